@@ -1,0 +1,114 @@
+Imports System.Windows
+Imports QuataVik.Accountant.BusinessObjects.Common
+Imports QuataVik.Core
+Imports QuataVik.Core.UI
+Imports DevExpress.Xpf.Core
+Imports DevExpress.Xpf.Core.MvvmSample
+Imports DevExpress.Xpf.Navigation
+Imports DevExpress.Xpf.Ribbon
+Imports System.Windows.Controls
+Imports QuataVik.Accountant.BusinessObjects
+
+Partial Public Class AccountingView
+    Inherits ModuleView
+
+    ''' <summary>
+    ''' Builds the accounting start screen. The title uses the same resource string as the
+    ''' accounting tile on the other screens.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+
+        ' Marks the navigation page declared in the markup as the accounting module.
+        AccountingPage.SubSystem = SubSystemTypes.Accounting
+
+        AccPageTitle.Text = Resources.Resources.Accounting
+
+        Dim theme As New Theme(Settings.GetApplicationTheme())
+        ThemeManager.SetTheme(Me, theme)
+
+        btnBack.VerticalAlignment = Windows.VerticalAlignment.Center
+        btnBack.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
+        btnBack.Margin = New Thickness(10, 0, 0, 0)
+        AccPageTitle.VerticalAlignment = Windows.VerticalAlignment.Center
+        AccPageTitle.Margin = New Thickness(5, 0, 0, 0)
+        AccPageTitle.FontSize = 24
+        Background = Settings.GetBackgroundBrush()
+        With TileView.TileBar
+            For Each item In SystemsUIList(SubSystemTypes.Accounting)
+                .Items.Add(item)
+            Next
+        End With
+
+    End Sub
+
+    ''' <summary>
+    ''' Returns tiles for every module except CurrentSystem that the user may open, in the order
+    ''' they are added here. In emergency mode only the administration tile can appear, so a
+    ''' non-administrator gets an empty list.
+    ''' </summary>
+    Public Shared Function SystemsUIList(ByVal CurrentSystem As SubSystemTypes) As List(Of TileBarItem)
+        Dim items As New List(Of TileBarItem)
+        If Not BOS.EmergencyMode Then
+            If CurrentSystem <> SubSystemTypes.Accounting AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Accounting) Then
+                items.Add(CreateSysItem(Resources.Resources.Accounting, NavigationMain.ShowAccountingViewCommand))
+            End If
+            If CurrentSystem <> SubSystemTypes.Materials AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Materials) Then
+                items.Add(CreateSysItem(Resources.Storage, NavigationMain.ShowMaterialsViewCommand))
+            End If
+            If CurrentSystem <> SubSystemTypes.ShortLifeItems AndAlso BOS.CS.CanAccessDB(SubSystemTypes.ShortLifeItems) Then
+                items.Add(CreateSysItem(Resources.Resources.ShortLifeItems, NavigationMain.ShowShortLifeItemsViewCommand))
+            End If
+            If CurrentSystem <> SubSystemTypes.Wages AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Wages) Then
+                items.Add(CreateSysItem(Resources.Resources.Salary, NavigationMain.ShowWagesViewCommand))
+            End If
+            If CurrentSystem <> SubSystemTypes.FixedAssets AndAlso BOS.CS.CanAccessDB(SubSystemTypes.FixedAssets) Then
+                items.Add(CreateSysItem(Resources.Resources.FixedAssets, NavigationMain.ShowFixedAssetsViewCommand))
+            End If
+
+            If CurrentSystem <> SubSystemTypes.Bank AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Bank) Then
+                items.Add(CreateSysItem(Resources.Bank, NavigationMain.ShowBankViewCommand))
+            End If
+        End If
+
+        ' This check is outside the emergency block, so administrators keep this tile in emergency
+        ' mode.
+        If CurrentSystem <> SubSystemTypes.AdminTools AndAlso BOS.IsAdmin Then
+            items.Add(CreateSysItem(Resources.AdministrativeTools, NavigationMain.ShowAdminToolsViewCommand))
+        End If
+        Return items
+    End Function
+    ''' <summary>
+    ''' A non-blank Image gives an icon tile that shows the name as a tooltip. A blank or whitespace
+    ''' Image gives a text tile.
+    ''' </summary>
+    Private Shared Function CreateSysItem(ByVal Systemname As String, ByVal cmd As Windows.Input.ICommand, Optional ByVal Image As String = "") As TileBarItem
+        Dim ss As New TileBarItem
+        If Not String.IsNullOrWhiteSpace(Image) Then
+            Dim img As New Image
+            img.Source = Settings.GetImage(Image)
+            ss.Content = img
+            ss.Command = cmd
+            ss.ToolTip = Systemname
+            ss.FontSize = 12
+        Else
+
+            Dim ht As New Documents.Hyperlink
+            Dim run As New Documents.Run(Systemname)
+            ht.Inlines.Add(run)
+            ss.Content = ht
+            ' In this branch the command is set only on the hyperlink. The tile's own Command
+            ' stays unset.
+            ht.Command = cmd
+            ht.Foreground = Windows.Media.Brushes.Black
+            ' Removes the underline a Hyperlink has by default.
+            ht.TextDecorations = Nothing
+            ss.Margin = New Thickness(5)
+            ss.FontSize = 14
+
+            ss.FontWeight = Windows.FontWeights.Normal
+            ss.VerticalAlignment = Windows.VerticalAlignment.Center
+        End If
+        Return ss
+    End Function
+End Class

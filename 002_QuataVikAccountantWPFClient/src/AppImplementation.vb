@@ -1,0 +1,7 @@
+Imports QuataVik.Core.UI
+
+
+
+Partial Class AppImplementation : Inherits AppImplementationBase
+
+End Class

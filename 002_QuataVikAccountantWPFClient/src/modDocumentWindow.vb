@@ -1,0 +1,418 @@
+Imports QuataVik.Accountant.BusinessObjects
+Imports Quatavik.Core
+Imports QuataVik.Core.UI
+Imports QuataVik.Core.PrintTemplatesSubstitution
+Imports QuataVik.Core.Directories
+
+Partial Module modDocumentWindow
+
+    ''' <summary>
+    ''' Maps a document to its editing window by DocType and returns Nothing for any type not
+    ''' listed, so callers must check for Nothing. Each CType throws InvalidCastException if the
+    ''' runtime object does not match its DocType, and a Nothing document fails here with
+    ''' NullReferenceException.
+    ''' </summary>
+    Friend Function GetDocumentWindow(ByVal document As Document) As IDocumentWindow
+
+        Dim res As IDocumentWindow = Nothing
+
+        Select Case document.DocType
+
+            Case DocumentType.CashIn
+                res = New CashInWindow() With {.Doc = CType(document, CashIn)}
+
+            Case DocumentType.CashOut
+                res = New CashOutWindow() With {.Doc = CType(document, CashOut)}
+
+            Case DocumentType.PayOrd
+                res = New PayOrdWindow() With {.Doc = CType(document, PayOrd)}
+
+            Case DocumentType.CurrencyConversion
+                res = New CurrencyConversionWindow() With {.Doc = CType(document, CurrencyConversion)}
+
+            Case DocumentType.SyntAccRevaluation
+                ' Both revaluation kinds share one window. The constructor flag is False for the
+                ' synthetic-account kind and True for the partner kind, and both set the same
+                ' property.
+                res = New SyntAccRevaluationWindow(False) With {.SyntOrPartRevaluationDoc = CType(document, SyntAccRevaluation)}
+
+            Case DocumentType.PartnerRevaluation
+                res = New SyntAccRevaluationWindow(True) With {.SyntOrPartRevaluationDoc = CType(document, PartnerRevaluation)}
+
+            Case DocumentType.SyntAccPartGroupRevaluation
+                res = New SyntAccPartGroupRevaluationWindow() With {.Doc = CType(document, SyntAccPartGroupRevaluation)}
+
+            Case DocumentType.ReceivedService
+                res = New ReceivedServiceWindow() With {.Doc = CType(document, ReceivedService)}
+
+            Case DocumentType.MTIncome
+                ' The MTIncome type opens MTIncomeWindow with the flag False and is cast to
+                ' QWIncome, not to a type named after MTIncome.
+                res = New MTIncomeWindow(False) With {.QWMTIncomeDoc = CType(document, QWIncome)}
+
+            Case DocumentType.QWIncomeRem
+                res = New QWIncomeRemWindow() With {.Doc = CType(document, QWIncomeRem)}
+
+            Case DocumentType.OverheadExp
+                res = New MTOverheadExpWindow() With {.Doc = CType(document, MTOverheadExp)}
+
+            Case DocumentType.MTImportDeclaration
+                res = New MTImportDeclarationWindow() With {.Doc = CType(document, MTImportDeclaration)}
+
+            Case DocumentType.MTExpense
+                res = New MTExpenseWindow() With {.Doc = CType(document, MTExpense)}
+
+            Case DocumentType.MTRevaluation
+                res = New MTRevaluationWindow() With {.Doc = CType(document, MTRevaluation)}
+
+            Case DocumentType.MTVATCorrection
+                res = New MTVATCorrectionWindow() With {.Doc = CType(document, MTVATCorrection)}
+
+            Case DocumentType.MTStockTaking
+                res = New MTStockTakingWindow() With {.Doc = CType(document, MTStockTaking)}
+
+            Case DocumentType.MemOrder
+                res = New MemOrderWindow() With {.Doc = CType(document, MemOrder)}
+
+            Case DocumentType.QWExploit
+                res = New QWExploitWindow() With {.Doc = CType(document, QWExploit)}
+
+            Case DocumentType.QWMove
+                res = New QWMoveWindow() With {.Doc = CType(document, QWMove)}
+
+            Case DocumentType.MTComplectation
+                res = New MTComplectationWindow() With {.Doc = CType(document, MTComplectation)}
+
+            Case DocumentType.MTDecomplectation
+                res = New MTDecomplectationWindow() With {.Doc = CType(document, MTDecomplectation)}
+
+            Case DocumentType.MTIncomeRem
+                res = New MTIncomeRemWindow() With {.Doc = CType(document, MTIncomeRem)}
+
+            Case DocumentType.InvoiceForPay
+                res = New InvoiceForPayWindow() With {.Doc = CType(document, InvoiceForPay)}
+
+            Case DocumentType.Reconciliation
+                res = New ReconciliationStatementWindow() With {.Doc = CType(document, Reconciliation)}
+
+            Case DocumentType.MTIncomeGE
+                res = New MTIncomeGEWindow With {.Doc = CType(document, MTIncomeGE)}
+
+            Case DocumentType.MTMoveGE
+                res = New MTMoveGEWindow With {.Doc = CType(document, MTMoveGE)}
+
+            Case DocumentType.MTInvoiceGE
+                res = New MTInvoiceGEWindow With {.Doc = CType(document, MTInvoiceGE)}
+
+            Case DocumentType.MTReturnToSupplierGE
+                res = New MTReturnToSupplierGEWindow With {.Doc = CType(document, MTReturnToSupplierGE)}
+
+            Case DocumentType.MTInvoiceUnitGE
+                res = New MTInvoiceUnitGEWindow With {.Doc = CType(document, MTInvoiceUnitGE)}
+
+            Case DocumentType.MTInvoiceRetail
+                res = New MTInvoiceRetailGEWindow With {.Doc = CType(document, MTInvoiceRetailGE)}
+
+            Case DocumentType.MTReturnFromCustomer
+                res = New MTReturnFromCustomerWindow With {.Doc = CType(document, MTReturnFromCustomer)}
+
+            Case DocumentType.QWOff
+                res = New QWOffWindow() With {.Doc = CType(document, QWOff)}
+
+            ' Two document types share this window, and each sets a different property, so exactly
+            ' one of them is set.
+            Case DocumentType.PUR_InvNum, DocumentType.PPP_InvNum
+                res = New InvNumDocumentWindow()
+
+                With CType(res, InvNumDocumentWindow)
+                    If document.DocType = DocumentType.PUR_InvNum Then
+                        .PUR_InvNumDoc = CType(document, InvNum)
+                    ElseIf document.DocType = DocumentType.PPP_InvNum Then
+                        .PPP_InvNumDoc = CType(document, FAPPP_PurchasePutting)
+                    End If
+                    ' The fixed-asset windows below all get FolderDocuments as their folder after
+                    ' the document is assigned.
+                    .Folder = InvNumDocumentWindow.CardFolder.FolderDocuments
+                End With
+
+            Case DocumentType.FAAMT_Amortisation
+                res = New FAAMT_AmortisationDocumentWindow()
+
+                With CType(res, FAAMT_AmortisationDocumentWindow)
+                    .FAAMT_AmortisationDoc = CType(document, FAAMT_Amortisation)
+                    .Folder = FAAMT_AmortisationDocumentWindow.CardFolder.FolderDocuments
+                End With
+
+            ' Five fixed-asset types share one window and one property, FAMOV_MovementDoc. Adding
+            ' a type here also needs a matching inner Case, or the property stays unset.
+            Case DocumentType.FAPIO_PuttingIntoOperation, DocumentType.FAMOV_Movement, DocumentType.FATMP_TemporaryDemounting, DocumentType.FARIO_ReturnInOperation, DocumentType.FAOFF_WriteOff
+                res = New FAMOV_MovementDocumentWindow()
+
+                With CType(res, FAMOV_MovementDocumentWindow)
+                    Select Case document.DocType
+                        Case DocumentType.FAMOV_Movement
+                            .FAMOV_MovementDoc = CType(document, FAMOV_Movement)
+                        Case DocumentType.FAPIO_PuttingIntoOperation
+                            .FAMOV_MovementDoc = CType(document, FAPIO_PuttingIntoOperation)
+                        Case DocumentType.FARIO_ReturnInOperation
+                            .FAMOV_MovementDoc = CType(document, FARIO_ReturnInOperation)
+                        Case DocumentType.FATMP_TemporaryDemounting
+                            .FAMOV_MovementDoc = CType(document, FATMP_TemporaryDemounting)
+                        Case DocumentType.FAOFF_WriteOff
+                            .FAMOV_MovementDoc = CType(document, FAOFF_WriteOff)
+                    End Select
+                    .Folder = FAMOV_MovementDocumentWindow.CardFolder.FolderDocuments
+                End With
+
+            ' Three types share this window but each sets its own property, so only one of the
+            ' three is set.
+            Case DocumentType.FAREC_Reconstruction, DocumentType.FARVL_Revaluation, DocumentType.FAPRT_PartialLiquidation
+                res = New FAREC_RVL_PRTDocumentWindow()
+
+                With CType(res, FAREC_RVL_PRTDocumentWindow)
+                    Select Case document.DocType
+                        Case DocumentType.FAREC_Reconstruction
+                            .FAREC_ReconstructionDoc = CType(document, FAREC_Reconstruction)
+                        Case DocumentType.FARVL_Revaluation
+                            .FARVL_RevaluationDoc = CType(document, FARVL_Revaluation)
+                        Case DocumentType.FAPRT_PartialLiquidation
+                            .FAPRT_PartialLiquidationDoc = CType(document, FAPRT_PartialLiquidation)
+                    End Select
+                    .Folder = FAREC_RVL_PRTDocumentWindow.CardFolder.FolderDocuments
+                End With
+
+            Case DocumentType.FASTR_StartDate
+                res = New FASTR_StartDateDocumentWindow()
+
+                With CType(res, FASTR_StartDateDocumentWindow)
+                    .FASTR_StartDateDoc = CType(document, FASTR_StartDate)
+                    .Folder = FASTR_StartDateDocumentWindow.CardFolder.FolderDocuments
+                End With
+
+            Case DocumentType.FAStockTaking
+                res = New FAStockTakingWindow() With {.Doc = CType(document, FAStockTaking)}
+
+            Case DocumentType.WG_ConstFeeHold
+                res = New WG_ConstFeeHoldWindow() With {.Doc = CType(document, WG_ConstFeeHold)}
+
+            Case DocumentType.WG_AutoFeeHold
+                res = New WG_AutoFeeHoldWindow() With {.Doc = CType(document, WG_AutoFeeHold)}
+
+            Case DocumentType.WG_SocBenefitCalc
+                res = New WG_VacationBenefitCalcGEWindow() With {.Doc = CType(document, WG_SocBenefitCalc)}
+
+            Case DocumentType.WG_Absences
+                res = New WG_AbsencesWindow() With {.Doc = CType(document, WG_Absences)}
+
+            Case DocumentType.WG_Payments
+                res = New WG_PaymentsWindow() With {.Doc = CType(document, WG_Payments)}
+
+            Case DocumentType.WG_PaymentsFromAccount
+                res = New WG_PaymentsFromAccWindow() With {.Doc = CType(document, WG_PaymentsFromAccount)}
+
+            Case DocumentType.WG_SyntEntries
+                res = New WG_SyntEntriesWindow() With {.Doc = CType(document, WG_SyntEntries)}
+
+            Case DocumentType.WG_AffirmWages
+                res = New WG_AffirmWagesWindow() With {.Doc = CType(document, WG_AffirmWages)}
+
+            Case DocumentType.HR_InOrder
+                res = New HR_InOrderWindow() With {.Doc = CType(document, HR_InOrder)}
+            Case DocumentType.HR_TransferOrder
+                res = New HR_TransferOrderWindow() With {.Doc = CType(document, HR_TransferOrder)}
+            Case DocumentType.HR_OffOrder
+                res = New HR_OffOrderWindow() With {.Doc = CType(document, HR_OffOrder)}
+
+        End Select
+
+        Return res
+
+    End Function
+
+    ''' <summary>
+    ''' Builds a preview from the default template of group "D" for the document's type. It returns
+    ''' either a temp file path for a Word template or a generated report, paired with the template
+    ''' caption.
+    ''' </summary>
+    Friend Function GetDocumentPreviewTemplate(ByVal DocISN As Guid) As Tuple(Of Object, String)
+
+        ' This load sits outside the Try, so its failures reach the caller unwrapped, not as
+        ' DocumentPreviewException.
+        Dim doc As Document = BOS.CS.LoadDocument(DocISN, False)
+
+        Try
+            Dim pTemplate As PrintTemplate = BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CType(doc.DocType, Byte), "")
+            If pTemplate.IsWordTemplate Then
+                ' The template is written to a temp file first because the substitution works on a
+                ' file path and changes it in place. The caller gets the path, and the file
+                ' outlives this call.
+                Using stream As System.IO.MemoryStream = BOS.CS.LoadPrintTemplate(pTemplate)
+                    Dim dataSource As Object = BOS.CS.GetDocumentPrintWrapper(doc)
+                    Dim binding As New TemplateBinding
+                    Dim printSubstitution As PrintTemplateSubstition = binding.GetPrintSubstitution(dataSource)
+                    Dim convertor As New PrintTemplateProcessor
+                    Dim fName As String = SettingsHelper.GetTempFileName(pTemplate.FileExtension, "")
+                    SettingsHelper.CopyToFile(fName, stream)
+
+                    ' This must follow CopyToFile, since it edits the file that call wrote.
+                    convertor.SubstituteToDOCX(printSubstitution, fName)
+
+                    Return New Tuple(Of Object, String)(fName, pTemplate.Caption)
+                End Using
+            Else
+                ' The report is created outside the Using and returned to the caller. Only the
+                ' template stream is disposed here.
+                Dim xrt As New XtraReportTemplate
+                Using stream As System.IO.MemoryStream = BOS.CS.LoadPrintTemplate(pTemplate)
+                    Dim dataSource As Object = BOS.CS.GetDocumentPrintWrapper(doc)
+                    ' Returns the title used below for the first bookmark. An empty title leaves
+                    ' the bookmark text as the layout set it.
+                    Dim sTitle As String = xrt.InitByDocumentType(New DocPrint(CType(doc.DocType, Byte)), dataSource)
+                    ' IsInnerXml picks the XML layout loader, and the other branch uses the
+                    ' standard layout loader.
+                    If pTemplate.IsInnerXml Then
+                        xrt.LoadLayoutFromXml(stream, False)
+                    Else
+                        xrt.LoadLayout(stream)
+                    End If
+                    ' CreateDocument must run before the bookmarks are read, because BookmarkNodes
+                    ' is filled only when the document is generated.
+                    xrt.CreateDocument()
+                    xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.Full)
+                    ' This is guarded for a report with no bookmarks and for an empty title.
+                    If xrt.PrintingSystem.Document.BookmarkNodes.Count > 0 AndAlso sTitle <> "" Then
+                        xrt.PrintingSystem.Document.BookmarkNodes(0).Text = sTitle
+                    End If
+                End Using
+
+                Return New Tuple(Of Object, String)(xrt, pTemplate.Caption)
+            End If
+
+        Catch ex As Exception
+            ' Only the message and DocISN are kept. The original exception is not passed on, so
+            ' its type and stack trace are lost.
+            Throw New DocumentPreviewException(ex.Message, DocISN)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' This works like GetDocumentPreviewTemplate but uses the first template matching
+    ''' templateName. It returns Nothing only when that first entry is Nothing.
+    ''' </summary>
+    Friend Function GetDocumentPreviewTemplateByName(ByVal DocISN As Guid, ByVal templateName As String) As Tuple(Of Object, String)
+
+        Dim doc As Document = BOS.CS.LoadDocument(DocISN, False)
+
+        Try
+            ' When several templates match, only the first is used. An empty match list throws on
+            ' (0) and is rethrown as DocumentPreviewException, while the check below handles only
+            ' a Nothing entry.
+            Dim pTemplate As PrintTemplate = BOS.Cache.Templates("D").GetDocumentPrintTemplates(CType(doc.DocType, Byte), templateName)(0)
+            If pTemplate IsNot Nothing Then
+                If pTemplate.IsWordTemplate Then
+                    Using stream As System.IO.MemoryStream = BOS.CS.LoadPrintTemplate(pTemplate)
+                        Dim dataSource As Object = BOS.CS.GetDocumentPrintWrapper(doc)
+                        Dim binding As New TemplateBinding
+                        Dim printSubstitution As PrintTemplateSubstition = binding.GetPrintSubstitution(dataSource)
+                        Dim convertor As New PrintTemplateProcessor
+                        Dim fName As String = SettingsHelper.GetTempFileName(pTemplate.FileExtension, "")
+                        SettingsHelper.CopyToFile(fName, stream)
+
+                        convertor.SubstituteToDOCX(printSubstitution, fName)
+
+                        Return New Tuple(Of Object, String)(fName, pTemplate.Caption)
+                    End Using
+                Else
+                    Dim xrt As New XtraReportTemplate
+                    Using stream As System.IO.MemoryStream = BOS.CS.LoadPrintTemplate(pTemplate)
+                        Dim dataSource As Object = BOS.CS.GetDocumentPrintWrapper(doc)
+                        Dim sTitle As String = xrt.InitByDocumentType(New DocPrint(CType(doc.DocType, Byte)), dataSource)
+
+                        If pTemplate.IsInnerXml Then
+                            xrt.LoadLayoutFromXml(stream, False)
+                        Else
+                            xrt.LoadLayout(stream)
+                        End If
+                        xrt.CreateDocument()
+                        xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.Full)
+                        If xrt.PrintingSystem.Document.BookmarkNodes.Count > 0 AndAlso sTitle <> "" Then
+                            xrt.PrintingSystem.Document.BookmarkNodes(0).Text = sTitle
+                        End If
+                    End Using
+
+                    Return New Tuple(Of Object, String)(xrt, pTemplate.Caption)
+                End If
+            End If
+        Catch ex As Exception
+            Throw New DocumentPreviewException(ex.Message, DocISN)
+        End Try
+
+        ' This is reached only when the first matching template is Nothing, because every other
+        ' path returns or throws.
+        Return Nothing
+
+    End Function
+
+    ''' <summary>
+    ''' Builds one preview for every template of the document's type, in the order the cache returns
+    ''' them. A type with no templates gives an empty list.
+    ''' </summary>
+    Friend Function GetDocumentPreviewTemplateList(ByVal DocISN As Guid) As List(Of Tuple(Of Object, String))
+
+        Dim doc As Document = BOS.CS.LoadDocument(DocISN, False)
+        Dim res As New List(Of Tuple(Of Object, String))
+
+        ' The result is all or nothing: if any template fails, no list is returned, including
+        ' previews already built for earlier templates. Temp files written before the failure stay
+        ' on disk.
+        Try
+            Dim pTemplateList As List(Of PrintTemplate) = BOS.Cache.Templates("D").GetDocumentPrintTemplates(CType(doc.DocType, Byte), "")
+            For Each pTemplate As PrintTemplate In pTemplateList
+
+                If pTemplate.IsWordTemplate Then
+                    Using stream As System.IO.MemoryStream = BOS.CS.LoadPrintTemplate(pTemplate)
+                        ' The print wrapper is fetched again for each template, not shared across
+                        ' them.
+                        Dim dataSource As Object = BOS.CS.GetDocumentPrintWrapper(doc)
+                        Dim binding As New TemplateBinding
+                        Dim printSubstitution As PrintTemplateSubstition = binding.GetPrintSubstitution(dataSource)
+                        Dim convertor As New PrintTemplateProcessor
+                        Dim fName As String = SettingsHelper.GetTempFileName(pTemplate.FileExtension, "")
+                        SettingsHelper.CopyToFile(fName, stream)
+
+                        convertor.SubstituteToDOCX(printSubstitution, fName)
+
+                        res.Add(New Tuple(Of Object, String)(fName, pTemplate.Caption))
+                    End Using
+                Else
+                    Dim xrt As New XtraReportTemplate
+                    Using stream As System.IO.MemoryStream = BOS.CS.LoadPrintTemplate(pTemplate)
+                        Dim dataSource As Object = BOS.CS.GetDocumentPrintWrapper(doc)
+                        Dim sTitle As String = xrt.InitByDocumentType(New DocPrint(CType(doc.DocType, Byte)), dataSource)
+
+                        If pTemplate.IsInnerXml Then
+                            xrt.LoadLayoutFromXml(stream, False)
+                        Else
+                            xrt.LoadLayout(stream)
+                        End If
+                        xrt.CreateDocument()
+                        xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.Full)
+                        If xrt.PrintingSystem.Document.BookmarkNodes.Count > 0 AndAlso sTitle <> "" Then
+                            xrt.PrintingSystem.Document.BookmarkNodes(0).Text = sTitle
+                        End If
+                        ' This is added inside the Using, but the report does not depend on the
+                        ' stream after CreateDocument. The caller owns each report.
+                        res.Add(New Tuple(Of Object, String)(xrt, pTemplate.Caption))
+                    End Using
+                End If
+            Next
+
+            Return res
+        Catch ex As Exception
+            Throw New DocumentPreviewException(ex.Message, DocISN)
+        End Try
+
+    End Function
+
+End Module

@@ -1,0 +1,6 @@
+Imports System.Windows
+
+Partial Class SetupWindow
+    Inherits Window
+
+End Class

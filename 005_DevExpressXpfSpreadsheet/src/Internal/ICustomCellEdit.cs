@@ -1,0 +1,5 @@
+namespace DevExpress.Xpf.Spreadsheet.Internal {
+	internal interface ICustomCellEdit {
+		void EnsureActualEditValue();
+	}
+}

@@ -1,0 +1,95 @@
+Imports DevExpress.Xpf.Grid
+Imports System.Windows
+Imports System.Windows.Data
+
+Public Class Mapper
+    Public Shared Function Convert(sourceColumn As DataViewColumn, getColumnType As Func(Of String, QuataVik.Core.DataColumnType)) As GridColumn
+        ' ReadOnly keeps values unchanged even though AllowEditing lets the cell editor open.
+        Dim column = New GridColumn() With {
+            .Name = sourceColumn.Name,
+            .FieldName = sourceColumn.Source,
+            .Header = sourceColumn.Caption,
+            .Visible = sourceColumn.Visible,
+            .AllowGrouping = DevExpress.Utils.DefaultBoolean.False,
+            .AllowEditing = DevExpress.Utils.DefaultBoolean.True,
+            .ReadOnly = True,
+            .AllowColumnFiltering = DevExpress.Utils.DefaultBoolean.True,
+            .FilterPopupMode = FilterPopupMode.CheckedList
+        }
+
+
+        Dim sourceColumn1 As DataViewColumn = sourceColumn
+        Dim dxColumn1 As GridColumn = column
+        ' A converter takes priority: the column returns here, and the type-based editors and
+        ' formats below are never applied. The binding path is the column's Name, not its Source.
+        If (sourceColumn1.Converter IsNot Nothing) Then
+            Dim b = New Binding(sourceColumn1.Name) With {
+                    .Converter = sourceColumn1.Converter,
+                    .Mode = BindingMode.TwoWay
+                }
+            dxColumn1.Binding = b
+            ' Image cells only work on this converter path. Editing is turned off so the image
+            ' cell cannot open a value editor.
+            If sourceColumn1.Format = "Image" Then
+                dxColumn1.CellTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(ModalBrowserWindow), "ColumnToImage"))
+                dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Object
+                dxColumn1.AllowEditing = DevExpress.Utils.DefaultBoolean.False
+            End If
+            Return column
+        End If
+        Select Case getColumnType(sourceColumn1.Source)
+            Case QuataVik.Core.DataColumnType.Date
+                ' Dynamic columns are given an unbound type so the grid knows the value type of a
+                ' field it does not bind to directly.
+                If sourceColumn1.isDynamic Then
+                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.DateTime
+                End If
+                dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.DateEditSettings()
+                ' Nothing also counts as empty here, but a whitespace-only format is passed on as
+                ' it is.
+                If sourceColumn1.Format = String.Empty Then
+                    dxColumn1.EditSettings.DisplayFormat = "dd/MM/yy"
+                Else
+                    dxColumn1.EditSettings.DisplayFormat = sourceColumn1.Format
+                End If
+
+            Case QuataVik.Core.DataColumnType.Decimal
+                If sourceColumn1.isDynamic Then
+                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Decimal
+                End If
+                dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
+                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(Controls.PopupCalcEditExt), "ColumnDisplayTemplate"))
+                If sourceColumn1.Format = String.Empty Then
+                    dxColumn1.EditSettings.DisplayFormat = DecimalExtension.GetCurrencyFormat(16, 2)
+                Else
+                    dxColumn1.EditSettings.DisplayFormat = sourceColumn1.Format
+                End If
+
+            Case QuataVik.Core.DataColumnType.Integer
+                If sourceColumn1.isDynamic Then
+                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Integer
+                End If
+                ' With a blank or whitespace format, the integer column keeps the grid's default
+                ' editor and has no display template.
+                If String.IsNullOrWhiteSpace(sourceColumn1.Format) Then
+                    Return column
+                End If
+                dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
+                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(Controls.PopupCalcEditExt), "ColumnDisplayTemplate"))
+                dxColumn1.EditSettings.DisplayFormat = sourceColumn1.Format
+
+            Case QuataVik.Core.DataColumnType.String
+                If sourceColumn1.isDynamic Then
+                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.String
+                End If
+
+            Case QuataVik.Core.DataColumnType.Boolean
+                If sourceColumn1.isDynamic Then
+                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Boolean
+                End If
+        End Select
+
+
+        Return column
+    End Function
+End Class

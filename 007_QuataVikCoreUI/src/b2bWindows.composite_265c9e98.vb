@@ -1,0 +1,10 @@
+Imports QuataVik.Core.Settings
+Imports QuataVik.Core.UI.b2bClient
+Imports DevExpress.Xpf.LayoutControl
+Imports DevExpress.Xpf.Editors
+Imports DevExpress.Xpf.Ribbon
+Imports DevExpress.Xpf.Grid
+Imports DevExpress.XtraEditors.Controls.Internal
+Imports DevExpress.XtraPrinting.Native.WebClientUIControl
+Imports System.Security.AccessControl
+Imports System.IO.Packaging

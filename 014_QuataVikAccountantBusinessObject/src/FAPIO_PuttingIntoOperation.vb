@@ -1,0 +1,46 @@
+Public Class FAPIO_PuttingIntoOperation
+	Inherits FAMOV_Movement
+
+	Public Sub New(ByVal BOS As BusinessObjectsServer)
+		MyBase.New(BOS)
+	End Sub
+
+	Public Sub New(ByVal BOS As BusinessObjectsServer, ByVal mISN As Guid)
+		MyBase.New(BOS, mISN)
+	End Sub
+
+	''' <summary>
+	''' Built on the same server without an ISN; CopyDoc then fills it from this document.
+	''' </summary>
+	Friend Overrides Function Clone() As Document
+		Dim aClone As New FAPIO_PuttingIntoOperation(BOS)
+		CopyDoc(aClone)
+		Return aClone
+	End Function
+
+	Public Overrides Function PrepareToExport() As Core.Exchange.ExchangeBase()
+		Dim Document = New Exchange.FAPuttingIntoOperation
+		CopyDocForExport(Document)
+		With Document
+			' A fresh list per call, one row per FAMoveList entry; no entries gives an empty
+			' specification.
+			.Specification = New List(Of Exchange.FAMoveSpecificationRow)
+			For Each MoveRow In FAMoveList
+				Dim SpecificationRow = New Exchange.FAMoveSpecificationRow() With
+				{
+					.InvNumCode = MoveRow.InvNumCode,
+					.BalSyntAccount = MoveRow.BalSyntAccount,
+					.DepSyntAccount = MoveRow.DepSyntAccount,
+					.ExpSyntAccount = MoveRow.ExpSyntAccount,
+					.FinIsDepreciate = MoveRow.FinIsDepreciate,
+					.TaxIsDepreciate = MoveRow.TaxIsDepreciate
+				}
+				.Specification.Add(SpecificationRow)
+			Next
+		End With
+
+		' Always one exchange document.
+		Return New QuataVik.Core.Exchange.ExchangeBase() {Document}
+	End Function
+
+End Class
