@@ -1,4 +1,3 @@
-using QuataVik.b2b.V2.BusinessUnit;
 using System;
 using System.Collections.Generic;
 using System.Text;

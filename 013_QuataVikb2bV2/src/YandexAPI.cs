@@ -72,7 +72,7 @@ namespace QuataVik.b2b.V2
             // string.
             url.Append(Uri.EscapeDataString(address));
 
-            HttpWebRequest request = B2BClient.CreateRequest("GET", url.ToString(), "");
+            HttpWebRequest request = B2BClient.CreateRequest("GET", url.ToString(), "", null);
             HttpWebResponse response = null;
             try
             {
