@@ -11,7 +11,7 @@ Partial Public Class ECR
     Public Async Function ConnectAsync(cancellationToken As CancellationToken) As Task
         Try
             TcpClient = New TcpClient()
-            Await TaskExtensions.HandleCancellation(
+            Await TaskExtensions.HandleCancellation(Of Object)(
                 Task.Factory.FromAsync(AddressOf TcpClient.BeginConnect, AddressOf TcpClient.EndConnect, IP, Port, Nothing),
                 cancellationToken)
             TcpStream = TcpClient.GetStream()
@@ -49,7 +49,7 @@ Partial Public Class ECR
     <ComVisible(False)>
     Private Async Function SendAndReceiveAsync(buffer() As Byte, cancellationToken As CancellationToken) As Task(Of Byte())
         Try
-            Await TaskExtensions.HandleCancellation(
+            Await TaskExtensions.HandleCancellation(Of Object)(
                 Task.Factory.FromAsync(AddressOf TcpStream.BeginWrite, AddressOf TcpStream.EndWrite, buffer, 0, buffer.Length, Nothing),
                 cancellationToken)
 
