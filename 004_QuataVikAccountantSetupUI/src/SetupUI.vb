@@ -1,6 +1,8 @@
 Imports Microsoft.Tools.WindowsInstallerXml
 Imports Microsoft.Tools.WindowsInstallerXml.Bootstrapper
 
+<Assembly: BootstrapperApplication(GetType(SetupUI))>
+
 Public Class SetupUI : Inherits BootstrapperApplication
 
     Protected Overrides Sub Run()
