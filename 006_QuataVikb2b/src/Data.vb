@@ -70,6 +70,26 @@ Public Enum ProductState As Short
     [New] = 4
     Closed = 8
 End Enum
+''' <summary>
+''' Legal status numbers of the service Organization.LegalStatus, read by
+''' Organization.DecodeLegalStatus. Zero is no status.
+''' </summary>
+<ComVisible(True), Guid("1A62A843-2D93-4E1F-983B-553E22A4CC63")>
+Public Enum OrganizationLegalStatus As Short
+    AO = 1
+    LLC = 2
+    JSC = 3
+    CJSC = 4
+    OJSC = 5
+    CMY = 6
+    [Private] = 7
+    PrivateLLC = 8
+    CO = 9
+    CC = 10
+    CSMO = 11
+    SSMO = 12
+    SMO = 13
+End Enum
 <ComVisible(True), Guid("D9324265-83E9-46A2-AAE8-4D84E3A76A46")>
 Public Interface IAuthenticate
     ''' <summary>

@@ -8,7 +8,7 @@ Imports System.Xml.Serialization
 <Guid("B1F14A16-1048-487B-868A-951E3327DAC8")>
 <ComVisible(True)>
 <ClassInterface(ClassInterfaceType.AutoDual)>
-<XmlRoot([Namespace]:="http://www.quatavik.am/b2b/", ElementName:=RootElement, IsNullable:=False)>
+<XmlRoot([Namespace]:="http://www.quatavik.am/b2b/", ElementName:=b2bDocCollection.RootElement, IsNullable:=False)>
 <XmlType([Namespace]:="http://www.quatavik.am/b2b/")>
 Public Class b2bDocCollection
 

@@ -30,7 +30,7 @@ Class DocumentStatistics
     ''' Holds elements this contract does not define, so a record that is read and then sent back
     ''' keeps them. The setter raises no PropertyChanged.
     ''' </summary>
-    <Global.System.Runtime.Serialization.ExtensionDataAttribute()> _
+    <Global.System.ComponentModel.BrowsableAttribute(false)> _
     Public Property ExtensionData() As System.Runtime.Serialization.ExtensionDataObject Implements System.Runtime.Serialization.IExtensibleDataObject.ExtensionData
         Get
             Return Me.extensionDataField
@@ -123,7 +123,7 @@ Class DocumentStatisticsResult
     
     Private DataField As System.Collections.Generic.List(Of DocumentStatistics)
     
-    <Global.System.Runtime.Serialization.ExtensionDataAttribute()> _
+    <Global.System.ComponentModel.BrowsableAttribute(false)> _
     Public Property ExtensionData() As System.Runtime.Serialization.ExtensionDataObject Implements System.Runtime.Serialization.IExtensibleDataObject.ExtensionData
         Get
             Return Me.extensionDataField
@@ -192,7 +192,7 @@ Class ChunkedResultOfProductVhJ2pvVQ
     
     Private RowsField As System.Collections.Generic.List(Of Product)
     
-    <Global.System.Runtime.Serialization.ExtensionDataAttribute()> _
+    <Global.System.ComponentModel.BrowsableAttribute(false)> _
     Public Property ExtensionData() As System.Runtime.Serialization.ExtensionDataObject Implements System.Runtime.Serialization.IExtensibleDataObject.ExtensionData
         Get
             Return Me.extensionDataField
@@ -354,7 +354,7 @@ Class Product
     <System.Runtime.Serialization.OptionalFieldAttribute()> _
     Private UnitsField As System.Collections.Generic.List(Of ProductUnit)
     
-    <Global.System.Runtime.Serialization.ExtensionDataAttribute()> _
+    <Global.System.ComponentModel.BrowsableAttribute(false)> _
     Public Property ExtensionData() As System.Runtime.Serialization.ExtensionDataObject Implements System.Runtime.Serialization.IExtensibleDataObject.ExtensionData
         Get
             Return Me.extensionDataField
@@ -617,7 +617,7 @@ Class ProductUnit
     <System.Runtime.Serialization.OptionalFieldAttribute()> _
     Private BarCodesField As System.Collections.Generic.List(Of String)
     
-    <Global.System.Runtime.Serialization.ExtensionDataAttribute()> _
+    <Global.System.ComponentModel.BrowsableAttribute(false)> _
     Public Property ExtensionData() As System.Runtime.Serialization.ExtensionDataObject Implements System.Runtime.Serialization.IExtensibleDataObject.ExtensionData
         Get
             Return Me.extensionDataField
@@ -720,7 +720,7 @@ Class Unit
     
     Private ActorIdField As Integer
     
-    <Global.System.Runtime.Serialization.ExtensionDataAttribute()> _
+    <Global.System.ComponentModel.BrowsableAttribute(false)> _
     Public Property ExtensionData() As System.Runtime.Serialization.ExtensionDataObject Implements System.Runtime.Serialization.IExtensibleDataObject.ExtensionData
         Get
             Return Me.extensionDataField

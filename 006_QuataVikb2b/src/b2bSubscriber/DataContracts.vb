@@ -6,7 +6,7 @@ Namespace b2bSubscriber
 
     Partial Friend Class Product
 
-        Friend Sub New(p As b2b.Product)
+        Friend Sub New(p As Global.QuataVik.b2b.Product)
             Me.Id = p.Id
             Me.Guid = p.Guid
             Me.ActorId = p.ActorId
@@ -34,7 +34,7 @@ Namespace b2bSubscriber
 
     Partial Friend Class ProductUnit
 
-        Friend Sub New(u As b2b.ProductUnit)
+        Friend Sub New(u As Global.QuataVik.b2b.ProductUnit)
             Me.UnitId = u.UnitId
             Me.Name = u.Name.Trim
             Me.IsDefault = u.isDefault
