@@ -1,0 +1,100 @@
+Imports QuataVik.ECRConnector
+Imports QuataVik.ECRConnector.Utilities
+Imports Xunit
+
+''' <summary>
+''' The ECR jobs against the cash register stand-in (stubs/ECRSimulator) on 127.0.0.1 and a free port.
+''' </summary>
+Public Class Part010Tests
+    Implements IDisposable
+
+    Private Const RegisterPassword As String = "ecr-password"
+    Private ReadOnly Register As New Global.ECRSimulator.CashRegister(RegisterPassword)
+
+    Public Sub New()
+        Register.Cashiers.Add(New Global.ECRSimulator.Cashier With {.Id = 3, .Name = "Cashier 3", .Pin = "4321", .Deps = {1}})
+        Register.Departments.Add(New Global.ECRSimulator.Department With {.Id = 1, .Name = "Shop", .Type = 1})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Register.Dispose()
+    End Sub
+
+    Private Function Connected(Optional password As String = RegisterPassword) As ECR
+        Dim ecr As New ECR("127.0.0.1", Register.Port, password)
+        ecr.Connect()
+        Return ecr
+    End Function
+
+    Private Shared Function NewItem(qty As Decimal, price As Decimal, name As String) As Item
+        Return New Item With {.dep = 1, .qty = qty, .price = price, .productCode = "001", .productName = name, .unit = "pc"}
+    End Function
+
+    <Fact>
+    Public Sub GetOperatorsAndDeps_ListsTheRegistersCashiersAndDepartments()
+        Dim response = Connected().GetOperatorsAndDeps()
+
+        Dim cashier = Assert.Single(response.c)
+        Assert.Equal(3, cashier.id)
+        Assert.Equal("Cashier 3", cashier.name)
+        Assert.Equal({1}, cashier.deps)
+        Assert.Equal("Shop", Assert.Single(response.d).name)
+    End Sub
+
+    <Fact>
+    Public Sub OperatorLogin_TakesTheSessionKey()
+        Dim response = Connected().OperatorLogin(3, "4321")
+
+        Assert.Equal(24, response.GetKeyBytes().Length)
+    End Sub
+
+    <Fact>
+    Public Sub PrintReceipt_TotalIsTheSumOfTheItems()
+        Dim ecr = Connected()
+        ecr.OperatorLogin(3, "4321")
+        ecr.AddItemToList(NewItem(2, 150, "Bread"))
+        ecr.AddItemToList(NewItem(1.5D, 200, "Cheese"))
+
+        Dim response = CType(ecr.PrintReceipt(PrintMode.Product, Nothing, 700), PrintReceiptResponse)
+
+        Assert.Equal(600, response.total)
+        Assert.Equal(100, response.change)
+        Assert.Equal(1, response.rseq)
+    End Sub
+
+    <Fact>
+    Public Sub PrintReturnReceipt_ReturnsPartOfASoldReceipt()
+        Dim ecr = Connected()
+        ecr.OperatorLogin(3, "4321")
+        Dim sold = CType(ecr.PrintReceipt(PrintMode.Product, New List(Of Item) From {NewItem(2, 150, "Bread"), NewItem(1, 300, "Cheese")}, 600), PrintReceiptResponse)
+        Dim request = CType(ecr.PrintReturnReceiptRequest(), PrintReturnReceiptRequest)
+        request.crn = sold.crn
+        request.returnTicketId = sold.rseq
+        request.returnItemList = New List(Of ReturnItem) From {New ReturnItem With {.rpid = 0, .quantity = 1}}
+        request.cashAmountForReturn = 150
+
+        Dim returned = CType(ecr.PrintReturnReceipt(request), PrintReceiptResponse)
+
+        Assert.Equal(150, returned.total)
+        Assert.Equal(sold.rseq + 1, returned.rseq)
+    End Sub
+
+    <Fact>
+    Public Sub WrongPassword_RaisesECRException()
+        Dim ecr = Connected("wrong-password")
+
+        Dim ex = Assert.Throws(Of ECRException)(Sub() ecr.GetOperatorsAndDeps())
+        Assert.Equal(101, ex.ErrCode)
+        Assert.Equal(101, Assert.Throws(Of ECRException)(Sub() ecr.OperatorLogin(3, "4321")).ErrCode)
+    End Sub
+
+    <Fact>
+    Public Sub PrintReceipt_RefusesAProductNameOverFiftyCharacters()
+        Dim ecr = Connected()
+        ecr.OperatorLogin(3, "4321")
+        ecr.AddItemToList(NewItem(1, 100, New String("x"c, 51)))
+
+        Dim ex = Assert.Throws(Of ECRException)(Sub() ecr.PrintReceipt(PrintMode.Product, Nothing, 100))
+        Assert.Equal(PRINT_RECEIPT_ERROR_EMPTY_NAME, ex.ErrCode)
+    End Sub
+End Class
