@@ -20,7 +20,8 @@ Public Enum DayType As Short
 End Enum
 ''' <summary>
 ''' Uses the same bits as the service DocumentType, with PurchaseOrder at Order's 1. The
-''' service's Message = 16 has no member here.
+''' service's Message = 16 has no member here. ConsumptionInvoice, MovementSheet and ReceiptNote
+''' are the sales management kinds; the service has no bits for them.
 ''' </summary>
 <ComVisible(True), Guid("76955CEC-7330-41F8-9E34-57B50A363216"), Flags()>
 Public Enum DocumentType As Short
@@ -29,6 +30,9 @@ Public Enum DocumentType As Short
     WayBill = 2
     InvoiceForPayment = 4
     ReconciliationStatement = 8
+    ConsumptionInvoice = 32
+    MovementSheet = 64
+    ReceiptNote = 128
 End Enum
 ''' <summary>
 ''' Red takes 0 where the service MarkerType has Default. Values 1 to 8 match its colors in
