@@ -519,7 +519,7 @@ Public Class Employee
     ' The salary account must exist and be a leaf; an account with Ident set also needs a
     ' partner.
     If Not String.IsNullOrWhiteSpace(SalaryAcc) Then
-      Dim Acc SolriVik.BusinessObjects.Directories.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(SalaryAcc, True)
+      Dim Acc As QuataVik.Accountant.BusinessObjects.Directories.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(SalaryAcc, True)
       If Acc Is Nothing Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.EmployeeSalaryAccNotExist, EmployeeCode.Trim, SalaryAcc.Trim), "SalaryAcc")
       ElseIf Not Acc.Leaf Then

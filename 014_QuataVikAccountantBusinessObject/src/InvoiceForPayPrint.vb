@@ -9,9 +9,9 @@ Public Class InvoiceForPayPrint
 
 #Region "Properties"
 
-    Public Property Supplier SolriVik.BusinessObjects.PrintUtils.InvSupplierInfo
-    Public Property Storage SolriVik.BusinessObjects.Directories.StoragesRow
-    Public Property Buyer SolriVik.BusinessObjects.PrintUtils.InvBuyerInfo
+    Public Property Supplier As QuataVik.Accountant.BusinessObjects.PrintUtils.InvSupplierInfo
+    Public Property Storage As QuataVik.Accountant.BusinessObjects.Directories.StoragesRow
+    Public Property Buyer As QuataVik.Accountant.BusinessObjects.PrintUtils.InvBuyerInfo
     Public Property DocNum As String = ""
     Public Property DocDate As String = ""
     Public Property DocDateToSymbol As String = ""

@@ -7,7 +7,7 @@ Imports QuataVik.Core
 ''' </summary>
 Public Class MTIncomeGEPrint
     Implements IAnalyticable
-    Public Property Company SolriVik.BusinessObjects.PrintUtils.CompanyRequisites
+    Public Property Company As QuataVik.Accountant.BusinessObjects.PrintUtils.CompanyRequisites
     Public Property DocNum As String = String.Empty
     Public Property DocDate As String = String.Empty
     Public Property Comment As String = String.Empty

@@ -402,7 +402,7 @@ Public Class WG_SyntEntries
             .AnalyticGroup1 = AnalyticGroup1
             .AnalyticGroup2 = AnalyticGroup2
             .CalcDate = CalcDate
-            Dim newrow SolriVik.BusinessObjects.Exchange.SyntEntriesSpecificationRow
+            Dim newrow As QuataVik.Accountant.BusinessObjects.Exchange.SyntEntriesSpecificationRow
 
             ' The export specification carries only the employee code and department. ID and name
             ' are not exported.

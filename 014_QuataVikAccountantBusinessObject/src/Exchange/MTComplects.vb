@@ -98,7 +98,7 @@ Namespace Exchange
         End Property
 
         Public Overrides Sub Import(ByVal bos As Core.BusinessObjectsServerBase, ByVal mode As Core.Exchange.ImportMode)
-            Dim Material SolriVik.BusinessObjects.Directories.MaterialsCacheRow
+            Dim Material As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow
 
             ' The kit material is resolved before the part. A missing kit or part throws before
             ' anything is added.
@@ -111,7 +111,7 @@ Namespace Exchange
                 ' "1" looks PartCode up among materials and "2" among services. Any other Type
                 ' leaves PartID at 0, and the row is still added.
                 If Type = "1" Then
-                    Dim MaterialPart SolriVik.BusinessObjects.Directories.MaterialsCacheRow
+                    Dim MaterialPart As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow
                     MaterialPart = .Cache.Materials.GetMaterialByCode(PartCode, True)
                     If MaterialPart Is Nothing Then Throw New Core.ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.MaterialNotExist, PartCode))
                     PartID = MaterialPart.MTID
@@ -149,7 +149,7 @@ Namespace Exchange
         End Property
 
         Public Overrides Sub Import(ByVal bos As Core.BusinessObjectsServerBase, ByVal mode As Core.Exchange.ImportMode)
-            Dim Material SolriVik.BusinessObjects.Directories.MaterialsCacheRow
+            Dim Material As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow
             Dim PartID As Integer
 
             ' Nothing means no parts, so nothing is validated or added.
@@ -161,7 +161,7 @@ Namespace Exchange
                         ' Here an unknown Type gives PartID -1, whereas MTComplectPart.Import
                         ' leaves 0.
                         If item.Type = "1" Then
-                            Dim MaterialPart SolriVik.BusinessObjects.Directories.MaterialsCacheRow
+                            Dim MaterialPart As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow
                             MaterialPart = .Cache.Materials.GetMaterialByCode(item.PartCode, True)
                             If MaterialPart Is Nothing Then Throw New Core.ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.MaterialNotExist, item.PartCode))
                             PartID = MaterialPart.MTID

@@ -79,7 +79,7 @@ Public Class MTExpense
         StoreDocument(bos, newDoc, req, True)
     End Sub
 
-    Private Sub InitializeDocument(ByVal bos As BusinessObjectsServer, ByVal doc SolriVik.BusinessObjects.MTExpense)
+    Private Sub InitializeDocument(ByVal bos As BusinessObjectsServer, ByVal doc As QuataVik.Accountant.BusinessObjects.MTExpense)
         With doc
             .DocNum = DocumentNumber
             .DocDate = DocumentDate
@@ -233,7 +233,7 @@ Public Class MTMove
         ISN = newDoc.ISN.ToString()
     End Sub
 
-    Private Sub InitializeDocument(ByVal bos As BusinessObjectsServer, ByVal doc SolriVik.BusinessObjects.MTMove)
+    Private Sub InitializeDocument(ByVal bos As BusinessObjectsServer, ByVal doc As QuataVik.Accountant.BusinessObjects.MTMove)
         With doc
             .DocNum = DocumentNumber
             .DocDate = DocumentDate
