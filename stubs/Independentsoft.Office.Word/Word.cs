@@ -1,5 +1,5 @@
 // Stand-in for Independentsoft.Office.Word (Independentsoft.Office library): a DOCX document read
-// with DocumentFormat.OpenXml, its body, paragraphs, runs and texts, text replacement and saving.
+// with DocumentFormat.OpenXml, its body, paragraphs, runs, texts and pictures, text replacement and saving.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -10,6 +10,9 @@ using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Packaging;
 using Independentsoft.Office.Word.HeaderFooter;
 using Independentsoft.Office.Word.Tables;
+using A = DocumentFormat.OpenXml.Drawing;
+using DW = DocumentFormat.OpenXml.Drawing.Wordprocessing;
+using PIC = DocumentFormat.OpenXml.Drawing.Pictures;
 using W = DocumentFormat.OpenXml.Wordprocessing;
 
 namespace Independentsoft.Office.Word
@@ -234,7 +237,7 @@ namespace Independentsoft.Office.Word
             if (element.Parent != null)
                 element.Remove();
             if (from != null && to != null && from != to)
-                foreach (var blip in element.Descendants<DocumentFormat.OpenXml.Drawing.Blip>().Where(b => b.Embed != null))
+                foreach (var blip in element.Descendants<A.Blip>().Where(b => b.Embed != null))
                     blip.Embed = to.GetIdOfPart(to.AddPart(from.GetPartById(blip.Embed)));
             var section = _container.ChildElements.LastOrDefault() as W.SectionProperties;
             if (section != null)
@@ -318,6 +321,69 @@ namespace Independentsoft.Office.Word
         public IList<Text> Content
         {
             get { return Element.Elements<W.Text>().Select(t => new Text(t)).ToList(); }
+        }
+
+        /// <summary>Appends the picture, in line with the text; its image goes into the part that holds the run.</summary>
+        public void Add(Picture picture)
+        {
+            var part = Element.Ancestors().OfType<OpenXmlPartRootElement>().FirstOrDefault()?.OpenXmlPart
+                ?? throw new InvalidOperationException("The run is not in a document.");
+            Element.AppendChild(picture.ToDrawing(part));
+        }
+    }
+
+    /// <summary>An image file shown in line with the text, its size in millimetres.</summary>
+    public class Picture
+    {
+        private const long EmuPerMillimetre = 36000;
+
+        public Picture(string fileName)
+        {
+            FileName = fileName;
+        }
+
+        public string FileName { get; }
+        public double Width { get; set; }
+        public double Height { get; set; }
+
+        internal W.Drawing ToDrawing(OpenXmlPart part)
+        {
+            ImagePart image;
+            switch (System.IO.Path.GetExtension(FileName).ToLowerInvariant())
+            {
+                case ".jpg": case ".jpeg": image = AddImage(part, ImagePartType.Jpeg); break;
+                case ".gif": image = AddImage(part, ImagePartType.Gif); break;
+                case ".bmp": image = AddImage(part, ImagePartType.Bmp); break;
+                case ".tif": case ".tiff": image = AddImage(part, ImagePartType.Tiff); break;
+                default: image = AddImage(part, ImagePartType.Png); break;
+            }
+            using (var stream = File.OpenRead(FileName))
+                image.FeedData(stream);
+            long cx = (long)(Width * EmuPerMillimetre), cy = (long)(Height * EmuPerMillimetre);
+            uint id = (uint)(part.RootElement.Descendants<DW.DocProperties>().Count() + 1);
+            var name = System.IO.Path.GetFileName(FileName);
+            return new W.Drawing(new DW.Inline(
+                new DW.Extent { Cx = cx, Cy = cy },
+                new DW.DocProperties { Id = id, Name = name },
+                new A.Graphic(new A.GraphicData(new PIC.Picture(
+                        new PIC.NonVisualPictureProperties(new PIC.NonVisualDrawingProperties { Id = 0U, Name = name },
+                            new PIC.NonVisualPictureDrawingProperties()),
+                        new PIC.BlipFill(new A.Blip { Embed = part.GetIdOfPart(image) }, new A.Stretch(new A.FillRectangle())),
+                        new PIC.ShapeProperties(new A.Transform2D(new A.Offset { X = 0L, Y = 0L }, new A.Extents { Cx = cx, Cy = cy }),
+                            new A.PresetGeometry(new A.AdjustValueList()) { Preset = A.ShapeTypeValues.Rectangle })))
+                    { Uri = "http://schemas.openxmlformats.org/drawingml/2006/picture" }))
+            { DistanceFromTop = 0U, DistanceFromBottom = 0U, DistanceFromLeft = 0U, DistanceFromRight = 0U });
+        }
+
+        private static ImagePart AddImage(OpenXmlPart part, PartTypeInfo type)
+        {
+            switch (part)
+            {
+                case MainDocumentPart main: return main.AddImagePart(type);
+                case HeaderPart header: return header.AddImagePart(type);
+                case FooterPart footer: return footer.AddImagePart(type);
+                default: throw new InvalidOperationException("Pictures go in the body, a header or a footer.");
+            }
         }
     }
 
