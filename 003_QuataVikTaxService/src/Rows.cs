@@ -259,15 +259,15 @@ namespace QuataVik.TaxService
       if (SupplyDate.HasValue)
       {
         buf.Append(SupplyDate.Value.ToString("dd-MM-yyyy", CultureInfo.InvariantCulture));
-        buf.Append('$');
       }
+      buf.Append('$');
       buf.Append(BuyerTin.TrimEnd());
       buf.Append('$');
       buf.Append(BuyerName.TrimEnd());
       buf.Append('$');
-      buf.Append(AccDocType);
-      buf.Append('$');
       buf.Append(Total.ToString(CultureInfo.InvariantCulture));
+      buf.Append('$');
+      buf.Append(AccDocType);
       return buf.ToString();
     }
 

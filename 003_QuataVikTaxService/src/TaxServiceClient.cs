@@ -40,6 +40,13 @@ namespace QuataVik.TaxService
 
         public short Language { get; set; }
 
+        [ComVisible(false)]
+        public static class tkLanguage
+        {
+            public const short hy = TaxServiceLanguage.hy;
+            public const short en = TaxServiceLanguage.en;
+        }
+
         public Transferred Transferred { get; set; }
 
         public int RowCountPerCall { get; set; }
@@ -348,7 +355,7 @@ namespace QuataVik.TaxService
                     invoiceFilter.StartPositionSpecified = true;
                     invoiceFilter.Count = cnt;
                     invoiceFilter.CountSpecified = true;
-                    GetInvoicesResponse response = null;
+                    Native.GetInvoicesResponse response = null;
                     try
                     {
                         response = InvoiceService.getReceivedList(request);
@@ -549,7 +556,7 @@ namespace QuataVik.TaxService
                     invoiceFilter.Count = Math.Min(cnt, count - transferred);
                     invoiceFilter.CountSpecified = true;
 
-                    GetInvoicesResponse response = null;
+                    Native.GetInvoicesResponse response = null;
                     try
                     {
                         response = OpenAndGetInvoiceService(i).getReceivedList(request);
@@ -802,7 +809,7 @@ namespace QuataVik.TaxService
                     invoiceFilter.Count = cnt;
                     invoiceFilter.CountSpecified = true;
 
-                    GetInvoicesResponse response = null;
+                    Native.GetInvoicesResponse response = null;
                     try
                     {
                         response = InvoiceService.getSubmittedList(request);
@@ -1000,7 +1007,7 @@ namespace QuataVik.TaxService
                     invoiceFilter.Count = Math.Min(cnt, count - transferred);
                     invoiceFilter.CountSpecified = true;
 
-                    GetInvoicesResponse response = null;
+                    Native.GetInvoicesResponse response = null;
                     try
                     {
                         response = OpenAndGetInvoiceService(i).getSubmittedList(request);
@@ -1275,9 +1282,9 @@ namespace QuataVik.TaxService
         private static string GetInvoicesDraftDirectory(string tin)
         {
             // windows7 like
-            var dir = new DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.CommonDesktopDirectory));
+            var dir = new DirectoryInfo(GetCommonDesktopDirectory());
 
-            return Path.Combine(dir.Parent.FullName, @"tp3\drafts\einvoicing", tin);
+            return Path.Combine(dir.Parent.FullName, "tp3", "drafts", "einvoicing", tin);
         }
 
         private static string GetInvoicesDraftIndexFile(string Tin)
@@ -1310,9 +1317,16 @@ namespace QuataVik.TaxService
         private static string GetAccDocDraftDirectory(string tin)
         {
             // windows7 like
-            var dir = new DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.CommonDesktopDirectory));
+            var dir = new DirectoryInfo(GetCommonDesktopDirectory());
 
-            return Path.Combine(dir.Parent.FullName, @"tp3\drafts\accdoc", tin);
+            return Path.Combine(dir.Parent.FullName, "tp3", "drafts", "accdoc", tin);
+        }
+
+        private static string GetCommonDesktopDirectory()
+        {
+            // Mono names no common desktop: there the user's desktop stands for it.
+            string dir = Environment.GetFolderPath(Environment.SpecialFolder.CommonDesktopDirectory);
+            return dir != "" ? dir : Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory);
         }
 
         private static string GetAccDocDraftIndexFile(string Tin)
@@ -1414,7 +1428,7 @@ namespace QuataVik.TaxService
                     accDocFilter.StartPositionSpecified = true;
                     accDocFilter.Count = cnt;
                     accDocFilter.CountSpecified = true;
-                    GetAccDocsResponse response = null;
+                    Native.GetAccDocsResponse response = null;
                     try
                     {
                         response = AccDocService.getAccDocReceivedList(request);
@@ -1669,7 +1683,7 @@ namespace QuataVik.TaxService
                     accDocFilter.Count = Math.Min(cnt, count - transferred);
                     accDocFilter.CountSpecified = true;
 
-                    GetAccDocsResponse response = null;
+                    Native.GetAccDocsResponse response = null;
                     try
                     {
                         response = OpenAndGetAccDocService(i).getAccDocReceivedList(request);
@@ -1904,7 +1918,7 @@ namespace QuataVik.TaxService
                     accDocFilter.Count = Math.Min(cnt, count - transferred);
                     accDocFilter.CountSpecified = true;
 
-                    GetAccDocsResponse response = null;
+                    Native.GetAccDocsResponse response = null;
                     try
                     {
                         response = OpenAndGetAccDocService(i).getAccDocSubmittedList(request);
@@ -1992,7 +2006,7 @@ namespace QuataVik.TaxService
                     accDocFilter.Count = RowCountPerCall;
                     accDocFilter.CountSpecified = true;
 
-                    GetAccDocsResponse response = AccDocService.getAccDocSubmittedList(request);
+                    Native.GetAccDocsResponse response = AccDocService.getAccDocSubmittedList(request);
                     CheckStatus(response.Status);
 
                     if (response.AccDocListElement != null)

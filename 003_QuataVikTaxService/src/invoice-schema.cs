@@ -721,6 +721,8 @@ namespace QuataVik.TaxService {
         
         private bool tinNotRequiredFieldSpecified;
         
+        private string statusField;
+        
         [System.Xml.Serialization.XmlElementAttribute("Passport", typeof(string))]
         [System.Xml.Serialization.XmlElementAttribute("TIN", typeof(string))]
         [System.Xml.Serialization.XmlChoiceIdentifierAttribute("ItemElementName")]
@@ -840,6 +842,15 @@ namespace QuataVik.TaxService {
             }
             set {
                 this.tinNotRequiredFieldSpecified = value;
+            }
+        }
+        
+        public string Status {
+            get {
+                return this.statusField;
+            }
+            set {
+                this.statusField = value;
             }
         }
     }
