@@ -20,7 +20,7 @@ Partial Public Class AccountingView
         InitializeComponent()
 
         ' Marks the navigation page declared in the markup as the accounting module.
-        AccountingPage.SubSystem = SubSystemTypes.Accounting
+        AccountingPage.SubSystem = SubSystemTypes.AccountantSS
 
         AccPageTitle.Text = Resources.Resources.Accounting
 
@@ -35,7 +35,7 @@ Partial Public Class AccountingView
         AccPageTitle.FontSize = 24
         Background = Settings.GetBackgroundBrush()
         With TileView.TileBar
-            For Each item In SystemsUIList(SubSystemTypes.Accounting)
+            For Each item In SystemsUIList(SubSystemTypes.AccountantSS)
                 .Items.Add(item)
             Next
         End With
@@ -50,23 +50,23 @@ Partial Public Class AccountingView
     Public Shared Function SystemsUIList(ByVal CurrentSystem As SubSystemTypes) As List(Of TileBarItem)
         Dim items As New List(Of TileBarItem)
         If Not BOS.EmergencyMode Then
-            If CurrentSystem <> SubSystemTypes.Accounting AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Accounting) Then
+            If CurrentSystem <> SubSystemTypes.AccountantSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.AccountantSS) Then
                 items.Add(CreateSysItem(Resources.Resources.Accounting, NavigationMain.ShowAccountingViewCommand))
             End If
-            If CurrentSystem <> SubSystemTypes.Materials AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Materials) Then
+            If CurrentSystem <> SubSystemTypes.MaterialsSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.MaterialsSS) Then
                 items.Add(CreateSysItem(Resources.Storage, NavigationMain.ShowMaterialsViewCommand))
             End If
-            If CurrentSystem <> SubSystemTypes.ShortLifeItems AndAlso BOS.CS.CanAccessDB(SubSystemTypes.ShortLifeItems) Then
+            If CurrentSystem <> SubSystemTypes.ShortLifeItemsSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.ShortLifeItemsSS) Then
                 items.Add(CreateSysItem(Resources.Resources.ShortLifeItems, NavigationMain.ShowShortLifeItemsViewCommand))
             End If
-            If CurrentSystem <> SubSystemTypes.Wages AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Wages) Then
+            If CurrentSystem <> SubSystemTypes.SalarySS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.SalarySS) Then
                 items.Add(CreateSysItem(Resources.Resources.Salary, NavigationMain.ShowWagesViewCommand))
             End If
-            If CurrentSystem <> SubSystemTypes.FixedAssets AndAlso BOS.CS.CanAccessDB(SubSystemTypes.FixedAssets) Then
+            If CurrentSystem <> SubSystemTypes.FixedAssetsSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.FixedAssetsSS) Then
                 items.Add(CreateSysItem(Resources.Resources.FixedAssets, NavigationMain.ShowFixedAssetsViewCommand))
             End If
 
-            If CurrentSystem <> SubSystemTypes.Bank AndAlso BOS.CS.CanAccessDB(SubSystemTypes.Bank) Then
+            If CurrentSystem <> SubSystemTypes.BankSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.BankSS) Then
                 items.Add(CreateSysItem(Resources.Bank, NavigationMain.ShowBankViewCommand))
             End If
         End If

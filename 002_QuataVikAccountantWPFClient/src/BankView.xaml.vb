@@ -16,7 +16,7 @@ Partial Public Class BankView
     Public Sub New()
         InitializeComponent()
 
-        BankPage.SubSystem = SubSystemTypes.Bank
+        BankPage.SubSystem = SubSystemTypes.BankSS
 
         BankPageTitle.Text = Resources.Bank
 
@@ -33,7 +33,7 @@ Partial Public Class BankView
         With TileView.TileBar
             ' Passing Bank leaves out the bank tile. The other tiles follow the access and
             ' emergency rules in SystemsUIList.
-            For Each item In AccountingView.SystemsUIList(SubSystemTypes.Bank)
+            For Each item In AccountingView.SystemsUIList(SubSystemTypes.BankSS)
                 .Items.Add(item)
             Next
         End With

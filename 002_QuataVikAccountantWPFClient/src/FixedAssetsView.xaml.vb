@@ -16,7 +16,7 @@ Partial Public Class FixedAssetsView
         InitializeComponent()
 
         ' Marks the navigation page declared in the markup as the fixed assets module.
-        NavPage.SubSystem = SubSystemTypes.FixedAssets
+        NavPage.SubSystem = SubSystemTypes.FixedAssetsSS
 
         PageTitle.Text = Resources.Resources.FixedAssets
 
@@ -33,7 +33,7 @@ Partial Public Class FixedAssetsView
         With TileView.TileBar
             ' Passing FixedAssets leaves out this module's own tile. The others depend on database
             ' access, emergency mode and administrator rights.
-            For Each item In AccountingView.SystemsUIList(SubSystemTypes.FixedAssets)
+            For Each item In AccountingView.SystemsUIList(SubSystemTypes.FixedAssetsSS)
                 .Items.Add(item)
             Next
         End With

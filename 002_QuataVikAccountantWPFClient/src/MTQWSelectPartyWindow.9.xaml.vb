@@ -135,7 +135,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 End With
             Case DocumentType.Expense
-                Dim MTExpenseSpecification SolriVik.BusinessObjects.MTExpense.MTExpenseSpecificationRow
+                Dim MTExpenseSpecification As QuataVik.Accountant.BusinessObjects.MTExpense.MTExpenseSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     MTExpenseSpecification = New Accountant.BusinessObjects.MTExpense.MTExpenseSpecificationRow(mMTExpenseDoc)
                     mMTExpenseList.Add(MTExpenseSpecification)
@@ -209,7 +209,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 End With
             Case DocumentType.QWExploit
-                Dim MTQWExploiteSpecification SolriVik.BusinessObjects.QWExploit.QWExploitSpecificationRow
+                Dim MTQWExploiteSpecification As QuataVik.Accountant.BusinessObjects.QWExploit.QWExploitSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     MTQWExploiteSpecification = New Accountant.BusinessObjects.QWExploit.QWExploitSpecificationRow(qwExploitDoc)
                     qwExploitList.Add(MTQWExploiteSpecification)
@@ -251,7 +251,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 End With
             Case DocumentType.MTComplectation
-                Dim RowSpecification SolriVik.BusinessObjects.MTComplectation.MTComplectationSpecificationRow
+                Dim RowSpecification As QuataVik.Accountant.BusinessObjects.MTComplectation.MTComplectationSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     RowSpecification = New Accountant.BusinessObjects.MTComplectation.MTComplectationSpecificationRow(mtComplectationDoc)
                     mtComplectationList.Add(RowSpecification)
@@ -324,7 +324,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 End With
             Case DocumentType.QWMove
-                Dim QWMoveSpecification SolriVik.BusinessObjects.QWMove.QWMoveSpecificationRow
+                Dim QWMoveSpecification As QuataVik.Accountant.BusinessObjects.QWMove.QWMoveSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     QWMoveSpecification = New Accountant.BusinessObjects.QWMove.QWMoveSpecificationRow(mQWMoveDoc)
                     mQWMoveList.Add(QWMoveSpecification)
@@ -368,7 +368,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 End With
             Case DocumentType.QWOff
-                Dim QWOffSpecification SolriVik.BusinessObjects.QWOff.QWOffSpecificationRow
+                Dim QWOffSpecification As QuataVik.Accountant.BusinessObjects.QWOff.QWOffSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     QWOffSpecification = New Accountant.BusinessObjects.QWOff.QWOffSpecificationRow(mQWOffDoc)
                     mQWOffList.Add(QWOffSpecification)

@@ -11,7 +11,7 @@ Public Partial Class MaterialsView
            InitializeComponent()
            ' Named elements exist only after InitializeComponent, so every setting below must
            ' follow it.
-           MaterialsPage.SubSystem = SubSystemTypes.Material
+           MaterialsPage.SubSystem = SubSystemTypes.MaterialsSS
            MaterialsPageTitle.Text = Core.Resources.Storage
            DevExpress.Xpf.Core.ThemeManager.SetTheme(Me, New DevExpress.Xpf.Core.Theme(CoreUI.Settings.GetApplicationTheme(False)))
            btnBack.VerticalAlignment = VerticalAlignment.Center
@@ -25,7 +25,7 @@ Public Partial Class MaterialsView
            With TileView.TileBar
                ' Uses the same SubSystemTypes value as the page, so the tiles and the page show
                ' one section.
-               For Each item As TileBarItem In AccountingView.SystemsUIList(SubSystemTypes.Material)
+               For Each item As TileBarItem In AccountingView.SystemsUIList(SubSystemTypes.MaterialsSS)
                    .Items.Add(item)
                Next
            End With

@@ -10,7 +10,7 @@ Public Partial Class ShortLifeItemsView
     Public Sub New()
         InitializeComponent()
         ' Named elements exist only after InitializeComponent, so this setup must come after it.
-        NavPage.SubSystem = SubSystemTypes.Short_Lifed
+        NavPage.SubSystem = SubSystemTypes.ShortLifeItemsSS
         PageTitle.Text = BusinessObjects.Resources.Resources.ShortLifeItems
         DevExpress.Xpf.Core.ThemeManager.SetTheme(Me, New DevExpress.Xpf.Core.Theme(CoreUI.Settings.GetApplicationTheme(False)))
         btnBack.VerticalAlignment = VerticalAlignment.Center
@@ -24,7 +24,7 @@ Public Partial Class ShortLifeItemsView
         With TileView.TileBar
             ' Uses the same Short_Lifed value as the page's SubSystem, so the tiles and the page
             ' show one section.
-            For Each item As TileBarItem In AccountingView.SystemsUIList(SubSystemTypes.Short_Lifed)
+            For Each item As TileBarItem In AccountingView.SystemsUIList(SubSystemTypes.ShortLifeItemsSS)
                 .Items.Add(item)
             Next
         End With

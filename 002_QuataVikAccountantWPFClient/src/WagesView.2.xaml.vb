@@ -10,7 +10,7 @@ Public Partial Class WagesView
     Public Sub New()
         InitializeComponent()
         ' Named elements exist only after InitializeComponent, so this setup must come after it.
-        NavPage.SubSystem = SubSystemTypes.Wages
+        NavPage.SubSystem = SubSystemTypes.SalarySS
         PageTitle.Text = BusinessObjects.Resources.Resources.Salary
         ' The theme is set on this view, so its own controls take the application theme.
         DevExpress.Xpf.Core.ThemeManager.SetTheme(Me, New DevExpress.Xpf.Core.Theme(CoreUI.Settings.GetApplicationTheme(False)))
@@ -24,7 +24,7 @@ Public Partial Class WagesView
         With TileView.TileBar
             ' Uses the same Wages value as the page's SubSystem, so the tiles and the page show
             ' one section.
-            For Each item As TileBarItem In AccountingView.SystemsUIList(SubSystemTypes.Wages)
+            For Each item As TileBarItem In AccountingView.SystemsUIList(SubSystemTypes.SalarySS)
                 .Items.Add(item)
             Next
         End With

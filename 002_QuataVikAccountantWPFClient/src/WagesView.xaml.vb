@@ -15,7 +15,7 @@ Partial Public Class WagesView
     Public Sub New()
         InitializeComponent()
 
-        NavPage.SubSystem = SubSystemTypes.Wages
+        NavPage.SubSystem = SubSystemTypes.SalarySS
 
         ' Uses the Salary resource, the same caption the wages tile shows on the other screens.
         PageTitle.Text = Resources.Resources.Salary
@@ -36,7 +36,7 @@ Partial Public Class WagesView
         With TileView.TileBar
             ' Passing Wages leaves out the Salary tile. In emergency mode only an administrator
             ' gets a tile here.
-            For Each item In AccountingView.SystemsUIList(SubSystemTypes.Wages)
+            For Each item In AccountingView.SystemsUIList(SubSystemTypes.SalarySS)
                 .Items.Add(item)
             Next
         End With

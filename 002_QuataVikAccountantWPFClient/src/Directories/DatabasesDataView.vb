@@ -104,7 +104,7 @@ Namespace Directories
 
         Public Overrides Sub Add()
             ' The demo check runs before anything is created, and again for copies.
-            BOS.CS.CheckForDemo(CommonConst.DemoCheck.Databases)
+            BOS.CS.CheckForDemo(CommonConst.DemoCheck.DB)
 
             Dim ad As New AccountingDatabase(BOS)
             ' Access is granted on the new object before the window opens.
@@ -120,7 +120,7 @@ Namespace Directories
             End If
             Dim drow As DatabasesRow = CType(CurrentViewPanel.FocusedRow, DatabasesRow)
             If drow IsNot Nothing Then
-                BOS.CS.CheckForDemo(CommonConst.DemoCheck.Databases)
+                BOS.CS.CheckForDemo(CommonConst.DemoCheck.DB)
                 ' The copy starts from a clone of the focused database and opens in ADD mode. The
                 ' last argument is True here and False for a plain Add.
                 Dim ad As AccountingDatabase = (New AccountingDatabase(BOS, drow.Name)).Clone

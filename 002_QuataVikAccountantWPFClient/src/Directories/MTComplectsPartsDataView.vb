@@ -42,14 +42,14 @@ Namespace Directories
             Else
                 ' For a single kit the caption shows its code and name. If the kit is not in the
                 ' cache, both are left empty.
-                Dim mc SolriVik.BusinessObjects.Directories.MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByID(MyClass.MyintMTDestID, True)
+                Dim mc As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByID(MyClass.MyintMTDestID, True)
                 Return String.Format(Accountant.BusinessObjects.Resources.Resources.MTComplect, If(mc Is Nothing, "", mc.MTCode), If(mc Is Nothing, "", mc.Caption))
             End If
         End Function
 #End Region
 
 #Region "class properties"
-        Public ReadOnly Property InnerDataProvider SolriVik.BusinessObjects.Directories.MTComplectsPartsDataProvider
+        Public ReadOnly Property InnerDataProvider As QuataVik.Accountant.BusinessObjects.Directories.MTComplectsPartsDataProvider
             Get
                 Return DirectCast(MyClass.DataProvider, Accountant.BusinessObjects.Directories.MTComplectsPartsDataProvider)
             End Get
@@ -150,7 +150,7 @@ Namespace Directories
             Dim mtcpr As MTComplectsPartsRow = DirectCast(Main.CurrentViewPanel.FocusedRow, MTComplectsPartsRow)
             If mtcpr Is Nothing Then Exit Sub
 
-            Dim Provider SolriVik.BusinessObjects.Directories.MTComplectsPartsDataProvider = MyClass.InnerDataProvider
+            Dim Provider As QuataVik.Accountant.BusinessObjects.Directories.MTComplectsPartsDataProvider = MyClass.InnerDataProvider
 
             ' The confirmation names the kit only when the list spans several kits. The default
             ' answer is No.
@@ -175,7 +175,7 @@ Namespace Directories
         Private Class ComplectsEditDialog
             Inherits DialogWindow
 
-            Private provider SolriVik.BusinessObjects.Directories.MTComplectsPartsDataProvider
+            Private provider As QuataVik.Accountant.BusinessObjects.Directories.MTComplectsPartsDataProvider
             Private MyintMTDestID As Integer
             Private bShowMTDestColumn As Boolean
 
@@ -207,7 +207,7 @@ Namespace Directories
             ''' key or TS, so saving it adds a new row.
             ''' </summary>
             Friend Overloads Sub Invoke(Optional ByVal forCreateCopy As Boolean = False)
-                Dim mtcpr SolriVik.BusinessObjects.Directories.MTComplectsPartsRow = Nothing
+                Dim mtcpr As QuataVik.Accountant.BusinessObjects.Directories.MTComplectsPartsRow = Nothing
                 If Main.CurrentViewPanel IsNot Nothing Then
                     mtcpr = DirectCast(Main.CurrentViewPanel.FocusedRow, Accountant.BusinessObjects.Directories.MTComplectsPartsRow)
                 End If
@@ -438,7 +438,7 @@ Namespace Directories
                 ' Any type other than "1" is resolved as a service. Codes are looked up in the
                 ' cache, and a missing code stops the save with a message naming the trimmed code.
                 If DD_Type.Code = "1" Then
-                    Dim mcr SolriVik.BusinessObjects.Directories.MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByCode(DD_MTSource.Code, True)
+                    Dim mcr As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByCode(DD_MTSource.Code, True)
                     If mcr Is Nothing Then
                         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.MaterialNotExist, DD_MTSource.Code.Trim()))
                     End If
@@ -451,7 +451,7 @@ Namespace Directories
                         Throw New ASException(QuataVik.Core.Resources.InvalidComplectMt)
                     End If
                 Else
-                    Dim scr SolriVik.BusinessObjects.Directories.ServicesCacheRow = Main.BOS.Cache.Services.GetServiceByCode(DD_MTSource.Code, True)
+                    Dim scr As QuataVik.Accountant.BusinessObjects.Directories.ServicesCacheRow = Main.BOS.Cache.Services.GetServiceByCode(DD_MTSource.Code, True)
                     If scr Is Nothing Then
                         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ServiceNotExist, DD_MTSource.Code.Trim()))
                     End If
@@ -502,7 +502,7 @@ Namespace Directories
                 Dim MyintMTSourceID As Integer
                 Dim MyMTSourceCode As String
                 If DD_Type.Code = "1" Then
-                    Dim mcr SolriVik.BusinessObjects.Directories.MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByCode(DD_MTSource.Code, True)
+                    Dim mcr As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByCode(DD_MTSource.Code, True)
                     If mcr Is Nothing Then
                         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.MaterialNotExist, DD_MTSource.Code.Trim()))
                     End If
@@ -513,7 +513,7 @@ Namespace Directories
                         Throw New ASException(QuataVik.Core.Resources.InvalidComplectMt)
                     End If
                 Else
-                    Dim scr SolriVik.BusinessObjects.Directories.ServicesCacheRow = Main.BOS.Cache.Services.GetServiceByCode(DD_MTSource.Code, True)
+                    Dim scr As QuataVik.Accountant.BusinessObjects.Directories.ServicesCacheRow = Main.BOS.Cache.Services.GetServiceByCode(DD_MTSource.Code, True)
                     If scr Is Nothing Then
                         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ServiceNotExist, DD_MTSource.Code.Trim()))
                     End If

@@ -674,7 +674,7 @@ Namespace Reports
                 If mFirstRow AndAlso mInvNumState.State <> "4" Then
                     departmentOut = mInvNumState.Department
                     EmplID = mInvNumState.EmplIDResp
-                    Dim mEmp SolriVik.BusinessObjects.Directories.EmployeesCacheRow = BOS.Cache.Employees.GetEmployeeByID(EmplID, True)
+                    Dim mEmp As QuataVik.Accountant.BusinessObjects.Directories.EmployeesCacheRow = BOS.Cache.Employees.GetEmployeeByID(EmplID, True)
                     ' The responsible person must exist in the employee cache, because its code
                     ' becomes ResponsePersonOutCode of the new document. A missing entry stops the
                     ' operation.
@@ -713,7 +713,7 @@ Namespace Reports
                             Throw New ASException(String.Format(Resources_Accountant.FAOpDepartMatch & ", " & departmentOut & ", " & mInvNumState.Department))
                         End If
                         If mInvNumState.EmplIDResp <> EmplID Then
-                            Dim mEmp SolriVik.BusinessObjects.Directories.EmployeesCacheRow = BOS.Cache.Employees.GetEmployeeByID(mInvNumState.EmplIDResp, True)
+                            Dim mEmp As QuataVik.Accountant.BusinessObjects.Directories.EmployeesCacheRow = BOS.Cache.Employees.GetEmployeeByID(mInvNumState.EmplIDResp, True)
                             Throw New ASException(String.Format(Resources_Accountant.FAOpEmloyeeMatch & ", " & employeeOutCode & ", " & If(mEmp Is Nothing, "", mEmp.EmployeeCode)))
                         End If
                         mFARow = New FAMOV_Movement.FAMoveSpecificationRow(mFAMOV_Movement)

@@ -720,7 +720,7 @@ Namespace Reports
                     If String.IsNullOrWhiteSpace(MaterialCode) Then
                         .MTID = -1
                     Else
-                        Dim materialRow SolriVik.BusinessObjects.Directories.MaterialsCacheRow = _
+                        Dim materialRow As QuataVik.Accountant.BusinessObjects.Directories.MaterialsCacheRow = _
                                 BOS.Cache.Materials.GetMaterialByCode(MaterialCode, True)
 
                         If materialRow IsNot Nothing Then
@@ -733,7 +733,7 @@ Namespace Reports
                     If String.IsNullOrWhiteSpace(PartnerCode) Then
                         .PartnerID = -1
                     Else
-                        Dim partnerRow SolriVik.BusinessObjects.Directories.PartnersCacheRow = _
+                        Dim partnerRow As QuataVik.Accountant.BusinessObjects.Directories.PartnersCacheRow = _
                                 BOS.Cache.Partners.GetPartnerByCode(PartnerCode, True)
                         If partnerRow IsNot Nothing Then
                             .PartnerID = partnerRow.PartID
