@@ -7,9 +7,6 @@ using System.ServiceModel;
 using System.Text;
 using QuataVik.Core.Directories;
 using QuataVik.Core.GE.Common;
-using QuataVik.Core.GE.WSGeorgianBanks.DataService;
-using QuataVik.Core.WebClientCore;
-using QuataVik.Core.Directories.Interops;
 using Exception = System.Exception;
 
 namespace QuataVik.Core.GE
@@ -97,17 +94,17 @@ namespace QuataVik.Core.GE
 			catch (System.TimeoutException)
 			{
 				InnerClient.Abort();
-				throw new ASException(String.Format(Resources.ServiceCallTimeOut, "ExchangeRates"));
+				throw new ASException(String.Format(QuataVik.Core.Resources.ServiceCallTimeOut, "ExchangeRates"));
 			}
 			catch (CommunicationException)
 			{
 				InnerClient.Abort();
-				throw new ASException(String.Format(Resources.CommunicationFail, "ExchangeRates"));
+				throw new ASException(String.Format(QuataVik.Core.Resources.CommunicationFail, "ExchangeRates"));
 			}
 			catch (Exception)
 			{
 				InnerClient.Abort();
-				throw new ASException(String.Format(Resources.ServiceCallUnexpectedError, "ExchangeRates"));
+				throw new ASException(String.Format(QuataVik.Core.Resources.ServiceCallUnexpectedError, "ExchangeRates"));
 			}
 			// Rate and Quantity become decimals, so Base keeps the unit count the rate is quoted
 			// for.
@@ -140,17 +137,17 @@ namespace QuataVik.Core.GE
 			catch (System.TimeoutException)
 			{
 				InnerClient.Abort();
-				throw new ASException(String.Format(Resources.ServiceCallTimeOut, "ExchangeRates"));
+				throw new ASException(String.Format(QuataVik.Core.Resources.ServiceCallTimeOut, "ExchangeRates"));
 			}
 			catch (CommunicationException)
 			{
 				InnerClient.Abort();
-				throw new ASException(String.Format(Resources.CommunicationFail, "ExchangeRates"));
+				throw new ASException(String.Format(QuataVik.Core.Resources.CommunicationFail, "ExchangeRates"));
 			}
 			catch (Exception)
 			{
 				InnerClient.Abort();
-				throw new ASException(String.Format(Resources.ServiceCallUnexpectedError, "ExchangeRates"));
+				throw new ASException(String.Format(QuataVik.Core.Resources.ServiceCallUnexpectedError, "ExchangeRates"));
 			}
 
 			foreach (CurrencyRate row in wsResult)

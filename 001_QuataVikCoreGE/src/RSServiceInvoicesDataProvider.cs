@@ -1,6 +1,5 @@
 using QuataVik.Core.GE.Common;
-using QuataVik.Core.GE.eInvoicing;
-using QuataVik.Core.WebClientCore;
+using eInvoicing;
 using System.Collections.Generic;
 
 namespace QuataVik.Core.GE

@@ -51,7 +51,7 @@ namespace QuataVik.Core.GE
 				foreach (BuyerWayBillsResponseRow row in result)
 				{
 					if ((row.Status !=  GEConst.RCGEWayBillsStatuses.Deleted)
-					&& (row.Type != (int)GEConst.ShippingTypes.INT))
+					&& (row.Type != (int)GEConst.ShippingTypes.InternalShipping))
 					{
 						row.StatusCaption = GECommon.DecodeRSGEWayBillStatus(row.Status);
 						string TypeCaption;

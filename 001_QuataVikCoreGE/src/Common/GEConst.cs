@@ -93,6 +93,14 @@ namespace QuataVik.Core.GE.Common
             SubWayBill
         }
 
+        /// <summary>
+        /// Raw waybill status codes of the service, compared with the int Status of its rows.
+        /// </summary>
+        public struct RCGEWayBillsStatuses
+        {
+            public const int Deleted = -1;
+        }
+
         public enum ImportFromJournalTypes : short
         {
             IssuedWayBills = 1,

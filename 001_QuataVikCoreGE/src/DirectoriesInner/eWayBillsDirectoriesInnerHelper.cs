@@ -3,7 +3,6 @@ using System.Resources;
 using System.Text;
 using System.Globalization;
 using QuataVik.Core.DirectoriesInner;
-using QuataVik.Core.eInvoicing;
 
 
 namespace QuataVik.Core.GE.DirectoriesInner

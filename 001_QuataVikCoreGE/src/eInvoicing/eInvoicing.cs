@@ -806,7 +806,7 @@ namespace QuataVik.Core.GE
         private void eInvoicingClientErrorHandler(Exception ex)
         {
             if (ex is EndpointNotFoundException)
-                throw new ASException(Resources.IBEndpointNotFound);
+                throw new ASException(QuataVik.Core.Resources.IBEndpointNotFound);
             else
                 throw new ASException(ex.Message);
         }

@@ -4,7 +4,6 @@ using System.ServiceModel;
 using QuataVik.Core.GE.eInvoicingGE;
 using QuataVik.Core;
 using System.Resources;
-using QuataVik.Core.Common;
 
 
 namespace QuataVik.Core.GE.eInvoicingGE

@@ -1,4 +1,3 @@
-using QuataVik.Core.eInvoicing;
 using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
