@@ -1,0 +1,124 @@
+// Stand-in for the DevExpress.Xpf.Core namespace (DevExpress.Xpf.Core.v19.1): themed windows, tab control,
+// buttons, theme names, message box and the image markup extension, as the suite's WPF parts use them.
+// Nothing is drawn: the controls are the plain WPF controls they stand for and keep the values set on them.
+using System;
+using System.Collections.Generic;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Markup;
+
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/core", "DevExpress.Xpf.Core")]
+[assembly: XmlnsPrefix("http://schemas.devexpress.com/winfx/2008/xaml/core", "dx")]
+
+namespace DevExpress.Xpf.Core
+{
+    /// <summary>A window with the suite's look; here a plain Window.</summary>
+    public class DXWindow : Window
+    {
+        public bool IsMaximizable { get; set; } = true;
+        public bool IsMinimizable { get; set; } = true;
+        public bool ShowIcon { get; set; } = true;
+        public bool ShowTitle { get; set; } = true;
+    }
+
+    public class DXDialogWindow : DXWindow { }
+
+    /// <summary>Tab control whose selected page the code moves by container.</summary>
+    public class DXTabControl : TabControl
+    {
+        public DXTabItem SelectedContainer
+        {
+            get { return ItemContainerGenerator.ContainerFromItem(SelectedItem) as DXTabItem ?? SelectedItem as DXTabItem; }
+            set { SelectedItem = value; }
+        }
+    }
+
+    public class DXTabItem : TabItem
+    {
+        public DXTabControl Owner { get { return ItemsControl.ItemsControlFromItemContainer(this) as DXTabControl ?? Parent as DXTabControl; } }
+    }
+
+    public enum ScrollBars { None, Auto, Visible }
+
+    /// <summary>A button with a drop-down part that shows PopupContent.</summary>
+    public class DropDownButton : Button
+    {
+        public object PopupContent { get; set; }
+        public bool IsPopupOpen { get; set; }
+        public Dock ArrowAlignment { get; set; }
+    }
+
+    public class SplitButton : DropDownButton { }
+
+    /// <summary>A named theme; the list holds the themes the suite offers.</summary>
+    public class Theme
+    {
+        static readonly List<Theme> themes = new List<Theme>();
+        public Theme(string name) { Name = name; FullName = name; }
+        public string Name { get; private set; }
+        public string FullName { get; set; }
+        public string Category { get; set; }
+        public bool ShowInThemeSelector { get; set; } = true;
+        public static IList<Theme> Themes { get { return themes; } }
+        public static Theme FindTheme(string name)
+        {
+            foreach (var t in themes) if (t.Name == name) return t;
+            return null;
+        }
+        public static void RegisterTheme(Theme theme) { themes.Add(theme); }
+        public override string ToString() { return Name; }
+    }
+
+    /// <summary>Theme names, kept per element and for the application.</summary>
+    public static class ThemeManager
+    {
+        public static readonly DependencyProperty ThemeNameProperty =
+            DependencyProperty.RegisterAttached("ThemeName", typeof(string), typeof(ThemeManager), new PropertyMetadata(null));
+        public static string GetThemeName(DependencyObject d) { return (string)d.GetValue(ThemeNameProperty); }
+        public static void SetThemeName(DependencyObject d, string value) { d.SetValue(ThemeNameProperty, value); }
+        public static string ApplicationThemeName { get; set; }
+        public static string ActualApplicationThemeName { get { return ApplicationThemeName; } }
+    }
+
+    public static class ApplicationThemeHelper
+    {
+        public static string ApplicationThemeName
+        {
+            get { return ThemeManager.ApplicationThemeName; }
+            set { ThemeManager.ApplicationThemeName = value; }
+        }
+        public static void UpdateApplicationThemeName() { }
+    }
+
+    public enum DXMessageBoxImage { None, Error, Question, Warning, Information }
+
+    /// <summary>Message box; shows the standard WPF one.</summary>
+    public static class DXMessageBox
+    {
+        public static MessageBoxResult Show(string text) { return MessageBox.Show(text); }
+        public static MessageBoxResult Show(string text, string caption) { return MessageBox.Show(text, caption); }
+        public static MessageBoxResult Show(string text, string caption, MessageBoxButton button, MessageBoxImage icon)
+        { return MessageBox.Show(text, caption, button, icon); }
+    }
+
+    public enum DXMessageBoxStringId { Ok, Cancel, Yes, No }
+    public class DXMessageBoxLocalizer : DevExpress.Utils.Localization.XtraLocalizer<DXMessageBoxStringId> { }
+
+    public enum SearchPanelStringId { Search, Next, Previous, Options, CaseSensitive, WholeWord, RegularExpression, Replace, ReplaceButton, ReplaceAllButton, Close }
+    public class SearchPanelLocalizer : DevExpress.Utils.Localization.XtraLocalizer<SearchPanelStringId> { }
+
+    /// <summary>Names an image of the library's set ("Image=Add_16x16.png" or an svg path); nothing is loaded.</summary>
+    public class DXImageExtension : MarkupExtension
+    {
+        public DXImageExtension() { }
+        public DXImageExtension(string image) { Image = image; }
+        public string Image { get; set; }
+        public override object ProvideValue(IServiceProvider serviceProvider) { return null; }
+    }
+
+    /// <summary>Layout serialization settings.</summary>
+    public static class DXSerializer
+    {
+        public static object UseParentDataContext { get { return null; } }
+    }
+}

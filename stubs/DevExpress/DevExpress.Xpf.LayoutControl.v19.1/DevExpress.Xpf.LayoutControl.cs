@@ -1,0 +1,65 @@
+// Stand-in for the DevExpress.Xpf.LayoutControl namespace (DevExpress.Xpf.LayoutControl.v19.1): the layout
+// control, its groups (plain, group box or tabs) and labelled items. Groups are panels that keep their
+// children in order; nothing is arranged or drawn.
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Markup;
+using DevExpress.Xpf.Core;
+
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/layoutcontrol", "DevExpress.Xpf.LayoutControl")]
+[assembly: XmlnsPrefix("http://schemas.devexpress.com/winfx/2008/xaml/layoutcontrol", "dxlc")]
+
+namespace DevExpress.Xpf.LayoutControl
+{
+    public enum LayoutGroupView { Group, GroupBox, Tabs }
+    public enum LayoutItemLabelPosition { Left, Top }
+    public enum GroupScrollMode { None, Auto }
+
+    /// <summary>A group of layout items and groups, laid side by side or one under the other.</summary>
+    public class LayoutGroup : Panel
+    {
+        public static readonly DependencyProperty HeaderProperty = DependencyProperty.Register("Header", typeof(object), typeof(LayoutGroup), new PropertyMetadata(null));
+        public object Header { get { return GetValue(HeaderProperty); } set { SetValue(HeaderProperty, value); } }
+        public Orientation Orientation { get; set; }
+        public LayoutGroupView View { get; set; }
+        public double ItemSpace { get; set; } = 4;
+        public Thickness Padding { get; set; }
+        public bool IsCollapsible { get; set; }
+        public bool IsCollapsed { get; set; }
+        public bool IsLocked { get; set; }
+        public bool IsActuallyCollapsed { get { return IsCollapsible && IsCollapsed; } }
+        public object SelectedTabChild { get; set; }
+        public int SelectedTabIndex { get; set; }
+        public GroupScrollMode GroupScrollMode { get; set; }
+        public bool HasItems { get { return Children.Count > 0; } }
+        public object Items { get { return Children; } }
+    }
+
+    /// <summary>The root of a layout.</summary>
+    public class LayoutControl : LayoutGroup
+    {
+        public ScrollBars ScrollBars { get; set; }
+        public bool AllowItemMoving { get; set; }
+        public bool AllowItemSizing { get; set; }
+        public bool IsCustomization { get; set; }
+    }
+
+    /// <summary>A labelled element of a layout.</summary>
+    public class LayoutItem : ContentControl
+    {
+        public static readonly DependencyProperty LabelProperty = DependencyProperty.Register("Label", typeof(object), typeof(LayoutItem), new PropertyMetadata(null));
+        public object Label { get { return GetValue(LabelProperty); } set { SetValue(LabelProperty, value); } }
+        public LayoutItemLabelPosition LabelPosition { get; set; }
+        public DataTemplate LabelTemplate { get; set; }
+        public Style LabelStyle { get; set; }
+        public HorizontalAlignment LabelHorizontalAlignment { get; set; }
+        public double ElementSpace { get; set; }
+        public bool AddColonToLabel { get; set; }
+        public bool IsRequired { get; set; }
+    }
+
+    public class GroupBox : HeaderedContentControl { }
+    public class GroupPanel : ContentControl { }
+    public class FlowLayoutControl : LayoutGroup { }
+    public class DockLayoutControl : LayoutGroup { }
+}
