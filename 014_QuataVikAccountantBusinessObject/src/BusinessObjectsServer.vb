@@ -373,11 +373,11 @@ Public Class BusinessObjectsServer
     End Function
 
     Public Function ExistsMTRetToSupByWayBillID(WayBillID As String, ByRef ReturnedISN As Guid) As Boolean
-        Return CS.ExistsMTDocByTypeWayBillID(DocumentType.MTReturnToSupp, WayBillID, ReturnedISN)
+        Return CS.ExistsMTDocByTypeWayBillID(DocumentType.MTReturnToSupplierDoc, WayBillID, ReturnedISN)
     End Function
 
     Public Function ExistsMTRetToSupByWayBillID(WayBillID As String) As Boolean
-        Return CS.ExistsMTDocByTypeWayBillID(DocumentType.MTReturnToSupp, WayBillID, Nothing)
+        Return CS.ExistsMTDocByTypeWayBillID(DocumentType.MTReturnToSupplierDoc, WayBillID, Nothing)
     End Function
 
 

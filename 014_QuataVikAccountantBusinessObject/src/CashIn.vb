@@ -194,7 +194,7 @@ Public Class CashIn
             .IsDraft = Me.IsDraftOrDeleted
             .IsDeleted = Me.IsDeleted
             ' This is True only for the two automatic entry states.
-            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.AutoEdited, EntryStates.AutoNoEdited)
+            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             .ManualEntriesList = Me.GetManualEntriesList
         End With
         Return {E}

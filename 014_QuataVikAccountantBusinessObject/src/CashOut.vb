@@ -195,7 +195,7 @@ Public Class CashOut
             ' A deleted document exports with IsDraft set as well as IsDeleted.
             .IsDraft = Me.IsDraftOrDeleted
             .IsDeleted = Me.IsDeleted
-            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.AutoEdited, EntryStates.AutoNoEdited)
+            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             .ManualEntriesList = Me.GetManualEntriesList
         End With
         Return {E}

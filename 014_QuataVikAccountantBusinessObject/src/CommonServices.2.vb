@@ -34,7 +34,7 @@ Partial Public Class CommonServices
                 End If
 
                 ' Only stored payment orders match; drafts and deleted ones are ignored.
-                .CommandText += "  AND fDOCSTATE = " & DocumentState.Stored & " "
+                .CommandText += "  AND fDOCSTATE = " & DocumentState.Saved & " "
 
                 .Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = DocDate
                 .Parameters.Add("@Cur", SqlDbType.NChar, 3).Value = Curr

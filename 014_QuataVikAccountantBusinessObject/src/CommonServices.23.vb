@@ -398,7 +398,7 @@ Partial Public Class CommonServices
         Dim dRemQty As Decimal = 0.0
 
         ' Nothing fills the sum slot, so only the quantity is returned.
-        GetMTRemInner(SummaTypes.NoSumma, MTID, dRemDate, Nothing, dRemQty)
+        GetMTRemInner(SummaTypes.Unknown, MTID, dRemDate, Nothing, dRemQty)
 
         Return dRemQty
 
@@ -421,7 +421,7 @@ Partial Public Class CommonServices
                                          ByVal Storage As String) As Decimal
         Dim dRemQty As Decimal = 0.0
 
-        GetMTRemByStorageInner(SummaTypes.NoSumma, Storage, MTID, dRemDate, Nothing, dRemQty)
+        GetMTRemByStorageInner(SummaTypes.Unknown, Storage, MTID, dRemDate, Nothing, dRemQty)
 
         Return dRemQty
 
@@ -474,7 +474,7 @@ Partial Public Class CommonServices
                             ' The procedure may return several rows, and all of them are summed.
                             Do While .Read
 
-                                If SummaType <> SummaTypes.NoSumma Then _
+                                If SummaType <> SummaTypes.Unknown Then _
                                     RemSum += .GetDecimal(COLSum)
 
                                 RemQty += .GetDecimal(COLQty)
@@ -585,7 +585,7 @@ Partial Public Class CommonServices
 
                         Do While .Read
 
-                            If SummaType <> SummaTypes.NoSumma Then _
+                            If SummaType <> SummaTypes.Unknown Then _
                                 RemSum += .GetDecimal(COLSum)
 
                             RemQty += .GetDecimal(COLQty)
@@ -691,7 +691,7 @@ Partial Public Class CommonServices
 
         Dim SumTurnQty As Decimal = 0
         ' The skipped argument sends dTurnSum to a temporary, so only the quantity is returned.
-        GetMTTurnInner(SummaTypes.NoSumma, MTID, Storage, SyntAccount, dStartDate, dEndDate, IsIncome, , SumTurnQty)
+        GetMTTurnInner(SummaTypes.Unknown, MTID, Storage, SyntAccount, dStartDate, dEndDate, IsIncome, , SumTurnQty)
 
         Return SumTurnQty
 

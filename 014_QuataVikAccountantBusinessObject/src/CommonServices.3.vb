@@ -69,7 +69,7 @@ Partial Public Class CommonServices
                     "               On (L.fISN = D.fISN) " & _
                     "  LEFT OUTER JOIN SL  " & _
                     "               On (L.fISN = SL.fBASE And L.fROWID = SL.fROWID) " & _
-                    "WHERE D.fDOCSTATE = " & CByte(QuataVik.Accountant.BusinessObjects.Enums.DocumentState.PostedAndSaved) & " " & _
+                    "WHERE D.fDOCSTATE = " & CByte(QuataVik.Accountant.BusinessObjects.DocumentState.Saved) & " " & _
                     CreateListCondition("+ " & CByte(5) & " " & CByte(20), "D.fDOCTYPE", " ", True) & "  And " & _
                     "(SL.fBASE Is NULL Or L.fQUANTITY <> SL.fTOTALQTY Or "
                 ' With Accuracy = 0, any amount difference qualifies. Otherwise only nonzero

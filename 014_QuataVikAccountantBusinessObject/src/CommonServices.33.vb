@@ -59,7 +59,7 @@ Partial Public Class CommonServices
                 .Parameters.Add("@EmplID", SqlDbType.Int).Value = EmplID
                 ' CStr of an enum gives its underlying number as text. The parameter holds one
                 ' character, so that value must be a single character.
-                .Parameters.Add("@FHType", SqlDbType.Char, 1).Value = CStr(FeeHoldType.Salary)
+                .Parameters.Add("@FHType", SqlDbType.Char, 1).Value = CStr(FeeHoldType.sFees)
                 .Parameters.Add("@FH900", SqlDbType.NChar, 1).Value = "9"
                 ' InHand sums code 971 when Payed is True and 951 otherwise.
                 .Parameters.Add("@FH951_971", SqlDbType.NChar, 3).Value = (If(Payed, "971", "951")).ToString
@@ -96,7 +96,7 @@ Partial Public Class CommonServices
                     "   LEFT OUTER JOIN DOCUMENTS AS D2 " & _
                     "                ON (D2.fISN = W.fBASE) " & _
                     " WHERE D1.fISN = @ISN AND D2.fDOCTYPE = " & DocType.SyntEntrieDoc & _
-                    "    AND D2.fDOCSTATE = " & DocumentState.dsApproved & " AND W.fFEEHOLD <> '948' "
+                    "    AND D2.fDOCSTATE = " & DocumentState.Saved & " AND W.fFEEHOLD <> '948' "
                 .Parameters.Add("@ISN", SqlDbType.UniqueIdentifier).Value = ISN
                 Using DR As SqlDataReader = .ExecuteReader()
                     ' Whether any row exists is the whole answer, so no row is read.

@@ -50,7 +50,7 @@ Partial Public Class CommonServices
         ' The item type literal must match the joined table: 1 for MATERIALS, 2 for SERVICES, 3
         ' for FAINVNUM. Because the join is an inner join, sales rows without a matching item are
         ' left out of the totals.
-        If SumMode = SalesSumType.SumMat Then
+        If SumMode = SalesSumType.SumNA Then
             AnalyticJoin = AnalyticJoin + "  INNER JOIN MATERIALS AS M WITH(nolock) ON (S.fITEMID = M.fMTID  AND  S.fITEMTYPE = '" & CStr(1) + "') "
         ElseIf SumMode = SalesSumType.SumSrv Then
             AnalyticJoin = AnalyticJoin + "   INNER JOIN SERVICES AS SERV WITH(nolock) ON (S.fITEMID = SERV.fSERVID  AND  S.fITEMTYPE = '" & CStr(2) + "') "
@@ -145,7 +145,7 @@ Partial Public Class CommonServices
 
         AnalyticJoin = ""
 
-        If SumMode = SalesSumType.SumMat Then
+        If SumMode = SalesSumType.SumNA Then
             AnalyticJoin = AnalyticJoin + "  INNER JOIN MATERIALS AS M WITH(nolock) ON (S.fITEMID = M.fMTID  AND S.fITEMTYPE = '" & CStr(1) + "') "
             SelectFields = " M.fMTCODE as ITEMCODE, M.fCAPTION as ITEMCAPTION "
             GroupByFields = " M.fMTCODE, M.fCAPTION "
@@ -182,7 +182,7 @@ Partial Public Class CommonServices
 
         cmd.CommandText = strQuery
 
-        If SumMode = SalesSumType.SumMat AndAlso Not String.IsNullOrWhiteSpace(ItemGroup) Then
+        If SumMode = SalesSumType.SumNA AndAlso Not String.IsNullOrWhiteSpace(ItemGroup) Then
             Dim MTGRow As MTGroupRow = myBOS.Cache.MTGroup.GetMTGroupByCode(ItemGroup, True)
 
             ' An unknown group code throws before the query runs, so no partial list is returned.

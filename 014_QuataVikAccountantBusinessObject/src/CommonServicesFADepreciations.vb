@@ -60,7 +60,7 @@ Partial Public Class CommonServices
                 " (" + dataChangedField & " = 1 OR OPER.fOP = 'STR') " + _
                    If(isIncludeAMT, "", _
                       " AND (" + StringExtension.CreateListCondition("- AMT", "OPER.fOP", " ", False) + _
-                               "   OR DOC.fDOCTYPE = " & DocumentType.FAAMT_AmortizationDoc & ") ") + _
+                               "   OR DOC.fDOCTYPE = " & DocumentType.FAAMT_AmortisationDoc & ") ") + _
                 " ORDER BY OPER.fDATE DESC, OPER.fORDERNUM DESC, OPER.fOPINDEX DESC "
                 .Parameters.Add("@InvNumID", SqlDbType.Int).Value = invNumID
                 Using reader As SqlDataReader = .ExecuteReader

@@ -740,7 +740,7 @@ Public Class CurrencyConversion
 
 			.IsDraft = IsDraftOrDeleted
 			.IsDeleted = IsDeleted
-			.DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemEdited, EntryStates.DoesNotExist)
+			.DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
 			.ManualEntriesList = GetManualEntriesList()
 		End With
 

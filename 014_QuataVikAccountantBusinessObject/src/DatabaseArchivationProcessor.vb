@@ -871,17 +871,17 @@ Public Class DatabaseArchivationProcessor
 				End If
 				.CommandTimeout = 3600
 
-				.CommandText = "UPDATE D SET D.fENTRYSTATE = " & EntryStates.NonAgregated & " FROM DOCUMENTS AS D " & _
+				.CommandText = "UPDATE D SET D.fENTRYSTATE = " & EntryStates.None & " FROM DOCUMENTS AS D " & _
 					"LEFT OUTER JOIN ENTRIES AS E " & _
 					"  ON D.fISN = E.fBASE WHERE D.fDOCSTATE = " & DocStates.Active & "  " & _
-					" AND D.fENTRYSTATE <> " & EntryStates.NonAgregated & _
+					" AND D.fENTRYSTATE <> " & EntryStates.None & _
 					" AND E.fBASE IS NULL "
 				.ExecuteNonQuery()
 
-				.CommandText = "UPDATE D SET D.fENTRYSTATE = " & EntryStates.NonAgregated & " FROM DOCUMENTS AS D " & _
+				.CommandText = "UPDATE D SET D.fENTRYSTATE = " & EntryStates.None & " FROM DOCUMENTS AS D " & _
 					"LEFT OUTER JOIN DRAFTENTRIES AS E " & _
 					"  ON D.fISN = E.fBASE WHERE D.fDOCSTATE <> " & DocStates.Active & "  " & _
-					" AND D.fENTRYSTATE <> " & EntryStates.NonAgregated & _
+					" AND D.fENTRYSTATE <> " & EntryStates.None & _
 					" AND E.fBASE IS NULL "
 				.ExecuteNonQuery()
 			End With
@@ -1408,7 +1408,7 @@ Public Class DatabaseArchivationProcessor
 					"WHERE D.fDOCTYPE = " & DocumentTypes.MemOrder & "   " & _
 					"AND D.fDATE >= @Date AND E.fDATE < @Date   " & _
 					"AND D.fDOCSTATE = " & DocStates.Active & _
-					"   AND NOT D.fENTRYSTATE = " & EntryStates.NonAgregated & _
+					"   AND NOT D.fENTRYSTATE = " & EntryStates.None & _
 					" UNION " & _
 					"SELECT DISTINCT D.fISN, D.fDATE, D.fSUMM " & _
 					"FROM DOCUMENTS AS D " & _
@@ -1418,7 +1418,7 @@ Public Class DatabaseArchivationProcessor
 					StringExtension.CreateListCondition("+ " & DocumentTypes.CAOrderIn & " " & DocumentTypes.CAOrderOut, "D.fDOCTYPE", " ", False) & _
 					"  AND D.fDATE >= @Date AND E.fDATE < @Date   " & _
 					"AND D.fDOCSTATE = " & DocStates.Active & _
-					"   AND NOT D.fENTRYSTATE = " & EntryStates.NonAgregated & _
+					"   AND NOT D.fENTRYSTATE = " & EntryStates.None & _
 				" "
 				' This row only pads the fixed UNION layout and adds no condition.
 				.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = CalcDate

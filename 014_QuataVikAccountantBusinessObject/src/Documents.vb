@@ -77,6 +77,15 @@ Public Enum DocumentType As Byte
 End Enum
 
 ''' <summary>
+''' The fDOCSTATE of a stored document: 1 draft, 2 saved, 99 deleted (the numbers of QuataVik.Core.DocumentStates).
+''' </summary>
+Public Enum DocumentState As Byte
+    Draft = 1
+    Saved = 2
+    Deleted = 99
+End Enum
+
+''' <summary>
 ''' COA is 150, the same as NavigationBarCommands.ChartOfAccounts.
 ''' </summary>
 Public Enum DirectoryType As Byte

@@ -748,7 +748,7 @@ Public Class FAAMT_Amortisation
             Next
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
-            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated, EntryStates.ManualEdited)
+            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.ManualEdited)
             .ManualEntriesList = GetManualEntriesList()
         End With
         Return New Core.Exchange.ExchangeBase() {exportDoc}

@@ -1368,7 +1368,7 @@ Public Class FAMOV_Movement
             .Comment = Me.Comment
             .IsDraft = Me.IsDraftOrDeleted
             .IsDeleted = Me.IsDeleted
-            .DocHasSystemEntries = CShort(Me.EntryState).Inlist({CShort(EntryStates.AutomaticUnChanged), CShort(EntryStates.AutomaticEdited)})
+            .DocHasSystemEntries = CShort(Me.EntryState).Inlist({CShort(EntryStates.SystemGenerated_Draft), CShort(EntryStates.SystemGenerated_Processed)})
             .ManualEntriesList = Me.GetManualEntriesList
         End With
     End Sub

@@ -114,7 +114,7 @@ Public Class FAREC_Reconstruction
             .OldTaxUsefulLife = OldTaxUslLife
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
-            .DocHasSystemEntries = EntryState.Inlist(EEntryState.SystemGenerated, EEntryState.ManOrSystemGenerated)
+            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             '-----------------------------------
             'ТАБЛИЧНАЯ ЧАСТЬ ДОКУМЕНТА
             '-----------------------------------
@@ -366,7 +366,7 @@ Public Class FARVL_Revaluation
             .OldTaxLiqSum = OldTaxLiqSum
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
-            .DocHasSystemEntries = EntryState.Inlist(EEntryState.SystemGenerated, EEntryState.ManOrSystemGenerated)
+            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             '-----------------------------------
             'ТАБЛИЧНАЯ ЧАСТЬ ДОКУМЕНТА
             '-----------------------------------
@@ -632,7 +632,7 @@ Public Class FAPRT_PartialLiquidation
             .OldTaxDepSum = OldTaxDepSum
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
-            .DocHasSystemEntries = EntryState.Inlist(EEntryState.SystemGenerated, EEntryState.ManOrSystemGenerated)
+            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             '-----------------------------------
             'ТАБЛИЧНАЯ ЧАСТЬ ДОКУМЕНТА
             '-----------------------------------

@@ -2204,7 +2204,7 @@ Public Class InvNum
             .Attachments = New Core.Attachments.AttachmentsManager(Me.BOS).PrepareToExport(Me.ISN)
             ' The card counts as having system entries only when it has no entries or
             ' auto-edited ones. Manual entries are exported separately.
-            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.NoEntries, EntryStates.AutoEditedEntries)
+            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.SystemGenerated_Draft, EntryStates.SystemGenerated_Processed)
             .ManualEntriesList = Me.GetManualEntriesList()
         End With
     End Sub

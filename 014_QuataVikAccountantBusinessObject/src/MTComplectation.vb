@@ -807,7 +807,7 @@ Public Class MTComplectation
             ' Deleted documents are also exported as drafts.
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
-            .DocHasSystemEntries = CShort(EntryState).Inlist(EntryStates.AutoEdited, EntryStates.UnEdited)
+            .DocHasSystemEntries = CShort(EntryState).Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             .ManualEntriesList = GetManualEntriesList()
             If HasExtension Then
                 .Extension = Extension.ToExchange("http://www.vendor.example/Accountant/6.0")

@@ -643,7 +643,7 @@ Public Class MTDecomplectation
             .IsDraft = Me.IsDraftOrDeleted
             .IsDeleted = Me.IsDeleted
             ' Manual-only documents export no system-entry flag.
-            .DocHasSystemEntries = (Me.EntryState = EntryStates.Generated) OrElse (Me.EntryState = EntryStates.GeneratedExtended)
+            .DocHasSystemEntries = (Me.EntryState = EntryStates.SystemGenerated_Processed) OrElse (Me.EntryState = EntryStates.SystemGenerated_Draft)
             .ManualEntriesList = Me.GetManualEntriesList
         End With
 

@@ -623,7 +623,7 @@ Public Class MTExpense
             ' A deleted document is also exported as a draft, with IsDeleted set as well.
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
-            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemCreated, EntryStates.SystemRunOnly)
+            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             .ManualEntriesList = GetManualEntriesList()
         End With
         Return {objExport}

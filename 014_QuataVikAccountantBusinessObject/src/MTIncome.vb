@@ -857,7 +857,7 @@ Public Class MTIncome
             .ISN = Me.ISN.ToString
             .IsDraft = Me.IsDraftOrDeleted
             .IsDeleted = Me.IsDeleted
-            .DocHasSystemEntries = (Me.EntryState).Inlist(EntryStates.ManualEdited, EntryStates.AutoEdited)
+            .DocHasSystemEntries = (Me.EntryState).Inlist(EntryStates.ManualEdited, EntryStates.SystemGenerated_Processed)
             .ManualEntriesList = Me.GetManualEntriesList()
             If HasExtension Then .Extension = Extension.ToExchange("http://www.quatavik.am/Accountant/6.0")
         End With
@@ -956,7 +956,7 @@ Public Class MTIncome
             .BaseISN = Me.ISN.ToString
             .IsDraft = OvExpDoc.IsDraftOrDeleted
             .IsDeleted = OvExpDoc.IsDeleted
-            .DocHasSystemEntries = (OvExpDoc.EntryState).Inlist(EntryStates.ManualEdited, EntryStates.AutoEdited)
+            .DocHasSystemEntries = (OvExpDoc.EntryState).Inlist(EntryStates.ManualEdited, EntryStates.SystemGenerated_Processed)
             .ManualEntriesList = OvExpDoc.GetManualEntriesList()
         End With
         Return doc
@@ -1225,8 +1225,8 @@ Public Class MTIncome
               & "     SELECT fISN " _
               & "     FROM MTIMPORTDECLARATIONLIST " _
               & "     WHERE fBASEISN = @BaseISN " _
-              & " )) AND D.fDOCSTATE = " & DocumentState.Working _
-              & " " & StringExtension.CreateListCondition("+ " & DocumentType.MTOverheadExpDoc & " " & DocumentType.AnotherCostDoc, "D.fDOCTYPE", " ", True) _
+              & " )) AND D.fDOCSTATE = " & DocumentState.Saved _
+              & " " & StringExtension.CreateListCondition("+ " & DocumentType.MTOverheadExpDoc & " " & DocumentType.ReceivedServiceDoc, "D.fDOCTYPE", " ", True) _
               & " ORDER BY D.fDATE, D.fORDERNUM, D.fDOCTYPE, D.fDOCNUM "
 
                 .Parameters.Add("@BaseISN", SqlDbType.UniqueIdentifier).Value = ISN

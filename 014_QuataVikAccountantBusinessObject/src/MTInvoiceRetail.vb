@@ -1115,7 +1115,7 @@ Public Class MTInvoiceRetail
                     .CommandText = " IF EXISTS(SELECT * FROM DOCUMENTS WITH (INDEX = I_fBASEISN) " _
                         & " WHERE fDOCTYPE = " & DocumentType.MTReturnFromCustomerDoc & "  " _
                         & " AND fBASEISN = @BaseISN   " _
-                        & " AND fDOCSTATE = " & DocumentState.Processed & ") " _
+                        & " AND fDOCSTATE = " & DocumentState.Saved & ") " _
                         & " SELECT 1 ELSE SELECT 0 "
                     .Parameters.Add("@BaseISN", SqlDbType.UniqueIdentifier).Value = ISN
                     Return CShort(.ExecuteScalar()) > 0
@@ -1187,7 +1187,7 @@ Public Class MTInvoiceRetail
             .IsDeleted = IsDeleted
             ' Entries count as system entries for export only in the ManualGenerated and
             ' SystemGenerated states.
-            .DocHasSystemEntries = CShort(EntryState).InList(CShort(EntryStates.ManualGenerated), CShort(EntryStates.SystemGenerated))
+            .DocHasSystemEntries = CShort(EntryState).InList(CShort(EntryStates.SystemGenerated_Draft), CShort(EntryStates.SystemGenerated_Processed))
             .ManualEntriesList = GetManualEntriesList()
 
             If HasExtension Then
@@ -1211,7 +1211,7 @@ Public Class MTInvoiceRetail
                              & " FROM MTRETFROMCUSTLIST AS L  " _
                              & " INNER JOIN DOCUMENTS AS D  " _
                              & "         ON L.fISN = D.fISN  " _
-                             & " WHERE D.fBASEISN = @BaseISN AND L.fISN <> @ISN AND D.fDOCSTATE = " & DocumentState.Processed & " "
+                             & " WHERE D.fBASEISN = @BaseISN AND L.fISN <> @ISN AND D.fDOCSTATE = " & DocumentState.Saved & " "
             With comm.Parameters
                 .Add("@BaseISN", SqlDbType.UniqueIdentifier).Value = BaseISN
                 .Add("@ISN", SqlDbType.UniqueIdentifier).Value = ISN

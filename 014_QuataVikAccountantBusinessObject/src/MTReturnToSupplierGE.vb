@@ -916,7 +916,7 @@ Public Class MTReturnToSupplierGE
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
             ' True when the entries were edited automatically or by hand.
-            .DocHasSystemEntries = (EntryState.Inlist(EntryStates.AutoEdited, EntryStates.ManualEdited))
+            .DocHasSystemEntries = (EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.ManualEdited))
             .ManualEntriesList = Me.GetManualEntriesList()
         End With
 

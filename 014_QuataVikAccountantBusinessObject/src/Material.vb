@@ -686,7 +686,7 @@ Public Class Material
                 ' below stays on the command for every later query in this block.
                 .CommandText = " IF EXISTS(SELECT * FROM DOCUMENTS " &
                                " WHERE fMTID = @MTID   " &
-                               " AND NOT fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 .Parameters.Add("@MTID", SqlDbType.Int).Value = MTID
                 If CShort(.ExecuteScalar) > 0 Then
@@ -697,7 +697,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted
                 ' With no matching row, ExecuteScalar returns Nothing and CByte turns it into
                 ' 0. That matches no case, so the check passes. Only the type of the single
                 ' row returned is examined.
@@ -714,7 +714,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -725,7 +725,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -736,7 +736,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -747,7 +747,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -757,7 +757,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -768,7 +768,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -779,7 +779,7 @@ Public Class Material
                                 "              INNER JOIN DOCUMENTS AS D " &
                                 "                      ON (LIST.fISN = D.fISN) " &
                                 " WHERE LIST.fMTID = @MTID   " &
-                                " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                                " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                 " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -790,7 +790,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                 " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -801,7 +801,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fMTID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode, Resources.Resources.DocQWIncomeShort))
@@ -811,7 +811,7 @@ Public Class Material
                               "              INNER JOIN DOCUMENTS AS D " &
                               "                      ON (LIST.fISN = D.fISN) " &
                               " WHERE LIST.fMTID = @MTID   " &
-                              " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                              " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                               " SELECT 1 ELSE SELECT 0 "
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
@@ -822,7 +822,7 @@ Public Class Material
                               "              INNER JOIN DOCUMENTS AS D " &
                               "                      ON (LIST.fISN = D.fISN) " &
                               " WHERE LIST.fITEMTYPE = @ItemType AND LIST.fITEMID = @MTID   " &
-                              " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                              " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                               " SELECT 1 ELSE SELECT 0 "
                 ' @ItemType is added once; the two following queries only change its value.
                 .Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(ItemType.FreeMaterial)
@@ -834,7 +834,7 @@ Public Class Material
                                "              INNER JOIN DOCUMENTS AS D " &
                                "                      ON (LIST.fISN = D.fISN) " &
                                " WHERE LIST.fITEMTYPE = @ItemType AND LIST.fITEMID = @MTID   " &
-                               " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
                 .Parameters("@ItemType").Value = CStr(ItemType.FreeMaterial)
                 If CShort(.ExecuteScalar) > 0 Then
@@ -845,7 +845,7 @@ Public Class Material
                              "              INNER JOIN DOCUMENTS AS D " &
                              "                      ON (LIST.fISN = D.fISN) " &
                              " WHERE LIST.fITEMTYPE = @ItemType AND LIST.fITEMID = @MTID   " &
-                             " AND NOT D.fDOCSTATE = " & DocumentState.DocDeleted & ")" &
+                             " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                              " SELECT 1 ELSE SELECT 0 "
 
                 .Parameters("@ItemType").Value = "1"

@@ -291,7 +291,7 @@ Public Class PatternFormulaCalculator
             Res = acp.Account
             bReadOnly = True
             AccRoot = ""
-        ElseIf acctype = AccountPatternType.Error_Expression Then
+        ElseIf acctype = AccountPatternType.Question_Account Then
             Dim bLeaf As Boolean = False
             If acp.ErrorText.Contains(p1 & " Invalid pattern!") Then
                 Dim acv As AccountsCacheRow = MyBOS.Cache.Accounts.GetAccountByCode(p1.Trim, True)
@@ -357,7 +357,7 @@ Public Class PatternFormulaCalculator
         bReadOnly = False
         Dim acp As New PartnerPatternParseResult
         Dim acctype As PartnerPatternType = ParsePartnerExpression(p1, -1, acp)
-        If acctype = PartnerPatternType.Error_Expression Then
+        If acctype = PartnerPatternType.Question_Partner Then
             Dim bLeaf As Boolean = False
             If acp.ErrorText.Contains(p1 & " Invalid pattern!") Then
                 bLeaf = MyBOS.Cache.Partners.GetPartnerByCode(p1.Trim, True) IsNot Nothing
@@ -419,7 +419,7 @@ Public Class PatternFormulaCalculator
         bReadOnly = False
         Dim acp As New AnalyticPatternParseResult
         Dim acctype As AnalyticPatternType = ParseAnalyticExpression(p1, -1, acp)
-        If acctype = AnalyticPatternType.Error_Expression Then
+        If acctype = AnalyticPatternType.Question_Analitc Then
             Dim bLeaf As Boolean = False
             If acp.ErrorText.Contains(p1 & " Invalid pattern!") Then
                 bLeaf = MyBOS.Cache.AnalyticGroup1.GetAnalyticGroup1ByCode(p1.Trim, True) IsNot Nothing
@@ -479,7 +479,7 @@ Public Class PatternFormulaCalculator
         bReadOnly = False
         Dim acp As New AnalyticPatternParseResult
         Dim acctype As AnalyticPatternType = ParseAnalyticExpression(p1, -1, acp)
-        If acctype = AnalyticPatternType.Error_Expression Then
+        If acctype = AnalyticPatternType.Question_Analitc Then
             Dim bLeaf As Boolean = False
             If acp.ErrorText.Contains(p1 & " Invalid pattern!") Then
                 bLeaf = MyBOS.Cache.AnalyticGroup2.GetAnalyticGroup2ByCode(p1.Trim, True) IsNot Nothing

@@ -281,7 +281,7 @@ Public Class PayOrd
             .TransactionDate = TransDate
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
-            .DocHasSystemEntries = (EntryState).Inlist(EntryStates.Autocomplete, EntryStates.SystemGenerated)
+            .DocHasSystemEntries = (EntryState).Inlist(EntryStates.SystemGenerated_Draft, EntryStates.SystemGenerated_Processed)
             .ManualEntriesList = GetManualEntriesList()
         End With
         Return {dox}

@@ -164,7 +164,7 @@ Public Class PropertyValidator
                     If Not bos.Params.FilterOnAccPart Then
                         ' Leaf accounts filtered by currency. A non-blank partner code requires
                         ' partner-ident accounts, and a blank one requires accounts without it.
-                        Dim accounts As ReadOnlyCollection(Of AccountsCacheRow) = bos.Cache.Accounts.GetList(ChartOfAccountsNodeType.Leaf, If(String.IsNullOrWhiteSpace(PartnerCode), ChartOfAccountsPartnerIdentType.No, ChartOfAccountsPartnerIdentType.Yes), "", CurrencyCode, checkRelevance, True)
+                        Dim accounts As ReadOnlyCollection(Of AccountsCacheRow) = bos.Cache.Accounts.GetList(ChartOfAccountsNodeType.Leaf, If(String.IsNullOrWhiteSpace(PartnerCode), ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent, ChartOfAccountsPartnerIdentType.PartnerIdent), "", CurrencyCode, checkRelevance, True)
                         If accounts.Count = 0 Then
                             info.ErrorType = ErrorType.Critical
                             info.ErrorText = "Invalid Account!"

@@ -436,7 +436,7 @@ Public Class QWIncome : Inherits MTIncome
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
             ' The flag is true only when entries are in the Same or Maintained state.
-            .DocHasSystemEntries = CShort(EntryState).Inlist(EntriesState.Same, EntriesState.Maintained)
+            .DocHasSystemEntries = CShort(EntryState).Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
             .ManualEntriesList = GetManualEntriesList()
         End With
 

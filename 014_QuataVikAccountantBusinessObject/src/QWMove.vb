@@ -564,7 +564,7 @@ Public Class QWMove
                ' apart.
                .IsDraft = Me.IsDraftOrDeleted
                .IsDeleted = Me.IsDeleted
-               .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.SystemEdited, EntryStates.SystemViewed)
+               .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
                .ManualEntriesList = Me.GetManualEntriesList
            End With
            Return New QuataVik.Core.Exchange.ExchangeBase() {doc}

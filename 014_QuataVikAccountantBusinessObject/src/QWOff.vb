@@ -476,7 +476,7 @@ Public Class QWOff
             ' Deleted documents are exported as drafts too.
             .IsDraft = Me.IsDraftOrDeleted
             .IsDeleted = Me.IsDeleted
-            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.SystemNotEdited, EntryStates.SystemEdited)
+            .DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.SystemGenerated_Draft, EntryStates.SystemGenerated_Processed)
             .ManualEntriesList = GetManualEntriesList()
         End With
         Return {rv}

@@ -522,7 +522,7 @@ Public Class ReceivedService
 			.IsDraft = IsDraftOrDeleted
 			.IsDeleted = IsDeleted
 			' Set to true only for manually edited or offline-loaded entry states.
-			.DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.ManualEdited, EntryStates.LoadOffline)
+			.DocHasSystemEntries = Me.EntryState.Inlist(EntryStates.ManualEdited, EntryStates.SystemGenerated_Processed)
 			.ManualEntriesList = Me.GetManualEntriesList()
 		End With
 

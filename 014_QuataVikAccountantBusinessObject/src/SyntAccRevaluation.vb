@@ -612,7 +612,7 @@ Public Class SyntAccRevaluation
 
             ' System entries are marked only for the Default and SystemEdited states.
             ' Hand-made entries go in ManualEntriesList.
-            .DocHasSystemEntries = EntryState.Inlist(EntryStates.Default, EntryStates.SystemEdited)
+            .DocHasSystemEntries = EntryState.Inlist(EntryStates.SystemGenerated_Draft, EntryStates.SystemGenerated_Processed)
             .ManualEntriesList = Me.GetManualEntriesList
         End With
     End Sub

@@ -417,7 +417,7 @@ Public Class WG_SyntEntries
             .IsDraft = Me.IsDraftOrDeleted
             .IsDeleted = Me.IsDeleted
             ' DocHasSystemEntries is True for BlueEntries and for BlueEntriesWithRedPart.
-            .DocHasSystemEntries = ({EntryStateEnum.BlueEntries, EntryStateEnum.BlueEntriesWithRedPart}).Contains(Me.EntryState)
+            .DocHasSystemEntries = ({EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft}).Contains(Me.EntryState)
 
             .ManualEntriesList = Me.GetManualEntriesList()
         End With

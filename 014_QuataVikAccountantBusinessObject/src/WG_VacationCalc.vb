@@ -196,15 +196,15 @@ Public Class WG_VacationCalc
             If Not StoredInDb Then
                 Select Case DocType
                     Case DocumentType.WG_VacationCalcDoc
-                        BOS.CS.CheckVacation942Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.CurrentYear)
+                        BOS.CS.CheckVacation942Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.Vacation)
                     Case DocumentType.WG_SocBenefitCalcDoc
-                        BOS.CS.CheckVacation942Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.ToPay)
-                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.ToPay, Common.CommonConst.CheckMonthsForward.Current)
+                        BOS.CS.CheckVacation942Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.BenefitCalc)
+                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.BenefitCalc, Common.CommonConst.CheckMonthsForward.One)
                     Case DocumentType.WG_VacCompensationDoc
-                        BOS.CS.CheckVacation942Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.NextYear)
-                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.NextYear, Common.CommonConst.CheckMonthsForward.Current)
-                        BOS.CS.CheckVacation947Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.NextYear)
-                        BOS.CS.CheckVacation948Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.NextYear)
+                        BOS.CS.CheckVacation942Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.VacCompensation)
+                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.VacCompensation, Common.CommonConst.CheckMonthsForward.One)
+                        BOS.CS.CheckVacation947Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.VacCompensation)
+                        BOS.CS.CheckVacation948Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.VacCompensation)
                 End Select
             End If
             ' When both period dates are given, the end must not be before the start. When
@@ -319,18 +319,18 @@ Public Class WG_VacationCalc
                     Throw New ASException(String.Format(Resources.ErrDaySummListCount, 3))
                 End If
                 ' The forward range for the 943 check follows the furthest month that has an
-                ' amount: the third month gives FSecond, the next month gives Next, and
-                ' otherwise Current is used.
+                ' amount: the third month gives Three, the next month gives Two, and
+                ' otherwise One is used.
                 If Not StoredInDb Then
                     If DaySummList(2).Summ <> 0 Then
-                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.CurrentYear, Common.CommonConst.CheckMonthsForward.FSecond)
+                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.Vacation, Common.CommonConst.CheckMonthsForward.Three)
                     ElseIf DaySummList(1).Summ <> 0 Then
-                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.CurrentYear, Common.CommonConst.CheckMonthsForward.Next)
+                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.Vacation, Common.CommonConst.CheckMonthsForward.Two)
                     Else
-                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.CurrentYear, Common.CommonConst.CheckMonthsForward.Current)
+                        BOS.CS.CheckVacation943Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.Vacation, Common.CommonConst.CheckMonthsForward.One)
                     End If
-                    BOS.CS.CheckVacation947Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.CurrentYear)
-                    BOS.CS.CheckVacation948Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.CurrentYear)
+                    BOS.CS.CheckVacation947Code(EmplIDRespIn, Common.CommonConst.CheckVacationTypes.Vacation)
+                    BOS.CS.CheckVacation948Code(EmplIDRespIn, WGCalcDate, Common.CommonConst.CheckVacationTypes.Vacation)
                 End If
             Else
                 Dim VacComp As WG_VacCompensation = Me

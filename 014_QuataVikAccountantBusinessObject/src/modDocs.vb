@@ -57,7 +57,7 @@ Module modDocs
         Return DocType.InList(DocumentType.WG_SyntEntriesDoc, DocumentType.WG_PaymentDoc, DocumentType.WG_PaymentsFromAccDoc,
                               DocumentType.WG_SocBenefitCalcDoc, DocumentType.WG_AffirmWages, DocumentType.WG_AbsencesDoc,
                               DocumentType.WG_ConstFeeHoldDoc, DocumentType.WG_AutoFeeHoldDoc,
-                              DocumentType.WG_WagesCalcDoc, DocumentType.WG_VacationCalcDoc)
+                              DocumentType.WG_VacCompensationDoc, DocumentType.WG_VacationCalcDoc)
     End Function
 
     ''' <summary>

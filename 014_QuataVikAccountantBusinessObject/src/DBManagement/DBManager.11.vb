@@ -128,7 +128,7 @@ Namespace DBManagement
                     lCmd.Connection = mBOS.Connection
                     lCmd.CommandText = " SELECT fISN " &
                                         " FROM DOCUMENTS " &
-                                        " WHERE fDOCTYPE = " & DocumentType.SEC_SecurityDoc &
+                                        " WHERE fDOCTYPE = " & DocumentType.MTIncomeDoc &
                                         "    AND dbo.asf_GetRekvValue(fBODY, 'SUMVAT') = 0 " &
                                         "   AND dbo.asf_GetRekvValue(fBODY, 'MTINCOMETYPE') = '1'" &
                                         "   AND dbo.asf_GetRekvValue(fBODY, 'VATTYPE') = '' "
@@ -158,7 +158,7 @@ Namespace DBManagement
 
                     lCmd.CommandText = " SELECT fISN " &
                                         " FROM DOCUMENTS " &
-                                        " WHERE fDOCTYPE = " & DocumentType.SupplierInvoiceDoc &
+                                        " WHERE fDOCTYPE = " & DocumentType.QWIncomeDoc &
                                         "    AND dbo.asf_GetRekvValue(fBODY, 'SUMVAT') = 0 " &
                                         "   AND dbo.asf_GetRekvValue(fBODY, 'QWINCOMETYPE') = '1'" &
                                         "   AND dbo.asf_GetRekvValue(fBODY, 'VATTYPE') = '' "
@@ -260,19 +260,19 @@ Namespace DBManagement
             Using lCmd As New SqlCommand
                 lCmd.Connection = mBOS.Connection
                 lCmd.CommandText = $" SELECT fDOCTYPE, fISN " &
-                                    $" FROM DOCUMENTS WHERE {StringExtension.CreateListCondition("+ " & DocumentType.SAL_SaleDoc & " " &
-                                                                                                DocumentType.WOT_WayOutDoc & " " &
-                                                                                                DocumentType.CRET_CashReturnDoc & " " &
-                                                                                                DocumentType.EXPS_ExpensesDoc & " " &
-                                                                                                DocumentType.SEC_SecurityDoc & " " &
-                                                                                                DocumentType.SupplierInvoiceDoc & " " &
+                                    $" FROM DOCUMENTS WHERE {StringExtension.CreateListCondition("+ " & DocumentType.MTInvoiceDoc & " " &
+                                                                                                DocumentType.MTExpenseDoc & " " &
+                                                                                                DocumentType.MTReturnFromCustomerDoc & " " &
+                                                                                                DocumentType.MTOverheadExpDoc & " " &
+                                                                                                DocumentType.MTIncomeDoc & " " &
+                                                                                                DocumentType.QWIncomeDoc & " " &
                                                                                                 DocumentType.PayOrdDoc & " " &
                                                                                                 DocumentType.CashInDoc & " " &
                                                                                                 DocumentType.CashOutDoc & " " &
-                                                                                                DocumentType.SpecificationForProduction & " " &
-                                                                                                DocumentType.SpecificationForMove & " " &
-                                                                                                DocumentType.SpecificationForRetail & " " &
-                                                                                                DocumentType.WriteOffDoc, "fDOCTYPE", " ", False)}" &
+                                                                                                DocumentType.MTComplectationDoc & " " &
+                                                                                                DocumentType.MTMoveDoc & " " &
+                                                                                                DocumentType.MTInvoiceRetailDoc & " " &
+                                                                                                DocumentType.QWOffDoc, "fDOCTYPE", " ", False)}" &
                                     $"  ORDER BY fDATE, fORDERNUM "
                 ' The reader is fully drained and closed before documents are loaded and stored on
                 ' the same connection.
@@ -335,7 +335,7 @@ Namespace DBManagement
                             ' Manually edited entries are totalled from the stored entry rows
                             ' (SummNCC). Otherwise the revaluation rows are used. For example,
                             ' rows of 100 and -30 give 70.
-                            If .EntryState = EntryStates.ManualEdited OrElse .EntryState = EntryStates.ManualCostEdited Then
+                            If .EntryState = EntryStates.ManualEdited OrElse .EntryState = EntryStates.SystemGenerated_Processed Then
                                 For Each lRow As EntriesEngine.EntriesRow In .GetStoredEntriesList
                                     lSum += lRow.SummNCC
                                 Next
@@ -378,15 +378,15 @@ Namespace DBManagement
                                     $" FROM DOCUMENTS WHERE {StringExtension.CreateListCondition("+ " & DocumentType.FAPIO_PuttingIntoOperationDoc & " " &
                                                                                                 DocumentType.FARIO_ReturnInOperationDoc & " " &
                                                                                                 DocumentType.FAMOV_MovementDoc & " " &
-                                                                                                DocumentType.FAAMT_ReEstimationDoc & " " &
+                                                                                                DocumentType.FARVL_RevaluationDoc & " " &
                                                                                                 DocumentType.FAAMT_AmortisationDoc & " " &
                                                                                                 DocumentType.FAOFF_WriteOffDoc & " " &
                                                                                                 DocumentType.FATMP_TemporaryDemountingDoc & " " &
-                                                                                                DocumentType.FACHG_ChangeDoc & " " &
-                                                                                                DocumentType.FASAL_SaleDoc & " " &
+                                                                                                DocumentType.FAREC_ReconstructionDoc & " " &
+                                                                                                DocumentType.FAPRT_PartialLiquidationDoc & " " &
                                                                                                 DocumentType.FASTR_StartDateDoc & " " &
-                                                                                                DocumentType.FAWOT_WayOutDoc & " " &
-                                                                                                DocumentType.FAWIN_WayInDoc, "fDOCTYPE", " ", False)}" &
+                                                                                                DocumentType.FAPPP_PurchasePuttingDoc & " " &
+                                                                                                DocumentType.FAPUR_PurchaseDoc, "fDOCTYPE", " ", False)}" &
                                     $"  ORDER BY fDATE, fORDERNUM "
                 Using lRdr As SqlDataReader = lCmd.ExecuteReader
                     Dim indDOCTYPE As Integer = lRdr.GetOrdinal("fDOCTYPE")

@@ -46,7 +46,7 @@ Partial Public Class DBManager
             CurrentDBVersion = Convert608To609_VB()
         End If
         'The DB version 6.09 contains merged 6.09 and 6.10 versions
-        If CurrentDBVersion = DBVersionLogNumbers.DBV_609 OrElse CurrentDBVersion = DBVersionLogNumbers.DBV_610 Then
+        If CurrentDBVersion = DBVersionLogNumbers.DBV_609 OrElse CurrentDBVersion = DBVersionLogNumbers.DBV_6010 Then
             CurrentDBVersion = DBVersionLogNumbers.DBV_6010
             mBOS.CoreParams.DBVersion = CurrentDBVersion
         End If

@@ -462,8 +462,8 @@ Namespace DBManagement
           .CommandText = " ALTER TABLE " & lTableName & "    ADD fETLSTATE char(1) "
           .ExecuteNonQuery()
 
-          ' Existing documents start in the InProcess state. The value must fit char(1).
-          .CommandText = " UPDATE " & lTableName & " SET fETLSTATE = '" & ETLStates.InProcess & "'"
+          ' Existing documents start in the ForExport state. The value must fit char(1).
+          .CommandText = " UPDATE " & lTableName & " SET fETLSTATE = '" & ETLStates.ForExport & "'"
           .ExecuteNonQuery()
 
           .CommandText = " ALTER TABLE " & lTableName & "    ALTER COLUMN fETLSTATE char(1) NOT NULL "

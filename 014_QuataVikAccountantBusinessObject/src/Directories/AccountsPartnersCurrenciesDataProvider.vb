@@ -122,7 +122,7 @@ Namespace Directories
                 End If
 
                 If mPartnerIdentType <> ChartOfAccountsPartnerIdentType.All Then
-                    selectedWhere += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " a.fIDENT = " & If(mPartnerIdentType = ChartOfAccountsPartnerIdentType.Ident, " 1 ", " 0 ")
+                    selectedWhere += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " a.fIDENT = " & If(mPartnerIdentType = ChartOfAccountsPartnerIdentType.PartnerIdent, " 1 ", " 0 ")
                 End If
 
                 If (mContent = EntriesDropDownContent.Partner) Then

@@ -414,9 +414,9 @@ Public Class DatabasesDataProvider
         ' Otherwise the cash, bank, payroll and fixed-asset types keep whatever earlier blocks
         ' set.
         If docInf.TryGetValue(31, docInfElement) OrElse docInf.TryGetValue(32, docInfElement) Then
-            For Each dType In New List(Of DocumentType) From {DocumentType.CashOperFromServ, DocumentType.CashOperToServ,
-                                                              DocumentType.BankOperFromServ, DocumentType.BankOperToServ,
-                                                              DocumentType.PayrollDept}
+            For Each dType In New List(Of DocumentType) From {DocumentType.FAPUR_PurchaseDoc, DocumentType.FAPPP_PurchasePuttingDoc,
+                                                              DocumentType.FAREC_ReconstructionDoc, DocumentType.FARVL_RevaluationDoc,
+                                                              DocumentType.FAPRT_PartialLiquidationDoc}
                 ' The enum value is used directly as the Byte key of the dictionary.
                 If docInf.TryGetValue(dType, docInfElement) Then
                     ' For these types, each document counts as exactly one list line, so the line
@@ -427,7 +427,7 @@ Public Class DatabasesDataProvider
 
             'ОПЕРАЦИЯ С ВНЕОБОРОТНЫМИ АКТИВАМИ - ПОСТУПЛЕНИЕ
             If docInf.TryGetValue(34, docInfElement) Then
-                ' This block is guarded by type 34 but filters on DocumentType.FAMove. The count
+                ' This block is guarded by type 34 and filters on DocumentType.FAAMT_AmortisationDoc. The count
                 ' lands wherever the returned fDOCTYPE is found in the dictionary.
                 cmd.CommandText = " SELECT fDOCTYPE, COUNT(fDOCTYPE) AS listOfRowsCount " & vbCrLf &
                                   " FROM FAOPERATIONS AS F WITH(READUNCOMMITTED) " & vbCrLf &
@@ -436,7 +436,7 @@ Public Class DatabasesDataProvider
                                   "   INNER JOIN FAAMTLIST AS AMT WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (AMT.fOPID = F.fOPID) " & vbCrLf &
                                   " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Archival) & vbCrLf &
-                                  "   AND fDOCTYPE = " & CStr(DocumentType.FAMove) & vbCrLf &
+                                  "   AND fDOCTYPE = " & CStr(DocumentType.FAAMT_AmortisationDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()
                     Do While r.Read
@@ -456,7 +456,7 @@ Public Class DatabasesDataProvider
                                   "   INNER JOIN FADRAFTAMTLIST AS AMT WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (AMT.fOPID = F.fOPID) " & vbCrLf &
                                   " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Draft) & vbCrLf &
-                                  "   AND fDOCTYPE = " & CStr(DocumentType.FAMove) & vbCrLf &
+                                  "   AND fDOCTYPE = " & CStr(DocumentType.FAAMT_AmortisationDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()
                     Do While r.Read
@@ -472,8 +472,8 @@ Public Class DatabasesDataProvider
             'ОПЕРАЦИЯ С ВНЕОБОРОТНЫМИ АКТИВАМИ - СПИСАНИЕ
             'ОПЕРАЦИЯ С ВНЕОБОРОТНЫМИ АКТИВАМИ - ПЕРЕОЦЕНКА
             'ОПЕРАЦИЯ С ВНЕОБОРОТНЫМИ АКТИВАМИ - ВЫБЫТИЕ В СТИРОИТЕЛЬСТВЕ
-            For Each faDocType As DocumentType In New List(Of DocumentType) From {DocumentType.FAReal, DocumentType.FAElic, DocumentType.FAClean,
-                                                                                   DocumentType.FARevaluation, DocumentType.FAProd}
+            For Each faDocType As DocumentType In New List(Of DocumentType) From {DocumentType.FAMOV_MovementDoc, DocumentType.FAPIO_PuttingIntoOperationDoc, DocumentType.FAOFF_WriteOffDoc,
+                                                                                   DocumentType.FATMP_TemporaryDemountingDoc, DocumentType.FARIO_ReturnInOperationDoc}
                 ' Each listed type runs its own pair of queries, archival lines from FAMOVELIST
                 ' and draft lines from FADRAFTMOVELIST. Both pairs filter on that type and sum
                 ' into it.
@@ -523,7 +523,7 @@ Public Class DatabasesDataProvider
                                   "   INNER JOIN FACALCLIST AS CALC WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (CALC.fOPID = F.fOPID) " & vbCrLf &
                                   " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Archival) & vbCrLf &
-                                  "   AND fDOCTYPE = " & CStr(DocumentType.FACalc) & vbCrLf &
+                                  "   AND fDOCTYPE = " & CStr(DocumentType.FASTR_StartDateDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()
                     Do While r.Read
@@ -540,7 +540,7 @@ Public Class DatabasesDataProvider
                                   "   INNER JOIN FADRAFTCALCLIST AS CALC WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (CALC.fOPID = F.fOPID) " & vbCrLf &
                                   " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Draft) & vbCrLf &
-                                  "   AND fDOCTYPE = " & CStr(DocumentType.FACalc) & vbCrLf &
+                                  "   AND fDOCTYPE = " & CStr(DocumentType.FASTR_StartDateDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()
                     Do While r.Read

@@ -308,7 +308,7 @@ Public Class DocumentsJournalDataProvider
                 End If
 
                 If Me.mReportType = "FASYSAMORTDOCUMENT" Then
-                    .CommandText += CreateListCondition("+ " & CStr(DocumentType.ConsumptionsOfFixedAssets), "fDOCTYPE", " ", True) & " "
+                    .CommandText += CreateListCondition("+ " & CStr(DocumentType.FAAMT_AmortisationDoc), "fDOCTYPE", " ", True) & " "
                     .CommandText += " AND dbo.asf_GetRekvValue(D.fBODY, 'FINALIZESYSTEMSIGN') = '1' "
                 Else
                     If String.IsNullOrWhiteSpace(Me.DocType) Then
@@ -350,7 +350,7 @@ Public Class DocumentsJournalDataProvider
                         ' A partner also matches as the credit partner of a pay sheet, or through
                         ' a non-zero group revaluation row. GRPRVL is joined only under
                         ' needFilterByPartne, the same condition as this branch.
-                        .CommandText += " AND (D.fPARTID = @PartID OR (D.fCRPARTID = @PartID AND D.fDOCTYPE = " & CStr(DocumentType.PaySheet) & ") OR GRPRVL.fPARTID = @PartID) "
+                        .CommandText += " AND (D.fPARTID = @PartID OR (D.fCRPARTID = @PartID AND D.fDOCTYPE = " & CStr(DocumentType.CurrencyConversionDoc) & ") OR GRPRVL.fPARTID = @PartID) "
                     Else
                         .CommandText += " AND D.fPARTID = @PartID "
                     End If
@@ -840,8 +840,8 @@ Public Class DocumentsJournalDataProvider
                 sbFilter.Append(" OR MTRETFRC.fITEMID = @MTID ")
 
                 ' Credit documents carry the material on the document itself, in fMTID.
-                sbFilter.Append(" OR (D.fDOCTYPE = " & CStr(DocumentType.IncomesOfCredits) & " AND D.fMTID = @MTID) ")
-                sbFilter.Append(" OR (D.fDOCTYPE = " & CStr(DocumentType.DecompletationOfCredits) & " AND D.fMTID = @MTID) ")
+                sbFilter.Append(" OR (D.fDOCTYPE = " & CStr(DocumentType.MTComplectationDoc) & " AND D.fMTID = @MTID) ")
+                sbFilter.Append(" OR (D.fDOCTYPE = " & CStr(DocumentType.MTDeComplectationDoc) & " AND D.fMTID = @MTID) ")
             End If
 
             sbFilter.Append(" ) ")
@@ -855,73 +855,73 @@ Public Class DocumentsJournalDataProvider
             ' The parts are compared as split, without trimming, so "a, b" leaves " b" unmatched.
             Dim docTypes() As String = Split(DocType, ",", -1, CompareMethod.Text)
             For Each dt In docTypes
-                If dt = CStr(DocumentType.IncomesOfCredits) Then
+                If dt = CStr(DocumentType.MTComplectationDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTCOMPLECTATIONLIST AS MTCOMPL WITH(#Lock#) ON (D.fISN = MTCOMPL.fISN AND MTCOMPL.fITEMTYPE = '1') ")
                     sbFilter.Append(" MTCOMPL.fITEMID = @MTID OR ")
-                    sbFilter.Append(" (D.fDOCTYPE = " & CStr(DocumentType.IncomesOfCredits) & " AND D.fMTID = @MTID) OR ")
-                ElseIf dt = CStr(DocumentType.DecompletationOfCredits) Then
+                    sbFilter.Append(" (D.fDOCTYPE = " & CStr(DocumentType.MTComplectationDoc) & " AND D.fMTID = @MTID) OR ")
+                ElseIf dt = CStr(DocumentType.MTDeComplectationDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTDECOMPLECTATIONLIST AS MTDECOMPL WITH(#Lock#) ON D.fISN = MTDECOMPL.fISN ")
                     sbFilter.Append(" MTDECOMPL.fMTID = @MTID OR ")
-                    sbFilter.Append(" (D.fDOCTYPE = " & CStr(DocumentType.DecompletationOfCredits) & " AND D.fMTID = @MTID) OR ")
-                ElseIf dt = CStr(DocumentType.ComplectingFromMC) OrElse dt = CStr(DocumentType.DecomplectingFromMC) Then
+                    sbFilter.Append(" (D.fDOCTYPE = " & CStr(DocumentType.MTDeComplectationDoc) & " AND D.fMTID = @MTID) OR ")
+                ElseIf dt = CStr(DocumentType.MTExpenseDoc) OrElse dt = CStr(DocumentType.QWOffDoc) Then
                     ' The flags keep one join per table when several types share it; for example,
-                    ' both ComplectingFromMC and DecomplectingFromMC map to MTEXP. A second join
+                    ' both MTExpenseDoc and QWOffDoc map to MTEXP. A second join
                     ' with the same alias would not be valid SQL.
                     If Not needSetExpensesFilter Then
                         sb.Append(" LEFT OUTER JOIN MTEXPENSELIST AS MTEXP WITH(#Lock#) ON D.fISN = MTEXP.fISN ")
                         sbFilter.Append(" MTEXP.fMTID = @MTID OR ")
                         needSetExpensesFilter = True
                     End If
-                ElseIf dt = CStr(DocumentType.ComplectingInMC) OrElse dt = CStr(DocumentType.DecomplectingInMC) Then
+                ElseIf dt = CStr(DocumentType.MTIncomeDoc) OrElse dt = CStr(DocumentType.MTIncomeDoc) Then
                     If Not needSetIncomeFilter Then
                         sb.Append(" LEFT OUTER JOIN MTINCOMELIST AS MTINC WITH(#Lock#) ON D.fISN = MTINC.fISN ")
                         sbFilter.Append(" MTINC.fMTID = @MTID OR ")
                         needSetIncomeFilter = True
                     End If
 
-                ElseIf dt = CStr(DocumentType.IncomeOfFlaws) Then
+                ElseIf dt = CStr(DocumentType.MTIncomeRemDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTINCOMEREMLIST AS MTINCREM WITH(#Lock#) ON D.fISN = MTINCREM.fISN ")
                     sbFilter.Append(" MTINCREM.fMTID = @MTID OR ")
-                ElseIf dt = CStr(DocumentType.IncomeOfFlawsByQW) Then
+                ElseIf dt = CStr(DocumentType.QWIncomeRemDoc) Then
                     sb.Append(" LEFT OUTER JOIN QWINCOMEREMLIST AS QWINCREM WITH(#Lock#) ON D.fISN = QWINCREM.fISN ")
                     sbFilter.Append(" QWINCREM.fMTID = @MTID OR ")
 
-                ElseIf dt = CStr(DocumentType.TransferFromHandoverOfOC) Then
+                ElseIf dt = CStr(DocumentType.MTReturnFromCustomerDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTRETFROMCUSTLIST AS MTRETFRC WITH(#Lock#) ON (D.fISN = MTRETFRC.fISN AND MTRETFRC.fITEMTYPE = '" & CStr(1) & "') ")
                     sbFilter.Append(" MTRETFRC.fITEMID = @MTID OR ")
 
-                ElseIf dt = CStr(DocumentType.WriteOffOther) _
-                        OrElse dt = CStr(DocumentType.ReceiptOther) _
-                        OrElse dt = CStr(DocumentType.ReceiptFromProducerBack) _
-                        OrElse dt = CStr(DocumentType.WriteOffFromProducer) Then
+                ElseIf dt = CStr(DocumentType.MTInvoiceDoc) _
+                        OrElse dt = CStr(DocumentType.MTInvoiceRetailDoc) _
+                        OrElse dt = CStr(DocumentType.MTReturnToSupplierDoc) _
+                        OrElse dt = CStr(DocumentType.InvoiceForPayDoc) Then
                     If Not needSetInvoiceFilter Then
                         sb.Append(" LEFT OUTER JOIN MTINVOICELIST AS MTINV WITH(#Lock#) ON (D.fISN = MTINV.fISN AND MTINV.fITEMTYPE = '" & CStr(1) & "') ")
                         sbFilter.Append(" MTINV.fITEMID = @MTID OR ")
                         needSetInvoiceFilter = True
                     End If
 
-                ElseIf dt = CStr(DocumentType.Move) _
-                        OrElse dt = CStr(DocumentType.Sending) _
-                        OrElse dt = CStr(DocumentType.ShipToProducer) Then
+                ElseIf dt = CStr(DocumentType.MTMoveDoc) _
+                        OrElse dt = CStr(DocumentType.QWMoveDoc) _
+                        OrElse dt = CStr(DocumentType.MTMoveDoc) Then
                     If Not needMoveFilter Then
                         sb.Append(" LEFT OUTER JOIN MTMOVELIST AS MTMOV WITH(#Lock#) ON D.fISN = MTMOV.fISN ")
                         sbFilter.Append(" MTMOV.fMTID = @MTID OR ")
                         needMoveFilter = True
                     End If
 
-                ElseIf dt = CStr(DocumentType.PostingOverhead) Then
+                ElseIf dt = CStr(DocumentType.MTOverheadExpDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTOVERHEADEXPLIST AS MTOVERH WITH(#Lock#) ON D.fISN = MTOVERH.fISN ")
                     sbFilter.Append(" MTOVERH.fMTID = @MTID OR ")
-                ElseIf dt = CStr(DocumentType.ImportDeclaration) Then
+                ElseIf dt = CStr(DocumentType.MTImportDeclarationDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTIMPORTDECLARATIONLIST AS MTIMPDEC WITH(#Lock#) ON D.fISN = MTIMPDEC.fISN ")
                     sbFilter.Append(" MTIMPDEC.fMTID = @MTID OR ")
-                ElseIf dt = CStr(DocumentType.Revaluation) Then
+                ElseIf dt = CStr(DocumentType.MTRevaluationDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTREVALUATIONLIST AS MTREV WITH(#Lock#) ON D.fISN = MTREV.fISN ")
                     sbFilter.Append(" MTREV.fMTID = @MTID OR ")
-                ElseIf dt = CStr(DocumentType.VATCorrection) Then
+                ElseIf dt = CStr(DocumentType.MTVATCorrectionDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTVATCORRECTIONLIST AS MTVAT WITH(#Lock#) ON D.fISN = MTVAT.fISN ")
                     sbFilter.Append(" MTVAT.fMTID = @MTID OR ")
-                ElseIf dt = CStr(DocumentType.Stocktaking) Then
+                ElseIf dt = CStr(DocumentType.MTStockTakingDoc) Then
                     sb.Append(" LEFT OUTER JOIN MTSTOCKTAKINGLIST AS MTST WITH(#Lock#) ON D.fISN = MTST.fISN ")
                     sbFilter.Append(" MTST.fMTID = @MTID OR ")
                 Else

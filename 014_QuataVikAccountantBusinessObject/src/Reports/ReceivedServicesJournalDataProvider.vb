@@ -119,7 +119,7 @@ Namespace Reports
 
             ' DocType must be a numeric string in byte range, or CByte throws. The last argument
             ' is True only when it equals ReceivedServices.
-            Return BOS.CS.CreateRSForReceivedServicesJournal(DateBegin, DateEnd, PartnerID, ServiceID, key, DocState, CByte(DocType) = DocumentType.ReceivedServices)
+            Return BOS.CS.CreateRSForReceivedServicesJournal(DateBegin, DateEnd, PartnerID, ServiceID, key, DocState, CByte(DocType) = DocumentType.ReceivedServiceDoc)
         End Function
 
 
