@@ -4,10 +4,7 @@ using System.Text;
 using System.Data.SqlClient;
 using QuataVik.Core.ConnectionManagment;
 using QuataVik.Core.MetaData;
-using QuataVik.Core.MetaData.DataViewInner;
-using QuataVik.Core.MetaData.DataProviderInner;
 using QuataVik.Core.b2bClient;
-using QuataVik.Core.Interface;
 using System.Resources;
 using System.Reflection;
 using System.Threading;
@@ -65,7 +62,7 @@ namespace QuataVik.Core
         public string RSUser { get; set; }
         public string RSPassword { get; set; }
 
-        public virtual PrintTemplatesDataProvider GetReportsTemplatesTypesDataProvider()
+        public virtual DirectoriesInner.PrintTemplatesDataProvider GetReportsTemplatesTypesDataProvider()
         {
             return null;
         }
@@ -892,7 +889,7 @@ namespace QuataVik.Core
 
         public abstract BanksDataProviderBase GetBanksDataProvider();
 
-        public abstract PrintTemplatesDataProvider GetPrintTemplatesTypesDataProvider();
+        public abstract DirectoriesInner.PrintTemplatesDataProvider GetPrintTemplatesTypesDataProvider();
 
         #endregion
     }

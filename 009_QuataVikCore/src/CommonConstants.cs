@@ -1,13 +1,6 @@
 using System;
-using QuataVik.Core.Report.DataView;
-using QuataVik.Core.RepWiz.RepWizLine;
 using System.Threading;
-using QuataVik.Core.Interface;
-using QuataVik.Core.Report;
-using QuataVik.Core.Webside;
 using System.Data.SqlClient;
-using QuataVik.Core.Programming;
-using QuataVik.Core.MetaData.DataViewInner;
 using System.Resources;
 using QuataVik.Core.MetaData;
 using QuataVik.Core.Directories;
@@ -105,6 +98,19 @@ namespace QuataVik.Core
         public const int TileSizeSmall = 144;
 
         public const short LenTimeStamp = 8;
+
+        /// <summary>
+        /// Column sizes of the master database tables (USERS, DATABASES, USERDB, DBLOG,
+        /// APPKEYTOKENS); they match the parameter sizes used by the queries on those tables.
+        /// </summary>
+        public const short TSLen = LenTimeStamp;
+        public const short MD5_Size = 16;
+        public const short CaptionLen = LenCaption;
+        public const short DBNameSystemLen = LenDBName;
+        public const short ServerNameLen = LenServerName;
+        public const short MachineNameLen = 32;
+        public const short KeyLen = AppKeyCodeLength;
+        public const short DescriptionLen = 50;
 
         /// <summary>
         /// Command timeout in seconds, which is one hour.
@@ -437,5 +443,10 @@ namespace QuataVik.Core
         }
         #endregion
 
+    }
+
+    public static class SqlConstants
+    {
+        public const int SQLTIMESTAMP_LEN = CommonConstants.LenTimeStamp;
     }
 }

@@ -410,7 +410,7 @@ namespace QuataVik.Core
         /// Parameters are the public properties marked with DataProviderParameterAttribute, looked
         /// up by the attribute name, or by the property name when the attribute has none.
         /// </summary>
-        object IDataProvider.get_Parameter(string name)
+        object IDataProvider.this[string name] { get
         {
             if (mParams == null)
                 InitParams();
@@ -423,7 +423,7 @@ namespace QuataVik.Core
                 throw new InvalidOperationException("Invalid parameter name '" + name + "'.");
         }
 
-        void IDataProvider.set_Parameter(string name, object value)
+        set
         {
             if (mParams == null)
                 InitParams();
@@ -443,7 +443,7 @@ namespace QuataVik.Core
             }
             else
                 throw new InvalidOperationException("Invalid parameter name '" + name + "'.");
-        }
+        } }
 
         /// <summary>
         /// Two properties that map to the same parameter name make Dictionary.Add throw

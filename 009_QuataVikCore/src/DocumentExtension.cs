@@ -327,7 +327,7 @@ namespace QuataVik.Core
                 if (!string.IsNullOrWhiteSpace(validatorName))
                 {
                     // The field's validator name has to resolve through MetaDataInfo.
-                    IFieldValidator validator = BOS.MetaDataInfo.GetValidator(validatorName);
+                    IValidate validator = BOS.MetaDataInfo.GetValidator(validatorName);
 
                     if (!validator.Validate(this[di.Name], di, out msg))
                     {

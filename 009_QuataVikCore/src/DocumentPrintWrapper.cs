@@ -206,7 +206,7 @@ namespace QuataVik.Core
                 while ((ptsg.RowCount - 1) < RowNum) 
                     ptsg.AddRow();
                 stringValue = GetStringValue(p2, tType, sPrephix);
-                ptsg.set_Value(RowNum, sPrephix, stringValue);
+                ptsg[RowNum, sPrephix] = stringValue;
             }
         }
 

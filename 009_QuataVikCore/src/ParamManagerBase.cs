@@ -520,6 +520,39 @@ IF @@ROWCOUNT=0
             set { SetStringParam(LocalBackUpPathID, value); }
         }
 
+        /// <summary>
+        /// The per-user settings below read as indexed properties: PrintTemplate[docType, UserID]
+        /// in C#, PrintTemplate(docType, UserID) and QuestWhenCloseWind(UserID) in Visual Basic.
+        /// </summary>
+        public ParamIndexer<string> PrintTemplate { get { return new ParamIndexer<string>(get_PrintTemplate, set_PrintTemplate); } }
+        public ParamIndexer<bool> QuestWhenCloseWind { get { return new ParamIndexer<bool>((d, u) => get_QuestWhenCloseWind(u), (d, u, v) => set_QuestWhenCloseWind(u, v)); } }
+        public ParamIndexer<bool> SpreadsheetMode { get { return new ParamIndexer<bool>((d, u) => get_SpreadsheetMode(u), (d, u, v) => set_SpreadsheetMode(u, v)); } }
+        public ParamIndexer<bool> FilterPopupModeExcel { get { return new ParamIndexer<bool>((d, u) => get_FilterPopupModeExcel(u), (d, u, v) => set_FilterPopupModeExcel(u, v)); } }
+
+        public class ParamIndexer<T>
+        {
+            private readonly Func<byte, short, T> mGet;
+            private readonly Action<byte, short, T> mSet;
+
+            public ParamIndexer(Func<byte, short, T> get, Action<byte, short, T> set)
+            {
+                mGet = get;
+                mSet = set;
+            }
+
+            public T this[byte docType, short UserID]
+            {
+                get { return mGet(docType, UserID); }
+                set { mSet(docType, UserID, value); }
+            }
+
+            public T this[short UserID]
+            {
+                get { return mGet(0, UserID); }
+                set { mSet(0, UserID, value); }
+            }
+        }
+
         public string get_PrintTemplate(byte docType, short UserID)
         {
             // Template id is docType plus 400, e.g. docType 5 gives id 405; a byte keeps it within

@@ -8,7 +8,6 @@ using System.IO;
 using System.IO.Compression;
 using System.Runtime.CompilerServices;
 using Independentsoft.Office;
-using DevExpress.Data;
 using Microsoft.Practices.EnterpriseLibrary.Logging;
 
 namespace QuataVik.Core
@@ -21,6 +20,19 @@ namespace QuataVik.Core
         Open,
         MakeParent,
         MakeLeaf
+    }
+
+    /// <summary>
+    /// DICTIONARYTS row ids of the caches kept here. The applications number their own caches
+    /// 1-15 and 101-112, so these must stay clear of those.
+    /// </summary>
+    public enum QUATAVIKDictionaryType : short
+    {
+        adtCurr = 2,
+        acdtargeted = 7,
+        adtTemplate = 16,
+        adtUserReport = 17,
+        adtUserAccess = 18
     }
 
     public interface IDynamicValue
@@ -43,7 +55,7 @@ namespace QuataVik.Core
         /// </summary>
         [IndexerName("Parameter")]
         Object this[string name] { get; set; }
-        List<ExtendableRow> Execute(RowProcessedCallback callback);
+        List<ExtendableRow> Execute(RowProcessedCallback callback = null);
         MetaData.ExtendableRowSchema Schema { get; }
         Dictionary<string, PropertyInfo> ParametersInfo { get; }
     }

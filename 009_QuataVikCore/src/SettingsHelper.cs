@@ -374,7 +374,7 @@ namespace QuataVik.Core
             }
         }
 
-        public static string ColumnToString(SqlDataReader reader, int ColumnOrdinal)
+        public static string ColumnToString(this SqlDataReader reader, int ColumnOrdinal)
         {
             char[] buffer = new char[BufferLength];
             StringBuilder builder = new StringBuilder();
@@ -783,7 +783,7 @@ namespace QuataVik.Core
             {
                 // The 32-bit registry view is read on purpose; any failure to open it is reported
                 // as "???", and a key without a Release value is reported as "?".
-                key = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, RegistryView.Registry32).OpenSubKey(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full\");
+                key = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, RegistryView.Registry32).OpenSubKey(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full\");
             }
             catch (Exception)
             {

@@ -631,7 +631,7 @@ namespace QuataVik.Core
         {
             if (mTree.System)
             {
-                BOSBase.BeforeTreeNodeChange(parentTreeNode, makeLeaf ? TreeNodeChange.SetLeaf : TreeNodeChange.SetNotLeaf);
+                BOSBase.BeforeTreeNodeChange(parentTreeNode, makeLeaf ? TreeNodeChange.MakeLeaf : TreeNodeChange.MakeParent);
             }
             using (SqlCommand command = new SqlCommand())
             {
@@ -652,7 +652,7 @@ namespace QuataVik.Core
             }
             if (mTree.System)
             {
-                BOSBase.AfterTreeNodeChange(parentTreeNode, makeLeaf ? TreeNodeChange.SetLeaf : TreeNodeChange.SetNotLeaf);
+                BOSBase.AfterTreeNodeChange(parentTreeNode, makeLeaf ? TreeNodeChange.MakeLeaf : TreeNodeChange.MakeParent);
             }
         }
 

@@ -1,5 +1,4 @@
 using QuataVik.b2b;
-using QuataVik.Core.Properties;
 using System;
 using System.Collections.Generic;
 
@@ -62,7 +61,7 @@ namespace QuataVik.Core
       this(BOS)
     {
       Product product = null;
-      using (b2bClient b2b = BOS.CreateB2BClient())
+      using (QuataVik.b2b.b2bClient b2b = BOS.CreateB2BClient())
       {
         b2b.AuthenticationProvider = BOS;
         product = b2b.GetProduct(Id);
@@ -275,7 +274,7 @@ namespace QuataVik.Core
       // Store
       try
       {
-        using (b2bClient b2b = BOSBase.CreateB2BClient())
+        using (QuataVik.b2b.b2bClient b2b = BOSBase.CreateB2BClient())
         {
           b2b.AuthenticationProvider = BOSBase;
           if (product.Id == 0)

@@ -1,5 +1,4 @@
 using QuataVik.b2b;
-using QuataVik.Core.Properties;
 using DevExpress.XtraEditors.DXErrorProvider;
 using System;
 using System.Collections.Generic;
@@ -51,7 +50,7 @@ namespace QuataVik.Core
       PurchaseOrder PO = null;
 
       Int32 actorId = BOS.CoreParams().B2BActorId;
-      using (b2bClient b2b = BOS.CreateB2BClient())
+      using (QuataVik.b2b.b2bClient b2b = BOS.CreateB2BClient())
       {
         b2b.AuthenticationProvider = BOS;
         PO = b2b.GetPurchaseOrder(IdAsGuid);

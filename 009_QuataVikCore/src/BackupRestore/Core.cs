@@ -666,6 +666,11 @@ namespace QuataVik.Core.ConnectionManagment
     /// </summary>
     public class ConnectionContext
     {
+        /// <summary>
+        /// Size of SQL Server's CONTEXT_INFO, which Store fills and Parse reads.
+        /// </summary>
+        public const int ConnectionContextLength = 128;
+
         private System.Data.SqlClient.SqlConnection mConnection;
 
         /// <summary>

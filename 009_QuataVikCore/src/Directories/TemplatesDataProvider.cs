@@ -1,9 +1,7 @@
-using QuataVik.Core.Security;
 using System;
 using System.Data;
 using System.Data.SqlClient;
 using System.IO;
-using QuataVik.Core.BusinessObjects.DB;
 
 namespace QuataVik.Core.Directories
 {
@@ -100,8 +98,8 @@ namespace QuataVik.Core.Directories
                 // row is left unchanged.
                 if (Convert.ToInt32(tmpCommand.Parameters["@Status"].Value) == 2) // Test to see - if row with (new) key exists 
                     if (bThrowException)
-                        throw new ASException(string.Format(Properties.Resources.RowWithCodeAlreadyExists, Name
-                          , Properties.Resources.PrintTemplate));
+                        throw new ASException(string.Format(Resources.RowWithCodeAlreadyExists, Name
+                          , Resources.PrintTemplate));
             }
             // The cache timestamp is bumped even when nothing was inserted, so open views reload.
             BOS.CacheBase().Templates(mTemplateType).UpdateTS();

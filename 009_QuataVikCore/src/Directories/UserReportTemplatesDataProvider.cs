@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.Data.SqlClient;
 using System.IO;
-using QuataVik.Core.BusinessObjects.DB;
 
 
 namespace QuataVik.Core.Directories
@@ -76,8 +75,8 @@ namespace QuataVik.Core.Directories
 
                 if (Convert.ToInt32(tmpCommand.Parameters["@Status"].Value) == 2) // Test to see - if row with (new) key exists 
                     if (bThrowException)
-                        throw new ASException(string.Format(Properties.Resources.RowWithCodeAlreadyExists, Name
-                          , Properties.Resources.PrintTemplate));
+                        throw new ASException(string.Format(Resources.RowWithCodeAlreadyExists, Name
+                          , Resources.PrintTemplate));
             }
             // The timestamp is bumped even when the insert was skipped as a duplicate.
             BOS.CacheBase().URTemplates().UpdateTS();

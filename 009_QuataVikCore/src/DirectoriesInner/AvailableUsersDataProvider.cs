@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
 using System.Data;
-using QuataVik.Storage;
 
 namespace QuataVik.Core.DirectoriesInner
 {
@@ -42,7 +41,7 @@ namespace QuataVik.Core.DirectoriesInner
 		/// <summary>
 		/// Dictionary.Add throws on a duplicate Name, so the source list must have unique names.
 		/// </summary>
-		protected override void AfterFillRows(DataProviderBase<AvailableUsersDataProvider.DataRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (DataRow R in Rows) {
@@ -69,7 +68,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<PrintTemplatesTypesRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (PrintTemplatesTypesRow R in Rows) {
@@ -92,7 +91,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (CodeCaptionPairsRow R in Rows) {
@@ -115,7 +114,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<fCodefCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (fCodefCaptionPairsRow R in Rows) {
@@ -138,7 +137,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<fCodefCommentPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (fCodefCommentPairsRow R in Rows) {
@@ -161,7 +160,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<fTypefCommentPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (fTypefCommentPairsRow R in Rows) {
@@ -184,7 +183,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<fTypefCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (fTypefCaptionPairsRow R in Rows) {
@@ -207,7 +206,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<CodefCodeCaptionRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (CodefCodeCaptionRow R in Rows) {
@@ -230,7 +229,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			get { return true; }
 		}
-		protected override void AfterFillRows(DataProviderBase<fCodefExportFormPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback)
+		protected override void AfterFillRows(RowProcessedCallback callback)
 		{
 			mKeyValuesDict = new Dictionary<string, string>();
 			foreach (fCodefExportFormPairsRow R in Rows) {
@@ -248,7 +247,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 		}
 
-		protected override void FillData(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback, ref byte[] TS)
+		protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
 		{
 			foreach (KeyValuePair<string, QuataVik.Core.MetaData.MetaDataInfo.ViewMetaData> d in BOS.MetaDataInfo.DataViewGroups) {
 				CodeCaptionPairsRow r = new CodeCaptionPairsRow {
@@ -269,7 +268,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 		}
 
-		protected override void FillData(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback, ref byte[] TS)
+		protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
 		{
 			CodeCaptionPairsRow r = new CodeCaptionPairsRow();
 			r.Code = "1";
@@ -288,7 +287,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 		}
 
-		protected override void FillData(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback, ref byte[] TS)
+		protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
 		{
 			CodeCaptionPairsRow r = new CodeCaptionPairsRow();
 			r.Code = "1";
@@ -323,7 +322,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 		}
 
-		protected override void FillData(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback, ref byte[] TS)
+		protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
 		{
 			CodeCaptionPairsRow r = new CodeCaptionPairsRow();
 			r.Code = "1";
@@ -348,7 +347,7 @@ namespace QuataVik.Core.DirectoriesInner
 			sourceList = source;
 		}
 
-		protected override void FillData(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback, ref byte[] TS)
+		protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
 		{
 			foreach (string s in sourceList) {
 				AddRow(new CodeCaptionPairsRow() { Code = s, Caption = s });
@@ -369,7 +368,7 @@ namespace QuataVik.Core.DirectoriesInner
 			IsOutgoing = isOutgoing;
 		}
 
-		protected override void FillData(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback, ref byte[] TS)
+		protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
 		{
 			foreach (QuataVik.b2b.DocumentType d in Enum.GetValues(typeof(QuataVik.b2b.DocumentType))) {
 				CodeCaptionPairsRow r = new CodeCaptionPairsRow();
@@ -400,7 +399,7 @@ namespace QuataVik.Core.DirectoriesInner
 			IsOutgoing = isOutgoing;
 		}
 
-		protected override void FillData(DataProviderBase<CodeCaptionPairsRow, BusinessObjectsServerBase>.RowProcessedCallback callback, ref byte[] TS)
+		protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
 		{
 			foreach (QuataVik.b2b.DocumentState d in Enum.GetValues(typeof(QuataVik.b2b.DocumentState))) {
 				CodeCaptionPairsRow r = new CodeCaptionPairsRow();
@@ -535,12 +534,12 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			CodeCaptionPairsRow item = new CodeCaptionPairsRow();
 			// The code is the classifier value as a byte, written in decimal.
-			item.Code = ((byte)ClassifierEnum.CNFEACode).ToString();
+			item.Code = ((byte)CommonConstants.Classifiers.CNFEA).ToString();
 			item.Caption = Resources.CNFEA;
 			AddRow(item);
 
 			item = new CodeCaptionPairsRow();
-			item.Code = ((byte)ClassifierEnum.CPACode).ToString();
+			item.Code = ((byte)CommonConstants.Classifiers.CPA).ToString();
 			item.Caption = Resources.CPA;
 			AddRow(item);
 		}

@@ -115,7 +115,7 @@ namespace QuataVik.Core.MetaData
 			// The name is validated after all attributes are read, so a missing Name attribute
 			// also fails here.
 			if (!Environment.IsIdentifier(ColumnCalculated.Name))
-				throw new ASException(String.Format(QuataVik.Core.MetaData.Resources.InvalidIdentifier, ColumnCalculated.Name));
+				throw new ASException(String.Format(Resources.InvalidIdentifier, ColumnCalculated.Name));
 
 			// With no caption id, the caption falls back to the column name, so the caption is
 			// never empty.
@@ -127,7 +127,7 @@ namespace QuataVik.Core.MetaData
 			else
 			{
 				if (!Environment.IsIdentifier(ColumnCalculated.CaptionId))
-					throw new ASException(string.Format(QuataVik.Core.MetaData.Resources.InvalidIdentifier, ColumnCalculated.CaptionId));
+					throw new ASException(string.Format(Resources.InvalidIdentifier, ColumnCalculated.CaptionId));
 
 				ColumnCalculated.Caption = Environment.GetStringResource(ColumnCalculated.CaptionId);
 			}

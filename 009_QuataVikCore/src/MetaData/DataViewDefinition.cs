@@ -1,4 +1,3 @@
-using QuataVik.Core.Localization;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -147,15 +146,15 @@ namespace QuataVik.Core.MetaData
 				}
 			}
 			// check validity
-			if (!Environment.IsIdentifier(Name)) { throw new ASException(String.Format(Localization.Resources.InvalidIdentifier, Name)); }
+			if (!Environment.IsIdentifier(Name)) { throw new ASException(String.Format(Resources.InvalidIdentifier, Name)); }
 			// The 20-character limit matches the NVarChar(20) size used for @Name in every query,
 			// so a longer name would be truncated in the database.
-			if (Name.Length > 20) { throw new ASException(String.Format(Localization.Resources.FieldLengthExceeded, "View - Name", Name, ((short)20))); }
-			if (!Environment.IsIdentifier(CaptionId)) { throw new ASException(String.Format(Localization.Resources.InvalidIdentifier, CaptionId)); }
+			if (Name.Length > 20) { throw new ASException(String.Format(Resources.FieldLengthExceeded, "View - Name", Name, ((short)20))); }
+			if (!Environment.IsIdentifier(CaptionId)) { throw new ASException(String.Format(Resources.InvalidIdentifier, CaptionId)); }
 			// Caption is resolved only after CaptionId passes the identifier check, so
 			// GetStringResource never sees an invalid id.
 			Caption = Environment.GetStringResource(CaptionId);
-			if (!Environment.IsIdentifier(Group)) { throw new ASException(String.Format(Localization.Resources.InvalidIdentifier, Group)); }
+			if (!Environment.IsIdentifier(Group)) { throw new ASException(String.Format(Resources.InvalidIdentifier, Group)); }
 
 			#endregion
 
@@ -346,7 +345,7 @@ namespace QuataVik.Core.MetaData
 				{
 					Column.Caption = Environment.GetStringResource(Column.CaptionId);
 				}
-				else { throw new ASException(String.Format(Localization.Resources.InvalidIdentifier, Column.CaptionId)); }
+				else { throw new ASException(String.Format(Resources.InvalidIdentifier, Column.CaptionId)); }
 			}
 			ViewColumns.Add(Column);
 		}

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.Data.SqlClient;
 using System.Text;
-using QuataVik.Core.Localization;
 using QuataVik.Core.MetaData;
 
 namespace QuataVik.Core.MetaData

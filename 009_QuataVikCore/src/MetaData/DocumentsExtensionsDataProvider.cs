@@ -1,7 +1,6 @@
 using System;
 using System.Text;
 using System.Data.SqlClient;
-using QuataVik.Core.DataLogger;
 using System.Data;
 
 namespace QuataVik.Core.MetaData

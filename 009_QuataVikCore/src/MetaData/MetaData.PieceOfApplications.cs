@@ -1,6 +1,5 @@
 using System;
 using System.Xml;
-using QuataVik.BOL.Disconnected;
 using System.Data.SqlClient;
 using System.Data;
 using System.Collections.Generic;

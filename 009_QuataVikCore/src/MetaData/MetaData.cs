@@ -2,7 +2,6 @@ namespace QuataVik.Core.MetaData {
     using System;
     using System.Data;
     using System.Data.SqlClient;
-    using QUERY;
 
     /// <summary>
     /// Definition of a directory tree as stored in one TREEDEF row; StoreInDB writes it through a

@@ -226,7 +226,7 @@ namespace QuataVik.Core.MetaData
             return File.ReadAllText(fullPath);
         }
 
-        public QuataVik.Core.MetaData.Tree Tree(string name)
+        public QuataVik.Core.Tree Tree(string name)
         {
             return mBOS.GetTree(name);
         }

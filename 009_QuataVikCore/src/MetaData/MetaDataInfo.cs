@@ -103,7 +103,7 @@ namespace QuataVik.Core.MetaData
             {
                 typeof(object).Assembly.Location,
                 typeof(ASException).Assembly.Location,
-                typeof(b2bClient).Assembly.Location,
+                typeof(QuataVik.b2b.b2bClient).Assembly.Location,
                 typeof(ErrorInfo).Assembly.Location,
                 typeof(SqlConnection).Assembly.Location,
                 typeof(System.Xml.Serialization.XmlSerializer).Assembly.Location,
@@ -162,7 +162,7 @@ namespace QuataVik.Core.MetaData
             {
                 // Keeping the temp files leaves the debug symbols and the generated source on
                 // disk, in the TEMP directory, so they can be debugged against.
-                options.TempFiles = new TempFileCollection(Environment.GetEnvironmentVariable("TEMP"), true);
+                options.TempFiles = new TempFileCollection(System.Environment.GetEnvironmentVariable("TEMP"), true);
                 options.IncludeDebugInformation = includeDebugInfo;
             }
             var sb = new StringBuilder();
@@ -846,7 +846,7 @@ namespace QuataVik.Core.MetaData
                     writer.WriteAttributeString("IsLogAvailable", "true");
                 if (tree.IsClosedAvailable)
                     writer.WriteAttributeString("IsClosedAvailable", "true");
-                if (tree.AttachmentsTypes != AttachmentsTypes.None)
+                if (tree.AttachmentsTypes != AttachType.None)
                     writer.WriteAttributeString("AttachmentsTypes", tree.AttachmentsTypes.ToString().Replace(",", ""));
                 writer.WriteEndElement();
             }

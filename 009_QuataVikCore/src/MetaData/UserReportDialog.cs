@@ -1,9 +1,7 @@
 namespace QuataVik.Core.MetaData {
-    using QuataVik.Core.MetaData.UserReports;
     using System;
     using System.Collections.Generic;
     using System.Xml;
-    using ASTypes;
 
 
     /// <summary>

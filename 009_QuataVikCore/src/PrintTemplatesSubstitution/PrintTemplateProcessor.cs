@@ -497,5 +497,24 @@ namespace QuataVik.Core.PrintTemplatesSubstitution
                 source = source.Replace("%" + grid.Name + "." + c.Name, " ");
             return source;
         }
+
+        /// <summary>
+        /// An image placeholder is written like a text one, "#" and the name (e.g. "#Img"). The
+        /// placeholder is removed and the picture, sized in millimetres, follows in the same run;
+        /// when the file does not exist only the placeholder is removed. Longest names first.
+        /// </summary>
+        private static void SubstituteImagesToDOCX(PrintTemplateSubstition substitution, WordDocument doc)
+        {
+            foreach (PrintTemplateSubstitionImage image in substitution.ImageSubstitutions.GetSortedByLengthSubstitutions())
+                foreach (P paragraph in doc.GetParagraphs())
+                    foreach (Run run in paragraph.Content)
+                        foreach (Text text in run.Content)
+                            if (text.Value.Contains("#" + image.Name))
+                            {
+                                text.Value = text.Value.Replace("#" + image.Name, "");
+                                if (!string.IsNullOrEmpty(image.FileName) && File.Exists(image.FileName))
+                                    run.Add(new Picture(image.FileName) { Width = image.Width, Height = image.Height });
+                            }
+        }
     }
 }

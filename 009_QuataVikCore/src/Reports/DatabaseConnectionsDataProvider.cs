@@ -1,5 +1,4 @@
 using System;
-using QuataVik.Core.DataSetTypes;
 using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;

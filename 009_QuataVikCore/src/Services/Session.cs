@@ -1,4 +1,3 @@
-using QuataVik.Logging;
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;

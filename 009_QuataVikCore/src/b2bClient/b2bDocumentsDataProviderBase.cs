@@ -383,4 +383,45 @@ namespace QuataVik.Core.b2bClient
 		}
 	}
 	#endregion
+
+	/// <summary>
+	/// One document or purchase order of the list. A purchase order keeps its state in POState,
+	/// a document in State; StateName shows whichever applies.
+	/// </summary>
+	public class b2bDocumentRowBase : IMatchedUpdateKey
+	{
+		public Guid Id { set; get; }
+		public DateTime CreationDate { set; get; }
+		public DateTime ModifiedDate { set; get; }
+		public string Number { set; get; }
+		public string Comment { set; get; }
+		public decimal Amount { set; get; }
+		public int ReceiverId { set; get; }
+		public int SenderId { set; get; }
+		public string Partner { set; get; }
+		public string TaxCode { set; get; }
+		public string PartnerInnerCode { set; get; }
+		public string PartnerInnerName { set; get; }
+		public bool ExistAttachment { set; get; }
+		public DocumentType DocType { set; get; }
+		public string DocTypeName { set; get; }
+		public DocumentState State { set; get; }
+		public PurchaseOrderState POState { set; get; }
+		public string StateName { set; get; }
+		public string StateChangeComment { set; get; }
+		public string Signatories { set; get; }
+		public bool IsCreatedDoc { set; get; }
+
+		public bool Matched(object key)
+		{
+			return ((Guid)key) == Id;
+		}
+	}
+
+	public class b2bCPACodesRowBase
+	{
+		public string Code { set; get; }
+		public string Caption { set; get; }
+		public bool IsService { set; get; }
+	}
 }
