@@ -411,7 +411,7 @@ Public Class DatabasesDataProvider
         End Using
 
         ' Everything up to the matching End If runs only when type 31 or type 32 has documents.
-        ' Otherwise the cash, bank, payroll and fixed-asset types keep whatever earlier blocks
+        ' Otherwise these fixed-asset types keep whatever earlier blocks
         ' set.
         If docInf.TryGetValue(31, docInfElement) OrElse docInf.TryGetValue(32, docInfElement) Then
             For Each dType In New List(Of DocumentType) From {DocumentType.FAPUR_PurchaseDoc, DocumentType.FAPPP_PurchasePuttingDoc,
