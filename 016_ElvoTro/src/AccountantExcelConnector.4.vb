@@ -21,7 +21,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal StartDate As Object = Nothing,
     Optional ByVal EndDate As Object = Nothing,
     Optional ByVal SyntAccount As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.CurPartTurnCrByAn2
         ' Any CalcMode other than 0 returns 0 at once, without checking the connection or touching
         ' the engine.
         If CalcMode <> 0 Then Return 0
@@ -49,7 +49,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal StartDate As Object = Nothing,
     Optional ByVal EndDate As Object = Nothing,
     Optional ByVal SyntAccount As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.CurPartTurnDbByAn1
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -71,7 +71,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal StartDate As Object = Nothing,
     Optional ByVal EndDate As Object = Nothing,
     Optional ByVal SyntAccount As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.CurPartTurnDbByAn2
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -93,7 +93,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = "",
     Optional ByVal CurrCode As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.PartRemCrByAn1
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -115,7 +115,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = "",
     Optional ByVal CurrCode As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.PartRemCrByAn2
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -135,7 +135,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = "",
     Optional ByVal CurrCode As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.PartRemDbByAn1
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -155,7 +155,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = "",
     Optional ByVal CurrCode As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.PartRemDbByAn2
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -176,7 +176,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal Analytic2 As String = "",
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.CurPartRemCrByAn1
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -196,7 +196,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal Analytic1 As String = "",
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.CurPartRemCrByAn2
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -216,7 +216,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal Analytic2 As String = "",
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.CurPartRemDbByAn1
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -236,7 +236,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     Optional ByVal Analytic1 As String = "",
     Optional ByVal RemDate As Object = Nothing,
     Optional ByVal SyntAccount As String = ""
-) As Decimal
+) As Decimal Implements IAccountantExcelConnector.CurPartRemDbByAn2
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -250,7 +250,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' The company detail functions below all return an empty string when CalcMode is not 0, when
     ''' not connected, or when the engine cannot start.
     ''' </summary>
-    Public Function GetCompanyName() As String
+    Public Function GetCompanyName() As String Implements IAccountantExcelConnector.GetCompanyName
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -260,7 +260,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyAddress() As String
+    Public Function GetCompanyAddress() As String Implements IAccountantExcelConnector.GetCompanyAddress
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -270,7 +270,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyBussAddress() As String
+    Public Function GetCompanyBussAddress() As String Implements IAccountantExcelConnector.GetCompanyBussAddress
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -280,7 +280,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyStateRegN() As String
+    Public Function GetCompanyStateRegN() As String Implements IAccountantExcelConnector.GetCompanyStateRegN
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -290,7 +290,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyStateRegDate() As String
+    Public Function GetCompanyStateRegDate() As String Implements IAccountantExcelConnector.GetCompanyStateRegDate
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -300,7 +300,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyPhone() As String
+    Public Function GetCompanyPhone() As String Implements IAccountantExcelConnector.GetCompanyPhone
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -310,7 +310,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyTIN() As String
+    Public Function GetCompanyTIN() As String Implements IAccountantExcelConnector.GetCompanyTIN
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -320,7 +320,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyManagerName() As String
+    Public Function GetCompanyManagerName() As String Implements IAccountantExcelConnector.GetCompanyManagerName
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -330,7 +330,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyManagerPost() As String
+    Public Function GetCompanyManagerPost() As String Implements IAccountantExcelConnector.GetCompanyManagerPost
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -340,7 +340,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyGenAccName() As String
+    Public Function GetCompanyGenAccName() As String Implements IAccountantExcelConnector.GetCompanyGenAccName
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -350,7 +350,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetCompanyGenAccPost() As String
+    Public Function GetCompanyGenAccPost() As String Implements IAccountantExcelConnector.GetCompanyGenAccPost
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -364,23 +364,23 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' Precision, Divider and the three date functions return session globals without checking
     ''' CalcMode or the connection.
     ''' </summary>
-    Public Function Precision() As Integer
+    Public Function Precision() As Integer Implements IAccountantExcelConnector.Precision
         Return gPrecision
     End Function
-    Public Function Divider() As Integer
+    Public Function Divider() As Integer Implements IAccountantExcelConnector.Divider
         Return gDivider
     End Function
-    Public Function ToArmenianUnicode(ByVal msg As String) As String
+    Public Function ToArmenianUnicode(ByVal msg As String) As String Implements IAccountantExcelConnector.ToArmenianUnicode
         Return msg.ToArmenianUnicode()
     End Function
-    Public Function ToGeorgianUnicode(ByVal msg As String) As String
+    Public Function ToGeorgianUnicode(ByVal msg As String) As String Implements IAccountantExcelConnector.ToGeorgianUnicode
         Return msg.ToGeorgianUnicode()
     End Function
     ''' <summary>
     ''' Maps gLang to a one-letter code: "1" gives "A", "2" gives "E", and every other value,
     ''' including an empty one, gives "G".
     ''' </summary>
-    Public Function Lang() As String
+    Public Function Lang() As String Implements IAccountantExcelConnector.Lang
         If gLang = "1" Then
             Return "A"
         ElseIf gLang = "2" Then
@@ -393,7 +393,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' Needs no engine and ignores CalcMode. It returns an empty string both when BOS is Nothing
     ''' and when no one is logged in.
     ''' </summary>
-    Public Function UserName() As String
+    Public Function UserName() As String Implements IAccountantExcelConnector.UserName
         If Not IsNothing(BOS) Then
             If BOS.IsLoggedIn Then
                 Return BOS.UserName
@@ -407,7 +407,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' <summary>
     ''' Same guards as UserName.
     ''' </summary>
-    Public Function ServerName() As String
+    Public Function ServerName() As String Implements IAccountantExcelConnector.ServerName
         If Not IsNothing(BOS) Then
             If BOS.IsLoggedIn Then
                 Return BOS.SqlServer
@@ -421,7 +421,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' <summary>
     ''' Same guards as UserName.
     ''' </summary>
-    Public Function DatabaseName() As String
+    Public Function DatabaseName() As String Implements IAccountantExcelConnector.DatabaseName
         If Not IsNothing(BOS) Then
             If BOS.IsLoggedIn Then
                 Return BOS.DatabaseName
@@ -432,7 +432,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetPartNameByCode(ByVal PartnerCode As String, Optional ByVal IsFullName As Boolean = False) As String
+    Public Function GetPartNameByCode(ByVal PartnerCode As String, Optional ByVal IsFullName As Boolean = False) As String Implements IAccountantExcelConnector.GetPartNameByCode
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -442,7 +442,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return ""
         End If
     End Function
-    Public Function GetPartCodeByTaxCode(ByVal TaxCode As String) As String
+    Public Function GetPartCodeByTaxCode(ByVal TaxCode As String) As String Implements IAccountantExcelConnector.GetPartCodeByTaxCode
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -456,7 +456,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' Unlike the neighbouring lookups, this one queries BOS.CS() directly and never calls
     ''' InitFormulaEngine.
     ''' </summary>
-    Public Function GetPartCodeByPassport(ByVal Passport As String) As String
+    Public Function GetPartCodeByPassport(ByVal Passport As String) As String Implements IAccountantExcelConnector.GetPartCodeByPassport
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -465,7 +465,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
 
     End Function
 
-    Public Function GetPartCodeBySettlAcc(ByVal SettlAcc As String) As String
+    Public Function GetPartCodeBySettlAcc(ByVal SettlAcc As String) As String Implements IAccountantExcelConnector.GetPartCodeBySettlAcc
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -478,7 +478,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' <summary>
     ''' Also bypasses the formula engine and queries BOS.CS() directly.
     ''' </summary>
-    Public Function GetQntUnitCodeByName(ByVal UnitName As String) As String
+    Public Function GetQntUnitCodeByName(ByVal UnitName As String) As String Implements IAccountantExcelConnector.GetQntUnitCodeByName
         If CalcMode <> 0 Then Return ""
         If Not IsConnected() Then Return ""
 
@@ -489,7 +489,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' CalcMode is not 0 or the connection is down, whatever Condition is. Both expressions are
     ''' evaluated by the caller before the call, so neither one is skipped.
     ''' </summary>
-    Public Function IIf(ByVal Condition As Boolean, ByVal ExpressionTrue As Object, ByVal ExpressionFalse As Object) As Object
+    Public Function IIf(ByVal Condition As Boolean, ByVal ExpressionTrue As Object, ByVal ExpressionFalse As Object) As Object Implements IAccountantExcelConnector.IIf
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -503,7 +503,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' Evaluates formula codes over a date range. An omitted DateFirst or DateLast falls back to
     ''' gDateBegin or gDateEnd.
     ''' </summary>
-    Public Function f(ByVal FormulaCodes As String, Optional ByVal DateFirst As Object = Nothing, Optional ByVal DateLast As Object = Nothing) As Decimal
+    Public Function f(ByVal FormulaCodes As String, Optional ByVal DateFirst As Object = Nothing, Optional ByVal DateLast As Object = Nothing) As Decimal Implements IAccountantExcelConnector.f
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -521,7 +521,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
     ''' <summary>
     ''' The Precision parameter hides this class's Precision() function inside the method body.
     ''' </summary>
-    Public Function AsRound(ByVal Number As Decimal, ByVal Precision As Integer) As Decimal
+    Public Function AsRound(ByVal Number As Decimal, ByVal Precision As Integer) As Decimal Implements IAccountantExcelConnector.AsRound
         If CalcMode <> 0 Then Return 0
         If Not IsConnected() Then Return 0
 
@@ -533,13 +533,13 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             Return Number.RoundAs(Precision)
         End If
     End Function
-    Public Function StartDate() As Date
+    Public Function StartDate() As Date Implements IAccountantExcelConnector.StartDate
         Return gDateBegin
     End Function
-    Public Function EndDate() As Date
+    Public Function EndDate() As Date Implements IAccountantExcelConnector.EndDate
         Return gDateEnd
     End Function
-    Public Function CurrentDate() As Date
+    Public Function CurrentDate() As Date Implements IAccountantExcelConnector.CurrentDate
         Return gCurrentDate
     End Function
 

@@ -37,7 +37,7 @@ Partial Public Class AccountantExcelConnector
     ''' <param name="ExternalCode">–í–Ω–µ—à–Ω–∏–π –∫–æ–¥ —Ç–æ–≤–∞—Ä–∞</param>
     ''' <returns>–í–æ–∑–≤—Ä–∞—â–∞–µ—Ç –∑–Ω–∞—á–µ–Ω–∏–µ –∏—Å—Ç–∏–Ω–∞ –µ—Å–ª–∏ –æ–ø–µ—Ä–∞—Ü–∏—è –ø—Ä–æ–∏–∑–≤–µ–¥–µ–Ω–∞ —É—Å–ø–µ—à–Ω–æ. –í –æ–±—Ä–∞—Ç–Ω–æ–º —Å–ª—É—á–∞–µ
     ''' –≤–æ–∑–≤—Ä–∞—â–∞–µ—Ç –∑–Ω–∞—á–µ–Ω–∏–µ –ª–æ–∂—å, –æ–ø–∏—Å–∞–Ω–∏–µ –ø—Ä–∏—á–∏–Ω –æ—à–∏–±–∫–∏ –æ–ø–µ—Ä–∞—Ü–∏–∏ –¥–æ—Å—Ç—É–ø–Ω–æ —á–µ—Ä–µ–∑ —Ñ—É–Ω–∫—Ü–∏—é GetLastError().</returns>
-    Public Function EditMaterial(Code As String, Name As String, LongName As String, Unit As String, [Group] As String, CPACode As String, SyntAcc As String, MTSaleIncomeAcc As String, MTRetailSaleIncomeAcc As String, MTSaleExpenseAcc As String, ExpMethod As String, Description As String, BarCode As String, Price As String, RetailPrice As String, CurrCode As String, CurrPrice As String, VAT As String, EcoFeeRate As String, Coeff As String, MinQty As String, MaxQty As String, ExternalCode As String) As Boolean
+    Public Function EditMaterial(Code As String, Name As String, LongName As String, Unit As String, [Group] As String, CPACode As String, SyntAcc As String, MTSaleIncomeAcc As String, MTRetailSaleIncomeAcc As String, MTSaleExpenseAcc As String, ExpMethod As String, Description As String, BarCode As String, Price As String, RetailPrice As String, CurrCode As String, CurrPrice As String, VAT As String, EcoFeeRate As String, Coeff As String, MinQty As String, MaxQty As String, ExternalCode As String) As Boolean Implements IAccountantExcelConnector.EditMaterial
         Try
             Dim Mat As New Material
             With Mat
@@ -126,7 +126,7 @@ Partial Public Class AccountantExcelConnector
     ''' –°–æ–∑–¥–∞–µ—Ç –ø—É—Å—Ç–æ–π –æ–±—ä–µ–∫—Ç –°–æ—Ç—Ä—É–¥–Ω–∏–∫
     ''' </summary>
     ''' <returns>Employee</returns>
-    Public Function CreateEmployee() As Employee
+    Public Function CreateEmployee() As Employee Implements IAccountantExcelConnector.CreateEmployee
         Return New Employee
     End Function
 
@@ -235,7 +235,7 @@ Partial Public Class AccountantExcelConnector
 
 #End Region
 #Region "–§–æ—Ä–º–∏—Ä–æ–≤–∞–Ω–∏–µ –ü–æ—Å—Ç–æ—è–Ω–Ω–æ–≥–æ –∑–∞—Ä–∞–±–æ—Ç–∞"
-    Public Function CreateConstFeeHold() As WGConstFeeHold
+    Public Function CreateConstFeeHold() As WGConstFeeHold Implements IAccountantExcelConnector.CreateConstFeeHold
         Return New WGConstFeeHold()
     End Function
 
@@ -314,7 +314,7 @@ Partial Public Class AccountantExcelConnector
 #End Region
 
 #Region "–§–æ—Ä–º–∏—Ä–æ–≤–∞–Ω–∏–µ –ø–ª–∞—Ç–µ–∂–∞ –ø–æ –æ—Å—Ç–∞–ª—å–Ω—ã–º –≤–≤–µ–¥–µ–Ω–∏—è –¥–æ 2013"
-    Public Function CreateWgPaymentFromAcc() As WGPaymentsFromAcc
+    Public Function CreateWgPaymentFromAcc() As WGPaymentsFromAcc Implements IAccountantExcelConnector.CreateWgPaymentFromAcc
         Return New WGPaymentsFromAcc()
     End Function
 
@@ -365,7 +365,7 @@ Partial Public Class AccountantExcelConnector
 #End Region
 
 #Region "–§–æ—Ä–º–∏—Ä–æ–≤–∞–Ω–∏–µ –ø–ª–∞—Ç–µ–∂–∞ –ø–æ –æ—Å—Ç–∞–ª—å–Ω—ã–º –Ω–∞—á–∏–Ω–∞—è —Å 2013"
-    Public Function CreateAffirmWages() As WGAffirmWages
+    Public Function CreateAffirmWages() As WGAffirmWages Implements IAccountantExcelConnector.CreateAffirmWages
         Return New WGAffirmWages()
     End Function
 
@@ -399,15 +399,15 @@ Partial Public Class AccountantExcelConnector
 
  #Region "–§–æ—Ä–º–∏—Ä–æ–≤–∞–Ω–∏–µ –ø–æ—Å—Ç—É–ø–ª–µ–Ω–∏—è –û–°"
 
-    Public Function CreateInvNum() As Exchange.InvNum
+    Public Function CreateInvNum() As Exchange.InvNum Implements IAccountantExcelConnector.CreateInvNum
         Return New Exchange.InvNum
     End Function
 
-    Public Function CreatePPTInvNum() As Exchange.FAPPP_PurchasePutting
+    Public Function CreatePPTInvNum() As Exchange.FAPPP_PurchasePutting Implements IAccountantExcelConnector.CreatePPTInvNum
         Return New Exchange.FAPPP_PurchasePutting
     End Function
 
-    Public Function ImportInvNum(InvNum As Exchange.InvNum) As Boolean
+    Public Function ImportInvNum(InvNum As Exchange.InvNum) As Boolean Implements IAccountantExcelConnector.ImportInvNum
         Try
             With InvNum
                 BOS.BeginTrans()
@@ -432,7 +432,7 @@ Partial Public Class AccountantExcelConnector
 #End Region
 
 #Region "–§–æ—Ä–º–∏—Ä–æ–≤–∞–Ω–∏–µ –ù–∞–∫–ª–∞–¥–Ω–æ–π"
-    Public Function CreateMTInvoice() As Exchange.MTInvoiceGE
+    Public Function CreateMTInvoice() As Exchange.MTInvoiceGE Implements IAccountantExcelConnector.CreateMTInvoice
         Return New Exchange.MTInvoiceGE
     End Function
 
@@ -569,7 +569,7 @@ Partial Public Class AccountantExcelConnector
     ''' This is the numbering rule the imports use to advance their counters, so a caller can
     ''' predict the next number.
     ''' </summary>
-    Public Function GetNextDocNum(DocNum As String) As String
+    Public Function GetNextDocNum(DocNum As String) As String Implements IAccountantExcelConnector.GetNextDocNum
         Return DocNum.NextDocNum(13)
     End Function
 

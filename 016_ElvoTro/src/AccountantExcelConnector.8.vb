@@ -418,7 +418,7 @@ Partial Public Class AccountantExcelConnector
 
 #Region " Form Functions "
 
-    Public Function CurRemCrAn1(ByVal CurrCode As String, ByVal Analytic1s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal
+    Public Function CurRemCrAn1(ByVal CurrCode As String, ByVal Analytic1s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal Implements IAccountantExcelConnector.CurRemCrAn1
         ' Worksheet functions return 0 while CalcMode is non-zero or there is no connection, and
         ' also when the formula engine cannot be initialised.
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
@@ -434,7 +434,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function CurRemCrAn2(ByVal CurrCode As String, ByVal Analytic2s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal
+    Public Function CurRemCrAn2(ByVal CurrCode As String, ByVal Analytic2s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal Implements IAccountantExcelConnector.CurRemCrAn2
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
 
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
@@ -448,7 +448,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function CurRemDbAn1(ByVal CurrCode As String, ByVal Analytic1s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal
+    Public Function CurRemDbAn1(ByVal CurrCode As String, ByVal Analytic1s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal Implements IAccountantExcelConnector.CurRemDbAn1
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
@@ -461,7 +461,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function CurRemDbAn2(ByVal CurrCode As String, ByVal Analytic2s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal
+    Public Function CurRemDbAn2(ByVal CurrCode As String, ByVal Analytic2s As String, Optional ByVal SyntAccount As String = "", Optional ByVal RemDate As Object = Nothing) As Decimal Implements IAccountantExcelConnector.CurRemDbAn2
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
@@ -474,7 +474,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function GetAnalytic1NameByCode(ByVal Analytic1Code As String) As String
+    Public Function GetAnalytic1NameByCode(ByVal Analytic1Code As String) As String Implements IAccountantExcelConnector.GetAnalytic1NameByCode
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         If InitFormulaEngine() Then
             Return MyCalcEngine.GetAnalytic1NameByCode(Analytic1Code)
@@ -483,7 +483,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function GetAnalytic2NameByCode(ByVal Analytic2Code As String) As String
+    Public Function GetAnalytic2NameByCode(ByVal Analytic2Code As String) As String Implements IAccountantExcelConnector.GetAnalytic2NameByCode
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         If InitFormulaEngine() Then
             Return MyCalcEngine.GetAnalytic2NameByCode(Analytic2Code)
@@ -492,7 +492,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function RemCrAn1(ByVal Analytic1s As String, Optional ByVal SyntAccounts As String = "", Optional ByVal RemDate As Object = Nothing, Optional ByVal CurrCode As String = "") As Decimal
+    Public Function RemCrAn1(ByVal Analytic1s As String, Optional ByVal SyntAccounts As String = "", Optional ByVal RemDate As Object = Nothing, Optional ByVal CurrCode As String = "") As Decimal Implements IAccountantExcelConnector.RemCrAn1
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         ' An omitted date means the balance is taken as of gCurrentDate.
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
@@ -506,7 +506,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function RemCrAn2(ByVal Analytic2s As String, Optional ByVal SyntAccounts As String = "", Optional ByVal RemDate As Object = Nothing, Optional ByVal CurrCode As String = "") As Decimal
+    Public Function RemCrAn2(ByVal Analytic2s As String, Optional ByVal SyntAccounts As String = "", Optional ByVal RemDate As Object = Nothing, Optional ByVal CurrCode As String = "") As Decimal Implements IAccountantExcelConnector.RemCrAn2
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 

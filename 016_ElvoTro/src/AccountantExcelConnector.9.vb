@@ -15,7 +15,7 @@ Partial Public Class AccountantExcelConnector
     Public Function RemDbAn1(ByVal Analytic1s As String,
                                      Optional ByVal SyntAccounts As String = "",
                                      Optional ByVal RemDate As Object = Nothing,
-                                     Optional ByVal CurrCode As String = "") As Decimal
+                                     Optional ByVal CurrCode As String = "") As Decimal Implements IAccountantExcelConnector.RemDbAn1
 
 
 
@@ -43,7 +43,7 @@ Partial Public Class AccountantExcelConnector
     Public Function RemDbAn2(ByVal Analytic2s As String,
                              Optional ByVal SyntAccounts As String = "",
                              Optional ByVal RemDate As Object = Nothing,
-                             Optional ByVal CurrCode As String = "") As Decimal
+                             Optional ByVal CurrCode As String = "") As Decimal Implements IAccountantExcelConnector.RemDbAn2
 
 
         If CalcMode = 0 AndAlso IsConnected() Then
@@ -70,7 +70,7 @@ Partial Public Class AccountantExcelConnector
                             Optional ByVal EndDate As Object = Nothing,
                             Optional ByVal CurrCode As String = "",
                             Optional ByVal Analytic1 As String = "",
-                            Optional ByVal Analytic2 As String = "") As Decimal
+                            Optional ByVal Analytic2 As String = "") As Decimal Implements IAccountantExcelConnector.TurnCrAccGr
         If CalcMode = 0 AndAlso IsConnected() Then
             ' Each omitted bound defaults on its own, so passing only StartDate still ends the
             ' period at gDateEnd.
@@ -90,7 +90,7 @@ Partial Public Class AccountantExcelConnector
                         Optional ByVal EndDate As Object = Nothing,
                         Optional ByVal CurrCode As String = "",
                         Optional ByVal Analytic1 As String = "",
-                        Optional ByVal Analytic2 As String = "") As Decimal
+                        Optional ByVal Analytic2 As String = "") As Decimal Implements IAccountantExcelConnector.TurnDbAccGr
         If CalcMode = 0 AndAlso IsConnected() Then
             Dim vStartDate = If(IsNothing(StartDate), gDateBegin, CDate(StartDate))
             Dim vEndDate = If(IsNothing(EndDate), gDateEnd, CDate(EndDate))
@@ -115,7 +115,7 @@ Partial Public Class AccountantExcelConnector
                          Optional ByVal Analytic2Db As String = "",
                          Optional ByVal Analytic1Cr As String = "",
                          Optional ByVal Analytic2Cr As String = "") _
-                         As Decimal
+                         As Decimal Implements IAccountantExcelConnector.TurnDbCrAccGr
         If CalcMode = 0 AndAlso IsConnected() Then
 
             Dim vStartDate = If(IsNothing(StartDate), gDateBegin, CDate(StartDate))

@@ -21,7 +21,7 @@ Partial Public Class AccountantExcelConnector
     ''' </summary>
     Public Sub New()
         If Not SettingsHelper.IsCoreInitialized Then
-            SettingsHelper.InitCore(SystemTypes.Enterprise, Localizations.Russia, "AccMaster60", QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName.Version)
+            SettingsHelper.InitCore(SystemTypes.Accountant, Localizations.Georgia, "AccMaster60", QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName.Version)
         End If
 
         SetCultures()

@@ -1,0 +1,41 @@
+// Stand-in for the Visual Studio Tools for Office runtime's add-in base (Microsoft.Office.Tools.AddInBase): the entry
+// class of an add-in derives from it; Start is the runtime's side, which hands the add-in its host application,
+// raises Startup, publishes the add-in's automation object and hands the host the add-in's ribbon.
+using System;
+using Microsoft.Office.Core;
+
+namespace Microsoft.Office.Tools
+{
+    public abstract class AddInBase
+    {
+        public event EventHandler Startup;
+        public event EventHandler Shutdown;
+
+        /// <summary>The host application the add-in runs in (for Excel, its Application).</summary>
+        public object Application { get; private set; }
+
+        protected virtual IRibbonExtensibility CreateRibbonExtensibilityObject() { return null; }
+
+        protected virtual object RequestComAddInAutomationService() { return null; }
+
+        /// <summary>The runtime's side: starts the add-in in its host and returns the ribbon it gives, or null.</summary>
+        public IRibbonExtensibility Start(object application, COMAddIn entry)
+        {
+            Application = application;
+            Startup?.Invoke(this, EventArgs.Empty);
+            if (entry != null)
+            {
+                entry.Object = RequestComAddInAutomationService();
+                entry.Connect = true;
+            }
+            return CreateRibbonExtensibilityObject();
+        }
+
+        /// <summary>The runtime's side when the host closes or unloads the add-in.</summary>
+        public void Stop()
+        {
+            Shutdown?.Invoke(this, EventArgs.Empty);
+            Application = null;
+        }
+    }
+}
