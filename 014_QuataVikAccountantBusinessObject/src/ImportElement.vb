@@ -275,7 +275,7 @@ Public Class ImportElement
     End Sub
 
     Friend Sub New_Param_Values_6043()
-        mBOS.Params.DefaultStorage() = ""
+        mBOS.Params.DefaultStorage(-1) = ""
     End Sub
     Friend Sub New_Param_Values_6046()
         With mBOS.Params
@@ -308,12 +308,12 @@ Public Class ImportElement
 
     Friend Sub New_Param_Values_6107()
         With mBOS.Params
-            .ASECRCheckItemCode() = "1"
-            .ASECRCheckItemName() = "1"
-            .ECROperator() = ""
-            .ECROperatorPassword() = ""
-            .SaveDocBeforePrintECRCheck() = True
-            .DefaultCash() = ""
+            .ASECRCheckItemCode(-1) = "1"
+            .ASECRCheckItemName(-1) = "1"
+            .ECROperator(-1) = ""
+            .ECROperatorPassword(-1) = ""
+            .SaveDocBeforePrintECRCheck(-1) = True
+            .DefaultCash(-1) = ""
         End With
         With mBOS.Params
 
@@ -397,7 +397,7 @@ Public Class ImportElement
             ' Sets the general value to False first, then sets True for each admin user in
             ' mBOS.Cache.Users. If the cache holds no admins, nobody gets the right. Reversing the
             ' two steps would leave the general False as the only effect.
-            .AllowEditCodeOfDirectories() = False
+            .AllowEditCodeOfDirectories(-1) = False
             For Each User As UsersRow In mBOS.Cache.Users.GetList()
                 If (User.Admin = True) Then
                     .AllowEditCodeOfDirectories(User.UserID) = True
@@ -410,7 +410,7 @@ Public Class ImportElement
     Friend Sub New_Param_Values_7006()
         With mBOS.Params
             .DBParticipateInETL = False
-            .ForETLExportDefaultValue() = False
+            .ForETLExportDefaultValue(-1) = False
             .TransitAccForVacCalc = ""
         End With
     End Sub
@@ -432,7 +432,7 @@ Public Class ImportElement
             ' Same pattern as AllowEditCodeOfDirectories: the general value is False, and only
             ' users with Admin = True get True. The result depends on the user cache at the time
             ' this runs.
-            .AllowGroupDelete() = False
+            .AllowGroupDelete(-1) = False
             For Each User As UsersRow In mBOS.Cache.Users.GetList()
                 If (User.Admin = True) Then
                     .AllowGroupDelete(User.UserID) = True
@@ -444,7 +444,7 @@ Public Class ImportElement
     Friend Sub New_Param_Values_7011()
         With mBOS.Params
             .AllowDiscountInPurchase = False
-            .DefaultBuyer() = "" 'значення що використовуватиметься в перевірках
+            .DefaultBuyer(-1) = "" 'значення що використовуватиметься в перевірках
             .WgEmployeeSocialTaxPercent = 2
             .WgEmployerSocialTaxPercent = 2
             .WgEmployerSocialTaxExpenseAcc = ""
