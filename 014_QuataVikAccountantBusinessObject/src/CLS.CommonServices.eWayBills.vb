@@ -489,7 +489,7 @@ Partial Public Class CommonServices
 
     Private Function GetNewGoodsListForInvoice(ByVal MTInvoiceDoc As MTInvoiceRetail, ByVal IsAlsoAddMaterialsRows As Boolean, ByVal IncludeServices As Boolean) As List(Of eInvoicing.Good)
         Dim result As New List(Of eInvoicing.Good)
-        Dim newGoodRow As QuataVik.Core.GE.eInvoicing.Good
+        Dim newGoodRow As eInvoicing.Good
         Dim MaterialCacheRow As Directories.MaterialsCacheRow
         Dim QntUnitRow As Directories.QntUnitsRow
         For Each MTInvoiceRow As MTInvoiceRetail.MTInvoiceSpecificationRow In MTInvoiceDoc.MTList

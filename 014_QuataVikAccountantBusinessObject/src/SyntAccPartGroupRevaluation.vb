@@ -552,7 +552,7 @@ Public Class SyntAccPartGroupRevaluation
             PropertyValidators.EmptyStringValidate(row.CurrCode, info, QuataVik.Core.Resources.Currency)
             If info.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical Then Exit Sub
 
-            Dim cur As CurrencyCacheRow = DirectCast(row.PO.BOSBase, BusinessObjectsServer).Cache.Currencies.GetCurrencyByCode(row.CurrCode, True)
+            Dim cur As Core.Directories.CurrencyRow = DirectCast(row.PO.BOSBase, BusinessObjectsServer).Cache.Currencies.GetCurrencyByCode(row.CurrCode, True)
             ' An unknown currency code is a critical error.
             If cur Is Nothing Then
                 info.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical

@@ -138,10 +138,10 @@ Namespace DBCache
         ''' <summary>
         ''' The rows are passed on here without cloning.
         ''' </summary>
-        Public Function GetLoadMCValList(Optional checkRelevance As Boolean = True) As DBRowList(Of LoadMCValRow)
+        Public Function GetLoadMCValList(Optional checkRelevance As Boolean = True) As ObjectModel.ReadOnlyCollection(Of LoadMCValRow)
 
             If checkRelevance Then ReloadIfNecessary()
-            Return New DBRowList(Of LoadMCValRow)(From row In LoadMCValList)
+            Return New ObjectModel.ReadOnlyCollection(Of LoadMCValRow)((From row In LoadMCValList).ToList)
         End Function
 
     End Class

@@ -261,7 +261,7 @@ Namespace DBManagement
                 ' The import file is read from a folder under the application directory, so it
                 ' must ship with the program.
                 Dim pathToFile As String = My.Application.Info.DirectoryPath & "\InitAcc\InitPS\NewAcc7016.xml"
-                Dim xmlParser As QuataVik.Core.Exchange.IExchangeFormatParser = New QuataVik.Accountant.BusinessObjects.Exchange.ExchangeProcessor
+                Dim xmlParser As QuataVik.Core.Exchange.ExchangeProcessorBase = New QuataVik.Accountant.BusinessObjects.Exchange.ExchangeProcessor
                 Dim nodes As List(Of QuataVik.Core.Exchange.ParseResult) = xmlParser.Parse(pathToFile)
                 ' An item whose import throws is skipped, and the remaining items still import.
                 For Each pr As QuataVik.Core.Exchange.ParseResult In nodes

@@ -1352,7 +1352,7 @@ Public Class QWEngine
     Protected Friend Sub CheckParamValues(ByVal FADepartment As String, ByVal Curr As String)
         ' Blank values are skipped; only a non-blank code missing from the cache is rejected.
         If Not String.IsNullOrWhiteSpace(Curr) Then
-            Dim currObj As CurrenciesCacheRow = BOS.Cache.Currencies().GetCurrencyByCode(Curr, True)
+            Dim currObj As Core.Directories.CurrencyRow = BOS.Cache.Currencies().GetCurrencyByCode(Curr, True)
             If currObj Is Nothing Then Throw New ASException(String.Format(Core.Resources.CurrMTHiNotExist, Curr.Trim))
         End If
         If Not String.IsNullOrWhiteSpace(FADepartment) Then

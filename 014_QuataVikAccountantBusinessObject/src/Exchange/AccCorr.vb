@@ -39,7 +39,7 @@ Namespace Exchange
         ''' </summary>
         Public Overrides Sub Import(ByVal BOS As Core.BusinessObjectsServerBase, ByVal mode As Core.Exchange.ImportMode)
             MyBase.DoAttributeValidations(False)
-            Dim dp As BusinessObjects.Data.Implementation.AccCorrDataProviderBase = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAccCorrsDataProvider()
+            Dim dp As BusinessObjects.Directories.AccCorrsDataProvider = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAccCorrsDataProvider()
             dp.Add(Acc, avr, Description)
         End Sub
     End Class

@@ -55,7 +55,7 @@ Namespace Exchange
             MyBase.DoAttributeValidations(False)
             ' The two empty arguments are passed to the provider factory unchanged for every
             ' record.
-            Dim dp As BusinessObjects.Data.Implementation.AccountInBankDataProviderBase = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAccountInBanksDataProvider("", "")
+            Dim dp As BusinessObjects.Directories.AccountInBanksDataProvider = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAccountInBanksDataProvider("", "")
             dp.Add(SettlAccount, Name, CurrencyCode, SyntAcc, IsDefault, NextNum, BankingModeCode)
         End Sub
     End Class

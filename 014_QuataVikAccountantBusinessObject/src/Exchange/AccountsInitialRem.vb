@@ -63,7 +63,7 @@ Namespace Exchange
             End If
             ' PartnerRemine picks which kind of remains the provider handles, so it must be set
             ' before this call.
-            Dim dp As BusinessObjects.Data.Implementation.AccountsInitialRemsDataProviderBase = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAccountsInitialRemsDataProvider(PartnerRemine, False, False, "", 0)
+            Dim dp As BusinessObjects.Reports.AccountsInitialRemsDataProvider = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAccountsInitialRemsDataProvider(PartnerRemine, False, False, "", 0)
 
             dp.Add(SyntheticAcc, PartnerID, Analytic1Code, Analytic2Code, CurrencyCode, InitialRemain, InitialCurrRemain)
         End Sub

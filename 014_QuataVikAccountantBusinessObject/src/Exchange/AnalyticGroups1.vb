@@ -36,7 +36,7 @@ Namespace Exchange
         ''' </summary>
         Public Overrides Sub Import(ByVal BOS As Core.BusinessObjectsServerBase, ByVal mode As Core.Exchange.ImportMode)
             MyBase.DoAttributeValidations(False)
-            Dim dp As BusinessObjects.Data.Implementation.AnalyticGroup1DataProviderBase = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAnalyticGroup1DataProvider()
+            Dim dp As BusinessObjects.Directories.AnalyticGroup1DataProvider = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAnalyticGroup1DataProvider()
             dp.Add(Code, Name, Parent, Accumulative)
         End Sub
     End Class

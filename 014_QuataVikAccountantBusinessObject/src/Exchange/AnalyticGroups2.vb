@@ -38,7 +38,7 @@ Namespace Exchange
         ''' </summary>
         Public Overrides Sub Import(ByVal BOS As Core.BusinessObjectsServerBase, ByVal mode As Core.Exchange.ImportMode)
             MyBase.DoAttributeValidations(False)
-            Dim dp As BusinessObjects.Data.Implementation.AnalyticGroup2DataProviderBase = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAnalyticGroup2DataProvider()
+            Dim dp As BusinessObjects.Directories.AnalyticGroup2DataProvider = DirectCast(BOS, BusinessObjects.BusinessObjectsServer).Data.GetAnalyticGroup2DataProvider()
             dp.Add(Code, Name, Parent, Accumulative)
         End Sub
     End Class

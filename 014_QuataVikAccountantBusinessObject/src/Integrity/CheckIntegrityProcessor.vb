@@ -188,7 +188,7 @@ Namespace Integrity
               ' CurrString is a "!"-separated list of currency codes. Each code must resolve in
               ' the currency cache.
               Dim listOfCurr = Split(.CurrString.Trim, "!")
-              Dim Curr As Directories.CurrenciesRow
+              Dim Curr As Core.Directories.CurrencyRow
 
               For Each CurrCode As String In listOfCurr
                 Curr = BOS.Cache.Currencies.GetCurrencyByCode(CurrCode, True)
