@@ -7,16 +7,6 @@ Imports DevExpress.Xpf.Editors
 Partial Public Class MTQWSelectPartyWindow
     Inherits DevExpress.Xpf.Core.DXWindow
 
-  Private Property DD_ItemType As DropDownControl
-  Private Property DD_Storage As DropDownControl
-  Private Property DD_ItemCode As DropDownControl
-  Private Property CE_Quantity As PopupCalcEditExt
-  Private Property CE_InitPrice As PopupCalcEditExt
-  Private Property CE_DiscountPercent As PopupCalcEditExt
-  Private Property CE_DiscountPrice As PopupCalcEditExt
-  Private Property CE_Summa As PopupCalcEditExt
-  Private Property CHK_VAT As CheckEditExt
-  Private Property CHK_Party As CheckEditExt
 
 #Region " Створення дочірніх форм "
 

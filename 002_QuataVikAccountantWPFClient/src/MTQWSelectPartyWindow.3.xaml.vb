@@ -24,20 +24,6 @@ Partial Public Class MTQWSelectPartyWindow
     ''' CE_DiscountPercent, CE_DiscountPrice, CE_Summa, CHK_VAT, and either DD_Storage or the
     ''' DD_FADep/DD_Empl pair. Check the document type or test for Nothing before touching them.
     ''' </summary>
-    Private Property PartiesGrid As DocumentGridControl
-    Private Property PartiesTableView As TableView
-    Private Property DD_ItemType As DropDownControl
-    Private Property DD_Storage As DropDownControl
-    Private Property DD_FADep As DropDownControl
-    Private Property DD_Empl As DropDownControl
-    Private Property DD_ItemCode As DropDownControl
-    Private Property CE_Quantity As PopupCalcEditExt
-    Private Property CE_InitPrice As PopupCalcEditExt
-    Private Property CE_DiscountPercent As PopupCalcEditExt
-    Private Property CE_DiscountPrice As PopupCalcEditExt
-    Private Property CE_Summa As PopupCalcEditExt
-    Private Property CHK_VAT As CheckEditExt
-    Private Property CHK_Party As CheckEditExt
 
 #Region "Initialization / Localization of the window"
     ''' <summary>

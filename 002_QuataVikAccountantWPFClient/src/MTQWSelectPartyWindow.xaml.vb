@@ -214,8 +214,4 @@ Partial Public Class MTQWSelectPartyWindow
     Private mQWOffList As BindingList(Of QWOff.QWOffSpecificationRow)
     Private mQWOffSourceRow As QWOff.QWOffSpecificationRow
 
-    Friend WithEvents NextButton As System.Windows.Controls.Button
-    Friend WithEvents OkButton As System.Windows.Controls.Button
-    Friend WithEvents CancelButton As System.Windows.Controls.Button
-    Friend WithEvents LayoutControl As DevExpress.Xpf.LayoutControl.LayoutControl
 End Class

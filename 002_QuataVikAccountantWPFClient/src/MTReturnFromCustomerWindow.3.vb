@@ -11,7 +11,6 @@ Partial Public Class MTReturnFromCustomerWindow
     Inherits POEntriesDocumentWindow(Of MTReturnFromCustomer)
     Private WithEvents DDC_BaseDocument As DropDownCommentControl
     Private WithEvents GLE_Entries As EntriesControl
-    Private WithEvents BaseDocument As Document
 
     Private DD_VATSyntAcc As DropDownControl
     Private CB_Comment As ComboBoxEditExt

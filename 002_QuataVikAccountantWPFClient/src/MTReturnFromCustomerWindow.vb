@@ -48,10 +48,10 @@ Partial Public Class MTReturnFromCustomerWindow
 
 #Region "Properties"
     ''' <summary>
-    ''' A plain flag that defaults to False. Setting it raises no change notification and has no
+    ''' A plain flag that defaults to True. Setting it raises no change notification and has no
     ''' side effects, so bindings will not see later changes.
     ''' </summary>
-    Private _FillAccountsFromParams As Boolean
+    Private _FillAccountsFromParams As Boolean = True
     Public Property FillAccountsFromParams As Boolean
         Get
             Return _FillAccountsFromParams

@@ -19,8 +19,6 @@ Partial Public Class MTReturnFromCustomerWindow
     Private mBaseISN As Guid = Guid.Empty
     Private mBaseDocument As BusinessObjects.Document = Nothing
 
-    Public Property FillAccountsFromParams As Boolean = True
-    Public Property BasedOnSalesJournal As Boolean = False
 
     Private Const IncomeSyntAccName As String = "IncomeSyntAcc"
     ''' <summary>

@@ -12,10 +12,7 @@ Imports DevExpress.Xpf.LayoutControl
 Partial Public Class OptionsWindow
 	Inherits DevExpress.Xpf.Core.DXWindow
 
-	Private Property HelpID As String
-	Private Property CE_UseHRSystem As CheckEdit
 
-	Friend WithEvents DocNumbers As DevExpress.Xpf.LayoutControl.LayoutControl
 
 	Private Sub FillDocNumPanel()
 		' HelpID is set before the loaded check, so the help topic follows the page being shown

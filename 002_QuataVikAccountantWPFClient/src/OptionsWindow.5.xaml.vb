@@ -19,14 +19,6 @@ Imports CoreResources = QuataVik.Core.Resources
 Partial Public Class OptionsWindow
     Inherits DevExpress.Xpf.Core.DXWindow
 
-    Friend WithEvents DockLayoutManager1 As DevExpress.Xpf.Docking.DockLayoutManager
-    Friend WithEvents MenuCaption As DevExpress.Xpf.Docking.LayoutPanel
-    Friend WithEvents PanelOptions As DevExpress.Xpf.Docking.LayoutPanel
-    Friend WithEvents OptionsPanels As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents PanelThemes As UI.AsFontsPanel
-    Friend WithEvents PageSetup As UI.AsPageSetup
-    Friend WithEvents OkButton As Button
-    Friend WithEvents CancelButton As Button
 
     Public Sub FillFAOptions()
         ' HelpID is set on every call, even when the page is already built, so F1 follows the page

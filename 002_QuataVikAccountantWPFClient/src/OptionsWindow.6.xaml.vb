@@ -14,8 +14,6 @@ Imports DevExpress.XtraEditors.DXErrorProvider
 Partial Public Class OptionsWindow
     Inherits DevExpress.Xpf.Core.DXWindow
 
-    Friend WithEvents MenuItemB2B As System.Windows.Controls.TreeViewItem
-    Friend WithEvents B2BPanel As DevExpress.Xpf.LayoutControl.LayoutControl
     ''' <summary>
     ''' WPF's InitializeComponent pattern checks this flag so the markup loads only once per window
     ''' instance.

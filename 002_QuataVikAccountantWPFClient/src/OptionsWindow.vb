@@ -11,7 +11,6 @@ Imports DevExpress.Xpf.LayoutControl
 Partial Public Class OptionsWindow
     Inherits DevExpress.Xpf.Core.DXWindow
 
-    Friend WithEvents BackUp As DevExpress.Xpf.LayoutControl.LayoutControl
 
     ''' <summary>
     ''' Builds the system page once: backup interval, local or Dropbox export, report query timeout

@@ -17,29 +17,8 @@ Partial Public Class OptionsWindow
 
 #Region "OpenOptionsWindow"
 
-    'Last invalid string
-    Private Property errStr As String
-    Friend Property LanguageChanged As Boolean
-    Friend Property UseHRSystemChangedToChecked As Boolean
 #End Region
 
-    Friend WithEvents MnuTree As TreeView
-    Friend WithEvents MenuItemGeneral As TreeViewItem
-    Friend WithEvents MenuItemComp As TreeViewItem
-    Friend WithEvents MenuItemThemesAndFonts As TreeViewItem
-    Friend WithEvents MenuItemPrintOptions As TreeViewItem
-    Friend WithEvents MenuItemPrintTemplates As TreeViewItem
-    Friend WithEvents MenuItemDocNum As TreeViewItem
-    Friend WithEvents MenuItemAccounts As TreeViewItem
-    Friend WithEvents MenuItemWages As TreeViewItem
-    Friend WithEvents MenuItemFixedAssets As TreeViewItem
-    Friend WithEvents MenuItemBackUp As TreeViewItem
-    Friend WithEvents PrintTemplates As DevExpress.Xpf.LayoutControl.LayoutControl
-    Friend WithEvents CompanyRekv As DevExpress.Xpf.LayoutControl.LayoutControl
-    Friend WithEvents GeneralRekv As DevExpress.Xpf.LayoutControl.LayoutControl
-    Friend WithEvents Accounts As DevExpress.Xpf.LayoutControl.LayoutControl
-    Friend WithEvents FixedAssetsPanel As DevExpress.Xpf.LayoutControl.LayoutControl
-    Friend WithEvents WagesPanel As DevExpress.Xpf.LayoutControl.LayoutControl
 
     ''' <summary>
     ''' Copies the company details from the editors into the parameters, trimmed.

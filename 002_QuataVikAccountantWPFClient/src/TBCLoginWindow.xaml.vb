@@ -38,7 +38,7 @@ Public Class TBCLoginWindow
         ' the labels and move focus.
         If Not firstActivate Then Exit Sub
         Select Case mDialogMode
-            Case GEConst.TBCDialogMode.UserLogin
+            Case GEConst.TBCDialogMode.LoginPassword
                 LINewPassword.Visibility = Visibility.Collapsed
                 LIConfirmNewPassword.Visibility = Visibility.Collapsed
                 LIChallengeValue.Visibility = Visibility.Collapsed
@@ -59,7 +59,7 @@ Public Class TBCLoginWindow
                     LoginButton.Focus()
                 End If
 
-            Case GEConst.TBCDialogMode.NonceReceive
+            Case GEConst.TBCDialogMode.RequestToken
                 LILogin.Visibility = Visibility.Collapsed
                 LIPassword.Visibility = Visibility.Collapsed
                 LINewPassword.Visibility = Visibility.Collapsed
@@ -85,12 +85,12 @@ Public Class TBCLoginWindow
     Private Sub LoginButton_Click(sender As Object, e As RoutedEventArgs) Handles LoginButton.Click
         Try
             Select Case mDialogMode
-                Case GEConst.TBCDialogMode.UserLogin
+                Case GEConst.TBCDialogMode.LoginPassword
                     If String.IsNullOrWhiteSpace(LoginName.Text) Then Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.UserName))
                     If String.IsNullOrWhiteSpace(Password.Text) Then Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Password))
                     Main.BOS.TBCUserName = LoginName.Text
                     Main.BOS.TBCPassword = Password.Text
-                Case GEConst.TBCDialogMode.NonceReceive
+                Case GEConst.TBCDialogMode.RequestToken
                     If String.IsNullOrWhiteSpace(ChallengeValue.Text) Then Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.IBTokenResponse))
                     Main.BOS.TBCNonce = ChallengeValue.Text
                 Case GEConst.TBCDialogMode.ChangePassword

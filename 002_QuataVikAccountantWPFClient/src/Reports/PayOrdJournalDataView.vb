@@ -420,7 +420,7 @@ Namespace Reports
 
             ' Nothing is sent unless the TBC login completes. If the user cancels it, the method
             ' ends with no error report.
-            If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LogIn) Then
+            If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
 
                 Dim Erp AS EnumerateErrorsReportViewer = Nothing
                 If ExportAsBatch Then
@@ -563,11 +563,11 @@ Namespace Reports
                     Case "INCORRECT_CREDENTIALS"
                         MessageBox.Show(QuataVik.Core.Resources.IBLoginFailedInvalidUsernamePassword, QuataVik.Core.Resources.InternetBank,
                                         System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LogIn) Then
+                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
                             ExportToTBCService(document, Exported)
                         End If
                     Case "OTP_FAILED"
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.OTPConfirm) Then
+                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.RequestToken) Then
                             ExportToTBCService(document, Exported)
                         End If
                     ' Other SOAP faults and any other exception are rethrown as ASException
@@ -603,11 +603,11 @@ Namespace Reports
                     Case "INCORRECT_CREDENTIALS"
                         MessageBox.Show(QuataVik.Core.Resources.IBLoginFailedInvalidUsernamePassword, QuataVik.Core.Resources.InternetBank,
                                         System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LogIn) Then
+                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
                             ExportToTBCService(Account, CurrCode, PayOrders, Exported)
                         End If
                     Case "OTP_FAILED"
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.OTPConfirm) Then
+                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.RequestToken) Then
                             ExportToTBCService(Account, CurrCode, PayOrders, Exported)
                         End If
                     Case Else

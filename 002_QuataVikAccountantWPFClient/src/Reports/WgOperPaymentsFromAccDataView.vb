@@ -380,11 +380,11 @@ Namespace Reports
                     Case "INCORRECT_CREDENTIALS"
                         MessageBox.Show(Resources.IBLoginFailedInvalidUsernamePassword, Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
 
-                        If Not Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.LogIn) Then Exit Sub
+                        If Not Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.LoginPassword) Then Exit Sub
                         ExportToTBCService(document, Exported)
 
                     Case "OTP_FAILED"
-                        If Not Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.OTPothUsername) Then Exit Sub
+                        If Not Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.RequestToken) Then Exit Sub
                         ExportToTBCService(document, Exported)
 
                     Case Else

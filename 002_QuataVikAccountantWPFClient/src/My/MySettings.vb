@@ -1,0 +1,19 @@
+Namespace My
+
+    ''' <summary>
+    ''' The program's user settings (My.Settings). The program keeps its settings in app.config
+    ''' and the registry, so this class holds no properties of its own.
+    ''' </summary>
+    Partial Friend NotInheritable Class MySettings
+        Inherits Global.System.Configuration.ApplicationSettingsBase
+
+        Private Shared defaultInstance As MySettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New MySettings()), MySettings)
+
+        Public Shared ReadOnly Property [Default]() As MySettings
+            Get
+                Return defaultInstance
+            End Get
+        End Property
+    End Class
+
+End Namespace
