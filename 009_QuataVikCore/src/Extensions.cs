@@ -95,14 +95,36 @@ namespace QuataVik.Core
             return value.PadLeft(length).Substring(0, length);
         }
 
-        public static bool Inlist<T>(this T value, params T[] list)
+        /// <summary>
+        /// True when value equals one of list. No form takes any class as value: Visual Basic would
+        /// take an unqualified Inlist(a, b, c) as Me.Inlist(a, b, c) through it.
+        /// </summary>
+        public static bool Inlist(this string value, params string[] list)
         {
             return list.Contains(value);
         }
 
-        public static bool Inlist(this string value, params string[] list)
+        public static bool Inlist(this short value, params short[] list)
         {
             return list.Contains(value);
+        }
+
+        public static bool Inlist(this int value, params int[] list)
+        {
+            return list.Contains(value);
+        }
+
+        public static bool Inlist<T>(this T value, params T[] list) where T : struct, Enum
+        {
+            return list.Contains(value);
+        }
+
+        /// <summary>
+        /// An enum against codes of its underlying type, e.g. DocType.Inlist(New Short() {5, 7}).
+        /// </summary>
+        public static bool Inlist<T>(this T value, params short[] list) where T : struct, Enum
+        {
+            return list.Contains(Convert.ToInt16(value));
         }
 
         /// <summary>
