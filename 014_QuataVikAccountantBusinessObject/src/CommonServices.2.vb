@@ -251,7 +251,7 @@ Partial Public Class CommonServices
         End Using
         ' doc was loaded before the UPDATE, so DocOrderNum still holds the old number and the log
         ' reads "old -> new".
-        doc.WriteToLog(DocumentLogOp.DocDayOrderNumberChanged, doc.DocOrderNum & " -> " & OrderNumber, True)
+        doc.WriteToLog(DocumentLogOp.OrderNumberChanged, doc.DocOrderNum & " -> " & OrderNumber, True)
     End Sub
     Public Function GetDocumentOrderNumberByISN(ByVal ISN As Guid) As Integer
         Using command As New SqlCommand

@@ -135,7 +135,7 @@ Partial Public Class CommonServices
             Case "5"
                 ' For this localization, type "5" applies the VATIncluded percentage directly
                 ' to the base, not the extraction formula.
-                If SettingsHelper.Localization = Localizations.QuataVik Then
+                If SettingsHelper.Localization = Localizations.Armenia Then
                     Return ( _
                         BaseSumma * myBOS.Params.VATIncluded / 100 _
                     ).RoundAs(Precision)

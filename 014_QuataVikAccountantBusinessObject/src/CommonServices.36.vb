@@ -195,7 +195,7 @@ Partial Public Class CommonServices
                 myBOS.BeginTrans()
                 ' The SkipExisting mode is passed to Import, so records that already exist are
                 ' handled by that mode rather than here.
-                PartnerGrpForImportNew.Import(myBOS, Core.Exchange.ImportMode.SkipExisting)
+                PartnerGrpForImportNew.Import(myBOS, Core.Exchange.ImportMode.PreserveState)
                 myBOS.CommitTrans()
             End With
             ' The success row is added only after the commit. An exception from Import or
@@ -301,7 +301,7 @@ Partial Public Class CommonServices
                     End Select
                 Next
                 myBOS.BeginTrans()
-                PartnerForImportNew.Import(myBOS, Core.Exchange.ImportMode.SkipExisting)
+                PartnerForImportNew.Import(myBOS, Core.Exchange.ImportMode.PreserveState)
                 myBOS.CommitTrans()
             End With
             ' The partner code is reported as it was read. If the Code element was missing, the

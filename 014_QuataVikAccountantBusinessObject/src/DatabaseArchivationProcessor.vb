@@ -1022,7 +1022,7 @@ Public Class DatabaseArchivationProcessor
 				' fROWID. SALES rows are then matched back by item and party. Each MTHI row
 				' takes its fROWID from the SALES row whose fTRANS is one higher.
 				.Parameters.Add("@UserId", SqlDbType.SmallInt).Value = BOSSecondDB.UserId
-				.Parameters.Add("@Op", SqlDbType.TinyInt).Value = DocumentLogOp.Modify
+				.Parameters.Add("@Op", SqlDbType.TinyInt).Value = DocumentLogOp.Edited
 				.Parameters.Add("@Comment", SqlDbType.NVarChar, 255).Value = Resources.Resources.ReturnArchivationLogComment & " "
 				.Parameters.Add("@MTInvoice", SqlDbType.NVarChar, 20).Value = QuataVik.Core.Resources.DocInvoiceShort
 				' Style 3 in CONVERT gives dd/mm/yy, which fits varchar(8).

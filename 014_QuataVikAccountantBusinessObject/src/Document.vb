@@ -658,7 +658,7 @@ Public MustInherit Class Document
                 ' is used: Store passes the target state and WriteToLog passes the current
                 ' IsDraft.
                 With .Parameters.Add("@STATE", SqlDbType.TinyInt)
-                    If Op = DocumentLogOp.Delete Then
+                    If Op = DocumentLogOp.Deleted Then
                         .Value = DocumentState.Deleted
                     Else
                         .Value = If(IsStoreAsDraft, DocumentState.Draft, DocumentState.Saved)
@@ -828,7 +828,7 @@ Public MustInherit Class Document
                 End If
                 Dim WasGLEntriesChanged As Boolean = False
                 If GLEntriesList.Count = 0 Then
-                    If sr.StoreMode = StoreMode.UpdateEntries AndAlso sr.MakeDraft Then
+                    If sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries AndAlso sr.MakeDraft Then
                         EntryState = EntryStates.SystemGenerated_Draft
                     Else
                         EntryState = EntryStates.None
@@ -895,52 +895,52 @@ Public MustInherit Class Document
 
         If StoredInDb Then
             If BOS.ConvertMode Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.ConvertedFromPreviousVersion, sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Converted, sr.DocLogComment)
             ElseIf BOS.UpgradeMode Then
                 ' The comment is prefixed with the target version. For example, DBVersion 605
                 ' logs "606 " followed by the request comment.
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.UpradedFromPreviousVersion, CStr(BOS.CoreParams.DBVersion + 1) & " " & sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.VersionUpgraded, CStr(BOS.CoreParams.DBVersion + 1) & " " & sr.DocLogComment)
             ElseIf sr.IsDataChanged Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Change, sr.DocLogComment)
-            ElseIf sr.StoreMode = StoreMode.UpdateEntries Then
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Edited, sr.DocLogComment)
+            ElseIf sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
                 If sr.RegenerateEntries OrElse sr.IsImported Then
-                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.RegenerateEntries, sr.DocLogComment)
+                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.SystemEntriesGenerated, sr.DocLogComment)
                 ElseIf sr.DeleteEntries Then
-                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.DeleteEntries, sr.DocLogComment)
+                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.EntriesDeleted, sr.DocLogComment)
                 Else
-                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.Change, sr.DocLogComment)
+                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.Edited, sr.DocLogComment)
                 End If
             ElseIf sr.MakeDraft AndAlso (Not IsDraft) Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.ChangeToDraft, sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.MadeDraft, sr.DocLogComment)
             ElseIf (Not sr.MakeDraft) AndAlso IsDraftOrDeleted Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.ChangeFromDraft, sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Processed, sr.DocLogComment)
             Else
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Change, sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Edited, sr.DocLogComment)
             End If
 
             ' A date change adds a second log row with the old and new dates, on top of the
             ' row above.
             If Date.Compare(OldDocDate, DocDate) <> 0 Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.DateChange, OldDocDate.FormatDDMMYY() & " -> " & DocDate.FormatDDMMYY())
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.DateChanged, OldDocDate.FormatDDMMYY() & " -> " & DocDate.FormatDDMMYY())
             End If
 
             EditDoc(sr)
         Else
             If BOS.ConvertMode Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.ConvertedFromPreviousVersion, sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Converted, sr.DocLogComment)
             ElseIf BOS.UpgradeMode Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.UpradedFromPreviousVersion, CStr(BOS.CoreParams.DBVersion + 1) & " " & sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.VersionUpgraded, CStr(BOS.CoreParams.DBVersion + 1) & " " & sr.DocLogComment)
             End If
 
             ' Imported documents log Importing, plus RegenerateEntries when requested. All
             ' other new documents log Creation. Either comes after any convert or upgrade row.
             If sr.IsImported Then
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Importing, sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Imported, sr.DocLogComment)
                 If sr.RegenerateEntries Then
-                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.RegenerateEntries, sr.DocLogComment)
+                    WriteToLogInner(sr.MakeDraft, DocumentLogOp.SystemEntriesGenerated, sr.DocLogComment)
                 End If
             Else
-                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Creation, sr.DocLogComment)
+                WriteToLogInner(sr.MakeDraft, DocumentLogOp.Created, sr.DocLogComment)
             End If
             AddDoc(sr)
         End If
@@ -1081,7 +1081,7 @@ Public MustInherit Class Document
 
             ' The log comment is the decoded draft or saved state the document had before
             ' deletion. This call also updates the change date.
-            WriteToLog(DocumentLogOp.Delete, DocumentStates.Decode(If(IsDraft, DocumentState.Draft, DocumentState.Saved)), True)
+            WriteToLog(DocumentLogOp.Deleted, DocumentStates.Decode(If(IsDraft, DocumentState.Draft, DocumentState.Saved)), True)
         End If
         ChangeState(DocumentState.Deleted)
     End Sub
@@ -1191,13 +1191,13 @@ Public MustInherit Class Document
     End Function
 
     ''' <summary>
-    ''' Insert needs no check. Update claims the row through UpdateTimeStamp. Any other mode
+    ''' None stores nothing and needs no check. TimeStamp claims the row through UpdateTimeStamp. Any other mode
     ''' returns False without touching the database.
     ''' </summary>
     Protected Function ProcessStoreMode(ByVal sr As StoreRequest) As Boolean
-        If sr.StoreMode = StoreMode.Insert Then
+        If sr.StoreMode = StoreMode.None Then
             Return True
-        ElseIf sr.StoreMode = StoreMode.Update Then
+        ElseIf sr.StoreMode = StoreMode.TimeStamp Then
             UpdateTimeStamp()
             Return True
         Else

@@ -1336,7 +1336,7 @@ Public Class Employee
 
 
     ' Logged before the assignment below, so EmployeeCode here is still the old code.
-    WriteToDirLogInner(DirectoriesLogOp.EditCode, EmployeeID, QuataVik.Core.Resources.OldCode & " - " & EmployeeCode & ", " & QuataVik.Core.Resources.NewCode & " - " & NewEmplCode)
+    WriteToDirLogInner(DirectoriesLogOp.EditedOnlyCodeOfDirectories, EmployeeID, QuataVik.Core.Resources.OldCode & " - " & EmployeeCode & ", " & QuataVik.Core.Resources.NewCode & " - " & NewEmplCode)
 
     BOS.Cache.Employees.UpdateTS()
     EmployeeCode = NewEmplCode
@@ -1345,7 +1345,7 @@ Public Class Employee
   'End TFS20408 19.1  , 2 
 
   Public Overrides Function AttachmentsTypes() As AttachType    'TFS10748
-    Return AttachType.Directory   'TFS10748
+    Return AttachType.All   'TFS10748
   End Function
 
   ''' <summary>

@@ -270,7 +270,7 @@ Public Class FAAMT_Amortisation
             For Each Entry In EntriesList
                 AddNewEntry(Entry)
             Next
-        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.ConfirmImport Then
+        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
             SetNewEntryList()
         End If
 

@@ -638,7 +638,7 @@ Public Class FAMOV_Movement
             Next
         Else
 
-            If sr.IsImported AndAlso sr.StoreMode = Core.StoreMode.Checked Then
+            If sr.IsImported AndAlso sr.StoreMode = Core.StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
                 SetNewEntryList()
             End If
 

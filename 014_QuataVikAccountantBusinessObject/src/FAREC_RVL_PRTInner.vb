@@ -703,7 +703,7 @@ Public Class FAREC_RVL_PRTInner
             For Each NewEntries As EntriesEngine.EntriesRow In NewEntryList
                 AddNewEntry(NewEntries)
             Next
-        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.ForceIntegraProvodkaUpdate Then
+        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
             SetNewEntryList()
         End If
 

@@ -303,7 +303,7 @@ Public Class FASTR_StartDate
             For Each tmpEntry In newWiringEntries
                 AddNewEntry(tmpEntry)
             Next
-        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.Import Then
+        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
             SetNewEntryList()
         End If
         If Not ProcessStoreMode(sr) Then

@@ -23,9 +23,9 @@ Public Class ImportElement
         ' Parses the whole file before importing anything. An empty result list imports nothing.
         Dim rezList As List(Of ParseResult) = processor.Parse(fileName)
         For Each pr As ParseResult In rezList
-            ' Every parsed item is imported with ImportMode.RelationsOnly into the database behind
+            ' Every parsed item is imported with ImportMode.PreserveState into the database behind
             ' mBOS.
-            pr.Item.Import(mBOS, ImportMode.RelationsOnly)
+            pr.Item.Import(mBOS, ImportMode.PreserveState)
         Next
     End Sub
     ''' <summary> імпорт з директорій що входять у разом із зборкою</summary>

@@ -2135,10 +2135,10 @@ Public Class InvNum
             End With
         End Using
 
-        MyBase.Store(New StoreRequest With {.MakeDraft = IsDraftOrDeleted, .StoreMode = StoreMode.ForceStore})
+        MyBase.Store(New StoreRequest With {.MakeDraft = IsDraftOrDeleted, .StoreMode = StoreMode.WithoutValidation})
         ' Logged while _InvNumCode still holds the old code. The field changes last, so a
         ' failure above leaves the old code in place.
-        WriteToLog(DocumentLogOp.EditedInvNumCode,
+        WriteToLog(DocumentLogOp.EditedOnlyCodeOfDirectories,
                    Core.Resources.OldCode & " - " & _InvNumCode & ", " &
                    Core.Resources.NewCode & " - " & NewInvNumCode, False)
         _InvNumCode = NewInvNumCode
@@ -2210,7 +2210,7 @@ Public Class InvNum
     End Sub
 
     Public Overrides Function AttachmentsTypes() As AttachType
-        Return AttachType.FAInvNum
+        Return AttachType.All
     End Function
 
 #End Region

@@ -271,7 +271,7 @@ Public Class InvoiceForPay
     End Sub
 #If Not PocketPC Then
     Public Overrides Function AttachmentsTypes() As Core.AttachType
-        Return Core.AttachType.InvoiceForPay
+        Return Core.AttachType.All
     End Function
 #End If
 

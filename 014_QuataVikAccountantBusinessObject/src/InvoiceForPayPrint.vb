@@ -66,7 +66,7 @@ Public Class InvoiceForPayPrint
             If .VATType.Trim() = "1" OrElse
                (Doc.DocType = DocumentType.InvoiceForPayDoc AndAlso .VATType.Trim() = "2") Then
 
-                If SettingsHelper.Localization = Localizations.RUS Then
+                If SettingsHelper.Localization = Localizations.Armenia Then
 
                     _vat = BOS.Params.VATIncluded
                 Else

@@ -557,7 +557,7 @@ Public Class MTComplectation
             For Each entry In generatedEntries
                 AddNewEntry(entry)
             Next
-        ElseIf sr.IsImported AndAlso sr.StoreMode = Core.StoreMode.ConvertStore Then
+        ElseIf sr.IsImported AndAlso sr.StoreMode = Core.StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
             SetNewEntryList()
         End If
     End Sub

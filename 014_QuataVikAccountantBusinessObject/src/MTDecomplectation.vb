@@ -327,7 +327,7 @@ Public Class MTDecomplectation
             For Each entryRow In entriesList
                 Me.AddNewEntry(entryRow)
             Next
-        ElseIf sr.IsImported AndAlso sr.StoreMode = Core.StoreMode.ImportWithClear Then 'При импорте и очистке существующих документов все старые проводки не включаем в измененный список.
+        ElseIf sr.IsImported AndAlso sr.StoreMode = Core.StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then 'При импорте и очистке существующих документов все старые проводки не включаем в измененный список.
             'Иначе они могут не удалиться по причине совпадения
             Me.SetNewEntryList()
         End If

@@ -377,14 +377,14 @@ Public Class MTExpense
         End If
 
         ' Entries are regenerated only on request and when validation passes. An imported
-        ' insert instead starts with an empty entry list.
+        ' store that regenerates no entries instead starts with an empty entry list.
         If sr.RegenerateEntries AndAlso ValidateOnRegenerateSystemEntries(sr) Then
             Dim en As List(Of EntriesEngine.EntriesRow) = GenerateSystemEntries()
             SetNewEntryList()
             For Each ente As EntriesEngine.EntriesRow In en
                 AddNewEntry(ente)
             Next
-        ElseIf (sr.IsImported AndAlso sr.StoreMode = StoreMode.Insert) Then
+        ElseIf (sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries) Then
             SetNewEntryList()
         End If
 

@@ -44,7 +44,7 @@ Public Class MTIncome
         MTIncomeType = "1"
         ' The default VAT type depends on the localization; "1" is used only for the Armenian
         ' one.
-        If SettingsHelper.Localization = Localizations.Armenian Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             VATType = "1"
         Else
             VATType = "2"

@@ -721,6 +721,6 @@ Public Class MTInvoiceGE
     End Function
 
     Public Overrides Function AttachmentsTypes() As AttachType
-        Return AttachType.Skyb
+        Return AttachType.All
     End Function
 End Class

@@ -213,7 +213,7 @@ Public Class MTInvoiceGEPrint
             If VATType = "1" Then
                 mVATPercent = BOS.Params.VAT
             ElseIf VATType = "2" Then
-                If SettingsHelper.Localization = Localizations.hy_AM Then
+                If SettingsHelper.Localization = Localizations.Armenia Then
                     mVATPercent = BOS.Params.VATIncluded
                 Else
                     mVATPercent = BOS.Params.VAT

@@ -576,14 +576,14 @@ Public Class MTInvoiceRetail
             MTEngine.Initialize()
         End If
         ' Entries are regenerated only on request and when the regeneration check passes. An
-        ' imported insert otherwise starts with an empty entry list.
+        ' imported store that regenerates no entries otherwise starts with an empty entry list.
         If sr.RegenerateEntries AndAlso ValidateOnRegenerateSystemEntries(sr) Then
             Dim newEntries As List(Of EntriesEngine.EntriesRow) = GenerateSystemEntries()
             SetNewEntryList()
             For Each ent As EntriesEngine.EntriesRow In newEntries
                 AddNewEntry(ent)
             Next
-        ElseIf sr.IsImported AndAlso (sr.StoreMode = StoreMode.Insert) Then
+        ElseIf sr.IsImported AndAlso (sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries) Then
             SetNewEntryList()
         End If
         If Not ProcessStoreMode(sr) Then

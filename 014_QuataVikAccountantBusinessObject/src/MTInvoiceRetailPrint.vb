@@ -78,7 +78,7 @@ Public Class MTInvoiceRetailPrint
 
         If d.VATType.Trim = "1" OrElse (Doc.DocType = DocumentType.InvoiceForPayDoc AndAlso d.VATType.Trim = "2") Then
             Dim vatpercent As Decimal
-            If SettingsHelper.Localization = Localizations.RA Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 vatpercent = BOS.Params.VATIncluded
             Else
                 vatpercent = BOS.Params.VAT

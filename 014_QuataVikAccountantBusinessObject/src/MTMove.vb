@@ -529,7 +529,7 @@ Public Class MTMove
 			For Each entry In entries
 				AddNewEntry(entry)
 			Next
-		ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.StoreImported Then
+		ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
 			SetNewEntryList()
 		End If
 

@@ -656,7 +656,7 @@ Public Class MTReturnToSupplierGE
             For Each ent In newEntries
                 AddNewEntry(ent)
             Next
-        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.SecondPass Then
+        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
             SetNewEntryList()
         End If
 

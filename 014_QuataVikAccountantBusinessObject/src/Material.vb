@@ -1010,7 +1010,7 @@ Public Class Material
             End With
         End Using
 
-        MyBase.WriteToDirLogInner(DirectoriesLogOp.Code, MTID, Core.Resources.OldCode & " - " & MTCode & ", " & Core.Resources.NewCode & " - " & NewMTCode)
+        MyBase.WriteToDirLogInner(DirectoriesLogOp.EditedOnlyCodeOfDirectories, MTID, Core.Resources.OldCode & " - " & MTCode & ", " & Core.Resources.NewCode & " - " & NewMTCode)
         BOS.Cache.Materials.UpdateTS()
         MTCode = NewMTCode
     End Sub

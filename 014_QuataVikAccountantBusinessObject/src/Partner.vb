@@ -1005,7 +1005,7 @@ Public Class Partner
     End Using
     ' The log needs the old code, so PartCode is replaced only after this line. Me.TS is not
     ' refreshed here.
-    WriteToDirLogInner(DirectoriesLogOp.ChangeCode, Me.PartID, Core.Resources.OldCode & " - " & PartCode & ", " & Core.Resources.NewCode & " - " & NewPartCode)
+    WriteToDirLogInner(DirectoriesLogOp.EditedOnlyCodeOfDirectories, Me.PartID, Core.Resources.OldCode & " - " & PartCode & ", " & Core.Resources.NewCode & " - " & NewPartCode)
 
     ' update cache
     BOS.Cache.Partners.UpdateTS()
@@ -1035,7 +1035,7 @@ Public Class Partner
   End Sub
 
   Public Overrides Function AttachmentsTypes() As AttachType
-    Return AttachType.Partners
+    Return AttachType.All
   End Function
 
   Public Overrides Function DocISN() As Guid

@@ -98,8 +98,8 @@ Public Class PayOrd
                             SummNCC = Summ
                         End If
                     Else
-                        ' Stays Insert when the log has no row for this document.
-                        Dim op As DocumentLogOp = DocumentLogOp.Insert
+                        ' Stays Created when the log has no row for this document.
+                        Dim op As DocumentLogOp = DocumentLogOp.Created
                         Using cmd As New SqlClient.SqlCommand
                             cmd.Connection = BOS.Connection
                             cmd.CommandText = " SELECT TOP(1) fOP  FROM DOCUMENTSLOG WHERE fISN = @ISN  ORDER by fDATE DESC "
@@ -114,10 +114,10 @@ Public Class PayOrd
                                 End Using
                             End With
                         End Using
-                        ' Unless the latest log operation is New, a nonzero SummNCC is swapped
+                        ' Unless the latest log operation is Created, a nonzero SummNCC is swapped
                         ' with Summ; for example SummNCC 150 and Summ 100 become SummNCC 100 and
                         ' Summ 150. Decimal Nothing is 0, so a zero SummNCC is left alone.
-                        If op <> DocumentLogOp.[New] Then
+                        If op <> DocumentLogOp.Created Then
                             Dim s As Decimal = SummNCC
                             If s <> Nothing Then
                                 SummNCC = Summ
@@ -169,7 +169,7 @@ Public Class PayOrd
                     Throw New ASException(String.Format(QuataVik.Core.Resources.FieldIsEmpty, QuataVik.Core.Resources.PayerName, NameOf(PayerName)))
                 End If
 
-                If SettingsHelper.Localization = Localizations.Azerbaijan Then
+                If SettingsHelper.Localization = Localizations.Armenia Then
                     ' Accounts are compared after trimming, so surrounding spaces do not make them
                     ' differ.
                     If PayerSettlAcc.Trim = ReceiverSettlAcc.Trim Then

@@ -295,7 +295,7 @@ Public Class QWOff
             For Each d In di
                 AddNewEntry(d)
             Next
-        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.Insert Then
+        ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
             Me.SetNewEntryList()
         End If
 

@@ -73,7 +73,7 @@ Public Class ReceivedService
 		MyBase.New(bos, True, "")
 		ReceivedType = "1"
 		' The default VAT type depends on localization: "1" for ru and "2" otherwise.
-		VATType = If(SettingsHelper.Localization = Localizations.ru, "1", "2")
+		VATType = If(SettingsHelper.Localization = Localizations.Armenia, "1", "2")
 
 		ReceivedServiceList = New List(Of ReceivedServiceSpecificationRow)
 

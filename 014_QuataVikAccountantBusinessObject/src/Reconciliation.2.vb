@@ -415,7 +415,7 @@ Partial Public Class Reconciliation
 #Region "Attachement Support"
 
     Public Overrides Function AttachmentsTypes() As AttachType
-        Return AttachType.Item
+        Return AttachType.All
     End Function
 
 #End Region

@@ -538,7 +538,7 @@ Public Class Service
         End Using
         ' The log line reads the old ServCode, so it must run before the assignment below
         ' overwrites it. Example: old A1, new B2 gives "<OldCode> - A1, <NewCode> - B2".
-        MyBase.WriteToDirLogInner(DirectoriesLogOp.dlEditService, ServID, Core.Resources.OldCode & " - " & ServCode.Trim & ", " & Core.Resources.NewCode & " - " & NewServCode.Trim)
+        MyBase.WriteToDirLogInner(DirectoriesLogOp.EditedOnlyCodeOfDirectories, ServID, Core.Resources.OldCode & " - " & ServCode.Trim & ", " & Core.Resources.NewCode & " - " & NewServCode.Trim)
 
         BOS.Cache.Services.UpdateTS()
         Me.ServCode = NewServCode

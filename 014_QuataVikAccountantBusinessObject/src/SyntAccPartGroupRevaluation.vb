@@ -179,7 +179,7 @@ Public Class SyntAccPartGroupRevaluation
 
             'О СИСТЕМНЫХ ПРОВОДКАХ
             'проверяем есть ли дата перерасчёта раньше даты проводок , если да то не будем регенерировать проводки
-            If sr.StoreMode = StoreMode.PreviewForPrint AndAlso sr.RegenerateEntries AndAlso GetStoredEntriesList.Count > 0 AndAlso Me.StoredInDb AndAlso Not Me.IsDraftOrDeleted AndAlso Not sr.MakeDraft Then
+            If sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries AndAlso sr.RegenerateEntries AndAlso GetStoredEntriesList.Count > 0 AndAlso Me.StoredInDb AndAlso Not Me.IsDraftOrDeleted AndAlso Not sr.MakeDraft Then
                 ' If any row already has "R" entries of other documents dated on or after
                 ' DocDate, this document's entries are kept. Only their number and comment are
                 ' refreshed, and the first such row ends the search.

@@ -28,7 +28,7 @@ Public Class PartnerRevaluation
             If String.IsNullOrWhiteSpace(PartnerCode) Then _
                Throw New ASException(String.Format(QuataVik.Core.Resources.FieldIsEmpty, QuataVik.Core.Resources.Partner), "PartnerCode")
 
-            If sr.StoreMode = StoreMode.ModifyStored AndAlso sr.RegenerateEntries AndAlso GetStoredEntriesList.Count > 0 AndAlso StoredInDb AndAlso Not IsDraftOrDeleted AndAlso Not sr.MakeDraft Then
+            If sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries AndAlso sr.RegenerateEntries AndAlso GetStoredEntriesList.Count > 0 AndAlso StoredInDb AndAlso Not IsDraftOrDeleted AndAlso Not sr.MakeDraft Then
                 ' The ID is re-read from the current code, because the partner may have been
                 ' changed since the document was loaded.
                 PartnerID = GetPartnerIDFromPartnerCode(BOS, PartnerCode, Nothing)
@@ -314,7 +314,7 @@ Public Class SyntAccRevaluation
 
                 If DocType = DocumentType.SyntAccRevaluationDoc Then
                     '*** Ստուգում է արդյոք գործողության ենթարկվող փաստաթուղթը դեռ բլոկավորված չի Բազայի տարեկան շարժերի փոփոխության արդյունքում
-                    If sr.StoreMode = StoreMode.ModifyStored AndAlso sr.RegenerateEntries AndAlso GetStoredEntriesList.Count > 0 AndAlso StoredInDb AndAlso Not IsDraftOrDeleted AndAlso Not sr.MakeDraft Then
+                    If sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries AndAlso sr.RegenerateEntries AndAlso GetStoredEntriesList.Count > 0 AndAlso StoredInDb AndAlso Not IsDraftOrDeleted AndAlso Not sr.MakeDraft Then
                         ' This check is the account-wide one, with no partner. It runs only
                         ' for the plain document type, so a PartnerRevaluation does its own
                         ' partner-aware check before calling this Store.

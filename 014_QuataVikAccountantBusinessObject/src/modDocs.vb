@@ -2126,7 +2126,7 @@ Module modDocs
                 .UnitFraction = lsQntUnits.Count > 0 AndAlso lsQntUnits(0).Fraction
                 ' A blank ExpenseMethod gets a default that depends on localization; a
                 ' non-blank value is kept as given.
-                If SettingsHelper.Localization = Localizations.GE Then
+                If SettingsHelper.Localization = Localizations.Georgia Then
                     .ExpenseMethod = If(String.IsNullOrWhiteSpace(ExpenseMethod), "1", ExpenseMethod)
                 Else
                     .ExpenseMethod = If(String.IsNullOrWhiteSpace(ExpenseMethod), "5", ExpenseMethod)

@@ -22,7 +22,7 @@ Public Class BankTransactionsDataProvider
 
     Friend Sub New(BOS As BusinessObjectsServer)
         MyBase.New(BOS)
-        LockMode = LockReplacmentMode.NoLock
+        LockMode = LockReplacmentMode.ReadUnCommitted
     End Sub
 
     Public Property DateBegin As Date

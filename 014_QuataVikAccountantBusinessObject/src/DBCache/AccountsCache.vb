@@ -268,8 +268,8 @@ Namespace DBCache
 			' field.
 			columns.Add(New DataColumn(namePrefix & "AccountTypeName", captionPrefix & QuataVik.Core.Resources.TypeWord, "AccountTypeName",, group))
 			columns.Add(New DataColumn(namePrefix & "AccountCurrencies", captionPrefix & QuataVik.Core.Resources.Currencies, "AccountCurrencies",, group))
-			columns.Add(New DataColumn(namePrefix & "AccountAnalytic1", captionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1Short, "AccountAnalytic1", DataColumnType.dtBoolean, group))
-			columns.Add(New DataColumn(namePrefix & "AccountAnalytic2", captionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2Short, "AccountAnalytic2", DataColumnType.dtBoolean, group))
+			columns.Add(New DataColumn(namePrefix & "AccountAnalytic1", captionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1Short, "AccountAnalytic1", DataColumnType.Boolean, group))
+			columns.Add(New DataColumn(namePrefix & "AccountAnalytic2", captionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2Short, "AccountAnalytic2", DataColumnType.Boolean, group))
 
 			Return columns
 

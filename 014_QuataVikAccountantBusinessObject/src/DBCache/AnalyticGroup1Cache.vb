@@ -142,8 +142,8 @@ Namespace DBCache
 	Public Function GetDataViewColumns(ByVal Group As String, ByVal NamePrefix As String, ByVal CaptionPrefix As String, Optional ByVal includeCode As Boolean = False, Optional ByVal includeCaption As Boolean = False) As List(Of Global.QuataVik.Core.DataColumn)
 		 ' If neither flag is set, the list is empty.
 		 Dim columns As List(Of Global.QuataVik.Core.DataColumn) = New List(Of Global.QuataVik.Core.DataColumn)
-		 If includeCode Then columns.Add(New Global.QuataVik.Core.DataColumn(NamePrefix + "AnalyticGroup1Code", CaptionPrefix + Global.QuataVik.Core.Resources.Code, "AnalyticGroup1Code", Global.QuataVik.Core.DataColumnType.Client, Group))
-		 If includeCaption Then columns.Add(New Global.QuataVik.Core.DataColumn(NamePrefix + "AnalyticGroup1Caption", CaptionPrefix + Global.QuataVik.Core.Resources.Name, "AnalyticGroup1Caption", Global.QuataVik.Core.DataColumnType.Client, Group))
+		 If includeCode Then columns.Add(New Global.QuataVik.Core.DataColumn(NamePrefix + "AnalyticGroup1Code", CaptionPrefix + Global.QuataVik.Core.Resources.Code, "AnalyticGroup1Code", Global.QuataVik.Core.DataColumnType.String, Group))
+		 If includeCaption Then columns.Add(New Global.QuataVik.Core.DataColumn(NamePrefix + "AnalyticGroup1Caption", CaptionPrefix + Global.QuataVik.Core.Resources.Name, "AnalyticGroup1Caption", Global.QuataVik.Core.DataColumnType.String, Group))
 		 Return columns
 		 End Function
 

@@ -438,19 +438,19 @@ Namespace DBCache
             ' Code and caption columns appear only on request and always come first. The six
             ' detail columns below are always added, in this order.
             If includeCode Then
-                result.Add(New Core.DataColumn(NamePrefix & "EmplCode", CaptionPrefix & Core.Resources.Code, NamePrefix & "EmplCode", Core.DataColumnType.CommonColumn, Group))
+                result.Add(New Core.DataColumn(NamePrefix & "EmplCode", CaptionPrefix & Core.Resources.Code, NamePrefix & "EmplCode", Core.DataColumnType.String, Group))
             End If
             If includeCaption Then
-                result.Add(New Core.DataColumn(NamePrefix & "EmplCaption", CaptionPrefix & Core.Resources.FIO, NamePrefix & "EmplCaption", Core.DataColumnType.CommonColumn, Group))
+                result.Add(New Core.DataColumn(NamePrefix & "EmplCaption", CaptionPrefix & Core.Resources.FIO, NamePrefix & "EmplCaption", Core.DataColumnType.String, Group))
             End If
             ' Department and Profession captions come from this project's Resources.Resources. The
             ' other captions come from Core.Resources.
-            result.Add(New Core.DataColumn(NamePrefix & "EmplDepartment", CaptionPrefix & Resources.Resources.Department, NamePrefix & "EmplDepartment", Core.DataColumnType.CommonColumn, Group))
-            result.Add(New Core.DataColumn(NamePrefix & "EmplPosition", CaptionPrefix & Core.Resources.Position, NamePrefix & "EmplPosition", Core.DataColumnType.CommonColumn, Group))
-            result.Add(New Core.DataColumn(NamePrefix & "EmplProfession", CaptionPrefix & Resources.Resources.Profession, NamePrefix & "EmplProfession", Core.DataColumnType.CommonColumn, Group))
-            result.Add(New Core.DataColumn(NamePrefix & "EmplPhone", CaptionPrefix & Core.Resources.Phone, NamePrefix & "EmplPhone", Core.DataColumnType.CommonColumn, Group))
-            result.Add(New Core.DataColumn(NamePrefix & "EmplMobilePhone", CaptionPrefix & Core.Resources.MobilePhone, NamePrefix & "EmplMobilePhone", Core.DataColumnType.CommonColumn, Group))
-            result.Add(New Core.DataColumn(NamePrefix & "EmplEmail", CaptionPrefix & Core.Resources.EMailShort, NamePrefix & "EmplEmail", Core.DataColumnType.CommonColumn, Group))
+            result.Add(New Core.DataColumn(NamePrefix & "EmplDepartment", CaptionPrefix & Resources.Resources.Department, NamePrefix & "EmplDepartment", Core.DataColumnType.String, Group))
+            result.Add(New Core.DataColumn(NamePrefix & "EmplPosition", CaptionPrefix & Core.Resources.Position, NamePrefix & "EmplPosition", Core.DataColumnType.String, Group))
+            result.Add(New Core.DataColumn(NamePrefix & "EmplProfession", CaptionPrefix & Resources.Resources.Profession, NamePrefix & "EmplProfession", Core.DataColumnType.String, Group))
+            result.Add(New Core.DataColumn(NamePrefix & "EmplPhone", CaptionPrefix & Core.Resources.Phone, NamePrefix & "EmplPhone", Core.DataColumnType.String, Group))
+            result.Add(New Core.DataColumn(NamePrefix & "EmplMobilePhone", CaptionPrefix & Core.Resources.MobilePhone, NamePrefix & "EmplMobilePhone", Core.DataColumnType.String, Group))
+            result.Add(New Core.DataColumn(NamePrefix & "EmplEmail", CaptionPrefix & Core.Resources.EMailShort, NamePrefix & "EmplEmail", Core.DataColumnType.String, Group))
 
 
             Return result

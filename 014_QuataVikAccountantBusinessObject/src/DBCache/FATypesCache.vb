@@ -168,16 +168,16 @@ Namespace DBCache
       Dim L As New List(Of QuataVik.Core.DataColumn)
 
       If includeCode Then
-        L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeCode", CaptionPrefix & QuataVik.Core.Resources.Code, "FATypeCode", QuataVik.Core.DataColumnType.Text, Group))
+        L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeCode", CaptionPrefix & QuataVik.Core.Resources.Code, "FATypeCode", QuataVik.Core.DataColumnType.String, Group))
       End If
       If includeCaption Then
-        L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeCaption", CaptionPrefix & QuataVik.Core.Resources.Name, "FATypeCaption", QuataVik.Core.DataColumnType.Text, Group))
+        L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeCaption", CaptionPrefix & QuataVik.Core.Resources.Name, "FATypeCaption", QuataVik.Core.DataColumnType.String, Group))
       End If
 
-      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeBalAcc", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FAFirstCostAcc, "FATypeBalAcc", QuataVik.Core.DataColumnType.Text, Group))
-      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeDepAcc", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FAAmortAcc, "FATypeDepAcc", QuataVik.Core.DataColumnType.Text, Group))
-      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeUseLife", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FADeadline, "FATypeUseLife", QuataVik.Core.DataColumnType.Text, Group))
-      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeFAGroup", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FAGroup, "FATypeFAGroup", QuataVik.Core.DataColumnType.Text, Group))
+      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeBalAcc", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FAFirstCostAcc, "FATypeBalAcc", QuataVik.Core.DataColumnType.String, Group))
+      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeDepAcc", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FAAmortAcc, "FATypeDepAcc", QuataVik.Core.DataColumnType.String, Group))
+      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeUseLife", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FADeadline, "FATypeUseLife", QuataVik.Core.DataColumnType.String, Group))
+      L.Add(New QuataVik.Core.DataColumn(NamePrefix & "FATypeFAGroup", CaptionPrefix & Accountant.BusinessObjects.Resources.Resources.FAGroup, "FATypeFAGroup", QuataVik.Core.DataColumnType.String, Group))
 
       Return L
     End Function

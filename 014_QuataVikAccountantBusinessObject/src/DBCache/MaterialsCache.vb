@@ -287,10 +287,10 @@ Namespace DBCache
 				ColList.Add(New DataColumn(NamePrefix & "MTUnitBrief", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.QntUnit, "MTUnitBrief", DataColumnType.String, Group))
 			End If
 
-			ColList.Add(New DataColumn(NamePrefix & "MTPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.WholeSalePriceWithNCC, "MTPrice", DataColumnType.Number, Group))
-			ColList.Add(New DataColumn(NamePrefix & "MTRetailPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.RetailSalePriceWithNCC, "MTRetailPrice", DataColumnType.Number, Group))
+			ColList.Add(New DataColumn(NamePrefix & "MTPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.WholeSalePriceWithNCC, "MTPrice", DataColumnType.Decimal, Group))
+			ColList.Add(New DataColumn(NamePrefix & "MTRetailPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.RetailSalePriceWithNCC, "MTRetailPrice", DataColumnType.Decimal, Group))
 			ColList.Add(New DataColumn(NamePrefix & "MTSyntAcc", CaptionPrefix & QuataVik.Core.Resources.Account, "MTSyntAcc", DataColumnType.String, Group))
-			ColList.Add(New DataColumn(NamePrefix & "MTVAT", CaptionPrefix & QuataVik.Core.Resources.OptionsVAT, "MTVAT", DataColumnType.Bool, Group))
+			ColList.Add(New DataColumn(NamePrefix & "MTVAT", CaptionPrefix & QuataVik.Core.Resources.OptionsVAT, "MTVAT", DataColumnType.Boolean, Group))
 			ColList.Add(New DataColumn(NamePrefix & "MTBarCode", CaptionPrefix & QuataVik.Core.Resources.BarCode, "MTBarCode", DataColumnType.String, Group))
 			ColList.Add(New DataColumn(NamePrefix & "MTExternalCode", CaptionPrefix & QuataVik.Core.Resources.ExternalCode, "MTExternalCode", DataColumnType.String, Group))
 			ColList.Add(New DataColumn(NamePrefix & "MTDescription", CaptionPrefix & QuataVik.Core.Resources.Specification, "MTDescription", DataColumnType.String, Group))

@@ -274,39 +274,39 @@ Namespace DBCache
 			Dim PartnerDataViewColumns As New List(Of Core.DataColumn)
 
 			If includeCode Then
-				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartCode", CaptionPrefix & Core.Resources.Code, "PartCode", DataColumnType.Text, Group))
+				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartCode", CaptionPrefix & Core.Resources.Code, "PartCode", DataColumnType.String, Group))
 			End If
 			If includeCaption Then
-				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartCaption", CaptionPrefix & Core.Resources.Name, "PartCaption", DataColumnType.Text, Group))
+				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartCaption", CaptionPrefix & Core.Resources.Name, "PartCaption", DataColumnType.String, Group))
 			End If
 			If includeFullCaption Then
-				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartFullCaption", CaptionPrefix & Core.Resources.FullName, "PartFullCaption", DataColumnType.Text, Group))
+				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartFullCaption", CaptionPrefix & Core.Resources.FullName, "PartFullCaption", DataColumnType.String, Group))
 			End If
 			If includeTaxCode Then
-				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartTaxCode", CaptionPrefix & Core.Resources.OptionsTaxCode, "PartTaxCode", DataColumnType.Text, Group))
+				PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartTaxCode", CaptionPrefix & Core.Resources.OptionsTaxCode, "PartTaxCode", DataColumnType.String, Group))
 			End If
 
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartType", CaptionPrefix & Core.Resources.Group, "PartType", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartTypeCaption", CaptionPrefix & Core.Resources.GroupName, "PartTypeCaption", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartDefaultSettlAcc", CaptionPrefix & Core.Resources.SettlementAccount, "PartDefaultSettlAcc", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherSettlAcc1", CaptionPrefix & Core.Resources.SettlementAccount & " 1", "PartOtherSettlAcc1", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherSettlAcc2", CaptionPrefix & Core.Resources.SettlementAccount & " 2", "PartOtherSettlAcc2", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartVATPayer", CaptionPrefix & Resources.Resources.VATPayer, "PartVATPayer", DataColumnType.Logic, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartPhone", CaptionPrefix & Core.Resources.PhoneNumber, "PartPhone", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartEmail", CaptionPrefix & Core.Resources.EMailShort, "PartEmail", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartPassport", CaptionPrefix & Core.Resources.Passport, "PartPassport", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartAddress", CaptionPrefix & Core.Resources.LegalAddresses, "PartAddress", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartBusinessAddress", CaptionPrefix & Core.Resources.BusinessAddresses, "PartBusinessAddress", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherBusinessAddress1", CaptionPrefix & Core.Resources.BusinessAddresses & " 1", "PartOtherBusinessAddress1", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherBusinessAddress2", CaptionPrefix & Core.Resources.BusinessAddresses & " 2", "PartOtherBusinessAddress2", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartManagerFIO", CaptionPrefix & Core.Resources.ManagerFIO, "PartManagerFIO", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartManagerPost", CaptionPrefix & Core.Resources.ManagerPost, "PartManagerPost", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartChiefAccFIO", CaptionPrefix & Core.Resources.ChAccFIO, "PartChiefAccFIO", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartChiefAccPost", CaptionPrefix & Core.Resources.AccountantPost, "PartChiefAccPost", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartMainAim", CaptionPrefix & Core.Resources.PaymentMainAim, "PartMainAim", DataColumnType.Text, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartContract", CaptionPrefix & Core.Resources.Contract, "PartContract", DataColumnType.Text, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartType", CaptionPrefix & Core.Resources.Group, "PartType", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartTypeCaption", CaptionPrefix & Core.Resources.GroupName, "PartTypeCaption", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartDefaultSettlAcc", CaptionPrefix & Core.Resources.SettlementAccount, "PartDefaultSettlAcc", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherSettlAcc1", CaptionPrefix & Core.Resources.SettlementAccount & " 1", "PartOtherSettlAcc1", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherSettlAcc2", CaptionPrefix & Core.Resources.SettlementAccount & " 2", "PartOtherSettlAcc2", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartVATPayer", CaptionPrefix & Resources.Resources.VATPayer, "PartVATPayer", DataColumnType.Boolean, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartPhone", CaptionPrefix & Core.Resources.PhoneNumber, "PartPhone", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartEmail", CaptionPrefix & Core.Resources.EMailShort, "PartEmail", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartPassport", CaptionPrefix & Core.Resources.Passport, "PartPassport", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartAddress", CaptionPrefix & Core.Resources.LegalAddresses, "PartAddress", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartBusinessAddress", CaptionPrefix & Core.Resources.BusinessAddresses, "PartBusinessAddress", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherBusinessAddress1", CaptionPrefix & Core.Resources.BusinessAddresses & " 1", "PartOtherBusinessAddress1", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartOtherBusinessAddress2", CaptionPrefix & Core.Resources.BusinessAddresses & " 2", "PartOtherBusinessAddress2", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartManagerFIO", CaptionPrefix & Core.Resources.ManagerFIO, "PartManagerFIO", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartManagerPost", CaptionPrefix & Core.Resources.ManagerPost, "PartManagerPost", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartChiefAccFIO", CaptionPrefix & Core.Resources.ChAccFIO, "PartChiefAccFIO", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartChiefAccPost", CaptionPrefix & Core.Resources.AccountantPost, "PartChiefAccPost", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartMainAim", CaptionPrefix & Core.Resources.PaymentMainAim, "PartMainAim", DataColumnType.String, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartContract", CaptionPrefix & Core.Resources.Contract, "PartContract", DataColumnType.String, Group))
 			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartContractDate", CaptionPrefix & Core.Resources.ContractDate, "PartContractDate", DataColumnType.Date, Group))
-			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartSaleDiscountPercent", CaptionPrefix & Resources.Resources.SaleDiscountPercent, "PartSaleDiscountPercent", DataColumnType.Number, Group))
+			PartnerDataViewColumns.Add(New Core.DataColumn(NamePrefix & "PartSaleDiscountPercent", CaptionPrefix & Resources.Resources.SaleDiscountPercent, "PartSaleDiscountPercent", DataColumnType.Decimal, Group))
 			Return PartnerDataViewColumns
 		End Function
 	End Class

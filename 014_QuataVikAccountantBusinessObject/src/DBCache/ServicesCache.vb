@@ -188,12 +188,12 @@ Namespace DBCache
 			End If
 
 			' Both price columns use dtMoney and are always included, whatever options are passed.
-			columns.Add(New DataColumn(NamePrefix & "ServPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.WholeSalePriceWithNCC, "ServPrice", DataColumnType.dtMoney, Group))
-			columns.Add(New DataColumn(NamePrefix & "ServRetailPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.RetailSalePriceWithNCC, "ServRetailPrice", DataColumnType.dtMoney, Group))
+			columns.Add(New DataColumn(NamePrefix & "ServPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.WholeSalePriceWithNCC, "ServPrice", DataColumnType.Decimal, Group))
+			columns.Add(New DataColumn(NamePrefix & "ServRetailPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.RetailSalePriceWithNCC, "ServRetailPrice", DataColumnType.Decimal, Group))
 
 			columns.Add(New DataColumn(NamePrefix & "ServSyntAcc", CaptionPrefix & QuataVik.Core.Resources.Account, "ServSyntAcc", , Group))
 			columns.Add(New DataColumn(NamePrefix & "ServBarCode", CaptionPrefix & QuataVik.Core.Resources.BarCode, "ServBarCode", , Group))
-			columns.Add(New DataColumn(NamePrefix & "ServVAT", CaptionPrefix & QuataVik.Core.Resources.OptionsVAT, "ServVAT", DataColumnType.dtBoolean, Group))
+			columns.Add(New DataColumn(NamePrefix & "ServVAT", CaptionPrefix & QuataVik.Core.Resources.OptionsVAT, "ServVAT", DataColumnType.Boolean, Group))
 
 			Return columns
 

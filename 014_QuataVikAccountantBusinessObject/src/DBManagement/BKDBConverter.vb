@@ -337,7 +337,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
             ConvertTableDocuments(SourceDBName)
             ConvertTableDocumentsLog(SourceDBName)
             ConvertTableDOCSORDERNUMBERS(SourceDBName)
-            If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+            If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                 ConvertTableTaxInvoiceNumbers(SourceDBName)
             End If
             ConvertTableEntries(SourceDBName)
@@ -923,7 +923,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
             ' This localization-dependent value goes into fEXPMETHOD for every material and
             ' matches parameterBookValue in ConvertTableInvoiceList.
             Dim exchgUnit As String = "1"
-            If QuataVik.Core.SettingsHelper.Localization = Localizations.Russian Then exchgUnit = "5"
+            If QuataVik.Core.SettingsHelper.Localization = Localizations.Armenia Then exchgUnit = "5"
             Using CMD As New SqlCommand
                 With CMD
                     .Connection = connection
@@ -967,7 +967,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
             ConvertTableInvoiceList(SourceDBName)
             ConvertTableReceivedServiceList(SourceDBName)
             ConvertTableGroupRevaluationList(SourceDBName)
-            If QuataVik.Core.SettingsHelper.Localization = Localizations.Armenian Then
+            If QuataVik.Core.SettingsHelper.Localization = Localizations.Armenia Then
                 ConvertTableReceivedTaxInvoiceList(SourceDBName)
             End If
         End Sub
@@ -975,7 +975,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
 		Protected Sub ConvertTableInvoiceList(ByVal SourceDBName As String)
             RaiseEventTableConvertion("MTINVOICELIST")
             Dim parameterBookValue As String = "1"
-            If QuataVik.Core.SettingsHelper.Localization = Localizations.Russian Then parameterBookValue = "5"
+            If QuataVik.Core.SettingsHelper.Localization = Localizations.Armenia Then parameterBookValue = "5"
             ' Quotes are doubled because the account is spliced into a SQL string literal: "71'1"
             ' becomes '71''1'.
             Dim initalDefaultSaleAccExpense As String = Replace(mConvertBOS.Params().MTSaleExpenseAcc, "'", "''")
@@ -1095,7 +1095,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
  WHERE ]]></String>.Value & CreateListCondition("+ " & DocumentType.MTInvoiceDoc & " " & DocumentType.MTInvoiceRetailDoc & " " & DocumentType.MTRevaluationDoc, "fDOCTYPE", " ", False)
                     .ExecuteNonQuery()
 
-                    If QuataVik.Core.SettingsHelper.Localization = Localizations.Armenian Then
+                    If QuataVik.Core.SettingsHelper.Localization = Localizations.Armenia Then
                         ' Order matters here. "3" is moved to "4" before "2" is moved to "3"; done
                         ' the other way round, a "2" would end up as "4". Only revaluation
                         ' documents are remapped.
@@ -1321,7 +1321,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
 
                                 If UpdateEntries Then
                                     .Store(New StoreRequest() With {
-                                     .StoreMode = StoreMode.RestoreDocument,
+                                     .StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries,
                                      .MakeDraft = False,
                                      .RegenerateEntries = UpdateEntries,
                                      .IsDataChanged = False})
@@ -1405,7 +1405,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
                 .WgInversCalcWithPension = False
                 .WgUseHRSystem = False
 
-                If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+                If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
 
                     .WGInitialDataNumber = "001"
                     ' In January, DateSerial turns month 0 into December of the previous year.

@@ -266,7 +266,7 @@ Namespace DBManagement
                 ' An item whose import throws is skipped, and the remaining items still import.
                 For Each pr As QuataVik.Core.Exchange.ParseResult In nodes
                     Try
-                        pr.Item.Import(mBOS, QuataVik.Core.Exchange.ImportMode.[New])
+                        pr.Item.Import(mBOS, QuataVik.Core.Exchange.ImportMode.PreserveState)
                     Catch ex As Exception
                     End Try
                 Next

@@ -44,7 +44,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                                    "    AND dbo.asf_GetRekvValue(fBODY, 'VATTYPE')  = '2' " &
                                    "  AND fISN IN (SELECT fISN FROM DOCUMENTSLOG " &
                                    "                GROUP BY fISN, fOP " &
-                                   "                HAVING COUNT(fISN) = 1 AND fOP = " & CType(DocumentLogOp.opCreate, Byte) &
+                                   "                HAVING COUNT(fISN) = 1 AND fOP = " & CType(DocumentLogOp.Created, Byte) &
                                    ") ORDER BY fDATE, fORDERNUM "
                     .Parameters.Add("@ConstVAT", SqlDbType.Money)
                     .Parameters("@ConstVAT").Value = mBOS.Params.VAT
@@ -80,7 +80,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                             .ExecuteNonQuery()
                             ' Every document updated gets an edit log entry inside the same
                             ' transaction.
-                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.opEdit, QuataVik.Core.Resources.Version & " " & 6013, True)
+                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.Edited, QuataVik.Core.Resources.Version & " " & 6013, True)
                         End If
                     Next
 
@@ -100,7 +100,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                             .Parameters("@ISN").Value = data.Key
                             .Parameters("@ConstVAT").Value = mBOS.Params.VAT
                             .ExecuteNonQuery()
-                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.opEdit, QuataVik.Core.Resources.Version & " " & 6013, True)
+                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.Edited, QuataVik.Core.Resources.Version & " " & 6013, True)
                         End If
                     Next
                     .Parameters.Clear()
@@ -137,7 +137,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                             .Parameters("@ISN").Value = data.Key
                             .Parameters("@ConstVAT").Value = mBOS.Params.VAT
                             .ExecuteNonQuery()
-                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.opEdit, QuataVik.Core.Resources.Version & " " & 6013, True)
+                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.Edited, QuataVik.Core.Resources.Version & " " & 6013, True)
                         End If
                     Next
 
@@ -154,7 +154,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                             ' This uses VATIncluded, not VAT.
                             .Parameters("@ConstVAT").Value = mBOS.Params.VATIncluded
                             .ExecuteNonQuery()
-                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.opEdit, QuataVik.Core.Resources.Version & " " & 6013, True)
+                            mBOS.CS.LoadDocument(data.Key, False).WriteToLog(DocumentLogOp.Edited, QuataVik.Core.Resources.Version & " " & 6013, True)
                         End If
                     Next
 
@@ -179,7 +179,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                                & " FROM DOCUMENTS " _
                                & " WHERE fDOCSTATE = " & CType(ACC_DOC_STATES.Confirmed, Byte) _
                                & CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
-                               & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.opCreate, Byte) & ")" _
+                               & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.Created, Byte) & ")" _
                                & " ORDER BY fDATE, fORDERNUM "
                 Using SRdr As SqlDataReader = .ExecuteReader()
                     With SRdr
@@ -294,7 +294,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                                & " FROM DOCUMENTS " _
                                & " WHERE fDOCSTATE = " & CType(ACC_DOC_STATES.Confirmed, Byte) _
                                & CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
-                               & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.opCreate, Byte) & ")" _
+                               & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.Created, Byte) & ")" _
                                & " ORDER BY fDATE, fORDERNUM "
                 Using SRdr As SqlDataReader = .ExecuteReader()
                     With SRdr
@@ -373,7 +373,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                             Next
                             ' Unlike the SALES version, this logs the edit inside the document's
                             ' transaction.
-                            doc.WriteToLog(DocumentLogOp.opEdit, QuataVik.Core.Resources.Version & " " & 6013, True)
+                            doc.WriteToLog(DocumentLogOp.Edited, QuataVik.Core.Resources.Version & " " & 6013, True)
                             mBOS.CommitTrans()
                         Catch ex As Exception
                             mBOS.RollBackTrans()

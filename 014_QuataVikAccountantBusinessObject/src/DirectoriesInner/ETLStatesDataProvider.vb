@@ -35,7 +35,7 @@ Namespace DirectoriesInner
                     ' Only the Bulgarian localization adds the included VAT rate from the
                     ' parameters. A rate of 20, for example, gives the caption followed by " 20%".
                     ' Other localizations show the caption alone.
-                    If Core.SettingsHelper.Localization = Core.Localizations.Bulgarian Then
+                    If Core.SettingsHelper.Localization = Core.Localizations.Armenia Then
                         .Caption = Core.Resources.CostWithInVAT & " " &
                             CType(BOS, BusinessObjectsServer).Params().VATIncluded & "%"
                     Else

@@ -20,17 +20,17 @@ Namespace Exchange
         '[Описание]
 
         <[DataMember](IsRequired:=True, Order:=0)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property Acc() As String
         ''' <summary>
         ''' IsRequired and Order are enforced when the file is read. A missing element, or one out
         ''' of Order, fails deserialization before Import runs.
         ''' </summary>
         <[DataMember](IsRequired:=True, Order:=1)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property avr() As String
         <[DataMember](IsRequired:=False, Order:=2)> _
-        <StringValidator(4000, False, TrimMode.Both)> _
+        <StringValidator(4000, False, TrimMode.All)> _
         Public Property Description() As String
 
         ''' <summary>

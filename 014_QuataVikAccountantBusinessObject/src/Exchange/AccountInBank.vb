@@ -21,16 +21,16 @@ Namespace Exchange
         '[Код режима учета обмена] <В обработке>
 
         <[DataMember](IsRequired:=True, Order:=0)> _
-        <StringValidator(22, True, TrimMode.Both)> _
+        <StringValidator(22, True, TrimMode.All)> _
         Public Property SettlAccount() As String
         <[DataMember](IsRequired:=True, Order:=1)> _
-        <StringValidator(50, True, TrimMode.Both)> _
+        <StringValidator(50, True, TrimMode.All)> _
         Public Property Name() As String
         <[DataMember](IsRequired:=True, Order:=2)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property CurrencyCode() As String
         <[DataMember](IsRequired:=False, Order:=3)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property SyntAcc() As String
         ''' <summary>
         ''' IsDefault has no validator. An absent element leaves the Boolean default of False.
@@ -38,13 +38,13 @@ Namespace Exchange
         <[DataMember](IsRequired:=False, Order:=4)> _
         Public Property IsDefault() As Boolean
         <[DataMember](IsRequired:=False, Order:=5)> _
-        <StringValidator(13, False, TrimMode.Both)> _
+        <StringValidator(13, False, TrimMode.All)> _
         Public Property NextNum() As String
         ''' <summary>
         ''' A single character at most once trimmed.
         ''' </summary>
         <[DataMember](IsRequired:=False, Order:=6)> _
-        <StringValidator(1, False, TrimMode.Both)> _
+        <StringValidator(1, False, TrimMode.All)> _
         Public Property BankingModeCode() As String
 
         ''' <summary>

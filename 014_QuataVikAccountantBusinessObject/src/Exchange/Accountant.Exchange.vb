@@ -15,7 +15,7 @@ Namespace Exchange
     Public Class MTOverheadExpenseSpecificationRow
 
         <DataMember(IsRequired:=True, Order:=0)> _
-        <StringValidator(20, True, TrimMode.Both)> _
+        <StringValidator(20, True, TrimMode.All)> _
         Public Property MTCode As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=1)> _
@@ -31,7 +31,7 @@ Namespace Exchange
         Public Property DistributedAmount As Decimal
 
         <DataMember(IsRequired:=True, Order:=4)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property Account As String = String.Empty
 
         ''' <summary>
@@ -63,7 +63,7 @@ Namespace Exchange
         Inherits ExchangeBaseDoc
 
         <DataMember(IsRequired:=True, Order:=0)> _
-        <StringValidator(13, True, TrimMode.Both)> _
+        <StringValidator(13, True, TrimMode.All)> _
         Public Property DocumentNumber As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=1)> _
@@ -71,11 +71,11 @@ Namespace Exchange
         Public Property DocumentDate As Date
 
         <DataMember(IsRequired:=False, Order:=2)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property Comment As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=3)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property CurrencyCode As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=4)> _
@@ -87,27 +87,27 @@ Namespace Exchange
         Public Property CurrencyExchangeBase As Decimal
 
         <DataMember(IsRequired:=False, Order:=6)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property SupplierCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=7)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property SupplierSyntAccount As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=8)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property PrePaymentAccount As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=9)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property VATSyntAccount As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=10)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup1 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=11)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup2 As String = String.Empty
 
         ''' <summary>
@@ -115,7 +115,7 @@ Namespace Exchange
         ''' existing values unchanged when adding members.
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=13)> _
-        <StringValidator(20, False, TrimMode.Both)> _
+        <StringValidator(20, False, TrimMode.All)> _
         Public Property InvoiceNumber As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=14)> _
@@ -123,11 +123,11 @@ Namespace Exchange
         Public Property InvoiceDate As Nullable(Of Date)
 
         <DataMember(IsRequired:=True, Order:=15)> _
-        <StringValidator(1, True, TrimMode.Both)> _
+        <StringValidator(1, True, TrimMode.All)> _
         Public Property OverheadExpenseType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=16)> _
-        <StringValidator(1, False, TrimMode.Both)> _
+        <StringValidator(1, False, TrimMode.All)> _
         Public Property VATType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=17)> _
@@ -135,15 +135,15 @@ Namespace Exchange
         Public Property AmountVAT As Decimal
 
         <DataMember(IsRequired:=False, Order:=18)> _
-        <StringValidator(3, False, TrimMode.Both)> _
+        <StringValidator(3, False, TrimMode.All)> _
         Public Property Storage As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=19)> _
-        <StringValidator(1, False, TrimMode.Both)> _
+        <StringValidator(1, False, TrimMode.All)> _
         Public Property DistrType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=20)> _
-        <StringValidator(1, False, TrimMode.Both)> _
+        <StringValidator(1, False, TrimMode.All)> _
         Public Property DistrSumBy As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=21)> _
@@ -154,11 +154,11 @@ Namespace Exchange
         Public Property AllowMTListEdit As Boolean
 
         <DataMember(IsRequired:=True, Order:=23)> _
-        <StringValidator(38, True, TrimMode.Both)> _
+        <StringValidator(38, True, TrimMode.All)> _
         Public Property BaseISN As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=24)> _
-        <StringValidator(38, False, TrimMode.Both)> _
+        <StringValidator(38, False, TrimMode.All)> _
         Public Property ISN As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=25)> _
@@ -255,7 +255,7 @@ Namespace Exchange
     Public Class MTStockTakingSpecificationRow
 
         <DataMember(IsRequired:=True, Order:=0)> _
-        <StringValidator(20, True, TrimMode.Both)> _
+        <StringValidator(20, True, TrimMode.All)> _
         Public Property MTCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=1)> _

@@ -12,13 +12,13 @@ Namespace Exchange
     ''' </summary>
     <DataContract([Namespace]:="http://www.quatavik.am/Accountant/6.0")> _
     Public Class MTIncomeRemSpecificationRow
-        <DataMember(IsRequired:=False, Order:=0), StringValidator(3, True, TrimMode.Both)> Public Property Storage As String = String.Empty
-        <DataMember(IsRequired:=True, Order:=1), StringValidator(20, True, TrimMode.Both)> Public Property Code As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=0), StringValidator(3, True, TrimMode.All)> Public Property Storage As String = String.Empty
+        <DataMember(IsRequired:=True, Order:=1), StringValidator(20, True, TrimMode.All)> Public Property Code As String = String.Empty
         <DataMember(IsRequired:=True, Order:=2), NumberValidator(14, 4, True, False)> Public Property Quantity As Decimal
         <DataMember(IsRequired:=True, Order:=3), NumberValidator(18, 4, True, False)> Public Property Price As Decimal
         <DataMember(IsRequired:=True, Order:=4), NumberValidator(16, 2, True, False)> Public Property Amount As Decimal
         <DataMember(IsRequired:=False, Order:=5), NumberValidator(16, 2, False, False)> Public Property VATAmount As Decimal
-        <DataMember(IsRequired:=True, Order:=6), StringValidator(12, True, TrimMode.Both)> Public Property Account As String = String.Empty
+        <DataMember(IsRequired:=True, Order:=6), StringValidator(12, True, TrimMode.All)> Public Property Account As String = String.Empty
     End Class
 
     ''' <summary>
@@ -29,13 +29,13 @@ Namespace Exchange
     Public Class MTIncomeRem
         Inherits ExchangeBaseDoc
 
-        <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.Both)> Public Property DocumentNumber As String = String.Empty
+        <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.All)> Public Property DocumentNumber As String = String.Empty
         <DataMember(IsRequired:=True, Order:=1), DateValidator(False)> Public Property DocumentDate As Date
-        <DataMember(IsRequired:=False, Order:=2), StringValidator(3, False, TrimMode.Both)> Public Property Storage As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=3), StringValidator(12, False, TrimMode.Both)> Public Property PartnerCode As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.Both)> Public Property AnalyticGroup1 As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.Both)> Public Property AnalyticGroup2 As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=6), StringValidator(255, False, TrimMode.Both)> Public Property Comment As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=2), StringValidator(3, False, TrimMode.All)> Public Property Storage As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=3), StringValidator(12, False, TrimMode.All)> Public Property PartnerCode As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.All)> Public Property AnalyticGroup1 As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.All)> Public Property AnalyticGroup2 As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=6), StringValidator(255, False, TrimMode.All)> Public Property Comment As String = String.Empty
         <DataMember(IsRequired:=False, Order:=7)> Public Property Specification As List(Of MTIncomeRemSpecificationRow)
 
         Public Overrides Sub Import(ByVal bosBase As BusinessObjectsServerBase, ByVal mode As ImportMode)
@@ -87,9 +87,9 @@ Namespace Exchange
     ''' </summary>
     <DataContract([Namespace]:="http://www.quatavik.am/Accountant/6.0")> _
     Public Class QWIncomeRemSpecificationRow
-        <DataMember(IsRequired:=False, Order:=0), StringValidator(3, True, TrimMode.Both)> Public Property Department As String = String.Empty
-        <DataMember(IsRequired:=True, Order:=1), StringValidator(12, True, TrimMode.Both)> Public Property MTResponsiblePerson As String = String.Empty
-        <DataMember(IsRequired:=True, Order:=2), StringValidator(20, True, TrimMode.Both)> Public Property Code As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=0), StringValidator(3, True, TrimMode.All)> Public Property Department As String = String.Empty
+        <DataMember(IsRequired:=True, Order:=1), StringValidator(12, True, TrimMode.All)> Public Property MTResponsiblePerson As String = String.Empty
+        <DataMember(IsRequired:=True, Order:=2), StringValidator(20, True, TrimMode.All)> Public Property Code As String = String.Empty
         <DataMember(IsRequired:=True, Order:=3), NumberValidator(14, 4, True, False)> Public Property Quantity As Decimal
         <DataMember(IsRequired:=True, Order:=4), NumberValidator(18, 4, True, False)> Public Property Price As Decimal
         <DataMember(IsRequired:=True, Order:=5), NumberValidator(16, 2, True, False)> Public Property Amount As Decimal

@@ -15,19 +15,19 @@ Namespace Exchange
         End Sub
 
         <[DataMember](IsRequired:=True, Order:=0)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property SyntheticAcc() As String
         <[DataMember](IsRequired:=True, Order:=1)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property CurrencyCode() As String
         <[DataMember](IsRequired:=False, Order:=2)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property PartnerCode() As String
         <[DataMember](IsRequired:=False, Order:=3)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property Analytic1Code() As String
         <[DataMember](IsRequired:=False, Order:=4)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property Analytic2Code() As String
         <[DataMember](IsRequired:=False, Order:=5)> _
         <NumberValidator(16S, 2S, False, True)> _

@@ -15,13 +15,13 @@ Namespace Exchange
         ''' Parent has the same 12-character limit as Code, so any group code can serve as a parent.
         ''' </summary>
         <[DataMember](IsRequired:=True, Order:=0)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Property Code As String
         <[DataMember](IsRequired:=True, Order:=1)> _
-        <StringValidator(255, True, TrimMode.Both)> _
+        <StringValidator(255, True, TrimMode.All)> _
         Property Name As String
         <[DataMember](IsRequired:=False, Order:=2)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Property Parent As String
         ''' <summary>
         ''' Required, so a file without Accumulative fails to deserialize instead of defaulting to

@@ -17,13 +17,13 @@ Namespace Exchange
         '* [nn] <Аналитика2>  <Наименование> [Родительская группа] [*Накопительный]
 
         <[DataMember](IsRequired:=True, Order:=0)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Property Code As String
         <[DataMember](IsRequired:=True, Order:=1)> _
-        <StringValidator(255, True, TrimMode.Both)> _
+        <StringValidator(255, True, TrimMode.All)> _
         Property Name As String
         <[DataMember](IsRequired:=False, Order:=2)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Property Parent As String
         ''' <summary>
         ''' Required, so a missing Accumulative element fails deserialization rather than becoming

@@ -36,40 +36,40 @@ Namespace Exchange
 		''' On every member here, the second StringValidator argument matches IsRequired on the
 		''' DataMember; keep the two in step when changing either.
 		''' </summary>
-		<DataMember(IsRequired:=True, Order:=0), StringValidatorAttribute(8, True, TrimMode.Both)> Public Property CashDesk As String
+		<DataMember(IsRequired:=True, Order:=0), StringValidatorAttribute(8, True, TrimMode.All)> Public Property CashDesk As String
 
 		<DataMemberAttribute(IsRequired:=True, Order:=1), DateValidatorAttribute(False)>
 		Public Property DocumentDate() As DateTime
 
-		<DataMember(IsRequired:=True, Order:=2), StringValidatorAttribute(13, True, TrimMode.Both)> Public Property DocumentNumber As String
+		<DataMember(IsRequired:=True, Order:=2), StringValidatorAttribute(13, True, TrimMode.All)> Public Property DocumentNumber As String
 
-		<DataMember(IsRequired:=False, Order:=3), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property CorrSyntAcc As String
+		<DataMember(IsRequired:=False, Order:=3), StringValidatorAttribute(12, False, TrimMode.All)> Public Property CorrSyntAcc As String
 
 		''' <summary>
 		''' Elements are expected in ascending Order, and the values need not be contiguous, so
 		''' renumbering changes the required XML layout.
 		''' </summary>
-		<DataMember(IsRequired:=False, Order:=5), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property AnalyticGroup1 As String
+		<DataMember(IsRequired:=False, Order:=5), StringValidatorAttribute(12, False, TrimMode.All)> Public Property AnalyticGroup1 As String
 
-		<DataMember(IsRequired:=False, Order:=6), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property AnalyticGroup2 As String
+		<DataMember(IsRequired:=False, Order:=6), StringValidatorAttribute(12, False, TrimMode.All)> Public Property AnalyticGroup2 As String
 
-		<DataMember(IsRequired:=True, Order:=7), StringValidatorAttribute(3, True, TrimMode.Both)> Public Property CurrencyCode As String
+		<DataMember(IsRequired:=True, Order:=7), StringValidatorAttribute(3, True, TrimMode.All)> Public Property CurrencyCode As String
 
 		<DataMember(IsRequired:=True, Order:=8), NumberValidatorAttribute(16S, 2S, True, False)> Public Property Amount As Decimal
 
 		<DataMember(IsRequired:=True, Order:=9), NumberValidatorAttribute(16S, 2S, True, False)> Public Property AmountNCC As Decimal
 
-		<DataMember(IsRequired:=False, Order:=10), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property PartnerCode As String
+		<DataMember(IsRequired:=False, Order:=10), StringValidatorAttribute(12, False, TrimMode.All)> Public Property PartnerCode As String
 
-		<DataMember(IsRequired:=True, Order:=11), StringValidatorAttribute(50, True, TrimMode.Both)> Public Property PayerName As String
+		<DataMember(IsRequired:=True, Order:=11), StringValidatorAttribute(50, True, TrimMode.All)> Public Property PayerName As String
 
-		<DataMember(IsRequired:=False, Order:=12), StringValidatorAttribute(255, False, TrimMode.Both)> Public Property Base As String
+		<DataMember(IsRequired:=False, Order:=12), StringValidatorAttribute(255, False, TrimMode.All)> Public Property Base As String
 
-		<DataMember(IsRequired:=False, Order:=13), StringValidatorAttribute(13, False, TrimMode.Both)> Public Property ECRCheckNumber As String
+		<DataMember(IsRequired:=False, Order:=13), StringValidatorAttribute(13, False, TrimMode.All)> Public Property ECRCheckNumber As String
 
-		<DataMember(IsRequired:=False, Order:=14), StringValidatorAttribute(50, False, TrimMode.Both)> Public Property Attached As String
+		<DataMember(IsRequired:=False, Order:=14), StringValidatorAttribute(50, False, TrimMode.All)> Public Property Attached As String
 
-		<DataMember(IsRequired:=False, Order:=15), StringValidatorAttribute(38, False, TrimMode.Both)> Public Property ISN As String
+		<DataMember(IsRequired:=False, Order:=15), StringValidatorAttribute(38, False, TrimMode.All)> Public Property ISN As String
 
 
 		' Note: XML serialization ignores Import method defined in the CashIn class
@@ -138,38 +138,38 @@ Namespace Exchange
 			Me.ISN = String.Empty
 		End Sub
 
-		<DataMember(IsRequired:=True, Order:=0), StringValidatorAttribute(8, True, TrimMode.Both)> Public Property CashDesk As String
+		<DataMember(IsRequired:=True, Order:=0), StringValidatorAttribute(8, True, TrimMode.All)> Public Property CashDesk As String
 
 		<DataMemberAttribute(IsRequired:=True, Order:=1), DateValidatorAttribute(False)>
 		Public Property DocumentDate() As DateTime
 
-		<DataMember(IsRequired:=True, Order:=2), StringValidatorAttribute(13, True, TrimMode.Both)> Public Property DocumentNumber As String
+		<DataMember(IsRequired:=True, Order:=2), StringValidatorAttribute(13, True, TrimMode.All)> Public Property DocumentNumber As String
 
-		<DataMember(IsRequired:=False, Order:=3), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property CorrSyntAcc As String
+		<DataMember(IsRequired:=False, Order:=3), StringValidatorAttribute(12, False, TrimMode.All)> Public Property CorrSyntAcc As String
 
-		<DataMember(IsRequired:=False, Order:=5), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property AnalyticGroup1 As String
+		<DataMember(IsRequired:=False, Order:=5), StringValidatorAttribute(12, False, TrimMode.All)> Public Property AnalyticGroup1 As String
 
-		<DataMember(IsRequired:=False, Order:=6), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property AnalyticGroup2 As String
+		<DataMember(IsRequired:=False, Order:=6), StringValidatorAttribute(12, False, TrimMode.All)> Public Property AnalyticGroup2 As String
 
-		<DataMember(IsRequired:=True, Order:=7), StringValidatorAttribute(3, True, TrimMode.Both)> Public Property CurrencyCode As String
+		<DataMember(IsRequired:=True, Order:=7), StringValidatorAttribute(3, True, TrimMode.All)> Public Property CurrencyCode As String
 
 		<DataMember(IsRequired:=True, Order:=8), NumberValidatorAttribute(16S, 2S, True, False)> Public Property Amount As Decimal
 
 		<DataMember(IsRequired:=True, Order:=9), NumberValidatorAttribute(16S, 2S, True, False)> Public Property AmountNCC As Decimal
 
-		<DataMember(IsRequired:=False, Order:=10), StringValidatorAttribute(12, False, TrimMode.Both)> Public Property PartnerCode As String
+		<DataMember(IsRequired:=False, Order:=10), StringValidatorAttribute(12, False, TrimMode.All)> Public Property PartnerCode As String
 
-		<DataMember(IsRequired:=True, Order:=11), StringValidatorAttribute(50, True, TrimMode.Both)> Public Property ReceiverName As String
+		<DataMember(IsRequired:=True, Order:=11), StringValidatorAttribute(50, True, TrimMode.All)> Public Property ReceiverName As String
 
-		<DataMember(IsRequired:=False, Order:=12), StringValidatorAttribute(50, False, TrimMode.Both)> Public Property Aim As String
+		<DataMember(IsRequired:=False, Order:=12), StringValidatorAttribute(50, False, TrimMode.All)> Public Property Aim As String
 
-		<DataMember(IsRequired:=False, Order:=13), StringValidatorAttribute(255, False, TrimMode.Both)> Public Property Base As String
+		<DataMember(IsRequired:=False, Order:=13), StringValidatorAttribute(255, False, TrimMode.All)> Public Property Base As String
 
-		<DataMember(IsRequired:=False, Order:=14), StringValidatorAttribute(50, False, TrimMode.Both)> Public Property Appendix As String
+		<DataMember(IsRequired:=False, Order:=14), StringValidatorAttribute(50, False, TrimMode.All)> Public Property Appendix As String
 
-		<DataMember(IsRequired:=False, Order:=15), StringValidatorAttribute(50, False, TrimMode.Both)> Public Property PassportNumber As String
+		<DataMember(IsRequired:=False, Order:=15), StringValidatorAttribute(50, False, TrimMode.All)> Public Property PassportNumber As String
 
-		<DataMember(IsRequired:=False, Order:=16), StringValidatorAttribute(38, False, TrimMode.Both)> Public Property ISN As String
+		<DataMember(IsRequired:=False, Order:=16), StringValidatorAttribute(38, False, TrimMode.All)> Public Property ISN As String
 
 
 		' Note: XML serialization ignores Import method defined in the CashOut class

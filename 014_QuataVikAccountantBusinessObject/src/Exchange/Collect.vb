@@ -41,31 +41,31 @@ Namespace Exchange
         System.Runtime.Serialization.DataMember(Order:=0, IsRequired:=True)>
         Public Property DocumentDate As Date
 
-        <StringValidator(13, False, TrimMode.Both),
+        <StringValidator(13, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=1, IsRequired:=False)>
         Public Property DocumentNumber As String
 
-        <StringValidator(3, True, TrimMode.Both),
+        <StringValidator(3, True, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=2, IsRequired:=True)>
         Public Property CurrencyCode As String
 
-        <StringValidator(12, True, TrimMode.Both),
+        <StringValidator(12, True, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=3, IsRequired:=True)>
         Public Property SyntAcc As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=4, IsRequired:=False)>
         Public Property PartnerCode As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=5, IsRequired:=False)>
         Public Property Analytic1Code As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=6, IsRequired:=False)>
         Public Property Analytic2Code As String
 
-        <StringValidator(12, True, TrimMode.Both),
+        <StringValidator(12, True, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=7, IsRequired:=False)>
         Public Property IncomeSyntAcc As String
 
@@ -73,15 +73,15 @@ Namespace Exchange
         System.Runtime.Serialization.DataMember(Order:=8, IsRequired:=False)>
         Public Property IncomePartnerCode As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=9, IsRequired:=False)>
         Public Property IncomeAccAnalyticGroup1 As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=10, IsRequired:=False)>
         Public Property IncomeAccAnalyticGroup2 As String
 
-        <StringValidator(12, True, TrimMode.Both),
+        <StringValidator(12, True, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=11, IsRequired:=False)>
         Public Property ExpenseSyntAcc As String
 
@@ -89,15 +89,15 @@ Namespace Exchange
         System.Runtime.Serialization.DataMember(Order:=12, IsRequired:=False)>
         Public Property ExpensePartnerCode As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=13, IsRequired:=False)>
         Public Property ExpenseAccAnalyticGroup1 As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=14, IsRequired:=False)>
         Public Property ExpenseAccAnalyticGroup2 As String
 
-        <StringValidator(12, True, TrimMode.Both),
+        <StringValidator(12, True, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=15, IsRequired:=False)>
         Public Property RoundDegree As Integer
 
@@ -109,7 +109,7 @@ Namespace Exchange
         Public Property PrevDayRate As Boolean
 
 
-        <StringValidator(255, False, TrimMode.Both),
+        <StringValidator(255, False, TrimMode.All),
         System.Runtime.Serialization.DataMember(Order:=17, IsRequired:=False)>
         Public Property Comment As String
 
@@ -190,7 +190,7 @@ Namespace Exchange
             TaxIsDepreciate = False
             EmptyArgs = 0
         End Sub
-        <StringValidator(12, True, TrimMode.Both),
+        <StringValidator(12, True, TrimMode.All),
           System.Runtime.Serialization.DataMember(Order:=0, IsRequired:=True)>
         Public Property InvNumCode As String
 
@@ -244,20 +244,20 @@ Namespace Exchange
         System.Runtime.Serialization.DataMember(Order:=0, IsRequired:=True)>
         Public Property DocumentDate As Date
 
-        <StringValidator(13, False, TrimMode.Both),
+        <StringValidator(13, False, TrimMode.All),
           System.Runtime.Serialization.DataMember(Order:=1, IsRequired:=False)>
         Public Property DocumentNumber As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
          System.Runtime.Serialization.DataMember(Order:=2, IsRequired:=False)>
         Public Property AnalyticGroup1 As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
            System.Runtime.Serialization.DataMember(Order:=3, IsRequired:=False)>
         Public Property AnalyticGroup2 As String
 
 
-        <StringValidator(255, False, TrimMode.Both),
+        <StringValidator(255, False, TrimMode.All),
            System.Runtime.Serialization.DataMember(Order:=4, IsRequired:=False)>
         Public Property Comment As String
 
@@ -331,7 +331,7 @@ Namespace Exchange
             InvNumCode = String.Empty
             ExpSyntAccount = String.Empty
         End Sub
-        <StringValidator(12, True, TrimMode.Both),
+        <StringValidator(12, True, TrimMode.All),
          System.Runtime.Serialization.DataMember(Order:=0, IsRequired:=True)>
         Public Property InvNumCode As String
 
@@ -339,7 +339,7 @@ Namespace Exchange
         ''' DataContract ordering only needs the Order values to ascend, so this member is still
         ''' written after InvNumCode.
         ''' </summary>
-        <StringValidator(12, True, TrimMode.Both),
+        <StringValidator(12, True, TrimMode.All),
            System.Runtime.Serialization.DataMember(Order:=2, IsRequired:=True)>
         Public Property ExpSyntAccount As String
 
@@ -360,20 +360,20 @@ Namespace Exchange
         System.Runtime.Serialization.DataMember(Order:=0, IsRequired:=True)>
         Public Property DocumentDate As Date
 
-        <StringValidator(13, False, TrimMode.Both),
+        <StringValidator(13, False, TrimMode.All),
           System.Runtime.Serialization.DataMember(Order:=1, IsRequired:=False)>
         Public Property DocumentNumber As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
          System.Runtime.Serialization.DataMember(Order:=2, IsRequired:=False)>
         Public Property AnalyticGroup1 As String
 
-        <StringValidator(12, False, TrimMode.Both),
+        <StringValidator(12, False, TrimMode.All),
            System.Runtime.Serialization.DataMember(Order:=3, IsRequired:=False)>
         Public Property AnalyticGroup2 As String
 
 
-        <StringValidator(255, False, TrimMode.Both),
+        <StringValidator(255, False, TrimMode.All),
            System.Runtime.Serialization.DataMember(Order:=4, IsRequired:=False)>
         Public Property Comment As String
 

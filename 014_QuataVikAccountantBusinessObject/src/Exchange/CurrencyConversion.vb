@@ -53,27 +53,27 @@ Namespace Exchange
         Public Property DocumentDate As Date
 
         <DataMember(Order:=1, IsRequired:=False)> _
-        <StringValidator(13, False, TrimMode.Both)> _
+        <StringValidator(13, False, TrimMode.All)> _
         Public Property DocumentNumber As String
 
         <DataMember(Order:=2, IsRequired:=True)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property DebitCurrencyCode As String
 
         <DataMember(Order:=3, IsRequired:=True)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property DebitSyntAcc As String
 
         <DataMember(Order:=4, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property DebitPartnerCode As String
 
         <DataMember(Order:=5, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property DebitAnalytic1Code As String
 
         <DataMember(Order:=6, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property DebitAnalytic2Code As String
 
         <DataMember(Order:=7, IsRequired:=True)> _
@@ -89,23 +89,23 @@ Namespace Exchange
         Public Property DebitCurrencyExchangeBase As Decimal
 
         <DataMember(Order:=10, IsRequired:=True)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property CreditCurrencyCode As String
 
         <DataMember(Order:=11, IsRequired:=True)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property CreditSyntAcc As String
 
         <DataMember(Order:=12, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property CreditPartnerCode As String
 
         <DataMember(Order:=13, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property CreditAnalytic1Code As String
 
         <DataMember(Order:=14, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property CreditAnalytic2Code As String
 
         <DataMember(Order:=15, IsRequired:=True)> _
@@ -121,51 +121,51 @@ Namespace Exchange
         Public Property CreditCurrencyExchangeBase As Decimal
 
         <DataMember(Order:=18, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property TransitSyntAcc As String
 
         <DataMember(Order:=19, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property TransitPartnerCode As String
 
         <DataMember(Order:=20, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property TransitAnalytic1Code As String
 
         <DataMember(Order:=21, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property TransitAnalytic2Code As String
 
         <DataMember(Order:=22, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property IncSyntAcc As String
 
         <DataMember(Order:=23, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property IncPartnerCode As String
 
         <DataMember(Order:=24, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property IncAnalytic1Code As String
 
         <DataMember(Order:=25, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property IncAnalytic2Code As String
 
         <DataMember(Order:=26, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property ExpSyntAcc As String
 
         <DataMember(Order:=27, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property ExpPartnerCode As String
 
         <DataMember(Order:=28, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property ExpAnalytic1Code As String
 
         <DataMember(Order:=29, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property ExpAnalytic2Code As String
 
         <DataMember(Order:=30, IsRequired:=False)> _
@@ -177,7 +177,7 @@ Namespace Exchange
 
 
         <DataMember(Order:=32, IsRequired:=False)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property Comment As String
 
         Public Overrides Sub Import(ByVal bosBase As BusinessObjectsServerBase, ByVal mode As ImportMode)

@@ -78,91 +78,91 @@ Namespace Exchange
         ''' this member is IsRequired, deserialization fails when the element is missing.
         ''' </summary>
         <System.Runtime.Serialization.DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property Code As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=True, Order:=1)>
-        <StringValidator(50, True, TrimMode.Both)>
+        <StringValidator(50, True, TrimMode.All)>
         Public Property FullName As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=2)>
         <DateValidator(False)> Public Property Birthday As Nullable(Of Date)
 
         <System.Runtime.Serialization.DataMember(IsRequired:=True, Order:=3)>
-        <StringValidator(1, True, TrimMode.Both)>
+        <StringValidator(1, True, TrimMode.All)>
         Public Property WGContract As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=4)>
         <DateValidator(False)> Public Property DateOn As Nullable(Of Date)
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=5)>
-        <StringValidator(16, False, TrimMode.Both)>
+        <StringValidator(16, False, TrimMode.All)>
         Public Property InOrderNumber As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=6)>
         <DateValidator(False)> Public Property DateOff As Nullable(Of Date)
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=7)>
-        <StringValidator(16, False, TrimMode.Both)>
+        <StringValidator(16, False, TrimMode.All)>
         Public Property OffOrderNumber As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=True, Order:=8)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property Department As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=9)>
-        <StringValidator(3, False, TrimMode.Both)>
+        <StringValidator(3, False, TrimMode.All)>
         Public Property Position As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=10)>
-        <StringValidator(4, False, TrimMode.Both)>
+        <StringValidator(4, False, TrimMode.All)>
         Public Property Profession As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=11)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property Gender As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=12)>
-        <StringValidator(11, False, TrimMode.Both)>
+        <StringValidator(11, False, TrimMode.All)>
         Public Property SocCardNumber As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=13)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property Phone As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=14)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property MobilePhone As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=15)>
-        <StringValidator(129, False, TrimMode.Both)>
+        <StringValidator(129, False, TrimMode.All)>
         Public Property Email As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=16)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property IDDocType As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=17)>
-        <StringValidator(25, False, TrimMode.Both)>
+        <StringValidator(25, False, TrimMode.All)>
         Public Property Passport As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=18)>
         <DateValidator(False)> Public Property GivenDate As Nullable(Of Date)
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=19)>
-        <StringValidator(3, False, TrimMode.Both)>
+        <StringValidator(3, False, TrimMode.All)>
         Public Property GivenBy As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=20)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property Nationality As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=21)>
-        <StringValidator(25, False, TrimMode.Both)>
+        <StringValidator(25, False, TrimMode.All)>
         Public Property OtherDocumentNumber As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=22)>
-        <StringValidator(22, False, TrimMode.Both)>
+        <StringValidator(22, False, TrimMode.All)>
         Public Property DepositAcc As String
 
         ''' <summary>
@@ -176,7 +176,7 @@ Namespace Exchange
         Public Property IncomeTax As Boolean
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=25)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property SalaryAccount As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=26)>
@@ -189,19 +189,19 @@ Namespace Exchange
         Public Property RegistrationPlace As Boolean
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=29)>
-        <StringValidator(7, False, TrimMode.Both)>
+        <StringValidator(7, False, TrimMode.All)>
         Public Property Region1 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=30)>
-        <StringValidator(7, False, TrimMode.Both)>
+        <StringValidator(7, False, TrimMode.All)>
         Public Property Commune1 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=31)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property City1 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=32)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property Street1 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=True, Order:=35)>
@@ -211,43 +211,43 @@ Namespace Exchange
         Public Property StayPlace As Boolean
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=37)>
-        <StringValidator(3, False, TrimMode.Both)>
+        <StringValidator(3, False, TrimMode.All)>
         Public Property Country2 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=38)>
-        <StringValidator(7, False, TrimMode.Both)>
+        <StringValidator(7, False, TrimMode.All)>
         Public Property Region2 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=39)>
-        <StringValidator(7, False, TrimMode.Both)>
+        <StringValidator(7, False, TrimMode.All)>
         Public Property Commune2 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=40)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property City2 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=42)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property Street2 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=45)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property AddressLine1 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=48)>
-        <StringValidator(15, False, TrimMode.Both)>
+        <StringValidator(15, False, TrimMode.All)>
         Public Property PostalNumber As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=49)>
-        <StringValidator(200, False, TrimMode.Both)>
+        <StringValidator(200, False, TrimMode.All)>
         Public Property EmployeeLanguages As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=50)>
-        <StringValidator(200, False, TrimMode.Both)>
+        <StringValidator(200, False, TrimMode.All)>
         Public Property Education As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=51)>
-        <StringValidator(200, False, TrimMode.Both)>
+        <StringValidator(200, False, TrimMode.All)>
         Public Property Institute As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=52)>
@@ -257,11 +257,11 @@ Namespace Exchange
         <DateValidator(False)> Public Property EduEndDate As Nullable(Of Date)
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=54)>
-        <StringValidator(200, False, TrimMode.Both)>
+        <StringValidator(200, False, TrimMode.All)>
         Public Property EduCertificateNumber As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=55)>
-        <StringValidator(200, False, TrimMode.Both)>
+        <StringValidator(200, False, TrimMode.All)>
         Public Property MilitaryService As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=56)>
@@ -271,39 +271,39 @@ Namespace Exchange
         <DateValidator(False)> Public Property MilitaryServiceEndDate As Nullable(Of Date)
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=58)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property FamilyMember1 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=59)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property FamilyMemberFullName1 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=60)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property FamilyMember2 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=61)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property FamilyMemberFullName2 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=62)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property FamilyMember3 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=63)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property FamilyMemberFullName3 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=64)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property FamilyMember4 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=65)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property FamilyMemberFullName4 As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=66)>
-        <StringValidator(200, False, TrimMode.Both)>
+        <StringValidator(200, False, TrimMode.All)>
         Public Property MaritalStatus As String
 
 
@@ -312,7 +312,7 @@ Namespace Exchange
         <DateValidator(False)> Public Property DatePositionStart As Nullable(Of Date)
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=69)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property PartnerCode As String
 
         <System.Runtime.Serialization.DataMember(IsRequired:=False, Order:=70)>

@@ -82,16 +82,16 @@ Namespace Exchange
             .IsImported = True
          }
          Select Case mode
-            Case ImportMode.Default
+            Case ImportMode.PreserveState
                ' A deleted document is saved as a draft first, because StoreDocument deletes it
                ' only after storing. Modes not listed here leave MakeDraft at the StoreRequest
                ' default.
                sr.MakeDraft = (IsDraft OrElse IsDeleted)
 
-            Case ImportMode.SaveOnlyAsDraft
+            Case ImportMode.MakeDraft
                sr.MakeDraft = True
 
-            Case ImportMode.SaveOnlyAsNonDraft
+            Case ImportMode.MakeRegistered
                sr.MakeDraft = False
 
          End Select
@@ -160,7 +160,7 @@ Namespace Exchange
                   ' finds the saved document by ISN and regenerates entries only for a non-draft
                   ' save.
                   If Me.DocHasSystemEntries Then
-                     sr.StoreMode = StoreMode.FindByISN
+                     sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries
                      sr.RegenerateEntries = Not sr.MakeDraft
                      sr.IsDataChanged = False
                   End If

@@ -18,19 +18,19 @@ Namespace Exchange
         ''' and a missing one makes deserialization fail.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property InvNumCode As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=1)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property BalSyntAccount As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=2)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property DepSyntAccount As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=3)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property ExpSyntAccount As String = String.Empty
 
         ''' <summary>
@@ -59,7 +59,7 @@ Namespace Exchange
         Public Property DocumentDate As Date
 
         <DataMember(IsRequired:=False, Order:=1)>
-        <StringValidator(13, False, TrimMode.Both)>
+        <StringValidator(13, False, TrimMode.All)>
         Public Property DocumentNumber As String = String.Empty
 
         ''' <summary>
@@ -67,31 +67,31 @@ Namespace Exchange
         ''' so a document may leave them out.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=2)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property DepartmentOut As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=3)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property ResponsePersonCodeOut As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=4)>
-        <StringValidator(3, False, TrimMode.Both)>
+        <StringValidator(3, False, TrimMode.All)>
         Public Property DepartmentIn As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=5)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property ResponsePersonCodeIn As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=6)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup1 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=7)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup2 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=8)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property Comment As String = String.Empty
 
         ''' <summary>

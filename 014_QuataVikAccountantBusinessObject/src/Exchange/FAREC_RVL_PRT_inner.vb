@@ -24,37 +24,37 @@ Namespace Exchange
         Public Property DocumentDate As Date
 
         <DataMember(IsRequired:=False, Order:=1)>
-        <StringValidator(13, False, TrimMode.Both)>
+        <StringValidator(13, False, TrimMode.All)>
         Public Property DocumentNumber As String = String.Empty
 
         ''' <summary>
         ''' Each document covers a single inventory number and has no specification list.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=2)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property InvNumCode As String = String.Empty
 
         ''' <summary>
         ''' Department and responsible person are required together with the inventory number.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=3)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property Department As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=4)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property ResponsePersonCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=5)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup1 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=6)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup2 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=7)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property Comment As String = String.Empty
 
     End Class

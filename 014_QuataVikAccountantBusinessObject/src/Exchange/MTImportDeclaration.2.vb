@@ -18,24 +18,24 @@ Namespace Exchange
         ''' DocumentNumber and DistributeAmountBy must always be sent.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0), DateValidator(False)> Public Property DocumentDate As Date
-        <DataMember(IsRequired:=True, Order:=1), StringValidator(13, True, TrimMode.Both)> Public Property DocumentNumber As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.Both)> Public Property CustomsCode As String = String.Empty
+        <DataMember(IsRequired:=True, Order:=1), StringValidator(13, True, TrimMode.All)> Public Property DocumentNumber As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.All)> Public Property CustomsCode As String = String.Empty
         <DataMember(IsRequired:=False, Order:=3), NumberValidator(16, 2, False, False)> Public Property CustomsFee As Decimal = Decimal.Zero
         ''' <summary>
         ''' Keep this property name character for character, because it is also the element name
         ''' senders use.
         ''' </summary>
-        <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.Both)> Public Property CustomsFeeAccօunt As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.Both)> Public Property CustomsDutyAccount As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=6), StringValidator(12, False, TrimMode.Both)> Public Property CustomsValueAccount As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=7), StringValidator(12, False, TrimMode.Both)> Public Property DebitVATAccount As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=8), StringValidator(12, False, TrimMode.Both)> Public Property CreditVATAccount As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=9), StringValidator(12, False, TrimMode.Both)> Public Property AnalyticGroup1 As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=10), StringValidator(12, False, TrimMode.Both)> Public Property AnalyticGroup2 As String = String.Empty
-        <DataMember(IsRequired:=False, Order:=11), StringValidator(20, False, TrimMode.Both)> Public Property DeclarationNumber As String = String.Empty
-        <DataMember(IsRequired:=True, Order:=12), StringValidator(1, True, TrimMode.Both)> Public Property DistributeAmountBy As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.All)> Public Property CustomsFeeAccօunt As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.All)> Public Property CustomsDutyAccount As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=6), StringValidator(12, False, TrimMode.All)> Public Property CustomsValueAccount As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=7), StringValidator(12, False, TrimMode.All)> Public Property DebitVATAccount As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=8), StringValidator(12, False, TrimMode.All)> Public Property CreditVATAccount As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=9), StringValidator(12, False, TrimMode.All)> Public Property AnalyticGroup1 As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=10), StringValidator(12, False, TrimMode.All)> Public Property AnalyticGroup2 As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=11), StringValidator(20, False, TrimMode.All)> Public Property DeclarationNumber As String = String.Empty
+        <DataMember(IsRequired:=True, Order:=12), StringValidator(1, True, TrimMode.All)> Public Property DistributeAmountBy As String = String.Empty
         <DataMember(IsRequired:=False, Order:=13)> Public Property IncludeVATInCost As Boolean = False
-        <DataMember(IsRequired:=False, Order:=14), StringValidator(255, False, TrimMode.Both)> Public Property Comment As String = String.Empty
+        <DataMember(IsRequired:=False, Order:=14), StringValidator(255, False, TrimMode.All)> Public Property Comment As String = String.Empty
         ''' <summary>
         ''' The serializer does not run property initializers. Optional strings and lists the sender
         ''' leaves out therefore arrive as Nothing, not String.Empty, which is why both lists are

@@ -21,12 +21,12 @@ Public Class MTIncome
 #Region "Properties"
     'DocNumber
     <DataMember(IsRequired:=True, Order:=0)> _
-    <StringValidator(13, True, TrimMode.Both)>
+    <StringValidator(13, True, TrimMode.All)>
     Public Property DocumentNumber As String = String.Empty
 
     'PartnerName
     <DataMember(IsRequired:=False, Order:=1)> _
-    <StringValidator(50, False, TrimMode.Both)>
+    <StringValidator(50, False, TrimMode.All)>
     Public Property PartnerName As String = String.Empty
 
     'DocDate
@@ -36,12 +36,12 @@ Public Class MTIncome
 
     'Comment
     <DataMember(IsRequired:=False, Order:=3)> _
-    <StringValidator(255, False, TrimMode.Both)>
+    <StringValidator(255, False, TrimMode.All)>
     Public Property Comment As String = String.Empty
 
     'Currency
     <DataMember(IsRequired:=True, Order:=4)> _
-    <StringValidator(3, True, TrimMode.Both)>
+    <StringValidator(3, True, TrimMode.All)>
     Public Property CurrencyCode As String = String.Empty
 
     'Currency rate
@@ -56,37 +56,37 @@ Public Class MTIncome
 
     'Storage
     <DataMember(IsRequired:=False, Order:=7)> _
-    <StringValidator(3, False, TrimMode.Both)>
+    <StringValidator(3, False, TrimMode.All)>
     Public Property Storage As String = String.Empty
 
     'PartnerCode
     <DataMember(IsRequired:=False, Order:=8)> _
-    <StringValidator(12, False, TrimMode.Both)>
+    <StringValidator(12, False, TrimMode.All)>
     Public Property PartnerCode As String = String.Empty
 
     'PartnerAccount
     <DataMember(IsRequired:=False, Order:=9)> _
-    <StringValidator(12, False, TrimMode.Both)>
+    <StringValidator(12, False, TrimMode.All)>
     Public Property PartnerAccount As String = String.Empty
 
     'PrePayment Account
     <DataMember(IsRequired:=False, Order:=10)> _
-    <StringValidator(12, False, TrimMode.Both)>
+    <StringValidator(12, False, TrimMode.All)>
     Public Property PrePaymentAccount As String = String.Empty
 
     'AnalyticGroup1
     <DataMember(IsRequired:=False, Order:=11)> _
-    <StringValidator(12, False, TrimMode.Both)>
+    <StringValidator(12, False, TrimMode.All)>
     Public Property AnalyticGroup1 As String = String.Empty
 
     'AnalyticGroup2
     <DataMember(IsRequired:=False, Order:=12)> _
-    <StringValidator(12, False, TrimMode.Both)>
+    <StringValidator(12, False, TrimMode.All)>
     Public Property AnalyticGroup2 As String = String.Empty
 
     'InvoiceNumber
     <DataMember(IsRequired:=False, Order:=14)> _
-    <StringValidator(20, False, TrimMode.Both)>
+    <StringValidator(20, False, TrimMode.All)>
     Public Property InvoiceNumber As String = String.Empty
 
     'InvoiceDate
@@ -101,48 +101,48 @@ Public Class MTIncome
 
     'Trust
     <DataMember(IsRequired:=False, Order:=17)> _
-    <StringValidator(6, False, TrimMode.Both)>
+    <StringValidator(6, False, TrimMode.All)>
     Public Property Trust As String = String.Empty
 
     'Mediator
     <DataMember(IsRequired:=False, Order:=18)> _
-    <StringValidator(50, False, TrimMode.Both)>
+    <StringValidator(50, False, TrimMode.All)>
     Public Property Mediator As String = String.Empty
 
 
     'Machine
     <DataMember(IsRequired:=False, Order:=19)> _
-    <StringValidator(9, False, TrimMode.Both)>
+    <StringValidator(9, False, TrimMode.All)>
     Public Property Machine As String = String.Empty
 
     'ChiefAccountant
     <DataMember(IsRequired:=False, Order:=20)> _
-    <StringValidator(50, False, TrimMode.Both)>
+    <StringValidator(50, False, TrimMode.All)>
     Public Property ChiefAccountant As String = String.Empty
 
     'Allower
     <DataMember(IsRequired:=False, Order:=21)> _
-    <StringValidator(50, False, TrimMode.Both)>
+    <StringValidator(50, False, TrimMode.All)>
     Public Property Allower As String = String.Empty
 
     'Response
     <DataMember(IsRequired:=False, Order:=22, EmitDefaultValue:=False)> _
-    <StringValidator(50, False, TrimMode.Both)>
+    <StringValidator(50, False, TrimMode.All)>
     Public Property Response As String = String.Empty
 
     'IncomeType
     <DataMember(IsRequired:=True, Order:=25)> _
-    <StringValidator(1, True, TrimMode.Both)>
+    <StringValidator(1, True, TrimMode.All)>
     Public Property IncomeType As String = String.Empty
 
     'VATType
     <DataMember(IsRequired:=False, Order:=26)> _
-    <StringValidator(1, False, TrimMode.Both)>
+    <StringValidator(1, False, TrimMode.All)>
     Public Property VATType As String = String.Empty
 
     'ISN
     <DataMember(IsRequired:=False, Order:=27)> _
-    <StringValidator(38, False, TrimMode.Both)>
+    <StringValidator(38, False, TrimMode.All)>
     Public Property ISN As String = String.Empty
 
     'IncludeVATInCost
@@ -306,13 +306,13 @@ Public Class PartnerSettlementAccount
 #Region "Properties"
 
     <DataMember(IsRequired:=True, Order:=0)> _
-    <StringValidator(22, True, TrimMode.Both)>
+    <StringValidator(22, True, TrimMode.All)>
     Public Property Account As String = ""
 
 
     'Name
     <DataMember(IsRequired:=True, Order:=1)> _
-    <StringValidator(50, True, TrimMode.Both)>
+    <StringValidator(50, True, TrimMode.All)>
     Public Property Name As String = ""
 
 #End Region
@@ -332,7 +332,7 @@ Public Class PartnerBusinessAddressRow
 
     'RecPartnerAddressRow_Name 
     <DataMember(IsRequired:=True, Order:=0)> _
-    <StringValidator(255, True, TrimMode.Both)>
+    <StringValidator(255, True, TrimMode.All)>
     Public Property Name As String = ""
 
 #End Region

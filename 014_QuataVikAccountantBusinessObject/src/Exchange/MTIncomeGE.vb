@@ -68,7 +68,7 @@ Namespace Exchange
         ''' the date, currency, exchange rate, exchange base, storage and income type.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(13, True, TrimMode.Both)>
+        <StringValidator(13, True, TrimMode.All)>
         Public Property DocumentNumber As String
             Get
                 Return _DocumentNumber
@@ -81,7 +81,7 @@ Namespace Exchange
         Private _PartnerName As String
         ''' <exclude />
         <DataMember(IsRequired:=False, Order:=1)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property PartnerName As String
             Get
                 Return _PartnerName
@@ -105,7 +105,7 @@ Namespace Exchange
 
         Private _Comment As String
         <DataMember(IsRequired:=False, Order:=3)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property Comment As String
             Get
                 Return _Comment
@@ -117,7 +117,7 @@ Namespace Exchange
 
         Private _CurrencyCode As String
         <DataMember(IsRequired:=True, Order:=4)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property CurrencyCode As String
             Get
                 Return _CurrencyCode
@@ -154,7 +154,7 @@ Namespace Exchange
         ''' <exclude />
         Private _Storage As String
         <DataMember(IsRequired:=True, Order:=7)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property Storage As String
             Get
                 Return _Storage
@@ -167,7 +167,7 @@ Namespace Exchange
         Private _PartnerCode As String
         ''' <exclude />
         <DataMember(IsRequired:=False, Order:=8)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property PartnerCode As String
             Get
                 Return _PartnerCode
@@ -180,7 +180,7 @@ Namespace Exchange
         Private _PartnerAccount As String
         ''' <exclude />
         <DataMember(IsRequired:=False, Order:=9)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property PartnerAccount As String
             Get
                 Return _PartnerAccount
@@ -193,7 +193,7 @@ Namespace Exchange
         Private _PrePaymentAccount As String
         ''' <exclude />
         <DataMember(IsRequired:=False, Order:=10)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property PrePaymentAccount As String
             Get
                 Return _PrePaymentAccount
@@ -205,7 +205,7 @@ Namespace Exchange
 
         Private _AnalyticGroup1 As String
         <DataMember(IsRequired:=False, Order:=11)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup1 As String
             Get
                 Return _AnalyticGroup1
@@ -217,7 +217,7 @@ Namespace Exchange
 
         Private _AnalyticGroup2 As String
         <DataMember(IsRequired:=False, Order:=12)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup2 As String
             Get
                 Return _AnalyticGroup2
@@ -242,7 +242,7 @@ Namespace Exchange
         Private _IncomeType As String
         ''' <exclude />
         <DataMember(IsRequired:=True, Order:=14)>
-        <StringValidator(1, True, TrimMode.Both)>
+        <StringValidator(1, True, TrimMode.All)>
         Public Property IncomeType As String
             Get
                 Return _IncomeType
@@ -255,7 +255,7 @@ Namespace Exchange
         Private _VATType As String
         ''' <exclude />
         <DataMember(IsRequired:=False, Order:=15)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property VATType As String
             Get
                 Return _VATType
@@ -268,7 +268,7 @@ Namespace Exchange
         ''' <exclude />
         Private _ISN As String
         <DataMember(IsRequired:=False, Order:=16)>
-        <StringValidator(38, False, TrimMode.Both)>
+        <StringValidator(38, False, TrimMode.All)>
         Public Property ISN As String
             Get
                 Return _ISN
@@ -281,7 +281,7 @@ Namespace Exchange
         Private _ShippingType As String
         ''' <exclude />
         <DataMember(IsRequired:=False, Order:=17)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property ShippingType As String
             Get
                 Return _ShippingType
@@ -293,7 +293,7 @@ Namespace Exchange
 
         Private _ShippingAddressStart As String
         <DataMember(IsRequired:=False, Order:=18)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressStart As String
             Get
                 Return _ShippingAddressStart
@@ -305,7 +305,7 @@ Namespace Exchange
 
         Private _ShippingAddressEnd As String
         <DataMember(IsRequired:=False, Order:=19)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressEnd As String
             Get
                 Return _ShippingAddressEnd
@@ -317,7 +317,7 @@ Namespace Exchange
 
         Private _TransportType As String
         <DataMember(IsRequired:=False, Order:=20)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property TransportType As String
             Get
                 Return _TransportType
@@ -329,7 +329,7 @@ Namespace Exchange
 
         Private _DriverID As String
         <DataMember(IsRequired:=False, Order:=21)>
-        <StringValidator(11, False, TrimMode.Both)>
+        <StringValidator(11, False, TrimMode.All)>
         Public Property DriverID As String
             Get
                 Return _DriverID
@@ -341,7 +341,7 @@ Namespace Exchange
 
         Private _DriverPerson As String
         <DataMember(IsRequired:=False, Order:=22)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property DriverPerson As String
             Get
                 Return _DriverPerson
@@ -353,7 +353,7 @@ Namespace Exchange
 
         Private _CarNumber As String
         <DataMember(IsRequired:=False, Order:=23)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property CarNumber As String
             Get
                 Return _CarNumber
@@ -365,7 +365,7 @@ Namespace Exchange
 
         Private _ShippingTrailer As String
         <DataMember(IsRequired:=False, Order:=24)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property ShippingTrailer As String
             Get
                 Return _ShippingTrailer
@@ -377,7 +377,7 @@ Namespace Exchange
 
         Private _ShippingCostsType As String
         <DataMember(IsRequired:=False, Order:=25)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property ShippingCostsType As String
             Get
                 Return _ShippingCostsType
@@ -417,7 +417,7 @@ Namespace Exchange
 
         Private _SubmittPerson As String
         <DataMember(IsRequired:=False, Order:=28)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property SubmittPerson As String
             Get
                 Return _SubmittPerson
@@ -429,7 +429,7 @@ Namespace Exchange
 
         Private _ReceiverPerson As String
         <DataMember(IsRequired:=False, Order:=29)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property ReceiverPerson As String
             Get
                 Return _ReceiverPerson
@@ -441,7 +441,7 @@ Namespace Exchange
 
         Private _WayBillN As String
         <DataMember(IsRequired:=False, Order:=30)>
-        <StringValidator(13, False, TrimMode.Both)>
+        <StringValidator(13, False, TrimMode.All)>
         Public Property WayBillN As String
             Get
                 Return _WayBillN
@@ -453,7 +453,7 @@ Namespace Exchange
 
         Private _WayBillID As String
         <DataMember(IsRequired:=False, Order:=31)>
-        <StringValidator(10, False, TrimMode.Both)>
+        <StringValidator(10, False, TrimMode.All)>
         Public Property WayBillID As String
             Get
                 Return _WayBillID
@@ -465,7 +465,7 @@ Namespace Exchange
 
         Private _InvoiceN As String
         <DataMember(IsRequired:=False, Order:=32)>
-        <StringValidator(13, False, TrimMode.Both)>
+        <StringValidator(13, False, TrimMode.All)>
         Public Property InvoiceN As String
             Get
                 Return _InvoiceN
@@ -477,7 +477,7 @@ Namespace Exchange
 
         Private _InvoiceID As String
         <DataMember(IsRequired:=False, Order:=33)>
-        <StringValidator(10, False, TrimMode.Both)>
+        <StringValidator(10, False, TrimMode.All)>
         Public Property InvoiceID As String
             Get
                 Return _InvoiceID
@@ -489,7 +489,7 @@ Namespace Exchange
 
         Private _RSWayBillState As String
         <DataMember(IsRequired:=False, Order:=34)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillState As String
             Get
                 Return _RSWayBillState
@@ -501,7 +501,7 @@ Namespace Exchange
 
         Private _RSWayBillStatus As String
         <DataMember(IsRequired:=False, Order:=35)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillStatus As String
             Get
                 Return _RSWayBillStatus
@@ -513,7 +513,7 @@ Namespace Exchange
 
         Private _RSInvoiceState As String
         <DataMember(IsRequired:=False, Order:=36)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property RSInvoiceState As String
             Get
                 Return _RSInvoiceState
@@ -525,7 +525,7 @@ Namespace Exchange
 
         Private _RSInvoiceStatus As String
         <DataMember(IsRequired:=False, Order:=37)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property RSInvoiceStatus As String
             Get
                 Return _RSInvoiceStatus

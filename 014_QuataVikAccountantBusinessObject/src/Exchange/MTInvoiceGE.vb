@@ -12,16 +12,16 @@ Namespace Exchange
     Public Class MTInvoiceGE
         Inherits ExchangeBaseDoc
 
-        <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.Trim)>
+        <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.All)>
         Public Property DocumentNumber As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=1), DateValidator(False)>
         Public Property DocumentDate As Date
 
-        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.All)>
         Public Property BuyerCode As String = String.Empty
 
-        <DataMember(IsRequired:=True, Order:=3), StringValidator(3, True, TrimMode.Trim)>
+        <DataMember(IsRequired:=True, Order:=3), StringValidator(3, True, TrimMode.All)>
         Public Property CurrencyCode As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=4), NumberValidator(11, 4, True, False)>
@@ -30,7 +30,7 @@ Namespace Exchange
         <DataMember(IsRequired:=True, Order:=5), NumberValidator(5, 0, True, False)>
         Public Property CurrencyExchangeBase As Decimal
 
-        <DataMember(IsRequired:=False, Order:=6), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=6), StringValidator(50, False, TrimMode.All)>
         Public Property ContractNumber As String = String.Empty
 
         ''' <summary>
@@ -71,109 +71,109 @@ Namespace Exchange
             End Set
         End Property
 
-        <DataMember(IsRequired:=False, Order:=8), StringValidator(12, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=8), StringValidator(12, False, TrimMode.All)>
         Public Property BuyerSyntAccount As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=9), StringValidator(12, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=9), StringValidator(12, False, TrimMode.All)>
         Public Property PrePaymentAccount As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=10), StringValidator(12, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=10), StringValidator(12, False, TrimMode.All)>
         Public Property VATSyntAccount As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=11), StringValidator(12, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=11), StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup1 As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=12), StringValidator(12, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=12), StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup2 As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=13), StringValidator(255, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=13), StringValidator(255, False, TrimMode.All)>
         Public Property Comment As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=14), StringValidator(100, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=14), StringValidator(100, False, TrimMode.All)>
         Public Property SupplierName As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=15), StringValidator(255, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=15), StringValidator(255, False, TrimMode.All)>
         Public Property SupplierLegalAddress As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=16), StringValidator(255, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=16), StringValidator(255, False, TrimMode.All)>
         Public Property SupplierBusinessAddress As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=17), StringValidator(22, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=17), StringValidator(22, False, TrimMode.All)>
         Public Property SupplierSettlementAccount As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=18), StringValidator(20, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=18), StringValidator(20, False, TrimMode.All)>
         Public Property SupplierTaxCode As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=19), StringValidator(32, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=19), StringValidator(32, False, TrimMode.All)>
         Public Property SupplierManagerPost As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=20), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=20), StringValidator(50, False, TrimMode.All)>
         Public Property SupplierManagerName As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=21), StringValidator(32, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=21), StringValidator(32, False, TrimMode.All)>
         Public Property SupplierChiefAccountantPost As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=22), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=22), StringValidator(50, False, TrimMode.All)>
         Public Property SupplierChiefAccountantName As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=23), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=23), StringValidator(50, False, TrimMode.All)>
         Public Property BuyerName As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=24), StringValidator(255, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=24), StringValidator(255, False, TrimMode.All)>
         Public Property BuyerLegalAddress As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=25), StringValidator(255, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=25), StringValidator(255, False, TrimMode.All)>
         Public Property BuyerBusinessAddress As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=26), StringValidator(22, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=26), StringValidator(22, False, TrimMode.All)>
         Public Property BuyerSettlementAccount As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=27), StringValidator(20, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=27), StringValidator(20, False, TrimMode.All)>
         Public Property BuyerTaxCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=28)>
         Public Property BuyerForeign As Boolean
 
-        <DataMember(IsRequired:=False, Order:=29), StringValidator(32, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=29), StringValidator(32, False, TrimMode.All)>
         Public Property BuyerManagerPost As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=30), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=30), StringValidator(50, False, TrimMode.All)>
         Public Property BuyerManagerName As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=31), StringValidator(32, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=31), StringValidator(32, False, TrimMode.All)>
         Public Property BuyerChiefAccountantPost As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=32), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=32), StringValidator(50, False, TrimMode.All)>
         Public Property BuyerChiefAccountantName As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=33), StringValidator(1, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=33), StringValidator(1, False, TrimMode.All)>
         Public Property ShippingType As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=34), StringValidator(255, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=34), StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressStart As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=35), StringValidator(255, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=35), StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressEnd As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=36), StringValidator(1, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=36), StringValidator(1, False, TrimMode.All)>
         Public Property TransportType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=37)>
         Public Property DriverForeign As Boolean
 
-        <DataMember(IsRequired:=False, Order:=38), StringValidator(11, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=38), StringValidator(11, False, TrimMode.All)>
         Public Property DriverID As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=39), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=39), StringValidator(50, False, TrimMode.All)>
         Public Property DriverPerson As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=40), StringValidator(12, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=40), StringValidator(12, False, TrimMode.All)>
         Public Property CarNumber As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=41), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=41), StringValidator(50, False, TrimMode.All)>
         Public Property ShippingTrailer As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=42), StringValidator(1, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=42), StringValidator(1, False, TrimMode.All)>
         Public Property ShippingCostsType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=43), NumberValidator(16, 2, False, False)>
@@ -186,28 +186,28 @@ Namespace Exchange
         <DataMember(IsRequired:=False, Order:=44), DateValidator(True)>
         Public Property ShippingStartDate As Date?
 
-        <DataMember(IsRequired:=False, Order:=45), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=45), StringValidator(50, False, TrimMode.All)>
         Public Property SubmittPerson As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=46), StringValidator(50, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=46), StringValidator(50, False, TrimMode.All)>
         Public Property ReceiverPerson As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=47), StringValidator(13, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=47), StringValidator(13, False, TrimMode.All)>
         Public Property WayBillN As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=48), StringValidator(10, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=48), StringValidator(10, False, TrimMode.All)>
         Public Property WayBillID As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=49), StringValidator(13, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=49), StringValidator(13, False, TrimMode.All)>
         Public Property InvoiceN As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=50), StringValidator(10, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=50), StringValidator(10, False, TrimMode.All)>
         Public Property InvoiceID As String = String.Empty
 
-        <DataMember(IsRequired:=True, Order:=51), StringValidator(1, True, TrimMode.Trim)>
+        <DataMember(IsRequired:=True, Order:=51), StringValidator(1, True, TrimMode.All)>
         Public Property VATType As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=52), StringValidator(3, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=52), StringValidator(3, False, TrimMode.All)>
         Public Property Storage As String = String.Empty
 
         ''' <summary>
@@ -222,22 +222,22 @@ Namespace Exchange
         <DataMember(IsRequired:=False, Order:=55), NumberValidator(16, 2, False, False)>
         Public Property AmountVAT As Decimal
 
-        <DataMember(IsRequired:=False, Order:=56), StringValidator(38, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=56), StringValidator(38, False, TrimMode.All)>
         Public Property ISN As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=57), StringValidator(38, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=57), StringValidator(38, False, TrimMode.All)>
         Public Property UnitInvoiceISN As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=58), StringValidator(1, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=58), StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillState As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=59), StringValidator(1, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=59), StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillStatus As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=60), StringValidator(1, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=60), StringValidator(1, False, TrimMode.All)>
         Public Property RSInvoiceState As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=61), StringValidator(1, False, TrimMode.Trim)>
+        <DataMember(IsRequired:=False, Order:=61), StringValidator(1, False, TrimMode.All)>
         Public Property RSInvoiceStatus As String = String.Empty
 
         ''' <summary>

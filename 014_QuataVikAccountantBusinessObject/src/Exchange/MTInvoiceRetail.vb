@@ -64,7 +64,7 @@ Namespace Exchange
         ''' makes deserialization fail.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0)> _
-        <StringValidator(13, True, TrimMode.Both)> _
+        <StringValidator(13, True, TrimMode.All)> _
         Public Property DocumentNumber() As String
 
         <DataMember(IsRequired:=True, Order:=10)> _
@@ -72,11 +72,11 @@ Namespace Exchange
         Public Property DocumentDate() As Date
 
         <DataMember(IsRequired:=False, Order:=20)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property BuyerCode() As String
 
         <DataMember(IsRequired:=False, Order:=30)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property ContractNumber() As String
 
         <DataMember(IsRequired:=False, Order:=40)> _
@@ -84,111 +84,111 @@ Namespace Exchange
         Public Property ContractDate() As Date?
 
         <DataMember(IsRequired:=False, Order:=50)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property BuyerSyntAccount() As String
 
         <DataMember(IsRequired:=False, Order:=70)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property BankAcquiringAccount() As String
 
         <DataMember(IsRequired:=False, Order:=80)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property VATSyntAccount() As String
 
         <DataMember(IsRequired:=False, Order:=100)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup1() As String
 
         <DataMember(IsRequired:=False, Order:=110)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup2() As String
 
         <DataMember(IsRequired:=False, Order:=160)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property Comment() As String
 
         <DataMember(IsRequired:=False, Order:=170)> _
-        <StringValidator(100, False, TrimMode.Both)> _
+        <StringValidator(100, False, TrimMode.All)> _
         Public Property SupplierName() As String
 
         <DataMember(IsRequired:=False, Order:=180)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property SupplierLegalAddress() As String
 
         <DataMember(IsRequired:=False, Order:=190)> _
-        <StringValidator(22, False, TrimMode.Both)> _
+        <StringValidator(22, False, TrimMode.All)> _
         Public Property SupplierSettlementAccount() As String
 
         <DataMember(IsRequired:=False, Order:=200)> _
-        <StringValidator(20, False, TrimMode.Both)> _
+        <StringValidator(20, False, TrimMode.All)> _
         Public Property SupplierTaxCode() As String
 
         <DataMember(IsRequired:=False, Order:=210)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property SupplierManagerPost() As String
 
         <DataMember(IsRequired:=False, Order:=220)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property SupplierManagerName() As String
 
         <DataMember(IsRequired:=False, Order:=230)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property SupplierChiefAccountantPost() As String
 
         <DataMember(IsRequired:=False, Order:=240)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property SupplierChiefAccountantName() As String
 
         <DataMember(IsRequired:=False, Order:=250)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property BuyerName() As String
 
         <DataMember(IsRequired:=False, Order:=260)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property BuyerLegalAddress() As String
 
         <DataMember(IsRequired:=False, Order:=270)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property BuyerBusinessAddress() As String
 
         <DataMember(IsRequired:=False, Order:=280)> _
-        <StringValidator(22, False, TrimMode.Both)> _
+        <StringValidator(22, False, TrimMode.All)> _
         Public Property BuyerSettlementAccount() As String
 
         <DataMember(IsRequired:=False, Order:=290)> _
-        <StringValidator(20, False, TrimMode.Both)> _
+        <StringValidator(20, False, TrimMode.All)> _
         Public Property BuyerTaxCode() As String
 
         <DataMember(IsRequired:=False, Order:=300)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property BuyerManagerPost() As String
 
         <DataMember(IsRequired:=False, Order:=310)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property BuyerManagerName() As String
 
         <DataMember(IsRequired:=False, Order:=310)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property BuyerChiefAccountantPost() As String
 
         <DataMember(IsRequired:=False, Order:=320)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property BuyerChiefAccountantName() As String
 
         <DataMember(IsRequired:=False, Order:=330)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property BuyerStateRegisterNumber() As String
 
         <DataMember(IsRequired:=False, Order:=340)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property BuyerPassportNumber() As String
 
         <DataMember(IsRequired:=True, Order:=350)> _
-        <StringValidator(1, True, TrimMode.Both)> _
+        <StringValidator(1, True, TrimMode.All)> _
         Public Property VATType() As String
 
         <DataMember(IsRequired:=False, Order:=360)> _
-        <StringValidator(3, False, TrimMode.Both)> _
+        <StringValidator(3, False, TrimMode.All)> _
         Public Property Storage() As String
 
         ''' <summary>
@@ -207,15 +207,15 @@ Namespace Exchange
         Public Property AmountVAT() As Decimal
 
         <DataMember(IsRequired:=False, Order:=410)> _
-        <StringValidator(13, False, TrimMode.Both)> _
+        <StringValidator(13, False, TrimMode.All)> _
         Public Property ECRCheckNumber() As String
 
         <DataMember(IsRequired:=False, Order:=420)> _
-        <StringValidator(8, False, TrimMode.Both)> _
+        <StringValidator(8, False, TrimMode.All)> _
         Public Property CashDesk() As String
 
         <DataMember(IsRequired:=False, Order:=430)> _
-        <StringValidator(38, False, TrimMode.Both)> _
+        <StringValidator(38, False, TrimMode.All)> _
         Public Property ISN() As String
 
         <DataMember(IsRequired:=False, Order:=440)> _

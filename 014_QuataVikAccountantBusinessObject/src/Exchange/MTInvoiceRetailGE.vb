@@ -84,7 +84,7 @@ Namespace Exchange
         ''' With IsRequired set to True, DataContractSerializer throws SerializationException when
         ''' this element is missing. The same applies to DocumentDate, VATType and TotalAmount.
         ''' </summary>
-        <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.Both)>
+        <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.All)>
         Public Property DocumentNumber() As String
             Get
                 Return _DocumentNumber
@@ -112,7 +112,7 @@ Namespace Exchange
 
 
         Private _BuyerCode As String
-        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.All)>
         Public Property BuyerCode() As String
             Get
                 Return _BuyerCode
@@ -124,7 +124,7 @@ Namespace Exchange
 
 
         Private _ContractNumber As String
-        <DataMember(IsRequired:=False, Order:=3), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=3), StringValidator(50, False, TrimMode.All)>
         Public Property ContractNumber() As String
             Get
                 Return _ContractNumber
@@ -152,7 +152,7 @@ Namespace Exchange
 
 
         Private _BuyerSyntAccount As String
-        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.All)>
         Public Property BuyerSyntAccount() As String
             Get
                 Return _BuyerSyntAccount
@@ -164,7 +164,7 @@ Namespace Exchange
 
 
         Private _VATSyntAccount As String
-        <DataMember(IsRequired:=False, Order:=6), StringValidator(12, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=6), StringValidator(12, False, TrimMode.All)>
         Public Property VATSyntAccount() As String
             Get
                 Return _VATSyntAccount
@@ -176,7 +176,7 @@ Namespace Exchange
 
 
         Private _AnalyticGroup1 As String
-        <DataMember(IsRequired:=False, Order:=7), StringValidator(12, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=7), StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup1() As String
             Get
                 Return _AnalyticGroup1
@@ -188,7 +188,7 @@ Namespace Exchange
 
 
         Private _AnalyticGroup2 As String
-        <DataMember(IsRequired:=False, Order:=8), StringValidator(12, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=8), StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup2() As String
             Get
                 Return _AnalyticGroup2
@@ -200,7 +200,7 @@ Namespace Exchange
 
 
         Private _Comment As String
-        <DataMember(IsRequired:=False, Order:=9), StringValidator(255, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=9), StringValidator(255, False, TrimMode.All)>
         Public Property Comment() As String
             Get
                 Return _Comment
@@ -212,7 +212,7 @@ Namespace Exchange
 
 
         Private _SupplierName As String
-        <DataMember(IsRequired:=False, Order:=10), StringValidator(100, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=10), StringValidator(100, False, TrimMode.All)>
         Public Property SupplierName() As String
             Get
                 Return _SupplierName
@@ -224,7 +224,7 @@ Namespace Exchange
 
 
         Private _SupplierLegalAddress As String
-        <DataMember(IsRequired:=False, Order:=11), StringValidator(255, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=11), StringValidator(255, False, TrimMode.All)>
         Public Property SupplierLegalAddress() As String
             Get
                 Return _SupplierLegalAddress
@@ -236,7 +236,7 @@ Namespace Exchange
 
 
         Private _SupplierBusinessAddress As String
-        <DataMember(IsRequired:=False, Order:=12), StringValidator(255, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=12), StringValidator(255, False, TrimMode.All)>
         Public Property SupplierBusinessAddress() As String
             Get
                 Return _SupplierBusinessAddress
@@ -248,7 +248,7 @@ Namespace Exchange
 
 
         Private _SupplierSettlementAccount As String
-        <DataMember(IsRequired:=False, Order:=13), StringValidator(22, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=13), StringValidator(22, False, TrimMode.All)>
         Public Property SupplierSettlementAccount() As String
             Get
                 Return _SupplierSettlementAccount
@@ -260,7 +260,7 @@ Namespace Exchange
 
 
         Private _SupplierTaxCode As String
-        <DataMember(IsRequired:=False, Order:=14), StringValidator(20, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=14), StringValidator(20, False, TrimMode.All)>
         Public Property SupplierTaxCode() As String
             Get
                 Return _SupplierTaxCode
@@ -272,7 +272,7 @@ Namespace Exchange
 
 
         Private _SupplierManagerPost As String
-        <DataMember(IsRequired:=False, Order:=15), StringValidator(32, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=15), StringValidator(32, False, TrimMode.All)>
         Public Property SupplierManagerPost() As String
             Get
                 Return _SupplierManagerPost
@@ -284,7 +284,7 @@ Namespace Exchange
 
 
         Private _SupplierManagerName As String
-        <DataMember(IsRequired:=False, Order:=16), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=16), StringValidator(50, False, TrimMode.All)>
         Public Property SupplierManagerName() As String
             Get
                 Return _SupplierManagerName
@@ -296,7 +296,7 @@ Namespace Exchange
 
 
         Private _SupplierChiefAccountantPost As String
-        <DataMember(IsRequired:=False, Order:=17), StringValidator(32, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=17), StringValidator(32, False, TrimMode.All)>
         Public Property SupplierChiefAccountantPost() As String
             Get
                 Return _SupplierChiefAccountantPost
@@ -308,7 +308,7 @@ Namespace Exchange
 
 
         Private _SupplierChiefAccountantName As String
-        <DataMember(IsRequired:=False, Order:=18), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=18), StringValidator(50, False, TrimMode.All)>
         Public Property SupplierChiefAccountantName() As String
             Get
                 Return _SupplierChiefAccountantName
@@ -320,7 +320,7 @@ Namespace Exchange
 
 
         Private _BuyerName As String
-        <DataMember(IsRequired:=False, Order:=19), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=19), StringValidator(50, False, TrimMode.All)>
         Public Property BuyerName() As String
             Get
                 Return _BuyerName
@@ -332,7 +332,7 @@ Namespace Exchange
 
 
         Private _BuyerLegalAddress As String
-        <DataMember(IsRequired:=False, Order:=20), StringValidator(255, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=20), StringValidator(255, False, TrimMode.All)>
         Public Property BuyerLegalAddress() As String
             Get
                 Return _BuyerLegalAddress
@@ -344,7 +344,7 @@ Namespace Exchange
 
 
         Private _BuyerBusinessAddress As String
-        <DataMember(IsRequired:=False, Order:=21), StringValidator(255, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=21), StringValidator(255, False, TrimMode.All)>
         Public Property BuyerBusinessAddress() As String
             Get
                 Return _BuyerBusinessAddress
@@ -356,7 +356,7 @@ Namespace Exchange
 
 
         Private _BuyerSettlementAccount As String
-        <DataMember(IsRequired:=False, Order:=22), StringValidator(22, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=22), StringValidator(22, False, TrimMode.All)>
         Public Property BuyerSettlementAccount() As String
             Get
                 Return _BuyerSettlementAccount
@@ -368,7 +368,7 @@ Namespace Exchange
 
 
         Private _BuyerTaxCode As String
-        <DataMember(IsRequired:=False, Order:=23), StringValidator(20, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=23), StringValidator(20, False, TrimMode.All)>
         Public Property BuyerTaxCode() As String
             Get
                 Return _BuyerTaxCode
@@ -380,7 +380,7 @@ Namespace Exchange
 
 
         Private _BuyerManagerPost As String
-        <DataMember(IsRequired:=False, Order:=24), StringValidator(32, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=24), StringValidator(32, False, TrimMode.All)>
         Public Property BuyerManagerPost() As String
             Get
                 Return _BuyerManagerPost
@@ -392,7 +392,7 @@ Namespace Exchange
 
 
         Private _BuyerManagerName As String
-        <DataMember(IsRequired:=False, Order:=25), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=25), StringValidator(50, False, TrimMode.All)>
         Public Property BuyerManagerName() As String
             Get
                 Return _BuyerManagerName
@@ -404,7 +404,7 @@ Namespace Exchange
 
 
         Private _BuyerChiefAccountantPost As String
-        <DataMember(IsRequired:=False, Order:=26), StringValidator(32, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=26), StringValidator(32, False, TrimMode.All)>
         Public Property BuyerChiefAccountantPost() As String
             Get
                 Return _BuyerChiefAccountantPost
@@ -416,7 +416,7 @@ Namespace Exchange
 
 
         Private _BuyerChiefAccountantName As String
-        <DataMember(IsRequired:=False, Order:=27), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=27), StringValidator(50, False, TrimMode.All)>
         Public Property BuyerChiefAccountantName() As String
             Get
                 Return _BuyerChiefAccountantName
@@ -428,7 +428,7 @@ Namespace Exchange
 
 
         Private _BuyerStateRegisterNumber As String
-        <DataMember(IsRequired:=False, Order:=28), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=28), StringValidator(50, False, TrimMode.All)>
         Public Property BuyerStateRegisterNumber() As String
             Get
                 Return _BuyerStateRegisterNumber
@@ -440,7 +440,7 @@ Namespace Exchange
 
 
         Private _BankAcquiringAccount As String
-        <DataMember(IsRequired:=False, Order:=29), StringValidator(22, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=29), StringValidator(22, False, TrimMode.All)>
         Public Property BankAcquiringAccount() As String
             Get
                 Return _BankAcquiringAccount
@@ -457,7 +457,7 @@ Namespace Exchange
         ''' of equal Order alphabetically, so BankAcquiringAccount is written first. Renaming either
         ''' member can change the serialized order.
         ''' </summary>
-        <DataMember(IsRequired:=True, Order:=29), StringValidator(1, True, TrimMode.Both)>
+        <DataMember(IsRequired:=True, Order:=29), StringValidator(1, True, TrimMode.All)>
         Public Property VATType() As String
             Get
                 Return _VATType
@@ -469,7 +469,7 @@ Namespace Exchange
 
 
         Private _Storage As String
-        <DataMember(IsRequired:=False, Order:=30), StringValidator(3, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=30), StringValidator(3, False, TrimMode.All)>
         Public Property Storage() As String
             Get
                 Return _Storage
@@ -522,7 +522,7 @@ Namespace Exchange
         ''' alphabetically, so PlasticCardAmount comes first on the wire, and renaming either member
         ''' can reorder them.
         ''' </summary>
-        <DataMember(IsRequired:=False, Order:=33), StringValidator(1, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=33), StringValidator(1, False, TrimMode.All)>
         Public Property ShippingType() As String
             Get
                 Return _ShippingType
@@ -534,7 +534,7 @@ Namespace Exchange
 
 
         Private _ShippingAddressStart As String
-        <DataMember(IsRequired:=False, Order:=34), StringValidator(255, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=34), StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressStart() As String
             Get
                 Return _ShippingAddressStart
@@ -546,7 +546,7 @@ Namespace Exchange
 
 
         Private _ShippingAddressEnd As String
-        <DataMember(IsRequired:=False, Order:=35), StringValidator(255, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=35), StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressEnd() As String
             Get
                 Return _ShippingAddressEnd
@@ -558,7 +558,7 @@ Namespace Exchange
 
 
         Private _TransportType As String
-        <DataMember(IsRequired:=False, Order:=36), StringValidator(1, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=36), StringValidator(1, False, TrimMode.All)>
         Public Property TransportType() As String
             Get
                 Return _TransportType
@@ -582,7 +582,7 @@ Namespace Exchange
 
 
         Private _DriverID As String
-        <DataMember(IsRequired:=False, Order:=38), StringValidator(11, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=38), StringValidator(11, False, TrimMode.All)>
         Public Property DriverID() As String
             Get
                 Return _DriverID
@@ -594,7 +594,7 @@ Namespace Exchange
 
 
         Private _DriverPerson As String
-        <DataMember(IsRequired:=False, Order:=39), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=39), StringValidator(50, False, TrimMode.All)>
         Public Property DriverPerson() As String
             Get
                 Return _DriverPerson
@@ -606,7 +606,7 @@ Namespace Exchange
 
 
         Private _CarNumber As String
-        <DataMember(IsRequired:=False, Order:=40), StringValidator(12, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=40), StringValidator(12, False, TrimMode.All)>
         Public Property CarNumber() As String
             Get
                 Return _CarNumber
@@ -618,7 +618,7 @@ Namespace Exchange
 
 
         Private _ShippingTrailer As String
-        <DataMember(IsRequired:=False, Order:=41), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=41), StringValidator(50, False, TrimMode.All)>
         Public Property ShippingTrailer() As String
             Get
                 Return _ShippingTrailer
@@ -630,7 +630,7 @@ Namespace Exchange
 
 
         Private _ShippingCostsType As String
-        <DataMember(IsRequired:=False, Order:=42), StringValidator(1, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=42), StringValidator(1, False, TrimMode.All)>
         Public Property ShippingCostsType() As String
             Get
                 Return _ShippingCostsType
@@ -666,7 +666,7 @@ Namespace Exchange
 
 
         Private _SubmittPerson As String
-        <DataMember(IsRequired:=False, Order:=45), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=45), StringValidator(50, False, TrimMode.All)>
         Public Property SubmittPerson() As String
             Get
                 Return _SubmittPerson
@@ -678,7 +678,7 @@ Namespace Exchange
 
 
         Private _ReceiverPerson As String
-        <DataMember(IsRequired:=False, Order:=46), StringValidator(50, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=46), StringValidator(50, False, TrimMode.All)>
         Public Property ReceiverPerson() As String
             Get
                 Return _ReceiverPerson
@@ -690,7 +690,7 @@ Namespace Exchange
 
 
         Private _WayBillN As String
-        <DataMember(IsRequired:=False, Order:=47), StringValidator(13, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=47), StringValidator(13, False, TrimMode.All)>
         Public Property WayBillN() As String
             Get
                 Return _WayBillN
@@ -702,7 +702,7 @@ Namespace Exchange
 
 
         Private _WayBillID As String
-        <DataMember(IsRequired:=False, Order:=48), StringValidator(10, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=48), StringValidator(10, False, TrimMode.All)>
         Public Property WayBillID() As String
             Get
                 Return _WayBillID
@@ -714,7 +714,7 @@ Namespace Exchange
 
 
         Private _InvoiceN As String
-        <DataMember(IsRequired:=False, Order:=49), StringValidator(13, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=49), StringValidator(13, False, TrimMode.All)>
         Public Property InvoiceN() As String
             Get
                 Return _InvoiceN
@@ -726,7 +726,7 @@ Namespace Exchange
 
 
         Private _InvoiceID As String
-        <DataMember(IsRequired:=False, Order:=50), StringValidator(10, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=50), StringValidator(10, False, TrimMode.All)>
         Public Property InvoiceID() As String
             Get
                 Return _InvoiceID
@@ -737,7 +737,7 @@ Namespace Exchange
         End Property
 
         Private _ECRCheckNumber As String
-        <DataMember(IsRequired:=False, Order:=51), StringValidator(13, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=51), StringValidator(13, False, TrimMode.All)>
         Public Property ECRCheckNumber() As String
             Get
                 Return _ECRCheckNumber
@@ -748,7 +748,7 @@ Namespace Exchange
         End Property
 
         Private _CashDesk As String
-        <DataMember(IsRequired:=False, Order:=52), StringValidator(8, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=52), StringValidator(8, False, TrimMode.All)>
         Public Property CashDesk() As String
             Get
                 Return _CashDesk
@@ -763,7 +763,7 @@ Namespace Exchange
         ''' stored document. After Import, it holds the stored document's ISN as text.
         ''' </summary>
         Private _ISN As String
-        <DataMember(IsRequired:=False, Order:=53), StringValidator(38, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=53), StringValidator(38, False, TrimMode.All)>
         Public Property ISN() As String
             Get
                 Return _ISN
@@ -811,7 +811,7 @@ Namespace Exchange
 
 #Region "Էɿ"
         Private _RSWayBillState As String
-        <DataMember(IsRequired:=False, Order:=56), StringValidator(1, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=56), StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillState() As String
             Get
                 Return _RSWayBillState
@@ -822,7 +822,7 @@ Namespace Exchange
         End Property
 
         Private _RSWayBillStatus As String
-        <DataMember(IsRequired:=False, Order:=57), StringValidator(1, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=57), StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillStatus() As String
             Get
                 Return _RSWayBillStatus
@@ -833,7 +833,7 @@ Namespace Exchange
         End Property
 
         Private _RSInvoiceState As String
-        <DataMember(IsRequired:=False, Order:=58), StringValidator(1, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=58), StringValidator(1, False, TrimMode.All)>
         Public Property RSInvoiceState() As String
             Get
                 Return _RSInvoiceState
@@ -844,7 +844,7 @@ Namespace Exchange
         End Property
 
         Private _RSInvoiceStatus As String
-        <DataMember(IsRequired:=False, Order:=59), StringValidator(1, False, TrimMode.Both)>
+        <DataMember(IsRequired:=False, Order:=59), StringValidator(1, False, TrimMode.All)>
         Public Property RSInvoiceStatus() As String
             Get
                 Return _RSInvoiceStatus

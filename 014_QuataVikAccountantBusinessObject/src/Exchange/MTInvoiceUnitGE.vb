@@ -18,26 +18,26 @@ Namespace Exchange
 Public Class MTInvoiceUnitGE
     Inherits ExchangeBaseDoc
 
-    <DataMember(IsRequired:=False, Order:=0)> <StringValidator(13, False, TrimMode.Both)> Public Property DocumentNumber As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=0)> <StringValidator(13, False, TrimMode.All)> Public Property DocumentNumber As String = System.String.Empty
     <DataMember(IsRequired:=True, Order:=1)> <DateValidator(False)> Public Property DocumentDate As Date
-    <DataMember(IsRequired:=False, Order:=2)> <StringValidator(12, False, TrimMode.Both)> Public Property BuyerCode As String = System.String.Empty
-    <DataMember(IsRequired:=True, Order:=3)> <StringValidator(3, True, TrimMode.Both)> Public Property CurrencyCode As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=2)> <StringValidator(12, False, TrimMode.All)> Public Property BuyerCode As String = System.String.Empty
+    <DataMember(IsRequired:=True, Order:=3)> <StringValidator(3, True, TrimMode.All)> Public Property CurrencyCode As String = System.String.Empty
     <DataMember(IsRequired:=True, Order:=4)> <NumberValidator(11S, 4S, True, False)> Public Property CurrencyExchangeRate As Decimal
     <DataMember(IsRequired:=True, Order:=5)> <NumberValidator(5S, 0S, True, False)> Public Property CurrencyExchangeBase As Decimal
-    <DataMember(IsRequired:=False, Order:=6)> <StringValidator(255, False, TrimMode.Both)> Public Property Comment As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=7)> <StringValidator(100, False, TrimMode.Both)> Public Property SupplierName As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=8)> <StringValidator(255, False, TrimMode.Both)> Public Property SupplierLegalAddress As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=9)> <StringValidator(20, False, TrimMode.Both)> Public Property SupplierTaxCode As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=10)> <StringValidator(50, False, TrimMode.Both)> Public Property BuyerName As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=11)> <StringValidator(255, False, TrimMode.Both)> Public Property BuyerBusinessAddress As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=12)> <StringValidator(20, False, TrimMode.Both)> Public Property BuyerTaxCode As String = System.String.Empty
-    <DataMember(IsRequired:=True, Order:=13)> <StringValidator(1, True, TrimMode.Both)> Public Property VATType As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=6)> <StringValidator(255, False, TrimMode.All)> Public Property Comment As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=7)> <StringValidator(100, False, TrimMode.All)> Public Property SupplierName As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=8)> <StringValidator(255, False, TrimMode.All)> Public Property SupplierLegalAddress As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=9)> <StringValidator(20, False, TrimMode.All)> Public Property SupplierTaxCode As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=10)> <StringValidator(50, False, TrimMode.All)> Public Property BuyerName As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=11)> <StringValidator(255, False, TrimMode.All)> Public Property BuyerBusinessAddress As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=12)> <StringValidator(20, False, TrimMode.All)> Public Property BuyerTaxCode As String = System.String.Empty
+    <DataMember(IsRequired:=True, Order:=13)> <StringValidator(1, True, TrimMode.All)> Public Property VATType As String = System.String.Empty
     <DataMember(IsRequired:=True, Order:=14)> <NumberValidator(16S, 2S, True, False)> Public Property TotalAmount As Decimal
-    <DataMember(IsRequired:=False, Order:=16)> <StringValidator(13, False, TrimMode.Both)> Public Property InvoiceN As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=17)> <StringValidator(10, False, TrimMode.Both)> Public Property InvoiceID As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=18)> <StringValidator(1, False, TrimMode.Both)> Public Property RSInvoiceState As String = System.String.Empty
-    <DataMember(IsRequired:=False, Order:=19)> <StringValidator(1, False, TrimMode.Both)> Public Property RSInvoiceStatus As String = System.String.Empty
-    <DataMember(IsRequired:=True, Order:=20)> <StringValidator(38, True, TrimMode.Both)> Public Property ISN As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=16)> <StringValidator(13, False, TrimMode.All)> Public Property InvoiceN As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=17)> <StringValidator(10, False, TrimMode.All)> Public Property InvoiceID As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=18)> <StringValidator(1, False, TrimMode.All)> Public Property RSInvoiceState As String = System.String.Empty
+    <DataMember(IsRequired:=False, Order:=19)> <StringValidator(1, False, TrimMode.All)> Public Property RSInvoiceStatus As String = System.String.Empty
+    <DataMember(IsRequired:=True, Order:=20)> <StringValidator(38, True, TrimMode.All)> Public Property ISN As String = System.String.Empty
     ''' <summary>
     ''' Generic lists cannot be exposed to COM, so this list is still serialized but hidden from COM
     ''' clients.

@@ -22,7 +22,7 @@ Namespace Exchange
         ''' փաստաթղթի հերթական համարը
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(13, True, TrimMode.Both)>
+        <StringValidator(13, True, TrimMode.All)>
         Public Property DocumentNumber As String = String.Empty
         ''' <summary>
         ''' փաստաթղթի ամսաթիվը
@@ -34,61 +34,61 @@ Namespace Exchange
         ''' Մեկնաբանում
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=2)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property Comment As String = String.Empty
         ''' <summary>
         ''' Պահեստը որտեղից է կատարվում տեղաշարժը
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=3)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property StorageExpense As String = String.Empty
         ''' <summary>
         ''' Պահեստը որտեղ է կատարվում տեղաշարժը
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=4)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property StorageIncome As String = String.Empty
         ''' <summary>
         ''' Տվյալների կառավարիչ անձնագիր
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=5)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property Chief As String = String.Empty
         ''' <summary>
         ''' Միջնորդ կազմակերպության տվյալները
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=6)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property Mediator As String = String.Empty
         ''' <summary>
         ''' Տեղափոխման հիմքը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=13)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property TransportationMethod As String = String.Empty
         ''' <summary>
         ''' փոխադրման հիմքի տեսակ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=32)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property ShippingType As String = String.Empty
         ''' <summary>
         ''' ապրանքի հասցեն որտեղից
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=33)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressStart As String = String.Empty
         ''' <summary>
         ''' Ապրանքի հասցեն որտեղ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=34)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property ShippingAddressEnd As String = String.Empty
         ''' <summary>
         ''' տարատեսակի կոդը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=35)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property TransportType As String = String.Empty
         ''' <summary>
         ''' Եթե դրոշակը սարքված է օտարերկրյա վարորդի համար
@@ -99,31 +99,31 @@ Namespace Exchange
         ''' վարորդի ինքնության քարտի կամ անձնագրի համարը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=37)>
-        <StringValidator(11, False, TrimMode.Both)>
+        <StringValidator(11, False, TrimMode.All)>
         Public Property DriverID As String = String.Empty
         ''' <summary>
         ''' վարորդի Ա․Ա․Ո․-ն կամ ազգանունն ու անունը՝ հայրանունը նշելու դեպքում
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=38)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property DriverPerson As String = String.Empty
         ''' <summary>
         '''  փոխադրող տրանսպորտային միջոցի համարանիշը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=39)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property CarNumber As String = String.Empty
         ''' <summary>
         ''' կցորդի համարանիշի բանաձևը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=40)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property ShippingTrailer As String = String.Empty
         ''' <summary>
         ''' փոխադրման ծախսը փոխկատարողի
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=41)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property ShippingCostsType As String = String.Empty
         ''' <summary>
         ''' Փոխադրման ծախսի գումարը
@@ -141,67 +141,67 @@ Namespace Exchange
         ''' Փոխանցողի անձի տվյալները
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=44)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property SubmittPerson As String = String.Empty
         ''' <summary>
         ''' Ստացողի անձի տվյալները
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=45)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property ReceiverPerson As String = String.Empty
         ''' <summary>
         ''' Ապրանքագրի համարը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=46)>
-        <StringValidator(13, False, TrimMode.Both)>
+        <StringValidator(13, False, TrimMode.All)>
         Public Property WayBillN As String = String.Empty
         ''' <summary>
         ''' Ապրանքագիր գործառնության ID համարը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=47)>
-        <StringValidator(10, False, TrimMode.Both)>
+        <StringValidator(10, False, TrimMode.All)>
         Public Property WayBillID As String = String.Empty
         ''' <summary>
         ''' Ապրանքագրի ստատուս
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=48)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillState As String = String.Empty
         ''' <summary>
         ''' Ապրանքագրի կարգավիճակը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=49)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property RSWayBillStatus As String = String.Empty
         ''' <summary>
         ''' Դրոշակը որը որոշում է տպել գործառնությունը վաճառքի գնով թե ոչ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=14)>
-        <StringValidator(1, False, TrimMode.Both)>
+        <StringValidator(1, False, TrimMode.All)>
         Public Property PrintWithSellingPrice As String = String.Empty
         ''' <summary>
         ''' Վերլուծական խմբավորման առաջին կոդը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=15)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup1 As String = String.Empty
         ''' <summary>
         ''' Վերլուծական խմբավորման երկրորդ կոդը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=16)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup2 As String = String.Empty
         ''' <summary>
         ''' փաստաթղթի թույլատրողը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=17)>
-        <StringValidator(50, False, TrimMode.Both)>
+        <StringValidator(50, False, TrimMode.All)>
         Public Property Allower As String = String.Empty
         ''' <summary>
         ''' Փաստաթղթի կոդը համակարգում
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=18)>
-        <StringValidator(38, False, TrimMode.Both)>
+        <StringValidator(38, False, TrimMode.All)>
         Public Property ISN As String = String.Empty
         ''' <summary>
         ''' Փաստաթղթի տողերը
@@ -335,7 +335,7 @@ Namespace Exchange
         ''' Հետ ներմուծվող գործառնության հիմքի ISN կոդը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=70)>
-        <StringValidator(38, False, TrimMode.Both)>
+        <StringValidator(38, False, TrimMode.All)>
         Public Property BaseISN As String = String.Empty
 
         ''' <summary>

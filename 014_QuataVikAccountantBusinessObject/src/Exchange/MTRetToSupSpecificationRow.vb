@@ -28,11 +28,11 @@ Public Class MTRetToSupSpecificationRow
     ''' member is absent.
     ''' </summary>
     <DataMember(IsRequired:=True, Order:=0)>
-    <StringValidator(3, True, TrimMode.Both)>
+    <StringValidator(3, True, TrimMode.All)>
     Public Property Storage As String
 
     <DataMember(IsRequired:=True, Order:=1)>
-    <StringValidator(20, True, TrimMode.Both)>
+    <StringValidator(20, True, TrimMode.All)>
     Public Property Code As String
 
     <DataMember(IsRequired:=True, Order:=2)>
@@ -51,7 +51,7 @@ Public Class MTRetToSupSpecificationRow
     Public Property [VAT] As Boolean
 
     <DataMember(IsRequired:=False, Order:=6)>
-    <StringValidator(19, False, TrimMode.Both)>
+    <StringValidator(19, False, TrimMode.All)>
     Public Property PartyMethod As String
 End Class
 End Namespace

@@ -29,28 +29,28 @@ Namespace Exchange
         <DataMember(IsRequired:=True, Order:=0), DateValidator(False)> _
         Public Property DocumentDate() As Date
 
-        <DataMember(IsRequired:=True, Order:=1), StringValidator(13, True, TrimMode.Both)> _
+        <DataMember(IsRequired:=True, Order:=1), StringValidator(13, True, TrimMode.All)> _
         Public Property DocumentNumber() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=2), StringValidator(12, False, TrimMode.All)> _
         Public Property PartnerCode() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=3), StringValidator(12, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=3), StringValidator(12, False, TrimMode.All)> _
         Public Property PartnerAccount() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.All)> _
         Public Property TransitSyntAccount() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=5), StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup1() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=6), StringValidator(12, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=6), StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup2() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=7), StringValidator(255, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=7), StringValidator(255, False, TrimMode.All)> _
         Public Property Comment() As String = String.Empty
 
-        <DataMember(IsRequired:=True, Order:=8), StringValidator(3, True, TrimMode.Both)> _
+        <DataMember(IsRequired:=True, Order:=8), StringValidator(3, True, TrimMode.All)> _
         Public Property CurrencyCode() As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=9), NumberValidator(11, 4, True, False)> _
@@ -59,7 +59,7 @@ Namespace Exchange
         <DataMember(IsRequired:=True, Order:=10), NumberValidator(5, 0, True, False)> _
         Public Property CurrencyExchangeBase() As Decimal
 
-        <DataMember(IsRequired:=True, Order:=11), StringValidator(1, True, TrimMode.Both)> _
+        <DataMember(IsRequired:=True, Order:=11), StringValidator(1, True, TrimMode.All)> _
         Public Property VATType() As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=12), NumberValidator(16, 2, False, False)> _
@@ -68,85 +68,85 @@ Namespace Exchange
         <DataMember(IsRequired:=True, Order:=13), NumberValidator(16, 2, True, False)> _
         Public Property TotalAmount() As Decimal
 
-        <DataMember(IsRequired:=False, Order:=14), StringValidator(100, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=14), StringValidator(100, False, TrimMode.All)> _
         Public Property SupplierName() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=15), StringValidator(255, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=15), StringValidator(255, False, TrimMode.All)> _
         Public Property SupplierLegalAddress() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=16), StringValidator(255, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=16), StringValidator(255, False, TrimMode.All)> _
         Public Property SupplierBusinessAddress() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=17), StringValidator(22, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=17), StringValidator(22, False, TrimMode.All)> _
         Public Property SupplierSettlementAccount() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=18), StringValidator(20, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=18), StringValidator(20, False, TrimMode.All)> _
         Public Property SupplierTaxCode() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=19), StringValidator(32, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=19), StringValidator(32, False, TrimMode.All)> _
         Public Property SupplierManagerPost() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=20), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=20), StringValidator(50, False, TrimMode.All)> _
         Public Property SupplierManagerName() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=21), StringValidator(32, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=21), StringValidator(32, False, TrimMode.All)> _
         Public Property SupplierChiefAccountantPost() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=22), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=22), StringValidator(50, False, TrimMode.All)> _
         Public Property SupplierChiefAccountantName() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=23), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=23), StringValidator(50, False, TrimMode.All)> _
         Public Property BuyerName() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=24), StringValidator(255, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=24), StringValidator(255, False, TrimMode.All)> _
         Public Property BuyerLegalAddress() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=25), StringValidator(255, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=25), StringValidator(255, False, TrimMode.All)> _
         Public Property BuyerBusinessAddress() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=26), StringValidator(22, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=26), StringValidator(22, False, TrimMode.All)> _
         Public Property BuyerSettlementAccount() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=27), StringValidator(20, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=27), StringValidator(20, False, TrimMode.All)> _
         Public Property BuyerTaxCode() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=28), StringValidator(32, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=28), StringValidator(32, False, TrimMode.All)> _
         Public Property BuyerManagerPost() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=29), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=29), StringValidator(50, False, TrimMode.All)> _
         Public Property BuyerManagerName() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=30), StringValidator(32, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=30), StringValidator(32, False, TrimMode.All)> _
         Public Property BuyerChiefAccountantPost() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=31), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=31), StringValidator(50, False, TrimMode.All)> _
         Public Property BuyerChiefAccountantName() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=32), StringValidator(1, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=32), StringValidator(1, False, TrimMode.All)> _
         Public Property ShippingType() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=33), StringValidator(255, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=33), StringValidator(255, False, TrimMode.All)> _
         Public Property ShippingAddressStart() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=34), StringValidator(255, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=34), StringValidator(255, False, TrimMode.All)> _
         Public Property ShippingAddressEnd() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=35), StringValidator(1, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=35), StringValidator(1, False, TrimMode.All)> _
         Public Property TransportType() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=36), StringValidator(11, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=36), StringValidator(11, False, TrimMode.All)> _
         Public Property DriverID() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=37), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=37), StringValidator(50, False, TrimMode.All)> _
         Public Property DriverPerson() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=38), StringValidator(12, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=38), StringValidator(12, False, TrimMode.All)> _
         Public Property CarNumber() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=39), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=39), StringValidator(50, False, TrimMode.All)> _
         Public Property ShippingTrailer() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=40), StringValidator(1, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=40), StringValidator(1, False, TrimMode.All)> _
         Public Property ShippingCostsType() As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=41), NumberValidator(16, 2, False, False)> _
@@ -159,34 +159,34 @@ Namespace Exchange
         <DataMember(IsRequired:=False, Order:=42), DateValidator(True)> _
         Public Property ShippingStartDate() As Nullable(Of Date)
 
-        <DataMember(IsRequired:=False, Order:=43), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=43), StringValidator(50, False, TrimMode.All)> _
         Public Property SubmittPerson() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=44), StringValidator(50, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=44), StringValidator(50, False, TrimMode.All)> _
         Public Property ReceiverPerson() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=45), StringValidator(13, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=45), StringValidator(13, False, TrimMode.All)> _
         Public Property WayBillN() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=46), StringValidator(10, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=46), StringValidator(10, False, TrimMode.All)> _
         Public Property WayBillID() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=47), StringValidator(13, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=47), StringValidator(13, False, TrimMode.All)> _
         Public Property InvoiceN() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=48), StringValidator(10, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=48), StringValidator(10, False, TrimMode.All)> _
         Public Property InvoiceID() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=49), StringValidator(1, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=49), StringValidator(1, False, TrimMode.All)> _
         Public Property RSWayBillState() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=50), StringValidator(1, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=50), StringValidator(1, False, TrimMode.All)> _
         Public Property RSWayBillStatus() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=51), StringValidator(1, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=51), StringValidator(1, False, TrimMode.All)> _
         Public Property RSInvoiceState() As String = String.Empty
 
-        <DataMember(IsRequired:=False, Order:=52), StringValidator(1, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=52), StringValidator(1, False, TrimMode.All)> _
         Public Property RSInvoiceStatus() As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=53)> _
@@ -196,7 +196,7 @@ Namespace Exchange
         ''' Thirty-eight characters fits a GUID in braced form. InitializeDocument parses this text
         ''' as a Guid.
         ''' </summary>
-        <DataMember(IsRequired:=False, Order:=54), StringValidator(38, False, TrimMode.Both)> _
+        <DataMember(IsRequired:=False, Order:=54), StringValidator(38, False, TrimMode.All)> _
         Public Property BaseISN() As String = String.Empty
 
 

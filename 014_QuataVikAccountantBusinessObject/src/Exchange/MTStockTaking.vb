@@ -35,7 +35,7 @@ Namespace Exchange
 #Region "Data"
 #Region "Attributes"
         <DataMember(Order:=0, IsRequired:=True)> _
-        <StringValidator(13, True, TrimMode.Both)> _
+        <StringValidator(13, True, TrimMode.All)> _
         Public Property DocumentNumber As [String]
 
         <DataMember(Order:=1, IsRequired:=True)> _
@@ -43,39 +43,39 @@ Namespace Exchange
         Public Property DocumentDate As Date
 
         <DataMember(Order:=2, IsRequired:=True)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property Storage As [String]
 
         <DataMember(Order:=3, IsRequired:=False)> _
-        <StringValidator(5, False, TrimMode.Both)> _
+        <StringValidator(5, False, TrimMode.All)> _
         Public Property MTGroup As [String]
 
         <DataMember(Order:=4, IsRequired:=False)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property Comment As [String]
 
         <DataMember(Order:=5, IsRequired:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property CommissionHeadName As [String]
 
         <DataMember(Order:=6, IsRequired:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property CommissionHeadPosition As [String]
 
         <DataMember(Order:=7, IsRequired:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property CommissionMember1Name As [String]
 
         <DataMember(Order:=8, IsRequired:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property CommissionMember1Position As [String]
 
         <DataMember(Order:=9, IsRequired:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property CommissionMember2Name As [String]
 
         <DataMember(Order:=10, IsRequired:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property CommissionMember2Position As [String]
 
 #End Region

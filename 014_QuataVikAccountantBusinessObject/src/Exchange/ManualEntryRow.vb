@@ -21,7 +21,7 @@ Namespace Exchange
       ''' validator's second argument is True on exactly these members.
       ''' </summary>
       <DataMember(IsRequired:=True, Order:=0)> _
-      <StringValidator(12, True, TrimMode.Both)> _
+      <StringValidator(12, True, TrimMode.All)> _
       Public Property SyntAccountCodeDb() As String
          Get
             Return _SyntAccountCodeDb
@@ -37,7 +37,7 @@ Namespace Exchange
       ''' </summary>
       Private _PartnerCodeDb As String = ""
       <DataMember(IsRequired:=False, Order:=1)> _
-      <StringValidator(12, False, TrimMode.Both)> _
+      <StringValidator(12, False, TrimMode.All)> _
       Public Property PartnerCodeDb() As String
          Get
             Return _PartnerCodeDb
@@ -49,7 +49,7 @@ Namespace Exchange
 
       Private _Analytic1CodeDb As String = ""
       <DataMember(IsRequired:=False, Order:=2)> _
-      <StringValidator(12, False, TrimMode.Both)> _
+      <StringValidator(12, False, TrimMode.All)> _
       Public Property Analytic1CodeDb() As String
          Get
             Return _Analytic1CodeDb
@@ -61,7 +61,7 @@ Namespace Exchange
 
       Private _Analytic2CodeDb As String = ""
       <DataMember(IsRequired:=False, Order:=3)> _
-      <StringValidator(12, False, TrimMode.Both)> _
+      <StringValidator(12, False, TrimMode.All)> _
       Public Property Analytic2CodeDb() As String
          Get
             Return _Analytic2CodeDb
@@ -77,7 +77,7 @@ Namespace Exchange
       ''' analytic codes use 12.
       ''' </summary>
       <DataMember(IsRequired:=True, Order:=4)> _
-      <StringValidator(3, True, TrimMode.Both)> _
+      <StringValidator(3, True, TrimMode.All)> _
       Public Property CurrCodeDb() As String
          Get
             Return _CurrCodeDb
@@ -89,7 +89,7 @@ Namespace Exchange
 
       Private _SyntAccountCodeCr As String = ""
       <DataMember(IsRequired:=True, Order:=5)> _
-      <StringValidator(12, True, TrimMode.Both)> _
+      <StringValidator(12, True, TrimMode.All)> _
       Public Property SyntAccountCodeCr() As String
          Get
             Return _SyntAccountCodeCr
@@ -101,7 +101,7 @@ Namespace Exchange
 
       Private _PartnerCodeCr As String = ""
       <DataMember(IsRequired:=False, Order:=6)> _
-      <StringValidator(12, False, TrimMode.Both)> _
+      <StringValidator(12, False, TrimMode.All)> _
       Public Property PartnerCodeCr() As String
          Get
             Return _PartnerCodeCr
@@ -113,7 +113,7 @@ Namespace Exchange
 
       Private _Analytic1CodeCr As String = ""
       <DataMember(IsRequired:=False, Order:=7)> _
-      <StringValidator(12, False, TrimMode.Both)> _
+      <StringValidator(12, False, TrimMode.All)> _
       Public Property Analytic1CodeCr() As String
          Get
             Return _Analytic1CodeCr
@@ -125,7 +125,7 @@ Namespace Exchange
 
       Private _Analytic2CodeCr As String = ""
       <DataMember(IsRequired:=False, Order:=8)> _
-      <StringValidator(12, False, TrimMode.Both)> _
+      <StringValidator(12, False, TrimMode.All)> _
       Public Property Analytic2CodeCr() As String
          Get
             Return _Analytic2CodeCr
@@ -137,7 +137,7 @@ Namespace Exchange
 
       Private _CurrCodeCr As String = ""
       <DataMember(IsRequired:=True, Order:=9)> _
-      <StringValidator(3, True, TrimMode.Both)> _
+      <StringValidator(3, True, TrimMode.All)> _
       Public Property CurrCodeCr() As String
          Get
             Return _CurrCodeCr
@@ -176,7 +176,7 @@ Namespace Exchange
 
       Private _Comment As String = ""
       <DataMember(IsRequired:=False, Order:=12)> _
-      <StringValidator(255, False, TrimMode.Both)> _
+      <StringValidator(255, False, TrimMode.All)> _
       Public Property Comment() As String
          Get
             Return _Comment
@@ -191,7 +191,7 @@ Namespace Exchange
       ''' </summary>
       Private _OP As String = ""
       <DataMember(IsRequired:=False, Order:=13)> _
-      <StringValidator(1, False, TrimMode.Both)> _
+      <StringValidator(1, False, TrimMode.All)> _
       Public Property OP() As String
          Get
             Return _OP

@@ -31,7 +31,7 @@ Namespace Exchange
 
 
         <DataMember(Order:=0, IsRequired:=False)> _
-        <StringValidator(13, False, TrimMode.Both)> _
+        <StringValidator(13, False, TrimMode.All)> _
         Public Property DocumentNumber As String
 
         <DataMember(Order:=1, IsRequired:=True)> _
@@ -43,11 +43,11 @@ Namespace Exchange
         Public Property Amount As Decimal
 
         <DataMember(Order:=3, IsRequired:=False)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property Comment As String
 
         <DataMember(Order:=4, IsRequired:=False)> _
-        <StringValidator(3, False, TrimMode.Both)> _
+        <StringValidator(3, False, TrimMode.All)> _
         Public Property CurrencyCode As String
 
         <DataMember(Order:=5, IsRequired:=False)> _
@@ -59,15 +59,15 @@ Namespace Exchange
         Public Property CurrencyExchangeBase As Decimal
 
         <DataMember(Order:=7, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup1 As String
 
         <DataMember(Order:=8, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup2 As String
 
         <DataMember(Order:=9, IsRequired:=False)> _
-        <StringValidator(38, False, TrimMode.Both)> _
+        <StringValidator(38, False, TrimMode.All)> _
         Public Property ISN As String
 
 

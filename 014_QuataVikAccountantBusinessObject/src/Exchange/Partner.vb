@@ -17,21 +17,21 @@ Namespace Exchange
         ''' Գործընկերոջ կոդ
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property Code As String = ""
 
         ''' <summary>
         ''' Կարճ անվանում
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=1)> _
-        <StringValidator(50, True, TrimMode.Both)> _
+        <StringValidator(50, True, TrimMode.All)> _
         Public Property Name As String = ""
 
         ''' <summary>
         ''' Լրիվ անվանում
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=2)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property LongName As String = ""
 
         ''' <summary>
@@ -51,7 +51,7 @@ Namespace Exchange
         ''' Հաշվառման կոդ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=5)> _
-        <StringValidator(20, False, TrimMode.Both)> _
+        <StringValidator(20, False, TrimMode.All)> _
         Public Property TaxCode As String = ""
 
         ''' <summary>
@@ -64,84 +64,84 @@ Namespace Exchange
         ''' Գտնվելու վայր (Փոստային հասցե)
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=7, EmitDefaultValue:=False)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property Address As String = ""
 
         ''' <summary>
         ''' Գործունեության հասցե
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=8, EmitDefaultValue:=False)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property BusinessAddress As String = ""
 
         ''' <summary>
         ''' Ղեկավարի անունը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=9, EmitDefaultValue:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property ManagerName As String = ""
 
         ''' <summary>
         ''' Ղեկավարի պաշտոնը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=10, EmitDefaultValue:=False)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property ManagerPosition As String = ""
 
         ''' <summary>
         ''' Գլխավոր հաշվապահի անունը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=11, EmitDefaultValue:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property ChiefAccountantName As String = ""
 
         ''' <summary>
         ''' Գլխավոր հաշվապահի պաշտոնը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=12, EmitDefaultValue:=False)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property ChiefAccountantPosition As String = ""
 
         ''' <summary>
         ''' Գործունեության հիմնական ուղղությունը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=13, EmitDefaultValue:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property MainAim As String = ""
 
         ''' <summary>
         ''' Հեռախոսահամար
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=14, EmitDefaultValue:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property Phone As String = ""
 
         ''' <summary>
         ''' Էլեկտրոնային փոստ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=15)> _
-        <StringValidator(129, False, TrimMode.Both)>
+        <StringValidator(129, False, TrimMode.All)>
         Public Property Email As String = ""
 
         ''' <summary>
         ''' Պետական գրանցման տվյալներ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=16, EmitDefaultValue:=False)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property StateRegister As String = ""
 
         ''' <summary>
         ''' Անձնագրի տվյալներ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=17, EmitDefaultValue:=False)> _
-        <StringValidator(32, False, TrimMode.Both)> _
+        <StringValidator(32, False, TrimMode.All)> _
         Public Property Passport As String = ""
 
         ''' <summary>
         ''' Պայմանագիր (տվյալներ)
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=18, EmitDefaultValue:=False)> _
-        <StringValidator(50, False, TrimMode.Both)> _
+        <StringValidator(50, False, TrimMode.All)> _
         Public Property Contract As String = ""
 
         ''' <summary>
@@ -173,28 +173,28 @@ Namespace Exchange
         ''' Ապրանքը ստացողի վերաբերյալ տեղեկություններ
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=23)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property BuyerAdditionalData As String = String.Empty
 
         ''' <summary>
         ''' Ապրանքը տեղափոխելու միջոցը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=24)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property BuyerShippingMethod As String = String.Empty
 
         ''' <summary>
         ''' Անձի անունը, ազգանունը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=25)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property ByWhomFIO As String = String.Empty
 
         ''' <summary>
         ''' Լիազորման համարը
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=26)> _
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property AuthorizationNumber As String = String.Empty
 
         ''' <summary>

@@ -26,11 +26,11 @@ Namespace Exchange
         ''' members.
         ''' </summary>
         <DataMember(Order:=33, IsRequired:=True)>
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property Department As [String]
 
         <DataMember(Order:=34, IsRequired:=True)>
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property EmployeeCode As [String]
 
         Public Overrides Sub Import(bosBase As QuataVik.Core.BusinessObjectsServerBase, mode As ImportMode)

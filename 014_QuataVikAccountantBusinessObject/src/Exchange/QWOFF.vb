@@ -29,7 +29,7 @@ Namespace Exchange
 #Region "Data"
 #Region "Attributes"
         <DataMember(Order:=0, IsRequired:=True)> _
-        <StringValidator(13, True, TrimMode.Both)> _
+        <StringValidator(13, True, TrimMode.All)> _
         Public Property DocumentNumber As [String]
 
         <DataMember(Order:=1, IsRequired:=True)> _
@@ -37,23 +37,23 @@ Namespace Exchange
         Public Property DocumentDate As Date
 
         <DataMember(Order:=2, IsRequired:=False)> _
-        <StringValidator(255, False, TrimMode.Both)> _
+        <StringValidator(255, False, TrimMode.All)> _
         Public Property Comment As [String]
 
         <DataMember(Order:=3, IsRequired:=True)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property DepartmentCode As [String]
 
         <DataMember(Order:=4, IsRequired:=True)> _
-        <StringValidator(12, True, TrimMode.Both)> _
+        <StringValidator(12, True, TrimMode.All)> _
         Public Property EmployeeCode As [String]
 
         <DataMember(Order:=5, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup1 As [String]
 
         <DataMember(Order:=6, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property AnalyticGroup2 As [String]
 
 #End Region

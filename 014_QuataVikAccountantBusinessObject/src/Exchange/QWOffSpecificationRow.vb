@@ -22,7 +22,7 @@ Namespace Exchange
         End Sub
 
         <DataMember(Order:=0, IsRequired:=True)> _
-        <StringValidator(20, True, TrimMode.Both)> _
+        <StringValidator(20, True, TrimMode.All)> _
         Public Property MTCode As [String]
 
         <DataMember(Order:=1, IsRequired:=True)> _
@@ -34,11 +34,11 @@ Namespace Exchange
         Public Property Amount As [Decimal]
 
         <DataMember(Order:=3, IsRequired:=False)> _
-        <StringValidator(1, False, TrimMode.Both)> _
+        <StringValidator(1, False, TrimMode.All)> _
         Public Property ExpenseMethod As [String]
 
         <DataMember(Order:=4, IsRequired:=False)> _
-        <StringValidator(19, False, TrimMode.Both)> _
+        <StringValidator(19, False, TrimMode.All)> _
         Public Property PartyMethod As [String]
     End Class
 End Namespace

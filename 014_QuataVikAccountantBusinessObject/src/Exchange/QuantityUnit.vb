@@ -14,7 +14,7 @@ Namespace Exchange
         ''' Կոդ
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0)> _
-        <StringValidator(3, True, TrimMode.Both)> _
+        <StringValidator(3, True, TrimMode.All)> _
         Public Property Code As String = ""
 
 
@@ -22,14 +22,14 @@ Namespace Exchange
         ''' Անվանում
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=1)> _
-        <StringValidator(50, True, TrimMode.Both)> _
+        <StringValidator(50, True, TrimMode.All)> _
         Public Property Name As String = ""
 
         ''' <summary>
         ''' Համառոտ անվանում
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=2)> _
-        <StringValidator(6, True, TrimMode.Both)> _
+        <StringValidator(6, True, TrimMode.All)> _
         Public Property BriefName As String = ""
 
         ''' <summary>

@@ -26,11 +26,11 @@ Namespace Exchange
         End Sub
 
         <DataMember(Order:=0, IsRequired:=True)> _
-        <StringValidator(20, True, TrimMode.Both)> _
+        <StringValidator(20, True, TrimMode.All)> _
         Public Property Code As [String]
 
         <DataMember(Order:=1, IsRequired:=False)> _
-        <StringValidator(200, False, TrimMode.Both)> _
+        <StringValidator(200, False, TrimMode.All)> _
         Public Property Name As [String]
 
         <DataMember(Order:=2, IsRequired:=True)> _
@@ -46,7 +46,7 @@ Namespace Exchange
         Public Property Amount As [Decimal]
 
         <DataMember(Order:=5, IsRequired:=False)> _
-        <StringValidator(12, False, TrimMode.Both)> _
+        <StringValidator(12, False, TrimMode.All)> _
         Public Property Account As [String]
 
         ''' <summary>

@@ -30,7 +30,7 @@ Namespace Exchange
       PartnerCode = String.Empty
       Comment = String.Empty
     End Sub
-    <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.All)>
     Public Property DocumentNumber As String
       Get
         Return _DocumentNumber
@@ -48,7 +48,7 @@ Namespace Exchange
         _DocumentDate = value
       End Set
     End Property
-    <DataMember(IsRequired:=False, Order:=2), StringValidator(3, True, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=2), StringValidator(3, True, TrimMode.All)>
     Public Property Department As String
       Get
         Return _Department
@@ -57,7 +57,7 @@ Namespace Exchange
         _Department = value
       End Set
     End Property
-    <DataMember(IsRequired:=True, Order:=3), StringValidator(12, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=3), StringValidator(12, True, TrimMode.All)>
     Public Property MTResponsiblePerson As String
       Get
         Return _MTResponsiblePerson
@@ -67,7 +67,7 @@ Namespace Exchange
       End Set
     End Property
 
-    <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=4), StringValidator(12, False, TrimMode.All)>
     Public Property PartnerCode As String
       Get
         Return _PartnerCode
@@ -76,7 +76,7 @@ Namespace Exchange
         _PartnerCode = value
       End Set
     End Property
-    <DataMember(IsRequired:=False, Order:=5), StringValidator(255, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=5), StringValidator(255, False, TrimMode.All)>
     Public Property Comment As String
       Get
         Return _Comment
@@ -171,7 +171,7 @@ Namespace Exchange
       DBSumm = Decimal.Zero
       CRSumm = Decimal.Zero
     End Sub
-    <DataMember(IsRequired:=True, Order:=0), StringValidator(1, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=0), StringValidator(1, True, TrimMode.All)>
     Public Property Type As String
       Get
         Return _Type
@@ -191,7 +191,7 @@ Namespace Exchange
         _Date = value
       End Set
     End Property
-    <DataMember(IsRequired:=True, Order:=2), StringValidator(1, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=2), StringValidator(1, True, TrimMode.All)>
     Public Property BaseDocISN As Guid
       Get
         Return _BaseDocISN
@@ -200,7 +200,7 @@ Namespace Exchange
         _BaseDocISN = value
       End Set
     End Property
-    <DataMember(IsRequired:=False, Order:=3), StringValidator(50, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=3), StringValidator(50, False, TrimMode.All)>
     Public Property BaseDocDescr As String
       Get
         Return _BaseDocDescr
@@ -209,7 +209,7 @@ Namespace Exchange
         _BaseDocDescr = value
       End Set
     End Property
-    <DataMember(IsRequired:=False, Order:=4), StringValidator(50, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=4), StringValidator(50, False, TrimMode.All)>
     Public Property TransactionComment As String
       Get
         Return _TransactionComment
@@ -251,7 +251,7 @@ Namespace Exchange
       DBRem = Decimal.Zero
       CRRem = Decimal.Zero
     End Sub
-    <DataMember(IsRequired:=True, Order:=0), StringValidator(1, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=0), StringValidator(1, True, TrimMode.All)>
     Public Property AccType As String
       Get
         Return _AccType
@@ -260,7 +260,7 @@ Namespace Exchange
         _AccType = value
       End Set
     End Property
-    <DataMember(IsRequired:=True, Order:=1), StringValidator(12, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=1), StringValidator(12, True, TrimMode.All)>
     Public Property Account As String
       Get
         Return _Account
@@ -324,7 +324,7 @@ Namespace Exchange
       Exclude = False
 
     End Sub
-    <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=0), StringValidator(13, True, TrimMode.All)>
     Public Property DocumentNumber As String
       Get
         Return _DocumentNumber
@@ -343,7 +343,7 @@ Namespace Exchange
       End Set
     End Property
 
-    <DataMember(IsRequired:=True, Order:=2), StringValidator(12, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=2), StringValidator(12, True, TrimMode.All)>
     Public Property PartnerCode As String
       Get
         Return _PartnerCode
@@ -352,7 +352,7 @@ Namespace Exchange
         _PartnerCode = value
       End Set
     End Property
-    <DataMember(IsRequired:=False, Order:=3), StringValidator(3, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=3), StringValidator(3, False, TrimMode.All)>
     Public Property CurrencyCode As String
       Get
         Return _CurrencyCode
@@ -379,7 +379,7 @@ Namespace Exchange
         _PeriodEndDate = value
       End Set
     End Property
-    <DataMember(IsRequired:=False, Order:=7), StringValidator(255, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=7), StringValidator(255, False, TrimMode.All)>
     Public Property Comment As String
       Get
         Return _Comment
@@ -564,14 +564,14 @@ Namespace Exchange
     <DataMember(IsRequired:=True, Order:=0), DateValidator(False)>
     Public Property DocumentDate As DateTime
 
-    <DataMember(IsRequired:=False, Order:=1), StringValidator(13, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=1), StringValidator(13, False, TrimMode.All)>
     Public Property DocumentNumber As String
 
-    <DataMember(IsRequired:=True, Order:=2), StringValidator(12, True, TrimMode.Both)>
+    <DataMember(IsRequired:=True, Order:=2), StringValidator(12, True, TrimMode.All)>
     Public Property EmployeeCode As String
 
 
-    <DataMember(IsRequired:=False, Order:=3), StringValidator(255, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=3), StringValidator(255, False, TrimMode.All)>
     Public Property Comment As String
 
 
@@ -582,10 +582,10 @@ Namespace Exchange
     <DataMember(IsRequired:=False, Order:=4), DateValidator(False)>
     Public Property DateOn As DateTime?
 
-    <DataMember(IsRequired:=False, Order:=4), StringValidator(3, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=4), StringValidator(3, False, TrimMode.All)>
     Public Property Department As String
 
-    <DataMember(IsRequired:=False, Order:=9), StringValidator(3, False, TrimMode.Both)>
+    <DataMember(IsRequired:=False, Order:=9), StringValidator(3, False, TrimMode.All)>
     Public Property Position As String
 
     <DataMember(IsRequired:=False, Order:=66), DateValidator(False)>

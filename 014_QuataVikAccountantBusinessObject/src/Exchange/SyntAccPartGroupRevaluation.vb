@@ -10,23 +10,23 @@ Namespace Exchange
     Public Class RevaluationSpecificationRow
 
         <DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(3, True, TrimMode.Both)>
+        <StringValidator(3, True, TrimMode.All)>
         Public Property CurrencyCode() As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=1)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property SyntAcc() As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=2)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property PartnerCode() As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=3)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property Analytic1Code() As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=4)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property Analytic2Code() As String = String.Empty
 
     End Class
@@ -44,39 +44,39 @@ Namespace Exchange
         Public Property DocumentDate() As Date
 
         <DataMember(IsRequired:=False, Order:=1)>
-        <StringValidator(13, False, TrimMode.Both)>
+        <StringValidator(13, False, TrimMode.All)>
         Public Property DocumentNumber As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=2)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property IncomeSyntAcc As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=3)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property IncomePartnerCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=4)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property IncomeAccAnalyticGroup1 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=5)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property IncomeAccAnalyticGroup2 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=6)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property ExpenseSyntAcc As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=7)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property ExpensePartnerCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=8)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property ExpenseAccAnalyticGroup1 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=9)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property ExpenseAccAnalyticGroup2 As String = String.Empty
 
         ''' <summary>
@@ -93,7 +93,7 @@ Namespace Exchange
         Public Property PrevDayRate As Boolean = False
 
         <DataMember(IsRequired:=False, Order:=12)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property Comment As String = String.Empty
 
         ''' <summary>

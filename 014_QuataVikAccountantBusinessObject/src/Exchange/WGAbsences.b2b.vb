@@ -39,7 +39,7 @@ Namespace Exchange
 		''' runs. Order fixes where the element sits in the message.
 		''' </summary>
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := True,  Order := 0)> _
-		<StringValidator(3, True, TrimMode.Both)>
+		<StringValidator(3, True, TrimMode.All)>
 		Public Property Department As String
 			Get
 				Return _Department
@@ -50,7 +50,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := True,  Order := 1)> _
-		<StringValidator(12, True, TrimMode.Both)>
+		<StringValidator(12, True, TrimMode.All)>
 		Public Property EmployeeCode As String
 			Get
 				Return _EmployeeCode
@@ -117,7 +117,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 1)>
-		<StringValidator(13, False, TrimMode.Both)>
+		<StringValidator(13, False, TrimMode.All)>
 		Public Property DocumentNumber As String
 			Get
 				Return _DocumentNumber
@@ -128,7 +128,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 2)>
-		<StringValidator(255, False, TrimMode.Both)>
+		<StringValidator(255, False, TrimMode.All)>
 		Public Property Comment As String
 			Get
 				Return _Comment
@@ -143,7 +143,7 @@ Namespace Exchange
 		''' is rejected at deserialization.
 		''' </summary>
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := True,  Order := 3)> _
-		<StringValidator(3, True, TrimMode.Both)>
+		<StringValidator(3, True, TrimMode.All)>
 		Public Property FeeHoldCode As String
 			Get
 				Return _FeeHoldCode
@@ -154,7 +154,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 4)>
-		<StringValidator(3, False, TrimMode.Both)>
+		<StringValidator(3, False, TrimMode.All)>
 		Public Property Department As String
 			Get
 				Return _Department
@@ -165,7 +165,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 5)>
-		<StringValidator(12, False, TrimMode.Both)>
+		<StringValidator(12, False, TrimMode.All)>
 		Public Property AnalyticGroup1 As String
 			Get
 				Return _AnalyticGroup1
@@ -176,7 +176,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 6)>
-		<StringValidator(12, False, TrimMode.Both)>
+		<StringValidator(12, False, TrimMode.All)>
 		Public Property AnalyticGroup2 As String
 			Get
 				Return _AnalyticGroup2

@@ -40,7 +40,7 @@ Namespace Exchange
 		End Sub
 		
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := True,  Order := 0)> _
-		<StringValidator(12, True, TrimMode.Both)>
+		<StringValidator(12, True, TrimMode.All)>
 		Public Property EmployeeCode As String
 			Get
 				Return _EmployeeCode
@@ -51,7 +51,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 1)>
-		<StringValidator(50, False, TrimMode.Both)>
+		<StringValidator(50, False, TrimMode.All)>
 		Public Property EmployeeName As String
 			Get
 				Return _EmployeeName
@@ -119,7 +119,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 1)>
-		<StringValidator(13, False, TrimMode.Both)>
+		<StringValidator(13, False, TrimMode.All)>
 		Public Property DocumentNumber As String
 			Get
 				Return _DocumentNumber
@@ -130,7 +130,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 2)>
-		<StringValidator(255, False, TrimMode.Both)>
+		<StringValidator(255, False, TrimMode.All)>
 		Public Property Comment As String
 			Get
 				Return _Comment
@@ -141,7 +141,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 3)>
-		<StringValidator(3, False, TrimMode.Both)>
+		<StringValidator(3, False, TrimMode.All)>
 		Public Property FeeHold As String
 			Get
 				Return _FeeHold
@@ -152,7 +152,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 4)>
-		<StringValidator(3, False, TrimMode.Both)>
+		<StringValidator(3, False, TrimMode.All)>
 		Public Property Department As String
 			Get
 				Return _Department

@@ -34,7 +34,7 @@ Namespace Exchange
 		End Sub
 		
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 6)>
-		<StringValidator(3, False, TrimMode.Both)>
+		<StringValidator(3, False, TrimMode.All)>
 		Public Property SecondFeeHoldCode As String
 			Get
 				Return _SecondFeeHoldCode

@@ -45,7 +45,7 @@ Namespace Exchange
 		End Sub
 		
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := True,  Order := 0)> _
-		<StringValidator(3, True, TrimMode.Both)>
+		<StringValidator(3, True, TrimMode.All)>
 		Public Property Department As String
 			Get
 				Return _Department
@@ -56,7 +56,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := True,  Order := 1)> _
-		<StringValidator(12, True, TrimMode.Both)>
+		<StringValidator(12, True, TrimMode.All)>
 		Public Property EmployeeCode As String
 			Get
 				Return _EmployeeCode
@@ -67,7 +67,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 2)>
-		<StringValidator(50, False, TrimMode.Both)>
+		<StringValidator(50, False, TrimMode.All)>
 		Public Property EmployeeName As String
 			Get
 				Return _EmployeeName
@@ -78,7 +78,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 3)>
-		<StringValidator(22, False, TrimMode.Both)>
+		<StringValidator(22, False, TrimMode.All)>
 		Public Property EmployeeSettlAcc As String
 			Get
 				Return _EmployeeSettlAcc
@@ -178,7 +178,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 1)>
-		<StringValidator(13, False, TrimMode.Both)>
+		<StringValidator(13, False, TrimMode.All)>
 		Public Property DocumentNumber As String
 			Get
 				Return _DocumentNumber
@@ -189,7 +189,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 2)>
-		<StringValidator(255, False, TrimMode.Both)>
+		<StringValidator(255, False, TrimMode.All)>
 		Public Property Comment As String
 			Get
 				Return _Comment
@@ -200,7 +200,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 3)>
-		<StringValidator(3, False, TrimMode.Both)>
+		<StringValidator(3, False, TrimMode.All)>
 		Public Property FeeHoldCode As String
 			Get
 				Return _FeeHoldCode
@@ -211,7 +211,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 4)>
-		<StringValidator(3, False, TrimMode.Both)>
+		<StringValidator(3, False, TrimMode.All)>
 		Public Property Department As String
 			Get
 				Return _Department
@@ -222,7 +222,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 5)>
-		<StringValidator(12, False, TrimMode.Both)>
+		<StringValidator(12, False, TrimMode.All)>
 		Public Property AnalyticGroup1 As String
 			Get
 				Return _AnalyticGroup1
@@ -233,7 +233,7 @@ Namespace Exchange
 		End Property
 
 		<System.Runtime.Serialization.DataMemberAttribute(IsRequired := False, Order := 6)>
-		<StringValidator(12, False, TrimMode.Both)>
+		<StringValidator(12, False, TrimMode.All)>
 		Public Property AnalyticGroup2 As String
 			Get
 				Return _AnalyticGroup2

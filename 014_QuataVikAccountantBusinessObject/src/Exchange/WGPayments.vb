@@ -25,19 +25,19 @@ Namespace Exchange
         Public Property TransDate As Date?
 
         <DataMember(IsRequired:=False, Order:=9)>
-        <StringValidator(12, trimMode:=TrimMode.Both)>
+        <StringValidator(12, trimMode:=TrimMode.All)>
         Public Property CorrSyntAcc As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=10)>
-        <StringValidator(12, trimMode:=TrimMode.Both)>
+        <StringValidator(12, trimMode:=TrimMode.All)>
         Public Property PrePaySyntAcc As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=30)>
-        <StringValidator(1, trimMode:=TrimMode.Both)>
+        <StringValidator(1, trimMode:=TrimMode.All)>
         Public Property PaymentType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=40)>
-        <StringValidator(3, trimMode:=TrimMode.Both)>
+        <StringValidator(3, trimMode:=TrimMode.All)>
         Public Property PrePaymentFeeHoldCode As String = String.Empty
 
         ''' <summary>

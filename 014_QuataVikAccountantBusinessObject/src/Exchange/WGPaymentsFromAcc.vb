@@ -22,7 +22,7 @@ Namespace Exchange
         ''' Required. Order 7 places it before CalcDate in the serialized element order.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=7)>
-        <StringValidator(22, True, trimMode:=TrimMode.Both)>
+        <StringValidator(22, True, trimMode:=TrimMode.All)>
         Public Property SettlementAccount As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=8)>
@@ -34,19 +34,19 @@ Namespace Exchange
         Public Property TransDate As Date?
 
         <DataMember(IsRequired:=False, Order:=10)>
-        <StringValidator(12, trimMode:=TrimMode.Both)>
+        <StringValidator(12, trimMode:=TrimMode.All)>
         Public Property CorrSyntAcc As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=20)>
-        <StringValidator(12, trimMode:=TrimMode.Both)>
+        <StringValidator(12, trimMode:=TrimMode.All)>
         Public Property PrePaySyntAcc As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=40)>
-        <StringValidator(1, trimMode:=TrimMode.Both)>
+        <StringValidator(1, trimMode:=TrimMode.All)>
         Public Property PaymentType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=50)>
-        <StringValidator(3, trimMode:=TrimMode.Both)>
+        <StringValidator(3, trimMode:=TrimMode.All)>
         Public Property PrePaymentFeeHoldCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=60)>

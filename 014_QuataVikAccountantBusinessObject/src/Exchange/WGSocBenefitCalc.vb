@@ -14,11 +14,11 @@ Namespace Exchange
         Inherits WGVacationCalc
 
         <DataMember(IsRequired:=True, Order:=15)>
-        <StringValidator(11, True, trimMode:=TrimMode.Both)>
+        <StringValidator(11, True, trimMode:=TrimMode.All)>
         Public Property BenefitType As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=16)>
-        <StringValidator(2, trimMode:=TrimMode.Both)>
+        <StringValidator(2, trimMode:=TrimMode.All)>
         Public Property Timesheet As String = String.Empty
 
         Public Overrides Sub Import(ByVal bosBase As BusinessObjectsServerBase, ByVal mode As ImportMode)

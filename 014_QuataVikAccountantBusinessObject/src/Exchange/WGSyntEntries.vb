@@ -12,11 +12,11 @@ Namespace Exchange
     Public Class SyntEntriesSpecificationRow
 
         <DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(3, True, trimMode:=TrimMode.Both)>
+        <StringValidator(3, True, trimMode:=TrimMode.All)>
         Public Property Department As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=1)>
-        <StringValidator(12, True, trimMode:=TrimMode.Both)>
+        <StringValidator(12, True, trimMode:=TrimMode.All)>
         Public Property EmployeeCode As String = String.Empty
 
     End Class
@@ -34,24 +34,24 @@ Namespace Exchange
         Public Property DocumentDate As Date
 
         <DataMember(IsRequired:=False, Order:=1)>
-        <StringValidator(13, trimMode:=TrimMode.Both)>
+        <StringValidator(13, trimMode:=TrimMode.All)>
         Public Property DocumentNumber As String = String.Empty
 
 
         <DataMember(IsRequired:=False, Order:=2)>
-        <StringValidator(3, trimMode:=TrimMode.Both)>
+        <StringValidator(3, trimMode:=TrimMode.All)>
         Public Property Department As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=3)>
-        <StringValidator(12, trimMode:=TrimMode.Both)>
+        <StringValidator(12, trimMode:=TrimMode.All)>
         Public Property AnalyticGroup1 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=4)>
-        <StringValidator(12, trimMode:=TrimMode.Both)>
+        <StringValidator(12, trimMode:=TrimMode.All)>
         Public Property AnalyticGroup2 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=5)>
-        <StringValidator(255, trimMode:=TrimMode.Both)>
+        <StringValidator(255, trimMode:=TrimMode.All)>
         Public Property Comment As String = String.Empty
 
 

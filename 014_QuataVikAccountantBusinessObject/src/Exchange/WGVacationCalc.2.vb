@@ -16,15 +16,15 @@ Namespace Exchange
         Public Property DocumentDate() As Date
 
         <DataMember(IsRequired:=False, Order:=1)>
-        <StringValidator(13, False, TrimMode.Both)>
+        <StringValidator(13, False, TrimMode.All)>
         Public Property DocumentNumber As String = String.Empty
 
         <DataMember(IsRequired:=True, Order:=2)>
-        <StringValidator(12, True, TrimMode.Both)>
+        <StringValidator(12, True, TrimMode.All)>
         Public Property EmployeeCode As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=3)>
-        <StringValidator(255, False, TrimMode.Both)>
+        <StringValidator(255, False, TrimMode.All)>
         Public Property Comment As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=4)>
@@ -59,19 +59,19 @@ Namespace Exchange
         ''' Renumbering changes the input layout that senders must follow.
         ''' </summary>
         <DataMember(IsRequired:=False, Order:=11)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property SyntExpenseAccount As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=12)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property SyntTransitAccount As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=13)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup1 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=14)>
-        <StringValidator(12, False, TrimMode.Both)>
+        <StringValidator(12, False, TrimMode.All)>
         Public Property AnalyticGroup2 As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=15)>

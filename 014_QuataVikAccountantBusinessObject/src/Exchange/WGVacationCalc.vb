@@ -13,7 +13,7 @@ Namespace Exchange
     Public Class MonthsDaySumm
 
         <DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(50, True, trimMode:=TrimMode.Both)>
+        <StringValidator(50, True, trimMode:=TrimMode.All)>
         Public Property YearMonth As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=1)>
@@ -30,7 +30,7 @@ Namespace Exchange
         ''' Required, with at most 7 characters.
         ''' </summary>
         <DataMember(IsRequired:=True, Order:=0)>
-        <StringValidator(7, True, trimMode:=TrimMode.Both)>
+        <StringValidator(7, True, trimMode:=TrimMode.All)>
         Public Property AverageYearMonth As String = String.Empty
 
         <DataMember(IsRequired:=False, Order:=1)>

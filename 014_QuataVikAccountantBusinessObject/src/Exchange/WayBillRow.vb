@@ -12,6 +12,6 @@ Public Class WayBillRow
     ''' Parsed as a Guid when the invoice is imported, so a value that does not parse throws and
     ''' stops the import.
     ''' </summary>
-    <DataMember(IsRequired:=True, Order:=0)> <StringValidator(38, True, TrimMode.Both)> Public Property ISN As String = System.String.Empty
+    <DataMember(IsRequired:=True, Order:=0)> <StringValidator(38, True, TrimMode.All)> Public Property ISN As String = System.String.Empty
 End Class 'WayBillRow
 End Namespace

@@ -27,7 +27,7 @@ Namespace InternetBank
 
     Friend Sub New(ByVal BOS As BusinessObjectsServer)
       MyBase.New(BOS)
-      LockMode = LockReplacmentMode.WithReadLock
+      LockMode = LockReplacmentMode.ReadCommitted
 
 
       ' The allowed types are read once here, so changes made later are not seen by this instance.

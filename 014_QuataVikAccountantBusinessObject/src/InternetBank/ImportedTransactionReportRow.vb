@@ -127,7 +127,7 @@ Namespace InternetBank
 
         Friend Sub New(ByVal BOS As BusinessObjectsServer)
             MyBase.New(BOS)
-            Me.LockMode = Core.LockReplacmentMode.HasUpdLock
+            Me.LockMode = Core.LockReplacmentMode.RepeatableRead
         End Sub
 
         Protected Overrides Function MakeSQLCommand() As SqlClient.SqlCommand

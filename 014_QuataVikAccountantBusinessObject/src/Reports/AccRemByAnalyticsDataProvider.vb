@@ -39,7 +39,7 @@ Namespace Reports
 
             mByAnalytic1Rem = ByAnalytic1Rem
             mByAnalytic2Rem = ByAnalytic2Rem
-            Me.LockMode = Core.LockReplacmentMode.Bit14
+            Me.LockMode = Core.LockReplacmentMode.ReadUnCommitted
             End Sub
 
         Protected Overrides Function MakeSQLCommand() As System.Data.SqlClient.SqlCommand

@@ -38,7 +38,7 @@ Public Class AccountsInitialRemsDataProvider
     Friend Sub New(ByVal BOS As BusinessObjectsServer, Optional ByVal ByPartnerRem As Boolean = False, Optional ByVal ByAnalytic1Rem As Boolean = False, Optional ByVal ByAnalytic2Rem As Boolean = False, _
             Optional ByVal SyntheticAcc As String = "", Optional ByVal PartnerID As Integer = 0)
         MyBase.New(BOS)
-        Me.LockMode = LockReplacmentMode.NoLock
+        Me.LockMode = LockReplacmentMode.ReadUnCommitted
         Me.mByPartnerRem = ByPartnerRem
         Me.mByAnalytic1Rem = ByAnalytic1Rem
         Me.mByAnalytic2Rem = ByAnalytic2Rem

@@ -184,7 +184,7 @@ Namespace Reports
         Friend Sub New(ByVal BOS As BusinessObjectsServer, ByVal CheckByAnalyse As Boolean)
             MyBase.New(BOS)
             MTAccountCode = ""
-            LockMode = LockReplacmentMode.Read
+            LockMode = LockReplacmentMode.ReadCommitted
             mCheckByAnalyse = CheckByAnalyse
         End Sub
 

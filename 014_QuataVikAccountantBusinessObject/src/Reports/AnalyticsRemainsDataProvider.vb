@@ -50,7 +50,7 @@ Namespace Reports
 			mRemRepCurr = RemRepCurr
 			mSelectedRows = SelectedRows
 			bSelectedRows = (mSelectedRows IsNot Nothing)
-			LockMode = LockReplacmentMode.WithNoLock
+			LockMode = LockReplacmentMode.ReadUnCommitted
 		End Sub
 
 		Protected Overrides Function MakeSQLCommand() As SqlClient.SqlCommand

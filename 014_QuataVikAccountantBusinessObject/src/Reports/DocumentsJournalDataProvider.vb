@@ -56,7 +56,7 @@ Public Class DocumentsJournalDataProvider
     Friend Sub New(ByVal BOS As BusinessObjectsServer, ByVal ReportType As String, Optional ByVal IsReceivedTaxInvoicesRep As Boolean = False,
                    Optional IncludeWGPaymentsFromAcc As Boolean = False)
         MyBase.New(BOS)
-        Me.LockMode = LockReplacmentMode.Nolock
+        Me.LockMode = LockReplacmentMode.ReadUnCommitted
         Me.mReportType = ReportType
         bInvoicesDocument = (Me.mReportType = "INVOICES")
         IsPurchaseDocuments = (Me.mReportType = "PURCHASEDOC")

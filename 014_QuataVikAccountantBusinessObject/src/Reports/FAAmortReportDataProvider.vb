@@ -235,7 +235,7 @@ Namespace Reports
         Friend Sub New(ByVal bos As BusinessObjectsServer)
             MyBase.New(bos)
 
-            Me.LockMode = Core.LockReplacmentMode.NoLock
+            Me.LockMode = Core.LockReplacmentMode.ReadUnCommitted
 
             faCalculations = bos.Data.GetFACalculationsDataProviderInnerDir()
             ' The calculation list is loaded once here, so each row can turn fCALC ("1" or "2")

@@ -14,7 +14,7 @@ Public Class FAByDepAndResPersReportDataProvider
         MyBase.New(bos)
         ' The calculation captions and the three caches are loaded up front because every row
         ' looks them up in ProcessDataReaderRow.
-        LockMode = LockReplacmentMode.SelectAll
+        LockMode = LockReplacmentMode.ReadUnCommitted
         faCalculations = bos.Data.GetFACalculationsDataProviderInnerDir
         faCalculations.Execute(Nothing)
         bos.Cache.FATypes.ReloadIfNecessary()

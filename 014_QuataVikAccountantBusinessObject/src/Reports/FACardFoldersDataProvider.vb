@@ -44,7 +44,7 @@ Namespace Reports
 		Friend Sub New(bos As BusinessObjectsServer, Optional isGetCommentAndPassport As Boolean = False)
 			MyBase.New(bos)
 			' The #Lock# placeholders in the query text are filled in according to this mode.
-			Me.LockMode = LockReplacmentMode.RowLockHints
+			Me.LockMode = LockReplacmentMode.RepeatableRead
 			' The states directory is loaded once here and used for every row's StateCaption.
 			_fsStates = bos.Data.GetFAStatesDataProviderInnerDir()
 			_fsStates.Execute(Nothing)

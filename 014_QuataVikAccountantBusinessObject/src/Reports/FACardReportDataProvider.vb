@@ -17,7 +17,7 @@ Public Class FACardReportDataProvider
     ''' </summary>
     Public Sub New(bos As BusinessObjectsServer)
         MyBase.New(bos)
-        Me.LockMode = QuataVik.Core.LockReplacmentMode.NoLock
+        Me.LockMode = QuataVik.Core.LockReplacmentMode.ReadUnCommitted
         mFACalculations = bos.Data.GetFACalculationsDataProviderInnerDir()
         mFACalculations.Execute(Nothing)
         mTaxInvExpForms = bos.Data.GetTaxInvExportFormsDataProviderInnerDir()

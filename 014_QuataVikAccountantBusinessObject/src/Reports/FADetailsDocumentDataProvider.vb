@@ -16,7 +16,7 @@ Namespace Reports
         Friend Sub New(BOS As BusinessObjectsServer)
             MyBase.New(BOS)
             ' Locking is set once here, and every WITH(#Lock#) hint in the query relies on it.
-            LockMode = LockReplacmentMode.NoDirtyRead
+            LockMode = LockReplacmentMode.ReadCommitted
         End Sub
 
         ''' <summary>

@@ -38,7 +38,7 @@ Public Class FANewDepCalcReportDataProvider
     Private mDetails As Boolean
     Friend Sub New(ByVal BOS As BusinessObjectsServer, Details As Boolean)
         MyBase.New(BOS)
-        Me.LockMode = LockReplacmentMode.Replace
+        Me.LockMode = LockReplacmentMode.ReadUnCommitted
         Me.mDetails = Details
         mFACalculations = BOS.Data.GetFACalculationsDataProviderInnerDir()
         mFACalculations.Execute()

@@ -57,7 +57,7 @@ Namespace Reports
         ''' </summary>
         Friend Sub New(BOS As BusinessObjectsServer, Optional OnlyForTAccount As Boolean = False, Optional SelectedRows As List(Of Integer) = Nothing)
             MyBase.New(BOS)
-            LockMode = LockReplacmentMode.WinLock
+            LockMode = LockReplacmentMode.RepeatableRead
 
             ListOfSelectedEmployeesID = SelectedRows
             IsForSelectedEmployees = (SelectedRows IsNot Nothing)

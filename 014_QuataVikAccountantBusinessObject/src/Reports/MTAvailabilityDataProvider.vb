@@ -157,7 +157,7 @@ Namespace Reports
 
         Public Sub New(BOS As BusinessObjectsServer)
             MyBase.New(BOS)
-            Me.LockMode = LockReplacmentMode.Lock
+            Me.LockMode = LockReplacmentMode.RepeatableRead
             QntUnits = New Dictionary(Of String, String)
             MTGroups = New Dictionary(Of String, String)
             Storages = New Dictionary(Of String, String)

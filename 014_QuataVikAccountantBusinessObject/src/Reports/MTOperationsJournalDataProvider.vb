@@ -43,7 +43,7 @@ Namespace Reports
 
 		Public Sub New(BOS As BusinessObjectsServer, Optional OnlyForTAccount As Boolean = False)
 			MyBase.New(BOS)
-			Me.LockMode = LockReplacmentMode.UpdLockIgnoreSessionLocked
+			Me.LockMode = LockReplacmentMode.RepeatableRead
 			bOnlyForTAccount = OnlyForTAccount
 			Me.Schema = New MetaData.ExtendableRowSchema(GetType(MTOperationsJournalRow))
 			Me.Schema.AddXMLColumns(BOS.MetaDataInfo.GetDocumentExtensionDefinition("Product"), "Body", "")

@@ -51,7 +51,7 @@ Namespace Reports
 		Sub New(ByVal BOS As BusinessObjectsServer)
 			MyBase.New(BOS)
             ' Set in the constructor, before any command is built from the #Lock# text.
-            Me.LockMode = LockReplacmentMode.AtSqlStatement
+            Me.LockMode = LockReplacmentMode.ReadUnCommitted
         End Sub
 
 		Protected Overrides Function MakeSQLCommand() As SqlCommand

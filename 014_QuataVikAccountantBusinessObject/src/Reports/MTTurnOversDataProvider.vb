@@ -62,7 +62,7 @@ Namespace Reports
 
         Public Sub New(BOS As BusinessObjectsServer, Optional OnlyForTAccount As Boolean = False)
             MyBase.New(BOS)
-            LockMode = LockReplacmentMode.NoLock
+            LockMode = LockReplacmentMode.ReadUnCommitted
             bOnlyForTAccount = OnlyForTAccount
             QntUnits = New Dictionary(Of String, String)
             MTGroups = New Dictionary(Of String, String)

@@ -139,7 +139,7 @@ Namespace Reports
             Me.Schema = New ExtendableRowSchema(GetType(PartnersTurnOverDataProvider.DataRow))
             Me.Schema.AddXMLColumns(bos.MetaDataInfo.GetDocumentExtensionDefinition("Partner"), "Body", "")
 
-            Me.LockMode = Core.LockReplacmentMode.RowUpdateable
+            Me.LockMode = Core.LockReplacmentMode.RepeatableRead
             _remRepCurr = remRepCurr
             _selectedRows = selectedRows
             _isSelectedRows = (_selectedRows IsNot Nothing)

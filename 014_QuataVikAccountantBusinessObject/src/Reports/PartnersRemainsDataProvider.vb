@@ -47,7 +47,7 @@ Namespace Reports
             ' Body extension columns come from the Partner document definition, so each row's Body
             ' is copied from its cached partner.
             Me.Schema.AddXMLColumns(bos.MetaDataInfo.GetDocumentExtensionDefinition("Partner"), "Body")
-            LockMode = LockReplacmentMode.NoLock
+            LockMode = LockReplacmentMode.ReadUnCommitted
             _remRepCurr = remRepCurr
             _selectedRows = selectedRows
             _isSelectedRows = _selectedRows IsNot Nothing

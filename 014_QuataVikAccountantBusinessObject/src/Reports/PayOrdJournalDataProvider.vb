@@ -16,7 +16,7 @@ Namespace Reports
         Friend Sub New(ByVal BOS As BusinessObjectsServer)
             MyBase.New(BOS)
             ' The query text carries #Lock# markers, which depend on this lock mode.
-            Me.LockMode = LockReplacmentMode.WithLocks
+            Me.LockMode = LockReplacmentMode.RepeatableRead
         End Sub
 
         Protected Overrides ReadOnly Property CommandBehaviorFlag() As System.Data.CommandBehavior

@@ -44,7 +44,7 @@ Namespace Reports
 
         Friend Sub New(BOS As BusinessObjectsServer)
             MyBase.New(BOS)
-            Me.LockMode = Core.LockReplacmentMode.NoLock
+            Me.LockMode = Core.LockReplacmentMode.ReadUnCommitted
         End Sub
         ''' <summary>
         ''' Unit briefs and the off-balance account are read once per command build and then used

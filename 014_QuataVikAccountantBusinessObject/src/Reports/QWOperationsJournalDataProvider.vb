@@ -65,7 +65,7 @@ Namespace Reports
 		''' </summary>
 		Friend Sub New(ByVal BOS As BusinessObjectsServer)
 			MyBase.New(BOS)
-			Me.LockMode = QuataVik.Core.LockReplacmentMode.RowLocks
+			Me.LockMode = QuataVik.Core.LockReplacmentMode.RepeatableRead
 
 			mDtpQWOperations = BOS.Data.GetQWOperationsDataProviderInnerDir()
 			mDtpQWOperations.Execute(Nothing)

@@ -45,7 +45,7 @@ Namespace Reports
 
         Friend Sub New(ByVal BOS As BusinessObjectsServer)
             MyBase.New(BOS)
-            MyBase.LockMode = Core.LockReplacmentMode.NoLock
+            MyBase.LockMode = Core.LockReplacmentMode.ReadUnCommitted
         End Sub
 
         ''' <summary>

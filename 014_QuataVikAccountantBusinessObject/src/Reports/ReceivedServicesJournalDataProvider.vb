@@ -65,7 +65,7 @@ Namespace Reports
 
         Public Sub New(ByVal BOS As BusinessObjectsServer)
             MyBase.New(BOS)
-            LockMode = LockReplacmentMode.WinLock
+            LockMode = LockReplacmentMode.RepeatableRead
             Schema = New ExtendableRowSchema(GetType(DataRow))
             ' Extension columns come from the "Service" document definition and are read from the
             ' row's Body, which is filled from EXTBODY.

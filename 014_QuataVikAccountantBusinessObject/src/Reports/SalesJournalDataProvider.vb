@@ -58,7 +58,7 @@ Namespace Reports
         Sub New(ByVal BOS As BusinessObjectsServer)
 			MyBase.New(BOS)
 
-			LockMode = LockReplacmentMode.RowCopy
+			LockMode = LockReplacmentMode.ReadUnCommitted
 			' The Product and Service extension definitions add XML columns under ProductBody and
 			' ServiceBody. These are filled from the PRODUCTBODY and SERVICEBODY result columns.
 			Schema = New QuataVik.Core.MetaData.ExtendableRowSchema(GetType(SalesJournalDataProvider.DataRow))

@@ -41,7 +41,7 @@ Namespace Reports
 		''' </summary>
 		Friend Sub New(BOS As BusinessObjectsServer, AnalyticNumber As Short)
 			MyBase.New(BOS)
-			LockMode = LockReplacmentMode.TableHints_WITHNOLOCK
+			LockMode = LockReplacmentMode.ReadUnCommitted
 			mAnalyticNumber = AnalyticNumber
 		End Sub
 		Protected Overrides Function MakeSQLCommand() As SqlClient.SqlCommand

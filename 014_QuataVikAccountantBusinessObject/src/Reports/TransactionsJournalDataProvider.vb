@@ -24,7 +24,7 @@ Namespace Reports
             Schema.AddXMLColumns(BOS.MetaDataInfo.GetDocumentExtensionDefinition("Partner"), "CRBody", "CR")
             ' Every table in the query text carries a #Lock# hint marker; this provider sets its
             ' lock mode to NoLock.
-            LockMode = Core.LockReplacmentMode.NoLock
+            LockMode = Core.LockReplacmentMode.ReadUnCommitted
             mByPartner = ByPartner
             mDraftEntries = DraftEntries
         End Sub

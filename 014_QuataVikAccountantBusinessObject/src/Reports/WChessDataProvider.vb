@@ -26,7 +26,7 @@ Namespace Reports
         ''' </summary>
         Friend Sub New(ByVal BOS As BusinessObjectsServer, Optional SelectedRows As List(Of Integer) = Nothing)
             MyBase.New(BOS)
-            LockMode = Core.LockReplacmentMode.Table
+            LockMode = Core.LockReplacmentMode.ReadUnCommitted
             ListOfSelectedEmployeesID = SelectedRows
             IsForSelectedEmployees = SelectedRows IsNot Nothing
         End Sub

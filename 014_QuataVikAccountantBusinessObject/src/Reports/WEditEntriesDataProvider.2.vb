@@ -50,7 +50,7 @@ Namespace Reports
         Friend Sub New(BOS As BusinessObjectsServer, EmplID As Integer)
             MyBase.new(BOS)
 
-            LockMode = LockReplacmentMode.NOLOCK
+            LockMode = LockReplacmentMode.ReadUnCommitted
 
             If (EmployeeID <> -1) Then
                 EmployeeID = EmplID

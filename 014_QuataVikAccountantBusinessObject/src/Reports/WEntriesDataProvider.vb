@@ -84,7 +84,7 @@ Namespace Reports
             MyBase.New(BOS)
             Schema = New ExtendableRowSchema(GetType(WEntriesRow))
             Schema.AddXMLColumns(BOS.MetaDataInfo.GetDocumentExtensionDefinition("Employee"), "Body", "")
-            LockMode = LockReplacmentMode.RowLock
+            LockMode = LockReplacmentMode.RepeatableRead
             ListOfSelectedEmployeesID = SelectedRows
             ' SelectedRows decides the filtering in AfterFillRows. Nothing means no filtering, and
             ' a list keeps only the listed employees.

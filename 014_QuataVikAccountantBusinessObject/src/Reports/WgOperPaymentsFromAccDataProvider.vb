@@ -31,7 +31,7 @@ Namespace Reports
 
         Friend Sub New(BOS As BusinessObjectsServer)
             MyBase.New(BOS)
-            Me.LockMode = Core.LockReplacmentMode.Bit14
+            Me.LockMode = Core.LockReplacmentMode.ReadUnCommitted
             End Sub
 
         Protected Overrides ReadOnly Property CommandBehaviorFlag As System.Data.CommandBehavior
