@@ -210,6 +210,32 @@ namespace PaymentSystems.Exceptions
     }
 
 	/// <summary>
+	/// PayX Exception
+	/// </summary>
+	class PayXException : PaymentSystemException
+	{
+		/// <summary>
+		/// Carries the service's own message from a reply whose success flag is not 1.
+		/// </summary>
+		public PayXException(string message) : base($"PayX Error: {message}")
+		{
+		}
+	}
+
+	/// <summary>
+	/// Telcell Exception
+	/// </summary>
+	class TelcellException : PaymentSystemException
+	{
+		/// <summary>
+		/// Carries the whole reply, which starts with the service's error code.
+		/// </summary>
+		public TelcellException(string message) : base($"Telcell Error: {message}")
+		{
+		}
+	}
+
+	/// <summary>
 	/// Payment System Exception
 	/// </summary>
 	public class PaymentSystemException : Exception

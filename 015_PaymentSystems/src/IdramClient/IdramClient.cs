@@ -66,8 +66,8 @@ namespace PaymentSystems.IdramClient
 
         static IdramClient()
         {
-            _httpDynamicQRClient = new HttpClient { BaseAddress = new Uri("https://web.idram.am/api/History/") };
-            _httpStaticQRClient = new HttpClient { BaseAddress = new Uri("https://cashback.idram.am/api/") };
+            _httpDynamicQRClient = new HttpClient { BaseAddress = new Uri(System.Configuration.ConfigurationManager.AppSettings["IdramDynamicQRAddress"] ?? "https://web.idram.am/api/History/") };
+            _httpStaticQRClient = new HttpClient { BaseAddress = new Uri(System.Configuration.ConfigurationManager.AppSettings["IdramStaticQRAddress"] ?? "https://cashback.idram.am/api/") };
         }
 
         #region Constructors
@@ -256,7 +256,7 @@ namespace PaymentSystems.IdramClient
         {
             return new UriBuilder
             {
-                Scheme = Uri.UriSchemeHttps,
+                Scheme = _httpStaticQRClient.BaseAddress.Scheme,
                 Path = _httpStaticQRClient.BaseAddress.PathAndQuery + requestPath,
                 Host = _httpStaticQRClient.BaseAddress.Host,
                 Port = _httpStaticQRClient.BaseAddress.Port

@@ -1,4 +1,5 @@
 using Newtonsoft.Json;
+using PaymentSystems.ArcusClient;
 using PaymentSystems.Exceptions;
 using PaymentSystems.InecoPayClient.Requests;
 using PaymentSystems.InecoPayClient.Responses;
@@ -27,7 +28,7 @@ namespace PaymentSystems.InecoPayClient
         {
             _httpClient = new HttpClient
             {
-                BaseAddress = new Uri("https://inecopay.am/intapi")
+                BaseAddress = new Uri(System.Configuration.ConfigurationManager.AppSettings["InecoPayAddress"] ?? "https://inecopay.am/intapi")
             };
         }
 
@@ -218,7 +219,7 @@ namespace PaymentSystems.InecoPayClient
             // "/intapi/api/transaction".
             return new UriBuilder
             {
-                Scheme = Uri.UriSchemeHttps,
+                Scheme = _httpClient.BaseAddress.Scheme,
                 Path = _httpClient.BaseAddress.AbsolutePath + "/" + requestPath,
                 Host = _httpClient.BaseAddress.Host,
                 Port = _httpClient.BaseAddress.Port

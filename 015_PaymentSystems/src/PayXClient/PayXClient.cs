@@ -20,7 +20,7 @@ namespace PaymentSystems.PayXClient
 
         static PayXClient()
         {
-            _httpClient = new HttpClient { BaseAddress = new Uri("https://online.payx.am/pos_api/") };
+            _httpClient = new HttpClient { BaseAddress = new Uri(System.Configuration.ConfigurationManager.AppSettings["PayXAddress"] ?? "https://online.payx.am/pos_api/") };
         }
 
         public PayXClient(string merchantId, string token, decimal amount, string paymentId = "") : base(merchantId, token, amount, paymentId, DataTpyes.NonCashQRPaymentTypes.DynamicQR)

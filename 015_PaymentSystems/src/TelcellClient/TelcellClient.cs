@@ -22,7 +22,7 @@ namespace PaymentSystems.TelcellClient
 
         static TelcellClient()
         {
-            _httpClient = new HttpClient { BaseAddress = new Uri("https://telcellmoney.am/") };
+            _httpClient = new HttpClient { BaseAddress = new Uri(System.Configuration.ConfigurationManager.AppSettings["TelcellAddress"] ?? "https://telcellmoney.am/") };
         }
 
         public TelcellClient(string merchantId, string token, decimal amount,
