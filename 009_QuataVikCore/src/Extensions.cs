@@ -174,6 +174,25 @@ namespace QuataVik.Core
                 + string.Join(",", list.Select(s => "'" + s.Replace("'", "''") + "'")) + ") ";
         }
 
+        /// <summary>
+        /// The list form written in the applications: "+ 920 921" gives "fFEEHOLD IN ('920','921')",
+        /// "- I O" gives "fOP NOT IN ('I','O')"; without a sign the list is taken as "+". The codes
+        /// are split by separator. With withAnd the condition starts with " AND ", so it can be
+        /// appended to a WHERE clause; an empty list then adds nothing, otherwise it is "1 = 1".
+        /// </summary>
+        public static string CreateListCondition(string list, string field, string separator, bool withAnd)
+        {
+            string value = (list ?? "").Trim();
+            bool notIn = value.StartsWith("-");
+            if (value.StartsWith("+") || notIn)
+                value = value.Substring(1);
+            List<string> codes = value.Split(new[] { separator }, StringSplitOptions.None)
+                .Select(s => s.Trim()).Where(s => s.Length > 0).ToList();
+            if (codes.Count == 0)
+                return withAnd ? "" : " 1 = 1 ";
+            return codes.CreateSQLListCondition(field, withAnd, notIn);
+        }
+
         public static string ToArmenianUnicode(this string value)
         {
             return StringConverter.ToArmenianUnicode(value);
@@ -235,6 +254,78 @@ namespace QuataVik.Core
         public static decimal RoundAs(this decimal value, int digits)
         {
             return Math.Round(value, digits, MidpointRounding.AwayFromZero);
+        }
+
+        /// <summary>
+        /// Length of an amount field with three decimals.
+        /// </summary>
+        public const short Size17With3D = 17;
+
+        /// <summary>
+        /// The amount in words, e.g. "one hundred twenty-five dram 50 luma" for 125.50 with the
+        /// English words: the integer part, the unit name and, with showCents, the two-digit cents
+        /// and the cent name. The words and separators are the StocString and StocSeparator
+        /// resources of the current culture, or of English when localized is false.
+        /// </summary>
+        public static string STOC(this decimal value, string unit, string cent, bool showCents = true, bool localized = true)
+        {
+            CultureInfo culture = localized ? Resources.Culture : SettingsHelper.EN_Culture;
+            Func<string, string> word = key => Resources.ResourceManager.GetString(key, culture);
+            decimal amount = Math.Round(Math.Abs(value), 2, MidpointRounding.AwayFromZero);
+            decimal whole = Math.Truncate(amount);
+            string separator = word("StocSeparatorWords");
+            StringBuilder result = new StringBuilder(value < 0 ? "-" : "");
+            result.Append(NumberInWords(whole, word)).Append(separator).Append(unit);
+            if (showCents)
+                result.Append(word("StocSeparatorDecimals")).Append(((int)((amount - whole) * 100)).ToString("00"))
+                      .Append(separator).Append(cent);
+            return result.ToString();
+        }
+
+        private static string NumberInWords(decimal number, Func<string, string> word)
+        {
+            if (number == 0)
+                return word("StocString00");
+            bool showOne;
+            bool.TryParse(word("StocShowOneHundredInTheMiddle"), out showOne);
+            string separator = word("StocSeparatorWords");
+            string[] groupWords = { "StocStringTrillion", "StocStringMilliard", "StocStringMillion", "StocStringThousand", "" };
+            decimal[] groupSizes = { 1000000000000m, 1000000000m, 1000000m, 1000m, 1m };
+            List<string> parts = new List<string>();
+            for (int i = 0; i < groupSizes.Length; i++)
+            {
+                int group = (int)(Math.Truncate(number / groupSizes[i]) % 1000);
+                if (group == 0)
+                    continue;
+                // "One" before a hundred or a thousand is left out in the middle of the number
+                // unless StocShowOneHundredInTheMiddle is true.
+                bool omitOne = group == 1 && groupWords[i] != "" && parts.Count > 0 && !showOne;
+                if (!omitOne)
+                    parts.Add(HundredsInWords(group, parts.Count > 0 || groupWords[i] != "", showOne, word));
+                if (groupWords[i] != "")
+                    parts.Add(word(groupWords[i]));
+            }
+            return string.Join(separator, parts);
+        }
+
+        private static string HundredsInWords(int number, bool inTheMiddle, bool showOne, Func<string, string> word)
+        {
+            StringBuilder result = new StringBuilder();
+            int hundreds = number / 100, rest = number % 100;
+            if (hundreds > 0)
+            {
+                if (hundreds > 1 || showOne || !inTheMiddle)
+                    result.Append(word("StocString" + hundreds.ToString("00"))).Append(word("StocSeparatorWords"));
+                result.Append(word("StocStringHundred"));
+                if (rest > 0)
+                    result.Append(word("StocSeparatorHundreds"));
+            }
+            if (rest > 20 && rest % 10 > 0)
+                result.Append(word("StocString" + (rest / 10 * 10).ToString("00"))).Append(word("StocSeparatorTwoDigits"))
+                      .Append(word("StocString" + (rest % 10).ToString("00")));
+            else if (rest > 0)
+                result.Append(word("StocString" + rest.ToString("00")));
+            return result.ToString();
         }
 
         public static string GetCurrencyFormat()
@@ -321,6 +412,34 @@ namespace QuataVik.Core
         public static string FormatYYYYMMDD(this DateTime? value)
         {
             return value.HasValue ? value.Value.FormatYYYYMMDD() : "";
+        }
+
+        /// <summary>
+        /// The month's name from the resources: the plain one (January...), with genitive the form
+        /// used inside a date (DtocString01...), with abbreviate the short form (DtocShortString01...).
+        /// </summary>
+        public static string MonthName(this DateTime value, bool abbreviate = false, bool genitive = false)
+        {
+            return value.Month.MonthName(abbreviate, genitive);
+        }
+
+        public static string MonthName(this int month, bool abbreviate = false, bool genitive = false)
+        {
+            if (abbreviate)
+                return Resources.ResourceManager.GetString("DtocShortString" + month.ToString("00"), Resources.Culture);
+            if (genitive)
+                return Resources.ResourceManager.GetString("DtocString" + month.ToString("00"), Resources.Culture);
+            return Resources.ResourceManager.GetString(CultureInfo.InvariantCulture.DateTimeFormat.GetMonthName(month), Resources.Culture);
+        }
+
+        /// <summary>
+        /// The date in words: the day, the month's name as used inside a date and the year, with
+        /// the year's short word (DtocShortYear) when withYearWord is set.
+        /// </summary>
+        public static string DateToSymbol(this DateTime value, bool abbreviate = false, bool withYearWord = true)
+        {
+            return value.Day.ToString() + " " + value.MonthName(abbreviate, true) + " " + value.Year.ToString()
+                + (withYearWord ? Resources.DtocShortYear : "");
         }
 
         public static string FormatHHMMSS(this DateTime value)
