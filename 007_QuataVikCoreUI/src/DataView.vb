@@ -500,7 +500,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
         End Set
     End Property
 
-    Private mDVD As MetaData.DataViewDefinition = Nothing
+    Private mDVD As Core.MetaData.DataViewDefinition = Nothing
 
     Public Overridable ReadOnly Property AllowAdd As Boolean Implements IDataView.AllowAdd
         Get
@@ -770,10 +770,10 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     ''' </summary>
     Public Sub ApplyDataViewDefinition(ByVal DD_Control As DropDownControl, Optional ByVal isRefreshMode As Boolean = False)
         If Not isRefreshMode Then
-            Dim dvd As MetaData.DataViewDefinition = Nothing
+            Dim dvd As Core.MetaData.DataViewDefinition = Nothing
             If DD_Control IsNot Nothing Then
                 If DD_Control.Code <> DataViewGroup Then
-                    dvd = MetaData.DataViewDefinition.LoadFromDB(DataViewGroup, DD_Control.Code, HostingEnvironment.BOS)
+                    dvd = Core.MetaData.DataViewDefinition.LoadFromDB(DataViewGroup, DD_Control.Code, HostingEnvironment.BOS)
                 End If
             End If
             ApplyDataViewDefinition(dvd)
@@ -784,8 +784,8 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     ''' Applies a stored view definition to Columns and to the provider schema. With no schema,
     ''' only the stored definition is cleared and the columns are left as they are.
     ''' </summary>
-    Public Sub ApplyDataViewDefinition(ByVal dvd As MetaData.DataViewDefinition) Implements IDataView.ApplyDataViewDefinition
-        Dim dataSchema As MetaData.ExtendableRowSchema = DataProvider.Schema
+    Public Sub ApplyDataViewDefinition(ByVal dvd As Core.MetaData.DataViewDefinition) Implements IDataView.ApplyDataViewDefinition
+        Dim dataSchema As Core.MetaData.ExtendableRowSchema = DataProvider.Schema
         If dataSchema Is Nothing Then
             mDVD = Nothing
             Return
@@ -806,8 +806,8 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
             If Not dvd.PreserveColumns Then
                 Columns.Clear()
             End If
-            For Each column As MetaData.ViewColumn In dvd.ViewColumns
-                If column.Action = MetaData.ViewColumnAction.Add Then
+            For Each column As Core.MetaData.ViewColumn In dvd.ViewColumns
+                If column.Action = Core.MetaData.ViewColumnAction.Add Then
                     ' This can only trigger when PreserveColumns is set or when the definition
                     ' adds the same name twice.
                     If Columns.Contains(column.Name) Then
@@ -816,7 +816,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
                     If oldCols.Contains(column.Name) Then
                         Columns.Add(oldCols.Item(column.Name))
                     Else
-                        Dim dataSchemaColumn As MetaData.ExtendableRowColumn = Nothing
+                        Dim dataSchemaColumn As Core.MetaData.ExtendableRowColumn = Nothing
                         ' Schema columns are looked up first. A calculated column from the
                         ' definition is registered in the schema before it is read back from
                         ' it.
@@ -829,22 +829,22 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
                             Throw New ASException(String.Format(My.Resources.InvalidColumnName, column.Name))
                         End If
 
-                        If dataSchemaColumn.SourceType = MetaData.ColumnSourceType.Calculated Then
+                        If dataSchemaColumn.SourceType = Core.MetaData.ColumnSourceType.Calculated Then
                             Columns.Add(dataSchemaColumn.Name, dataSchemaColumn.Caption, dataSchemaColumn.Source)
                         Else
                             Dim columnType As DataColumnType
                             ' A schema type outside these five cases leaves columnType at the
                             ' default value of DataColumnType.
                             Select Case dataSchemaColumn.Type
-                                Case MetaData.ColumnType.vcString
+                                Case Core.MetaData.ColumnType.vcString
                                     columnType = DataColumnType.vleString
-                                Case MetaData.ColumnType.vcbit
+                                Case Core.MetaData.ColumnType.vcbit
                                     columnType = DataColumnType.vleBool
-                                Case MetaData.ColumnType.vcDateTime
+                                Case Core.MetaData.ColumnType.vcDateTime
                                     columnType = DataColumnType.vleDateTime
-                                Case MetaData.ColumnType.vcDecimal
+                                Case Core.MetaData.ColumnType.vcDecimal
                                     columnType = DataColumnType.vleDecimal
-                                Case MetaData.ColumnType.vcNumeric
+                                Case Core.MetaData.ColumnType.vcNumeric
                                     columnType = DataColumnType.vleNumeric
                             End Select
                             Columns.AddDynamic(dataSchemaColumn.Name, dataSchemaColumn.Caption, dataSchemaColumn.Name, columnType)
@@ -861,7 +861,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
                     End If
                 End If
 
-                If column.Action = MetaData.ViewColumnAction.Remove Then
+                If column.Action = Core.MetaData.ViewColumnAction.Remove Then
                     Columns.Remove(column.Name)
                 Else
                     Dim dvColumn As DataViewColumn = Columns(column.Name)
@@ -914,18 +914,18 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
             ' current sorting stays.
             If dvd.SortOrder.Count > 0 Then
                 Columns.ClearSorting()
-                For Each order As MetaData.ColumnOrder In dvd.SortOrder
+                For Each order As Core.MetaData.ColumnOrder In dvd.SortOrder
                     Columns.AddSorting(order.Name, order.Descending)
                 Next
             End If
             ' An indication value outside these three cases leaves the previous loading mode
             ' in place.
             Select Case dvd.Indication
-                Case MetaData.ViewLoadIndication.Allways
+                Case Core.MetaData.ViewLoadIndication.Allways
                     mLoadingIndication = LoadIndication.Allways
-                Case MetaData.ViewLoadIndication.LoadOnly
+                Case Core.MetaData.ViewLoadIndication.LoadOnly
                     mLoadingIndication = LoadIndication.LoadOnly
-                Case MetaData.ViewLoadIndication.None
+                Case Core.MetaData.ViewLoadIndication.None
                     mLoadingIndication = LoadIndication.None
             End Select
         End If
@@ -957,7 +957,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
                     ' A column taken from PotentiallyColumns must be a DataColumn and the
                     ' provider must have a schema; otherwise this throws. The reference column
                     ' lets the schema supply data for it.
-                    Dim rowSchema As MetaData.ExtendableRowSchema = DataProvider.Schema
+                    Dim rowSchema As Core.MetaData.ExtendableRowSchema = DataProvider.Schema
                     If rowSchema.Columns.ContainsKey(col.Name) = False Then
                         rowSchema.AddReferenceColumn(CType(col, DataColumn))
                     End If
@@ -975,7 +975,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
         ' contain any. Empty group lists are skipped.
         If AllowChangeSorting AndAlso dvs.SortOrder.Count > 0 Then
             Columns.ClearSorting()
-            For Each order As MetaData.ColumnOrder In dvs.SortOrder
+            For Each order As Core.MetaData.ColumnOrder In dvs.SortOrder
                 Columns.AddSorting(order.Name, order.Descending)
             Next
         End If
@@ -994,7 +994,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
         FilterString = dvs.FilterString
     End Sub
 
-    Public ReadOnly Property DVD As MetaData.DataViewDefinition Implements IDataView.DVD
+    Public ReadOnly Property DVD As Core.MetaData.DataViewDefinition Implements IDataView.DVD
         Get
             Return mDVD
         End Get
@@ -1002,7 +1002,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
 
     Public Sub ApplyDefaultDataViewDefinition() Implements IDataView.ApplyDefaultDataViewDefinition
         If Not String.IsNullOrWhiteSpace(DataViewGroup) Then
-            Dim dvd As MetaData.DataViewDefinition = MetaData.DataViewDefinition.LoadDefaultFromDB(DataViewGroup, HostingEnvironment.BOS)
+            Dim dvd As Core.MetaData.DataViewDefinition = Core.MetaData.DataViewDefinition.LoadDefaultFromDB(DataViewGroup, HostingEnvironment.BOS)
             If dvd IsNot Nothing Then
                 ApplyDataViewDefinition(dvd)
             End If
@@ -1013,7 +1013,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     ''' Does nothing when the provider has no schema.
     ''' </summary>
     Friend Sub ApplyDataViewDefinitionParameters() Implements IDataView.ApplyDataViewDefinitionParameters
-        Dim dataSchema As MetaData.ExtendableRowSchema = DataProvider.Schema
+        Dim dataSchema As Core.MetaData.ExtendableRowSchema = DataProvider.Schema
         If dataSchema IsNot Nothing Then
             ApplyDataViewDefinitionParametersInner(dataSchema)
         End If
@@ -1023,7 +1023,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     ''' Parameters are rebuilt from scratch each time. View parameters win over extended
     ''' parameters with the same key, and extended ones only fill missing keys.
     ''' </summary>
-    Private Sub ApplyDataViewDefinitionParametersInner(ByVal dataSchema As MetaData.ExtendableRowSchema)
+    Private Sub ApplyDataViewDefinitionParametersInner(ByVal dataSchema As Core.MetaData.ExtendableRowSchema)
         dataSchema.Parameters.Clear()
         For Each param As KeyValuePair(Of String, DataViewParameter) In Parameters
             dataSchema.Parameters.Add(param.Value.Name, param.Value.Value)
@@ -1231,7 +1231,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
         Next
     End Sub
 
-    Public Function RowSchema() As MetaData.ExtendableRowSchema Implements IDataView.RowSchema
+    Public Function RowSchema() As Core.MetaData.ExtendableRowSchema Implements IDataView.RowSchema
         Return DataProvider.Schema
     End Function
 

@@ -36,9 +36,6 @@ Partial Public Class DataViewPanel
     Public WithEvents xView As MyTableView
     Public WithEvents xCardView As CardView
     Friend WithEvents bDataViewEdit As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents StatusBarCurrentRow As DevExpress.Xpf.Bars.BarStaticItem
-    Friend WithEvents StatusBarSelectedRows As DevExpress.Xpf.Bars.BarStaticItem
-    Friend WithEvents RibbonControl As DevExpress.Xpf.Ribbon.RibbonControl
 
     ''' <summary>
     ''' Runs the panel's default function for the current row. A DwpFunctions entry takes precedence

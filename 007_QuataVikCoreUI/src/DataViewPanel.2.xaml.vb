@@ -12,7 +12,7 @@ Imports DevExpress.Xpf.Ribbon
 
 Partial Public Class DataViewPanel
     Inherits DocumentPanel
-    Implements INotifyPropertyChanged, IComponentConnector, IStyleConnector
+    Implements INotifyPropertyChanged
 
     ''' <summary>
     ''' Builds the panel for one IDataView: ribbon links, table, card and tree views, helper

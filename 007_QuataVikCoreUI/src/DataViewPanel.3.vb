@@ -44,10 +44,6 @@ Partial Public Class DataViewPanel
     Friend WithEvents bDataViewDelete As BarButtonItem
     Friend WithEvents chkReportDetail As BarCheckItem
     Friend WithEvents cmdShowTransactions As BarCheckItem
-    Friend WithEvents RibbonDefaultPageCategory As DevExpress.Xpf.Ribbon.RibbonDefaultPageCategory
-    Friend WithEvents TotalsPanel As LayoutPanel
-    Friend WithEvents DetailsPanel As LayoutPanel
-    Friend WithEvents TotalsPanelRight As LayoutPanel
 
 #End Region
 

@@ -16,7 +16,6 @@ Partial Public Class DataViewPanel
     Implements INotifyPropertyChanged
 
     Friend WithEvents cmdExpandGroupLevel As DevExpress.Xpf.Bars.BarSubItem
-    Friend WithEvents ChartGroup As O.DocumentGroup
 
     Private _TotalsPanelRightWidth As Double
     Public Property TotalsPanelRightWidth As Double

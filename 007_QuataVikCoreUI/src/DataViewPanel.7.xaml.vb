@@ -35,7 +35,7 @@ Imports DevExpress.Spreadsheet.Model
 Imports DevExpress.Xpf.Core.Commands
 Partial Public Class DataViewPanel
     Inherits DocumentPanel
-    Implements INotifyPropertyChanged, System.Windows.Markup.IComponentConnector, System.Windows.Markup.IStyleConnector
+    Implements INotifyPropertyChanged
 
     ''' <summary>
     ''' Opens a modal checklist of the grid's columns and applies the user's choices to column

@@ -12,7 +12,6 @@ Partial Public Class DataViewPanel
 
     Private ReadOnly idv As IDataView
 
-    Friend WithEvents Grid As GridControl
 
     Public WithEvents xTreeView As MyTreeView
 

@@ -3,11 +3,9 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports DevExpress.Xpf.Bars
 Imports DevExpress.Xpf.Grid
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class DataViewPanel
     Inherits DevExpress.Xpf.Docking.DocumentPanel
     Implements INotifyPropertyChanged
-    Implements System.Windows.Markup.IComponentConnector, System.Windows.Markup.IStyleConnector
     ''' <summary>
     ''' Shared, so one counter serves every DataViewPanel in the process, starting at 1.
     ''' </summary>
@@ -93,42 +91,6 @@ Partial Public Class DataViewPanel
     Private OldFilterstring As String
     Private bInFilterPanel As Boolean
 
-    Friend WithEvents btnClearFilter As BarButtonItem
-    Friend WithEvents cmdFindNext As BarButtonItem
-    Friend WithEvents cmdFindPrevious As BarButtonItem
-    Friend WithEvents BarButtonHelp As BarButtonItem
-    Friend WithEvents cmdColumnChooser As BarButtonItem
 
-    Friend WithEvents bLayoutSave As BarButtonItem
-    Friend WithEvents bLayoutEdit As BarButtonItem
-    Friend WithEvents bLayoutLoad As BarButtonItem
-    Friend WithEvents bLayoutDefault As BarButtonItem
-    Friend WithEvents bGridLayout As BarSubItem
-    Friend WithEvents cmdSave As BarButtonItem
-    Friend WithEvents StatusBarDBName As DevExpress.Xpf.Bars.BarStaticItem
-    Friend WithEvents StatusBarLogin As DevExpress.Xpf.Bars.BarStaticItem
-    Friend WithEvents DockPanel1 As System.Windows.Controls.DockPanel
-    Friend WithEvents RibbonPageHome As DevExpress.Xpf.Ribbon.RibbonPage
-    Friend WithEvents RibbonPageGroupRecords As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageGroupDataView As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageGroupPrint As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageGroupDocument As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents cmdShowTransactionsLink As DevExpress.Xpf.Bars.BarCheckItemLink
-    Friend WithEvents RibbonPageData As DevExpress.Xpf.Ribbon.RibbonPage
-    Friend WithEvents RibbonPageGroupView As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageGroupDataFilter As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageGroupDataGroup As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageGroupSelect As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageExport As DevExpress.Xpf.Ribbon.RibbonPage
-    Friend WithEvents RibbonPageGroupExport As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents RibbonPageHelp As DevExpress.Xpf.Ribbon.RibbonPage
-    Friend WithEvents RibbonPageGroupHelp As DevExpress.Xpf.Ribbon.RibbonPageGroup
-    Friend WithEvents detailLayoutManager As DevExpress.Xpf.Docking.DockLayoutManager
-    Friend WithEvents MainPanel As DevExpress.Xpf.Docking.LayoutPanel
-    Friend WithEvents GridContextMenu As DevExpress.Xpf.Bars.PopupMenu
-    Friend WithEvents DetailsPanelSc As System.Windows.Controls.FlowDocumentScrollViewer
-    Friend WithEvents RibbonStatusBar As DevExpress.Xpf.Ribbon.RibbonStatusBarControl
-    Friend WithEvents StatusBarCurrentRowLink As DevExpress.Xpf.Bars.BarStaticItemLink
-    Friend WithEvents StatusBarSelectedRowsLink As DevExpress.Xpf.Bars.BarStaticItemLink
 
 End Class

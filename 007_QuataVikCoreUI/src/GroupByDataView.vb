@@ -8,13 +8,13 @@ Imports QuataVik.Core.MetaData
 ''' </summary>
 Public Class GroupByDataView
     Inherits DataView(Of ExtendableRow, BusinessObjectsServerBase)
-    Dim UserRepDef As MetaData.UserReportDefinition
+    Dim UserRepDef As Core.MetaData.UserReportDefinition
     Private mIsDialogSupported As Boolean
     Dim MyBos As BusinessObjectsServerBase
     Dim Dvp As DataViewPanel
     Dim GroupingInfo As ComponentModel.BindingList(Of GroupingColumn)
     Dim WithQty As Boolean
-    Dim Schema As New MetaData.ExtendableRowSchema(GetType(ExtendableRow))
+    Dim Schema As New Core.MetaData.ExtendableRowSchema(GetType(ExtendableRow))
 
     Dim Rows As List(Of ExtendableRow)
     Dim DetailsRows As Dictionary(Of Integer, List(Of Integer))

@@ -85,7 +85,7 @@ Public Interface IDataView
     ''' Apply the Param, columns, Sort Order, Groupings defined for the given DataView (If dvd is Nothing, then default)
     ''' </summary>
     ''' <param name="dvd">Dataview to use (Nothing if Default)</param>
-    Sub ApplyDataViewDefinition(ByVal dvd As MetaData.DataViewDefinition)
+    Sub ApplyDataViewDefinition(ByVal dvd As Core.MetaData.DataViewDefinition)
 
     ''' <summary>
     ''' Applies the data view specific Filter and Sort settings 
@@ -95,7 +95,7 @@ Public Interface IDataView
     ''' <summary>
     ''' Dataview definition used in the active Control
     ''' </summary>
-    ReadOnly Property DVD() As MetaData.DataViewDefinition
+    ReadOnly Property DVD() As Core.MetaData.DataViewDefinition
 
     ''' <summary>
     ''' The data that populates the view (task list)
@@ -203,7 +203,7 @@ Public Interface IDataView
     ''' <summary>
     ''' The data schema (columns and orders) associated with an type instance
     ''' </summary>
-    Function RowSchema() As MetaData.ExtendableRowSchema
+    Function RowSchema() As Core.MetaData.ExtendableRowSchema
 
 
     ''' <summary>
@@ -437,7 +437,7 @@ Public Interface IDocumentPrint
     ''' <summary>
     ''' Each entry becomes a calculated field in the designer. Nothing or an empty list adds none.
     ''' </summary>
-    Function GetCalculatedFieldsInfo() As List(Of MetaData.CalculatedFieldInfo)
+    Function GetCalculatedFieldsInfo() As List(Of Core.MetaData.CalculatedFieldInfo)
     ''' <summary>
     ''' Returns the designer's data source. The template passes DisplayName in empty and ignores
     ''' what comes back.

@@ -131,4 +131,50 @@ Partial Public MustInherit Class MainWindowBase
     ''' <returns></returns>
     Public MustOverride Function ApplicationName() As String
 
+    ''' <summary>
+    ''' The data view panel that is active in the main window, Nothing while another panel is.
+    ''' </summary>
+    Public MustOverride Property CurrentViewPanel As DataViewPanel
+    ''' <summary>
+    ''' True when the user may run operations (the right the application checks for it).
+    ''' </summary>
+    Public MustOverride Function CheckOperationAccess() As Boolean
+    Public MustOverride Function DocumentPrint(ByVal DocType As Byte) As IDocumentPrint
+    ''' <summary>
+    ''' Builds the data view of the given name; with defaultDataViewDefinition its default
+    ''' definition is applied.
+    ''' </summary>
+    Public MustOverride Function DataView(ByVal name As String, ByVal defaultDataViewDefinition As Boolean) As IDataView
+    Public MustOverride Function getDocumentDescription(ByVal ExceptionDocISN As Guid) As String
+    Public MustOverride Function LoadDocument(ByVal docISN As Guid) As PersistableObject
+    Public MustOverride Sub setTitle(Optional ByVal dbName As String = "")
+    Public MustOverride Sub ShowDocument(ByVal docISN As Guid, Optional ByVal DocType As Byte = 0, Optional ByVal IsReadOnly As Boolean = False, Optional ByVal forCreateCopy As Boolean = False, Optional ByVal dvpId As Integer = -1)
+    Public MustOverride Sub ShowHelp(HelpID As String)
+    Public MustOverride Sub ShowOptionsWindow(Optional ShowCompany As Boolean = False)
+    ''' <summary>
+    ''' Fills the spreadsheet's collection with the application's own functions.
+    ''' </summary>
+    Public MustOverride Sub InitSpreadsheetFunctions(ByVal customFunctionCollection As DevExpress.Spreadsheet.Functions.CustomFunctionCollection)
+    ''' <summary>
+    ''' True when another active window is the options window, so a shortcut named by
+    ''' CallingSubName must do nothing.
+    ''' </summary>
+    Public MustOverride Function IsActiveWindowOptionsWindow(ByVal CallingSubName As String) As Boolean
+
+    ''' <summary>
+    ''' True while the active panel of the main window is a document form rather than a view.
+    ''' </summary>
+    Public Overridable Function IsForm() As Boolean
+        Return mCurrentPanel IsNot Nothing AndAlso Not TypeOf mCurrentPanel Is DataViewPanel AndAlso
+            Not TypeOf mCurrentPanel Is TreeViewPanel AndAlso Not TypeOf mCurrentPanel Is AsReportViewer
+    End Function
+
+    ''' <summary>
+    ''' True when the active data view panel shows the view at the given position.
+    ''' </summary>
+    Public Overridable Function IsCurrentView(ByVal position As ViewPosition) As Boolean
+        Return CurrentViewPanel IsNot Nothing AndAlso
+            String.Equals(CurrentViewPanel.IdvName(), position.ToString(), StringComparison.OrdinalIgnoreCase)
+    End Function
+
 End Class

@@ -256,7 +256,7 @@ Public Module MetaDataModule
                     ' When the group and name differ, the name selects a stored view definition.
                     ' It is applied only if found and not the default.
                     If uf.DropDownItem.Group <> uf.DropDownItem.Name Then
-                        Dim dvd = MetaData.DataViewDefinition.LoadFromDB(uf.DropDownItem.Group, uf.DropDownItem.Name, Settings.HostingEnvironment().BOS())
+                        Dim dvd = Core.MetaData.DataViewDefinition.LoadFromDB(uf.DropDownItem.Group, uf.DropDownItem.Name, Settings.HostingEnvironment().BOS())
                         If dvd IsNot Nothing AndAlso Not dvd.IsDefault Then dataView.ApplyDataViewDefinition(dvd)
                     End If
                     ' A comment drop-down that is not text-editable gets no control, and its item

@@ -25,7 +25,7 @@ Public Class ModalBrowser
 		Me.Caption = Nothing
 		' A caption from the extension handler wins. idv.Caption is used when there is no schema,
 		' no handler, or the handler returns Nothing.
-		Dim rs As MetaData.ExtendableRowSchema = idv.RowSchema()
+		Dim rs As Core.MetaData.ExtendableRowSchema = idv.RowSchema()
 		If Not rs Is Nothing Then
 			Dim edp As IDataProviderExtentionHandler = rs.ExtentionHandler()
 			If Not edp Is Nothing Then

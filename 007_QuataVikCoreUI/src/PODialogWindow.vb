@@ -82,10 +82,10 @@ Partial Public Class PODialogWindow(Of T As PersistableObject)
     ''' Groups recurse into their children, so nesting depth follows the metadata. Elements that
     ''' are neither a group nor a field are ignored.
     ''' </summary>
-    Private Sub AddExtensionUIElement(ByVal headerUIElement As MetaData.UIElement, ByVal headerLayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup)
+    Private Sub AddExtensionUIElement(ByVal headerUIElement As Core.MetaData.UIElement, ByVal headerLayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup)
         Dim layoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing
-        If TypeOf headerUIElement Is MetaData.UIGroup Then
-            Dim uiGroup As MetaData.UIGroup = DirectCast(headerUIElement, MetaData.UIGroup)
+        If TypeOf headerUIElement Is Core.MetaData.UIGroup Then
+            Dim uiGroup As Core.MetaData.UIGroup = DirectCast(headerUIElement, Core.MetaData.UIGroup)
             If uiGroup.isHorisontal Then
                 ' A blank caption gives a plain group with no frame. Otherwise a captioned
                 ' group box is used.
@@ -106,14 +106,14 @@ Partial Public Class PODialogWindow(Of T As PersistableObject)
             For Each uelem In uiGroup.Elements
                 AddExtensionUIElement(uelem, layoutGroup)
             Next
-        ElseIf TypeOf headerUIElement Is MetaData.UIField Then
-            Dim uiField As MetaData.UIField = DirectCast(headerUIElement, MetaData.UIField)
+        ElseIf TypeOf headerUIElement Is Core.MetaData.UIField Then
+            Dim uiField As Core.MetaData.UIField = DirectCast(headerUIElement, Core.MetaData.UIField)
             AddExtensionFieldControl(uiField, headerLayoutGroup)
         End If
     End Sub
 
-    Private Sub AddExtensionFieldControl(ByVal uf As MetaData.UIField, ByVal lg As DevExpress.Xpf.LayoutControl.LayoutGroup)
-        Dim fld As MetaData.DataItem = uf.DataItem
+    Private Sub AddExtensionFieldControl(ByVal uf As Core.MetaData.UIField, ByVal lg As DevExpress.Xpf.LayoutControl.LayoutGroup)
+        Dim fld As Core.MetaData.DataItem = uf.DataItem
         Dim HorAlign As HorizontalAlignment
         ' The metadata codes do not match the WPF enum order: 1 is Right and 2 is Center. Any
         ' other code leaves the default, Left. Only drop-down comment controls use this value.
@@ -139,8 +139,8 @@ Partial Public Class PODialogWindow(Of T As PersistableObject)
                 cap = uf.Caption
             End If
         End If
-        If TypeOf fld Is MetaData.StringDataItem Then
-            Dim sfld As MetaData.StringDataItem = DirectCast(fld, MetaData.StringDataItem)
+        If TypeOf fld Is Core.MetaData.StringDataItem Then
+            Dim sfld As Core.MetaData.StringDataItem = DirectCast(fld, Core.MetaData.StringDataItem)
             If uf.DropDownItem Is Nothing Then
                 Dim c As TextEditExt
                 c = AddStringControl(lg, uf.Name, cap, sfld.Length, sfld.Required, uf.StoreValue)
@@ -151,7 +151,7 @@ Partial Public Class PODialogWindow(Of T As PersistableObject)
                 ' When Name differs from Group, a saved view definition is looked up. It is
                 ' applied only if it exists and is not the default.
                 If uf.DropDownItem.Group <> uf.DropDownItem.Name Then
-                    Dim dvdef As MetaData.DataViewDefinition = MetaData.DataViewDefinition.LoadFromDB(uf.DropDownItem.Group, uf.DropDownItem.Name, Settings.HostingEnvironment.BOS)
+                    Dim dvdef As Core.MetaData.DataViewDefinition = Core.MetaData.DataViewDefinition.LoadFromDB(uf.DropDownItem.Group, uf.DropDownItem.Name, Settings.HostingEnvironment.BOS)
                     If dvdef IsNot Nothing AndAlso Not dvdef.IsDefault Then
                         dataView.ApplyDataViewDefinition(dvdef)
                     End If
@@ -173,8 +173,8 @@ Partial Public Class PODialogWindow(Of T As PersistableObject)
                     ExtensionManager.AddControlToExtensionsList(cc, fld, uf.ReadOnlySource)
                 End If
             End If
-        ElseIf TypeOf fld Is MetaData.TreeNodeDataItem Then
-            Dim tfld As MetaData.TreeNodeDataItem = DirectCast(fld, MetaData.TreeNodeDataItem)
+        ElseIf TypeOf fld Is Core.MetaData.TreeNodeDataItem Then
+            Dim tfld As Core.MetaData.TreeNodeDataItem = DirectCast(fld, Core.MetaData.TreeNodeDataItem)
             Dim tdv As IDataView = New Directories.TreeNodesDataView(tfld.Tree, "", True, True, True, False, True)
             ' For tree fields the drop-down item is optional. Without one, a plain drop-down
             ' with no comment is built, and the addition buttons come from the tree field
@@ -194,20 +194,20 @@ Partial Public Class PODialogWindow(Of T As PersistableObject)
                 End If
                 ExtensionManager.AddControlToExtensionsList(cc, fld, uf.ReadOnlySource)
             End If
-        ElseIf TypeOf fld Is MetaData.NumberDataItem Then
-            Dim nfld As MetaData.NumberDataItem = DirectCast(fld, MetaData.NumberDataItem)
+        ElseIf TypeOf fld Is Core.MetaData.NumberDataItem Then
+            Dim nfld As Core.MetaData.NumberDataItem = DirectCast(fld, Core.MetaData.NumberDataItem)
             Dim nc As PopupCalcEditExt = AddNumericControl(lg, uf.Name, cap, nfld.Length, nfld.Precision, nfld.Required, nfld.AllowNegativeNumbers, nfld.UseCurrencyFormat, uf.StoreValue)
             ExtensionManager.AddControlToExtensionsList(nc, fld, uf.ReadOnlySource)
-        ElseIf TypeOf fld Is MetaData.DateDataItem Then
-            Dim dfld As MetaData.DateDataItem = DirectCast(fld, MetaData.DateDataItem)
+        ElseIf TypeOf fld Is Core.MetaData.DateDataItem Then
+            Dim dfld As Core.MetaData.DateDataItem = DirectCast(fld, Core.MetaData.DateDataItem)
             Dim dc As DateEditControl = AddDateControl(lg, uf.Name, cap, dfld.UseLongDate, dfld.Required, uf.StoreValue)
             ExtensionManager.AddControlToExtensionsList(dc, fld, uf.ReadOnlySource)
-        ElseIf TypeOf fld Is MetaData.TimeDataItem Then
-            Dim tfld As MetaData.TimeDataItem = DirectCast(fld, MetaData.TimeDataItem)
+        ElseIf TypeOf fld Is Core.MetaData.TimeDataItem Then
+            Dim tfld As Core.MetaData.TimeDataItem = DirectCast(fld, Core.MetaData.TimeDataItem)
             Dim tc As TimeEditControl = AddTimeControl(lg, uf.Name, cap, tfld.ShowSeconds, tfld.Required, uf.StoreValue)
             ExtensionManager.AddControlToExtensionsList(tc, fld, uf.ReadOnlySource)
-        ElseIf TypeOf fld Is MetaData.BooleanDataItem Then
-            Dim bfld As MetaData.BooleanDataItem = DirectCast(fld, MetaData.BooleanDataItem)
+        ElseIf TypeOf fld Is Core.MetaData.BooleanDataItem Then
+            Dim bfld As Core.MetaData.BooleanDataItem = DirectCast(fld, Core.MetaData.BooleanDataItem)
             Dim bc As CheckEditExt = AddBooleanControl(lg, uf.Name, cap, uf.StoreValue, False)
             ExtensionManager.AddControlToExtensionsList(bc, fld, uf.ReadOnlySource)
         End If

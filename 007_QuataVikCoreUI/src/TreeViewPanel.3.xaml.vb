@@ -14,16 +14,6 @@ Imports System.Windows.Data
 Partial Public Class TreeViewPanel
     Inherits DevExpress.Xpf.Docking.DocumentPanel
 
-    Friend WithEvents BarManager As DevExpress.Xpf.Bars.BarManager
-    Friend WithEvents bDataViewAdd As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents bDataViewEdit As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents bDataViewDelete As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents bDataViewCreateCopy As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents bDataViewDocument As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents bDocumentHistory As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents bExpandCollapseNodes As DevExpress.Xpf.Bars.BarCheckItem
-    Friend WithEvents RibbonDefaultPageCategory As DevExpress.Xpf.Ribbon.RibbonDefaultPageCategory
-    Friend WithEvents TreeContextMenu As DevExpress.Xpf.Bars.PopupMenu
 
 
 

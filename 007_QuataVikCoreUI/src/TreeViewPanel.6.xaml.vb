@@ -14,13 +14,6 @@ Imports DevExpress.Xpf.Printing
 Partial Public Class TreeViewPanel
     Inherits DevExpress.Xpf.Docking.DocumentPanel
 
-    Friend WithEvents detailLayoutManager As DevExpress.Xpf.Docking.DockLayoutManager
-    Friend WithEvents MainPanel As DevExpress.Xpf.Docking.LayoutPanel
-    Friend WithEvents TotalsPanel As DevExpress.Xpf.Docking.LayoutPanel
-    Friend WithEvents DetailsPanel As DevExpress.Xpf.Docking.LayoutPanel
-    Friend WithEvents RibbonStatusBar As DevExpress.Xpf.Ribbon.RibbonStatusBarControl
-    Friend WithEvents StatusBarCurrentRowLink As DevExpress.Xpf.Bars.BarStaticItemLink
-    Friend WithEvents StatusBarSelectedRowsLink As DevExpress.Xpf.Bars.BarStaticItemLink
 
 End Class
 

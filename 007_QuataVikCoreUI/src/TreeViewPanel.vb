@@ -16,8 +16,6 @@ Partial Public Class TreeViewPanel
 
  Private ReadOnly itv As ITreeView
 
- Friend WithEvents Tree As TreeListControl
- Friend WithEvents DetailsPanelSc As FlowDocumentScrollViewer
 
 #Region "variables"
 

@@ -10,7 +10,7 @@ Imports System.Windows.Input
 Public Class UserReportDataView
     Inherits DataView(Of ExtendableRow, BusinessObjectsServerBase)
 
-    Private UserRepDef As MetaData.UserReportDefinition
+    Private UserRepDef As Core.MetaData.UserReportDefinition
     Private mIsDialogSupported As Boolean
     Private MyBos As BusinessObjectsServerBase
     Private mCaption As String
@@ -18,16 +18,16 @@ Public Class UserReportDataView
 
 
     Sub New(UserRepName As String, bos As BusinessObjectsServerBase)
-        UserRepDef = MetaData.UserReportDefinition.LoadFromDB(UserRepName, bos, True)
+        UserRepDef = Core.MetaData.UserReportDefinition.LoadFromDB(UserRepName, bos, True)
         UserRepDef.Handler = bos.MetaDataInfo.UserReportHandler(UserRepDef.Name)
 
         DataProvider = New UserReportDataProvider(bos, UserRepDef.DataProvider, UserRepDef)
 
         ' A definition column is added only when the provider exposes it, or when the schema has
         ' it as a Column or Expression source. Any other column is skipped without error.
-        For Each c As MetaData.UserReportColumn In UserRepDef.UserReportColumns
+        For Each c As Core.MetaData.UserReportColumn In UserRepDef.UserReportColumns
             Dim dp As IDataView.DataColumn = Nothing
-            Dim dps As MetaData.ExtendableRowColumn = Nothing
+            Dim dps As Core.MetaData.ExtendableRowColumn = Nothing
 
             If DataProvider.Columns.TryGetValue(c.Name, dp) Then
                 ' A blank definition caption falls back to the provider's caption.
@@ -35,18 +35,18 @@ Public Class UserReportDataView
                 ctr.Visible = c.Visible
                 ctr.FooterSum = c.FooterSum
             Else
-                If DataProvider.Schema.Columns.TryGetValue(c.Name, dps) AndAlso (dps.SourceType = MetaData.ColumnSourceType.Column Or dps.SourceType = MetaData.ColumnSourceType.Expression) Then
+                If DataProvider.Schema.Columns.TryGetValue(c.Name, dps) AndAlso (dps.SourceType = Core.MetaData.ColumnSourceType.Column Or dps.SourceType = Core.MetaData.ColumnSourceType.Expression) Then
                     Dim dctype As DataColumnType
                     Select Case dps.Type
-                        Case MetaData.ColumnType.varchar, MetaData.ColumnType.nvarchar, MetaData.ColumnType.code
+                        Case Core.MetaData.ColumnType.varchar, Core.MetaData.ColumnType.nvarchar, Core.MetaData.ColumnType.code
                             dctype = DataColumnType.String
-                        Case MetaData.ColumnType.money
+                        Case Core.MetaData.ColumnType.money
                             dctype = DataColumnType.Money
-                        Case MetaData.ColumnType.number
+                        Case Core.MetaData.ColumnType.number
                             dctype = DataColumnType.Number
-                        Case MetaData.ColumnType.datetime
+                        Case Core.MetaData.ColumnType.datetime
                             dctype = DataColumnType.Date
-                        Case MetaData.ColumnType.bool
+                        Case Core.MetaData.ColumnType.bool
                             dctype = DataColumnType.Boolean
                         ' Types not listed become Other, which the export formats as text.
                         Case Else
@@ -114,24 +114,24 @@ Public Class UserReportDataView
     ''' Adds the control for one field, or recurses into a group. In refresh mode controls are
     ''' filled from the last applied parameters; otherwise they take the data item's default.
     ''' </summary>
-    Private Sub AddControlToDialog(dlg As DialogWindow, el As MetaData.UIElement, isRefreshMode As Boolean, Optional parent As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing)
+    Private Sub AddControlToDialog(dlg As DialogWindow, el As Core.MetaData.UIElement, isRefreshMode As Boolean, Optional parent As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing)
 
 
-        Dim uif As MetaData.UIField = TryCast(el, MetaData.UIField)
-        Dim uig As MetaData.UIGroup = TryCast(el, MetaData.UIGroup)
+        Dim uif As Core.MetaData.UIField = TryCast(el, Core.MetaData.UIField)
+        Dim uig As Core.MetaData.UIGroup = TryCast(el, Core.MetaData.UIGroup)
 
         If Not IsNothing(uif) Then
             Dim ah As HorizontalAlignment
             ' Values not listed leave ah at its default, Left. The alignment is only passed to
             ' comment drop-downs.
             Select Case uif.HorizontalAlignment
-                Case MetaData.HorizontalAlignment.Stretch
+                Case Core.MetaData.HorizontalAlignment.Stretch
                     ah = HorizontalAlignment.Stretch
-                Case MetaData.HorizontalAlignment.Left
+                Case Core.MetaData.HorizontalAlignment.Left
                     ah = HorizontalAlignment.Left
-                Case MetaData.HorizontalAlignment.Right
+                Case Core.MetaData.HorizontalAlignment.Right
                     ah = HorizontalAlignment.Right
-                Case MetaData.HorizontalAlignment.Center
+                Case Core.MetaData.HorizontalAlignment.Center
                     ah = HorizontalAlignment.Center
             End Select
 
@@ -149,8 +149,8 @@ Public Class UserReportDataView
                     End If
                 End If
 
-                If TypeOf uif.DataItem Is MetaData.StringDataItem Then
-                    Dim ItemSource As MetaData.StringDataItem = uif.DataItem
+                If TypeOf uif.DataItem Is Core.MetaData.StringDataItem Then
+                    Dim ItemSource As Core.MetaData.StringDataItem = uif.DataItem
                     If uif.DropDownItem Is Nothing Then
                         Dim txtEditor As TextEditExt
                         txtEditor = dlg.AddStringControl(parent, uif.Name, cpn, ItemSource.Length, ItemSource.Required, uif.StoreValue)
@@ -165,7 +165,7 @@ Public Class UserReportDataView
                         ' When the item name differs from its group, the name selects a stored
                         ' view definition for the drop-down. A default definition is not applied.
                         If uif.DropDownItem.Group <> uif.DropDownItem.Name Then
-                            Dim tdfn As MetaData.DataViewDefinition = QuataVik.Core.MetaData.DataViewDefinition.LoadFromDB(uif.DropDownItem.Group, uif.DropDownItem.Name, Settings.HostingEnvironment().BOS)
+                            Dim tdfn As Core.MetaData.DataViewDefinition = QuataVik.Core.MetaData.DataViewDefinition.LoadFromDB(uif.DropDownItem.Group, uif.DropDownItem.Name, Settings.HostingEnvironment().BOS)
                             If Not IsNothing(tdfn) AndAlso Not tdfn.IsDefault Then
                                 dvDropDown.ApplyDataViewDefinition(tdfn)
                             End If
@@ -200,8 +200,8 @@ Public Class UserReportDataView
                             End If
                         End If
                     End If
-                ElseIf TypeOf uif.DataItem Is MetaData.TreeNodeDataItem Then
-                    Dim ItemSource As MetaData.TreeNodeDataItem = uif.DataItem
+                ElseIf TypeOf uif.DataItem Is Core.MetaData.TreeNodeDataItem Then
+                    Dim ItemSource As Core.MetaData.TreeNodeDataItem = uif.DataItem
                     ' Tree data items always use a tree-node view as the drop-down source. The
                     ' tree's code length sets the field width.
                     Dim dvTree As IDataView = New Directories.TreeNodesDataView(ItemSource.Tree, "", True, True, True, False, True)
@@ -235,8 +235,8 @@ Public Class UserReportDataView
                             If uif.DataItem.DefaultValue IsNot Nothing Then ctr.Code = CStr(uif.DataItem.DefaultValue)
                         End If
                     End If
-                ElseIf TypeOf uif.DataItem Is MetaData.NumberDataItem Then
-                    Dim ItemSource As MetaData.NumberDataItem = uif.DataItem
+                ElseIf TypeOf uif.DataItem Is Core.MetaData.NumberDataItem Then
+                    Dim ItemSource As Core.MetaData.NumberDataItem = uif.DataItem
                     Dim ctr As PopupCalcEditExt = dlg.AddNumericControl(parent, uif.Name, cpn, ItemSource.Length, ItemSource.Precision, ItemSource.Required, ItemSource.AllowNegativeNumbers, ItemSource.UseCurrencyFormat, uif.StoreValue)
                     If isRefreshMode Then
                         Dim itmCurValue = GetParameterValue(uif.Name)
@@ -245,8 +245,8 @@ Public Class UserReportDataView
                         If uif.DataItem.DefaultValue IsNot Nothing Then ctr.Value = CDec(uif.DataItem.DefaultValue)
                     End If
 
-                ElseIf TypeOf uif.DataItem Is MetaData.DateDataItem Then
-                    Dim ItemSource As MetaData.DateDataItem = uif.DataItem
+                ElseIf TypeOf uif.DataItem Is Core.MetaData.DateDataItem Then
+                    Dim ItemSource As Core.MetaData.DateDataItem = uif.DataItem
                     Dim ctr As DateEditControl
                     ctr = dlg.AddDateControl(parent, uif.Name, cpn, ItemSource.UseLongDate, ItemSource.Required, uif.StoreValue)
                     If isRefreshMode Then
@@ -267,8 +267,8 @@ Public Class UserReportDataView
                             End If
                         End If
                     End If
-                ElseIf TypeOf uif.DataItem Is MetaData.TimeDataItem Then
-                    Dim ItemSource As MetaData.TimeDataItem = uif.DataItem
+                ElseIf TypeOf uif.DataItem Is Core.MetaData.TimeDataItem Then
+                    Dim ItemSource As Core.MetaData.TimeDataItem = uif.DataItem
                     Dim ctr As TimeEditControl = dlg.AddTimeControl(parent, uif.Name, cpn, ItemSource.ShowSeconds, ItemSource.Required, uif.StoreValue)
                     If isRefreshMode Then
                         Dim itmCurValue = GetParameterValue(uif.Name)
@@ -276,8 +276,8 @@ Public Class UserReportDataView
                     Else
                         If uif.DataItem.DefaultValue IsNot Nothing Then ctr.EditValue = CStr(uif.DataItem.DefaultValue)
                     End If
-                ElseIf TypeOf uif.DataItem Is MetaData.BooleanDataItem Then
-                    Dim ItemSource As MetaData.BooleanDataItem = uif.DataItem
+                ElseIf TypeOf uif.DataItem Is Core.MetaData.BooleanDataItem Then
+                    Dim ItemSource As Core.MetaData.BooleanDataItem = uif.DataItem
                     Dim ctr As CheckEditExt = dlg.AddBooleanControl(parent, uif.Name, cpn, uif.StoreValue, False)
                     If isRefreshMode Then
                         Dim itmCurValue = GetParameterValue(uif.Name)
@@ -297,7 +297,7 @@ Public Class UserReportDataView
                     gr = .AddVerticalLayoutGroup(parent, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, uig.Caption)
                 End If
 
-                For Each ui As MetaData.UIElement In uig.Elements
+                For Each ui As Core.MetaData.UIElement In uig.Elements
                     AddControlToDialog(dlg, ui, isRefreshMode, gr)
                 Next
             End With
@@ -329,7 +329,7 @@ Public Class UserReportDataView
             ' The store-values button is offered only on the first run, not on refresh.
             If Not isRefreshMode Then dlg.AddStoreValuesButton(buttonGroup)
 
-            For Each el As MetaData.UIElement In UserRepDef.UserReportDlg.Elements
+            For Each el As Core.MetaData.UIElement In UserRepDef.UserReportDlg.Elements
                 ' Only the first element shares the horizontal group with the button. The rest go
                 ' to the top level.
                 If isM Then
@@ -393,7 +393,7 @@ Public Class UserReportDataView
             Next
 
             If Not IsNothing(UserRepDef.SortOrder) Then
-                For Each co As MetaData.ExtendableRowSortOrderItem In UserRepDef.SortOrder
+                For Each co As Core.MetaData.ColumnOrder In UserRepDef.SortOrder
                     Dim colName As String = co.Name
                     If co.Descending Then
                         dvp.ColumnSortOrder(colName) = DevExpress.Data.ColumnSortOrder.Descending
@@ -403,7 +403,7 @@ Public Class UserReportDataView
                 Next
             End If
 
-            For Each dvdc As MetaData.UserReportColumn In UserRepDef.UserReportColumns
+            For Each dvdc As Core.MetaData.UserReportColumn In UserRepDef.UserReportColumns
                 ' Visibility is reapplied from the definition after the grid has built its
                 ' columns.
                 dvp.Grid.Columns(dvdc.Name).Visible = dvdc.Visible
@@ -448,15 +448,15 @@ Public Class UserReportDataView
 
         Dim fns As String = "_" & DateExtension.FormatYYYYMMDD(Date.Now) & "_" + Left(DateExtension.FormatHHMMSS(Date.Now), 4)
         Try
-            Dim xt As MetaData.ExcelTransformation = UserRepDef.ExcelTransformation
-            Dim userRepMode As MetaData.UserRepExcelShowMode = xt.Mode
+            Dim xt As Core.MetaData.ExcelTransformation = UserRepDef.ExcelTransformation
+            Dim userRepMode As Core.MetaData.UserRepExcelShowMode = xt.Mode
             fullTmpFilePath = ""
 
             ' The output path is chosen in this order: an explicit OutputFile, then a temp file
             ' named after the copied file in FileCopy mode, then a generated temp name.
             If xt.OutputFile.Trim <> "" Then
                 fullTmpFilePath = xt.OutputFile
-            ElseIf xt.Mode = MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
                 ' The copy is saved under the source file's name in the temp folder, so the source
                 ' file is not overwritten.
                 fullTmpFilePath = TempFileByName(xt.CopyFile)
@@ -474,13 +474,13 @@ Public Class UserReportDataView
 
             ' File mode opens OutputFile and saves back to it, unless a time suffix changes the
             ' name.
-            If xt.Mode = MetaData.UserRepExcelShowMode.File Then
+            If xt.Mode = Core.MetaData.UserRepExcelShowMode.File Then
                 s = x1.Workbooks.Open(xt.OutputFile)
-            ElseIf xt.Mode = MetaData.UserRepExcelShowMode.Program Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.Program Then
                 s = x1.Workbooks.Add
-            ElseIf xt.Mode = MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
                 s = x1.Workbooks.Open(xt.CopyFile)
-            ElseIf xt.Mode = MetaData.UserRepExcelShowMode.Template Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.Template Then
 
                 Dim ct As String = ""
                 Dim fst As System.IO.MemoryStream = MyBos.CSBase().LoadUserReportTemplate(xt.TemplateCode, ct)
@@ -564,7 +564,7 @@ Public Class UserReportDataView
             With sr
                 ' Existing contents in the target block are cleared, except in FileCopy mode and
                 ' in insert mode.
-                If (userRepMode <> MetaData.UserRepExcelShowMode.FileCopy) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
+                If (userRepMode <> Core.MetaData.UserRepExcelShowMode.FileCopy) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
                     .Range(.Cells(r, c), .Cells(rLast, cLast)).ClearContents()
                 End If
 
@@ -645,7 +645,7 @@ Public Class UserReportDataView
                 ' Number formats are set only when the workbook is built from scratch, so files
                 ' and templates keep their own formats. They are set before the values are
                 ' written, so "@" columns keep codes as text.
-                If userRepMode = MetaData.UserRepExcelShowMode.Program Then
+                If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                     For i As Integer = 0 To ColFromRangeCount - 1
                         If Columns.ViewList(i).Visible Then
 
@@ -709,7 +709,7 @@ Public Class UserReportDataView
                             End If
 
                             Dim ranf As Microsoft.Office.Interop.Excel.Range = .Cells(rIndex, rc + cIndex)
-                            If userRepMode = MetaData.UserRepExcelShowMode.Program Then
+                            If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                                 Select Case dvp1.Type
                                     Case DataColumnType.String, DataColumnType.Other
                                         ranf.NumberFormat = "@"
@@ -744,7 +744,7 @@ Public Class UserReportDataView
                 If rEndData >= rstart Then
                     With sr.Range(.Cells(rstart, rc), .Cells(rEndData, rc + cIndex - 1))
                         If UserRepDef.ExcelTransformation.ShowBorders Then .Borders.LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
-                        If userRepMode = MetaData.UserRepExcelShowMode.Program Then
+                        If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                             .Columns.AutoFit()
                         End If
                     End With
@@ -775,7 +775,7 @@ Public Class UserReportDataView
 
         ' In Excel show mode the data is loaded and exported straight to a spreadsheet file
         ' instead of the grid.
-        If UserRepDef.ShowMode = MetaData.UserReportShowMode.Excel Then
+        If UserRepDef.ShowMode = Core.MetaData.UserReportShowMode.Excel Then
             LoadData()
             ExportToExcelSpreadSheet()
         Else
@@ -843,13 +843,13 @@ Public Class UserReportDataView
 
         Dim fns As String = "_" & DateExtension.FormatYYYYMMDD(Date.Now) & "_" + Left(DateExtension.FormatHHMMSS(Date.Now), 4)
         Try
-            Dim xt As MetaData.ExcelTransformation = UserRepDef.ExcelTransformation
-            Dim userRepMode As MetaData.UserRepExcelShowMode = xt.Mode
+            Dim xt As Core.MetaData.ExcelTransformation = UserRepDef.ExcelTransformation
+            Dim userRepMode As Core.MetaData.UserRepExcelShowMode = xt.Mode
             fullTmpFilePath = ""
 
             If xt.OutputFile.Trim <> "" Then
                 fullTmpFilePath = xt.OutputFile
-            ElseIf xt.Mode = MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
                 fullTmpFilePath = TempFileByName(xt.CopyFile)
                 fullTmpFilePath = Path.Combine(IO.Path.GetDirectoryName(fullTmpFilePath), Path.GetFileNameWithoutExtension(fullTmpFilePath) + IO.Path.GetExtension(xt.CopyFile))
             Else
@@ -867,11 +867,11 @@ Public Class UserReportDataView
             ' --- 
             xl.DocumentSettings.Calculation.Mode = DevExpress.Spreadsheet.CalculationMode.Manual
 
-            If xt.Mode = MetaData.UserRepExcelShowMode.File Then
+            If xt.Mode = Core.MetaData.UserRepExcelShowMode.File Then
                 x1.LoadFile(xt.OutputFile)
-            ElseIf xt.Mode = MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
                 x1.LoadFile(xt.CopyFile)
-            ElseIf xt.Mode = MetaData.UserRepExcelShowMode.Template Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.Template Then
                 Dim ct As String = ""
                 Dim fst As System.IO.MemoryStream = MyBos.CSBase().LoadUserReportTemplate(xt.TemplateCode, ct)
                 If Not IsNothing(fst) Then
@@ -951,7 +951,7 @@ Public Class UserReportDataView
             With sr
                 ' Gridlines are turned on explicitly for the sheet being filled.
                 .ActiveView.ShowGridlines = True
-                If (userRepMode <> MetaData.UserRepExcelShowMode.FileCopy) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
+                If (userRepMode <> Core.MetaData.UserRepExcelShowMode.FileCopy) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
                     ' FromLTRB takes the left column and top row first, the reverse of the
                     ' Cells(row, column) order.
                     .Range.FromLTRB(c, r, cLast, rLast).ClearContents()
@@ -1018,7 +1018,7 @@ Public Class UserReportDataView
                 Dim rIndex As Integer = rstart
 
 
-                If userRepMode = MetaData.UserRepExcelShowMode.Program Then
+                If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                     For i As Integer = 0 To ColFromRangeCount - 1
                         If Columns.ViewList(i).Visible Then
 
@@ -1078,7 +1078,7 @@ Public Class UserReportDataView
                             End If
 
                             Dim ranf As DevExpress.Spreadsheet.Range = .Cells(rIndex, rc + cIndex)
-                            If userRepMode = MetaData.UserRepExcelShowMode.Program Then
+                            If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                                 Select Case dvp1.Type
                                     Case DataColumnType.String, DataColumnType.Other
                                         ranf.NumberFormat = "@"
@@ -1110,7 +1110,7 @@ Public Class UserReportDataView
                 If rEndData >= rstart Then
                     With sr.Range.FromLTRB(rc, rstart, rc + cIndex - 1, rEndData)
                         If UserRepDef.ExcelTransformation.ShowBorders Then .Borders.SetAllBorders(Color.Gray, DevExpress.Spreadsheet.BorderLineStyle.Thin)
-                        If userRepMode = MetaData.UserRepExcelShowMode.Program Then
+                        If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                             .AutoFitColumns()
                         End If
                     End With

@@ -124,14 +124,14 @@ Public Class XtraReportTemplate
     ''' </summary>
     Private Sub XtraReportTemplate_DesignerLoaded(ByVal sender As Object, ByVal e As DesignerLoadedEventArgs) Handles MyBase.DesignerLoaded
         Dim DisplayName As String = ""
-        Dim CalcFieldsInfo As List(Of MetaData.CalculatedFieldInfo)
+        Dim CalcFieldsInfo As List(Of Core.MetaData.CalculatedFieldInfo)
 
         If Not IsNothing(PrintObject) Then
             CalcFieldsInfo = PrintObject.GetCalculatedFieldsInfo
             Me.DataSource = PrintObject.InitDesignerByDocumentType(DisplayName)
 
             If Not IsNothing(CalcFieldsInfo) AndAlso CalcFieldsInfo.Count > 0 Then
-                For Each CalcField As MetaData.CalculatedFieldInfo In CalcFieldsInfo
+                For Each CalcField As Core.MetaData.CalculatedFieldInfo In CalcFieldsInfo
                     Dim field As New DevExpress.XtraReports.UI.CalculatedField()
 
                     field.Name = CalcField.Name

@@ -154,12 +154,12 @@ Namespace Directories
 		''' order follows the extension definition.
 		''' </summary>
 		Private Sub AddDynamicColumns()
-			For Each col As MetaData.UIElement In mTree.ExtensionDefinition.Elements
+			For Each col As Core.MetaData.UIElement In mTree.ExtensionDefinition.Elements
 				AddDynamicColumnsInner(col)
 			Next
 
-			For Each t As MetaData.UITab In mTree.ExtensionDefinition.Tabs
-				For Each col As MetaData.UIElement In t.Elements
+			For Each t As Core.MetaData.UITab In mTree.ExtensionDefinition.Tabs
+				For Each col As Core.MetaData.UIElement In t.Elements
 					AddDynamicColumnsInner(col)
 				Next
 			Next
@@ -169,33 +169,33 @@ Namespace Directories
 		''' Groups are walked recursively, so nested fields also get columns. Elements that are
 		''' neither group nor field add no column. Data items of other types get a General column.
 		''' </summary>
-		Private Sub AddDynamicColumnsInner(ByVal HeaderUIElement As MetaData.UIElement)
-			If TypeOf HeaderUIElement Is MetaData.UIGroup Then
-				Dim uig As MetaData.UIGroup
-				uig = CType(HeaderUIElement, MetaData.UIGroup)
+		Private Sub AddDynamicColumnsInner(ByVal HeaderUIElement As Core.MetaData.UIElement)
+			If TypeOf HeaderUIElement Is Core.MetaData.UIGroup Then
+				Dim uig As Core.MetaData.UIGroup
+				uig = CType(HeaderUIElement, Core.MetaData.UIGroup)
 
-				For Each e As MetaData.UIElement In uig.Elements
+				For Each e As Core.MetaData.UIElement In uig.Elements
 					AddDynamicColumnsInner(e)
 				Next
 
-			ElseIf TypeOf HeaderUIElement Is MetaData.UIField Then
-				Dim dataItem As MetaData.DataItem = CType(HeaderUIElement, MetaData.UIField).DataItem
+			ElseIf TypeOf HeaderUIElement Is Core.MetaData.UIField Then
+				Dim dataItem As Core.MetaData.DataItem = CType(HeaderUIElement, Core.MetaData.UIField).DataItem
 				Dim valueType As DataColumnType = DataColumnType.General
-				If TypeOf dataItem Is MetaData.NumberDataItem Then
+				If TypeOf dataItem Is Core.MetaData.NumberDataItem Then
 					valueType = DataColumnType.Number
-				ElseIf TypeOf dataItem Is MetaData.DateDataItem Then
+				ElseIf TypeOf dataItem Is Core.MetaData.DateDataItem Then
 					valueType = DataColumnType.DataTime
-				ElseIf TypeOf dataItem Is MetaData.BooleanDataItem Then
+				ElseIf TypeOf dataItem Is Core.MetaData.BooleanDataItem Then
 					valueType = DataColumnType.Boolean
-				ElseIf TypeOf dataItem Is MetaData.StringDataItem OrElse TypeOf dataItem Is MetaData.TreeNodeDataItem Then
+				ElseIf TypeOf dataItem Is Core.MetaData.StringDataItem OrElse TypeOf dataItem Is Core.MetaData.TreeNodeDataItem Then
 					valueType = DataColumnType.String
 				End If
 
 				Dim col As DataViewColumn = Columns.AddDynamic(dataItem.Name, dataItem.Caption, dataItem.Name, valueType)
-				If TypeOf dataItem Is MetaData.DateDataItem Then
+				If TypeOf dataItem Is Core.MetaData.DateDataItem Then
 					col.Format = "dd/MM/yy H:mm:ss"
-				ElseIf TypeOf dataItem Is MetaData.NumberDataItem Then
-					Dim nd As MetaData.NumberDataItem = CType(dataItem, MetaData.NumberDataItem)
+				ElseIf TypeOf dataItem Is Core.MetaData.NumberDataItem Then
+					Dim nd As Core.MetaData.NumberDataItem = CType(dataItem, Core.MetaData.NumberDataItem)
 					' The number format follows the data item's length and precision.
 					col.Format = DecimalExtension.GetCurrencyFormat(nd.Length, nd.Precision)
 				End If

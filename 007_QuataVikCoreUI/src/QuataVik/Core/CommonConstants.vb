@@ -1,6 +1,6 @@
 Imports QuataVik.Core.UI
 Namespace Global.QuataVik.Core
-Partial Public Class CommonConstants
+Partial Public Class UICommonConstants
 
     ''' <summary>
     ''' Command bar identifiers for custom commands added to splash screen

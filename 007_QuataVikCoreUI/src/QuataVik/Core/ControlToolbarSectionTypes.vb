@@ -1,6 +1,6 @@
 Imports QuataVik.Core.UI
 Namespace Global.QuataVik.Core
-Partial Public Class CommonConstants
+Partial Public Class UICommonConstants
 
     ''' <summary>
     ''' Position of a command within a control toolbar.
