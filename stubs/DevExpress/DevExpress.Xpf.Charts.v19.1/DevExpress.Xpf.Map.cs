@@ -93,7 +93,10 @@ namespace DevExpress.Xpf.Map
         }
     }
 
-    public abstract class LayerBase : Control { }
+    public abstract class LayerBase : Control
+    {
+        public MapControl Map { get; internal set; }
+    }
 
     public class ImageLayer : LayerBase
     {
@@ -115,13 +118,27 @@ namespace DevExpress.Xpf.Map
 
     public class MapItemCollection : ObservableCollection<MapItem> { }
 
-    public class MapItemStorage
+    public class MapItemStorage : DependencyObject
     {
         public MapItemCollection Items { get; } = new MapItemCollection();
     }
 
     public class VectorLayer : LayerBase
     {
+        /// <summary>The map point under a point of the layer, by the owning map's centre and zoom (spherical Mercator, 256-pixel tiles).</summary>
+        public GeoPoint ScreenToGeoPoint(Point point)
+        {
+            var map = Map;
+            var c = map == null ? new GeoPoint() : map.CenterPoint;
+            double zoom = map == null ? 1 : map.ZoomLevel, size = 256 * Math.Pow(2, zoom);
+            double cx = (c.Longitude + 180) / 360 * size;
+            double sin = Math.Sin(c.Latitude * Math.PI / 180);
+            double cy = (0.5 - Math.Log((1 + sin) / (1 - sin)) / (4 * Math.PI)) * size;
+            double x = cx + point.X - ActualWidth / 2, y = cy + point.Y - ActualHeight / 2;
+            double lon = x / size * 360 - 180;
+            double lat = 90 - 360 * Math.Atan(Math.Exp((y / size - 0.5) * 2 * Math.PI)) / Math.PI;
+            return new GeoPoint(lat, lon);
+        }
         public MapItemStorage Data { get; set; }
     }
 
@@ -149,16 +166,30 @@ namespace DevExpress.Xpf.Map
     }
     public delegate void MapItemSelectionChangedEventHandler(object sender, MapItemSelectionChangedEventArgs e);
 
+    public class MapHitInfo
+    {
+        public MapHitInfo(Point point, object item) { HitPoint = point; HitObjects = item == null ? new object[0] : new[] { item }; }
+        public Point HitPoint { get; private set; }
+        public object[] HitObjects { get; private set; }
+        public bool InMapPushpin { get { return HitObjects.Length > 0 && HitObjects[0] is MapPushpin; } }
+        public MapPushpin MapPushpin { get { return InMapPushpin ? (MapPushpin)HitObjects[0] : null; } }
+    }
+
     /// <summary>The map: its layers, centre, zoom and selected items.</summary>
     [ContentProperty("Layers")]
     public class MapControl : Control
     {
         readonly List<object> selected = new List<object>();
+        public MapControl() { Layers.CollectionChanged += (s, e) => { if (e.NewItems != null) foreach (LayerBase l in e.NewItems) l.Map = this; }; }
         public LayerCollection Layers { get; } = new LayerCollection();
         public GeoPoint CenterPoint { get; set; } = new GeoPoint();
         public double ZoomLevel { get; set; } = 1;
         public double MinZoomLevel { get; set; } = 1;
         public double MaxZoomLevel { get; set; } = 20;
+        public bool EnableScrolling { get; set; } = true;
+        public bool EnableZooming { get; set; } = true;
+        /// <summary>Nothing is drawn, so a point hits the selected item, if any.</summary>
+        public MapHitInfo CalcHitInfo(Point point) { return new MapHitInfo(point, selected.Count > 0 ? selected[0] : null); }
         public ScalePanelOptions ScalePanelOptions { get; set; } = new ScalePanelOptions();
         public CoordinatesPanelOptions CoordinatesPanelOptions { get; set; } = new CoordinatesPanelOptions();
         public IList<object> SelectedItems { get { return selected; } }
@@ -172,6 +203,14 @@ namespace DevExpress.Xpf.Map
             SelectionChanged?.Invoke(this, new MapItemSelectionChangedEventArgs(new List<object>(selected)));
         }
 
-        public void ZoomToFit(IEnumerable<MapItem> items) { }
+        public void ZoomToFit(IEnumerable<MapItem> items) { ZoomToFit(items, 0); }
+
+        /// <summary>Centres the map on the pushpins of the items.</summary>
+        public void ZoomToFit(IEnumerable<MapItem> items, double paddingFactor)
+        {
+            var pts = System.Linq.Enumerable.ToList(System.Linq.Enumerable.Where(System.Linq.Enumerable.OfType<MapPushpin>(items), p => p.Location != null));
+            if (pts.Count == 0) return;
+            CenterPoint = new GeoPoint(System.Linq.Enumerable.Average(pts, p => p.Location.Latitude), System.Linq.Enumerable.Average(pts, p => p.Location.Longitude));
+        }
     }
 }

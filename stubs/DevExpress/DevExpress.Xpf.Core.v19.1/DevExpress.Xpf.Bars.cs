@@ -23,7 +23,7 @@ namespace DevExpress.Xpf.Bars
     public enum ContextMenuOpenReason { None, Mouse, Keyboard }
     public enum ItemClickMode { Click, CanExecute }
 
-    public interface IBarItem { }
+    public interface IBarItem { string Name { get; } }
 
     public delegate void ItemClickEventHandler(object sender, ItemClickEventArgs e);
 
@@ -42,13 +42,17 @@ namespace DevExpress.Xpf.Bars
         public static readonly DependencyProperty CommandParameterProperty = DependencyProperty.Register("CommandParameter", typeof(object), typeof(BarItem), new PropertyMetadata(null));
         public static readonly DependencyProperty ContentProperty = DependencyProperty.Register("Content", typeof(object), typeof(BarItem), new PropertyMetadata(null));
         public static readonly DependencyProperty IsVisibleProperty = DependencyProperty.Register("IsVisible", typeof(bool), typeof(BarItem), new PropertyMetadata(true));
+        public static readonly DependencyProperty GlyphProperty = DependencyProperty.Register("Glyph", typeof(ImageSource), typeof(BarItem), new PropertyMetadata(null));
+        public static readonly DependencyProperty LargeGlyphProperty = DependencyProperty.Register("LargeGlyph", typeof(ImageSource), typeof(BarItem), new PropertyMetadata(null));
 
         public ICommand Command { get { return (ICommand)GetValue(CommandProperty); } set { SetValue(CommandProperty, value); } }
         public object CommandParameter { get { return GetValue(CommandParameterProperty); } set { SetValue(CommandParameterProperty, value); } }
         public object Content { get { return GetValue(ContentProperty); } set { SetValue(ContentProperty, value); } }
         public bool IsVisible { get { return (bool)GetValue(IsVisibleProperty); } set { SetValue(IsVisibleProperty, value); } }
-        public ImageSource Glyph { get; set; }
-        public ImageSource LargeGlyph { get; set; }
+        public ImageSource Glyph { get { return (ImageSource)GetValue(GlyphProperty); } set { SetValue(GlyphProperty, value); } }
+        public ImageSource LargeGlyph { get { return (ImageSource)GetValue(LargeGlyphProperty); } set { SetValue(LargeGlyphProperty, value); } }
+        public DataTemplate ContentTemplate { get; set; }
+        public string CategoryName { get; set; }
         public GlyphSize GlyphSize { get; set; }
         public GlyphSize LargeGlyphSize { get; set; }
         public object Hint { get; set; }
@@ -106,6 +110,8 @@ namespace DevExpress.Xpf.Bars
         protected override BarItemLink CreateLinkCore() { return new BarStaticItemLink(); }
         public BarItemAutoSizeMode AutoSizeMode { get; set; }
         public HorizontalAlignment ContentAlignment { get; set; }
+        public event ItemClickEventHandler ItemDoubleClick;
+        public void PerformDoubleClick() { ItemDoubleClick?.Invoke(this, new ItemClickEventArgs(this, null)); }
         public double ItemMinWidth { get; set; }
         public double ItemWidth { get; set; }
     }
@@ -142,6 +148,9 @@ namespace DevExpress.Xpf.Bars
     /// <summary>A place of an item in a bar, ribbon group or menu; names the item by BarItemName.</summary>
     public class BarItemLinkBase : FrameworkContentElement, IBarItem
     {
+        BarItem item;
+        public string BarItemName { get; set; }
+        public BarItem Item { get { return item; } set { item = value; if (value != null && string.IsNullOrEmpty(BarItemName)) BarItemName = value.Name; } }
         public bool IsVisible { get; set; } = true;
         public int MergeOrder { get; set; }
         public BarItemMergeType MergeType { get; set; }
@@ -151,11 +160,8 @@ namespace DevExpress.Xpf.Bars
 
     public class BarItemLink : BarItemLinkBase
     {
-        BarItem item;
         public BarItemLink() { }
         public BarItemLink(BarItem item) { Item = item; }
-        public string BarItemName { get; set; }
-        public BarItem Item { get { return item; } set { item = value; if (value != null && string.IsNullOrEmpty(BarItemName)) BarItemName = value.Name; } }
         public bool UseSeparator { get; set; }
         public RibbonItemStyles RibbonStyle { get; set; }
         public double Width { get; set; } = double.NaN;
@@ -195,9 +201,11 @@ namespace DevExpress.Xpf.Bars
         public bool Visible { get; set; } = true;
     }
 
-    /// <summary>Holds the bars and items of a window around its content.</summary>
-    public class BarManager : ContentControl
+    /// <summary>Holds the bars and items of a window around its content (Child).</summary>
+    public class BarManager : System.Windows.Controls.Decorator
     {
+        public bool AllowHotCustomization { get; set; }
+        public bool ShowShortcutInScreenTips { get; set; } = true;
         public static readonly DependencyProperty DXContextMenuProperty = DependencyProperty.RegisterAttached("DXContextMenu", typeof(PopupMenu), typeof(BarManager), new PropertyMetadata(null));
         public static readonly DependencyProperty ShowGlyphsInPopupMenusProperty = DependencyProperty.RegisterAttached("ShowGlyphsInPopupMenus", typeof(bool), typeof(BarManager), new PropertyMetadata(true));
         public static PopupMenu GetDXContextMenu(DependencyObject d) { return (PopupMenu)d.GetValue(DXContextMenuProperty); }
@@ -221,6 +229,13 @@ namespace DevExpress.Xpf.Bars
         readonly BarItemLinkCollection links = new BarItemLinkCollection();
         public BarItemLinkCollection ItemLinks { get { return links; } }
         public UIElement PlacementTargetElement { get; private set; }
+        public event System.ComponentModel.CancelEventHandler Opening;
+        protected override void OnOpened(RoutedEventArgs e)
+        {
+            var c = new System.ComponentModel.CancelEventArgs();
+            Opening?.Invoke(this, c);
+            if (c.Cancel) IsOpen = false; else base.OnOpened(e);
+        }
         public void ShowPopup(UIElement control) { PlacementTargetElement = control; IsOpen = true; }
         public void ClosePopup() { IsOpen = false; }
     }
@@ -244,6 +259,7 @@ namespace DevExpress.Xpf.Bars
 
     public class BarContainerControl : ItemsControl
     {
+        public Orientation Orientation { get; set; }
         public BarContainerType ContainerType { get; set; }
     }
 
@@ -253,6 +269,14 @@ namespace DevExpress.Xpf.Bars
         public BarItemLinkCollection ItemLinks { get { return links; } }
         public string Caption { get; set; }
     }
+
+    public class BarMergeEventArgs : RoutedEventArgs
+    {
+        public BarMergeEventArgs(object child) { ChildBarManager = child; }
+        public object ChildBarManager { get; private set; }
+        public bool Cancel { get; set; }
+    }
+    public delegate void BarMergeEventHandler(object sender, BarMergeEventArgs e);
 
     public class BarManagerActionCollection : ObservableCollection<object> { }
 }

@@ -38,6 +38,7 @@ namespace DevExpress.Xpf.Core
         public DXTabControl Owner { get { return ItemsControl.ItemsControlFromItemContainer(this) as DXTabControl ?? Parent as DXTabControl; } }
     }
 
+    public enum TabHeaderLayoutType { Scroll, MultiLine, Stretch, Trim }
     public enum ScrollBars { None, Auto, Visible }
 
     /// <summary>A button with a drop-down part that shows PopupContent.</summary>
@@ -46,6 +47,7 @@ namespace DevExpress.Xpf.Core
         public object PopupContent { get; set; }
         public bool IsPopupOpen { get; set; }
         public Dock ArrowAlignment { get; set; }
+        public Thickness ArrowPadding { get; set; }
     }
 
     public class SplitButton : DropDownButton { }
@@ -115,6 +117,16 @@ namespace DevExpress.Xpf.Core
         public string Image { get; set; }
         public override object ProvideValue(IServiceProvider serviceProvider) { return null; }
     }
+
+    /// <summary>A rich tooltip: header and content items.</summary>
+    [ContentProperty("Items")]
+    public class SuperTip
+    {
+        public System.Collections.ObjectModel.ObservableCollection<SuperTipItemBase> Items { get; } = new System.Collections.ObjectModel.ObservableCollection<SuperTipItemBase>();
+    }
+    public class SuperTipItemBase { public object Content { get; set; } }
+    public class SuperTipItem : SuperTipItemBase { }
+    public class SuperTipHeaderItem : SuperTipItemBase { }
 
     /// <summary>Layout serialization settings.</summary>
     public static class DXSerializer

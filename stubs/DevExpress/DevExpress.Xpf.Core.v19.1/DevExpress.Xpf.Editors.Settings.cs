@@ -18,6 +18,7 @@ namespace DevExpress.Xpf.Editors.Settings
         public string NullText { get; set; }
         public double MaxWidth { get; set; } = double.PositiveInfinity;
         public bool ShowBorder { get; set; } = true;
+        public bool ValidateOnTextInput { get; set; }
     }
 
     public class TextEditSettings : BaseEditSettings
@@ -29,20 +30,26 @@ namespace DevExpress.Xpf.Editors.Settings
         public TextWrapping TextWrapping { get; set; }
     }
 
-    public class ButtonEditSettings : TextEditSettings { }
+    public class ButtonEditSettings : TextEditSettings
+    {
+        public ButtonInfoCollection Buttons { get; } = new ButtonInfoCollection();
+        public bool IsTextEditable { get; set; } = true;
+        public bool AllowSpinOnMouseWheel { get; set; }
+    }
 
     public class ComboBoxEditSettings : ButtonEditSettings
     {
         public object ItemsSource { get; set; }
         public string DisplayMember { get; set; }
         public string ValueMember { get; set; }
-        public bool IsTextEditable { get; set; } = true;
+        public DataTemplate ItemTemplate { get; set; }
+        public bool ApplyItemTemplateToSelectedItem { get; set; }
+        public double PopupMaxHeight { get; set; } = double.PositiveInfinity;
     }
 
     public class CalcEditSettings : ButtonEditSettings
     {
         public int Precision { get; set; } = 2;
-        public bool AllowSpinOnMouseWheel { get; set; }
     }
 
     public class SpinEditSettings : TextEditSettings

@@ -43,7 +43,9 @@ namespace DevExpress.Xpf.Editors
     /// <summary>What Validate hands its handlers: the value, and the verdict they set.</summary>
     public class ValidationEventArgs : RoutedEventArgs
     {
-        public ValidationEventArgs(object value) { Value = value; IsValid = true; }
+        public ValidationEventArgs(object value) : this(value, UpdateEditorSource.DoValidate) { }
+        public ValidationEventArgs(object value, UpdateEditorSource updateSource) { Value = value; IsValid = true; UpdateSource = updateSource; }
+        public UpdateEditorSource UpdateSource { get; private set; }
         public object Value { get; private set; }
         public bool IsValid { get; set; }
         public object ErrorContent { get; set; }
@@ -65,6 +67,9 @@ namespace DevExpress.Xpf.Editors
 
     public enum ContentDisplayMode { None, Value, Content }
     public enum MaskType { None, Simple, Numeric, DateTime, DateTimeAdvancingCaret, RegEx, Regular, TimeSpan }
+    public enum ShowLoadDialogOnClickMode { Auto, Always, Empty, Never }
+    public enum ShowMenuMode { Always, Hover, Never }
+    public enum UpdateEditorSource { DoValidate, ValueChanging, EnterKeyPressed, LostFocus, TextInput }
     public enum GlyphKind { None, User, Regular, Cancel, Apply, Up, Down, Left, Right, Plus, Minus, Redo, Undo, Refresh, Search, Edit, NextPage, PrevPage, Last, First, DropDown }
 
     /// <summary>Base of the editors: the edit value, read-only state and validation.</summary>
@@ -73,11 +78,13 @@ namespace DevExpress.Xpf.Editors
         public static readonly DependencyProperty EditValueProperty = DependencyProperty.Register("EditValue", typeof(object), typeof(BaseEdit),
             new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => ((BaseEdit)d).OnEditValueChanged(e.OldValue, e.NewValue)));
         public static readonly DependencyProperty IsReadOnlyProperty = DependencyProperty.Register("IsReadOnly", typeof(bool), typeof(BaseEdit), new PropertyMetadata(false));
+        public static readonly DependencyProperty DisplayFormatStringProperty = DependencyProperty.Register("DisplayFormatString", typeof(string), typeof(BaseEdit), new PropertyMetadata(null));
+        public static readonly RoutedEvent EditValueChangedEvent = EventManager.RegisterRoutedEvent("EditValueChanged", RoutingStrategy.Direct, typeof(EditValueChangedEventHandler), typeof(BaseEdit));
 
         public object EditValue { get { return GetValue(EditValueProperty); } set { SetValue(EditValueProperty, value); } }
         public bool IsReadOnly { get { return (bool)GetValue(IsReadOnlyProperty); } set { SetValue(IsReadOnlyProperty, value); } }
         public bool ShowBorder { get; set; } = true;
-        public string DisplayFormatString { get; set; }
+        public string DisplayFormatString { get { return (string)GetValue(DisplayFormatStringProperty); } set { SetValue(DisplayFormatStringProperty, value); } }
         public string DisplayText { get { return EditValue == null ? NullText : string.Format("{0:" + DisplayFormatString + "}", EditValue); } }
         public string NullText { get; set; }
         public bool ShowNullText { get; set; }
@@ -91,21 +98,22 @@ namespace DevExpress.Xpf.Editors
         public HorizontalAlignment EditorHorizontalAlignment { get; set; }
         public VerticalAlignment EditorVerticalAlignment { get; set; }
 
-        public event EditValueChangedEventHandler EditValueChanged;
+        public event EditValueChangedEventHandler EditValueChanged { add { AddHandler(EditValueChangedEvent, value); } remove { RemoveHandler(EditValueChangedEvent, value); } }
         public event EditValueChangingEventHandler EditValueChanging;
         public event ValidationEventHandler Validate;
 
         protected virtual void OnEditValueChanged(object oldValue, object newValue)
         {
             EditValueChanging?.Invoke(this, new EditValueChangingEventArgs(oldValue, newValue));
-            EditValueChanged?.Invoke(this, new EditValueChangedEventArgs(oldValue, newValue));
-            if (ValidateOnTextInput) DoValidate();
+            RaiseEvent(new EditValueChangedEventArgs(oldValue, newValue) { RoutedEvent = EditValueChangedEvent });
+            if (ValidateOnTextInput) DoValidate(UpdateEditorSource.ValueChanging);
         }
 
         /// <summary>Runs the Validate handlers on the current value; false when one of them rejects it.</summary>
-        public bool DoValidate()
+        public bool DoValidate() { return DoValidate(UpdateEditorSource.DoValidate); }
+        bool DoValidate(UpdateEditorSource source)
         {
-            var e = new ValidationEventArgs(EditValue);
+            var e = new ValidationEventArgs(EditValue, source);
             Validate?.Invoke(this, e);
             HasValidationError = !e.IsValid;
             ValidationError = e.IsValid ? null : e.ErrorContent;
@@ -122,6 +130,8 @@ namespace DevExpress.Xpf.Editors
         public static readonly DependencyProperty TextProperty = DependencyProperty.Register("Text", typeof(string), typeof(TextEditBase),
             new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => { var t = (TextEditBase)d; if (!Equals(t.EditValue, e.NewValue)) t.EditValue = e.NewValue; }));
         public static readonly DependencyProperty MaxLengthProperty = DependencyProperty.Register("MaxLength", typeof(int), typeof(TextEditBase), new PropertyMetadata(0));
+        public static readonly DependencyProperty IsPrintingModeProperty = DependencyProperty.Register("IsPrintingMode", typeof(bool), typeof(TextEditBase), new PropertyMetadata(false));
+        public static readonly DependencyProperty PrintTextWrappingProperty = DependencyProperty.Register("PrintTextWrapping", typeof(TextWrapping), typeof(TextEditBase), new PropertyMetadata(TextWrapping.NoWrap));
 
         public string Text { get { return (string)GetValue(TextProperty); } set { SetValue(TextProperty, value); } }
         public int MaxLength { get { return (int)GetValue(MaxLengthProperty); } set { SetValue(MaxLengthProperty, value); } }
@@ -138,6 +148,16 @@ namespace DevExpress.Xpf.Editors
         public MaskType MaskType { get; set; }
         public bool MaskUseAsDisplayFormat { get; set; }
         public bool ShowNullTextForEmptyValue { get; set; }
+        public bool MaskAutoComplete { get; set; }
+        public bool MaskIgnoreBlank { get; set; } = true;
+        public char MaskPlaceHolder { get; set; } = '_';
+        public bool MaskSaveLiteral { get; set; } = true;
+        public bool AllowSpinOnMouseWheel { get; set; } = true;
+        public CharacterCasing CharacterCasing { get; set; }
+
+        /// <summary>Selects part of the text.</summary>
+        public void Select(int start, int length) { SelectionStart = start; SelectionLength = length; }
+        public void Clear() { EditValue = null; }
 
         protected override void OnEditValueChanged(object oldValue, object newValue)
         {
@@ -207,6 +227,7 @@ namespace DevExpress.Xpf.Editors
             IsPopupOpen = true;
             PopupOpened?.Invoke(this, new RoutedEventArgs());
         }
+        public void CancelPopup() { ClosePopup(); }
         public void ClosePopup()
         {
             if (!IsPopupOpen) return;
@@ -229,6 +250,12 @@ namespace DevExpress.Xpf.Editors
         public bool IncrementalFiltering { get; set; }
         public object StyleSettings { get; set; }
         public object ItemTemplate { get; set; }
+        public event RoutedEventHandler SelectedIndexChanged;
+        protected override void OnEditValueChanged(object oldValue, object newValue)
+        {
+            base.OnEditValueChanged(oldValue, newValue);
+            SelectedIndexChanged?.Invoke(this, new RoutedEventArgs());
+        }
         IEnumerable Source { get { return ItemsSource as IEnumerable ?? items; } }
         public object SelectedItem
         {
@@ -336,6 +363,9 @@ namespace DevExpress.Xpf.Editors
         public bool IsPercent { get; set; }
         public object Text { get; set; }
         public object Position { get; set; }
+        public double SmallStep { get; set; } = 1;
+        public double LargeStep { get; set; } = 10;
+        public object Content { get; set; }
         public object StepProgress { get; set; }
         public object TrackerPosition { get; set; }
     }
@@ -344,6 +374,7 @@ namespace DevExpress.Xpf.Editors
     {
         public Color Color { get { return EditValue is Color ? (Color)EditValue : Colors.Transparent; } set { EditValue = value; } }
         public bool ShowMoreColorsButton { get; set; }
+        public Color DefaultColor { get; set; }
     }
 
     public class PopupColorEdit : PopupBaseEdit
@@ -356,9 +387,16 @@ namespace DevExpress.Xpf.Editors
         public ImageSource Source { get { return EditValue as ImageSource; } set { EditValue = value; } }
         public Stretch Stretch { get; set; }
         public bool ShowMenu { get; set; } = true;
+        public ShowLoadDialogOnClickMode ShowLoadDialogOnClickMode { get; set; }
+        public ShowMenuMode ShowMenuMode { get; set; }
+        public void Copy() { var s = Source as System.Windows.Media.Imaging.BitmapSource; if (s != null) Clipboard.SetImage(s); }
+        public void Paste() { if (Clipboard.ContainsImage()) Source = Clipboard.GetImage(); }
     }
 
-    public class CheckedListBoxEditStyleSettings { }
+    public class CheckedListBoxEditStyleSettings
+    {
+        public void ApplyToEdit(ListBoxEdit editor) { editor.StyleSettings = this; editor.SelectionMode = SelectionMode.Multiple; }
+    }
     public class RadioListBoxEditStyleSettings { }
 
     /// <summary>List box editor: the selected items of ItemsSource.</summary>
@@ -376,6 +414,7 @@ namespace DevExpress.Xpf.Editors
         public object StyleSettings { get; set; }
         public SelectionMode SelectionMode { get; set; }
         public object ItemTemplate { get; set; }
+        public bool ShowCustomItems { get; set; }
     }
 
     public enum EditorStringId

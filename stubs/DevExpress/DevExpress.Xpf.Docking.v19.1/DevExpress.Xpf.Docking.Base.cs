@@ -9,7 +9,6 @@ namespace DevExpress.Xpf.Docking.Base
     public delegate void DockItemCancelEventHandler(object sender, ItemCancelEventArgs e);
     public delegate void SelectedItemChangedEventHandler(object sender, SelectedItemChangedEventArgs e);
     public delegate void ShowingMenuEventHandler(object sender, ShowingMenuEventArgs e);
-    public delegate void BarMergeEventHandler(object sender, BarMergeEventArgs e);
 
     public class ItemEventArgs : RoutedEventArgs
     {
@@ -35,16 +34,10 @@ namespace DevExpress.Xpf.Docking.Base
         readonly ObservableCollection<object> actions = new ObservableCollection<object>();
         public ShowingMenuEventArgs(BaseLayoutItem item) { Item = item; }
         public BaseLayoutItem Item { get; private set; }
+        public object TargetElement { get; set; }
         public ObservableCollection<object> Customizations { get { return actions; } }
         public object ActionList { get { return actions; } }
         public object MenuInfo { get; set; }
-    }
-
-    public class BarMergeEventArgs : RoutedEventArgs
-    {
-        public BarMergeEventArgs(object child) { ChildBarManager = child; }
-        public object ChildBarManager { get; private set; }
-        public bool Cancel { get; set; }
     }
 
     public enum DockingStringId { Close, AutoHide, AutoHideHint, Restore, RestoreTab, CloseAllButThisMenuItemCaption, CloseCheckinHint, DockMoveNext, DockMovePrev, DockNewHorizontal, DockNewVertical, FloatingWindowCaption }

@@ -24,6 +24,7 @@ namespace DevExpress.Xpf.Docking
     public enum ClosePageButtonShowMode { Default, InActiveTabPageHeader, InAllTabPageHeaders, InActiveTabPageAndTabControlHeader, InAllTabPagesAndTabControlHeader, InTabControlHeader, NoWhere }
     public enum MDIStyle { Default, Tabbed, MDI }
     public enum FloatingMode { Window, Desktop, Adorner }
+    public enum CaptionAlignMode { Default, AlignInGroup, AutoSize, Custom }
 
     /// <summary>An item of the dock layout: caption, size in its group, and what the user may do with it.</summary>
     public class BaseLayoutItem : HeaderedContentControl
@@ -31,6 +32,7 @@ namespace DevExpress.Xpf.Docking
         public static readonly DependencyProperty CaptionProperty = DependencyProperty.Register("Caption", typeof(object), typeof(BaseLayoutItem), new PropertyMetadata(null));
         public object Caption { get { return GetValue(CaptionProperty); } set { SetValue(CaptionProperty, value); } }
         public ImageSource CaptionImage { get; set; }
+        public DataTemplate CaptionTemplate { get; set; }
         public ImageLocation CaptionImageLocation { get; set; }
         public bool ShowCaption { get; set; } = true;
         public bool ShowBorder { get; set; } = true;
@@ -46,6 +48,9 @@ namespace DevExpress.Xpf.Docking
         public bool AllowMaximize { get; set; } = true;
         public bool AllowDock { get; set; } = true;
         public bool FloatOnDoubleClick { get; set; } = true;
+        public bool AllowContextMenu { get; set; } = true;
+        public bool AllowSizing { get; set; } = true;
+        public bool ShowCaptionImage { get; set; } = true;
         public ClosingBehavior ClosingBehavior { get; set; }
         public GridLength ItemWidth { get; set; } = new GridLength(1, GridUnitType.Star);
         public GridLength ItemHeight { get; set; } = new GridLength(1, GridUnitType.Star);
@@ -128,6 +133,9 @@ namespace DevExpress.Xpf.Docking
     {
         public ClosePageButtonShowMode ClosePageButtonShowMode { get; set; }
         public MDIStyle MDIStyle { get; set; }
+        public CaptionAlignMode CaptionAlignMode { get; set; }
+        public bool ShowTabForSinglePage { get; set; } = true;
+        public DevExpress.Xpf.Core.TabHeaderLayoutType TabHeaderLayoutType { get; set; }
     }
 
     public class TabbedGroup : LayoutGroup { }

@@ -45,6 +45,8 @@ namespace DevExpress.Xpf.Grid
     public enum GroupItemDisplayMode { Default, TemplateWithSummary }
     public enum AutoFilterCondition { Default, Like, Equals, Contains }
     public enum CardLayout { Rows, Columns }
+    public enum ColumnGroupInterval { Default, Value, Date, DateMonth, DateYear, DateRange, Alphabetical, DisplayText }
+    public enum TableViewHitTest { None, Row, RowCell, RowIndicator, ColumnHeader, GroupRow, FilterPanel, TotalSummary }
 
     /// <summary>Column width in pixels or as a share of the star width.</summary>
     [TypeConverter(typeof(GridColumnWidthConverter))]
@@ -77,6 +79,7 @@ namespace DevExpress.Xpf.Grid
         public static readonly DependencyProperty VisibleProperty = DependencyProperty.Register("Visible", typeof(bool), typeof(ColumnBase), new PropertyMetadata(true));
         public static readonly DependencyProperty HeaderProperty = DependencyProperty.Register("Header", typeof(object), typeof(ColumnBase), new PropertyMetadata(null));
         public static readonly DependencyProperty WidthProperty = DependencyProperty.Register("Width", typeof(GridColumnWidth), typeof(ColumnBase), new PropertyMetadata(new GridColumnWidth(double.NaN)));
+        public static readonly DependencyProperty SortIndexProperty = DependencyProperty.Register("SortIndex", typeof(int), typeof(ColumnBase), new PropertyMetadata(-1));
 
         public string FieldName { get; set; }
         public object Header { get { return GetValue(HeaderProperty); } set { SetValue(HeaderProperty, value); } }
@@ -108,9 +111,10 @@ namespace DevExpress.Xpf.Grid
         public UnboundColumnType UnboundType { get; set; }
         public string UnboundExpression { get; set; }
         public ColumnSortOrder SortOrder { get; set; }
-        public int SortIndex { get; set; } = -1;
+        public int SortIndex { get { return (int)GetValue(SortIndexProperty); } set { SetValue(SortIndexProperty, value); } }
         public int GroupIndex { get; set; } = -1;
         public bool IsGrouped { get { return GroupIndex >= 0; } }
+        public int GroupLevel { get { return GroupIndex; } }
         public bool IsSorted { get { return SortOrder != ColumnSortOrder.None; } }
         public FilterPopupMode FilterPopupMode { get; set; }
         public AutoFilterCondition AutoFilterCondition { get; set; }
@@ -120,7 +124,49 @@ namespace DevExpress.Xpf.Grid
         public object ActualEditSettings { get { return EditSettings; } }
         public object CellStyle { get; set; }
         public string Caption { get { return Convert.ToString(Header); } }
-        public DataViewBase View { get; internal set; }
+        /// <summary>The header, or the field name when there is none.</summary>
+        public object HeaderCaption { get { return Header ?? FieldName; } }
+        public object ColumnChooserHeaderCaption { get; set; }
+        public double ActualDataWidth { get { return ActualWidth; } }
+        public DevExpress.Utils.DefaultBoolean AllowGrouping { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
+        public DevExpress.Utils.DefaultBoolean AllowAutoFilter { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
+        public bool AllowPrinting { get; set; } = true;
+        public ColumnGroupInterval GroupInterval { get; set; }
+        public DataTemplate HeaderCustomizationAreaTemplate { get; set; }
+        public Style TotalSummaryContentStyle { get; set; }
+        public bool IsFiltered { get { return View != null && View.DataControl != null && View.DataControl.FilterString.Contains("[" + FieldName + "]"); } }
+        /// <summary>The type of the column's values: the row property's type, or the unbound type.</summary>
+        public Type FieldType
+        {
+            get
+            {
+                switch (UnboundType)
+                {
+                    case UnboundColumnType.Integer: return typeof(int);
+                    case UnboundColumnType.Decimal: return typeof(decimal);
+                    case UnboundColumnType.DateTime: return typeof(DateTime);
+                    case UnboundColumnType.String: return typeof(string);
+                    case UnboundColumnType.Boolean: return typeof(bool);
+                    case UnboundColumnType.Object: return typeof(object);
+                }
+                var row = View == null || View.DataControl == null ? null : View.DataControl.ListItems.Cast<object>().FirstOrDefault();
+                var pd = row == null ? null : TypeDescriptor.GetProperties(row)[FieldName];
+                return pd == null ? typeof(object) : pd.PropertyType;
+            }
+        }
+        /// <summary>The total summaries shown under this column, with their values.</summary>
+        public IList<GridTotalSummaryData> TotalSummaries
+        {
+            get
+            {
+                var dc = View == null ? null : View.DataControl;
+                if (dc == null) return new List<GridTotalSummaryData>();
+                return dc.TotalSummaryCore.Where(s => s.Visible && (s.ShowInColumn ?? s.FieldName) == FieldName).Select(s => new GridTotalSummaryData(s, dc.GetTotalSummaryValue(s), this)).ToList();
+            }
+        }
+        public bool HasTotalSummaries { get { return TotalSummaries.Count > 0; } }
+        internal DataControlBase Owner { get; set; }
+        public DataViewBase View { get { return Owner == null ? null : Owner.View; } }
         public int ActualVisibleIndex { get { return VisibleIndex; } }
     }
 
@@ -134,11 +180,15 @@ namespace DevExpress.Xpf.Grid
 
     public class GridColumnCollection : ObservableCollection<GridColumn>
     {
+        public void BeginUpdate() { }
+        public void EndUpdate() { }
         public GridColumn this[string fieldName] { get { return this.FirstOrDefault(c => c.FieldName == fieldName || c.Name == fieldName); } }
     }
 
     public class TreeListColumnCollection : ObservableCollection<TreeListColumn>
     {
+        public void BeginUpdate() { }
+        public void EndUpdate() { }
         public TreeListColumn this[string fieldName] { get { return this.FirstOrDefault(c => c.FieldName == fieldName || c.Name == fieldName); } }
     }
 
@@ -178,6 +228,8 @@ namespace DevExpress.Xpf.Grid
 
     public class FormatConditionBase : FrameworkContentElement
     {
+        public bool Fixed { get; set; }
+        public string SelectiveExpression { get; set; }
         public string FieldName { get; set; }
         public string Expression { get; set; }
         public string PredefinedFormatName { get; set; }
@@ -359,6 +411,9 @@ namespace DevExpress.Xpf.Grid
     public class GridMenuEventArgs : RoutedEventArgs
     {
         readonly ObservableCollection<object> customizations = new ObservableCollection<object>();
+        readonly ObservableCollection<DevExpress.Xpf.Bars.IBarItem> items = new ObservableCollection<DevExpress.Xpf.Bars.IBarItem>();
+        /// <summary>The bar items of the menu.</summary>
+        public ObservableCollection<DevExpress.Xpf.Bars.IBarItem> Items { get { return items; } }
         public GridMenuEventArgs(GridCellMenuInfo menuInfo) { MenuInfo = menuInfo; }
         public GridCellMenuInfo MenuInfo { get; private set; }
         public GridMenuType MenuType { get { return MenuInfo.MenuType; } }
@@ -390,6 +445,9 @@ namespace DevExpress.Xpf.Grid
         public ColumnBase Column { get; private set; }
         public bool InRow { get { return RowHandle != DataControlBase.InvalidRowHandle; } }
         public bool InColumnHeader { get; set; }
+        public bool InFilterPanel { get; set; }
+        public bool InCardRow { get { return InRow; } }
+        public TableViewHitTest HitTest { get { return InColumnHeader ? TableViewHitTest.ColumnHeader : InFilterPanel ? TableViewHitTest.FilterPanel : InRowCell ? TableViewHitTest.RowCell : InRow ? TableViewHitTest.Row : TableViewHitTest.None; } }
         public bool InRowCell { get { return InRow && Column != null; } }
         public bool IsRowCell { get { return InRowCell; } }
     }
@@ -489,6 +547,8 @@ namespace DevExpress.Xpf.Grid
         public CriteriaOperator FilterCriteria { get { return (CriteriaOperator)GetValue(FilterCriteriaProperty); } set { SetValue(FilterCriteriaProperty, value); } }
         public string FilterString { get { return ReferenceEquals(FilterCriteria, null) ? "" : FilterCriteria.ToString(); } set { FilterCriteria = CriteriaOperator.Parse(value); } }
         public bool IsFilterEnabled { get; set; } = true;
+        public bool ImplyNullLikeEmptyStringWhenFiltering { get; set; }
+        public bool IsGrouped { get { return GroupCount > 0; } }
         public object CurrentItem { get { return GetValue(CurrentItemProperty); } set { SetValue(CurrentItemProperty, value); } }
         public object SelectedItem { get { return GetValue(SelectedItemProperty); } set { SetValue(SelectedItemProperty, value); } }
         public ObservableCollection<object> SelectedItems { get { return selectedItems; } }
@@ -699,6 +759,9 @@ namespace DevExpress.Xpf.Grid
 
         internal void RaiseCustomSummary(CustomSummaryEventArgs e) { CustomSummary?.Invoke(this, e); }
 
+        /// <summary>No group rows are built here, so a group summary has no value.</summary>
+        public object GetGroupSummaryValue(int groupRowHandle, SummaryItemBase item) { return null; }
+
         // Selection: row handles of the selected rows.
         public void BeginSelection() { selectionLocks++; }
         public void EndSelection() { if (selectionLocks > 0 && --selectionLocks == 0) SelectionChanged?.Invoke(this, new GridSelectionChangedEventArgs(CollectionChangeAction.Refresh, InvalidRowHandle)); }
@@ -797,7 +860,7 @@ namespace DevExpress.Xpf.Grid
         readonly GridColumnCollection columns = new GridColumnCollection();
         readonly GridSummaryItemCollection totalSummary = new GridSummaryItemCollection();
         readonly GridSummaryItemCollection groupSummary = new GridSummaryItemCollection();
-        public GridControl() { View = new TableView(); }
+        public GridControl() { View = new TableView(); columns.CollectionChanged += (s, e) => { if (e.NewItems != null) foreach (ColumnBase c in e.NewItems) c.Owner = this; }; }
         public GridColumnCollection Columns { get { return columns; } }
         public GridSummaryItemCollection TotalSummary { get { return totalSummary; } }
         public GridSummaryItemCollection GroupSummary { get { return groupSummary; } }
@@ -813,7 +876,7 @@ namespace DevExpress.Xpf.Grid
     {
         readonly TreeListColumnCollection columns = new TreeListColumnCollection();
         readonly TreeListSummaryItemCollection totalSummary = new TreeListSummaryItemCollection();
-        public TreeListControl() { View = new TreeListView(); }
+        public TreeListControl() { View = new TreeListView(); columns.CollectionChanged += (s, e) => { if (e.NewItems != null) foreach (ColumnBase c in e.NewItems) c.Owner = this; }; }
         public TreeListColumnCollection Columns { get { return columns; } }
         public TreeListSummaryItemCollection TotalSummary { get { return totalSummary; } }
         internal override IEnumerable<ColumnBase> ColumnsCore { get { return columns; } }
@@ -850,6 +913,15 @@ namespace DevExpress.Xpf.Grid
         public bool AllowMasterDetail { get; set; }
         public bool AllowDeleting { get; set; }
         public bool AllowBestFit { get; set; } = true;
+        public bool AllowColumnMoving { get; set; } = true;
+        public bool AllowMoveColumnToDropArea { get; set; } = true;
+        public bool AllowScrollToFocusedRow { get; set; } = true;
+        public bool AllowGrouping { get; set; } = true;
+        public bool AutoScrollOnSorting { get; set; } = true;
+        public bool ShowColumnHeaders { get; set; } = true;
+        public bool UseIndicatorForSelection { get; set; } = true;
+        public ScrollBarVisibility VerticalScrollbarVisibility { get; set; } = ScrollBarVisibility.Auto;
+        public bool IsColumnChooserVisible { get; private set; }
         public bool AutoWidth { get; set; }
         public bool IsColumnMenuEnabled { get; set; } = true;
         public bool IsRowCellMenuEnabled { get; set; } = true;
@@ -880,6 +952,15 @@ namespace DevExpress.Xpf.Grid
         public string SearchString { get; set; }
         public bool ActualShowSearchPanel { get; private set; }
         public bool IsEditing { get; private set; }
+        public bool IsEditorOpen { get { return IsEditing; } }
+        public bool HasValidationError { get; set; }
+        public bool AllowResizing { get; set; } = true;
+        public bool AllowScrollHeaders { get; set; } = true;
+        public bool SummariesIgnoreNullValues { get; set; }
+        public double RowIndent { get; set; }
+        /// <summary>The search box of the view.</summary>
+        public DevExpress.Xpf.Editors.TextEdit FilterEditor { get; } = new DevExpress.Xpf.Editors.TextEdit();
+        public ColumnBase FocusedColumn { get { return DataControl == null ? null : DataControl.CurrentColumn; } set { if (DataControl != null) DataControl.CurrentColumn = value; } }
         public object ActiveEditor { get; private set; }
         public Style RowStyle { get; set; }
         public Style CellStyle { get; set; }
@@ -903,6 +984,10 @@ namespace DevExpress.Xpf.Grid
         public event ShowingEditorEventHandler ShowingEditor;
         public event CancelEventHandler Opening;
         public event GridMenuEventHandler CurrentCellMenuOpening;
+        public event CellValueChangedEventHandler CellValueChanged;
+        public event CellValueChangedEventHandler CellValueChanging;
+        internal void RaiseCellValueChanging(CellValueChangedEventArgs e) { CellValueChanging?.Invoke(this, e); }
+        internal void RaiseCellValueChanged(CellValueChangedEventArgs e) { CellValueChanged?.Invoke(this, e); }
 
         void OnFocusedRowHandleChanged(int rowHandle)
         {
@@ -939,9 +1024,11 @@ namespace DevExpress.Xpf.Grid
         public void CancelRowEdit() { IsEditing = false; }
         public void PostEditor() { }
         public void BestFitColumns() { }
+        public void BestFitColumn(ColumnBase column) { }
+        public void HideColumnChooser() { IsColumnChooserVisible = false; }
         public void ShowSearchPanel(bool moveFocus) { ActualShowSearchPanel = true; }
         public void HideSearchPanel() { ActualShowSearchPanel = false; }
-        public void ShowColumnChooser() { }
+        public void ShowColumnChooser() { IsColumnChooserVisible = true; }
         public void ShowFilterEditor(ColumnBase defaultColumn) { }
 
         public bool IsRowSelected(int rowHandle) { return DataControl != null && DataControl.IsSelected(rowHandle); }
@@ -1020,11 +1107,8 @@ namespace DevExpress.Xpf.Grid
         public bool ShowCheckBoxSelectorInGroupRow { get; set; }
         public double CheckBoxSelectorColumnWidth { get; set; }
         public DataTemplate CheckBoxSelectorColumnHeaderTemplate { get; set; }
-        public bool UseIndicatorForSelection { get; set; } = true;
         public bool ShowIndicator { get; set; } = true;
         public bool AllowPerPixelScrolling { get; set; }
-        public bool AllowResizing { get; set; } = true;
-        public bool AllowMoveColumnToDropArea { get; set; } = true;
         public bool ShowHorizontalLines { get; set; } = true;
         public bool ShowVerticalLines { get; set; } = true;
         public new TableViewHitInfo CalcHitInfo(DependencyObject d) { return new TableViewHitInfo(FocusedRowHandle, DataControl == null ? null : DataControl.CurrentColumn); }
@@ -1036,6 +1120,13 @@ namespace DevExpress.Xpf.Grid
         public DataTemplate PrintCardTemplate { get; set; }
         public DataTemplate CardTemplate { get; set; }
         public CardLayout CardLayout { get; set; }
+        public bool AllowCardResizing { get; set; }
+        public DataTemplate CardHeaderTemplate { get; set; }
+        public DataTemplateSelector CardRowTemplateSelector { get; set; }
+        public int MaxCardCountInRow { get; set; } = int.MaxValue;
+        public bool PrintAutoCardWidth { get; set; }
+        public Thickness PrintCardMargin { get; set; }
+        public Style PrintCellStyle { get; set; }
         public new CardViewHitInfo CalcHitInfo(DependencyObject d) { return new CardViewHitInfo(FocusedRowHandle, null); }
         public new CardViewHitInfo CalcHitInfo(Point p) { return new CardViewHitInfo(FocusedRowHandle, null); }
     }
@@ -1056,6 +1147,7 @@ namespace DevExpress.Xpf.Grid
         public bool? IsChecked { get; set; } = false;
         public bool IsCheckBoxEnabled { get; set; } = true;
         public bool IsVisible { get; set; } = true;
+        public bool IsFiltered { get; set; }
         public ImageSource Image { get; set; }
         public void ExpandAll() { IsExpanded = true; foreach (var n in nodes) n.ExpandAll(); }
         public void CollapseAll() { IsExpanded = false; foreach (var n in nodes) n.CollapseAll(); }
@@ -1100,6 +1192,7 @@ namespace DevExpress.Xpf.Grid
         public string ImageFieldName { get; set; }
         public TreeListNodeImageSelector NodeImageSelector { get; set; }
         public bool AutoExpandAllNodes { get; set; }
+        public bool ExpandNodesOnFiltering { get; set; }
         public TreeListControl TreeList { get { return DataControl as TreeListControl; } }
 
         public TreeListNodeCollection Nodes { get { Build(); return nodes; } }
@@ -1194,8 +1287,8 @@ namespace DevExpress.Xpf.Grid
         public DataTemplate DragElementTemplate { get; set; }
         public bool AllowDrag { get; set; }
         public bool AllowDrop { get; set; }
-        public FrameworkElement Target { get; private set; }
-        public void Attach(FrameworkElement target) { Target = target; }
+        public FrameworkElement AssociatedObject { get; private set; }
+        public void Attach(FrameworkElement target) { AssociatedObject = target; }
     }
 
     public class GridDragDropManager : DragDropManagerBase

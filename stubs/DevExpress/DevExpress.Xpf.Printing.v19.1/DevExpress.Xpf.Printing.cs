@@ -82,6 +82,8 @@ namespace DevExpress.Xpf.Printing
     {
         public PrintableControlLink(object printableControl) { PrintableControl = printableControl; }
         public object PrintableControl { get; private set; }
+        public DataTemplate ReportHeaderTemplate { get; set; }
+        public object ReportHeaderData { get; set; }
         public DataTemplate PageHeaderTemplate { get; set; }
         public object PageHeaderData { get; set; }
         public DataTemplate PageFooterTemplate { get; set; }

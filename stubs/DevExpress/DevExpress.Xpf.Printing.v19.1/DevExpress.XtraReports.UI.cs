@@ -49,6 +49,10 @@ namespace DevExpress.XtraReports.UI
         public float TopF { get; set; }
         public virtual float WidthF { get; set; }
         public virtual float HeightF { get; set; }
+        public float RightF { get { return LeftF + WidthF; } }
+        public float BottomF { get { return TopF + HeightF; } }
+        public int Left { get { return (int)LeftF; } set { LeftF = value; } }
+        public int Height { get { return (int)HeightF; } set { HeightF = value; } }
         public PointF LocationF { get { return new PointF(LeftF, TopF); } set { LeftF = value.X; TopF = value.Y; } }
         public SizeF SizeF { get { return new SizeF(WidthF, HeightF); } set { WidthF = value.Width; HeightF = value.Height; } }
         public Size Size { get { return new Size((int)WidthF, (int)HeightF); } set { WidthF = value.Width; HeightF = value.Height; } }
@@ -126,6 +130,8 @@ namespace DevExpress.XtraReports.UI
         readonly XRTable owner;
         internal XRTableRowCollection(XRTable owner) { this.owner = owner; }
         public void AddRange(XRTableRow[] rows) { foreach (var r in rows) Add(r); }
+        public XRTableRow LastRow { get { return Count == 0 ? null : this[Count - 1]; } }
+        public XRTableRow FirstRow { get { return Count == 0 ? null : this[0]; } }
         protected override void InsertItem(int index, XRTableRow item) { item.Parent = owner; base.InsertItem(index, item); }
     }
 
@@ -165,6 +171,7 @@ namespace DevExpress.XtraReports.UI
 
     public class Band : XRControl
     {
+        public bool Expanded { get; set; } = true;
         public bool KeepTogether { get; set; }
     }
 
@@ -197,7 +204,19 @@ namespace DevExpress.XtraReports.UI
         public string DataMember { get; set; }
         public FieldType FieldType { get; set; }
         public string DisplayName { get; set; }
+        /// <summary>Asks the handlers for the field's value in a row.</summary>
+        public event GetValueEventHandler GetValue;
+        public object Evaluate(object row) { var e = new GetValueEventArgs(row); GetValue?.Invoke(this, e); return e.Value; }
     }
+
+    public class GetValueEventArgs : EventArgs
+    {
+        public GetValueEventArgs(object row) { Row = row; }
+        public object Row { get; private set; }
+        public object Value { get; set; }
+        public object GetColumnValue(string name) { return Row == null ? null : TypeDescriptor.GetProperties(Row)[name]?.GetValue(Row); }
+    }
+    public delegate void GetValueEventHandler(object sender, GetValueEventArgs e);
 
     public enum FieldType { None, String, DateTime, TimeSpan, Byte, Int16, Int32, Float, Double, Decimal, Boolean, Guid }
 
@@ -236,9 +255,29 @@ namespace DevExpress.XtraReports.UI
         public CalculatedFieldCollection CalculatedFields { get; } = new CalculatedFieldCollection();
         public DevExpress.XtraReports.Parameters.ParameterCollection Parameters { get; } = new DevExpress.XtraReports.Parameters.ParameterCollection();
         public PrintingSystemBase PrintingSystem { get { return printingSystem; } }
+        public PageList Pages { get { return printingSystem.Pages; } }
+        public object CurrentRow { get; set; }
+        public object GetCurrentColumnValue(string columnName) { return CurrentRow == null ? null : TypeDescriptor.GetProperties(CurrentRow)[columnName]?.GetValue(CurrentRow); }
+        /// <summary>There is no preview window here: the document is built only.</summary>
+        public void ShowPreview() { CreateDocument(); }
+        public void ShowPreviewDialog() { CreateDocument(); }
         public bool RequestParameters { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
+
+        /// <summary>The saved layout (.repx or XML) the report was loaded from, kept as read.</summary>
+        public string LayoutText { get; private set; }
+        public void LoadLayout(string fileName) { LayoutText = File.ReadAllText(fileName); }
+        public void LoadLayout(Stream stream) { LayoutText = new StreamReader(stream).ReadToEnd(); }
+        public void LoadLayoutFromXml(string fileName) { LoadLayout(fileName); }
+        public void LoadLayoutFromXml(Stream stream) { LoadLayout(stream); }
+        public void SaveLayout(string fileName) { File.WriteAllText(fileName, LayoutText ?? ""); }
+        public void SaveLayoutToXml(string fileName) { SaveLayout(fileName); }
+
+        /// <summary>The designer is a program of its own that is not here: opening it raises DesignerLoaded only.</summary>
+        public void ShowDesignerDialog() { DesignerLoaded?.Invoke(this, new DevExpress.XtraReports.UserDesigner.DesignerLoadedEventArgs(null)); }
+        public void ShowDesigner() { ShowDesignerDialog(); }
+        public event DevExpress.XtraReports.UserDesigner.DesignerLoadedEventHandler DesignerLoaded;
 
         /// <summary>Raises BeforePrint; there is no page renderer here, so no pages are made.</summary>
         public void CreateDocument() { OnBeforePrint(new PrintEventArgs()); }

@@ -52,6 +52,7 @@ namespace DevExpress.Xpf.Ribbon
         public bool AllowCollapse { get; set; } = true;
         public bool ShowCaptionButton { get; set; }
         public ImageSource Glyph { get; set; }
+        public ImageSource SmallGlyph { get; set; }
         public int MergeOrder { get; set; }
         public BarItemMergeType MergeType { get; set; }
         public RibbonPage Page { get { return Parent as RibbonPage; } }
@@ -61,11 +62,13 @@ namespace DevExpress.Xpf.Ribbon
     [ContentProperty("Groups")]
     public class RibbonPage : FrameworkContentElement
     {
+        public static readonly DependencyProperty IsVisibleProperty = DependencyProperty.Register("IsVisible", typeof(bool), typeof(RibbonPage), new PropertyMetadata(true));
+        public DataTemplate CaptionTemplate { get; set; }
         readonly RibbonPageGroupCollection groups = new RibbonPageGroupCollection();
         public RibbonPageGroupCollection Groups { get { return groups; } }
         public object Caption { get; set; }
         public bool IsSelected { get; set; }
-        public bool IsVisible { get; set; } = true;
+        public bool IsVisible { get { return (bool)GetValue(IsVisibleProperty); } set { SetValue(IsVisibleProperty, value); } }
         public int MergeOrder { get; set; }
         public BarItemMergeType MergeType { get; set; }
     }
@@ -122,7 +125,15 @@ namespace DevExpress.Xpf.Ribbon
         public bool IsMinimized { get; set; }
         public bool AllowCustomization { get; set; } = true;
         public bool ShowApplicationButton { get; set; } = true;
-        public bool IsMerged { get; private set; }
+        public bool IsMerged { get { return merged.Count > 0; } }
+        readonly System.Collections.Generic.List<RibbonControl> merged = new System.Collections.Generic.List<RibbonControl>();
+        public RibbonPageCategoryCollection ActualCategories { get { return categories; } }
+
+        /// <summary>Takes in another ribbon's pages (as a child) until UnMerge.</summary>
+        public void Merge(RibbonControl child) { if (child != null && !merged.Contains(child)) merged.Add(child); }
+        public void UnMerge(RibbonControl child) { merged.Remove(child); }
+        public void UnMerge() { merged.Clear(); }
+        public bool IsMergedChild(RibbonControl child) { return merged.Contains(child); }
 
         /// <summary>The default category, made when a page is put straight in the ribbon.</summary>
         public RibbonDefaultPageCategory DefaultPageCategory

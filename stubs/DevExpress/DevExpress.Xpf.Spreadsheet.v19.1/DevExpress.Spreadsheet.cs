@@ -13,6 +13,7 @@ using System.IO.Packaging;
 using System.Linq;
 using System.Text.RegularExpressions;
 using System.Xml.Linq;
+using DevExpress.Spreadsheet.Functions;
 
 namespace DevExpress.Spreadsheet
 {
@@ -176,6 +177,40 @@ namespace DevExpress.Spreadsheet
         public void ClearContents() { Worksheet.ClearContents(this); }
         public void SetValue(object value) { Value = CellValue.FromObject(value); }
 
+        /// <summary>Sets the value from text as typed: "=..." is a formula, a number or date in the current culture becomes one, else text.</summary>
+        public void SetValueFromText(string text)
+        {
+            double d; DateTime dt;
+            if (string.IsNullOrEmpty(text)) Value = CellValue.Empty;
+            else if (text.StartsWith("=")) Formula = text;
+            else if (double.TryParse(text, NumberStyles.Any, CultureInfo.CurrentCulture, out d)) Value = d;
+            else if (DateTime.TryParse(text, CultureInfo.CurrentCulture, DateTimeStyles.None, out dt)) Value = dt;
+            else Value = text;
+        }
+        public void SetValueFromText(string text, bool preserveNumberFormat) { SetValueFromText(text); }
+
+        /// <summary>Widens each column to its longest text (7 pixels a character).</summary>
+        public void AutoFitColumns()
+        {
+            for (int c = LeftColumnIndex; c <= RightColumnIndex; c++)
+            {
+                int col = c;
+                var longest = Worksheet.cells.Where(kv => kv.Key.Item2 == col && kv.Key.Item1 >= TopRowIndex && kv.Key.Item1 <= BottomRowIndex).Select(kv => kv.Value.Value.ToString().Length).DefaultIfEmpty(0).Max();
+                if (longest > 0) Worksheet.Columns[c].WidthInCharacters = longest + 1;
+            }
+        }
+
+        /// <summary>Copies values, formulas and formats of the source range to this range's top left corner.</summary>
+        public void CopyFrom(Range source)
+        {
+            foreach (var c in source.ToList())
+            {
+                var from = source.Worksheet.Data(c.RowIndex, c.ColumnIndex);
+                var to = Worksheet.Data(TopRowIndex + c.RowIndex - source.TopRowIndex, LeftColumnIndex + c.ColumnIndex - source.LeftColumnIndex);
+                to.Value = from.Value; to.Formula = from.Formula; to.Format = from.Format;
+            }
+        }
+
         /// <summary>The common part of two ranges, Nothing when they do not meet.</summary>
         public Range Intersect(Range other)
         {
@@ -249,6 +284,8 @@ namespace DevExpress.Spreadsheet
         public void Insert(int index, int count) { sheet.ShiftRows(index, count); }
         public void Remove(int index) { Remove(index, 1); }
         public void Remove(int index, int count) { sheet.ShiftRows(index + count, -count); }
+        public void Hide(int first, int last) { for (int i = first; i <= last; i++) sheet.hiddenRows.Add(i); }
+        public void Unhide(int first, int last) { for (int i = first; i <= last; i++) sheet.hiddenRows.Remove(i); }
     }
 
     public class Column
@@ -281,6 +318,7 @@ namespace DevExpress.Spreadsheet
         public int FitToHeight { get; set; } = 1;
         public bool PrintTitles { get; set; }
         public PageOrder PageOrder { get; set; }
+        public int Scale { get; set; } = 100;
     }
 
     public class Margins
@@ -335,6 +373,8 @@ namespace DevExpress.Spreadsheet
         internal const int MaxColumn = 16383, MaxRow = 1048575;
         internal readonly Dictionary<Tuple<int, int>, CellData> cells = new Dictionary<Tuple<int, int>, CellData>();
         internal readonly List<Range> merged = new List<Range>();
+        internal readonly HashSet<int> hiddenRows = new HashSet<int>();
+        readonly List<Range> printRanges = new List<Range>();
         string password;
 
         internal Worksheet(IWorkbook workbook, string name)
@@ -387,8 +427,10 @@ namespace DevExpress.Spreadsheet
         public void Clear(Range range) { ClearContents(range); ClearFormats(range); }
         public void MergeCells(Range range) { UnMergeCells(range); merged.Add(range); }
         public void UnMergeCells(Range range) { merged.RemoveAll(m => m.Intersect(range) != null); }
-        public void SetPrintRange(Range range) { PrintRange = range; }
-        public void ClearPrintRange() { PrintRange = null; }
+        public void SetPrintRange(Range range) { printRanges.Clear(); printRanges.Add(range); PrintRange = range; }
+        public void AddPrintRange(Range range) { printRanges.Add(range); if (PrintRange == null) PrintRange = range; }
+        public void ClearPrintRange() { printRanges.Clear(); PrintRange = null; }
+        public IList<Range> GetPrintRanges() { return printRanges; }
         public void FreezeRows(int rowOffset) { FrozenRows = rowOffset + 1; }
         public void UnfreezePanes() { FrozenRows = 0; }
         public void Protect(string password, WorksheetProtectionPermissions permissions) { this.password = password; ProtectionPermissions = permissions; IsProtected = true; }
@@ -452,13 +494,6 @@ namespace DevExpress.Spreadsheet
         public int IndexOf(Worksheet sheet) { return sheets.IndexOf(sheet); }
         public IEnumerator<Worksheet> GetEnumerator() { return sheets.GetEnumerator(); }
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
-    }
-
-    public interface ICustomFunction { string Name { get; } }
-
-    public class CustomFunctionCollection : List<ICustomFunction>
-    {
-        public bool Contains(string name) { return this.Any(f => f.Name == name); }
     }
 
     public class CalculationOptions

@@ -8,6 +8,7 @@ namespace DevExpress.Xpf.Spreadsheet.Menu
     {
         public PopupMenuShowingEventArgs(SpreadsheetMenuType menuType) { MenuType = menuType; }
         public SpreadsheetMenuType MenuType { get; private set; }
+        public DevExpress.Xpf.Bars.PopupMenu Menu { get; set; }
         public ObservableCollection<object> Customizations { get; } = new ObservableCollection<object>();
         public bool Cancel { get; set; }
     }
