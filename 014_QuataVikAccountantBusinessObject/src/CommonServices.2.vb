@@ -16,7 +16,7 @@ Partial Public Class CommonServices
                 .Connection = myBOS.Connection
                 ' Without ORDER BY, any one of several matching payment orders may be returned.
                 .CommandText = "SELECT TOP(1) fISN FROM DOCUMENTS " _
-                    & "WHERE fDOCTYPE = " & PayOrder & "  " _
+                    & "WHERE fDOCTYPE = " & DocumentType.PayOrdDoc & "  " _
                     & " AND fDATE = @Date AND fCUR = @Cur AND fSUMM = @Summ  " _
                     & " AND dbo.asf_GetRekvValue(fBODY, 'PAYERACC') = @PayerAcc  " _
                     & " AND dbo.asf_GetRekvValue(fBODY, 'RECEIVERACC') = @ReceiverAcc "

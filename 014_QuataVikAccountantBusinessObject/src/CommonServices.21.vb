@@ -339,13 +339,13 @@ Partial Public Class CommonServices
                     ' With a partner but no operation list, the condition uses the fixed list
                     ' of all seven letters, separated by spaces.
                     .CommandText &= _
-                        CreateListCondition("+ I R T O B W V", "H.fOP", " ", True) & " "
+                        StringExtension.CreateListCondition("+ I R T O B W V", "H.fOP", " ", True) & " "
                 End If
             ElseIf Not String.IsNullOrWhiteSpace(operationTypes) Then
                 ' Without a partner, the caller's list goes to CreateListCondition unchecked,
                 ' with a comma separator.
                 .CommandText &=
-                    CreateListCondition("+ " & operationTypes, "H.fOP", ",", True) & " "
+                    StringExtension.CreateListCondition("+ " & operationTypes, "H.fOP", ",", True) & " "
             End If
 
             If Not String.IsNullOrWhiteSpace(currCode) Then
@@ -466,7 +466,7 @@ Partial Public Class CommonServices
             ' Operation types are passed to CreateListCondition as given. This journal has no
             ' letter whitelist.
             If Not String.IsNullOrWhiteSpace(OperationTypes) Then .CommandText &=
-                    CreateListCondition("+ " & OperationTypes, "H.fOP", ",", True) & " "
+                    StringExtension.CreateListCondition("+ " & OperationTypes, "H.fOP", ",", True) & " "
 
             If Not String.IsNullOrWhiteSpace(CurrCode) Then
                 .CommandText &= " AND H.fCUR = @CurrCode "

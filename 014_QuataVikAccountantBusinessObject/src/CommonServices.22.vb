@@ -302,7 +302,7 @@ Partial Public Class CommonServices
                    .Parameters.Add("@PartPath", SqlDbType.NVarChar, 50).Value = prg.Path.Trim & "!%"
                End If
                If Not String.IsNullOrWhiteSpace(OperationTypes) Then
-                   .CommandText &= CreateListCondition("+ " & OperationTypes, "T.fOP", ",", True) & " "
+                   .CommandText &= StringExtension.CreateListCondition("+ " & OperationTypes, "T.fOP", ",", True) & " "
                End If
                If Not String.IsNullOrWhiteSpace(CurrCode) Then
                    .CommandText &= " AND T.fCUR = @CurrCode "
@@ -442,14 +442,14 @@ Partial Public Class CommonServices
                    .CommandText &= " And PH.fPOSITION = @Position "
                    .Parameters.Add("@Position", SqlDbType.NChar, 3).Value = Position
                End If
-               .CommandText &= " And D.fDOCSTATE = " & DocStates.Registered & " "
+               .CommandText &= " And D.fDOCSTATE = " & DocumentState.Saved & " "
                If Not String.IsNullOrWhiteSpace(DocType) Then
-                   .CommandText &= CreateListCondition("+ " & DocType, "fDOCTYPE", ",", True) & " "
+                   .CommandText &= StringExtension.CreateListCondition("+ " & DocType, "fDOCTYPE", ",", True) & " "
                Else
                    ' With no DocType given, only these four document types are listed. They are
                    ' separated by spaces, hence the " " delimiter here against "," above.
                    Dim sDocType As String = "+ " & CStr(DocTypes.WorkOrder) & " " & CStr(DocTypes.FeesHolds) & " " & CStr(DocTypes.Dismissal) & " " & CStr(DocTypes.Storno)
-                   .CommandText &= CreateListCondition(sDocType, "D.fDOCTYPE", " ", True)
+                   .CommandText &= StringExtension.CreateListCondition(sDocType, "D.fDOCTYPE", " ", True)
                End If
 
                .CommandText &= " ORDER BY EMPLCODE, D.fDATE, D.fORDERNUM "

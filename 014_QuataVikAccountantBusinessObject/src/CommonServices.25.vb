@@ -232,7 +232,7 @@ Partial Public Class CommonServices
 					.Connection = myBOS.Connection
 					.CommandTimeout = myBOS.ReportQueryTimeout
 					.CommandText = " SELECT fPARTYBASE, fDATE FROM PARTIES WHERE " _
-												 + CreateListCondition("+ " & strPartyBaseList.Substring(0, strPartyBaseList.Length - 1), "fPARTYBASE", ",", False)
+												 + StringExtension.CreateListCondition("+ " & strPartyBaseList.Substring(0, strPartyBaseList.Length - 1), "fPARTYBASE", ",", False)
 
 					Using MyReader As SqlDataReader = .ExecuteReader
 						With MyReader
@@ -398,7 +398,7 @@ Partial Public Class CommonServices
           .CommandText = " SELECT fPARTYBASE, fDATE " _
                        + " FROM QWPARTIES " _
                        + " WHERE " _
-                       + CreateListCondition("+ " & strPartyBaseList.Substring(0, strPartyBaseList.Length - 1), "fPARTYBASE", ",", False)
+                       + StringExtension.CreateListCondition("+ " & strPartyBaseList.Substring(0, strPartyBaseList.Length - 1), "fPARTYBASE", ",", False)
 
           Using MyReader As SqlDataReader = .ExecuteReader
             With MyReader

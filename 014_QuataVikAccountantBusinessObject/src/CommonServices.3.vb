@@ -70,7 +70,7 @@ Partial Public Class CommonServices
                     "  LEFT OUTER JOIN SL  " & _
                     "               On (L.fISN = SL.fBASE And L.fROWID = SL.fROWID) " & _
                     "WHERE D.fDOCSTATE = " & CByte(QuataVik.Accountant.BusinessObjects.DocumentState.Saved) & " " & _
-                    CreateListCondition("+ " & CByte(5) & " " & CByte(20), "D.fDOCTYPE", " ", True) & "  And " & _
+                    StringExtension.CreateListCondition("+ " & CByte(5) & " " & CByte(20), "D.fDOCTYPE", " ", True) & "  And " & _
                     "(SL.fBASE Is NULL Or L.fQUANTITY <> SL.fTOTALQTY Or "
                 ' With Accuracy = 0, any amount difference qualifies. Otherwise only nonzero
                 ' differences no larger than Accuracy qualify.

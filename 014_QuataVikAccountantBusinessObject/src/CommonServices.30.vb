@@ -463,7 +463,7 @@ Partial Public Class CommonServices
                 .CommandText = " SELECT fFEEHOLD, fFHTYPE, fSUMMR, fFHAVERAGEWAGES " _
                                & " FROM WENTRIES " _
                                & " WHERE fEMPLID = @EmplID And fDATE BETWEEN @DateStart And @DateEnd " _
-                               & CreateListCondition("- 904 905 911 951 971 973", "fFEEHOLD", " ", True)
+                               & StringExtension.CreateListCondition("- 904 905 911 951 971 973", "fFEEHOLD", " ", True)
                 ' This order decides which row sets Cause last; changing it can change the
                 ' cause reported for a month.
                 .CommandText &= " ORDER BY fFEEHOLD DESC"
@@ -607,7 +607,7 @@ Partial Public Class CommonServices
                 .CommandText = "SELECT fFEEHOLD, fFHTYPE, fSUMMR, fEMPLINCOMETAX, fFHINCOMETAX" _
                                & " FROM WENTRIES" _
                                & " WHERE fEMPLID = @EmplID And fDATE BETWEEN @DateStart And @DateEnd " _
-                               & CreateListCondition("- 904 905 911 942 951 971 973", "fFEEHOLD", " ", True)
+                               & StringExtension.CreateListCondition("- 904 905 911 942 951 971 973", "fFEEHOLD", " ", True)
                 .CommandText &= " ORDER BY fFEEHOLD DESC "
                 .Parameters.Add("@EmplID", SqlDbType.Int).Value = EmplID
                 .Parameters.Add("@DateStart", SqlDbType.SmallDateTime).Value = sDate

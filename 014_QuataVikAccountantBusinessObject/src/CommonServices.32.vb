@@ -388,12 +388,12 @@ Partial Public Class CommonServices
                 .Parameters.Add("@Type", SqlDbType.Char, 1).Value = FeeHoldType
                 If FeeHoldType = "1" Then
                     .CommandText &= " OR fTYPE = @SysFees  " _
-                                  & CreateListCondition("- 900 903 904 905 911 906 989 951 971", _
+                                  & StringExtension.CreateListCondition("- 900 903 904 905 911 906 989 951 971", _
                                                         "fCODE", " ", True)
                     .Parameters.Add("@SysFees", SqlDbType.Char, 1).Value = "9"
                 ElseIf FeeHoldType = "2" Then
                     .CommandText &= " OR " _
-                                  & CreateListCondition("+ 900 903 904 905 911 906 989 971", _
+                                  & StringExtension.CreateListCondition("+ 900 903 904 905 911 906 989 971", _
                                                         "fCODE", " ", False)
                 End If
                 .CommandText &= " ORDER BY fCODE "

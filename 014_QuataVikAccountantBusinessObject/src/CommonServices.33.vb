@@ -95,7 +95,7 @@ Partial Public Class CommonServices
                     "            ON (D1.fISN = W.fOPISN) " & _
                     "   LEFT OUTER JOIN DOCUMENTS AS D2 " & _
                     "                ON (D2.fISN = W.fBASE) " & _
-                    " WHERE D1.fISN = @ISN AND D2.fDOCTYPE = " & DocType.SyntEntrieDoc & _
+                    " WHERE D1.fISN = @ISN AND D2.fDOCTYPE = " & DocumentType.WG_SyntEntriesDoc & _
                     "    AND D2.fDOCSTATE = " & DocumentState.Saved & " AND W.fFEEHOLD <> '948' "
                 .Parameters.Add("@ISN", SqlDbType.UniqueIdentifier).Value = ISN
                 Using DR As SqlDataReader = .ExecuteReader()

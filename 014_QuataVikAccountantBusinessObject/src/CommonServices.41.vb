@@ -141,7 +141,7 @@ Partial Public Class CommonServices
                                                 ' VAT is added only for VAT types "1" and "2", only
                                                 ' for rows flagged VAT, and only for rows with a
                                                 ' non-zero amount read before this element.
-                                                If Inlist(MTReturnFromCustomer.VATType, "1", "2") AndAlso .VAT AndAlso Not (.Summa = 0) Then
+                                                If StringExtension.Inlist(MTReturnFromCustomer.VATType, "1", "2") AndAlso .VAT AndAlso Not (.Summa = 0) Then
                                                     MTReturnFromCustomer.SummVAT += CalcVATAmountByType(.Summa, MTReturnFromCustomer.VATType, 2)
                                                 End If
                                             Case "CostPrice"

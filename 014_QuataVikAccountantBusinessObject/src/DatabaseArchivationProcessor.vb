@@ -334,7 +334,7 @@ Public Class DatabaseArchivationProcessor
 					"FROM DOCUMENTS AS D1 " &
 					"INNER JOIN DOCUMENTS AS D2 " &
 					"        ON D1.fBASEISN = D2.fISN " &
-					"WHERE D1.fDOCTYPE = " & DocumentTypes.Sentence & "   " &
+					"WHERE D1.fDOCTYPE = " & DocumentType.MTOverheadExpDoc & "   " &
 					" AND D1.fDATE > @Date AND D2.fDATE <= @Date "
 				.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = mArchivationDate
 				Using Reader As SqlDataReader = .ExecuteReader()
@@ -351,8 +351,8 @@ Public Class DatabaseArchivationProcessor
 					"         ON D1.fISN = L.fISN " & _
 					" INNER JOIN DOCUMENTS AS D2 " & _
 					"         ON D2.fISN = L.fBASEISN " & _
-					" WHERE D1.fDOCTYPE = " & DocumentTypes.MTImportDeclaration & "   " & _
-					" AND D2.fDOCTYPE = " & DocumentTypes.MTRecieveGoods & "   " & _
+					" WHERE D1.fDOCTYPE = " & DocumentType.MTImportDeclarationDoc & "   " & _
+					" AND D2.fDOCTYPE = " & DocumentType.MTIncomeDoc & "   " & _
 					" AND D1.fDATE > @Date AND D2.fDATE <= @Date "
 				Using Reader As SqlDataReader = .ExecuteReader()
 					If Reader.Read() Then
@@ -363,7 +363,7 @@ Public Class DatabaseArchivationProcessor
 
 				.CommandText = "SELECT TOP(1) D2.fISN " & _
 					"FROM DOCUMENTS AS D1 INNER JOIN DOCUMENTS AS D2 " & _
-					"  ON D1.fBASEISN = D2.fISN WHERE D1.fDOCTYPE = " & DocumentTypes.MTInvoice & "   " & _
+					"  ON D1.fBASEISN = D2.fISN WHERE D1.fDOCTYPE = " & DocumentType.MTInvoiceDoc & "   " & _
 					"AND D1.fDATE <= @Date AND D2.fDATE > @Date "
 				Using Reader As SqlDataReader = .ExecuteReader()
 					If Reader.Read() Then
@@ -830,21 +830,21 @@ Public Class DatabaseArchivationProcessor
 				' This list starts with "-", whereas DeleteSalaryDocuments uses "+". The
 				' salary, cash order and timesheet types named here are the ones that method
 				' handles by CalcDate.
-				Dim doctypes As String = "- " & DocumentTypes.WBAct & " " & DocumentTypes.WBExcessAct & " " & _
-				DocumentTypes.WBFirstCommisStatement & " " & DocumentTypes.WBTransferStatement & " " & _
-				DocumentTypes.WBReceiveStatement & " " & DocumentTypes.WBExcessCommisStatement & " " & _
-				DocumentTypes.WBCommisStatement & " " & DocumentTypes.WBJobGivingAct & " " & _
-				DocumentTypes.WBSecondCommisStatement & " " & DocumentTypes.WBThirdCommisStatement & " " & _
-				DocumentTypes.WBExcessFirstCommisStatement & " " & _
-				DocumentTypes.WBExcessSecondCommisStatement & " " & _
-				DocumentTypes.WayBill & " " & _
-				DocumentTypes.SalaryAccrual & " " & DocumentTypes.SalaryTax & " " & _
-				DocumentTypes.SalaryAttachment & " " & DocumentTypes.CAOrderIn & " " & _
-				DocumentTypes.CAOrderOut & " " & DocumentTypes.SalaryAdmin & " " & _
-				DocumentTypes.MemOrder & " " & DocumentTypes.SalarySocialTax & " " & _
-				DocumentTypes.SalaryFund & " " & DocumentTypes.Timesheet & " " & _
-				DocumentTypes.TimesheetCorrection & " " & DocumentTypes.TimesheetCumulative & " " & _
-				DocumentTypes.TimesheetLimit
+				Dim doctypes As String = "- " & DocumentType.WG_SyntEntriesDoc & " " & DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & _
+				DocumentType.WG_ConstFeeHoldDoc & " " & DocumentType.WG_AutoFeeHoldDoc & " " & _
+				DocumentType.WG_VacationCalcDoc & " " & DocumentType.CashInDoc & " " & _
+				DocumentType.CashOutDoc & " " & DocumentType.WG_SocBenefitCalcDoc & " " & _
+				DocumentType.WG_SyntEntriesDoc & " " & DocumentType.WG_PaymentDoc & " " & _
+				DocumentType.WG_PaymentsFromAccDoc & " " & DocumentType.WG_AbsencesDoc & " " & _
+				DocumentType.WG_VacCompensationDoc & " " & DocumentType.WG_AffirmWages & " " & _
+				DocumentType.WG_AbsencesDoc
 				.CommandText = "DELETE FROM DOCUMENTS " & _
 					"WHERE fDATE " & _
 					If(bFirstDB, ">", "<=") & " @Date " & _
@@ -873,14 +873,14 @@ Public Class DatabaseArchivationProcessor
 
 				.CommandText = "UPDATE D SET D.fENTRYSTATE = " & EntryStates.None & " FROM DOCUMENTS AS D " & _
 					"LEFT OUTER JOIN ENTRIES AS E " & _
-					"  ON D.fISN = E.fBASE WHERE D.fDOCSTATE = " & DocStates.Active & "  " & _
+					"  ON D.fISN = E.fBASE WHERE D.fDOCSTATE = " & DocumentState.Saved & "  " & _
 					" AND D.fENTRYSTATE <> " & EntryStates.None & _
 					" AND E.fBASE IS NULL "
 				.ExecuteNonQuery()
 
 				.CommandText = "UPDATE D SET D.fENTRYSTATE = " & EntryStates.None & " FROM DOCUMENTS AS D " & _
 					"LEFT OUTER JOIN DRAFTENTRIES AS E " & _
-					"  ON D.fISN = E.fBASE WHERE D.fDOCSTATE <> " & DocStates.Active & "  " & _
+					"  ON D.fISN = E.fBASE WHERE D.fDOCSTATE <> " & DocumentState.Saved & "  " & _
 					" AND D.fENTRYSTATE <> " & EntryStates.None & _
 					" AND E.fBASE IS NULL "
 				.ExecuteNonQuery()
@@ -975,12 +975,12 @@ Public Class DatabaseArchivationProcessor
 					"         ON (L.fISN = S.fBASE AND L.fROWID = S.fROWID) " & _
 					" LEFT OUTER JOIN MTHI AS H " & _
 					"         ON (S.fBASE = H.fBASE AND S.fROWID = H.fROWID AND S.fPARTYBASE = H.fPARTYBASE AND S.fPARTYROW = H.fPARTYROW) " & _
-					" WHERE D.fDOCSTATE = " & DocStates.Active & "; " & vbCrLf & _
+					" WHERE D.fDOCSTATE = " & DocumentState.Saved & "; " & vbCrLf & _
 					" DELETE L " & _
 					" FROM MTRETFROMCUSTLIST AS L " & _
 					" INNER JOIN #TEMP_DOCUMENTS AS D " & _
 					"         ON L.fISN = D.fISN " & _
-					" WHERE D.fDOCSTATE = " & DocStates.Active & "; " & vbCrLf & _
+					" WHERE D.fDOCSTATE = " & DocumentState.Saved & "; " & vbCrLf & _
 					" INSERT INTO MTRETFROMCUSTLIST(fISN, fROWNUM, fITEMTYPE, fITEMID, fITEMNAME, fUNITBRIEF, fSTORAGE" & _
 					" , fQUANTITY, fINITPRICE, fDISCOUNT, fPRICE, fSUMMA, fVAT, fCOSTPRICE, fCOSTSUMMA, fVATSUMMA" & _
 					" , fACCCOST, fACCEXPENSE, fACCINCOME, fROWID, fPARTYBASE, fPARTYROW) " & _
@@ -995,7 +995,7 @@ Public Class DatabaseArchivationProcessor
 					"         ON D.fISN = S.fBASE " & _
 					" INNER JOIN MTRETFROMCUSTLIST AS L " & _
 					"         ON (S.fBASE = L.fISN AND S.fITEMID = L.fITEMID AND S.fPARTYBASE = L.fPARTYBASE AND S.fPARTYROW = L.fPARTYROW) " & _
-					" WHERE D.fDOCSTATE = " & DocStates.Active & "; " & vbCrLf & _
+					" WHERE D.fDOCSTATE = " & DocumentState.Saved & "; " & vbCrLf & _
 					" UPDATE H " & _
 					" SET H.fROWID = S.fROWID " & _
 					" FROM #TEMP_DOCUMENTS AS D " & _
@@ -1003,10 +1003,10 @@ Public Class DatabaseArchivationProcessor
 					"         ON D.fISN = H.fBASE " & _
 					" INNER JOIN SALES AS S " & _
 					"         ON (H.fBASE = S.fBASE AND H.fTRANS = S.fTRANS - 1) " & _
-					" WHERE D.fDOCSTATE = " & DocStates.Active & "; " & vbCrLf & _
+					" WHERE D.fDOCSTATE = " & DocumentState.Saved & "; " & vbCrLf & _
 					" INSERT INTO DOCUMENTSLOG(fISN, fUSERID, fSTATE, fOP, fCOMMENT, fCOMPNAME) " & _
 					" SELECT fISN, @UserId, fDOCSTATE, @Op" & _
-					" , @Comment + (CASE WHEN fBASEDOCTYPE = " & DocumentTypes.MTInvoice & " THEN @MTInvoice ELSE @MTInvoiceRetail END)" & _
+					" , @Comment + (CASE WHEN fBASEDOCTYPE = " & DocumentType.MTInvoiceDoc & " THEN @MTInvoice ELSE @MTInvoiceRetail END)" & _
 					"            + ' N ' + LTRIM(RTRIM(fBASEDOCNUM)) + ', ' + @DateShort + CONVERT(varchar(8), fBASEDOCDATE, 3), @CompName " & _
 					" FROM #TEMP_DOCUMENTS; " & vbCrLf & _
 					" IF OBJECT_ID('tempdb..#TEMP_DOCUMENTS') IS NOT NULL " & _
@@ -1058,7 +1058,7 @@ Public Class DatabaseArchivationProcessor
 					"FROM DOCUMENTS AS D1 " & _
 					"INNER JOIN DOCUMENTS AS D2 " & _
 					"  ON D1.fBASEISN = D2.fISN " & _
-					"WHERE D1.fDOCTYPE <> " & DocumentTypes.Sentence & "   " & _
+					"WHERE D1.fDOCTYPE <> " & DocumentType.MTOverheadExpDoc & "   " & _
 					"AND D1.fDATE > @Date AND D2.fDATE <= @Date "
 				.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = mArchivationDate
 				.ExecuteNonQuery()
@@ -1405,9 +1405,9 @@ Public Class DatabaseArchivationProcessor
 					"FROM DOCUMENTS AS D " & _
 					"INNER JOIN WENTRIES AS E " & _
 					"  ON D.fISN = E.fBASE " & _
-					"WHERE D.fDOCTYPE = " & DocumentTypes.MemOrder & "   " & _
+					"WHERE D.fDOCTYPE = " & DocumentType.WG_SyntEntriesDoc & "   " & _
 					"AND D.fDATE >= @Date AND E.fDATE < @Date   " & _
-					"AND D.fDOCSTATE = " & DocStates.Active & _
+					"AND D.fDOCSTATE = " & DocumentState.Saved & _
 					"   AND NOT D.fENTRYSTATE = " & EntryStates.None & _
 					" UNION " & _
 					"SELECT DISTINCT D.fISN, D.fDATE, D.fSUMM " & _
@@ -1415,9 +1415,9 @@ Public Class DatabaseArchivationProcessor
 					"INNER JOIN WENTRIES AS E " & _
 					"  ON D.fISN = E.fOPISN " & _
 					"WHERE " & _
-					StringExtension.CreateListCondition("+ " & DocumentTypes.CAOrderIn & " " & DocumentTypes.CAOrderOut, "D.fDOCTYPE", " ", False) & _
+					StringExtension.CreateListCondition("+ " & DocumentType.CashInDoc & " " & DocumentType.CashOutDoc, "D.fDOCTYPE", " ", False) & _
 					"  AND D.fDATE >= @Date AND E.fDATE < @Date   " & _
-					"AND D.fDOCSTATE = " & DocStates.Active & _
+					"AND D.fDOCSTATE = " & DocumentState.Saved & _
 					"   AND NOT D.fENTRYSTATE = " & EntryStates.None & _
 				" "
 				' This row only pads the fixed UNION layout and adds no condition.
@@ -1439,14 +1439,14 @@ Public Class DatabaseArchivationProcessor
 					"FROM DOCUMENTS AS D " & _
 					"INNER JOIN WENTRIES AS E " & _
 					"  ON D.fISN = E.fBASE " & _
-					"WHERE D.fDOCTYPE = " & DocumentTypes.MemOrder & "   " & _
+					"WHERE D.fDOCTYPE = " & DocumentType.WG_SyntEntriesDoc & "   " & _
 					"AND D.fDATE >= @Date AND E.fDATE < @Date "
 				.ExecuteNonQuery()
 				.CommandText = "DELETE D " & _
 					"FROM DOCUMENTS AS D " & _
 					"INNER JOIN WENTRIES AS E " & _
 					"  ON D.fISN = E.fOPISN " & _
-					"WHERE " & StringExtension.CreateListCondition("+ " & DocumentTypes.CAOrderIn & " " & DocumentTypes.CAOrderOut, "D.fDOCTYPE", " ", False) & _
+					"WHERE " & StringExtension.CreateListCondition("+ " & DocumentType.CashInDoc & " " & DocumentType.CashOutDoc, "D.fDOCTYPE", " ", False) & _
 					"  AND D.fDATE >= @Date AND E.fDATE < @Date "
 				.ExecuteNonQuery()
 			End With
@@ -1513,17 +1513,17 @@ Public Class DatabaseArchivationProcessor
 					.Connection = BOSSecondDB.Connection()
 				End If
 
-				Dim doctypes As String = "+ " & DocumentTypes.SalaryAccrual & " " & _
-					DocumentTypes.SalaryTax & " " & DocumentTypes.SalaryAttachment & " " & _
-					DocumentTypes.SalaryAdmin & " " & DocumentTypes.MemOrder & " " & _
-					DocumentTypes.SalarySocialTax & " " & DocumentTypes.SalaryFund
+				Dim doctypes As String = "+ " & DocumentType.WG_ConstFeeHoldDoc & " " & _
+					DocumentType.WG_AutoFeeHoldDoc & " " & DocumentType.WG_VacationCalcDoc & " " & _
+					DocumentType.WG_SocBenefitCalcDoc & " " & DocumentType.WG_SyntEntriesDoc & " " & _
+					DocumentType.WG_PaymentDoc & " " & DocumentType.WG_PaymentsFromAccDoc
 
 				' Timesheet types are added only for the first copy.
 				If bFirstDB Then
-					doctypes &= " " & DocumentTypes.Timesheet & " " & _
-						DocumentTypes.TimesheetCorrection & " " & _
-						DocumentTypes.TimesheetCumulative & " " & _
-						DocumentTypes.TimesheetLimit
+					doctypes &= " " & DocumentType.WG_AbsencesDoc & " " & _
+						DocumentType.WG_VacCompensationDoc & " " & _
+						DocumentType.WG_AffirmWages & " " & _
+						DocumentType.WG_AbsencesDoc
 				End If
 				.CommandTimeout = 3600
 
@@ -1532,7 +1532,7 @@ Public Class DatabaseArchivationProcessor
 					StringExtension.CreateListCondition(doctypes, "fDOCTYPE", " ", True)
 				.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = CalcDate
 				.ExecuteNonQuery()
-				doctypes = "+ " & DocumentTypes.CAOrderIn & " " & DocumentTypes.CAOrderOut
+				doctypes = "+ " & DocumentType.CashInDoc & " " & DocumentType.CashOutDoc
 				' Cash orders are chosen by the date of their WENTRIES rows, not by the
 				' document date.
 				.CommandText = "DELETE D " & _

@@ -109,17 +109,17 @@ Public Class MTInvoiceGE
         ' number and 41-50 the invoice ID. Then come the activation date (51-58), activation
         ' time (59-63) and creation time (64-68). Any change to a width or to the order must
         ' be made in both methods together.
-        SpecField = LeftAlign(RSWayBillStatus, 1) & LeftAlign(ShippingType, 1) & LeftAlign(RSInvoiceState, 1) & LeftAlign(RSInvoiceStatus, 1) & LeftAlign(WayBillN, 13) & LeftAlign(WayBillID, 10) & LeftAlign(InvoiceN, 13) & LeftAlign(InvoiceID, 10)
+        SpecField = StringExtension.LeftAlign(RSWayBillStatus, 1) & StringExtension.LeftAlign(ShippingType, 1) & StringExtension.LeftAlign(RSInvoiceState, 1) & StringExtension.LeftAlign(RSInvoiceStatus, 1) & StringExtension.LeftAlign(WayBillN, 13) & StringExtension.LeftAlign(WayBillID, 10) & StringExtension.LeftAlign(InvoiceN, 13) & StringExtension.LeftAlign(InvoiceID, 10)
 
         If ActivatedDate Is Nothing = False Then
-            SpecField &= LeftAlign(ActivatedDate.FormatDDMMYY, 8)
+            SpecField &= StringExtension.LeftAlign(ActivatedDate.FormatDDMMYY, 8)
         Else
             ' Blank padding keeps the two time fields at positions 59 and 64 when there is no
             ' activation date.
-            SpecField &= LeftAlign("", 8)
+            SpecField &= StringExtension.LeftAlign("", 8)
         End If
 
-        SpecField = SpecField & LeftAlign(ActivatedTime, 5) & LeftAlign(CreatedTime, 5)
+        SpecField = SpecField & StringExtension.LeftAlign(ActivatedTime, 5) & StringExtension.LeftAlign(CreatedTime, 5)
 
         InvoiceNumber = BuyerTaxCode
         InvoiceDate = ShippingStartDate

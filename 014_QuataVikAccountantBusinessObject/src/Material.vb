@@ -702,10 +702,10 @@ Public Class Material
                 ' 0. That matches no case, so the check passes. Only the type of the single
                 ' row returned is examined.
                 Select Case CByte(.ExecuteScalar)
-                    Case DocumentTypes.DocMTIncome
+                    Case DocumentType.MTIncomeDoc
                         Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
                             Core.Resources.DocMTIncomeShort))
-                    Case DocumentTypes.DOcQWIncome
+                    Case DocumentType.QWIncomeDoc
                         Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode,
                             Resources.Resources.DOcQWIncome))
                 End Select

@@ -831,7 +831,7 @@ Public Class Partner
         ' Validate Documents
         .CommandText = " IF EXISTS(SELECT * FROM DOCUMENTS " &
                        "  WHERE (fPARTID = @PartID " &
-                       "     OR (fCRPARTID = @PartID AND fDOCTYPE = " & DocType.RentCardPay & ")) " &
+                       "     OR (fCRPARTID = @PartID AND fDOCTYPE = " & DocumentType.CurrencyConversionDoc & ")) " &
                        "    AND NOT fDOCSTATE = " & DocState.Erased & ")" &
                        "  SELECT 1 ELSE SELECT 0 "
         ' The IF EXISTS query returns 1 or 0, so CShort only ever sees those two values.

@@ -432,7 +432,7 @@ Public Class Service
                                            "             INNER JOIN DOCUMENTS AS D " & _
                                            "                     ON (LIST.fISN = D.fISN)" & _
                                            " WHERE LIST.fSERVID = @ServID " & _
-                                           "   AND NOT D.fDOCSTATE = " & CByte(ObjectState.Deleted) & ") " & _
+                                           "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & ") " & _
                                              " SELECT 1 ELSE SELECT 0 "
                 With sc.Parameters
                     .Add("@ServID", SqlDbType.Int).Value = Me.ServID
@@ -445,7 +445,7 @@ Public Class Service
                                            "             INNER JOIN DOCUMENTS AS D " & _
                                            "                     ON (LIST.fISN = D.fISN)" & _
                                            " WHERE LIST.fITEMTYPE = @ItemType AND LIST.fITEMID = @ServID " & _
-                                           "   AND NOT D.fDOCSTATE = " & CByte(ObjectState.Deleted) & ") " & _
+                                           "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & ") " & _
                                              " SELECT 1 ELSE SELECT 0 "
 
                 ' Parameters stay on the command across queries. @ServID serves all three, and
@@ -459,7 +459,7 @@ Public Class Service
                                            "             INNER JOIN DOCUMENTS AS D " & _
                                            "                     ON (LIST.fISN = D.fISN)" & _
                                            " WHERE LIST.fITEMTYPE = @ItemType AND LIST.fITEMID = @ServID " & _
-                                           "   AND NOT D.fDOCSTATE = " & CByte(ObjectState.Deleted) & ") " & _
+                                           "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & ") " & _
                                              " SELECT 1 ELSE SELECT 0 "
                 sc.Parameters("@ItemType").Value = CStr(ExchangeComplectItemType.Service)
                 If CShort(sc.ExecuteScalar) > 0 Then

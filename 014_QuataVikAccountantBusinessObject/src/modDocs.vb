@@ -945,7 +945,7 @@ Module modDocs
             ' listed codes.
             CMD.CommandText = _
                 " IF EXISTS(SELECT * FROM MTHI " & _
-                " WHERE fPARTYBASE = @Base AND fDATE >= @Date " & CreateListCondition("- I O B", "fOP", " ", True) & " )" & _
+                " WHERE fPARTYBASE = @Base AND fDATE >= @Date " & StringExtension.CreateListCondition("- I O B", "fOP", " ", True) & " )" & _
                 " SELECT 1 ELSE SELECT 0 "
 
             CMD.Parameters.Add("@Base", SqlDbType.UniqueIdentifier).Value = Base
@@ -1307,7 +1307,7 @@ Module modDocs
                 " FROM MTHI " &
                 " WHERE fMTID = @MTID AND fSTORAGE = @Storage AND fACC = @Acc " &
                 "       AND (fDATE > @Date OR (fDATE = @Date AND fORDERNUM > @OrderNum)) " &
-                CreateListCondition("+ O B F", "fOP", " ", True)
+                StringExtension.CreateListCondition("+ O B F", "fOP", " ", True)
 
             CMD.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = DocDate
             CMD.Parameters.Add("@MTID", SqlDbType.Int).Value = MTID
@@ -1350,7 +1350,7 @@ Module modDocs
                 " SELECT TOP(1) fBASE " &
                 " FROM MTHI " &
                 " WHERE fPARTYBASE = @PartyBase AND fPARTYROW = @PartyRow AND fDATE > @Date " &
-                CreateListCondition("+ O B F", "fOP", " ", True)
+                StringExtension.CreateListCondition("+ O B F", "fOP", " ", True)
 
             CMD.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = DocDate
             CMD.Parameters.Add("@PartyBase", SqlDbType.UniqueIdentifier).Value = PartyBase

@@ -1092,7 +1092,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
                         <String><![CDATA[
  UPDATE DOCUMENTS 
  SET fVATTYPE = dbo.asf_GetRekvValue(fBODY, 'VATTYPE') 
- WHERE ]]></String>.Value & CreateListCondition("+ " & DocumentType.MTInvoiceDoc & " " & DocumentType.MTInvoiceRetailDoc & " " & DocumentType.MTRevaluationDoc, "fDOCTYPE", " ", False)
+ WHERE ]]></String>.Value & StringExtension.CreateListCondition("+ " & DocumentType.MTInvoiceDoc & " " & DocumentType.MTInvoiceRetailDoc & " " & DocumentType.MTRevaluationDoc, "fDOCTYPE", " ", False)
                     .ExecuteNonQuery()
 
                     If QuataVik.Core.SettingsHelper.Localization = Localizations.Armenia Then
@@ -1164,7 +1164,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
  SELECT fDOCTYPE, fISN, fUSERID 
  FROM DOCUMENTS 
  WHERE ]]></String>.Value _
-            & CreateListCondition("+ " & DocumentType.MTInvoiceDoc & " " & DocumentType.MTInvoiceRetailDoc, "fDOCTYPE", " ", False) _
+            & StringExtension.CreateListCondition("+ " & DocumentType.MTInvoiceDoc & " " & DocumentType.MTInvoiceRetailDoc, "fDOCTYPE", " ", False) _
 &
 <String><![CDATA[
  ORDER BY fDATE, fORDERNUM 

@@ -108,7 +108,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                     .CommandText = " SELECT fISN, fDOCTYPE" &
                                    " , dbo.asf_GetRekvValue(fBODY, 'VATTYPE') AS VATType " &
                                    " FROM DOCUMENTS" &
-                                   " WHERE " & CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", False)
+                                   " WHERE " & StringExtension.CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", False)
 
                     Using MTISNAndType As SqlDataReader = .ExecuteReader
                         With MTISNAndType
@@ -177,8 +177,8 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                 ' order number.
                 .CommandText = " SELECT fISN " _
                                & " FROM DOCUMENTS " _
-                               & " WHERE fDOCSTATE = " & CType(ACC_DOC_STATES.Confirmed, Byte) _
-                               & CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
+                               & " WHERE fDOCSTATE = " & CType(DocumentState.Saved, Byte) _
+                               & StringExtension.CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
                                & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.Created, Byte) & ")" _
                                & " ORDER BY fDATE, fORDERNUM "
                 Using SRdr As SqlDataReader = .ExecuteReader()
@@ -292,8 +292,8 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                 .Connection = mBOS.Connection
                 .CommandText = " SELECT fISN " _
                                & " FROM DOCUMENTS " _
-                               & " WHERE fDOCSTATE = " & CType(ACC_DOC_STATES.Confirmed, Byte) _
-                               & CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
+                               & " WHERE fDOCSTATE = " & CType(DocumentState.Saved, Byte) _
+                               & StringExtension.CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
                                & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.Created, Byte) & ")" _
                                & " ORDER BY fDATE, fORDERNUM "
                 Using SRdr As SqlDataReader = .ExecuteReader()

@@ -185,7 +185,7 @@ Partial Public Class DBManager : Inherits DBManagerBase
             ' This needs fMANDATORYPENSION, which the matching SQL step adds, to exist already.
             cmd.CommandText = "UPDATE WFEESHOLDS SET fMANDATORYPENSION = 1 WHERE " & _
                                 "  fINCOMETYPE = '1' OR " & _
-                                CreateListCondition("+ 941 942 943 945", "fCODE", " ", False)
+                                StringExtension.CreateListCondition("+ 941 942 943 945", "fCODE", " ", False)
             cmd.ExecuteNonQuery()
         End Using
 

@@ -462,7 +462,7 @@ Namespace DBManagement
                                     & "              FROM DOCUMENTSLOG " _
                                     & "              WHERE fOP = " & DocLogOpTypes.lgCONTR & ") AS L2 " _
                                     & "       ON (L1.fISN = L2.fISN) " _
-                                    & " WHERE D.fDOCSTATE = " & DocStateTypes.stConfirmed _
+                                    & " WHERE D.fDOCSTATE = " & DocumentState.Saved _
                                     & " " & "" _
                                     & StringExtension.CreateListCondition("- " & DocLogOpTypes.lgCONTR & " " & DocLogOpTypes.lgCONTRV, "L1.fOP", " ", True) _
                                     & " " & "" _

@@ -398,7 +398,7 @@ Namespace DBManagement
                         "                                , SUBSTRING(fSPEC, " & 18 & ", " & 10 & ") " & _
                         "                               , SUBSTRING(fSPEC, " & 41 & ", " & 10 & ") " & _
                         "                 from DOCUMENTS " & _
-                        "                  where not fDOCSTATE = " & CByte(DocStates.Deleted) & _
+                        "                  where not fDOCSTATE = " & CByte(DocumentState.Deleted) & _
                         "                    and (not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 18 & ", " & 10 & "))) = '' " & _
                         "                            or not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 41 & ", " & 10 & "))) = '' ) " & _
                               QuataVik.Core.StringExtension.CreateListCondition("+ " & _
@@ -419,7 +419,7 @@ Namespace DBManagement
                         "                                , SUBSTRING(fSPEC, " & 18 & ", " & 10 & ") " & _
                         "                               , '' " & _
                         "                  from DOCUMENTS " & _
-                        "                  where not fDOCSTATE = " & CByte(DocStates.Deleted) & _
+                        "                  where not fDOCSTATE = " & CByte(DocumentState.Deleted) & _
                         "                    and not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 18 & ", " & 10 & "))) = '' " & _
                               QuataVik.Core.StringExtension.CreateListCondition("+  " & _
                                                             CByte(DocTypes.PCOTInvoice), _
@@ -433,7 +433,7 @@ Namespace DBManagement
                         "                                , '' " & _
                         "                                , SUBSTRING(fSPEC, " & 14 & ", " & 10 & ") " & _
                         "                 from DOCUMENTS " & _
-                        "                  where not fDOCSTATE = " & CByte(DocStates.Deleted) & _
+                        "                  where not fDOCSTATE = " & CByte(DocumentState.Deleted) & _
                         "                    and not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 14 & ", " & 10 & "))) = '' " & _
                               QuataVik.Core.StringExtension.CreateListCondition("+ " & _
                                                             CByte(DocTypes.PCOEWaybill), _

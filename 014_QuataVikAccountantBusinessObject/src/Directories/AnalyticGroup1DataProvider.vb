@@ -337,7 +337,7 @@ Namespace Directories
                                    "   INNER JOIN DOCUMENTS AS D " & _
                                    "           ON (DE.fBASE = D.fISN) " & _
                                    " WHERE (DE.fANALYTIC1DB = @Analytic1 OR DE.fANALYTIC1CR = @Analytic1) " & _
-                                   "   AND NOT D.fDOCSTATE = " & DocStateEnum.dsDELETED & " "
+                                   "   AND NOT D.fDOCSTATE = " & DocumentState.Deleted & " "
                     Using reader = .ExecuteReader
                         With reader
                             If .Read Then

@@ -435,7 +435,7 @@ Public Class DatabasesDataProvider
                                   "           ON (F.fISN = D.fISN) " & vbCrLf &
                                   "   INNER JOIN FAAMTLIST AS AMT WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (AMT.fOPID = F.fOPID) " & vbCrLf &
-                                  " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Archival) & vbCrLf &
+                                  " WHERE fDOCSTATE = " & CStr(DocumentState.Saved) & vbCrLf &
                                   "   AND fDOCTYPE = " & CStr(DocumentType.FAAMT_AmortisationDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()
@@ -455,7 +455,7 @@ Public Class DatabasesDataProvider
                                   "           ON (F.fISN = D.fISN) " & vbCrLf &
                                   "   INNER JOIN FADRAFTAMTLIST AS AMT WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (AMT.fOPID = F.fOPID) " & vbCrLf &
-                                  " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Draft) & vbCrLf &
+                                  " WHERE fDOCSTATE = " & CStr(DocumentState.Draft) & vbCrLf &
                                   "   AND fDOCTYPE = " & CStr(DocumentType.FAAMT_AmortisationDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()
@@ -484,7 +484,7 @@ Public Class DatabasesDataProvider
                                   "           ON (F.fISN = D.fISN) " & vbCrLf &
                                   "   INNER JOIN FAMOVELIST AS MOV WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (MOV.fOPID = F.fOPID) " & vbCrLf &
-                                  " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Archival) & vbCrLf &
+                                  " WHERE fDOCSTATE = " & CStr(DocumentState.Saved) & vbCrLf &
                                   "   AND fDOCTYPE = " & CStr(faDocType) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                     Using r As SqlDataReader = cmd.ExecuteReader()
@@ -501,7 +501,7 @@ Public Class DatabasesDataProvider
                                       "           ON (F.fISN = D.fISN) " & vbCrLf &
                                       "   INNER JOIN FADRAFTMOVELIST AS MOV WITH(READUNCOMMITTED) " & vbCrLf &
                                       "           ON (MOV.fOPID = F.fOPID) " & vbCrLf &
-                                      " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Draft) & vbCrLf &
+                                      " WHERE fDOCSTATE = " & CStr(DocumentState.Draft) & vbCrLf &
                                       "   AND fDOCTYPE = " & CStr(faDocType) & vbCrLf &
                                       " GROUP BY fDOCTYPE "
                     Using r As SqlDataReader = cmd.ExecuteReader()
@@ -522,7 +522,7 @@ Public Class DatabasesDataProvider
                                   "           ON (F.fISN = D.fISN) " & vbCrLf &
                                   "   INNER JOIN FACALCLIST AS CALC WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (CALC.fOPID = F.fOPID) " & vbCrLf &
-                                  " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Archival) & vbCrLf &
+                                  " WHERE fDOCSTATE = " & CStr(DocumentState.Saved) & vbCrLf &
                                   "   AND fDOCTYPE = " & CStr(DocumentType.FASTR_StartDateDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()
@@ -539,7 +539,7 @@ Public Class DatabasesDataProvider
                                   "           ON (F.fISN = D.fISN) " & vbCrLf &
                                   "   INNER JOIN FADRAFTCALCLIST AS CALC WITH(READUNCOMMITTED) " & vbCrLf &
                                   "           ON (CALC.fOPID = F.fOPID) " & vbCrLf &
-                                  " WHERE fDOCSTATE = " & CStr(DocStateDataKind.Draft) & vbCrLf &
+                                  " WHERE fDOCSTATE = " & CStr(DocumentState.Draft) & vbCrLf &
                                   "   AND fDOCTYPE = " & CStr(DocumentType.FASTR_StartDateDoc) & vbCrLf &
                                   " GROUP BY fDOCTYPE "
                 Using r As SqlDataReader = cmd.ExecuteReader()

@@ -289,15 +289,15 @@ Namespace InternetBank
                             Else
                                 Dim docTypeStr As String
                                 Select Case CInt(.Parameters("@DocType").Value)
-                                    Case QuataVik.Core.DocumentTypes.MemorialOrder
+                                    Case DocumentType.MemOrderDoc
                                         docTypeStr = Resources.Resources.MemorialOrderVS
-                                    Case QuataVik.Core.DocumentTypes.PaymentOrder
+                                    Case DocumentType.PayOrdDoc
                                         docTypeStr = Core.Resources.PaymentOrderVS
-                                    Case QuataVik.Core.DocumentTypes.CashInputOrder
+                                    Case DocumentType.CashInDoc
                                         docTypeStr = Core.Resources.CashInputOrderVS
-                                    Case QuataVik.Core.DocumentTypes.CashOutputOrder
+                                    Case DocumentType.CashOutDoc
                                         docTypeStr = Core.Resources.CashOutputOrderVS
-                                    Case QuataVik.Core.DocumentTypes.ConversionOrder
+                                    Case DocumentType.CurrencyConversionDoc
                                         docTypeStr = Resources.Resources.ConversionVS
                                     ' A document type not listed here is shown as "?".
                                     Case Else

@@ -133,7 +133,7 @@ Public Class DocumentsJournalDataProvider
             .CommandTimeout = Me.BOS.ReportQueryTimeout
 
             Dim isDeletedDocumentsReport As Boolean = (Me.mReportType = "DELETEDDOCUMENT")
-            Dim needFilterByPartne = (Me.PartnerID <> -1 AndAlso Inlist(mReportType, "ALLDOCUMENT", "DOCUMENT", "DELETEDDOCUMENT"))
+            Dim needFilterByPartne = (Me.PartnerID <> -1 AndAlso StringExtension.Inlist(mReportType, "ALLDOCUMENT", "DOCUMENT", "DELETEDDOCUMENT"))
             Dim bUseInvNumFilter As Boolean = (Me.InvNumID <> -1)
             Dim needFilterByEmpl = Me.EmplID <> -1
             Dim bUseMTFilter As Boolean = (Me.MTID <> -1)
@@ -273,7 +273,7 @@ Public Class DocumentsJournalDataProvider
                         ' row per document and uses its latest delete. The inner join drops
                         ' documents that have no delete entry in DOCUMENTSLOG.
                         .CommandText += "   INNER JOIN (select max(fDATE) as maxDelDate, fISN from DOCUMENTSLOG WITH(#Lock#) " & _
-                           "               where fOP = " & CByte(DocumentsHistoryOperation.Delete) & " group by fISN) docLog " & _
+                           "               where fOP = " & CByte(DocumentLogOp.Deleted) & " group by fISN) docLog " & _
                            "           ON (docLog.fISN = D.fISN) "
                     End If
                 End If
@@ -308,7 +308,7 @@ Public Class DocumentsJournalDataProvider
                 End If
 
                 If Me.mReportType = "FASYSAMORTDOCUMENT" Then
-                    .CommandText += CreateListCondition("+ " & CStr(DocumentType.FAAMT_AmortisationDoc), "fDOCTYPE", " ", True) & " "
+                    .CommandText += StringExtension.CreateListCondition("+ " & CStr(DocumentType.FAAMT_AmortisationDoc), "fDOCTYPE", " ", True) & " "
                     .CommandText += " AND dbo.asf_GetRekvValue(D.fBODY, 'FINALIZESYSTEMSIGN') = '1' "
                 Else
                     If String.IsNullOrWhiteSpace(Me.DocType) Then
@@ -326,7 +326,7 @@ Public Class DocumentsJournalDataProvider
                                 For Each id In Me.AvailableDocumentTypesList
                                     strDocTypes += " " & CByte(id)
                                 Next
-                                .CommandText += CreateListCondition(strDocTypes, "fDOCTYPE", " ", True) & " "
+                                .CommandText += StringExtension.CreateListCondition(strDocTypes, "fDOCTYPE", " ", True) & " "
                             Else
                                 ' An empty available list still adds a type condition instead of
                                 ' leaving the type unfiltered.
@@ -337,7 +337,7 @@ Public Class DocumentsJournalDataProvider
                     Else
                         ' DocType arrives as a comma-separated list, so "," is passed as the
                         ' separator here, unlike the space used above.
-                        .CommandText += CreateListCondition("+ " & Me.DocType, "fDOCTYPE", ",", True) & " "
+                        .CommandText += StringExtension.CreateListCondition("+ " & Me.DocType, "fDOCTYPE", ",", True) & " "
                     End If
                 End If
                 If Not String.IsNullOrWhiteSpace(Me.CurrCode) Then

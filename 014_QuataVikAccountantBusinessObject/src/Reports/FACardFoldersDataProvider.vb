@@ -113,7 +113,7 @@ Namespace Reports
 					' A FolderState of "9" is passed on as "- 4". Any other value is passed as "+
 					' " followed by the value, so a comma-separated list of states also works
 					' here.
-					.CommandText &= CreateListCondition(If(FolderState = "9", "- 4", "+ " & FolderState), "FAREST.fSTATE", ",", True) & " "
+					.CommandText &= StringExtension.CreateListCondition(If(FolderState = "9", "- 4", "+ " & FolderState), "FAREST.fSTATE", ",", True) & " "
 				End If
 				' A key takes precedence over invNumCode. Either one skips the department,
 				' employee and type filters and the ORDER BY.

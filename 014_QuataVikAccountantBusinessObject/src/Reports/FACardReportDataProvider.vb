@@ -157,14 +157,14 @@ Public Class FACardReportDataProvider
                                        "  INNER JOIN FAOPERATIONS AS OPER WITH(#Lock#) " &
                                        "          ON (AMT.fOPID = OPER.fOPID) " &
                                        "  WHERE OPER.fDATE <= @RepDate " & If(InvNumID = -1, "", " AND AMT.fINVNUMID = @InvNumID ") &
-                                       CreateListCondition("- AMT STR", "OPER.fOP", " ", True) &
+                                       StringExtension.CreateListCondition("- AMT STR", "OPER.fOP", " ", True) &
                                        "  GROUP BY AMT.fINVNUMID ), OPID2 AS (  " &
                                        "  SELECT CALC.fINVNUMID, MAX(OPER.fOPID) AS fMAXOPID  " &
                                        "  FROM FACALCLIST AS CALC WITH(#Lock#) " &
                                        "  INNER JOIN FAOPERATIONS AS OPER WITH(#Lock#) " &
                                        "          ON (CALC.fOPID = OPER.fOPID) " &
                                        "  WHERE OPER.fDATE <= @RepDate " & If(InvNumID = -1, "", " AND CALC.fINVNUMID = @InvNumID ") &
-                                       CreateListCondition("+ PUR PIO TMP RIO OFF", "OPER.fOP", " ", True) &
+                                       StringExtension.CreateListCondition("+ PUR PIO TMP RIO OFF", "OPER.fOP", " ", True) &
                                        "  GROUP BY CALC.fINVNUMID ), SUMMS AS ( "
 
                 Dim sums As String = String.Empty
@@ -277,7 +277,7 @@ Public Class FACardReportDataProvider
                             Case "4"
                                 str &= "OFF"
                         End Select
-                        cmd.CommandText &= CreateListCondition(str, "OPER2.fOP", " ", True)
+                        cmd.CommandText &= StringExtension.CreateListCondition(str, "OPER2.fOP", " ", True)
                     End If
 
                     .Connection = BOS.Connection
@@ -582,7 +582,7 @@ Public Class FACardReportDataProvider
                            "                INNER JOIN FAOPERATIONS AS OPER WITH(#Lock#) " &
                            "                        ON (AMT.fOPID = OPER.fOPID)  " &
                            "              WHERE OPER.fDATE <= @RepDate " &
-                           CreateListCondition("- AMT STR", "OPER.fOP", " ", True) &
+                           StringExtension.CreateListCondition("- AMT STR", "OPER.fOP", " ", True) &
                            "  GROUP BY AMT.fINVNUMID " &
                            "              ) AS OPID1 " &
                            "           ON (OPID1.fINVNUMID = INV.fINVNUMID) " &
@@ -594,7 +594,7 @@ Public Class FACardReportDataProvider
                            "                INNER JOIN FAOPERATIONS AS OPER WITH(#Lock#) " &
                            "                        ON (CALC.fOPID = OPER.fOPID)  " &
                            "              WHERE OPER.fDATE <= @RepDate " &
-                           CreateListCondition("+ PUR PIO TMP RIO OFF", "OPER.fOP", " ", True) &
+                           StringExtension.CreateListCondition("+ PUR PIO TMP RIO OFF", "OPER.fOP", " ", True) &
                            "  GROUP BY CALC.fINVNUMID " &
                            "              ) AS OPID2 " &
                            "           ON (INV.fINVNUMID = OPID2.fINVNUMID) " &
@@ -661,7 +661,7 @@ Public Class FACardReportDataProvider
                     Case "4"
                         str &= "OFF"
                 End Select
-                cmd.CommandText &= CreateListCondition(str, "OPER2.fOP", " ", True)
+                cmd.CommandText &= StringExtension.CreateListCondition(str, "OPER2.fOP", " ", True)
             End If
 
             cmd.CommandText &= ctgs3 & ") "

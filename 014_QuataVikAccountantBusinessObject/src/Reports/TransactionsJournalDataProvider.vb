@@ -614,7 +614,7 @@ Namespace Reports
                 ' posted entries alike. Like every filter here, it relies on the WHERE clause that
                 ' each branch adds first.
                 If Not String.IsNullOrWhiteSpace(DocType) Then
-                    .CommandText = .CommandText & CreateListCondition("+ " & DocType, "D.fDOCTYPE", ",", True) & " "
+                    .CommandText = .CommandText & StringExtension.CreateListCondition("+ " & DocType, "D.fDOCTYPE", ",", True) & " "
                 End If
 
                 If mByPartner Then

@@ -96,7 +96,7 @@ Namespace Reports
                                                         & "                ON (W.fEMPLID = E.fEMPLID) " _
                                                         & "   LEFT OUTER JOIN WFEESHOLDS AS WF WITH(#Lock#) " _
                                                         & "                ON (W.fFEEHOLD = WF.fCODE) " _
-                                                        & " WHERE {0}", CreateListCondition("- 905 951 971 943 948 904 900 903 906 989 911", "W.fFEEHOLD", " ", False))
+                                                        & " WHERE {0}", StringExtension.CreateListCondition("- 905 951 971 943 948 904 900 903 906 989 911", "W.fFEEHOLD", " ", False))
                 ' These four columns together pick out one entry. This branch adds no date filter
                 ' and no ORDER BY. A key of another type makes DirectCast throw.
                 If Key IsNot Nothing Then
