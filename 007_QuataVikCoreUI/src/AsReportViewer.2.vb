@@ -27,30 +27,30 @@ Partial Public Class AsReportViewer
         Me.AllowDrag = True
         flag = False
         MyReport = rep
-        RibbonPageHome.Caption = Resources.Home
-        RibbonPageData.Caption = Resources.DataView
-        RibbonPageGroupDocument.Caption = Resources.Documents
-        RibbonPageGroupRecords.Caption = Resources.Records
-        RibbonPageGroupDataView.Caption = Resources.DataView
-        RibbonPageGroupView.Caption = Resources.Face
-        RibbonPageGroupExport.Caption = Resources.Export
-        RibbonPageExport.Caption = Resources.Export
-        RibbonPagePrint.Caption = Resources.Print
-        RibbonPageHelp.Caption = Resources.Help
-        RibbonPageGroupHelp.Caption = Resources.Help
-        BarButtonHelp.Content = Resources.Help
+        RibbonPageHome.Caption = Core.Resources.Home
+        RibbonPageData.Caption = Core.Resources.DataView
+        RibbonPageGroupDocument.Caption = Core.Resources.Documents
+        RibbonPageGroupRecords.Caption = Core.Resources.Records
+        RibbonPageGroupDataView.Caption = Core.Resources.DataView
+        RibbonPageGroupView.Caption = Core.Resources.Face
+        RibbonPageGroupExport.Caption = Core.Resources.Export
+        RibbonPageExport.Caption = Core.Resources.Export
+        RibbonPagePrint.Caption = Core.Resources.Print
+        RibbonPageHelp.Caption = Core.Resources.Help
+        RibbonPageGroupHelp.Caption = Core.Resources.Help
+        BarButtonHelp.Content = Core.Resources.Help
         Settings.LoadBarItemsTitles(BarManager)
         Settings.SetCoreImages(BarManager)
         Settings.SetCoreImages(RibbonPageHome)
         Settings.SetCoreImages(RibbonPageData)
         SearchPanel.ShowCaption = True
-        SearchPanel.Caption = Resources.Find
+        SearchPanel.Caption = Core.Resources.Find
         SearchPanel.AllowFloat = False
         SearchPanel.AllowSizing = False
-        btnFindNext.Content = Resources.FindNext
-        chkSearchUp.Content = Resources.SearchUp
-        chkIgnoreCase.Content = Resources.IgnoreCase
-        chkMatchWholeWord.Content = Resources.FindWholeWord
+        btnFindNext.Content = Core.Resources.FindNext
+        chkSearchUp.Content = Core.Resources.SearchUp
+        chkIgnoreCase.Content = Core.Resources.IgnoreCase
+        chkMatchWholeWord.Content = Core.Resources.FindWholeWord
 
         ' Every item already in BarManager at this point is routed to HandleButtonClick. Items
         ' added later are not wired. Dispatch there goes by item Name, so renaming an item in
@@ -197,9 +197,9 @@ Partial Public Class AsReportViewer
         If chkSearchUp.IsChecked = True Then
             ' The button caption follows the search direction so it reads Find Previous while
             ' searching up.
-            btnFindNext.Content = Resources.FindPrevious
+            btnFindNext.Content = Core.Resources.FindPrevious
         Else
-            btnFindNext.Content = Resources.FindNext
+            btnFindNext.Content = Core.Resources.FindNext
         End If
 
     End Sub
@@ -402,7 +402,7 @@ Partial Public Class AsReportViewer
         Dim bnd As New System.Windows.Data.Binding("FontFamily")
         bnd.Source = Settings.HostingEnvironment
         DetailsDocument.SetBinding(FontFamilyProperty, bnd)
-        DetailsPanel.Caption = Resources.ReportDetails
+        DetailsPanel.Caption = Core.Resources.ReportDetails
         DetailsDocument.FontSize = 3
 
         scVFooter.Document = myFooter

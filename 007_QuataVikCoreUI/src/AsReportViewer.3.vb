@@ -276,7 +276,7 @@ Partial Public Class AsReportViewer
             If Name = "" AndAlso ExportName = "" Then ExportName = ReportName
             PrintHelper.Print(RepPrint.CreateReport(False, True, True))
         Catch ex As Exception
-            MessageBox.Show(Resources.ErrorWord & " - " & ex.Message, Resources.Print, MessageBoxButton.OK, MessageBoxImage.Error)
+            MessageBox.Show(Core.Resources.ErrorWord & " - " & ex.Message, Core.Resources.Print, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
 
     End Sub
@@ -327,13 +327,13 @@ Partial Public Class AsReportViewer
                 Try
                     Process.Start(sFilename)
                 Catch ex As Exception
-                    MessageBox.Show(Resources.ExportOk & " " & sFilename, Resources.FileExport)
+                    MessageBox.Show(Core.Resources.ExportOk & " " & sFilename, Core.Resources.FileExport)
                 End Try
             Catch ex As IO.IOException
                 ' This test matches the English runtime message text. Any other wording goes
                 ' to the generic error handler.
                 If ex.Message Like "The process cannot access the file * because it is being used by another process." Then
-                    Dim NEx As New ASException(String.Format(Resources.ApplicationCannotAccessTheFile, sFilename))
+                    Dim NEx As New ASException(String.Format(Core.Resources.ApplicationCannotAccessTheFile, sFilename))
                     Settings.HostingEnvironment().ErrorHandler(NEx)
                 Else
                     Settings.HostingEnvironment().ErrorHandler(ex)
@@ -423,11 +423,11 @@ Partial Public Class AsReportViewer
         ' A docked panel writes to the host's status bar. A floating panel shows its own
         ' status bar instead. The row number is shown 1-based.
         If Not IsFloating Then
-            Settings.HostingEnvironment.StatusBarSelectedRows(String.Format(Resources.StatusSelectedRows, SelectedRows.Count))
-            Settings.HostingEnvironment.StatusBarCurrentRow(String.Format(Resources.StatusRows, ActiveRow.ActiveRow + 1, RepRows.Count))
+            Settings.HostingEnvironment.StatusBarSelectedRows(String.Format(Core.Resources.StatusSelectedRows, SelectedRows.Count))
+            Settings.HostingEnvironment.StatusBarCurrentRow(String.Format(Core.Resources.StatusRows, ActiveRow.ActiveRow + 1, RepRows.Count))
         Else
-            StatusBarSelectedRows.Content = String.Format(Resources.StatusSelectedRows, SelectedRows.Count)
-            StatusBarCurrentRow.Content = String.Format(Resources.StatusRows, ActiveRow.ActiveRow + 1, RepRows.Count)
+            StatusBarSelectedRows.Content = String.Format(Core.Resources.StatusSelectedRows, SelectedRows.Count)
+            StatusBarCurrentRow.Content = String.Format(Core.Resources.StatusRows, ActiveRow.ActiveRow + 1, RepRows.Count)
         End If
         If IsFloating Then RibbonStatusBar.Visibility = Visibility.Visible
 

@@ -345,27 +345,27 @@ Public Class AttachmentsWindow
     Protected Overridable Sub ConstructUI()
         MakeWindowTitle()
 
-        RibbonPageHome.Caption = Resources.Home
-        RibbonPageOperations.Caption = Resources.Operations
+        RibbonPageHome.Caption = Core.Resources.Home
+        RibbonPageOperations.Caption = Core.Resources.Operations
 
-        BarButtonSave.Content = Resources.Save
-        BarButtonSaveAndClose.Content = Resources.SaveAndClose
-        BarButtonView.Content = Resources.View
-        BarButtonHelp.Content = Resources.Help
-        BarButtonFileSaveAs.Content = Resources.FileSaveAs
-        BarButtonFileSaveAsAll.Content = Resources.FileaAllSaveAs
+        BarButtonSave.Content = Core.Resources.Save
+        BarButtonSaveAndClose.Content = Core.Resources.SaveAndClose
+        BarButtonView.Content = Core.Resources.View
+        BarButtonHelp.Content = Core.Resources.Help
+        BarButtonFileSaveAs.Content = Core.Resources.FileSaveAs
+        BarButtonFileSaveAsAll.Content = Core.Resources.FileaAllSaveAs
 
         Dim SuperTip As New SuperTip
         Dim SuperTipHeaderItem As New SuperTipHeaderItem With
                 {
-                    .Content = Resources.SaveAndClose & " (Ctrl+Enter)"
+                    .Content = Core.Resources.SaveAndClose & " (Ctrl+Enter)"
                 }
         SuperTip.Items.Add(SuperTipHeaderItem)
 
         BarButtonSaveAndClose.SuperTip = SuperTip
-        BarButtonAdd.Content = Resources.NewAdd
-        BarButtonDelete.Content = Resources.Delete
-        BarButtonClose.Content = Resources.Close
+        BarButtonAdd.Content = Core.Resources.NewAdd
+        BarButtonDelete.Content = Core.Resources.Delete
+        BarButtonClose.Content = Core.Resources.Close
 
         BarButtonSave.IsVisible = BarButtonSave.IsVisible AndAlso Not IsReadOnly
         BarButtonSaveAndClose.IsVisible = Not IsReadOnly
@@ -465,14 +465,14 @@ Public Class AttachmentsWindow
             Else
                 Dim vCaption As String = ""
                 If mAttachType = AttachType.Attachments Then
-                    vCaption = Resources.Files
+                    vCaption = Core.Resources.Files
                 ElseIf mAttachType = AttachType.Links Then
-                    vCaption = Resources.Links
+                    vCaption = Core.Resources.Links
                 Else
-                    vCaption = Resources.Documents
+                    vCaption = Core.Resources.Documents
                 End If
                 vCaption = vCaption.Substring(0, 1).ToLower & vCaption.Substring(1)
-                Return Settings.HostingEnvironment.BOS.DatabaseName & " - " & String.Format(Resources.Attachments, vCaption)
+                Return Settings.HostingEnvironment.BOS.DatabaseName & " - " & String.Format(Core.Resources.Attachments, vCaption)
             End If
         End Get
     End Property
@@ -583,7 +583,7 @@ Public Class AttachmentsWindow
             Catch oEx As IO.IOException
                 Mouse.OverrideCursor = Nothing
                 If oEx.Message Like "The process cannot access the file * because it is being used by another process." Then
-                    Dim ex As New ASException(String.Format(Resources.ApplicationCannotAccessTheFile, filePath))
+                    Dim ex As New ASException(String.Format(Core.Resources.ApplicationCannotAccessTheFile, filePath))
                     Settings.HostingEnvironment.ErrorHandler(ex)
                 Else
                     Settings.HostingEnvironment.ErrorHandler(oEx)
@@ -657,8 +657,8 @@ Public Class AttachmentsWindow
                     Dim localName As String = AttachmentFileName(filename)
                     defpath = vdir & Path.DirectorySeparatorChar & localName
 
-                    If System.IO.File.Exists(defpath) AndAlso MessageBox.Show(String.Format(Resources.FileAlreadyExists, defpath) & vbCrLf &
-                         Resources.ExploreFileFolder, Me.Title, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes, Me) = MessageBoxResult.Yes Then
+                    If System.IO.File.Exists(defpath) AndAlso MessageBox.Show(String.Format(Core.Resources.FileAlreadyExists, defpath) & vbCrLf &
+                         Core.Resources.ExploreFileFolder, Me.Title, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes, Me) = MessageBoxResult.Yes Then
                         System.Diagnostics.Process.Start("explorer.exe", vdir)
                         defpath = ""
                     Else
@@ -669,7 +669,7 @@ Public Class AttachmentsWindow
                             d.FileName = localName
                             d.AddExtension = True
                             d.OverwritePrompt = True
-                            d.Title = Resources.FileSaveAs
+                            d.Title = Core.Resources.FileSaveAs
                             d.ValidateNames = True
                             If d.ShowDialog() Then
                                 defpath = d.FileName
@@ -682,7 +682,7 @@ Public Class AttachmentsWindow
                             d = Nothing
                         Catch oEx As IO.IOException
                             If oEx.Message Like "The process cannot access the file * because it is being used by another process." Then
-                                Dim ex As New ASException(String.Format(Resources.ApplicationCannotAccessTheFile, defpath))
+                                Dim ex As New ASException(String.Format(Core.Resources.ApplicationCannotAccessTheFile, defpath))
                                 Settings.HostingEnvironment.ErrorHandler(ex)
                             Else
                                 Settings.HostingEnvironment.ErrorHandler(oEx)
@@ -696,7 +696,7 @@ Public Class AttachmentsWindow
                     Try
                         System.Diagnostics.Process.Start(defpath)
                     Catch ex As Exception
-                        MessageBox.Show(Resources.ExportOk & " " & defpath, Resources.FileSaveAs)
+                        MessageBox.Show(Core.Resources.ExportOk & " " & defpath, Core.Resources.FileSaveAs)
                     End Try
                 End If
             End If
@@ -710,7 +710,7 @@ Public Class AttachmentsWindow
             Dim filePath As String = ""
             Try
                 If IsChanged Then
-                    If MessageBox.Show(Resources.ForActionMustSaveDoc, Resources.AttachedFiles, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) <> MessageBoxResult.Yes _
+                    If MessageBox.Show(Core.Resources.ForActionMustSaveDoc, Core.Resources.AttachedFiles, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) <> MessageBoxResult.Yes _
                 OrElse Not SaveDocument() Then Exit Sub
                 End If
                 Dim d As New Forms.FolderBrowserDialog
@@ -719,8 +719,8 @@ Public Class AttachmentsWindow
                     Dim path = d.SelectedPath
                     For Each attreg In mFilesList
                         filePath = System.IO.Path.Combine(path, AttachmentFileName(attreg.FileName))
-                        If Not System.IO.File.Exists(filePath) OrElse MessageBox.Show(String.Format(Resources.FileAlreadyExists, filePath) & vbCrLf &
-                                  Resources.AskContinue, Me.Title, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes, Me) = MessageBoxResult.Yes Then
+                        If Not System.IO.File.Exists(filePath) OrElse MessageBox.Show(String.Format(Core.Resources.FileAlreadyExists, filePath) & vbCrLf &
+                                  Core.Resources.AskContinue, Me.Title, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes, Me) = MessageBoxResult.Yes Then
                             mAttachmentsManager.ExportFromDBToFile(filePath, attreg.FileName)
                         End If
                     Next
@@ -731,7 +731,7 @@ Public Class AttachmentsWindow
                 End If
             Catch oEx As IO.IOException
                 If oEx.Message Like "The process cannot access the file * because it is being used by another process." Then
-                    Dim ex As New ASException(String.Format(Resources.ApplicationCannotAccessTheFile, filePath))
+                    Dim ex As New ASException(String.Format(Core.Resources.ApplicationCannotAccessTheFile, filePath))
                     Settings.HostingEnvironment.ErrorHandler(ex)
                 Else
                     Settings.HostingEnvironment.ErrorHandler(oEx)
@@ -767,7 +767,7 @@ Public Class AttachmentsWindow
                             mAttachmentsManager.ExportFromDBToFile(defpath, filename)
                         Catch oEx As IO.IOException
                             If oEx.Message Like "The process cannot access the file * because it is being used by another process." Then
-                                Dim ex As New ASException(String.Format(Resources.ApplicationCannotAccessTheFile, defpath))
+                                Dim ex As New ASException(String.Format(Core.Resources.ApplicationCannotAccessTheFile, defpath))
                                 Settings.HostingEnvironment.ErrorHandler(ex)
                             Else
                                 Settings.HostingEnvironment.ErrorHandler(oEx)
@@ -781,7 +781,7 @@ Public Class AttachmentsWindow
                     Try
                         System.Diagnostics.Process.Start(defpath)
                     Catch ex As Exception
-                        MessageBox.Show(Resources.ExportOk & " " & defpath, Resources.View)
+                        MessageBox.Show(Core.Resources.ExportOk & " " & defpath, Core.Resources.View)
                     End Try
                 End If
             End If
@@ -791,7 +791,7 @@ Public Class AttachmentsWindow
                 Try
                     System.Diagnostics.Process.Start(attreg.Link)
                 Catch ex As Exception
-                    MessageBox.Show(String.Format(Resources.InvalidLink, attreg.Link), Resources.View)
+                    MessageBox.Show(String.Format(Core.Resources.InvalidLink, attreg.Link), Core.Resources.View)
                 End Try
             End If
 
@@ -826,7 +826,7 @@ Public Class AttachmentsWindow
             Settings.HostingEnvironment.BOS.AppLock("Attachment", Me.Doc.DocISN().ToString(), "", "Exclusive", "Transaction", 0, "public")
 
             If (Not SettingsHelper.IsSameTS(Doc.TS, Doc.GetActualTS())) Then
-                Throw New ASException(String.Format(Resources.ObjectChangedWhenEdited, Caption))
+                Throw New ASException(String.Format(Core.Resources.ObjectChangedWhenEdited, Caption))
             End If
             mAttachmentsManager.Store()
             Settings.HostingEnvironment.BOS.CommitTrans()
@@ -999,7 +999,7 @@ Public Class AttachmentsWindow
                 If WindowState = WindowState.Minimized Then
                     WindowState = WindowState.Normal
                 End If
-                If MessageBox.Show(Resources.QuestionWhenCloseWindow, Title, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes, Me) = MessageBoxResult.No Then
+                If MessageBox.Show(Core.Resources.QuestionWhenCloseWindow, Title, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes, Me) = MessageBoxResult.No Then
                     e.Cancel = True
                 End If
             End If
@@ -1009,7 +1009,7 @@ Public Class AttachmentsWindow
         Else
             If Env IsNot Nothing Then
                 Dim vBas = If(Not IsNothing(Sos), Sos.DatabaseName, "")
-                Settings.GibraltarLogInformation(Resources.SQLServerCommunicationFail & " AttachmentsWindow_Closing",
+                Settings.GibraltarLogInformation(Core.Resources.SQLServerCommunicationFail & " AttachmentsWindow_Closing",
                                                               String.Format("Database {0}", vBas), "System.Info")
             End If
         End If

@@ -26,16 +26,16 @@ Partial Public Class BackupRestoreProgressWindow
     ''' stays disabled until the worker finishes.
     ''' </summary>
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        LDBName.Label = Resources.Database
+        LDBName.Label = Core.Resources.Database
         TEDBName.Text = DatabaseName
         If BackupProcess Then
-            Title = Resources.BackupInfo
-            LProgressBar1.Label = Resources.CreatingBackup
-            LProgressBar2.Label = Resources.CreatingArchive
+            Title = Core.Resources.BackupInfo
+            LProgressBar1.Label = Core.Resources.CreatingBackup
+            LProgressBar2.Label = Core.Resources.CreatingArchive
         Else
-            Title = Resources.RestoreInfo
-            LProgressBar1.Label = Resources.ExtractingArchive
-            LProgressBar2.Label = Resources.Restoring
+            Title = Core.Resources.RestoreInfo
+            LProgressBar1.Label = Core.Resources.ExtractingArchive
+            LProgressBar2.Label = Core.Resources.Restoring
         End If
         CloseButton.Content = "Ok"
         CloseButton.IsEnabled = False
@@ -78,15 +78,15 @@ Partial Public Class BackupRestoreProgressWindow
     Private Sub worker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles worker.RunWorkerCompleted
         If BackupProcess Then
             If ProgressBar2.Value = 100 Then
-                Title = Resources.BackupSuccessful
+                Title = Core.Resources.BackupSuccessful
             Else
-                Title += " - " + Resources.ErrorWord
+                Title += " - " + Core.Resources.ErrorWord
             End If
         Else
             If ProgressBar2.Value = 100 Then
-                Title = Resources.RestoreSuccessful
+                Title = Core.Resources.RestoreSuccessful
             Else
-                Title = Resources.RestoreError
+                Title = Core.Resources.RestoreError
             End If
         End If
         CloseButton.IsEnabled = True

@@ -33,7 +33,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
 
     Public Function Invoke() As Boolean?
         HostingEnvironment.BOS()
-        Me.Caption = Resources.AddNewMT
+        Me.Caption = Core.Resources.AddNewMT
         Width = 2000
         Dim CloudImage = AddHorizontalLayoutGroup()
         Dim ImageEdit As New DevExpress.Xpf.Editors.ImageEdit()
@@ -46,7 +46,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
         ImageEdit.Margin = New System.Windows.Thickness(0, 0, 0, 0)
         Dim TitleLabel As New Windows.Controls.Label
         Dim TitleTB As New System.Windows.Controls.TextBlock
-        TitleTB.Text = Resources.Unitedb2bCloudGoodsCatalog
+        TitleTB.Text = Core.Resources.Unitedb2bCloudGoodsCatalog
         TitleTB.HorizontalAlignment = HorizontalAlignment.Center
         TitleTB.TextWrapping = TextWrapping.Wrap
         TitleTB.FontSize = 26
@@ -62,7 +62,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
         Dim TextGroup = AddHorizontalLayoutGroup()
         Dim DescriptionLabel As New Windows.Controls.Label
         Dim DescriptionTB As New System.Windows.Controls.TextBlock
-        DescriptionTB.Text = String.Format(Resources.Unitedb2bCloudGoodsCatalogText, HostingEnvironment.ApplicationName)
+        DescriptionTB.Text = String.Format(Core.Resources.Unitedb2bCloudGoodsCatalogText, HostingEnvironment.ApplicationName)
         DescriptionTB.TextWrapping = TextWrapping.Wrap
         DescriptionTB.HorizontalAlignment = HorizontalAlignment.Center
         DescriptionTB.TextAlignment = TextAlignment.Center
@@ -91,7 +91,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
         Dim FillBarcodeGroup = AddHorizontalLayoutGroup()
         Dim BarCodeLabel = New Windows.Controls.Label
         Dim BarCodeTB = New System.Windows.Controls.TextBlock
-        BarCodeTB.Text = Resources.FillBarCode
+        BarCodeTB.Text = Core.Resources.FillBarCode
         BarCodeTB.TextWrapping = TextWrapping.Wrap
         BarCodeTB.HorizontalAlignment = HorizontalAlignment.Center
         BarCodeTB.TextAlignment = TextAlignment.Center
@@ -116,7 +116,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
         End If
         Dim BCGroup = AddHorizontalLayoutGroup(BarcodeGroup)
         BCGroup.Margin = New System.Windows.Thickness(72, 0, 0, 0)
-        TE_BarCode = AddStringControl(BCGroup, "BarCode", Resources.BarCode + " (F2)", 20)
+        TE_BarCode = AddStringControl(BCGroup, "BarCode", Core.Resources.BarCode + " (F2)", 20)
         Dim statusLabel = New Controls.Label
         statusTextBlock = New TextBlock With {.Text = "",
             .Width = 130,
@@ -126,7 +126,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
 
         Dim CheckGroup = AddHorizontalLayoutGroup(BarcodeGroup)
         CheckGroup.Margin = New System.Windows.Thickness(72, 0, 0, 0)
-        chkNotShowAgain = AddBooleanControl(CheckGroup, "NotShowAgain", Resources.DontShowNextTimeThisWindow)
+        chkNotShowAgain = AddBooleanControl(CheckGroup, "NotShowAgain", Core.Resources.DontShowNextTimeThisWindow)
         ' Kept out of the tab order, so tabbing from the barcode field skips the checkbox.
         chkNotShowAgain.IsTabStop = False
         ' Focus is set before ShowDialog, so typed or scanned input lands in the barcode field
@@ -183,15 +183,15 @@ Public Class BarcodeFromb2bCloudDialogWindow
                     statusTextBlock.Text = B2BGoodRow.Name
                 Else
                     B2BGoodRow = Nothing
-                    statusTextBlock.Text = Resources.NothingWasFound
+                    statusTextBlock.Text = Core.Resources.NothingWasFound
                 End If
             Else
-                statusTextBlock.Text = Resources.NothingWasFound
+                statusTextBlock.Text = Core.Resources.NothingWasFound
                 BarCode = ""
                 B2BGoodRow = Nothing
             End If
         Else
-            statusTextBlock.Text = Resources.NothingWasFound
+            statusTextBlock.Text = Core.Resources.NothingWasFound
             BarCode = ""
             B2BGoodRow = Nothing
         End If

@@ -155,7 +155,7 @@ Public Class ButtonEditExt
             ' Whitespace-only text such as "  " counts as empty.
             If e.Value Is Nothing OrElse e.Value.ToString().Trim() = "" Then
                 e.IsValid = False
-                e.ErrorContent = Resources.FieldIsEmptyWithoutName
+                e.ErrorContent = Core.Resources.FieldIsEmptyWithoutName
             End If
         End If
     End Sub

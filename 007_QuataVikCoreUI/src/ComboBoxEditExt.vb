@@ -101,7 +101,7 @@ Public Class ComboBoxEditExt
             ' from DoValidateWithoutRequired.
             If e.Value Is Nothing OrElse e.Value.ToString().Trim() = "" Then
                 e.IsValid = False
-                e.ErrorContent = Resources.FieldIsEmptyWithoutName
+                e.ErrorContent = Core.Resources.FieldIsEmptyWithoutName
             End If
         End If
     End Sub

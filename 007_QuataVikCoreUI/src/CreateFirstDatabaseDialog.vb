@@ -15,11 +15,11 @@ Public Class CreateFirstDatabaseDialog
 
     Public Overloads Function Invoke(DefaultDB As String, VersionNumber As String) As Boolean?
         Me.Owner = Settings.HostingEnvironment()
-        Me.Caption = Resources.CreateDatabase
-        TEName = AddStringControl("Name", Resources.Name, 20, True, False)
+        Me.Caption = Core.Resources.CreateDatabase
+        TEName = AddStringControl("Name", Core.Resources.Name, 20, True, False)
         AddHandler TEName.LostFocus, AddressOf RemoveSpacesLostFocus
         AddHandler TEName.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
-        TEComment = AddStringControl("Comment", Resources.Comment, 50, True, False)
+        TEComment = AddStringControl("Comment", Core.Resources.Comment, 50, True, False)
         dbManager = Settings.HostingEnvironment.BOS.DBManager
         ' If the default name is taken, the version number is appended to suggest another, e.g.
         ' "Main" and "5" give "Main5". That name is not checked here.
@@ -28,7 +28,7 @@ Public Class CreateFirstDatabaseDialog
         Else
             TEName.Text = DefaultDB
         End If
-        TEComment.Text = TEName.Text & " " & Resources.Database
+        TEComment.Text = TEName.Text & " " & Core.Resources.Database
         Invoke = MyBase.ShowDialog()
     End Function
 
@@ -46,7 +46,7 @@ Public Class CreateFirstDatabaseDialog
         Dim DBName As String = TEName.Text
         ' The name is checked again because the user may have edited it since the default was
         ' chosen.
-        If dbManager.ExistDB(DBName, "") Then Throw New ASException(String.Format(Resources.DatabaseAlreadyExists, DBName))
+        If dbManager.ExistDB(DBName, "") Then Throw New ASException(String.Format(Core.Resources.DatabaseAlreadyExists, DBName))
         Dim Dialog As New CreateFirstDatabaseProgressWindow(Me, DBName, TEComment.Text.Trim)
         Dim dialogResult As Boolean? = Dialog.ShowDialog
         ' Both False and Nothing (failed creation, or the window closed) keep this dialog open.

@@ -302,7 +302,7 @@ Partial Public Class DataViewPanel
             Try
                 ep = New ExpressionEvaluator(props, filterstring, CaseSensitive)
             Catch ex As Exception
-                DXMessageBox.Show(Resources.CompareOpInvalidCondition)
+                DXMessageBox.Show(Core.Resources.CompareOpInvalidCondition)
                 Return
             End Try
 
@@ -507,9 +507,9 @@ Partial Public Class DataViewPanel
 
         Dim dlg = New DialogWindow(Nothing)
 
-        dlg.Title = Resources.LayoutTitle
+        dlg.Title = Core.Resources.LayoutTitle
 
-        dlg.AddButtonEditControl("LayoutCaption", Resources.Name, 50, True, 1)
+        dlg.AddButtonEditControl("LayoutCaption", Core.Resources.Name, 50, True, 1)
 
         ' The built-in "Default" layout is shown as a blank name so it is not saved over under
         ' that caption.
@@ -560,7 +560,7 @@ Partial Public Class DataViewPanel
     Private Sub LoadLayoutClick(sender As Object, e As ItemClickEventArgs)
 
 
-        Dim dlg = New DialogWindow(Nothing) With {.Title = Resources.LayoutTitle}
+        Dim dlg = New DialogWindow(Nothing) With {.Title = Core.Resources.LayoutTitle}
 
         Dim grd As DocumentGridControl = dlg.AddGridControl("Layouts")
         FillGrid(grd)
@@ -654,7 +654,7 @@ Partial Public Class DataViewPanel
     End Sub
 
     Private Sub EditLayoutClick(sender As Object, e As ItemClickEventArgs)
-        Dim dlg = New DialogWindow(Nothing) With {.Title = Resources.LayoutTitle}
+        Dim dlg = New DialogWindow(Nothing) With {.Title = Core.Resources.LayoutTitle}
 
         Dim grd As DocumentGridControl = dlg.AddGridControl("Layouts")
         FillGrid(grd)

@@ -259,9 +259,9 @@ Partial Public Class DataViewPanel
             Dim btnDockTotalsPanel = New BarButtonItem
             btnDockTotalsPanel.Name = "btnDockTotalsPanel"
             If targetPanel.Name = "TotalsPanel" Then
-                btnDockTotalsPanel.Content = Resources.DockToRight
+                btnDockTotalsPanel.Content = Core.Resources.DockToRight
             Else
-                btnDockTotalsPanel.Content = Resources.DockToBottom
+                btnDockTotalsPanel.Content = Core.Resources.DockToBottom
             End If
             AddHandler btnDockTotalsPanel.ItemClick, AddressOf DockTotalsPanel
             e.ActionList.Add(btnDockTotalsPanel)

@@ -212,7 +212,7 @@ Partial Public Class DataViewPanel
 
                 btnIT = New BarButtonItem()
                 btnIT.Name = "bShowHeaderIn2Lines"
-                btnIT.Content = Resources.ShowHeaderIn2Lines
+                btnIT.Content = Core.Resources.ShowHeaderIn2Lines
                 ' The check glyph shows the option's current state each time the menu opens.
                 If Me.ColHeadersShowIn2lines = True Then
                     btnIT.Glyph = Settings.GetImage("check_16.png", False, "")
@@ -225,7 +225,7 @@ Partial Public Class DataViewPanel
                 Me.BarManager.Items.Add(btnIT)
 
                 btnIT = New BarButtonItem()
-                btnIT.Content = Resources.AutoWidthColumns
+                btnIT.Content = Core.Resources.AutoWidthColumns
                 btnIT.Name = "AutoWidthColumns"
                 If Me.IsAutoWidthMode = True Then
                     btnIT.Glyph = Settings.GetImage("check_16.png", False, "")
@@ -262,8 +262,8 @@ Partial Public Class DataViewPanel
                 ActiveTotalSummary = samItemi
 
                 Dim SummarySelectedRowsSum As BarButtonItem = New BarButtonItem()
-                SummarySelectedRowsSum.Content = Resources.SummarySelectedRowsSum
-                SummarySelectedRowsSum.ToolTip = Resources.SummarySelectedRowsSum
+                SummarySelectedRowsSum.Content = Core.Resources.SummarySelectedRowsSum
+                SummarySelectedRowsSum.ToolTip = Core.Resources.SummarySelectedRowsSum
                 SummarySelectedRowsSum.Tag = samItemi
                 AddHandler SummarySelectedRowsSum.ItemClick, AddressOf ShowCustomSummary
                 _Customizations.Add(SummarySelectedRowsSum)

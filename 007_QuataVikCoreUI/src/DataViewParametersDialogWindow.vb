@@ -91,7 +91,7 @@ Public MustInherit Class DataViewParametersDialogWindow
             dataViewGroup = idv.DataViewGroup
 
             Dim extdvg As New DataViewsExtensionsByGroupDataView(dataViewGroup, AlwaysUseDataViewDefinition OrElse Not dvdDefault, True)
-            mExtendedView = AddDropDownControl(extViewLine, "DataView", Resources.DataViewDefinition, extdvg, True, False, True, True, 10)
+            mExtendedView = AddDropDownControl(extViewLine, "DataView", Core.Resources.DataViewDefinition, extdvg, True, False, True, True, 10)
 
             ' In refresh mode the drop-down shows the view's current definition and is locked. The
             ' group name as Code stands for the default view.
@@ -531,7 +531,7 @@ Public MustInherit Class DataViewParametersDialogWindow
     Private CurrentDVS As DataViewSettings
     Public Property AlwaysUseDataViewDefinition As Boolean
     Public Function AddColumnsSelectionTab(tc As DevExpress.Xpf.Core.DXTabControl, lgBindWidth As LayoutGroup, lgBindHeight As LayoutGroup) As LayoutGroup
-        Dim ColumnsTab As LayoutGroup = AddTabedGroup(tc, Resources.Columns)
+        Dim ColumnsTab As LayoutGroup = AddTabedGroup(tc, Core.Resources.Columns)
         ' The bound MaxWidth keeps the tab no wider than the given group. Without a group the tab
         ' gets a fixed 400 by 300.
         If lgBindWidth IsNot Nothing Then
@@ -571,7 +571,7 @@ Public MustInherit Class DataViewParametersDialogWindow
             OptionsButton.IsTabStop = False
 
             lg.Content = OptionsButton
-            OptionsButton.ToolTip = Resources.Options & " (Ctrl+O)"
+            OptionsButton.ToolTip = Core.Resources.Options & " (Ctrl+O)"
 
             Dim Image As System.Windows.Media.ImageSource = GetImage("options_16.png")
             Dim imageCtrl As New System.Windows.Controls.Image
@@ -584,16 +584,16 @@ Public MustInherit Class DataViewParametersDialogWindow
             sp.Margin = New System.Windows.Thickness(-7, 0, -7, 0)
             OptionsButton.Content = sp
 
-            BarButtonSaveAs = New DevExpress.Xpf.Bars.BarButtonItem With {.Content = Resources.SaveAs, .Glyph = GetImage("save_as_16.png")}
+            BarButtonSaveAs = New DevExpress.Xpf.Bars.BarButtonItem With {.Content = Core.Resources.SaveAs, .Glyph = GetImage("save_as_16.png")}
             BarManager.Items.Add(BarButtonSaveAs)
 
-            BarButtonManageViews = New DevExpress.Xpf.Bars.BarButtonItem With {.Content = Resources.ManageDataViewSettings}
+            BarButtonManageViews = New DevExpress.Xpf.Bars.BarButtonItem With {.Content = Core.Resources.ManageDataViewSettings}
             BarManager.Items.Add(BarButtonManageViews)
 
-            BarButtonEditView = New DevExpress.Xpf.Bars.BarButtonItem With {.Content = Resources.EditViewSetting}
+            BarButtonEditView = New DevExpress.Xpf.Bars.BarButtonItem With {.Content = Core.Resources.EditViewSetting}
             BarManager.Items.Add(BarButtonEditView)
 
-            BarSubItemAvailableViews = New DevExpress.Xpf.Bars.BarSubItem With {.Content = Resources.LayoutLoad}
+            BarSubItemAvailableViews = New DevExpress.Xpf.Bars.BarSubItem With {.Content = Core.Resources.LayoutLoad}
             BarManager.Items.Add(BarSubItemAvailableViews)
 
             AvailableViews = New List(Of BarButtonItem)
@@ -692,8 +692,8 @@ Public MustInherit Class DataViewParametersDialogWindow
     Private Sub BarButtonSaveAs_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles BarButtonSaveAs.ItemClick
         Dim NewLayoutWindow As New DialogWindow
         NewLayoutWindow.Owner = Me
-        NewLayoutWindow.Title = Resources.DataViewDefinition & Resources.CaptionNew
-        DirectCast(NewLayoutWindow.AddStringControl("LayoutCaption", Resources.Name, 50, True), DevExpress.Xpf.Editors.BaseEdit).EditValue = Title
+        NewLayoutWindow.Title = Core.Resources.DataViewDefinition & Core.Resources.CaptionNew
+        DirectCast(NewLayoutWindow.AddStringControl("LayoutCaption", Core.Resources.Name, 50, True), DevExpress.Xpf.Editors.BaseEdit).EditValue = Title
         AddHandler NewLayoutWindow.WindowValidation, AddressOf LayoutWindowEditValidation
         If NewLayoutWindow.ShowDialog Then
 
@@ -720,7 +720,7 @@ Public MustInherit Class DataViewParametersDialogWindow
         Dim NDVS As New DataViewSettings(idv.Name) With {.Caption = nName}
         ' Duplicates are checked against the trimmed caption, the same text that is saved.
         If NDVS.ExistsDuplicateCaption(HostingEnvironment.BOS) Then
-            MessageBox.Show(String.Format(Resources.LayoutDuplicate, nName))
+            MessageBox.Show(String.Format(Core.Resources.LayoutDuplicate, nName))
             args.isValid = False
         End If
     End Sub

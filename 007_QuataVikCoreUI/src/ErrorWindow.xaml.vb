@@ -22,11 +22,11 @@ Public Class ErrorWindow
         MyBase.New()
         ' This call is required by the designer.
         InitializeComponent()
-        Me.Title = Resources.ErrorWord
+        Me.Title = Core.Resources.ErrorWord
         Me.MsgTextBlock.Text = ex.Message
-        Me.DetailsExpander.Header = Resources.Details
-        LabelSave.Content = Resources.Save
-        LabelSend.Content = Resources.Send
+        Me.DetailsExpander.Header = Core.Resources.Details
+        LabelSave.Content = Core.Resources.Save
+        LabelSend.Content = Core.Resources.Send
         LabelOk.Content = "Ok"
         ' Add any initialization after the InitializeComponent() call.
         Dim ownerWindow As Window = CalcOwner()

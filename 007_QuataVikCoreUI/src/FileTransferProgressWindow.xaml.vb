@@ -31,9 +31,9 @@ Partial Public Class FileTransferProgressWindow
 
     Private Sub FileTransferWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
         If mImport Then
-            Title = Resources.BackupImport
+            Title = Core.Resources.BackupImport
         Else
-            Title = Resources.BackupExport
+            Title = Core.Resources.BackupExport
         End If
         OKButton.IsEnabled = False
         OKButton.Content = "Ok"

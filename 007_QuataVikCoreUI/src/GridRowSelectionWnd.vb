@@ -50,9 +50,9 @@ Public Class GridRowSelectionWnd
     Private WithEvents DialogGrid As DocumentGridControl
     Public Sub ConstructUI(dvp As DataViewPanel, Optional OldCondition As List(Of SelectByConditionGridRow) = Nothing, Optional isSelectMode As Boolean = True)
         If isSelectMode Then
-            Me.Title = Resources.SelectByCondition
+            Me.Title = Core.Resources.SelectByCondition
         Else
-            Me.Title = Resources.UnSelectByCondition
+            Me.Title = Core.Resources.UnSelectByCondition
         End If
 
         MyDvp = dvp
@@ -62,21 +62,21 @@ Public Class GridRowSelectionWnd
 
         ' In unselect mode the option is hidden and forced on, so unselecting always keeps the
         ' rest of the current selection.
-        Dim res = AddBooleanControl(lgr1, "PreserveSelection", Resources.PreserveSelection, False, False)
+        Dim res = AddBooleanControl(lgr1, "PreserveSelection", Core.Resources.PreserveSelection, False, False)
         If Not isSelectMode Then
             res.Visibility = Windows.Visibility.Collapsed
             res.IsChecked = True
             ' The hosting layout item is collapsed as well, so no empty label or slot remains.
             CType(res.Parent, LayoutItemWithRequired).Visibility = Windows.Visibility.Collapsed
         End If
-        AddBooleanControl(lgr1, "CaseInSensitive", Resources.IgnoreCase, False, False).IsChecked = True
+        AddBooleanControl(lgr1, "CaseInSensitive", Core.Resources.IgnoreCase, False, False).IsChecked = True
 
         Dim lgr2 = AddVerticalLayoutGroup(lrgMain, LayoutGroupView.Group, "")
         lgr2.HorizontalAlignment = Windows.HorizontalAlignment.Right
         Dim btnClear As New Button
         btnClear.Height = 20
         btnClear.HorizontalAlignment = Windows.HorizontalAlignment.Right
-        btnClear.Content = Resources.ClearWord
+        btnClear.Content = Core.Resources.ClearWord
         AddHandler btnClear.Click, AddressOf ClearFilter
         lgr2.Children.Add(btnClear)
 
@@ -89,17 +89,17 @@ Public Class GridRowSelectionWnd
         DialogGrid.AllowAdd = False
         DialogGrid.AllowDelete = False
         DialogGrid.AllowDublicate = False
-        Dim cl = DialogGrid.AddStringColumn("ColCode", Resources.Column, 8, True)
+        Dim cl = DialogGrid.AddStringColumn("ColCode", Core.Resources.Column, 8, True)
         cl.FieldName = "ColCode"
         cl.Visible = False
         cl.ReadOnly = True
         cl.AllowMoving = DevExpress.Utils.DefaultBoolean.False
-        cl = DialogGrid.AddStringColumn("ColName", Resources.Column, 10, True)
+        cl = DialogGrid.AddStringColumn("ColName", Core.Resources.Column, 10, True)
         cl.FieldName = "ColName"
         cl.Visible = True
         cl.ReadOnly = True
         cl.AllowMoving = DevExpress.Utils.DefaultBoolean.False
-        cl = DialogGrid.AddStringColumn("Operation", Resources.Operation, 12, True)
+        cl = DialogGrid.AddStringColumn("Operation", Core.Resources.Operation, 12, True)
         cl.FieldName = "OperationString"
         Dim es As New DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings()
         cl.EditSettings = es
@@ -108,11 +108,11 @@ Public Class GridRowSelectionWnd
         AddHandler (DialogGrid.View).CellValueChanged, AddressOf ViewCellValueChanged
         cl.AllowMoving = DevExpress.Utils.DefaultBoolean.False
         cl.ReadOnly = False
-        cl = DialogGrid.AddStringColumn("ColValue1", Resources.Value, 10, True)
+        cl = DialogGrid.AddStringColumn("ColValue1", Core.Resources.Value, 10, True)
         cl.FieldName = "ColValue1"
         cl.EditSettings = New DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings()
         cl.AllowMoving = DevExpress.Utils.DefaultBoolean.False
-        cl = DialogGrid.AddStringColumn("ColValue2", Resources.Value, 10, True)
+        cl = DialogGrid.AddStringColumn("ColValue2", Core.Resources.Value, 10, True)
         cl.FieldName = "ColValue2"
         cl.EditSettings = New DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings()
         cl.AllowMoving = DevExpress.Utils.DefaultBoolean.False

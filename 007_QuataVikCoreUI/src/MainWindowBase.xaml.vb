@@ -24,11 +24,11 @@ Partial Public MustInherit Class MainWindowBase
         Try
             ' Logging in or out is refused while the backup window is open.
             If Not AutoBackupWindow Is Nothing Then
-                Throw New ASException(Resources.BackupIsNotYetComplete)
+                Throw New ASException(Core.Resources.BackupIsNotYetComplete)
             End If
 
             If BOS().IsLoggedIn Then
-                If CheckOpenWindows AndAlso MessageBox.Show(Resources.ConfirmLogout, Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
+                If CheckOpenWindows AndAlso MessageBox.Show(Core.Resources.ConfirmLogout, Core.Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
                     e.Handled = True
                     Exit Sub
                 End If
@@ -45,10 +45,10 @@ Partial Public MustInherit Class MainWindowBase
     Private Sub bLogout_ItemClick(sender As Object, e As ItemClickEventArgs) Handles bLogout.ItemClick
         Try
             If Not AutoBackupWindow Is Nothing Then
-                Throw New ASException(Resources.BackupIsNotYetComplete)
+                Throw New ASException(Core.Resources.BackupIsNotYetComplete)
             End If
 
-            If CheckOpenWindows AndAlso MessageBox.Show(Resources.ConfirmLogout, Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
+            If CheckOpenWindows AndAlso MessageBox.Show(Core.Resources.ConfirmLogout, Core.Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
                 Exit Sub
             End If
 
@@ -70,7 +70,7 @@ Partial Public MustInherit Class MainWindowBase
         ' data.
         If bSaveSettings Then RaiseEvent ResponseOnLogOut(Me)
         If SettingsHelper.SystemType = SystemTypes.Novi OrElse SettingsHelper.SystemType = SystemTypes.Asp Then
-            BOS.CSBase.WriteToDbLog(GetKey(), Resources.Logout, ProcessId)
+            BOS.CSBase.WriteToDbLog(GetKey(), Core.Resources.Logout, ProcessId)
             ProcessId += 1
         End If
 

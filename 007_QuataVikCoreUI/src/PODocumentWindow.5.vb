@@ -121,7 +121,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 ' A failed InnerValidate has already focused the failing control. The handler
                 ' below compares against this message to raise ClearEntriesRows, so the resource
                 ' and that comparison must stay in step.
-                Throw New ASException(Resources.ErrorInSave)
+                Throw New ASException(Core.Resources.ErrorInSave)
             End If
         Catch ex As ASException
             Settings.HostingEnvironment.ErrorHandler(ex)
@@ -136,7 +136,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             Else
                 ' This matches only the exception thrown when validation fails. Other ASExceptions
                 ' without a field leave the entries rows in place.
-                If ex.Message = Resources.ErrorInSave Then
+                If ex.Message = Core.Resources.ErrorInSave Then
                     RaiseEvent ClearEntriesRows()
                 End If
             End If
@@ -314,7 +314,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 ' message carries the grid caption.
                 If Not sr.MakeDraft AndAlso sr.StoreMode <> StoreMode.ValidateOnly AndAlso ctrlDocumentGridControl.IsRequired AndAlso ctrlDocumentGridControl.Grid.VisibleRowCount = 0 Then
                     SetFocus(ctrlDocumentGridControl, True)
-                    Throw New ASException(String.Format(Resources.NamedListIsEpmty, ctrlDocumentGridControl.Caption))
+                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, ctrlDocumentGridControl.Caption))
                 End If
             Else
                 ' Every control type not listed above is left to subscribers of

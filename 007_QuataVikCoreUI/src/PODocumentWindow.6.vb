@@ -69,7 +69,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 If WindowState = WindowState.Minimized Then
                     WindowState = WindowState.Normal
                 End If
-                If MessageBox.Show(Resources.QuestionWhenCloseWindow, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question,
+                If MessageBox.Show(Core.Resources.QuestionWhenCloseWindow, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question,
                                    MessageBoxResult.Yes, Me) = MessageBoxResult.No Then
                     e.Cancel = True
                 End If
@@ -81,7 +81,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 Settings.HostingEnvironment().BOS().CSBase().ClearOperationContext()
             End If
         ElseIf Settings.HostingEnvironment() IsNot Nothing Then
-            Settings.GibraltarLogInformation(Resources.SQLServerCommunicationFail & " DocumentWindow_Closing", $"Database {If(Not IsNothing(BOS), BOS.DatabaseName, "")}", "System.Info")
+            Settings.GibraltarLogInformation(Core.Resources.SQLServerCommunicationFail & " DocumentWindow_Closing", $"Database {If(Not IsNothing(BOS), BOS.DatabaseName, "")}", "System.Info")
         End If
     End Sub
 

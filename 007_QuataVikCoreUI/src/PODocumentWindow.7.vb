@@ -17,7 +17,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
     Protected Sub AddOtherRibbonPage()
         RibbonPageOther = New RibbonPage
         Ribbon.Categories(0).Pages.Add(RibbonPageOther)
-        RibbonPageOther.Caption = Resources.Other
+        RibbonPageOther.Caption = Core.Resources.Other
     End Sub
 
     ''' <summary>
@@ -33,7 +33,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             RibbonPageGroupActions = New RibbonPageGroup
             RibbonPageGroupActions.AllowCollapse = False
             RibbonPageOther.Groups.Add(RibbonPageGroupActions)
-            RibbonPageGroupActions.Caption = Resources.Operations
+            RibbonPageGroupActions.Caption = Core.Resources.Operations
         End If
     End Sub
 
@@ -50,7 +50,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             RibbonPageGroupReportes = New RibbonPageGroup
             RibbonPageGroupReportes.AllowCollapse = False
             RibbonPageOther.Groups.Add(RibbonPageGroupReportes)
-            RibbonPageGroupReportes.Caption = Resources.Reports
+            RibbonPageGroupReportes.Caption = Core.Resources.Reports
         End If
     End Sub
 

@@ -17,20 +17,20 @@ Public Class PrintPreviewDialog
     ''' caption lookup below throws. Returns False on cancel.
     ''' </summary>
     Public Function PrepareAndShow() As Boolean
-        Caption = Resources.PrintPreview
+        Caption = Core.Resources.PrintPreview
 
-        dd_Mode = AddDropDownCommentControl("Mode", Resources.Print, New UI.DirectoriesInner.PrintPreviewModeDataView(), True, False, 50, System.Windows.HorizontalAlignment.Left)
+        dd_Mode = AddDropDownCommentControl("Mode", Core.Resources.Print, New UI.DirectoriesInner.PrintPreviewModeDataView(), True, False, 50, System.Windows.HorizontalAlignment.Left)
         dd_Mode.IsTextEditable = False
 
-        dd_Templates = AddDropDownCommentControl("Template", Resources.PrintTemplate, New Directories.PrintTemplatesDataView(Descriptor.Templates, False), True, False, 50, System.Windows.HorizontalAlignment.Left)
+        dd_Templates = AddDropDownCommentControl("Template", Core.Resources.PrintTemplate, New Directories.PrintTemplatesDataView(Descriptor.Templates, False), True, False, 50, System.Windows.HorizontalAlignment.Left)
         dd_Templates.IsTextEditable = False
         dd_Templates.Text = Descriptor.Templates(Descriptor.IndexOfDefault).Caption
 
         ' The mode change handler does nothing while this checkbox is Nothing, so the mode text is
         ' set only after the checkbox exists.
-        ce_InsertPageBreaks = AddBooleanControl("BREAKS", Resources.InsertPageBreaks, False)
+        ce_InsertPageBreaks = AddBooleanControl("BREAKS", Core.Resources.InsertPageBreaks, False)
 
-        dd_Mode.Text = If(SelectedCount > 0, Resources.SelectedRowsMode, Resources.CurrentRowMode)
+        dd_Mode.Text = If(SelectedCount > 0, Core.Resources.SelectedRowsMode, Core.Resources.CurrentRowMode)
         ' With nothing selected, the mode is locked to the current row. Otherwise page breaks
         ' start switched on.
         If SelectedCount = 0 Then
@@ -42,7 +42,7 @@ Public Class PrintPreviewDialog
 
         If ShowDialog() Then
             ' Any mode text other than CurrentRowMode counts as printing the selected rows.
-            Descriptor.PrintSelectedRows = dd_Mode.Text <> Resources.CurrentRowMode
+            Descriptor.PrintSelectedRows = dd_Mode.Text <> Core.Resources.CurrentRowMode
             Descriptor.InsertPageBreaks = ce_InsertPageBreaks.IsChecked.Value
 
             ' The chosen template is found by Name. If no template matches, IndexOfDefault keeps
@@ -68,7 +68,7 @@ Public Class PrintPreviewDialog
     ''' </summary>
     Private Sub dd_Mode_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles dd_Mode.EditValueChanged
         If ce_InsertPageBreaks IsNot Nothing Then
-            If dd_Mode.Text = Resources.CurrentRowMode Then
+            If dd_Mode.Text = Core.Resources.CurrentRowMode Then
                 ce_InsertPageBreaks.IsReadOnly = True
                 ce_InsertPageBreaks.IsChecked = False
             Else

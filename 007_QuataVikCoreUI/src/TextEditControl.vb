@@ -86,7 +86,7 @@ Public Class MemoEditControl
             ' Text made only of whitespace counts as empty.
             If e.Value Is Nothing OrElse e.Value.ToString.Trim = "" Then
                 e.IsValid = False
-                e.ErrorContent = Resources.FieldIsEmptyWithoutName
+                e.ErrorContent = Core.Resources.FieldIsEmptyWithoutName
             End If
         End If
     End Sub

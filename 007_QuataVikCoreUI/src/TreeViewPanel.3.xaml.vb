@@ -498,7 +498,7 @@ Partial Public Class TreeViewPanel
         ' The connection is checked before the operation context is stored. ExecuteDefaultFunction
         ' and Refresh clear that context afterwards.
         Settings.CheckConnectionState()
-        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Resources.NewAdd)
+        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Core.Resources.NewAdd)
         ShownGridMenu?.ClosePopup()
         itv.Add()
     End Sub
@@ -513,7 +513,7 @@ Partial Public Class TreeViewPanel
         ' selected.
         If Tree.CurrentItem Is Nothing Then Return
         Settings.CheckConnectionState()
-        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Resources.Edit)
+        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Core.Resources.Edit)
         ' The menu is closed before the view's action runs.
         ShownGridMenu?.ClosePopup()
         ' The view must also implement IDataView here, or the cast throws.
@@ -528,7 +528,7 @@ Partial Public Class TreeViewPanel
 
         If Tree.CurrentItem Is Nothing Then Return
         Settings.CheckConnectionState()
-        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Resources.View)
+        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Core.Resources.View)
         ShownGridMenu?.ClosePopup()
         itv.View()
 
@@ -541,7 +541,7 @@ Partial Public Class TreeViewPanel
 
         If Tree.CurrentItem Is Nothing Then Return
         Settings.CheckConnectionState()
-        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Resources.View)
+        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Core.Resources.View)
         ShownGridMenu?.ClosePopup()
         itv.Delete()
 
@@ -554,7 +554,7 @@ Partial Public Class TreeViewPanel
 
         If Tree.CurrentItem Is Nothing Then Return
         Settings.CheckConnectionState()
-        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Resources.Copy)
+        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Core.Resources.Copy)
         ShownGridMenu?.ClosePopup()
         itv.CreateCopy()
 
@@ -581,7 +581,7 @@ Partial Public Class TreeViewPanel
     Public Sub Refresh()
 
         Settings.CheckConnectionState()
-        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Resources.Refresh)
+        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Core.Resources.Refresh)
 
         ' признак прохождения обновления
         inRefresh = True
@@ -679,7 +679,7 @@ Partial Public Class TreeViewPanel
                 ' The message text is matched as English text. A message in any other language
                 ' falls through to the general handler.
                 If exIO.Message Like "The process cannot access the file * because it is being used by another process." Then
-                    Settings.HostingEnvironment().ErrorHandler(New ASException(String.Format(Resources.ApplicationCannotAccessTheFile, fileName)))
+                    Settings.HostingEnvironment().ErrorHandler(New ASException(String.Format(Core.Resources.ApplicationCannotAccessTheFile, fileName)))
                 Else
                     Settings.HostingEnvironment().ErrorHandler(exIO)
                 End If
@@ -711,7 +711,7 @@ Partial Public Class TreeViewPanel
             Dim report = CreateReport(False, True)
             DevExpress.Xpf.Printing.PrintHelper.Print(report)
         Catch ex As Exception
-            MessageBox.Show(Resources.ErrorWord & " - " & ex.Message, Resources.Print, MessageBoxButton.OK, MessageBoxImage.Error)
+            MessageBox.Show(Core.Resources.ErrorWord & " - " & ex.Message, Core.Resources.Print, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
 
     End Sub

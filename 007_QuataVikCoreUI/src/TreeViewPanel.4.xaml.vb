@@ -26,7 +26,7 @@ Partial Public Class TreeViewPanel
 
         If GetFocusedRow() Is Nothing Then Exit Sub
 
-        Dim dlg As New EnumerateErrorsReportViewer(Resources.PreviewErrorsReportTitle, "PreviewDocsErrors")
+        Dim dlg As New EnumerateErrorsReportViewer(Core.Resources.PreviewErrorsReportTitle, "PreviewDocsErrors")
         Dim rowhandles As List(Of Integer)
         Dim choosenitems As Integer = SelectedRowCount()
 
@@ -59,7 +59,7 @@ Partial Public Class TreeViewPanel
             Dim tempPrintableReportTemplate As XtraReportTemplate = Nothing
 
             PrintableReportTemplate = New XtraReportTemplate
-            PrintableReportTemplate.Bookmark = Resources.Documents
+            PrintableReportTemplate.Bookmark = Core.Resources.Documents
             PrintableReportTemplate.CreateDocument()
             PrintableReportTemplate.PrintingSystem.ContinuousPageNumbering = True
 
@@ -80,7 +80,7 @@ Partial Public Class TreeViewPanel
                     ElseIf IsNothing(oPreview) Then
                         ' A row with no preview at all is turned into the same exception type, so
                         ' it is reported like other preview failures.
-                        Throw New DocumentPreviewException(Resources.PrintTemplateNotFound)
+                        Throw New DocumentPreviewException(Core.Resources.PrintTemplateNotFound)
                     Else
                         ' Any result that is neither a template nor Nothing is taken as a file
                         ' path. It is collected for the merge after printing and is not added to
@@ -112,9 +112,9 @@ Partial Public Class TreeViewPanel
             DocumentPrint(PrintableReportTemplate, mode, choosenitems, PrintableReportTemplate.Tag, True, "")
         Else
             If IsMerge AndAlso mode = PrintMode.ExportToWord Then
-                DocumentPrint(PrintableReportTemplate, mode, choosenitems, Resources.Documents, False, outputPath)
+                DocumentPrint(PrintableReportTemplate, mode, choosenitems, Core.Resources.Documents, False, outputPath)
             Else
-                DocumentPrint(PrintableReportTemplate, mode, choosenitems, Resources.Documents, True, "")
+                DocumentPrint(PrintableReportTemplate, mode, choosenitems, Core.Resources.Documents, True, "")
             End If
         End If
 
@@ -223,7 +223,7 @@ Partial Public Class TreeViewPanel
         If GetFocusedRow() Is Nothing Then Exit Sub
         ' The connection is checked before the operation context is stored.
         Settings.CheckConnectionState()
-        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Resources.ShowDocumentLog)
+        Settings.HostingEnvironment().BOS().CSBase().StoreOperationContext(itv.Caption(), Core.Resources.ShowDocumentLog)
 
         If Not ShownGridMenu Is Nothing Then
             ShownGridMenu.ClosePopup()
@@ -331,7 +331,7 @@ Partial Public Class TreeViewPanel
             Image.ToolTip = Tip
         Else
             Tip = New ToolTip()
-            Tip.Content = Resources.NoImage
+            Tip.Content = Core.Resources.NoImage
             Image.ToolTip = Tip
         End If
 
@@ -372,7 +372,7 @@ Partial Public Class TreeViewPanel
 
     ''' <summary>Обработчик изменения свойства VisibleRowCount у списка строк</summary>
     Private Sub ShowSelectedCount(ByVal sender As Object, ByVal e As PropertyChangedEventArgs)
-        StatusBarSelectedRows.Content = String.Format(Resources.StatusSelectedRows, selectedRowsCount.Count)
+        StatusBarSelectedRows.Content = String.Format(Core.Resources.StatusSelectedRows, selectedRowsCount.Count)
         ' The text is forwarded to the main window's status bar only while this panel's ribbon is
         ' merged into it.
         If Settings.HostingEnvironment().MainWindowRibbon.IsMergedChild(RibbonControl) Then
@@ -389,19 +389,19 @@ Partial Public Class TreeViewPanel
     ''' </summary>
     Public Sub ShowOnStatusBar()
         Dim focusedRowHandle As Integer = Tree.View.FocusedRowHandle
-        StatusBarSelectedRows.Content = String.Format(Resources.StatusSelectedRows, selectedRowsCount.Count)
+        StatusBarSelectedRows.Content = String.Format(Core.Resources.StatusSelectedRows, selectedRowsCount.Count)
         If Settings.HostingEnvironment().MainWindowRibbon.IsMergedChild(RibbonControl) Then
             Settings.HostingEnvironment().StatusBarSelectedRows(StatusBarSelectedRows.Content)
         End If
 
         ' For these two handles the position shown is 0 with the full visible count.
         If GridControl.InvalidRowHandle = focusedRowHandle OrElse -999997 = focusedRowHandle Then
-            StatusBarCurrentRow.Content = String.Format(Resources.StatusRows, 0, Tree.VisibleRowCount)
+            StatusBarCurrentRow.Content = String.Format(Core.Resources.StatusRows, 0, Tree.VisibleRowCount)
         ElseIf Tree.VisibleRowCount = 0 Then
-            StatusBarCurrentRow.Content = String.Format(Resources.StatusRows, 0, 0)
+            StatusBarCurrentRow.Content = String.Format(Core.Resources.StatusRows, 0, 0)
         Else
             ' The visible index is 0-based, so the first visible node shows as position 1.
-            StatusBarCurrentRow.Content = String.Format(Resources.StatusRows, Tree.View.GetNodeVisibleIndex(Tree.View.GetNodeByRowHandle(focusedRowHandle)) + 1, Tree.VisibleRowCount)
+            StatusBarCurrentRow.Content = String.Format(Core.Resources.StatusRows, Tree.View.GetNodeVisibleIndex(Tree.View.GetNodeByRowHandle(focusedRowHandle)) + 1, Tree.VisibleRowCount)
         End If
         If Settings.HostingEnvironment().MainWindowRibbon.IsMergedChild(RibbonControl) Then
             Settings.HostingEnvironment().StatusBarCurrentRow(StatusBarCurrentRow.Content)

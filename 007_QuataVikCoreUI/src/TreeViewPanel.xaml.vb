@@ -82,7 +82,7 @@ Partial Public Class TreeViewPanel
 
         Dim detailsDocument As New FlowDocument()
         detailsDocument.FontFamily = New FontFamily(Settings.GetFontFamily(False))
-        DetailsPanel.Caption = Resources.ReportDetails
+        DetailsPanel.Caption = Core.Resources.ReportDetails
         ' FillDetail runs last because it needs the document already assigned to the viewer.
         DetailsPanelSc.Document = detailsDocument
         detailsDocument.FontSize = 3
@@ -147,35 +147,35 @@ Partial Public Class TreeViewPanel
     ''' "Table Format") never reach the user.
     ''' </summary>
     Private Sub SetRibbonItemsCaptions()
-        RibbonPageHome.Caption = Resources.Home
+        RibbonPageHome.Caption = Core.Resources.Home
 
-        RibbonPageGroupRecords.Caption = Resources.Records
-        RibbonPageGroupDataView.Caption = Resources.DataView
-        RibbonPageGroupPrint.Caption = Resources.Print
-        RibbonPageGroupDocument.Caption = Resources.Documents
+        RibbonPageGroupRecords.Caption = Core.Resources.Records
+        RibbonPageGroupDataView.Caption = Core.Resources.DataView
+        RibbonPageGroupPrint.Caption = Core.Resources.Print
+        RibbonPageGroupDocument.Caption = Core.Resources.Documents
 
-        bExpandCollapseNodes.Content = Resources.ExpandCollapseNodes
+        bExpandCollapseNodes.Content = Core.Resources.ExpandCollapseNodes
 
 
-        RibbonPageData.Caption = Resources.DataView
+        RibbonPageData.Caption = Core.Resources.DataView
 
-        RibbonPageGroupView.Caption = Resources.View
-        RibbonPageGroupView.Caption = Resources.View
+        RibbonPageGroupView.Caption = Core.Resources.View
+        RibbonPageGroupView.Caption = Core.Resources.View
 
-        RibbonPageGroupDataFilter.Caption = Resources.Filtering
+        RibbonPageGroupDataFilter.Caption = Core.Resources.Filtering
 
-        RibbonPageGroupDataGroup.Caption = Resources.Grouping
+        RibbonPageGroupDataGroup.Caption = Core.Resources.Grouping
 
-        RibbonPageGroupSelect.Caption = Resources.SelectingWord
+        RibbonPageGroupSelect.Caption = Core.Resources.SelectingWord
 
-        RibbonPageExport.Caption = Resources.Export
-        RibbonPageGroupExport.Caption = Resources.Export
+        RibbonPageExport.Caption = Core.Resources.Export
+        RibbonPageGroupExport.Caption = Core.Resources.Export
 
-        RibbonPageHelp.Caption = Resources.Help
-        RibbonPageGroupHelp.Caption = Resources.Help
+        RibbonPageHelp.Caption = Core.Resources.Help
+        RibbonPageGroupHelp.Caption = Core.Resources.Help
 
-        BarButtonHelp.Content = Resources.Help
-        chkShowGroupSummaryEditor.Content = Resources.ShowSubTotals
+        BarButtonHelp.Content = Core.Resources.Help
+        chkShowGroupSummaryEditor.Content = Core.Resources.ShowSubTotals
         Settings.LoadBarItemsTitles(BarManager)
         Settings.SetCoreImages(BarManager)
         Settings.SetCoreImages(RibbonPageHome)

@@ -34,14 +34,14 @@ Public Class UpdateBanksFromb2b
         If SettingsHelper.SystemType = SystemTypes.AccountingTarget OrElse SettingsHelper.SystemType = SystemTypes.ProductionTarget Then
             HelpId = "Accounting_Lists_Banks"
         End If
-        Caption = Resources.ImportBanksFromB2B
+        Caption = Core.Resources.ImportBanksFromB2B
         Dim panelParameters As LayoutGroup = AddHorizontalLayoutGroup()
         Dim ImgAddressBook As New ImageEdit With {.Source = Settings.GetImage("b2b_160x80.png"), .IsEnabled = False, .ShowBorder = False, .Stretch = Media.Stretch.Fill}
         ImgAddressBook.Height = 80.0
         ImgAddressBook.Width = 160.0
 
         Dim textBox As New Label
-        Dim textBlock As New TextBlock With {.Text = Resources.ImportBankInfoFromb2bLongText, .TextWrapping = TextWrapping.Wrap}
+        Dim textBlock As New TextBlock With {.Text = Core.Resources.ImportBankInfoFromb2bLongText, .TextWrapping = TextWrapping.Wrap}
         textBox.Content = textBlock
         textBox.BorderThickness = New Thickness With {.Bottom = 0.0, .Left = 0.0, .Right = 0.0, .Top = 0.0}
         textBox.Width = SizeCalculator.Width(500.0)
@@ -94,7 +94,7 @@ Public Class UpdateBanksFromb2b
                     ' The prefix becomes part of ExternalBankName, which is the text compared
                     ' with the local name and saved on confirmation.
                     If ExtBank.State = 8 Then
-                        .ExternalBankName = "(" + Resources.NotActive + ") " + .ExternalBankName
+                        .ExternalBankName = "(" + Core.Resources.NotActive + ") " + .ExternalBankName
                     End If
                     .SWIFTCode = ExtBank.SWIFTCode
                 End With
@@ -110,11 +110,11 @@ Public Class UpdateBanksFromb2b
             SelectedCol = .AddBooleanColumn("Selected", "")
             SelectedCol.Width = 40.0
             SelectedCol.AllowSorting = DevExpress.Utils.DefaultBoolean.True
-            BankCode = .AddStringColumn("BankCode", Resources.Code, CommonConstants.LenBank, True)
+            BankCode = .AddStringColumn("BankCode", Core.Resources.Code, CommonConstants.LenBank, True)
             BankCode.AllowEditing = DevExpress.Utils.DefaultBoolean.False
-            BankInternalCaption = .AddStringColumn("InternalBankName", Resources.InternalBankCaption, 50, True)
+            BankInternalCaption = .AddStringColumn("InternalBankName", Core.Resources.InternalBankCaption, 50, True)
             BankInternalCaption.AllowEditing = DevExpress.Utils.DefaultBoolean.False
-            BankExternalCaption = .AddStringColumn("ExternalBankName", Resources.ExternalBankCaption, 50, True)
+            BankExternalCaption = .AddStringColumn("ExternalBankName", Core.Resources.ExternalBankCaption, 50, True)
             BankExternalCaption.AllowEditing = DevExpress.Utils.DefaultBoolean.False
         End With
         ' The WindowValidation handler performs the import when the dialog is confirmed.

@@ -57,7 +57,7 @@ Public Class b2bPurchaseOrderWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.PurchaseOrder
+            Return Core.Resources.PurchaseOrder
         End Get
     End Property
 
@@ -69,43 +69,43 @@ Public Class b2bPurchaseOrderWindow
             AddProcessedItemsToRibbon()
         End If
 
-        mDocNum = AddStringControl(Nothing, Resources.DocNumber, False, 12, HorizontalAlignment.Left)
+        mDocNum = AddStringControl(Nothing, Core.Resources.DocNumber, False, 12, HorizontalAlignment.Left)
         mDocNum.IsReadOnly = True
-        mCreationDate = AddDateControl(Nothing, Resources.CreationDate, True, False, HorizontalAlignment.Left)
-        mDeliveryDate = AddDateControl(Nothing, Resources.DeliveryDate, False, False, HorizontalAlignment.Left)
-        mModifiedDate = AddDateControl(Nothing, Resources.LastModifyDate, False, False, HorizontalAlignment.Left)
-        mStateName = AddStringControl(Nothing, Resources.State, False, 32, HorizontalAlignment.Left)
+        mCreationDate = AddDateControl(Nothing, Core.Resources.CreationDate, True, False, HorizontalAlignment.Left)
+        mDeliveryDate = AddDateControl(Nothing, Core.Resources.DeliveryDate, False, False, HorizontalAlignment.Left)
+        mModifiedDate = AddDateControl(Nothing, Core.Resources.LastModifyDate, False, False, HorizontalAlignment.Left)
+        mStateName = AddStringControl(Nothing, Core.Resources.State, False, 32, HorizontalAlignment.Left)
         mStateName.IsReadOnly = True
-        mComment = AddStringControl(Nothing, Resources.Comment, False, 50, HorizontalAlignment.Left)
+        mComment = AddStringControl(Nothing, Core.Resources.Comment, False, 50, HorizontalAlignment.Left)
         mComment.IsReadOnly = True
 
 
         Dim LControl As DevExpress.Xpf.Core.DXTabControl = AddTabControl(Nothing)
 
 
-        Dim ProductGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Resources.Products, "Products")
+        Dim ProductGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Core.Resources.Products, "Products")
 
 
-        mProductsGrid = AddGrid(ProductGroup, Resources.Products, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
+        mProductsGrid = AddGrid(ProductGroup, Core.Resources.Products, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
         mProductsGrid.ShowColHeaderIn2Lines = True
         mProductsTableView = mProductsGrid.View
 
-        Dim CodeProducts As DocumentGridColumn = mProductsGrid.AddStringColumn("Code", Resources.Code, 20, True)
+        Dim CodeProducts As DocumentGridColumn = mProductsGrid.AddStringColumn("Code", Core.Resources.Code, 20, True)
         CodeProducts.AllowEditing = DevExpress.Utils.DefaultBoolean.True
         CodeProducts.Width = 190
 
-        Dim NameProducts As DocumentGridColumn = mProductsGrid.AddStringColumn("Name", Resources.Name, 250, True)
+        Dim NameProducts As DocumentGridColumn = mProductsGrid.AddStringColumn("Name", Core.Resources.Name, 250, True)
         NameProducts.AllowEditing = DevExpress.Utils.DefaultBoolean.True
         NameProducts.Width = 225
-        Dim MDimMU As DocumentGridColumn = mProductsGrid.AddStringColumn("Unit", Resources.MeasureUnit, 6, True)
+        Dim MDimMU As DocumentGridColumn = mProductsGrid.AddStringColumn("Unit", Core.Resources.MeasureUnit, 6, True)
         MDimMU.AllowEditing = DevExpress.Utils.DefaultBoolean.True
         MDimMU.Width = 66
-        mProductsGrid.AddNumberColumn("Quantity", Resources.Quantity, 13, 3, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
-        mProductsGrid.AddNumberColumn("Price", Resources.Price, 16, 2, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
-        mProductsGrid.AddNumberColumn("Discount", Resources.DiscountPercent, 6, 2, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
-        mProductsGrid.AddNumberColumn("DiscountedPrice", Resources.DiscountedPrice, 16, 2, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
-        mProductsGrid.AddNumberColumn("Amount", Resources.Summa, 16, 2, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
-        mProductsGrid.AddNumberColumn("VAT", Resources.IncludedVAT, 16, 2, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
+        mProductsGrid.AddNumberColumn("Quantity", Core.Resources.Quantity, 13, 3, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
+        mProductsGrid.AddNumberColumn("Price", Core.Resources.Price, 16, 2, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
+        mProductsGrid.AddNumberColumn("Discount", Core.Resources.DiscountPercent, 6, 2, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
+        mProductsGrid.AddNumberColumn("DiscountedPrice", Core.Resources.DiscountedPrice, 16, 2, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
+        mProductsGrid.AddNumberColumn("Amount", Core.Resources.Summa, 16, 2, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
+        mProductsGrid.AddNumberColumn("VAT", Core.Resources.IncludedVAT, 16, 2, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.True
 
         ' Created once per window and reused by every load. LoadDataToControls empties and
         ' refills it rather than replacing it.
@@ -113,42 +113,42 @@ Public Class b2bPurchaseOrderWindow
 
         ' The total is shown under the grid on the Products tab. Its value comes from the
         ' order's TotalAmount, not from summing the grid rows.
-        mTotalSum = AddNumericControl(ProductGroup, Resources.TotalSum, False, 16, 2, False, True, HorizontalAlignment.Right)
+        mTotalSum = AddNumericControl(ProductGroup, Core.Resources.TotalSum, False, 16, 2, False, True, HorizontalAlignment.Right)
         mTotalSum.IsReadOnly = True
 
-        Dim tabItemSupplier As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Resources.Supplier, "Supplier")
-        mSupplierLegalName = AddStringControl(tabItemSupplier, Resources.Name, False, 100, HorizontalAlignment.Stretch)
+        Dim tabItemSupplier As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Core.Resources.Supplier, "Supplier")
+        mSupplierLegalName = AddStringControl(tabItemSupplier, Core.Resources.Name, False, 100, HorizontalAlignment.Stretch)
         mSupplierLegalName.IsReadOnly = True
-        mSupplierLegalAddress = AddStringControl(tabItemSupplier, Resources.LegalAddresses, False, 100, HorizontalAlignment.Stretch)
+        mSupplierLegalAddress = AddStringControl(tabItemSupplier, Core.Resources.LegalAddresses, False, 100, HorizontalAlignment.Stretch)
         mSupplierLegalAddress.IsReadOnly = True
-        mSupplierTIN = AddStringControl(tabItemSupplier, Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
+        mSupplierTIN = AddStringControl(tabItemSupplier, Core.Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
         mSupplierTIN.IsReadOnly = True
-        mSupplierPassport = AddStringControl(tabItemSupplier, Resources.Passport, False, 50, HorizontalAlignment.Stretch)
+        mSupplierPassport = AddStringControl(tabItemSupplier, Core.Resources.Passport, False, 50, HorizontalAlignment.Stretch)
         mSupplierPassport.IsReadOnly = True
-        mSupplierBankName = AddStringControl(tabItemSupplier, Resources.Bank, False, 255, HorizontalAlignment.Stretch)
+        mSupplierBankName = AddStringControl(tabItemSupplier, Core.Resources.Bank, False, 255, HorizontalAlignment.Stretch)
         mSupplierBankName.IsReadOnly = True
-        mSupplierBankAccount = AddStringControl(tabItemSupplier, Resources.SettlementAccount, False, 22, HorizontalAlignment.Stretch)
+        mSupplierBankAccount = AddStringControl(tabItemSupplier, Core.Resources.SettlementAccount, False, 22, HorizontalAlignment.Stretch)
         mSupplierBankAccount.IsReadOnly = True
-        mSupplierAdditionalInfo = AddMemoControl(tabItemSupplier, Resources.AdditionalInfo, False, 255, HorizontalAlignment.Stretch)
+        mSupplierAdditionalInfo = AddMemoControl(tabItemSupplier, Core.Resources.AdditionalInfo, False, 255, HorizontalAlignment.Stretch)
         mSupplierAdditionalInfo.IsReadOnly = True
 
-        Dim tabItemBuyer As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Resources.Buyer, "Buyer")
-        mBuyerLegalName = AddStringControl(tabItemBuyer, Resources.Name, False, 100, HorizontalAlignment.Stretch)
+        Dim tabItemBuyer As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Core.Resources.Buyer, "Buyer")
+        mBuyerLegalName = AddStringControl(tabItemBuyer, Core.Resources.Name, False, 100, HorizontalAlignment.Stretch)
         mBuyerLegalName.IsReadOnly = True
-        mBuyerLegalAddress = AddStringControl(tabItemBuyer, Resources.LegalAddresses, False, 100, HorizontalAlignment.Stretch)
+        mBuyerLegalAddress = AddStringControl(tabItemBuyer, Core.Resources.LegalAddresses, False, 100, HorizontalAlignment.Stretch)
         mBuyerLegalAddress.IsReadOnly = True
-        mBuyerTIN = AddStringControl(tabItemBuyer, Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
+        mBuyerTIN = AddStringControl(tabItemBuyer, Core.Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
         mBuyerTIN.IsReadOnly = True
-        mBuyerPassport = AddStringControl(tabItemBuyer, Resources.Passport, False, 50, HorizontalAlignment.Stretch)
+        mBuyerPassport = AddStringControl(tabItemBuyer, Core.Resources.Passport, False, 50, HorizontalAlignment.Stretch)
         mBuyerPassport.IsReadOnly = True
-        mBuyerBankName = AddStringControl(tabItemBuyer, Resources.Bank, False, 255, HorizontalAlignment.Stretch)
+        mBuyerBankName = AddStringControl(tabItemBuyer, Core.Resources.Bank, False, 255, HorizontalAlignment.Stretch)
         mBuyerBankName.IsReadOnly = True
-        mBuyerBankAccount = AddStringControl(tabItemBuyer, Resources.SettlementAccount, False, 22, HorizontalAlignment.Stretch)
+        mBuyerBankAccount = AddStringControl(tabItemBuyer, Core.Resources.SettlementAccount, False, 22, HorizontalAlignment.Stretch)
         mBuyerBankAccount.IsReadOnly = True
-        mBuyerAdditionalInfo = AddMemoControl(tabItemBuyer, Resources.AdditionalInfo, False, 255, HorizontalAlignment.Stretch)
+        mBuyerAdditionalInfo = AddMemoControl(tabItemBuyer, Core.Resources.AdditionalInfo, False, 255, HorizontalAlignment.Stretch)
         mBuyerAdditionalInfo.IsReadOnly = True
 
-        Dim tabItemDelivery As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Resources.Delivery, "DeliveryInfo")
+        Dim tabItemDelivery As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Core.Resources.Delivery, "DeliveryInfo")
         mMethod = AddStringControl(tabItemDelivery, "Method", False, 50, HorizontalAlignment.Stretch)
         mMethod.IsReadOnly = True
         mSupplyLocation = AddStringControl(tabItemDelivery, "SupplyLocation", False, 50, HorizontalAlignment.Stretch)
@@ -168,20 +168,20 @@ Public Class b2bPurchaseOrderWindow
         ' other change. The cast requires the group's parent to be a DXTabItem.
         CType(tabItemDelivery.Parent, DevExpress.Xpf.Core.DXTabItem).Visibility = Windows.Visibility.Collapsed
 
-        Dim tabItemMediator As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Resources.Mediator, "Mediator")
-        mMediatorLegalName = AddStringControl(tabItemMediator, Resources.Name, False, 100, HorizontalAlignment.Stretch)
+        Dim tabItemMediator As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(LControl, Core.Resources.Mediator, "Mediator")
+        mMediatorLegalName = AddStringControl(tabItemMediator, Core.Resources.Name, False, 100, HorizontalAlignment.Stretch)
         mMediatorLegalName.IsReadOnly = True
-        mMediatorLegalAddress = AddStringControl(tabItemMediator, Resources.LegalAddresses, False, 100, HorizontalAlignment.Stretch)
+        mMediatorLegalAddress = AddStringControl(tabItemMediator, Core.Resources.LegalAddresses, False, 100, HorizontalAlignment.Stretch)
         mMediatorLegalAddress.IsReadOnly = True
-        mMediatorTIN = AddStringControl(tabItemMediator, Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
+        mMediatorTIN = AddStringControl(tabItemMediator, Core.Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
         mMediatorTIN.IsReadOnly = True
-        mMediatorPassport = AddStringControl(tabItemMediator, Resources.Passport, False, 50, HorizontalAlignment.Stretch)
+        mMediatorPassport = AddStringControl(tabItemMediator, Core.Resources.Passport, False, 50, HorizontalAlignment.Stretch)
         mMediatorPassport.IsReadOnly = True
-        mMediatorBankName = AddStringControl(tabItemMediator, Resources.Bank, False, 255, HorizontalAlignment.Stretch)
+        mMediatorBankName = AddStringControl(tabItemMediator, Core.Resources.Bank, False, 255, HorizontalAlignment.Stretch)
         mMediatorBankName.IsReadOnly = True
-        mMediatorBankAccount = AddStringControl(tabItemMediator, Resources.SettlementAccount, False, 22, HorizontalAlignment.Stretch)
+        mMediatorBankAccount = AddStringControl(tabItemMediator, Core.Resources.SettlementAccount, False, 22, HorizontalAlignment.Stretch)
         mMediatorBankAccount.IsReadOnly = True
-        mMediatorAdditionalInfo = AddMemoControl(tabItemMediator, Resources.AdditionalInfo, False, 255, HorizontalAlignment.Stretch)
+        mMediatorAdditionalInfo = AddMemoControl(tabItemMediator, Core.Resources.AdditionalInfo, False, 255, HorizontalAlignment.Stretch)
         mMediatorAdditionalInfo.IsReadOnly = True
         ' Hides the Mediator tab the same way as the Delivery tab. Its fields are still filled
         ' on every load.
@@ -313,7 +313,7 @@ Public Class b2bPurchaseOrderWindow
 
         BarSubItemsProcessed = New DevExpress.Xpf.Bars.BarSubItem
         With BarSubItemsProcessed
-            .Content = Resources.Process
+            .Content = Core.Resources.Process
             .KeyGesture = New Windows.Input.KeyGesture(System.Windows.Input.Key.I, System.Windows.Input.ModifierKeys.Control)
             .Glyph = Settings.GetImage("action_16.png", False, "")
             .LargeGlyph = Settings.GetImage("action_32.png", False, "")
@@ -321,7 +321,7 @@ Public Class b2bPurchaseOrderWindow
 
         BarButtonReject = New DevExpress.Xpf.Bars.BarButtonItem()
         With BarButtonReject
-            .Content = Resources.Reject
+            .Content = Core.Resources.Reject
             .Glyph = Settings.GetImage("action_16.png", False, "")
             .LargeGlyph = Settings.GetImage("action_32.png", False, "")
         End With

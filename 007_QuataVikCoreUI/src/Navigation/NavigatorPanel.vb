@@ -85,7 +85,7 @@ Namespace Navigation
         Private Sub New()
             ' Provisional width. RestoreSettings replaces it with the saved width, or 300.
             ItemWidth = New GridLength(220)
-            Caption = Resources.Explorer
+            Caption = Core.Resources.Explorer
             navBar = New NavBarControl
             navBar.Margin = New Thickness(0)
             navBar.UseLayoutRounding = True
