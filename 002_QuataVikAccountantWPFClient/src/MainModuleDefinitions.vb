@@ -18,6 +18,26 @@ Public Class AdminToolsModel
     End Sub
 
 End Class
+Public Class AccountingModel
+    Inherits [Module]
+    Public Shared Property Instance() As AccountingModel
+
+    Public Sub New()
+        Me.IsPersistentModule = True
+        Instance = Me
+    End Sub
+
+End Class
+Public Class BankModel
+    Inherits [Module]
+    Public Shared Property Instance() As BankModel
+
+    Public Sub New()
+        Me.IsPersistentModule = True
+        Instance = Me
+    End Sub
+
+End Class
 Public Class FixedAssetsModel
     Inherits [Module]
     Public Shared Property Instance() As FixedAssetsModel

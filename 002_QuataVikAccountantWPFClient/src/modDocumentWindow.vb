@@ -45,9 +45,8 @@ Partial Module modDocumentWindow
             Case DocumentType.ReceivedService
                 res = New ReceivedServiceWindow() With {.Doc = CType(document, ReceivedService)}
 
-            Case DocumentType.MTIncome
-                ' The MTIncome type opens MTIncomeWindow with the flag False and is cast to
-                ' QWIncome, not to a type named after MTIncome.
+            Case DocumentType.QWIncome
+                ' Short-life items income opens MTIncomeWindow with the flag False.
                 res = New MTIncomeWindow(False) With {.QWMTIncomeDoc = CType(document, QWIncome)}
 
             Case DocumentType.QWIncomeRem
