@@ -53,6 +53,7 @@ namespace DevExpress.Xpf.Bars
         public ImageSource LargeGlyph { get { return (ImageSource)GetValue(LargeGlyphProperty); } set { SetValue(LargeGlyphProperty, value); } }
         public DataTemplate ContentTemplate { get; set; }
         public string CategoryName { get; set; }
+        public ImageSource SmallGlyph { get; set; }
         public GlyphSize GlyphSize { get; set; }
         public GlyphSize LargeGlyphSize { get; set; }
         public object Hint { get; set; }
@@ -214,6 +215,7 @@ namespace DevExpress.Xpf.Bars
         public static void SetShowGlyphsInPopupMenus(DependencyObject d, bool value) { d.SetValue(ShowGlyphsInPopupMenusProperty, value); }
 
         readonly ObservableCollection<Bar> bars = new ObservableCollection<Bar>();
+        public ObservableCollection<BarManagerCategory> Categories { get; } = new ObservableCollection<BarManagerCategory>();
         readonly BarItemCollection items = new BarItemCollection();
         public ObservableCollection<Bar> Bars { get { return bars; } }
         public BarItemCollection Items { get { return items; } }
@@ -221,6 +223,12 @@ namespace DevExpress.Xpf.Bars
         public bool AllowCustomization { get; set; }
         public bool AllowQuickCustomization { get; set; }
         public bool AllowUIAutomationSupport { get; set; }
+    }
+
+    /// <summary>A named group of bar items.</summary>
+    public class BarManagerCategory : FrameworkContentElement
+    {
+        public string Caption { get; set; }
     }
 
     /// <summary>A menu of bar items shown at an element; ShowPopup opens it, ClosePopup closes it.</summary>

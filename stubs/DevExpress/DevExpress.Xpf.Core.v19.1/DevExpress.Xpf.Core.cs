@@ -38,7 +38,6 @@ namespace DevExpress.Xpf.Core
         public DXTabControl Owner { get { return ItemsControl.ItemsControlFromItemContainer(this) as DXTabControl ?? Parent as DXTabControl; } }
     }
 
-    public enum TabHeaderLayoutType { Scroll, MultiLine, Stretch, Trim }
     public enum ScrollBars { None, Auto, Visible }
 
     /// <summary>A button with a drop-down part that shows PopupContent.</summary>

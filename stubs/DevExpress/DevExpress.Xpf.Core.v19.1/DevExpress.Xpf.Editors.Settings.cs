@@ -60,7 +60,10 @@ namespace DevExpress.Xpf.Editors.Settings
     }
 
     public class DateEditSettings : ButtonEditSettings { }
-    public class ImageEditSettings : BaseEditSettings { }
+    public class ImageEditSettings : BaseEditSettings
+    {
+        public bool ShowMenu { get; set; } = true;
+    }
 
     public class CheckEditSettings : BaseEditSettings
     {

@@ -361,6 +361,7 @@ namespace DevExpress.Xpf.Editors
         public object StyleSettings { get; set; }
         public ContentDisplayMode ContentDisplayMode { get; set; }
         public bool IsPercent { get; set; }
+        public bool IsIndeterminate { get; set; }
         public object Text { get; set; }
         public object Position { get; set; }
         public double SmallStep { get; set; } = 1;

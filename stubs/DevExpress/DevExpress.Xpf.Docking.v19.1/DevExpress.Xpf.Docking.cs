@@ -18,7 +18,7 @@ using DevExpress.Xpf.Layout.Core;
 
 namespace DevExpress.Xpf.Docking
 {
-    public enum AutoHideMode { Default, Inline, Overlay }
+    public enum AutoHideMode { Default, Inline, Overlay, Minimized }
     public enum ImageLocation { Default, BeforeText, AfterText, Right }
     public enum ClosingBehavior { Default, HideToClosedPanelsCollection, ImmediatelyRemove }
     public enum ClosePageButtonShowMode { Default, InActiveTabPageHeader, InAllTabPageHeaders, InActiveTabPageAndTabControlHeader, InAllTabPagesAndTabControlHeader, InTabControlHeader, NoWhere }
@@ -51,6 +51,7 @@ namespace DevExpress.Xpf.Docking
         public bool AllowContextMenu { get; set; } = true;
         public bool AllowSizing { get; set; } = true;
         public bool ShowCaptionImage { get; set; } = true;
+        public Visibility CaptionVisibility { get; set; }
         public ClosingBehavior ClosingBehavior { get; set; }
         public GridLength ItemWidth { get; set; } = new GridLength(1, GridUnitType.Star);
         public GridLength ItemHeight { get; set; } = new GridLength(1, GridUnitType.Star);
@@ -111,6 +112,7 @@ namespace DevExpress.Xpf.Docking
         public Orientation Orientation { get; set; }
         public bool DestroyOnClosingChildren { get; set; } = true;
         public bool IsDocumentHostGroup { get; set; }
+        public bool AllowSplitters { get; set; } = true;
         public int SelectedTabIndex { get { return items.IndexOf(SelectedItem); } set { SelectedItem = value >= 0 && value < items.Count ? items[value] : null; } }
         public BaseLayoutItem SelectedItem
         {
@@ -135,7 +137,7 @@ namespace DevExpress.Xpf.Docking
         public MDIStyle MDIStyle { get; set; }
         public CaptionAlignMode CaptionAlignMode { get; set; }
         public bool ShowTabForSinglePage { get; set; } = true;
-        public DevExpress.Xpf.Core.TabHeaderLayoutType TabHeaderLayoutType { get; set; }
+        public TabHeaderLayoutType TabHeaderLayoutType { get; set; }
     }
 
     public class TabbedGroup : LayoutGroup { }

@@ -2,4 +2,5 @@
 namespace DevExpress.Xpf.Layout.Core
 {
     public enum DockType { None, Left, Right, Top, Bottom, Fill }
+    public enum TabHeaderLayoutType { Default, Scroll, MultiLine, Trim, Stretch }
 }

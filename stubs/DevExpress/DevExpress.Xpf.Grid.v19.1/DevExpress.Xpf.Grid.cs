@@ -73,8 +73,15 @@ namespace DevExpress.Xpf.Grid
         }
     }
 
+    /// <summary>Where a column is fixed; Fixed is a dependency property so that its metadata can be overridden.</summary>
+    public class BaseColumn : FrameworkContentElement
+    {
+        public static readonly DependencyProperty FixedProperty = DependencyProperty.Register("Fixed", typeof(FixedStyle), typeof(BaseColumn), new FrameworkPropertyMetadata(FixedStyle.None));
+        public FixedStyle Fixed { get { return (FixedStyle)GetValue(FixedProperty); } set { SetValue(FixedProperty, value); } }
+    }
+
     /// <summary>A column: which field of the row it shows, its header, place, sort and group order.</summary>
-    public class ColumnBase : FrameworkContentElement
+    public class ColumnBase : BaseColumn
     {
         public static readonly DependencyProperty VisibleProperty = DependencyProperty.Register("Visible", typeof(bool), typeof(ColumnBase), new PropertyMetadata(true));
         public static readonly DependencyProperty HeaderProperty = DependencyProperty.Register("Header", typeof(object), typeof(ColumnBase), new PropertyMetadata(null));
@@ -107,7 +114,6 @@ namespace DevExpress.Xpf.Grid
         public bool ShowInColumnChooser { get; set; } = true;
         public bool AllowSearchPanel { get; set; } = true;
         public bool IsSmart { get; set; }
-        public FixedStyle Fixed { get; set; }
         public UnboundColumnType UnboundType { get; set; }
         public string UnboundExpression { get; set; }
         public ColumnSortOrder SortOrder { get; set; }
@@ -1110,6 +1116,11 @@ namespace DevExpress.Xpf.Grid
         public bool ShowIndicator { get; set; } = true;
         public bool AllowPerPixelScrolling { get; set; }
         public bool ShowHorizontalLines { get; set; } = true;
+        public bool AllowCopyDetailGridCells { get; set; }
+        public bool AllowCopySampleText { get; set; }
+        public bool AllowGroupCollapse { get; set; } = true;
+        public bool EnableImmediatePosting { get; set; }
+        public bool UseDefaultFilterPanel { get; set; } = true;
         public bool ShowVerticalLines { get; set; } = true;
         public new TableViewHitInfo CalcHitInfo(DependencyObject d) { return new TableViewHitInfo(FocusedRowHandle, DataControl == null ? null : DataControl.CurrentColumn); }
         public new TableViewHitInfo CalcHitInfo(Point p) { return new TableViewHitInfo(FocusedRowHandle, DataControl == null ? null : DataControl.CurrentColumn); }

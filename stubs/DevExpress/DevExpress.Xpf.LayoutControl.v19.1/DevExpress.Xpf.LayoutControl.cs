@@ -14,6 +14,7 @@ namespace DevExpress.Xpf.LayoutControl
     public enum LayoutGroupView { Group, GroupBox, Tabs }
     public enum LayoutItemLabelPosition { Left, Top }
     public enum GroupScrollMode { None, Auto }
+    public enum LayoutItemLabelsAlignment { Default, Local }
 
     /// <summary>A group of layout items and groups, laid side by side or one under the other.</summary>
     public class LayoutGroup : Panel
@@ -31,6 +32,12 @@ namespace DevExpress.Xpf.LayoutControl
         public object SelectedTabChild { get; set; }
         public int SelectedTabIndex { get; set; }
         public GroupScrollMode GroupScrollMode { get; set; }
+        public bool AllowSplitters { get; set; }
+        public Style GroupBoxStyle { get; set; }
+        public DataTemplate HeaderTemplate { get; set; }
+        public LayoutItemLabelsAlignment ItemLabelsAlignment { get; set; }
+        public object PaintStyleCollapse { get; set; }
+        public object PaintStyleGroup { get; set; }
         public bool HasItems { get { return Children.Count > 0; } }
         public object Items { get { return Children; } }
     }
@@ -42,6 +49,17 @@ namespace DevExpress.Xpf.LayoutControl
         public bool AllowItemMoving { get; set; }
         public bool AllowItemSizing { get; set; }
         public bool IsCustomization { get; set; }
+        public bool ShowBorder { get; set; }
+        public bool IsItemLabelsAlignDisabled { get; set; }
+        public bool IsSpaceReservedForButtonCaptions { get; set; }
+        public HorizontalAlignment HorizontalContentAlignment { get; set; }
+        public VerticalAlignment VerticalContentAlignment { get; set; }
+        public static readonly DependencyProperty AllowHorizontalSizingProperty = DependencyProperty.RegisterAttached("AllowHorizontalSizing", typeof(bool), typeof(LayoutControl), new PropertyMetadata(false));
+        public static readonly DependencyProperty AllowVerticalSizingProperty = DependencyProperty.RegisterAttached("AllowVerticalSizing", typeof(bool), typeof(LayoutControl), new PropertyMetadata(false));
+        public static bool GetAllowHorizontalSizing(DependencyObject d) { return (bool)d.GetValue(AllowHorizontalSizingProperty); }
+        public static void SetAllowHorizontalSizing(DependencyObject d, bool value) { d.SetValue(AllowHorizontalSizingProperty, value); }
+        public static bool GetAllowVerticalSizing(DependencyObject d) { return (bool)d.GetValue(AllowVerticalSizingProperty); }
+        public static void SetAllowVerticalSizing(DependencyObject d, bool value) { d.SetValue(AllowVerticalSizingProperty, value); }
     }
 
     /// <summary>A labelled element of a layout.</summary>
@@ -59,6 +77,16 @@ namespace DevExpress.Xpf.LayoutControl
     }
 
     public class GroupBox : HeaderedContentControl { }
+
+    /// <summary>A panel of tiles.</summary>
+    public class TileLayoutControl : LayoutControl { }
+    public class Tile : HeaderedContentControl
+    {
+        public System.Windows.Input.ICommand Command { get; set; }
+        public object CommandParameter { get; set; }
+        public event RoutedEventHandler Click;
+        public void PerformClick() { Click?.Invoke(this, new RoutedEventArgs()); if (Command != null && Command.CanExecute(CommandParameter)) Command.Execute(CommandParameter); }
+    }
     public class GroupPanel : ContentControl { }
     public class FlowLayoutControl : LayoutGroup { }
     public class DockLayoutControl : LayoutGroup { }

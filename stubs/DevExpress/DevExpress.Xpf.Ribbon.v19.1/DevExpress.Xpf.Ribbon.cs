@@ -19,6 +19,7 @@ namespace DevExpress.Xpf.Ribbon
 {
     public enum RibbonStyle { Office2007, Office2010, TabletOffice, OfficeSlim, Office2019 }
     public enum RibbonQuickAccessToolbarShowMode { Default, ShowAbove, ShowBelow, Hide }
+    public enum RibbonHeaderVisibility { Visible, Collapsed }
     public enum SelectedPageOnMerging { BasedOnActivePanel, ParentSelectedPage, SelectedPage }
     public enum RibbonControlStringId { AddToQuickAccessToolbar, RemoveFromQuickAccessToolbar, TopQuickAccessToolbar, BottomQuickAccessToolbar, MinimizeRibbon, TransformGroup, TransformGroupBottom }
 
@@ -125,6 +126,7 @@ namespace DevExpress.Xpf.Ribbon
         public bool IsMinimized { get; set; }
         public bool AllowCustomization { get; set; } = true;
         public bool ShowApplicationButton { get; set; } = true;
+        public RibbonHeaderVisibility RibbonHeaderVisibility { get; set; }
         public bool IsMerged { get { return merged.Count > 0; } }
         readonly System.Collections.Generic.List<RibbonControl> merged = new System.Collections.Generic.List<RibbonControl>();
         public RibbonPageCategoryCollection ActualCategories { get { return categories; } }
