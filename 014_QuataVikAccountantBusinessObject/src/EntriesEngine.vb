@@ -229,7 +229,7 @@ Public Class EntriesEngine
             ' more than 32767 entries would overflow it.
             Dim Trans As Int16 = 1
 
-            For Each row In CreatedEntriesList
+            For Each row As EntriesRow In CreatedEntriesList
                 ' A partner ID is filled from the code when the entry still has -1, and reset
                 ' to -1 when the code is blank. A blank code therefore never goes out with a
                 ' stale ID.
@@ -296,7 +296,7 @@ Public Class EntriesEngine
                         ' credit half follows with DbCr False and every Db/Cr pair swapped.
                         ' Both halves carry the same Trans and SummNCC, and Load depends on
                         ' this debit-then-credit order.
-                        For Each row In CreatedEntriesList
+                        For Each row As EntriesRow In CreatedEntriesList
                             .Parameters("@Comment").Value = row.Comment
                             .Parameters("@SystemGenerate").Value = row.IsSystemGenerated
                             .Parameters("@Op").Value = row.Op
@@ -362,7 +362,7 @@ Public Class EntriesEngine
                         .Parameters.Add("@Comment", SqlDbType.NVarChar, 255)
                         .Parameters.Add("@Op", SqlDbType.Char, 1)
                         .Parameters.Add("@Trans", SqlDbType.SmallInt)
-                        For Each row In CreatedEntriesList
+                        For Each row As EntriesRow In CreatedEntriesList
                             .Parameters("@AccDb").Value = row.SyntAccountCodeDb
                             .Parameters("@AccCr").Value = row.SyntAccountCodeCr
                             .Parameters("@PartDbID").Value = row.PartDbID
@@ -422,7 +422,7 @@ Public Class EntriesEngine
                     .Parameters.Add("@Comment", SqlDbType.NVarChar, 255)
                     .Parameters.Add("@Op", SqlDbType.Char, 1)
                     .Parameters.Add("@Trans", SqlDbType.SmallInt)
-                    For Each row In StoredEntriesList
+                    For Each row As EntriesRow In StoredEntriesList
                         .Parameters("@AccDb").Value = row.SyntAccountCodeDb
                         .Parameters("@AccCr").Value = row.SyntAccountCodeCr
                         .Parameters("@PartDbID").Value = row.PartDbID

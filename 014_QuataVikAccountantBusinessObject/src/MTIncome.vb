@@ -150,7 +150,7 @@ Public Class MTIncome
                 ' Short matches the SmallInt RowNum column; more than 32767 rows would
                 ' overflow the counter.
                 Dim rowNum As Short = 0
-                For Each row In MTList
+                For Each row As MTIncomeSpecificationRow In MTList
                     row.RowNum = rowNum
                     row.RowID = rowNum
                     rowNum += 1
@@ -183,7 +183,7 @@ Public Class MTIncome
     ''' </summary>
     Private Function CalcMTListSumm() As Decimal
         CalcMTListSumm = 0
-        For Each row In MTList
+        For Each row As MTIncomeSpecificationRow In MTList
             CalcMTListSumm += row.Summa
         Next
     End Function
@@ -308,7 +308,7 @@ Public Class MTIncome
                 ' With VAT type "1" or "2", any row flagged with VAT requires a positive
                 ' SummVAT. Drafts skip this check.
                 If Me.VATType.Inlist("1", "2") AndAlso Me.SummVAT <= 0 Then
-                    For Each row In Me.MTList
+                    For Each row As MTIncomeSpecificationRow In Me.MTList
                         If row.VAT Then Throw New ASException(Accountant.BusinessObjects.Resources.Resources.ValidSummaVAT, "SummVAT")
                     Next
                 End If
@@ -342,7 +342,7 @@ Public Class MTIncome
             BOS.Cache.QntUnits.ReloadIfNecessary()
             structMT = Nothing
             openTransMaterial = New Material(BOS)
-            For Each row In MTList
+            For Each row As MTIncomeSpecificationRow In MTList
                 row.MTID = modDocs.GetMaterialIdFromCode(BOS, row.MTCode, structMT, False)
 
                 '<ConvertMode>
@@ -380,7 +380,7 @@ Public Class MTIncome
             ' ProcessStoreMode, which may end the store.
             Dim entries = GenerateSystemEntries()
             SetNewEntryList()
-            For Each entry In entries
+            For Each entry As EntriesEngine.EntriesRow In entries
                 AddNewEntry(entry)
             Next
         End If
@@ -700,7 +700,7 @@ Public Class MTIncome
         ' RowNum is saved as the list position, counting from 0, while RowID keeps its own
         ' value. The RowNum values in memory are not changed.
         Dim rowNum1 As Short = 0   '<ConvertMode/>
-        For Each row In MTList
+        For Each row As MTIncomeSpecificationRow In MTList
             Using command = New SqlCommand()
                 command.Connection = BOS.Connection()
                 command.CommandType = CommandType.StoredProcedure
@@ -780,7 +780,7 @@ Public Class MTIncome
             Dim newRow As MTIncomeSpecificationRow
             ' Each row is copied into a new row owned by the clone, so the two documents share
             ' no row objects.
-            For Each row In MTList
+            For Each row As MTIncomeSpecificationRow In MTList
                 newRow = New MTIncomeSpecificationRow(clonedDoc)
                 row.Clone(newRow)
                 .MTList.Add(newRow)
@@ -1008,7 +1008,7 @@ Public Class MTIncome
             If part.Analytic2 Then analytic2CodeDbVAT = AnalyticGroup2.Trim
         End If
 
-        For Each row In MTList
+        For Each row As MTIncomeSpecificationRow In MTList
             ' The row cost in document currency follows the same VAT rules as Store: VAT is
             ' added for type "1" with VAT in cost, and subtracted for type "2" without it.
             If IncludeVATInCost AndAlso VATType = "1" AndAlso row.VAT Then
@@ -1181,7 +1181,7 @@ Public Class MTIncome
         Dim code As String
         Dim cost As Decimal
         Dim acc As String
-        For Each row In MTList
+        For Each row As MTIncomeSpecificationRow In MTList
             code = row.MTCode.Trim
             cost = row.Cost
             acc = row.SyntAcc.Trim

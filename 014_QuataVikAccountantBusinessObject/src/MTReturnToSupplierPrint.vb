@@ -92,11 +92,11 @@ Public Class MTReturnToSupplierPrint
             ' was derived above.
             Select Case mVATType
                 Case "3"
-                    DocumentsTotalLabel = Resources.DocumentsInvoiceItogo
+                    DocumentsTotalLabel = Core.Resources.DocumentsInvoiceItogo
                 Case "4"
-                    DocumentsTotalLabel = Resources.DocumentsInvoiceItogo & vbCr & String.Format("{0:F}", 0) & Resources.DocumentsInvoiceVAT
+                    DocumentsTotalLabel = Core.Resources.DocumentsInvoiceItogo & vbCr & String.Format("{0:F}", 0) & Core.Resources.DocumentsInvoiceVAT
                 Case Else
-                    DocumentsTotalLabel = Resources.DocumentsInvoiceItogo & vbCr & String.Format("{0:F}", BOS.Params.VAT) & Resources.DocumentsInvoiceVAT
+                    DocumentsTotalLabel = Core.Resources.DocumentsInvoiceItogo & vbCr & String.Format("{0:F}", BOS.Params.VAT) & Core.Resources.DocumentsInvoiceVAT
             End Select
 
             ' The company is the sender of a return. So the Supplier block takes company
@@ -112,10 +112,10 @@ Public Class MTReturnToSupplierPrint
             ' One "Address" line is printed when there is no distinct business address.
             ' Otherwise both are stacked under a two-line label.
             If String.IsNullOrWhiteSpace(tmpStr) OrElse tmpStr = BOS.Params.CompanyAddress Then
-                Supplier.AddressLabel = Resources.Address
+                Supplier.AddressLabel = Core.Resources.Address
                 Supplier.Address = BOS.Params.CompanyAddress
             Else
-                Supplier.AddressLabel = Resources.LegalAddresses & vbCr & Resources.BusinessAddresses
+                Supplier.AddressLabel = Core.Resources.LegalAddresses & vbCr & Core.Resources.BusinessAddresses
                 Supplier.Address = BOS.Params.CompanyAddress & vbCr & tmpStr.Trim()
             End If
             Supplier.SettlementAccount = .BuyerSettlAcc.Trim
@@ -132,7 +132,7 @@ Public Class MTReturnToSupplierPrint
             Buyer.TaxCodeSeparated = New TaxCodeSeparatedClass(.SupplierTaxCode)
             If Not String.IsNullOrWhiteSpace(.SupplierTaxCode) Then
                 Buyer.TaxCodeStateRegNum = .SupplierTaxCode
-                Buyer.TaxCodeStateRegNumLabel = Resources.OptionsTaxCode
+                Buyer.TaxCodeStateRegNumLabel = Core.Resources.OptionsTaxCode
             End If
 
             Buyer.Name = .SupplierName.Trim
@@ -160,10 +160,10 @@ Public Class MTReturnToSupplierPrint
             ' surrounding spaces print as a single address.
             If String.IsNullOrWhiteSpace(.SupplierBusinessAddress) OrElse
                     .SupplierBusinessAddress.Trim = .SupplierLegalAddress.Trim Then
-                Buyer.AddressLabel = Resources.Address
+                Buyer.AddressLabel = Core.Resources.Address
                 Buyer.Address = .SupplierLegalAddress.Trim
             Else
-                Buyer.AddressLabel = Resources.LegalAddresses & vbCr & Resources.BusinessAddresses
+                Buyer.AddressLabel = Core.Resources.LegalAddresses & vbCr & Core.Resources.BusinessAddresses
                 Buyer.Address = .SupplierLegalAddress.Trim & vbCr & .SupplierBusinessAddress.Trim
             End If
             Buyer.SettlementAccount = .SupplierSettlAcc

@@ -155,7 +155,7 @@ Public Class NotificationsProcessor
                 ' already exists. In TryImportExchangeRates this ends the whole import with
                 ' -1.
                 If CInt(.Parameters("@Status").Value) = 2 Then
-                    Throw New ASException(String.Format(Resources.RowWithCodeAndDateAlreadyExists, row.Curr, Format(row.Date, "d"), Resources.ExchangeRate))
+                    Throw New ASException(String.Format(Core.Resources.RowWithCodeAndDateAlreadyExists, row.Curr, Format(row.Date, "d"), Core.Resources.ExchangeRate))
                 End If
             End With
         End Using
@@ -173,7 +173,7 @@ Public Class NotificationsProcessor
                 .Parameters.Add("@Status", SqlDbType.Int).Direction = ParameterDirection.Output
                 .ExecuteNonQuery()
                 If CInt(.Parameters("@Status").Value) = 2 Then
-                    Throw New ASException(String.Format(Resources.RowWithCodeAndDateAlreadyExists, row.Currency, Format(row.CreationDate, "d"), Resources.ExchangeRate))
+                    Throw New ASException(String.Format(Core.Resources.RowWithCodeAndDateAlreadyExists, row.Currency, Format(row.CreationDate, "d"), Core.Resources.ExchangeRate))
                 End If
             End With
         End Using
@@ -190,7 +190,7 @@ Public Class NotificationsProcessor
         Try
             availableCurrencies = NBRatesClient.GetCurrencyList(RateDate)
         Catch ex As EndpointNotFoundException
-            Throw New ASException(Resources.IBEndpointNotFound)
+            Throw New ASException(Core.Resources.IBEndpointNotFound)
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
@@ -275,7 +275,7 @@ Public Class NotificationsProcessor
                 returnValue = 0
             End If
         Catch erx As EndpointNotFoundException
-            message = Resources.IBEndpointNotFound
+            message = Core.Resources.IBEndpointNotFound
         Catch ex As Exception
             message = ex.Message
         End Try

@@ -196,7 +196,7 @@ Partial Public Class Reconciliation
 
         ' A final save needs at least one line in either list. A draft may be saved with both
         ' lists empty.
-        If Not sr.MakeDraft AndAlso Me.ReconcilationAccountsList.Count = 0 AndAlso OurCalcsList.Count = 0 Then Throw New ASException(String.Format(Resources.NamedListIsEpmty, Resources.ItemList), "OurCalcsList")
+        If Not sr.MakeDraft AndAlso Me.ReconcilationAccountsList.Count = 0 AndAlso OurCalcsList.Count = 0 Then Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Core.Resources.ItemList), "OurCalcsList")
 
 
         ' Both lists are validated before the store mode is processed and before any stored

@@ -57,17 +57,17 @@ Partial Public Class Reconciliation
         End Sub
 
         Private Shared Sub ValidateDate(row As ReconcilationSpecificationRow, info As DevExpress.XtraEditors.DXErrorProvider.ErrorInfo)
-            PropertyValidators.EmptyStringValidate(row.Date, info, Resources.DateShort)
+            PropertyValidators.EmptyStringValidate(row.Date, info, Core.Resources.DateShort)
         End Sub
 
         Private Shared Sub ValidateDBSumm(row As ReconcilationSpecificationRow, info As DevExpress.XtraEditors.DXErrorProvider.ErrorInfo)
             ' Debit and credit sums may be zero but must not be negative.
-            PropertyValidators.NonNegativeValidate(row.DBSumm, info, Resources.Debit)
+            PropertyValidators.NonNegativeValidate(row.DBSumm, info, Core.Resources.Debit)
 
         End Sub
 
         Private Shared Sub ValidateCRSumm(row As ReconcilationSpecificationRow, info As DevExpress.XtraEditors.DXErrorProvider.ErrorInfo)
-            PropertyValidators.NonNegativeValidate(row.CRSumm, info, Resources.Credit)
+            PropertyValidators.NonNegativeValidate(row.CRSumm, info, Core.Resources.Credit)
 
         End Sub
 
@@ -118,11 +118,11 @@ Partial Public Class Reconciliation
         End Sub
 
         Private Shared Sub ValidateItemType(row As ReconcilationAccountSpecificationRow, info As DevExpress.XtraEditors.DXErrorProvider.ErrorInfo)
-            PropertyValidators.EmptyStringValidate(row.AccType, info, Resources.TypeWord)
+            PropertyValidators.EmptyStringValidate(row.AccType, info, Core.Resources.TypeWord)
         End Sub
 
         Protected Shared Sub ValidateAccount(row As ReconcilationAccountSpecificationRow, info As DevExpress.XtraEditors.DXErrorProvider.ErrorInfo)
-            PropertyValidators.EmptyStringValidate(row.Account, info, Resources.Account)
+            PropertyValidators.EmptyStringValidate(row.Account, info, Core.Resources.Account)
 
             ' An empty account already gives a critical error, so the lookup by account parts
             ' runs only on a non-empty value and the row shows one message instead of two.

@@ -98,7 +98,7 @@ Namespace Directories
                     .ExecuteNonQuery()
 
                     If CInt(.Parameters("@Status").Value) = 2 Then _
-                        Throw New ASException(String.Format(Resources.RowWithCodeAlreadyExists, Code, Accountant.BusinessObjects.Resources.Resources.QntUnit))
+                        Throw New ASException(String.Format(Core.Resources.RowWithCodeAlreadyExists, Code, Accountant.BusinessObjects.Resources.Resources.QntUnit))
 
                 End With
 
@@ -142,7 +142,7 @@ Namespace Directories
 
                     ' Zero rows means the TS did not match or the unit was removed.
                     If CInt(.Parameters("@RowCount").Value) = 0 Then _
-                        Throw New ASException(Resources.RowChangedWhenEdited)
+                        Throw New ASException(Core.Resources.RowChangedWhenEdited)
 
                 End With
 
@@ -210,7 +210,7 @@ Namespace Directories
 
                     ' Zero rows means the row changed or was deleted after the caller read TS.
                     If CInt(.Parameters("@RowCount").Value) = 0 Then _
-                        Throw New ASException(Resources.RowChangedWhenDeleted)
+                        Throw New ASException(Core.Resources.RowChangedWhenDeleted)
 
                 End With
 
@@ -250,11 +250,11 @@ Namespace Directories
 
                     ' A duplicate NewCode is reported before the concurrency check below.
                     If CInt(.Parameters("@Status").Value) = 2 Then
-                        Throw New ASException(String.Format(Resources.RowWithCodeAlreadyExists, NewCode, Accountant.BusinessObjects.Resources.Resources.QntUnit))
+                        Throw New ASException(String.Format(Core.Resources.RowWithCodeAlreadyExists, NewCode, Accountant.BusinessObjects.Resources.Resources.QntUnit))
                     End If
 
                     If CInt(.Parameters("@RowCount").Value) = 0 Then
-                        Throw New ASException(Resources.RowChangedWhenEdited)
+                        Throw New ASException(Core.Resources.RowChangedWhenEdited)
                     End If
                 End With
 

@@ -111,7 +111,7 @@ Namespace Directories
                     .ExecuteNonQuery()
 
                     If CInt(.Parameters("@Status").Value) = 2 Then _
-                        Throw New ASException(String.Format(Resources.RowWithCodeAlreadyExists, Code, Resources.Storage))
+                        Throw New ASException(String.Format(Core.Resources.RowWithCodeAlreadyExists, Code, Core.Resources.Storage))
 
                 End With
 
@@ -166,7 +166,7 @@ Namespace Directories
                     ' Zero rows means no row matched both the code and TS: the row was changed or
                     ' removed since it was read.
                     If CInt(.Parameters("@RowCount").Value) = 0 Then _
-                        Throw New ASException(Resources.RowChangedWhenEdited)
+                        Throw New ASException(Core.Resources.RowChangedWhenEdited)
 
                 End With
 
@@ -295,7 +295,7 @@ Namespace Directories
 
                     ' Zero rows means the TS did not match or the row no longer exists.
                     If CInt(.Parameters("@RowCount").Value) = 0 Then _
-                        Throw New ASException(Resources.RowChangedWhenDeleted)
+                        Throw New ASException(Core.Resources.RowChangedWhenDeleted)
 
                 End With
             End Using
@@ -351,11 +351,11 @@ Namespace Directories
                     ' @Status is checked before @RowCount, so a duplicate NewCode reports the
                     ' duplicate message even if RowCount is also 0.
                     If CInt(.Parameters("@Status").Value) = 2 Then
-                        Throw New ASException(String.Format(Resources.RowWithCodeAlreadyExists, NewCode, Resources.Storage))
+                        Throw New ASException(String.Format(Core.Resources.RowWithCodeAlreadyExists, NewCode, Core.Resources.Storage))
                     End If
 
                     If CInt(.Parameters("@RowCount").Value) = 0 Then
-                        Throw New ASException(Resources.RowChangedWhenEdited)
+                        Throw New ASException(Core.Resources.RowChangedWhenEdited)
                     End If
                 End With
 

@@ -101,7 +101,7 @@ Namespace Exchange
                                     {
                                     .MTCode = s.MTCode,
                                     .Quantity = s.Quantity,
-                                    .PartyMethod = Resources.AutoSelection,
+                                    .PartyMethod = Core.Resources.AutoSelection,
                                     .ExpenseMethod = s.ExpenseMethod,
                                     .Summa = s.Amount,
                                     .RowID = rowid

@@ -34,17 +34,17 @@ Namespace InternetBank
                 mAvailableBanks = New List(Of BankInfo)
                 ' Codes must stay unique, because GetInfo returns the first bank with a matching
                 ' code.
-                mAvailableBanks.Add(New BankInfo("777", Resources.Bank_Demo, "https://internetbank.quatavik.am/InternetBank/ImportService/ImportService.svc", "Bank/default.gif"))
-                mAvailableBanks.Add(New BankInfo("115", Resources.Bank_ArmBusinessBank, "https://internetbank.armbusinessbank.am/InternetBank/ImportService/ImportService.svc", "Bank/abb.gif"))
-                mAvailableBanks.Add(New BankInfo("151", Resources.Bank_AraratBank, "https://direct.araratbank.am/InternetBank/ImportService/ImportService.svc", "Bank/ararat.gif"))
-                mAvailableBanks.Add(New BankInfo("157", Resources.Bank_Ameria, "https://online.ameriabank.am/InternetBank/ImportService/ImportService.svc", "Bank/ameria.gif"))
-                mAvailableBanks.Add(New BankInfo("166", Resources.Bank_Evoca, "https://online.evocabank.am/internetbank/ImportService/ImportService.svc", "Bank/evoca.gif"))
-                mAvailableBanks.Add(New BankInfo("175", Resources.Bank_BTA, "https://online.bta.am/ib/ImportService/ImportService.svc", "Bank/bta.gif"))
-                mAvailableBanks.Add(New BankInfo("181", Resources.Bank_ArmDevBank, "https://bcl.armdb.com/InternetBank/ImportService/ImportService.svc", "Bank/adb.gif"))
-                mAvailableBanks.Add(New BankInfo("193", Resources.Bank_Converse, "https://ebanking.conversebank.am/InternetBank/ImportService/ImportService.svc", "Bank/converse.gif"))
-                mAvailableBanks.Add(New BankInfo("238", Resources.Bank_AreximBank, "https://ic.ebank.areximbank.am/InternetBank/ImportService/ImportService.svc", "Bank/arexim.gif"))
-                mAvailableBanks.Add(New BankInfo("250", Resources.Bank_ArmSwissBank, "https://client.armswissbank.am/Internetbank/ImportService/ImportService.svc", "Bank/armswiss.gif"))
-                mAvailableBanks.Add(New BankInfo("214", Resources.Bank_Byblos, "https://online.byblosbankarmenia.am/InternetBank/ImportService/ImportService.svc", "Bank/byblos.gif"))
+                mAvailableBanks.Add(New BankInfo("777", Core.Resources.Bank_Demo, "https://internetbank.quatavik.am/InternetBank/ImportService/ImportService.svc", "Bank/default.gif"))
+                mAvailableBanks.Add(New BankInfo("115", Core.Resources.Bank_ArmBusinessBank, "https://internetbank.armbusinessbank.am/InternetBank/ImportService/ImportService.svc", "Bank/abb.gif"))
+                mAvailableBanks.Add(New BankInfo("151", Core.Resources.Bank_AraratBank, "https://direct.araratbank.am/InternetBank/ImportService/ImportService.svc", "Bank/ararat.gif"))
+                mAvailableBanks.Add(New BankInfo("157", Core.Resources.Bank_Ameria, "https://online.ameriabank.am/InternetBank/ImportService/ImportService.svc", "Bank/ameria.gif"))
+                mAvailableBanks.Add(New BankInfo("166", Core.Resources.Bank_Evoca, "https://online.evocabank.am/internetbank/ImportService/ImportService.svc", "Bank/evoca.gif"))
+                mAvailableBanks.Add(New BankInfo("175", Core.Resources.Bank_BTA, "https://online.bta.am/ib/ImportService/ImportService.svc", "Bank/bta.gif"))
+                mAvailableBanks.Add(New BankInfo("181", Core.Resources.Bank_ArmDevBank, "https://bcl.armdb.com/InternetBank/ImportService/ImportService.svc", "Bank/adb.gif"))
+                mAvailableBanks.Add(New BankInfo("193", Core.Resources.Bank_Converse, "https://ebanking.conversebank.am/InternetBank/ImportService/ImportService.svc", "Bank/converse.gif"))
+                mAvailableBanks.Add(New BankInfo("238", Core.Resources.Bank_AreximBank, "https://ic.ebank.areximbank.am/InternetBank/ImportService/ImportService.svc", "Bank/arexim.gif"))
+                mAvailableBanks.Add(New BankInfo("250", Core.Resources.Bank_ArmSwissBank, "https://client.armswissbank.am/Internetbank/ImportService/ImportService.svc", "Bank/armswiss.gif"))
+                mAvailableBanks.Add(New BankInfo("214", Core.Resources.Bank_Byblos, "https://online.byblosbankarmenia.am/InternetBank/ImportService/ImportService.svc", "Bank/byblos.gif"))
             End If
         End Sub
         ''' <summary>

@@ -187,7 +187,7 @@ Namespace Reports
                     ' row.
                     If _isSelectedRows Then
                         isElseCurr = True
-                        For Each rows In _selectedRows
+                        For Each rows As ListOfSelectedSyntheticAccAndAnalyticAndCurrCode In _selectedRows
                             ' A currency match is needed only when remRepCurr is set and the row
                             ' has a currency. Otherwise the account code alone decides. Both sides
                             ' are trimmed before comparing.

@@ -32,7 +32,7 @@ Namespace InternetBank.cba
             Try
                 cbaAvailableCurrencies = cbaClient.GetCurrencyList()
             Catch ex As EndpointNotFoundException
-                Throw New ASException(Resources.IBEndpointNotFound)
+                Throw New ASException(Core.Resources.IBEndpointNotFound)
             Catch ex As Exception
                 Throw New Exception(ex.Message)
             End Try
@@ -124,13 +124,13 @@ Namespace InternetBank.cba
                         ' After Abort the WCF client can't be used again, so this
                         ' ExchangeRatesClient can make no further calls.
                         cbaClient.Abort()
-                        Throw New ASException(String.Format(Resources.ServiceCallTimeOut, "ExchangeRates"))
+                        Throw New ASException(String.Format(Core.Resources.ServiceCallTimeOut, "ExchangeRates"))
                     Catch ex As CommunicationException
                         cbaClient.Abort()
-                        Throw New ASException(String.Format(Resources.CommunicationFail, "ExchangeRates"))
+                        Throw New ASException(String.Format(Core.Resources.CommunicationFail, "ExchangeRates"))
                     Catch ex As Exception
                         cbaClient.Abort()
-                        Throw New ASException(String.Format(Resources.ServiceCallUnexpectedError, "ExchangeRates"))
+                        Throw New ASException(String.Format(Core.Resources.ServiceCallUnexpectedError, "ExchangeRates"))
                     End Try
                     If Not rates Is Nothing Then
                         ' Answers dated before the requested day are skipped, and so are answers
