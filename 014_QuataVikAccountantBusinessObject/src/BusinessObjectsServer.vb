@@ -250,7 +250,7 @@ Public Class BusinessObjectsServer
     End Function
 
 
-    Public Overrides Function GetPrintTemplatesTypesDataProvider() As PrintTemplatesDataProvider
+    Public Overrides Function GetPrintTemplatesTypesDataProvider() As Core.DirectoriesInner.PrintTemplatesDataProvider
         Return New DirectoriesInner.PrintTemplatesTypesDataProvider(Me)
     End Function
 

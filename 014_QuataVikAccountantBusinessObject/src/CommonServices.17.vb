@@ -431,10 +431,10 @@ Partial Public Class CommonServices
         Return ResultPartner
     End Function
 
-    Public Function GetPartnersListByTaxCode(TaxCode As String) As List(Of CodeCaptionPairsRow)
-        Dim cpRow As CodeCaptionPairsRow = Nothing
+    Public Function GetPartnersListByTaxCode(TaxCode As String) As List(Of Core.DirectoriesInner.CodeCaptionPairsRow)
+        Dim cpRow As Core.DirectoriesInner.CodeCaptionPairsRow = Nothing
         ' The result is never Nothing. A blank tax code or no match gives an empty list.
-        Dim result As New List(Of CodeCaptionPairsRow)()
+        Dim result As New List(Of Core.DirectoriesInner.CodeCaptionPairsRow)()
         If Not String.IsNullOrWhiteSpace(TaxCode) Then
             Using cmd As New SqlClient.SqlCommand()
                 cmd.Connection = myBOS.Connection()
@@ -445,7 +445,7 @@ Partial Public Class CommonServices
                     .Parameters.Add("@TaxCode", SqlDbType.NVarChar, 20).Value = TaxCode
                     Using dr As SqlClient.SqlDataReader = .ExecuteReader
                         Do While dr.Read()
-                            cpRow = New CodeCaptionPairsRow()
+                            cpRow = New Core.DirectoriesInner.CodeCaptionPairsRow()
                             cpRow.Code = dr.GetString(dr.GetOrdinal("fPARTCODE"))
                             cpRow.Caption = dr.GetString(dr.GetOrdinal("fCAPTION"))
                             result.Add(cpRow)

@@ -127,9 +127,9 @@ Public Class MTInvoiceGEPrint
     Private ListRow As MTInvoiceGridRow
     Private BankCode As String = String.Empty
     Private mVATPercent As Decimal
-    Private mShippingTypes As List(Of CodeCaptionPairsRow)
-    Private mShippingCostTypes As List(Of CodeCaptionPairsRow)
-    Private mTransportTypes As List(Of CodeCaptionPairsRow)
+    Private mShippingTypes As List(Of Core.DirectoriesInner.CodeCaptionPairsRow)
+    Private mShippingCostTypes As List(Of Core.DirectoriesInner.CodeCaptionPairsRow)
+    Private mTransportTypes As List(Of Core.DirectoriesInner.CodeCaptionPairsRow)
 
     Public Sub New(Doc As MTInvoiceGE, ByVal BOS As BusinessObjectsServer)
         Supplier = New InvSupplierInfo()

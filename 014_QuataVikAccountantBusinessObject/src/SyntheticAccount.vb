@@ -155,7 +155,7 @@ Public Class SyntheticAccount
         If String.IsNullOrWhiteSpace(Type) Then Throw New ASException(Resources.Resources.ValidateEmptyTypeName, "Type")
 
         ' The type must be one of the codes in the account types list.
-        If ((From row As CodeCaptionPairsRow In BOS.Data().GetSyntheticAccountsTypesDataProviderInnerDir(False).Execute(Nothing)
+        If ((From row As Core.DirectoriesInner.CodeCaptionPairsRow In BOS.Data().GetSyntheticAccountsTypesDataProviderInnerDir(False).Execute(Nothing)
               Where row.Code = Type
               Select row.Caption).Count() = 0) Then
             Throw New ASException(String.Format(Resources.Resources.ValueDoesNotExistInTheListWithName, Core.Resources.TypeWord, Type, Resources.Resources.AccTypes), "Type")
