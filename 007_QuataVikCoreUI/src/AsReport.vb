@@ -143,7 +143,7 @@ Public MustInherit Class AsReport
         If Not IsNothing(XtraReportTemplate) Then
             ' Only a report template is exported. Any other result is opened through the shell,
             ' just as in Preview.
-            DocumentPrint(XtraReportTemplate, PrintMode.ExportXls, 0, "", True, "")
+            DocumentPrint(XtraReportTemplate, PrintMode.ExportToExcel, 0, "", True, "")
         Else
             System.Diagnostics.Process.Start(FilePath.ToString)
         End If
@@ -153,7 +153,7 @@ Public MustInherit Class AsReport
         Dim FilePath = CreatePreview(RowInfo)
         Dim XtraReportTemplate As XtraReportTemplate = TryCast(FilePath, XtraReportTemplate)
         If Not IsNothing(XtraReportTemplate) Then
-            DocumentPrint(XtraReportTemplate, PrintMode.ExportDoc, 0, "", True, "")
+            DocumentPrint(XtraReportTemplate, PrintMode.ExportToWord, 0, "", True, "")
         Else
             System.Diagnostics.Process.Start(FilePath.ToString)
         End If

@@ -940,7 +940,7 @@ Public Class AsSpreadSheet
         End If
     End Sub
     Private Sub SetCaption()
-        Dim r As Window = Settings.GetMainWindow
+        Dim r As Window = Settings.HostingEnvironment()
         If IsRepViewerBased Then
             Caption = MyReport.Report.Caption.ToString
             ToolTip = MyReport.ReportTitle

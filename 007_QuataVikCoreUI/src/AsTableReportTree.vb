@@ -61,7 +61,7 @@ Public Class AsTableReportTree
         Dim reportWidth As Single = 0.0
         Dim xWidth As Single
         Dim fitToPage As Boolean
-        Dim usingSelectedRows As Boolean = tvPanel.SelectedRowCount > 0
+        Dim usingSelectedRows As Boolean = tvPanel.GetSelectedRowsCount() > 0
 
         ' Printed output always gets light blue grid lines. The preview gets them only when
         ' PrintInfo.ShowLines is set; otherwise borders are drawn white.

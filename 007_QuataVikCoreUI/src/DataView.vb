@@ -1085,32 +1085,32 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     End Function
 #End Region
 
-    Protected Overridable ReadOnly Property AddNewSupported As Boolean
+    Protected Overridable ReadOnly Property AddNewSupported As Boolean Implements IDataView.AddNewSupported
         Get
             Return False
         End Get
     End Property
-    Protected Overridable ReadOnly Property EditSupported As Boolean
+    Protected Overridable ReadOnly Property EditSupported As Boolean Implements IDataView.EditSupported
         Get
             Return False
         End Get
     End Property
-    Protected Overridable ReadOnly Property FilteredSearchSupported As Boolean
+    Protected Overridable ReadOnly Property FilteredSearchSupported As Boolean Implements IDataView.FilteredSearchSupported
         Get
             Return False
         End Get
     End Property
-    Protected Overridable ReadOnly Property AddNewEnabled As Boolean
+    Protected Overridable ReadOnly Property AddNewEnabled As Boolean Implements IDataView.AddNewEnabled
         Get
             Return AddNewSupported
         End Get
     End Property
-    Protected Overridable ReadOnly Property EditEnabled As Boolean
+    Protected Overridable ReadOnly Property EditEnabled As Boolean Implements IDataView.EditEnabled
         Get
             Return EditSupported
         End Get
     End Property
-    Protected Overridable ReadOnly Property FilteredSearchEnabled As Boolean
+    Protected Overridable ReadOnly Property FilteredSearchEnabled As Boolean Implements IDataView.FilteredSearchEnabled
         Get
             Return FilteredSearchSupported
         End Get
@@ -1120,7 +1120,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
             Return False
         End Get
     End Property
-    Protected Overridable ReadOnly Property KeyMemberSupported As Boolean
+    Protected Overridable ReadOnly Property KeyMemberSupported As Boolean Implements IDataView.KeyMemberSupported
         Get
             Return False
         End Get

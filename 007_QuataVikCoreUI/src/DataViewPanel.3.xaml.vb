@@ -17,10 +17,6 @@ Partial Public Class DataViewPanel
     Inherits DocumentPanel
     Implements INotifyPropertyChanged
 
-    Public Property TotalsPanelRightWidth As Double
-    Public Property TotalsPanelHeight As Double
-    Public Property ColHeadersShowIn2lines As Boolean
-    Public Property IsAutoWidthMode As Boolean
 
     Private Sub PreventExpandingRow(sender As Object, e As RowAllowEventArgs)
         Dim lvl = xView.DesiredLevel

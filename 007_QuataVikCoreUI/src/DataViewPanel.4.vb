@@ -237,12 +237,12 @@ Partial Public Class DataViewPanel
             gcol.SortOrder = so
             ' Direction cycle: ascending becomes descending, descending becomes ascending, and an
             ' unsorted column starts ascending.
-            If gcol.IsSorted AndAlso gcol.SortOrder = ColumnSortOrder.Ascending Then
-                gcol.SortOrder = ColumnSortOrder.Descending
-            ElseIf gcol.IsSorted AndAlso gcol.SortOrder = ColumnSortOrder.Descending Then
-                gcol.SortOrder = ColumnSortOrder.Ascending
+            If gcol.IsSorted AndAlso gcol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending Then
+                gcol.SortOrder = DevExpress.Data.ColumnSortOrder.Descending
+            ElseIf gcol.IsSorted AndAlso gcol.SortOrder = DevExpress.Data.ColumnSortOrder.Descending Then
+                gcol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
             ElseIf Not gcol.IsSorted Then
-                gcol.SortOrder = ColumnSortOrder.Ascending
+                gcol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending
             End If
             Grid.RefreshData()
             ' Marking the click handled stops the grid's own header-click sorting from also

@@ -14,8 +14,6 @@ Imports DevExpress.Xpf.Grid
 Partial Public Class DataViewPanel
     Inherits DevExpress.Xpf.Docking.DocumentPanel
 
-    Public Property CategoryRibbon As AsRibbon
-    Public Property ContextRibbon As AsRibbon
 
     ''' <summary>
     ''' Reading an unknown code gives False. Writing is ignored for unknown codes and for ribbon

@@ -1344,6 +1344,57 @@ Public Class DialogWindow
     End Property
 
     ''' <summary>
+    ''' The default property Value under the name callers use as Item.
+    ''' </summary>
+    Public Property Item(ByVal name As String) As Object
+        Get
+            Return Value(name)
+        End Get
+        Set(ByVal value As Object)
+            Me.Value(name) = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Value of a date or time control.
+    ''' </summary>
+    Public Property dt(ByVal name As String) As Object
+        Get
+            Return Value(name)
+        End Get
+        Set(ByVal value As Object)
+            Me.Value(name) = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The control registered under the name, late bound; Nothing for an unknown name.
+    ''' </summary>
+    Public ReadOnly Property dxi(ByVal name As String) As Object
+        Get
+            Dim xControl As Control = Nothing
+            mControls.TryGetValue(name.ToUpper, xControl)
+            Return xControl
+        End Get
+    End Property
+
+    Public Function GetDateValue(ByVal name As String) As Date?
+        Return CType(Value(name), Date?)
+    End Function
+
+    Public Function GetStringValue(ByVal name As String) As String
+        Return CStr(Value(name))
+    End Function
+
+    ''' <summary>
+    ''' A control with no value gives 0.
+    ''' </summary>
+    Public Function GetdecValue(ByVal name As String) As Decimal
+        Dim v As Object = Value(name)
+        Return If(v Is Nothing, 0D, CDec(v))
+    End Function
+
+    ''' <summary>
     ''' Validation errors go to the hosting environment's error handler, and the dialog stays open.
     ''' </summary>
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles OkButton.Click

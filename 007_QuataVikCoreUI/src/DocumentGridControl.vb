@@ -82,15 +82,15 @@ Public Class DocumentGridControl
         ButtonDublicate = MakeButton("copy_16.png", QuataVik.Core.Resources.Copy & " (F9)", AddressOf ButtonDublicate_Click)
         ButtonEdit = MakeButton("edit_16.png", QuataVik.Core.Resources.Edit & " (F4)", AddressOf ButtonEdit_Click)
         ButtonDelete = MakeButton("delete_16.png", QuataVik.Core.Resources.Delete & " (Ctrl+Del)", AddressOf ButtonDelete_Click)
-        ButtonUp = MakeButton("arrow_up_16.png", Resources.MoveUp, AddressOf ButtonUp_Click)
-        ButtonDown = MakeButton("arrow_down_16.png", Resources.MoveDown, AddressOf ButtonDown_Click)
+        ButtonUp = MakeButton("arrow_up_16.png", UI.Resources.MoveUp, AddressOf ButtonUp_Click)
+        ButtonDown = MakeButton("arrow_down_16.png", UI.Resources.MoveDown, AddressOf ButtonDown_Click)
         If Not IsSupportDialogMode Then ButtonEdit.Visibility = Visibility.Collapsed
 
-        Dim dock As New DockPanel()
+        Dim panel As New DockPanel()
         DockPanel.SetDock(ButtonsPanel, Dock.Left)
-        dock.Children.Add(ButtonsPanel)
-        dock.Children.Add(Grid)
-        Content = dock
+        panel.Children.Add(ButtonsPanel)
+        panel.Children.Add(Grid)
+        Content = panel
         MinHeight = 100
 
         AddHandler View.FocusedRowHandleChanged, AddressOf View_FocusedRowHandleChanged

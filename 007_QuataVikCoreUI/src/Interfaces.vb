@@ -396,6 +396,17 @@ Public Interface IDataView
     ''' </summary>
     Function FilteredSearch(ByRef Value As String, ByRef Comment As String, ByVal Owner As Window, ByVal Top As Double, ByVal Left As Double) As Boolean
     Function GetRowByValue(ByVal Value As String) As Object
+    ''' <summary>
+    ''' What the drop-down editors offer for this view: adding or editing an entry, a filtered
+    ''' search, and a key member beside the value.
+    ''' </summary>
+    ReadOnly Property AddNewSupported() As Boolean
+    ReadOnly Property AddNewEnabled() As Boolean
+    ReadOnly Property EditSupported() As Boolean
+    ReadOnly Property EditEnabled() As Boolean
+    ReadOnly Property FilteredSearchSupported() As Boolean
+    ReadOnly Property FilteredSearchEnabled() As Boolean
+    ReadOnly Property KeyMemberSupported() As Boolean
     Function GetKeyValuesDict() As Dictionary(Of String, String)
     Function ValuesList() As List(Of String)
 

@@ -494,7 +494,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         BarButtonAttachmentDocs.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.PODocument)
         ' The tax-service commands are updated only for Russian localization or the RSGE system
         ' type; otherwise their enabled state is left as it was.
-        If Settings.Localization = Enumerations.Localizations.Russia OrElse Settings.SystemType = SystemTypes.RSGE Then
+        If SettingsHelper.Localization = Enumerations.Localizations.Russia OrElse SettingsHelper.SystemType = SystemTypes.RSGE Then
             BarItemRSGE.IsEnabled = Not IsReadOnly
             BarButtonRSActivateWayBill.IsEnabled = BarItemRSGE.IsEnabled AndAlso AllowRSActivateWayBill()
             BarButtonRSCorrectWayBill.IsEnabled = BarItemRSGE.IsEnabled AndAlso AllowRSCorrectWayBill()

@@ -6,4 +6,8 @@ Public Enum PrintMode As Integer
     PrintPreview = 1
     ExportToExcel = 2
     ExportToWord = 3
+    ''' <summary>
+    ''' Merged documents are saved as PDF instead of being opened in Word.
+    ''' </summary>
+    PrinttoPDF = 4
 End Enum

@@ -28,7 +28,7 @@ Partial Public Class TreeViewPanel
 
         Dim dlg As New EnumerateErrorsReportViewer(Core.Resources.PreviewErrorsReportTitle, "PreviewDocsErrors")
         Dim rowhandles As List(Of Integer)
-        Dim choosenitems As Integer = SelectedRowCount()
+        Dim choosenitems As Integer = GetSelectedRowsCount()
 
         Dim PrintableReportTemplate As XtraReportTemplate
 
@@ -362,7 +362,7 @@ Partial Public Class TreeViewPanel
         ' ColSortIndex is the 1-based sort position, for example SortIndex 0 gives 1. A column
         ' with a sort index but no ascending or descending order gets -1, like an unsorted one.
         If column.SortIndex >= 0 Then
-            If column.SortOrder = ColumnSortOrder.Ascending OrElse column.SortOrder = ColumnSortOrder.Descending Then
+            If column.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending OrElse column.SortOrder = DevExpress.Data.ColumnSortOrder.Descending Then
                 column.ColSortIndex = column.SortIndex + 1
                 Exit Sub
             End If

@@ -742,4 +742,120 @@ Partial Public Class TreeViewPanel
 
 #End Region
 
+#Region "Rows and view handlers"
+
+ ''' <summary>
+ ''' The data row of the node with the given handle.
+ ''' </summary>
+ Public Function GetRow(rowHandle As Integer) As Object
+  Return Tree.GetRow(rowHandle)
+ End Function
+
+ ''' <summary>
+ ''' The row of the focused node, Nothing when no node is focused.
+ ''' </summary>
+ Public Function GetFocusedRow() As Object
+  If Tree.View.FocusedRowHandle < 0 Then Return Nothing
+  Return Tree.GetRow(Tree.View.FocusedRowHandle)
+ End Function
+
+ ''' <summary>
+ ''' The number of nodes of the tree, collapsed and filtered ones included.
+ ''' </summary>
+ Public ReadOnly Property TotalRowCount As Integer
+  Get
+   Return Tree.View.TotalNodesCount
+  End Get
+ End Property
+
+ Private Sub VIEW_NodeCheckStateChanged(sender As Object, e As DevExpress.Xpf.Grid.TreeList.TreeListNodeEventArgs)
+  selectedRowsCount.Count = GetSelectedRowHandles().Count
+  Tree.UpdateTotalSummary()
+ End Sub
+
+ Private Sub VIEW_FocusedRowHandleChanged(sender As Object, e As FocusedRowHandleChangedEventArgs)
+  ShowOnStatusBar()
+  FillDetail()
+ End Sub
+
+ ''' <summary>
+ ''' The "SelectedSum" summaries add up the checked nodes that are visible.
+ ''' </summary>
+ Private Sub VIEW_TreeCustomSummary(sender As Object, e As TreeListCustomSummaryEventArgs)
+  Dim item As TreeListSummaryItem = TryCast(e.SummaryItem, TreeListSummaryItem)
+  If item Is Nothing OrElse Not Object.Equals(item.Tag, "SelectedSum") Then Exit Sub
+  Select Case e.SummaryProcess
+   Case DevExpress.Data.CustomSummaryProcess.Start
+    e.TotalValue = 0D
+   Case DevExpress.Data.CustomSummaryProcess.Calculate
+    If e.Node.IsChecked.GetValueOrDefault() AndAlso Tree.IsRowVisible(e.Node.RowHandle) AndAlso e.FieldValue IsNot Nothing AndAlso Not IsDBNull(e.FieldValue) Then
+     e.TotalValue = CDec(e.TotalValue) + CDec(e.FieldValue)
+    End If
+  End Select
+ End Sub
+
+ ''' <summary>
+ ''' A right-click on a row focuses it and opens the tree's own context menu instead of the
+ ''' standard one.
+ ''' </summary>
+ Private Sub VIEW_ShowGridMenu(sender As Object, e As GridMenuEventArgs)
+  If e.MenuType = GridMenuType.RowCell Then
+   Dim cellInfo As GridCellMenuInfo = CType(e.MenuInfo, GridCellMenuInfo)
+   If cellInfo.Row IsNot Nothing Then Tree.View.FocusedRowHandle = cellInfo.Row.RowHandle.Value
+   e.Handled = True
+   TreeContextMenu_Opening(TreeContextMenu, New System.ComponentModel.CancelEventArgs())
+   TreeContextMenu.ShowPopup(Tree)
+  End If
+ End Sub
+
+ Private Sub VIEW_RowDoubleClick(sender As Object, e As RowDoubleClickEventArgs)
+  If e.HitInfo.RowHandle >= 0 Then ExecuteDefaultFunction()
+ End Sub
+
+ Private Sub BarButtonHelp_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonHelp.ItemClick
+  Try
+   Settings.HostingEnvironment.ShowHelp(itv.HelpID)
+  Catch ex As Exception
+   Settings.HostingEnvironment.ErrorHandler(ex)
+  End Try
+ End Sub
+
+ ''' <summary>
+ ''' Escape in the details panel hands the focus back to the tree.
+ ''' </summary>
+ Private Sub DetailsPanel_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles DetailsPanel.PreviewKeyDown
+  If e.Key = Key.Escape Then
+   SetFocus()
+   e.Handled = True
+  End If
+ End Sub
+
+ ''' <summary>
+ ''' Enter runs the default function on the focused node and Space checks or unchecks it.
+ ''' </summary>
+ Private Sub Tree_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles Tree.PreviewKeyDown
+  If Keyboard.Modifiers <> ModifierKeys.None OrElse Tree.View.FocusedRowHandle < 0 Then Exit Sub
+  If e.Key = Key.Enter Then
+   ExecuteDefaultFunction()
+   e.Handled = True
+  ElseIf e.Key = Key.Space AndAlso Tree.View.GetNodeByRowHandle(Tree.View.FocusedRowHandle) IsNot Nothing Then
+   Dim node = Tree.View.GetNodeByRowHandle(Tree.View.FocusedRowHandle)
+   node.IsChecked = Not node.IsChecked.GetValueOrDefault()
+   e.Handled = True
+  End If
+ End Sub
+
+ ''' <summary>
+ ''' Closing the details panel only hides it, so it can be shown again.
+ ''' </summary>
+ Private Sub detailLayoutManager_DockItemClosing(sender As Object, e As DevExpress.Xpf.Docking.Base.ItemCancelEventArgs) Handles detailLayoutManager.DockItemClosing
+  If e.Item Is DetailsPanel Then
+   DetailsPanel.Visibility = Visibility.Collapsed
+   chkReportDetail.IsChecked = False
+   e.Cancel = True
+  End If
+ End Sub
+
+#End Region
+
 End Class
