@@ -38,8 +38,8 @@ Namespace DBManagement
                         " , @ItemType char(1)" & _
                         " , @ItemID int" & _
                         " , @ItemName nvarchar(255)" & _
-                        " , @UnitBrief nchar(" & GridTexts.BriefLen & ")" & _
-                        " , @Storage nchar(" & StorageLen & ")" & _
+                        " , @UnitBrief nchar(" & gLenBriefQNTUNIT & ")" & _
+                        " , @Storage nchar(" & gLenStorage & ")" & _
                         " , @Quantity money" & _
                         " , @InitPrice money" & _
                         " , @Discount smallmoney" & _
@@ -50,8 +50,8 @@ Namespace DBManagement
                         " , @EnvFeeSumma money" & _
                         " , @VAT bit" & _
                         " , @ExpMethod char(1)" & _
-                        " , @AccExpense nvarchar(" & AccLen & ")" & _
-                        " , @AccIncome nvarchar(" & AccLen & ")" & _
+                        " , @AccExpense nvarchar(" & gLenSintAcc & ")" & _
+                        " , @AccIncome nvarchar(" & gLenSintAcc & ")" & _
                         " , @RowID int" & _
                         " , @PartyMethod bit" & _
                         "  " & _
@@ -144,8 +144,8 @@ Namespace DBManagement
                     DeleteSP("asp_addMTRetFromCustList", Nothing)
 
                     .Connection = connection
-                    ' Text parameter widths are read from AccLen, StorageLen and
-                    ' GridTexts.BriefLen when the procedure is built. Changing one of these
+                    ' Text parameter widths are read from gLenSintAcc, gLenStorage and
+                    ' gLenBriefQNTUNIT when the procedure is built. Changing one of these
                     ' constants affects a procedure only after it is rebuilt. A longer string
                     ' passed to a procedure parameter is cut to the declared width without an
                     ' error.
@@ -156,8 +156,8 @@ Namespace DBManagement
                         " , @ItemType char(1)" & _
                         " , @ItemID int" & _
                         " , @ItemName nvarchar(255)" & _
-                        " , @UnitBrief nchar(" & GridTexts.BriefLen & ")" & _
-                        " , @Storage nchar(" & StorageLen & ")" & _
+                        " , @UnitBrief nchar(" & gLenBriefQNTUNIT & ")" & _
+                        " , @Storage nchar(" & gLenStorage & ")" & _
                         " , @Quantity money" & _
                         " , @InitPrice money" & _
                         " , @Discount smallmoney" & _
@@ -167,9 +167,9 @@ Namespace DBManagement
                         " , @CostPrice money" & _
                         " , @CostSumma money" & _
                         " , @VATSumma money" & _
-                        " , @AccCost nvarchar(" & AccLen & ")" & _
-                        " , @AccExpense nvarchar(" & AccLen & ")" & _
-                        " , @AccIncome nvarchar(" & AccLen & ")" & _
+                        " , @AccCost nvarchar(" & gLenSintAcc & ")" & _
+                        " , @AccExpense nvarchar(" & gLenSintAcc & ")" & _
+                        " , @AccIncome nvarchar(" & gLenSintAcc & ")" & _
                         " , @RowID int" & _
                         " , @PartyBase uniqueidentifier" & _
                         " , @PartyRow int" & _
@@ -226,7 +226,7 @@ Namespace DBManagement
                         " , @Quantity money" & _
                         " , @Summa money" & _
                         " , @ExpMethod char(1)" & _
-                        " , @Acc nvarchar(" & AccLen & ")" & _
+                        " , @Acc nvarchar(" & gLenSintAcc & ")" & _
                         " , @RowID int" & _
                         " , @PartyMethod bit" & _
                         "  " & _
@@ -287,7 +287,7 @@ Namespace DBManagement
                         " , @Quantity money" & _
                         " , @PricePart money" & _
                         " , @SummaPart money" & _
-                        " , @Acc nvarchar(" & AccLen & ")" & _
+                        " , @Acc nvarchar(" & gLenSintAcc & ")" & _
                         " , @RowID int" & _
                         "  " & _
                         " AS" & _
@@ -415,7 +415,7 @@ Namespace DBManagement
                         " , @Quantity money" & _
                         " , @Summa money" & _
                         " , @DistrSumma money" & _
-                        " , @Acc nvarchar(" & AccLen & ")" & _
+                        " , @Acc nvarchar(" & gLenSintAcc & ")" & _
                         " , @RowID int" & _
                         " , @Coeff smallmoney" & _
                         "  " & _
@@ -464,7 +464,7 @@ Namespace DBManagement
                         " , @PartyRow int" & _
                         " , @Quantity money" & _
                         " , @Summa money" & _
-                        " , @Acc nvarchar(" & AccLen & ")" & _
+                        " , @Acc nvarchar(" & gLenSintAcc & ")" & _
                         "  " & _
                         " AS" & _
                         "       BEGIN" & _
@@ -594,12 +594,12 @@ Namespace DBManagement
                         "CREATE PROCEDURE asp_addFASurplusList" & _
                         "   @ISN uniqueidentifier" & _
                         " , @RowNum smallint" & _
-                        " , @InvNumCode nvarchar(" & FixAsset.InvNumCodeLen & ")" & _
+                        " , @InvNumCode nvarchar(" & gLenFAInvNum & ")" & _
                         " , @InvNumName nvarchar(50)" & _
                         " , @ActualValue money" & _
                         " , @MakeYear smallint" & _
-                        " , @SerialNum nvarchar(" & FixAsset.SerialNumLen & ")" & _
-                        " , @Passport nvarchar(" & FixAsset.PassportLen & ")" & _
+                        " , @SerialNum nvarchar(" & gLenFASerialNum & ")" & _
+                        " , @Passport nvarchar(" & gLenPassportNum & ")" & _
                         "  " & _
                         " AS" & _
                         "       BEGIN" & _
@@ -644,13 +644,13 @@ Namespace DBManagement
                         "   @ISN uniqueidentifier" & _
                         " , @RowNum smallint" & _
                         " , @ServID int" & _
-                        " , @ServName nvarchar(" & GridTexts.NameLen & ")" & _
+                        " , @ServName nvarchar(" & CommonConstants.LenMTCaption & ")" & _
                         " , @Quantity money" & _
                         " , @Price money" & _
                         " , @PriceVAT money" & _
                         " , @VAT bit" & _
                         " , @Summa money" & _
-                        " , @Acc nvarchar(" & AccLen & ")" & _
+                        " , @Acc nvarchar(" & gLenSintAcc & ")" & _
                         "  " & _
                         " AS" & _
                         "       BEGIN" & _
@@ -695,8 +695,8 @@ Namespace DBManagement
                         "   @ISN uniqueidentifier" & _
                         " , @RowNum smallint" & _
                         " , @DocDate smalldatetime" & _
-                        " , @DocNum nvarchar(" & BaseDocs.BaseDocDocNumLen & ")" & _
-                        " , @DocName nvarchar(" & BaseDocs.BaseDocCaptionLen & ")" & _
+                        " , @DocNum nvarchar(" & gLenDocNum & ")" & _
+                        " , @DocName nvarchar(" & CommonConstants.LenCaption & ")" & _
                         " , @Comment nvarchar(255)" & _
                         " , @Price money" & _
                         " , @Quantity money" & _
@@ -749,11 +749,11 @@ Namespace DBManagement
                     .CommandText = _
                         "CREATE PROCEDURE asp_addGroupRevaluationList" & _
                         "   @ISN uniqueidentifier" & _
-                        " , @Acc nvarchar(" & AccLen & ")" & _
+                        " , @Acc nvarchar(" & gLenSintAcc & ")" & _
                         " , @PartID int" & _
-                        " , @Analytic1 nvarchar(" & AccLen & ")" & _
-                        " , @Analytic2 nvarchar(" & AccLen & ")" & _
-                        " , @CurrCode nchar(" & CurrencyLen & ")" & _
+                        " , @Analytic1 nvarchar(" & gLenSintAcc & ")" & _
+                        " , @Analytic2 nvarchar(" & gLenSintAcc & ")" & _
+                        " , @CurrCode nchar(" & CommonConstants.LenCurrency & ")" & _
                         " , @Summ money" & _
                         " , @Trans smallint" & _
                         "  " & _
@@ -791,8 +791,8 @@ Namespace DBManagement
                     DeleteSP("asp_addReceivedTaxInvoiceList", Nothing)
 
                     .Connection = connection
-                    ' In the @ItemExternalCode width, * binds before &, so the width is CodeLen
-                    ' times three. A CodeLen of 20 would give nvarchar(60). The INSERT pairs
+                    ' In the @ItemExternalCode width, * binds before &, so the width is gLenMaterial
+                    ' times three. A gLenMaterial of 20 would give nvarchar(60). The INSERT pairs
                     ' columns and values by position, not by name. @Quantity lands in fQTY, and
                     ' @ItemID sits before @ItemTypeCaption to match the column list. Add any new
                     ' column at the same position in both lists. @VAT is money here, not the bit
@@ -804,12 +804,12 @@ Namespace DBManagement
                         " , @ItemType char(1)" & _
                         " , @ItemTypeCaption nvarchar(50)" & _
                         " , @ItemID int" & _
-                        " , @ItemCode nvarchar(" & CodeLen & ")" & _
-                        " , @ItemNameFromDirectory nvarchar(" & GridTexts.NameLen & ")" & _
-                        " , @ItemExternalCode nvarchar(" & CodeLen * 3 & ")" & _
+                        " , @ItemCode nvarchar(" & gLenMaterial & ")" & _
+                        " , @ItemNameFromDirectory nvarchar(" & CommonConstants.LenMTCaption & ")" & _
+                        " , @ItemExternalCode nvarchar(" & gLenMaterial * 3 & ")" & _
                         " , @ItemName nvarchar(150)" & _
                         " , @UnitID smallint" & _
-                        " , @UnitBrief nchar(" & GridTexts.BriefLen & ")" & _
+                        " , @UnitBrief nchar(" & gLenBriefQNTUNIT & ")" & _
                         " , @Volume money" & _
                         " , @Quantity money" & _
                         " , @Price money" & _
@@ -870,7 +870,7 @@ Namespace DBManagement
                         " , @BASEDOCISN uniqueidentifier" & _
                         " , @RowNum smallint" & _
                         " , @Date smalldatetime" & _
-                        " , @BaseDocDescr nvarchar(" & BaseDocs.BaseDocCaptionLen & ")" & _
+                        " , @BaseDocDescr nvarchar(" & CommonConstants.LenCaption & ")" & _
                         " , @TransComment nvarchar(50)" & _
                         " , @DBSumm money" & _
                         " , @CRSumm money" & _
@@ -935,14 +935,14 @@ Namespace DBManagement
                     DeleteSP("asp_addReconciliationAccList", Nothing)
 
                     .Connection = connection
-                    ' The account width follows AccLen. The stray space inside "nvarchar(... )"
+                    ' The account width follows gLenSintAcc. The stray space inside "nvarchar(... )"
                     ' makes no difference to SQL Server.
                     .CommandText = _
                         "CREATE PROCEDURE asp_addReconciliationAccList" & _
                         "   @Type char(1)" & _
                         " , @ISN uniqueidentifier" & _
                         " , @RowNum smallint" & _
-                        " , @Account nvarchar(" & AccLen & " )" & _
+                        " , @Account nvarchar(" & gLenSintAcc & " )" & _
                         " , @DBRem money" & _
                         " , @CRRem money" & _
                         "  " & _

@@ -481,24 +481,24 @@ Namespace DBManagement
           .CommandTimeout = 24 * 60 * 60
 
           .CommandText = " ALTER TABLE " & lTableName & vbNewLine &
-                         "    ADD fINCOMEACC nvarchar(" & gcl_IdentifierLength12 & ") " & vbNewLine &
-                         "      , fRETAILINCOMEACC nvarchar(" & gcl_IdentifierLength12 & ") " & vbNewLine &
-                         "      , fEXPENSEACC nvarchar(" & gcl_IdentifierLength12 & ") "
+                         "    ADD fINCOMEACC nvarchar(" & gLenSintAcc & ") " & vbNewLine &
+                         "      , fRETAILINCOMEACC nvarchar(" & gLenSintAcc & ") " & vbNewLine &
+                         "      , fEXPENSEACC nvarchar(" & gLenSintAcc & ") "
           .ExecuteNonQuery()
 
           .CommandText = " UPDATE " & lTableName & " SET fINCOMEACC = '', fRETAILINCOMEACC = '', fEXPENSEACC = ''"
           .ExecuteNonQuery()
 
           .CommandText = " ALTER TABLE " & lTableName & vbNewLine &
-                         "    ALTER COLUMN fINCOMEACC nvarchar(" & gcl_IdentifierLength12 & ") Not NULL "
+                         "    ALTER COLUMN fINCOMEACC nvarchar(" & gLenSintAcc & ") Not NULL "
           .ExecuteNonQuery()
 
           .CommandText = " ALTER TABLE " & lTableName & vbNewLine &
-                         "    ALTER COLUMN fRETAILINCOMEACC nvarchar(" & gcl_IdentifierLength12 & ") Not NULL "
+                         "    ALTER COLUMN fRETAILINCOMEACC nvarchar(" & gLenSintAcc & ") Not NULL "
           .ExecuteNonQuery()
 
           .CommandText = " ALTER TABLE " & lTableName & vbNewLine &
-                         "    ALTER COLUMN fEXPENSEACC nvarchar(" & gcl_IdentifierLength12 & ") Not NULL "
+                         "    ALTER COLUMN fEXPENSEACC nvarchar(" & gLenSintAcc & ") Not NULL "
           .ExecuteNonQuery()
         End With
       End Using

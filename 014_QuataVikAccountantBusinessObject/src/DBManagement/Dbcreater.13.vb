@@ -10,6 +10,9 @@ Namespace DBManagement
   Partial Friend Class DBCreater
     Inherits DBCreaterBase
 
+    ' Separates the parameters of the procedures written below.
+    Private Const sepComma As String = ","
+
 
 #Region "Documents creation queries"
 
@@ -42,7 +45,7 @@ Namespace DBManagement
                        & "  @ISN  uniqueidentifier " & sepComma & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
                        & "  @Date smalldatetime " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
                        & "  @Summ money " & sepComma & vbNewLine _
                        & "  @Default bit " & sepComma & vbNewLine _
                        & "  @Status int OUTPUT " & vbNewLine _
@@ -73,10 +76,10 @@ Namespace DBManagement
           ' and the date can't be edited here.
           .CommandText = "CREATE PROCEDURE asp_editWOrder" & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
                        & "  @Summ money " & sepComma & vbNewLine _
                        & "  @Default bit " & sepComma & vbNewLine _
-                       & "  @TS varbinary(" & CStr(lenTS) & ") " & sepComma & vbNewLine _
+                       & "  @TS varbinary(" & CStr(CommonConstants.LenTimeStamp) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    UPDATE WORDERS " & vbNewLine _
@@ -128,8 +131,8 @@ Namespace DBManagement
           ' was deleted.
           .CommandText = "CREATE PROCEDURE asp_deleteWOrder" & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
-                       & "  @TS varbinary(" & CStr(lenTS) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
+                       & "  @TS varbinary(" & CStr(CommonConstants.LenTimeStamp) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    DELETE FROM WORDERS " & vbNewLine _
@@ -152,7 +155,7 @@ Namespace DBManagement
                        & "  @ISN  uniqueidentifier " & sepComma & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
                        & "  @Date smalldatetime " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
                        & "  @Summ money " & sepComma & vbNewLine _
                        & "  @Default bit " & vbNewLine _
                        & "  AS " & vbNewLine _
@@ -185,7 +188,7 @@ Namespace DBManagement
           ' must already carry the flag, or the employee is left with no default.
           .CommandText = "CREATE PROCEDURE asp_UpdateDefaultFeeForEmployee" & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
                        & "  @Date smalldatetime " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    UPDATE WORDERS " & vbNewLine _
@@ -227,8 +230,8 @@ Namespace DBManagement
                        & "  @ISN  uniqueidentifier " & sepComma & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
                        & "  @ORDERDATE smalldatetime " & sepComma & vbNewLine _
-                       & "  @ORDERNUM nvarchar(" & CStr(lenDocNomer) & ") " & sepComma & vbNewLine _
-                       & "  @DEPARTMENT nchar(" & CStr(lenDepartment) & ") " & vbNewLine _
+                       & "  @ORDERNUM nvarchar(" & CStr(gLenOrderNum) & ") " & sepComma & vbNewLine _
+                       & "  @DEPARTMENT nchar(" & CStr(gLenDepartment) & ") " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    INSERT INTO WEMPLDEPHI(fISN, fEMPLID, fORDERDATE, fORDERNUM, fDEPARTMENT) " & vbNewLine _
                        & "                     VALUES(@ISN, @EmplID, @ORDERDATE, @ORDERNUM, @DEPARTMENT) "
@@ -275,8 +278,8 @@ Namespace DBManagement
           .CommandText = "CREATE PROCEDURE asp_updateWEmplDepHIByEmpl" & vbNewLine _
                        & "  @EmplID  Int " & sepComma & vbNewLine _
                        & "  @ORDERDATE smalldatetime " & sepComma & vbNewLine _
-                       & "  @ORDERNUM nvarchar(" & CStr(lenDocNomer) & ") " & sepComma & vbNewLine _
-                       & "  @DEPARTMENT nchar(" & CStr(lenDepartment) & ") " & sepComma & vbNewLine _
+                       & "  @ORDERNUM nvarchar(" & CStr(gLenOrderNum) & ") " & sepComma & vbNewLine _
+                       & "  @DEPARTMENT nchar(" & CStr(gLenDepartment) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    UPDATE WEMPLDEPHI SET fORDERDATE = @ORDERDATE, fORDERNUM = @ORDERNUM, fDEPARTMENT = @DEPARTMENT " & vbNewLine _
@@ -297,8 +300,8 @@ Namespace DBManagement
                        & "  @ISN  uniqueidentifier " & sepComma & vbNewLine _
                        & "  @EmplID  Int " & sepComma & vbNewLine _
                        & "  @ORDERDATE smalldatetime " & sepComma & vbNewLine _
-                       & "  @ORDERNUM nvarchar(" & CStr(lenDocNomer) & ") " & sepComma & vbNewLine _
-                       & "  @DEPARTMENT nchar(" & CStr(lenDepartment) & ") " & sepComma & vbNewLine _
+                       & "  @ORDERNUM nvarchar(" & CStr(gLenOrderNum) & ") " & sepComma & vbNewLine _
+                       & "  @DEPARTMENT nchar(" & CStr(gLenDepartment) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    IF EXISTS (SELECT fEMPLID FROM WEMPLDEPHI WHERE fISN = @ISN) " & vbNewLine _
@@ -342,8 +345,8 @@ Namespace DBManagement
                        & "  @ISN  uniqueidentifier " & sepComma & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
                        & "  @ORDERDATE smalldatetime " & sepComma & vbNewLine _
-                       & "  @ORDERNUM nvarchar(" & CStr(lenDocNomer) & ") " & sepComma & vbNewLine _
-                       & "  @POSITION nchar(" & CStr(lenPosition) & ") " & vbNewLine _
+                       & "  @ORDERNUM nvarchar(" & CStr(gLenOrderNum) & ") " & sepComma & vbNewLine _
+                       & "  @POSITION nchar(" & CStr(gLenPosition) & ") " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    INSERT INTO WEMPLPOSITIONHI(fISN, fEMPLID, fORDERDATE, fORDERNUM, fPOSITION) " & vbNewLine _
                        & "                     VALUES(@ISN, @EmplID, @ORDERDATE, @ORDERNUM, @POSITION) "
@@ -390,7 +393,7 @@ Namespace DBManagement
           .CommandText = "CREATE PROCEDURE asp_updateWEmplPositionHIByEmpl" & vbNewLine _
                        & "  @EmplID  Int " & sepComma & vbNewLine _
                        & "  @ORDERDATE smalldatetime " & sepComma & vbNewLine _
-                       & "  @POSITION nchar(" & CStr(lenPosition) & ") " & sepComma & vbNewLine _
+                       & "  @POSITION nchar(" & CStr(gLenPosition) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    UPDATE WEMPLPOSITIONHI SET fORDERDATE = @ORDERDATE, fPOSITION = @POSITION " & vbNewLine _
@@ -410,8 +413,8 @@ Namespace DBManagement
                        & "  @ISN  uniqueidentifier " & sepComma & vbNewLine _
                        & "  @EmplID  Int " & sepComma & vbNewLine _
                        & "  @ORDERDATE smalldatetime " & sepComma & vbNewLine _
-                       & "  @ORDERNUM nvarchar(" & CStr(lenDocNomer) & ") " & sepComma & vbNewLine _
-                       & "  @POSITION nchar(" & CStr(lenPosition) & ") " & sepComma & vbNewLine _
+                       & "  @ORDERNUM nvarchar(" & CStr(gLenOrderNum) & ") " & sepComma & vbNewLine _
+                       & "  @POSITION nchar(" & CStr(gLenPosition) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    IF EXISTS (SELECT fEMPLID FROM WEMPLPOSITIONHI WHERE fISN = @ISN) " & vbNewLine _
@@ -468,8 +471,8 @@ Namespace DBManagement
                        & "  @VacDate smalldatetime " & sepComma & vbNewLine _
                        & "  @OpISN uniqueidentifier " & sepComma & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
-                       & "  @Department nchar(" & CStr(lenDepartment) & ") " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
+                       & "  @Department nchar(" & CStr(gLenDepartment) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
                        & "  @FHType char(1) " & sepComma & vbNewLine _
                        & "  @FHVARRS bit " & sepComma & vbNewLine _
                        & "  @FHINCOMETAX bit " & sepComma & vbNewLine _
@@ -496,7 +499,7 @@ Namespace DBManagement
                        & "  @GenHours money " & sepComma & vbNewLine _
                        & "  @Days smallmoney " & sepComma & vbNewLine _
                        & "  @Hours money " & sepComma & vbNewLine _
-                       & "  @Tabcode nchar(" & CStr(lenTabcode) & ") " & sepComma & vbNewLine _
+                       & "  @Tabcode nchar(" & CStr(gLenTabel) & ") " & sepComma & vbNewLine _
                        & "  @Coeff money " & sepComma & vbNewLine _
                        & "  @Summ money " & sepComma & vbNewLine _
                        & "  @SummR money " & sepComma & vbNewLine _
@@ -504,12 +507,12 @@ Namespace DBManagement
                        & "  @SummMandPens money " & sepComma & vbNewLine _
                        & "  @SummStampFee money " & sepComma & vbNewLine _
                        & "  @PaidBy char(1) " & sepComma & vbNewLine _
-                       & "  @Acc nvarchar(" & CStr(lenAccount) & ") " & sepComma & vbNewLine _
-                       & "  @AccCorr nvarchar(" & CStr(lenAccount) & ") " & sepComma & vbNewLine _
+                       & "  @Acc nvarchar(" & CStr(gLenSintAcc) & ") " & sepComma & vbNewLine _
+                       & "  @AccCorr nvarchar(" & CStr(gLenSintAcc) & ") " & sepComma & vbNewLine _
                        & "  @PartID int  " & sepComma & vbNewLine _
                        & "  @PartIDCor int  " & sepComma & vbNewLine _
-                       & "  @Analytic1 nvarchar(" & CStr(lenItemCode) & ") " & sepComma & vbNewLine _
-                       & "  @Analytic2 nvarchar(" & CStr(lenItemCode) & ") " & sepComma & vbNewLine _
+                       & "  @Analytic1 nvarchar(" & CStr(gLenSintAcc) & ") " & sepComma & vbNewLine _
+                       & "  @Analytic2 nvarchar(" & CStr(gLenSintAcc) & ") " & sepComma & vbNewLine _
                        & "  @Base uniqueidentifier " & sepComma & vbNewLine _
                        & "  @SplitVacEntries bit " & vbNewLine _
                        & "  AS " & vbNewLine _
@@ -681,7 +684,7 @@ Namespace DBManagement
                        & "  @Coeff money " & sepComma & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
                        & "  @Date smalldatetime " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    UPDATE WENTRIES " & vbNewLine _
@@ -729,7 +732,7 @@ Namespace DBManagement
                        & "  @Hours money " & sepComma & vbNewLine _
                        & "  @Date smalldatetime " & sepComma & vbNewLine _
                        & "  @EmplID int " & sepComma & vbNewLine _
-                       & "  @FeeHold nchar(" & CStr(lenFeeHold) & ") " & sepComma & vbNewLine _
+                       & "  @FeeHold nchar(" & CStr(gLenFeesHolds) & ") " & sepComma & vbNewLine _
                        & "  @RowCount int OUTPUT " & vbNewLine _
                        & "  AS " & vbNewLine _
                        & "    UPDATE WENTRIES " & vbNewLine _
