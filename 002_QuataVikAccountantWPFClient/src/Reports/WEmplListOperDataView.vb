@@ -1,0 +1,164 @@
+Imports QuataVik.Accountant.BusinessObjects
+Imports QuataVik.Accountant.BusinessObjects.Reports
+Imports QuataVik.Core
+Imports QuataVik.Core.UI
+
+Namespace Reports
+    ''' <summary>
+    ''' The employees the wage operations work on: those not dismissed as of the wage calculation
+    ''' date, with department, position and contract. From a row the employee card, the
+    ''' calculation sheet and the wage entries open.
+    ''' </summary>
+    Public Class WEmplListOperDataView
+        Inherits DataView(Of WEmplListOperRow, BusinessObjectsServer)
+
+        Public Sub New()
+            DataProvider = New WEmplListOperDataProvider(Main.BOS)
+            ' "2" is the list of employees not dismissed, as of the wage calculation date.
+            With AddParameter("EmplListType", Resources.WgEmplListType, "2")
+            End With
+            With AddParameter("EmplListDate", Core.Resources.DateWord, Main.BOS.Params.WgCalcDate, "dd/MM/yyyy")
+            End With
+            With AddParameter("ContractType", Resources.WagesContractType, "")
+            End With
+
+            With Columns
+                .Add("EmplTabCode", Resources.TabelNum)
+                .Add("EmployeeName", Core.Resources.Name)
+                .Add("DepartmentCode", Resources.Department)
+                .Add("Department", Core.Resources.Name)
+                .Add("Position", Core.Resources.Position)
+                .Add("Profession", Resources.Profession)
+                .Add("ContractTypeCaption", Resources.WagesContractType)
+                With .Add("DateOn", Resources.EmplDateOn)
+                    .Format = "dd/MM/yyyy"
+                End With
+                With .Add("DateOff", Resources.EmplDateOff)
+                    .Format = "dd/MM/yyyy"
+                End With
+                .Add("SettlementAccount", Core.Resources.SettlementAccount)
+                .Add("WGSyntAcc", Resources.EmplSalaryFundAccount)
+                .Add("SocCardNum", Resources.IDNumber)
+            End With
+        End Sub
+
+        Public Overrides Function Caption() As String
+            If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
+                Return Resources.WgOperEmployeeList
+            Else
+                Return DataProvider.Schema.Caption
+            End If
+        End Function
+
+        Public Overrides ReadOnly Property Name As String
+            Get
+                Return "WGEmployeeListOper"
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property HelpID As String
+            Get
+                Return "Salary_Operations_EmployeeList"
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property DataViewGroup As String
+            Get
+                Return "EmployeesOperations"
+            End Get
+        End Property
+
+        Public Property EmplListType As String
+            Get
+                Return Parameters("EmplListType").Value
+            End Get
+            Set(value As String)
+                Parameters("EmplListType").Value = value
+            End Set
+        End Property
+
+        Public Property EmplListDate As Date?
+            Get
+                Return Parameters("EmplListDate").Value
+            End Get
+            Set(value As Date?)
+                Parameters("EmplListDate").Value = value
+            End Set
+        End Property
+
+        Public Property ContractType As String
+            Get
+                Return Parameters("ContractType").Value
+            End Get
+            Set(value As String)
+                Parameters("ContractType").Value = value
+            End Set
+        End Property
+
+        Protected Overrides Sub ApplyParametersToDataProvider()
+            Dim DP = CType(DataProvider, WEmplListOperDataProvider)
+            DP.EmplListType = EmplListType
+            DP.EmplListDate = EmplListDate
+            DP.ContractType = ContractType
+        End Sub
+
+        Protected Overrides Function GetDefaultFunction() As String
+            Return "OpenEmployee"
+        End Function
+
+        Protected Overrides Sub InitContextFunctions()
+            If Main.CurrentViewPanel Is Nothing Then Exit Sub
+            With Main.CurrentViewPanel
+                If IsNothing(.FocusedRow) Then Exit Sub
+                If Main.BOS.UserAccess(2, 169, True) Then
+                    .AddContextFunction("ContextFunctions", "OpenEmployee", Core.Resources.Employees, AddressOf myFuncOpenEmployee)
+                End If
+                If Main.BOS.UserAccess(2, 140) Then
+                    .AddContextFunction("ContextFunctions", "WgRepCalcSheet", Resources.WgRepRList, AddressOf myFuncShowCalcSheet)
+                End If
+                If Main.BOS.UserAccess(2, 144) Then
+                    .AddContextFunction("ContextFunctions", "WgRepWGEntries", Resources.WgRepEntries, AddressOf myFuncShowEntries)
+                End If
+            End With
+        End Sub
+
+        ''' <summary>
+        ''' The selected employees' IDs; the focused one when nothing is selected.
+        ''' </summary>
+        Private Function SelectedEmployees() As List(Of Integer)
+            Dim result As New List(Of Integer)
+            If Not Main.CurrentViewPanel.GetSelectedAny Then
+                Dim row As WEmplListOperRow = Main.CurrentViewPanel.FocusedRow
+                If Not IsNothing(row) Then result.Add(row.EmplID)
+            Else
+                For Each row In Main.CurrentViewPanel.GetSelectedRows(Of WEmplListOperRow)
+                    result.Add(row.EmplID)
+                Next
+            End If
+            Return result
+        End Function
+
+        Private Sub myFuncOpenEmployee()
+            Dim row As WEmplListOperRow = Main.CurrentViewPanel.FocusedRow
+            If IsNothing(row) Then Exit Sub
+            Dim win = New Directories.EmployeeDocumentWindow With {.Doc = New BusinessObjects.Employee(Main.BOS, row.EmplID)}
+            win.Show(Not Main.BOS.UserAccess(2, 169, False))
+        End Sub
+
+        Private Sub myFuncShowCalcSheet()
+            Dim employees = SelectedEmployees()
+            If employees.Count = 0 Then Exit Sub
+            Dim viewer = New CalcSheetReportViewer(employees) With {.RepDate = Main.BOS.Params.WgCalcDate.Value, .ShowHours = True}
+            viewer.Show(True)
+        End Sub
+
+        Private Sub myFuncShowEntries()
+            Dim employees = SelectedEmployees()
+            If employees.Count = 0 Then Exit Sub
+            Dim calcDate As Date = Main.BOS.Params.WgCalcDate.Value
+            Dim entries As New WEntriesDataView(employees) With {.StartDate = calcDate, .EndDate = calcDate, .AllowOperation = Main.BOS.UserAccess(2, 144, False)}
+            entries.Show(True)
+        End Sub
+
+    End Class
+End Namespace
