@@ -448,7 +448,7 @@ Partial Public Class CommonServices
                Else
                    ' With no DocType given, only these four document types are listed. They are
                    ' separated by spaces, hence the " " delimiter here against "," above.
-                   Dim sDocType As String = "+ " & CStr(DocTypes.WorkOrder) & " " & CStr(DocTypes.FeesHolds) & " " & CStr(DocTypes.Dismissal) & " " & CStr(DocTypes.Storno)
+                   Dim sDocType As String = "+ " & CStr(DocumentType.HR_InOrderDoc) & " " & CStr(DocumentType.WG_AffirmWages) & " " & CStr(DocumentType.HR_OffOrderDoc) & " " & CStr(DocumentType.HR_TransferOrderDoc)
                    .CommandText &= StringExtension.CreateListCondition(sDocType, "D.fDOCTYPE", " ", True)
                End If
 

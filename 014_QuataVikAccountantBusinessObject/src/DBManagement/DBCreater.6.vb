@@ -178,87 +178,87 @@ Namespace DBManagement
                                    " ) AS " & _
                                    "    BEGIN " & _
                                    "      INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.MemorialOrder & ", N'" & Resources.MemorialOrder & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.MemOrderDoc & ", N'" & Resources.MemorialOrder & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.PayOrd & ", N'" & Core.Resources.DocPayOrdShort & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.PayOrdDoc & ", N'" & Core.Resources.DocPayOrdShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.IncomeCash & ", N'" & Core.Resources.DocCashInShort & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.CashInDoc & ", N'" & Core.Resources.DocCashInShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.ExpenseCash & ", N'" & Core.Resources.DocCashOutShort & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.CashOutDoc & ", N'" & Core.Resources.DocCashOutShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.ConversionOfCurrency & ", N'" & Resources.Conversion & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.CurrencyConversionDoc & ", N'" & Resources.Conversion & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.AccRevaluation & ", N'" & Resources.AccRevaluationShort & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.SyntAccRevaluationDoc & ", N'" & Resources.AccRevaluationShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.PartnerRevaluation & ", N'" & Resources.PartnerRevaluationShort & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.PartnerRevaluationDoc & ", N'" & Resources.PartnerRevaluationShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.BoughtServices & ", N'" & Core.Resources.BoughtServicesShort & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.ReceivedServiceDoc & ", N'" & Core.Resources.BoughtServicesShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'O', " & invdoctype.AccGroupRevaluation & ", N'" & Resources.AccGroupRevaluationShort & "'); " & _
+                                   "         VALUES(N'O', " & DocumentType.SyntAccPartGroupRevaluationDoc & ", N'" & Resources.AccGroupRevaluationShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.Income_TLD & ", N'" & Core.Resources.DocMTIncomeShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTIncomeDoc & ", N'" & Core.Resources.DocMTIncomeShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.MTOvernightExpense & ", N'" & Core.Resources.DocMTOverheadExpShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTOverheadExpDoc & ", N'" & Core.Resources.DocMTOverheadExpShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.OrderFromSuppliers & ", N'" & Resources.DocMTImportDeclaration & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTImportDeclarationDoc & ", N'" & Resources.DocMTImportDeclaration & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.WayBillOut & ", N'" & Core.Resources.DocInvoiceShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTInvoiceDoc & ", N'" & Core.Resources.DocInvoiceShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.MTExpense & ", N'" & Core.Resources.DocMTExpenseShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTExpenseDoc & ", N'" & Core.Resources.DocMTExpenseShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.Move & ", N'" & Resources.DocMTMoveShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTMoveDoc & ", N'" & Resources.DocMTMoveShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.RetailInvoice & ", N'" & Core.Resources.DocInvoiceRetailShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTInvoiceRetailDoc & ", N'" & Core.Resources.DocInvoiceRetailShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.Complectation & ", N'" & Resources.DocMTComplectationShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTComplectationDoc & ", N'" & Resources.DocMTComplectationShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.DeComplectation & ", N'" & Resources.DocMTDeComplectationShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTDeComplectationDoc & ", N'" & Resources.DocMTDeComplectationShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.ReturnToSupplier & ", N'" & Resources.DocMTReturnToSupplier & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTReturnToSupplierDoc & ", N'" & Resources.DocMTReturnToSupplier & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.ReturnFromCustomer & ", N'" & Resources.DocMTReturnFromCustomer & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTReturnFromCustomerDoc & ", N'" & Resources.DocMTReturnFromCustomer & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.QWIncome & ", N'" & Resources.DocQWIncomeShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.QWIncomeDoc & ", N'" & Resources.DocQWIncomeShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.QWExploate & ", N'" & Resources.DocQWExploitShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.QWExploitDoc & ", N'" & Resources.DocQWExploitShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.QWMove & ", N'" & Resources.ShortQWMOve & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.QWMoveDoc & ", N'" & Resources.ShortQWMOve & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.QWOff & ", N'" & Resources.ShortQWOff & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.QWOffDoc & ", N'" & Resources.ShortQWOff & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.Revaluation & ", N'" & Resources.DocMTRevalShort & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTRevaluationDoc & ", N'" & Resources.DocMTRevalShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'M', " & invdoctype.MTVATCorrection & ", N'" & Resources.MTVATCorrectionDoc & "'); " & _
+                                   "         VALUES(N'M', " & DocumentType.MTVATCorrectionDoc & ", N'" & Resources.MTVATCorrectionDoc & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FAPUROp & ", N'" & Resources.FAPUROp & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAPUR_PurchaseDoc & ", N'" & Resources.FAPUROp & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FAPPPOp & ", N'" & Resources.FAPPPOpShort & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAPPP_PurchasePuttingDoc & ", N'" & Resources.FAPPPOpShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FAPIOOp & ", N'" & Resources.FAPIOOpShort & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAPIO_PuttingIntoOperationDoc & ", N'" & Resources.FAPIOOpShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FAAMTOp & ", N'" & Resources.FAAMTOp & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAAMT_AmortisationDoc & ", N'" & Resources.FAAMTOp & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FAMOVOp & ", N'" & Resources.FAMOVOpShort & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAMOV_MovementDoc & ", N'" & Resources.FAMOVOpShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FATMPOp & ", N'" & Resources.FATMPOpShort & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FATMP_TemporaryDemountingDoc & ", N'" & Resources.FATMPOpShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FARIOOp & ", N'" & Resources.FARIOOp & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FARIO_ReturnInOperationDoc & ", N'" & Resources.FARIOOp & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FARVLOp & ", N'" & Resources.FARVLOp & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FARVL_RevaluationDoc & ", N'" & Resources.FARVLOp & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FARECOp & ", N'" & Resources.FARECOp & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAREC_ReconstructionDoc & ", N'" & Resources.FARECOp & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FAPRTOp & ", N'" & Resources.FAPRTOp & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAPRT_PartialLiquidationDoc & ", N'" & Resources.FAPRTOp & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FASTROp & ", N'" & Resources.FASTROpShort & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FASTR_StartDateDoc & ", N'" & Resources.FASTROpShort & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'F', " & invdoctype.FAOFFOp & ", N'" & Resources.FAOFFOp & "'); " & _
+                                   "         VALUES(N'F', " & DocumentType.FAOFF_WriteOffDoc & ", N'" & Resources.FAOFFOp & "'); " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'S', " & invdoctype.WgOperPayments & ", N'" & Resources.WgOperPayments & "')  " & _
+                                   "         VALUES(N'S', " & DocumentType.WG_PaymentDoc & ", N'" & Resources.WgOperPayments & "')  " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'S', " & invdoctype.WgOperPaymentsFromAcc & ", N'" & Resources.WgOperPaymentsFromAcc & "')  " & _
+                                   "         VALUES(N'S', " & DocumentType.WG_PaymentsFromAccDoc & ", N'" & Resources.WgOperPaymentsFromAcc & "')  " & _
                                    "     INSERT INTO @retTable (fOPCODE,fDOCTYPECODE,fDOCTYPE) " & _
-                                   "         VALUES(N'S', " & invdoctype.Salary & ", N'" & Resources.Salary & "')  " & _
+                                   "         VALUES(N'S', " & DocumentType.WG_SyntEntriesDoc & ", N'" & Resources.Salary & "')  " & _
                                    "      RETURN " & _
                                    " END "
                     .ExecuteNonQuery()

@@ -416,7 +416,7 @@ Namespace DBManagement
                 ' receive it.
                 cmd.CommandText = _
                 " UPDATE DOCUMENTS SET fBODY = fBODY + '" & vbCrLf & "VATINCLUSIONMETHOD:1" & vbCrLf & _
-                "' WHERE fDOCTYPE = " & CByte(DocTypes.ReceivedServices) & _
+                "' WHERE fDOCTYPE = " & CByte(DocumentType.ReceivedServiceDoc) & _
                 "    AND dbo.asf_GetRekvValue(fBODY, 'INCLUDEVATINEXPENSE') = '1' "
                 cmd.ExecuteNonQuery()
             End Using

@@ -237,7 +237,7 @@ Namespace DBManagement
                 xSqlCommand.Connection = mBOS.Connection()
                 xSqlCommand.CommandTimeout = 3600
                 ' Clears fBASEISN on every payment document, not only on selected ones.
-                xSqlCommand.CommandText = "UPDATE DOCUMENTS SET fBASEISN = null WHERE fDOCTYPE = " & DocTypes.dtPayments
+                xSqlCommand.CommandText = "UPDATE DOCUMENTS SET fBASEISN = null WHERE fDOCTYPE = " & DocumentType.PayOrdDoc
                 xSqlCommand.ExecuteNonQuery()
             End Using
 
@@ -395,7 +395,7 @@ Namespace DBManagement
                 'Update Documents
                 Dim xUpdCmd As String
                 xUpdCmd = "UPDATE DOCUMENTS Set fSUMM = ROUND(fSUMM, 2)" _
-                        & " WHERE fDOCTYPE = " & DocTypes.dtMemOrdersIncome & " "
+                        & " WHERE fDOCTYPE = " & DocumentType.MemOrderDoc & " "
 
                 xSqlCommand.CommandText = xUpdCmd
                 xSqlCommand.ExecuteNonQuery()
@@ -466,7 +466,7 @@ Namespace DBManagement
                                     & " " & "" _
                                     & StringExtension.CreateListCondition("- " & DocLogOpTypes.lgCONTR & " " & DocLogOpTypes.lgCONTRV, "L1.fOP", " ", True) _
                                     & " " & "" _
-                                    & StringExtension.CreateListCondition("+ " & DocTypes.dtPaymentOrder & " " & DocTypes.dtReceiptOrder, "D.fDOCTYPE", " ", True) _
+                                    & StringExtension.CreateListCondition("+ " & DocumentType.PayOrdDoc & " " & DocumentType.CashInDoc, "D.fDOCTYPE", " ", True) _
                                     & "   AND RTRIM(F.fVATTYPE) = ''" _
                                     & "   AND E.fDBCR = 1 AND E.fACC = @SyntAcc" _
                                     & "   AND ((L1.fCOMMENT like @DocLogComment AND NOT D.fPARTID = -1) OR D.fPARTID = -1)" _

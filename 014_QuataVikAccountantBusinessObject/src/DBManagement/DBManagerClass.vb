@@ -402,12 +402,12 @@ Namespace DBManagement
                         "                    and (not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 18 & ", " & 10 & "))) = '' " & _
                         "                            or not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 41 & ", " & 10 & "))) = '' ) " & _
                               QuataVik.Core.StringExtension.CreateListCondition("+ " & _
-                                                            CByte(DocTypes.SaleWaybill) & " " & _
-                                                            CByte(DocTypes.InternalWaybill) & " " & _
-                                                            CByte(DocTypes.MTReceiveWaybill) & " " & _
-                                                            CByte(DocTypes.MTInvoice) & " " & _
-                                                            CByte(DocTypes.SaleTaxInvoice) & " " & _
-                                                            CByte(DocTypes.RecivedTaxInvoice), _
+                                                            CByte(DocumentType.MTInvoiceDoc) & " " & _
+                                                            CByte(DocumentType.MTMoveDoc) & " " & _
+                                                            CByte(DocumentType.MTReturnFromCustomerDoc) & " " & _
+                                                            CByte(DocumentType.MTInvoiceRetailDoc) & " " & _
+                                                            CByte(DocumentType.MTReturnToSupplierDoc) & " " & _
+                                                            CByte(DocumentType.MTInvoiceUnitGEDoc), _
                                                             "fDOCTYPE", " ", True)
                         .ExecuteNonQuery()
 
@@ -422,7 +422,7 @@ Namespace DBManagement
                         "                  where not fDOCSTATE = " & CByte(DocumentState.Deleted) & _
                         "                    and not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 18 & ", " & 10 & "))) = '' " & _
                               QuataVik.Core.StringExtension.CreateListCondition("+  " & _
-                                                            CByte(DocTypes.PCOTInvoice), _
+                                                            CByte(DocumentType.MTIncomeDoc), _
                                                             "fDOCTYPE", " ", True)
                         .ExecuteNonQuery()
                         ' This type carries only an invoice id, at characters 14 to 23 of fSPEC,
@@ -436,7 +436,7 @@ Namespace DBManagement
                         "                  where not fDOCSTATE = " & CByte(DocumentState.Deleted) & _
                         "                    and not LTRIM(RTRIM(SUBSTRING(fSPEC, " & 14 & ", " & 10 & "))) = '' " & _
                               QuataVik.Core.StringExtension.CreateListCondition("+ " & _
-                                                            CByte(DocTypes.PCOEWaybill), _
+                                                            CByte(DocumentType.ReceivedServiceDoc), _
                                                             "fDOCTYPE", " ", True)
                         .ExecuteNonQuery()
 
@@ -450,7 +450,7 @@ Namespace DBManagement
                     .CommandText = " DELETE L " & _
                                    " FROM MTINVOICELIST AS L   " & _
                                    " INNER JOIN DOCUMENTS AS D " & _
-                                   "           ON (L.fISN = D.fISN AND D.fDOCTYPE = " & CByte(DocTypes.MTInvoice) & ") " & _
+                                   "           ON (L.fISN = D.fISN AND D.fDOCTYPE = " & CByte(DocumentType.MTInvoiceDoc) & ") " & _
                                    " WHERE D.fISN IS NULL "
                     .ExecuteNonQuery()
                 End With

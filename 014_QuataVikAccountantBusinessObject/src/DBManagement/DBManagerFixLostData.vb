@@ -220,10 +220,10 @@ Partial Public Class DBManager
                 .Connection = mBOS.Connection
                 .CommandText = "SELECT fISN FROM DOCUMENTS WHERE "
                 If IsSyntEntriesDoc Then
-                    .CommandText &= " fDOCTYPE = " & CByte(ASDBEnums.ASDBDocTypes.dt_SyntEntries)
+                    .CommandText &= " fDOCTYPE = " & CByte(DocumentType.WG_SyntEntriesDoc)
                 Else
-                    .CommandText &= ("+ " & CByte(ASDBEnums.ASDBDocTypes.dt_Payment) & " " & _
-                                    CByte(ASDBEnums.ASDBDocTypes.dt_PayPlan)).CreateListCondition("fDOCTYPE", " ", False)
+                    .CommandText &= ("+ " & CByte(DocumentType.WG_PaymentDoc) & " " & _
+                                    CByte(DocumentType.WG_PaymentsFromAccDoc)).CreateListCondition("fDOCTYPE", " ", False)
                 End If
                 ' All ISNs are read first, so the reader is closed before the per-document queries
                 ' start.
@@ -303,8 +303,8 @@ Partial Public Class DBManager
                                 " UPDATE SALES " & _
                                 " SET SALES.fVATSUMM = " & _
                                 "     CASE " & _
-                                "         WHEN " & ("+ " & CByte(ASDBEnums.ASDBDocTypes.dt_RegInvoiceFromCustomer) & " " & _
-                                                            CByte(ASDBEnums.ASDBDocTypes.dt_SaleOrder)).CreateListCondition("DOC.fDOCTYPE", " ", False) & _
+                                "         WHEN " & ("+ " & CByte(DocumentType.MTInvoiceDoc) & " " & _
+                                                            CByte(DocumentType.MTInvoiceRetailDoc)).CreateListCondition("DOC.fDOCTYPE", " ", False) & _
                                 "             THEN ROUND(SALES.fSUMM * @VAT / 100, 2)" & _
                                 "         ELSE ROUND(SALES.fSUMM * @VATIncluded / (100 - @VATIncluded), 2) " & _
                                 "     END " & _
@@ -313,9 +313,9 @@ Partial Public Class DBManager
                                 "         ON DOC.fISN = LIST.fISN " & _
                                 " INNER JOIN SALES " & _
                                 "         ON (LIST.fISN = SALES.fBASE AND LIST.fROWID = SALES.fROWID) " & _
-                                " WHERE " & ("+ " & CByte(ASDBEnums.ASDBDocTypes.dt_RegInvoiceFromCustomer) & " " & _
-                                         CByte(ASDBEnums.ASDBDocTypes.dt_RetFromCustomerInvoice) & " " & _
-                                         CByte(ASDBEnums.ASDBDocTypes.dt_SaleOrder)).CreateListCondition("DOC.fDOCTYPE", " ", False) & _
+                                " WHERE " & ("+ " & CByte(DocumentType.MTInvoiceDoc) & " " & _
+                                         CByte(DocumentType.MTReturnFromCustomerDoc) & " " & _
+                                         CByte(DocumentType.MTInvoiceRetailDoc)).CreateListCondition("DOC.fDOCTYPE", " ", False) & _
                                  " " & "+ 1 2 5".CreateListCondition("DOC.fVATTYPE", " ", True)
 
                 ' SmallMoney holds four decimal places, so the rates are passed at that precision.
@@ -334,8 +334,8 @@ Partial Public Class DBManager
                                 " ), S_VAR AS ( " & _
                                 "     SELECT S.fBASE, S.fROWID, MAX(S.fTRANS) AS fMAXTRANS " & _
                                 "     , (CASE " & _
-                                "            WHEN " & ("+ " & CByte(ASDBEnums.ASDBDocTypes.dt_RegInvoiceFromCustomer) & " " & _
-                                                           CByte(ASDBEnums.ASDBDocTypes.dt_SaleOrder)).CreateListCondition("D.fDOCTYPE", " ", False) & _
+                                "            WHEN " & ("+ " & CByte(DocumentType.MTInvoiceDoc) & " " & _
+                                                           CByte(DocumentType.MTInvoiceRetailDoc)).CreateListCondition("D.fDOCTYPE", " ", False) & _
                                 "                THEN ROUND(SUM(S.fSUMM) * @VAT / 100, 2) - SUM(S.fVATSUMM) " & _
                                 "            ELSE ROUND(SUM(S.fSUMM) * @VATIncluded / (100 - @VATIncluded), 2) - SUM(S.fVATSUMM) " & _
                                 "        END) AS fVATVARIANCE " & _
@@ -344,15 +344,15 @@ Partial Public Class DBManager
                                 "             ON LIST.fISN = D.fISN " & _
                                 "     INNER JOIN SALES AS S " & _
                                 "             ON (LIST.fISN = S.fBASE AND LIST.fROWID = S.fROWID) " & _
-                                "     WHERE " & ("+ " & CByte(ASDBEnums.ASDBDocTypes.dt_RegInvoiceFromCustomer) & " " & _
-                                            CByte(ASDBEnums.ASDBDocTypes.dt_RetFromCustomerInvoice) & " " & _
-                                            CByte(ASDBEnums.ASDBDocTypes.dt_SaleOrder)).CreateListCondition("D.fDOCTYPE", " ", False) & _
+                                "     WHERE " & ("+ " & CByte(DocumentType.MTInvoiceDoc) & " " & _
+                                            CByte(DocumentType.MTReturnFromCustomerDoc) & " " & _
+                                            CByte(DocumentType.MTInvoiceRetailDoc)).CreateListCondition("D.fDOCTYPE", " ", False) & _
                                     " " & "+ 1 2 5".CreateListCondition("D.fVATTYPE", " ", True) & _
                                 "      GROUP BY D.fDOCTYPE, S.fBASE, S.fROWID " & _
-                                "     HAVING ( " & ("+ " & CByte(ASDBEnums.ASDBDocTypes.dt_RegInvoiceFromCustomer) & " " & _
-                                                           CByte(ASDBEnums.ASDBDocTypes.dt_SaleOrder)).CreateListCondition("D.fDOCTYPE", " ", False) & " AND " & _
+                                "     HAVING ( " & ("+ " & CByte(DocumentType.MTInvoiceDoc) & " " & _
+                                                           CByte(DocumentType.MTInvoiceRetailDoc)).CreateListCondition("D.fDOCTYPE", " ", False) & " AND " & _
                                 "             SUM(S.fVATSUMM) <> ROUND(SUM(S.fSUMM) * @VAT / 100, 2)) OR " & _
-                                "            (D.fDOCTYPE = " & CByte(ASDBEnums.ASDBDocTypes.dt_RetFromCustomerInvoice) & " AND " & _
+                                "            (D.fDOCTYPE = " & CByte(DocumentType.MTReturnFromCustomerDoc) & " AND " & _
                                 "             SUM(S.fVATSUMM) <> ROUND(SUM(S.fSUMM) * @VATIncluded / (100 - @VATIncluded), 2)) " & _
                                 " ) " & _
                                 " UPDATE SALES " & _
@@ -374,7 +374,7 @@ Partial Public Class DBManager
                                 " ), S_VAR AS ( " & _
                                 "     SELECT S.fBASE, MAX(S.fROWID) AS fMAXROWID " & _
                                 "     , (CASE " & _
-                                "            WHEN D.fDOCTYPE = " & CByte(ASDBEnums.ASDBDocTypes.dt_RegInvoiceFromCustomer) & _
+                                "            WHEN D.fDOCTYPE = " & CByte(DocumentType.MTInvoiceDoc) & _
                                 "                 THEN ROUND(CAST(dbo.asf_GetRekvValue(D.fBODY, 'SUMMVAT') AS money) * " & _
                                 "                     CAST(dbo.asf_GetRekvValue(D.fBODY, 'CUREXCHNG') AS smallmoney) / " & _
                                 "                     CAST(dbo.asf_GetRekvValue(D.fBODY, 'COURSECOUNT') AS smallmoney), 2) - SUM(S.fVATSUMM) " & _
@@ -387,8 +387,8 @@ Partial Public Class DBManager
                                 "             ON LIST.fISN = D.fISN " & _
                                 "     INNER JOIN SALES AS S " & _
                                 "             ON (LIST.fISN = S.fBASE AND LIST.fROWID = S.fROWID) " & _
-                                "     WHERE " & ("+ " & CByte(ASDBEnums.ASDBDocTypes.dt_RegInvoiceFromCustomer) & " " & _
-                                            CByte(ASDBEnums.ASDBDocTypes.dt_SaleOrder)).CreateListCondition("D.fDOCTYPE", " ", False) & _
+                                "     WHERE " & ("+ " & CByte(DocumentType.MTInvoiceDoc) & " " & _
+                                            CByte(DocumentType.MTInvoiceRetailDoc)).CreateListCondition("D.fDOCTYPE", " ", False) & _
                                     " " & "+ 1 2".CreateListCondition("D.fVATTYPE", " ", True) & _
                                 "      GROUP BY D.fDOCTYPE, S.fBASE, D.fBODY " & _
                                 "     HAVING ABS(SUM(S.fVATSUMM)) <> ROUND(CAST(dbo.asf_GetRekvValue(D.fBODY, 'SUMMVAT') AS money) * " & _

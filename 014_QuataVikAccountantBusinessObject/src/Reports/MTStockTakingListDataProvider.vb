@@ -85,7 +85,7 @@ Namespace Reports
                     & "              ON (L.fMTID = M.fMTID) " _
                     & "      INNER JOIN QNTUNIT AS QU WITH(#Lock#) " _
                     & "              ON (M.fUNIT = QU.fCODE) " _
-                    & " WHERE D.fDOCTYPE = " & DocTypes.DocOperMTStockTaking_16 _
+                    & " WHERE D.fDOCTYPE = " & DocumentType.MTStockTakingDoc _
                     & "    AND D.fDATE BETWEEN @DateBegin AND @DateEnd "
 
                 ' SmallDateTime has minute precision and a narrower range than DateTime, so values
