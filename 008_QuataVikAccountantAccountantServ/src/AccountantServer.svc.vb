@@ -23,7 +23,7 @@ Partial Public Class AccountantService
         ' The call context is opened per call from the session id and sequence number, and it
         ' is disposed when the Using block ends.
         Using ctx = SessionsManager.GetCallContext(sessionId, seqNumber)
-            Dim objdoc = CType(ctx.BOS.CS.LoadDocument(BusinessObjects.DocumentType.MTReturnFromCustomer, ISN, False), MTReturnFromCustomer)
+            Dim objdoc = CType(ctx.BOS.CS.LoadDocument(BusinessObjects.DocumentType.MTReturnFromCustomerDoc, ISN, False), MTReturnFromCustomer)
 
             ' When no document is loaded, the Using block is left and Nothing is returned.
             If objdoc IsNot Nothing Then

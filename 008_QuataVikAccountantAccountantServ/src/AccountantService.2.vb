@@ -28,7 +28,7 @@ Partial Public Class AccountantService
         ' The call context is disposed when the Using block ends, including on the early Return
         ' inside it.
         Using tran1 = SessionsManager.GetCallContext(sessionId, seqNumber)
-            Dim ovrDoc = DirectCast(tran1.BOS.CS().LoadDocument(DocumentType.MTOverheadExp, ISN, False), MTOverheadExp)
+            Dim ovrDoc = DirectCast(tran1.BOS.CS().LoadDocument(DocumentType.MTOverheadExpDoc, ISN, False), MTOverheadExp)
             If ovrDoc IsNot Nothing Then
                 Dim result As New MTOverheadExpenseDocInfo
                 With result
@@ -203,7 +203,7 @@ Partial Public Class AccountantService
                 MTInvoice.BuyerForeign = MTInvoiceDocInfo.BuyerForeign
             End If
             ' None means the request gave no choice, so the invoice keeps its own default.
-            If MTInvoiceDocInfo.ShippingType <> InvoiceShippingTypeEnum.None Then
+            If MTInvoiceDocInfo.ShippingType <> ShippingTypeEnum.None Then
                 MTInvoice.ShippingType = MTInvoiceDocInfo.ShippingType
             End If
             ' The start address comes from the request, or else from the storage's address. It
@@ -217,7 +217,7 @@ Partial Public Class AccountantService
                 End If
             End If
             MTInvoice.ShippingAddressEnd = MTInvoiceDocInfo.ShippingAddressEnd
-            If MTInvoiceDocInfo.TransportType <> InvoiceTransportTypeEnum.None Then
+            If MTInvoiceDocInfo.TransportType <> TransportTypeEnum.None Then
                 MTInvoice.TransportType = MTInvoiceDocInfo.TransportType
             End If
             MTInvoice.DriverForeign = MTInvoiceDocInfo.DriverForeign
@@ -234,7 +234,7 @@ Partial Public Class AccountantService
             End If
             MTInvoice.CarNumber = MTInvoiceDocInfo.CarNumber
             MTInvoice.ShippingTrailer = MTInvoiceDocInfo.ShippingTrailer
-            If MTInvoiceDocInfo.ShippingCostsType <> InvoiceShippingCostsTypeEnum.None Then
+            If MTInvoiceDocInfo.ShippingCostsType <> ShippingCostsTypeEnum.None Then
                 MTInvoice.ShippingCostsType = MTInvoiceDocInfo.ShippingCostsType
             End If
             MTInvoice.ShippingCostsSumm = MTInvoiceDocInfo.ShippingCostsSumm
@@ -330,7 +330,7 @@ Partial Public Class AccountantService
             ' The insert runs inside a business transaction. CommitTrans is reached only if Import
             ' returns without throwing.
             tran1.BOS.BeginTrans()
-            MTInvoice.Import(tran1.BOS, Exchange.ImportMode.Insert)
+            MTInvoice.Import(tran1.BOS, Exchange.ImportMode.PreserveState)
             tran1.BOS.CommitTrans()
             ' The counter advances only when the invoice used the settings number. A
             ' caller-supplied number leaves the counter alone. Both sides are trimmed before the

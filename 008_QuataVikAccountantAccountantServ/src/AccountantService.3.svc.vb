@@ -112,7 +112,7 @@ Public Function CreateMTMoveDoc(ByVal sessionId As Guid, ByVal seqNumber As Inte
 
             ' If Import throws, CommitTrans and the numbering update below are both skipped.
             context.BOS.BeginTrans()
-            .Import(context.BOS, Core.Exchange.ImportMode.InsertDocuments)
+            .Import(context.BOS, Core.Exchange.ImportMode.PreserveState)
             context.BOS.CommitTrans()
 
             ' The counter advances only when the saved number equals the current MTMoveNumber
@@ -132,7 +132,7 @@ Public Function LoadMTMoveDoc(ByVal sessionId As Guid, ByVal seqNumber As Intege
     Using Context = SessionsManager.GetCallContext(sessionId, seqNumber)
         ' DirectCast throws InvalidCastException if the loaded object is not an MTMoveGE. A
         ' document that is not found returns Nothing from this method.
-        Dim MTMoveDoc = DirectCast(Context.BOS.CS().LoadDocument(BusinessObjects.DocumentType.MTMove, ISN, False), BusinessObjects.MTMoveGE)
+        Dim MTMoveDoc = DirectCast(Context.BOS.CS().LoadDocument(BusinessObjects.DocumentType.MTMoveDoc, ISN, False), BusinessObjects.MTMoveGE)
         Dim MTMoveSpecionToExport As MTMoveSpecificationRow
         If MTMoveDoc IsNot Nothing Then
             Dim MTMoveDocInfo As New MTMoveDocInfo
@@ -257,9 +257,7 @@ Public Function CreateCashInDoc(ByVal sessionId As Guid, ByVal seqNumber As Inte
                 End If
             End If
             Context.BOS.BeginTrans()
-            ' Cash receipts use InsertOrUpdateDocuments, while the stock transfer and manual
-            ' journal orders use InsertDocuments.
-            .Import(Context.BOS, Core.Exchange.ImportMode.InsertOrUpdateDocuments)
+            .Import(Context.BOS, Core.Exchange.ImportMode.PreserveState)
             Context.BOS.CommitTrans()
             ' The desk counter advances only when the desk was found with a non-empty NextNumIn
             ' and the saved number equals it after trimming. The counter belongs to the cash desk,
@@ -275,7 +273,7 @@ Public Function CreateCashInDoc(ByVal sessionId As Guid, ByVal seqNumber As Inte
 End Function
 Public Function LoadCashInDoc(ByVal sessionId As Guid, ByVal seqNumber As Integer, ByVal ISN As Guid) As CashInDocInfo Implements IAccountantService.LoadCashInDoc
     Using Context = SessionsManager.GetCallContext(sessionId, seqNumber)
-        Dim CashInDoc = DirectCast(Context.BOS.CS().LoadDocument(BusinessObjects.DocumentType.CashIn, ISN, False), BusinessObjects.CashIn)
+        Dim CashInDoc = DirectCast(Context.BOS.CS().LoadDocument(BusinessObjects.DocumentType.CashInDoc, ISN, False), BusinessObjects.CashIn)
         If CashInDoc IsNot Nothing Then
             ' Store field names differ from the exchange names: DocDate, DocNum, CurrCode, Summ
             ' and SummNCC.
@@ -330,7 +328,7 @@ Public Function CreateCashOutDoc(ByVal sessionId As Guid, ByVal seqNumber As Int
                 End If
             End If
             Context.BOS.BeginTrans()
-            .Import(Context.BOS, Core.Exchange.ImportMode.InsertOrUpdateDocuments)
+            .Import(Context.BOS, Core.Exchange.ImportMode.PreserveState)
             Context.BOS.CommitTrans()
             ' The same rule as for receipts, applied to the desk's NextNumOut counter through
             ' UpdateNextNumberForCashOut.
@@ -344,7 +342,7 @@ Public Function CreateCashOutDoc(ByVal sessionId As Guid, ByVal seqNumber As Int
 End Function
 Public Function LoadCashOutDoc(ByVal sessionId As Guid, ByVal seqNumber As Integer, ByVal ISN As Guid) As CashOutDocInfo Implements IAccountantService.LoadCashOutDoc
     Using Context = SessionsManager.GetCallContext(sessionId, seqNumber)
-        Dim CashOutDoc = DirectCast(Context.BOS.CS().LoadDocument(BusinessObjects.DocumentType.CashOut, ISN, False), BusinessObjects.CashOut)
+        Dim CashOutDoc = DirectCast(Context.BOS.CS().LoadDocument(BusinessObjects.DocumentType.CashOutDoc, ISN, False), BusinessObjects.CashOut)
         If CashOutDoc IsNot Nothing Then
             ' PassportNumber is read from NPassport.
             Return New CashOutDocInfo() With {
@@ -378,7 +376,7 @@ Public Function CreateMemOrderDoc(ByVal sessionId As Guid, ByVal seqNumber As In
             ' list it starts with.
             If MemOrderDocInfo.ManualEntriesList IsNot Nothing Then .ManualEntriesList = MemOrderDocInfo.ManualEntriesList
             Context.BOS.BeginTrans()
-            .Import(Context.BOS, Core.Exchange.ImportMode.InsertDocuments)
+            .Import(Context.BOS, Core.Exchange.ImportMode.PreserveState)
             Context.BOS.CommitTrans()
 
             ' MemOrderNumber advances only when the saved number matches it after trimming, and

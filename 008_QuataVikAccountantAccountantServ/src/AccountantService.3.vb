@@ -22,7 +22,7 @@ Partial Public Class AccountantService
 
             ' DirectCast throws if the document loaded for this ISN is not an MTInvoiceGE. A
             ' missing document falls through to return Nothing.
-            Dim DBDoc = DirectCast(cc.BOS.CS.LoadDocument(DocumentType.MTInvoice, ISN, False), MTInvoiceGE)
+            Dim DBDoc = DirectCast(cc.BOS.CS.LoadDocument(DocumentType.MTInvoiceDoc, ISN, False), BusinessObjects.MTInvoiceGE)
 
             If DBDoc IsNot Nothing Then
                 Dim resultDocInfo As New MTInvoiceGEDocInfo
@@ -205,7 +205,7 @@ Partial Public Class AccountantService
                     .BuyerChiefAccountantPost = MTInvoiceRetailDocInfo.BuyerChiefAccountantPost
                     .BuyerChiefAccountantName = MTInvoiceRetailDocInfo.BuyerChiefAccountantName
                 Else
-                    Dim partner As New Partner(cc.BOS, .BuyerCode, True)
+                    Dim partner As New BusinessObjects.Partner(cc.BOS, .BuyerCode, True)
 
                     ' Contract number and date fall back to the partner only when the request left
                     ' them empty.
@@ -347,7 +347,7 @@ Partial Public Class AccountantService
             ' Import runs between BeginTrans and CommitTrans, so the commit happens only after
             ' Import returns without an exception.
             cc.BOS.BeginTrans()
-            DBDoc.Import(cc.BOS, ImportMode.Import)
+            DBDoc.Import(cc.BOS, ImportMode.PreserveState)
             cc.BOS.CommitTrans()
 
             ' The number sequence advances only when this document used the current next number,

@@ -47,7 +47,7 @@ Partial Public Class AccountantService
             ' If Import throws, CommitTrans is not reached and the counter update below is
             ' skipped.
             CallContext.BOS.BeginTrans()
-            pt.Import(CallContext.BOS, ImportMode.OnDuplicateKeyIgnore)
+            pt.Import(CallContext.BOS, ImportMode.PreserveState)
             CallContext.BOS.CommitTrans()
 
             ' The counter advances only when the saved number equals the current counter
@@ -164,7 +164,7 @@ Partial Public Class AccountantService
             ' copied at all. Each field prefers the client value and falls back to the partner
             ' record.
             If Not String.IsNullOrWhiteSpace(mt.BuyerCode) Then
-                Dim buyerPartner = New Partner(CallContext.BOS, mt.BuyerCode, True)
+                Dim buyerPartner = New BusinessObjects.Partner(CallContext.BOS, mt.BuyerCode, True)
                 ' Contract number and date are taken from the partner only when the client
                 ' left them empty. Each is checked separately.
                 If String.IsNullOrWhiteSpace(mt.ContractNumber) Then
@@ -214,8 +214,8 @@ Partial Public Class AccountantService
                     mt.ShippingAddressEnd = storage.Address
                 End If
             End If
-            ' NotSet leaves the document's own default in place instead of overwriting it.
-            If MTReturnFromCustomerDocInfo.TransportType <> TraficTypeEnum.NotSet Then
+            ' None leaves the document's own default in place instead of overwriting it.
+            If MTReturnFromCustomerDocInfo.TransportType <> TransportTypeEnum.None Then
                 mt.TransportType = MTReturnFromCustomerDocInfo.TransportType
             End If
             mt.DriverForeign = MTReturnFromCustomerDocInfo.DriverForeign
@@ -234,8 +234,8 @@ Partial Public Class AccountantService
 
             mt.CarNumber = MTReturnFromCustomerDocInfo.CarNumber
             mt.ShippingTrailer = MTReturnFromCustomerDocInfo.ShippingTrailer
-            ' As with transport type, NotSet keeps the document default.
-            If MTReturnFromCustomerDocInfo.ShippingCostsType <> PayerTypeEnum.NotSet Then
+            ' As with transport type, None keeps the document default.
+            If MTReturnFromCustomerDocInfo.ShippingCostsType <> ShippingCostsTypeEnum.None Then
                 mt.ShippingCostsType = MTReturnFromCustomerDocInfo.ShippingCostsType
             End If
             mt.ShippingCostsSumm = MTReturnFromCustomerDocInfo.ShippingCostsSumm
@@ -343,7 +343,7 @@ Partial Public Class AccountantService
             End If
 
             CallContext.BOS.BeginTrans()
-            mt.Import(CallContext.BOS, ImportMode.OnDuplicateKeyIgnore)
+            mt.Import(CallContext.BOS, ImportMode.PreserveState)
             CallContext.BOS.CommitTrans()
 
             ' Same rule as for payment orders: the return counter advances only when this

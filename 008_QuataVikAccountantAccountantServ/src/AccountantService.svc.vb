@@ -101,11 +101,11 @@ Partial Public Class AccountantService
 
             ' Import runs inside a transaction that is committed only after Import returns.
             callContext.BOS.BeginTrans()
-            Partner.Import(callContext.BOS)
+            Partner.Import(callContext.BOS, ImportMode.PreserveState)
             callContext.BOS.CommitTrans()
             'Если пересчитали следующее значение из базы переносим его в настройки клиентских параметров
             If callContext.BOS.Params.NextPartner.Trim() = Partner.Code.Trim() Then
-                callContext.BOS.Params.NextPartner = NextDocNum(Partner.Code, 12)
+                callContext.BOS.Params.NextPartner = StringExtension.NextDocNum(Partner.Code, 12)
             End If
             ' The returned id is read from Partner after Import, not from the request.
             Return Partner.PartnerID
@@ -358,11 +358,11 @@ Partial Public Class AccountantService
             Material.MTSaleExpenseAcc = MaterialInfo.SaleExpenseAcc
 
             CallContext.BOS.BeginTrans()
-            Material.Import(CallContext.BOS)
+            Material.Import(CallContext.BOS, ImportMode.PreserveState)
             CallContext.BOS.CommitTrans()
             'Если пересчитали следующее значение из базы переносим его в настройки клиентских параметров
             If CallContext.BOS.Params.NextMaterial.Trim() = Material.Code.Trim() Then
-                CallContext.BOS.Params.NextMaterial = NextDocNum(Material.Code, 20)
+                CallContext.BOS.Params.NextMaterial = StringExtension.NextDocNum(Material.Code, 20)
             End If
             Return Material.MTID
         End Using
@@ -402,7 +402,7 @@ Partial Public Class AccountantService
                     ' Acc is copied only on the import path, so an existing material's account
                     ' is never changed through this method.
                     Material.Acc = MaterialInfo.Acc
-                    Material.Import(CallContext.BOS)
+                    Material.Import(CallContext.BOS, ImportMode.PreserveState)
                 End If
             End If
             CallContext.BOS.CommitTrans()

@@ -131,7 +131,7 @@ Partial Public Class AccountantService
                 .DocHasSystemEntries = MTIncomeDocInfo.DocHasSystemEntries
             End With
             callContext.BOS.BeginTrans()
-            MTI.Import(callContext.BOS)
+            MTI.Import(callContext.BOS, ImportMode.PreserveState)
             callContext.BOS.CommitTrans()
             ' The counter is advanced only when this receipt actually used the current counter
             ' value. A caller-supplied number leaves it untouched. This runs after commit, so
@@ -151,7 +151,7 @@ Partial Public Class AccountantService
     ''' </summary>
     Public Function LoadMTIncomeDoc(sessionId As Guid, seqNumber As Integer, ISN As Guid) As MTIncomeGEDocInfo Implements IAccountantService.LoadMTIncomeDoc
         Using callContext = SessionsManager.GetCallContext(sessionId, seqNumber)
-            Dim MTI As BusinessObjects.MTIncomeGE = DirectCast(callContext.BOS.CS().LoadDocument(DocumentType.MTIncome, ISN, False), BusinessObjects.MTIncomeGE)
+            Dim MTI As BusinessObjects.MTIncomeGE = DirectCast(callContext.BOS.CS().LoadDocument(DocumentType.MTIncomeDoc, ISN, False), BusinessObjects.MTIncomeGE)
             If MTI IsNot Nothing Then
                 Dim MTIExportRes As New MTIncomeGEDocInfo()
                 With MTIExportRes
@@ -422,7 +422,7 @@ Partial Public Class AccountantService
                 .RefreshNumeration = False
             End With
             callContext.BOS.BeginTrans()
-            MTOExpDoc.Import(callContext.BOS)
+            MTOExpDoc.Import(callContext.BOS, ImportMode.PreserveState)
             callContext.BOS.CommitTrans()
             ' The overhead counter is advanced only if this document used its current value,
             ' and only after commit.

@@ -17,6 +17,6 @@ Public Class AccountantSessionsManager
 	Public Overrides Sub InitializeCore()
 		' The version comes from the BusinessObjects assembly, so it follows that assembly and
 		' not this service.
-		Core.SettingsHelper.InitCore(Core.SystemTypes.Accountant, Core.Localizations.Armenian, "AccMaster60", BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName().Version)
+		Core.SettingsHelper.InitCore(Core.SystemTypes.Accountant, Core.Localizations.Armenia, "AccMaster60", BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName().Version)
 	End Sub
 End Class
