@@ -188,6 +188,7 @@ namespace Microsoft.Office.Interop.Excel
             if (s != null && s.Length > 1 && s[0] == '=')
             {
                 Formula = s;
+                Value = null;
                 Calculate();
                 return;
             }

@@ -1,0 +1,148 @@
+Imports System.Threading
+Imports System.Windows.Forms
+Imports ElvoTro
+Imports Microsoft.Office.Core
+Imports Microsoft.Office.Interop
+Imports QuataVik.Accountant.BusinessObjects
+Imports Xunit
+
+''' <summary>
+''' The add-in's ribbon jobs as Excel runs them: on the Excel stand-in (stubs/Microsoft.Office.Interop.Excel), the
+''' add-in loaded through ThisAddIn and its buttons pressed through the ribbon. The add-in's dialogs are answered by a
+''' timer, so these tests need a display (Xvfb).
+''' </summary>
+Public Class Part016Tests
+    Implements IDisposable
+
+    Private Const AddInLink As String = "'C:\AddIns\SolrivikAddin.xla'!"
+
+    Private ReadOnly ExcelApp As New Excel.Application()
+    Private ReadOnly Book As Excel.Workbook
+    Private ReadOnly Ribbon As RibbonHost
+    Private ReadOnly Culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+    Private ReadOnly UICulture As Globalization.CultureInfo = Thread.CurrentThread.CurrentUICulture
+
+    Public Sub New()
+        Book = ExcelApp.Workbooks.Add()
+        Ribbon = New RibbonHost(New ThisAddIn().Start(ExcelApp, ExcelApp.COMAddIns.Add("ElvoTro")))
+    End Sub
+
+    ''' <summary>The add-in sets the thread's culture to its language; other tests get theirs back.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ModMain.BOS = Nothing
+        Thread.CurrentThread.CurrentCulture = Culture
+        Thread.CurrentThread.CurrentUICulture = UICulture
+    End Sub
+
+    ''' <summary>A session that counts as logged in, without a database: the formula jobs only ask whether one is open.</summary>
+    Private Class OpenSession
+        Inherits BusinessObjectsServer
+
+        Public Sub New()
+            MyBase.New("localhost")
+            Set_IsLoggedIn(True)
+        End Sub
+    End Class
+
+    ''' <summary>Presses a ribbon button and answers every dialog the add-in opens meanwhile; returns those dialogs.</summary>
+    Private Function Press(button As String, answer As DialogResult) As List(Of Form)
+        Dim seen As New List(Of Form)
+        Using timer As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                           If f.Modal AndAlso Not seen.Contains(f) Then
+                                               seen.Add(f)
+                                               f.DialogResult = answer
+                                           End If
+                                       Next
+                                   End Sub
+            timer.Start()
+            Ribbon.Execute(button)
+        End Using
+        Return seen
+    End Function
+
+    <Fact>
+    Public Sub EncodeThenDecodeFormulas_TurnsEverySheetsFormulasIntoTextAndBack()
+        ModMain.BOS = New OpenSession()
+        Dim sheet1 As Excel.Worksheet = Book.Worksheets(1)
+        Dim sheet2 As Excel.Worksheet = Book.Worksheets.Add()
+        sheet1.Range("A1").Value = 10
+        sheet1.Range("A2").Formula = "=A1*2"
+        sheet1.Range("B1").Formula = "=" & AddInLink & "Precision()*100"
+        sheet2.Range("C3").Formula = "=Sheet1!A1+1"
+
+        Press("EncodeFormulas", DialogResult.OK)
+
+        Assert.Equal(Chr(7) & "=A1*2", sheet1.Range("A2").Value)
+        Assert.Equal(Chr(7) & "=" & AddInLink & "Precision()*100", sheet1.Range("B1").Value)
+        Assert.Equal(Chr(7) & "=Sheet1!A1+1", sheet2.Range("C3").Value)
+        Assert.Equal(10.0, sheet1.Range("A1").Value)
+
+        Press("DecodeFormulas", DialogResult.OK)
+
+        Assert.Equal("=A1*2", sheet1.Range("A2").Formula)
+        Assert.Equal(20.0, sheet1.Range("A2").Value)
+        Assert.Equal("=" & AddInLink & "Precision()*100", sheet1.Range("B1").Formula)
+        Assert.Equal(200.0, sheet1.Range("B1").Value)
+        Assert.Equal(11.0, sheet2.Range("C3").Value)
+    End Sub
+
+    <Fact>
+    Public Sub EncodeFormulas_OnAProtectedSheetPassesOverLockedCells_AndWithoutASessionDoesNothing()
+        Dim sheet As Excel.Worksheet = Book.Worksheets(1)
+        sheet.Range("A1").Formula = "=1+1"
+        sheet.Range("A2").Formula = "=2+2"
+
+        Press("EncodeFormulas", DialogResult.OK)
+        Assert.Equal("=1+1", sheet.Range("A1").Formula)
+
+        ModMain.BOS = New OpenSession()
+        sheet.Range("A2").Locked = False
+        sheet.Protect()
+        Press("EncodeFormulas", DialogResult.OK)
+
+        Assert.Equal("=1+1", sheet.Range("A1").Formula)
+        Assert.Equal(Chr(7) & "=2+2", sheet.Range("A2").Formula)
+    End Sub
+
+    <Fact>
+    Public Sub PasteValues_TurnsTheAddInsFormulasIntoTheirValues_AndKeepsOtherFormulas()
+        ModMain.BOS = New OpenSession()
+        Dim sheet As Excel.Worksheet = Book.Worksheets(1)
+        sheet.Range("A1").Formula = "=" & AddInLink & "Precision()*100"
+        sheet.Range("A2").Formula = "=A1+1"
+        sheet.Range("A3").Formula = "='C:\Books\[Rates.xls]Sheet1'!$A$1"
+
+        Press("PasteValues", DialogResult.Yes)
+
+        Assert.Equal("200", sheet.Range("A1").Formula)
+        Assert.Equal(200.0, sheet.Range("A1").Value)
+        Assert.Equal("=A1+1", sheet.Range("A2").Formula)
+        Assert.Equal("='C:\Books\[Rates.xls]Sheet1'!$A$1", sheet.Range("A3").Formula)
+        Dim links As Array = Book.LinkSources(1)
+        Assert.Equal(1, links.Length)
+        Assert.Equal("C:\Books\Rates.xls", links.GetValue(1))
+    End Sub
+
+    <Fact>
+    Public Sub Connect_WithoutAReachableSqlServer_ReportsTheFailureAndStaysUnconnected()
+        ' This machine, on a port where no SQL Server listens.
+        ModMain.gServername = "localhost,1"
+        Dim reported As Exception = Nothing
+        Dim report As ThreadExceptionEventHandler = Sub(sender, e) reported = e.Exception
+        AddHandler Application.ThreadException, report
+        Dim seen As List(Of Form)
+        Try
+            seen = Press("Connect", DialogResult.Cancel)
+        Finally
+            RemoveHandler Application.ThreadException, report
+        End Try
+
+        Assert.Contains(seen, Function(f) TypeOf f Is LoginForm)
+        Assert.NotNull(reported)
+        Assert.False(ModMain.Connector.IsConnected())
+        Assert.Equal("", ModMain.gUserName)
+        Assert.Equal("", ExcelApp.StatusBar)
+    End Sub
+End Class
