@@ -58,7 +58,7 @@ Public Class Mapper
                     dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Decimal
                 End If
                 dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
-                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(Controls.PopupCalcEditExt), "ColumnDisplayTemplate"))
+                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate"))
                 If sourceColumn1.Format = String.Empty Then
                     dxColumn1.EditSettings.DisplayFormat = DecimalExtension.GetCurrencyFormat(16, 2)
                 Else
@@ -75,7 +75,7 @@ Public Class Mapper
                     Return column
                 End If
                 dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
-                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(Controls.PopupCalcEditExt), "ColumnDisplayTemplate"))
+                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate"))
                 dxColumn1.EditSettings.DisplayFormat = sourceColumn1.Format
 
             Case QuataVik.Core.DataColumnType.String
