@@ -120,12 +120,12 @@ Public Class AccountingDatabase
                 For Each UAR As UserAccessRow In mUsersAccess
                     ' These are six CanAccessDB calls per user, all on the same open master
                     ' connection.
-                    UAR.Accounting = .CanAccessDB(UAR.UserID, DBName, DataModelType.mtAccounting, cn)          ' обязательно аккаунтинг
-                    UAR.Materials = .CanAccessDB(UAR.UserID, DBName, DataModelType.mtMaterials, cn)            ' материалы (фактура)
-                    UAR.ShortLifeItems = .CanAccessDB(UAR.UserID, DBName, DataModelType.mtShortLifeItems, cn)  ' краткосрочка
-                    UAR.Salary = .CanAccessDB(UAR.UserID, DBName, DataModelType.mtSalary, cn)                  ' зарплата
-                    UAR.FixedAssets = .CanAccessDB(UAR.UserID, DBName, DataModelType.mtFixedAssets, cn)        ' основные средства
-                    UAR.Bank = .CanAccessDB(UAR.UserID, DBName, DataModelType.mtBank, cn)        ' банк
+                    UAR.Accounting = .CanAccessDB(UAR.UserID, DBName, Common.SubSystemTypes.AccountantSS, cn)          ' обязательно аккаунтинг
+                    UAR.Materials = .CanAccessDB(UAR.UserID, DBName, Common.SubSystemTypes.MaterialsSS, cn)            ' материалы (фактура)
+                    UAR.ShortLifeItems = .CanAccessDB(UAR.UserID, DBName, Common.SubSystemTypes.ShortLifeItemsSS, cn)  ' краткосрочка
+                    UAR.Salary = .CanAccessDB(UAR.UserID, DBName, Common.SubSystemTypes.SalarySS, cn)                  ' зарплата
+                    UAR.FixedAssets = .CanAccessDB(UAR.UserID, DBName, Common.SubSystemTypes.FixedAssetsSS, cn)        ' основные средства
+                    UAR.Bank = .CanAccessDB(UAR.UserID, DBName, Common.SubSystemTypes.BankSS, cn)        ' банк
                 Next
             End With
         End Using

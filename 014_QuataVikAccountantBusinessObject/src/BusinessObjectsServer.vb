@@ -112,7 +112,7 @@ Public Class BusinessObjectsServer
         Dim subSystems As New List(Of Short)
         ' These six subsystems are the ones this product passes to the connections manager at
         ' login.
-        subSystems.AddRange({SubSystemType.svcAccounts, SubSystemType.svcEUResidue, SubSystemType.svc3rdCReminder, SubSystemType.svcVATExemption, SubSystemType.svcSales, SubSystemType.svcReports})
+        subSystems.AddRange({Common.SubSystemTypes.AccountantSS, Common.SubSystemTypes.SalarySS, Common.SubSystemTypes.FixedAssetsSS, Common.SubSystemTypes.MaterialsSS, Common.SubSystemTypes.ShortLifeItemsSS, Common.SubSystemTypes.BankSS})
         mConnectionsManager.Authenticate(serverName, userName, dbName, password, subSystems, checkSubSystems)
         ' IsLoggedIn is set only if the connections manager's Authenticate returned without
         ' throwing.

@@ -67,7 +67,7 @@ Partial Public Class CommonServices
                    .CommandText &= " FROM SALES AS S WITH(#Lock#)  " + _
                                    "  INNER JOIN MATERIALS AS M WITH(#Lock#)          " + _
                                    "  ON (S.fITEMID = M.fMTID " + _
-                                   "          AND  S.fITEMTYPE = '" & CInt(T6ItemTypes.Material) & "') "
+                                   "          AND  S.fITEMTYPE = '" & CInt(InvoiceRowType.Materials) & "') "
                    ' GR is joined only in the case where the group predicate below uses it. Keep
                    ' this condition the same as the ElseIf that adds the GR predicates.
                    If MTID <= 0 AndAlso Not String.IsNullOrWhiteSpace(MaterialGroup) Then
@@ -121,7 +121,7 @@ Partial Public Class CommonServices
                    .CommandText &= " FROM SALES AS S WITH(#Lock#)  " + _
                                    "  INNER JOIN SERVICES AS SERV WITH(#Lock#)          " + _
                                    "  ON (S.fITEMID = SERV.fSERVID " + _
-                                   "          AND  S.fITEMTYPE = '" & CInt(T6ItemTypes.Service) & "') "
+                                   "          AND  S.fITEMTYPE = '" & CInt(InvoiceRowType.Services) & "') "
                    If ServiceID <> -1 Then
                        .CommandText &= " AND S.fITEMID = @ServID "
                        .Parameters.Add("@ServID", SqlDbType.Int).Value = ServiceID
@@ -147,7 +147,7 @@ Partial Public Class CommonServices
                    .CommandText &= " FROM SALES AS S WITH(#Lock#)  " + _
                                    "  INNER JOIN FAINVNUM AS F WITH(#Lock#)          " + _
                                    "  ON (S.fITEMID = F.fINVNUMID " + _
-                                   "          AND  S.fITEMTYPE = '" & CInt(T6ItemTypes.FA) & "') "
+                                   "          AND  S.fITEMTYPE = '" & CInt(InvoiceRowType.FixedAssets) & "') "
                    If FAID <> -1 Then
                        .CommandText &= " AND S.fITEMID = @FAID "
                        .Parameters.Add("@FAID", SqlDbType.Int).Value = FAID

@@ -187,7 +187,7 @@ Partial Public Class CommonServices
                                                 ' looked up as a service. An unknown code leaves
                                                 ' ItemID unset without error, and the later checks
                                                 ' that need the item are skipped.
-                                                If .ItemType = CStr(MaterialType.mtType) Then
+                                                If .ItemType = CStr(InvoiceRowType.Materials) Then
                                                     mt = myBOS.Cache.Materials.GetMaterialByCode(.ItemCode, True)
                                                     If mt IsNot Nothing Then
                                                         .ItemID = mt.MTID
@@ -203,13 +203,13 @@ Partial Public Class CommonServices
                                                     End If
                                                 End If
                                             Case "Unit"
-                                                If .ItemType = CStr(MaterialType.mtType) Then
+                                                If .ItemType = CStr(InvoiceRowType.Materials) Then
                                                     ' Units are compared trimmed and exactly, and only
                                                     ' when the item was found.
                                                     If mt IsNot Nothing AndAlso mt.Unit.Trim <> rec.Value.Trim Then
                                                         Throw New Core.ASException(String.Format(Resources.Resources.QntUnitMismatch, mt.MTCode, rec.Value.Trim, mt.Unit.Trim))
                                                     End If
-                                                ElseIf .ItemType = CStr(MaterialType.srvType) Then
+                                                ElseIf .ItemType = CStr(InvoiceRowType.Services) Then
                                                     If srv IsNot Nothing AndAlso srv.Unit.Trim <> rec.Value.Trim Then
                                                         Throw New Core.ASException(String.Format(Resources.Resources.ServiceQntUnitMismatch, srv.ServCode, rec.Value.Trim, srv.Unit.Trim))
                                                     End If
@@ -228,9 +228,9 @@ Partial Public Class CommonServices
                                                 ' otherwise a fractional quantity passes.
                                                 If unt IsNot Nothing AndAlso unt.Fraction = False Then
                                                     If CDec(.Quantity) <> Fix(.Quantity) Then
-                                                        If .ItemType = CStr(MaterialType.mtType) AndAlso mt IsNot Nothing Then
+                                                        If .ItemType = CStr(InvoiceRowType.Materials) AndAlso mt IsNot Nothing Then
                                                             Throw New Core.ASException(String.Format(Resources.Resources.MTQntUnitHavntFractionalPart, mt.MTCode))
-                                                        ElseIf .ItemType = CStr(MaterialType.srvType) AndAlso srv IsNot Nothing Then
+                                                        ElseIf .ItemType = CStr(InvoiceRowType.Services) AndAlso srv IsNot Nothing Then
                                                             Throw New Core.ASException(String.Format(Resources.Resources.ServiceQntUnitHasntFractionalPart, srv.ServCode))
                                                         End If
                                                     End If
@@ -258,7 +258,7 @@ Partial Public Class CommonServices
                                         ' Material rows start from the option accounts and then
                                         ' take each of the material's own accounts that is not
                                         ' blank.
-                                        If .ItemType = CStr(MaterialType.mtType) Then
+                                        If .ItemType = CStr(InvoiceRowType.Materials) Then
 
                                             onStorage = True
                                             .ExpenseSyntAcc = myBOS.Params.MTSaleExpenseAcc

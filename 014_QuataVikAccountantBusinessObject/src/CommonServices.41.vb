@@ -162,7 +162,7 @@ Partial Public Class CommonServices
                                                 .CostSumma = (.CostPrice * .Quantity).RoundAs(2)
                                         End Select
                                     Next
-                                    .ItemType = CommonConst.ItemType.Goods
+                                    .ItemType = InvoiceRowType.Materials
                                     ' Rows are numbered from 0, and MaxRowId ends up as the
                                     ' row count. For example, three rows get IDs 0, 1 and 2,
                                     ' and MaxRowId is 3.

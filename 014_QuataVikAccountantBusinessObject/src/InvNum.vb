@@ -1920,7 +1920,7 @@ Public Class InvNum
                                 " SELECT 1 ELSE SELECT 0 "
                 ' ItemType goes in as the digit text of the enum value, to fit a one-character
                 ' column.
-                .Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(CInt(ItemType.FixedAsset))
+                .Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(CInt(InvoiceRowType.FixedAssets))
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(
                         String.Format(Resources.Resources.ExistDocumentWithSpecifiedInventoryCard,

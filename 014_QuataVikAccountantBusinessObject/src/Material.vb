@@ -825,7 +825,7 @@ Public Class Material
                               " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                               " SELECT 1 ELSE SELECT 0 "
                 ' @ItemType is added once; the two following queries only change its value.
-                .Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(ItemType.FreeMaterial)
+                .Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(InvoiceRowType.Materials)
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode, Core.Resources.Invoice))
                 End If
@@ -836,7 +836,7 @@ Public Class Material
                                " WHERE LIST.fITEMTYPE = @ItemType AND LIST.fITEMID = @MTID   " &
                                " AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                                " SELECT 1 ELSE SELECT 0 "
-                .Parameters("@ItemType").Value = CStr(ItemType.FreeMaterial)
+                .Parameters("@ItemType").Value = CStr(InvoiceRowType.Materials)
                 If CShort(.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedMaterial, MTCode, Resources.Resources.DocMTReturnFromCustomer))
                 End If

@@ -450,7 +450,7 @@ Public Class Service
 
                 ' Parameters stay on the command across queries. @ServID serves all three, and
                 ' @ItemType is added here and only reassigned for the third query.
-                sc.Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(ExchangeComplectItemType.Service)
+                sc.Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(InvoiceRowType.Services)
                 If CShort(sc.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedService, Me.ServCode, QuataVik.Core.Resources.Invoice))
                 End If
@@ -461,7 +461,7 @@ Public Class Service
                                            " WHERE LIST.fITEMTYPE = @ItemType AND LIST.fITEMID = @ServID " & _
                                            "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & ") " & _
                                              " SELECT 1 ELSE SELECT 0 "
-                sc.Parameters("@ItemType").Value = CStr(ExchangeComplectItemType.Service)
+                sc.Parameters("@ItemType").Value = CStr(InvoiceRowType.Services)
                 If CShort(sc.ExecuteScalar) > 0 Then
                     Throw New ASException(String.Format(Resources.Resources.ExistTypeOfDocumentWithSpecifiedService, Me.ServCode, Resources.Resources.DocMTComplectationShort))
                 End If

@@ -991,12 +991,12 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
                     , fPARTYMETHOD, fROWID 
                     , fQUANTITY, fINITPRICE, fDISCOUNT, fPRICE, fSUMMA, fSUMMA1, fENVFEEPERCENT, fENVFEESUMMA, fVAT, fACCINCOME) 
                SELECT fISN, fROWNUM, fITEMTYPE, fITEMID, fITEMNAME, fUNITBRIEF 
-                    , CASE WHEN fITEMTYPE = ']]></String>.Value & CInt(SubjectTypes.Material) &
+                    , CASE WHEN fITEMTYPE = ']]></String>.Value & CInt(InvoiceRowType.Materials) &
                 <String><![CDATA['
                            THEN '001'
                            ELSE ''
                       END 
-                    , CASE WHEN fITEMTYPE = ']]></String>.Value & CInt(SubjectTypes.Material) &
+                    , CASE WHEN fITEMTYPE = ']]></String>.Value & CInt(InvoiceRowType.Materials) &
                 <String><![CDATA['
                            THEN ']]></String>.Value & parameterBookValue & <String><![CDATA['
                            ELSE ''

@@ -40,7 +40,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                     .CommandText = " SELECT fISN " &
                                    "       , dbo.asf_GetRekvValue(fBODY, 'DISCOUNT') AS DISCOUNT " &
                                    " FROM DOCUMENTS " &
-                                   " WHERE fDOCTYPE = " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) &
+                                   " WHERE fDOCTYPE = " & CType(DocumentType.MTInvoiceDoc, Byte) &
                                    "    AND dbo.asf_GetRekvValue(fBODY, 'VATTYPE')  = '2' " &
                                    "  AND fISN IN (SELECT fISN FROM DOCUMENTSLOG " &
                                    "                GROUP BY fISN, fOP " &
@@ -108,14 +108,14 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                     .CommandText = " SELECT fISN, fDOCTYPE" &
                                    " , dbo.asf_GetRekvValue(fBODY, 'VATTYPE') AS VATType " &
                                    " FROM DOCUMENTS" &
-                                   " WHERE " & StringExtension.CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", False)
+                                   " WHERE " & StringExtension.CreateListCondition("+ " & CType(DocumentType.MTInvoiceDoc, Byte) & " " & CType(DocumentType.MTReturnFromCustomerDoc, Byte), "fDOCTYPE", " ", False)
 
                     Using MTISNAndType As SqlDataReader = .ExecuteReader
                         With MTISNAndType
                             Do While .Read
                                 ' Sale invoices go to the first list and every other type read
                                 ' goes to the second.
-                                If .GetByte(.GetOrdinal("fDOCTYPE")) = CType(ACC_DOC_TYPES.SaleInvoice, Byte) Then
+                                If .GetByte(.GetOrdinal("fDOCTYPE")) = CType(DocumentType.MTInvoiceDoc, Byte) Then
                                     arrRG14AndRN14.Add(New KeyValuePair(Of Guid, String)(.GetGuid(.GetOrdinal("fISN")), .GetString(.GetOrdinal("VATType"))))
                                 Else
                                     arrOtherMTInvoiceRetailWithOutLog.Add(New KeyValuePair(Of Guid, String)(.GetGuid(.GetOrdinal("fISN")), .GetString(.GetOrdinal("VATType"))))
@@ -178,7 +178,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                 .CommandText = " SELECT fISN " _
                                & " FROM DOCUMENTS " _
                                & " WHERE fDOCSTATE = " & CType(DocumentState.Saved, Byte) _
-                               & StringExtension.CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
+                               & StringExtension.CreateListCondition("+ " & CType(DocumentType.MTInvoiceDoc, Byte) & " " & CType(DocumentType.MTReturnFromCustomerDoc, Byte), "fDOCTYPE", " ", True) _
                                & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.Created, Byte) & ")" _
                                & " ORDER BY fDATE, fORDERNUM "
                 Using SRdr As SqlDataReader = .ExecuteReader()
@@ -236,7 +236,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                                 End If
                                 ' Only goods rows have batch allocations, so service rows are not
                                 ' touched.
-                                If MTInvoiceRow.ItemType = CType(ItemType.Good, String) Then
+                                If MTInvoiceRow.ItemType = CType(InvoiceRowType.Materials, String) Then
                                     fnd = New MTRowFindPredicate(MTInvoiceRow.RowID)
                                     ' These are the batches that the predicate picks for this
                                     ' RowID. With no batches nothing is written for the row.
@@ -293,7 +293,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                 .CommandText = " SELECT fISN " _
                                & " FROM DOCUMENTS " _
                                & " WHERE fDOCSTATE = " & CType(DocumentState.Saved, Byte) _
-                               & StringExtension.CreateListCondition("+ " & CType(ACC_DOC_TYPES.SaleInvoice, Byte) & " " & CType(ACC_DOC_TYPES.ReturnFromClient, Byte), "fDOCTYPE", " ", True) _
+                               & StringExtension.CreateListCondition("+ " & CType(DocumentType.MTInvoiceDoc, Byte) & " " & CType(DocumentType.MTReturnFromCustomerDoc, Byte), "fDOCTYPE", " ", True) _
                                & " AND fISN NOT IN (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & CType(DocumentLogOp.Created, Byte) & ")" _
                                & " ORDER BY fDATE, fORDERNUM "
                 Using SRdr As SqlDataReader = .ExecuteReader()
@@ -344,7 +344,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                                     CalcRowSumm = RoundAs(MTInvoiceRow.Summa1 * doc.CurrExChngRate / doc.CurrExChngBase, 2)
                                     CalcRowCurSumm = MTInvoiceRow.Summa1
                                 End If
-                                If MTInvoiceRow.ItemType = CType(ItemType.Good, String) Then
+                                If MTInvoiceRow.ItemType = CType(InvoiceRowType.Materials, String) Then
                                     fnd = New MTRowFindPredicate(MTInvoiceRow.RowID)
                                     MTList = doc.MTExpDocSelectedPartiesList.FindAll(AddressOf fnd.FindGridRowGtZeroQtyInList)
                                     RowCurSummAccumulator = 0
@@ -535,12 +535,12 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                     'DOCUMENTS
                     .CommandText = "UPDATE DOCUMENTS " _
                                    & "    SET  fBODY = REPLACE (fBODY, 'DBCUR:' + @OldCurr, 'DBCUR:' + @NewCurr ) " _
-                                   & "WHERE  fDOCTYPE = " & CType(ACC_DOC_TYPES.Maneuvers, Byte)
+                                   & "WHERE  fDOCTYPE = " & CType(DocumentType.CurrencyConversionDoc, Byte)
                     .ExecuteNonQuery()
 
                     .CommandText = "UPDATE DOCUMENTS " _
                                    & "     SET  fBODY = REPLACE (fBODY, 'CRCUR:' + @OldCurr, 'CRCUR:' + @NewCurr ) " _
-                                   & "WHERE   fDOCTYPE = " & CType(ACC_DOC_TYPES.Maneuvers, Byte)
+                                   & "WHERE   fDOCTYPE = " & CType(DocumentType.CurrencyConversionDoc, Byte)
                     .ExecuteNonQuery()
 
                     'PATTERNS

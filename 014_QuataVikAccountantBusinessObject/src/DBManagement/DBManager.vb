@@ -240,12 +240,12 @@ Partial Public Class DBManager
                     ' execution continues to CreateNewDB.
                     mBOS.BeginTrans(xConn)
                     DPS.Add(DBName, Caption, xConn)
-                    DPS.AddUserDB(xUserID, DBName, Modules.General, True, xConn)
-                    DPS.AddUserDB(xUserID, DBName, Modules.TRD, True, xConn)
-                    DPS.AddUserDB(xUserID, DBName, Modules.ASG, True, xConn)
-                    DPS.AddUserDB(xUserID, DBName, Modules.BnkMng, True, xConn)
-                    DPS.AddUserDB(xUserID, DBName, Modules.CshMng, True, xConn)
-                    DPS.AddUserDB(xUserID, DBName, Modules.Fixture, True, xConn)
+                    DPS.AddUserDB(xUserID, DBName, Common.SubSystemTypes.AccountantSS, True, xConn)
+                    DPS.AddUserDB(xUserID, DBName, Common.SubSystemTypes.MaterialsSS, True, xConn)
+                    DPS.AddUserDB(xUserID, DBName, Common.SubSystemTypes.SalarySS, True, xConn)
+                    DPS.AddUserDB(xUserID, DBName, Common.SubSystemTypes.BankSS, True, xConn)
+                    DPS.AddUserDB(xUserID, DBName, Common.SubSystemTypes.ShortLifeItemsSS, True, xConn)
+                    DPS.AddUserDB(xUserID, DBName, Common.SubSystemTypes.FixedAssetsSS, True, xConn)
                     mBOS.CommitTrans(xConn)
                 Catch ex As Exception
                     mBOS.RollBackTrans(xConn)

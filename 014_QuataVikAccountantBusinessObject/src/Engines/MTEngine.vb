@@ -1382,7 +1382,7 @@ Namespace Engines
                         .Add("@Analytic1", SqlDbType.NVarChar, 12).Value = mBaseDocument.AnalyticGroup1
                         .Add("@Analytic2", SqlDbType.NVarChar, 12).Value = mBaseDocument.AnalyticGroup2
 
-                        .Add("@ItemType", SqlDbType.Char, 1).Value = CStr(ItemTypes.Material)
+                        .Add("@ItemType", SqlDbType.Char, 1).Value = CStr(InvoiceRowType.Materials)
                         .Add("@ItemID", SqlDbType.Int).Value = MTID
                         .Add("@Qty", SqlDbType.Money)
                         .Add("@CostSumm", SqlDbType.Money)
@@ -1504,7 +1504,7 @@ Namespace Engines
                     .Parameters.Add("@Storage", SqlDbType.NChar, 3).Value = Storage
                     .Parameters.Add("@Analytic1", SqlDbType.NVarChar, 12).Value = mBaseDocument.AnalyticGroup1
                     .Parameters.Add("@Analytic2", SqlDbType.NVarChar, 12).Value = mBaseDocument.AnalyticGroup2
-                    .Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(ItemTypes.Material)
+                    .Parameters.Add("@ItemType", SqlDbType.Char, 1).Value = CStr(InvoiceRowType.Materials)
                     .Parameters.Add("@ItemID", SqlDbType.Int).Value = MTID
                     .Parameters.Add("@Qty", SqlDbType.Money).Value = Qty
                     .Parameters.Add("@CostSumm", SqlDbType.Money).Value = CostSumm

@@ -294,14 +294,14 @@ Namespace Reports
                 .Unit = reader.GetString(fUnitOrdinal)
                 ' Materials take their brief unit name from the cached dictionary, and stay empty
                 ' if the unit code is absent. Other item types read fUNITBRIEF from the query.
-                If .ItemType = CStr(ItemType.Material) Then
+                If .ItemType = CStr(InvoiceRowType.Materials) Then
                     If QntUnits.ContainsKey(.Unit) Then
                         .UnitBrief = QntUnits(.Unit)
                     End If
                     .Material = BOS.Cache.Materials.GetMaterialByID(.ItemID)
                 Else
                     .UnitBrief = reader.GetString(fUnitBriefOrdinal)
-                    If .ItemType = CStr(ItemType.Service) Then
+                    If .ItemType = CStr(InvoiceRowType.Services) Then
                         .Service = BOS.Cache.Services.GetServiceByID(.ItemID)
                     End If
                 End If
@@ -363,7 +363,7 @@ Namespace Reports
 
                 If ShowMTAdditionalColumns Then
                     ' Workpieces have no CPA code read, so CPACode stays empty for them.
-                    If .ItemType <> CStr(ItemType.WorkPiece) Then
+                    If .ItemType <> CStr(InvoiceRowType.FixedAssets) Then
                         .CPACode = reader.GetString(fCPACodeOrdinal)
                     End If
                     .VAT = reader.GetBoolean(fVATOrdinal)
@@ -383,7 +383,7 @@ Namespace Reports
 
                 ' Batch columns exist only when ShowByDiffParties is set, and only material rows
                 ' read them.
-                If ShowByDiffParties AndAlso .ItemType = CStr(ItemType.Material) Then
+                If ShowByDiffParties AndAlso .ItemType = CStr(InvoiceRowType.Materials) Then
                     ' Expense method "5" rows carry no batch data: the batch columns are not read,
                     ' PartyPartID is set to -1 and the captions are blanked.
                     If .MTExpMethod = "5" Then
