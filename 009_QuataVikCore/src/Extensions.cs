@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Data.SqlClient;
 using System.Globalization;
 using System.Linq;
 using System.Text;
@@ -109,6 +110,11 @@ namespace QuataVik.Core
             return list.Contains(value);
         }
 
+        public static bool Inlist(this byte value, params byte[] list)
+        {
+            return list.Contains(value);
+        }
+
         public static bool Inlist(this int value, params int[] list)
         {
             return list.Contains(value);
@@ -120,11 +126,16 @@ namespace QuataVik.Core
         }
 
         /// <summary>
-        /// An enum against codes of its underlying type, e.g. DocType.Inlist(New Short() {5, 7}).
+        /// An enum against plain codes, e.g. DocType.Inlist(New Short() {5, 7}) or EntryState.Inlist(2, 3).
         /// </summary>
         public static bool Inlist<T>(this T value, params short[] list) where T : struct, Enum
         {
             return list.Contains(Convert.ToInt16(value));
+        }
+
+        public static bool Inlist<T>(this T value, params int[] list) where T : struct, Enum
+        {
+            return list.Contains(Convert.ToInt32(value));
         }
 
         /// <summary>
@@ -155,6 +166,24 @@ namespace QuataVik.Core
         }
 
         /// <summary>
+        /// Reads a day-month-year date with any one-character separators, "31.12.2020" or
+        /// "31/12/2020"; anything after the year (a time) is ignored.
+        /// </summary>
+        public static DateTime DDMMYYYYToDate(this string value)
+        {
+            string text = value.Trim();
+            return new DateTime(int.Parse(text.Substring(6, 4)), int.Parse(text.Substring(3, 2)), int.Parse(text.Substring(0, 2)));
+        }
+
+        /// <summary>
+        /// The column's text, or an empty string for NULL.
+        /// </summary>
+        public static string GetstringNotNull(this SqlDataReader reader, int ordinal)
+        {
+            return reader.IsDBNull(ordinal) ? "" : reader.GetString(ordinal);
+        }
+
+        /// <summary>
         /// Splits a multi-select value such as "1, 2,3" into its trimmed, non-empty codes.
         /// </summary>
         public static List<string> SplitSelected(this string value)
@@ -180,7 +209,7 @@ namespace QuataVik.Core
         /// are split by separator. With withAnd the condition starts with " AND ", so it can be
         /// appended to a WHERE clause; an empty list then adds nothing, otherwise it is "1 = 1".
         /// </summary>
-        public static string CreateListCondition(string list, string field, string separator, bool withAnd)
+        public static string CreateListCondition(this string list, string field, string separator, bool withAnd)
         {
             string value = (list ?? "").Trim();
             bool notIn = value.StartsWith("-");
