@@ -1171,7 +1171,7 @@ Public Class Employee
         .CommandText = " IF EXISTS(SELECT * FROM DOCUMENTS " _
                        & "  WHERE (fEMPLIDRESPIN  = @EmplID " _
                        & "      OR fEMPLIDRESPOUT = @EmplID)   " _
-                       & "    AND NOT fDOCSTATE = " & CByte(DocState.Confirmed) _
+                       & "    AND NOT fDOCSTATE = " & CByte(DocumentState.Deleted) _
                        & ")  SELECT 1 ELSE SELECT 0 "
 
         ' Only documents not in Confirmed state block deletion; each query returns 1 or 0, read
@@ -1184,7 +1184,7 @@ Public Class Employee
                        & "                      ON (FAOPER.fISN = D.fISN) " _
                        & " WHERE (FAOPER.fEMPLIDRESPIN  = @EmplID " _
                        & "     OR FAOPER.fEMPLIDRESPOUT = @EmplID)   " _
-                       & "   AND NOT D.fDOCSTATE = " & CByte(DocState.Confirmed) _
+                       & "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) _
                        & ")  SELECT 1 ELSE SELECT 0 "
 
         If CShort(.ExecuteScalar) > 0 Then Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ExistDocumentWithSpecifiedEmployee, EmployeeCode))
@@ -1195,7 +1195,7 @@ Public Class Employee
                        & "              INNER JOIN DOCUMENTS AS D " _
                        & "                      ON (FAOPER.fISN = D.fISN) " _
                        & " WHERE LIST.fEMPLIDRESP = @EmplID " _
-                       & "   AND NOT D.fDOCSTATE = " & CByte(DocState.Confirmed) _
+                       & "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) _
                        & ")  SELECT 1 ELSE SELECT 0 "
 
         If CShort(.ExecuteScalar) > 0 Then Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.FACantDeleteEmplFA, EmployeeCode))

@@ -633,7 +633,7 @@ Public Class FAAMT_Amortisation
                 Catch ex As Exception
                 End Try
                 '   Если последнего документа нет или он нужного типа, то можно удалять
-                If DocOrder = Guid.Empty OrElse BOS.CS.GetDocumentDocType(DocOrder).Inlist(OrderType.Reduce, OrderType.Residue) Then
+                If DocOrder = Guid.Empty OrElse BOS.CS.GetDocumentDocType(DocOrder).Inlist(DocumentType.FAAMT_AmortisationDoc, DocumentType.FASTR_StartDateDoc) Then
                     IsAllowDeleteFinDraft = True
                 End If
             End If

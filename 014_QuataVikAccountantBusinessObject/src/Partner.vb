@@ -817,7 +817,7 @@ Public Class Partner
                        "   INNER JOIN DOCUMENTS AS D " &
                        "           ON (DE.fBASE = D.fISN) " &
                        " WHERE (DE.fPARTDBID = @PartID OR DE.fPARTCRID = @PartID) " &
-                       "   AND NOT D.fDOCSTATE = " & DocState.Erased & " "
+                       "   AND NOT D.fDOCSTATE = " & DocumentState.Deleted & " "
         Using dr As SqlClient.SqlDataReader = .ExecuteReader
           With dr
             If .Read Then
@@ -832,7 +832,7 @@ Public Class Partner
         .CommandText = " IF EXISTS(SELECT * FROM DOCUMENTS " &
                        "  WHERE (fPARTID = @PartID " &
                        "     OR (fCRPARTID = @PartID AND fDOCTYPE = " & DocumentType.CurrencyConversionDoc & ")) " &
-                       "    AND NOT fDOCSTATE = " & DocState.Erased & ")" &
+                       "    AND NOT fDOCSTATE = " & DocumentState.Deleted & ")" &
                        "  SELECT 1 ELSE SELECT 0 "
         ' The IF EXISTS query returns 1 or 0, so CShort only ever sees those two values.
         If CShort(.ExecuteScalar) > 0 Then
@@ -873,7 +873,7 @@ Public Class Partner
                        "              INNER JOIN DOCUMENTS AS D " &
                        "                      ON (LIST.fISN = D.fISN) " &
                        "  WHERE LIST.fPARTID = @PartID " &
-                       "    AND NOT D.fDOCSTATE = " & DocState.Erased & ")" &
+                       "    AND NOT D.fDOCSTATE = " & DocumentState.Deleted & ")" &
                        "  SELECT 1 ELSE SELECT 0 "
         If CShort(.ExecuteScalar) > 0 Then
           Throw New QuataVik.Core.ASException(String.Format(Resources.Resources.PartnerExistenceInTableByField, "GROUPREVALUATIONLIST", "fPARTID"))

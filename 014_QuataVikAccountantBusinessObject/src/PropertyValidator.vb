@@ -63,7 +63,7 @@ Public Class PropertyValidator
         If String.IsNullOrWhiteSpace(fh.Code) Then
             info.ErrorType = ErrorType.Critical
             info.ErrorText = String.Format(Resources.Resources.WgNoSuchFeeHoldCode, value)
-        ElseIf fh.FeeHoldType = CStr(enFeeHoldType.SysFees) Then
+        ElseIf fh.FeeHoldType = CStr(FeeHoldType.sSystemFeesHolds) Then
             info.ErrorType = ErrorType.Critical
             info.ErrorText = Resources.Resources.FeeHoldValidate
         End If

@@ -90,7 +90,7 @@ Public Class QWIncomeRem
 	Public Sub New(BOS As BusinessObjectsServer, mISN As Guid)
 		MyBase.New(BOS, True, "")
 		' Manual is the default type. ParseBody overwrites it for a loaded document.
-		_CreateType = CStr(modMainENUM.MTInputType.Manual)
+		_CreateType = CStr(QWMTIncomeRemCreateTypes.Manual)
 		CurrCode = BOS.NCC()
 		MTList = New List(Of QWIncomeRemSpecificationRow)
 		' Guid.Empty means a new, unsaved document, so nothing is loaded.
@@ -294,7 +294,7 @@ Public Class QWIncomeRem
 				'если пытаемся сохранить в проект документ любого класса кроме 
 				'прихода с нулевой себестоимостью, то удаляем все проводки документа
 				' в противном случае - перевод в проект не разрешен и генерируется ошибка
-				If CreateType = CStr(modMainENUM.DocType.Archivation) Then
+				If CreateType = CStr(QWMTIncomeRemCreateTypes.ClosingYear) Then
 					Throw New ASException(Resources.Resources.ArchivationMTQWRemDraftNotPermitted)
 				Else
 					QWEngine.DeleteTrans(True)

@@ -573,10 +573,10 @@ Public Class ReceivedService
 			vatAmount = BOS.CS.CalcVATAmountByType(Row.Summa, VATType, 2)
 			' With VAT type "1" and the VATInExpense method, VAT is added on top of the row
 			' amount. If Summa is 100 and vatAmount is 20, the expense entry is 120.
-			If IncludeVATInExpense AndAlso VATInclusionMethod = CStr(VATInclusionMethodTypes.VATInExpense) AndAlso VATType = "1" AndAlso Row.VAT Then
+			If IncludeVATInExpense AndAlso VATInclusionMethod = CStr(VATInclusionMethods.NotInVATTurn) AndAlso VATType = "1" AndAlso Row.VAT Then
 				mSummCurr = Row.Summa + vatAmount
 			ElseIf VATType = "2" AndAlso Row.VAT AndAlso
-			   (Not IncludeVATInExpense OrElse VATInclusionMethod = CStr(VATInclusionMethodTypes.ARMSignal)) Then
+			   (Not IncludeVATInExpense OrElse VATInclusionMethod = CStr(VATInclusionMethods.InVATTurn)) Then
 				mSummCurr = Row.Summa - vatAmount
 			Else
 				mSummCurr = Row.Summa
@@ -631,7 +631,7 @@ Public Class ReceivedService
 			' the row's expense account. These entries are collected apart and appended after
 			' the total VAT entry.
 			If VATType.Inlist({"1", "2"}) AndAlso Row.VAT AndAlso vatAmount > 0 AndAlso
-			   ReceivedType = "1" AndAlso IncludeVATInExpense AndAlso VATInclusionMethod = CStr(VATInclusionMethodTypes.ARMSignal) Then
+			   ReceivedType = "1" AndAlso IncludeVATInExpense AndAlso VATInclusionMethod = CStr(VATInclusionMethods.InVATTurn) Then
 				mDbAnalytic1 = ""
 				mDbAnalytic2 = ""
 				If ParamAnalyticsCount <> 0 AndAlso Not String.IsNullOrWhiteSpace(Row.SyntAcc) Then
@@ -666,7 +666,7 @@ Public Class ReceivedService
 		If VATType.Inlist({"1", "2"}) AndAlso SummVAT > 0 AndAlso ReceivedType = "1" Then
 			' AndAlso binds tighter than OrElse. This reads as "VAT not included in expense,
 			' or included using the ARMSignal method".
-			If Not IncludeVATInExpense OrElse IncludeVATInExpense AndAlso VATInclusionMethod = CStr(VATInclusionMethodTypes.ARMSignal) Then
+			If Not IncludeVATInExpense OrElse IncludeVATInExpense AndAlso VATInclusionMethod = CStr(VATInclusionMethods.InVATTurn) Then
 				mDbSyntAcc = mVatAcc
 				mCrAnalytic1 = ""
 				mCrAnalytic2 = ""

@@ -37,8 +37,8 @@ Public Class SyntAccPartGroupRevaluation
         MyBase.New(bos, True)
         ' In ConvertMode both analytic flags stay False, so Load reads no analytic columns.
         If Not bos.ConvertMode Then
-            IsAnalytic1Enabled = bos.Params.AnalyticsCount <> EParamOptions.ZeroAnalytic
-            IsAnalytic2Enabled = bos.Params.AnalyticsCount = EParamOptions.TwoAnalytic
+            IsAnalytic1Enabled = bos.Params.AnalyticsCount <> NoAnalyticAccount
+            IsAnalytic2Enabled = bos.Params.AnalyticsCount = TwoAnalyticAccount
         End If
 
         If isn = Guid.Empty Then Return

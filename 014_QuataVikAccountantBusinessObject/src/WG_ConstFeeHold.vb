@@ -752,7 +752,7 @@ Public Class WG_ConstFeeHold
                                        " FROM WENTRIES" & _
                                        " WHERE fEMPLID = @EmplID AND fDATE = @Date " & _
                                        "      AND (" & _
-                                       "fFHTYPE = '" & FHTYPE_INCOME.FEEHOLD_TYPE_ANALIZ & "' OR " & QuataVik.Core.StringExtension.CreateListCondition("+ 920 921 922 924", "fFEEHOLD", " ", False) & ") " & _
+                                       "fFHTYPE = '" & CInt(FeeHoldType.sFees) & "' OR " & QuataVik.Core.StringExtension.CreateListCondition("+ 920 921 922 924", "fFEEHOLD", " ", False) & ") " & _
                                        "GROUP BY fFHINCOMETYPE "
 
                         .Parameters.Add("@EmplID", SqlDbType.Int).Value = row.EmplID

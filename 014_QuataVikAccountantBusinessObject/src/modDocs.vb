@@ -1817,7 +1817,7 @@ Module modDocs
 
             cmd.CommandText =
             " IF EXISTS(SELECT fISN FROM  DOCUMENTS  WHERE fEMPLIDRESPIN = @EmplID AND fISN <> @ISN AND " &
-            " fDOCTYPE = @DocType AND fDOCSTATE = " & CByte(DocState.State_Affirm) & ") " &
+            " fDOCTYPE = @DocType AND fDOCSTATE = " & CByte(DocumentState.Saved) & ") " &
             " SELECT 1 ELSE SELECT 0 "
 
             With cmd.Parameters
@@ -1849,7 +1849,7 @@ Module modDocs
                 " FROM DOCUMENTS  " &
                 " WHERE fEMPLIDRESPIN = @EmplID" &
                 "    AND fDATE = @DocDate" &
-                "   AND fDOCTYPE = @DocType AND fDOCSTATE = " & CByte(DocState.State_Affirm) & " "
+                "   AND fDOCTYPE = @DocType AND fDOCSTATE = " & CByte(DocumentState.Saved) & " "
             With cmd.Parameters
                 .Add("@EmplID", SqlDbType.Int).Value = emplօyeeID
                 .Add("@DocDate", SqlDbType.SmallDateTime).Value = docDate

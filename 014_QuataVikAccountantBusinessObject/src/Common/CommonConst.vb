@@ -531,6 +531,15 @@ Namespace Common
             Exported = 2
         End Enum
 
+        ''' <summary>
+        ''' How a received service's VAT is counted: 1 into the expense, not the VAT turnover; 2 into the
+        ''' VAT turnover.
+        ''' </summary>
+        Public Enum VATInclusionMethods As Short
+            NotInVATTurn = 1
+            InVATTurn = 2
+        End Enum
+
         Public Enum ElSupportSystem As Short
             InternetBank = 1
             ClientBank = 2

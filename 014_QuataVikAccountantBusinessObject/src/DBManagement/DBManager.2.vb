@@ -657,7 +657,7 @@ Partial Public Class DBManager
                                 " WHERE MTHI.fOP = 'R' " &
                                 " AND dbo.asf_GetRekvValue(D.fBODY, 'VATTYPE') = '2' " &
                                 " AND MTHI.fBASE IN   " &
-                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & eDOCUMENTSLOGOpCode.cDOC_OP_CALCPRICE & ") "
+                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & DocumentLogOp.SystemEntriesGenerated & ") "
                 ' The parameter is typed Money, so the VAT rate reaches SQL Server as money, not
                 ' as a float.
                 .Parameters.Add("@ConstVAT", SqlDbType.Money)
@@ -671,7 +671,7 @@ Partial Public Class DBManager
                                 " WHERE SALES.fOP = 'R' " &
                                 " AND dbo.asf_GetRekvValue(D.fBODY, 'VATTYPE') = '2' " &
                                 " AND SALES.fBASE IN   " &
-                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & eDOCUMENTSLOGOpCode.cDOC_OP_CALCPRICE & ") "
+                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & DocumentLogOp.SystemEntriesGenerated & ") "
                 .Parameters("@ConstVAT").Value = mBOS.Params.VAT
                 .ExecuteNonQuery()
 
@@ -685,7 +685,7 @@ Partial Public Class DBManager
                                 " WHERE MTHI.fOP = 'T' " &
                                 " AND dbo.asf_GetRekvValue(D.fBODY, 'VATTYPE') = '5' " &
                                 " AND MTHI.fBASE IN   " &
-                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & eDOCUMENTSLOGOpCode.cDOC_OP_CALCPRICE & ") "
+                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & DocumentLogOp.SystemEntriesGenerated & ") "
                 ' The same @ConstVAT parameter object is reused for all four updates, and only its
                 ' Value changes. From here on it carries VATIncluded instead of VAT.
                 .Parameters("@ConstVAT").Value = mBOS.Params.VATIncluded
@@ -698,7 +698,7 @@ Partial Public Class DBManager
                                 " WHERE SALES.fOP = 'T' " &
                                 " AND dbo.asf_GetRekvValue(D.fBODY, 'VATTYPE') = '5' " &
                                 " AND SALES.fBASE IN   " &
-                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & eDOCUMENTSLOGOpCode.cDOC_OP_CALCPRICE & ") "
+                                " (SELECT fISN FROM DOCUMENTSLOG WHERE fOP = " & DocumentLogOp.SystemEntriesGenerated & ") "
                 .Parameters("@ConstVAT").Value = mBOS.Params.VATIncluded
 
                 .ExecuteNonQuery()

@@ -230,12 +230,12 @@ Partial Public Class DBManager
                 ' After one run, no matching row keeps the old document type, so running this
                 ' again changes nothing. Each document also takes its date from the linked
                 ' operation.
-                .CommandText = "UPDATE DOC SET DOC.fDOCTYPE = " & CStr(DocType.FA_Invent) & _
+                .CommandText = "UPDATE DOC SET DOC.fDOCTYPE = " & CStr(DocumentType.FAPIO_PuttingIntoOperationDoc) & _
                                 "              , DOC.fDATE = OPER.fDATE" & _
                                 " FROM FAOPERATIONS AS OPER" & _
                                 " INNER JOIN DOCUMENTS AS DOC" & _
                                 "         ON OPER.fISN = DOC.fISN" & _
-                                " WHERE DOC.fDOCTYPE = " & CStr(DocType.Doc_18_Customer_Obl_Inc) & _
+                                " WHERE DOC.fDOCTYPE = " & CStr(DocumentType.FAStockTakingDoc) & _
                                 "   AND OPER.fOP = 'PIO' "
                 .ExecuteNonQuery()
             End With

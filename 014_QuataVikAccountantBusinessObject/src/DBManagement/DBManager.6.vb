@@ -460,11 +460,11 @@ Namespace DBManagement
                                     & "   INNER JOIN (" _
                                     & "              SELECT DISTINCT fISN " _
                                     & "              FROM DOCUMENTSLOG " _
-                                    & "              WHERE fOP = " & DocLogOpTypes.lgCONTR & ") AS L2 " _
+                                    & "              WHERE fOP = " & DocumentLogOp.Processed & ") AS L2 " _
                                     & "       ON (L1.fISN = L2.fISN) " _
                                     & " WHERE D.fDOCSTATE = " & DocumentState.Saved _
                                     & " " & "" _
-                                    & StringExtension.CreateListCondition("- " & DocLogOpTypes.lgCONTR & " " & DocLogOpTypes.lgCONTRV, "L1.fOP", " ", True) _
+                                    & StringExtension.CreateListCondition("- " & DocumentLogOp.Processed & " " & DocumentLogOp.MadeDraft, "L1.fOP", " ", True) _
                                     & " " & "" _
                                     & StringExtension.CreateListCondition("+ " & DocumentType.PayOrdDoc & " " & DocumentType.CashInDoc, "D.fDOCTYPE", " ", True) _
                                     & "   AND RTRIM(F.fVATTYPE) = ''" _

@@ -254,8 +254,8 @@ Partial Public Class DBManager
                 .CommandText = " UPDATE DOCUMENTS " & _
                                " SET fBODY = replace(fBODY, 'INCEXPSYNTACC', 'INCOMESYNTACC') + '" & vbCrLf & " " & _
                                             "EXPENSESYNTACC:' + dbo.asf_GetRekvValue(fBODY, 'INCEXPSYNTACC') + '" & vbCrLf & "' " & _
-                               "WHERE fDOCTYPE = " & BETypes.btIncExpOrder & " or " & _
-                               "       fDOCTYPE = " & BETypes.btIncExpOrderCash
+                               "WHERE fDOCTYPE = " & DocumentType.PayOrdDoc & " or " & _
+                               "       fDOCTYPE = " & DocumentType.CashOutDoc
                 .ExecuteNonQuery()
 
                 ' Same rewrite for expense lists: INCEXPACC becomes INCACC, and its old value is
@@ -263,7 +263,7 @@ Partial Public Class DBManager
                 .CommandText = " UPDATE DOCUMENTS " & _
                                " SET fBODY = replace(fBODY, 'INCEXPACC', 'INCACC')" & _
                                             " + '" & vbCrLf & " EXPACC:' + dbo.asf_GetRekvValue(fBODY, 'INCEXPACC') + '" & vbCrLf & "' " & _
-                               "WHERE fDOCTYPE = " & BETypes.btIncExpList & " "
+                               "WHERE fDOCTYPE = " & DocumentType.ReceivedServiceDoc & " "
                 .ExecuteNonQuery()
             End With
         End Using

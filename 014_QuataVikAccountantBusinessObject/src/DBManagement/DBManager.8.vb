@@ -239,7 +239,7 @@ Namespace DBManagement
         ' A NULL fBODY stays NULL, since NULL + text yields NULL under default settings.
         .CommandText = " UPDATE DOCUMENTS" &
                        " SET fBODY = fBODY + '" & vbNewLine & "PAYMENTTYPE" & ":" & "1" & vbNewLine & "'" &
-                       " WHERE " & StringExtension.CreateListCondition("+ " & WOrderOperationList.Type.ProducedByCommisioner & " " & WOrderOperationList.Type.ProducedDirectly, "fDOCTYPE", " ", False)
+                       " WHERE " & StringExtension.CreateListCondition("+ " & DocumentType.WG_PaymentDoc & " " & DocumentType.WG_PaymentsFromAccDoc, "fDOCTYPE", " ", False)
         .ExecuteNonQuery()
       End With
     End Using
@@ -364,7 +364,7 @@ Namespace DBManagement
     End If
 
     ' The parameter is written only when it is absent, so an existing setting is kept.
-    If Not xDBCreater.ExistsParameter(WgParamsEnum.WgUseHRSystem) Then
+    If Not xDBCreater.ExistsParameter(ParamManager.WgUseHRSystemID) Then
       Me.mBOS.Params.WgUseHRSystem = False
     End If
 

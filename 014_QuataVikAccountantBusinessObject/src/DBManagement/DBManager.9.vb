@@ -128,9 +128,9 @@ Partial Public Class DBManager
                 " UPDATE DOCUMENTS " & _
                 " Set fBODY = fBODY + '" & vbCrLf & "'" & _
                 " WHERE right(fBODY,2) <> '" & vbCrLf & "'" & _
-                "   AND (fDOCTYPE = " & CByte(DocTypeEnum.PlanBalance) & _
+                "   AND (fDOCTYPE = " & CByte(DocumentType.SyntAccRevaluationDoc) & _
                 " Or " & _
-                "       fDOCTYPE = " & CByte(DocTypeEnum.EndTermBalance) & ")"
+                "       fDOCTYPE = " & CByte(DocumentType.PartnerRevaluationDoc) & ")"
             comm.ExecuteNonQuery()
         End Using
 
@@ -282,9 +282,9 @@ Partial Public Class DBManager
                     ' all-zero GUID and -1, so both columns are filled before they are made NOT
                     ' NULL.
                     .CommandText = " UPDATE " & TBLNAME & _
-                                   "  SET fPARTYBASE = (CASE WHEN fITEMTYPE = '" & CInt(CliCustSelTypeEnum.Client) & "' THEN fISN" & _
+                                   "  SET fPARTYBASE = (CASE WHEN fITEMTYPE = '" & CInt(InvoiceRowType.Materials) & "' THEN fISN" & _
                                    "                         ELSE '00000000-0000-0000-0000-000000000000' END)" & _
-                                   "    , fPARTYROW = (CASE WHEN fITEMTYPE = '" & CInt(CliCustSelTypeEnum.Client) & "' THEN fROWID" & _
+                                   "    , fPARTYROW = (CASE WHEN fITEMTYPE = '" & CInt(InvoiceRowType.Materials) & "' THEN fROWID" & _
                                     " ELSE -1 END) "
                     .ExecuteNonQuery()
 

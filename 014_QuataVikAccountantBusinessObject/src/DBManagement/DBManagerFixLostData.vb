@@ -264,7 +264,7 @@ Partial Public Class DBManager
                         ' Cmd1 keeps its @ISN parameter, so the UPDATE hits the same document the
                         ' SELECT read. Nothing checks for an existing CALCDATE, so a second run
                         ' appends another line.
-                        .CommandText = " UPDATE DOCUMENTS SET fBODY = fBODY + '" & MyConvLib.br & "CALCDATE:" & CalcDate.FormatYYYYMMDD & MyConvLib.br & "' WHERE fISN = @ISN"
+                        .CommandText = " UPDATE DOCUMENTS SET fBODY = fBODY + '" & vbCrLf & "CALCDATE:" & CalcDate.FormatYYYYMMDD & vbCrLf & "' WHERE fISN = @ISN"
                         Cmd1.ExecuteNonQuery()
                     End If
                 End With

@@ -291,7 +291,7 @@ Namespace Directories
 								   "   INNER JOIN DOCUMENTS AS D " & _
 								   "           ON (DE.fBASE = D.fISN) " & _
 								   " WHERE (DE.fANALYTIC2DB = @Analytic2 OR DE.fANALYTIC2CR = @Analytic2) " & _
-								   "   AND NOT D.fDOCSTATE = " & CType(DocState.DELETED, String) & " "
+								   "   AND NOT D.fDOCSTATE = " & CType(DocumentState.Deleted, String) & " "
 					Using reader As SqlDataReader = .ExecuteReader
 						With reader
 							If .Read Then

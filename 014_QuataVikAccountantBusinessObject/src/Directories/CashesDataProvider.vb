@@ -244,11 +244,11 @@ Namespace Directories
         With cmd
           .Connection = BOS.Connection()
 
-          Dim cashWhere As String = " AND ((" & StringExtension.CreateListCondition("+ " & CByte(DatabaseType.CashIn) & " " & CByte(DatabaseType.CashOut),
+          Dim cashWhere As String = " AND ((" & StringExtension.CreateListCondition("+ " & CByte(DocumentType.CashInDoc) & " " & CByte(DocumentType.CashOutDoc),
                                                                                     "fDOCTYPE", " ", False) & _
                                     "    AND dbo.asf_GetRekvValue(fBODY, '" & "Cash".ToUpper() & "') = @CashDesk ) "
 
-          cashWhere += "  OR ( fDOCTYPE = " & CByte(DatabaseType.TransferSumFromCash) & "  AND " &
+          cashWhere += "  OR ( fDOCTYPE = " & CByte(DocumentType.MTInvoiceRetailDoc) & "  AND " &
                        "SUBSTRING(fSPEC," & 82 & "," & 8 & ")" & " = @CashDesk) "
           cashWhere += " )"
 

@@ -321,12 +321,12 @@ Namespace DirectoriesInner
       row = New CodeCaptionPairsRow
       ' Codes come from VATInclusionMethods and not from literals, so the stored values follow
       ' that type.
-      row.Code = VATInclusionMethods.fNotInVATTurn
+      row.Code = VATInclusionMethods.NotInVATTurn
       row.Caption = Resources.Resources.VATInclusionMethodNotIncludeInVATTurn
       MyBase.AddRow(row)
 
       row = New CodeCaptionPairsRow
-      row.Code = VATInclusionMethods.fInVATTurn
+      row.Code = VATInclusionMethods.InVATTurn
       row.Caption = Resources.Resources.VATInclusionMethodIncludeInVATTurn
       MyBase.AddRow(row)
 

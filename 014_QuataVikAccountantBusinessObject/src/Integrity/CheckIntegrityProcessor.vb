@@ -547,7 +547,7 @@ Namespace Integrity
           ' stored state and has no entries. A type that cannot create entries is reported if it
           ' has entries or draft entries.
           If BOS.CS.IsDocumentCannotStoreWithEmptyEntriesList(.DocType) Then
-            If Not .EntriesBase.HasValue AndAlso .fDocState = DocState.rsStored Then
+            If Not .EntriesBase.HasValue AndAlso .fDocState = DocumentState.Saved Then
               RaiseEvent IntegrityError(QuataVik.Core.Resources.CheCkDocsIntegrity, String.Format(Resources.DocumentEntriesNotExist, BOS.CS.ConfigureDocumentDescription(DocumentDescriptionMode.TypeDateNum, .DocTypeName, .DocNum, .Date, 0, 0)))
             End If
           ElseIf BOS.CS.IsDocumentCannotCreateAnyEntries(.DocType) Then

@@ -169,7 +169,7 @@ Namespace Reports
 
             ' Set before any command is built, since every table in the query carries the #Lock#
             ' hint.
-            Me.LockMode = LockHintMode.NoLock
+            Me.LockMode = LockReplacmentMode.ReadUnCommitted
 
             ' Both lookups are loaded once here, because every row reads OperName and CalcCaption
             ' from them.

@@ -101,7 +101,7 @@ Namespace Reports
                                   " WHERE EMPLBYDATE.fEMPLID NOT IN "
 
                         ' For type "3", a department entry after the clearing order, from a
-                        ' document of type WhereDocTypeEnum.et_835, removes the employee.
+                        ' document of type DocumentType.HR_OffOrderDoc, removes the employee.
                         If EmplListType = "3" Then
                             strText = strText & _
                             " ( SELECT fEMPLID " & _
@@ -110,7 +110,7 @@ Namespace Reports
                             " ON (PH.fISN = D.fISN) " & _
                             "  WHERE (PH.fORDERDATE > EMPLBYDATE.ORDERDATE AND PH.fORDERDATE < @Date " & _
                             "     AND PH.fEMPLID = EMPLBYDATE.fEMPLID) " & _
-                            "         AND D.fDOCTYPE = " & WhereDocTypeEnum.et_835 & " " & _
+                            "         AND D.fDOCTYPE = " & DocumentType.HR_OffOrderDoc & " " & _
                             " ) "
                         Else
                             ' For the other types, a later entry with a blank position removes the
