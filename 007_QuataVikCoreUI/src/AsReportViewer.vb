@@ -11,7 +11,6 @@ Imports DevExpress.Xpf.Charts
 Imports QuataVik.Core
 Imports System.Diagnostics.CodeAnalysis
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class AsReportViewer
     Inherits DevExpress.Xpf.Docking.DocumentPanel
 

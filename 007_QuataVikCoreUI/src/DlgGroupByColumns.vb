@@ -91,7 +91,7 @@ Public Class DlgGroupByColumns
 		End With
 
 		Dim AyControls As DocumentGridControl = AddGridControl(g, "Columns")
-		InnerGrid = AyControls.InnerGrid
+		InnerGrid = AyControls.Grid
 		InnerGrid.Name = "Columns"
 
 		GrdMng.Attach(InnerGrid)
@@ -101,7 +101,7 @@ Public Class DlgGroupByColumns
 		AddHandler GrdMng.Drop, AddressOf AddColumnToGrd
 		AddHandler InnerGrid.MouseDoubleClick, AddressOf MoveGridItem
 
-		With AyControls.InnerView
+		With AyControls.View
 			.EditorShowMode = EditorShowMode.MouseDownFocused
 		End With
 

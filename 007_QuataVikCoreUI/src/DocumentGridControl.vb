@@ -84,7 +84,6 @@ Public Class DocumentGridControl
         ButtonDelete = MakeButton("delete_16.png", QuataVik.Core.Resources.Delete & " (Ctrl+Del)", AddressOf ButtonDelete_Click)
         ButtonUp = MakeButton("arrow_up_16.png", UI.Resources.MoveUp, AddressOf ButtonUp_Click)
         ButtonDown = MakeButton("arrow_down_16.png", UI.Resources.MoveDown, AddressOf ButtonDown_Click)
-        If Not IsSupportDialogMode Then ButtonEdit.Visibility = Visibility.Collapsed
 
         Dim panel As New DockPanel()
         DockPanel.SetDock(ButtonsPanel, Dock.Left)
@@ -152,6 +151,12 @@ Public Class DocumentGridControl
             ConfigureButtons()
         End Set
     End Property
+
+    ''' <summary>
+    ''' A grid that supports dialog mode edits its rows in the grid itself while this is True, and
+    ''' through the *WithDialog events while it is False.
+    ''' </summary>
+    Public Property IsGridMode As Boolean
 
     ''' <summary>
     ''' Long captions wrap onto a second header line.
@@ -266,6 +271,7 @@ Public Class DocumentGridControl
         ButtonAdd.IsEnabled = Not IsReadOnly AndAlso AllowAdd
         ButtonDublicate.IsEnabled = Not IsReadOnly AndAlso AllowDublicate AndAlso hasRow
         ButtonEdit.IsEnabled = AllowEdit AndAlso hasRow
+        ButtonEdit.Visibility = If(DialogMode(), Visibility.Visible, Visibility.Collapsed)
         ButtonDelete.IsEnabled = Not IsReadOnly AndAlso AllowDelete AndAlso hasRow
         ButtonUp.IsEnabled = Not IsReadOnly AndAlso AllowMoveUp AndAlso hasRow
         ButtonDown.IsEnabled = Not IsReadOnly AndAlso AllowMoveDown AndAlso hasRow
@@ -279,7 +285,7 @@ Public Class DocumentGridControl
     ''' </summary>
     Public Sub InnerAddRow(ByVal e As DocumentGridAddingRowEventArgs)
         View.CommitEditing()
-        If mIsSupportDialogMode Then
+        If DialogMode() Then
             RaiseEvent AddingRowWithDialog(Me, e)
         Else
             RaiseEvent AddingRow(Me, e)
@@ -288,6 +294,10 @@ Public Class DocumentGridControl
         Dim handle As Integer = If(e.rowNumber >= 0, Grid.GetRowHandleByListIndex(e.rowNumber), Grid.GetRowHandleByVisibleIndex(Grid.VisibleRowCount - 1))
         FocusRow(handle, e.FocusFirstColumn)
     End Sub
+
+    Private Function DialogMode() As Boolean
+        Return mIsSupportDialogMode AndAlso Not IsGridMode
+    End Function
 
     Private Sub AddRow()
         If IsReadOnly OrElse Not AllowAdd Then Exit Sub
@@ -298,7 +308,7 @@ Public Class DocumentGridControl
         If IsReadOnly OrElse Not AllowDublicate OrElse Grid.VisibleRowCount = 0 Then Exit Sub
         View.CommitEditing()
         Dim e As New DocumentGridDublicatingRowEventArgs(Me, View.FocusedRowHandle)
-        If mIsSupportDialogMode Then
+        If DialogMode() Then
             RaiseEvent DublicatingRowWithDialog(Me, e)
         Else
             RaiseEvent DublicatingRow(Me, e)
@@ -420,7 +430,7 @@ Public Class DocumentGridControl
                 DublicateRow()
                 e.Handled = True
             Case Key.F4
-                If mIsSupportDialogMode Then
+                If DialogMode() Then
                     EditRow()
                     e.Handled = True
                 ElseIf TypeOf Grid.CurrentColumn Is DocumentGridColumn AndAlso CType(Grid.CurrentColumn, DocumentGridColumn).DropDownEnabled Then

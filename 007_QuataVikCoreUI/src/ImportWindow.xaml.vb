@@ -275,7 +275,7 @@ Public Class ImportWindow
     ''' Selection set keyed by row Number. The setter is idempotent: selecting a selected row or
     ''' clearing an unselected one does nothing.
     ''' </summary>
-    Default Private Property Selected(ByVal row As ContentRow) As Boolean
+    Private Property Selected(ByVal row As ContentRow) As Boolean
         Get
             Return SelectedRows.ContainsKey(row.Number)
         End Get

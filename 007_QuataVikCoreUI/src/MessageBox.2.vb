@@ -35,66 +35,6 @@ Partial Public Class MessageBox
 
     ''' <summary>Отображает диалоговое окно, в котором содержатся сообщение, возможные варианты ответа и кнопки.</summary> 
     ''' <param name="message">Сообщение диалогового окна.</param>
-    Public Shared Function Show(ByVal message As String) As MessageBoxResult
-        Dim wnd As New MessageBox
-        With wnd
-            .CreateMessageTextBox(message)
-            .CreateConfirmationButton()
-            .ShowDialog()
-            ' Closing the window without pressing a button leaves Tag as Nothing, which
-            ' converts to MessageBoxResult.None.
-            Return .Tag
-        End With
-    End Function
-
-    ''' <summary>Отображает диалоговое окно, в котором содержатся сообщение, возможные варианты ответа и кнопки.</summary> 
-    ''' <param name="message">Сообщение диалогового окна.</param>
-    ''' <param name="title">Название диалогового окна.</param>
-    Public Shared Function Show(ByVal message As String, ByVal title As String) As MessageBoxResult
-        Dim wnd As New MessageBox
-        With wnd
-            .Title = title
-            .CreateMessageTextBox(message)
-            .CreateConfirmationButton()
-            .ShowDialog()
-            Return .Tag
-        End With
-    End Function
-
-    ''' <summary>Отображает диалоговое окно, в котором содержатся сообщение, возможные варианты ответа и кнопки.</summary> 
-    ''' <param name="message">Сообщение диалогового окна.</param>
-    ''' <param name="title">Название диалогового окна.</param>
-    ''' <param name="Buttons">Кнопки, отображаемые в диалоговом окне.</param> 
-    Public Shared Function Show(ByVal message As String, ByVal title As String, ByVal Buttons As MessageBoxButton) As MessageBoxResult
-        Dim wnd As New MessageBox
-        With wnd
-            .Title = title
-            .CreateMessageTextBox(message)
-            ' A Buttons value outside these four cases adds no button at all, and the result
-            ' is then MessageBoxResult.None.
-            Select Case Buttons
-                Case MessageBoxButton.OK
-                    .CreateConfirmationButton()
-                Case MessageBoxButton.OKCancel
-                    .CreateConfirmationButton()
-                    .CreateEscapeButton()
-                Case MessageBoxButton.YesNo
-                    ' Buttons appear in call order, left to right, so the calls fix the order
-                    ' Yes, No, Cancel.
-                    .CreateYesButton()
-                    .CreateNoButton()
-                Case MessageBoxButton.YesNoCancel
-                    .CreateYesButton()
-                    .CreateNoButton()
-                    .CreateEscapeButton()
-            End Select
-            .ShowDialog()
-            Return .Tag
-        End With
-    End Function
-
-    ''' <summary>Отображает диалоговое окно, в котором содержатся сообщение, возможные варианты ответа и кнопки.</summary> 
-    ''' <param name="message">Сообщение диалогового окна.</param>
     ''' <param name="title">Название диалогового окна.</param>
     ''' <param name="Buttons">Кнопки, отображаемые в диалоговом окне.</param> 
     ''' <param name="CancelName">Название отменяющей кнопки, сопоставленное кнопке MessageBoxResult.Cancel.</param>
