@@ -294,67 +294,67 @@ Public Class BusinessObjectsServer
         End Get
     End Property
 
-    Public Function RSParams() As RSParamManager
+    Public Function RSParams() As RSParamManager Implements IBOSExtension.RSParams
         Return MyRSParams()
     End Function
 
-    Public Function ParamTaxCode() As String
+    Public Function ParamTaxCode() As String Implements IBOSExtension.ParamTaxCode
         Return Params.TaxCode
     End Function
 
 
-    Public Function GetShippingTypesDataProviderInnerDir(Optional IsExtented As Boolean = False, Optional IsGetLocalizationCulture As Boolean = False) As Core.GE.DirectoriesInner.ShippingTypesDataProvider
+    Public Function GetShippingTypesDataProviderInnerDir(Optional IsExtented As Boolean = False, Optional IsGetLocalizationCulture As Boolean = False) As Core.GE.DirectoriesInner.ShippingTypesDataProvider Implements IBOSExtension.GetShippingTypesDataProviderInnerDir
         Return New Core.GE.DirectoriesInner.ShippingTypesDataProvider(Me, IsExtented, IsGetLocalizationCulture)
     End Function
 
 
-    Public Function GetShippingCostsTypesDataProviderInnerDir(Optional IsGetLocalizationCulture As Boolean = False) As Core.GE.DirectoriesInner.ShippingCostsTypesDataProvider
+    Public Function GetShippingCostsTypesDataProviderInnerDir(Optional IsGetLocalizationCulture As Boolean = False) As Core.GE.DirectoriesInner.ShippingCostsTypesDataProvider Implements IBOSExtension.GetShippingCostsTypesDataProviderInnerDir
         Return New Core.GE.DirectoriesInner.ShippingCostsTypesDataProvider(Me, IsGetLocalizationCulture)
     End Function
 
 
-    Public Function GetTransportTypesDataProviderInnerDir(Optional IncludeCarsCarrier As Boolean = True, Optional IsGetLocalizationCulture As Boolean = False) As Core.GE.DirectoriesInner.TransportTypesDataProvider
+    Public Function GetTransportTypesDataProviderInnerDir(Optional IncludeCarsCarrier As Boolean = True, Optional IsGetLocalizationCulture As Boolean = False) As Core.GE.DirectoriesInner.TransportTypesDataProvider Implements IBOSExtension.GetTransportTypesDataProviderInnerDir
         Return New Core.GE.DirectoriesInner.TransportTypesDataProvider(Me, IncludeCarsCarrier, IsGetLocalizationCulture)
     End Function
 
-    Public Function GetImportFromJournalDataProviderInnerDir() As Core.GE.DirectoriesInner.ImportFromJournalDataProvider
+    Public Function GetImportFromJournalDataProviderInnerDir() As Core.GE.DirectoriesInner.ImportFromJournalDataProvider Implements IBOSExtension.GetImportFromJournalDataProviderInnerDir
         Return New Core.GE.DirectoriesInner.ImportFromJournalDataProvider(Me)
     End Function
 
-    Public Function GetRSServiceUsersDataProvider(users As List(Of ServiceUser)) As RSServiceUsersDataProvider
+    Public Function GetRSServiceUsersDataProvider(users As List(Of ServiceUser)) As RSServiceUsersDataProvider Implements IBOSExtension.GetRSServiceUsersDataProvider
         Return New RSServiceUsersDataProvider(Me, users)
     End Function
 
-    Public Function GetRSServiceUsersManagmentDataProvider(Login As String, Password As String) As RSServiceUsersManagmentDataProvider
+    Public Function GetRSServiceUsersManagmentDataProvider(Login As String, Password As String) As RSServiceUsersManagmentDataProvider Implements IBOSExtension.GetRSServiceUsersManagmentDataProvider
         Return New RSServiceUsersManagmentDataProvider(Me, Login, Password)
     End Function
 
-    Public Function GetRSServiceCarNumbersDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceCarNumbersDataProvider
+    Public Function GetRSServiceCarNumbersDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceCarNumbersDataProvider Implements IBOSExtension.GetRSServiceCarNumbersDataProvider
         Return New RSServiceCarNumbersDataProvider(Me, IdentityCallback)
     End Function
 
-    Public Function GetRSServiceWayBillTypesDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceWayBillTypesDataProvider
+    Public Function GetRSServiceWayBillTypesDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceWayBillTypesDataProvider Implements IBOSExtension.GetRSServiceWayBillTypesDataProvider
         Return New RSServiceWayBillTypesDataProvider(Me, IdentityCallback)
     End Function
 
-    Public Function GetRSServiceWayBillUnitsDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceWayBillUnitsDataProvider
+    Public Function GetRSServiceWayBillUnitsDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceWayBillUnitsDataProvider Implements IBOSExtension.GetRSServiceWayBillUnitsDataProvider
         Return New RSServiceWayBillUnitsDataProvider(Me, IdentityCallback)
     End Function
 
-    Public Function GetRSServiceTransportTypesDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceTransportTypesDataProvider
+    Public Function GetRSServiceTransportTypesDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceTransportTypesDataProvider Implements IBOSExtension.GetRSServiceTransportTypesDataProvider
         Return New RSServiceTransportTypesDataProvider(Me, IdentityCallback)
     End Function
 
-    Public Function GetRSServiceWayBillsDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceWayBillsDataProvider
+    Public Function GetRSServiceWayBillsDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceWayBillsDataProvider Implements IBOSExtension.GetRSServiceWayBillsDataProvider
         Return New RSServiceWayBillsDataProvider(Me, IdentityCallback)
     End Function
 
 
-    Public Function GetRSServiceInvoicesDataProvider(BuyerInvoices As Boolean, IdentityCallback As RSIdentityCallback) As RSServiceInvoicesDataProvider
+    Public Function GetRSServiceInvoicesDataProvider(BuyerInvoices As Boolean, IdentityCallback As RSIdentityCallback) As RSServiceInvoicesDataProvider Implements IBOSExtension.GetRSServiceInvoicesDataProvider
         Return New RSServiceInvoicesDataProvider(Me, IdentityCallback, BuyerInvoices)
     End Function
 
-    Public Function GetRSServiceReceivedWayBillsDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceReceivedWayBillsDataProvider
+    Public Function GetRSServiceReceivedWayBillsDataProvider(IdentityCallback As RSIdentityCallback) As RSServiceReceivedWayBillsDataProvider Implements IBOSExtension.GetRSServiceReceivedWayBillsDataProvider
         Return New RSServiceReceivedWayBillsDataProvider(Me, IdentityCallback)
     End Function
 
@@ -366,17 +366,17 @@ Public Class BusinessObjectsServer
         Return CS.ExistsMTIncomeByWayBillID(WayBillID, ReturnedISN)
     End Function
 
-    Public Function ExistsMTIncomeByWayBillID(WayBillID As String) As Boolean
+    Public Function ExistsMTIncomeByWayBillID(WayBillID As String) As Boolean Implements IBOSExtension.ExistsMTIncomeByWayBillID
         ' Passing Nothing to the ByRef Guid hands over a temporary, so the found document ISN is
         ' discarded and only existence is reported.
         Return CS.ExistsMTIncomeByWayBillID(WayBillID, Nothing)
     End Function
 
-    Public Function ExistsMTRetToSupByWayBillID(WayBillID As String, ByRef ReturnedISN As Guid) As Boolean
+    Public Function ExistsMTRetToSupByWayBillID(WayBillID As String, ByRef ReturnedISN As Guid) As Boolean Implements IBOSExtension.ExistsMTRetToSupByWayBillID
         Return CS.ExistsMTDocByTypeWayBillID(DocumentType.MTReturnToSupplierDoc, WayBillID, ReturnedISN)
     End Function
 
-    Public Function ExistsMTRetToSupByWayBillID(WayBillID As String) As Boolean
+    Public Function ExistsMTRetToSupByWayBillID(WayBillID As String) As Boolean Implements IBOSExtension.ExistsMTRetToSupByWayBillID
         Return CS.ExistsMTDocByTypeWayBillID(DocumentType.MTReturnToSupplierDoc, WayBillID, Nothing)
     End Function
 
@@ -385,7 +385,7 @@ Public Class BusinessObjectsServer
         Return CS.ExistsInvoiceByInvoiceID(InvoiceID, ReturnedISN)
     End Function
 
-    Public Function ExistsInvoiceByInvoiceID(InvoiceID As String) As Boolean
+    Public Function ExistsInvoiceByInvoiceID(InvoiceID As String) As Boolean Implements IBOSExtension.ExistsInvoiceByInvoiceID
         Return CS.ExistsInvoiceByInvoiceID(InvoiceID, Nothing)
     End Function
 
@@ -393,7 +393,7 @@ Public Class BusinessObjectsServer
         Return CS.ExistsDocumentByWayBillID(WayBillID, ShippingType, ReturnedISN)
     End Function
 
-    Public Function ExistsInvoiceOrMoveByWayBillID(WayBillID As String, ShippingType As GEConst.ShippingTypes) As Boolean
+    Public Function ExistsInvoiceOrMoveByWayBillID(WayBillID As String, ShippingType As GEConst.ShippingTypes) As Boolean Implements IBOSExtension.ExistsInvoiceOrMoveByWayBillID
         Return CS.ExistsDocumentByWayBillID(WayBillID, ShippingType, Nothing)
     End Function
 
@@ -401,7 +401,7 @@ Public Class BusinessObjectsServer
         Return CS.ExistsReceivedServiceByInvoiceID(InvoiceID, ReturnedISN)
     End Function
 
-    Public Function ExistsReceivedServiceByInvoiceID(InvoiceID As String) As Boolean
+    Public Function ExistsReceivedServiceByInvoiceID(InvoiceID As String) As Boolean Implements IBOSExtension.ExistsReceivedServiceByInvoiceID
         Return CS.ExistsReceivedServiceByInvoiceID(InvoiceID, Nothing)
     End Function
 

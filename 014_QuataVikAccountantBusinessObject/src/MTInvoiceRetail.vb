@@ -163,7 +163,7 @@ Public Class MTInvoiceRetail
             ' Everything below applies only to converted data. Normal documents take their rows
             ' from the database in InnerLoad.
             If BOS.ConvertMode Then
-                If DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                If DocType = DocumentType.MTInvoiceDoc Then
                     VATType = .GetString("VATType")
                 Else
                     ' Documents of other types keep only two VAT types: old "5" becomes "1" and
@@ -199,7 +199,7 @@ Public Class MTInvoiceRetail
                     Else
                         infRow.ItemType = CStr(CShort(InvoiceRowType.Services))
                     End If
-                    If DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                    If DocType = DocumentType.MTInvoiceDoc Then
                         ' For MTInvoiceDoc with VATType "2", VAT-flagged rows are recalculated.
                         ' InitPrice gets VAT of type "1" added, and Summa and Summa1 swap places.
                         If VATType = "2" AndAlso infRow.VAT Then
@@ -327,14 +327,14 @@ Public Class MTInvoiceRetail
         Dim index As Integer = 0
         If Not BOS.ConvertMode Then
             BuyerName = PartnerName
-            If DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc OrElse DocType = QuataVik.Core.DocumentType.MTReturnFromCustomerDoc Then
+            If DocType = DocumentType.MTInvoiceRetailDoc OrElse DocType = DocumentType.MTReturnFromCustomerDoc Then
                 ' SpecField layout: 13 characters of ECR check number, then 8 characters of
                 ' cash-desk code, both right-padded. GettingIdentifiersFromCodes builds the same
                 ' layout, so the widths must change in both places together.
                 ECRCheckNum = Left(SpecField, 13).TrimEnd
                 index += 13 ' ECR check number length
                 Cash = Mid(SpecField, index + 1, 8).TrimEnd
-                If DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc Then
+                If DocType = DocumentType.MTInvoiceRetailDoc Then
                     index = index + 8 'Cash length
                 End If
             End If
@@ -345,7 +345,7 @@ Public Class MTInvoiceRetail
         PartnerID = modDocs.GetPartnerIDFromPartnerCode(BOS, BuyerCode, Nothing)
         If Not BOS.ConvertMode Then
             PartnerName = BuyerName
-            If DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc OrElse DocType = QuataVik.Core.DocumentType.MTReturnFromCustomerDoc Then
+            If DocType = DocumentType.MTInvoiceRetailDoc OrElse DocType = DocumentType.MTReturnFromCustomerDoc Then
                 ' Writes the fixed-width layout that GettingCodesFromIdentifiers reads back.
                 SpecField = ECRCheckNum.LeftAlign(13) & Cash.LeftAlign(8)
             End If
@@ -487,7 +487,7 @@ Public Class MTInvoiceRetail
                         While .Read()
                             Dim line As New MTInvoiceSpecificationRow(Me)
                             ' InvoiceForPayDoc rows do not need a storage.
-                            If DocType = QuataVik.Core.DocumentType.InvoiceForPayDoc Then line.IsStorageRequired = False
+                            If DocType = DocumentType.InvoiceForPayDoc Then line.IsStorageRequired = False
                             line.ItemType = .GetString(itemTypePos)
                             line.ItemID = .GetInt32(itemIDPos)
                             line.ItemName = .GetString(itemNamePos)
@@ -572,7 +572,7 @@ Public Class MTInvoiceRetail
         ValidateDocument(sr)
 
         ' InvoiceForPayDoc writes no stock movements, so the stock engine is not set up for it.
-        If DocType <> QuataVik.Core.DocumentType.InvoiceForPayDoc Then
+        If DocType <> DocumentType.InvoiceForPayDoc Then
             MTEngine.Initialize()
         End If
         ' Entries are regenerated only on request and when the regeneration check passes. An
@@ -830,7 +830,7 @@ Public Class MTInvoiceRetail
                     ' expense.
                     MTEngine.MTExpSelectedPartiesList = MTExpDocSelectedPartiesList
                     Dim PartyID As Integer = modDocs.GetPartnerIDFromPartnerCode(BOS, BuyerCode, Nothing)
-                    If DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                    If DocType = DocumentType.MTInvoiceDoc Then
                         If VATType = "1" OrElse VATType = "2" Then
                             ' When no row has the VAT flag, or VATType is neither "1" nor "2",
                             ' VATRowNumber stays 0 and row 0 takes the whole SummVAT difference.
@@ -846,20 +846,20 @@ Public Class MTInvoiceRetail
                     For i As Integer = 0 To MTList.Count - 1
                         With MTList.Item(i)
                             'ИД56107
-                            If (.VAT AndAlso (((DocType = QuataVik.Core.DocumentType.MTInvoiceDoc) AndAlso (VATType = "2")) OrElse _
-                                ((DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc) AndAlso (VATType = "1")))) Then
+                            If (.VAT AndAlso (((DocType = DocumentType.MTInvoiceDoc) AndAlso (VATType = "2")) OrElse _
+                                ((DocType = DocumentType.MTInvoiceRetailDoc) AndAlso (VATType = "1")))) Then
                                 ' Only VAT-flagged rows in these two type combinations have VAT
                                 ' split out of Summa. Summa1 then holds the amount without VAT,
                                 ' which is passed to the stock engine.
-                                If DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc Then
+                                If DocType = DocumentType.MTInvoiceRetailDoc Then
                                     VATSumm = BOS.CS.CalcVATAmountByType(.Summa, "5", 2)
-                                ElseIf DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                                ElseIf DocType = DocumentType.MTInvoiceDoc Then
                                     VATSumm = BOS.CS.CalcVATAmountByType(.Summa, "2", 2)
                                 End If
                                 .Summa1 = .Summa - VATSumm
                             Else
                                 'Если тип документа счет-фактура а тип НДС включаемый, то отнимаем его.
-                                If .VAT AndAlso (DocType = QuataVik.Core.DocumentType.MTInvoiceDoc) AndAlso (VATType = "1") Then
+                                If .VAT AndAlso (DocType = DocumentType.MTInvoiceDoc) AndAlso (VATType = "1") Then
                                     VATSumm = BOS.CS.CalcVATAmountByType(.Summa, VATType, 2)
                                 Else
                                     VATSumm = 0
@@ -877,7 +877,7 @@ Public Class MTInvoiceRetail
                                 VATSumm = (VATSumm * CurrExChngRate / CurrExChngBase).RoundAs(2)
                             End If
 
-                            If DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                            If DocType = DocumentType.MTInvoiceDoc Then
                                 ' TotalSummaVAT already includes the current row when the
                                 ' correction below is applied, so the difference is taken against
                                 ' the running total up to this row.
@@ -918,7 +918,7 @@ Public Class MTInvoiceRetail
                                     .RowID, _
                                     PartyID, _
                                     String.Empty, _
-                                    If(DocType = QuataVik.Core.DocumentType.MTInvoiceDoc, "R", "T"), _
+                                    If(DocType = DocumentType.MTInvoiceDoc, "R", "T"), _
                                     .PartyMethod = QuataVik.Core.Resources.AutoSelection, _
                                     PartiesList, _
                                     TotalSummaVARR)
@@ -939,7 +939,7 @@ Public Class MTInvoiceRetail
                 ' UpdateMTHIRows is called with the buyer's ID.
                 If Not StoredInDb Then
                     MTEngine.MTExpSelectedPartiesList = MTExpDocSelectedPartiesList
-                    If DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                    If DocType = DocumentType.MTInvoiceDoc Then
                         If VATType = "1" OrElse VATType = "2" Then
                             For rowIndex As Integer = MTList.Count - 1 To 0 Step -1
                                 If MTList(rowIndex).VAT Then
@@ -952,17 +952,17 @@ Public Class MTInvoiceRetail
 
                     For i As Integer = 0 To MTList.Count - 1
                         With MTList.Item(i)
-                            If (.VAT AndAlso (((DocType = QuataVik.Core.DocumentType.MTInvoiceDoc) AndAlso (VATType = "2")) OrElse _
-                                 ((DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc) AndAlso (VATType = "1")))) Then
-                                If DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc Then
+                            If (.VAT AndAlso (((DocType = DocumentType.MTInvoiceDoc) AndAlso (VATType = "2")) OrElse _
+                                 ((DocType = DocumentType.MTInvoiceRetailDoc) AndAlso (VATType = "1")))) Then
+                                If DocType = DocumentType.MTInvoiceRetailDoc Then
                                     VATSumm = BOS.CS.CalcVATAmountByType(.Summa, "5", 2)
-                                ElseIf DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                                ElseIf DocType = DocumentType.MTInvoiceDoc Then
                                     VATSumm = BOS.CS.CalcVATAmountByType(.Summa, "2", 2)
                                 End If
                                 .Summa1 = .Summa - VATSumm
                             Else
                                 'Если тип документа счет-фактура а тип НДС включаемый, то отнимаем его.
-                                If .VAT AndAlso (DocType = QuataVik.Core.DocumentType.MTInvoiceDoc) AndAlso (VATType = "1") Then
+                                If .VAT AndAlso (DocType = DocumentType.MTInvoiceDoc) AndAlso (VATType = "1") Then
                                     VATSumm = BOS.CS.CalcVATAmountByType(.Summa, VATType, 2)
                                 Else
                                     VATSumm = 0
@@ -976,7 +976,7 @@ Public Class MTInvoiceRetail
                                 currentSumm = (.Summa1 * CurrExChngRate / CurrExChngBase).RoundAs(2)
                                 VATSumm = (VATSumm * CurrExChngRate / CurrExChngBase).RoundAs(2)
                             End If
-                            If DocType = QuataVik.Core.DocumentType.MTInvoiceDoc Then
+                            If DocType = DocumentType.MTInvoiceDoc Then
                                 TotalSummaVAT += VATSumm
                                 If i = VATRowNumber Then
                                     If CurrCode = BOS.NCC() Then
@@ -1001,7 +1001,7 @@ Public Class MTInvoiceRetail
                                     .RowID, _
                                     PartyID, _
                                     String.Empty, _
-                                    If(DocType = QuataVik.Core.DocumentType.MTInvoiceDoc, "R", "T"), _
+                                    If(DocType = DocumentType.MTInvoiceDoc, "R", "T"), _
                                     .PartyMethod = QuataVik.Core.Resources.AutoSelection, _
                                     PartiesList, _
                                     TotalSummaVARR)
@@ -1106,7 +1106,7 @@ Public Class MTInvoiceRetail
     Private Function ExistsProcessedMTReturnBySaleBaseISN() As Boolean
         ' Only these two document types can have customer returns. Every other type returns False
         ' without a query.
-        If DocType = QuataVik.Core.DocumentType.MTInvoiceDoc OrElse DocType = QuataVik.Core.DocumentType.MTInvoiceRetailDoc Then
+        If DocType = DocumentType.MTInvoiceDoc OrElse DocType = DocumentType.MTInvoiceRetailDoc Then
             Using comm As New SqlClient.SqlCommand
                 With comm
                     .Connection = BOS.Connection
@@ -1653,7 +1653,7 @@ Public Class MTInvoiceRetail
             ' Material rows need a storage, except in InvoiceForPayDoc. The cache check is skipped
             ' once the row already has a critical error.
             If row.ItemType = CStr(CShort(InvoiceRowType.Materials)) Then
-                If (CType(row.PO, Document).DocType <> QuataVik.Core.DocumentType.InvoiceForPayDoc) Then
+                If (CType(row.PO, Document).DocType <> DocumentType.InvoiceForPayDoc) Then
                     QuataVik.Core.PropertyValidators.EmptyStringValidate(row.Storage, info, QuataVik.Core.Resources.Storage)
                 End If
                 If Not String.IsNullOrWhiteSpace(row.Storage) Then

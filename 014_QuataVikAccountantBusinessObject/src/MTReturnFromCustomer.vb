@@ -48,7 +48,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
         CopyDoc(ClonedDoc)
         ClonedDoc.BaseISN = BaseISN
         For Each ClonedDocSpecRow As MTInvoiceRetail.MTInvoiceSpecificationRow In ClonedDoc.MTList
-            If ClonedDocSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+            If ClonedDocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
                 ClonedDocSpecRow.PartyBase = ClonedDoc.ISN
                 ClonedDocSpecRow.PartyRow = ClonedDocSpecRow.RowID
             End If
@@ -116,8 +116,8 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                 With .Parameters
                     .Add("@ISN", SqlDbType.UniqueIdentifier).Value = mISN
 
-                    .Add("@MaterialType", SqlDbType.Char, 1).Value = CommonConstants.DocumentItemTypeMaterials
-                    .Add("@InvNumType", SqlDbType.Char, 1).Value = CommonConstants.DocumentItemTypeInvnums
+                    .Add("@MaterialType", SqlDbType.Char, 1).Value = CStr(InvoiceRowType.Materials)
+                    .Add("@InvNumType", SqlDbType.Char, 1).Value = CStr(InvoiceRowType.FixedAssets)
                 End With
 
                 Using dr As SqlDataReader = .ExecuteReader
@@ -194,7 +194,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                             ' Only material rows get MTID, the unit fraction and MTVAT. All
                             ' other rows take the inventory-number columns and never have
                             ' fractional units.
-                            If newMTInvoiceSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                            If newMTInvoiceSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
                                 newMTInvoiceSpecRow.MTCode = .GetString(fMTCODE_Column)
                                 newMTInvoiceSpecRow.ItemCode = newMTInvoiceSpecRow.MTCode
                                 newMTInvoiceSpecRow.MTID = newMTInvoiceSpecRow.ItemID
@@ -237,7 +237,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                     Throw New ASException(String.Format(ErrEntEnAccIsAccumulate, DocSpecRow.CostSyntAcc.Trim), NameOf(MTList))
                 End If
             Else
-                If BaseISN = Guid.Empty AndAlso DocSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                If BaseISN = Guid.Empty AndAlso DocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
                     Throw New ASException(String.Format(FieldIsEmpty, CostSyntAcc), NameOf(MTList))
                 End If
             End If
@@ -269,7 +269,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
             ' or cost sum. Every other row must have no cost price, cost sum or VAT sum.
             If Not sr.MakeDraft Then
                 For Each DocSpecRow As MTInvoiceRetail.MTInvoiceSpecificationRow In MTList
-                    If DocSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                    If DocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
                         If DocSpecRow.CostPrice <= 0D AndAlso DocSpecRow.CostSumma <= 0D Then Throw New ASException(ErrCostPriceForMTMustBeGtZero)
                     Else
                         If DocSpecRow.CostPrice > 0D OrElse DocSpecRow.CostSumma > 0D OrElse DocSpecRow.VATSumma > 0D Then Throw New ASException(ErrCostPriceForFAMustBeGtZero)
@@ -381,7 +381,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                 ' AdjustQuantities is the only reader and writer.
                 MTAndQtyList = New Dictionary(Of Integer, Decimal)
 
-                If VATType = CommonConstants.VATTypeInTotal OrElse VATType = CommonConstants.VATTypeFromInvoice Then
+                If VATType = CostWithVAT OrElse VATType = CostWithInVAT Then
                     For idx = MTList.Count - 1 To 0 Step -1
                         If MTList(idx).VAT Then
                             l = idx
@@ -397,9 +397,9 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                     ' type is FromInvoice, in which case the computed VAT is subtracted.
                     DocSpecRow.Summa1 = DocSpecRow.Summa
 
-                    If DocSpecRow.VAT AndAlso (VATType = CommonConstants.VATTypeFromInvoice OrElse VATType = CommonConstants.VATTypeInTotal) Then
+                    If DocSpecRow.VAT AndAlso (VATType = CostWithInVAT OrElse VATType = CostWithVAT) Then
                         c = BOS.CS.CalcVATAmountByType(DocSpecRow.Summa, VATType, 2)
-                        If VATType = CommonConstants.VATTypeFromInvoice Then DocSpecRow.Summa1 -= c
+                        If VATType = CostWithInVAT Then DocSpecRow.Summa1 -= c
                     Else
                         c = 0D
                     End If
@@ -433,7 +433,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                     End If
 
 
-                    If DocSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                    If DocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
                         MTEngine.CheckParamValues(DocSpecRow.Storage, "")
 
                         ' Parties the base document shipped this material from. They are
@@ -477,7 +477,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                                 RestCostVATSumm -= nn
                             End If
 
-                            MTEngine.Income(DocSpecRow.Storage, mtp.PartyBase, mtp.PartyRow, mtp.SyntAcc, CurrCode, DocSpecRow.ItemID, mtp.Qty, mtp.CostSumm, mtp.CostVATSumm, mtp.CostSumm, DocSpecRow.RowID, CustomerID, "", CommonConstants.VTypeInDSpec, mm, nn, ll, True)
+                            MTEngine.Income(DocSpecRow.Storage, mtp.PartyBase, mtp.PartyRow, mtp.SyntAcc, CurrCode, DocSpecRow.ItemID, mtp.Qty, mtp.CostSumm, mtp.CostVATSumm, mtp.CostSumm, DocSpecRow.RowID, CustomerID, "", OpMTHI_Return, mm, nn, ll, True)
                             ' Amounts are negated so the return reverses the sale figures for
                             ' each party.
                             MTEngine.ReturnOfSaleMaterial(mtp.PartyBase, mtp.PartyRow, DocSpecRow.Storage, DocSpecRow.ItemID, DocSpecRow.ExpenseMethod, -mtp.Qty, -mm, -nn, -mtp.CostSumm, -mtp.CostVATSumm, CurrCode, -ll, DocSpecRow.RowID, False)
@@ -506,7 +506,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                 Dim j, k, i, j1, j2, j3, j4 As Decimal
 
                 Dim NewParty As Boolean = True
-                Dim IsVAT_Base As Boolean = (VATType = CommonConstants.VATTypeInTotal OrElse VATType = CommonConstants.VATTypeFromInvoice)
+                Dim IsVAT_Base As Boolean = (VATType = CostWithVAT OrElse VATType = CostWithInVAT)
 
                 ' One backward pass finds both the last material row and the last VAT row, and
                 ' stops once both are found. NewParty and IsVAT_Base are True while their
@@ -514,7 +514,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                 ' InTotal nor FromInvoice, so then only the material row is sought. Both
                 ' indexes default to 0.
                 For idx = MTList.Count - 1 To 0 Step -1
-                    If NewParty AndAlso MTList(idx).ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                    If NewParty AndAlso MTList(idx).ItemType = CStr(InvoiceRowType.Materials) Then
                         LastMTIdx = idx
                         NewParty = False
                     End If
@@ -534,9 +534,9 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                     DocSpecRow = MTList(idx)
                     DocSpecRow.Summa1 = DocSpecRow.Summa
 
-                    If DocSpecRow.VAT AndAlso (VATType = CommonConstants.VATTypeFromInvoice OrElse VATType = CommonConstants.VATTypeInTotal) Then
+                    If DocSpecRow.VAT AndAlso (VATType = CostWithInVAT OrElse VATType = CostWithVAT) Then
                         k = BOS.CS.CalcVATAmountByType(DocSpecRow.Summa, VATType, 2)
-                        If VATType = CommonConstants.VATTypeFromInvoice Then DocSpecRow.Summa1 -= k
+                        If VATType = CostWithInVAT Then DocSpecRow.Summa1 -= k
                     Else
                         k = 0D
                     End If
@@ -561,7 +561,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                         End If
                     End If
 
-                    If DocSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                    If DocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
                         MTEngine.CheckParamValues(DocSpecRow.Storage, "")
 
                         ' A row without a party becomes its own party: the base is this
@@ -614,7 +614,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
 
                             MTCacheRow = BOS.Cache.Materials.GetMaterialByID(DocSpecRow.MTID, True)
                             If MTCacheRow IsNot Nothing Then
-                                If MTCacheRow.ExpenseMethod <> CommonConstants.ExpenseMethodActualannual Then
+                                If MTCacheRow.ExpenseMethod <> MTExpMethodAverage Then
                                     ' The third argument is True when the per-unit cost with
                                     ' VAT (j2) differs from the cost price without it (j).
                                     MTEngine.UpdateMTPartyCost(j, j, j <> j2, DocSpecRow.PartyBase, DocSpecRow.PartyRow)
@@ -624,7 +624,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                             MTEngine.CreateParty(DocSpecRow.ItemID, DocDate, CustomerID, j, j, j <> j2, DocSpecRow.PartyBase, DocSpecRow.PartyRow, DocSpecRow.PartyBase, DocSpecRow.PartyRow)
                         End If
 
-                        MTEngine.Income(DocSpecRow.Storage, DocSpecRow.PartyBase, DocSpecRow.PartyRow, DocSpecRow.CostSyntAcc, CurrCode, DocSpecRow.ItemID, DocSpecRow.Quantity, j1, j3, j4, DocSpecRow.RowID, CustomerID, "", CommonConstants.VTypeInDSpec, l, k, DocSpecRow.Summa1, False)
+                        MTEngine.Income(DocSpecRow.Storage, DocSpecRow.PartyBase, DocSpecRow.PartyRow, DocSpecRow.CostSyntAcc, CurrCode, DocSpecRow.ItemID, DocSpecRow.Quantity, j1, j3, j4, DocSpecRow.RowID, CustomerID, "", OpMTHI_Return, l, k, DocSpecRow.Summa1, False)
                         MTEngine.ReturnOfSaleMaterial(DocSpecRow.PartyBase, DocSpecRow.PartyRow, DocSpecRow.Storage, DocSpecRow.ItemID, DocSpecRow.ExpenseMethod, -DocSpecRow.Quantity, -l, -k, -j1, -j3, CurrCode, -DocSpecRow.Summa1, DocSpecRow.RowID, True)
                     Else
                         DocSpecRow.PartyBase = Guid.Empty
@@ -900,7 +900,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
 
 
                     For Each DocSpecRow In MTList
-                        If DocSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                        If DocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
 
                             ExpAcc_an1 = ""
                             ExpAcc_an2 = ""
@@ -963,7 +963,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                                                                                      .SummNCC = fDebetSumm,
                                                                                      .SummCurr = .SummNCC,
                                                                                      .Comment = Comment,
-                                                                                     .Op = CommonConstants.DocumentTypeMaterials,
+                                                                                     .Op = OpENTRIES_Miscellaneous,
                                                                                      .IsSystemGenerated = True
                                                                                  })
 
@@ -982,7 +982,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
 
         Else
             For idx = MTList.Count - 1 To 0 Step -1
-                If MTList(idx).ItemType = CommonConstants.DocumentItemTypeMaterials Then
+                If MTList(idx).ItemType = CStr(InvoiceRowType.Materials) Then
                     LastMTIdx = idx
                     Exit For
                 End If
@@ -1019,7 +1019,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
             TransSumm = 0D
             ' Only with the FromInvoice VAT type is VAT taken out of the income entry.
             ' TransSumm is that VAT converted to national currency.
-            If VATType = CommonConstants.VATTypeFromInvoice AndAlso DocSpecRow.VAT Then
+            If VATType = CostWithInVAT AndAlso DocSpecRow.VAT Then
                 VATSumma = BOS.CS.CalcVATAmountByType(DocSpecRow.Summa, VATType, 2)
                 TransSumm = (VATSumma * CurrExChngRate / CurrExChngBase).RoundAs(2)
             End If
@@ -1041,7 +1041,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                 End If
             End If
 
-            If DocSpecRow.ItemType = CommonConstants.DocumentItemTypeMaterials Then
+            If DocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
 
                 ' One cost entry per material row. RestSumma stays 0 until the last material
                 ' row, which adds the difference between the converted total and the sum of
@@ -1103,7 +1103,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                        })
                     lstSp2(lstSp2.Count - 1).SummCurr = lstSp2(lstSp2.Count - 1).SummNCC
                     lstSp2(lstSp2.Count - 1).Comment = Comment
-                    lstSp2(lstSp2.Count - 1).Op = CommonConstants.DocumentTypeMaterials
+                    lstSp2(lstSp2.Count - 1).Op = OpENTRIES_Miscellaneous
                     lstSp2(lstSp2.Count - 1).IsSystemGenerated = True
 
                 End If
@@ -1122,7 +1122,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                                        .SummNCC = TransIncomeSumm - TransSumm,
                                        .SummCurr = DocSpecRow.Summa - VATSumma,
                                        .Comment = Comment,
-                                       .Op = CommonConstants.DocumentTypeMaterials,
+                                       .Op = OpENTRIES_Miscellaneous,
                                        .IsSystemGenerated = True
                                    })
 
@@ -1151,7 +1151,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                                        .SummNCC = TransIncomeSumm - TransSumm,
                                        .SummCurr = DocSpecRow.Summa - VATSumma,
                                        .Comment = Comment,
-                                       .Op = CommonConstants.DocumentTypeMaterials,
+                                       .Op = OpENTRIES_Miscellaneous,
                                        .IsSystemGenerated = True
                                    })
 
@@ -1200,7 +1200,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
            .SummNCC = TotalVATSummaCurr,
            .SummCurr = TotalVATSumma,
            .Comment = Comment,
-           .Op = CommonConstants.DocumentTypeMaterials,
+           .Op = OpENTRIES_Miscellaneous,
            .IsSystemGenerated = True
        })
         End If
@@ -1221,7 +1221,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
            .SummNCC = TotalOtherVATSummaCurr,
            .SummCurr = TotalOtherVATSumma,
            .Comment = Comment,
-           .Op = CommonConstants.DocumentTypeMaterials,
+           .Op = OpENTRIES_Miscellaneous,
            .IsSystemGenerated = True
        })
         End If
