@@ -943,7 +943,7 @@ Partial Public Class MainWindow
         BOS.CheckActiveTrans()
         If mBOS.UserAccess(1, 109) Then
           SyncVar = True
-          Dim view = New Reports.DocumentsJournalDataView
+          Dim view = New Reports.DocumentsJournalDataView("DOCUMENT")
           view.AllowOperation = mBOS.UserAccess(1, 109, False)
           view.Show()
           SyncVar = False

@@ -297,4 +297,27 @@ Partial Public Class OptionsWindow
         FontOrThemeChanged = PanelThemes.SaveSettings
     End Sub
 
+    ''' <summary>
+    ''' The menu tree shows one options page at a time: the page of the selected item becomes
+    ''' visible (its IsVisibleChanged handler fills it the first time) and the others are hidden.
+    ''' </summary>
+    Private Sub TreeViewItem_ItemSelected(sender As Object, e As RoutedEventArgs)
+        Dim pages As New Dictionary(Of TreeViewItem, UIElement) From {
+            {MenuItemGeneral, GeneralRekv}, {MenuItemComp, CompanyRekv}, {MenuItemB2B, B2BPanel},
+            {MenuItemThemesAndFonts, PanelThemes}, {MenuItemPrintOptions, PageSetup},
+            {MenuItemPrintTemplates, PrintTemplates}, {MenuItemDocNum, DocNumbers}, {MenuItemAccounts, Accounts},
+            {MenuItemWages, WagesPanel}, {MenuItemFixedAssets, FixedAssetsPanel}, {MenuItemBackUp, BackUp}}
+        Dim selected As UIElement = Nothing
+        If Not pages.TryGetValue(TryCast(sender, TreeViewItem), selected) Then Exit Sub
+        For Each page In pages.Values
+            If page IsNot selected Then page.Visibility = Visibility.Collapsed
+        Next
+        selected.Visibility = Visibility.Visible
+        e.Handled = True
+    End Sub
+
+    Private Sub HelpExecuted(sender As Object, e As ExecutedRoutedEventArgs)
+        HelpProvider.Show(HelpID)
+    End Sub
+
 End Class
