@@ -621,7 +621,7 @@ Public Class PartnerDocumentWindow
         ' Every report button is created even without permission. ConstructUI, OnNewAfterSave and
         ' AfterStore set IsEnabled on all of them. Only the links are skipped when access is
         ' denied.
-        If Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.Remains, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains, True) Then
             With BarButtonRemains
                 .Content = BusinessObjects.Resources.Resources.Balance
                 .Glyph = GetImage("report_16.png")
@@ -637,7 +637,7 @@ Public Class PartnerDocumentWindow
         End If
         'TurnOver
         BarButtonPartnerTurnOver = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.TurnOver, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersTurnOvers, True) Then
             With BarButtonPartnerTurnOver
                 .Content = Resources.TurnOver
                 .Glyph = GetImage("report_16.png")
@@ -650,7 +650,7 @@ Public Class PartnerDocumentWindow
         End If
         'TAccount
         BarButtonTAccount = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.TAccount, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, True) Then
             With BarButtonTAccount
                 .Content = BusinessObjects.Resources.Resources.TAccount
                 .Glyph = GetImage("report_16.png")
@@ -663,7 +663,7 @@ Public Class PartnerDocumentWindow
         End If
         'Transactions 
         BarButtonTransactionsJournal = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.TransactionJournal, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersTransactionsJournal, True) Then
             With BarButtonTransactionsJournal
                 .Content = BusinessObjects.Resources.Resources.Transactions
                 .Glyph = GetImage("report_16.png")
@@ -676,7 +676,7 @@ Public Class PartnerDocumentWindow
         End If
         'DraftEntries 
         BarButtonDraftEntriesJournal = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.DraftEntryJournal, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersDraftEntriesJournal, True) Then
             With BarButtonDraftEntriesJournal
                 .Content = BusinessObjects.Resources.Resources.DraftEntries
                 .Glyph = GetImage("report_16.png")
@@ -690,7 +690,7 @@ Public Class PartnerDocumentWindow
 
         'Documents
         BarButtonDocumentsJournal = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.AllDocJournal_Documents, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonDocumentsJournal
                 .Content = Resources.Documents
                 .Glyph = GetImage("journal_16.png")
@@ -722,14 +722,14 @@ Public Class PartnerDocumentWindow
 
     Private Sub BarButtonAllDocsJournal_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonDocumentsJournal.ItemClick
         Dim journal As New DocumentsJournalDataView("ALLDOCUMENT", "", CommonConst.TaxInvoiceTypes.All, False)
-        journal.AllowOperation = Main.BOS.UserAccess(BONames.Reports, PermissionTypes.AllDocJournal_Documents, False)
+        journal.AllowOperation = Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False)
         journal.PartnerCode = Doc.PartCode
         journal.Show()
     End Sub
 
     Private Sub BarButtonRemains_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonRemains.ItemClick
         Dim remainsView As New PartnersRemainsDataView(False)
-        remainsView.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.Remains, False)
+        remainsView.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains, False)
         remainsView.PartnerCode = BE_Code.Text
         remainsView.ReportCurrTypes = "1"
         remainsView.SyntAccBalanceTypes = "1"
@@ -739,7 +739,7 @@ Public Class PartnerDocumentWindow
 
     Private Sub BarButtonPartnerTurnOver_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonPartnerTurnOver.ItemClick
         Dim view As New PartnersTurnOverDataView(False)
-        view.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.TurnOver, False)
+        view.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersTurnOvers, False)
         view.PartnerCode = BE_Code.Text
         view.ReportCurrTypes = "1"
         view.SyntAccBalanceTypes = "1"
@@ -749,7 +749,7 @@ Public Class PartnerDocumentWindow
 
     Private Sub BarButtonTAccount_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonTAccount.ItemClick
         Dim report As New TAccountReportViewer(True, False, False, Nothing, False, False, False)
-        report.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.TAccount, False)
+        report.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, False)
         report.PartnerCode = BE_Code.Text
         report.ReportCurrTypes = "1"
         report.Show()
@@ -757,7 +757,7 @@ Public Class PartnerDocumentWindow
 
     Private Sub BarButtonTransactionsJournal_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonTransactionsJournal.ItemClick
         Dim transJournal As New TransactionsJournalDataView(True, False)
-        transJournal.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.TransactionJournal, False)
+        transJournal.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersTransactionsJournal, False)
         transJournal.PartnerCodeDb = BE_Code.Text
         ' The debit and credit partner filters are both set to this partner's code.
         transJournal.PartnerCodeCr = transJournal.PartnerCodeDb
@@ -767,7 +767,7 @@ Public Class PartnerDocumentWindow
 
     Private Sub BarButtonDraftEntriesJournal_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonDraftEntriesJournal.ItemClick
         Dim v As New TransactionsJournalDataView(True, True)
-        v.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(BONames.Reports, PermissionTypes.DraftEntryJournal, False)
+        v.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersDraftEntriesJournal, False)
         v.PartnerCodeDb = BE_Code.Text
         v.PartnerCodeCr = v.PartnerCodeDb
         v.PartnerCodeSign = False

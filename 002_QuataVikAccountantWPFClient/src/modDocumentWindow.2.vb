@@ -70,7 +70,7 @@ Partial Module modDocumentWindow
     Friend Sub ShowSyntheticAccountsRemains(message As String)
         Dim arw = New Reports.SyntheticAccountsRemainsDataView
         MessageBox.Show(message, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
-        If BOS.UserAccess(Explorer.Module.Accountant_Accounting, Explorer.Component.rep_AccountsRemains) Then
+        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.SyntheticAccountsRemains) Then
             arw.ShowForReval = True
             arw.ReportCurrTypes = "3"
             arw.SyntAccBalanceTypes = "1"
@@ -87,7 +87,7 @@ Partial Module modDocumentWindow
     Friend Sub ShowPartnersRemains(message As String)
         Dim arw = New Reports.PartnersRemainsDataView(False)
         MessageBox.Show(message, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
-        If BOS.UserAccess(Explorer.Module.Accountant_Partners, Explorer.Component.rep_PartnersRemains) Then
+        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains) Then
             arw.ShowForReval = True
             arw.ReportCurrTypes = "3"
             arw.SyntAccBalanceTypes = "1"
@@ -105,7 +105,7 @@ Partial Module modDocumentWindow
 
         Dim arw = New Reports.MTAvailabilityDataView
         MessageBox.Show(stMessagetext, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
-        If BOS.UserAccess(Explorer.Module.Accountant_Stock, Explorer.Component.rep_MTAvailabilityDataView) Then
+        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTAvailability) Then
             arw.ShowForReval = True
             arw.ShowByDifferentParties = True
             arw.ShowByDifferentAcc = True

@@ -141,7 +141,7 @@ Namespace Reports
                 If Not mByPartner Then lDvTransactionsJournal.ShowPartners = mShowPartners
                 ' The view permission checked depends on both flags: draft or posted entries, and
                 ' by partner or not, each with its own code.
-                If mDraftEntries Then lDvTransactionsJournal.AllowOperation = BOS.UserAccess(UserGroupAccessAction.UGAAView, If(mByPartner, 302, 303), False) Else lDvTransactionsJournal.AllowOperation = BOS.UserAccess(UserGroupAccessAction.UGAAView, If(mByPartner, 120, 108), False)
+                If mDraftEntries Then lDvTransactionsJournal.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, If(mByPartner, 302, 303), False) Else lDvTransactionsJournal.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, If(mByPartner, 120, 108), False)
 
                 lDvTransactionsJournal.Show(False, True)
             End If

@@ -653,49 +653,49 @@ Namespace Reports
                 ' nothing fits.
                 If .GetSelectedCount > 1 Then
 
-                    If BOS.UserAccess(BusinessObjects.AccessType.CanView, 105, True) Then
+                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, True) Then
                         .AddContextFunction("ContextFunctions", "ShowTAccount", Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
                     End If
                     ' Partner rows exist only in tree mode, so the partner T-account is opened
                     ' with showAsTree True and reads the codes in swapped form.
                     If ShowAsTree Then
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 117, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
                         End If
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 118, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartnerRemains", Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                         End If
                         If AnalyticsCount <> 0 Then
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 404, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 404, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
                             End If
                             If AnalyticsCount = 2 Then
-                                If BOS.UserAccess(BusinessObjects.AccessType.CanView, 406, True) Then
+                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 406, True) Then
                                     .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
                                 End If
                             End If
                         End If
                     Else
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 117, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(False), "", "", False, True)
                         End If
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 118, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartnerRemains", Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                         End If
                     End If
                     ' Revaluation and closing are offered only when ReportCurrTypes is not "1".
                     If ReportCurrTypes <> "1" Then
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 306, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
                             .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", Resources.Resources.SyntAccGroupRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
                         End If
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 261, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 261, True) Then
                             .AddContextFunction("ContextFunctions", "CloseSyntAccounts", Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
                         End If
                         If ShowAsTree Then
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 306, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
                                 .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", Resources.Resources.PartnersGroupRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 262, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 262, True) Then
                                 .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
                             End If
                         End If
@@ -719,16 +719,16 @@ Namespace Reports
                     ' shorter menu further down.
                     If Not row.PartnerRow AndAlso Not row.Analytic1Row AndAlso Not row.Analytic2Row Then
 
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 105, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, True) Then
                             .AddContextFunction("ContextFunctions", "ShowTAccount", Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
                         End If
                         If Not String.IsNullOrWhiteSpace(row.PartCode) Then
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 117, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(), "", "", False, True)
                             End If
                         End If
                         If row.Ident Then
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 118, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowPartnerRemains", Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                             End If
                         End If
@@ -736,21 +736,21 @@ Namespace Reports
                         ' account row in tree mode.
                         If (Not row.Leaf OrElse ShowAsTree) Then
                             If AnalyticsCount <> 0 Then
-                                If BOS.UserAccess(BusinessObjects.AccessType.CanView, 404, True) Then
+                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 404, True) Then
                                     .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
                                 End If
                                 If AnalyticsCount = 2 Then
-                                    If BOS.UserAccess(BusinessObjects.AccessType.CanView, 406, True) Then
+                                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 406, True) Then
                                         .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
                                     End If
                                 End If
                             End If
                         End If
-                        If ReportCurrTypes <> "1" AndAlso BOS.UserAccess(BusinessObjects.AccessType.CanView, 106, False) Then
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 102, True) Then
+                        If ReportCurrTypes <> "1" AndAlso BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 106, False) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 102, True) Then
                                 .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", Resources.Resources.AccRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 261, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 261, True) Then
                                 .AddContextFunction("ContextFunctions", "CloseSyntAccounts", Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
                             End If
 
@@ -758,29 +758,29 @@ Namespace Reports
                         ' Material reports are offered only for leaf rows whose Ident flag is
                         ' False.
                         If row.Leaf AndAlso row.Ident = False Then
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanExecute, 131, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 131, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowMTTAvailability", Resources.Resources.MatRepAvail, AddressOf ShowMTAvailibility, "", "", False, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanExecute, 129, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 129, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowMTTAccount", Resources.Resources.MaterialTAccount, AddressOf ShowMTTAccount, "", "", False, True)
                             End If
                         End If
                     ElseIf row.PartnerRow Then
-                        If BOS.UserAccess(BusinessObjects.AccessType.CanView, 117, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
                         End If
                         If ReportCurrTypes <> "1" Then
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 306, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
                                 .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", Resources.Resources.PartnerRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.AccessType.CanView, 262, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 262, True) Then
                                 .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
                             End If
                         End If
                     End If
                     ' The journal is offered for every single row, analytic sub-rows included. The
                     ' lambda captures the row chosen above.
-                    If BOS.UserAccess(BusinessObjects.AccessType.CanView, 108, False) Then
+                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 108, False) Then
                         .AddContextFunction("ContextFunctions", "ShowTransactionsJournal", Resources.Resources.TransactionsJournal, Sub() ShowTransactionsJournal(row), "", "", False, True)
                     End If
                 End If
@@ -789,7 +789,7 @@ Namespace Reports
 
         Private Sub ShowTransactionsJournal(remainRow As Reports.SyntheticAccountsRemainsDataProvider.DataRow)
             Dim _TransactionsJournalDataView As New TransactionsJournalDataView(False, False, True, True)
-            _TransactionsJournalDataView.AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.AccessType.CanView, 108, False)
+            _TransactionsJournalDataView.AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 108, False)
             ' For a partner row the codes are swapped back: the partner code goes into the partner
             ' filters and the account code into the account filters, on both the debit and credit
             ' sides.
@@ -819,7 +819,7 @@ Namespace Reports
             If CurrentViewPanel Is Nothing Then
                 Exit Sub
             End If
-            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.AccessType.CanView, 117, False)
+            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, False)
 
             If CurrentViewPanel.GetSelectedCount <= 1 Then
 
@@ -884,7 +884,7 @@ Namespace Reports
             If CurrentViewPanel Is Nothing Then
                 Exit Sub
             End If
-            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.AccessType.CanView, 105, False)
+            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, False)
 
             If CurrentViewPanel.GetSelectedCount <= 1 Then
 
@@ -1051,7 +1051,7 @@ Namespace Reports
             Dim v = New MTTAccountReportViewer()
             With v
                 .AccountCode = row.AccCode.Trim
-                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.AccessType.CanExecute, 129, False)
+                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 129, False)
                 .Show(True, True)
             End With
         End Sub
@@ -1074,7 +1074,7 @@ Namespace Reports
 
             Dim v = New MTAvailabilityDataView()
             With v
-                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.AccessType.CanExecute, 131, False)
+                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 131, False)
                 .AccountCode = row.AccCode.Trim
                 .Show(True, True)
             End With
