@@ -26,6 +26,7 @@ namespace DevExpress.Xpf.Core
     /// <summary>Tab control whose selected page the code moves by container.</summary>
     public class DXTabControl : TabControl
     {
+        public DXTabItem GetTabItem(int index) { return index >= 0 && index < Items.Count ? (Items[index] as DXTabItem ?? ItemContainerGenerator.ContainerFromIndex(index) as DXTabItem) : null; }
         public DXTabItem SelectedContainer
         {
             get { return ItemContainerGenerator.ContainerFromItem(SelectedItem) as DXTabItem ?? SelectedItem as DXTabItem; }

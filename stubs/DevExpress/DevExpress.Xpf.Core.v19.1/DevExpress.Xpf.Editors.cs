@@ -69,6 +69,7 @@ namespace DevExpress.Xpf.Editors
     public enum MaskType { None, Simple, Numeric, DateTime, DateTimeAdvancingCaret, RegEx, Regular, TimeSpan }
     public enum ShowLoadDialogOnClickMode { Auto, Always, Empty, Never }
     public enum ShowMenuMode { Always, Hover, Never }
+    public enum EditMode { Standalone, InplaceInactive, InplaceActive }
     public enum UpdateEditorSource { DoValidate, ValueChanging, EnterKeyPressed, LostFocus, TextInput }
     public enum GlyphKind { None, User, Regular, Cancel, Apply, Up, Down, Left, Right, Plus, Minus, Redo, Undo, Refresh, Search, Edit, NextPage, PrevPage, Last, First, DropDown }
 
@@ -152,6 +153,8 @@ namespace DevExpress.Xpf.Editors
         public bool MaskIgnoreBlank { get; set; } = true;
         public char MaskPlaceHolder { get; set; } = '_';
         public bool MaskSaveLiteral { get; set; } = true;
+        public bool MaskShowPlaceHolders { get; set; } = true;
+        public bool SelectAllOnGotFocus { get; set; }
         public bool AllowSpinOnMouseWheel { get; set; } = true;
         public CharacterCasing CharacterCasing { get; set; }
 
@@ -390,6 +393,7 @@ namespace DevExpress.Xpf.Editors
         public bool ShowMenu { get; set; } = true;
         public ShowLoadDialogOnClickMode ShowLoadDialogOnClickMode { get; set; }
         public ShowMenuMode ShowMenuMode { get; set; }
+        public EditMode EditMode { get; set; }
         public void Copy() { var s = Source as System.Windows.Media.Imaging.BitmapSource; if (s != null) Clipboard.SetImage(s); }
         public void Paste() { if (Clipboard.ContainsImage()) Source = Clipboard.GetImage(); }
     }

@@ -46,6 +46,7 @@ namespace DevExpress.Xpf.Grid
     public enum AutoFilterCondition { Default, Like, Equals, Contains }
     public enum CardLayout { Rows, Columns }
     public enum ColumnGroupInterval { Default, Value, Date, DateMonth, DateYear, DateRange, Alphabetical, DisplayText }
+    public enum EditorButtonShowMode { ShowOnlyInEditor, ShowForFocusedCell, ShowForFocusedRow, ShowAlways }
     public enum TableViewHitTest { None, Row, RowCell, RowIndicator, ColumnHeader, GroupRow, FilterPanel, TotalSummary }
 
     /// <summary>Column width in pixels or as a share of the star width.</summary>
@@ -101,6 +102,8 @@ namespace DevExpress.Xpf.Grid
         public DataTemplate HeaderTemplate { get; set; }
         public DataTemplate CellDisplayTemplate { get; set; }
         public DataTemplate CellEditTemplate { get; set; }
+        public ControlTemplate DisplayTemplate { get; set; }
+        public ControlTemplate EditTemplate { get; set; }
         public object HeaderToolTip { get; set; }
         public object HeaderCustomizationCaption { get; set; }
         public bool ReadOnly { get; set; }
@@ -992,6 +995,15 @@ namespace DevExpress.Xpf.Grid
         public event GridMenuEventHandler CurrentCellMenuOpening;
         public event CellValueChangedEventHandler CellValueChanged;
         public event CellValueChangedEventHandler CellValueChanging;
+        public event ColumnHeaderClickEventHandler ColumnHeaderClick;
+        /// <summary>A click on a column header: the handlers run, then the column is sorted unless they refuse it.</summary>
+        public void RaiseColumnHeaderClick(ColumnBase column)
+        {
+            var e = new ColumnHeaderClickEventArgs(column);
+            ColumnHeaderClick?.Invoke(this, e);
+            if (e.AllowSorting && AllowSorting && column.AllowSorting && DataControl != null)
+                DataControl.SortBy(column, column.SortOrder == ColumnSortOrder.Ascending ? ColumnSortOrder.Descending : ColumnSortOrder.Ascending);
+        }
         internal void RaiseCellValueChanging(CellValueChangedEventArgs e) { CellValueChanging?.Invoke(this, e); }
         internal void RaiseCellValueChanged(CellValueChangedEventArgs e) { CellValueChanged?.Invoke(this, e); }
 
@@ -1120,6 +1132,8 @@ namespace DevExpress.Xpf.Grid
         public bool AllowCopySampleText { get; set; }
         public bool AllowGroupCollapse { get; set; } = true;
         public bool EnableImmediatePosting { get; set; }
+        public EditorButtonShowMode EditorButtonShowMode { get; set; }
+        public bool EnterMoveNextColumn { get; set; }
         public bool UseDefaultFilterPanel { get; set; } = true;
         public bool ShowVerticalLines { get; set; } = true;
         public new TableViewHitInfo CalcHitInfo(DependencyObject d) { return new TableViewHitInfo(FocusedRowHandle, DataControl == null ? null : DataControl.CurrentColumn); }

@@ -88,6 +88,9 @@ namespace DevExpress.Xpf.LayoutControl
         public void PerformClick() { Click?.Invoke(this, new RoutedEventArgs()); if (Command != null && Command.CanExecute(CommandParameter)) Command.Execute(CommandParameter); }
     }
     public class GroupPanel : ContentControl { }
-    public class FlowLayoutControl : LayoutGroup { }
+    public class FlowLayoutControl : LayoutGroup
+    {
+        public bool BreakFlowToFit { get; set; } = true;
+    }
     public class DockLayoutControl : LayoutGroup { }
 }

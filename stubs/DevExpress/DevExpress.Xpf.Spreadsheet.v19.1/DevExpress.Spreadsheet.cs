@@ -496,6 +496,47 @@ namespace DevExpress.Spreadsheet
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
 
+    /// <summary>A name for a range of the workbook ("Sheet1!$A$1:$B$3").</summary>
+    public class DefinedName
+    {
+        readonly IWorkbook workbook;
+        internal DefinedName(IWorkbook workbook, string name, string refersTo) { this.workbook = workbook; Name = name; RefersTo = refersTo; }
+        public string Name { get; set; }
+        public string RefersTo { get; set; }
+        public string Comment { get; set; }
+        /// <summary>The range the name refers to; Nothing when it names no sheet of the workbook.</summary>
+        public Range Range
+        {
+            get
+            {
+                var text = (RefersTo ?? "").TrimStart('=');
+                int bang = text.LastIndexOf('!');
+                var sheet = bang < 0 ? workbook.Worksheets.ActiveWorksheet : workbook.Worksheets[text.Substring(0, bang).Trim('\'')];
+                return sheet == null ? null : sheet.Range[text.Substring(bang + 1)];
+            }
+        }
+    }
+
+    public class DefinedNameCollection : IEnumerable<DefinedName>
+    {
+        readonly List<DefinedName> names = new List<DefinedName>();
+        readonly IWorkbook workbook;
+        internal DefinedNameCollection(IWorkbook workbook) { this.workbook = workbook; }
+        public int Count { get { return names.Count; } }
+        public DefinedName this[int index] { get { return names[index]; } }
+        public DefinedName Add(string name, string refersTo)
+        {
+            Remove(name);
+            var n = new DefinedName(workbook, name, refersTo); names.Add(n); return n;
+        }
+        public DefinedName GetDefinedName(string name) { return names.FirstOrDefault(n => string.Equals(n.Name, name, StringComparison.OrdinalIgnoreCase)); }
+        public bool Contains(string name) { return GetDefinedName(name) != null; }
+        public bool Remove(string name) { return names.RemoveAll(n => string.Equals(n.Name, name, StringComparison.OrdinalIgnoreCase)) > 0; }
+        public void Clear() { names.Clear(); }
+        public IEnumerator<DefinedName> GetEnumerator() { return names.GetEnumerator(); }
+        IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
+    }
+
     public class CalculationOptions
     {
         public CalculationMode Mode { get; set; }
@@ -514,6 +555,7 @@ namespace DevExpress.Spreadsheet
     public interface IWorkbook
     {
         WorksheetCollection Worksheets { get; }
+        DefinedNameCollection DefinedNames { get; }
         CustomFunctionCollection CustomFunctions { get; }
         DocumentSettings DocumentSettings { get; }
         DocumentOptions Options { get; }
@@ -533,8 +575,9 @@ namespace DevExpress.Spreadsheet
         const string Ns = "http://schemas.openxmlformats.org/spreadsheetml/2006/main";
         const string RelNs = "http://schemas.openxmlformats.org/officeDocument/2006/relationships";
 
-        public Workbook() { Worksheets = new WorksheetCollection(this); Worksheets.Add(); }
+        public Workbook() { Worksheets = new WorksheetCollection(this); DefinedNames = new DefinedNameCollection(this); Worksheets.Add(); }
         public WorksheetCollection Worksheets { get; private set; }
+        public DefinedNameCollection DefinedNames { get; private set; }
         public CustomFunctionCollection CustomFunctions { get; } = new CustomFunctionCollection();
         public DocumentSettings DocumentSettings { get; } = new DocumentSettings();
         public DocumentOptions Options { get; } = new DocumentOptions();
@@ -542,7 +585,7 @@ namespace DevExpress.Spreadsheet
         public void BeginUpdate() { }
         public void EndUpdate() { }
         public void Calculate() { }
-        public void CreateNewDocument() { Worksheets.Clear(); Worksheets.Add(); CurrentFileName = null; }
+        public void CreateNewDocument() { Worksheets.Clear(); DefinedNames.Clear(); Worksheets.Add(); CurrentFileName = null; }
 
         public void SaveDocument(string fileName, DocumentFormat format) { using (var f = File.Create(fileName)) SaveDocument(f, format); CurrentFileName = fileName; }
         public void LoadDocument(string fileName, DocumentFormat format) { using (var f = File.OpenRead(fileName)) LoadDocument(f, format); CurrentFileName = fileName; }
@@ -583,7 +626,8 @@ namespace DevExpress.Spreadsheet
                     }
                     using (var s = part.GetStream()) new XDocument(new XElement(x + "worksheet", data)).Save(s);
                 }
-                using (var s = wb.GetStream()) new XDocument(new XElement(x + "workbook", new XAttribute(XNamespace.Xmlns + "r", RelNs), sheetsEl)).Save(s);
+                var names = new XElement(x + "definedNames", DefinedNames.Select(d => new XElement(x + "definedName", new XAttribute("name", d.Name), (d.RefersTo ?? "").TrimStart('='))));
+                using (var s = wb.GetStream()) new XDocument(new XElement(x + "workbook", new XAttribute(XNamespace.Xmlns + "r", RelNs), sheetsEl, DefinedNames.Count > 0 ? names : null)).Save(s);
             }
         }
 
@@ -591,6 +635,7 @@ namespace DevExpress.Spreadsheet
         {
             XNamespace x = Ns, r = RelNs;
             Worksheets.Clear();
+            DefinedNames.Clear();
             using (var pkg = Package.Open(stream, FileMode.Open, FileAccess.Read))
             {
                 var wbRel = pkg.GetRelationshipsByType("http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument").First();
@@ -602,6 +647,7 @@ namespace DevExpress.Spreadsheet
                 if (sst != null)
                     using (var s = pkg.GetPart(PackUriHelper.ResolvePartUri(wbUri, sst.TargetUri)).GetStream())
                         strings.AddRange(XDocument.Load(s).Root.Elements(x + "si").Select(si => string.Concat(si.Descendants(x + "t").Select(t => t.Value))));
+                foreach (var d in wbDoc.Root.Descendants(x + "definedName")) DefinedNames.Add((string)d.Attribute("name"), "=" + d.Value);
                 foreach (var sheetEl in wbDoc.Root.Element(x + "sheets").Elements(x + "sheet"))
                 {
                     var sheet = Worksheets.Add((string)sheetEl.Attribute("name"));
