@@ -8,6 +8,10 @@ Namespace Directories
         Inherits DataView(Of Core.Directories.RatesOfExchangeRow, BusinessObjectsServerBase)
 
         Private mShowIntialDialog As Boolean
+        ''' <summary>
+        ''' The parameters dialog of the last ShowDialog; its validation reads it back.
+        ''' </summary>
+        Private Dialog As DialogWindow
 
         ''' <summary>
         ''' Passing False skips the parameter dialog only on the first load; a refresh still shows

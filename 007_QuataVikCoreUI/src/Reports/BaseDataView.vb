@@ -16,17 +16,17 @@ Public MustInherit Class DirectoriesLogBaseDataView
 
         ' The parameter values are boxed as Byte and Integer here. The DirectCast getters below
         ' need exactly these types, so storing another numeric type would make them throw.
-        AddParameter("DirLogID", NameOfDirectories, DirectoryLogID)
-        AddParameter("ItemID", ItemList, ItemID)
+        AddParameter("DirLogID", Core.Resources.NameOfDirectories, DirectoryLogID)
+        AddParameter("ItemID", Core.Resources.ItemList, ItemID)
 
         mCaption = GetCaption()
         With Columns
             ' 24-hour clock; the hour has no leading zero.
-            .Add("Date", DateWord).Format = "dd/MM/yy H:mm:ss"
-            .Add("UserName", UserName)
-            .Add("OpName", Operation)
-            .Add("CompName", CompName)
-            .Add("Comment", Comment)
+            .Add("Date", Core.Resources.DateWord).Format = "dd/MM/yy H:mm:ss"
+            .Add("UserName", Core.Resources.UserName)
+            .Add("OpName", Core.Resources.Operation)
+            .Add("CompName", Core.Resources.CompName)
+            .Add("Comment", Core.Resources.Comment)
         End With
     End Sub
 
@@ -79,18 +79,18 @@ Public Class DocumentLogDataView
     Public Sub New(ISN As Guid)
         DataProvider = New DocumentLogDataProvider(Settings.HostingEnvironment.BOS)
 
-        AddParameter("ISN", DocumentISN, ISN)
+        AddParameter("ISN", Core.Resources.DocumentISN, ISN)
 
         ' Here a failing description lookup propagates out of the constructor. When the panel
         ' reloads, the same failure is only reported.
-        mCaption = String.Format(DocumentLogCaption, Settings.HostingEnvironment.getDocumentDescription(ISN))
+        mCaption = String.Format(Core.Resources.DocumentLogCaption, Settings.HostingEnvironment.getDocumentDescription(ISN))
         With Columns
-            .Add("Date", DateWord).Format = "dd/MM/yy H:mm:ss"
-            .Add("UserName", UserName)
-            .Add("StateName", State)
-            .Add("OpName", Operation)
-            .Add("CompName", CompName)
-            .Add("Comment", Comment)
+            .Add("Date", Core.Resources.DateWord).Format = "dd/MM/yy H:mm:ss"
+            .Add("UserName", Core.Resources.UserName)
+            .Add("StateName", Core.Resources.State)
+            .Add("OpName", Core.Resources.Operation)
+            .Add("CompName", Core.Resources.CompName)
+            .Add("Comment", Core.Resources.Comment)
         End With
     End Sub
 
@@ -116,9 +116,9 @@ Public Class DocumentLogDataView
             If Not .IsSorted Then .ColumnSortOrder("Date") = Data.ColumnSortOrder.Descending
             If .IsActive Then
                 Try
-                    mCaption = String.Format(DocumentLogCaption, Settings.HostingEnvironment.getDocumentDescription(ISN))
+                    mCaption = String.Format(Core.Resources.DocumentLogCaption, Settings.HostingEnvironment.getDocumentDescription(ISN))
                 Catch ex As Exception
-                    MessageBox.Show(ex.Message, ErrorWord, MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                    MessageBox.Show(ex.Message, Core.Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Exclamation)
                 End Try
             End If
         End With
