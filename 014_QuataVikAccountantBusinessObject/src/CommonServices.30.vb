@@ -361,7 +361,7 @@ Partial Public Class CommonServices
     ''' <returns>Return Average Wage of employee</returns>
     Public Function CalculateAverageWageGE(
                 EmplID As Integer, dAvgCalcDate As Date, MonthQty As Integer,
-                ByRef AvgWage As Decimal, ByRef DividedMonth As Short, ByRef AvgWagesList As List(Of WGAvgWagesSpecificationRow)) _
+                ByRef AvgWage As Decimal, ByRef DividedMonth As Short, ByRef AvgWagesList As List(Of WG_VacationCalc.WGAvgWagesSpecificationRow)) _
                                 As Decimal
         ' The per-month detail goes to AvgWagesList and the count of counted months to
         ' DividedMonth; only counted months divide the total.
@@ -374,7 +374,7 @@ Partial Public Class CommonServices
         Dim TotalSumm As Decimal
         Dim CurrentMonthSumm As Decimal
         Dim iAvgDividedMonth As Short
-        Dim objrWGAvgWagesSpecification As WGAvgWagesSpecificationRow
+        Dim objrWGAvgWagesSpecification As WG_VacationCalc.WGAvgWagesSpecificationRow
         ' This starts at the first of the calc month, and the loop moves it back one month
         ' before first use.
         Dim mAvgWageDate As Date = DateSerial(dAvgCalcDate.Year, dAvgCalcDate.Month, 1)
@@ -384,9 +384,9 @@ Partial Public Class CommonServices
         cAvgWageSumm = 0
         CurrentMonthSumm = 0
 
-        AvgWagesList = New List(Of WGAvgWagesSpecificationRow)
+        AvgWagesList = New List(Of WG_VacationCalc.WGAvgWagesSpecificationRow)
         For i As Integer = 1 To MonthQty
-            objrWGAvgWagesSpecification = New WGAvgWagesSpecificationRow
+            objrWGAvgWagesSpecification = New WG_VacationCalc.WGAvgWagesSpecificationRow
             With objrWGAvgWagesSpecification
                 ' The label steps back one month per pass, so it names the same month as
                 ' dStart.
@@ -513,7 +513,7 @@ Partial Public Class CommonServices
     ''' <returns>Return Average Wage of employee</returns>
     Public Function CalculateSocBenAverageWageGE(
                     EmplID As Integer, AvgCalcDate As Date, MonthQty As Integer,
-                    ByRef AvgWage As Decimal, ByRef AvgWagesList As List(Of WGAvgWagesSpecificationRow)) _
+                    ByRef AvgWage As Decimal, ByRef AvgWagesList As List(Of WG_VacationCalc.WGAvgWagesSpecificationRow)) _
                                 As Decimal
 
         ' Unlike CalculateAverageWageGE, this also counts full-month benefits and selected
@@ -522,15 +522,15 @@ Partial Public Class CommonServices
         Dim dEnd As Date
         Dim cAvgWageSumm As Decimal = 0
         Dim cAvgSumm As Decimal
-        Dim objrWGAvgWagesSpecification As WGAvgWagesSpecificationRow
+        Dim objrWGAvgWagesSpecification As WG_VacationCalc.WGAvgWagesSpecificationRow
         Dim mAvgWageDate As Date = DateSerial(AvgCalcDate.Year, AvgCalcDate.Month, 1)
         Dim cSocBenSumm As Decimal
         Dim cFeesSumm As Decimal
 
-        AvgWagesList = New List(Of WGAvgWagesSpecificationRow)
+        AvgWagesList = New List(Of WG_VacationCalc.WGAvgWagesSpecificationRow)
 
         For i As Integer = 1 To MonthQty
-            objrWGAvgWagesSpecification = New WGAvgWagesSpecificationRow
+            objrWGAvgWagesSpecification = New WG_VacationCalc.WGAvgWagesSpecificationRow
             With objrWGAvgWagesSpecification
                 mAvgWageDate = DateAdd(DateInterval.Month, -1, mAvgWageDate)
                 .AvgYearMonth = mAvgWageDate.ToString("yyyy/MM")

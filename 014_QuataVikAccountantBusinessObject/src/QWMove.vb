@@ -534,7 +534,7 @@ Public Class QWMove
        Public Overrides Function PrepareToExport() As QuataVik.Core.Exchange.ExchangeBase()
            Dim doc As Exchange.QWMove
            Dim Row As QWMoveSpecificationRow
-           Dim GridRow As Exchange.QWMoveSpecificationRow
+           Dim GridRow As Exchange.MTExpenseSpecificationRow
 
            doc = New Exchange.QWMove
            With doc
@@ -548,9 +548,9 @@ Public Class QWMove
                .AnalyticGroup1 = Me.AnalyticGroup1
                .AnalyticGroup2 = Me.AnalyticGroup2
                .Comment = Me.Comment
-               .Specification = New List(Of Exchange.QWMoveSpecificationRow)
+               .Specification = New List(Of Exchange.MTExpenseSpecificationRow)
                For Each Row In Me.QWList
-                   GridRow = New Exchange.QWMoveSpecificationRow
+                   GridRow = New Exchange.MTExpenseSpecificationRow
                    With GridRow
                        .MTCode = Row.MTCode
                        .Quantity = Row.Quantity

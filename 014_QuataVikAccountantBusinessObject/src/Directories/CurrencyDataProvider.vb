@@ -1,6 +1,5 @@
 Imports QuataVik.Core
 Imports QuataVik.Core.DBCache
-Imports QuataVik.Core.DataProviderBase
 Imports QuataVik.Core.Directories
 
 Namespace Directories

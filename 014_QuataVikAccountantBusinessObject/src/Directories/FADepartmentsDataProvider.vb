@@ -1,7 +1,6 @@
 Imports QuataVik.Accountant.BusinessObjects.Resources
 Imports QuataVik.Core
 Imports QuataVik.Core.DBCache
-Imports QuataVik.Core.DataProviderBase
 Imports QuataVik.Core.MetaData
 
 Namespace Directories

@@ -1,5 +1,4 @@
 Imports QuataVik.Core
-Imports QuataVik.Core.DataProviderBase
 
 Namespace Directories
     ''' <summary>

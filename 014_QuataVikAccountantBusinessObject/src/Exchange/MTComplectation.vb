@@ -11,7 +11,7 @@ Namespace Exchange
     <System.Runtime.Serialization.DataContract([Namespace]:="http://www.softvendor.example/Accountant/6.0")>
     Public Class MTComplectationSpecificationRow
         <System.Runtime.Serialization.DataMember(isRequired:=True, order:=0)> <StringValidator(1, True)> Public Property ItemType As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=10)> <StringValidator(maxLength:=20, mustFill:=True)> Public Property ItemCode As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=10)> <StringValidator(Length:=20, IsRequired:=True)> Public Property ItemCode As String = String.Empty
         <System.Runtime.Serialization.DataMember(isRequired:=True, order:=20)> <NumberValidator(14, 4, True, False)> Public Property Quantity As Decimal
         <System.Runtime.Serialization.DataMember(isRequired:=False, order:=30)> <NumberValidator(16, 2, False, False)> Public Property Amount As Decimal
         ''' <summary>
@@ -19,9 +19,9 @@ Namespace Exchange
         ''' the message therefore arrives as Nothing, not String.Empty; the defaults hold only for
         ''' rows built in code, such as through AddRow.
         ''' </summary>
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=40)> <StringValidator(maxLength:=12)> Public Property SyntAccount As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=50)> <StringValidator(maxLength:=1)> Public Property ExpenseMethod As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=60)> <StringValidator(maxLength:=19)> Public Property PartyMethod As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=40)> <StringValidator(Length:=12)> Public Property SyntAccount As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=50)> <StringValidator(Length:=1)> Public Property ExpenseMethod As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=60)> <StringValidator(Length:=19)> Public Property PartyMethod As String = String.Empty
     End Class
 
     <ComVisible(True), Guid("71E8B2EF-A6AC-4337-978B-F4A331BB29B0"), ClassInterface(ClassInterfaceType.AutoDual)>
@@ -32,20 +32,20 @@ Namespace Exchange
         ''' Order values step by ten, which leaves room for new members without renumbering.
         ''' Elements in an incoming message must appear in this order.
         ''' </summary>
-        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=0)> <StringValidator(maxLength:=13, mustFill:=True)> Public Property DocumentNumber As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=0)> <StringValidator(Length:=13, IsRequired:=True)> Public Property DocumentNumber As String = String.Empty
         <System.Runtime.Serialization.DataMember(isRequired:=True, order:=10)> <DateValidator(False)> Public Property DocumentDate As Date
-        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=20)> <StringValidator(maxLength:=20, mustFill:=True)> Public Property MTComplectCode As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=20)> <StringValidator(Length:=20, IsRequired:=True)> Public Property MTComplectCode As String = String.Empty
         ''' <summary>
         ''' StorageExpense may be left empty, while StorageIncome must be filled.
         ''' </summary>
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=30)> <StringValidator(maxLength:=3)> Public Property StorageExpense As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=40)> <StringValidator(maxLength:=3, mustFill:=True)> Public Property StorageIncome As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=50)> <StringValidator(maxLength:=255)> Public Property Comment As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=30)> <StringValidator(Length:=3)> Public Property StorageExpense As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=40)> <StringValidator(Length:=3, IsRequired:=True)> Public Property StorageIncome As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=50)> <StringValidator(Length:=255)> Public Property Comment As String = String.Empty
         <System.Runtime.Serialization.DataMember(isRequired:=True, order:=60)> <NumberValidator(14, 4, True, False)> Public Property Quantity As Decimal
-        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=70)> <StringValidator(maxLength:=12, mustFill:=True)> Public Property ComplectSyntAccount As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=80)> <StringValidator(maxLength:=12)> Public Property TransitSyntAccount As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=90)> <StringValidator(maxLength:=12)> Public Property AnalyticGroup1 As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=100)> <StringValidator(maxLength:=12)> Public Property AnalyticGroup2 As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=70)> <StringValidator(Length:=12, IsRequired:=True)> Public Property ComplectSyntAccount As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=80)> <StringValidator(Length:=12)> Public Property TransitSyntAccount As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=90)> <StringValidator(Length:=12)> Public Property AnalyticGroup1 As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=100)> <StringValidator(Length:=12)> Public Property AnalyticGroup2 As String = String.Empty
         ''' <summary>
         ''' This has no initializer, so it stays Nothing until deserialization or AddRow fills it.
         ''' An absent element means the document has no component lines.

@@ -12,7 +12,7 @@ Namespace Exchange
     Public Class MTInvoiceSpecificationRow
         <System.Runtime.Serialization.DataMember(isRequired:=True, order:=0)> <StringValidator(1, True)> Public Property ItemType As String = String.Empty
         <System.Runtime.Serialization.DataMember(isRequired:=False, order:=1)> <StringValidator(3)> Public Property Storage As String = String.Empty
-        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=2)> <StringValidator(maxLength:=20, mustFill:=True)> Public Property ItemCode As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=True, order:=2)> <StringValidator(Length:=20, IsRequired:=True)> Public Property ItemCode As String = String.Empty
         ''' <summary>
         ''' If an optional string is omitted, it arrives as Nothing, because the serializer does not
         ''' run the String.Empty initializers.
@@ -38,6 +38,6 @@ Namespace Exchange
         <System.Runtime.Serialization.DataMember(isRequired:=False, order:=15)> <NumberValidator(18, 4, False, False)> Public Property CostPrice As Decimal
         <System.Runtime.Serialization.DataMember(isRequired:=False, order:=16)> <NumberValidator(16, 2, False, False)> Public Property CostAmount As Decimal
         <System.Runtime.Serialization.DataMember(isRequired:=False, order:=17)> <NumberValidator(16, 2, False, False)> Public Property VATAmount As Decimal
-        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=18)> <StringValidator(maxLength:=12)> Public Property CostSyntAccount As String = String.Empty
+        <System.Runtime.Serialization.DataMember(isRequired:=False, order:=18)> <StringValidator(Length:=12)> Public Property CostSyntAccount As String = String.Empty
     End Class
 End Namespace

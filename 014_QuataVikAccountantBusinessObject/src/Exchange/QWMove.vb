@@ -61,7 +61,7 @@ Namespace Exchange
         Public Property AnalyticGroup2 As String
 
         <Runtime.Serialization.DataMember(Order:=9)>
-        Public Property Specification As List(Of QWMoveSpecificationRow)
+        Public Property Specification As List(Of MTExpenseSpecificationRow)
 
         Public Overrides Sub Import(bosBase As BusinessObjectsServerBase, mode As ImportMode)
             Dim sr As StoreRequest = CreateStoreRequest(mode)

@@ -28,7 +28,7 @@ Namespace Reports
         ''' <summary>
         ''' Keys are stored lower-cased, so the lookup ignores case.
         ''' </summary>
-        Default Public Property DynamicValue(name As String) As Object Implements QuataVik.Core.IDynamicValue.DynamicValue
+        Default Public Property DynamicValue(name As String) As Object
             Get
                 name = name.ToLower
                 If dictionary.ContainsKey(name) Then
@@ -67,7 +67,7 @@ Namespace Reports
 
 #Region "GetDynamicValue"
 
-        Public Function GetDynamicValue(ByVal name As String) As Object
+        Public Function GetDynamicValue(ByVal name As String) As Object Implements QuataVik.Core.IDynamicValue.GetDynamicValue
             ' Price and date columns come from the dictionary, and every other name goes to the
             ' base Value.
             If name.Contains("PD_") OrElse name.Contains("PT_") Then
