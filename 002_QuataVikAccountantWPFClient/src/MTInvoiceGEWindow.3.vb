@@ -18,8 +18,6 @@ Imports QuataVik.Accountant.BusinessObjects
 Partial Public Class MTInvoiceGEWindow
     Inherits POEntriesDocumentWindow(Of MTInvoiceGE)
 #Region "Contolir"
-    Private WithEvents BarButtonMTOperJournal As BarButtonItem
-    Private WithEvents BarButtonJumpTo As BarButtonItem
 #End Region
 
 

@@ -16,8 +16,6 @@ Partial Public Class MTInvoiceGEWindow
 
     Inherits POEntriesDocumentWindow(Of MTInvoiceGE)
 
-    Private WithEvents DD_TransportType As QuataVik.Core.UI.DropDownControl
-    Private WithEvents DD_ShippingCostsType As QuataVik.Core.UI.DropDownControl
 
     ''' <summary>
     ''' This copies every control value into Doc before storing. Where a date is missing, the

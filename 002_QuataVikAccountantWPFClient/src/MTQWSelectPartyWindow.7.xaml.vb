@@ -17,7 +17,6 @@ Partial Class MTQWSelectPartyWindow
     Private mEmployee$
     Private mMaxRowId%
     Private mRowID%
-    Private mDepartmentExpenseAcc$
 
 #End Region
 

@@ -25,12 +25,8 @@ Partial Public Class MTQWSelectPartyWindow
     Private MTCodeSelectedPartiesList As List(Of MTEngine.PartyRow)
     Private mMTExpDocSelectedPartiesList As List(Of MTEngine.PartyRow)
 
-    Private mPartyRow As Integer
-    Private mSyntAcc As String
 
     Private Const RegistryKey As String = "MTQWSelectPartyWindow"
-    Const DefaultWidth As Double = 920
-    Const DefaultHeight As Double = 530
 
 #Region "Constructors"
     ''' <summary>

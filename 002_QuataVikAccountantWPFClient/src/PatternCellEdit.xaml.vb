@@ -4,7 +4,6 @@ Imports QuataVik.Core
 Imports QuataVik.Core.UI
 Imports System.ComponentModel
 Imports DevExpress.Xpf.Core
-Imports DevExpress.Xpf.Docking
 Imports DevExpress.Xpf.Editors
 Imports DevExpress.Xpf.Editors.Settings
 Imports DevExpress.Xpf.Layout.Core
