@@ -45,7 +45,7 @@ Public Class AppUpdateWindow
             Controller = New UpdateController()
             ' Armenian localization uses a different application id and update location than the
             ' other localizations.
-            If Localization = Localizations.Armenian Then
+            If Localization = Localizations.Armenia Then
                 Controller.ApplicationId = New Guid("00000000-0000-0000-0000-000000000002")
                 Controller.PublicKeyToken = "<RSAKeyValue><Modulus>PUBLIC_KEY_PLACEHOLDER</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>"
                 Controller.UpdateLocation = "http://update.vendor.example/trade7/"
@@ -59,7 +59,7 @@ Public Class AppUpdateWindow
             Controller.ElevationType = UpdateElevationType.Auto
         ElseIf SettingsHelper.SystemType = SystemTypes.QuataVikAccountant Then
             Controller = New UpdateController()
-            If Localization = Localizations.Armenian Then
+            If Localization = Localizations.Armenia Then
                 Controller.ApplicationId = New Guid("00000000-0000-0000-0000-000000000004")
                 Controller.PublicKeyToken = "<RSAKeyValue><Modulus>PUBLIC_KEY_PLACEHOLDER</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>"
                 Controller.UpdateLocation = "http://update.vendor.example/accountant7/"

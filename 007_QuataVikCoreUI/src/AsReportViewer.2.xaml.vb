@@ -558,14 +558,14 @@ Partial Public Class AsReportViewer
         If currindex < 0 Then currindex = 0
         Dim res As Integer = -1
         Select Case SearchInfo.SearchDirection
-            Case FindDirection.fdDown
+            Case FindDirection.Back
                 For i As Integer = currindex + 1 To RepRows.Count - 1
                     If RepRows(i).FindText(Pattern, SearchInfo.IgnoreCase) >= 0 Then
                         res = i
                         Exit For
                     End If
                 Next
-            ' Every direction other than fdDown searches upward.
+            ' Every direction other than Back searches upward.
             Case Else
                 For i As Integer = currindex - 1 To 0 Step -1
                     If RepRows(i).FindText(Pattern, SearchInfo.IgnoreCase) >= 0 Then

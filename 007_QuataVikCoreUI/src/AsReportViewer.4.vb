@@ -461,7 +461,7 @@ Partial Public Class AsReportViewer
                 .FontSize = RepRow.StyleCollection("FontSize")
             End If
             ' A text abstract row with no width of its own spans the full page width.
-            If RepRow.RowType = AsRepRowType.TextAbstract AndAlso RepRow.RowCells.Count() > 0 AndAlso RepRow.RowCells(0).WidthD <= 0 Then
+            If RepRow.RowType = AsRepRowType.Text AndAlso RepRow.RowCells.Count() > 0 AndAlso RepRow.RowCells(0).WidthD <= 0 Then
                 RepRow.RowCells(0).WidthD = myFlowDocument.PageWidth
             End If
         End With
@@ -532,7 +532,7 @@ Partial Public Class AsReportViewer
                         fr.Cells(0).Background = Settings.RepBulletBackgroundBrush()
                     Else
                         Select Case RepRows(fno).RowType
-                            Case AsRepRowType.TextAbstract
+                            Case AsRepRowType.Text
                                 fr.Background = Settings.GetBackgroundBrush()
                             Case Else
                                 fr.Background = ModPrint.ThemeBackGroundBrush

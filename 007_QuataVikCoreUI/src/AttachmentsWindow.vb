@@ -167,7 +167,7 @@ Public Class AttachmentsWindow
         FileColumn.Width = SizeCalculator.WidthForString(EditSetting.MaxLength)
         mGrid.Columns.Add(FileColumn)
 
-        If mAttachType = AttachType.Attachments Then
+        If mAttachType = AttachType.File Then
             EditSetting = GetTextEditSetting(50)
             FileColumn = GetGridColumn("FileName", QuataVik.Core.Resources.File, EditSetting, DevExpress.Data.UnboundColumnType.String)
             mGrid.Columns.Add(FileColumn)
@@ -185,7 +185,7 @@ Public Class AttachmentsWindow
 
             End With
             mGrid.Columns.Add(FileColumn)
-        ElseIf mAttachType = AttachType.Links Then
+        ElseIf mAttachType = AttachType.Link Then
             Dim EditSettingLink As TextEditSettings = GetTextEditSetting(256)
             FileColumn = GetGridColumn("Link", QuataVik.Core.Resources.Link, EditSettingLink, DevExpress.Data.UnboundColumnType.String)
             FileColumn.AllowEditing = DefaultBoolean.Default
@@ -221,7 +221,7 @@ Public Class AttachmentsWindow
             .AutoWidth = True
             .VerticalScrollbarVisibility = ScrollBarVisibility.Auto
             AddHandler .CellValueChanged, AddressOf GridCellValueChanged
-            .ShowTotalSummary = mAttachType = AttachType.Attachments
+            .ShowTotalSummary = mAttachType = AttachType.File
             .SearchPanelPosition = SearchPanelPosition.OverGroupPanel
         End With
         mGrid.View = mTableView
@@ -252,13 +252,13 @@ Public Class AttachmentsWindow
 
     Private Sub LoadData()
         mAttachmentsManager = New AttachmentsManager(Settings.HostingEnvironment.BOS(), Doc.DocISN(), mAttachType, Caption)
-        If mAttachType = AttachType.Attachments Then
+        If mAttachType = AttachType.File Then
             mFilesList = New BindingList(Of AttachmentsManager.FileRow)
             For Each files As AttachmentsManager.FileRow In mAttachmentsManager.FileList
                 mFilesList.Add(files)
             Next
             mGrid.ItemsSource = mFilesList
-        ElseIf mAttachType = AttachType.Links Then
+        ElseIf mAttachType = AttachType.Link Then
             mLinksList = New BindingList(Of AttachmentsManager.LinkRow)
             For Each links As AttachmentsManager.LinkRow In mAttachmentsManager.LinkList
                 mLinksList.Add(links)
@@ -372,20 +372,20 @@ Public Class AttachmentsWindow
         BarButtonAdd.IsVisible = Not IsReadOnly
         BarButtonDelete.IsVisible = Not IsReadOnly
 
-        BarButtonFileSaveAs.IsVisible = mAttachType = AttachType.Attachments
-        BarButtonFileSaveAsAll.IsVisible = mAttachType = AttachType.Attachments
+        BarButtonFileSaveAs.IsVisible = mAttachType = AttachType.File
+        BarButtonFileSaveAsAll.IsVisible = mAttachType = AttachType.File
 
         Ribbon.IsMinimized = mRibbonIsMinimized
         Ribbon.ToolbarShowMode = If(mRibbonToolbarShowAbove, RibbonQuickAccessToolbarShowMode.ShowAbove,
                                     RibbonQuickAccessToolbarShowMode.ShowBelow)
 
         Me.MinWidth = SizeCalculator.Width(300)
-        Me.MinHeight = SizeCalculator.Height(200 + If(mAttachType = AttachType.Attachments, 25, 0))
+        Me.MinHeight = SizeCalculator.Height(200 + If(mAttachType = AttachType.File, 25, 0))
 
         Me.Icon = DirectCast(Settings.HostingEnvironment(), Window).Icon
 
-        Me.Width = 971 + If(mAttachType = AttachType.Links, 80, 0)
-        Me.Height = 300 + If(mAttachType = AttachType.Attachments, 25, 0)
+        Me.Width = 971 + If(mAttachType = AttachType.Link, 80, 0)
+        Me.Height = 300 + If(mAttachType = AttachType.File, 25, 0)
 
         RestoreSettings(Me.Width, Me.Height)
     End Sub
@@ -464,9 +464,9 @@ Public Class AttachmentsWindow
                 Return ""
             Else
                 Dim vCaption As String = ""
-                If mAttachType = AttachType.Attachments Then
+                If mAttachType = AttachType.File Then
                     vCaption = Core.Resources.Files
-                ElseIf mAttachType = AttachType.Links Then
+                ElseIf mAttachType = AttachType.Link Then
                     vCaption = Core.Resources.Links
                 Else
                     vCaption = Core.Resources.Documents
@@ -537,7 +537,7 @@ Public Class AttachmentsWindow
 
         End Try
         Dim newRowHandle As Integer
-        If mAttachType = AttachType.Attachments Then
+        If mAttachType = AttachType.File Then
             Dim filePath As String = ""
             Try
 
@@ -592,7 +592,7 @@ Public Class AttachmentsWindow
                 Mouse.OverrideCursor = Nothing
                 Settings.HostingEnvironment.ErrorHandler(ex)
             End Try
-        ElseIf mAttachType = AttachType.Links Then
+        ElseIf mAttachType = AttachType.Link Then
             Dim aRow = New AttachmentsManager.LinkRow()
             With aRow
                 .CompName = computerName
@@ -641,7 +641,7 @@ Public Class AttachmentsWindow
     End Sub
 
     Private Sub FileSaveAs()
-        If mAttachType = AttachType.Attachments Then
+        If mAttachType = AttachType.File Then
             Dim attreg As AttachmentsManager.FileRow = mGrid.GetFocusedRow
 
             If attreg IsNot Nothing Then
@@ -704,7 +704,7 @@ Public Class AttachmentsWindow
     End Sub
 
     Private Sub FileSaveAsAll()
-        If mAttachType = AttachType.Attachments AndAlso mFilesList.Count > 0 Then
+        If mAttachType = AttachType.File AndAlso mFilesList.Count > 0 Then
             mTableView.CommitEditing()
             mTableView.HideEditor()
             Dim filePath As String = ""
@@ -746,7 +746,7 @@ Public Class AttachmentsWindow
         Settings.CheckConnectionState()
         mTableView.CommitEditing()
         mTableView.HideEditor()
-        If mAttachType = AttachType.Attachments Then
+        If mAttachType = AttachType.File Then
             Dim attreg As AttachmentsManager.FileRow = mGrid.GetFocusedRow
             If attreg IsNot Nothing Then
                 Dim defpath As String = ""
@@ -785,7 +785,7 @@ Public Class AttachmentsWindow
                     End Try
                 End If
             End If
-        ElseIf mAttachType = AttachType.Links Then
+        ElseIf mAttachType = AttachType.Link Then
             Dim attreg As AttachmentsManager.LinkRow = mGrid.GetFocusedRow
             If attreg IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(attreg.Link) Then
                 Try
@@ -810,12 +810,12 @@ Public Class AttachmentsWindow
 
         mTableView.CommitEditing()
         mTableView.HideEditor()
-        If mAttachType = AttachType.Attachments Then
+        If mAttachType = AttachType.File Then
             mAttachmentsManager.FileList.Clear()
             For Each file As AttachmentsManager.FileRow In mFilesList
                 mAttachmentsManager.FileList.Add(file)
             Next
-        ElseIf mAttachType = AttachType.Links Then
+        ElseIf mAttachType = AttachType.Link Then
             mAttachmentsManager.LinkList.Clear()
             For Each link As AttachmentsManager.LinkRow In mLinksList
                 mAttachmentsManager.LinkList.Add(link)
@@ -1118,7 +1118,7 @@ Public Class AttachmentsWindow
 
     Protected Friend Sub GridCellValueChanged(ByVal sender As Object, ByVal e As CellValueChangedEventArgs)
         If Not FirstActivation Then
-            If mAttachType = AttachType.Links OrElse mAttachType = AttachType.EServices Then
+            If mAttachType = AttachType.Link OrElse mAttachType = AttachType.EServices Then
                 Dim baseRow As AttachmentsManager.BaseRow = DirectCast(mGrid.GetRow(e.RowHandle), AttachmentsManager.BaseRow)
                 If baseRow IsNot Nothing Then
                     If e.Column.Name = "link" OrElse e.Column.Name = "baseISN" Then

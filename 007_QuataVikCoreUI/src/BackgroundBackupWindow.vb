@@ -215,7 +215,7 @@ Public Class BackgroundBackupWindow
                     End If
                     TB_DBName.Text = DBName
                     Dim Comment = Core.Resources.OptionAutoBackUpTab
-                    If SettingsHelper.Localization = Localizations.Georgian Then
+                    If SettingsHelper.Localization = Localizations.Georgia Then
                         Dim cultureInfo = New CultureInfo("ka-GE")
                         Comment = Core.Resources.ResourceManager.GetString("OptionAutoBackUpTab", cultureInfo)
                     End If

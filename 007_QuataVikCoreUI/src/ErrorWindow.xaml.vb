@@ -206,7 +206,7 @@ Public Class ErrorWindow
             Dim supportEmail As String
 
             ' The support address is chosen by the UI localization.
-            If SettingsHelper.Localization = Localizations.Armenian Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 supportEmail = "support@regional-vendor.example"
             Else
                 supportEmail = "support@international-vendor.example"

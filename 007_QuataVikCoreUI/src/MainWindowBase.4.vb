@@ -446,7 +446,7 @@ Partial Public MustInherit Class MainWindowBase
 
         BarButtonLiveChat = New BarButtonItem()
         With BarButtonLiveChat
-            .Content = If(SettingsHelper.Localization = Localizations.Armenian, QuataVik.Core.Resources.QuataVikLiveChat, QuataVik.Core.Resources.MibeNorLiveChat)
+            .Content = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuataVikLiveChat, QuataVik.Core.Resources.MibeNorLiveChat)
             .Glyph = Settings.GetImage("Chat_16.png", False, "")
             .LargeGlyph = Settings.GetImage("Chat_32.png", False, "")
             .Name = "BarButtonLiveChat"
@@ -464,7 +464,7 @@ Partial Public MustInherit Class MainWindowBase
 
         BarButtonWebSite = New BarButtonItem()
         With BarButtonWebSite
-            .Content = If(SettingsHelper.Localization = Localizations.Armenian, QuataVik.Core.Resources.QuataVikHomePage, QuataVik.Core.Resources.MibeNorHomePage)
+            .Content = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuataVikHomePage, QuataVik.Core.Resources.MibeNorHomePage)
             .Name = "BarButtonWebSite"
         End With
         BarManager.Items.Add(BarButtonWebSite)
@@ -805,7 +805,7 @@ Partial Public MustInherit Class MainWindowBase
             RibbonPageGroupQuatavikOnline = New RibbonPageGroup()
             RibbonPageHelp.Groups.Add(RibbonPageGroupQuatavikOnline)
             With RibbonPageGroupQuatavikOnline
-                .Caption = If(SettingsHelper.Localization = Localizations.Armenian, QuataVik.Core.Resources.QuatavikOnline, QuataVik.Core.Resources.MibeNorOnline)
+                .Caption = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuatavikOnline, QuataVik.Core.Resources.MibeNorOnline)
                 .AllowCollapse = False
                 .Name = "RibbonPageGroupQuatavikOnline"
                 .ItemLinks.Add(BarButtonKB.CreateLink())

@@ -237,9 +237,9 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
         ' AttachmentsTypes is tested flag by flag, so any combination of the three buttons can
         ' show. When none is set, the group, the page and BarItemAttachments are all hidden.
-        BarButtonAttachmentFiles.IsVisible = Doc.AttachmentsTypes().HasFlag(AttachType.AttachFiles)
-        BarButtonAttachmentLinks.IsVisible = Doc.AttachmentsTypes().HasFlag(AttachType.AttachLinks)
-        BarButtonAttachmentDocs.IsVisible = Doc.AttachmentsTypes().HasFlag(AttachType.AttachDocuments)
+        BarButtonAttachmentFiles.IsVisible = Doc.AttachmentsTypes().HasFlag(AttachType.File)
+        BarButtonAttachmentLinks.IsVisible = Doc.AttachmentsTypes().HasFlag(AttachType.Link)
+        BarButtonAttachmentDocs.IsVisible = Doc.AttachmentsTypes().HasFlag(AttachType.Doc)
         RibbonAttachmentPageGroup.IsVisible = BarButtonAttachmentFiles.IsVisible OrElse BarButtonAttachmentLinks.IsVisible OrElse BarButtonAttachmentDocs.IsVisible
         RibbonAttachmentPage.IsVisible = RibbonAttachmentPageGroup.IsVisible
         BarItemAttachments.IsVisible = RibbonAttachmentPageGroup.IsVisible

@@ -491,7 +491,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
         BarButtonAttachmentFiles.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.File)
         BarButtonAttachmentLinks.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.Link)
-        BarButtonAttachmentDocs.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.PODocument)
+        BarButtonAttachmentDocs.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.Doc)
         ' The tax-service commands are updated only for Russian localization or the RSGE system
         ' type; otherwise their enabled state is left as it was.
         If SettingsHelper.Localization = Enumerations.Localizations.Russia OrElse SettingsHelper.SystemType = SystemTypes.RSGE Then

@@ -382,13 +382,13 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
     End Sub
 
     Private Sub BarButtonAttachmentFiles_ItemClick(sender As System.Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonAttachmentFiles.ItemClick
-        ShowAttachmentsWindow(AttachType.FILES)
+        ShowAttachmentsWindow(AttachType.File)
     End Sub
     Private Sub BarButtonAttachmentLinks_ItemClick(sender As System.Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonAttachmentLinks.ItemClick
-        ShowAttachmentsWindow(AttachType.LINKS)
+        ShowAttachmentsWindow(AttachType.Link)
     End Sub
     Private Sub BarButtonAttachmentDocs_ItemClick(sender As System.Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonAttachmentDocs.ItemClick
-        ShowAttachmentsWindow(AttachType.DOCUMENTS)
+        ShowAttachmentsWindow(AttachType.Doc)
     End Sub
     Private Sub ShowAttachmentsWindow(ByVal AttachedType As AttachType)
         Try

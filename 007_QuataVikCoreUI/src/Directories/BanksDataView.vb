@@ -24,7 +24,7 @@ Namespace Directories
         .Add("Caption", My.Resources.Name)
         ' Any other localization shows just Code and Name, and the dialog and the save handlers
         ' follow the same rule.
-        If SettingsHelper.Localization = Localizations.Armenian Then .Add("IBANCODE", My.Resources.IBANCODE)
+        If SettingsHelper.Localization = Localizations.Armenia Then .Add("IBANCODE", My.Resources.IBANCODE)
         If SettingsHelper.Localization = Localizations.Russian Then .Add("SWIFTCODE", My.Resources.SWIFTCODE)
       End With
 
@@ -155,7 +155,7 @@ Namespace Directories
         edit.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
         ' IBANCODE accepts at most 2 characters and SWIFTCODE at most 11.
-        If SettingsHelper.Localization = Localizations.Armenian Then .AddStringControl("IBANCODE", My.Resources.IBANCODE, 2).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+        If SettingsHelper.Localization = Localizations.Armenia Then .AddStringControl("IBANCODE", My.Resources.IBANCODE, 2).IsReadOnly = (mode = DialogWindowMode.ViewMode)
         If SettingsHelper.Localization = Localizations.Russian Then .AddStringControl("SWIFTCODE", My.Resources.SWIFTCODE, 11, False).IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
         ' Edit, View and Copy prefill from the focused row. With no current panel, the fields are
@@ -168,7 +168,7 @@ Namespace Directories
           ' A copy takes every field but Code, so the new bank needs a code of its own.
           If Not forCreateCopy Then .Item("Code") = If(row Is Nothing, "", row.Code)
           .Item("Caption") = If(row Is Nothing, "", row.Caption)
-          If SettingsHelper.Localization = Localizations.Armenian Then .Item("IBANCODE") = If(row Is Nothing, "", row.IBANCODE)
+          If SettingsHelper.Localization = Localizations.Armenia Then .Item("IBANCODE") = If(row Is Nothing, "", row.IBANCODE)
           ' Only SWIFTCODE is trimmed on load; IBANCODE is shown as stored.
           If SettingsHelper.Localization = Localizations.Russian Then .Item("SWIFTCODE") = If(row Is Nothing, "", row.SWIFTCODE.Trim)
         End If
@@ -201,7 +201,7 @@ Namespace Directories
           Dim BankСode As String = ""
           Dim SwiftCode As String = ""
 
-          If SettingsHelper.Localization = Localizations.Armenian Then
+          If SettingsHelper.Localization = Localizations.Armenia Then
             BankСode = .Item("IBANCODE")
           End If
 
@@ -239,7 +239,7 @@ Namespace Directories
           Dim BankСode As String = ""
           Dim SwiftCode As String = ""
 
-          If SettingsHelper.Localization = Localizations.Armenian Then
+          If SettingsHelper.Localization = Localizations.Armenia Then
             BankСode = .Item("IBANCODE")
           End If
 

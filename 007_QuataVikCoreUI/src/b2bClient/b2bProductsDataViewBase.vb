@@ -71,13 +71,13 @@ Namespace b2bClient
 
 				' The Description and HasDescription columns are never both visible: full text
 				' with details on, only the flag with details off.
-				.set_ColumnVisible("Description", ShowDetails)
-				.set_ColumnVisible("HasDescription", Me.ShowDetails = False)
+				.ColumnVisible("Description") = ShowDetails
+				.ColumnVisible("HasDescription") = (Me.ShowDetails = False)
 
 				' The Code sort is applied only when the user has not sorted, so a chosen sort
 				' survives reloads.
 				If Not dvp.IsSorted Then
-					dvp.set_ColumnSortOrder("Code", ColumnSortOrder.Ascending)
+					dvp.ColumnSortOrder("Code") = ColumnSortOrder.Ascending
 				End If
 
 			End With
