@@ -57,6 +57,12 @@ namespace DevExpress.Xpf.Core
     {
         static readonly List<Theme> themes = new List<Theme>();
         public Theme(string name) { Name = name; FullName = name; }
+        public Theme(string name, string assemblyName, string category, Uri smallGlyph, Uri largeGlyph, Uri svgGlyph) : this(name)
+        { AssemblyName = assemblyName; Category = category; SmallGlyph = smallGlyph; LargeGlyph = largeGlyph; SvgGlyph = svgGlyph; }
+        public string AssemblyName { get; private set; }
+        public Uri SmallGlyph { get; private set; }
+        public Uri LargeGlyph { get; private set; }
+        public Uri SvgGlyph { get; private set; }
         public string Name { get; private set; }
         public string FullName { get; set; }
         public string Category { get; set; }
@@ -127,6 +133,18 @@ namespace DevExpress.Xpf.Core
     public class SuperTipItemBase { public object Content { get; set; } }
     public class SuperTipItem : SuperTipItemBase { }
     public class SuperTipHeaderItem : SuperTipItemBase { }
+
+    /// <summary>The splash screen shown while the program starts: whether it is shown and the state text it shows.</summary>
+    public static class DXSplashScreen
+    {
+        public static bool IsActive { get; private set; }
+        public static object State { get; private set; }
+        public static Type SplashScreenType { get; private set; }
+        public static void Show(Type splashScreenType) { SplashScreenType = splashScreenType; IsActive = true; }
+        public static void Show<T>() { Show(typeof(T)); }
+        public static void SetState(object state) { if (IsActive) State = state; }
+        public static void Close() { IsActive = false; State = null; }
+    }
 
     /// <summary>Layout serialization settings.</summary>
     public static class DXSerializer

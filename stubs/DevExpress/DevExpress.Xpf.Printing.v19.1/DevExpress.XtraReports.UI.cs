@@ -53,6 +53,7 @@ namespace DevExpress.XtraReports.UI
         public float BottomF { get { return TopF + HeightF; } }
         public int Left { get { return (int)LeftF; } set { LeftF = value; } }
         public int Height { get { return (int)HeightF; } set { HeightF = value; } }
+        public DevExpress.Utils.PointFloat LocationFloat { get { return new DevExpress.Utils.PointFloat(LeftF, TopF); } set { LeftF = value.X; TopF = value.Y; } }
         public PointF LocationF { get { return new PointF(LeftF, TopF); } set { LeftF = value.X; TopF = value.Y; } }
         public SizeF SizeF { get { return new SizeF(WidthF, HeightF); } set { WidthF = value.Width; HeightF = value.Height; } }
         public Size Size { get { return new Size((int)WidthF, (int)HeightF); } set { WidthF = value.Width; HeightF = value.Height; } }
