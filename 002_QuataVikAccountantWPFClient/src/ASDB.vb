@@ -43,3 +43,26 @@ Public Enum PatternCellType
     Summa
     SummaNC
 End Enum
+
+''' <summary>
+''' How the formulas chart splits the period: by months (ByDays) or as one whole period.
+''' </summary>
+Public Enum DiagramPeriodKind
+    ByDays = 0
+    ByPeriod = 1
+End Enum
+
+''' <summary>
+''' Field lengths and scales of a material row in the row dialogs (code, name, unit, quantity,
+''' price, discount), the same the other row dialogs give their editors.
+''' </summary>
+Public NotInheritable Class DirectoryConst
+    Public Const ItemSmallCodeLength As Integer = 12
+    Public Const FullNameLength As Integer = 200
+    Public Const UnitBriefLength As Integer = 6
+    Public Const ItemQuantityLength As Integer = 14
+    Public Const ItemQuantityScale As Integer = 4
+    Public Const ItemPriceLength As Integer = 18
+    Public Const ItemPriceScale As Integer = 4
+    Public Const ItemDiscountLength As Integer = 6
+End Class

@@ -752,4 +752,16 @@ Public Class AvailableCOMPortsDataView
 End Class
 #End Region
 
+    ''' <summary>
+    ''' Names of the row properties the inner directories show: the code and caption columns.
+    ''' </summary>
+    Friend NotInheritable Class BaseColumnNames
+        Public Const Code As String = "Code"
+        Public Const Caption As String = "Caption"
+        Public Const fType As String = "fType"
+        Public Const fCode As String = "fCode"
+        Public Const fCaption As String = "fCaption"
+        Public Const fComment As String = "fComment"
+        Public Const fExportForm As String = "fExportForm"
+    End Class
 End Namespace
