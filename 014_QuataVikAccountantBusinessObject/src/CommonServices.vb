@@ -224,7 +224,7 @@ Partial Public Class CommonServices
 		Dim UserDateBegin As Date?
 
 		Try
-			UserDateBegin = ParObj(UserId)
+			UserDateBegin = ParObj.DateBegin(UserId)
 		Catch E As ASException
 			UserDateBegin = Today
 		End Try
@@ -242,7 +242,7 @@ Partial Public Class CommonServices
 		Else
 			' No fallback here: the shared period must have both bounds, or the .Value calls
 			' throw.
-			DateBegin = ParObj(-1).Value
+			DateBegin = ParObj.DateBegin(-1).Value
 			DateEnd = ParObj.DateEnd(-1).Value
 		End If
 

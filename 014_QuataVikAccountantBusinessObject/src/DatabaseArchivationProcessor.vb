@@ -275,13 +275,13 @@ Public Class DatabaseArchivationProcessor
 		' operational date is set to minOPDate; it is put back once both closing steps are
 		' done. A user who has their own value gets that value changed. Otherwise the shared
 		' entry under key -1 is changed.
-		Dim OperDate As Date? = BOSSecondDB.Params()(BOSSecondDB.UserId)
+		Dim OperDate As Date? = BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId)
 		Dim FirstCase As Boolean = OperDate.HasValue
 		If FirstCase Then
-			BOSSecondDB.Params()(BOSSecondDB.UserId) = CommonConstants.minOPDate
+			BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId) = CommonConstants.minOPDate
 		Else
-			OperDate = BOSSecondDB.Params()(-1)
-			BOSSecondDB.Params()(-1) = CommonConstants.minOPDate
+			OperDate = BOSSecondDB.Params().DateBegin(-1)
+			BOSSecondDB.Params().DateBegin(-1) = CommonConstants.minOPDate
 		End If
 
 		' The remainder documents are stored before the parties are pruned. The pruning checks
@@ -295,9 +295,9 @@ Public Class DatabaseArchivationProcessor
 		DeleteFromQWPartiesForSecondDB()
 
 		If FirstCase Then
-			BOSSecondDB.Params()(BOSSecondDB.UserId) = OperDate
+			BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId) = OperDate
 		Else
-			BOSSecondDB.Params()(-1) = OperDate
+			BOSSecondDB.Params().DateBegin(-1) = OperDate
 		End If
 
 		' This runs after the remainder documents are stored, so they are reset as well when

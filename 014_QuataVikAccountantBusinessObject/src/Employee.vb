@@ -481,37 +481,37 @@ Public Class Employee
       Dim sexdp = New DirectoriesInner.SexDataProvider(BOS)
       ' Count = 0 means the code is not in the list; selecting captions does not change the
       ' count.
-      If (From row As DirectoriesInner.CodeCaptionPairsRow In sexdp.Execute Where row.Code = Sex).Select(Function(row) row.Caption).Count = 0 Then
+      If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In sexdp.Execute Where row.Code = Sex).Select(Function(row) row.Caption).Count = 0 Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ValueDoesNotExistInTheListWithName, QuataVik.Core.Resources.Sex, Sex, QuataVik.Core.Resources.Sex), "Sex")
       End If
     End If
 
     If Not String.IsNullOrWhiteSpace(FamilyMember1) Then
-      If (From row As DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember1).Select(Function(row) row.Caption).Count = 0 Then
+      If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember1).Select(Function(row) row.Caption).Count = 0 Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ValueDoesNotExistInTheListWithName, Accountant.BusinessObjects.Resources.Resources.FamilyMember, FamilyMember1, Accountant.BusinessObjects.Resources.Resources.FamilyMembers), "FamilyMembers")
       End If
     End If
 
     If Not String.IsNullOrWhiteSpace(FamilyMember2) Then
-      If (From row As DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember2).Select(Function(row) row.Caption).Count = 0 Then
+      If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember2).Select(Function(row) row.Caption).Count = 0 Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ValueDoesNotExistInTheListWithName, Accountant.BusinessObjects.Resources.Resources.FamilyMember, FamilyMember2, Accountant.BusinessObjects.Resources.Resources.FamilyMembers), "FamilyMembers")
       End If
     End If
 
     If Not String.IsNullOrWhiteSpace(FamilyMember3) Then
-      If (From row As DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember3).Select(Function(row) row.Caption).Count = 0 Then
+      If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember3).Select(Function(row) row.Caption).Count = 0 Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ValueDoesNotExistInTheListWithName, Accountant.BusinessObjects.Resources.Resources.FamilyMember, FamilyMember3, Accountant.BusinessObjects.Resources.Resources.FamilyMembers), "FamilyMembers")
       End If
     End If
 
     If Not String.IsNullOrWhiteSpace(FamilyMember4) Then
-      If (From row As DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember4).Select(Function(row) row.Caption).Count = 0 Then
+      If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetFamilyMembersTypesDataProviderInnerDir.Execute Where row.Code = FamilyMember4).Select(Function(row) row.Caption).Count = 0 Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ValueDoesNotExistInTheListWithName, Accountant.BusinessObjects.Resources.Resources.FamilyMember, FamilyMember4, Accountant.BusinessObjects.Resources.Resources.FamilyMembers), "FamilyMembers")
       End If
     End If
 
     If Not String.IsNullOrWhiteSpace(WgContractCode) Then
-      If (From row As DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetWGContractsDataProviderInnerDir(False).Execute Where row.Code = WgContractCode).Select(Function(row) row.Caption).Count = 0 Then
+      If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetWGContractsDataProviderInnerDir(False).Execute Where row.Code = WgContractCode).Select(Function(row) row.Caption).Count = 0 Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ValueDoesNotExistInTheListWithName, Accountant.BusinessObjects.Resources.Resources.WagesContractType, WgContractCode, Accountant.BusinessObjects.Resources.Resources.WagesContractType), "WgContractCode")
       End If
     End If
@@ -576,7 +576,7 @@ Public Class Employee
     End If
 
     If Not String.IsNullOrWhiteSpace(IDDocType) Then
-      If (From row As DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetIDDocTypesDataProviderInnerDir.Execute Where row.Code = IDDocType).Select(Function(row) row.Caption).Count = 0 Then
+      If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In BOS.Data.GetIDDocTypesDataProviderInnerDir.Execute Where row.Code = IDDocType).Select(Function(row) row.Caption).Count = 0 Then
         Throw New ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ValueDoesNotExistInTheListWithName, Accountant.BusinessObjects.Resources.Resources.IDDocType, IDDocType, Accountant.BusinessObjects.Resources.Resources.IDDocTypes), "IDDocType")
       End If
     End If
@@ -841,7 +841,7 @@ Public Class Employee
     End If
 
     If (EmplFeesHolds.Count > 0) Then
-      For Each item In EmplFeesHolds
+      For Each item As EmplFeeHold In EmplFeesHolds
         ' Every row is written with 1 Jan 2001 as its date, not its OrderDate, and all rows of
         ' one save share WOrderEntryIsn.
         WGEngine.HRAddOrderSumms(WOrderEntryIsn, EmployeeID, New Date(2001, 1, 1), item.Code, item.Summa, item.IsDefault)
@@ -920,7 +920,7 @@ Public Class Employee
       .DocNum = InOrderNum
       .Position = PositionCode
 
-      For Each item In EmplOrdersList
+      For Each item As EmplFeeHold In EmplOrdersList
         ' The same row instances are added, not copies.
         .EmplFeesHolds.Add(item)
       Next
@@ -1017,7 +1017,7 @@ Public Class Employee
 
       ' The same EmplFeeHold instances are shared with the source, and they were created with
       ' the source as their owner.
-      For Each item In EmplFeesHolds
+      For Each item As EmplFeeHold In EmplFeesHolds
         .EmplFeesHolds.Add(item)
       Next
 
@@ -1202,7 +1202,7 @@ Public Class Employee
 
         ' Each entry is "TABLE FIELD" split on the space; both parts are concatenated into the
         ' SQL text, so entries must be plain identifiers.
-        For Each item In New List(Of String) From {"WGDOCSLIST fEMPLID", "WORDERS fEMPLID", "WENTRIES fEMPLID", "FADEPARTMENTS fEMPLID", "QWHI fEMPLID"}
+        For Each item As String In New List(Of String) From {"WGDOCSLIST fEMPLID", "WORDERS fEMPLID", "WENTRIES fEMPLID", "FADEPARTMENTS fEMPLID", "QWHI fEMPLID"}
 
           Dim itemArr() As String = Split(item, " ")
           TableName = itemArr(0)

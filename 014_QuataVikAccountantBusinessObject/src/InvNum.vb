@@ -871,7 +871,7 @@ Public Class InvNum
     ''' Each non-blank account must exist and be a leaf; blank accounts are skipped.
     ''' </summary>
     Private Sub CheckSyntheticAccountsValidity()
-        Dim dbAccRow As AccountsCacheRow
+        Dim dbAccRow As Directories.AccountsCacheRow
 
         If Not String.IsNullOrWhiteSpace(PartnerSyntAcc) Then
             dbAccRow = BOS.Cache.Accounts().GetAccountByCode(_PartnerSyntAcc, True)
@@ -1688,7 +1688,7 @@ Public Class InvNum
 
         GenerateSystemEntriesStandart(newEntriesList)
 
-        Dim accRow As AccountsCacheRow
+        Dim accRow As Directories.AccountsCacheRow
         With newEntriesList
 
             If VATType.Inlist("1", "2") Then
@@ -1822,7 +1822,7 @@ Public Class InvNum
     ''' groups apply. An account missing from the cache gets both blank.
     ''' </summary>
     Private Sub DefineAnalytic1Analytic2ForAccount(account As String, ByRef analytic1Code As String, ByRef analytic2Code As String)
-        Dim AccRow As AccountsCacheRow = BOS.Cache.Accounts().GetAccountByCode(account, True)
+        Dim AccRow As Directories.AccountsCacheRow = BOS.Cache.Accounts().GetAccountByCode(account, True)
         If AccRow IsNot Nothing Then
             analytic1Code = If(AccRow.Analytic1, AnalyticGroup1.Trim, "")
             analytic2Code = If(AccRow.Analytic2, AnalyticGroup2.Trim, "")

@@ -314,7 +314,7 @@ Public Class MTReturnToSupplierGE
             .Summ = Summ
             .SummVAT = SummVAT
             ' Each cloned row is owned by the copy.
-            For Each item In Me.MTList
+            For Each item As MTRetToSupSpecificationRow In Me.MTList
                 Dim specItem As New MTRetToSupSpecificationRow(retval)
                 item.Clone(specItem)
                 retval.MTList.Add(specItem)

@@ -563,7 +563,7 @@ Public Class MTRevaluation
         Dim an2 As String = String.Empty
         ' The revaluation account carries the document analytics only when analytics are
         ' configured and the account is flagged for them.
-        If ParamAnalyticsCount() <> 0 AndAlso Not String.IsNullOrWhiteSpace(RevaluationSyntAcc) Then
+        If ParamAnalyticsCount <> 0 AndAlso Not String.IsNullOrWhiteSpace(RevaluationSyntAcc) Then
             Dim rvlAcc As AccountsCacheRow = BOS.Cache.Accounts().GetAccountByCode(RevaluationSyntAcc, False)
             If rvlAcc IsNot Nothing Then
                 If rvlAcc.Analytic1 Then an1 = AnalyticGroup1
@@ -633,7 +633,7 @@ Public Class MTRevaluation
                 Dim varianceAcc As String = BOS.Params().VarianceAcc
                 Dim a1 As String = String.Empty
                 Dim a2 As String = String.Empty
-                If ParamAnalyticsCount() <> 0 AndAlso Not String.IsNullOrWhiteSpace(varianceAcc) Then
+                If ParamAnalyticsCount <> 0 AndAlso Not String.IsNullOrWhiteSpace(varianceAcc) Then
                     Dim vA As AccountsCacheRow = BOS.Cache.Accounts().GetAccountByCode(varianceAcc, False)
                     If vA IsNot Nothing Then
                         If vA.Analytic1 Then a1 = AnalyticGroup1

@@ -77,7 +77,7 @@ Public Class NotificationsProcessor
 
             For Each IBExchangeRate In IBExchangeRates
                 Dim DBExchangeRate As RatesOfExchangeRow = Nothing
-                For Each Rate In DBExchangeRates
+                For Each Rate As RatesOfExchangeRow In DBExchangeRates
                     ' Dates must be equal exactly, time part included. The first stored row
                     ' with the same currency and date is used.
                     If Rate.Curr = IBExchangeRate.Curr AndAlso IBExchangeRate.Date = Rate.Date Then
@@ -111,7 +111,7 @@ Public Class NotificationsProcessor
                     ' skipped.
                     If currencies.Contains(exchangeRate.Currency) Then
                         Dim DBExchangeRate As RatesOfExchangeRow = Nothing
-                        For Each Rate In DBExchangeRates
+                        For Each Rate As RatesOfExchangeRow In DBExchangeRates
                             If Rate.Curr = exchangeRate.Currency AndAlso exchangeRate.CreationDate = Rate.Date Then
                                 DBExchangeRate = Rate
                                 Exit For

@@ -881,7 +881,7 @@ Public Class Partner
 
         ' Reservations and project
         Dim al As New List(Of String) From {"PARTIES fPARTID", "QWPARTIES fPARTID", "MTHI fPARTIDCOROBJECT", "QWHI fPARTIDCOROBJECT"}
-        For Each item In al
+        For Each item As String In al
           Dim sp = Split(item, " ")
           Dim strTable As String = sp(0), strField As String = sp(1)
           .CommandText = " IF EXISTS(SELECT * FROM " & strTable & " " &

@@ -700,7 +700,7 @@ Public Class ReceivedService
 					})
 			End If
 		End If
-		For Each item In mIncludeVatInExpense
+		For Each item As EntriesRow In mIncludeVatInExpense
 			mEntryList.Add(item)
 		Next
 		For Each item In mListAccoutnFromVATNotIncludedInExpense

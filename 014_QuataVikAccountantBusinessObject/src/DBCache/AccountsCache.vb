@@ -258,16 +258,16 @@ Namespace DBCache
 			Dim columns As New List(Of DataColumn)
 
 			If includeCode Then
-				columns.Add(New DataColumn(namePrefix & "AccountAcc", captionPrefix & QuataVik.Core.Resources.Account, "AccountAcc",, group))
+				columns.Add(New DataColumn(namePrefix & "AccountAcc", captionPrefix & QuataVik.Core.Resources.Account, "AccountAcc", DataColumnType.String, group))
 			End If
 			If includeCaption Then
-				columns.Add(New DataColumn(namePrefix & "AccountCaption", captionPrefix & QuataVik.Core.Resources.Name, "AccountCaption",, group))
+				columns.Add(New DataColumn(namePrefix & "AccountCaption", captionPrefix & QuataVik.Core.Resources.Name, "AccountCaption", DataColumnType.String, group))
 			End If
-			columns.Add(New DataColumn(namePrefix & "AccountType", captionPrefix & QuataVik.Core.Resources.TypeWord, "AccountType",, group))
+			columns.Add(New DataColumn(namePrefix & "AccountType", captionPrefix & QuataVik.Core.Resources.TypeWord, "AccountType", DataColumnType.String, group))
 			' AccountType and AccountTypeName get the same caption and differ only in name and
 			' field.
-			columns.Add(New DataColumn(namePrefix & "AccountTypeName", captionPrefix & QuataVik.Core.Resources.TypeWord, "AccountTypeName",, group))
-			columns.Add(New DataColumn(namePrefix & "AccountCurrencies", captionPrefix & QuataVik.Core.Resources.Currencies, "AccountCurrencies",, group))
+			columns.Add(New DataColumn(namePrefix & "AccountTypeName", captionPrefix & QuataVik.Core.Resources.TypeWord, "AccountTypeName", DataColumnType.String, group))
+			columns.Add(New DataColumn(namePrefix & "AccountCurrencies", captionPrefix & QuataVik.Core.Resources.Currencies, "AccountCurrencies", DataColumnType.String, group))
 			columns.Add(New DataColumn(namePrefix & "AccountAnalytic1", captionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1Short, "AccountAnalytic1", DataColumnType.Boolean, group))
 			columns.Add(New DataColumn(namePrefix & "AccountAnalytic2", captionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2Short, "AccountAnalytic2", DataColumnType.Boolean, group))
 

@@ -177,22 +177,22 @@ Namespace DBCache
 										   Optional includeUnitBrief As Boolean = False) As List(Of DataColumn)
 			Dim columns As New List(Of DataColumn)
 			If includeCode Then
-				columns.Add(New DataColumn(NamePrefix & "ServCode", CaptionPrefix & QuataVik.Core.Resources.Code, "ServCode", , Group))
+				columns.Add(New DataColumn(NamePrefix & "ServCode", CaptionPrefix & QuataVik.Core.Resources.Code, "ServCode", DataColumnType.String, Group))
 			End If
 			If includeCaption Then
-				columns.Add(New DataColumn(NamePrefix & "ServCaption", CaptionPrefix & QuataVik.Core.Resources.Name, "ServCaption", , Group))
+				columns.Add(New DataColumn(NamePrefix & "ServCaption", CaptionPrefix & QuataVik.Core.Resources.Name, "ServCaption", DataColumnType.String, Group))
 			End If
-			columns.Add(New DataColumn(NamePrefix & "ServFullCaption", CaptionPrefix & QuataVik.Core.Resources.FullCaption, "ServFullCaption", , Group))
+			columns.Add(New DataColumn(NamePrefix & "ServFullCaption", CaptionPrefix & QuataVik.Core.Resources.FullCaption, "ServFullCaption", DataColumnType.String, Group))
 			If includeUnitBrief Then
-				columns.Add(New DataColumn(NamePrefix & "ServUnitBrief", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.QntUnit, "ServUnitBrief", , Group))
+				columns.Add(New DataColumn(NamePrefix & "ServUnitBrief", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.QntUnit, "ServUnitBrief", DataColumnType.String, Group))
 			End If
 
 			' Both price columns use dtMoney and are always included, whatever options are passed.
 			columns.Add(New DataColumn(NamePrefix & "ServPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.WholeSalePriceWithNCC, "ServPrice", DataColumnType.Decimal, Group))
 			columns.Add(New DataColumn(NamePrefix & "ServRetailPrice", CaptionPrefix & QuataVik.Accountant.BusinessObjects.Resources.Resources.RetailSalePriceWithNCC, "ServRetailPrice", DataColumnType.Decimal, Group))
 
-			columns.Add(New DataColumn(NamePrefix & "ServSyntAcc", CaptionPrefix & QuataVik.Core.Resources.Account, "ServSyntAcc", , Group))
-			columns.Add(New DataColumn(NamePrefix & "ServBarCode", CaptionPrefix & QuataVik.Core.Resources.BarCode, "ServBarCode", , Group))
+			columns.Add(New DataColumn(NamePrefix & "ServSyntAcc", CaptionPrefix & QuataVik.Core.Resources.Account, "ServSyntAcc", DataColumnType.String, Group))
+			columns.Add(New DataColumn(NamePrefix & "ServBarCode", CaptionPrefix & QuataVik.Core.Resources.BarCode, "ServBarCode", DataColumnType.String, Group))
 			columns.Add(New DataColumn(NamePrefix & "ServVAT", CaptionPrefix & QuataVik.Core.Resources.OptionsVAT, "ServVAT", DataColumnType.Boolean, Group))
 
 			Return columns

@@ -273,7 +273,7 @@ Namespace Directories
             'Check for account existance and correctness
 
             If Not String.IsNullOrWhiteSpace(AccCode) Then
-                Dim AccountInfo As QuataVik.Core.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(AccCode, True)
+                Dim AccountInfo As Directories.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(AccCode, True)
 
                 ' The message depends on the type: fee ("1"), hold ("2"), or any other value.
                 If AccountInfo Is Nothing Then

@@ -268,8 +268,8 @@ Namespace Exchange
                 .WayBillID = WayBillID
                 ' The waybill state and status are passed through GECommon converters rather than
                 ' copied as plain strings.
-                .RSWayBillState = GE.Common.GECommon.SetRSWayBillState(RSWayBillState)
-                .RSWayBillStatus = GE.Common.GECommon.SetRSWayBillStatus(RSWayBillStatus)
+                .RSWayBillState = Core.GE.Common.GECommon.SetRSWayBillState(RSWayBillState)
+                .RSWayBillStatus = Core.GE.Common.GECommon.SetRSWayBillStatus(RSWayBillStatus)
 
                 ' RowID comes from a local counter, not from the incoming rows. Row identity
                 ' therefore depends only on the position in Specification.
@@ -419,10 +419,10 @@ Namespace Exchange
                 .InvoiceID = InvoiceID
                 ' The invoice state and status go through the same GECommon converters as the
                 ' waybill fields.
-                .RSWayBillState = GE.Common.GECommon.SetRSWayBillState(RSWayBillState)
-                .RSWayBillStatus = GE.Common.GECommon.SetRSWayBillStatus(RSWayBillStatus)
-                .RSInvoiceState = GE.Common.GECommon.SetRSInvoiceState(RSInvoiceState)
-                .RSInvoiceStatus = GE.Common.GECommon.SetRSInvoiceStatus(RSInvoiceStatus)
+                .RSWayBillState = Core.GE.Common.GECommon.SetRSWayBillState(RSWayBillState)
+                .RSWayBillStatus = Core.GE.Common.GECommon.SetRSWayBillStatus(RSWayBillStatus)
+                .RSInvoiceState = Core.GE.Common.GECommon.SetRSInvoiceState(RSInvoiceState)
+                .RSInvoiceStatus = Core.GE.Common.GECommon.SetRSInvoiceStatus(RSInvoiceStatus)
                 Dim newRow As MTInvoiceRetail.MTInvoiceSpecificationRow
                 Dim rowId = 0
                 If Specification IsNot Nothing Then

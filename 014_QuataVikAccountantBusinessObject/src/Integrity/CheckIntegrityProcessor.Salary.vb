@@ -37,7 +37,7 @@ Namespace Integrity
       RaiseEvent IntegrityCheckStart(Resources.CheckEmployeesIntegrity)
 
       Dim ListOfWEmpl As List(Of DBCheckIntegrity.WEmployeesIntegrity) = DBCheckIntegrity.GetListOfWEmployeesIntegrity
-      Dim ListOfIdDocTypes As List(Of DirectoriesInner.CodeCaptionPairsRow) = BOS.Data().GetIDDocTypesDataProviderInnerDir.Execute(Nothing)
+      Dim ListOfIdDocTypes As List(Of Core.DirectoriesInner.CodeCaptionPairsRow) = BOS.Data().GetIDDocTypesDataProviderInnerDir.Execute(Nothing)
 
       Dim DictIdDoctypes As New Dictionary(Of String, String)
       For Each Item In ListOfIdDocTypes
