@@ -66,3 +66,13 @@ Public NotInheritable Class DirectoryConst
     Public Const ItemPriceScale As Integer = 4
     Public Const ItemDiscountLength As Integer = 6
 End Class
+
+''' <summary>
+''' Codes of the kinds of an invoice row (InvoiceRowTypesDataProvider): material value, service,
+''' fixed asset by inventory number.
+''' </summary>
+Public NotInheritable Class GoodsItemType
+    Public Const Material As String = "1"
+    Public Const OtherService As String = "2"
+    Public Const Invoice As String = "3"
+End Class

@@ -21,7 +21,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             Dim CurrentRow As MTInvoiceSpecificationRow = MTInvoiceRetailGrid.Grid.GetRow(e.rowHandle)
             If CurrentRow Is Nothing Then Exit Sub
             If e.column Is ItemCodeCol Then
-                If CurrentRow.ItemType = CStr(TypeofItems.Service) Then
+                If CurrentRow.ItemType = GoodsItemType.OtherService Then
                     Dim DV As IDataView = New ServicesDataView(True, True)
                     Dim MB = New ModalBrowser(DV, False)
                     MB.LookUpValue = e.value
@@ -33,7 +33,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                         e.newValue = DV.ValueMember(MB.SelectedRowIndex)
 
                     End If
-                ElseIf CurrentRow.ItemType = CStr(TypeofItems.Material) Then
+                ElseIf CurrentRow.ItemType = GoodsItemType.Material Then
                     ' Stock availability depends on the document date. A failure here is
                     ' reported through the handler at the end of the method.
                     If Not DC_Date.DoValidate Then Throw New ASException(Resources.ValidateEmptyDate)
@@ -50,7 +50,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 End If
             ElseIf e.column Is StorageCol Then
                 ' Services carry no storage, so the storage lookup does nothing for them.
-                If CurrentRow.ItemType = CStr(TypeofItems.Service) Then Exit Sub
+                If CurrentRow.ItemType = GoodsItemType.OtherService Then Exit Sub
                 Dim DV As IDataView = New StoragesDataView()
                 Dim MB = New ModalBrowser(DV, False)
                 MB.LookUpValue = e.value
@@ -68,7 +68,7 @@ Partial Public Class MTInvoiceRetailGEWindow
 
             ElseIf e.column Is ExpAccCol Then
                 ' Services carry no expense account, so the lookup does nothing for them.
-                If CurrentRow.ItemType = CStr(TypeofItems.Service) Then Exit Sub
+                If CurrentRow.ItemType = GoodsItemType.OtherService Then Exit Sub
                 Dim DV As IDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.AllMaterialAccounts, "", "", False, True)
                 Dim MB = New ModalBrowser(DV, False)
                 MB.LookUpValue = e.value
@@ -82,7 +82,7 @@ Partial Public Class MTInvoiceRetailGEWindow
 
             ElseIf e.column Is PartyCol Then
                 ' Batches apply only to materials.
-                If CurrentRow.ItemType = CStr(TypeofItems.Service) Then Exit Sub
+                If CurrentRow.ItemType = GoodsItemType.OtherService Then Exit Sub
 
                 If Not DC_Date.DoValidate Then Throw New ASException(Resources.ValidateEmptyDate)
                 ' Choosing a batch needs item code, storage and date.
@@ -190,9 +190,9 @@ Partial Public Class MTInvoiceRetailGEWindow
     ''' Types other than material and service leave the current DataView in place.
     ''' </summary>
     Private Sub ChangeItemCodeColumnAdditonalView(TypeValue As String)
-        If TypeValue = CStr(TypeofItems.Material) Then
+        If TypeValue = GoodsItemType.Material Then
             ItemCodeCol.DataView = New MaterialsDataView(False, True, False)
-        ElseIf TypeValue = CStr(TypeofItems.Service) Then
+        ElseIf TypeValue = GoodsItemType.OtherService Then
             ItemCodeCol.DataView = New ServicesDataView(True, False)
         End If
     End Sub

@@ -44,7 +44,7 @@ Partial Public Class MTReturnFromCustomerWindow
         BE_DocNum.MagicToolTip = Resources.DocNextNumbers
         ' The base document can only be a sales invoice in draft or processed state. The text is
         ' not editable, so a value can only be picked from the list or cleared.
-        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc,, New DocumentsJournalDataView(BaseDocListType.ONLYINVOICES,, Common.CommonConst.TaxInvoiceTypes.Sales) With {.DocState = Core.DocumentStates.DraftOrProcessed}, 50, WpfControlSetup.StretchProperty)
+        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc,, New DocumentsJournalDataView(BaseDocListType.ONLYINVOICES,, Common.CommonConst.TaxInvoiceTypes.Sales) With {.DocState = Core.DocumentStates.DraftOrProcessed}, 50, HorizontalAlignment.Stretch)
         DDC_BaseDocument.ShowClearButton = True
         DDC_BaseDocument.ShowSearchButton = True
         DDC_BaseDocument.IsTextEditable = False
@@ -83,7 +83,7 @@ Partial Public Class MTReturnFromCustomerWindow
         g12.HorizontalAlignment = Windows.HorizontalAlignment.Right
         DD_VATType = AddDropDownControl(g11, Resources.Aah, True, New VATTypesDataView())
         DD_Storage = AddDropDownControl(g11, Resources.Storage, False, New StoragesDataView())
-        CE_DiscountPercent = AddNumericControl(g12, Resources.DiscountPercent, False, 6, 2, WpfControlSetup.RightAlignProperty)
+        CE_DiscountPercent = AddNumericControl(g12, Resources.DiscountPercent, False, 6, 2, HorizontalAlignment.Right)
         'List
         MTRetFromCustGrid = AddGrid(tab2, Resources.ItemList, Windows.HorizontalAlignment.Stretch, Windows.VerticalAlignment.Stretch, True)
         With MTRetFromCustGrid
@@ -137,30 +137,30 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_InvoiceID = AddStringControl(contrRow2, GE.Resources.InvoiceID)
         TE_InvoiceID.IsReadOnly = True
         CB_ShippingAddressStart = AddComboBoxControl(contTab, GE.Resources.ShippingAddressStart, 255)
-        TE_ShippingAddressEnd = AddStringControl(contTab, GE.Resources.ShippingAddressEnd, , 255,, WpfControlSetup.StretchProperty)
+        TE_ShippingAddressEnd = AddStringControl(contTab, GE.Resources.ShippingAddressEnd, , 255,, HorizontalAlignment.Stretch)
         DD_TransportType = AddDropDownControl(contTab, GE.Resources.TransportType, False, New TransportTypesDataView(False))
         TE_TransportOtherCaption = AddStringControl(contTab, GE.Resources.OtherTransportCaption)
         CEC_DriverForeign = AddBooleanControl(contTab, Resources.ForeignPartner, , False)
-        DDC_DriverID = AddDropDownCommentControl(contTab, GE.Resources.DriverID, , New PartnersDataView(ShowPartnersModeType.TINCode), 50, WpfControlSetup.StretchProperty)
+        DDC_DriverID = AddDropDownCommentControl(contTab, GE.Resources.DriverID, , New PartnersDataView(ShowPartnersModeType.TINCode), 50, HorizontalAlignment.Stretch)
         DDC_DriverID.MaxLength = CommonFieldWidth.MaxLen100
         TE_DriverPerson = AddStringControl(contTab, GE.Resources.DriverPerson, False)
         TE_DriverPerson.IsReadOnly = True
         CB_CarNumber = AddComboBoxControl(contTab, GE.Resources.CarNumber, 12)
-        TE_ShippingTrailer = AddStringControl(contTab, GE.Resources.ShippingTrailer, , 50,, WpfControlSetup.StretchProperty)
+        TE_ShippingTrailer = AddStringControl(contTab, GE.Resources.ShippingTrailer, , 50,, HorizontalAlignment.Stretch)
         DD_ShippingCostsType = AddDropDownControl(contTab, GE.Resources.ShippingCostsType, , New ShippingCostsTypesDataView())
         CE_ShippingCostsSumm = AddNumericControl(contTab, GE.Resources.ShippingCostsSumm, False)
         Dim shipdate As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(contTab, Nothing, Windows.Controls.Orientation.Horizontal)
         DC_ShippingStartDate = AddDateControl(shipdate, GE.Resources.ShippingStartDate)
         TM_ShippingStartTime = AddTimeControl(shipdate)
-        TE_SubmittPerson = AddStringControl(contTab, GE.Resources.SubmittPerson, , 50,, WpfControlSetup.StretchProperty)
-        TE_ReceiverPerson = AddStringControl(contTab, GE.Resources.ReceiverPerson, , 50,, WpfControlSetup.StretchProperty)
+        TE_SubmittPerson = AddStringControl(contTab, GE.Resources.SubmittPerson, , 50,, HorizontalAlignment.Stretch)
+        TE_ReceiverPerson = AddStringControl(contTab, GE.Resources.ReceiverPerson, , 50,, HorizontalAlignment.Stretch)
         'Table3
         Dim tab3 = AddTabedGroup(Tabs, Resources.Supplier, "Tab_Supplier")
         TE_SupplierName = AddStringControl(tab3, Resources.Name, False, , CommonFieldWidth.MaxLen100)
         TE_SupplierName.IsReadOnly = True
         TE_SupplierLegalAddress = AddStringControl(tab3, Resources.LegalAddresses, False)
         TE_SupplierLegalAddress.IsReadOnly = True
-        DDC_SupplierBusinessAddress = AddDropDownCommentControl(tab3, Resources.BusinessAddresses, , New StoragesDataView(),, WpfControlSetup.StretchProperty)
+        DDC_SupplierBusinessAddress = AddDropDownCommentControl(tab3, Resources.BusinessAddresses, , New StoragesDataView(),, HorizontalAlignment.Stretch)
         DD_SupplierSettlAcc = AddDropDownControl(tab3, Resources.SettlementAccount, , New AccountInBanksDataView("", ""))
         DD_SupplierSettlAcc.CheckValue = False
         TE_SupplierTaxCode = AddStringControl(tab3, Resources.OptionsTaxCode, False,, CommonFieldWidth.MaxLen20)
@@ -170,11 +170,11 @@ Partial Public Class MTReturnFromCustomerWindow
         ' twice does not fetch the data again.
         Dim managerPostList As List(Of DirectoriesInner.CodeCaptionPairsRow) = Main.BOS.Data().GetManagerPositionsDataProviderInnerDir().Execute()
         Dim postsManagers = From row In managerPostList Select row.Caption
-        CB_SupplierMngPost = AddComboBoxControl(tab3, Resources.ManagerPost,,, postsManagers, WpfControlSetup.StretchProperty)
+        CB_SupplierMngPost = AddComboBoxControl(tab3, Resources.ManagerPost,,, postsManagers, HorizontalAlignment.Stretch)
         TE_SupplierMngName = AddStringControl(tab3, Resources.ManagerFIO)
         Dim accMLP As List(Of DirectoriesInner.CodeCaptionPairsRow) = Main.BOS.Data().GetChiefAccPositionsDataProviderInnerDir().Execute()
         Dim accMLPs = From row In accMLP Select row.Caption
-        CB_SupplierChiefAccPost = AddComboBoxControl(tab3, Resources.AccountantPost,,, accMLPs, WpfControlSetup.StretchProperty)
+        CB_SupplierChiefAccPost = AddComboBoxControl(tab3, Resources.AccountantPost,,, accMLPs, HorizontalAlignment.Stretch)
         TE_SupplierChiefAccName = AddStringControl(tab3, Resources.ChAccFIO)
         'Table4
         Dim tab4 = AddTabedGroup(Tabs, Resources.Buyer, "Tab_Customer")
@@ -189,9 +189,9 @@ Partial Public Class MTReturnFromCustomerWindow
         ' The tax code is trimmed whenever its value changes, so stray spaces are not stored.
         AddHandler TE_BuyerTaxCode.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
         CEC_BuyerForeign = AddBooleanControl(tab4, Resources.ForeignPartner, , False)
-        CB_BuyerMngPost = AddComboBoxControl(tab4, Resources.ManagerPost,,, postsManagers, WpfControlSetup.StretchProperty)
+        CB_BuyerMngPost = AddComboBoxControl(tab4, Resources.ManagerPost,,, postsManagers, HorizontalAlignment.Stretch)
         TE_BuyerMngName = AddStringControl(tab4, Resources.ManagerFIO)
-        CB_BuyerChiefAccPost = AddComboBoxControl(tab4, Resources.AccountantPost,,, accMLPs, WpfControlSetup.StretchProperty)
+        CB_BuyerChiefAccPost = AddComboBoxControl(tab4, Resources.AccountantPost,,, accMLPs, HorizontalAlignment.Stretch)
         TE_BuyerChiefAccName = AddStringControl(tab4, Resources.ChAccFIO)
         'Table5
         Dim tab5 = AddTabedGroup(Tabs, Resources.Transactions, "Tab_Transactions")

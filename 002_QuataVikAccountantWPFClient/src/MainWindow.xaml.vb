@@ -49,6 +49,7 @@ Partial Public Class MainWindow
   Private firstActivated As Boolean = True
 
   Private TokenLicense As String
+  Private appUpdateResponse As QuataVik.Cloud.Client.AS7X.UpdateResponse
   Public Sub New()
     InitializeComponent()
 

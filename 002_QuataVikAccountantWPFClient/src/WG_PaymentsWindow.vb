@@ -119,11 +119,11 @@ Public Class WG_PaymentsWindow
     ' Analytic drop-downs exist only when the document uses analytics. Otherwise they stay
     ' Nothing, so every access repeats this same count check. Their WithEvents handlers are then
     ' never attached.
-    If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.None Then
+    If Doc.ParamAnalyticsCount = 0 Then
     Else
       DD_AnalyticGroup1 = AddDropDownControl(generalGroup, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
 
-      If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.Two Then
+      If Doc.ParamAnalyticsCount = 2 Then
         DD_AnalyticGroup2 = AddDropDownControl(generalGroup, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
       End If
     End If
@@ -213,10 +213,10 @@ Public Class WG_PaymentsWindow
 
     SetReadOnlyOnEditOnNewAfterSave(True)
 
-    If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.None Then
+    If Doc.ParamAnalyticsCount = 0 Then
     Else
       DD_AnalyticGroup1.IsReadOnly = True
-      If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.Two Then
+      If Doc.ParamAnalyticsCount = 2 Then
         DD_AnalyticGroup2.IsReadOnly = True
       End If
     End If
@@ -246,10 +246,10 @@ Public Class WG_PaymentsWindow
       CE_Percent.Value = .Percent
       DD_PrePaySyntAcc.Code = .PrePaySyntAcc
 
-      If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.None Then
+      If Doc.ParamAnalyticsCount = 0 Then
       Else
         DD_AnalyticGroup1.Code = .AnalyticGroup1
-        If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.Two Then
+        If Doc.ParamAnalyticsCount = 2 Then
           DD_AnalyticGroup2.Code = .AnalyticGroup2
         End If
       End If
@@ -506,10 +506,10 @@ Public Class WG_PaymentsWindow
       .CorrSyntAcc = DD_CorrSyntAcc.Code
 
       .Department = DD_Department.Code
-      If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.None Then
+      If Doc.ParamAnalyticsCount = 0 Then
       Else
         .AnalyticGroup1 = DD_AnalyticGroup1.Code
-        If Doc.ParamAnalyticsCount = AccountantDocument.ParamAnalytics.Two Then
+        If Doc.ParamAnalyticsCount = 2 Then
           .AnalyticGroup2 = DD_AnalyticGroup2.Code
         End If
       End If
