@@ -11,21 +11,21 @@ Public Class AppUpdateWindow
         Me.AppUpdateRequest = AppUpdateRequest
         Me.Owner = HostingEnvironment()
         SetFonts(Me)
-        Title = Resources.UpdateSystem
+        Title = Core.Resources.UpdateSystem
 
         TBApplicationName.Text = HostingEnvironment.ApplicationName
-        TBCurrentVersion.Text = Resources.Version & " " & AppUpdateRequest.ApplicationVersion
+        TBCurrentVersion.Text = Core.Resources.Version & " " & AppUpdateRequest.ApplicationVersion
         If String.IsNullOrWhiteSpace(AppUpdateRequest.KeySerialNumber) Then
             TBKey.Visibility = Windows.Visibility.Collapsed
         Else
-            TBKey.Text = Resources.HardwareKey & " " & AppUpdateRequest.KeySerialNumber
+            TBKey.Text = Core.Resources.HardwareKey & " " & AppUpdateRequest.KeySerialNumber
         End If
-        TBUpdateInformation.Text = Resources.UpdateInformation
-        LIVersion.Label = Resources.VersionCapital
-        LIPublished.Label = Resources.Published
-        LISize.Label = Resources.Size
-        LISummary.Label = Resources.Details
-        CancelButton.Content = Resources.Cancel
+        TBUpdateInformation.Text = Core.Resources.UpdateInformation
+        LIVersion.Label = Core.Resources.VersionCapital
+        LIPublished.Label = Core.Resources.Published
+        LISize.Label = Core.Resources.Size
+        LISummary.Label = Core.Resources.Details
+        CancelButton.Content = Core.Resources.Cancel
 
         State = UpdateState.ReadyToCheckUpdate
         ConfigureLine(Me, Line1)
@@ -107,7 +107,7 @@ Public Class AppUpdateWindow
     Private Sub CheckUpdates()
         Try
             State = UpdateState.GetUpdateInfo
-            TBUpdateState.Text = Resources.CheckForUpdates
+            TBUpdateState.Text = Core.Resources.CheckForUpdates
             SetUI()
             Worker.RunWorkerAsync()
         Catch ex As Exception
@@ -146,7 +146,7 @@ Public Class AppUpdateWindow
             If appUpdateResponse IsNot Nothing Then
                 If appUpdateResponse.isAvailalble Then
                     If Not appUpdateResponse.forcedKeyUpdate Then
-                        TBUpdateState.Text = Resources.UpdateAvailable
+                        TBUpdateState.Text = Core.Resources.UpdateAvailable
                         TBVersion.Text = appUpdateResponse.RecommendVesion
                         ' The cloud service only names the recommended version. Notes, date, size
                         ' and the package come from the AppLife controller. The handler is removed
@@ -160,14 +160,14 @@ Public Class AppUpdateWindow
                         TBUpdateState.Text = appUpdateResponse.Message
                     End If
                 Else
-                    TBUpdateState.Text = Resources.NoUpdatesAreFound
+                    TBUpdateState.Text = Core.Resources.NoUpdatesAreFound
                     State = UpdateState.ReadyToCheckUpdate
                 End If
             Else
                 If String.IsNullOrWhiteSpace(message) Then
-                    TBUpdateState.Text = Resources.NoUpdatesAreFound
+                    TBUpdateState.Text = Core.Resources.NoUpdatesAreFound
                 Else
-                    MessageBox.Show(message, Resources.CheckForUpdates)
+                    MessageBox.Show(message, Core.Resources.CheckForUpdates)
                     TBUpdateState.Text = ""
                 End If
                 State = UpdateState.ReadyToCheckUpdate
@@ -193,10 +193,10 @@ Public Class AppUpdateWindow
             Case UpdateState.ReadyToCheckUpdate
                 OkButton.IsEnabled = True
                 CancelButton.IsEnabled = True
-                OkButton.Content = Resources.Check
+                OkButton.Content = Core.Resources.Check
                 ' The icon is chosen by comparing the status text, so it depends on that text
                 ' being set before SetUI runs.
-                If TBUpdateState.Text = Resources.NoUpdatesAreFound Then
+                If TBUpdateState.Text = Core.Resources.NoUpdatesAreFound Then
                     popupStaticImage.Source = GetImage("accept_48.png")
                 Else
                     popupStaticImage.Source = GetImage("checking_update_48.png")
@@ -217,7 +217,7 @@ Public Class AppUpdateWindow
                 OkButton.IsEnabled = True
                 CancelButton.IsEnabled = True
                 popupStaticImage.Source = GetImage("software_update_available_48.png")
-                OkButton.Content = Resources.Download
+                OkButton.Content = Core.Resources.Download
                 Exit Select
             Case UpdateState.VersionInfoNoFound
                 OkButton.IsEnabled = False
@@ -225,7 +225,7 @@ Public Class AppUpdateWindow
                 popupStaticImage.Source = GetImage("error_48.png")
                 ' Needs appUpdateResponse to be set. This state is reached only after the cloud
                 ' check returned a response.
-                TBUpdateState.Text = String.Format(Resources.UpdateDescriptionNotFound, appUpdateResponse.RecommendVesion)
+                TBUpdateState.Text = String.Format(Core.Resources.UpdateDescriptionNotFound, appUpdateResponse.RecommendVesion)
                 Exit Select
             Case UpdateState.Downloading
                 OkButton.IsEnabled = False
@@ -233,20 +233,20 @@ Public Class AppUpdateWindow
                 DownloadAnimation48.Visibility = Windows.Visibility.Visible
                 popupStaticImage.Visibility = Windows.Visibility.Collapsed
                 ' Progress text is reset to 0% before the first progress event arrives.
-                TBUpdateState.Text = Resources.Downloaded & " 0%"
+                TBUpdateState.Text = Core.Resources.Downloaded & " 0%"
                 Exit Select
             Case UpdateState.DownloadError
                 OkButton.IsEnabled = False
                 CancelButton.IsEnabled = True
                 popupStaticImage.Source = GetImage("error_48.png")
-                TBUpdateState.Text = Resources.DownloadError
+                TBUpdateState.Text = Core.Resources.DownloadError
                 Exit Select
             Case UpdateState.ReadyToApplyUpdate
                 OkButton.IsEnabled = True
                 CancelButton.IsEnabled = True
                 popupStaticImage.Source = GetImage("software_update_available_48.png")
-                TBUpdateState.Text = Resources.ReadyToInstallUpdate
-                OkButton.Content = Resources.Install
+                TBUpdateState.Text = Core.Resources.ReadyToInstallUpdate
+                OkButton.Content = Core.Resources.Install
                 Exit Select
         End Select
     End Sub
@@ -384,7 +384,7 @@ Public Class AppUpdateWindow
 
 
     Private Sub Controller_DownloadUpdateProgressChanged(sender As Object, e As DownloadUpdateProgressChangedEventArgs)
-        TBUpdateState.Text = Resources.Downloaded & " " & e.ProgressPercentage & "%"
+        TBUpdateState.Text = Core.Resources.Downloaded & " " & e.ProgressPercentage & "%"
     End Sub
 
     Private Sub Controller_DownloadUpdateCompleted(sender As Object, e As AsyncCompletedEventArgs)

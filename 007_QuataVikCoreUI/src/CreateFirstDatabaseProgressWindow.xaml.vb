@@ -14,7 +14,7 @@ Public Class CreateFirstDatabaseProgressWindow
         Me.DBName = DBName
         Me.Caption = Caption
         ProgressBarExec.StyleSettings = New ProgressBarMarqueeStyleSettings()
-        ProgressBlock.Text = Resources.TheDatabaseIsCreating
+        ProgressBlock.Text = Core.Resources.TheDatabaseIsCreating
         StartTime = DateTime.Now
         ' This overload starts the timer at once. It ticks every 50 ms on the window's dispatcher,
         ' so the handler can update TimeBlock directly.

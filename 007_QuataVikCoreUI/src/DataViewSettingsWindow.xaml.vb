@@ -19,16 +19,16 @@ Public Class DataViewSettingsWindow
         Me.Owner = owner
         DestinationDVS = DVS
         Me.DVS = DVS.Clone
-        Me.Title = Resources.EditViewSetting
-        TB_Caption.Text = Resources.Name
+        Me.Title = Core.Resources.EditViewSetting
+        TB_Caption.Text = Core.Resources.Name
         TE_Caption.EditValue = DVS.Caption
         If isDefault Then
             TB_Caption.Visibility = Windows.Visibility.Collapsed
             TE_Caption.Visibility = Windows.Visibility.Collapsed
         End If
-        Me.ColumnsTab.Header = Resources.Columns
-        Me.GroupByTab.Header = Resources.Grouping
-        Me.SortTab.Header = Resources.Sorting
+        Me.ColumnsTab.Header = Core.Resources.Columns
+        Me.GroupByTab.Header = Core.Resources.Grouping
+        Me.SortTab.Header = Core.Resources.Sorting
         ColumnsSelectionControl.idv = idv
         ' With no saved columns, grouping and sorting start from Reset instead of the saved lists.
         Dim NoColumns As Boolean = DVS.Columns.Count = 0
@@ -56,8 +56,8 @@ Public Class DataViewSettingsWindow
         If Not idv.AllowChangeSorting Then
             SortTab.Visibility = Windows.Visibility.Hidden
         End If
-        Me.OkButton.Content = Resources.Ok
-        Me.CancelButton.Content = Resources.Cancel
+        Me.OkButton.Content = Core.Resources.Ok
+        Me.CancelButton.Content = Core.Resources.Cancel
         Settings.SetFonts(Me)
     End Sub
     Private Sub OkButton_Click(sender As Object, e As RoutedEventArgs) Handles OkButton.Click
@@ -68,7 +68,7 @@ Public Class DataViewSettingsWindow
                 Dim Caption As String = TE_Caption.Text.Trim
                 If String.IsNullOrWhiteSpace(Caption) Then
                     TE_Caption.Focus()
-                    Throw New ASException(String.Format(Resources.FieldIsEmpty, Resources.Name))
+                    Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Name))
                 End If
                 ' An unchanged name skips the duplicate check, so the view does not clash with
                 ' itself.
@@ -77,7 +77,7 @@ Public Class DataViewSettingsWindow
                     CheckCaption.Invoke(Caption, Exists)
                     If Exists Then
                         TE_Caption.Focus()
-                        Throw New ASException(String.Format(Resources.DataViewNameDuplicate, Caption))
+                        Throw New ASException(String.Format(Core.Resources.DataViewNameDuplicate, Caption))
                     End If
                 End If
                 Me.DestinationDVS.Caption = Caption

@@ -37,9 +37,9 @@ Partial Public Class DropBoxBrowserLoginWindow
         Owner = Settings.HostingEnvironment
         cts = New CancellationTokenSource()
 
-        Title = Resources.AuthenticateWithDropbox
-        lblMessage.Content = Resources.WaitingResponseFromBrowser
-        cmdCancel.Content = Resources.Cancel
+        Title = Core.Resources.AuthenticateWithDropbox
+        lblMessage.Content = Core.Resources.WaitingResponseFromBrowser
+        cmdCancel.Content = Core.Resources.Cancel
 
         Settings.SetFonts(Me)
 

@@ -16,7 +16,7 @@ Public Class ReindexProgressWindow
         Me.ServerName = ServerName
         Me.DatabaseName = DatabaseName
         Me.DeleteSpecSymbols = DeleteSpecSymbols
-        Me.Title = String.Format(Resources.ReindexDatabase, DatabaseName)
+        Me.Title = String.Format(Core.Resources.ReindexDatabase, DatabaseName)
         Owner = HostingEnvironment()
     End Sub
 

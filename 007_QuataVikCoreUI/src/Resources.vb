@@ -94,12 +94,6 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property AuthenticateWithDropbox() As String
-        Get
-            Return ResourceManager.GetString("AuthenticateWithDropbox", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property BarCodes() As String
         Get
             Return ResourceManager.GetString("BarCodes", resourceCulture)
@@ -115,12 +109,6 @@ Public Class Resources
     Public Shared ReadOnly Property CalculateReport() As String
         Get
             Return ResourceManager.GetString("CalculateReport", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Cancel() As String
-        Get
-            Return ResourceManager.GetString("Cancel", resourceCulture)
         End Get
     End Property
 
@@ -145,18 +133,6 @@ Public Class Resources
     Public Shared ReadOnly Property CertificateError() As String
         Get
             Return ResourceManager.GetString("CertificateError", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Check() As String
-        Get
-            Return ResourceManager.GetString("Check", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property CheckForUpdates() As String
-        Get
-            Return ResourceManager.GetString("CheckForUpdates", resourceCulture)
         End Get
     End Property
 
@@ -187,12 +163,6 @@ Public Class Resources
     Public Shared ReadOnly Property Color() As String
         Get
             Return ResourceManager.GetString("Color", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Columns() As String
-        Get
-            Return ResourceManager.GetString("Columns", resourceCulture)
         End Get
     End Property
 
@@ -430,12 +400,6 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property DataViewNameDuplicate() As String
-        Get
-            Return ResourceManager.GetString("DataViewNameDuplicate", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property DataViewsExtensions() As String
         Get
             Return ResourceManager.GetString("DataViewsExtensions", resourceCulture)
@@ -604,24 +568,6 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property Download() As String
-        Get
-            Return ResourceManager.GetString("Download", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property DownloadError() As String
-        Get
-            Return ResourceManager.GetString("DownloadError", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Downloaded() As String
-        Get
-            Return ResourceManager.GetString("Downloaded", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property DropDown() As String
         Get
             Return ResourceManager.GetString("DropDown", resourceCulture)
@@ -655,12 +601,6 @@ Public Class Resources
     Public Shared ReadOnly Property EditSelected() As String
         Get
             Return ResourceManager.GetString("EditSelected", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property EditViewSetting() As String
-        Get
-            Return ResourceManager.GetString("EditViewSetting", resourceCulture)
         End Get
     End Property
 
@@ -727,12 +667,6 @@ Public Class Resources
     Public Shared ReadOnly Property ExportToExcel() As String
         Get
             Return ResourceManager.GetString("ExportToExcel", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property FieldIsEmpty() As String
-        Get
-            Return ResourceManager.GetString("FieldIsEmpty", resourceCulture)
         End Get
     End Property
 
@@ -832,18 +766,6 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property Grouping() As String
-        Get
-            Return ResourceManager.GetString("Grouping", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property HardwareKey() As String
-        Get
-            Return ResourceManager.GetString("HardwareKey", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property HasExtension() As String
         Get
             Return ResourceManager.GetString("HasExtension", resourceCulture)
@@ -883,12 +805,6 @@ Public Class Resources
     Public Shared ReadOnly Property InecoPay() As String
         Get
             Return ResourceManager.GetString("InecoPay", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Install() As String
-        Get
-            Return ResourceManager.GetString("Install", resourceCulture)
         End Get
     End Property
 
@@ -1024,12 +940,6 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property NoUpdatesAreFound() As String
-        Get
-            Return ResourceManager.GetString("NoUpdatesAreFound", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property NodeName() As String
         Get
             Return ResourceManager.GetString("NodeName", resourceCulture)
@@ -1039,12 +949,6 @@ Public Class Resources
     Public Shared ReadOnly Property NumOfOperations() As String
         Get
             Return ResourceManager.GetString("NumOfOperations", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Ok() As String
-        Get
-            Return ResourceManager.GetString("Ok", resourceCulture)
         End Get
     End Property
 
@@ -1111,12 +1015,6 @@ Public Class Resources
     Public Shared ReadOnly Property PrefixBased() As String
         Get
             Return ResourceManager.GetString("PrefixBased", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property PreviewOptions() As String
-        Get
-            Return ResourceManager.GetString("PreviewOptions", resourceCulture)
         End Get
     End Property
 
@@ -1240,21 +1138,9 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property Published() As String
-        Get
-            Return ResourceManager.GetString("Published", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property Quantity() As String
         Get
             Return ResourceManager.GetString("Quantity", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property ReadyToInstallUpdate() As String
-        Get
-            Return ResourceManager.GetString("ReadyToInstallUpdate", resourceCulture)
         End Get
     End Property
 
@@ -1273,12 +1159,6 @@ Public Class Resources
     Public Shared ReadOnly Property Refresh() As String
         Get
             Return ResourceManager.GetString("Refresh", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property ReindexDatabase() As String
-        Get
-            Return ResourceManager.GetString("ReindexDatabase", resourceCulture)
         End Get
     End Property
 
@@ -1369,18 +1249,6 @@ Public Class Resources
     Public Shared ReadOnly Property Sign() As String
         Get
             Return ResourceManager.GetString("Sign", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Size() As String
-        Get
-            Return ResourceManager.GetString("Size", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Sorting() As String
-        Get
-            Return ResourceManager.GetString("Sorting", resourceCulture)
         End Get
     End Property
 
@@ -1486,18 +1354,6 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property TheDatabaseIsCreating() As String
-        Get
-            Return ResourceManager.GetString("TheDatabaseIsCreating", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property TheDatabaseIsUpdating() As String
-        Get
-            Return ResourceManager.GetString("TheDatabaseIsUpdating", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property Today() As String
         Get
             Return ResourceManager.GetString("Today", resourceCulture)
@@ -1519,30 +1375,6 @@ Public Class Resources
     Public Shared ReadOnly Property TypeWord() As String
         Get
             Return ResourceManager.GetString("TypeWord", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property UpdateAvailable() As String
-        Get
-            Return ResourceManager.GetString("UpdateAvailable", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property UpdateDescriptionNotFound() As String
-        Get
-            Return ResourceManager.GetString("UpdateDescriptionNotFound", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property UpdateInformation() As String
-        Get
-            Return ResourceManager.GetString("UpdateInformation", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property UpdateSystem() As String
-        Get
-            Return ResourceManager.GetString("UpdateSystem", resourceCulture)
         End Get
     End Property
 
@@ -1606,33 +1438,9 @@ Public Class Resources
         End Get
     End Property
 
-    Public Shared ReadOnly Property Version() As String
-        Get
-            Return ResourceManager.GetString("Version", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property VersionCapital() As String
-        Get
-            Return ResourceManager.GetString("VersionCapital", resourceCulture)
-        End Get
-    End Property
-
     Public Shared ReadOnly Property ViewAttachments() As String
         Get
             Return ResourceManager.GetString("ViewAttachments", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property WaitingResponseFromBrowser() As String
-        Get
-            Return ResourceManager.GetString("WaitingResponseFromBrowser", resourceCulture)
-        End Get
-    End Property
-
-    Public Shared ReadOnly Property Warnings() As String
-        Get
-            Return ResourceManager.GetString("Warnings", resourceCulture)
         End Get
     End Property
 

@@ -21,7 +21,7 @@ Public Class UpgradeProgressWindow
         Me.Owner = owner
         ProgressBarExec.StyleSettings = New DevExpress.Xpf.Editors.ProgressBarMarqueeStyleSettings
 
-        ProgressBlock.Text = Resources.TheDatabaseIsUpdating
+        ProgressBlock.Text = Core.Resources.TheDatabaseIsUpdating
         If SettingsHelper.Localization = Localizations.Russian Then
             ' The width changes by 25 px per font point away from 11 (35 px for other languages).
             ' At font size 13 it is 300 px, or 320 px for other languages.
@@ -87,7 +87,7 @@ Public Class UpgradeProgressWindow
         ' A nonzero Count converts to True.
         If Not dbManager.Warnings Is Nothing AndAlso dbManager.Warnings.Count Then
 
-            Dim errorViewer = New EnumerateErrorsReportViewer(Resources.Warnings)
+            Dim errorViewer = New EnumerateErrorsReportViewer(Core.Resources.Warnings)
 
             For Each warning In dbManager.Warnings
                 errorViewer.AddError(warning.Message, warning.SourceGuid)

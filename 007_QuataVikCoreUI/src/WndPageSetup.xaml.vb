@@ -31,10 +31,10 @@ Public Class WndPageSetup
         InitializeComponent()
 
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
-        Title = Resources.PreviewOptions
+        Title = Core.Resources.PreviewOptions
 
-        OkButton.Content = Resources.Ok
-        CancelButton.Content = Resources.Cancel
+        OkButton.Content = Core.Resources.Ok
+        CancelButton.Content = Core.Resources.Cancel
         Me.Owner = HostingEnvironment
 
         FontFamily = New Windows.Media.FontFamily(Settings.GetFontFamily())
