@@ -49,7 +49,7 @@ Partial Public Class CommonServices
            "   (  " &
            "   SELECT MAX(fDATE) AS fMAXDATE, fITEMID " &
            "   FROM DIRSLOG " &
-           "   WHERE fID = " & CByte(DirsLogType.Material) &
+           "   WHERE fID = " & CByte(DirectoriesLogID.Material) &
            "  GROUP BY fITEMID  " &
            "   )" &
         " SELECT DISTINCT   M.* , MAXLOG.fMAXDATE AS fCHANGEDATE, cast(DATALENGTH(M.fIMAGE) AS int)  as fIMAGELEN  " &

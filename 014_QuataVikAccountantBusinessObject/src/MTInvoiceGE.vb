@@ -64,10 +64,10 @@ Public Class MTInvoiceGE
         ' 1-based. When SpecField is shorter, Mid returns fewer characters or an empty string.
         ' The date and time fields below are assigned only when their slice is not blank, so
         ' they keep their previous values otherwise.
-        RSWayBillStatus = SetRSWayBillStatus(Left(SpecField, 1))
+        RSWayBillStatus = Core.GE.Common.GECommon.SetRSWayBillStatus(Left(SpecField, 1))
         ShippingType = Mid(SpecField, 2, 1)
-        RSInvoiceState = SetRSInvoiceState(Mid(SpecField, 3, 1))
-        RSInvoiceStatus = SetRSInvoiceStatus(Mid(SpecField, 4, 1))
+        RSInvoiceState = Core.GE.Common.GECommon.SetRSInvoiceState(Mid(SpecField, 3, 1))
+        RSInvoiceStatus = Core.GE.Common.GECommon.SetRSInvoiceStatus(Mid(SpecField, 4, 1))
         WayBillN = Mid(SpecField, 5, 13).TrimEnd
         WayBillID = Mid(SpecField, 18, 10).TrimEnd
         InvoiceN = Mid(SpecField, 28, 13).TrimEnd
@@ -96,7 +96,7 @@ Public Class MTInvoiceGE
             ShippingStartTime = Right(Format(ShippingStartDate.Value, "dd/MM/yyyy HH:mm"), 5)
         End If
 
-        RSWayBillState = SetRSWayBillState(ExportedType)
+        RSWayBillState = Core.GE.Common.GECommon.SetRSWayBillState(ExportedType)
 
     End Sub
 

@@ -238,7 +238,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                 End If
             Else
                 If BaseISN = Guid.Empty AndAlso DocSpecRow.ItemType = CStr(InvoiceRowType.Materials) Then
-                    Throw New ASException(String.Format(FieldIsEmpty, CostSyntAcc), NameOf(MTList))
+                    Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, CostSyntAcc), NameOf(MTList))
                 End If
             End If
         Next
@@ -250,12 +250,12 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
             ' date it must not come later in order once this document is stored. It must not
             ' be deleted, and a draft base is accepted only while saving as a draft.
             BaseDoc = BOS.CS.LoadDocument(BaseISN, False)
-            If BaseDoc Is Nothing Then Throw New ASException(BaseDocNotExist)
-            If BaseDoc.DocDate > DocDate Then Throw New ASException(BaseDocDateValidate)
+            If BaseDoc Is Nothing Then Throw New ASException(Core.Resources.BaseDocNotExist)
+            If BaseDoc.DocDate > DocDate Then Throw New ASException(Core.Resources.BaseDocDateValidate)
             If BaseDoc.DocDate = DocDate AndAlso
                        BaseDoc.DocOrderNum > DocOrderNum AndAlso
                        StoredInDb Then Throw New ASException(BaseDocTimeValidate)
-            If BaseDoc.IsDeleted Then Throw New ASException(ErrBaseDocDeletedState)
+            If BaseDoc.IsDeleted Then Throw New ASException(Core.Resources.ErrBaseDocDeletedState)
             If Not sr.MakeDraft AndAlso BaseDoc.IsDraft Then Throw New ASException(ErrBaseDocDraftState)
 
             ' Returned quantities are checked against the base when this document is new or is

@@ -488,7 +488,7 @@ Public Class SyntAccPartGroupRevaluation
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
             ' EntryState values 2 and 3 count as having system entries.
-            .DocHasSystemEntries = ShortExtensions.Inlist(CShort(EntryState), 2, 3)
+            .DocHasSystemEntries = StringExtension.Inlist(CShort(EntryState), 2, 3)
             .ManualEntriesList = GetManualEntriesList()
         End With
         Return New QuataVik.Core.Exchange.ExchangeBase() {exportDoc}

@@ -211,16 +211,16 @@ Public Class BankTransactionsDataProvider
                             ' Any code not listed shows as "?".
                             Select Case CType(.Parameters("@DocType").Value, Byte)
                                 Case 1 : DocType = Resources.MemorialOrderVS
-                                Case 2 : DocType = PaymentOrderVS
-                                Case 3 : DocType = CashInputOrderVS
-                                Case 4 : DocType = CashOutputOrderVS
+                                Case 2 : DocType = Core.Resources.PaymentOrderVS
+                                Case 3 : DocType = Core.Resources.CashInputOrderVS
+                                Case 4 : DocType = Core.Resources.CashOutputOrderVS
                                 Case 9 : DocType = Resources.ConversionVS
                                 Case 58 : DocType = Resources.PaymentsFromAccVS
                                 Case Else : DocType = "?"
                             End Select
                             ' For example, @DocNum "  123  " becomes "<type> N 123, " followed by
                             ' DateShort, two spaces and the formatted @Date.
-                            R.MatchedDocDescription = DocType & " N " & .Parameters("@DocNum").Value.ToString.Trim & ", " & DateShort & "  " & CType(.Parameters("@Date").Value, Date).FormatDDMMYY
+                            R.MatchedDocDescription = DocType & " N " & .Parameters("@DocNum").Value.ToString.Trim & ", " & Core.Resources.DateShort & "  " & CType(.Parameters("@Date").Value, Date).FormatDDMMYY
                             ' Once @DocType is not null, @DocState, @EntryState and @Date must not
                             ' be null either, or CType throws.
                             R.MatchedDocState = DocumentStates.Decode(CType(.Parameters("@DocState").Value, Byte))

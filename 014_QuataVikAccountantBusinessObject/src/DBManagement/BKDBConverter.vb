@@ -1138,7 +1138,7 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
                     .Parameters.Add("@Status", SqlDbType.Int).Direction = ParameterDirection.Output
 
                     .ExecuteNonQuery()
-                    If CInt(.Parameters("@Status").Value) = BusinessObjectsReplyStatuses.QueryFailed Then
+                    If CInt(.Parameters("@Status").Value) = 2 Then
                         MessageListener("Invalid insert Default Storage Code 001", "InsertDefaultStorageCode")
                     End If
                 End With

@@ -306,7 +306,7 @@ Namespace Directories
         ' Status is checked before row count, so a clash with an existing code is reported ahead
         ' of a concurrency conflict.
         Select Case CInt(.Parameters("@Status").Value)
-          Case CType(DbStatus.ExistSpecifiedObject, Integer)
+          Case 2
             Throw New ASException(String.Format(Core.Resources.RowWithCodeAlreadyExists, newCode, Core.Resources.Cash))
         End Select
 

@@ -161,7 +161,7 @@ Namespace Directories
                 & "    ( " _
                 & "    SELECT MAX(fDATE) AS fMAXDATE, fITEMID " _
                 & "    FROM DIRSLOG " _
-                & "    WHERE fID = " & Entities.EMPLOYEES _
+                & "    WHERE fID = " & CByte(DirectoriesLogID.Employee) _
                                         & If(Key IsNot Nothing, " AND fITEMID = @EmplID ", "") _
                 & "    GROUP BY fITEMID " _
                 & "    )" _

@@ -455,7 +455,7 @@ Namespace Exchange
                             ' equals RowID. Every other item type gets Guid.Empty and -1, meaning
                             ' no party. doc.ISN is read here, before StoreDocument, so the
                             ' reference holds whatever key the new object carries at this point.
-                            If .ItemType = CStr(Item.ItemType.ProductAndServices) Then
+                            If .ItemType = CStr(InvoiceRowType.Services) Then
                                 .PartyBase = doc.ISN
                                 .PartyRow = rowId
                             Else

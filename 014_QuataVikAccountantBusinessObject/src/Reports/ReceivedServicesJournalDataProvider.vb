@@ -71,27 +71,27 @@ Namespace Reports
             ' row's Body, which is filled from EXTBODY.
             Schema.AddXMLColumns(BOS.MetaDataInfo.GetDocumentExtensionDefinition("Service"), "Body", "")
             With Columns
-                .Add("Date", DateWord)
-                .Add("DocNum", DocNumber)
+                .Add("Date", Core.Resources.DateWord)
+                .Add("DocNum", Core.Resources.DocNumber)
 
-                .Add("ServiceCode", Code)
-                .Add("ServiceCaption", Name)
+                .Add("ServiceCode", Core.Resources.Code)
+                .Add("ServiceCaption", Core.Resources.Name)
 
                 .Add("UnitBrief", QntUnit)
 
-                .Add("PartnerCode", Supplier)
-                .Add("PartnerCaption", SupplierName)
-                .Add("PartnerTaxCode", SupplierTaxCode)
+                .Add("PartnerCode", Core.Resources.Supplier)
+                .Add("PartnerCaption", Core.Resources.SupplierName)
+                .Add("PartnerTaxCode", Core.Resources.SupplierTaxCode)
 
                 ' Quantity is shown with 4 decimals and Summ with 2.
-                .Add("Quantity", Quantity).Format = GetCurrencyFormat(18, 4)
-                .Add("CurrCode", Curr)
-                .Add("Cost", Price)
-                .Add("Summ", Summa).Format = GetCurrencyFormat(18, 2)
-                .Add("VAT", OptionsVAT)
-                .Add("Account", Account)
-                .Add("Comment", Comment)
-                .Add("DocState", State)
+                .Add("Core.Resources.Quantity", Quantity).Format = GetCurrencyFormat(18, 4)
+                .Add("CurrCode", Core.Resources.Curr)
+                .Add("Cost", Core.Resources.Price)
+                .Add("Summ", Core.Resources.Summa).Format = GetCurrencyFormat(18, 2)
+                .Add("VAT", Core.Resources.OptionsVAT)
+                .Add("Core.Resources.Account", Account)
+                .Add("Core.Resources.Comment", Comment)
+                .Add("DocState", Core.Resources.State)
             End With
         End Sub
 
