@@ -531,28 +531,28 @@ Public Class DashBoardWindow
         Dim rep As BestSellers = InitBestSellersReport()
         ' The panel reloads only when ShowDialog returns True, and then it uses the edited
         ' report. Otherwise the kept parameters stay unchanged.
-        If rep.ShowDialog(True) Then
+        If rep.ShowDialog(True, False) Then
             LoadBestSellers(rep)
         End If
     End Sub
 
     Private Sub ShowCBReportDialog(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rep As CashBank = InitCashBankReport()
-        If rep.ShowDialog(True) Then
+        If rep.ShowDialog(True, False) Then
             LoadCashBank(rep)
         End If
     End Sub
 
     Private Sub ShowDbReportDialog(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rep As DebitorsCreditors = InitDbCrReport()
-        If rep.ShowDialog(True) Then
+        If rep.ShowDialog(True, False) Then
             LoadDebtorsCreditors(rep)
         End If
     End Sub
 
     Private Sub ShowSalesReportDialog(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rep As SalesAnalysisReport1 = InitsalesReport()
-        If rep.ShowDialog(True) Then
+        If rep.ShowDialog(True, False) Then
             LoadSales(rep)
         End If
     End Sub

@@ -65,7 +65,7 @@ Public MustInherit Class POEntriesDocumentWindow(Of T As Document)
     ''' Connects the grid's status-bar, Escape, Ctrl+Enter and cell-change events to this
     ''' window, then adds the control and registers it for tab validation.
     ''' </summary>
-    Protected Function AddEntriesControl(Container As DevExpress.Xpf.LayoutControl.LayoutGroup, HorizontalAlignment As System.Windows.HorizontalAlignment, VerticalAlignment As System.Windows.VerticalAlignment) As EntriesControl
+    Protected Function AddEntriesControl(Container As DevExpress.Xpf.LayoutControl.LayoutGroup, Optional HorizontalAlignment As System.Windows.HorizontalAlignment = System.Windows.HorizontalAlignment.Stretch, Optional VerticalAlignment As System.Windows.VerticalAlignment = System.Windows.VerticalAlignment.Stretch) As EntriesControl
         Dim newControl As New EntriesControl(Doc)
         Dim myLayoutItem As LayoutItemWithRequired = AddLayoutItem(Container, newControl, HorizontalAlignment)
         ' The layout item always stretches vertically. The VerticalAlignment argument applies

@@ -99,12 +99,7 @@ Public Class MTDeComplRowAddEditDialog
     ''' </summary>
     Public Overloads Function Invoke() As Boolean?
 
-        DD_MTCode = AddDropDownControl("MTCode", Core.Resources.Code,
-                                        New Directories.MaterialsDataView(isRecursiveCheckNeeded:=False,
-                                                                        isEditSpecificationButtonVisible:=True,
-                                                                        isArchiveButtonVisible:=False),
-                                        True, True, isDefaultFocusedControl:=True, incrementForQuickselection:=12,
-                                        defaultValueFromMRUCache:=False)
+        DD_MTCode = AddDropDownControl("MTCode", Core.Resources.Code, New Directories.MaterialsDataView(False, True, True), True, True, False, True, 12)
 
         TE_MTName = AddStringControl("MTName", Core.Resources.Name, 200, , True)
         TE_MTName.IsReadOnly = True

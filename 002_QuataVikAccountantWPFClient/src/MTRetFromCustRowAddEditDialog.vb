@@ -103,7 +103,7 @@ Public Class MTRetFromCustRowAddEditDialog
         DD_Storage = AddDropDownControl("Storage", QuataVik.Core.Resources.Storage,
                                         New Directories.StoragesDataView, True, False, False, True)
         DD_ItemCode = AddDropDownControl("ItemCode", QuataVik.Core.Resources.Code,
-                                         New Directories.MaterialsDataView(False, True, isMTDefined:=False),
+                                         New Directories.MaterialsDataView(False, True, False),
                                          True, True, False, True, DirectoryConst.ItemSmallCodeLength)
         TE_ItemName = AddStringControl("ItemName", QuataVik.Core.Resources.Name,
                                        DirectoryConst.FullNameLength, True, False)
@@ -137,14 +137,14 @@ Public Class MTRetFromCustRowAddEditDialog
             CE_VATSumma = AddNumericControl("VATSumma",
                                          QuataVik.Accountant.BusinessObjects.Resources.Resources.CostVATSumm, 16, 2, False, False)
             DD_CostSyntAcc = AddDropDownControl("CostSyntAcc", QuataVik.Accountant.BusinessObjects.Resources.Resources.CostSyntAcc,
-                                                 New Directories.ChartOfAccountsListDataView,
+                                                 New Directories.ChartOfAccountsListDataView(True),
                                                  False, False, False, True)
         End If
         DD_ExpSyntAcc = AddDropDownControl("ExpenseSyntAcc", QuataVik.Accountant.BusinessObjects.Resources.Resources.ExpAcc,
-                                             New Directories.ChartOfAccountsListDataView,
+                                             New Directories.ChartOfAccountsListDataView(True),
                                              False, False, False, True)
         DD_IncSyntAcc = AddDropDownControl("IncomeSyntAcc", QuataVik.Accountant.BusinessObjects.Resources.Resources.EarnAcc,
-                                             New Directories.ChartOfAccountsListDataView,
+                                             New Directories.ChartOfAccountsListDataView(True),
                                              False, False, False, True)
 
         Return ShowDialog()

@@ -126,7 +126,7 @@ Public Class ReceivedServiceWindow
             .AllowMoveUp = True
             .AllowMoveDown = True
             ReceivedServiceTableView = .View
-            ServCodeCol = .AddDropDownColumn("ServCode", QuataVik.Core.Resources.Code, New QuataVik.Accountant.WPFClient.Directories.ServicesDataView(showUsingTree:=True), True)
+            ServCodeCol = .AddDropDownColumn("ServCode", QuataVik.Core.Resources.Code, New QuataVik.Accountant.WPFClient.Directories.ServicesDataView(), True)
             ServCodeCol.Width = 100
             .AddStringColumn("ServName", QuataVik.Core.Resources.Name, 200, True).Width = 225
             .AddStringColumn("UnitBrief", QuataVik.Core.Resources.Unit, 6, True).AllowEditing = DevExpress.Utils.DefaultBoolean.True

@@ -193,9 +193,9 @@ Namespace Directories
                 If bShowCodeColumn Then
                     Dim DC_ItemCode As DropDownControl
                     If IsServicePriceList Then
-                        DC_ItemCode = .AddDropDownControl("ItemCode", Resources.Service, New ServicesDataView(useServiceFilter:=True))
+                        DC_ItemCode = .AddDropDownControl("ItemCode", Resources.Service, New ServicesDataView())
                     Else
-                        DC_ItemCode = .AddDropDownControl("ItemCode", Resources.Resources.MaterialValue, New MaterialsDataView(useMaterialFilters:=True), , , True, True, 12)
+                        DC_ItemCode = .AddDropDownControl("ItemCode", Resources.Resources.MaterialValue, New MaterialsDataView(), , , True, True, 12)
                     End If
                     ' When stored values are not used, the filters start empty rather than keeping
                     ' the last choice.

@@ -713,9 +713,9 @@ Namespace Reports
             If Not IsForSelectedEmployees Then
                 ' The employee and department editors exist only when no ID list was given, which
                 ' is why they are read back only in that case.
-                Dim fiedit = dlgWindow.AddDropDownControl("EmployeeCode", Resources.Employee, New Directories.EmployeesDataView(True, isDynamic:=True), Not UseParamValues, False, , True)
+                Dim fiedit = dlgWindow.AddDropDownControl("EmployeeCode", Resources.Employee, New Directories.EmployeesDataView(True), Not UseParamValues, False, , True)
                 fiedit.Code = If(UseParamValues, EmployeeCode, String.Empty)
-                Dim _DepartmentAllEditor = dlgWindow.AddDropDownControl("Department", BusinessObjects.Resources.Resources.Department, New Directories.CodeCaptionPairsDataView("DEPARTMENTS", isDynamic:=True), , , True)
+                Dim _DepartmentAllEditor = dlgWindow.AddDropDownControl("Department", BusinessObjects.Resources.Resources.Department, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), , , True)
                 _DepartmentAllEditor.Code = If(UseParamValues, Department, String.Empty)
             End If
             dlgWindow.AddLine()

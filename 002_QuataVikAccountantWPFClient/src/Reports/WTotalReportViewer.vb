@@ -514,7 +514,7 @@ Namespace Reports
                 Dim empEdit As Controls.Editors.DropDownEdit = DialogWin.AddDropDownControl(PARAM_EMPLOYEECODE, Core.Resources.Employee, New EmployeesDataView(True), False, False, Not UseParamValues, True)
                 empEdit.Code = If(UseParamValues, EmployeeCode, String.Empty)
 
-                Dim departmanEdit As Controls.Editors.DropDownEdit = DialogWin.AddDropDownControl(PARAM_DEPARTMENT, BusinessObjects.Resources.Resources.Department, New CodeCaptionPairsDataView(dTableName:="DEPARTMENTS"), False, False, True, True)
+                Dim departmanEdit As Controls.Editors.DropDownEdit = DialogWin.AddDropDownControl(PARAM_DEPARTMENT, BusinessObjects.Resources.Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), False, False, True, True)
                 departmanEdit.Code = If(UseParamValues, Department, String.Empty)
             End If
 
