@@ -50,7 +50,7 @@ Public Class AsTableReportTree
         Dim xrl As PrintPreviewFormEx = New PrintPreviewFormEx
         xrl.Text = Core.Settings.HostingEnvironment.BOS.CoreParams.CompanyName & " " & tvPanel.Caption.ToString
         Dim fnt As Font
-        Dim fntStyle As FontStyle = FontStyle.Regular
+        Dim fntStyle As System.Drawing.FontStyle = System.Drawing.FontStyle.Regular
         Dim fnts As String = Settings.HostingEnvironment.FontFamily.Source
         ' Base font size. Preview text is scaled down from 11 and print text is sized from 9. For
         ' example, preview data cells use 11 * 0.65 = 7.15 pt, while the printed first title line
@@ -98,7 +98,7 @@ Public Class AsTableReportTree
         rep.Padding = New PaddingInfo(3, 3, 1, 1)
         rep.BeginInit()
         rep.WidthF = contentWidth
-        fntStyle = FontStyle.Bold
+        fntStyle = System.Drawing.FontStyle.Bold
         For i As Integer = 0 To UBound(rtit)
             xrRow = New XRTableRow
             xrRow.WidthF = contentWidth
@@ -145,7 +145,7 @@ Public Class AsTableReportTree
             xrCell.Multiline = True
             xrCell.Padding = New PaddingInfo(3, 3, 5, 1)
             xrCell.TextAlignment = TextAlignment.TopLeft
-            xrCell.Font = New Font(fnts, 8, FontStyle.Bold)
+            xrCell.Font = New Font(fnts, 8, System.Drawing.FontStyle.Bold)
             xrCell.WidthF = contentWidth
             xrRow.Cells.Add(xrCell)
             xrRow.Padding = xrCell.Padding
@@ -339,7 +339,7 @@ Public Class AsTableReportTree
                 xrCell.WidthF = RepColumns(i).WidthF
             End If
 
-            fntStyle = FontStyle.Bold
+            fntStyle = System.Drawing.FontStyle.Bold
 
             If Not isPreview Then
                 fnt = New Font(fnts, fntSizeSmall, fntStyle)
@@ -406,7 +406,7 @@ Public Class AsTableReportTree
                         End If
                     End If
                     fntStyle = Nothing
-                    fntStyle = FontStyle.Regular
+                    fntStyle = System.Drawing.FontStyle.Regular
 
                     If Not isPreview Then
                         fnt = New Font(fnts, fntSizeSmall, fntStyle)
@@ -461,7 +461,7 @@ Public Class AsTableReportTree
         summTable.BeginInit()
 
         fntStyle = Nothing
-        fntStyle = FontStyle.Bold
+        fntStyle = System.Drawing.FontStyle.Bold
         If Not isPreview Then
             fnt = New Font(fnts, fntSizeSmall, fntStyle)
         Else

@@ -75,7 +75,7 @@ Public Class DataViewManage
             dialog.Properties.Add("oldCaption", CType(li.Content, String))
             AddHandler dialog.WindowValidation, AddressOf LayoutWindowEditValidation
             If dialog.ShowDialog Then
-                Dim Caption As String = dialog.Item("LayoutCaption").Trim()
+                Dim Caption As String = dialog.Value("LayoutCaption").Trim()
                 Dim dvs As DataViewSettings
                 dvs = li.dvs.Clone()
                 ' This Id is provisional; Save renumbers every item.
@@ -171,7 +171,7 @@ Public Class DataViewManage
     Private Sub LayoutWindowEditValidation(dialog As DialogWindow, args As DialogWindowValidationArgs)
         Dim Caption As String
         Dim OldCaption As String
-        Caption = dialog.Item("LayoutCaption").Trim
+        Caption = dialog.Value("LayoutCaption").Trim
         OldCaption = CType(dialog.Properties("oldCaption"), String).Trim
         For Each li As LVSetting In ViewNames.Items
             If CType(li.Content, String).Trim = Caption Then

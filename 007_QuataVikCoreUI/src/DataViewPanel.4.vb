@@ -40,7 +40,7 @@ Partial Public Class DataViewPanel
     ''' per bad row. Captions are trimmed and compared case-sensitively.
     ''' </summary>
     Private Sub LayoutWindowEditValidation(ByVal dialog As DialogWindow, ByVal args As DialogWindowValidationArgs)
-        Dim grd As GridControl = DirectCast(dialog.Item("Layouts"), DocumentGridControl).Grid
+        Dim grd As GridControl = DirectCast(dialog.Value("Layouts"), DocumentGridControl).Grid
         Dim arr As New Dictionary(Of String, String)
         For iRowNum As Integer = 0 To grd.VisibleRowCount - 1
             Dim iRowHandle As Integer = grd.GetRowHandleByVisibleIndex(iRowNum)
@@ -120,7 +120,7 @@ Partial Public Class DataViewPanel
     End Function
 
     Private Sub FocusGrid(ByVal sender As Object, ByVal e As EventArgs)
-        Dim grd As DocumentGridControl = DirectCast(DirectCast(sender, DialogWindow).Item("Layouts"), DocumentGridControl)
+        Dim grd As DocumentGridControl = DirectCast(DirectCast(sender, DialogWindow).Value("Layouts"), DocumentGridControl)
         If grd.Grid.VisibleRowCount > 0 Then
             ' Focuses the row for list index 0, which is not the top visible row once the grid is
             ' sorted.

@@ -315,7 +315,7 @@ Partial Public Class DataViewPanel
     End Sub
 
     Private Sub xView_FocusedRowChanged(sender As Object, e As FocusedRowHandleChangedEventArgs) Handles xView.FocusedRowChanged
-        CurrentRowhandle = e.RowData.RowHandle.Value
+        CurrentRowhandle = xView.FocusedRowHandle
     End Sub
 
     ''' <summary>

@@ -187,7 +187,7 @@ Public MustInherit Class DataViewParametersDialogWindow
             Dim key As String = dvd.Name & "_" & uif.Name
             ' Values are keyed by the bare field name, while the control is read under the
             ' composite name. Two fields with the same name in one definition make Add throw.
-            dvd.DialogExtention.Values.Add(uif.Name, Me.Item(key))
+            dvd.DialogExtention.Values.Add(uif.Name, Me.Value(key))
             Return
         End If
         Dim uig As UIGroup = TryCast(el, UIGroup)
@@ -697,7 +697,7 @@ Public MustInherit Class DataViewParametersDialogWindow
         AddHandler NewLayoutWindow.WindowValidation, AddressOf LayoutWindowEditValidation
         If NewLayoutWindow.ShowDialog Then
 
-            Dim LayoutCaption As String = CStr(NewLayoutWindow.Item("LayoutCaption")).Trim
+            Dim LayoutCaption As String = CStr(NewLayoutWindow.Value("LayoutCaption")).Trim
 
             If ColumnsSelectionControl IsNot Nothing Then
                 ' Fill first so the copy holds the on-screen columns. The clone leaves the earlier
@@ -716,7 +716,7 @@ Public MustInherit Class DataViewParametersDialogWindow
 
     End Sub
     Private Sub LayoutWindowEditValidation(dialog As DialogWindow, args As DialogWindowValidationArgs)
-        Dim nName As String = CStr(dialog.Item("LayoutCaption")).Trim
+        Dim nName As String = CStr(dialog.Value("LayoutCaption")).Trim
         Dim NDVS As New DataViewSettings(idv.Name) With {.Caption = nName}
         ' Duplicates are checked against the trimmed caption, the same text that is saved.
         If NDVS.ExistsDuplicateCaption(HostingEnvironment.BOS) Then

@@ -13,7 +13,7 @@ Public Module DialogChangeDemandControls
         ' This reads the state of the field's tick box, which is stored under controlName & "ChB".
         ' Call it only for names added by one of the AddChangeDemand methods, or the lookup finds
         ' no such item.
-        Return CBool(dialog.Item(controlName & "ChB"))
+        Return CBool(dialog.Value(controlName & "ChB"))
     End Function
 
     Public Sub AddChangeDemandDropDownControl(dialog As DialogWindow,

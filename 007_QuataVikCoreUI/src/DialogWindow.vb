@@ -1344,18 +1344,6 @@ Public Class DialogWindow
     End Property
 
     ''' <summary>
-    ''' The default property Value under the name callers use as Item.
-    ''' </summary>
-    Public Property Item(ByVal name As String) As Object
-        Get
-            Return Value(name)
-        End Get
-        Set(ByVal value As Object)
-            Me.Value(name) = value
-        End Set
-    End Property
-
-    ''' <summary>
     ''' Value of a date or time control.
     ''' </summary>
     Public Property dt(ByVal name As String) As Object

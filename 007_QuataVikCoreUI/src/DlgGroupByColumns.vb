@@ -20,7 +20,7 @@ Public Class DlgGroupByColumns
 	Public ReadOnly Property ShowQTY As Boolean
 		Get
 			' The key must match the name given to the boolean control in ConstructUI.
-			Return CBool(Item("ShowQTY"))
+			Return CBool(Value("ShowQTY"))
 		End Get
 	End Property
 

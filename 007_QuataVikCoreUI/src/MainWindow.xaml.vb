@@ -398,9 +398,9 @@ Partial Public MustInherit Class MainWindowBase
         dlg.AddSpecialDateButton(LayoutGroup, ctrl_DateBegin, ctrl_DateEnd)
         AddHandler dlg.WindowValidation, AddressOf ReportDatesValidation
         If dlg.ShowDialog Then
-            CurrentDate = CDate(dlg.Item("DateCurrent"))
-            DateBegin = CDate(dlg.Item("DateStart"))
-            DateEnd = CDate(dlg.Item("DateEnd"))
+            CurrentDate = CDate(dlg.Value("DateCurrent"))
+            DateBegin = CDate(dlg.Value("DateStart"))
+            DateEnd = CDate(dlg.Value("DateEnd"))
         End If
     End Sub
     ''' <summary>
@@ -409,7 +409,7 @@ Partial Public MustInherit Class MainWindowBase
     ''' </summary>
     Private Sub ReportDatesValidation(dialog As DialogWindow, args As DialogWindowValidationArgs)
         Try
-            Settings.ValidateWrongPeriod(CDate(dialog.Item("DateStart")), CDate(dialog.Item("DateEnd")))
+            Settings.ValidateWrongPeriod(CDate(dialog.Value("DateStart")), CDate(dialog.Value("DateEnd")))
         Catch ex As Exception
             ErrorHandler(ex)
             args.isValid = False
@@ -532,7 +532,6 @@ Partial Public MustInherit Class MainWindowBase
 #End Region
 
 
-    Public Delegate Sub ResponseOnLogOutEventHandler(sender As Object)
 
     ''' <summary>
     ''' Ignores the bound value and uses the hosting environment's current day as two digits. For

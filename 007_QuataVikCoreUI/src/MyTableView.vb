@@ -15,7 +15,7 @@ Public Class MyTableView
 
 	Private _dvp As DataViewPanel
 	Private _idv As IDataView
-	Public Property dvp As DataViewPanel Implements IPanelView.dvp
+	Public Property dvp As DataViewPanel
 		Get
 			Return _dvp
 		End Get
@@ -24,7 +24,7 @@ Public Class MyTableView
 		End Set
 	End Property
 
-	Public Property idv As IDataView Implements IPanelView.idv
+	Public Property idv As IDataView
 		Get
 			Return _idv
 		End Get
@@ -101,7 +101,7 @@ Public Class MyTableView
 	''' Multi-column group rows return all their values. Otherwise the single value is wrapped,
 	''' so callers always get an array.
 	''' </summary>
-	Public Function MyGetGroupRowDisplayText(ByVal rowHandle As Integer) As Object() Implements IPanelView.MyGetGroupRowDisplayText
+	Public Function MyGetGroupRowDisplayText(ByVal rowHandle As Integer) As Object()
 		Dim ret() As Object = GetGroupDisplayValues(rowHandle)
 		If Not IsNothing(ret) Then Return ret Else Return {GetGroupDisplayValue(rowHandle)}
 	End Function
@@ -110,7 +110,7 @@ Public Class MyTableView
 	''' Same rule as the display text: the result is always an array, one element for
 	''' single-column grouping.
 	''' </summary>
-	Public Function MyGetGroupRowCaptions(ByVal rowHandle As Integer) As String() Implements IPanelView.MyGetGroupRowCaptions
+	Public Function MyGetGroupRowCaptions(ByVal rowHandle As Integer) As String()
 		Dim ret() As String = GetGroupRowHeadersCaptions(rowHandle)
 		If Not IsNothing(ret) Then Return ret Else Return {GetGroupRowHeaderCaption(rowHandle)}
 	End Function

@@ -6,6 +6,21 @@ Public MustInherit Class TreeView(Of T, B As BusinessObjectsServerBase)
         MyBase.New()
     End Sub
 
+    ''' <summary>
+    ''' The tree's key and parent fields are the view's KeyFieldName and ParentFieldName.
+    ''' </summary>
+    Private ReadOnly Property TreeKeyFieldName As String Implements ITreeView.KeyFieldName
+        Get
+            Return KeyFieldName()
+        End Get
+    End Property
+
+    Private ReadOnly Property TreeParentFieldName As String Implements ITreeView.ParentFieldName
+        Get
+            Return ParentFieldName()
+        End Get
+    End Property
+
     Public Overridable ReadOnly Property ShowImage As Boolean Implements ITreeView.ShowImage
         Get
             Return False
@@ -24,7 +39,7 @@ Public MustInherit Class TreeView(Of T, B As BusinessObjectsServerBase)
         End Get
     End Property
 
-    Public Overridable ReadOnly Property AllowRecursiveSelection As Boolean
+    Public Overridable ReadOnly Property AllowRecursiveSelection As Boolean Implements ITreeView.AllowRecursiveSelection
         Get
             Return False
         End Get
@@ -33,28 +48,28 @@ Public MustInherit Class TreeView(Of T, B As BusinessObjectsServerBase)
     ''' <summary>
     ''' Sealed as no-ops; subclasses hook the TreeViewPanel overloads instead.
     ''' </summary>
-    Protected NotOverridable Overrides Sub AfterLoadData(dvp As DataViewPanel)
+    Protected NotOverridable Overloads Overrides Sub AfterLoadData(dvp As DataViewPanel)
     End Sub
 
-    Protected NotOverridable Overrides Sub BeforeLoadData(dvp As DataViewPanel)
+    Protected NotOverridable Overloads Overrides Sub BeforeLoadData(dvp As DataViewPanel)
     End Sub
 
     ''' <summary>
     ''' This DataViewPanel overload always returns -1.
     ''' </summary>
-    Public Function LoadUpdatedRows(ByVal key As Object, ByVal dvp As DataViewPanel) As Integer
+    Public Overloads Function LoadUpdatedRows(ByVal key As Object, ByVal dvp As DataViewPanel) As Integer
 
         Return -1
 
     End Function
 
-    Protected Overridable Sub AfterLoadData(tvp As TreeViewPanel) Implements ITreeView.AfterLoadData
+    Protected Overridable Overloads Sub AfterLoadData(tvp As TreeViewPanel) Implements ITreeView.AfterLoadData
     End Sub
 
-    Protected Overridable Sub BeforeLoadData(tvp As TreeViewPanel) Implements ITreeView.BeforeLoadData
+    Protected Overridable Overloads Sub BeforeLoadData(tvp As TreeViewPanel) Implements ITreeView.BeforeLoadData
     End Sub
 
-    Public Function LoadUpdatedRows(ByVal key As Object, ByVal tvp As TreeViewPanel) As Integer
+    Public Overloads Function LoadUpdatedRows(ByVal key As Object, ByVal tvp As TreeViewPanel) As Integer Implements ITreeView.LoadUpdatedRows
 
         Dim ind As Integer = -1
 
@@ -120,7 +135,7 @@ Public MustInherit Class TreeView(Of T, B As BusinessObjectsServerBase)
 
         Dim tvp As TreeViewPanel = New TreeViewPanel(Me)
         BeforeLoadData(tvp)
-        If LoadingIndication = DataView.LoadingIndicationType.Sync Then
+        If LoadingIndication = LoadIndication.None Then
             LoadData()
             AfterLoadData(tvp)
         End If
@@ -132,7 +147,7 @@ Public MustInherit Class TreeView(Of T, B As BusinessObjectsServerBase)
         Settings.HostingEnvironment.AddPanelToDocumentGroup(tvp, bOpenAsChild)
 
 
-        If LoadingIndication = DataView.LoadingIndicationType.Sync Then
+        If LoadingIndication = LoadIndication.None Then
 
             tvp.FitColumns()
             Settings.HostingEnvironment.LayoutManager.Activate(tvp)

@@ -166,11 +166,11 @@ Namespace Directories
           End If
 
           ' A copy takes every field but Code, so the new bank needs a code of its own.
-          If Not forCreateCopy Then .Item("Code") = If(row Is Nothing, "", row.Code)
-          .Item("Caption") = If(row Is Nothing, "", row.Caption)
-          If SettingsHelper.Localization = Localizations.Armenia Then .Item("IBANCODE") = If(row Is Nothing, "", row.IBANCODE)
+          If Not forCreateCopy Then .Value("Code") = If(row Is Nothing, "", row.Code)
+          .Value("Caption") = If(row Is Nothing, "", row.Caption)
+          If SettingsHelper.Localization = Localizations.Armenia Then .Value("IBANCODE") = If(row Is Nothing, "", row.IBANCODE)
           ' Only SWIFTCODE is trimmed on load; IBANCODE is shown as stored.
-          If SettingsHelper.Localization = Localizations.Russian Then .Item("SWIFTCODE") = If(row Is Nothing, "", row.SWIFTCODE.Trim)
+          If SettingsHelper.Localization = Localizations.Russian Then .Value("SWIFTCODE") = If(row Is Nothing, "", row.SWIFTCODE.Trim)
         End If
 
         If mode = DialogWindowMode.NewMode Then
@@ -196,21 +196,21 @@ Namespace Directories
       Try
         Dim ProviderBase As BanksDataProviderBase = DirectCast(MyBase.DataProvider, BanksDataProviderBase)
         With dialog
-          Dim Code As String = .Item("Code")
+          Dim Code As String = .Value("Code")
 
           Dim BankСode As String = ""
           Dim SwiftCode As String = ""
 
           If SettingsHelper.Localization = Localizations.Armenia Then
-            BankСode = .Item("IBANCODE")
+            BankСode = .Value("IBANCODE")
           End If
 
           If SettingsHelper.Localization = Localizations.Russian Then
-            SwiftCode = .Item("SWIFTCODE")
+            SwiftCode = .Value("SWIFTCODE")
           End If
 
           Settings.HostingEnvironment().BOS().BeginTrans()
-          ProviderBase.Add(Code, .Item("Caption"), BankСode, SwiftCode)
+          ProviderBase.Add(Code, .Value("Caption"), BankСode, SwiftCode)
           Settings.HostingEnvironment().BOS().CommitTrans()
 
           ' The grid is updated for the new code only after the commit succeeds.
@@ -234,21 +234,21 @@ Namespace Directories
       Try
         Dim ProviderBase As BanksDataProviderBase = DirectCast(MyBase.DataProvider, BanksDataProviderBase)
         With dialog
-          Dim Code As String = .Item("Code")
+          Dim Code As String = .Value("Code")
 
           Dim BankСode As String = ""
           Dim SwiftCode As String = ""
 
           If SettingsHelper.Localization = Localizations.Armenia Then
-            BankСode = .Item("IBANCODE")
+            BankСode = .Value("IBANCODE")
           End If
 
           If SettingsHelper.Localization = Localizations.Russian Then
-            SwiftCode = .Item("SWIFTCODE")
+            SwiftCode = .Value("SWIFTCODE")
           End If
 
           Settings.HostingEnvironment().BOS().BeginTrans()
-          ProviderBase.Edit(Code, .Item("Caption"), BankСode, SwiftCode, CType(.Properties("TS"), Byte()))
+          ProviderBase.Edit(Code, .Value("Caption"), BankСode, SwiftCode, CType(.Properties("TS"), Byte()))
           Settings.HostingEnvironment().BOS().CommitTrans()
 
           If Not (Settings.HostingEnvironment().CurrentViewPanel Is Nothing) Then

@@ -165,11 +165,11 @@ Namespace Directories
             row = CType(Settings.HostingEnvironment().CurrentViewPanel.FocusedRow, CurrencyRow)
           End If
 
-          If Not forCreateCopy Then .Item("Curr") = If(row Is Nothing, "", row.Curr)
+          If Not forCreateCopy Then .Value("Curr") = If(row Is Nothing, "", row.Curr)
 
-          .Item("Caption") = If(row Is Nothing, "", row.Caption)
-          .Item("UnitName") = If(row Is Nothing, "", row.UnitName)
-          .Item("CentName") = If(row Is Nothing, "", row.CentName)
+          .Value("Caption") = If(row Is Nothing, "", row.Caption)
+          .Value("UnitName") = If(row Is Nothing, "", row.UnitName)
+          .Value("CentName") = If(row Is Nothing, "", row.CentName)
         End If
 
         If mode = DialogWindowMode.NewMode Then
@@ -191,10 +191,10 @@ Namespace Directories
       Try
         Dim ProviderBase As CurrencyDataProviderBase = DirectCast(MyBase.DataProvider, CurrencyDataProviderBase)
         With dialog
-          Dim Curr As String = .Item("Curr")
+          Dim Curr As String = .Value("Curr")
 
           Settings.HostingEnvironment().BOS().BeginTrans()
-          ProviderBase.Add(Curr, .Item("Caption"), .Item("UnitName"), .Item("CentName"))
+          ProviderBase.Add(Curr, .Value("Caption"), .Value("UnitName"), .Value("CentName"))
           Settings.HostingEnvironment().BOS().CommitTrans()
 
           If Not (Settings.HostingEnvironment().CurrentViewPanel Is Nothing) Then
@@ -213,10 +213,10 @@ Namespace Directories
       Try
         Dim ProviderBase As CurrencyDataProviderBase = DirectCast(MyBase.DataProvider, CurrencyDataProviderBase)
         With dialog
-          Dim Curr As String = .Item("Curr")
+          Dim Curr As String = .Value("Curr")
 
           Settings.HostingEnvironment().BOS().BeginTrans()
-          ProviderBase.Edit(Curr, .Item("Caption"), .Item("UnitName"), .Item("CentName"), CType(.Properties("TS"), Byte()))
+          ProviderBase.Edit(Curr, .Value("Caption"), .Value("UnitName"), .Value("CentName"), CType(.Properties("TS"), Byte()))
           Settings.HostingEnvironment().BOS().CommitTrans()
 
           If Not (Settings.HostingEnvironment().CurrentViewPanel Is Nothing) Then

@@ -263,13 +263,13 @@ Namespace Directories
             If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then 'Если изменение, то необходимо заполнить артикул, наименование, разрешение на использование и тип шаблона
                 ' A copy keeps its Name box empty, so the user must enter a new code. Caption and
                 ' document type are carried over from the source.
-                If Not forCreateCopy Then dw.Item(NameOf(TemplateRow.Name)) = If(template Is Nothing, "", template.Name)
+                If Not forCreateCopy Then dw.Value(NameOf(TemplateRow.Name)) = If(template Is Nothing, "", template.Name)
 
-                dw.Item(NameOf(TemplateRow.Caption)) = If(template Is Nothing, "", template.Caption)
+                dw.Value(NameOf(TemplateRow.Caption)) = If(template Is Nothing, "", template.Caption)
                 ' A copy always starts enabled, whatever the source's setting.
-                dw.Item(NameOf(TemplateRow.Enabled)) = If(forCreateCopy OrElse (template IsNot Nothing AndAlso template.Enabled), True, False)
+                dw.Value(NameOf(TemplateRow.Enabled)) = If(forCreateCopy OrElse (template IsNot Nothing AndAlso template.Enabled), True, False)
 
-                dw.Item(NameOf(TemplateRow.DocType)) = String.Empty
+                dw.Value(NameOf(TemplateRow.DocType)) = String.Empty
 
                 ' A DocType of 0 leaves the document type box empty. A type missing from
                 ' PrintFormTypes also leaves it empty.
@@ -277,14 +277,14 @@ Namespace Directories
 
                     For Each printFormType In PrintFormTypes
                         If printFormType.fType = template.DocType Then
-                            dw.Item(NameOf(TemplateRow.DocType)) = printFormType.fCode
+                            dw.Value(NameOf(TemplateRow.DocType)) = printFormType.fCode
                             Exit For
                         End If
                     Next
                 End If
 
             Else
-                dw.Item(NameOf(TemplateRow.Enabled)) = True
+                dw.Value(NameOf(TemplateRow.Enabled)) = True
             End If
 
             If mode = DialogWindowMode.NewMode Then
@@ -313,11 +313,11 @@ Namespace Directories
             Try
                 Dim provider As TemplatesDataProvider = CType(DataProvider, TemplatesDataProvider)
                 With dialog
-                    Dim templateName As String = CStr(.Item(NameOf(TemplateRow.Name))).Trim()
-                    Dim templateCaption As String = CStr(.Item(NameOf(TemplateRow.Caption))).Trim()
-                    Dim enabled As Boolean = CBool(.Item(NameOf(TemplateRow.Enabled)))
+                    Dim templateName As String = CStr(.Value(NameOf(TemplateRow.Name))).Trim()
+                    Dim templateCaption As String = CStr(.Value(NameOf(TemplateRow.Caption))).Trim()
+                    Dim enabled As Boolean = CBool(.Value(NameOf(TemplateRow.Enabled)))
 
-                    Dim mdt As String = CStr(.Item(NameOf(TemplateRow.DocType)))
+                    Dim mdt As String = CStr(.Value(NameOf(TemplateRow.DocType)))
                     Dim docType As Byte = 0
                     ' An empty document type code is saved as 0. A code with no match in
                     ' PrintFormTypes also leaves docType at 0.

@@ -206,8 +206,8 @@ Namespace Directories
 			If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
 				' A copy takes the source caption but leaves the code empty, since the new
 				' template needs its own code.
-				If Not forCreateCopy Then dialog.Item("Name") = If(template Is Nothing, "", template.Name)
-				dialog.Item("Caption") = If(template Is Nothing, "", template.Caption)
+				If Not forCreateCopy Then dialog.Value("Name") = If(template Is Nothing, "", template.Name)
+				dialog.Value("Caption") = If(template Is Nothing, "", template.Caption)
 			End If
 
 			If mode = DialogWindowMode.NewMode Then
@@ -240,8 +240,8 @@ Namespace Directories
 				Dim provider As UserReportTemplatesDataProvider = DataProvider
 				With dialog
 
-					Dim name As String = CStr(.Item("Name")).Trim
-					Dim caption As String = CStr(.Item("Caption")).Trim
+					Dim name As String = CStr(.Value("Name")).Trim
+					Dim caption As String = CStr(.Value("Caption")).Trim
 
 					Settings.hostingenvironment.bos.BeginTrans()
 
