@@ -295,7 +295,7 @@ Public Class AsTableReportTree
                 Else
                     Dim treeCol As MyTreeColumn = grd.Columns(.GridIndex)
                     Dim colType As DataColumnType = tvPanel.GetColumnType(treeCol.Name)
-                    If colType = DataColumnType.Bool Then
+                    If colType = DataColumnType.Boolean Then
                         RepColumns(i).BooleanBased = True
                         .ContentAlignment = TextAlignment.TopCenter
                     ElseIf colType = DataColumnType.img Then

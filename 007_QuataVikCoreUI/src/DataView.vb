@@ -382,29 +382,29 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     Public Function GetColumnType(ByVal Name As String) As DataColumnType Implements IDataView.GetColumnType
         If Columns.Contains(Name) Then
             Dim col As DataViewColumn = Columns.Item(Name)
-            If col.Type = DataColumnType.vleOther Then
+            If col.Type = DataColumnType.Unknown Then
                 Dim pi As System.Reflection.PropertyInfo = GetType(T).GetProperty(col.Source)
                 If pi IsNot Nothing Then
                     Select Case pi.PropertyType
                         Case GetType(String)
-                            col.Type = DataColumnType.vleString
+                            col.Type = DataColumnType.String
                         ' Only DateTime and Decimal accept nullable forms. Other nullable
                         ' types, such as Boolean?, fall to Case Else and are treated as
                         ' strings.
                         Case GetType(DateTime), GetType(DateTime?)
-                            col.Type = DataColumnType.vleDateTime
+                            col.Type = DataColumnType.Date
                         Case GetType(Decimal), GetType(Decimal?)
-                            col.Type = DataColumnType.vleDecimal
+                            col.Type = DataColumnType.Decimal
                         Case GetType(Boolean)
-                            col.Type = DataColumnType.vleBool
+                            col.Type = DataColumnType.Boolean
                         Case GetType(Int32)
-                            col.Type = DataColumnType.vleNumeric
+                            col.Type = DataColumnType.Integer
                         Case GetType(Int64)
-                            col.Type = DataColumnType.vleNumeric
+                            col.Type = DataColumnType.Integer
                         Case GetType(Byte())
-                            col.Type = DataColumnType.vleByteArray
+                            col.Type = DataColumnType.Unknown
                         Case Else
-                            col.Type = DataColumnType.vleString
+                            col.Type = DataColumnType.String
                     End Select
                 End If
             End If
@@ -837,15 +837,15 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
                             ' default value of DataColumnType.
                             Select Case dataSchemaColumn.Type
                                 Case Core.MetaData.ColumnType.vcString
-                                    columnType = DataColumnType.vleString
+                                    columnType = DataColumnType.String
                                 Case Core.MetaData.ColumnType.vcbit
-                                    columnType = DataColumnType.vleBool
+                                    columnType = DataColumnType.Boolean
                                 Case Core.MetaData.ColumnType.vcDateTime
-                                    columnType = DataColumnType.vleDateTime
+                                    columnType = DataColumnType.Date
                                 Case Core.MetaData.ColumnType.vcDecimal
-                                    columnType = DataColumnType.vleDecimal
+                                    columnType = DataColumnType.Decimal
                                 Case Core.MetaData.ColumnType.vcNumeric
-                                    columnType = DataColumnType.vleNumeric
+                                    columnType = DataColumnType.Integer
                             End Select
                             Columns.AddDynamic(dataSchemaColumn.Name, dataSchemaColumn.Caption, dataSchemaColumn.Name, columnType)
                         End If

@@ -425,9 +425,9 @@ Partial Public Class DataViewPanel
     ''' </summary>
     Public Overloads Function GetColumntype(ColName As String) As DataColumnType
         If ColName = "Selected" OrElse ColName = "IsLeaf" Then
-            Return DataColumnType.Unbound
+            Return DataColumnType.Unknown
         ElseIf ColName = "_GroupQuantity" Then
-            Return DataColumnType.Numeric
+            Return DataColumnType.Decimal
         ElseIf idv.Columns.Contains(ColName) Then
             Return idv.GetColumnType(ColName)
         Else

@@ -202,7 +202,7 @@ Partial Public Class DataViewPanel
                                 .AllowEditing = DevExpress.Utils.DefaultBoolean.True
                             End If
                             .UnboundType = DevExpress.Data.UnboundColumnType.Object
-                        Case DataColumnType.cdString
+                        Case DataColumnType.String
                             .AutoFilterCondition = AutoFilterCondition.Contains
                             Dim colEdit As New DevExpress.Xpf.Editors.Settings.TextEditSettings()
                             .EditSettings = colEdit
@@ -212,7 +212,7 @@ Partial Public Class DataViewPanel
                             End If
                             colEdit.HorizontalContentAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left
                             If dc.isDynamic Then .UnboundType = DevExpress.Data.UnboundColumnType.String
-                        Case DataColumnType.cdDate
+                        Case DataColumnType.Date
                             Dim colEdit As New DevExpress.Xpf.Editors.Settings.DateEditSettings()
                             .EditSettings = colEdit
                             If dc.Format = String.Empty Then
@@ -225,7 +225,7 @@ Partial Public Class DataViewPanel
                             .Width = SizeCalculator.WidthForDate(False)
                             .IsColumnWidthSpecified = True
                             If IsFilterPopupModeExcel Then .FilterPopupMode = FilterPopupMode.Excel
-                        Case DataColumnType.cdMoneyPure
+                        Case DataColumnType.Decimal
                             Dim colEdit As New DevExpress.Xpf.Editors.Settings.TextEditSettings()
                             .EditSettings = colEdit
                             .DisplayTemplate = CType(FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate")), ControlTemplate)
@@ -238,7 +238,7 @@ Partial Public Class DataViewPanel
                             ' Dynamic MoneyPure columns are unbound integers, while cdMoney uses
                             ' Decimal.
                             If dc.isDynamic Then .UnboundType = DevExpress.Data.UnboundColumnType.Integer
-                        Case DataColumnType.cdMoney
+                        Case DataColumnType.Decimal
                             Dim colEdit As New DevExpress.Xpf.Editors.Settings.TextEditSettings()
                             .EditSettings = colEdit
                             .DisplayTemplate = CType(FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate")), ControlTemplate)
@@ -251,7 +251,7 @@ Partial Public Class DataViewPanel
                             .IsColumnWidthSpecified = True
                             colEdit.HorizontalContentAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Right
                             If dc.isDynamic Then .UnboundType = DevExpress.Data.UnboundColumnType.Decimal
-                        Case DataColumnType.cdBoolean
+                        Case DataColumnType.Boolean
                             .isBooleanBased = True
                             .CellTemplate = CType(Resources("GridBooleanCelltemplate"), DataTemplate)
                             If dc.isDynamic Then .UnboundType = DevExpress.Data.UnboundColumnType.Boolean
@@ -274,7 +274,7 @@ Partial Public Class DataViewPanel
                 ' Every money column gets a custom "SelectedSum" total, even without FooterSum. It
                 ' stays hidden unless FooterSum is set, and it is recursive, so it aggregates
                 ' through tree levels.
-                If dc.FooterSum OrElse idv.GetColumnType(dc.Name) = DataColumnType.cdMoney OrElse idv.GetColumnType(dc.Name) = DataColumnType.cdMoneyPure Then
+                If dc.FooterSum OrElse idv.GetColumnType(dc.Name) = DataColumnType.Decimal OrElse idv.GetColumnType(dc.Name) = DataColumnType.Decimal Then
                     If FindTotalSummary(xc.FieldName, True) = False Then
                         Dim f = New GridSummaryItem()
                         TreeListSummarySettings.SetIsRecursive(f, True)

@@ -377,7 +377,7 @@ Partial Public Class DataViewPanel
                 Dim DisplayFormat As String = ""
                 ' Bit columns show converted text and ignore any display format. Other columns use
                 ' their edit settings' format when one is set.
-                If idv.GetColumnType(tmpColumn.Name) = DataColumnType.bit Then
+                If idv.GetColumnType(tmpColumn.Name) = DataColumnType.Boolean Then
                     fieldValueBinding.Converter = bToStringConverter
                 Else
                     If Not IsNothing(tmpColumn.EditSettings) Then DisplayFormat = tmpColumn.EditSettings.DisplayFormat

@@ -184,21 +184,21 @@ Public Class DlgGroupByColumns
 				' aggregates enabled, so Max and Min are still allowed, but sums are not.
 				If C.FieldType Is GetType(Date) OrElse C.FieldType Is GetType(DateTime) OrElse
 					C.FieldType Is GetType(Date?) OrElse C.FieldType Is GetType(DateTime?) Then
-					ColumnX.TypeGroup = DataColumnType.Data
+					ColumnX.TypeGroup = DataColumnType.Date
 				ElseIf C.FieldType Is GetType(String) Then
-					ColumnX.TypeGroup = DataColumnType.Stringa
+					ColumnX.TypeGroup = DataColumnType.String
 				ElseIf C.FieldType Is GetType(Boolean) Then
-					ColumnX.TypeGroup = DataColumnType.Check
+					ColumnX.TypeGroup = DataColumnType.Boolean
 					ColumnX.AllowSum = False
 					ColumnX.EnableAggregates = False
 				ElseIf C.FieldType Is GetType(Integer) Then
-					ColumnX.TypeGroup = DataColumnType.Intiero
+					ColumnX.TypeGroup = DataColumnType.Integer
 					ColumnX.AllowSum = True
 				ElseIf C.FieldType Is GetType(Decimal) Then
-					ColumnX.TypeGroup = DataColumnType.Numerico
+					ColumnX.TypeGroup = DataColumnType.Decimal
 					ColumnX.AllowSum = True
 				Else
-					ColumnX.TypeGroup = DataColumnType.Others
+					ColumnX.TypeGroup = DataColumnType.Unknown
 					ColumnX.AllowSum = False
 					ColumnX.EnableAggregates = False
 				End If
@@ -371,7 +371,7 @@ Public Class DlgGroupByColumns
 			' AllowSum is always recomputed from TypeGroup because MoveGridRowToList does not
 			' carry it back. Numeric rows start with CalcSum and others with GroupBy, so a freshly
 			' moved row always counts as UsedInGrouping.
-			.AllowSum = .TypeGroup = DataColumnType.Numerico OrElse .TypeGroup = DataColumnType.Intiero
+			.AllowSum = .TypeGroup = DataColumnType.Decimal OrElse .TypeGroup = DataColumnType.Integer
 			.EnableAggregates = row.EnableAggregates
 			If .AllowSum Then
 				.CalcSum = True : .GroupBy = False
@@ -437,7 +437,7 @@ Public Class GroupingColumn
 	Public Property CalcSum As Boolean = False
 	Public Property CalcAvg As Boolean = False
 	Public Property Caption As String
-	Public Property TypeGroup As DataColumnType = DataColumnType.Others
+	Public Property TypeGroup As DataColumnType = DataColumnType.Unknown
 	Public Property AllowSum As Boolean
 	Public Property EnableAggregates As Boolean
 	''' <summary>

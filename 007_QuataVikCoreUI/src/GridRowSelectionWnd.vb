@@ -273,13 +273,13 @@ Public Class GridRowSelectionWnd
                     ' CInt rounds to even, so "2.5" gives 2 and "3.5" gives 4.
                     Return CInt(FormattedValue)
                 End If
-            Case Is = DataColumnType.Numeric
+            Case Is = DataColumnType.Decimal
                 If FormattedValue = "EMPTY" Then
                     Return "Nothing"
                 Else
                     Return CDec(FormattedValue)
                 End If
-            Case Is = DataColumnType.DateTime
+            Case Is = DataColumnType.Date
                 If FormattedValue = "EMPTY" Then
                     Return "Nothing"
                 Else
@@ -388,7 +388,7 @@ Public Class GridRowSelectionWnd
                     If Value1 = "" Or Value2 = "" Then
                         strCurr = ""
                     Else
-                        If row.ColumnType = QuataVik.DataColumnType.String Then
+                        If row.ColumnType = QuataVik.Core.DataColumnType.String Then
                             ' String columns are compared after Trim so padded values still match.
                             ' Both bounds are inclusive: 10 and 20 matches 10 and 20, and
                             ' NotBetween is its exact complement (< 10 OR > 20).
@@ -406,7 +406,7 @@ Public Class GridRowSelectionWnd
                     If Value1 = "" Or Value2 = "" Then
                         strCurr = ""
                     Else
-                        If row.ColumnType = QuataVik.DataColumnType.String Then
+                        If row.ColumnType = QuataVik.Core.DataColumnType.String Then
                             strCurr = "(Trim([" & CurrCol & "]) < " & Value1 & " OR Trim([" & CurrCol & "]) > " & Value2 & ")"
                         Else
                             strCurr = "([" & CurrCol & "] < " & Value1 & " OR [" & CurrCol & "] > " & Value2 & ")"
@@ -434,7 +434,7 @@ Public Class GridRowSelectionWnd
                     ' Items are split on commas with no quoting and are not trimmed, so "A, B"
                     ' gives 'A' and ' B'. "1,2" on an Integer column Qty gives "([Qty] IN (1,2))".
                     Dim values = Split(Value1, ",")
-                    If row.ColumnType = QuataVik.DataColumnType.String Then
+                    If row.ColumnType = QuataVik.Core.DataColumnType.String Then
                         strCurr = "(Trim([" & CurrCol & "]) IN ("
                     Else
                         strCurr = "([" & CurrCol & "] IN ("
@@ -460,7 +460,7 @@ Public Class GridRowSelectionWnd
                 Case Else
 
                     Value1 = ExpressionValue(Value1.Trim(), CurrCol, row.ColumnType)
-                    If row.ColumnType = QuataVik.DataColumnType.String Then
+                    If row.ColumnType = QuataVik.Core.DataColumnType.String Then
                         strCurr = "(Trim([" & CurrCol & "]) " & strOP & " " & Value1 & ")"
                     Else
                         strCurr = "([" & CurrCol & "] " & strOP & " " & Value1 & ")"

@@ -98,7 +98,7 @@ Public Class GroupByDataView
                                 .Type = colInfo.TypeGroup
                                 ' MAX and MIN get a footer total only for numeric types, whereas
                                 ' SUM and AVG always get one.
-                                If colInfo.TypeGroup = DataColumnType.Decimal OrElse colInfo.TypeGroup = DataColumnType.Int Then .FooterSum = True
+                                If colInfo.TypeGroup = DataColumnType.Decimal OrElse colInfo.TypeGroup = DataColumnType.Integer Then .FooterSum = True
                             End With
                             e_col = New CalculatedColumn
                             e_col.Name = "MAX_" & colInfo.Name
@@ -112,7 +112,7 @@ Public Class GroupByDataView
                                 .Source = .Name
                                 .Visible = col.Visible
                                 .Type = colInfo.TypeGroup
-                                If colInfo.TypeGroup = DataColumnType.Decimal OrElse colInfo.TypeGroup = DataColumnType.Int Then .FooterSum = True
+                                If colInfo.TypeGroup = DataColumnType.Decimal OrElse colInfo.TypeGroup = DataColumnType.Integer Then .FooterSum = True
                             End With
                             e_col = New CalculatedColumn
                             e_col.Name = "MIN_" & colInfo.Name
@@ -124,7 +124,7 @@ Public Class GroupByDataView
             Next
         Next
         If WithQty Then
-            With Columns.AddDynamic("_GroupQuantity", Resources.Quantity, "_GroupQuantity", DataColumnType.Int)
+            With Columns.AddDynamic("_GroupQuantity", Resources.Quantity, "_GroupQuantity", DataColumnType.Integer)
                 .Visible = True
                 .Source = .Name
                 .FooterSum = True
@@ -161,9 +161,9 @@ Public Class GroupByDataView
     Private Function CalcColTypeByDataColType(typeGroup As DataColumnType) As ColumnType
         Select Case typeGroup
             Case DataColumnType.Date : Return ColumnType.Date
-            Case DataColumnType.Text : Return ColumnType.Text
+            Case DataColumnType.String : Return ColumnType.Text
             Case DataColumnType.Decimal : Return ColumnType.Decimal
-            Case DataColumnType.Int : Return ColumnType.Int
+            Case DataColumnType.Integer : Return ColumnType.Int
             Case Else : Return ColumnType.Unknown
         End Select
     End Function

@@ -89,7 +89,7 @@ Public Class SelectByConditionGridRow
 			info.ErrorText = My.Resources.CompareOpInvalidCondition
 			Return
 		ElseIf mOperation = SelectCompareOperations.LikeMask Or mOperation = SelectCompareOperations.NotLikeMask Or mOperation = SelectCompareOperations.StartsWith Or mOperation = SelectCompareOperations.EndsWith Then
-			If ColumnType <> DataColumnType.stringdata Then
+			If ColumnType <> DataColumnType.String Then
 				info.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical
 				info.ErrorText = My.Resources.CompareOpInvalidCondition
 				Return
@@ -103,10 +103,10 @@ Public Class SelectByConditionGridRow
 			For Each s As String In Split(ColValue1, ",")
 				Try
 					Select Case ColumnType
-						Case DataColumnType.inttype : Dim tmp As Integer = CInt(s)
-						Case DataColumnType.decimaltype : Dim tmp As Decimal = CDec(s)
-						Case DataColumnType.datetype : Dim tmp As Date = CDate(s)
-						Case DataColumnType.booltype : Dim tmp As Boolean = CBool(s)
+						Case DataColumnType.Integer : Dim tmp As Integer = CInt(s)
+						Case DataColumnType.Decimal : Dim tmp As Decimal = CDec(s)
+						Case DataColumnType.Date : Dim tmp As Date = CDate(s)
+						Case DataColumnType.Boolean : Dim tmp As Boolean = CBool(s)
 					End Select
 				Catch ex As Exception
 					info.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical
@@ -118,10 +118,10 @@ Public Class SelectByConditionGridRow
 			For Each s As String In Split(ColValue2, ",")
 				Try
 					Select Case ColumnType
-						Case DataColumnType.inttype : Dim tmp As Integer = CInt(s)
-						Case DataColumnType.decimaltype : Dim tmp As Decimal = CDec(s)
-						Case DataColumnType.datetype : Dim tmp As Date = CDate(s)
-						Case DataColumnType.booltype : Dim tmp As Boolean = CBool(s)
+						Case DataColumnType.Integer : Dim tmp As Integer = CInt(s)
+						Case DataColumnType.Decimal : Dim tmp As Decimal = CDec(s)
+						Case DataColumnType.Date : Dim tmp As Date = CDate(s)
+						Case DataColumnType.Boolean : Dim tmp As Boolean = CBool(s)
 					End Select
 				Catch ex As Exception
 					info.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical

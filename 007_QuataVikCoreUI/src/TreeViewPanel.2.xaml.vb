@@ -219,7 +219,7 @@ Partial Public Class TreeViewPanel
             Else
                 Select Case itv.GetColumnType(dvColumn.Name)
 
-                    Case DataColumnType.Button
+                    Case DataColumnType.ButtonToolTip
                         .UnboundType = DevExpress.Data.UnboundColumnType.Object
                         .CellTemplate = TryCast(Me.Resources("ButtonColumn"), DataTemplate)
                         .AllowEditing = DevExpress.Utils.DefaultBoolean.True
@@ -229,7 +229,7 @@ Partial Public Class TreeViewPanel
                         .AllowAutoFilter = False
                         .AllowResizing = DevExpress.Utils.DefaultBoolean.True
 
-                    Case DataColumnType.Text
+                    Case DataColumnType.String
                         .AutoFilterCondition = AutoFilterCondition.Contains
                         .EditSettings = New TextEditSettings()
                         If Not String.IsNullOrWhiteSpace(dvColumn.Format) Then
@@ -253,7 +253,7 @@ Partial Public Class TreeViewPanel
                         If dvColumn.isDynamic Then .UnboundType = DevExpress.Data.UnboundColumnType.DateTime
                         If IsFilterPopupModeExcel Then .FilterPopupMode = FilterPopupMode.Excel
 
-                    Case DataColumnType.MoneyPrintOut
+                    Case DataColumnType.Decimal
                         .EditSettings = New TextEditSettings()
                         .DisplayTemplate = CType(FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate")), ControlTemplate)
                         If String.IsNullOrWhiteSpace(dvColumn.Format) Then
@@ -298,7 +298,7 @@ Partial Public Class TreeViewPanel
         Dim [cType] As DataColumnType = itv.GetColumnType(dvColumn.Name)
         ' Money and Decimal columns always get a hidden custom summary tagged "SelectedSum", which
         ' VIEW_TreeCustomSummary can compute. It becomes visible only when FooterSum is set.
-        If dvColumn.FooterSum OrElse [cType] = DataColumnType.MoneyPrintOut OrElse [cType] = DataColumnType.Decimal Then
+        If dvColumn.FooterSum OrElse [cType] = DataColumnType.Decimal OrElse [cType] = DataColumnType.Decimal Then
             Dim summ As New DevExpress.Xpf.Grid.TreeListSummaryItem
             With summ
                 .FieldName = tcolumn.FieldName

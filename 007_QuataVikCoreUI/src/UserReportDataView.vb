@@ -41,16 +41,16 @@ Public Class UserReportDataView
                         Case Core.MetaData.ColumnType.varchar, Core.MetaData.ColumnType.nvarchar, Core.MetaData.ColumnType.code
                             dctype = DataColumnType.String
                         Case Core.MetaData.ColumnType.money
-                            dctype = DataColumnType.Money
+                            dctype = DataColumnType.Decimal
                         Case Core.MetaData.ColumnType.number
-                            dctype = DataColumnType.Number
+                            dctype = DataColumnType.Decimal
                         Case Core.MetaData.ColumnType.datetime
                             dctype = DataColumnType.Date
                         Case Core.MetaData.ColumnType.bool
                             dctype = DataColumnType.Boolean
                         ' Types not listed become Other, which the export formats as text.
                         Case Else
-                            dctype = DataColumnType.Other
+                            dctype = DataColumnType.Unknown
                     End Select
                     Dim ctr As DataViewColumn = Me.Columns.AddDynamic(dps.Name, If(c.Caption <> "", c.Caption, dps.Caption), dps.Name, dctype)
                     ctr.Format = dps.Format
@@ -653,11 +653,11 @@ Public Class UserReportDataView
                             Dim colRange As Microsoft.Office.Interop.Excel.Range
                             colRange = .Columns(rc + cIndex)
                             Select Case dvp1.Type
-                                Case DataColumnType.String, DataColumnType.Other
+                                Case DataColumnType.String, DataColumnType.Unknown
                                     colRange.NumberFormat = "@"
-                                Case DataColumnType.Money
+                                Case DataColumnType.Decimal
                                     colRange.NumberFormat = "#,##0.00"
-                                Case DataColumnType.Number
+                                Case DataColumnType.Decimal
                                     colRange.NumberFormat = "#,##0"
                                 Case DataColumnType.Date
                                     colRange.NumberFormat = "dd/mm/yy"
@@ -711,11 +711,11 @@ Public Class UserReportDataView
                             Dim ranf As Microsoft.Office.Interop.Excel.Range = .Cells(rIndex, rc + cIndex)
                             If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                                 Select Case dvp1.Type
-                                    Case DataColumnType.String, DataColumnType.Other
+                                    Case DataColumnType.String, DataColumnType.Unknown
                                         ranf.NumberFormat = "@"
-                                    Case DataColumnType.Money
+                                    Case DataColumnType.Decimal
                                         ranf.NumberFormat = "#,##0.00"
-                                    Case DataColumnType.Number
+                                    Case DataColumnType.Decimal
                                         ranf.NumberFormat = "#,##0"
                                     Case DataColumnType.Date
                                         ranf.NumberFormat = "dd/mm/yy"
@@ -1026,11 +1026,11 @@ Public Class UserReportDataView
                             Dim colRange As DevExpress.Spreadsheet.Range
                             colRange = .Columns(rc + cIndex)
                             Select Case dvp1.Type
-                                Case DataColumnType.String, DataColumnType.Other
+                                Case DataColumnType.String, DataColumnType.Unknown
                                     colRange.NumberFormat = "@"
-                                Case DataColumnType.Money
+                                Case DataColumnType.Decimal
                                     colRange.NumberFormat = "#,##0.00"
-                                Case DataColumnType.Number
+                                Case DataColumnType.Decimal
                                     colRange.NumberFormat = "#,##0"
                                 Case DataColumnType.Date
                                     colRange.NumberFormat = "dd/mm/yy"
@@ -1080,11 +1080,11 @@ Public Class UserReportDataView
                             Dim ranf As DevExpress.Spreadsheet.Range = .Cells(rIndex, rc + cIndex)
                             If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
                                 Select Case dvp1.Type
-                                    Case DataColumnType.String, DataColumnType.Other
+                                    Case DataColumnType.String, DataColumnType.Unknown
                                         ranf.NumberFormat = "@"
-                                    Case DataColumnType.Money
+                                    Case DataColumnType.Decimal
                                         ranf.NumberFormat = "#,##0.00"
-                                    Case DataColumnType.Number
+                                    Case DataColumnType.Decimal
                                         ranf.NumberFormat = "#,##0"
                                     Case DataColumnType.Date
                                         ranf.NumberFormat = "dd/mm/yy"

@@ -180,11 +180,11 @@ Namespace Directories
 
 			ElseIf TypeOf HeaderUIElement Is Core.MetaData.UIField Then
 				Dim dataItem As Core.MetaData.DataItem = CType(HeaderUIElement, Core.MetaData.UIField).DataItem
-				Dim valueType As DataColumnType = DataColumnType.General
+				Dim valueType As DataColumnType = DataColumnType.String
 				If TypeOf dataItem Is Core.MetaData.NumberDataItem Then
-					valueType = DataColumnType.Number
+					valueType = DataColumnType.Decimal
 				ElseIf TypeOf dataItem Is Core.MetaData.DateDataItem Then
-					valueType = DataColumnType.DataTime
+					valueType = DataColumnType.Date
 				ElseIf TypeOf dataItem Is Core.MetaData.BooleanDataItem Then
 					valueType = DataColumnType.Boolean
 				ElseIf TypeOf dataItem Is Core.MetaData.StringDataItem OrElse TypeOf dataItem Is Core.MetaData.TreeNodeDataItem Then
