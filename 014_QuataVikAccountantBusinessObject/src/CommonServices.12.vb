@@ -320,7 +320,7 @@ Partial Public Class CommonServices
         myBOS.BeginTrans()
         CheckExistenceMTHIRowsByAcc(Account)
         Acc.Ident = True
-        Acc.Store()
+        Acc.Store(New StoreRequest())
         ' One command and one parameter set are reused for all six statements, and each
         ' statement replaces only CommandText.
         Using SqlComm As New SqlCommand
@@ -372,7 +372,7 @@ Partial Public Class CommonServices
         Else
             Acc.Analytic2 = True
         End If
-        Acc.Store()
+        Acc.Store(New StoreRequest())
         Using SqlComm As New SqlCommand
             With SqlComm
                 .Connection = myBOS.Connection()

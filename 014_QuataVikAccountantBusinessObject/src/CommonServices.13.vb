@@ -34,7 +34,7 @@ Partial Public Class CommonServices
         For Each curr As String In oSynthAcc.Currencies
             oChildAcc.Currencies.Add(curr)
         Next
-        oChildAcc.Store()
+        oChildAcc.Store(New StoreRequest())
         oChildAcc = Nothing
 
         ' The parent keeps its type and off-balance flag. Leaf, Ident and the analytics are
@@ -43,7 +43,7 @@ Partial Public Class CommonServices
         oSynthAcc.Ident = False
         oSynthAcc.Analytic1 = False
         oSynthAcc.Analytic2 = False
-        oSynthAcc.Store()
+        oSynthAcc.Store(New StoreRequest())
 
 
         Using oCom As New System.Data.SqlClient.SqlCommand
@@ -177,7 +177,7 @@ Partial Public Class CommonServices
         ' The parent's currencies are cleared only after all rows have moved to the child. A
         ' parent account holds no currency list of its own.
         oSynthAcc.Currencies.Clear()
-        oSynthAcc.Store()
+        oSynthAcc.Store(New StoreRequest())
         myBOS.CommitTrans()
         ' Cached directories are stamped only after commit, because their rows may carry the
         ' changed account fields and must reload from the committed state.

@@ -131,7 +131,7 @@ Partial Public Class CommonServices
         For Each Rezult In Item.Elements
             If Rezult.Name.LocalName = "Type" Then
                 If Rezult.Value = "1" Then
-                    Dim Mat As New Material()
+                    Dim Mat As New Exchange.Material()
                     Try
                         With Mat
                             ' Walks all sibling elements again to fill the material, so
@@ -177,7 +177,7 @@ Partial Public Class CommonServices
                         MatchedCount += 1
                     End Try
                 ElseIf Rezult.Value = "2" Then
-                    Dim Servc As New Service()
+                    Dim Servc As New Exchange.Service()
                     Try
                         With Servc
                             For Each itm In Item.Elements

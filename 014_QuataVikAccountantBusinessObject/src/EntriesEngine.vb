@@ -808,42 +808,42 @@ Public Class EntriesEngine
                         If .SyntAccountType = "1" Then
                             If RemNC < 0 OrElse RemCur < 0 Then
                                 If .PartID = -1 AndAlso String.IsNullOrWhiteSpace(.Analytic1Code) AndAlso String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDate, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDate, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY), "EntriesEngine")
                                 ElseIf .PartID = -1 AndAlso String.IsNullOrWhiteSpace(.Analytic1Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY, .Analytic2Code), "EntriesEngine")
                                 ElseIf .PartID = -1 AndAlso String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY, .Analytic1Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY, .Analytic1Code), "EntriesEngine")
                                 ElseIf .PartID = -1 Then
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY, .Analytic1Code, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY, .Analytic1Code, .Analytic2Code), "EntriesEngine")
                                 ElseIf String.IsNullOrWhiteSpace(.Analytic1Code) AndAlso String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPart, .PartCode, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPart, .PartCode, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY), "EntriesEngine")
                                 ElseIf String.IsNullOrWhiteSpace(.Analytic1Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPartAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY, .PartCode, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPartAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY, .PartCode, .Analytic2Code), "EntriesEngine")
                                 ElseIf String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPartAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY, .PartCode, .Analytic1Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPartAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY, .PartCode, .Analytic1Code), "EntriesEngine")
                                 Else
-                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPartAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY, .PartCode, .Analytic1Code, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistPasiveRemByDateAndPartAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY, .PartCode, .Analytic1Code, .Analytic2Code), "EntriesEngine")
                                 End If
                             End If
                         End If
                         If .SyntAccountType = "2" Then
                             If RemNC > 0 OrElse RemCur > 0 Then
                                 If .PartID = -1 AndAlso String.IsNullOrWhiteSpace(.Analytic1Code) AndAlso String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDate, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDate, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY), "EntriesEngine")
                                 ElseIf .PartID = -1 AndAlso String.IsNullOrWhiteSpace(.Analytic1Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY, .Analytic2Code), "EntriesEngine")
                                 ElseIf .PartID = -1 AndAlso String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY, .Analytic1Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY, .Analytic1Code), "EntriesEngine")
                                 ElseIf .PartID = -1 Then
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Nothing, "").FormatDDMMYY, .Analytic1Code, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .CurrCode, Guid.Empty, "").FormatDDMMYY, .Analytic1Code, .Analytic2Code), "EntriesEngine")
                                 ElseIf String.IsNullOrWhiteSpace(.Analytic1Code) AndAlso String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPart, .PartCode, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPart, .PartCode, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY), "EntriesEngine")
                                 ElseIf String.IsNullOrWhiteSpace(.Analytic1Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPartAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY, .PartCode, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPartAndAnalytic2, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY, .PartCode, .Analytic2Code), "EntriesEngine")
                                 ElseIf String.IsNullOrWhiteSpace(.Analytic2Code) Then
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPartAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY, .PartCode, .Analytic1Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPartAndAnalytic1, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY, .PartCode, .Analytic1Code), "EntriesEngine")
                                 Else
-                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPartAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Nothing, "").FormatDDMMYY, .PartCode, .Analytic1Code, .Analytic2Code), "EntriesEngine")
+                                    Throw New ASException(String.Format(Resources.ExistActiveRemByDateAndPartAndAnalytics, .SyntAccountCode, BOS.CS.GetLastEntriesDate(.SyntAccountCode, .PartID, .CurrCode, Guid.Empty, "").FormatDDMMYY, .PartCode, .Analytic1Code, .Analytic2Code), "EntriesEngine")
                                 End If
                             End If
                         End If

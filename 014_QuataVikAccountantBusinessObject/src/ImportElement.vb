@@ -65,16 +65,16 @@ Public Class ImportElement
         params.EntriesTrans = 1 'послідовні 
         ' Stamps the new database with the current version. The versioned defaults below are
         ' applied directly rather than being left for an upgrade step.
-        params.DBVersion = Params.CurrentDBVersion
+        params.DBVersion = DBManagement.DBManager.DBVersion
         ' .Date drops the time of day, so only the creation day is stored.
         params.InstallDate = Date.Now.Date
         ' The period covers the whole current calendar year, 1 January to 31 December of the year
-        ' the database is created. Only the local parameter slot is set.
-        params.DateBeg(ParamManager.LocalParamSymbol) = DateSerial(Date.Now.Year, 1, 1)
-        params.DateEnd(ParamManager.LocalParamSymbol) = DateSerial(Date.Now.Year, 12, 31)
+        ' the database is created. Only the general (-1) parameter slot is set.
+        params.DateBegin(-1) = DateSerial(Date.Now.Year, 1, 1)
+        params.DateEnd(-1) = DateSerial(Date.Now.Year, 12, 31)
         params.RoundTrans = 2
 
-        params.QuestWhenCloseWind(ParamManager.LocalParamSymbol) = True
+        params.QuestWhenCloseWind(-1) = True
         params.FilterOnAccPart = False
         params.IgnoreEntrSumZero = False
         params.RemByDayOnRed = True

@@ -459,7 +459,7 @@ Namespace Exchange
                 ' Extension data is applied only when the business object supports extensions;
                 ' otherwise Me.Extension is ignored.
                 If .HasExtension() Then
-                    .Extension.FromExchange(Me.Extension)
+                    .Extension.FromExchange(Me.Extension, False)
                 End If
                 ' A blank or whitespace-only Image leaves Img unset. Invalid base64 throws
                 ' FormatException here, before Store, so nothing is saved.

@@ -423,11 +423,11 @@ Namespace Exchange
                 .RSWayBillStatus = Core.GE.Common.GECommon.SetRSWayBillStatus(RSWayBillStatus)
                 .RSInvoiceState = Core.GE.Common.GECommon.SetRSInvoiceState(RSInvoiceState)
                 .RSInvoiceStatus = Core.GE.Common.GECommon.SetRSInvoiceStatus(RSInvoiceStatus)
-                Dim newRow As MTInvoiceRetail.MTInvoiceSpecificationRow
+                Dim newRow As BusinessObjects.MTInvoiceRetail.MTInvoiceSpecificationRow
                 Dim rowId = 0
                 If Specification IsNot Nothing Then
                     For Each row In Specification
-                        newRow = New MTInvoiceRetail.MTInvoiceSpecificationRow(doc)
+                        newRow = New BusinessObjects.MTInvoiceRetail.MTInvoiceSpecificationRow(doc)
                         With newRow
                             .ItemType = row.ItemType
                             ' Each row carries its own storage, separate from the header Storage

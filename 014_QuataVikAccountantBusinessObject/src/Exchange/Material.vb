@@ -148,9 +148,9 @@ Namespace Exchange
             ' Extension nodes are applied only when the material declares an extension; otherwise
             ' they are ignored.
             If mt.HasExtension Then
-                mt.Extension.FromExchange(Extension)
+                mt.Extension.FromExchange(Extension, False)
             End If
-            mt.Store(New StoreRequest(True))
+            mt.Store(New StoreRequest With {.IsImported = True})
             MTID = mt.MTID
         End Sub
 
@@ -274,7 +274,7 @@ Namespace Exchange
             DoAttributeValidations(True)
 
 
-            mt.Store(New StoreRequest(True))
+            mt.Store(New StoreRequest With {.IsImported = True})
 
         End Sub
     End Class

@@ -53,7 +53,7 @@ Namespace Exchange
             Dim EmployeeID As Integer = -1
             If Not String.IsNullOrWhiteSpace(Me.EmployeeCode) Then
                 ' The employee is resolved only when a code is given; its ID then replaces the -1.
-                Dim employeeItem As New Employee(DirectCast(BOS, BusinessObjectsServer), Me.EmployeeCode)
+                Dim employeeItem As New BusinessObjects.Employee(DirectCast(BOS, BusinessObjectsServer), Me.EmployeeCode)
                 EmployeeID = employeeItem.EmployeeID
             End If
             FADepartment.Add(Me.Code, Me.Name, EmployeeID, Me.ExpenseAccount, True, Me.ExpenseQWAccount)

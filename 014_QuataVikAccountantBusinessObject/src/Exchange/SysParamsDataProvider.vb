@@ -80,7 +80,7 @@ Namespace Exchange
                 ' Extension data is applied only when the account reports an extension. Otherwise
                 ' the Extension element of the record is ignored.
                 If account.HasExtension Then
-                    account.Extension.FromExchange(Extension)
+                    account.Extension.FromExchange(Extension, False)
                 End If
                 ' Store comes last so it sees the account with its fields, currencies and
                 ' extension already set.

@@ -29,7 +29,7 @@ Namespace Exchange
             Me.DoAttributeValidations(False)
             ' The employee is resolved from its code first; its ID both scopes the provider and is
             ' stored on the order.
-            Dim em As New Employee(DirectCast(BOS, BusinessObjectsServer), Me.EmployeeCode)
+            Dim em As New BusinessObjects.Employee(DirectCast(BOS, BusinessObjectsServer), Me.EmployeeCode)
             ' "ONEEMPLOYEE" limits the provider to this employee's orders.
             Dim EmployeeOrders As Payroll.EmployeeOrdersDataProvider = DirectCast(BOS, BusinessObjectsServer).Data().GetEmployeeOrdersDataProvider("ONEEMPLOYEE", em.EmployeeID, "", "", #1/1/2001#)
             EmployeeOrders.Add(em.EmployeeID, Me.FeeHoldCode, Me.Amount, Me.IsDefault, "")

@@ -103,13 +103,13 @@ Namespace Reports
                 'DocState
                 If (Me.DocState = "3") Then
                     .CommandText &= " AND D.fDOCSTATE = @DocState "
-                    .Parameters.Add("@DocState", SqlDbType.TinyInt).Value = DocumentStates.DocRemovedState_99
+                    .Parameters.Add("@DocState", SqlDbType.TinyInt).Value = DocumentStates.DeletedState
                 Else
                     If Not String.IsNullOrWhiteSpace(Me.DocState) Then
                         If Me.DocState = DocumentStates.DraftOrProcessedState Then
                             ' The draft and processed constants are concatenated into the SQL text
                             ' rather than passed as parameters.
-                            .CommandText &= " AND D.fDOCSTATE IN (" & DocumentStates.DocDraftState_1 & "," & DocumentStates.DocProcessedState_2 & ")"
+                            .CommandText &= " AND D.fDOCSTATE IN (" & DocumentStates.DraftState & "," & DocumentStates.ProcessedState & ")"
                         Else
                             .CommandText &= " AND D.fDOCSTATE = @DocState "
                             ' CType throws if DocState is not a number in the Byte range 0 to 255.
