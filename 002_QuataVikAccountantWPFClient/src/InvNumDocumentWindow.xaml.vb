@@ -825,7 +825,7 @@ Public Class InvNumDocumentWindow
         ' get no ribbon links.
         BarButtonFAOperReport = New BarButtonItem
         Dim ItemLink As BarItemLink
-        If Main.BOS.CSBase.AllowOperationOrView(ModuleType._Accountant, ReportType.FAReportByOper, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FAByOperReport, True) Then
             With BarButtonFAOperReport
                 .Content = Resources.FAReportByOper
                 .Glyph = Settings.GetImage("report_16.png")
@@ -901,7 +901,7 @@ Public Class InvNumDocumentWindow
     End Sub
 
     Private Sub BarButtonFAOperReport_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonFAOperReport.ItemClick
-        ShowDocReportByISN(ReportType.FAReportByOper, PPP_Or_PUR_InvNumDoc, False)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.FAByOperReport, PPP_Or_PUR_InvNumDoc, False)
     End Sub
 
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick

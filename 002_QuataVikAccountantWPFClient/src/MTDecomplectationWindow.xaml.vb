@@ -774,7 +774,7 @@ Public Class MTDecomplectationWindow
         ' The button is always created so that the IsEnabled assignments elsewhere have an object.
         ' Without the right, no link is shown.
         BarButtonMTOperJournal = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(ModuleID.Warehouse, OperationID.MtOper) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTOperationsJournal) Then
             With BarButtonMTOperJournal
                 .Content = Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png")
@@ -790,7 +790,7 @@ Public Class MTDecomplectationWindow
         ' As with the journal button, the object always exists, but the action group and links are
         ' added only with the jump right.
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(ModuleID.Documents, OperationID.JumpToDocument) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal) Then
             MyBase.AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
@@ -810,7 +810,7 @@ Public Class MTDecomplectationWindow
     Private Sub BarButtonMTOperJournal_ItemClick(ByVal sender As Object,
                                                  ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) _
         Handles BarButtonMTOperJournal.ItemClick
-        modDocumentWindow.ShowDocReportByISN(OperationID.MtOper, Doc, False)
+        modDocumentWindow.ShowDocReportByISN(BusinessObjects.NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object,

@@ -675,7 +675,7 @@ Public Class MTExpenseWindow
             .LargeGlyph = Core.UI.Settings.GetImage("report_32.png")
         End With
         BarButtonMTOperJournal = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Directories.Constants.ControlledObjectsEnum.Documents, BusinessObjects.Directories.Constants.DocumentActionsEnum.MTOperations) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTOperationsJournal) Then
             With BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Core.UI.Settings.GetImage("report_16.png")
@@ -688,7 +688,7 @@ Public Class MTExpenseWindow
         End If
 
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Directories.Constants.ControlledObjectsEnum.Administration, BusinessObjects.Directories.Constants.AdministrationActionsEnum.Journals) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
@@ -704,7 +704,7 @@ Public Class MTExpenseWindow
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(BusinessObjects.Directories.Constants.DocumentActionsEnum.MTOperations, Doc, False)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

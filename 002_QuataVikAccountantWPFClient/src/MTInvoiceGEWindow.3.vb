@@ -294,7 +294,7 @@ Partial Public Class MTInvoiceGEWindow
             .LargeGlyph = Settings.GetImage("report_32.png", False, "")
         End With
         BarButtonSalesJournal = New BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(DocumentType.AllDocument, Operations.ShowDocSales, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.SalesJournal, True) Then
             With BarButtonSalesJournal
                 .Content = Core.Resources.Sales
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -309,7 +309,7 @@ Partial Public Class MTInvoiceGEWindow
             BarSubItemJournals.ItemLinks.Add(barLink1)
         End If
         BarButtonMTOperJournal = New BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(DocumentType.AllDocument, Operations.ShowMTOperJournal, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -354,11 +354,11 @@ Partial Public Class MTInvoiceGEWindow
     End Sub
 
     Private Sub BarButtonSalesJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonSalesJournal.ItemClick
-        ShowDocReportByISN(Operations.ShowDocSales, Doc, False)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.SalesJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(Operations.ShowMTOperJournal, Doc, False)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick

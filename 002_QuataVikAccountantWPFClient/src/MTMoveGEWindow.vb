@@ -927,7 +927,7 @@ Public Class MTMoveGEWindow
         End With
 
         BarButtonMTOperJournal = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Operations.MTOper, DocumentType.MTOper) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTOperationsJournal) Then
             With BarButtonMTOperJournal
                 .Content = Accountant.BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = QuataVik.Core.UI.Settings.GetImage("report_16.png")
@@ -959,7 +959,7 @@ Public Class MTMoveGEWindow
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        modDocumentWindow.ShowDocReportByISN(DocumentType.MTOper, Doc, False)
+        modDocumentWindow.ShowDocReportByISN(BusinessObjects.NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

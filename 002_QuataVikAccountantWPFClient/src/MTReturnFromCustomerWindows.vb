@@ -157,7 +157,7 @@ Partial Public Class MTReturnFromCustomerWindow
             .Content = String.Empty, .Glyph = Settings.GetImage("report_16.png", False, ""), .LargeGlyph = Settings.GetImage("report_32.png", False, "")}
         'Վաճառքների ամսագիր
         BarButtonSalesJournal = New BarButtonItem
-        If Main.BOS.CSBase().AllowOperationOrView(Enums.FormType.Journal, FormOperations.SalesJournal, True) Then
+        If Main.BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.SalesJournal, True) Then
             With BarButtonSalesJournal
                 .Content = Resources.Sales
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -172,7 +172,7 @@ Partial Public Class MTReturnFromCustomerWindow
         End If
         'Նյութական ակտիվների տեղաշարժում
         BarButtonMTOperJournal = New BarButtonItem
-        If Main.BOS.CSBase().AllowOperationOrView(Enums.FormType.Journal, FormOperations.MTJournal, True) Then
+        If Main.BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -184,8 +184,8 @@ Partial Public Class MTReturnFromCustomerWindow
             BarSubItemJournals.ItemLinks.Add(barLink)
         End If
         'Հիմք դոկումենտների ստեղծման կոճակը
-        If Main.BOS.UserAccess(Enums.FormType.Document, FormOperations.PayOrd, True) OrElse
-            Main.BOS.UserAccess(Enums.FormType.Document, FormOperations.CashOut, True) Then
+        If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PaymentOrder, True) OrElse
+            Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.CashOutputOrder, True) Then
             ' Without PayOrd or CashOut access this button stays Nothing and is never placed.
             BarButtonCreateBasedOnDoc = New BarButtonItem With {
                 .Content = Resources.CreateBasedOnDoc, .KeyGesture = New Windows.Input.KeyGesture(Windows.Input.Key.Y, ModifierKeys.Control Or ModifierKeys.Shift),
@@ -195,7 +195,7 @@ Partial Public Class MTReturnFromCustomerWindow
             Ribbon.ToolbarItemLinks.Add(BarButtonCreateBasedOnDoc.CreateLink)
         End If
         BarButtonJumpTo = New BarButtonItem
-        If Main.BOS.CSBase().AllowOperationOrView(Enums.FormType.Document, FormOperations.DocJumpTo, True) Then
+        If Main.BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
@@ -210,11 +210,11 @@ Partial Public Class MTReturnFromCustomerWindow
     End Sub
 
     Private Sub BarButtonSalesJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonSalesJournal.ItemClick
-        ShowDocReportByISN(FormOperations.SalesJournal, Doc, False)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.SalesJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(FormOperations.MTJournal, Doc, False)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick

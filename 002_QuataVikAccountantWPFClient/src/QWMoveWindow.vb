@@ -844,7 +844,7 @@ Public Class QWMoveWindow
         ' OnNewAfterSave and AfterStore set IsEnabled on them unconditionally. Permission only
         ' decides whether they are shown.
         BarButtonQWOperJournal = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(5, DocumentType.QWOperationsRegister) Then
+        If BOS.CSBase.AllowOperationOrView(5, BusinessObjects.NavigationBarCommands.QWOperationsJournal) Then
             With BarButtonQWOperJournal
                 .Content = Resources.Resources.QWOperations
                 .Glyph = Settings.GetImage("report_16.png")
@@ -878,7 +878,7 @@ Public Class QWMoveWindow
 
 
     Private Sub BarButtonQWOperJournal_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonQWOperJournal.ItemClick
-        ShowDocReportByISN(DocumentType.QWOperationsRegister, Doc)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.QWOperationsJournal, Doc)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

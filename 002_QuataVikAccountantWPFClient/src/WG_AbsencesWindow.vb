@@ -369,7 +369,7 @@ Public Class WG_AbsencesWindow
       BarButtonWgRepEntries = New BarButtonItem
       ' The button is always created, because the IsEnabled calls in ConstructUI and AfterStore
       ' use it. Without permission it is simply never linked into the ribbon.
-      If Main.BOS.CSBase.AllowOperationOrView(SecurityOperation.Report, ReportType.WgRepEntries, True) Then
+      If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries, True) Then
          With BarButtonWgRepEntries
             .Content = Resources.WgRepEntries
             .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -401,7 +401,7 @@ Public Class WG_AbsencesWindow
 
 
    Private Sub BarButtonWgRepEntries_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonWgRepEntries.ItemClick
-      ShowDocReportByISN(ReportType.WgRepEntries, Doc, False)
+      ShowDocReportByISN(BusinessObjects.NavigationBarCommands.WGEntries, Doc, False)
    End Sub
 
    Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

@@ -518,7 +518,7 @@ Public Class WG_AutoFeeHoldWindow
 
         ' Проводки
         BarButtonWgRepEntries = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(AccountantOperation.Documents, DocumentType.REP_WgEntries) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries) Then
             With BarButtonWgRepEntries
                 .Content = Resources.WgRepEntries
                 .Glyph = Settings.GetImage("report_16.png")
@@ -552,7 +552,7 @@ Public Class WG_AutoFeeHoldWindow
     End Sub
 
     Private Sub BarButtonWgRepEntries_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonWgRepEntries.ItemClick
-        ShowDocReportByISN(DocumentType.REP_WgEntries, Doc)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.WGEntries, Doc)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

@@ -28,7 +28,7 @@ Partial Friend Module modDocumentWindow
         Try
             ' Both checks must pass: access to the wage operations journal and to payment
             ' initialization. Failing either one denies the whole action.
-            If BOS.UserAccess(CommonConst.Modules.Wage, CommonConst.WageModule.OperationsJournal, True) AndAlso BOS.UserAccess(CommonConst.Modules.SysAdmin, CommonConst.SysAdminModule.WGPaymentInitialize, False) Then
+            If BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGDocumentsJournal, True) AndAlso BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.CashOutputOrder, False) Then
                 Dim WageCalcDate As Date
 
                 WageCalcDate = BOS.Params().WgCalcDate
@@ -105,30 +105,30 @@ Partial Friend Module modDocumentWindow
     ''' </summary>
     Private Sub CreateMaterialReport(ByVal ReportType As Integer, ByVal MTCode As String)
         Select Case ReportType
-            Case CommonConst.Reports.DirectoriesMaterialsRemains
+            Case NavigationBarCommands.MTAvailability
                 Dim Report As New MTAvailabilityDataView(Nothing)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.MaterialsValuables, CommonConst.Reports.DirectoriesMaterialsRemains, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTAvailability, False)
                 Report.MaterialCode = MTCode
                 Report.Show(True, True)
-            Case CommonConst.Reports.DirectoriesMaterialsTurnOvers
+            Case NavigationBarCommands.MTTurnOvers
                 Dim Report As New MTTurnOversDataView(Nothing)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.MaterialsValuables, CommonConst.Reports.DirectoriesMaterialsTurnOvers, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTurnOvers, False)
                 Report.MaterialCode = MTCode
                 Report.SubTotalType = ""
                 Report.Show(True, True)
-            Case CommonConst.Reports.DirectoriesMaterialsTAccount
+            Case NavigationBarCommands.MTTAccount
                 Dim Report As New MTTAccountReportViewer(False, False, Nothing)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.MaterialsValuables, CommonConst.Reports.DirectoriesMaterialsTAccount, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
                 Report.MaterialCode = MTCode
                 Report.Show(True, True)
-            Case CommonConst.Reports.DirectoriesMTOperationsJournal
+            Case NavigationBarCommands.MTOperationsJournal
                 Dim Report As New MTOperationsJournalDataView(Nothing)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.MaterialsValuables, CommonConst.Reports.DirectoriesMTOperationsJournal, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, False)
                 Report.MaterialCode = MTCode
                 Report.Show(True, True)
-            Case CommonConst.Reports.SalesJournal
+            Case NavigationBarCommands.SalesJournal
                 Dim Report As New SalesJournalDataView
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.MaterialsValuables, CommonConst.Reports.SalesJournal, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.SalesJournal, False)
                 Report.MaterialCode = MTCode
                 Report.Show(True, True)
         End Select
@@ -156,40 +156,40 @@ Partial Friend Module modDocumentWindow
     ''' </summary>
     Private Sub CreatePartnerReport(ByVal ReportType As Integer, ByVal PartCode As String)
         Select Case ReportType
-            Case CommonConst.Reports.DirectoriesPartnersRemains
+            Case NavigationBarCommands.PartnersRemains
                 Dim Report As New PartnersRemainsDataView(False, Nothing, Nothing)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.Directories, CommonConst.Reports.DirectoriesPartnersRemains, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains, False)
                 Report.PartnerCode = PartCode
                 Report.ReportCurrTypes = "1"
                 Report.SyntAccBalanceTypes = "1"
                 Report.ShowNames = True
                 Report.Show(True, True)
-            Case CommonConst.Reports.DirectoriesPartnersTurnOvers
+            Case NavigationBarCommands.PartnersTurnOvers
                 Dim Report As New PartnersTurnOverDataView(False, Nothing, Nothing)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.Directories, CommonConst.Reports.DirectoriesPartnersTurnOvers, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersTurnOvers, False)
                 Report.PartnerCode = PartCode
                 Report.ReportCurrTypes = "1"
                 Report.SyntAccBalanceTypes = "1"
                 Report.ShowNames = True
                 Report.Show(True, True)
-            Case CommonConst.Reports.DirectoriesPartnersTAccount
+            Case NavigationBarCommands.PartnerTAccount
                 Dim Report As New TAccountReportViewer(True, False, False, Nothing, False, False, False)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.Directories, CommonConst.Reports.DirectoriesPartnersTAccount, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, False)
                 Report.PartnerCode = PartCode
                 Report.ReportCurrTypes = "1"
                 Report.Show(True, True)
-            Case CommonConst.Reports.DirectoriesPartnersTransactionsJournal
+            Case NavigationBarCommands.PartnersTransactionsJournal
                 Dim Report As New TransactionsJournalDataView(True, False, True, True, Nothing)
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.Directories, CommonConst.Reports.DirectoriesPartnersTransactionsJournal, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersTransactionsJournal, False)
                 Report.PartnerCodeDb = PartCode
                 Report.PartnerCodeCr = Report.PartnerCodeDb
                 Report.PartnerCodeSign = False
                 Report.Show(True, True)
-            Case CommonConst.Reports.CashRegistryPartnersTransactionsJournal
+            Case NavigationBarCommands.PartnersDraftEntriesJournal
                 Dim Report As New TransactionsJournalDataView(True, True, True, True, Nothing)
                 ' Unlike the other partner reports, this journal checks its permission under
                 ' the CashRegistry module, not Directories.
-                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.CashRegistry, CommonConst.Reports.CashRegistryPartnersTransactionsJournal, False)
+                Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersDraftEntriesJournal, False)
                 Report.PartnerCodeDb = PartCode
                 Report.PartnerCodeCr = Report.PartnerCodeDb
                 Report.PartnerCodeSign = False
@@ -208,29 +208,29 @@ Partial Friend Module modDocumentWindow
     Friend Sub ShowDocReportByISN(ByVal ReportType As Integer, ByVal Doc As Document, Optional ByVal isOpenAsChild As Boolean = False)
         Try
             Select Case ReportType
-                Case CommonConst.Reports.SalesJournal
+                Case NavigationBarCommands.SalesJournal
                     Dim Report As New SalesJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
-                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.MaterialsValuables, CommonConst.Reports.SalesJournal, False)
+                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.SalesJournal, False)
                     Report.Show(True, isOpenAsChild)
-                Case CommonConst.Reports.DirectoriesMTOperationsJournal
+                Case NavigationBarCommands.MTOperationsJournal
                     Dim Report As New MTOperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
-                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.MaterialsValuables, CommonConst.Reports.DirectoriesMTOperationsJournal, False)
+                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, False)
                     Report.Show(True, isOpenAsChild)
-                Case CommonConst.Reports.HRUsersJournal
+                Case NavigationBarCommands.HR_OperationsJournal
                     Dim Report As New HROperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
-                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.HumanResource, CommonConst.Reports.HRUsersJournal, False)
+                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.HR_OperationsJournal, False)
                     Report.Show(True, isOpenAsChild)
-                Case CommonConst.Reports.FAOperationsJournal
+                Case NavigationBarCommands.FAByOperReport
                     Dim Report As New FAOperReportByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
-                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.FixedAssets, CommonConst.Reports.FAOperationsJournal, False)
+                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAByOperReport, False)
                     Report.Show(True, isOpenAsChild)
-                Case CommonConst.Reports.QualityWarrantyCardOperationsJournal
+                Case NavigationBarCommands.QWOperationsJournal
                     Dim Report As New QWOperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
-                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.QualityWarrantyCard, CommonConst.Reports.QualityWarrantyCardOperationsJournal, False)
+                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.ShortLifeItemsSS, NavigationBarCommands.QWOperationsJournal, False)
                     Report.Show(True, isOpenAsChild)
-                Case CommonConst.Reports.WEntriesJournal
+                Case NavigationBarCommands.WGEntries
                     Dim Report As New WEntriesByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
-                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(CommonConst.Modules.Wage, CommonConst.Reports.WEntriesJournal, False)
+                    Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, False)
                     Report.Show(True, isOpenAsChild)
             End Select
         Catch ex As Exception
@@ -243,7 +243,7 @@ Partial Friend Module modDocumentWindow
             Dim Report As New DocumentsJournalDataViewWithJumpTo(DocISN, DocType, StartDate, EndDate, ReportType)
             ' Operations in this journal depend on access to the SysAdmin documents function,
             ' not on the module that owns DocType.
-            Report.AllowOperation = BOS.UserAccess(CommonConst.Modules.SysAdmin, CommonConst.SysAdminModule.Documents, False)
+            Report.AllowOperation = BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False)
             Report.Show(True, True)
         Catch ex As Exception
             Settings.ErrorHandler(ex)

@@ -254,7 +254,7 @@ Namespace Directories
                     ' The MT list is editable only with view rights on partners and edit rights on
                     ' the MT directory. The menu item itself needs only view rights on the
                     ' directory.
-                    dataView.AllowOperation = Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.Partners, False) AndAlso Main.BOS.UserAccess(UserAccessRight.Edit, FunctionalityId.PartnersMTDirectory, False)
+                    dataView.AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.Partners, False) AndAlso Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.PartnersMT, False)
                     dataView.Show(False, True)
                 End If
             End If
@@ -283,7 +283,7 @@ Namespace Directories
                 Dim currentRow = DirectCast(Main.CurrentViewPanel.FocusedRow, PartnersRow)
                 If currentRow IsNot Nothing Then
                     Dim dataView1 = New AccountsInitialRemsDataView(True, True, True, String.Empty, currentRow.PartID)
-                    dataView1.AllowOperation = Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.InitRem, False)
+                    dataView1.AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AnalyticsInitialRems, False)
                     dataView1.Show(False, True)
                 End If
             End If
@@ -296,7 +296,7 @@ Namespace Directories
                     Dim dataView = New PartnerAccountsInBankDataView(currentRow.PartID)
                     ' Operations in the bank accounts list need view rights on both bank accounts
                     ' and partners.
-                    dataView.AllowOperation = Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.PartAccountInBank, False) AndAlso Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.Partners, False)
+                    dataView.AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerAccountsInBank, False) AndAlso Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.Partners, False)
                     dataView.Show(False, True)
                 End If
             End If
@@ -324,7 +324,7 @@ Namespace Directories
                     ' The whole document journal, all tax invoice types, is opened filtered to
                     ' this partner's code.
                     Dim dataView = New DocumentsJournalDataView("ALLDOCUMENT", String.Empty, CommonConst.TaxInvoiceTypes.All, False)
-                    dataView.AllowOperation = Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.Documents, False)
+                    dataView.AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, False)
                     dataView.PartnerCode = currentRow.PartCode
                     dataView.Show(True, True)
                 End If
@@ -612,26 +612,26 @@ Namespace Directories
                     .AddContextSeparator("ContextFunctions")
                 End If
                 If Not IsNothing(.FocusedRow) Then
-                    If Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.InitRem, True) Then
+                    If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AnalyticsInitialRems, True) Then
                         .AddContextFunction("ContextFunctions", "ShowInitRemIn", Accountant.BusinessObjects.Resources.InitRemIn, AddressOf myFuncShowInitRemIn, "", "", False, True)
                     End If
-                    If Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.PartAccountInBank, True) Then
+                    If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerAccountsInBank, True) Then
                         .AddContextFunction("ContextFunctions", "PartAccInBank", Core.Resources.PartnerAccountsInBank, AddressOf myFuncPartAccInBank, "", "", False, True)
                     End If
-                    If Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.PartnersMTDirectory, True) Then
+                    If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.PartnersMT, True) Then
                         .AddContextFunction("ContextFunctions", "ShowPartnerMTs", Accountant.BusinessObjects.Resources.PartnersMTDirectory, AddressOf myFuncShowPartnersMT, "", "", False, True)
                     End If
                     .AddContextSeparator("ContextFunctions")
                     ' The Reports item appears if the user may view at least one of these five
                     ' report kinds.
-                    If (Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.AccountDebitTurnover, True) OrElse
-                        Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.AccountCreditTurnover, True) OrElse
-                        Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.NormativeReport, True) OrElse
-                        Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.NotCorrespondentAccounts, True) OrElse
-                        Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.SaleReport, True)) Then
+                    If (Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnersRemains, True) OrElse
+                        Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnersTurnOvers, True) OrElse
+                        Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerTAccount, True) OrElse
+                        Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnersTransactionsJournal, True) OrElse
+                        Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnersDraftEntriesJournal, True)) Then
                         .AddContextFunction("ContextFunctions", "PartnerReports", Core.Resources.Reports, AddressOf myFuncPartnerReports, "report_16.png", "", True, True)
                     End If
-                    If Main.BOS.UserAccess(UserAccessRight.View, FunctionalityId.Documents, True) Then
+                    If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
                         .AddContextFunction("ContextFunctions", "Documents", Core.Resources.Documents, AddressOf myFuncShowPartnerDocuments, "journal_16.png", "", False, True)
                     End If
                     ' Renaming codes is a per-user permission, separate from the edit right.

@@ -48,12 +48,12 @@ Public Class WEditEntriesDataView
     Public Overrides ReadOnly Property AllowEdit As Boolean
         Get
             ' Editing and deleting are gated by the same salary accountant operation.
-            Return BOS.UserAccess(PredefinedRole.SalaryAccountant, OperationID.EditEmployeeEntries, False)
+            Return BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries, False)
         End Get
     End Property
     Public Overrides ReadOnly Property AllowDelete As Boolean
         Get
-            Return BOS.UserAccess(PredefinedRole.SalaryAccountant, OperationID.EditEmployeeEntries, False)
+            Return BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries, False)
         End Get
     End Property
     Public Overrides Sub Edit()
@@ -132,7 +132,7 @@ Public Class WEditEntriesDataView
         With Main.CurrentViewPanel
             If IsNothing(.FocusedRow) Then Exit Sub
             ' The document editing command is offered only to users who may edit entries.
-            If BOS.UserAccess(PredefinedRole.SalaryAccountant, OperationID.EditEmployeeEntries, False) Then .AddContextFunction("ContextFunctions", "EditDocument", Resources.EditDocument, AddressOf myFuncEditDocument, "", "", False, True)
+            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries, False) Then .AddContextFunction("ContextFunctions", "EditDocument", Resources.EditDocument, AddressOf myFuncEditDocument, "", "", False, True)
         End With
     End Sub
     Private Sub myFuncEditDocument()
