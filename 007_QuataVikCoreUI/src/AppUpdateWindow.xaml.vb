@@ -45,7 +45,7 @@ Public Class AppUpdateWindow
             Controller = New UpdateController()
             ' Armenian localization uses a different application id and update location than the
             ' other localizations.
-            If Localization = Localizations.Armenia Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 Controller.ApplicationId = New Guid("00000000-0000-0000-0000-000000000002")
                 Controller.PublicKeyToken = "<RSAKeyValue><Modulus>PUBLIC_KEY_PLACEHOLDER</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>"
                 Controller.UpdateLocation = "http://update.vendor.example/trade7/"
@@ -59,7 +59,7 @@ Public Class AppUpdateWindow
             Controller.ElevationType = UpdateElevationType.Auto
         ElseIf SettingsHelper.SystemType = SystemTypes.QuataVikAccountant Then
             Controller = New UpdateController()
-            If Localization = Localizations.Armenia Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 Controller.ApplicationId = New Guid("00000000-0000-0000-0000-000000000004")
                 Controller.PublicKeyToken = "<RSAKeyValue><Modulus>PUBLIC_KEY_PLACEHOLDER</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>"
                 Controller.UpdateLocation = "http://update.vendor.example/accountant7/"
@@ -281,7 +281,7 @@ Public Class AppUpdateWindow
             Dim recommendedVersion As Version = ParseVersion(appUpdateResponse.RecommendVesion)
             Dim currentVersion As Version = ParseVersion(AppUpdateRequest.ApplicationVersion)
             Dim i As Integer, aUpdate As UpdateInformation
-            Dim BsVer_Details As New Text.StringBuilder
+            Dim BsVer_Details As New System.Text.StringBuilder
             Dim Can_Update As Boolean
             ' Walks the list from the last index down and stops at the entry equal to the
             ' recommended version. Only entries at higher indices than that one can add their

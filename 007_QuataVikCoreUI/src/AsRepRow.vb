@@ -342,13 +342,13 @@ Public Class AsRepRow
         For I As Integer = 0 To RowCells.Count - 1
             ' The raw value is tried first. For example, a date cell can match either its stored
             ' value or its formatted text.
-            If Text.RegularExpressions.Regex.Matches(RowCells.Item(I).sValue.ToString, Pattern, If(Ignorecase, Text.RegularExpressions.RegexOptions.IgnoreCase, Text.RegularExpressions.RegexOptions.None)).Count > 0 Then
+            If System.Text.RegularExpressions.Regex.Matches(RowCells.Item(I).sValue.ToString, Pattern, If(Ignorecase, System.Text.RegularExpressions.RegexOptions.IgnoreCase, System.Text.RegularExpressions.RegexOptions.None)).Count > 0 Then
                 Return I
             End If
             ' Text cells show their value unchanged, so only formatted styles get a second match.
             ' Calling ValueToString here can switch a numeric cell's Alignment to Right.
             If RowCells.Item(I).ValueStyle <> AsRepColStyle.TextStyle Then
-                If Text.RegularExpressions.Regex.Matches(RowCells.Item(I).ValueToString, Pattern, If(Ignorecase, Text.RegularExpressions.RegexOptions.IgnoreCase, Text.RegularExpressions.RegexOptions.None)).Count > 0 Then
+                If System.Text.RegularExpressions.Regex.Matches(RowCells.Item(I).ValueToString, Pattern, If(Ignorecase, System.Text.RegularExpressions.RegexOptions.IgnoreCase, System.Text.RegularExpressions.RegexOptions.None)).Count > 0 Then
                     Return I
                 End If
             End If

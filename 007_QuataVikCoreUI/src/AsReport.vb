@@ -177,7 +177,7 @@ Public MustInherit Class AsReport
     ''' line reads "   Region  - "N"".
     ''' </summary>
     Public Function ComposeTitle() As String
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
         sb.Append(CaptionToolTip)
         Dim CodeValues As Dictionary(Of String, String)
         For Each param In Parameters.Values

@@ -55,10 +55,10 @@ Partial Public Class AsReportViewer
             If Cell.Borders.Count > 0 Then
                 ' AllBorders is tested before None, so AllBorders wins when both are listed.
                 ' Otherwise each listed side gets a 0.5 black line and unlisted sides get none.
-                If Cell.Borders.Contains(QuataVik.BorderType.AllBorders) Then
+                If Cell.Borders.Contains(BorderType.AllBorders) Then
                     Tcell.BorderThickness = New Thickness(0.5)
                     Tcell.BorderBrush = Brushes.Black
-                ElseIf Cell.Borders.Contains(QuataVik.BorderType.None) Then
+                ElseIf Cell.Borders.Contains(BorderType.None) Then
                     Tcell.BorderThickness = New Thickness(0.5)
                     Tcell.BorderBrush = Brushes.Transparent
                 Else
@@ -66,28 +66,28 @@ Partial Public Class AsReportViewer
                     Dim BrGrThk As Thickness = New Thickness
                     Dim BrThk As Thickness = New Thickness
 
-                    If Cell.Borders.Contains(QuataVik.BorderType.LeftBorder) Then
+                    If Cell.Borders.Contains(BorderType.LeftBorder) Then
                         BrGrThk.Left = 0.5
                         BrThk.Left = -0.5
                     Else
                         BrGrThk.Left = 0
                         BrThk.Left = 0.5
                     End If
-                    If Cell.Borders.Contains(QuataVik.BorderType.RightBorder) Then
+                    If Cell.Borders.Contains(BorderType.RightBorder) Then
                         BrGrThk.Right = 0.5
                         BrThk.Right = -0.5
                     Else
                         BrGrThk.Right = 0
                         BrThk.Right = 0.5
                     End If
-                    If Cell.Borders.Contains(QuataVik.BorderType.TopBorder) Then
+                    If Cell.Borders.Contains(BorderType.TopBorder) Then
                         BrGrThk.Top = 0.5
                         BrThk.Top = 0
                     Else
                         BrGrThk.Top = 0
                         BrThk.Top = 0
                     End If
-                    If Cell.Borders.Contains(QuataVik.BorderType.BottomBorder) Then
+                    If Cell.Borders.Contains(BorderType.BottomBorder) Then
                         BrGrThk.Bottom = 0.5
                         BrThk.Bottom = 0
                     Else

@@ -729,7 +729,7 @@ Public Class AsSpreadSheet
     ''' System.Drawing colour the spreadsheet API takes.
     ''' </summary>
     Private Function GetColor() As Drawing.Color
-        Dim c As Color = CType(GetActiveRowBrush(), SolidColorBrush).Color
+        Dim c As Color = CType(GetActiveRowBrush(), System.Windows.Media.SolidColorBrush).Color
         Return Drawing.Color.FromArgb(c.A, c.R, c.G, c.B)
     End Function
     Private Sub CreateCell(ByVal rownum As Integer, ByVal Cell As AsRepRowCell, ByVal cellnum As Integer, ByVal RowInfoNum As Integer)
@@ -1105,7 +1105,7 @@ Public Class AsSpreadSheet
             ' page is removed before being added, so it never sits in two categories at once.
             For i As Integer = 0 To rb.ActualCategories.Count - 1
                 Dim it As New RibbonPageCategory
-                it.Color = CType(GetActiveRowBrush(), SolidColorBrush).Color
+                it.Color = CType(GetActiveRowBrush(), System.Windows.Media.SolidColorBrush).Color
                 Do While rb.ActualCategories(i).Pages.Count > 0
                     Dim rp1 As RibbonPage = rb.ActualCategories(i).Pages(0)
                     rb.ActualCategories(i).Pages.RemoveAt(0)

@@ -48,7 +48,7 @@ Public Class AsTableReportTree
         Dim xrRow As XRTableRow
         Dim xrCell As XRTableCell
         Dim xrl As PrintPreviewFormEx = New PrintPreviewFormEx
-        xrl.Text = Core.Settings.HostingEnvironment.BOS.CoreParams.CompanyName & " " & tvPanel.Caption.ToString
+        xrl.Text = Settings.HostingEnvironment.BOS.CoreParams.CompanyName & " " & tvPanel.Caption.ToString
         Dim fnt As Font
         Dim fntStyle As System.Drawing.FontStyle = System.Drawing.FontStyle.Regular
         Dim fnts As String = Settings.HostingEnvironment.FontFamily.Source

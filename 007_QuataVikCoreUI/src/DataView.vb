@@ -76,7 +76,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     ''' format "0.00", the line reads "   Amount  - 12.50".
     ''' </summary>
     Public Function ComposeTitle() As String
-        Dim sb As New Text.StringBuilder()
+        Dim sb As New System.Text.StringBuilder()
         sb.Append(CaptionToolTip())
         For Each param As DataViewParameter In Parameters.Values
             If param.IncludeCaptionToolTip Then

@@ -15,9 +15,9 @@ Public Class HistoryPanel
         xView.UseLightweightTemplates = DevExpress.Xpf.Grid.UseLightweightTemplates.None
         AddHandler _Controller.ItemsChanged, AddressOf RefreshGrid
         ' Every tooltip, caption and image is set before the grid raises events.
-        Me.Caption = Localization.Resources.History
+        Me.Caption = Core.Resources.History
         With btnClearList
-            .ToolTip = Localization.Resources.ClearWord
+            .ToolTip = Core.Resources.ClearWord
             .Content = .ToolTip
             .Glyph = Settings.GetImage("delete_16.png", False, "")
         End With

@@ -59,7 +59,7 @@ Public Module Settings
     Private ResolveAssemblyHandlerisSet As Boolean = False
 
     Public Sub InitCore(Optional mAppAssembly As Reflection.Assembly = Nothing)
-        If Threading.Thread.CurrentThread.CurrentUICulture Is SettingsHelper.AM_Culture Then
+        If System.Threading.Thread.CurrentThread.CurrentUICulture Is SettingsHelper.AM_Culture Then
             DevExpress.Utils.Localization.XtraLocalizer(Of DevExpress.Xpf.Grid.GridControlStringId).Active = New AsGridLocaLizer()
             DevExpress.Utils.Localization.XtraLocalizer(Of DevExpress.Xpf.Ribbon.RibbonControlStringId).Active = New AsRibbonLocaLizer()
             DevExpress.Xpf.Editors.EditorLocalizer.Active = New AsEditorsLocaLizer()
@@ -70,7 +70,7 @@ Public Module Settings
             DevExpress.Utils.Localization.XtraLocalizer(Of DevExpress.Xpf.Core.ConditionalFormatting.ConditionalFormattingStringId).Active = New AsConditionalFormattingLocaLizer()
 
             PreviewLocalizer.Active = New AsReportPreviewLocaLizer()
-        ElseIf Threading.Thread.CurrentThread.CurrentUICulture Is SettingsHelper.GE_Culture Then
+        ElseIf System.Threading.Thread.CurrentThread.CurrentUICulture Is SettingsHelper.GE_Culture Then
             DevExpress.Utils.Localization.XtraLocalizer(Of DevExpress.Xpf.Grid.GridControlStringId).Active = New AsGridLocaLizerGE()
             DevExpress.Utils.Localization.XtraLocalizer(Of DevExpress.Xpf.Ribbon.RibbonControlStringId).Active = New AsRibbonLocaLizerGE()
             DevExpress.Xpf.Editors.EditorLocalizer.Active = New AsEditorsLocaLizerGE()

@@ -36,7 +36,7 @@ Public Class b2bProductWindow
 
     Protected Overrides Sub ReLoadPersistableObject()
         ' Reloads by the current Id, so this depends on Doc already being set.
-        Doc = New b2bProduct(Core.Settings.HostingEnvironment.BOS, Doc.Id)
+        Doc = New b2bProduct(Settings.HostingEnvironment.BOS, Doc.Id)
     End Sub
 
     Protected Overrides ReadOnly Property Caption() As String
@@ -150,7 +150,7 @@ Public Class b2bProductWindow
     ''' record. The fields are then cleared for the next entry.
     ''' </summary>
     Protected Overrides Sub OnNewAfterSave()
-        Doc = New b2bProduct(Core.Settings.HostingEnvironment.BOS)
+        Doc = New b2bProduct(Settings.HostingEnvironment.BOS)
         MyBase.OnNewAfterSave()
         TE_Code.EditValue = ""
         TE_Name.EditValue = ""

@@ -334,7 +334,7 @@ Namespace Directories
         Dim OldCode As String = CType(dialog("OldCode"), String).Trim
         ' Both codes are trimmed before they are compared, so "01 " against "01" counts as
         ' unchanged and is rejected.
-        If NewCode = OldCode Then Throw New QuataVik.ASException(My.Resources.NewCodeEqualToOldCode)
+        If NewCode = OldCode Then Throw New QuataVik.Core.ASException(My.Resources.NewCodeEqualToOldCode)
         Settings.HostingEnvironment().BOS().BeginTrans()
         ProviderBase.EditOnlyBankCode(OldCode, NewCode, CType(dialog.Properties("TS"), Byte()))
         Settings.HostingEnvironment().BOS().CommitTrans()

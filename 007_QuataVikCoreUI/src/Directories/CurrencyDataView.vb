@@ -117,7 +117,7 @@ Namespace Directories
           ' The NCC currency can never be deleted. This check runs before ValidateDelete and
           ' before the user is asked.
           If Curr.Curr = Settings.HostingEnvironment().BOS().NCC() Then
-            Throw New QuataVik.ASException(String.Format(My.Resources.UserCanntRemoveAMD, Settings.HostingEnvironment().BOS().NCC))
+            Throw New QuataVik.Core.ASException(String.Format(My.Resources.UserCanntRemoveAMD, Settings.HostingEnvironment().BOS().NCC))
           End If
           Dim ProviderBase As CurrencyDataProviderBase = DirectCast(MyBase.DataProvider, CurrencyDataProviderBase)
 
@@ -275,7 +275,7 @@ Namespace Directories
         Dim OldCode As String = CType(dialog("OldCode"), String).Trim
         ' Both codes are trimmed before they are compared, so a code that differs only by spaces
         ' is rejected as unchanged.
-        If NewCode = OldCode Then Throw New QuataVik.ASException(My.Resources.NewCodeEqualToOldCode)
+        If NewCode = OldCode Then Throw New QuataVik.Core.ASException(My.Resources.NewCodeEqualToOldCode)
         Settings.HostingEnvironment().BOS().BeginTrans()
         ProviderBase.EditOnlyCurrencyCode(OldCode, NewCode, CType(dialog.Properties("TS"), Byte()))
         Settings.HostingEnvironment().BOS().CommitTrans()
