@@ -110,7 +110,7 @@ Namespace Directories
                 Return True
             End If
 
-            Dim dvCurr As New CurrencyDataView()
+            Dim dvCurr As New CurrencyDataView(True)
             Dialog = New DialogWindow(Nothing) With {.Caption = InnerCaption, .Name = Name, .HelpId = HelpID}
 
             Dim lgrView As Layout.LayoutGroup = Dialog.AddHorizontalLayoutGroup(Nothing, LayoutGroupView.Group)

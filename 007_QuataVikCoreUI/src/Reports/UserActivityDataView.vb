@@ -21,8 +21,8 @@ Namespace Reports
         Public Sub New(ByVal noGroupingColumns As Boolean)
             DataProvider = New Core.Reports.UserActivityDataProvider(Settings.HostingEnvironment.BOS)
 
-            AddParameter("DateBegin", Resources.DatePeriodBegin)
-            AddParameter("DateEnd", Resources.DatePeriodEnd)
+            AddParameter("DateBegin", Resources.DatePeriodBegin, Nothing)
+            AddParameter("DateEnd", Resources.DatePeriodEnd, Nothing)
             AddParameter("UserName", Resources.UserName, String.Empty, "")
             AddParameter("OpTypeParam", Resources.OpType, DataStatus.All, "", True, New Directories.EnumDataView(GetType(DataStatus), Nothing))
 

@@ -62,7 +62,7 @@ Namespace b2bClient
         Protected Overrides Sub BeforeLoadData(ByVal dvp As DataViewPanel)
             With dvp
                 ' A flat list with no user sort falls back to ascending Code.
-                If Not .IsSorted AndAlso Not mShowAsTree Then .ColumnSortOrder("Code") = ColumnSortOrder.Ascending
+                If Not .IsSorted AndAlso Not mShowAsTree Then .ColumnSortOrder("Code") = DevExpress.Data.ColumnSortOrder.Ascending
             End With
         End Sub
 

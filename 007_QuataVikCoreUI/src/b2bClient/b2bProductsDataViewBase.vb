@@ -77,7 +77,7 @@ Namespace b2bClient
 				' The Code sort is applied only when the user has not sorted, so a chosen sort
 				' survives reloads.
 				If Not dvp.IsSorted Then
-					dvp.ColumnSortOrder("Code") = ColumnSortOrder.Ascending
+					dvp.ColumnSortOrder("Code") = DevExpress.Data.ColumnSortOrder.Ascending
 				End If
 
 			End With
