@@ -502,7 +502,7 @@ Public Class CashOutWindow
         ' rights it is simply never added to the ribbon.
         BarButtonJumpTo = New BarButtonItem
 
-        If BOS.CSBase.AllowOperationOrView(AdminMode.FullAccess, OperationType.GoTo, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
 
             AddRibbonPageGroupActions()
 

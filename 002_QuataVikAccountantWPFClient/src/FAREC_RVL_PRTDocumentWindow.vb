@@ -753,7 +753,7 @@ Public Class FAREC_RVL_PRTDocumentWindow
         ' The buttons are created even without permission, so later IsEnabled assignments always
         ' have an object. They are linked to the ribbon only when the operation is allowed.
         BarButtonFAOperReport = New DevExpress.Xpf.Bars.BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(OperationType.ViewReport, OperationSubType.FARECReportByOper, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FAByOperReport, True) Then
             With BarButtonFAOperReport
                 .Content = BusinessObjects.Resources.Resources.FAReportByOper
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -767,7 +767,7 @@ Public Class FAREC_RVL_PRTDocumentWindow
         End If
 
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(OperationType.ViewJournal, OperationSubType.ViewAllDocuments, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo

@@ -466,7 +466,7 @@ Public Class FAStockTakingWindow
     ''' BarButtonCreateBasedOnDoc is created only with permission, so it can stay Nothing.
     ''' </summary>
     Private Sub AddItemsToRibbon()
-        If Main.BOS.CSBase.AllowOperationOrView(OperationCode.CreatingBasedDocuments, ObjectType.FAStockTaking, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FAStockTaking, True) Then
             AddRibbonPageGroupActions()
             BarButtonCreateBasedOnDoc = New DevExpress.Xpf.Bars.BarButtonItem
             With BarButtonCreateBasedOnDoc
@@ -481,7 +481,7 @@ Public Class FAStockTakingWindow
         End If
 
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(OperationCode.View, ObjectType.AllDocument, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo

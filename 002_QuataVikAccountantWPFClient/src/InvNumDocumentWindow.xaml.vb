@@ -838,7 +838,7 @@ Public Class InvNumDocumentWindow
         End If
 
         BarButtonFADocsJournal = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(ModuleType._Accountant, JournalType.FADocsJournal, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FADocumentsJournal, True) Then
             With BarButtonFADocsJournal
                 .Content = Core.Resources.DocumentsJournal
                 .Glyph = Settings.GetImage("journal_16.png")
@@ -864,7 +864,7 @@ Public Class InvNumDocumentWindow
         End If
 
         BarButtonJumpTo = New BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(ModuleType._Core, CoreActionType.JumpTo, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png")
@@ -883,7 +883,7 @@ Public Class InvNumDocumentWindow
 
     Private Sub BarButtonFADocsJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonFADocsJournal.ItemClick
         Dim doc As New DocumentsJournalDataView("FADOCUMENT", , TaxInvoiceTypes.None)
-        doc.AllowOperation = Main.BOS.UserAccess(ModuleType._Accountant, JournalType.FADocsJournal)
+        doc.AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FADocumentsJournal)
         doc.InvNumCode = PPP_Or_PUR_InvNumDoc.InvNumCode
         doc.Show(True)
     End Sub

@@ -338,7 +338,7 @@ Partial Public Class MTInvoiceGEWindow
         End If
 
         BarButtonJumpTo = New BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(DocumentType.Invoice, Operations.DocJumpTo, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")

@@ -941,7 +941,7 @@ Public Class MTMoveGEWindow
 
 
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Operations.GotoReports, 311S) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311S) Then
             Me.AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

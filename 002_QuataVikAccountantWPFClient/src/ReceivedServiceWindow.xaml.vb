@@ -652,7 +652,7 @@ Public Class ReceivedServiceWindow
         ' ConstructUI, OnNewAfterSave and AfterStore always have an object. Only its ribbon links
         ' depend on the permission.
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(QuataVik.Accountant.BusinessObjects.ObjectName.DOCUMENTS, QuataVik.Accountant.BusinessObjects.DocPermCode.DOCUMENTS_JUMPTO, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo
                 .Glyph = QuataVik.Core.UI.Settings.GetImage("doc_JumpTo_16.png")

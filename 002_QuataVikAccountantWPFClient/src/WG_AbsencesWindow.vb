@@ -384,7 +384,7 @@ Public Class WG_AbsencesWindow
       End If
 
       BarButtonJumpTo = New BarButtonItem
-      If Main.BOS.CSBase.AllowOperationOrView(SecurityOperation.Operation, ReportType.JumpTo, True) Then
+      If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
          AddRibbonPageGroupActions()
          With BarButtonJumpTo
             .Content = QuataVik.Core.Resources.JumpTo

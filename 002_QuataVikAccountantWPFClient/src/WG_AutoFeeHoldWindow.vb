@@ -534,7 +534,7 @@ Public Class WG_AutoFeeHoldWindow
 
         ' Кнопка 'Перейти к'
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(AccountantOperation.DocumentsJournals, DocumentType.REP_JournalRecs) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal) Then
             Me.AddRibbonPageGroupActions()
 
             With BarButtonJumpTo

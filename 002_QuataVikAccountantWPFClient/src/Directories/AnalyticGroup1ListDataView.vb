@@ -78,7 +78,7 @@ Public Class AnalyticGroup1ListDataView
     ''' Runs once per instance as a field initializer, so a change in rights shows only in new
     ''' instances.
     ''' </summary>
-    Private mAllowOperationWithAdditionButtons As Boolean = BOS.UserAccess(BusinessObjects.UserAccessOperation.Directories, BusinessObjects.Directories.DirectoryType.AnalyticsGroup1, False)
+    Private mAllowOperationWithAdditionButtons As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AnalyticGroups1, False)
     Protected Overrides ReadOnly Property AddNewEnabled As Boolean
         Get
             Return mAllowOperationWithAdditionButtons

@@ -77,7 +77,7 @@ Public Class AnalyticGroup2ListDataView
     ''' Runs once per instance as a field initializer, so a change in rights shows only in new
     ''' instances.
     ''' </summary>
-    Private mAllowOperationWithAdditionButtons As Boolean = BOS.UserAccess(BusinessObjects.UserAccessOperation.Directories, BusinessObjects.Directories.DirectoryType.AnalyticsGroup2, False)
+    Private mAllowOperationWithAdditionButtons As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AnalyticGroups2, False)
     Protected Overrides ReadOnly Property AddNewEnabled As Boolean
         Get
             Return mAllowOperationWithAdditionButtons

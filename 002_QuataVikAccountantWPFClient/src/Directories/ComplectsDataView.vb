@@ -62,7 +62,7 @@ Namespace Directories
           ' access. myFuncShowComplectPart still checks again, because focus can change before it
           ' runs.
           If Not IsNothing(.FocusedRow) Then
-            If Main.BOS.UserAccess(BusinessObjects.AccessModuleType.Directories, BusinessObjects.AccessSubModule.MTComplectsParts, True) Then
+            If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTComplectsParts, True) Then
               .AddContextFunction("ContextFunctions", "ShowComplectPart", BusinessObjects.Resources.Resources.MTComplectation, AddressOf myFuncShowComplectPart, "", "", False, True)
             End If
           End If

@@ -10,7 +10,7 @@ Public Class EmployeesDataView
         DataProvider = New BusinessObjects.DropDownDataProviders.EmployeesDataProvider(BOS, Department)
         ' Access rights are read once, here. The add and edit buttons keep this result for the
         ' life of the instance.
-        mAllowOperationWithAdditionButtons = BOS.UserAccess(BusinessObjects.UserAccessOperation.SalaryDirectories, BusinessObjects.Directories.DirectoryType.Employee, False)
+        mAllowOperationWithAdditionButtons = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.Employees, False)
         With Columns
             .Add("EmployeeCode", BusinessObjects.Resources.Resources.TabelNum)
             .Add("Caption", Core.Resources.FIO)

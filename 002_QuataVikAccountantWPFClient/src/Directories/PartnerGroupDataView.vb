@@ -20,7 +20,7 @@ Public Class PartnerGroupDataView
         mShowAsTree = ShowAsTree
         ' Read once when the view is built; it gates only the drop-down add and edit buttons,
         ' while the list actions call AllowOperation on each check.
-        mAllowOperationWithAdditionButtons = BOS.UserAccess(UserGroup.Administrator, LogItem.Codes.ListPartnersGroupChange, False)
+        mAllowOperationWithAdditionButtons = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartGroups, False)
         Me.DataProvider = BOS.Data.GetPartnerGroupDataProvider(ParentAccount, mShowAsTree)
         With Me.Columns
             ' Tree mode shows the CodeForTree column in place of Code.

@@ -20,7 +20,7 @@ Namespace Directories
       ' Read once, at construction. Access to Units under either Accounting or Directories enables
       ' the drop-down add and edit buttons, whatever AllowOperation is. Rights changed later are
       ' not seen by this instance.
-      mAllowOperationWithAdditionButtons = Main.BOS.UserAccess(BusinessObjects.AccessModuleType.Accounting, BusinessObjects.AccessSubModule.Units, False) OrElse Main.BOS.UserAccess(BusinessObjects.AccessModuleType.Directories, BusinessObjects.AccessSubModule.Units, False)
+      mAllowOperationWithAdditionButtons = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.QntUnits, False) OrElse Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.QntUnits, False)
 
       With Columns
         .Add("Code", Resources.Code)

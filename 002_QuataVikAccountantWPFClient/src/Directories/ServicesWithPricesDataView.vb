@@ -274,7 +274,7 @@ Namespace Directories
                 If IsNothing(.FocusedRow) Then Exit Sub
                 ' This only decides whether the item appears. The price window's own edit rights
                 ' are set separately in myFuncShowPriceList.
-                If BOS.UserAccess(UserTypes.Marketing, AccessRights.Prices, True) Then
+                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.ServPriceList, True) Then
                     .AddContextFunction("ContextFunctions", "ShowPriceList", Core.Resources.Prices, New ButtonClickFunction(AddressOf myFuncShowPriceList), "", "", False, True)
                 End If
                 If BOS.Params.AllowEditCodeOfDirectories(BOS.UserId) Then _
@@ -300,8 +300,8 @@ Namespace Directories
                 Dim ServIDPrice As Int32 = serviceRow.ServID
                 ' The price list opens for this one service. It is editable only when the user has
                 ' both the Prices and the PriceLists rights.
-                Dim PricesDV As New PriceListsDataView(True, ServIDPrice) With {.AllowOperation = BOS.UserAccess(UserTypes.Marketing, AccessRights.Prices, False) AndAlso
-                BOS.UserAccess(UserTypes.Marketing, AccessRights.PriceLists, False)}
+                Dim PricesDV As New PriceListsDataView(True, ServIDPrice) With {.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.ServPriceList, False) AndAlso
+                BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.ServPriceList, False)}
                 PricesDV.Show(True, True)
             End If
 

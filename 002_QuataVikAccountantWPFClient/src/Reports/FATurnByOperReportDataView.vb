@@ -250,7 +250,7 @@ Namespace Reports
                     ' The journal function is offered only when a row is focused and the user has
                     ' access to the asset journal.
                     If Not IsNothing(.FocusedRow()) Then
-                        If Main.BOS.UserAccess(CommonConst.ModuleCodes.FixAssets, CommonConst.DocumentTypeCodes.FAJournal, True) Then
+                        If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FADocumentsJournal, True) Then
                             .AddContextFunction("ContextFunctions", "ShowFADocumentsJournal", Accountant.BusinessObjects.Resources.Resources.FADocumentsJournal, AddressOf myFuncShowFADocumentsJournal, "", "", False, True)
                         End If
                     End If
@@ -264,7 +264,7 @@ Namespace Reports
             Dim row = CType(Main.CurrentViewPanel.FocusedRow(), BusinessObjects.Reports.FATurnByOperReportDataProvider.DataRow)
             If row IsNot Nothing Then
                 Dim actv As New DocumentsJournalDataView("FADOCUMENT", "", CommonConst.TaxInvoiceTypes.WithoutTaxInvoice, False) With {
-                    .AllowOperation = Main.BOS.UserAccess(CommonConst.ModuleCodes.FixAssets, CommonConst.DocumentTypeCodes.FAJournal, False),
+                    .AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FADocumentsJournal, False),
                     .InvNumCode = row.InvNumCode}
 
                 actv.Show(True, True)

@@ -464,7 +464,7 @@ Namespace Reports
                     ' With several rows selected, the functions are offered without looking at row
                     ' kinds, and each handler filters the selection itself.
                     If .GetSelectedCount() > 1 Then
-                        If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.TAccounts_R, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.TAccount, True) Then
                             .AddContextFunction("ContextFunctions", "ShowTAccount", BusinessObjects.Resources.TAccount,
                                                 New HFW.ButtonClickFunction(AddressOf myFuncShowTAccount), "", "",
                                                 False, True)
@@ -472,20 +472,20 @@ Namespace Reports
                         ' Tree mode wires the ForTree variant, which swaps the account and partner
                         ' codes.
                         If ShowAsTree Then
-                            If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.PartTAccounts_R, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerTAccount, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.PartTAccount,
                                                     New HFW.ButtonClickFunction(AddressOf myFuncShowPartTAccountForTree), "", "",
                                                     False, True)
                             End If
                         Else
-                            If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.PartTAccounts_R, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerTAccount, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.PartTAccount,
                                                     New HFW.ButtonClickFunction(AddressOf myFuncShowPartTAccount), "", "",
                                                     False, True)
                             End If
                         End If
 
-                        If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.PartnerTurnOvers_R, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnersTurnOvers, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartnerTurnovers", BusinessObjects.Resources.OLAPPartTurnOver,
                                                 New HFW.ButtonClickFunction(AddressOf myFuncShowPartnerTurnovers), "", "",
                                                 False, True)
@@ -497,27 +497,27 @@ Namespace Reports
                             ' functions. Partner rows get only the tree part T-account, and
                             ' analytic rows get none.
                             If Not _row.PartnerRow AndAlso Not _row.Analytic1Row AndAlso Not _row.Analytic2Row Then
-                                If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.TAccounts_R, True) Then
+                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.TAccount, True) Then
                                     .AddContextFunction("ContextFunctions", "ShowTAccount", BusinessObjects.Resources.TAccount,
                                                         New HFW.ButtonClickFunction(AddressOf myFuncShowTAccount), "", "",
                                                         False, True)
                                 End If
                                 ' The part T-account needs a partner code on the row.
                                 If Not String.IsNullOrWhiteSpace(_row.PartCode) Then
-                                    If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.PartTAccounts_R, True) Then
+                                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerTAccount, True) Then
                                         .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.PartTAccount,
                                                             New HFW.ButtonClickFunction(AddressOf myFuncShowPartTAccount), "", "",
                                                             False, True)
                                     End If
                                 End If
 
-                                If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.PartnerTurnOvers_R, True) Then
+                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnersTurnOvers, True) Then
                                     .AddContextFunction("ContextFunctions", "ShowPartnerTurnovers", BusinessObjects.Resources.OLAPPartTurnOver,
                                                         New HFW.ButtonClickFunction(AddressOf myFuncShowPartnerTurnovers), "", "",
                                                         False, True)
                                 End If
                             ElseIf _row.PartnerRow Then    'Partner
-                                If BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.PartTAccounts_R, True) Then
+                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerTAccount, True) Then
                                     .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.PartTAccount,
                                                         New HFW.ButtonClickFunction(AddressOf myFuncShowPartTAccountForTree), "", "",
                                                         False, True)
@@ -544,7 +544,7 @@ Namespace Reports
         ''' </summary>
         Private Sub FuncShowPartTAccount(Optional ShowAsTree As Boolean = False)
             If Main.CurrentViewPanel IsNot Nothing Then
-                Dim hasAccess As Boolean = BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.PartTAccounts_R, False)
+                Dim hasAccess As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PartnerTAccount, False)
 
                 ' With one or no selected row, the selected row is used, or else the focused row.
                 If Main.CurrentViewPanel.GetSelectedCount <= 1 Then
@@ -618,7 +618,7 @@ Namespace Reports
 
         Private Sub myFuncShowTAccount()
             If Main.CurrentViewPanel IsNot Nothing Then
-                Dim hasAccess As Boolean = BOS.UserAccess(BusinessObjects.Subsystems.Accounting, BusinessObjects.AccountingCommands.TAccounts_R, False)
+                Dim hasAccess As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.TAccount, False)
 
                 If Main.CurrentViewPanel.GetSelectedCount() <= 1 Then
                     Dim row As BusinessObjects.Reports.SyntheticAccountsTurnoversDataProvider.DataRow
