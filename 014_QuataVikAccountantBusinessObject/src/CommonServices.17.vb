@@ -52,7 +52,7 @@ Partial Public Class CommonServices
                     Return cmd
                 End If
             End If
-            Dim sql As New Text.StringBuilder(2000)
+            Dim sql As New System.Text.StringBuilder(2000)
             sql.AppendLine("WITH TURN AS (")
             sql.Append("      SELECT E.fPARTID, E.fACC")
             ' With reportCurrType "1" every CTE puts the same @ReportCurr constant in fCUR and

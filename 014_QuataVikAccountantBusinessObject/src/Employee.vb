@@ -478,7 +478,7 @@ Public Class Employee
     End If
 
     If Not String.IsNullOrWhiteSpace(Sex) Then
-      Dim sexdp = New DirectoriesInner.SexDataProvider(BOS)
+      Dim sexdp = New Core.DirectoriesInner.SexDataProvider(BOS)
       ' Count = 0 means the code is not in the list; selecting captions does not change the
       ' count.
       If (From row As Core.DirectoriesInner.CodeCaptionPairsRow In sexdp.Execute Where row.Code = Sex).Select(Function(row) row.Caption).Count = 0 Then

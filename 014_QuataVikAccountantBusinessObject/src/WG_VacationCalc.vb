@@ -225,7 +225,7 @@ Public Class WG_VacationCalc
             If WGMonthQty < 0 Then Throw New ASException(String.Format(Resources.FAFieldCantBeNegative, Resources.WgOptionVacationMonthQTY), "MonthQty")
             If WGAvgCoeff < 0 Then Throw New ASException(String.Format(Resources.FAFieldCantBeNegative, Resources.WgShortAverageCoeff), "AvgCoeff")
             If String.IsNullOrWhiteSpace(EmplCode) Then Throw New ASException(String.Format(QuataVik.Core.Resources.FieldIsEmpty, QuataVik.Core.Resources.Employee), "EmplCode")
-            Dim empl As Common.Employee = BOS.Cache.Employees.GetEmployeeByCode(EmplCode, True)
+            Dim empl As Directories.EmployeesCacheRow = BOS.Cache.Employees.GetEmployeeByCode(EmplCode, True)
             If empl Is Nothing Then
                 Throw New ASException(String.Format(Resources.EmployeeNotExist, EmplCode), "EmplCode")
             End If

@@ -404,31 +404,31 @@ Namespace DBManagement
                         Dim lCanSave As Boolean = False
                         Select Case lDoc.DocType
                             Case DocumentType.FAAMT_AmortisationDoc
-                                If CType(lDoc, FixedAssets.FAAMT_Amortisation).FAAmortList.Count = 1 Then
+                                If CType(lDoc, FAAMT_Amortisation).FAAmortList.Count = 1 Then
                                     lCanSave = True
                                 End If
                             Case DocumentType.FAMOV_MovementDoc
-                                If CType(lDoc, FixedAssets.FAMOV_Movement).FAMoveList.Count = 1 Then
+                                If CType(lDoc, FAMOV_Movement).FAMoveList.Count = 1 Then
                                     lCanSave = True
                                 End If
                             Case DocumentType.FAPIO_PuttingIntoOperationDoc
-                                If CType(lDoc, FixedAssets.FAPIO_PuttingIntoOperation).FAMoveList.Count = 1 Then
+                                If CType(lDoc, FAPIO_PuttingIntoOperation).FAMoveList.Count = 1 Then
                                     lCanSave = True
                                 End If
                             Case DocumentType.FARIO_ReturnInOperationDoc
-                                If CType(lDoc, FixedAssets.FARIO_ReturnInOperation).FAMoveList.Count = 1 Then
+                                If CType(lDoc, FARIO_ReturnInOperation).FAMoveList.Count = 1 Then
                                     lCanSave = True
                                 End If
                             Case DocumentType.FATMP_TemporaryDemountingDoc
-                                If CType(lDoc, FixedAssets.FATMP_TemporaryDemounting).FAMoveList.Count = 1 Then
+                                If CType(lDoc, FATMP_TemporaryDemounting).FAMoveList.Count = 1 Then
                                     lCanSave = True
                                 End If
                             Case DocumentType.FAOFF_WriteOffDoc
-                                If CType(lDoc, FixedAssets.FAOFF_WriteOff).FAMoveList.Count = 1 Then
+                                If CType(lDoc, FAOFF_WriteOff).FAMoveList.Count = 1 Then
                                     lCanSave = True
                                 End If
                             Case DocumentType.FASTR_StartDateDoc
-                                If CType(lDoc, FixedAssets.FASTR_StartDate).FASTRList.Count = 1 Then
+                                If CType(lDoc, FASTR_StartDate).FASTRList.Count = 1 Then
                                     lCanSave = True
                                 End If
                             ' Re-estimation, change, sale, start-of-way-out and way-in documents

@@ -249,7 +249,7 @@ Namespace DBManagement
         Private Function Convert6112To6113_VB() As Integer
             Dim xResult As DBVersionLogNumbers = DBVersionLogNumbers.DBV_6113
 
-            Dim xImpElem As New DBManagement.ImportElement(mBOS)
+            Dim xImpElem As New ImportElement(mBOS)
             xImpElem.New_Param_Values_6113()
 
             mBOS.CoreParams().DBVersion = xResult

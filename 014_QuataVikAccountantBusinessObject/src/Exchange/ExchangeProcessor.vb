@@ -18,13 +18,13 @@ Namespace Exchange
             MyBase.Register(GetType(Core.Exchange.TreeNode), Core.Resources.TreeNode)
             ' Directory types from the business-object namespaces are registered alongside the
             ' exchange record classes. Their import behaviour is defined in those types, not here.
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.ChartOfAccount), BusinessObjects.Resources.Resources.ChartOfAccount)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.ChartOfAccount), BusinessObjects.Resources.Resources.ChartOfAccount)
             ' This is the Core Partner type. PartnersInitialRem looks partners up through the
             ' Accountant Partner class instead.
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.Partner), Core.Resources.Partner)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.PartnerType), BusinessObjects.Resources.Resources.PartnerGroup)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Partner), Core.Resources.Partner)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.PartnerType), BusinessObjects.Resources.Resources.PartnerGroup)
             MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Service), Core.Resources.Service)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.ServicePriceList), BusinessObjects.Resources.Resources.ServPrices)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.ServicePriceList), BusinessObjects.Resources.Resources.ServPrices)
             ' Currency, rate and bank come from Core.Exchange. Their names start with
             ' Core.Exchange, which keeps them apart from same-named business objects.
             MyBase.Register(GetType(Core.Exchange.Currency), Core.Resources.Currency)
@@ -34,40 +34,40 @@ Namespace Exchange
             ' exchange classes in this namespace. Each of these validates its attributes and then
             ' calls one data provider's Add.
             MyBase.Register(GetType(AccountInBank), Core.Resources.AccountInBank)
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.CashDesk), Core.Resources.Cash)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.CashDesk), Core.Resources.Cash)
             MyBase.Register(GetType(StdCom), Core.Resources.StandartComment)
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.Formula), Core.Resources.Formula)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Pattern), BusinessObjects.Resources.Resources.Pattern)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Formula), Core.Resources.Formula)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Pattern), BusinessObjects.Resources.Resources.Pattern)
             MyBase.Register(GetType(AccCorr), BusinessObjects.Resources.Resources.AccCorr)
             MyBase.Register(GetType(AnalyticGroups1), BusinessObjects.Resources.Resources.AnalyticGroup1)
             MyBase.Register(GetType(AnalyticGroups2), BusinessObjects.Resources.Resources.AnalyticGroup2)
             MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Material), BusinessObjects.Resources.Resources.MaterialValue)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.MaterGrp), BusinessObjects.Resources.Resources.MaterialGroup)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.MaterialPriceList), BusinessObjects.Resources.Resources.MTPrices)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.MTComplect), BusinessObjects.Resources.Resources.MTComplectPart)
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.Storage), Core.Resources.Storage)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.QuantityUnit), BusinessObjects.Resources.Resources.QntUnit)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.PartnersMT), BusinessObjects.Resources.Resources.PartnersMTDirectory)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.FAType), BusinessObjects.Resources.Resources.FAType)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.FADepartment), BusinessObjects.Resources.Resources.FAStructDepartment)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.FAGroup), BusinessObjects.Resources.Resources.FAGroup)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.FAInitValue), BusinessObjects.Resources.Resources.FAInitSumm)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.MaterGrp), BusinessObjects.Resources.Resources.MaterialGroup)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.MaterialPriceList), BusinessObjects.Resources.Resources.MTPrices)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.MTComplect), BusinessObjects.Resources.Resources.MTComplectPart)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Storage), Core.Resources.Storage)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.QuantityUnit), BusinessObjects.Resources.Resources.QntUnit)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.PartnersMT), BusinessObjects.Resources.Resources.PartnersMTDirectory)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.FAType), BusinessObjects.Resources.Resources.FAType)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.FADepartment), BusinessObjects.Resources.Resources.FAStructDepartment)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.FAGroup), BusinessObjects.Resources.Resources.FAGroup)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.FAInitValue), BusinessObjects.Resources.Resources.FAInitSumm)
             ' Staff, payroll and tax directories share this block. Every type still gets its own
             ' registration and its own display name.
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.Employee), Core.Resources.Employee)
-            MyBase.Register(GetType(Accountant.BusinessObjects.WEmployeeOrder), BusinessObjects.Resources.Resources.EmplFessHolds)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Department), BusinessObjects.Resources.Resources.Department)
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.Position), Core.Resources.Position)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Profession), BusinessObjects.Resources.Resources.Profession)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.WFee), BusinessObjects.Resources.Resources.Fee)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.WHold), BusinessObjects.Resources.Resources.Hold)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.SysFeeHold), BusinessObjects.Resources.Resources.SysFeesHold)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.WTabel), BusinessObjects.Resources.Resources.Tabel)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.IncomeTax), BusinessObjects.Resources.Resources.IncomeTax)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.PensionTax), BusinessObjects.Resources.Resources.PensionTax)
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.IndividualPensionTax), BusinessObjects.Resources.Resources.IndividualPensionTax)
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.Location), Core.Resources.Location)
-            MyBase.Register(GetType(QuataVik.Core.BusinessObjects.Country), Core.Resources.Country)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Employee), Core.Resources.Employee)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.WEmployeeOrder), BusinessObjects.Resources.Resources.EmplFessHolds)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Department), BusinessObjects.Resources.Resources.Department)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Position), Core.Resources.Position)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Profession), BusinessObjects.Resources.Resources.Profession)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.WFee), BusinessObjects.Resources.Resources.Fee)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.WHold), BusinessObjects.Resources.Resources.Hold)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.SysFeeHold), BusinessObjects.Resources.Resources.SysFeesHold)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.WTabel), BusinessObjects.Resources.Resources.Tabel)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.IncomeTax), BusinessObjects.Resources.Resources.IncomeTax)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.PensionTax), BusinessObjects.Resources.Resources.PensionTax)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.IndividualPensionTax), BusinessObjects.Resources.Resources.IndividualPensionTax)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Location), Core.Resources.Location)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.Country), Core.Resources.Country)
             ' Classifier is a Core.Exchange type but takes its display name from
             ' BusinessObjects.Resources.Resources.
             MyBase.Register(GetType(Core.Exchange.Classifier), BusinessObjects.Resources.Resources.CNFEAClassifiers)
@@ -107,7 +107,7 @@ Namespace Exchange
             MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.MTReturnFromCustomer), BusinessObjects.Resources.Resources.DocMTReturnFromCustomer)
             MyBase.Register(GetType(Accountant.BusinessObjects.MTIncomeRem), BusinessObjects.Resources.Resources.DocMTIncomeRem)
             MyBase.Register(GetType(Accountant.BusinessObjects.MTExpense), Core.Resources.DocMTExpense)
-            MyBase.Register(GetType(Accountant.BusinessObjects.MTOverheadExpense), Core.Resources.DocMTOverheadExpenses)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.MTOverheadExpense), Core.Resources.DocMTOverheadExpenses)
             MyBase.Register(GetType(Accountant.BusinessObjects.MTImportDeclaration), BusinessObjects.Resources.Resources.DocMTImportDeclaration)
             MyBase.Register(GetType(MTComplectation), BusinessObjects.Resources.Resources.DocMTComplectation)
             MyBase.Register(GetType(MTDecomplectation), BusinessObjects.Resources.Resources.DocMTDeComplectation)
@@ -156,7 +156,7 @@ Namespace Exchange
             MyBase.Register(GetType(HRTransferOrder), BusinessObjects.Resources.Resources.HRTransferOrder)
             MyBase.Register(GetType(HROffOrder), BusinessObjects.Resources.Resources.HROffOrder)
             ' This type is written fully qualified, unlike the other entries in this block.
-            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.WGAffirmWages), BusinessObjects.Resources.Resources.WgOperAffirmWages)
+            MyBase.Register(GetType(QuataVik.Accountant.BusinessObjects.Exchange.WGAffirmWages), BusinessObjects.Resources.Resources.WgOperAffirmWages)
 
 
         End Sub

@@ -278,7 +278,7 @@ Namespace Exchange
                     For Each row In Specification
                         ' PartyMethod is always Resources.AutoSelection. The incoming row has no
                         ' say in it.
-                        .MTList.Add(New MTMove.MTMoveSpecificationRow(doc) With
+                        .MTList.Add(New BusinessObjects.MTMove.MTMoveSpecificationRow(doc) With
                                                                           {
                                                                            .MTCode = row.MTCode,
                                                                            .Quantity = row.Quantity,

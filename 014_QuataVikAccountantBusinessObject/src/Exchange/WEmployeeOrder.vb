@@ -31,7 +31,7 @@ Namespace Exchange
             ' stored on the order.
             Dim em As New BusinessObjects.Employee(DirectCast(BOS, BusinessObjectsServer), Me.EmployeeCode)
             ' "ONEEMPLOYEE" limits the provider to this employee's orders.
-            Dim EmployeeOrders As Payroll.EmployeeOrdersDataProvider = DirectCast(BOS, BusinessObjectsServer).Data().GetEmployeeOrdersDataProvider("ONEEMPLOYEE", em.EmployeeID, "", "", #1/1/2001#)
+            Dim EmployeeOrders As Directories.EmployeeOrdersDataProvider = DirectCast(BOS, BusinessObjectsServer).Data().GetEmployeeOrdersDataProvider("ONEEMPLOYEE", em.EmployeeID, "", "", #1/1/2001#)
             EmployeeOrders.Add(em.EmployeeID, Me.FeeHoldCode, Me.Amount, Me.IsDefault, "")
         End Sub
 #End Region
