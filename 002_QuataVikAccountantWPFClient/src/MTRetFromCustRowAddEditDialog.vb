@@ -137,14 +137,14 @@ Public Class MTRetFromCustRowAddEditDialog
             CE_VATSumma = AddNumericControl("VATSumma",
                                          QuataVik.Accountant.BusinessObjects.Resources.Resources.CostVATSumm, 16, 2, False, False)
             DD_CostSyntAcc = AddDropDownControl("CostSyntAcc", QuataVik.Accountant.BusinessObjects.Resources.Resources.CostSyntAcc,
-                                                 New Directories.ChartOfAccountsListDataView(True),
+                                                 New Directories.ChartOfAccountsListDataView,
                                                  False, False, False, True)
         End If
         DD_ExpSyntAcc = AddDropDownControl("ExpenseSyntAcc", QuataVik.Accountant.BusinessObjects.Resources.Resources.ExpAcc,
-                                             New Directories.ChartOfAccountsListDataView(True),
+                                             New Directories.ChartOfAccountsListDataView,
                                              False, False, False, True)
         DD_IncSyntAcc = AddDropDownControl("IncomeSyntAcc", QuataVik.Accountant.BusinessObjects.Resources.Resources.EarnAcc,
-                                             New Directories.ChartOfAccountsListDataView(True),
+                                             New Directories.ChartOfAccountsListDataView,
                                              False, False, False, True)
 
         Return ShowDialog()

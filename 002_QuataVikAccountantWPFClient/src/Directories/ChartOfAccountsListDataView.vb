@@ -10,7 +10,7 @@ Public Class ChartOfAccountsListDataView
     ''' StdCOAType, ParentAccount and Currency are passed straight to the provider and only narrow
     ''' what it returns.
     ''' </summary>
-    Public Sub New(ShortMode As Boolean,
+    Public Sub New(Optional ShortMode As Boolean = True,
                    Optional NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType = BusinessObjects.Directories.ChartOfAccountsNodeType.AllNodes,
                    Optional StdCOAType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType = 6,
                    Optional ParentAccount As String = "",
