@@ -28,7 +28,7 @@ Public Class AppUpdateWindow
         CancelButton.Content = Core.Resources.Cancel
 
         State = UpdateState.ReadyToCheckUpdate
-        ConfigureLine(Me, Line1)
+        SizeCalculator.ConfigureLine(Me, Line1)
         SetUI()
         ' Each system type picks its own application id, key and update location. Any other type
         ' throws, so Controller is never Nothing after construction.
@@ -124,13 +124,13 @@ Public Class AppUpdateWindow
     Private Sub Worker_DoWork(sender As Object, e As DoWorkEventArgs) Handles Worker.DoWork
         ' The worker thread gets the UI culture so resource strings and server messages come back
         ' in the user's language.
-        SetCurrentThreadCulture(GetCurrentCultureName())
+        SettingsHelper.SetCurrentThreadCulture(SettingsHelper.GetCurrentCultureName())
         ' The worker is reused for every check, so results from the previous run are cleared
         ' first.
         message = ""
         appUpdateResponse = Nothing
         Try
-            Using Client As New Cloud.Client.CloudClient("", B2BCloudBaseAddress)
+            Using Client As New Cloud.Client.CloudClient("", SettingsHelper.B2BCloudBaseAddress)
                 appUpdateResponse = Client.AS7X.CheckApplicationUpdate(AppUpdateRequest)
             End Using
         Catch ex As Exception

@@ -25,17 +25,17 @@ Public Class AsPageSetup
         txtPortrait.Text = QuataVik.Core.Resources.PaperPortrait
         txtLandscape.Text = QuataVik.Core.Resources.PaperLandscape
         gbMargins.Header = QuataVik.Core.Resources.PaperMargins
-        txtMarginsLeft.Mask = GetCurrencyFormat(2, 1)
+        txtMarginsLeft.Mask = DecimalExtension.GetCurrencyFormat(2, 1)
         txtMarginsLeft.MaskUseAsDisplayFormat = True 'выровнять числа
         MarginsLeft.Label = QuataVik.Core.Resources.MarginLeft
-        txtMarginsRight.Mask = GetCurrencyFormat(2, 1)
+        txtMarginsRight.Mask = DecimalExtension.GetCurrencyFormat(2, 1)
         txtMarginsRight.MaskUseAsDisplayFormat = True 'выровнять числа
         MarginsRight.Label = QuataVik.Core.Resources.MarginRight
         MarginsTop.Label = QuataVik.Core.Resources.MarginTop
-        txtMarginsTop.Mask = GetCurrencyFormat(2, 1)
+        txtMarginsTop.Mask = DecimalExtension.GetCurrencyFormat(2, 1)
         txtMarginsTop.MaskUseAsDisplayFormat = True 'выровнять числа
         MarginsBottom.Label = QuataVik.Core.Resources.MarginBottom
-        txtMarginsBottom.Mask = GetCurrencyFormat(2, 1)
+        txtMarginsBottom.Mask = DecimalExtension.GetCurrencyFormat(2, 1)
         txtMarginsBottom.MaskUseAsDisplayFormat = True 'выровнять числа
 
         CompanyName.Content = QuataVik.Core.Resources.ShowCompanyName

@@ -36,7 +36,7 @@ Partial Public Class AsReportViewer
             col.ReadOnly = True
             Dim calcEdit As DevExpress.Xpf.Editors.Settings.CalcEditSettings = New DevExpress.Xpf.Editors.Settings.CalcEditSettings()
             ' Sum shows 2 decimals, while Avg below shows 4.
-            calcEdit.DisplayFormat = GetCurrencyFormat(16, 2)
+            calcEdit.DisplayFormat = DecimalExtension.GetCurrencyFormat(16, 2)
             calcEdit.Precision = 4
             col.EditSettings = calcEdit
             .Columns.Add(col)
@@ -53,7 +53,7 @@ Partial Public Class AsReportViewer
             col.AllowEditing = DevExpress.Utils.DefaultBoolean.True
             col.ReadOnly = True
             calcEdit = New DevExpress.Xpf.Editors.Settings.CalcEditSettings()
-            calcEdit.DisplayFormat = GetCurrencyFormat(16, 4)
+            calcEdit.DisplayFormat = DecimalExtension.GetCurrencyFormat(16, 4)
             calcEdit.Precision = 4
             col.EditSettings = calcEdit
             .Columns.Add(col)

@@ -348,8 +348,8 @@ Public Class AsSpreadSheet
                 With HeaderFooterOptions
                     .AlignWithMargins = True
                     If ReportPrintInfo.PrintDate Then
-                        .EvenFooter.Left = FormatDDMMYY(Date.Now)
-                        .OddFooter.Left = FormatDDMMYY(Date.Now)
+                        .EvenFooter.Left = DateExtension.FormatDDMMYY(Date.Now)
+                        .OddFooter.Left = DateExtension.FormatDDMMYY(Date.Now)
                     End If
                     If ReportPrintInfo.PrintCompanyName Then
                         Dim CompName As String = HostingEnvironment.BOS.CoreParams.CompanyName
@@ -665,7 +665,7 @@ Public Class AsSpreadSheet
                         End If
                     End If
                     If Not .StyleCollection.ContainsKey("BackgroundColor") Then
-                        .BackGround = Colors.Transparent
+                        .BackGround = System.Windows.Media.Colors.Transparent
                     End If
 
                     If Not .StyleCollection.ContainsKey("ForeGroundColor") Then
@@ -729,7 +729,7 @@ Public Class AsSpreadSheet
     ''' System.Drawing colour the spreadsheet API takes.
     ''' </summary>
     Private Function GetColor() As Drawing.Color
-        Dim c As Color = CType(GetActiveRowBrush(), System.Windows.Media.SolidColorBrush).Color
+        Dim c As System.Windows.Media.Color = CType(GetActiveRowBrush(), System.Windows.Media.SolidColorBrush).Color
         Return Drawing.Color.FromArgb(c.A, c.R, c.G, c.B)
     End Function
     Private Sub CreateCell(ByVal rownum As Integer, ByVal Cell As AsRepRowCell, ByVal cellnum As Integer, ByVal RowInfoNum As Integer)
@@ -1125,7 +1125,7 @@ Public Class AsSpreadSheet
             Return Nothing
         End If
         For i As Integer = 0 To System.Windows.Media.VisualTreeHelper.GetChildrenCount(el) - 1
-            Dim vis As DependencyObject = VisualTreeHelper.GetChild(el, i)
+            Dim vis As DependencyObject = System.Windows.Media.VisualTreeHelper.GetChild(el, i)
             If Not IsNothing(TryCast(vis, RibbonControl)) Then
                 Return CType(vis, RibbonControl)
             Else

@@ -79,7 +79,7 @@ Partial Public Class DataViewPanel
             End If
             Windows.Input.Mouse.OverrideCursor = Windows.Input.Cursors.Wait
             ' The template is read after the dialog, which may have changed IndexOfDefault.
-            Dim template As Directories.PrintTemplate = ViewDataDescriptor.Templates(ViewDataDescriptor.IndexOfDefault)
+            Dim template As Core.Directories.PrintTemplate = ViewDataDescriptor.Templates(ViewDataDescriptor.IndexOfDefault)
             ' The merged path needs PrintSelectedRows and more than one row in SelectedRows. One
             ' selected row goes through the single-document branch.
             If ViewDataDescriptor.PrintSelectedRows AndAlso SelectedRows.Count > 1 Then

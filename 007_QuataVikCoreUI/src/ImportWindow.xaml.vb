@@ -553,7 +553,7 @@ Public Class ImportWindow
     Private Sub worker_DoWork(sender As Object, e As ComponentModel.DoWorkEventArgs) Handles worker.DoWork
         ' The import runs on a pool thread, so its culture is set here before any row is
         ' processed.
-        SetCurrentThreadCulture(GetCurrentCultureName(False))
+        SettingsHelper.SetCurrentThreadCulture(SettingsHelper.GetCurrentCultureName(False))
 
         ' These counters are reset here but only incremented by RowProcessed on the UI thread.
         ImportedCount = 0

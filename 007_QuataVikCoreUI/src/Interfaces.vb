@@ -306,7 +306,7 @@ Public Interface IDataView
     ''' <summary>
     ''' Executes when an Action Preview Occurs
     ''' </summary>
-    Function Preview(Optional ByVal RowHandle As Integer = -1, Optional ByVal Template As Directories.PrintTemplate = Nothing) As Object
+    Function Preview(Optional ByVal RowHandle As Integer = -1, Optional ByVal Template As Core.Directories.PrintTemplate = Nothing) As Object
 
     ''' <summary>
     ''' Retrieves the Preview Descriptor to be passed to Preview Implementor

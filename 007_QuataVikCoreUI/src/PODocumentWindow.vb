@@ -52,9 +52,9 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
     Protected RegistryKey As String
 
 
-    Private mPrintTemplates As BindingList(Of Directories.PrintTemplate)
+    Private mPrintTemplates As BindingList(Of Core.Directories.PrintTemplate)
     Private mPrintTemplatesTS() As Byte
-    Private PrintTemplate As Directories.PrintTemplate
+    Private PrintTemplate As Core.Directories.PrintTemplate
     Protected ForceClose As Boolean
 
     Private mRibbonToolbarShowAbove As Boolean

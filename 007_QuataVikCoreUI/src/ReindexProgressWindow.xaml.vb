@@ -42,7 +42,7 @@ Public Class ReindexProgressWindow
 
     Private Sub worker_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles worker.DoWork
         ' The worker thread does not inherit the UI thread's culture, so it is set before Run.
-        SetCurrentThreadCulture(GetCurrentCultureName(False))
+        SettingsHelper.SetCurrentThreadCulture(SettingsHelper.GetCurrentCultureName(False))
         indexer.Run()
     End Sub
 
