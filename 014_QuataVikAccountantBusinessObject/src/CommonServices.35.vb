@@ -111,7 +111,7 @@ Partial Public Class CommonServices
                 ' The transaction covers only the Import call, so each group commits or rolls
                 ' back on its own.
                 myBOS.BeginTrans()
-                .Import(myBOS)
+                .Import(myBOS, Core.Exchange.ImportMode.PreserveState)
                 myBOS.CommitTrans()
             End With
             RepRows.Add((New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = Resources.Resources.MTGroupShort, .DocNumOrCode = MTGr.Code, .Reason = ""}))
@@ -166,7 +166,7 @@ Partial Public Class CommonServices
                             ' the XML.
                             .Acc = GetMTAccountFromOptions()
                             myBOS.BeginTrans()
-                            .Import(myBOS)
+                            .Import(myBOS, Core.Exchange.ImportMode.PreserveState)
                             myBOS.CommitTrans()
                         End With
                         RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = Resources.Resources.MaterialValue, .DocNumOrCode = Mat.Code, .Reason = ""})
@@ -193,7 +193,7 @@ Partial Public Class CommonServices
                             Next
 
                             myBOS.BeginTrans()
-                            .Import(myBOS)
+                            .Import(myBOS, Core.Exchange.ImportMode.PreserveState)
                             myBOS.CommitTrans()
                         End With
                         RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = Core.Resources.Service, .DocNumOrCode = Servc.Code, .Reason = ""})
@@ -315,7 +315,7 @@ Partial Public Class CommonServices
             ' Only one transaction is opened per kit, after all parts have passed their
             ' checks.
             myBOS.BeginTrans()
-            MTCompl.Import(myBOS)
+            MTCompl.Import(myBOS, Core.Exchange.ImportMode.PreserveState)
             myBOS.CommitTrans()
             RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = Core.Resources.Complect, .DocNumOrCode = MTCode, .Reason = ""})
             SuccImpCount += 1

@@ -166,9 +166,9 @@ Partial Public Class CommonServices
                         Case "WayBillID"
                             .WayBillID = el.Value.Trim
                         Case "RSWayBillState"
-                            .RSWayBillState = el.Value.Trim.SetRSWayBillState
+                            .RSWayBillState = Core.GE.Common.GECommon.SetRSWayBillState(el.Value.Trim)
                         Case "RSWayBillStatus"
-                            .RSWayBillStatus = el.Value.Trim.SetRSWayBillStatus
+                            .RSWayBillStatus = Core.GE.Common.GECommon.SetRSWayBillStatus(el.Value.Trim)
                     End Select
                 Next
                 ' Parsing and validation finish before the transaction begins, so nothing is

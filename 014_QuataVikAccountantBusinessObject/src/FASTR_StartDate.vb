@@ -732,7 +732,7 @@ Public Class FASTR_StartDate
         exportObject.IsDraft = Me.IsDraftOrDeleted
         exportObject.IsDeleted = Me.IsDeleted
         ' This is True only for the two listed entry states.
-        exportObject.DocHasSystemEntries = CType(Me.EntryState, Byte).Inlist(EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
+        exportObject.DocHasSystemEntries = CShort(Me.EntryState).Inlist(CShort(EntryStates.SystemGenerated_Processed), CShort(EntryStates.SystemGenerated_Draft))
         exportObject.ManualEntriesList = Me.GetManualEntriesList()
         Return {exportObject}
     End Function

@@ -283,7 +283,7 @@ Public Class ImportElement
     End Sub
 
     Friend Sub New_Param_Values_6047()
-        mBOS.Params.SpreadsheetMode() = False
+        mBOS.Params.SpreadsheetMode(-1) = False
     End Sub
 
     Friend Sub New_Param_Values_6048()
@@ -388,7 +388,7 @@ Public Class ImportElement
             .OnlineBackUp = False
             .LocalBackUp = False
             .LocalBackUpPath = ""
-            .FilterPopupModeExcel() = True
+            .FilterPopupModeExcel(-1) = True
         End With
     End Sub
 

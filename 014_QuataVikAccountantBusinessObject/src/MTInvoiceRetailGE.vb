@@ -357,7 +357,7 @@ Public Class MTInvoiceRetailGE
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
             ' System entries count as present only when EntryState is 2 or 3.
-            .DocHasSystemEntries = EntryState.Inlist(2, 3)
+            .DocHasSystemEntries = CShort(EntryState).Inlist(2S, 3S)
             .ManualEntriesList = GetManualEntriesList()
             If HasExtension Then
                 ' The extension is exported only when one exists.

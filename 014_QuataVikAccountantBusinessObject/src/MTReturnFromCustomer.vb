@@ -844,7 +844,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
             .IsDraft = IsDraftOrDeleted
             .IsDeleted = IsDeleted
 
-            .DocHasSystemEntries = EntryState.Inlist(2, 3)
+            .DocHasSystemEntries = CShort(EntryState).Inlist(2S, 3S)
             .ManualEntriesList = GetManualEntriesList()
         End With
 

@@ -279,7 +279,7 @@ Public Class MTVATCorrection
             ' Entries are copied only when the parameter allows it, the entries were edited by
             ' hand and some entries are stored. Otherwise the copy builds its entries when it
             ' is stored.
-            If BOS.Params.CopyDocumentEntries AndAlso EntryState = Engines.EntriesEngine.EntryStates.ManualEdited AndAlso GetStoredEntriesList.Count > 0 Then
+            If BOS.Params.CopyDocumentEntries AndAlso EntryState = EntryStates.ManualEdited AndAlso GetStoredEntriesList.Count > 0 Then
                 For Each entry In GetStoredEntriesList
                     .AddNewEntry(entry.Clone(MTVC))
                 Next

@@ -283,7 +283,7 @@ Namespace Exchange
                                                                            .MTCode = row.MTCode,
                                                                            .Quantity = row.Quantity,
                                                                            .IncomeSyntAcc = row.IncomeSyntAcc,
-                                                                           .PartyMethod = Resources.AutoSelection,
+                                                                           .PartyMethod = Core.Resources.AutoSelection,
                                                                            .ExpenseMethod = row.ExpenseMethod,
                                                                            .Summa = row.Amount,
                                                                            .RowID = rowId

@@ -164,7 +164,7 @@ Namespace Exchange
                             ByVal Coeff As String, ByVal EcoFeeRate As String, ByVal MinQTY As String, ByVal MaxQTY As String)
             Dim TempD As Decimal
             ' The existing material is loaded by Code, and Edit never changes the code.
-            Dim mt As New BusinessObjects.Material(BOS, Code, True, True)
+            Dim mt As New BusinessObjects.Material(DirectCast(BOS, BusinessObjectsServer), Code, True, True)
             ' When blank, Name, Unit and ExpMethod are written back from the stored material, so
             ' the validation below checks the values that will be stored.
             If Not String.IsNullOrWhiteSpace(Name) Then

@@ -314,7 +314,7 @@ Namespace Exchange
         ''' again.
         ''' </summary>
         Public Sub ImportSettlAcc(bos As Core.BusinessObjectsServerBase, account As String, name As String, isDefault As Boolean)
-            Dim Part As New Accountant.BusinessObjects.Partner(bos, Code, True)
+            Dim Part As New Accountant.BusinessObjects.Partner(DirectCast(bos, BusinessObjectsServer), Code, True)
 
             If Part Is Nothing Then
                 Throw New QuataVik.Core.ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.PartnerCodeIsNotExist, Code))
@@ -357,7 +357,7 @@ Namespace Exchange
         ''' </summary>
         Public Sub Edit(bos As Core.BusinessObjectsServerBase, isForeign As String, isVATPayer As String, isSaleDiscountPercent As String)
             Dim boolRet As Boolean
-            Dim Part As New Accountant.BusinessObjects.Partner(bos, Code, True)
+            Dim Part As New Accountant.BusinessObjects.Partner(DirectCast(bos, BusinessObjectsServer), Code, True)
             If Not String.IsNullOrWhiteSpace(Name) Then
                 Part.Caption = Name
             Else

@@ -215,7 +215,7 @@ Namespace Exchange
             DoAttributeValidations()
 
             With CType(BOS, BusinessObjectsServer)
-                .Data().GetCashesDataProvider().Add(Code, Name, CurrencyCode, SyntAcc, IsDefault, NextNumIn, NextNumOut)
+                .Data().GetCashesDataProvider().Add(Code, Name, CurrencyCode, SyntAcc, IsDefault, NextNumIn, NextNumOut, "", "", "", "", "", "", "")
             End With
         End Sub
 
