@@ -336,16 +336,16 @@ Partial Public Class OptionsWindow
     ''' </summary>
     Function InitGeneralList() As Dictionary(Of Short, String)
         Return New Dictionary(Of Short, String) From {
-                {ParamCodes.IgnoreEntrZeroSum, BusinessObjects.Resources.Resources.OptionsIgnoreEntrZeroSum},
+                {BusinessObjects.ParamManager.IgnoreEntrSumZeroID, BusinessObjects.Resources.Resources.OptionsIgnoreEntrZeroSum},
                 {ParamCodes.FilterAccPart, BusinessObjects.Resources.Resources.OptionsFilterAccPart},
-                {ParamCodes.CheckEntriesCorr, BusinessObjects.Resources.Resources.OptionsCheckEntriesCorr},
-                {ParamCodes.CheckSyntheticSubAcctCode, BusinessObjects.Resources.Resources.OptionCheckSyntheticSubAccountCode},
-                {ParamCodes.CopyDocumentEntries, BusinessObjects.Resources.Resources.CopyDocumentEntries},
-                {ParamCodes.ShowPartIdentAccounts, BusinessObjects.Resources.Resources.ShowPartIdentAccounts},
-                {ParamCodes.DiscountUse, BusinessObjects.Resources.Resources.DiscountUse},
-                {ParamCodes.AllowDiscountInPurchase, BusinessObjects.Resources.Resources.AllowDiscountInPurchase},
+                {BusinessObjects.ParamManager.CheckEntriesCorrID, BusinessObjects.Resources.Resources.OptionsCheckEntriesCorr},
+                {BusinessObjects.ParamManager.CheckSyntheticSubAccountCodeID, BusinessObjects.Resources.Resources.OptionCheckSyntheticSubAccountCode},
+                {BusinessObjects.ParamManager.CopyDocumentEntriesID, BusinessObjects.Resources.Resources.CopyDocumentEntries},
+                {BusinessObjects.ParamManager.ShowPartIdentAccountsID, BusinessObjects.Resources.Resources.ShowPartIdentAccounts},
+                {BusinessObjects.ParamManager.DiscountUseID, BusinessObjects.Resources.Resources.DiscountUse},
+                {BusinessObjects.ParamManager.AllowDiscountInPurchaseID, BusinessObjects.Resources.Resources.AllowDiscountInPurchase},
                 {ParamCodes.OptionGroupReRecord, Core.Resources.OptionGroupReRecord},
-                {ParamCodes.ShowPartnerTaxCode, Core.Resources.ShowPartnerTaxCode},
+                {BusinessObjects.ParamManager.ShowPartnerTaxCodeID, Core.Resources.ShowPartnerTaxCode},
                 {ParamCodes.ImportExchangeRatesOnLogin, GE.Resources.ImportExchangeRatesOnLogin}
             }
     End Function
