@@ -836,15 +836,15 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
                             ' A schema type outside these five cases leaves columnType at the
                             ' default value of DataColumnType.
                             Select Case dataSchemaColumn.Type
-                                Case Core.MetaData.ColumnType.vcString
+                                Case Core.MetaData.ColumnType.String
                                     columnType = DataColumnType.String
-                                Case Core.MetaData.ColumnType.vcbit
+                                Case Core.MetaData.ColumnType.Boolean
                                     columnType = DataColumnType.Boolean
-                                Case Core.MetaData.ColumnType.vcDateTime
+                                Case Core.MetaData.ColumnType.Date
                                     columnType = DataColumnType.Date
-                                Case Core.MetaData.ColumnType.vcDecimal
+                                Case Core.MetaData.ColumnType.Decimal
                                     columnType = DataColumnType.Decimal
-                                Case Core.MetaData.ColumnType.vcNumeric
+                                Case Core.MetaData.ColumnType.Integer
                                     columnType = DataColumnType.Integer
                             End Select
                             Columns.AddDynamic(dataSchemaColumn.Name, dataSchemaColumn.Caption, dataSchemaColumn.Name, columnType)

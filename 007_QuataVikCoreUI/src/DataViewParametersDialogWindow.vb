@@ -387,7 +387,7 @@ Public MustInherit Class DataViewParametersDialogWindow
 
             ElseIf TypeOf uif.DataItem Is NumberDataItem Then
                 Dim ndi As NumberDataItem = DirectCast(uif.DataItem, NumberDataItem)
-                Dim numControl As Editors.NumericControl = AddNumericControl(container, Name, Caption, ndi.Length, ndi.Precision, ndi.Required, ndi.AllowNegativeNumbers, ndi.UseCurrencyFormat, uif.StoreValue)
+                Dim numControl As PopupCalcEditExt = AddNumericControl(container, Name, Caption, ndi.Length, ndi.Precision, ndi.Required, ndi.AllowNegativeNumbers, ndi.UseCurrencyFormat, uif.StoreValue)
                 numControl.Value = defaultVal
 
             ElseIf TypeOf uif.DataItem Is DateDataItem Then
@@ -398,11 +398,11 @@ Public MustInherit Class DataViewParametersDialogWindow
                 If defaultVal IsNot Nothing Then dControl.EditValue = CDate(defaultVal)
             ElseIf TypeOf uif.DataItem Is TimeDataItem Then
                 Dim tdi As TimeDataItem = uif.DataItem
-                Dim timeEdit As TimeEdit = AddTimeControl(container, Name, Caption, tdi.ShowSeconds, tdi.Required, uif.StoreValue)
+                Dim timeEdit As TimeEditControl = AddTimeControl(container, Name, Caption, tdi.ShowSeconds, tdi.Required, uif.StoreValue)
                 timeEdit.EditValue = CStr(defaultVal)
             ElseIf TypeOf uif.DataItem Is BooleanDataItem Then
                 Dim bdi As BooleanDataItem = uif.DataItem
-                Dim cb As Editors.CheckBoxControl = AddBooleanControl(container, Name, Caption, uif.StoreValue, False)
+                Dim cb As CheckEditExt = AddBooleanControl(container, Name, Caption, uif.StoreValue, False)
                 cb.IsChecked = defaultVal
             End If
 
@@ -563,7 +563,7 @@ Public MustInherit Class DataViewParametersDialogWindow
         If Me.AllowStoreValues Then
 
             Dim line As LayoutGroup = ButtonsContainer()
-            Dim lg As LayoutItemWithRequired = Me.AddLayoutItem(line)
+            Dim lg As LayoutItemWithRequired = Me.AddLayoutItem(line, "")
             lg.HorizontalAlignment = Windows.HorizontalAlignment.Right
 
             OptionsButton = New System.Windows.Controls.Button
@@ -598,7 +598,7 @@ Public MustInherit Class DataViewParametersDialogWindow
 
             AvailableViews = New List(Of BarButtonItem)
             OptionsPopupMenu = New PopupMenu
-            dvsList = DataViewSettings.LoadDataViewSettings(HostingEnvironment.BOS, idv.Name)
+            dvsList = DataViewSettings.LoadDataViewSettings(HostingEnvironment.BOS, idv.Name, idv.DataViewGroup)
             RefreshOptionsPopupMenu()
         End If
         Return ColumnsTab
@@ -717,7 +717,7 @@ Public MustInherit Class DataViewParametersDialogWindow
     End Sub
     Private Sub LayoutWindowEditValidation(dialog As DialogWindow, args As DialogWindowValidationArgs)
         Dim nName As String = CStr(dialog.Value("LayoutCaption")).Trim
-        Dim NDVS As New DataViewSettings(idv.Name) With {.Caption = nName}
+        Dim NDVS As New DataViewSettings(idv.Name, idv.DataViewGroup) With {.Caption = nName}
         ' Duplicates are checked against the trimmed caption, the same text that is saved.
         If NDVS.ExistsDuplicateCaption(HostingEnvironment.BOS) Then
             MessageBox.Show(String.Format(Core.Resources.LayoutDuplicate, nName))

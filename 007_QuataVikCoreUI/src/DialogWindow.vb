@@ -626,7 +626,7 @@ Public Class DialogWindow
         Dim xControl As PopupCalcEditExt = New PopupCalcEditExt
         xControl.Name = name.ToUpper()
         CommonEventHandlers.AddIsRequiredBinding(xControl, li)
-        xControl.Mask = If(UseCurrencyFormat, length.GetCurrencyFormat(precision), length.GetNumberFormat(precision))
+        xControl.Mask = If(UseCurrencyFormat, CInt(length).GetCurrencyFormat(precision), CInt(length).GetNumberFormat(precision))
         xControl.Precision = precision
         xControl.IsRequired = IsRequired
         xControl.AllowNegativeNumbers = AllowNegativeNumbers

@@ -10,12 +10,12 @@ Partial Public MustInherit Class DocumentWindow
 	''' <summary>
 	''' The extension argument is unused; both overloads defer to the parameterless versions.
 	''' </summary>
-	Protected Sub LoadDataToExtensionControls(extension As DocumentExtension)
+	Protected Overloads Sub LoadDataToExtensionControls(extension As DocumentExtension)
 		LoadDataToExtensionControls()
 	End Sub
 
 
-	Protected Sub FillExtension(extension As DocumentExtension)
+	Protected Overloads Sub FillExtension(extension As DocumentExtension)
 		FillExtension()
 	End Sub
 

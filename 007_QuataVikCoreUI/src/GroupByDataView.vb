@@ -130,7 +130,7 @@ Public Class GroupByDataView
                 .FooterSum = True
                 Dim e_col = New CalculatedColumn
                 e_col.Caption = Resources.Quantity
-                e_col.Type = ColumnType.Int
+                e_col.Type = ColumnType.Integer
                 e_col.Name = "_GroupQuantity"
                 Schema.AddAggregatedColumn(e_col)
             End With
@@ -161,10 +161,10 @@ Public Class GroupByDataView
     Private Function CalcColTypeByDataColType(typeGroup As DataColumnType) As ColumnType
         Select Case typeGroup
             Case DataColumnType.Date : Return ColumnType.Date
-            Case DataColumnType.String : Return ColumnType.Text
+            Case DataColumnType.String : Return ColumnType.String
             Case DataColumnType.Decimal : Return ColumnType.Decimal
-            Case DataColumnType.Integer : Return ColumnType.Int
-            Case Else : Return ColumnType.Unknown
+            Case DataColumnType.Integer : Return ColumnType.Integer
+            Case Else : Return ColumnType.String
         End Select
     End Function
     '------------------Gets rows grouped by Columns

@@ -87,7 +87,7 @@ Public Class UpgradeProgressWindow
         ' A nonzero Count converts to True.
         If Not dbManager.Warnings Is Nothing AndAlso dbManager.Warnings.Count Then
 
-            Dim errorViewer = New EnumerateErrorsReportViewer(Core.Resources.Warnings)
+            Dim errorViewer = New EnumerateErrorsReportViewer(Core.Resources.Warnings, "UpgradeWarnings")
 
             For Each warning In dbManager.Warnings
                 errorViewer.AddError(warning.Message, warning.SourceGuid)

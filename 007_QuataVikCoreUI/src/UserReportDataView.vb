@@ -35,18 +35,18 @@ Public Class UserReportDataView
                 ctr.Visible = c.Visible
                 ctr.FooterSum = c.FooterSum
             Else
-                If DataProvider.Schema.Columns.TryGetValue(c.Name, dps) AndAlso (dps.SourceType = Core.MetaData.ColumnSourceType.Column Or dps.SourceType = Core.MetaData.ColumnSourceType.Expression) Then
+                If DataProvider.Schema.Columns.TryGetValue(c.Name, dps) AndAlso (dps.SourceType = Core.MetaData.ColumnSourceType.Regular Or dps.SourceType = Core.MetaData.ColumnSourceType.Calculated) Then
                     Dim dctype As DataColumnType
                     Select Case dps.Type
-                        Case Core.MetaData.ColumnType.varchar, Core.MetaData.ColumnType.nvarchar, Core.MetaData.ColumnType.code
+                        Case Core.MetaData.ColumnType.String, Core.MetaData.ColumnType.String, Core.MetaData.ColumnType.String
                             dctype = DataColumnType.String
-                        Case Core.MetaData.ColumnType.money
+                        Case Core.MetaData.ColumnType.Decimal
                             dctype = DataColumnType.Decimal
-                        Case Core.MetaData.ColumnType.number
+                        Case Core.MetaData.ColumnType.Integer
                             dctype = DataColumnType.Decimal
-                        Case Core.MetaData.ColumnType.datetime
+                        Case Core.MetaData.ColumnType.Date
                             dctype = DataColumnType.Date
-                        Case Core.MetaData.ColumnType.bool
+                        Case Core.MetaData.ColumnType.Boolean
                             dctype = DataColumnType.Boolean
                         ' Types not listed become Other, which the export formats as text.
                         Case Else
@@ -456,7 +456,7 @@ Public Class UserReportDataView
             ' named after the copied file in FileCopy mode, then a generated temp name.
             If xt.OutputFile.Trim <> "" Then
                 fullTmpFilePath = xt.OutputFile
-            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CopyFile Then
                 ' The copy is saved under the source file's name in the temp folder, so the source
                 ' file is not overwritten.
                 fullTmpFilePath = TempFileByName(xt.CopyFile)
@@ -474,13 +474,13 @@ Public Class UserReportDataView
 
             ' File mode opens OutputFile and saves back to it, unless a time suffix changes the
             ' name.
-            If xt.Mode = Core.MetaData.UserRepExcelShowMode.File Then
+            If xt.Mode = Core.MetaData.UserRepExcelShowMode.FillFile Then
                 s = x1.Workbooks.Open(xt.OutputFile)
-            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.Program Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
                 s = x1.Workbooks.Add
-            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CopyFile Then
                 s = x1.Workbooks.Open(xt.CopyFile)
-            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.Template Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FillTemplate Then
 
                 Dim ct As String = ""
                 Dim fst As System.IO.MemoryStream = MyBos.CSBase().LoadUserReportTemplate(xt.TemplateCode, ct)
@@ -564,7 +564,7 @@ Public Class UserReportDataView
             With sr
                 ' Existing contents in the target block are cleared, except in FileCopy mode and
                 ' in insert mode.
-                If (userRepMode <> Core.MetaData.UserRepExcelShowMode.FileCopy) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
+                If (userRepMode <> Core.MetaData.UserRepExcelShowMode.CopyFile) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
                     .Range(.Cells(r, c), .Cells(rLast, cLast)).ClearContents()
                 End If
 
@@ -645,7 +645,7 @@ Public Class UserReportDataView
                 ' Number formats are set only when the workbook is built from scratch, so files
                 ' and templates keep their own formats. They are set before the values are
                 ' written, so "@" columns keep codes as text.
-                If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
+                If userRepMode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
                     For i As Integer = 0 To ColFromRangeCount - 1
                         If Columns.ViewList(i).Visible Then
 
@@ -709,7 +709,7 @@ Public Class UserReportDataView
                             End If
 
                             Dim ranf As Microsoft.Office.Interop.Excel.Range = .Cells(rIndex, rc + cIndex)
-                            If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
+                            If userRepMode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
                                 Select Case dvp1.Type
                                     Case DataColumnType.String, DataColumnType.Unknown
                                         ranf.NumberFormat = "@"
@@ -744,7 +744,7 @@ Public Class UserReportDataView
                 If rEndData >= rstart Then
                     With sr.Range(.Cells(rstart, rc), .Cells(rEndData, rc + cIndex - 1))
                         If UserRepDef.ExcelTransformation.ShowBorders Then .Borders.LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
-                        If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
+                        If userRepMode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
                             .Columns.AutoFit()
                         End If
                     End With
@@ -849,7 +849,7 @@ Public Class UserReportDataView
 
             If xt.OutputFile.Trim <> "" Then
                 fullTmpFilePath = xt.OutputFile
-            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CopyFile Then
                 fullTmpFilePath = TempFileByName(xt.CopyFile)
                 fullTmpFilePath = Path.Combine(IO.Path.GetDirectoryName(fullTmpFilePath), Path.GetFileNameWithoutExtension(fullTmpFilePath) + IO.Path.GetExtension(xt.CopyFile))
             Else
@@ -867,11 +867,11 @@ Public Class UserReportDataView
             ' --- 
             xl.DocumentSettings.Calculation.Mode = DevExpress.Spreadsheet.CalculationMode.Manual
 
-            If xt.Mode = Core.MetaData.UserRepExcelShowMode.File Then
+            If xt.Mode = Core.MetaData.UserRepExcelShowMode.FillFile Then
                 x1.LoadFile(xt.OutputFile)
-            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FileCopy Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CopyFile Then
                 x1.LoadFile(xt.CopyFile)
-            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.Template Then
+            ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FillTemplate Then
                 Dim ct As String = ""
                 Dim fst As System.IO.MemoryStream = MyBos.CSBase().LoadUserReportTemplate(xt.TemplateCode, ct)
                 If Not IsNothing(fst) Then
@@ -951,7 +951,7 @@ Public Class UserReportDataView
             With sr
                 ' Gridlines are turned on explicitly for the sheet being filled.
                 .ActiveView.ShowGridlines = True
-                If (userRepMode <> Core.MetaData.UserRepExcelShowMode.FileCopy) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
+                If (userRepMode <> Core.MetaData.UserRepExcelShowMode.CopyFile) And (rLast <> 0) And (cLast <> 0) And (Not isInsert) Then
                     ' FromLTRB takes the left column and top row first, the reverse of the
                     ' Cells(row, column) order.
                     .Range.FromLTRB(c, r, cLast, rLast).ClearContents()
@@ -1018,7 +1018,7 @@ Public Class UserReportDataView
                 Dim rIndex As Integer = rstart
 
 
-                If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
+                If userRepMode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
                     For i As Integer = 0 To ColFromRangeCount - 1
                         If Columns.ViewList(i).Visible Then
 
@@ -1078,7 +1078,7 @@ Public Class UserReportDataView
                             End If
 
                             Dim ranf As DevExpress.Spreadsheet.Range = .Cells(rIndex, rc + cIndex)
-                            If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
+                            If userRepMode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
                                 Select Case dvp1.Type
                                     Case DataColumnType.String, DataColumnType.Unknown
                                         ranf.NumberFormat = "@"
@@ -1110,7 +1110,7 @@ Public Class UserReportDataView
                 If rEndData >= rstart Then
                     With sr.Range.FromLTRB(rc, rstart, rc + cIndex - 1, rEndData)
                         If UserRepDef.ExcelTransformation.ShowBorders Then .Borders.SetAllBorders(Color.Gray, DevExpress.Spreadsheet.BorderLineStyle.Thin)
-                        If userRepMode = Core.MetaData.UserRepExcelShowMode.Program Then
+                        If userRepMode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
                             .AutoFitColumns()
                         End If
                     End With

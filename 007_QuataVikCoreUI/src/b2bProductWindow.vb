@@ -325,7 +325,7 @@ Public Class b2bProductWindow
                     line.BarCodesList = New List(Of String)
                     line.HasFraction = False
                     line.IsDefault = False
-                    Core.Settings.ErrorHandler(ex)
+                    Settings.ErrorHandler(ex)
                 End Try
                 ' Redraws the grid so the fields reset above become visible.
                 UnitsGrid.Grid.RefreshData()

@@ -113,14 +113,14 @@ Namespace Directories
             Dim dvCurr As New CurrencyDataView(True)
             Dialog = New DialogWindow(Nothing) With {.Caption = InnerCaption, .Name = Name, .HelpId = HelpID}
 
-            Dim lgrView As Layout.LayoutGroup = Dialog.AddHorizontalLayoutGroup(Nothing, LayoutGroupView.Group)
+            Dim lgrView As DevExpress.Xpf.LayoutControl.LayoutGroup = Dialog.AddHorizontalLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group)
             ' The store-values button is offered only on first open, not on refresh.
             If Not IsRefreshMode Then Dialog.AddStoreValuesButton(lgrView)
             Dim dateBeginControl As DateEditControl = Dialog.AddDateControl(lgrView, "DateBegin", Resources.DatePeriod, , , True)
             ' Without UseParamValues the period comes from the hosting environment and the
             ' currency filter is cleared.
             dateBeginControl.EditValue = If(UseParamValues, DateBegin, Settings.HostingEnvironment.DateBegin)
-            Dim dateEndControl As DateEditControl = Dialog.AddDateControl(lgrView, "DateEnd", , , , True)
+            Dim dateEndControl As DateEditControl = Dialog.AddDateControl(lgrView, "DateEnd", "", , , True)
             dateEndControl.EditValue = If(UseParamValues, DateEnd, Settings.HostingEnvironment.DateEnd)
             Dialog.AddSpecialDateButton(lgrView, dateBeginControl, dateEndControl)
 
@@ -261,7 +261,7 @@ Namespace Directories
                 ' Only the default for a new record; overwritten below when a row is loaded.
                 dateControl.EditValue = Settings.HostingEnvironment.CurrentDate
 
-                Dim Currs As DropDownControl = .AddDropDownControl("Curr", Resources.Currency, New CurrencyDataView)
+                Dim Currs As DropDownControl = .AddDropDownControl("Curr", Resources.Currency, New CurrencyDataView(True))
                 Currs.IsReadOnly = Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode
 
                 Dim Rate As PopupCalcEditExt = .AddNumericControl("Rate", Resources.ExchangeRateShort, 11, 4)

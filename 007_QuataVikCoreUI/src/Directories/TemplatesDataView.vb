@@ -82,7 +82,7 @@ Namespace Directories
             End Get
         End Property
 
-        Protected Overrides Sub BeforeLoadData(dvp As Panels.DataViewPanel)
+        Protected Overrides Sub BeforeLoadData(dvp As DataViewPanel)
             If Not dvp.IsSorted Then
                 ' The default ascending sort by code applies only when the user has not already
                 ' sorted the panel.
