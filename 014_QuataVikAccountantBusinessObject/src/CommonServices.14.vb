@@ -57,9 +57,9 @@ Partial Public Class CommonServices
     Public Function ExistsDocumentByWayBillID(ByVal WayBillId As String, ByVal ShippingType As GEConst.ShippingTypes, Optional ByRef ReturnedISN As Guid = Nothing) As Boolean
         Dim DocType As DocumentType
         Select Case ShippingType
-            Case GEConst.ShippingTypes.Shipping
+            Case GEConst.ShippingTypes.InternalShipping
                 DocType = DocumentType.MTMoveDoc
-            Case GEConst.ShippingTypes.ReturnFromCustomer
+            Case GEConst.ShippingTypes.Reversion
                 DocType = DocumentType.MTReturnFromCustomerDoc
             Case Else
                 ' Any shipping type other than Shipping and ReturnFromCustomer is looked up as

@@ -98,7 +98,7 @@ Public Class NotificationsProcessor
 
             Dim exchangeRates As QuataVik.b2b.ExchangeRate()
             Using b2bClient1 = New QuataVik.b2b.b2bClient(QuataVik.Core.SettingsHelper.B2BServiceBaseAddress)
-                exchangeRates = b2bClient1.GetExchangeRates(QuataVik.b2b.CountryEnum.Georgia, currencies, dBegin, dEnd)
+                exchangeRates = b2bClient1.GetExchangeRates(QuataVik.b2b.CountryEnum.GE, currencies, dBegin, dEnd)
             End Using
             If exchangeRates IsNot Nothing AndAlso exchangeRates.Count > 0 Then
                 ' Re-read after the national bank inserts, over the whole dBegin–dEnd range. A
@@ -293,7 +293,7 @@ Public Class NotificationsProcessor
         Using b2bClient1 = B2BClientFactory.CreateB2BClient()
 
             ' No calendar for the year returns -1, which the caller reports as no update.
-            Dim calendar = b2bClient1.GetCalendar(CountryEnum.Armenia, currentYear, 0)
+            Dim calendar = b2bClient1.GetCalendar(CountryEnum.AM, currentYear, 0)
             If calendar Is Nothing Then
                 Return version1
             End If
@@ -371,7 +371,7 @@ Public Class NotificationsProcessor
                                 'Մանրամասների ցուցադրման համար` բոլոր չներմուծած տարբերակների նկարագրություններ
 
                                 Do While version1 <= version2
-                                    Dim updateDescriptions() As String = b2bClient1.GetCalendarUpdates(CountryEnum.Armenia, CUShort(version1))
+                                    Dim updateDescriptions() As String = b2bClient1.GetCalendarUpdates(CountryEnum.AM, CUShort(version1))
                                     For i As Integer = 0 To updateDescriptions.Length - 1
                                         Dim updateDescription As String = updateDescriptions(i)
                                         ' Appends to whatever text the caller passed in, one

@@ -113,7 +113,7 @@ Public Class PatternDefinition
         lst = P.Value
         ' The first lexem is handled as the program, and its ComplexValue holds the entries
         ' inside PATTERN { }.
-        lst.Item(0).Complexity = AsScriptParser.CParser.E_Complexity.Program
+        lst.Item(0).Complexity = AsScriptParser.CParser.E_Complexity.ECComplex
         lst.Item(0).Identifier = "ParsePattern"
         lst = lst(0).ComplexValue
 

@@ -703,7 +703,7 @@ Public Class ReceivedService
 		For Each item As EntriesRow In mIncludeVatInExpense
 			mEntryList.Add(item)
 		Next
-		For Each item In mListAccoutnFromVATNotIncludedInExpense
+		For Each item As EntriesRow In mListAccoutnFromVATNotIncludedInExpense
 			mEntryList.Add(item)
 		Next
 		' A prepayment offset is made only when both accounts are set and different.

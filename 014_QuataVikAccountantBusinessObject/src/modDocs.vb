@@ -2047,7 +2047,7 @@ Module modDocs
             Partner.FullCaption = Partner.Caption
             ' Store runs before the out-parameter is set and before PartID is read. If Store
             ' throws, the caller's variable is not changed, and no ID is returned.
-            Partner.Store()
+            Partner.Store(New StoreRequest())
 
             With Partner
                 ReturnedPartnerDoc = Partner
@@ -2084,7 +2084,7 @@ Module modDocs
                 ' A placeholder service is always created without fractional units.
                 .UnitFraction = False
 
-                .Store()
+                .Store(New StoreRequest())
                 ReturnedServiceDoc = Service
 
                 If BOS.ConvertMode Then
@@ -2132,7 +2132,7 @@ Module modDocs
                     .ExpenseMethod = If(String.IsNullOrWhiteSpace(ExpenseMethod), "5", ExpenseMethod)
                 End If
 
-                .Store()
+                .Store(New StoreRequest())
                 ReturnedMaterialDoc = Material
 
                 If BOS.ConvertMode Then
@@ -2165,7 +2165,7 @@ Module modDocs
                 Dim lsDepartments As List(Of CodeCaptionPairsRow) = BOS.Cache.CodeCaptionCache("DEPARTMENTS").GetList()
                 .DepartmentCode = If(lsDepartments.Count > 0, lsDepartments(0).Code, "")
                 .WgContractCode = "1"
-                .Store()
+                .Store(New StoreRequest())
                 ReturnedEmployeeDoc = Employee
 
                 If BOS.ConvertMode Then

@@ -206,42 +206,42 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
                         .CommandText =
                         <String><![CDATA[INSERT INTO USERDB(fUSERID,fDBNAME,fSUBSYSTEM) 
                                  SELECT fUSERID, fDBNAME, ]]></String>.Value _
-                                             & CInt(QuataVik.CommonTypes.SubSystems.IDroInvoice) _
+                                             & CInt(Common.SubSystemTypes.MaterialsSS) _
                                              & <String><![CDATA[ 
                                  FROM USERDB 
                                  WHERE fDBNAME = @DestinationDBName
                                    AND fSUBSYSTEM = ]]></String>.Value _
-                                               & CInt(QuataVik.CommonTypes.SubSystems.EDrms) _
+                                               & CInt(Common.SubSystemTypes.AccountantSS) _
                                                &
 <String><![CDATA[ 
                                  UNION ALL 
                                  SELECT fUSERID, fDBNAME, ]]></String>.Value _
-                                             & CInt(QuataVik.CommonTypes.SubSystems.MTRetailOperations) _
+                                             & CInt(Common.SubSystemTypes.ShortLifeItemsSS) _
                                              & <String><![CDATA[ 
                                  FROM USERDB 
                                  WHERE fDBNAME = @DestinationDBName
                                    AND fSUBSYSTEM = ]]></String>.Value _
-                                               & CInt(QuataVik.CommonTypes.SubSystems.EDrms) _
+                                               & CInt(Common.SubSystemTypes.AccountantSS) _
                                                &
 <String><![CDATA[ 
                                  UNION ALL 
                                  SELECT fUSERID, fDBNAME, ]]></String>.Value _
-                                             & CInt(QuataVik.CommonTypes.SubSystems.ETransportation) _
+                                             & CInt(Common.SubSystemTypes.FixedAssetsSS) _
                                              & <String><![CDATA[ 
                                  FROM USERDB 
                                  WHERE fDBNAME = @DestinationDBName
                                    AND fSUBSYSTEM = ]]></String>.Value _
-                                               & CInt(QuataVik.CommonTypes.SubSystems.EDrms) _
+                                               & CInt(Common.SubSystemTypes.AccountantSS) _
                                                &
 <String><![CDATA[ 
                                  UNION ALL 
                                  SELECT fUSERID, fDBNAME, ]]></String>.Value _
-                                             & CInt(QuataVik.CommonTypes.SubSystems.IDASCommand) _
+                                             & CInt(Common.SubSystemTypes.BankSS) _
                                              & <String><![CDATA[ 
                                  FROM USERDB 
                                  WHERE fDBNAME = @DestinationDBName
                                    AND fSUBSYSTEM = ]]></String>.Value _
-                                               & CInt(QuataVik.CommonTypes.SubSystems.EDrms) _
+                                               & CInt(Common.SubSystemTypes.AccountantSS) _
                                                & <String><![CDATA[ 
                                  ]]></String>.Value
                         .ExecuteNonQuery()

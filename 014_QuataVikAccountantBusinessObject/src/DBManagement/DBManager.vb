@@ -264,7 +264,7 @@ Partial Public Class DBManager
             ' A database newer than this build is refused before any conversion touches it. Older
             ' versions are not refused here.
             If xDatasbaseVersion > DBVersion Then
-                Throw New ASException(String.Format(Resources.Resources.ExeVersOlderThenDBVers, SupportedDBVersion, xDatasbaseVersion))
+                Throw New ASException(String.Format(Core.Resources.ExeVersOlderThenDBVers, SupportedDBVersion, xDatasbaseVersion))
             End If
 
             xDatasbaseVersion = ConvertSQL(xDatasbaseVersion, xDBCreater)

@@ -34,7 +34,7 @@ Namespace Exchange
 			DoAttributeValidations()
 			' The code is resolved through the materials cache. An unknown code throws ASException
 			' with the MaterialNotExist message, and nothing is added.
-			Dim Mcr As MaterialsCacheRow = CType(BOS, BusinessObjectsServer).Cache.GetMaterials.GetMaterialByCode(MaterialCode)
+			Dim Mcr As MaterialsCacheRow = CType(BOS, BusinessObjectsServer).Cache.Materials.GetMaterialByCode(MaterialCode)
 			If (Not Mcr Is Nothing) Then
 				' The material's MTID selects the data provider and is stored on the row,
 				' alongside the original MaterialCode.

@@ -93,7 +93,7 @@ Public Class Connection
       ' The server gets the UI culture name, for example "en-US".
       request.CultureName = System.Threading.Thread.CurrentThread.CurrentUICulture.Name
       response = ch.Login(request)
-      If response.Status = QuataVik.Accountant.BusinessObjects.InternetBank.LoginStatus.Succeeded Then
+      If response.Status = QuataVik.Accountant.BusinessObjects.InternetBank.LoginResponseStatus.Success Then
         mChannel = ch
         mStatus = ConnectionStatus.LoggedIn
       End If

@@ -84,13 +84,13 @@ Namespace Reports
                 .Add("PartnerTaxCode", Core.Resources.SupplierTaxCode)
 
                 ' Quantity is shown with 4 decimals and Summ with 2.
-                .Add("Core.Resources.Quantity", Quantity).Format = GetCurrencyFormat(18, 4)
+                .Add("Quantity", Core.Resources.Quantity).Format = GetCurrencyFormat(18, 4)
                 .Add("CurrCode", Core.Resources.Curr)
                 .Add("Cost", Core.Resources.Price)
                 .Add("Summ", Core.Resources.Summa).Format = GetCurrencyFormat(18, 2)
                 .Add("VAT", Core.Resources.OptionsVAT)
-                .Add("Core.Resources.Account", Account)
-                .Add("Core.Resources.Comment", Comment)
+                .Add("Account", Core.Resources.Account)
+                .Add("Comment", Core.Resources.Comment)
                 .Add("DocState", Core.Resources.State)
             End With
         End Sub
