@@ -228,6 +228,7 @@ namespace DevExpress.Xpf.Grid
         public ColumnBase Column { get; private set; }
     }
 
+    [ContentProperty("DataControl")]
     public class DataControlDetailDescriptor : FrameworkContentElement
     {
         public DataControlBase DataControl { get; set; }

@@ -76,6 +76,11 @@ namespace DevExpress.Xpf.LayoutControl
         public bool IsRequired { get; set; }
     }
 
+    public class LayoutControlItem : LayoutItem
+    {
+        public bool ShowLabel { get; set; } = true;
+    }
+
     public class GroupBox : HeaderedContentControl { }
 
     /// <summary>A panel of tiles.</summary>
