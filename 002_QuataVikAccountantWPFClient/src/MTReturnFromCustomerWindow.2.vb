@@ -39,12 +39,12 @@ Partial Public Class MTReturnFromCustomerWindow
         Dim row1 = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Horizontal)
         DC_Date = AddDateControl(row1, Resources.DateWord)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(row1, Resources.DocNumber, True,, CompanyDocumentNumMaxLength)
+        BE_DocNum = AddButtonEditControl(row1, Resources.DocNumber, True,, 13)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Resources.DocNextNumbers
         ' The base document can only be a sales invoice in draft or processed state. The text is
         ' not editable, so a value can only be picked from the list or cleared.
-        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc,, New DocumentsJournalDataView(BaseDocListType.ONLYINVOICES,, Common.CommonConst.TaxInvoiceTypes.Sales) With {.DocState = Core.DocumentStates.DraftOrProcessed}, 50, HorizontalAlignment.Stretch)
+        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc,, New DocumentsJournalDataView("ONLYINVOICES",, Common.CommonConst.TaxInvoiceTypes.Sales) With {.DocState = Core.DocumentStates.DraftOrProcessed}, 50, HorizontalAlignment.Stretch)
         DDC_BaseDocument.ShowClearButton = True
         DDC_BaseDocument.ShowSearchButton = True
         DDC_BaseDocument.IsTextEditable = False
@@ -142,7 +142,7 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_TransportOtherCaption = AddStringControl(contTab, GE.Resources.OtherTransportCaption)
         CEC_DriverForeign = AddBooleanControl(contTab, Resources.ForeignPartner, , False)
         DDC_DriverID = AddDropDownCommentControl(contTab, GE.Resources.DriverID, , New PartnersDataView(ShowPartnersModeType.TINCode), 50, HorizontalAlignment.Stretch)
-        DDC_DriverID.MaxLength = CommonFieldWidth.MaxLen100
+        DDC_DriverID.MaxLength = 100
         TE_DriverPerson = AddStringControl(contTab, GE.Resources.DriverPerson, False)
         TE_DriverPerson.IsReadOnly = True
         CB_CarNumber = AddComboBoxControl(contTab, GE.Resources.CarNumber, 12)
@@ -156,14 +156,14 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_ReceiverPerson = AddStringControl(contTab, GE.Resources.ReceiverPerson, , 50,, HorizontalAlignment.Stretch)
         'Table3
         Dim tab3 = AddTabedGroup(Tabs, Resources.Supplier, "Tab_Supplier")
-        TE_SupplierName = AddStringControl(tab3, Resources.Name, False, , CommonFieldWidth.MaxLen100)
+        TE_SupplierName = AddStringControl(tab3, Resources.Name, False, , 100)
         TE_SupplierName.IsReadOnly = True
         TE_SupplierLegalAddress = AddStringControl(tab3, Resources.LegalAddresses, False)
         TE_SupplierLegalAddress.IsReadOnly = True
         DDC_SupplierBusinessAddress = AddDropDownCommentControl(tab3, Resources.BusinessAddresses, , New StoragesDataView(),, HorizontalAlignment.Stretch)
         DD_SupplierSettlAcc = AddDropDownControl(tab3, Resources.SettlementAccount, , New AccountInBanksDataView("", ""))
         DD_SupplierSettlAcc.CheckValue = False
-        TE_SupplierTaxCode = AddStringControl(tab3, Resources.OptionsTaxCode, False,, CommonFieldWidth.MaxLen20)
+        TE_SupplierTaxCode = AddStringControl(tab3, Resources.OptionsTaxCode, False,, 20)
         TE_SupplierTaxCode.IsReadOnly = True
         ' Each list is fetched once and its caption query is shared by the supplier and buyer
         ' combo boxes. The query runs over the list already in memory, so showing the captions
@@ -178,12 +178,12 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_SupplierChiefAccName = AddStringControl(tab3, Resources.ChAccFIO)
         'Table4
         Dim tab4 = AddTabedGroup(Tabs, Resources.Buyer, "Tab_Customer")
-        TE_BuyerName = AddStringControl(tab4, Resources.Name, False, , CommonFieldWidth.ObjNameLen)
+        TE_BuyerName = AddStringControl(tab4, Resources.Name, False, , 50)
         TE_BuyerLegalAddress = AddStringControl(tab4, Resources.LegalAddresses, False)
         CB_BuyerBusinessAddress = AddComboBoxControl(tab4, Resources.BusinessAddresses)
         DD_BuyerSettlAcc = AddDropDownControl(tab4, Resources.SettlementAccount, , New PartnerAccountsInBankDataView())
         DD_BuyerSettlAcc.CheckValue = False
-        TE_BuyerTaxCode = AddButtonEditControl(tab4, Resources.OptionsTaxCode, False, , CommonFieldWidth.MaxLen20, Windows.HorizontalAlignment.Left)
+        TE_BuyerTaxCode = AddButtonEditControl(tab4, Resources.OptionsTaxCode, False, , 20, Windows.HorizontalAlignment.Left)
         TE_BuyerTaxCode.AllowMagicButton = True
         TE_BuyerTaxCode.MagicToolTip = GE.Resources.GetNameFromTIN
         ' The tax code is trimmed whenever its value changes, so stray spaces are not stored.

@@ -135,7 +135,7 @@ Partial Public Class MTReturnFromCustomerWindow
                 ' A row adds VAT only when its Summa is nonzero and its VAT flag is set, but its
                 ' Summa always counts toward the total.
                 If Row.Summa <> 0 AndAlso Row.VAT Then
-                    VatSumm += Main.BOS.CS().CalcVATAmountByType(Row.Summa, DD_VATType.Code, MTInvoiceCalcType.Rate)
+                    VatSumm += Main.BOS.CS().CalcVATAmountByType(Row.Summa, DD_VATType.Code, 2)
                 End If
                 TotalSumm += Row.Summa
             Next
@@ -165,7 +165,7 @@ Partial Public Class MTReturnFromCustomerWindow
             Dim TotalSumm_local As Decimal = 0
             For Each Row In MTRetFromCustList
                 If Row.Summa <> 0 AndAlso Row.VAT Then
-                    VatSumm_local += Main.BOS.CS().CalcVATAmountByType(Row.Summa, DD_VATType.Code, MTInvoiceCalcType.Rate)
+                    VatSumm_local += Main.BOS.CS().CalcVATAmountByType(Row.Summa, DD_VATType.Code, 2)
                 End If
                 TotalSumm_local += Row.Summa
             Next

@@ -42,7 +42,7 @@ Partial Public Class MTReturnFromCustomerWindow
                 ' InitPrice and Price are filled only while zero, so a price already on the
                 ' row is kept. The row's own Discount applies, not CE_DiscountPercent.
                 If fromInvoiceRow.InitPrice = 0 Then
-                    fromInvoiceRow.InitPrice = Main.BOS.CS().GetItemPriceByDate(Me.DC_Date.EditValue.Value, MTCostType.Normal,
+                    fromInvoiceRow.InitPrice = Main.BOS.CS().GetItemPriceByDate(Me.DC_Date.EditValue.Value, 1,
                         neg, Me.DD_CurrCode.Code, MaterialDoc.MTID)
                 End If
                 If fromInvoiceRow.Price = 0 Then
@@ -63,7 +63,7 @@ Partial Public Class MTReturnFromCustomerWindow
             End If
         Next
         Dim fromInvoiceItem As New MTInvoiceRetail.MTInvoiceSpecificationRow(Doc)
-        fromInvoiceItem.ItemType = MTType.MT
+        fromInvoiceItem.ItemType = GoodsItemType.Material
         fromInvoiceItem.Storage = DD_Storage.Code
         fromInvoiceItem.CostSyntAcc = MaterialDoc.SyntAcc
         fromInvoiceItem.ExpenseSyntAcc = Main.BOS.Params().MTSaleExpenseAcc
@@ -77,7 +77,7 @@ Partial Public Class MTReturnFromCustomerWindow
         fromInvoiceItem.UnitBrief = MaterialDoc.UnitBrief
         fromInvoiceItem.UnitFraction = MaterialDoc.UnitFraction
         fromInvoiceItem.Quantity = 1
-        fromInvoiceItem.InitPrice = Main.BOS.CS().GetItemPriceByDate(Me.DC_Date.EditValue.Value, MTCostType.Normal,
+        fromInvoiceItem.InitPrice = Main.BOS.CS().GetItemPriceByDate(Me.DC_Date.EditValue.Value, 1,
             neg, Me.DD_CurrCode.Code, MaterialDoc.MTID)
         fromInvoiceItem.Discount = CE_DiscountPercent.Value
         fromInvoiceItem.Price = (fromInvoiceItem.InitPrice -

@@ -105,7 +105,7 @@ Public Class WG_PaymentsFromAccWindow
         CE_PrePaymentSumma = AddNumericControl(lg1, QuataVik.Core.Resources.Summa, False, 16, 2, False, True, HorizontalAlignment.Left)
         DD_PrePaymentFeeHold = AddDropDownControl(lg1, Resources.FeeHold, False, New Directories.WFeesHoldsDataView("3", False, False), False, HorizontalAlignment.Stretch)
         CE_Percent = AddNumericControl(lg1, QuataVik.Core.Resources.Percent, False, 6, 2, False, True, HorizontalAlignment.Left)
-        DD_Department = AddDropDownControl(lg1, Resources.Department, False, New Directories.CodeCaptionPairsDataView(CodeCaptionDirCodes.DEPARTMENTS), False, HorizontalAlignment.Stretch)
+        DD_Department = AddDropDownControl(lg1, Resources.Department, False, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), False, HorizontalAlignment.Stretch)
         ' DD_AnalyticGroup1 exists only when ParamAnalyticsCount is not zero, and
         ' DD_AnalyticGroup2 only when it is 2. Every later use repeats these checks.
         If Doc.ParamAnalyticsCount <> 0 Then
@@ -116,7 +116,7 @@ Public Class WG_PaymentsFromAccWindow
         End If
         DD_PayerSettlAcc = AddDropDownControl(lg1, QuataVik.Core.Resources.SettlementAccount, True, New Directories.AccountInBanksDataView(Main.BOS.NCC, ""), False, HorizontalAlignment.Left)
         DD_PayerSettlAcc.CheckValue = False
-        Dim _StdCommentsList As IEnumerable(Of String) = Main.BOS.Cache.CodeCaptionCache(CodeCaptionDirCodes.STDCOMM).GetList.Select(Function(row) row.Caption)
+        Dim _StdCommentsList As IEnumerable(Of String) = Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList.Select(Function(row) row.Caption)
         CB_Comment = AddComboBoxControl(lg1, QuataVik.Core.Resources.Comment, 255, True, _StdCommentsList, HorizontalAlignment.Stretch)
 
         WGPaymentsGrid = AddGrid(lg1, QuataVik.Core.Resources.Employees, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
@@ -125,7 +125,7 @@ Public Class WG_PaymentsFromAccWindow
             WGPaymentsTableView = .View
             BE_LoadEmplList = .AddButton("fill_down_16.png", QuataVik.Core.Resources.ButtonLoad, QuataVik.Core.Resources.ButtonLoad)
             BE_LoadEmplList.IsTabStop = True
-            DepartmentCol = .AddDropDownColumn("Department", Resources.Department, New Directories.CodeCaptionPairsDataView(CodeCaptionDirCodes.DEPARTMENTS), True, False)
+            DepartmentCol = .AddDropDownColumn("Department", Resources.Department, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), True, False)
             EmplTabNumCol = .AddDropDownColumn("EmplCode", Resources.TabelNum, 12, True, GlyphKind.Regular)
             EmplNameCol = .AddStringColumn("EmplName", QuataVik.Core.Resources.Name, 50, True)
             With EmplNameCol

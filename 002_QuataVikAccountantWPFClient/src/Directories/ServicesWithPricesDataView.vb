@@ -240,7 +240,7 @@ Namespace Directories
             If Not CurrentViewPanel Is Nothing Then
                 Dim serviceRow As ServicesRow = CurrentViewPanel.FocusedRow
                 If serviceRow Is Nothing Then Exit Sub
-                Dim DirectoriesLogDV As DirectoriesLogDataView = New DirectoriesLogDataView(LogTable.Services, serviceRow.ServID)
+                Dim DirectoriesLogDV As DirectoriesLogDataView = New DirectoriesLogDataView(2, serviceRow.ServID)
                 DirectoriesLogDV.Show(False, True)
             End If
         End Sub

@@ -1222,7 +1222,7 @@ Namespace Reports
             Dim MT As New Material(BOS, CurrentRow.MTID, False, True)
             With NewRow
                 .RowID = RowID
-                .ItemType = CStr(InvoiceRowItemType.Material)
+                .ItemType = GoodsItemType.Material
                 .Storage = CurrentRow.Storage
                 .ItemID = CurrentRow.MTID
                 ' Code, name and unit come from the material record, not from the report row.
