@@ -252,7 +252,7 @@ Public Module MetaDataModule
                     DialogChangeDemandControls.AddChangeDemandStringControl(dialog, uf.Name, caption, .Length, .Required, False, .LeftAlign, lg)
                     extensionDataItems.Add(dataItem)
                 Else
-                    Dim dataView As IDataView = Settings.HostingEnvironment().DataView(uf.DropDownItem.Group)
+                    Dim dataView As IDataView = Settings.HostingEnvironment().DataView(uf.DropDownItem.Group, False)
                     ' When the group and name differ, the name selects a stored view definition.
                     ' It is applied only if found and not the default.
                     If uf.DropDownItem.Group <> uf.DropDownItem.Name Then
@@ -278,7 +278,7 @@ Public Module MetaDataModule
         ElseIf TypeOf dataItem Is TreeNodeDataItem Then
             With CType(dataItem, TreeNodeDataItem)
                 ' The node list includes closed nodes and allows parents to be chosen.
-                Dim dataView As IDataView = New QuataVik.Core.UI.Directories.TreeNodesDataView(.Tree, showClosed:=True, showParentChoice:=True)
+                Dim dataView As IDataView = New QuataVik.Core.UI.Directories.TreeNodesDataView(.Tree, showClosed:=True, ShowOnlyLeafNodes:=False)
                 If uf.DropDownItem IsNot Nothing AndAlso uf.DropDownItem.IsDropDownComment Then
                     If uf.DropDownItem.IsTextEditable Then
                         DialogChangeDemandControls.AddChangeDemandDropDownCommentControl(dialog, uf.Name, caption, dataView, .Required, False, .Tree.CaptionLen, horAlign, lg)

@@ -65,7 +65,7 @@ Public Class UpdateBanksFromb2b
             Dim Banks As ReadOnlyCollection(Of BanksRow) = BOS.CacheBase().Banks().GetList()
             Dim ExtBanks As List(Of Bank)
             ' ToList reads the banks fully before the client is disposed.
-            Using b2bClient As b2bClient = Settings.HostingEnvironment.BOS.CreateB2BClient()
+            Using b2bClient As QuataVik.b2b.b2bClient = Settings.HostingEnvironment.BOS.CreateB2BClient()
                 ExtBanks = b2bClient.GetBanks().ToList()
             End Using
             ' Left outer join: every external bank yields a row, with Caption empty when no

@@ -219,7 +219,7 @@ Public Class b2bLoginWindow
       End If
    End Sub
 
-   Private Sub RegisterHL_RequestNavigate(sender As Object, e As Navigation.RequestNavigateEventArgs) Handles RegisterHL.RequestNavigate
+   Private Sub RegisterHL_RequestNavigate(sender As Object, e As System.Windows.Navigation.RequestNavigateEventArgs) Handles RegisterHL.RequestNavigate
       Try
          e.Handled = True
          Dim RegisterUrl As String = Nothing
