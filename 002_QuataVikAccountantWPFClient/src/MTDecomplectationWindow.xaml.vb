@@ -302,7 +302,7 @@ Public Class MTDecomplectationWindow
                                                     DC_Date.EditValue.Value,
                                                     DD_Complect.Code, [mE].ExpenseMethod,
                                                     [mE].UnitBrief, CE_Quantity.Value, 0,
-                                                    IIf(Doc.StoredInDb AndAlso Not Doc.IsDraftOrDeleted, EStorageResetLevels.StoreDocument, EStorageResetLevels.BeforePost))
+                                                    CType(IIf(Doc.StoredInDb AndAlso Not Doc.IsDraftOrDeleted, 2, 1), Short))
             partyWin.MTExpDocSelectedPartiesList = Doc.MTExpDocSelectedPartiesList
             partyWin.load()
             partyWin.Owner = Me
