@@ -197,7 +197,7 @@ Partial Public MustInherit Class MainWindowBase
                             .CommandType = o.CommandType,
                             .CommandTag = o.CommandTag
                         }
-                    If nc.CommandType = Core.MetaData.AWPCommandType.Form Then
+                    If nc.CommandType = Core.MetaData.AWPCommandType.SystemCall Then
                         AddCommandToFavorites(o.ToolTip.ToString, nc, o.GetImage.Source)
                     End If
                 End If

@@ -343,7 +343,7 @@ Public Class b2bPurchaseOrderWindow
     Private Sub BarButtonReject_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonReject.ItemClick
         ' Only an order in the Sended state can be rejected. In any other state the click does
         ' nothing and shows no message.
-        If Doc.State = b2b.PurchaseOrderState.Sended Then
+        If Doc.State = b2b.PurchaseOrderState.Sent Then
             Try
                 ' The client is disposed when the Using block ends. The authentication
                 ' provider has to be set before the state change call, on the same client

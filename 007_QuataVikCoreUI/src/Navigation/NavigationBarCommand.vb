@@ -39,7 +39,7 @@ Namespace Navigation
 		Public Sub New(ByVal title As String, ByVal cmd As Short, Optional ByVal imgUri As String = Nothing, Optional ByVal isTopLevel As Boolean = True, Optional ByVal ToolTip As String = "")
 			Me.CommandTag = ""
 			Me.Command = cmd
-			Me.CommandType = AWPCommandType.eNone
+			Me.CommandType = AWPCommandType.SystemCall
 			Initialize(title, imgUri, isTopLevel, ToolTip)
 		End Sub
 
@@ -131,7 +131,7 @@ Namespace Navigation
 			Dim nc As NavigationCommand = CType(CType(sender, DevExpress.Xpf.Bars.BarButtonItem).Tag, NavigationCommand)
 			' The hidden item runs only eNone commands. Reports and trees are started from
 			' ExecuteCommandInner.
-			If nc.CommandType = AWPCommandType.eNone Then
+			If nc.CommandType = AWPCommandType.SystemCall Then
 				Settings.HostingEnvironment().NavigationBarsController().ExecuteCommand(nc)
 			End If
 		End Sub
@@ -149,7 +149,7 @@ Namespace Navigation
 			' command already in favourites. The shared buttons' Tag is overwritten on every
 			' opening, so it refers to the last menu opened.
 			If IsNothing(bl) Then
-				If CType(btn.Tag, NavigationCommand).CommandType = AWPCommandType.eNone Then
+				If CType(btn.Tag, NavigationCommand).CommandType = AWPCommandType.SystemCall Then
 					Settings.HostingEnvironment().btnAddToFavorites.Tag = btn.Tag
 					Menu.ItemLinks.Add(CType(Settings.HostingEnvironment().btnAddToFavorites, DevExpress.Xpf.Bars.BarItem).CreateLink())
 				End If
@@ -318,7 +318,7 @@ Namespace Navigation
 
 			toolTipText = If(String.IsNullOrWhiteSpace(toolTipText), header, toolTipText)
 			Dim newCmd As NavigationBarCommand = Nothing
-			If cmdType = AWPCommandType.eNone Then
+			If cmdType = AWPCommandType.SystemCall Then
 				newCmd = New NavigationBarCommand(header, cmd, imgUri, True, toolTipText)
 			Else
 				newCmd = New NavigationBarCommand(header, cmdType, cmdTag, imgUri, True, toolTipText)
@@ -341,7 +341,7 @@ Namespace Navigation
 			If String.IsNullOrWhiteSpace(imgUri) Then imgUri = "action_16.png"
 			toolTipText = If(String.IsNullOrWhiteSpace(toolTipText), header, toolTipText)
 			Dim newCmd As NavigationBarCommand = Nothing
-			If cmdType = AWPCommandType.eNone Then
+			If cmdType = AWPCommandType.SystemCall Then
 				newCmd = New NavigationBarCommand(header, cmd, imgUri, True, toolTipText)
 			Else
 				newCmd = New NavigationBarCommand(header, cmdType, cmdTag, imgUri, True, toolTipText)
@@ -411,12 +411,12 @@ Namespace Navigation
 		''' <summary>
 		''' Report and tree commands check the connection and the active transaction first. Their
 		''' errors go to Settings.ErrorHandler instead of propagating, and an empty CommandTag does
-		''' nothing. eNone commands go to the overridable ExecuteCommand without a handler.
+		''' nothing. SystemCall commands go to the overridable ExecuteCommand without a handler.
 		''' </summary>
 		Private Sub ExecuteCommandInner(ByVal nbc As NavigationBarCommand)
 			Dim nc As New NavigationCommand() With {.Command = nbc.Command, .Subsystem = nbc.Subsystem, .CommandType = nbc.CommandType, .CommandTag = nbc.CommandTag}
 			Select Case nc.CommandType
-				Case AWPCommandType.eReport
+				Case AWPCommandType.UserReport
 					Try
 						Settings.CheckConnectionState()
 						Settings.HostingEnvironment().BOS().CheckActiveTrans()
@@ -427,7 +427,7 @@ Namespace Navigation
 					Catch ex As Exception
 						Settings.ErrorHandler(ex)
 					End Try
-				Case AWPCommandType.eTree
+				Case AWPCommandType.Tree
 					Try
 						Settings.CheckConnectionState()
 						Settings.HostingEnvironment().BOS().CheckActiveTrans()
@@ -439,7 +439,7 @@ Namespace Navigation
 					Catch ex As Exception
 						Settings.ErrorHandler(ex)
 					End Try
-				Case AWPCommandType.eNone
+				Case AWPCommandType.SystemCall
 					ExecuteCommand(nc)
 			End Select
 		End Sub

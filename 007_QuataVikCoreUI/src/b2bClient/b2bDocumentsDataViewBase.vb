@@ -15,11 +15,11 @@ Namespace b2bClient
             DataProvider = New QuataVik.Core.b2bClient.b2bDocumentsDataProviderBase(Settings.HostingEnvironment.BOS(), mIsOutgoing)
             AddParameter("StartDate", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
             AddParameter("EndDate", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
-            AddParameter("DocType", Resources.DocumentType, b2b.DocumentType.None, "", True, Nothing)
+            AddParameter("DocType", Resources.DocumentType, b2b.DocumentType.Undefined, "", True, Nothing)
             ' The parameters dialog never sets DocTypeFlag; it changes only through its property
             ' and reaches the provider unchanged.
-            AddParameter("DocTypeFlag", Resources.DocumentType, b2b.DocumentType.None, "", False, Nothing)
-            AddParameter("DocState", Resources.DocumentState, b2b.DocumentState.None, "", True, Nothing)
+            AddParameter("DocTypeFlag", Resources.DocumentType, b2b.DocumentType.Undefined, "", False, Nothing)
+            AddParameter("DocState", Resources.DocumentState, b2b.DocumentState.Undefined, "", True, Nothing)
             ' Must run before the Columns block, since "Amount" is looked up among the columns
             ' taken from the provider.
             FillColumnsFromDataProvider()
@@ -147,12 +147,12 @@ Namespace b2bClient
                 .EndDate = EndDate
                 .DocTypeFlag = DocTypeFlag
                 If String.IsNullOrWhiteSpace(DocType) Then
-                    .DocType = DocumentType.None
+                    .DocType = DocumentType.Undefined
                 Else
                     .DocType = CType(CShort(DocType), DocumentType)
                 End If
                 If String.IsNullOrWhiteSpace(DocState) Then
-                    .DocState = DocumentState.None
+                    .DocState = DocumentState.Undefined
                 Else
                     .DocState = Settings.HostingEnvironment.BOS().CSBase().Encodeb2bDocState(CType(CShort(DocState), CommonConstants.b2bDocStates))
                 End If
@@ -189,7 +189,7 @@ Namespace b2bClient
                 Dim row = CType(.FocusedRow, QuataVik.Core.b2bClient.b2bDocumentRowBase)
                 If Not IsNothing(row) Then
                     If Not mIsOutgoing Then
-                        If (row.DocType = b2b.DocumentType.PurchaseOrder AndAlso row.POState = PurchaseOrderState.New) OrElse (row.DocType <> b2b.DocumentType.PurchaseOrder AndAlso row.State = DocumentState.New) Then
+                        If (row.DocType = b2b.DocumentType.PurchaseOrder AndAlso row.POState = PurchaseOrderState.Sent) OrElse (row.DocType <> b2b.DocumentType.PurchaseOrder AndAlso row.State = DocumentState.Sent) Then
                             .AddContextFunction("ContextFunctions", "Confirm", Resources.Confirm, New ButtonClickFunction(AddressOf SetDocStateConfirmed), "Check_16.png", "", False, True)
                             .AddContextFunction("ContextFunctions", "Reject", Resources.Reject, New ButtonClickFunction(AddressOf SetDocStateRejected), "delete_16.png", "", False, True)
                             .AddContextSeparator("ContextFunctions")
@@ -228,7 +228,7 @@ Namespace b2bClient
             Dim row = CType(Settings.HostingEnvironment.CurrentViewPanel.FocusedRow, QuataVik.Core.b2bClient.b2bDocumentRowBase)
             If row Is Nothing Then Return
 
-            If ((row.DocType = b2b.DocumentType.Invoice OrElse row.DocType = b2b.DocumentType.WaybillReceipt) AndAlso b2bDocState = DocumentState.Confirmed) Then
+            If ((row.DocType = b2b.DocumentType.InvoiceForPayment OrElse row.DocType = b2b.DocumentType.WayBill) AndAlso b2bDocState = DocumentState.Confirmed) Then
                 Dim idCardDialog As New SigningWithIDCardDialog()
                 ' The argument is True when the row already has signatories.
                 certificateName = idCardDialog.SelectCertificate(Not String.IsNullOrWhiteSpace(row.Signatories))
@@ -255,7 +255,7 @@ Namespace b2bClient
                         ' PurchaseOrderState.
                         b2bClientCloud.ChangePurchaseOrderState(Settings.HostingEnvironment.BOS.CoreParams.B2BActorId, row.Id, If(b2bDocState = DocumentState.Confirmed, PurchaseOrderState.Confirmed, PurchaseOrderState.Rejected), certificateName)
                     Else
-                        If row.DocType = b2b.DocumentType.Invoice OrElse row.DocType = b2b.DocumentType.WaybillReceipt Then
+                        If row.DocType = b2b.DocumentType.InvoiceForPayment OrElse row.DocType = b2b.DocumentType.WayBill Then
                             ' Attachments are signed before the state change, so if signing
                             ' throws, the state is left unchanged.
                             If isWithSign = True Then
@@ -289,9 +289,9 @@ Namespace b2bClient
             Using b2bClientCloud As b2b.b2bClient = Settings.HostingEnvironment.BOS().CreateB2BClient()
                 b2bClientCloud.AuthenticationProvider = Settings.HostingEnvironment.BOS()
                 If row.DocType = b2b.DocumentType.PurchaseOrder Then
-                    b2bClientCloud.ChangePurchaseOrderState(Settings.HostingEnvironment.BOS.CoreParams.B2BActorId, row.Id, PurchaseOrderState.New, CStr(dialog("Comment")).Trim())
+                    b2bClientCloud.ChangePurchaseOrderState(Settings.HostingEnvironment.BOS.CoreParams.B2BActorId, row.Id, PurchaseOrderState.Sent, CStr(dialog("Comment")).Trim())
                 Else
-                    b2bClientCloud.ChangeDocumentState(Settings.HostingEnvironment.BOS.CoreParams.B2BActorId, row.Id, DocumentState.New, CStr(dialog("Comment")).Trim())
+                    b2bClientCloud.ChangeDocumentState(Settings.HostingEnvironment.BOS.CoreParams.B2BActorId, row.Id, DocumentState.Sent, CStr(dialog("Comment")).Trim())
                 End If
             End Using
             Settings.HostingEnvironment.CurrentViewPanel.Update(row.Id, True)
