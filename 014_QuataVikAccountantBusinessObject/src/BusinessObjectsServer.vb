@@ -35,7 +35,7 @@ Public Class BusinessObjectsServer
         If Not SettingsHelper.IsCoreInitialized Then
             ' Core settings are process-wide. Only the first server instance initializes them, and
             ' later instances reuse them unchanged.
-            SettingsHelper.InitCore(SystemTypes.AccountantService, Localizations.Georgia, "AccMaster60", Global.QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName().Version)
+            SettingsHelper.InitCore(SystemTypes.Accountant, Localizations.Georgia, "AccMaster60", Global.QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName().Version)
         End If
         ' Only the first instance is handed to InitBOSExtension. Later instances do not replace
         ' it.
@@ -116,7 +116,7 @@ Public Class BusinessObjectsServer
         mConnectionsManager.Authenticate(serverName, userName, dbName, password, subSystems, checkSubSystems)
         ' IsLoggedIn is set only if the connections manager's Authenticate returned without
         ' throwing.
-        IsLoggedIn = True
+        Set_IsLoggedIn(True)
     End Sub
 
     Public Function Clone() As BusinessObjectsServer

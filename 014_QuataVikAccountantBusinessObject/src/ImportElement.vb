@@ -82,7 +82,7 @@ Public Class ImportElement
 
         ' Clears both RS login values so that a new database holds no credentials.
         mBOS.RSParams.RSLogin = ""
-        mBOS.RSParams.RSUser() = ""
+        mBOS.RSParams.set_RSUser("")
         params.CheckEntriesCorr = True
         'резервування бази
         params.AutoBackUp = True

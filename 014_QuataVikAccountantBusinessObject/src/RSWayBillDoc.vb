@@ -40,7 +40,7 @@ Public Class RSWayBillDoc
     Public Sub New(ByVal BOS As QuataVik.Core.BusinessObjectsServerBase, IdentityCallBack As QuataVik.Core.GE.RSIdentityCallback, Id As Integer)
         Me.New(BOS)
         ' The client is disposed right after the single load.
-        Using RSClient As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.SmallBufferSize, IdentityCallBack)
+        Using RSClient As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.Small, IdentityCallBack)
             Dim wayBill As eWayBills.WayBill = RSClient.LoadWayBillByID(Id)
             If wayBill IsNot Nothing Then
                 InnerLoad(wayBill)
@@ -95,7 +95,7 @@ Public Class RSWayBillDoc
             Me.InvoiceId = .InvoiceId
             Me.IsConfirmed = .IsConfirmed
             Me.ConfirmationDate = .ConfirmationDate
-            If .TransportCostPayer <> Nothing Then Me.TransportCostPayer = If(.TransportCostPayer = eWayBills.TransportCostPayer.Buyer, eWayBills.TransportCostPayer.Seller, eWayBills.TransportCostPayer.Buyer)
+            If .TransportCostPayer <> Nothing Then Me.TransportCostPayer = If(.TransportCostPayer = Core.GE.Common.GEConst.TransportCostPayer.Buyer, Core.GE.Common.GEConst.TransportCostPayer.Suplier, Core.GE.Common.GEConst.TransportCostPayer.Buyer)
             If .TransportType <> Nothing Then Me.TransportType = .TransportType
             Me.TransportText = .TransportText
             Me.Comment = .Comment
@@ -126,9 +126,9 @@ Public Class RSWayBillDoc
                         .QuantityExt = good.QuantityExt
                         ' Any VAT type other than these two, including an unrecognized one, is
                         ' treated as without VAT.
-                        If good.VATType = eWayBills.VATType.WithInVAT Then
+                        If good.VATType = Core.GE.Common.GEConst.GoodVATType.Ordinary Then
                             .VATType = QuataVik.Core.Resources.CostWithInVAT
-                        ElseIf good.VATType = eWayBills.VATType.ZeroVAT Then
+                        ElseIf good.VATType = Core.GE.Common.GEConst.GoodVATType.Zero Then
                             .VATType = QuataVik.Core.Resources.CostZeroVAT
                         Else
                             .VATType = QuataVik.Core.Resources.CostWithoutVAT

@@ -104,12 +104,12 @@ Namespace Directories
             MyBase.New(BOS)
 
             ' Setting Accounts Types
-            Using provider = BOS.Data().GetSyntheticAccountsTypesDataProviderInnerDir(True)
-                For Each row In provider.Execute()
+            With BOS.Data().GetSyntheticAccountsTypesDataProviderInnerDir(True)
+                For Each row In .Execute()
                     ' Add throws if the type provider returns the same code twice.
                     AccountsTypes.Add(row.Code, row.Caption)
                 Next
-            End Using
+            End With
 
             ' Setting Schema
             Schema = New MetaData.ExtendableRowSchema(GetType(ChartOfAccountsRow))

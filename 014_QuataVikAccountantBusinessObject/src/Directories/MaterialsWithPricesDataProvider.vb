@@ -64,7 +64,7 @@ Public Class MaterialsWithPricesDataProvider
                                "    ( " &
                                "    SELECT MAX(fDATE) AS fMAXDATE, fITEMID " &
                                "    FROM DIRSLOG " &
-                               "    WHERE fID = " & CStr(QuataVik.Core.DirectorySection.Materials) &
+                               "    WHERE fID = " & CStr(CByte(DirectoriesLogID.Material)) &
                                If(Key IsNot Nothing, " AND fITEMID = @MTID ", "") & " " &
                                "   GROUP BY fITEMID " &
                                "    ) "

@@ -682,7 +682,7 @@ Namespace DirectoriesInner
 
             ' This compares the numeric value of the invoice type against 1, 4 and 3. Renumbering
             ' the InvoiceTypes members changes which types offer fixed assets (code 3).
-            If Core.IntegerExtensions.Inlist(CInt(mInvType), {1, 4, 3}) Then
+            If Core.StringExtension.Inlist(CInt(mInvType), {1, 4, 3}) Then
                 MyRow = New Core.DirectoriesInner.CodeCaptionPairsRow
                 MyRow.Code = 3
                 MyRow.Caption = Resources.Resources.FixedAssets

@@ -191,10 +191,9 @@ Namespace Reports
             row.Comment = reader.GetstringNotNull(fCommentOrdinal)
             row.Storage = reader.GetstringNotNull(fStorageOrdinal)
             ' GetInt16 needs fUSERID to be a smallint column; the typed getter does not convert
-            ' other integer types. An empty cache view leaves UserName empty.
-            With BOS.Cache.Users.GetUserView(reader.GetInt16(fUserIdOrdinal))
-                row.UserName = If(.IsNullOrEmpty, "", .Name)
-            End With
+            ' other integer types. An unknown user leaves UserName empty.
+            Dim user As UsersRow = BOS.Cache.Users(reader.GetInt16(fUserIdOrdinal))
+            row.UserName = If(user Is Nothing, "", user.Name)
             row.ChangeDate = reader.GetDateTime(fChangeDateOrdinal)
             row.MTCode = reader.GetstringNotNull(fMTCodeOrdinal)
             row.MTCaption = reader.GetstringNotNull(fMTCaptionOrdinal)

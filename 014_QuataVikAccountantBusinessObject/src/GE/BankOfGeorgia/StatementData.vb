@@ -56,7 +56,7 @@ Namespace GE.BankOfGeorgia
                     Case "StartDate"
                         result.FilterDateFrom = el.InnerText.DDMMYYYYToDate
                     Case "EndDate"
-                        result.FilterDateTo = el.InnerText.DDMMYYToDate
+                        result.FilterDateTo = el.InnerText.DDMMYYYYToDate
                 End Select
             Next
 
