@@ -192,7 +192,7 @@ Namespace Reports
             row.Storage = reader.GetstringNotNull(fStorageOrdinal)
             ' GetInt16 needs fUSERID to be a smallint column; the typed getter does not convert
             ' other integer types. An unknown user leaves UserName empty.
-            Dim user As UsersRow = BOS.Cache.Users(reader.GetInt16(fUserIdOrdinal))
+            Dim user As Core.Directories.UsersRow = BOS.Cache.Users(reader.GetInt16(fUserIdOrdinal))
             row.UserName = If(user Is Nothing, "", user.Name)
             row.ChangeDate = reader.GetDateTime(fChangeDateOrdinal)
             row.MTCode = reader.GetstringNotNull(fMTCodeOrdinal)
