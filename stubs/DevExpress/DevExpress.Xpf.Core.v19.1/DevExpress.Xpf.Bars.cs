@@ -118,7 +118,12 @@ namespace DevExpress.Xpf.Bars
     }
 
     public class BarItemCollection : ObservableCollection<BarItem> { }
-    public class BarItemLinkCollection : ObservableCollection<BarItemLinkBase> { }
+    /// <summary>Links of a bar, group or menu; adding an item adds a new link to it.</summary>
+    public class BarItemLinkCollection : ObservableCollection<BarItemLinkBase>
+    {
+        public BarItemLink Add(BarItem item) { var link = item.CreateLink(); Add(link); return link; }
+        public BarItemLink Insert(int index, BarItem item) { var link = item.CreateLink(); Insert(index, link); return link; }
+    }
 
     /// <summary>A sub menu: its items and item links.</summary>
     [ContentProperty("Items")]

@@ -33,6 +33,8 @@ namespace DevExpress.Xpf.Editors.Settings
     public class ButtonEditSettings : TextEditSettings
     {
         public ButtonInfoCollection Buttons { get; } = new ButtonInfoCollection();
+        public event RoutedEventHandler DefaultButtonClick;
+        public void RaiseDefaultButtonClick() { DefaultButtonClick?.Invoke(this, new RoutedEventArgs()); }
         public bool IsTextEditable { get; set; } = true;
         public bool AllowSpinOnMouseWheel { get; set; }
     }

@@ -160,6 +160,10 @@ namespace DevExpress.Xpf.Editors
         public bool AllowSpinOnMouseWheel { get; set; } = true;
         public CharacterCasing CharacterCasing { get; set; }
 
+        public event SpinEventHandler Spin;
+        /// <summary>Raises Spin; true when a handler took care of it.</summary>
+        protected bool RaiseSpin(bool up) { var e = new SpinEventArgs(up); Spin?.Invoke(this, e); return e.Handled; }
+
         /// <summary>Selects part of the text.</summary>
         public void Select(int start, int length) { SelectionStart = start; SelectionLength = length; }
         public void Clear() { EditValue = null; }
@@ -311,14 +315,11 @@ namespace DevExpress.Xpf.Editors
         public decimal Increment { get; set; } = 1m;
         public bool IsFloatValue { get; set; } = true;
         public bool AllowRoundOutOfRangeValue { get; set; }
-        public event SpinEventHandler Spin;
         public void SpinUp() { DoSpin(true); }
         public void SpinDown() { DoSpin(false); }
         void DoSpin(bool up)
         {
-            var e = new SpinEventArgs(up);
-            Spin?.Invoke(this, e);
-            if (e.Handled) return;
+            if (RaiseSpin(up)) return;
             decimal v = Value + (up ? Increment : -Increment);
             if (MinValue.HasValue && v < MinValue.Value) v = MinValue.Value;
             if (MaxValue.HasValue && v > MaxValue.Value) v = MaxValue.Value;
@@ -381,6 +382,12 @@ namespace DevExpress.Xpf.Editors
         public Color Color { get { return EditValue is Color ? (Color)EditValue : Colors.Transparent; } set { EditValue = value; } }
         public bool ShowMoreColorsButton { get; set; }
         public Color DefaultColor { get; set; }
+        public event RoutedEventHandler ColorChanged;
+        protected override void OnEditValueChanged(object oldValue, object newValue)
+        {
+            base.OnEditValueChanged(oldValue, newValue);
+            ColorChanged?.Invoke(this, new RoutedEventArgs());
+        }
     }
 
     public class PopupColorEdit : PopupBaseEdit

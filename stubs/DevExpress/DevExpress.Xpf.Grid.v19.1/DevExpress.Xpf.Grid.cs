@@ -529,8 +529,9 @@ namespace DevExpress.Xpf.Grid
 
     /// <summary>What grid and tree list share: the rows of ItemsSource that meet the filter, selection, focus,
     /// cell values (bound and unbound), summaries, sorting and grouping state, and layout saving.</summary>
-    public abstract class DataControlBase : Control
+    public abstract class DataControlBase : Control, INotifyPropertyChanged
     {
+        public event PropertyChangedEventHandler PropertyChanged;
         public const int InvalidRowHandle = int.MinValue;
         public const int AutoFilterRowHandle = int.MinValue + 2;
         public const int NewItemRowHandle = int.MinValue + 1;
@@ -639,6 +640,7 @@ namespace DevExpress.Xpf.Grid
                 if (ev == null || ev.Fit(item)) rows.Add(item);
             }
             OnRowsChanged();
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("VisibleRowCount"));
         }
 
         internal virtual void OnRowsChanged() { }
@@ -876,7 +878,6 @@ namespace DevExpress.Xpf.Grid
         public GridSummaryItemCollection GroupSummary { get { return groupSummary; } }
         internal override IEnumerable<ColumnBase> ColumnsCore { get { return columns; } }
         internal override IEnumerable<SummaryItemBase> TotalSummaryCore { get { return totalSummary; } }
-        public new GridViewBase View { get { return (GridViewBase)base.View; } set { base.View = value; } }
         public event RoutedEventHandler GroupCountChanged;
         internal override void OnGroupCountChanged() { GroupCountChanged?.Invoke(this, new RoutedEventArgs()); }
     }
@@ -931,7 +932,7 @@ namespace DevExpress.Xpf.Grid
         public bool ShowColumnHeaders { get; set; } = true;
         public bool UseIndicatorForSelection { get; set; } = true;
         public ScrollBarVisibility VerticalScrollbarVisibility { get; set; } = ScrollBarVisibility.Auto;
-        public bool IsColumnChooserVisible { get; private set; }
+        public bool IsColumnChooserVisible { get; set; }
         public bool AutoWidth { get; set; }
         public bool IsColumnMenuEnabled { get; set; } = true;
         public bool IsRowCellMenuEnabled { get; set; } = true;

@@ -248,8 +248,10 @@ namespace DevExpress.XtraReports.UI
         public Margins Margins { get { return printingSystem.PageSettings.Margins; } set { printingSystem.PageSettings.Margins = value; } }
         public PaperKind PaperKind { get { return printingSystem.PageSettings.PaperKind; } set { printingSystem.PageSettings.PaperKind = value; } }
         public bool Landscape { get { return printingSystem.PageSettings.Landscape; } set { printingSystem.PageSettings.Landscape = value; } }
-        public int PageWidth { get { return printingSystem.PageSettings.PaperSize.Width; } }
-        public int PageHeight { get { return printingSystem.PageSettings.PaperSize.Height; } }
+        int pageWidth = -1, pageHeight = -1;
+        /// <summary>Page size in hundredths of an inch: set for a custom paper, else that of the paper kind.</summary>
+        public int PageWidth { get { return pageWidth >= 0 ? pageWidth : printingSystem.PageSettings.PaperSize.Width; } set { pageWidth = value; } }
+        public int PageHeight { get { return pageHeight >= 0 ? pageHeight : printingSystem.PageSettings.PaperSize.Height; } set { pageHeight = value; } }
         public string Version { get; set; }
         public string DisplayName { get; set; }
         public XRControlStyleCollection StyleSheet { get; } = new XRControlStyleCollection();

@@ -153,7 +153,15 @@ namespace DevExpress.Spreadsheet
         public Cell this[int index] { get { return Worksheet.Cells[TopRowIndex + index / ColumnCount, LeftColumnIndex + index % ColumnCount]; } }
         public Cell this[int row, int column] { get { return Worksheet.Cells[TopRowIndex + row, LeftColumnIndex + column]; } }
 
-        IEnumerable<CellData> Data { get { foreach (var c in this) yield return Worksheet.Data(c.RowIndex, c.ColumnIndex); } }
+        /// <summary>The cells a setting goes to: every cell of a small range; of a large one (whole rows or columns), the cells in use.</summary>
+        IEnumerable<CellData> Data
+        {
+            get
+            {
+                if ((long)RowCount * ColumnCount <= 100000) return this.Select(c => Worksheet.Data(c.RowIndex, c.ColumnIndex)).ToList();
+                return Worksheet.cells.Where(kv => kv.Key.Item1 >= TopRowIndex && kv.Key.Item1 <= BottomRowIndex && kv.Key.Item2 >= LeftColumnIndex && kv.Key.Item2 <= RightColumnIndex).Select(kv => kv.Value).ToList();
+            }
+        }
         CellData First { get { return Worksheet.Data(TopRowIndex, LeftColumnIndex); } }
 
         public CellValue Value { get { return First.Value; } set { foreach (var d in Data) { d.Value = value ?? CellValue.Empty; d.Formula = null; } } }
@@ -288,23 +296,28 @@ namespace DevExpress.Spreadsheet
         public void Unhide(int first, int last) { for (int i = first; i <= last; i++) sheet.hiddenRows.Remove(i); }
     }
 
-    public class Column
+    /// <summary>A whole column; its width (pixels, 7 to a character) is kept by the worksheet.</summary>
+    public class Column : Range
     {
-        internal Column(int index) { Index = index; }
-        public int Index { get; private set; }
-        public double Width { get; set; } = 64;
+        readonly ColumnCollection owner;
+        internal Column(Worksheet sheet, ColumnCollection owner, int index) : base(sheet, 0, index, Worksheet.MaxRow, index) { this.owner = owner; }
+        public int Index { get { return LeftColumnIndex; } }
+        public double Width { get { double w; return owner.widths.TryGetValue(Index, out w) ? w : 64; } set { owner.widths[Index] = value; } }
         public double WidthInCharacters { get { return Width / 7.0; } set { Width = value * 7.0; } }
-        public bool Visible { get; set; } = true;
-        public void AutoFit() { }
+        public bool Visible { get { return !owner.hidden.Contains(Index); } set { if (value) owner.hidden.Remove(Index); else owner.hidden.Add(Index); } }
+        public void AutoFit() { AutoFitColumns(); }
     }
 
     public class ColumnCollection
     {
-        readonly Dictionary<int, Column> columns = new Dictionary<int, Column>();
-        public Column this[int index] { get { Column c; if (!columns.TryGetValue(index, out c)) columns[index] = c = new Column(index); return c; } }
+        readonly Worksheet sheet;
+        internal readonly Dictionary<int, double> widths = new Dictionary<int, double>();
+        internal readonly HashSet<int> hidden = new HashSet<int>();
+        internal ColumnCollection(Worksheet sheet) { this.sheet = sheet; }
+        public Column this[int index] { get { return new Column(sheet, this, index); } }
         public Column this[string name] { get { return this[Worksheet.ColumnIndex(name.Trim('$'))]; } }
-        public int Count { get { return columns.Count == 0 ? 0 : columns.Keys.Max() + 1; } }
-        public void AutoFit(int first, int last) { }
+        public int Count { get { return sheet.cells.Count == 0 ? 0 : sheet.cells.Keys.Max(k => k.Item2) + 1; } }
+        public void AutoFit(int first, int last) { for (int i = first; i <= last; i++) this[i].AutoFit(); }
     }
 
     public class PageBreaksCollection : List<int> { }
@@ -380,7 +393,7 @@ namespace DevExpress.Spreadsheet
         internal Worksheet(IWorkbook workbook, string name)
         {
             Workbook = workbook; Name = name;
-            Cells = new CellCollection(this); Range = new RangeProvider(this); Rows = new RowCollection(this);
+            Cells = new CellCollection(this); Range = new RangeProvider(this); Rows = new RowCollection(this); Columns = new ColumnCollection(this);
         }
 
         public IWorkbook Workbook { get; private set; }
@@ -389,7 +402,7 @@ namespace DevExpress.Spreadsheet
         public CellCollection Cells { get; private set; }
         public RangeProvider Range { get; private set; }
         public RowCollection Rows { get; private set; }
-        public ColumnCollection Columns { get; } = new ColumnCollection();
+        public ColumnCollection Columns { get; private set; }
         public Range this[string reference] { get { return Parse(reference); } }
         public PageBreaksCollection HorizontalPageBreaks { get; } = new PageBreaksCollection();
         public PageBreaksCollection VerticalPageBreaks { get; } = new PageBreaksCollection();
@@ -559,7 +572,9 @@ namespace DevExpress.Spreadsheet
         CustomFunctionCollection CustomFunctions { get; }
         DocumentSettings DocumentSettings { get; }
         DocumentOptions Options { get; }
+        void LoadDocument(string fileName);
         void LoadDocument(string fileName, DocumentFormat format);
+        void SaveDocument(string fileName);
         void LoadDocument(Stream stream, DocumentFormat format);
         void SaveDocument(string fileName, DocumentFormat format);
         void SaveDocument(Stream stream, DocumentFormat format);
@@ -587,6 +602,8 @@ namespace DevExpress.Spreadsheet
         public void Calculate() { }
         public void CreateNewDocument() { Worksheets.Clear(); DefinedNames.Clear(); Worksheets.Add(); CurrentFileName = null; }
 
+        public void LoadDocument(string fileName) { LoadDocument(fileName, DocumentFormat.Xlsx); }
+        public void SaveDocument(string fileName) { SaveDocument(fileName, DocumentFormat.Xlsx); }
         public void SaveDocument(string fileName, DocumentFormat format) { using (var f = File.Create(fileName)) SaveDocument(f, format); CurrentFileName = fileName; }
         public void LoadDocument(string fileName, DocumentFormat format) { using (var f = File.OpenRead(fileName)) LoadDocument(f, format); CurrentFileName = fileName; }
 
