@@ -902,7 +902,7 @@ Public Class AsTableReportTree
         xrep.RepPageFooter.Height = 0
         ' This size is set even when no date is printed, so the page number box always starts 313
         ' from the left.
-        pgInfo2.Size = New Size(313, 23)
+        pgInfo2.Size = New System.Drawing.Size(313, 23)
 
         If pi.PrintDate Then
             xrep.RepPageFooter.Controls.AddRange(New XRPageInfo() {pgInfo2})

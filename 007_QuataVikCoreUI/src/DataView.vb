@@ -1077,7 +1077,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
     Protected Overridable Function AddNew(ByRef Value As String, ByRef Comment As String, Owner As Windows.Window, Top As Double, Left As Double) As Boolean Implements IDataView.AddNew
         Throw New NotImplementedException
     End Function
-    Protected Overridable Function Edit(ByRef Value As String, ByRef Comment As String, Owner As Windows.Window, Top As Double, Left As Double) As Boolean
+    Protected Overridable Function Edit(ByRef Value As String, ByRef Comment As String, Owner As Windows.Window, Top As Double, Left As Double) As Boolean Implements IDataView.Edit
         Throw New NotImplementedException
     End Function
     Protected Overridable Function FilteredSearch(ByRef Value As String, ByRef Comment As String, Owner As Windows.Window, Top As Double, Left As Double) As Boolean Implements IDataView.FilteredSearch

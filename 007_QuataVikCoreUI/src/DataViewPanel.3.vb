@@ -208,7 +208,7 @@ Partial Public Class DataViewPanel
 
 
     Private Sub ShowColumnChooser(sender As Object, e As ItemClickEventArgs)
-        ShowColumnChooser(Grid, Nothing)
+        ShowColumnChooser(Grid, CObj(Nothing))
     End Sub
 
 

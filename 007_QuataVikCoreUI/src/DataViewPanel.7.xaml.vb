@@ -76,7 +76,7 @@ Partial Public Class DataViewPanel
         End If
 
         AddHandler dv.WindowValidation, AddressOf ValidateDialog
-        dv.Caption = Resources.SelectColumns
+        dv.Caption = Core.Resources.SelectColumns
         dv.LayoutControl.Children.Add(lstColumns)
 
         If dv.ShowDialog() Then

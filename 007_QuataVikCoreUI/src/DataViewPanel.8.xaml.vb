@@ -429,7 +429,7 @@ Partial Public Class DataViewPanel
                         CopyFilterString(Nothing, Nothing)
 
                     ElseIf itm Is cmdColumnChooser Then
-                        ShowColumnChooser(Grid, Nothing)
+                        ShowColumnChooser(Grid, CObj(Nothing))
 
                     ElseIf itm Is btnFilterSelected OrElse itm Is btnFilterSelectedData Then
 

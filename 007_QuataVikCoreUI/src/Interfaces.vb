@@ -395,6 +395,10 @@ Public Interface IDataView
     ''' Value and Comment are ByRef, so the chosen entry can be written back to the caller.
     ''' </summary>
     Function FilteredSearch(ByRef Value As String, ByRef Comment As String, ByVal Owner As Window, ByVal Top As Double, ByVal Left As Double) As Boolean
+    ''' <summary>
+    ''' Value and Comment are ByRef, so the edited entry can be written back to the caller.
+    ''' </summary>
+    Function Edit(ByRef Value As String, ByRef Comment As String, ByVal Owner As Window, ByVal Top As Double, ByVal Left As Double) As Boolean
     Function GetRowByValue(ByVal Value As String) As Object
     ''' <summary>
     ''' What the drop-down editors offer for this view: adding or editing an entry, a filtered
