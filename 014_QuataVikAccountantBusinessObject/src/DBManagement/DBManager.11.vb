@@ -332,7 +332,7 @@ Namespace DBManagement
                         ' Drafts keep lSum at 0. A draft whose Summ is 150 is therefore stored
                         ' with Summ 0.
                         If Not .IsDraft Then
-                            ' Manually edited entries are totalled from the stored entry rows
+                            ' Manually edited and processed system entries are totalled from the stored entry rows
                             ' (SummNCC). Otherwise the revaluation rows are used. For example,
                             ' rows of 100 and -30 give 70.
                             If .EntryState = EntryStates.ManualEdited OrElse .EntryState = EntryStates.SystemGenerated_Processed Then
