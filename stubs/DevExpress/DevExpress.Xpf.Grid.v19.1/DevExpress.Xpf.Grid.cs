@@ -807,6 +807,13 @@ namespace DevExpress.Xpf.Grid
         public void SortBy(ColumnBase column, ColumnSortOrder order, int sortIndex) { SortBy(column, order); column.SortIndex = sortIndex; }
         public void ClearSorting() { foreach (var c in ColumnsCore) { c.SortOrder = ColumnSortOrder.None; c.SortIndex = -1; } sortInfo.Clear(); }
         public void GroupBy(string fieldName) { var c = FindColumn(fieldName); if (c != null) GroupBy(c); }
+        /// <summary>Groups by the field; merged with the previous grouping it takes that group's level (no merged rows are drawn here).</summary>
+        public void GroupBy(string fieldName, bool mergeWithPreviousGroup)
+        {
+            var c = FindColumn(fieldName);
+            if (c == null) return;
+            GroupBy(c, mergeWithPreviousGroup && GroupCount > 0 ? GroupCount - 1 : GroupCount);
+        }
         public void GroupBy(ColumnBase column) { GroupBy(column, GroupCount); }
         public void GroupBy(ColumnBase column, int groupIndex)
         {
@@ -1178,7 +1185,12 @@ namespace DevExpress.Xpf.Grid
         public ImageSource Image { get; set; }
         public void ExpandAll() { IsExpanded = true; foreach (var n in nodes) n.ExpandAll(); }
         public void CollapseAll() { IsExpanded = false; foreach (var n in nodes) n.CollapseAll(); }
-        internal IEnumerable<TreeListNode> DepthFirst() { yield return this; foreach (var n in nodes) foreach (var d in n.DepthFirst()) yield return d; }
+        internal IEnumerable<TreeListNode> DepthFirst(bool visibleOnly = false)
+        {
+            yield return this;
+            if (visibleOnly && !IsExpanded) yield break;
+            foreach (var n in nodes) foreach (var d in n.DepthFirst(visibleOnly)) yield return d;
+        }
     }
 
     public class TreeListNodeCollection : ObservableCollection<TreeListNode> { }
@@ -1188,7 +1200,10 @@ namespace DevExpress.Xpf.Grid
     {
         readonly List<TreeListNode> all; int pos = -1;
         public TreeListNodeIterator(TreeListNode node) : this(new[] { node }) { }
-        public TreeListNodeIterator(IEnumerable<TreeListNode> nodes) { all = nodes.SelectMany(n => n.DepthFirst()).ToList(); }
+        public TreeListNodeIterator(IEnumerable<TreeListNode> nodes) : this(nodes, false) { }
+        /// <summary>With visibleOnly, the children of collapsed nodes are skipped.</summary>
+        public TreeListNodeIterator(IEnumerable<TreeListNode> nodes, bool visibleOnly) { all = nodes.SelectMany(n => n.DepthFirst(visibleOnly)).ToList(); }
+        public TreeListNodeIterator(TreeListNode node, bool visibleOnly) : this(new[] { node }, visibleOnly) { }
         public TreeListNode Current { get { return pos >= 0 && pos < all.Count ? all[pos] : null; } }
         object IEnumerator.Current { get { return Current; } }
         public bool MoveNext() { return ++pos < all.Count; }
