@@ -429,7 +429,7 @@ Partial Public Class AsReportViewer
                         ' A row with no preview at all is reported as a missing print template
                         ' under that row's ISN.
                         If IsNothing(preview) Then
-                            Throw New DocumentPreviewException(My.Resources.PrintTemplateNotFound, rows(ind))
+                            Throw New DocumentPreviewException(My.Resources.PrintTemplateNotFound, CType(rows(ind), Guid))
                         Else
                             attachedFiles.Add(preview.ToString())
                             hasDoc = True

@@ -56,8 +56,8 @@ Public Class BarcodeFromb2bCloudDialogWindow
         TitleLabel.HorizontalAlignment = HorizontalAlignment.Left
         TitleLabel.Width = SizeCalculator.Width(590)
         TitleLabel.Height = SizeCalculator.Height(50)
-        AddControl(CloudImage, "CloudImage", , ImageEdit)
-        AddControl(CloudImage, "Title", , TitleLabel)
+        AddControl(CloudImage, "CloudImage", "", ImageEdit)
+        AddControl(CloudImage, "Title", "", TitleLabel)
         '---------------------------
         Dim TextGroup = AddHorizontalLayoutGroup()
         Dim DescriptionLabel As New Windows.Controls.Label
@@ -75,7 +75,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
         DescriptionLabel.Margin = New System.Windows.Thickness(150, 0, 0, 0)
         DescriptionLabel.Width = SizeCalculator.Width(550)
         DescriptionLabel.Height = SizeCalculator.Height(120)
-        AddControl(TextGroup, "Text", , DescriptionLabel)
+        AddControl(TextGroup, "Text", "", DescriptionLabel)
         '-----------------------
         Dim ImageGroup = AddHorizontalLayoutGroup()
         Dim ScаnBarcodeImage As New DevExpress.Xpf.Editors.ImageEdit()
@@ -86,7 +86,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
         ScаnBarcodeImage.Margin = New System.Windows.Thickness(290, 0, 0, 0)
         ScаnBarcodeImage.Height = 179
         ScаnBarcodeImage.Width = 459
-        AddControl(ImageGroup, "ScаnBarcode", , ScаnBarcodeImage)
+        AddControl(ImageGroup, "ScаnBarcode", "", ScаnBarcodeImage)
         '-----------------------
         Dim FillBarcodeGroup = AddHorizontalLayoutGroup()
         Dim BarCodeLabel = New Windows.Controls.Label
@@ -103,7 +103,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
         BarCodeLabel.Margin = New System.Windows.Thickness(279, -35, 0, 0)
         BarCodeLabel.Width = SizeCalculator.Width(250)
         BarCodeLabel.Height = SizeCalculator.Height(50)
-        AddControl(FillBarcodeGroup, "BarCodeText", , BarCodeLabel)
+        AddControl(FillBarcodeGroup, "BarCodeText", "", BarCodeLabel)
         '-----------------------
         '-----------------------
         Dim BarcodeGroup = AddVerticalLayoutGroup()
@@ -122,7 +122,7 @@ Public Class BarcodeFromb2bCloudDialogWindow
             .Width = 130,
             .Foreground = Windows.Media.Brushes.Blue}
         statusLabel.Content = statusTextBlock
-        AddControl(BCGroup, "StatusText", , statusLabel)
+        AddControl(BCGroup, "StatusText", "", statusLabel)
 
         Dim CheckGroup = AddHorizontalLayoutGroup(BarcodeGroup)
         CheckGroup.Margin = New System.Windows.Thickness(72, 0, 0, 0)

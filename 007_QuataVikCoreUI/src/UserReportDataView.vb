@@ -26,7 +26,7 @@ Public Class UserReportDataView
         ' A definition column is added only when the provider exposes it, or when the schema has
         ' it as a Column or Expression source. Any other column is skipped without error.
         For Each c As Core.MetaData.UserReportColumn In UserRepDef.UserReportColumns
-            Dim dp As IDataView.DataColumn = Nothing
+            Dim dp As Core.DataColumn = Nothing
             Dim dps As Core.MetaData.ExtendableRowColumn = Nothing
 
             If DataProvider.Columns.TryGetValue(c.Name, dp) Then
