@@ -218,7 +218,7 @@ Public Class ErrorWindow
             ' mailto URI.
             body = body.Replace(vbLf, "%0A")
 
-            Diagnostics.Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", supportEmail, subject, body))
+            System.Diagnostics.Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", supportEmail, subject, body))
         Catch ex As Exception
             'do nothing
         End Try

@@ -65,7 +65,7 @@ Public MustInherit Class DirectoriesLogBaseDataView
     Protected Overrides Sub BeforeLoadData(dvp As DataViewPanel)
         With dvp
             ' Newest entries first by default, but only when the user has not chosen a sort.
-            If Not .IsSorted Then .ColumnSortOrder("Date") = Data.ColumnSortOrder.Descending
+            If Not .IsSorted Then .ColumnSortOrder("Date") = DevExpress.Data.ColumnSortOrder.Descending
             ' The caption is rebuilt only for the active panel. Inactive panels keep the text they
             ' had.
             If .IsActive Then mCaption = GetCaption()
@@ -113,7 +113,7 @@ Public Class DocumentLogDataView
     End Sub
     Protected Overrides Sub BeforeLoadData(dvp As DataViewPanel)
         With dvp
-            If Not .IsSorted Then .ColumnSortOrder("Date") = Data.ColumnSortOrder.Descending
+            If Not .IsSorted Then .ColumnSortOrder("Date") = DevExpress.Data.ColumnSortOrder.Descending
             If .IsActive Then
                 Try
                     mCaption = String.Format(Core.Resources.DocumentLogCaption, Settings.HostingEnvironment.getDocumentDescription(ISN))
