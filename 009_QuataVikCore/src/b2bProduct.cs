@@ -45,7 +45,7 @@ namespace QuataVik.Core
       Guid = Guid.Empty;
       IsService = false;
       IsWebAccess = true;
-      State = ProductState.Plan;
+      State = ProductState.Basic;
       CPACode = "";
       Category = "";
       Description = "";
@@ -240,7 +240,7 @@ namespace QuataVik.Core
       if (IsClosed)
         product.State = ProductState.Closed;
       else
-        product.State = ProductState.Plan;
+        product.State = ProductState.Basic;
 
       // Fill Units
       if (ProductUnits.Count > 0)

@@ -372,7 +372,7 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			foreach (QuataVik.b2b.DocumentType d in Enum.GetValues(typeof(QuataVik.b2b.DocumentType))) {
 				CodeCaptionPairsRow r = new CodeCaptionPairsRow();
-				if (d != QuataVik.b2b.DocumentType.Unknown) {
+				if (d != QuataVik.b2b.DocumentType.Undefined) {
 					// The code is left-padded to two digits, so 3 becomes "03" and 12 stays "12".
 					r.Code = ("0" + Convert.ToString(Convert.ToInt16(d))).RightAlign(2);
 					r.Caption = QuataVik.Core.b2bClient.b2bDocumentsDataProviderBase.GetDocTypeName(d);
@@ -403,9 +403,9 @@ namespace QuataVik.Core.DirectoriesInner
 		{
 			foreach (QuataVik.b2b.DocumentState d in Enum.GetValues(typeof(QuataVik.b2b.DocumentState))) {
 				CodeCaptionPairsRow r = new CodeCaptionPairsRow();
-				if (d != QuataVik.b2b.DocumentState.None) {
+				if (d != QuataVik.b2b.DocumentState.Undefined) {
 					// Incoming lists leave out Sent and Draft.
-					if (IsOutgoing || (d != QuataVik.b2b.DocumentState.Sent && d != QuataVik.b2b.DocumentState.Draft)) {
+					if (IsOutgoing || (d != QuataVik.b2b.DocumentState.Sent && d != QuataVik.b2b.DocumentState.Proposed)) {
 						// The code is the value returned by Decodeb2bDocState, while the caption
 						// is looked up from the raw enum value.
 						r.Code = Convert.ToString((short)BOS.CSBase().Decodeb2bDocState(d));

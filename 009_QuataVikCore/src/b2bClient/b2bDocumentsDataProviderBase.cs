@@ -133,8 +133,8 @@ namespace QuataVik.Core.b2bClient
 								// updated so the row shows the new state.
 								if (item.State == DocumentState.Pending)
 								{
-									client.ChangeDocumentState(actorId, item.Id, DocumentState.NotProcessed);
-									item.State = DocumentState.NotProcessed;
+									client.ChangeDocumentState(actorId, item.Id, DocumentState.Sent);
+									item.State = DocumentState.Sent;
 								}
 								Rows.Add(CreateRow(item));
 							}
@@ -142,15 +142,15 @@ namespace QuataVik.Core.b2bClient
 
 						// A NotProcessed filter also covers items still Pending. They are fetched
 						// with a second call and converted, so they appear in the same list.
-						if (DocState == DocumentState.NotProcessed)
+						if (DocState == DocumentState.Sent)
 						{
 							docs = client.GetIncomingDocuments(actorId, StartDate, EndDate, GetDocTypeFlag(), (short)DocumentState.Pending);
 							if (docs != null)
 							{
 								foreach (var item in docs)
 								{
-									client.ChangeDocumentState(actorId, item.Id, DocumentState.NotProcessed);
-									item.State = DocumentState.NotProcessed;
+									client.ChangeDocumentState(actorId, item.Id, DocumentState.Sent);
+									item.State = DocumentState.Sent;
 									Rows.Add(CreateRow(item));
 								}
 							}								
@@ -167,12 +167,12 @@ namespace QuataVik.Core.b2bClient
 								// Orders have no server-side state filter. Under a NotProcessed
 								// filter, Pending orders also pass, and they are converted on the
 								// spot.
-								if (((DocState == DocumentState.Undefined) || (DocState == (DocumentState)item.State) || ((DocState == DocumentState.NotProcessed) && (item.State == PurchaseOrderState.Pending))))
+								if (((DocState == DocumentState.Undefined) || (DocState == (DocumentState)item.State) || ((DocState == DocumentState.Sent) && (item.State == PurchaseOrderState.Pending))))
 								{
 									if (item.State == PurchaseOrderState.Pending)
 									{
-										client.ChangePurchaseOrderState(actorId, item.Id, PurchaseOrderState.NotProcessed);
-										item.State = PurchaseOrderState.NotProcessed;
+										client.ChangePurchaseOrderState(actorId, item.Id, PurchaseOrderState.Sent);
+										item.State = PurchaseOrderState.Sent;
 									}
 									Rows.Add(CreateRow(item));
 								}
@@ -218,7 +218,7 @@ namespace QuataVik.Core.b2bClient
 				if (((DocType == DocumentType.Undefined) || (DocType == item.Type)) &&
 					(!StartDate.HasValue || (item.CreationDate.Date >= StartDate.Value)) &&
 					(!EndDate.HasValue || (item.CreationDate.Date <= EndDate.Value)) &&
-					((DocState == DocumentState.Undefined) || (DocState == item.State) || (!mIsOutgoing && (DocState == DocumentState.NotProcessed) && (item.State == DocumentState.Pending))))
+					((DocState == DocumentState.Undefined) || (DocState == item.State) || (!mIsOutgoing && (DocState == DocumentState.Sent) && (item.State == DocumentState.Pending))))
 				{
 					Rows.Add(CreateRow(item));
 				}				
@@ -228,7 +228,7 @@ namespace QuataVik.Core.b2bClient
 				if (((DocType == DocumentType.Undefined) || (DocType == DocumentType.PurchaseOrder)) &&
 					(!StartDate.HasValue || (order.CreationDate.Date >= StartDate.Value)) &&
 					(!EndDate.HasValue || (order.CreationDate.Date <= EndDate.Value)) &&
-					((DocState == DocumentState.Undefined) || (DocState == (DocumentState)order.State) || (!mIsOutgoing && (DocState == DocumentState.NotProcessed) && (order.State == PurchaseOrderState.Pending))))
+					((DocState == DocumentState.Undefined) || (DocState == (DocumentState)order.State) || (!mIsOutgoing && (DocState == DocumentState.Sent) && (order.State == PurchaseOrderState.Pending))))
 				{
 					Rows.Add(CreateRow(order));
 				}
@@ -357,7 +357,7 @@ namespace QuataVik.Core.b2bClient
 			{
 				case DocumentType.WayBill:
 					return Resources.InvoiceForPay;
-				case DocumentType.Invoice:
+				case DocumentType.InvoiceForPayment:
 					return Resources.Invoice;
 				case DocumentType.PurchaseOrder:
 					return Resources.PurchaseOrder;

@@ -53,8 +53,8 @@ namespace QuataVik.Core.b2bClient
 					// NotProcessed on the service.
 					if (item.State == PurchaseOrderState.Pending)
 					{
-						client.ChangePurchaseOrderState(actorId, order.Id, PurchaseOrderState.NotProcessed);						
-						order.State = PurchaseOrderState.NotProcessed;
+						client.ChangePurchaseOrderState(actorId, order.Id, PurchaseOrderState.Sent);						
+						order.State = PurchaseOrderState.Sent;
 					}
 					else
 					{
