@@ -1242,7 +1242,7 @@ namespace DevExpress.Xpf.Grid
         IEnumerable<TreeListNode> AllNodes { get { return Nodes.SelectMany(n => n.DepthFirst()); } }
 
         public event DevExpress.Xpf.Grid.TreeList.TreeListNodeEventHandler NodeCheckStateChanged;
-        public event DevExpress.Xpf.Grid.TreeList.TreeListCellValueChangedEventHandler CellValueChanged;
+        public new event DevExpress.Xpf.Grid.TreeList.TreeListCellValueChangedEventHandler CellValueChanged;
         public event TreeListCustomSummaryEventHandler CustomSummary;
         public event TreeListUnboundColumnDataEventHandler CustomUnboundColumnData;
 
