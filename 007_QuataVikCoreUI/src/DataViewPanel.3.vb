@@ -534,7 +534,7 @@ Partial Public Class DataViewPanel
             ElseIf Grid.View Is xTreeView Then
                 vtype = DataViewTypes.TreeView
             ElseIf Grid.View Is xCardView Then
-                vtype = DataViewTypes.Cards
+                vtype = DataViewTypes.CardView
             Else
                 ' Any view other than the three known ones is saved as a table layout.
                 vtype = DataViewTypes.TableView
@@ -619,7 +619,7 @@ Partial Public Class DataViewPanel
                             Grid.View = xTreeView
                         End If
 
-                    Case DataViewTypes.Cards
+                    Case DataViewTypes.CardView
                         If Grid.View IsNot xCardView Then
                             Grid.View = xCardView
                         End If

@@ -107,12 +107,12 @@ Public Class DropBoxTransferProgressWindow
     Private Sub ConstructUI()
         Select Case Request.Mode
 
-            Case RequestModes.Export
+            Case RequestModes.ExportToDropBox
                 Title() = QuataVik.Core.Resources.ExportToDropBox
                 ' CompSize appears only as a raw number, with no unit added.
                 ProggressInfo.Text = QuataVik.Core.Resources.Database + " - " + Request.DBName + vbNewLine + QuataVik.Core.Resources.Comment + " - " + Request.DBCaption.Trim() + vbNewLine + QuataVik.Core.Resources.File + " - " + Request.FileName + vbNewLine + QuataVik.Core.Resources.CompressedSize + " - " + CStr(Request.CompSize)
 
-            Case RequestModes.Import
+            Case RequestModes.ImportFromDropBox
                 ProggressInfo.Text = QuataVik.Core.Resources.File + " - " + Request.FileName + vbNewLine + QuataVik.Core.Resources.CompressedSize + " - " + CStr(Request.CompSize)
 
         End Select
@@ -152,14 +152,14 @@ Public Class DropBoxTransferProgressWindow
                 ' This must be set before the first await, or a cancel click would not reach
                 ' cts.
                 state = ProgressState.Processing
-                If Request.Mode = RequestModes.Export Then
+                If Request.Mode = RequestModes.ExportToDropBox Then
                     Dim DBFile As String = Processor.BackupPath + "\" + Request.FileName
                     Dim DBListFiles As List(Of String) = Await Processor.PrepareFileForUpload(DBFile, 100000, 10, Me, cts.Token)
                     ' Each Dropbox client is disposed as soon as its transfer call completes.
                     Using client = New DropboxClient(AccessToken)
                         Await (Processor.UploadToDropBox(client, DBListFiles, Request.FileName, Me, cts.Token))
                     End Using
-                ElseIf Request.Mode = RequestModes.Import Then
+                ElseIf Request.Mode = RequestModes.ImportFromDropBox Then
                     Dim DBFiletmp As String = Nothing
                     Using client = New DropboxClient(AccessToken)
                         DBFiletmp = Await (Processor.DownloadFromDropBox(client, Request.FileName, 100000, Me, cts.Token))

@@ -534,14 +534,14 @@ Public Class ImportWindow
             State = 2
             SetButtons()
 
-            ' PreserveState wins over ReregisterAll. RegistredMakeDraft is the fallback, also when
+            ' PreserveState wins over MakeRegistered. MakeDraft is the fallback, also when
             ' all three items are unchecked.
             If BarCheckItemPreserveState.IsChecked Then
                 DocImportMode = Exchange.ImportMode.PreserveState
             ElseIf BarCheckItemReregisterAll.IsChecked Then
-                DocImportMode = Exchange.ImportMode.ReregisterAll
+                DocImportMode = Exchange.ImportMode.MakeRegistered
             Else
-                DocImportMode = Exchange.ImportMode.RegistredMakeDraft
+                DocImportMode = Exchange.ImportMode.MakeDraft
             End If
             worker.RunWorkerAsync(rows)
         Catch ex As Exception

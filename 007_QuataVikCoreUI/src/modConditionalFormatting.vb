@@ -20,7 +20,7 @@ Public Module modConditionalFormatting
                 ' Unique and duplicate rules are stored as top/bottom rules, but the grid has a
                 ' separate condition type for them. They are routed off here, so
                 ' CreateTopBottomCondition never receives them.
-                If TopBottomCondition.InnerTopBottomRule() = AsTopBottomRule.DuplicateValues OrElse TopBottomCondition.InnerTopBottomRule() = AsTopBottomRule.UniqueValues Then
+                If TopBottomCondition.InnerTopBottomRule() = AsTopBottomRule.Duplicate OrElse TopBottomCondition.InnerTopBottomRule() = AsTopBottomRule.Unique Then
                     Dim devCondition As UniqueDuplicateRuleFormatCondition = CreateUniqueDuplicateCondition(TopBottomCondition)
                     converted.Add(devCondition)
                 Else
@@ -77,9 +77,9 @@ Public Module modConditionalFormatting
             If typedCond.Expression <> "" Then .Expression = typedCond.Expression
             If typedCond.FieldName <> "" Then .FieldName = typedCond.FieldName
             .ApplyToRow = typedCond.ApplyToRow
-            ' The custom format is used only for UserDefined with a CustomFormat present.
+            ' The custom format is used only for Custom with a CustomFormat present.
             ' Otherwise the enum member name is handed to the grid as a predefined format name.
-            If typedCond.InnerFormatName() = PredefinedFormatNames.UserDefined AndAlso Not IsNothing(typedCond.CustomFormat) Then
+            If typedCond.InnerFormatName() = PredefinedFormatNames.Custom AndAlso Not IsNothing(typedCond.CustomFormat) Then
                 Dim devFormat As DevExpress.Xpf.Core.ConditionalFormatting.Format = CreateDevExFormat(typedCond.CustomFormat)
                 .Format = devFormat
             Else
@@ -103,20 +103,20 @@ Public Module modConditionalFormatting
                     .Rule = TopBottomRule.AboveAverage
                 Case AsTopBottomRule.BelowAverage
                     .Rule = TopBottomRule.BelowAverage
-                Case AsTopBottomRule.BottomValues
+                Case AsTopBottomRule.BottomItems
                     .Rule = TopBottomRule.BottomItems
                     .Threshold = condition.CountOrPercent
                 Case AsTopBottomRule.BottomPercent
                     .Rule = TopBottomRule.BottomPercent
                     .Threshold = condition.CountOrPercent
-                Case AsTopBottomRule.TopValues
+                Case AsTopBottomRule.TopItems
                     .Rule = TopBottomRule.TopItems
                     .Threshold = condition.CountOrPercent
                 Case AsTopBottomRule.TopPercent
                     .Rule = TopBottomRule.TopPercent
                     .Threshold = condition.CountOrPercent
             End Select
-            If condition.InnerFormatName() = PredefinedFormatNames.UserDefined AndAlso Not IsNothing(condition.CustomFormat) Then
+            If condition.InnerFormatName() = PredefinedFormatNames.Custom AndAlso Not IsNothing(condition.CustomFormat) Then
                 Dim devFormat As DevExpress.Xpf.Core.ConditionalFormatting.Format = CreateDevExFormat(condition.CustomFormat)
                 .Format = devFormat
             Else
@@ -130,12 +130,12 @@ Public Module modConditionalFormatting
         With UniqueDuplicateRuleFormatCondition
             If Condition.FieldName <> "" Then .FieldName = Condition.FieldName
             ' Only UniqueValues maps to Unique; every other rule value becomes Duplicate.
-            If Condition.InnerTopBottomRule() = AsTopBottomRule.UniqueValues Then
+            If Condition.InnerTopBottomRule() = AsTopBottomRule.Unique Then
                 .Rule = UniqueDuplicateRule.Unique
             Else
                 .Rule = UniqueDuplicateRule.Duplicate
             End If
-            If Condition.InnerFormatName() = PredefinedFormatNames.UserDefined AndAlso Not IsNothing(Condition.CustomFormat) Then
+            If Condition.InnerFormatName() = PredefinedFormatNames.Custom AndAlso Not IsNothing(Condition.CustomFormat) Then
                 Dim devFormat As DevExpress.Xpf.Core.ConditionalFormatting.Format = CreateDevExFormat(Condition.CustomFormat)
                 .Format = devFormat
             Else
