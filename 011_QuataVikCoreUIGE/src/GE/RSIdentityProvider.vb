@@ -48,12 +48,12 @@ Namespace GE
         Private Sub ShowUI()
             ' Prefilled with the name remembered for the current user id. On OK both values go
             ' into the session, but only the name is written back per user id.
-            Dim RSWindow As New RSLoginWindow(QuataVik.Core.GE.Common.GECommon.BOSExtension.RSParams.RSUser(Settings.HostingEnvironment.BOS.UserId), Owner)
+            Dim RSWindow As New RSLoginWindow(QuataVik.Core.GE.Common.GECommon.BOSExtension.RSParams.get_RSUser(Settings.HostingEnvironment.BOS.UserId), Owner)
             If RSWindow.ShowDialog Then
                 With Settings.HostingEnvironment.BOS
                     .RSUser = RSWindow.LoginName.Text
                     .RSPassword = RSWindow.Password.Text
-                    QuataVik.Core.GE.Common.GECommon.BOSExtension.RSParams.RSUser(Settings.HostingEnvironment.BOS.UserId) = .RSUser
+                    QuataVik.Core.GE.Common.GECommon.BOSExtension.RSParams.set_RSUser(.RSUser, Settings.HostingEnvironment.BOS.UserId)
                 End With
             End If
         End Sub

@@ -45,7 +45,7 @@ Namespace GE
             LILogin.Label = QuataVik.Core.GE.Resources.RSUser
             LIPassword.Label = QuataVik.Core.Resources.Password
 
-            LoginName.EditValue = GECommon.BOSExtension.RSParams.RSUser(Settings.HostingEnvironment.BOS.UserId)
+            LoginName.EditValue = GECommon.BOSExtension.RSParams.get_RSUser(Settings.HostingEnvironment.BOS.UserId)
 
         End Sub
 
@@ -55,7 +55,7 @@ Namespace GE
         ''' </summary>
         Private Sub OkButton_Click(sender As Object, e As RoutedEventArgs) Handles OkButton.Click
             Try
-                Using client As New eInvoicingClient(eWayBillsClientBufferSize.Large)
+                Using client As New eInvoicingClient(eWayBillsClientBufferSize.Big)
                     client.User = LoginName.Text
                     client.Password = Password.Text
                     If Not client.CheckServiceUser() Then
@@ -116,11 +116,11 @@ Namespace GE
                     End If
                 Else
                     ' Later drop-downs fetch the list with the stored master credentials.
-                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Large)
+                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Big)
                         ServiceUsers = client.GetServiceUsers(MasterLogin, MasterPassword)
                     End Using
                 End If
-                Dim dv As New RSServiceUsersDataView(ServiceUsers)
+                Dim dv As IDataView = New RSServiceUsersDataView(ServiceUsers)
                 Dim mb As New ModalBrowser(dv, False) With {
                     .Top = Top, .Left = Left, .LookUpValue = LoginName.Text, .Owner = Me}
                 If mb.Show(False) Then

@@ -55,7 +55,7 @@ Public Class RSMasterLoginWindow
         Try
 
             LoginName.Text = LoginName.Text.Trim()
-            Using WCFService As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.eWayBills)
+            Using WCFService As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.Big)
                 ' If this call throws, DialogResult is never set and the window stays open. The
                 ' login is stored for next time only after the service accepts it.
                 UsersList = WCFService.GetServiceUsers(LoginName.Text.Trim(), Password.Text)

@@ -76,7 +76,7 @@ Public Class RSServiceUsersManagmentDataView
             TE_CompIP.IsReadOnly = True
             ' Asks the service which IP it sees for this computer. The address is shown read-only
             ' so it can be copied into the IP field.
-            Using WCFService As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.eWayBills)
+            Using WCFService As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.Big)
                 .Value("ComputerIPForRS") = WCFService.WhatIsMyIP()
             End Using
             AddHandler .WindowValidation, AddressOf EditValidation
@@ -95,7 +95,7 @@ Public Class RSServiceUsersManagmentDataView
                 ' A password mismatch throws before the service is called. The catch below then
                 ' marks the dialog invalid so it stays open.
                 Validation(Password, .Value("ConfirmPassword"))
-                Using WCFService As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.eWayBills)
+                Using WCFService As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.Big)
                     ' The update authenticates with the credentials held by the provider, not with
                     ' the sub-user's new password.
                     Result = WCFService.UpdateServiceUser(Provider.Login, Provider.Password, User, Name, UserName, Password)
