@@ -442,6 +442,10 @@ Public Class ParamManager
 	Private Const DefaultBuyerID As Short = 10052
 	Public Const CrImportVATAccountID As Short = 10053
 	Public Const DbImportVATAccountID As Short = 10054
+	''' <summary>
+	''' The calculation period of a document starts by default on the first day of its month
+	''' </summary>
+	Private Const DefDateCalcPeriodIsFirstDayID As Short = 10055
 #End Region
 
 #Region "Constructors"
@@ -2377,6 +2381,15 @@ Public Class ParamManager
 		Set(value As Boolean)
 			SetBoolParam(AllowDiscountInPurchaseID, value)
 		End Set
+	End Property
+	''' <summary>
+	''' A database that has no row for this id yet reads False, as in emergency mode.
+	''' </summary>
+	Public ReadOnly Property DefDateCalcPeriodIsFirstDay As Boolean
+		Get
+			If EmergencyMode OrElse GetParamValue(DefDateCalcPeriodIsFirstDayID) Is Nothing Then Return False
+			Return GetBoolParam(DefDateCalcPeriodIsFirstDayID)
+		End Get
 	End Property
 
 #End Region

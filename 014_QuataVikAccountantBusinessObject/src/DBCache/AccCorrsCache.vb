@@ -10,6 +10,13 @@ Namespace DBCache
 
 		Private AccCorrsList As List(Of AccCorrsRow)
 		Private AccCorrsByPairs As Dictionary(Of String, AccCorrsRow)
+		Private mLoaded As Boolean
+
+		''' <summary>
+		''' While True, the pairs loaded once are kept: lookups skip the stamp check, so no change
+		''' made later in ACCCORRS drops them.
+		''' </summary>
+		Public Property KeepCache As Boolean
 
         Friend Sub New(ByVal BOS as BusinessObjectsServer)
             MyBase.New(BOS)
@@ -56,11 +63,17 @@ Namespace DBCache
 					End While
 				End Using
 			End Using
+			mLoaded = True
 
 			End Sub
 
-		Public Function GetList() As List(Of AccCorrsRow)
+		Private Sub CheckRelevance()
+			If KeepCache AndAlso mLoaded Then Return
 			ReloadIfNecessary()
+		End Sub
+
+		Public Function GetList() As List(Of AccCorrsRow)
+			CheckRelevance()
 
 			Dim listRowsForReturn As New List(Of AccCorrsRow)
 
@@ -77,7 +90,7 @@ Namespace DBCache
 		''' Nothing for an unknown pair.
 		''' </summary>
 		Public Function GetAccCorrByPairs(AccCorrByPairs As AccCorrsRow.AccCorrsRowKey) As AccCorrsRow
-			ReloadIfNecessary()
+			CheckRelevance()
 			Dim key As String = AccCorrByPairs.SyntAcc.TrimEnd & "!" & AccCorrByPairs.CorrSyntAcc.TrimEnd()
 
 			If AccCorrsByPairs.ContainsKey(key) Then

@@ -17,6 +17,7 @@ Namespace DBCache
 		Private AccountsList As New List(Of AccountsCacheRow)
 		Private AccountsByCode As Dictionary(Of String, AccountsCacheRow)
 		Private AccountsTypes As New Dictionary(Of String, String)
+		Private KeptAccounts As New List(Of String)
 
 		Friend mRowSchema As ExtendableRowSchema
 
@@ -209,10 +210,21 @@ Namespace DBCache
 
 		Public Function GetAccountByCode(acc As String, Optional CheckRelevance As Boolean = True) As AccountsCacheRow
 
-			' With CheckRelevance False, the current contents are returned even if stale.
-			If CheckRelevance Then ReloadIfNecessary()
+			' With CheckRelevance False, the current contents are returned even if stale. So are
+			' the accounts kept by CreateCustomCache.
+			If CheckRelevance AndAlso Not KeptAccounts.Contains(acc.Trim) Then ReloadIfNecessary()
 			Return InnerGetAccountByCode(acc)
 		End Function
+
+		''' <summary>
+		''' Loads the chart now and keeps the listed accounts: GetAccountByCode serves them from
+		''' memory afterwards, without the stamp check. The chart holds no dates, so the rows are the
+		''' same whatever periodIsFirstDay says.
+		''' </summary>
+		Public Sub CreateCustomCache(accounts As List(Of String), periodIsFirstDay As Boolean)
+			ReloadIfNecessary()
+			KeptAccounts = (From acc In accounts Select acc.Trim).ToList
+		End Sub
 
 		Private Function InnerGetAccountByCode(acc As String) As AccountsCacheRow
 			' Input is trimmed before lookup. A Nothing code throws NullReferenceException here.

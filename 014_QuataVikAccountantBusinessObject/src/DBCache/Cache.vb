@@ -25,6 +25,7 @@ Public Class Cache
     Private _qntUnitsCache As QntUnitsCache
     Private _analyticGroup1Cache As AnalyticGroup1Cache
     Private _analyticGroup2Cache As AnalyticGroup2Cache
+    Private _assetsCache As AssetsCache
 
     Friend Sub New(ByVal _BOS As BusinessObjectsServer)
         MyBase.New(_BOS)
@@ -162,6 +163,13 @@ Public Class Cache
             _analyticGroup2Cache = New AnalyticGroup2Cache(BOS)
         End If
         Return _analyticGroup2Cache
+    End Function
+
+    Public Function Assets() As AssetsCache
+        If _assetsCache Is Nothing Then
+            _assetsCache = New AssetsCache(BOS)
+        End If
+        Return _assetsCache
     End Function
 
     ''' <summary>

@@ -156,11 +156,11 @@ Partial Public Class DBManager
                 Try
                     mBOS.BeginTrans()
                     '                            ¬ ÆÆ Øª√‹», ∂˘ÌÙ·, ≈„Û¿⁄Æ˜ Æ·Œ∫Øª≈ TransactionΩÆ, ≈·Ì≈ÍË∂‹Ø ÍÀÛÈÆ˘·ÙÍËÌáÛÆ ÈÌÛ˜, ≈Øª‹·Ø ‡Êﬂ Ù˘ËÂÊÆÌ˙ŒÊÌÏ∂È''
-                    mBOS.CacheDB.AccCorrs.KeepCache = True
+                    mBOS.Cache.AccCorrs.KeepCache = True
                     ' The account cache is built only for the listed codes. Both custom caches use
                     ' the first-day flag, which is read once at the start.
-                    mBOS.CacheDB.Accounts.CreateCustomCache(New List(Of String) From {"201", "211"}, _defDateCalcPeriodIsFirstDay)
-                    mBOS.CacheDB.Assets.CreateFASAMSCustomCache(_defDateCalcPeriodIsFirstDay)
+                    mBOS.Cache.Accounts.CreateCustomCache(New List(Of String) From {"201", "211"}, _defDateCalcPeriodIsFirstDay)
+                    mBOS.Cache.Assets.CreateFASAMSCustomCache(_defDateCalcPeriodIsFirstDay)
 
                     '-------------------------------------------------------------------------------------
                     Dim _error As New StoreRequest()
