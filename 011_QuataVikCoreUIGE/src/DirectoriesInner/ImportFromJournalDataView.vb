@@ -14,8 +14,8 @@ Namespace DirectoriesInner
             With MyBase.Columns
                 ' As in the shipping views, Code gives piValueMember and Caption, shown under the
                 ' Name header, gives piCommentMember.
-                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Resources.Code).Source)
-                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
             End With
         End Sub
 

@@ -17,8 +17,8 @@ Namespace DirectoriesInner
             With MyBase.Columns
                 ' The Code column supplies piValueMember and the Caption column, headed Name,
                 ' supplies piCommentMember; the other views here pair them the same way.
-                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Resources.Code).Source)
-                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
             End With
         End Sub
 
@@ -43,8 +43,8 @@ Namespace DirectoriesInner
         Public Sub New()
             MyBase.DataProvider = BOSExtension.GetShippingCostsTypesDataProviderInnerDir()
             With MyBase.Columns
-                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Resources.Code).Source)
-                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
             End With
         End Sub
 
@@ -69,8 +69,8 @@ Namespace DirectoriesInner
         Public Sub New(Optional ByVal IncludeCarsCarrier As Boolean = True)
             MyBase.DataProvider = BOSExtension.GetTransportTypesDataProviderInnerDir(IncludeCarsCarrier)
             With MyBase.Columns
-                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Resources.Code).Source)
-                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+                piValueMember = MyBase.GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+                piCommentMember = MyBase.GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
             End With
         End Sub
 

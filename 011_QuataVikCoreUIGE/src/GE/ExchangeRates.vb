@@ -76,7 +76,7 @@ Namespace GE
             ' This client only feeds the currency drop-down and is disposed before the dialog
             ' opens. The fetch below creates its own client.
             Using client = Settings.HostingEnvironment.BOS.CreateB2BClient
-                dialog.AddMultiSelectDropDownControl("Currencies", QuataVik.Core.Resources.Currencies, New DirectoriesInner.b2bAvailableCurrenciesDataView(client, QuataVik.b2b.CountryEnum.GE), True, True)
+                dialog.AddMultiSelectDropDownControl("Currencies", QuataVik.Core.Resources.Currencies, New QuataVik.Core.UI.DirectoriesInner.b2bAvailableCurrenciesDataView(client, QuataVik.b2b.CountryEnum.GE), True, True)
             End Using
             If dialog.ShowDialog Then
                 Dim client As New NBRatesClient
@@ -103,7 +103,7 @@ Namespace GE
                     ' Each returned rate becomes one row dated by its CreationDate, so a period
                     ' can yield several rows per currency.
                     Dim ExchangeRates = client2.GetExchangeRates(QuataVik.b2b.CountryEnum.GE, currencies, dateBegin, dateEnd).ToList
-                    For Each rate In ExchangeRates
+                    For Each rate As QuataVik.b2b.ExchangeRate In ExchangeRates
                         aRate = New RatesOfExchangeRow
                         aRate.Curr = rate.Currency
                         aRate.Base = rate.Base

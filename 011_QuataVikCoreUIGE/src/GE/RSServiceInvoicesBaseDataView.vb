@@ -58,7 +58,7 @@ Public MustInherit Class RSServiceInvoicesBaseDataView
 
     Public Overrides ReadOnly Property LoadingIndication As LoadIndication
         Get
-            Return LoadIndication.FullScreen
+            Return LoadIndication.Allways
         End Get
     End Property
 

@@ -70,7 +70,7 @@ Namespace GE
 
     Public Overrides ReadOnly Property LoadingIndication As LoadIndication
       Get
-        Return LoadIndication.ProgressBar
+        Return LoadIndication.Allways
       End Get
     End Property
 

@@ -16,8 +16,8 @@ Public Class RSServiceWayBillTypesDataView
         DataProvider = BOSExtension.GetRSServiceWayBillTypesDataProvider(AddressOf IdentityProvider.GetRSIdentity)
 
         With Columns
-            .Add("Id", Resources.Code)
-            .Add("Name", Resources.Name)
+            .Add("Id", Core.Resources.Code)
+            .Add("Name", Core.Resources.Name)
         End With
     End Sub
 

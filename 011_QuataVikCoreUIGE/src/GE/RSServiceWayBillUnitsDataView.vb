@@ -16,13 +16,13 @@ Public Class RSServiceWayBillUnitsDataView
         DataProvider = BOSExtension.GetRSServiceWayBillUnitsDataProvider(AddressOf IdentityProvider.GetRSIdentity)
 
         With Columns
-            .Add("Id", Resources.Code).Visible = False
-            .Add("Name", Resources.Name)
+            .Add("Id", Core.Resources.Code).Visible = False
+            .Add("Name", Core.Resources.Name)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.MeasureUnits
+        Return Core.Resources.MeasureUnits
     End Function
 
     Public Overrides ReadOnly Property Name As String

@@ -28,9 +28,9 @@ Public Class RSServiceWayBillsBaseDataView
         ' provider calls it.
         DataProvider = BOSExtension.GetRSServiceWayBillsDataProvider(AddressOf IdentityProvider.GetRSIdentity)
 
-        AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-        AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
-        AddParameter("Extended", Resources.Extended, False, "", True, Nothing)
+        AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
+        AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+        AddParameter("Extended", Core.Resources.Extended, False, "", True, Nothing)
 
         ' Column keys must match the row's property names and the keys toggled in BeforeLoadData.
         ' BuyerTIN and the columns after the Extended marker are hidden unless Extended is set.
@@ -40,9 +40,9 @@ Public Class RSServiceWayBillsBaseDataView
             .Add("StatusCaption", QuataVik.Core.GE.Resources.RSWayBillStatus)
             .Add("IsConfirmed", QuataVik.Core.GE.Resources.RSIsConfirmed)
             .Add("TypeCaption", QuataVik.Core.GE.Resources.ShippingType)
-            .Add("BuyerName", Resources.Buyer)
-            .Add("BuyerTIN", Resources.OptionsTaxCode)
-            .Add("FullAmount", Resources.Summa).FooterSum = True
+            .Add("BuyerName", Core.Resources.Buyer)
+            .Add("BuyerTIN", Core.Resources.OptionsTaxCode)
+            .Add("FullAmount", Core.Resources.Summa).FooterSum = True
             .Add("DriverTIN", QuataVik.Core.GE.Resources.DriverID)
             .Add("DriverName", QuataVik.Core.GE.Resources.DriverPerson)
             .Add("CarNumber", QuataVik.Core.GE.Resources.CarNumber)
@@ -52,7 +52,7 @@ Public Class RSServiceWayBillsBaseDataView
             CType(.Add("ActivateDate", QuataVik.Core.GE.Resources.RSActivateDate), DataColumn).Format = "dd/MM/yy HH:mm"
             CType(.Add("BeginDate", QuataVik.Core.GE.Resources.ShippingStartDate), DataColumn).Format = "dd/MM/yy HH:mm"
             CType(.Add("DeliveryDate", QuataVik.Core.GE.Resources.ShippingEndDate), DataColumn).Format = "dd/MM/yy HH:mm"
-            .Add("Comment", Resources.Comment)
+            .Add("Comment", Core.Resources.Comment)
             'Extended
             .Add("WayBillID", QuataVik.Core.GE.Resources.WayBillID)
             .Add("InvoiceIDStr", QuataVik.Core.GE.Resources.InvoiceID)
@@ -82,7 +82,7 @@ Public Class RSServiceWayBillsBaseDataView
 
     Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
         Get
-            Return LoadIndication.ProgressBar
+            Return LoadIndication.Allways
         End Get
     End Property
 
@@ -131,7 +131,7 @@ Public Class RSServiceWayBillsBaseDataView
             Dim gr As LayoutGroup = .AddHorizontalLayoutGroup()
             ' The store-values button is offered only on first open, not on refresh.
             If Not IsRefreshMode Then .AddStoreValuesButton(gr)
-            Dim dc1 As DateEditControl = .AddDateControl(gr, "DateBegin", Resources.DatePeriod, False)
+            Dim dc1 As DateEditControl = .AddDateControl(gr, "DateBegin", Core.Resources.DatePeriod, False)
             ' When UseParamValues is False, the dialog starts from the host period and Extended is
             ' cleared, not from the last values used.
             dc1.EditValue = If(UseParamValues, Me.DateBegin, Settings.HostingEnvironment().DateBegin)
@@ -139,7 +139,7 @@ Public Class RSServiceWayBillsBaseDataView
             dc2.EditValue = If(UseParamValues, Me.DateEnd, Settings.HostingEnvironment().DateEnd)
             .AddSpecialDateButton(gr, dc1, dc2)
 
-            With .AddBooleanControl("Extended", Resources.Extended)
+            With .AddBooleanControl("Extended", Core.Resources.Extended)
                 .IsChecked = If(UseParamValues, Me.Extended, False)
             End With
 

@@ -118,30 +118,30 @@ Public Class RSWayBillWindow
         DC_ActivationDate = AddDateControl(gr, QuataVik.Core.GE.Resources.RSActivateDate, False, False, HorizontalAlignment.Left)
         TM_ActivationTime = AddTimeControl(gr, "", False, False, HorizontalAlignment.Left)
 
-        TE_SellerName = AddStringControl(Nothing, Resources.SupplierName, False, 50, HorizontalAlignment.Stretch)
-        TE_SellerTIN = AddStringControl(Nothing, Resources.SupplierTaxCode, False, 20, HorizontalAlignment.Stretch)
+        TE_SellerName = AddStringControl(Nothing, Core.Resources.SupplierName, False, 50, HorizontalAlignment.Stretch)
+        TE_SellerTIN = AddStringControl(Nothing, Core.Resources.SupplierTaxCode, False, 20, HorizontalAlignment.Stretch)
 
-        TE_Comment = AddStringControl(Nothing, Resources.Comment, False, 50, HorizontalAlignment.Stretch)
+        TE_Comment = AddStringControl(Nothing, Core.Resources.Comment, False, 50, HorizontalAlignment.Stretch)
         'Goods
-        GoodsWayBillGrid = AddGrid(Nothing, Resources.ItemList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
+        GoodsWayBillGrid = AddGrid(Nothing, Core.Resources.ItemList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
         ' IsRequired is set before OnView makes the grid read-only.
         GoodsWayBillGrid.IsRequired = True
         GoodsWayBillGrid.ShowButtons = False
-        GoodsWayBillGrid.ToolTip = Resources.ItemList
+        GoodsWayBillGrid.ToolTip = Core.Resources.ItemList
 
-        ItemCodeCol = GoodsWayBillGrid.AddStringColumn("Code", Resources.Code, 20, True)
-        ItemNameCol = GoodsWayBillGrid.AddStringColumn("Name", Resources.Name, 255, True)
-        UnitCol = GoodsWayBillGrid.AddStringColumn("UnitText", Resources.MeasureUnit, 7, True)
-        QuantityCol = GoodsWayBillGrid.AddNumberColumn("Quantity", Resources.Quantity, 14, 4, False, False, True, False)
-        PriceCol = GoodsWayBillGrid.AddNumberColumn("Price", Resources.Price, 18, 4, False, False, True, False)
-        SummaCol = GoodsWayBillGrid.AddNumberColumn("Amount", Resources.Summa, 16, 2, False, True, True, False)
-        VATTypeCol = GoodsWayBillGrid.AddStringColumn("VATType", Resources.VATType, 10, True)
+        ItemCodeCol = GoodsWayBillGrid.AddStringColumn("Code", Core.Resources.Code, 20, True)
+        ItemNameCol = GoodsWayBillGrid.AddStringColumn("Name", Core.Resources.Name, 255, True)
+        UnitCol = GoodsWayBillGrid.AddStringColumn("UnitText", Core.Resources.MeasureUnit, 7, True)
+        QuantityCol = GoodsWayBillGrid.AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4, False, False, True, False)
+        PriceCol = GoodsWayBillGrid.AddNumberColumn("Price", Core.Resources.Price, 18, 4, False, False, True, False)
+        SummaCol = GoodsWayBillGrid.AddNumberColumn("Amount", Core.Resources.Summa, 16, 2, False, True, True, False)
+        VATTypeCol = GoodsWayBillGrid.AddStringColumn("VATType", Core.Resources.VATType, 10, True)
 
         ' Created once and reused. LoadDataToControls clears and refills it on every view.
         GoodsList = New BindingList(Of RSWayBillGoodsRow)
 
         'Other
-        Dim grOther = AddLayoutGroup(Nothing, LayoutGroupView.GroupBox, Orientation.Vertical, Resources.Other)
+        Dim grOther = AddLayoutGroup(Nothing, LayoutGroupView.GroupBox, Orientation.Vertical, Core.Resources.Other)
         grOther.IsCollapsible = True
         ' The secondary transport and date fields start collapsed so the header and goods take the
         ' space.

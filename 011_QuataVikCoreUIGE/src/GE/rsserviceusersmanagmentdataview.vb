@@ -54,7 +54,7 @@ Public Class RSServiceUsersManagmentDataView
         With DlgWin
             .Caption = QuataVik.Core.GE.Resources.RSUser
             .HelpId = HelpID
-            .Mode = DialogWindowMode.Edit
+            .Mode = DialogWindowMode.EditMode
             Dim User = .AddStringControl("UserName", QuataVik.Core.GE.Resources.RSUser, , True)
             ' UserName is read-only because it identifies the user both in the update call and in
             ' the row refresh.
