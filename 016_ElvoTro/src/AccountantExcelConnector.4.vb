@@ -596,7 +596,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             ' Everything before this point only fills the object. The database work is limited to
             ' the import between BeginTrans and CommitTrans.
             BOS.BeginTrans()
-            exchPartner.Import(BOS, QuataVik.Core.Exchange.ImportMode.Add)
+            exchPartner.Import(BOS, QuataVik.Core.Exchange.ImportMode.PreserveState)
             BOS.CommitTrans()
             ' Cleared only after the commit succeeds, so a False result always leaves the failure
             ' message in place.
@@ -697,8 +697,8 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             p.BarCode = BarCode
             p.VAT = VAT
             BOS.BeginTrans()
-            ' ImportMode.Add is used, as for partners and materials.
-            p.Import(BOS, QuataVik.Core.Exchange.ImportMode.Add)
+            ' ImportMode.PreserveState is used, as for partners and materials.
+            p.Import(BOS, QuataVik.Core.Exchange.ImportMode.PreserveState)
             BOS.CommitTrans()
             mLastErrorMessage = ""
             Return True
@@ -740,7 +740,7 @@ Partial Public Class AccountantExcelConnector : Implements IAccountantExcelConne
             ' All fields are set before the transaction opens, so only the import itself runs
             ' inside it.
             BOS.BeginTrans()
-            p.Import(BOS, QuataVik.Core.Exchange.ImportMode.Add)
+            p.Import(BOS, QuataVik.Core.Exchange.ImportMode.PreserveState)
             BOS.CommitTrans()
             mLastErrorMessage = ""
             Return True

@@ -106,7 +106,7 @@ Partial Public Class AccountantExcelConnector
                 End If
                 .ItemCode = InternalItemCode
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.Add)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
             End With
             mLastErrorMessage = ""
@@ -161,7 +161,7 @@ Partial Public Class AccountantExcelConnector
                         Throw New ASException(String.Format(Resources.Resources.WgNoSuchFeeHoldCode, FeeHoldCode))
                     End If
                 End If
-                .Import(BOS, ImportMode.Add)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
             End With
             mLastErrorMessage = ""
@@ -291,7 +291,7 @@ Partial Public Class AccountantExcelConnector
                     End If
                 Next
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.Add)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
                 ' The counter advances only if it still equals the number just used, so a
                 ' caller-supplied number leaves the counter as it was. Trimming both sides keeps
@@ -347,7 +347,7 @@ Partial Public Class AccountantExcelConnector
                 ' by the caller.
                 .CalcDate = BOS.Params.WgCalcDate
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.Add)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
                 If BOS.Params().PaymentFromAccountNumber.Trim().Equals(.DocumentNumber.Trim()) Then
                     BOS.Params().PaymentFromAccountNumber = .DocumentNumber.NextDocNum(13)
@@ -380,7 +380,7 @@ Partial Public Class AccountantExcelConnector
                     .DocumentNumber = BOS.Params.WGAffirmWagesDocNumber
                 End If
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.Add)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
                 If BOS.Params().WGAffirmWagesDocNumber.Trim().Equals(.DocumentNumber.Trim()) Then
                     BOS.Params().WGAffirmWagesDocNumber = .DocumentNumber.NextDocNum(13)
@@ -417,7 +417,7 @@ Partial Public Class AccountantExcelConnector
                 If String.IsNullOrWhiteSpace(.PartnerAccount) Then
                     .PartnerAccount = BOS.Params().FAPartnerAccPur
                 End If
-                .Import(BOS, ImportMode.Add)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
                 mLastErrorMessage = ""
             End With
@@ -548,7 +548,7 @@ Partial Public Class AccountantExcelConnector
                 ' 30 give 180 for type "1" and 150 for type "2".
                 If .VATType = "1" Then .TotalAmount += .AmountVAT.RoundAs(2)
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.Add)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
                 If BOS.Params().MTInvoiceNumber.Trim().Equals(.DocumentNumber.Trim()) Then
                     BOS.Params().MTInvoiceNumber = .DocumentNumber.NextDocNum(13)

@@ -67,7 +67,7 @@ Partial Public Class AccountantExcelConnector
             End If
 
             BOS.BeginTrans()
-            xDoc.Import(BOS, ImportMode.Create)
+            xDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If Not String.IsNullOrWhiteSpace(xDoc.CashDesk) Then
                 ' The counter moves forward only when the saved number equals the cash desk's
@@ -125,7 +125,7 @@ Partial Public Class AccountantExcelConnector
             xDoc.PayerName = BOS.CoreParams.CompanyName
             xDoc.PayerTaxCode = BOS.Params.TaxCode
             BOS.BeginTrans()
-            xDoc.Import(BOS, ImportMode.Create)
+            xDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             xDoc = Nothing
             mLastErrorMessage = ""
@@ -194,7 +194,7 @@ Partial Public Class AccountantExcelConnector
             Next
 
             BOS.BeginTrans()
-            xDoc.Import(BOS, ImportMode.Create)
+            xDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If BOS.Params.ReceivedSerNum.Trim = xDoc.DocumentNumber.Trim Then
                 BOS.Params.ReceivedSerNum = StringExtension.NextDocNum(xDoc.DocumentNumber)
@@ -314,7 +314,7 @@ Partial Public Class AccountantExcelConnector
             End If
 
             BOS.BeginTrans()
-            xDoc.Import(BOS, ImportMode.Create)
+            xDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If BOS.Params.MTReturnFromCustNumber.Trim = xDoc.DocumentNumber.Trim Then
                 BOS.Params.MTReturnFromCustNumber = StringExtension.NextDocNum(xDoc.DocumentNumber)

@@ -96,7 +96,7 @@ Partial Public Class AccountantExcelConnector
                 ' reports failure through the return value and mLastErrorMessage instead of
                 ' throwing.
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.FULLIMPORT)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
 
                 ' The stored counter advances only when this document used the stored number, not
@@ -172,7 +172,7 @@ Partial Public Class AccountantExcelConnector
                 Next
 
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.FULLIMPORT)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
 
                 If BOS.Params.FASTRNumber.Trim = .DocumentNumber.Trim Then BOS.Params.FASTRNumber = .DocumentNumber.NextDocNum(13)
@@ -279,7 +279,7 @@ Partial Public Class AccountantExcelConnector
                 End If
 
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.FULLIMPORT)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
 
                 If BOS.Params.FARVLNumber.Trim = .DocumentNumber.Trim Then BOS.Params.FARVLNumber = .DocumentNumber.NextDocNum(13)
@@ -354,7 +354,7 @@ Partial Public Class AccountantExcelConnector
                 End If
 
                 BOS.BeginTrans()
-                .Import(BOS, ImportMode.FULLIMPORT)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
 
                 If BOS.Params.ComplectNumber.Trim = .DocumentNumber.Trim Then BOS.Params.ComplectNumber = .DocumentNumber.NextDocNum(13)
@@ -375,7 +375,7 @@ Partial Public Class AccountantExcelConnector
         Try
             ' No defaults are applied here. The object is imported as given, inside a transaction.
             BOS.BeginTrans()
-            mtComplectPart.Import(BOS, ImportMode.FULLIMPORT)
+            mtComplectPart.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
 
             mLastErrorMessage = ""
@@ -401,7 +401,7 @@ Partial Public Class AccountantExcelConnector
             ' The price list is imported as given. A failure rolls back and returns False with the
             ' message kept.
             BOS.BeginTrans()
-            priceList.Import(BOS, ImportMode.FULLIMPORT)
+            priceList.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
 
             mLastErrorMessage = ""
