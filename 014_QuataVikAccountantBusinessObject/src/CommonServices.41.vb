@@ -175,7 +175,7 @@ Partial Public Class CommonServices
                                         ' the default sale expense account is used.
                                         Dim BindingListRow As MTInvoiceRetail.MTInvoiceSpecificationRow =
                                         bindingList.FirstOrDefault(Function(row As MTInvoiceRetail.MTInvoiceSpecificationRow)
-                                                                       Return row.ItemCode.Trim.CompareTo(SpecificationRow.ItemCode.Trim)
+                                                                       Return row.ItemCode.Trim.CompareTo(SpecificationRow.ItemCode.Trim) = 0
                                                                    End Function)
                                         .ExpenseSyntAcc = If(BindingListRow Is Nothing, CostAcc, BindingListRow.ExpenseSyntAcc)
                                     Else
