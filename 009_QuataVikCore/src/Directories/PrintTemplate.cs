@@ -48,6 +48,15 @@ namespace QuataVik.Core.Directories
     }
 
     /// <summary>
+    /// The name of the template that a copy is made from.
+    /// </summary>
+    public string Source
+    {
+      get;
+      set;
+    }
+
+    /// <summary>
     /// The order of the checks matters. ".xml" also passes IsInnerTemplate, so the IsInnerXml
     /// branch is never reached and XML files are named as inner templates.
     /// </summary>
