@@ -32,7 +32,7 @@ Public Class AppUpdateWindow
         SetUI()
         ' Each system type picks its own application id, key and update location. Any other type
         ' throws, so Controller is never Nothing after construction.
-        If SettingsHelper.SystemType = SystemTypes.QuataVikSM7 Then
+        If SettingsHelper.SystemType = SystemTypes.SalesManagement Then
             Controller = New UpdateController()
             Controller.ApplicationId = New Guid("00000000-0000-0000-0000-000000000001")
             Controller.PublicKeyToken = "<RSAKeyValue><Modulus>PUBLIC_KEY_PLACEHOLDER</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>"
@@ -41,7 +41,7 @@ Public Class AppUpdateWindow
             ' the update details arrive, not from the host assembly.
             Controller.UseHostAssemblyVersion = False
             Controller.ElevationType = UpdateElevationType.Auto
-        ElseIf SettingsHelper.SystemType = SystemTypes.QuataVikBM7 Then
+        ElseIf SettingsHelper.SystemType = SystemTypes.Trade Then
             Controller = New UpdateController()
             ' Armenian localization uses a different application id and update location than the
             ' other localizations.
@@ -57,7 +57,7 @@ Public Class AppUpdateWindow
 
             Controller.UseHostAssemblyVersion = False
             Controller.ElevationType = UpdateElevationType.Auto
-        ElseIf SettingsHelper.SystemType = SystemTypes.QuataVikAccountant Then
+        ElseIf SettingsHelper.SystemType = SystemTypes.Accountant Then
             Controller = New UpdateController()
             If SettingsHelper.Localization = Localizations.Armenia Then
                 Controller.ApplicationId = New Guid("00000000-0000-0000-0000-000000000004")
@@ -71,7 +71,7 @@ Public Class AppUpdateWindow
 
             Controller.UseHostAssemblyVersion = False
             Controller.ElevationType = UpdateElevationType.Auto
-        ElseIf SettingsHelper.SystemType = SystemTypes.VMS Then
+        ElseIf SettingsHelper.SystemType = SystemTypes.MarketPlace Then
             Controller = New UpdateController()
             Controller.ApplicationId = New Guid("00000000-0000-0000-0000-000000000006")
             Controller.PublicKeyToken = "<RSAKeyValue><Modulus>PUBLIC_KEY_PLACEHOLDER</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>"

@@ -81,13 +81,13 @@ Partial Public Class AsFontsPanel
             End If
 
             ' These system types get one extra theme at index 0, ahead of the built-in ones.
-            If SettingsHelper.SystemType.Inlist(SystemTypes.U8Applicant, SystemTypes.U8Server, SystemTypes.AMO) Then
+            If SettingsHelper.SystemType.Inlist(SystemTypes.Trade, SystemTypes.MarketPlace, SystemTypes.SalesManagement) Then
                 Dim AppendTheme As DevExpress.Xpf.Core.Theme = Nothing
                 Dim ThemeImage As String = ""
-                If SettingsHelper.SystemType.Inlist(SystemTypes.U8Applicant, SystemTypes.U8Server) Then
+                If SettingsHelper.SystemType.Inlist(SystemTypes.Trade, SystemTypes.MarketPlace) Then
                     AppendTheme = New DevExpress.Xpf.Core.Theme("Office2013Green", "DevExpress.Xpf.Themes.Office2013Green.v19.1", "Standard Themes", Nothing, Nothing, Nothing)
                     ThemeImage = "Office2013Green.png"
-                ElseIf SettingsHelper.SystemType = SystemTypes.AMO Then
+                ElseIf SettingsHelper.SystemType = SystemTypes.SalesManagement Then
                     AppendTheme = New DevExpress.Xpf.Core.Theme("Office2013Orange", "DevExpress.Xpf.Themes.Office2013Orange.v19.1", "Standard Themes", Nothing, Nothing, Nothing)
                     ThemeImage = "Office2013Orange.png"
                 End If

@@ -293,7 +293,7 @@ Public MustInherit Class AsReport
 
         ' Document history is never offered when SystemType is BOS. When it is offered, a
         ' separator sets it apart from the other commands.
-        If SettingsHelper.SystemType <> SystemTypes.BOS AndAlso AllowDocumentHistory Then
+        If SettingsHelper.SystemType <> SystemTypes.InternetTradeAdmin AndAlso AllowDocumentHistory Then
             ContextMenuItem = ReportPanel.bDocumentHistory.CreateLink
             If FuncName = ContextMenuItem.BarItemName Then
                 ContextMenuItem.Item.ContentTemplate = DirectCast(System.Windows.Application.Current.Resources.Item("DefButtonTemplate"), DataTemplate)
@@ -517,7 +517,7 @@ Public MustInherit Class AsReport
                     ReportPanel.DeleteFunction.Item.PerformClick()
                 ElseIf BarContent = ReportPanel.PreviewFunction.Item.Content.ToString Then
                     ReportPanel.PreviewFunction.Item.PerformClick()
-                ElseIf SettingsHelper.SystemType <> SystemTypes.BOS AndAlso bar.Content.ToString = ReportPanel.DocumentHistoryFunction.Item.Content.ToString Then
+                ElseIf SettingsHelper.SystemType <> SystemTypes.InternetTradeAdmin AndAlso bar.Content.ToString = ReportPanel.DocumentHistoryFunction.Item.Content.ToString Then
                     ReportPanel.DocumentHistoryFunction.Item.PerformClick()
                 Else
                     Dim func As New ReportMenuItem(UserFunctions(bar.Content))
@@ -564,7 +564,7 @@ Public MustInherit Class AsReport
                 ReportPanel.DeleteFunction.Item.PerformClick()
             ElseIf DefFunction = ReportPanel.PreviewFunction.Item.Content.ToString Then
                 ReportPanel.PreviewFunction.Item.PerformClick()
-            ElseIf SettingsHelper.SystemType <> SystemTypes.BOS AndAlso DefFunction = ReportPanel.DocumentHistoryFunction.Item.Content.ToString Then
+            ElseIf SettingsHelper.SystemType <> SystemTypes.InternetTradeAdmin AndAlso DefFunction = ReportPanel.DocumentHistoryFunction.Item.Content.ToString Then
                 ReportPanel.DocumentHistoryFunction.Item.PerformClick()
             Else
                 If UserFunctions.ContainsKey(DefFunction) Then

@@ -77,12 +77,12 @@ Partial Public Class AsReportViewer
         RibbonControl.ToolbarItemLinks.Add(bExportDocumentExcel.CreateLink())
         ' Under ГРЦ no history link is created and DocumentHistoryFunction stays Nothing, so
         ' any reader of that field must allow for Nothing. SetBarStates also hides the button.
-        If SettingsHelper.SystemType = SystemTypes.ГРЦ Then
+        If SettingsHelper.SystemType = SystemTypes.InternetTradeAdmin Then
             DocumentHistoryFunction = Nothing
         Else
             DocumentHistoryFunction = bDocumentHistory.CreateLink()
             RibbonControl.ToolbarItemLinks.Add(DocumentHistoryFunction)
-            If SettingsHelper.SystemType = SystemTypes.Banks Then
+            If SettingsHelper.SystemType = SystemTypes.MarketPlace Then
                 scV.SelectionBrush = New BrushConverter().ConvertFrom("#DEF0E0")
             End If
         End If
@@ -317,7 +317,7 @@ Partial Public Class AsReportViewer
         bDataViewDocument.IsEnabled = AllowPreview()
         bDocumentHistory.IsEnabled = AllowDocumentHistory()
         ' Under ГРЦ the history button is hidden whatever AllowDocumentHistory returns.
-        If SettingsHelper.SystemType = SystemTypes.ГРЦ Then bDocumentHistory.IsVisible = False
+        If SettingsHelper.SystemType = SystemTypes.InternetTradeAdmin Then bDocumentHistory.IsVisible = False
         bExportDocumentWord.IsEnabled = AllowPreview()
         bExportDocumentExcel.IsEnabled = AllowPreview()
         bExportDocumentXML.IsEnabled = False

@@ -49,7 +49,7 @@ Public Class AsSpreadSheet
         MyDocument.ShowCellToolTipMode = ShowCellToolTipMode.Always
         MyDocument.Options.Behavior.Selection.AllowMultiSelection = True
         bDataViewAdd.Content = UIResources.NewAdd
-        bDataViewEdit.Content = If(SettingsHelper.SystemType = SystemTypes.BSL, UIResources.Open, UIResources.Edit)
+        bDataViewEdit.Content = If(SettingsHelper.SystemType = SystemTypes.SalesManagement, UIResources.Open, UIResources.Edit)
         bDataViewDelete.Content = UIResources.Delete
         bDataViewCreateCopy.Content = UIResources.Copy
         bRefreshDataView.Content = UIResources.Refresh
@@ -113,7 +113,7 @@ Public Class AsSpreadSheet
             bExportDocumentExcel.IsEnabled = False
             bExportDocumentXML.IsEnabled = False
         End If
-        If SettingsHelper.SystemType = SystemTypes.aspx Then
+        If SettingsHelper.SystemType = SystemTypes.InternetTradeAdmin Then
             bDocumentHistory.IsVisible = False
         End If
     End Sub

@@ -65,7 +65,7 @@ Public Class AsTableReport
         xrep.Margins.Right = CSng(printparam.MarginRight * 100)
         ' Top and bottom margins from PrintInfo are applied only on the mobile table terminal;
         ' elsewhere the report keeps its own.
-        If SettingsHelper.SystemType = SystemTypes.Mobile_table_terminal Then
+        If SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
             xrep.TopMargin.HeightF = CInt(printparam.MarginTop * 100)
             xrep.BottomMargin.HeightF = CInt(printparam.MarginBottom * 100)
         End If
@@ -327,7 +327,7 @@ Public Class AsTableReport
                     ' When only group rows are visible, only summary columns are.
                     If Not Evencolor OrElse xc.IsSummary Then
                         ' Картинки пока не выгружаем
-                        If dVPanel.GetColumntype(View.GetVisibleColumns(s).Name) <> DataColumnType.Image Then
+                        If dVPanel.GetColumntype(View.GetVisibleColumns(s).Name) <> DataColumnType.Unknown Then
                             RepColumns.Add(xc)
                         End If
                     End If
@@ -422,7 +422,7 @@ Public Class AsTableReport
                     If gridcol.isBooleanBased Then
                         RepColumns(a).BooleanBased = True
                         .ContentAlignment = TextAlignment.TopCenter
-                    ElseIf dVPanel.GetColumntype(gridcol.Name) = DataColumnType.Image Then
+                    ElseIf dVPanel.GetColumntype(gridcol.Name) = DataColumnType.Unknown Then
                         RepColumns(a).IsImage = True
                         .ContentAlignment = TextAlignment.MiddleCenter
                     Else

@@ -298,7 +298,7 @@ Public Class AsTableReportTree
                     If colType = DataColumnType.Boolean Then
                         RepColumns(i).BooleanBased = True
                         .ContentAlignment = TextAlignment.TopCenter
-                    ElseIf colType = DataColumnType.img Then
+                    ElseIf colType = DataColumnType.Unknown Then
                         RepColumns(i).IsImage = True
                         .ContentAlignment = TextAlignment.MiddleCenter
                     Else

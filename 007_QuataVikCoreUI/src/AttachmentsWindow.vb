@@ -1118,7 +1118,7 @@ Public Class AttachmentsWindow
 
     Protected Friend Sub GridCellValueChanged(ByVal sender As Object, ByVal e As CellValueChangedEventArgs)
         If Not FirstActivation Then
-            If mAttachType = AttachType.Link OrElse mAttachType = AttachType.EServices Then
+            If mAttachType = AttachType.Link OrElse mAttachType = AttachType.Doc Then
                 Dim baseRow As AttachmentsManager.BaseRow = DirectCast(mGrid.GetRow(e.RowHandle), AttachmentsManager.BaseRow)
                 If baseRow IsNot Nothing Then
                     If e.Column.Name = "link" OrElse e.Column.Name = "baseISN" Then

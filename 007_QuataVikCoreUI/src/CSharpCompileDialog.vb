@@ -26,7 +26,7 @@ Public Class CSharpCompileDialog
         Dim boss As BusinessObjectsServerBase = Settings.HostingEnvironment.BOS()
         Caption = QuataVik.Core.Resources.MakeAssemblyFromExtensions
         Me.Name = "CompileExtensions"
-        If SettingsHelper.SystemType = SystemTypes.Production Then
+        If SettingsHelper.SystemType = SystemTypes.SeedSystem Then
             ' The help topic is attached only on production systems.
             Me.HelpId = "Extensions"
         End If
@@ -104,7 +104,7 @@ Public Class CSharpSourceCodeReport
         MyBase.New()
         ReportPanel.ClearAll()
 
-        If SettingsHelper.SystemType = SystemTypes.Production Then
+        If SettingsHelper.SystemType = SystemTypes.SeedSystem Then
             HelpId = "Extensions"
         End If
 
@@ -140,7 +140,7 @@ Public Class CompileResultsReport
         MyBase.New()
         ReportPanel.ClearAll()
 
-        If SettingsHelper.SystemType = SystemTypes.Production Then
+        If SettingsHelper.SystemType = SystemTypes.SeedSystem Then
             HelpId = "Extensions"
         End If
 

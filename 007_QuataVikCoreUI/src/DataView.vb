@@ -556,6 +556,36 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
         End Get
     End Property
 
+    ''' <summary>
+    ''' The period a view shows, for views that show one period at a time (Nothing otherwise).
+    ''' </summary>
+    Public Overridable ReadOnly Property CurrentPeriod As Nullable(Of DateTime)
+        Get
+            Return Nothing
+        End Get
+    End Property
+
+    Public Overridable Function ViewPeriodString() As String
+        Return String.Empty
+    End Function
+
+    ''' <summary>
+    ''' True where the view can show its rows grouped by period or plain.
+    ''' </summary>
+    Public Overridable ReadOnly Property HasGroupMode As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overridable Function GetDefaultGroupMode() As Boolean
+        Return False
+    End Function
+
+    Public Overridable Function GetDefaultDateFieldName() As String
+        Return Nothing
+    End Function
+
     Public Overridable Sub Add() Implements IDataView.Add
         Throw New NotImplementedException
     End Sub

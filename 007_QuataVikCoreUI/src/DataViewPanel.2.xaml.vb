@@ -155,7 +155,7 @@ Partial Public Class DataViewPanel
         bGridLayout.Content = My.Resources.LayoutTitle
         ' In the BusinessExchange system type the layout command reads "Open" instead of
         ' "Edit".
-        bLayoutEdit.Content = If(SettingsHelper.SystemType = SystemTypes.BusinessExchange, My.Resources.Open, My.Resources.Edit)
+        bLayoutEdit.Content = If(SettingsHelper.SystemType = SystemTypes.SalesManagement, My.Resources.Open, My.Resources.Edit)
         bLayoutLoad.Content = My.Resources.LayoutLoad
         bLayoutSave.Content = My.Resources.Save
         bLayoutDefault.Content = My.Resources.LayoutRestoreDefault

@@ -192,7 +192,7 @@ Partial Public Class DataViewPanel
                     End If
                 Else
                     Select Case idv.GetColumnType(dc.Name)
-                        Case DataColumnType.cdImage
+                        Case DataColumnType.Unknown
                             If dc.Format = "LargeImage" Then
                                 Dim colEdit As New DevExpress.Xpf.Editors.Settings.ImageEditSettings()
                                 colEdit.MaxWidth = 100

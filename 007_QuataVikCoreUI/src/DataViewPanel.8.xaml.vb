@@ -58,7 +58,7 @@ Partial Public Class DataViewPanel
 
             ' For GulValiuta the history item is hidden and disabled regardless of
             ' AllowDocumentHistory.
-            If SettingsHelper.SystemType = SystemTypes.GulValiuta Then
+            If SettingsHelper.SystemType = SystemTypes.InternetTradeAdmin Then
                 bDocumentHistory.IsVisible = False
                 bDocumentHistory.IsEnabled = False
             Else

@@ -66,7 +66,7 @@ Partial Public Class DropBoxBrowserLoginWindow
             Dim tkManager As New TokensManager(cntMain)
             Dim uid As String = ""
 
-            tk = tkManager.Token(Registers.DropBox, uid)
+            tk = tkManager.Token(TokenTypeEnum.DropBox, uid)
 
             If Not String.IsNullOrWhiteSpace(tk) AndAlso DropBoxBrowserLoginWindow.ValidateAccessToken(tk) Then Return tk
 
@@ -74,7 +74,7 @@ Partial Public Class DropBoxBrowserLoginWindow
 
             If dlg.ShowDialog Then
                 tk = dlg.AccessToken
-                tkManager.Store(Registers.DropBox, tk, dlg.AccounteMail)
+                tkManager.Store(TokenTypeEnum.DropBox, tk, dlg.AccounteMail)
                 Return tk
             Else
                 Return String.Empty
@@ -101,11 +101,11 @@ Partial Public Class DropBoxBrowserLoginWindow
 
     Private Async Sub Start(appKey As String, CT As CancellationToken)
         Select Case SettingsHelper.SystemType
-            Case SystemTypes.Accounting
+            Case SystemTypes.Accountant
                 oauth2State = "A"
-            Case SystemTypes.Purchases
+            Case SystemTypes.Trade
                 oauth2State = "T"
-            Case SystemTypes.Salary
+            Case SystemTypes.SalesManagement
                 oauth2State = "S"
         End Select
         ' The state is the system letter, two culture letters and 32 hex digits, for example

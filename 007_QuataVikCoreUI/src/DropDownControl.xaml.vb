@@ -187,7 +187,7 @@ Partial Public Class DropDownControl
           If Not bFound Then
             ButtonEdit = New ButtonInfo
             ButtonEdit.GlyphKind = GlyphKind.Edit
-            ButtonEdit.ToolTip = If(SettingsHelper.SystemType = SystemTypes.Retail, QuataVik.Core.Resources.Open, QuataVik.Core.Resources.Edit) & " (Ctrl+E)"
+            ButtonEdit.ToolTip = If(SettingsHelper.SystemType = SystemTypes.SalesManagement, QuataVik.Core.Resources.Open, QuataVik.Core.Resources.Edit) & " (Ctrl+E)"
             CodeEdit.Buttons.Add(ButtonEdit)
           End If
           ContentWidth += 20

@@ -209,9 +209,9 @@ Public Class GroupByDataView
             ElseIf col.Name.StartsWith("MAX_") Then
                 ' MAX and MIN compare raw cell values, while SUM and AVG convert each value to
                 ' Decimal first.
-                Row.Item(col.Name) = Aggregate a In r Into Max(Dvp.Grid.GetCellValue(a, Mid(col.Name, 5)))
+                Row.Item(col.Name) = r.Select(Function(a) Dvp.Grid.GetCellValue(a, Mid(col.Name, 5))).Max()
             ElseIf col.Name.StartsWith("MIN_") Then
-                Row.Item(col.Name) = Aggregate a In r Into Min(Dvp.Grid.GetCellValue(a, Mid(col.Name, 5)))
+                Row.Item(col.Name) = r.Select(Function(a) Dvp.Grid.GetCellValue(a, Mid(col.Name, 5))).Min()
             End If
         Next
         Rows.Add(Row)

@@ -73,7 +73,7 @@ Public Class ImportWindow
         BarCheckItemPreserveState.Content = Core.Resources.PreserveState
         BarCheckItemReregisterAll.Content = Core.Resources.ReregisterAll
         BarCheckItemRegistredMakeDraft.Content = Core.Resources.RegistredMakeDraft
-        BarCheckItemRegistredMakeDraft.IsVisible = SettingsHelper.SystemType <> SystemTypes.KAS
+        BarCheckItemRegistredMakeDraft.IsVisible = SettingsHelper.SystemType <> SystemTypes.HRMS
 
         BarEditItemImportProgress.Content = Core.Resources.ImportProgress
         SummarizedTab.Header = Core.Resources.Summarized

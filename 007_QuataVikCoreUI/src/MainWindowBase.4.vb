@@ -200,7 +200,7 @@ Partial Public MustInherit Class MainWindowBase
         With bDataViewEdit
             ' The caption is chosen from SystemType once, at construction. In an Archive system
             ' the same button and Ctrl+E read as Open instead of Edit.
-            .Content = If(SettingsHelper.SystemType = SystemTypes.Archive, QuataVik.Core.Resources.Open, QuataVik.Core.Resources.Edit)
+            .Content = If(SettingsHelper.SystemType = SystemTypes.SalesManagement, QuataVik.Core.Resources.Open, QuataVik.Core.Resources.Edit)
             .KeyGesture = New KeyGesture(Key.E, ModifierKeys.Control)
             .Glyph = Settings.GetImage("edit_16.png", False, "")
             .LargeGlyph = Settings.GetImage("edit_32.png", False, "")
@@ -446,7 +446,7 @@ Partial Public MustInherit Class MainWindowBase
 
         BarButtonLiveChat = New BarButtonItem()
         With BarButtonLiveChat
-            .Content = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuataVikLiveChat, QuataVik.Core.Resources.MibeNorLiveChat)
+            .Content = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuataVikLiveChat, QuataVik.Core.Resources.TelneTorwareLiveChat)
             .Glyph = Settings.GetImage("Chat_16.png", False, "")
             .LargeGlyph = Settings.GetImage("Chat_32.png", False, "")
             .Name = "BarButtonLiveChat"
@@ -464,7 +464,7 @@ Partial Public MustInherit Class MainWindowBase
 
         BarButtonWebSite = New BarButtonItem()
         With BarButtonWebSite
-            .Content = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuataVikHomePage, QuataVik.Core.Resources.MibeNorHomePage)
+            .Content = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuataVikHomePage, QuataVik.Core.Resources.TelneTorwareHomePage)
             .Name = "BarButtonWebSite"
         End With
         BarManager.Items.Add(BarButtonWebSite)
@@ -805,7 +805,7 @@ Partial Public MustInherit Class MainWindowBase
             RibbonPageGroupQuatavikOnline = New RibbonPageGroup()
             RibbonPageHelp.Groups.Add(RibbonPageGroupQuatavikOnline)
             With RibbonPageGroupQuatavikOnline
-                .Caption = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuatavikOnline, QuataVik.Core.Resources.MibeNorOnline)
+                .Caption = If(SettingsHelper.Localization = Localizations.Armenia, QuataVik.Core.Resources.QuatavikOnline, QuataVik.Core.Resources.TelneTorwareOnline)
                 .AllowCollapse = False
                 .Name = "RibbonPageGroupQuatavikOnline"
                 .ItemLinks.Add(BarButtonKB.CreateLink())

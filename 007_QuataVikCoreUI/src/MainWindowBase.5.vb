@@ -532,7 +532,7 @@ Partial Public MustInherit Class MainWindowBase
                MessageBoxResult.[Yes] Then
                 If (BOS().IsLoggedIn) Then BOS().Logout()
                 Close()
-                If SettingsHelper.SystemType <> SystemTypes.Cloud Then
+                If SettingsHelper.SystemType <> SystemTypes.InternetTradeAdmin Then
                     Process.Start(GetUpdateFilePath())
                 End If
             End If

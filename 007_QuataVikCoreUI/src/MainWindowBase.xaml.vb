@@ -69,7 +69,7 @@ Partial Public MustInherit Class MainWindowBase
         ' The event is raised while the session is still open, so handlers can still read user
         ' data.
         If bSaveSettings Then RaiseEvent ResponseOnLogOut(Me)
-        If SettingsHelper.SystemType = SystemTypes.Novi OrElse SettingsHelper.SystemType = SystemTypes.Asp Then
+        If SettingsHelper.SystemType = SystemTypes.Accountant OrElse SettingsHelper.SystemType = SystemTypes.BookKeeper Then
             BOS.CSBase.WriteToDbLog(GetKey(), Core.Resources.Logout, ProcessId)
             ProcessId += 1
         End If
@@ -390,7 +390,7 @@ Partial Public MustInherit Class MainWindowBase
                     ShowNavigatorPanel()
                     e.Handled = True
                 ElseIf Keyboard.Modifiers = ModifierKeys.None AndAlso e.Key = Key.F11 Then
-                    If AllowHomePanel AndAlso SettingsHelper.SystemType <> SystemTypes.Sales Then ShowHomePanel()
+                    If AllowHomePanel AndAlso SettingsHelper.SystemType <> SystemTypes.SalesManagement Then ShowHomePanel()
                     ' Plain F11 is marked handled even when the home panel is not shown, so the
                     ' key never reaches other controls.
                     e.Handled = True

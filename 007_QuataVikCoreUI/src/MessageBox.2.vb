@@ -19,6 +19,21 @@ Partial Public Class MessageBox
     WithEvents messagebutton_Retry As Windows.Controls.Button
     WithEvents messagebutton_Ignore As Windows.Controls.Button
 
+    ''' <summary>Панель кнопок: CreateButton добавляет в нее каждую кнопку.</summary>
+    Private ReadOnly stackpanel_buttonspanel As New Controls.StackPanel With {.Orientation = Controls.Orientation.Horizontal, .HorizontalAlignment = HorizontalAlignment.Right}
+    ''' <summary>Текст сообщения: CreateParagraphInDocument кладет сюда документ.</summary>
+    Private ReadOnly documentviewer_message As New Controls.FlowDocumentScrollViewer With {.VerticalScrollBarVisibility = Controls.ScrollBarVisibility.Auto}
+
+    Public Sub New()
+        SizeToContent = SizeToContent.WidthAndHeight
+        WindowStartupLocation = WindowStartupLocation.CenterOwner
+        Dim panel As New Controls.DockPanel
+        Controls.DockPanel.SetDock(stackpanel_buttonspanel, Controls.Dock.Bottom)
+        panel.Children.Add(stackpanel_buttonspanel)
+        panel.Children.Add(documentviewer_message)
+        Content = panel
+    End Sub
+
     ''' <summary>
     ''' All seven buttons share this handler. Each button's Tag holds its MessageBoxResult,
     ''' which is copied to the window's Tag so Show can return it. A new button kind needs a Tag
@@ -120,7 +135,7 @@ Partial Public Class MessageBox
 
     ''' <summary>Подтверждающая кнопка.</summary> 
     Private Sub CreateConfirmationButton()
-        messagebutton_Ok = CreateButton(Core.Resources.DismissConfirmationWord)
+        messagebutton_Ok = CreateButton(Core.Resources.Ok)
         With messagebutton_Ok
             ' IsDefault lets Enter press this button. OK and Yes are never created together,
             ' so only one default exists per window.
@@ -131,7 +146,7 @@ Partial Public Class MessageBox
 
     ''' <summary>Отменяющая кнопка.</summary>
     Private Sub CreateEscapeButton()
-        messagebutton_Cancel = CreateButton(Core.Resources.DismissEscapeWord)
+        messagebutton_Cancel = CreateButton(Core.Resources.Cancel)
         With messagebutton_Cancel
             ' IsCancel lets Escape press this button. In YesNo no button has it, so Escape has
             ' no button to press.
@@ -152,7 +167,7 @@ Partial Public Class MessageBox
 
     ''' <summary>Кнопка ответа "Да".</summary>
     Private Sub CreateYesButton()
-        messagebutton_Yes = CreateButton(Core.Resources.DismissYesWord)
+        messagebutton_Yes = CreateButton(Core.Resources.Yes)
         With messagebutton_Yes
             .IsDefault = True
             .Tag = MessageBoxResult.Yes
@@ -171,7 +186,7 @@ Partial Public Class MessageBox
 
     ''' <summary>Кнопка ответа "Нет".</summary>
     Private Sub CreateNoButton()
-        messagebutton_No = CreateButton(Core.Resources.DismissNoWord)
+        messagebutton_No = CreateButton(Core.Resources.No)
         With messagebutton_No
             ' The No button is neither default nor cancel, so it is reached only by click or
             ' focus.
@@ -227,6 +242,7 @@ Partial Public Class MessageBox
         flowDoc.FontWeight = FontWeights.Bold
         flowDoc.TextAlignment = TextAlignment.Left
         flowDoc.Blocks.Add(paragraph)
+        documentviewer_message.Document = flowDoc
     End Sub
 #End Region
 

@@ -160,7 +160,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
         ' The tax-service commands are set up only for ka_GE localization or the BOS_365
         ' system type. Otherwise their captions and visibility are left as they are.
-        If SettingsHelper.Localization = Localizations.ka_GE OrElse SettingsHelper.SystemType = SystemTypes.BOS_365 Then
+        If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
             RibbonRSGeorgian.Caption = QuataVik.Core.Resources.RSGE
             RibbonRSWayBill.Caption = QuataVik.Core.Resources.WayBill
             BarButtonRSActivateWayBill.Content = QuataVik.Core.Resources.ActivateWayBill

@@ -92,15 +92,15 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             AddExtensionFieldControl(field, headerLayoutGroup)
         End If
 
-        Debug.Assert(Not TypeOf headerUIElement Is UIControl)
+        Debug.Assert(Not TypeOf headerUIElement Is UITab)
     End Sub
     Private Sub AddExtensionFieldControl(ByVal uf As UIField, ByVal lg As LayoutGroup)
         Dim item As DataItem = uf.DataItem
 
         Dim alignment As Windows.HorizontalAlignment
-        ' Custom maps to Stretch; any value not listed keeps the enum default, Left.
+        ' Any value not listed keeps the enum default, Left.
         Select Case uf.HorizontalAlignment
-            Case QuataVik.Core.MetaData.HorizontalAlignment.Custom
+            Case QuataVik.Core.MetaData.HorizontalAlignment.Stretch
                 alignment = Windows.HorizontalAlignment.Stretch
             Case QuataVik.Core.MetaData.HorizontalAlignment.Left
                 alignment = Windows.HorizontalAlignment.Left
@@ -494,7 +494,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         BarButtonAttachmentDocs.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.Doc)
         ' The tax-service commands are updated only for Russian localization or the RSGE system
         ' type; otherwise their enabled state is left as it was.
-        If SettingsHelper.Localization = Enumerations.Localizations.Russia OrElse SettingsHelper.SystemType = SystemTypes.RSGE Then
+        If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
             BarItemRSGE.IsEnabled = Not IsReadOnly
             BarButtonRSActivateWayBill.IsEnabled = BarItemRSGE.IsEnabled AndAlso AllowRSActivateWayBill()
             BarButtonRSCorrectWayBill.IsEnabled = BarItemRSGE.IsEnabled AndAlso AllowRSCorrectWayBill()

@@ -105,9 +105,9 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                     Doc.Store(sr) ' պահում է փաստաթուղթը
 
                     ' AfterStore runs after the commit, outside the transaction, and only for
-                    ' StoreOnServer requests.
+                    ' requests that store all (StoreMode.All).
                     Settings.HostingEnvironment.BOS.CommitTrans() ' փակում տրանզակցիան
-                    If sr.StoreMode = StoreMode.StoreOnServer Then
+                    If sr.StoreMode = StoreMode.All Then
                         Me.AfterStore(sr, newDoc) ' պահելուց հետո
                     End If
 
@@ -130,7 +130,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 SetFocus(SetFocusAfterInvalidSave, True)
                 ' Entries are rebuilt only when the request asked for regeneration and was meant
                 ' to store, not just to validate.
-                If sr.RegenerateEntries AndAlso Not sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.RegenerateEntries AndAlso Not sr.StoreMode = StoreMode.None Then
                     RaiseEvent CallRefreshEntriesControlFromDocument(ex)
                 End If
             Else
@@ -162,7 +162,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
                 Dim ctrlDropDownControl = CType(ctrl, DropDownControl)
 
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlDropDownControl.DoValidateWithoutRequired()
                 Else
                     Result = ctrlDropDownControl.DoValidate()
@@ -176,7 +176,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
                 Dim ctrlDateEditControl = CType(ctrl, DateEditControl)
 
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
 
                     Result = ctrlDateEditControl.DoValidateWithoutRequired()
                 Else
@@ -191,7 +191,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
                 Dim ctrlTimeEditControl = CType(ctrl, TimeEditControl)
 
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlTimeEditControl.DoValidateWithoutRequired()
 
                 Else
@@ -205,7 +205,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
                 Dim ctrlPopupCalcEditExt = CType(ctrl, PopupCalcEditExt)
 
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlPopupCalcEditExt.DoValidateWithoutRequired()
                 Else
                     Result = ctrlPopupCalcEditExt.DoValidate()
@@ -223,7 +223,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 End If
             ElseIf TypeOf ctrl Is MultiSelectDropDownControl Then
                 Dim ctrlMultiSelectDropDownControl = CType(ctrl, MultiSelectDropDownControl)
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlMultiSelectDropDownControl.DoValidateWithoutRequired
                 Else
                     Result = ctrlMultiSelectDropDownControl.DoValidate
@@ -235,7 +235,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             ElseIf TypeOf ctrl Is DropDownCommentControl Then
 
                 Dim ctrlDropDownCommentControl = CType(ctrl, DropDownCommentControl)
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlDropDownCommentControl.DoValidateWithoutRequired()
                 Else
                     Result = ctrlDropDownCommentControl.DoValidate()
@@ -247,7 +247,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 End If
             ElseIf TypeOf ctrl Is ComboBoxEditExt Then
                 Dim ctrlcbEditExt = CType(ctrl, ComboBoxEditExt)
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlcbEditExt.DoValidateWithoutRequired
                 Else
                     Result = ctrlcbEditExt.DoValidate
@@ -258,7 +258,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 End If
             ElseIf TypeOf ctrl Is ExchangeRateControl Then
                 Dim ctrlExchangeRateControl = CType(ctrl, ExchangeRateControl)
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlExchangeRateControl.DoValidateWithoutRequired()
                 Else
                     Result = ctrlExchangeRateControl.DoValidate()
@@ -269,7 +269,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 End If
             ElseIf TypeOf ctrl Is ButtonEditExt Then
                 Dim ctrlButtonEditExt = CType(ctrl, ButtonEditExt)
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlButtonEditExt.DoValidateWithoutRequired()
                 Else
                     Result = ctrlButtonEditExt.DoValidate()
@@ -280,7 +280,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 End If
             ElseIf TypeOf ctrl Is TextEditExt Then
                 Dim ctrlTextEditExt = CType(ctrl, TextEditExt)
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = ctrlTextEditExt.DoValidateWithoutRequired()
                 Else
                     Result = ctrlTextEditExt.DoValidate()
@@ -291,7 +291,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 End If
             ElseIf TypeOf ctrl Is MemoEditControl Then
                 Dim dec = CType(ctrl, MemoEditControl)
-                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.ValidateOnly Then
+                If sr.MakeDraft OrElse sr.StoreMode = StoreMode.None Then
                     Result = dec.DoValidateWithoutRequired()
                 Else
                     Result = dec.DoValidate()
@@ -312,7 +312,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 ' an empty grid. VisibleRowCount counts only rows shown, so a grid whose rows are
                 ' all filtered out also fails. This throws instead of returning False, and the
                 ' message carries the grid caption.
-                If Not sr.MakeDraft AndAlso sr.StoreMode <> StoreMode.ValidateOnly AndAlso ctrlDocumentGridControl.IsRequired AndAlso ctrlDocumentGridControl.Grid.VisibleRowCount = 0 Then
+                If Not sr.MakeDraft AndAlso sr.StoreMode <> StoreMode.None AndAlso ctrlDocumentGridControl.IsRequired AndAlso ctrlDocumentGridControl.Grid.VisibleRowCount = 0 Then
                     SetFocus(ctrlDocumentGridControl, True)
                     Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, ctrlDocumentGridControl.Caption))
                 End If
@@ -533,9 +533,9 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
                 Dim sr = New StoreRequest
 
                 ' validation is only.
-                sr.StoreMode = StoreMode.ValidateOnly
+                sr.StoreMode = StoreMode.None
                 ' FillDocument runs whatever this returns; a failing control is only focused. With
-                ' ValidateOnly the required-grid check never throws.
+                ' StoreMode.None the required-grid check never throws.
                 Me.InnerValidate(sr)
                 Me.FillDocument(sr)
             End If

@@ -184,7 +184,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         BarManager.Items.Add(BarButtonExportXML)
 
         'RS.GE
-        If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.Marketer Then
+        If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
             ' Both images are loaded once and shared by the six RS buttons and their submenu.
             Dim imageRSGe16 As ImageSource = Settings.GetImage("RS_Logo_16.png", False, "")
             Dim imageRSGe32 As ImageSource = Settings.GetImage("RS_Logo_32.png", False, "")
@@ -365,7 +365,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             .ToolbarItemLinks.Add(BarButtonPrintPreview.CreateLink)
             ' Must match the condition that created BarItemRSGE above; if this test is true while
             ' that one was false, the call fails on a null reference.
-            If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.Marketer Then
+            If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
                 .ToolbarItemLinks.Add(BarItemRSGE.CreateLink)
             End If
             .ToolbarItemLinks.Add(BarItemAttachments.CreateLink)
@@ -436,7 +436,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             .PageHeaderItemLinks.Add(BarButtonHelp.CreateLink)
 
             'RS.GE
-            If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.Marketer Then
+            If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
                 RibbonRSGeorgian = New RibbonPage
                 defaultCategory.Pages.Add(RibbonRSGeorgian)
                 'RSWayBill Group

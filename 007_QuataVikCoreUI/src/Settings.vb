@@ -181,7 +181,7 @@ Public Module Settings
             .Application = SettingsHelper.SystemType
             .ApplicationVersion = SettingsHelper.AppVesion
             ' Svc always reports localization 1, whatever the configured localization is.
-            If SettingsHelper.SystemType = SystemTypes.Svc Then
+            If SettingsHelper.SystemType = SystemTypes.SalesManagement Then
                 .Localization = 1
             Else
                 .Localization = SettingsHelper.Localization
@@ -474,9 +474,9 @@ Public Module Settings
             Dim result As String
             Dim defaultApplicationThemeName As String = "Office2013"
 
-            If SettingsHelper.SystemType = SystemTypes.Precondition OrElse SettingsHelper.SystemType = SystemTypes.Bank Then
+            If SettingsHelper.SystemType = SystemTypes.Trade OrElse SettingsHelper.SystemType = SystemTypes.MarketPlace Then
                 defaultApplicationThemeName = "Office2013Green"
-            ElseIf SettingsHelper.SystemType = SystemTypes.Svc Then
+            ElseIf SettingsHelper.SystemType = SystemTypes.SalesManagement Then
                 defaultApplicationThemeName = "Office2013Orange"
             End If
 
@@ -721,13 +721,13 @@ Public Module Settings
     Friend Function ShowTransactionsSupport() As Boolean
 
         Select Case SettingsHelper.SystemType
-            Case SystemTypes.work
+            Case SystemTypes.Accountant
                 Return True
-            Case SystemTypes.Svc
+            Case SystemTypes.SalesManagement
                 Return True
-            Case SystemTypes.Depo
+            Case SystemTypes.BookKeeper
                 Return True
-            Case SystemTypes.precondition
+            Case SystemTypes.Trade
                 Return True
             Case Else
                 Return False
@@ -957,7 +957,7 @@ Public Module Settings
                     ' The icon choice must stay in step with the caption chosen for the same
                     ' item in LoadBarItemsTitles.
                     Select Case SettingsHelper.SystemType
-                        Case SystemTypes.precondition, SystemTypes.Svc
+                        Case SystemTypes.Trade, SystemTypes.SalesManagement
                             MySmallImg = "show_row_details_16.png"
                             MyLargeImg = "show_row_details_32.png"
                         Case Else
@@ -1230,7 +1230,7 @@ Public Module Settings
                 Case "bDataViewAdd"
                     item.Content = My.Resources.NewAdd
                 Case "bDataViewEdit"
-                    item.Content = If(SettingsHelper.SystemType = SystemTypes.Svc, My.Resources.Open, My.Resources.Edit)
+                    item.Content = If(SettingsHelper.SystemType = SystemTypes.SalesManagement, My.Resources.Open, My.Resources.Edit)
                 Case "bDataViewDelete"
                     item.Content = My.Resources.Delete
                 Case "bDataViewCreateCopy"
@@ -1349,7 +1349,7 @@ Public Module Settings
                     item.Content = My.Resources.History
                 Case "cmdShowTransactions"
                     Select Case SettingsHelper.SystemType
-                        Case SystemTypes.precondition, SystemTypes.Svc
+                        Case SystemTypes.Trade, SystemTypes.SalesManagement
                             item.Content = My.Resources.ViewMoreDetails
                         Case Else
                             item.Content = My.Resources.ViewTrans

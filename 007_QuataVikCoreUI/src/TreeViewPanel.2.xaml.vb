@@ -279,7 +279,7 @@ Partial Public Class TreeViewPanel
 
                         If dvColumn.isDynamic Then .UnboundType = DevExpress.Data.UnboundColumnType.Integer
 
-                    Case DataColumnType.Image
+                    Case DataColumnType.Unknown
                         If dvColumn.isDynamic Then .UnboundType = DevExpress.Data.UnboundColumnType.Boolean
 
                     Case Else

@@ -31,7 +31,7 @@ Public Class UpdateBanksFromb2b
         Dim BOS As BusinessObjectsServerBase = Settings.HostingEnvironment.BOS
         ' HelpId is set only for these system types; elsewhere F1 uses whatever HelpId already
         ' holds.
-        If SettingsHelper.SystemType = SystemTypes.AccountingTarget OrElse SettingsHelper.SystemType = SystemTypes.ProductionTarget Then
+        If SettingsHelper.SystemType = SystemTypes.Accountant OrElse SettingsHelper.SystemType = SystemTypes.BookKeeper Then
             HelpId = "Accounting_Lists_Banks"
         End If
         Caption = Core.Resources.ImportBanksFromB2B

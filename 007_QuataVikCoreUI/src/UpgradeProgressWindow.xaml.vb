@@ -22,7 +22,7 @@ Public Class UpgradeProgressWindow
         ProgressBarExec.StyleSettings = New DevExpress.Xpf.Editors.ProgressBarMarqueeStyleSettings
 
         ProgressBlock.Text = Core.Resources.TheDatabaseIsUpdating
-        If SettingsHelper.Localization = Localizations.Russian Then
+        If SettingsHelper.Localization = Localizations.Georgia Then
             ' The width changes by 25 px per font point away from 11 (35 px for other languages).
             ' At font size 13 it is 300 px, or 320 px for other languages.
             ProgressBarExec.Width = ProgressBarExec.Width + (Settings.GetFontSize - 11) * 25

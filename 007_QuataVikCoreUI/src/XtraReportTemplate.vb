@@ -84,7 +84,7 @@ Public Class XtraReportTemplate
 
                 ' For KA localization the text is rebuilt from the ka-GE resource. This drops the
                 ' web-page suffix and appends a fixed one instead.
-                If SettingsHelper.Localization = Localizations.KA Then
+                If SettingsHelper.Localization = Localizations.Georgia Then
                     Dim c As New CultureInfo("ka-GE")
                     lbl.Text = String.Format(Resources.ResourceManager.GetString("PrintedByAsSystem", c), Settings.HostingEnvironment().ApplicationName)
                     lbl.Text += " (Sample Vendor - www.vendor.example)"

@@ -201,7 +201,7 @@ Public Class b2bLoginWindow
       End If
       ' Only a bare F1 opens help. F1 with a modifier is ignored.
       If Keyboard.Modifiers = ModifierKeys.None AndAlso e.Key = Key.F1 Then
-         If SettingsHelper.SystemType = SystemTypes.B2BQuataVik Then
+         If SettingsHelper.SystemType = SystemTypes.MarketPlace Then
             Settings.HostingEnvironment.ShowHelp("b2bQuatavikModule")
          Else
             Settings.HostingEnvironment.ShowHelp(HelpID)

@@ -25,7 +25,7 @@ Namespace Directories
         ' Any other localization shows just Code and Name, and the dialog and the save handlers
         ' follow the same rule.
         If SettingsHelper.Localization = Localizations.Armenia Then .Add("IBANCODE", My.Resources.IBANCODE)
-        If SettingsHelper.Localization = Localizations.Russian Then .Add("SWIFTCODE", My.Resources.SWIFTCODE)
+        If SettingsHelper.Localization = Localizations.Georgia Then .Add("SWIFTCODE", My.Resources.SWIFTCODE)
       End With
 
     End Sub
@@ -42,9 +42,9 @@ Namespace Directories
 
     Public Overrides ReadOnly Property HelpID() As String
       Get
-        If SettingsHelper.SystemType() = SystemTypes.Purchase Then
+        If SettingsHelper.SystemType() = SystemTypes.Trade Then
           Return "Purchases_Lists_OtherLists_Banks"
-        ElseIf SettingsHelper.SystemType() = SystemTypes.M3 Then
+        ElseIf SettingsHelper.SystemType() = SystemTypes.MarketPlace Then
           Return "Banks"
         Else
           Return "Accounting_Lists_Banks"
@@ -156,7 +156,7 @@ Namespace Directories
 
         ' IBANCODE accepts at most 2 characters and SWIFTCODE at most 11.
         If SettingsHelper.Localization = Localizations.Armenia Then .AddStringControl("IBANCODE", My.Resources.IBANCODE, 2).IsReadOnly = (mode = DialogWindowMode.ViewMode)
-        If SettingsHelper.Localization = Localizations.Russian Then .AddStringControl("SWIFTCODE", My.Resources.SWIFTCODE, 11, False).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+        If SettingsHelper.Localization = Localizations.Georgia Then .AddStringControl("SWIFTCODE", My.Resources.SWIFTCODE, 11, False).IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
         ' Edit, View and Copy prefill from the focused row. With no current panel, the fields are
         ' filled with empty strings instead.
@@ -170,7 +170,7 @@ Namespace Directories
           .Value("Caption") = If(row Is Nothing, "", row.Caption)
           If SettingsHelper.Localization = Localizations.Armenia Then .Value("IBANCODE") = If(row Is Nothing, "", row.IBANCODE)
           ' Only SWIFTCODE is trimmed on load; IBANCODE is shown as stored.
-          If SettingsHelper.Localization = Localizations.Russian Then .Value("SWIFTCODE") = If(row Is Nothing, "", row.SWIFTCODE.Trim)
+          If SettingsHelper.Localization = Localizations.Georgia Then .Value("SWIFTCODE") = If(row Is Nothing, "", row.SWIFTCODE.Trim)
         End If
 
         If mode = DialogWindowMode.NewMode Then
@@ -205,7 +205,7 @@ Namespace Directories
             BankСode = .Value("IBANCODE")
           End If
 
-          If SettingsHelper.Localization = Localizations.Russian Then
+          If SettingsHelper.Localization = Localizations.Georgia Then
             SwiftCode = .Value("SWIFTCODE")
           End If
 
@@ -243,7 +243,7 @@ Namespace Directories
             BankСode = .Value("IBANCODE")
           End If
 
-          If SettingsHelper.Localization = Localizations.Russian Then
+          If SettingsHelper.Localization = Localizations.Georgia Then
             SwiftCode = .Value("SWIFTCODE")
           End If
 
@@ -267,7 +267,7 @@ Namespace Directories
         With Settings.HostingEnvironment().CurrentViewPanel
           ' Code change is offered only in Accounting, only with a focused row, and only when
           ' editing is allowed.
-          If SettingsHelper.SystemType = SystemTypes.Accounting AndAlso
+          If SettingsHelper.SystemType = SystemTypes.Accountant AndAlso
              Not IsNothing(.FocusedRow) AndAlso
              AllowEdit Then
             .AddContextFunction("ContextFunctions", "EditOnlyCode", My.Resources.EditCodeOfDirectories, AddressOf EditOnlyCode, "", "", True, True)
@@ -275,8 +275,8 @@ Namespace Directories
 
           ' The B2B import is offered only for the Russian localization in these three system
           ' types.
-          If SettingsHelper.SystemType.Inlist(SystemTypes.Accounting, SystemTypes.Purchase, SystemTypes.M3) _
-          AndAlso SettingsHelper.Localization = Localizations.Russian Then
+          If SettingsHelper.SystemType.Inlist(SystemTypes.Accountant, SystemTypes.Trade, SystemTypes.MarketPlace) _
+          AndAlso SettingsHelper.Localization = Localizations.Georgia Then
             .AddContextFunction("ContextFunctions", "ImportBanksFromB2B", My.Resources.ImportFromB2B, AddressOf ImportBanksFromB2B, "cloud_16.png", "", True, True)
           End If
         End With

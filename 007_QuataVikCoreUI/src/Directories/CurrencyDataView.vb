@@ -101,7 +101,7 @@ Namespace Directories
 
     Public Overrides ReadOnly Property HelpID() As String
       Get
-        If SettingsHelper.SystemType() = SystemTypes.Purchase Then
+        If SettingsHelper.SystemType() = SystemTypes.Trade Then
           Return "Purchases_Lists_OtherLists_Currencies"
         Else
           Return "Accounting_Lists_Currencies"
@@ -235,7 +235,7 @@ Namespace Directories
         With Settings.HostingEnvironment().CurrentViewPanel
           ' Code change is offered only in Accounting, only with a focused row, and only when
           ' editing is allowed.
-          If SettingsHelper.SystemType = SystemTypes.Accounting AndAlso
+          If SettingsHelper.SystemType = SystemTypes.Accountant AndAlso
              Not IsNothing(.FocusedRow) AndAlso
              AllowEdit Then
             .AddContextFunction("ContextFunctions", "EditOnlyCode", My.Resources.EditCodeOfDirectories, AddressOf EditOnlyCode, "", "", True, True)

@@ -95,7 +95,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property HelpID() As String
             Get
-                If SettingsHelper.SystemType = SystemTypes.Purchases Then
+                If SettingsHelper.SystemType = SystemTypes.Trade Then
                     Return "Purchases_Lists_OtherLists_ExchangeRates"
                 Else
                     Return "Accounting_Lists_ExchangeRates"

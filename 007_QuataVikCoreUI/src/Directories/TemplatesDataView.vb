@@ -611,7 +611,7 @@ Namespace Directories
         ''' shows caption and template type, with no default sort.
         ''' </summary>
         Public Sub New(ByVal list As List(Of PrintTemplate), Optional ByVal codeCaptionMode As Boolean = False)
-            Me.DataProvider = New PrintTemplatesDataProvider(Settings.HostingEnvironment().BOS(), list)
+            Me.DataProvider = New Core.Directories.PrintTemplatesDataProvider(Settings.HostingEnvironment().BOS(), list)
             _codeCaptionMode = codeCaptionMode
             With Columns
                 If _codeCaptionMode Then

@@ -36,7 +36,7 @@ Namespace Directories
 			Get
 				' The help topic depends on the system type, so the same view opens a different
 				' help page in the extensions system.
-				If SettingsHelper.systemtype = SystemTypes.Extensions Then
+				If SettingsHelper.systemtype = SystemTypes.SeedSystem Then
 					Return "Extensions"
 				Else
 					Return "AdminTools_PrintingTemplates"

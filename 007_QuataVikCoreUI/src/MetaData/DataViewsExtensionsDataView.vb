@@ -44,7 +44,7 @@ Public Class DataViewsExtensionsDataView
     Overrides ReadOnly Property HelpID As String
         Get
             ' Lite systems share one help topic, "Extensions", with the tree definitions screen.
-            Return If(SettingsHelper.SystemType = SystemTypes.lite, "Extensions", "DataViewsExts")
+            Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "DataViewsExts")
         End Get
     End Property
 

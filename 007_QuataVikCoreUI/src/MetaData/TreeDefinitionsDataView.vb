@@ -43,7 +43,7 @@ Public Class TreeDefinitionsDataView
     Overrides ReadOnly Property HelpID As String
         Get
             ' Lite systems share the "Extensions" help topic with the data-view extensions screen.
-            Return If(SettingsHelper.SystemType = SystemTypes.lite, "Extensions", "TreeDefs")
+            Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "TreeDefs")
         End Get
     End Property
 

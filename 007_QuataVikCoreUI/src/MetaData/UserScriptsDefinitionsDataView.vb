@@ -31,7 +31,7 @@ Namespace MetaData
 			Get
 				' In Extensions mode every definition list opens the shared "Extensions" help
 				' topic instead of its own.
-				Return If(SettingsHelper.SystemType = SystemTypes.Extensions, "Extensions", "UserScriptsDefs")
+				Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "UserScriptsDefs")
 			End Get
 		End Property
 
@@ -91,7 +91,7 @@ Namespace MetaData
 
 		Public Overrides ReadOnly Property HelpID() As String
 			Get
-				Return If(SettingsHelper.SystemType = SystemTypes.Extensions, "Extensions", "AWPDefs")
+				Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "AWPDefs")
 			End Get
 		End Property
 
@@ -201,7 +201,7 @@ Namespace MetaData
 
 		Public Overrides ReadOnly Property HelpID() As String
 			Get
-				Return If(SettingsHelper.SystemType = SystemTypes.Extensions, "Extensions", "UserReportsDefs")
+				Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "UserReportsDefs")
 			End Get
 		End Property
 
@@ -324,7 +324,7 @@ Namespace MetaData
 
 		Public Overrides ReadOnly Property HelpID() As String
 			Get
-				Return If(SettingsHelper.SystemType = SystemTypes.Extensions, "Extensions", "DocumentsExts")
+				Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "DocumentsExts")
 			End Get
 		End Property
 

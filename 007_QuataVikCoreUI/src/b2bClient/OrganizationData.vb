@@ -41,7 +41,7 @@ Public Class OrganizationData
 
         ' FrontUI skips the authentication step; every other system type must complete it or no
         ' dialog is shown.
-        If SettingsHelper.SystemType <> SystemTypes.FrontUI AndAlso Settings.Ensureb2bAuthenticationCompleted() = False Then Exit Sub
+        If SettingsHelper.SystemType <> SystemTypes.MarketPlace AndAlso Settings.Ensureb2bAuthenticationCompleted() = False Then Exit Sub
 
         If GetActorCombinedFunc Is Nothing Then
             Using cl = Settings.HostingEnvironment.BOS.CreateB2BClient
@@ -62,7 +62,7 @@ Public Class OrganizationData
         dialog = New DialogWindow
         With dialog
             .Caption = Resources.ActorInfoCombineInb2b
-            If SettingsHelper.SystemType = SystemTypes.ManagerUI Then
+            If SettingsHelper.SystemType = SystemTypes.MarketPlace Then
                 .HelpId = "b2bOrganizationData"
             End If
             Dim TabControl_01 As DevExpress.Xpf.Core.DXTabControl = .AddTabControl(Nothing)

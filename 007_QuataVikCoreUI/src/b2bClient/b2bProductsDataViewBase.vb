@@ -57,7 +57,7 @@ Namespace b2bClient
 		Public Overrides ReadOnly Property HelpID As String
 			Get
 				' The help topic depends on the system type.
-				If SettingsHelper.SystemType = SystemTypes.b2bOnline Then
+				If SettingsHelper.SystemType = SystemTypes.MarketPlace Then
 					Return "b2bProductsAndServices"
 				Else
 					Return "b2b.quatavik.am_Lists_Products"
