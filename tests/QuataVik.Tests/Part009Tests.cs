@@ -1,0 +1,226 @@
+using System;
+using System.IO;
+using System.Linq;
+using DocumentFormat.OpenXml.Packaging;
+using QuataVik.Core;
+using QuataVik.Core.PrintTemplatesSubstitution;
+using QuataVik.Core.Text;
+using Xunit;
+using W = DocumentFormat.OpenXml.Wordprocessing;
+
+namespace QuataVik.Tests
+{
+    // QuataVik.Core jobs that need no SQL Server: Armenian and Georgian text as the backups and
+    // the b2b exchange keep it, and DOCX print templates filled by PrintTemplateProcessor.
+    public class Part009Tests
+    {
+        #region Armenian and Georgian text
+
+        [Fact]
+        public void BackupComment_ArmenianTextSurvivesTheSingleByteCodePage()
+        {
+            // A backup's zip comment is written in the single-byte code page and read back as
+            // Unicode (BackupRestoreProcess, BackupsDataProvider).
+            const string comment = "Պահուստ՝ Երևան, 2026";
+            string stored = comment.ToArmenianANSI();
+            Assert.True(stored.All(c => c < 256));
+            Assert.Equal(comment, stored.ToArmenianUnicode());
+        }
+
+        [Fact]
+        public void ArmenianCodePage_EvenBytesAreCapitalsAndOddBytesSmallLetters()
+        {
+            Assert.Equal("Աա", StringConverter.ToArmenianUnicode("\u00B2\u00B3"));
+            Assert.Equal("Ֆֆ", StringConverter.ToArmenianUnicode("\u00FC\u00FD"));
+            Assert.Equal(new byte[] { 178, 179, 65 }, StringConverter.ToArmenianANSI("ԱաA"));
+            // Latin text and digits pass through unchanged.
+            Assert.Equal("Invoice 12", StringConverter.ToArmenianUnicode("Invoice 12"));
+        }
+
+        [Fact]
+        public void BackupComment_GeorgianTextSurvivesTheSingleByteCodePage()
+        {
+            const string comment = "სარეზერვო ასლი თბილისი";
+            string stored = comment.ToGeorgianANSI();
+            Assert.True(stored.All(c => c < 256));
+            Assert.Equal(comment, stored.ToGeorgianUnicode());
+            Assert.Equal("ა", StringConverter.ToGeorgianUnicode("\u00C0"));
+        }
+
+        [Fact]
+        public void Translit_ArmenianAndGeorgianNamesBecomeLatin()
+        {
+            Assert.Equal("Aram Voskanyan", StringConverter.TranslitArmenian("Արամ Ոսկանյան"));
+            // "ու" is one letter, also at the start of a word.
+            Assert.Equal("Urax", StringConverter.TranslitArmenian("Ուրախ"));
+            Assert.Equal("Tamar mari", StringConverter.TranslitGeorgian("თამარ მარი"));
+        }
+
+        [Fact]
+        public void TaxCodeForB2B_LongFormsAreCutToTheirLastEightDigits()
+        {
+            Assert.Equal("02500001", StringConverter.FormatTaxCodeForB2B("02500001"));
+            Assert.Equal("02500001", StringConverter.FormatTaxCodeForB2B("AM-02500001"));
+            Assert.Equal("", StringConverter.FormatTaxCodeForB2B("0250", false));
+            ASException ex = Assert.Throws<ASException>(() => StringConverter.FormatTaxCodeForB2B("0250"));
+            Assert.EndsWith(": 0250", ex.Message);
+        }
+
+        #endregion
+
+        #region DOCX print templates
+
+        private static string NewTemplate(params DocumentFormat.OpenXml.OpenXmlElement[] body)
+        {
+            string file = Path.Combine(Path.GetTempPath(), "qv009-" + Guid.NewGuid().ToString("N") + ".docx");
+            using (WordprocessingDocument doc = WordprocessingDocument.Create(file, DocumentFormat.OpenXml.WordprocessingDocumentType.Document))
+            {
+                MainDocumentPart main = doc.AddMainDocumentPart();
+                main.Document = new W.Document(new W.Body(body));
+            }
+            return file;
+        }
+
+        private static W.Paragraph Para(params string[] runs)
+        {
+            return new W.Paragraph(runs.Select(r => new W.Run(new W.Text(r) { Space = DocumentFormat.OpenXml.SpaceProcessingModeValues.Preserve })));
+        }
+
+        private static W.TableRow TableRow(params string[] cells)
+        {
+            return new W.TableRow(cells.Select(c => new W.TableCell(Para(c))));
+        }
+
+        private static string[] Paragraphs(WordprocessingDocument doc)
+        {
+            return doc.MainDocumentPart.Document.Body.Elements<W.Paragraph>().Select(p => p.InnerText).ToArray();
+        }
+
+        private static string[][] TableRows(WordprocessingDocument doc)
+        {
+            return doc.MainDocumentPart.Document.Body.Descendants<W.TableRow>()
+                .Select(r => r.Elements<W.TableCell>().Select(c => c.InnerText).ToArray()).ToArray();
+        }
+
+        // 1x1 PNG
+        private static readonly byte[] Png = Convert.FromBase64String(
+            "iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mP8z8BQDwAEhQGAhKmMIQAAAABJRU5ErkJggg==");
+
+        [Fact]
+        public void SubstituteToDOCX_FillsFieldsTableRowsAndImage()
+        {
+            string logo = Path.Combine(Path.GetTempPath(), "qv009-" + Guid.NewGuid().ToString("N") + ".png");
+            File.WriteAllBytes(logo, Png);
+            string file = NewTemplate(
+                Para("Invoice #DocNum of #Date"),
+                Para("Buyer: #Buyer"),
+                Para("#Img"),
+                new W.Table(
+                    TableRow("Code", "Quantity", "Sum"),
+                    TableRow("%Lines.Code", "%Lines.Qty", "%Lines.Sum"),
+                    TableRow("Total", "", "#Total")));
+
+            var subst = new PrintTemplateSubstition();
+            subst.AtomicSubstitutions.Add("DocNum", "A-0012");
+            subst.AtomicSubstitutions.Add("Date", "14/12/26");
+            subst.AtomicSubstitutions.Add("Buyer", "«Արարատ» ՍՊԸ");
+            subst.AtomicSubstitutions.Add("Total", "1,500.00");
+            subst.GridSubstitutions.Add("Lines");
+            PrintTemplateSubstitionGrid lines = subst.GridSubstitutions.Value("Lines");
+            lines.AddColumn("Code", "Code");
+            lines.AddColumn("Qty", "Quantity");
+            lines.AddColumn("Sum", "Sum");
+            lines.AddRow();
+            lines[0, "Code"] = "M-001";
+            lines[0, "Qty"] = "2";
+            lines[0, "Sum"] = "1,000.00";
+            lines.AddRow();
+            lines[1, "Code"] = "M-002";
+            lines[1, "Qty"] = "1";
+            lines[1, "Sum"] = "500.00";
+            subst.ImageSubstitutions.Add("Img", logo, 31.5, 31.5);
+
+            new PrintTemplateProcessor().SubstituteToDOCX(subst, file);
+
+            using (WordprocessingDocument doc = WordprocessingDocument.Open(file, false))
+            {
+                Assert.Equal(new[] { "Invoice A-0012 of 14/12/26", "Buyer: «Արարատ» ՍՊԸ", "" }, Paragraphs(doc));
+                Assert.Equal(new[]
+                {
+                    new[] { "Code", "Quantity", "Sum" },
+                    new[] { "M-001", "2", "1,000.00" },
+                    new[] { "M-002", "1", "500.00" },
+                    new[] { "Total", "", "1,500.00" }
+                }, TableRows(doc));
+                Assert.Single(doc.MainDocumentPart.ImageParts);
+                Assert.Single(doc.MainDocumentPart.Document.Body.Descendants<W.Drawing>());
+            }
+        }
+
+        [Fact]
+        public void SubstituteToDOCX_BlankValuesDropTheirLineOrTableRow()
+        {
+            // '^' drops the paragraph and '$' the table row when the value is blank; '#' is
+            // always replaced, by an empty value too.
+            string file = NewTemplate(
+                Para("Contract: ^Contract"),
+                Para("Comment: ^Comment"),
+                Para("Phone: #Phone."),
+                new W.Table(
+                    TableRow("Discount", "$Discount"),
+                    TableRow("VAT", "$VAT")));
+
+            var subst = new PrintTemplateSubstition();
+            subst.AtomicSubstitutions.Add("Contract", "N 7");
+            subst.AtomicSubstitutions.Add("Comment", " ");
+            subst.AtomicSubstitutions.Add("Phone", "");
+            subst.AtomicSubstitutions.Add("Discount", "");
+            subst.AtomicSubstitutions.Add("VAT", "200.00");
+
+            new PrintTemplateProcessor().SubstituteToDOCX(subst, file);
+
+            using (WordprocessingDocument doc = WordprocessingDocument.Open(file, false))
+            {
+                Assert.Equal(new[] { "Contract: N 7", "Phone: ." }, Paragraphs(doc));
+                Assert.Equal(new[] { new[] { "VAT", "200.00" } }, TableRows(doc));
+            }
+        }
+
+        [Fact]
+        public void SubstituteToDOCX_PlaceholderSplitAcrossRunsIsJoined()
+        {
+            // Word may keep "#" and the code in separate runs; the longer code wins over its
+            // prefix.
+            string file = NewTemplate(Para("Sum: ", "#", "SumVAT", " / #Sum"));
+
+            var subst = new PrintTemplateSubstition();
+            subst.AtomicSubstitutions.Add("Sum", "100");
+            subst.AtomicSubstitutions.Add("SumVAT", "120");
+
+            new PrintTemplateProcessor().SubstituteToDOCX(subst, file);
+
+            using (WordprocessingDocument doc = WordprocessingDocument.Open(file, false))
+                Assert.Equal(new[] { "Sum: 120 / 100" }, Paragraphs(doc));
+        }
+
+        [Fact]
+        public void SubstituteToDOCX_GridWithoutRowsBlanksTheTemplateRow()
+        {
+            string file = NewTemplate(new W.Table(
+                TableRow("Code", "Sum"),
+                TableRow("%Lines.Code", "%Lines.Sum")));
+
+            var subst = new PrintTemplateSubstition();
+            subst.GridSubstitutions.Add("Lines");
+            subst.GridSubstitutions.Value("Lines").AddColumn("Code", "Code");
+            subst.GridSubstitutions.Value("Lines").AddColumn("Sum", "Sum");
+
+            new PrintTemplateProcessor().SubstituteToDOCX(subst, file);
+
+            using (WordprocessingDocument doc = WordprocessingDocument.Open(file, false))
+                Assert.Equal(new[] { new[] { "Code", "Sum" }, new[] { " ", " " } }, TableRows(doc));
+        }
+
+        #endregion
+    }
+}
