@@ -553,8 +553,8 @@ namespace QuataVik.Core
                 {
                     // The assembly and a new ResourceManager are loaded on every miss, and a
                     // failure to load is swallowed so the lookup falls back to the name.
-                    Assembly Ass = Assembly.LoadFrom("Quatavik.Core.GE.dll");
-                    Value = (new ResourceManager("Quatavik.Core.GE.Properties.Resources", Ass)).GetString(ResourceName);
+                    Assembly Ass = Assembly.LoadFrom("QuataVik.Core.GE.dll");
+                    Value = (new ResourceManager("QuataVik.Core.GE.Properties.Resources", Ass)).GetString(ResourceName);
                 }
                 catch
                 {

@@ -180,7 +180,7 @@ namespace DevExpress.Xpf.Bars
     public class BarStaticItemLink : BarItemLink { }
     public class BarEditItemLink : BarItemLink { }
     public class BarSubItemLink : BarItemLink { }
-    public class BarItemLinkSeparator : BarItemLinkBase { }
+    public class BarItemLinkSeparator : BarItemLink { }
     public class BarItemSeparator : BarItem { }
 
     public class BarDockInfo
