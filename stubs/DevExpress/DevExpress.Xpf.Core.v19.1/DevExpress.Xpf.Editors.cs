@@ -286,6 +286,24 @@ namespace DevExpress.Xpf.Editors
 
     public class FontEdit : ComboBoxEdit { }
 
+    /// <summary>An item of a combo box list: what it shows (text or an element) and the value it stands for.</summary>
+    public class CustomComboBoxItem
+    {
+        public object DisplayValue { get; set; }
+        public object EditValue { get; set; }
+    }
+
+    public enum AutoCompleteType { Default, None, Strong, Optimistic }
+
+    public static class ComboBoxEditItemsExtensions
+    {
+        /// <summary>Adds the values to a combo box's Items in their order.</summary>
+        public static void AddRange(this ObservableCollection<object> items, IEnumerable values)
+        {
+            foreach (var v in values) items.Add(v);
+        }
+    }
+
     public class DateEdit : PopupBaseEdit
     {
         public DateTime DateTime { get { return EditValue is DateTime ? (DateTime)EditValue : DateTime.MinValue; } set { EditValue = value; } }

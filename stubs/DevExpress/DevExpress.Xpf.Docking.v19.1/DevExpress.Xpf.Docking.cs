@@ -55,7 +55,13 @@ namespace DevExpress.Xpf.Docking
         public ClosingBehavior ClosingBehavior { get; set; }
         public GridLength ItemWidth { get; set; } = new GridLength(1, GridUnitType.Star);
         public GridLength ItemHeight { get; set; } = new GridLength(1, GridUnitType.Star);
-        public bool IsActive { get; internal set; }
+        bool isActive;
+        /// <summary>Setting it True activates the item through its manager's DockController.</summary>
+        public bool IsActive
+        {
+            get { return isActive; }
+            set { isActive = value; if (value && Manager != null) Manager.DockController.Activate(this); }
+        }
         public bool IsClosed { get; internal set; }
         public bool IsHidden { get; internal set; }
         public bool IsAutoHidden { get { return Parent is AutoHideGroup; } }

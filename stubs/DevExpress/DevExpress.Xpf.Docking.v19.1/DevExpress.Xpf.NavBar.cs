@@ -33,6 +33,12 @@ namespace DevExpress.Xpf.NavBar
         public bool IsExpanded { get; set; } = true;
         public NavBarControl NavBar { get; internal set; }
         public bool ActualIsVisible { get { return Visibility == Visibility.Visible; } }
+        /// <summary>Shows or collapses the group.</summary>
+        public new bool IsVisible
+        {
+            get { return Visibility == Visibility.Visible; }
+            set { Visibility = value ? Visibility.Visible : Visibility.Collapsed; }
+        }
     }
 
     public class NavBarGroupCollection : ObservableCollection<NavBarGroup> { }

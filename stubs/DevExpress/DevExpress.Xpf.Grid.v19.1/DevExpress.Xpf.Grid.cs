@@ -1127,6 +1127,34 @@ namespace DevExpress.Xpf.Grid
 
     public class TableView : GridViewBase
     {
+        IList<GridColumn> GroupColumnsOf(int rowHandle)
+        {
+            int level = Grid == null ? 0 : Grid.GetRowLevelByRowHandle(rowHandle);
+            return GroupedColumns.Where(c => c.GroupIndex == level).ToList();
+        }
+        /// <summary>The values of the columns merged in the row's group level; null where it groups by one column.</summary>
+        public object[] GetGroupDisplayValues(int rowHandle)
+        {
+            var cols = GroupColumnsOf(rowHandle);
+            return cols.Count > 1 ? cols.Select(c => Grid.GetCellValue(rowHandle, c)).ToArray() : null;
+        }
+        /// <summary>The value of the row's grouped column (group rows themselves hold no row here, so theirs is null).</summary>
+        public object GetGroupDisplayValue(int rowHandle)
+        {
+            var cols = GroupColumnsOf(rowHandle);
+            return cols.Count == 0 ? null : Grid.GetCellValue(rowHandle, cols[0]);
+        }
+        /// <summary>The headers of the columns merged in the row's group level; null where it groups by one column.</summary>
+        public string[] GetGroupRowHeadersCaptions(int rowHandle)
+        {
+            var cols = GroupColumnsOf(rowHandle);
+            return cols.Count > 1 ? cols.Select(c => Convert.ToString(c.Header)).ToArray() : null;
+        }
+        public string GetGroupRowHeaderCaption(int rowHandle)
+        {
+            var cols = GroupColumnsOf(rowHandle);
+            return cols.Count == 0 ? null : Convert.ToString(cols[0].Header);
+        }
         readonly GridSummaryItemCollection fixedTotalSummary = new GridSummaryItemCollection();
         public GridSummaryItemCollection FixedTotalSummary { get { return fixedTotalSummary; } }
         public NewItemRowPosition? NewItemRowPosition { get; set; }
