@@ -606,28 +606,28 @@ Public Class BankTransactionsDataView
                 If Main.BOS.UserAccess(1, 311, False) Then
                     Dim CorrsepondentDocument As Document = Main.BOS.CS.LoadDocument(CurRow.MatchedDocument.Value)
                     Select Case CorrsepondentDocument.DocType
-                        Case DocumentType.MemOrder
+                        Case DocumentType.MemOrderDoc
                             Dim dw = New MemOrderWindow()
                             dw.Doc = CorrsepondentDocument
                             dw.dvpID = Main.CurrentViewPanel.Id
                             dw.ImpTransIDUpdateList = New List(Of Object)()
                             dw.ImpTransIDUpdateList.Add(CurRow.Id)
                             dw.Show()
-                        Case DocumentType.PayOrder
+                        Case DocumentType.PayOrdDoc
                             Dim dw = New PayOrdWindow()
                             dw.Doc = CorrsepondentDocument
                             dw.dvpID = Main.CurrentViewPanel.Id
                             dw.ImpTransIDUpdateList = New List(Of Object)()
                             dw.ImpTransIDUpdateList.Add(CurRow.Id)
                             dw.Show()
-                        Case DocumentType.CashIn
+                        Case DocumentType.CashInDoc
                             Dim dw = New CashInWindow()
                             dw.Doc = CorrsepondentDocument
                             dw.dvpID = Main.CurrentViewPanel.Id
                             dw.ImpTransIDUpdateList = New List(Of Object)()
                             dw.ImpTransIDUpdateList.Add(CurRow.Id)
                             dw.Show()
-                        Case DocumentType.CashOut
+                        Case DocumentType.CashOutDoc
                             Dim dw = New CashOutWindow()
                             dw.Doc = CorrsepondentDocument
                             dw.dvpID = Main.CurrentViewPanel.Id

@@ -141,7 +141,7 @@ Public Class CashInWindow
         GLE_Entries.DocParams = DocParams
         MinWidth = SizeCalculator.Width(600)
         MinHeight = SizeCalculator.Height(250)
-        RegistryKey = DocumentType.CashIn.ToString
+        RegistryKey = DocumentType.CashInDoc.ToString
         RestoreSettings(700, 480)
     End Sub
 
@@ -420,11 +420,11 @@ Public Class CashInWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of PrintTemplate)
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.CashIn, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.CashInDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.CashIn, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.CashInDoc, "")
     End Function
 
     Private Sub PrintECRCheck()
@@ -595,7 +595,7 @@ Public Class CashInWindow
         End If
     End Sub
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.CashIn, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.CashInDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Sub FillDocument(sr As StoreRequest)

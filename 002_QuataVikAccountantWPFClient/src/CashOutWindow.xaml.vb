@@ -142,7 +142,7 @@ Public Class CashOutWindow
         MinWidth = SizeCalculator.Width(610)
         MinHeight = SizeCalculator.Height(250)
 
-        RegistryKey = DocumentType.CashOut.ToString()
+        RegistryKey = DocumentType.CashOutDoc.ToString()
         RestoreSettings(700, 550)
     End Sub
 
@@ -490,11 +490,11 @@ Public Class CashOutWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As System.Collections.Generic.List(Of PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.CashOut, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.CashOutDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.CashOut, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.CashOutDoc, "")
     End Function
 
     Private Sub AddItemsToRibbon()
@@ -519,7 +519,7 @@ Public Class CashOutWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.CashOut, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.CashOutDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Sub FillDocument(ByVal sr As StoreRequest)

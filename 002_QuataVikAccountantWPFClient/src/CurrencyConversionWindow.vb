@@ -265,7 +265,7 @@ Public Class CurrencyConversionWindow
         MinWidth = SizeCalculator.Width(770)
         MinHeight = SizeCalculator.Height(250)
 
-        RegistryKey = DocumentType.CurrencyConversion.ToString()
+        RegistryKey = DocumentType.CurrencyConversionDoc.ToString()
         RestoreSettings(1020, 460)
 
     End Sub
@@ -1233,7 +1233,7 @@ Public Class CurrencyConversionWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.CurrencyConversion, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.CurrencyConversionDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region
@@ -1434,11 +1434,11 @@ Public Class CurrencyConversionWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.CurrencyConversion, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.CurrencyConversionDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.CurrencyConversion, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.CurrencyConversionDoc, "")
 
     End Function
 

@@ -70,7 +70,7 @@ Public Class DocPrint : Implements IDocumentPrint
         ' DocType is a Byte compared with DocumentType members; each Case matches on the
         ' numeric value of the member.
         Select Case DocType
-            Case BusinessObjects.DocumentType.CashInputOrder
+            Case BusinessObjects.DocumentType.CashInDoc
 
                 DisplayName = Core.Resources.CashInputOrder
                 ' The type argument of each binding here matches the BindingList element type
@@ -79,44 +79,44 @@ Public Class DocPrint : Implements IDocumentPrint
                 ' data.
                 Dim id As New DesignerBinding(Of BusinessObjects.CashInPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.CashOutputOrder
+            Case BusinessObjects.DocumentType.CashOutDoc
 
                 DisplayName = Core.Resources.CashOutputOrder
                 Dim id As New DesignerBinding(Of BusinessObjects.CashOutPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.MemorialOrder
+            Case BusinessObjects.DocumentType.MemOrderDoc
                 DisplayName = BusinessObjects.Resources.Resources.MemorialOrder
                 Dim id As New DesignerBinding(Of BusinessObjects.MemOrdPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.PaymentOrder
+            Case BusinessObjects.DocumentType.PayOrdDoc
                 DisplayName = Core.Resources.PaymentOrder
                 Dim id As New DesignerBinding(Of BusinessObjects.PayOrdPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTComplectation
+            Case BusinessObjects.DocumentType.MTComplectationDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocMTComplectation
                 Dim id As New DesignerBinding(Of BusinessObjects.MTComplectationPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTDeComplectation
+            Case BusinessObjects.DocumentType.MTDeComplectationDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocMTDeComplectation
                 Dim id As New DesignerBinding(Of BusinessObjects.MTDecomplectationPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTExpense
+            Case BusinessObjects.DocumentType.MTExpenseDoc
                 DisplayName = Core.Resources.DocMTExpense
                 Dim id As New DesignerBinding(Of BusinessObjects.MTExpensePrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTStockTaking
+            Case BusinessObjects.DocumentType.MTStockTakingDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocMTStockTaking
                 Dim id As New DesignerBinding(Of BusinessObjects.MTStockTakingPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.ReconciliationStatement
+            Case BusinessObjects.DocumentType.ReconciliationDoc
                 DisplayName = Core.Resources.ReconciliationStatement
                 Dim id As New DesignerBinding(Of BusinessObjects.ReconciliationPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTIncome
+            Case BusinessObjects.DocumentType.MTIncomeDoc
                 DisplayName = Core.Resources.DocMTIncome
                 Dim id As New DesignerBinding(Of BusinessObjects.MTIncomeGEPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTMove
+            Case BusinessObjects.DocumentType.MTMoveDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocMTMove
                 Dim id As New DesignerBinding(Of BusinessObjects.MTMoveGEPrint)(DisplayName)
                 Return id
@@ -126,63 +126,63 @@ Public Class DocPrint : Implements IDocumentPrint
                 Return id
             ' Invoice binds to MTInvoiceUnitGEPrint, while MatOperRealization above binds to
             ' MTInvoiceGEPrint. The two cases do not share a print class.
-            Case BusinessObjects.DocumentType.Invoice
+            Case BusinessObjects.DocumentType.MTInvoiceDoc
                 DisplayName = Core.Resources.Invoice
                 Dim id As New DesignerBinding(Of BusinessObjects.MTInvoiceUnitGEPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTReturnFromCustomer
+            Case BusinessObjects.DocumentType.MTReturnFromCustomerDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocMTReturnFromCustomer
                 Dim id As New DesignerBinding(Of BusinessObjects.MTReturnFromCustomerGEPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTReturnToSupplier
+            Case BusinessObjects.DocumentType.MTReturnToSupplierDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocMTReturnToSupplier
                 Dim id As New DesignerBinding(Of BusinessObjects.MTReturnToSupplierPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.InvoiceForPay
+            Case BusinessObjects.DocumentType.InvoiceForPayDoc
                 DisplayName = Core.Resources.InvoiceForPay
                 Dim id As New DesignerBinding(Of BusinessObjects.InvoiceForPayPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocInvoiceRetail
+            Case BusinessObjects.DocumentType.MTInvoiceRetailDoc
                 DisplayName = Core.Resources.DocInvoiceRetail
                 Dim id As New DesignerBinding(Of BusinessObjects.MTInvoiceRetailPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocQWExploit
+            Case BusinessObjects.DocumentType.QWExploitDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocQWExploit
                 Dim id As New DesignerBinding(Of BusinessObjects.QWExploitPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocQWIncome
+            Case BusinessObjects.DocumentType.QWIncomeDoc
                 DisplayName = BusinessObjects.Resources.Resources.DOcQWIncome
                 Dim id As New DesignerBinding(Of BusinessObjects.QWIncomePrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocQWMove
+            Case BusinessObjects.DocumentType.QWMoveDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocQWMove
                 Dim id As New DesignerBinding(Of BusinessObjects.QWMovePrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocQWOff
+            Case BusinessObjects.DocumentType.QWOffDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocQWOff
                 Dim id As New DesignerBinding(Of BusinessObjects.QWOffPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTOverheadExpenses
+            Case BusinessObjects.DocumentType.MTOverheadExpDoc
                 DisplayName = Core.Resources.DocMTOverheadExpenses
                 Dim id As New DesignerBinding(Of BusinessObjects.MTOverheadExpPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.DocMTRevalShort
+            Case BusinessObjects.DocumentType.MTRevaluationDoc
                 DisplayName = BusinessObjects.Resources.Resources.DocMTRevalShort
                 Dim id As New DesignerBinding(Of BusinessObjects.MTRevaluationPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.BoughtServices
+            Case BusinessObjects.DocumentType.ReceivedServiceDoc
                 DisplayName = Core.Resources.BoughtServices
                 Dim id As New DesignerBinding(Of BusinessObjects.ReceivedServicePrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.AccRevaluation
+            Case BusinessObjects.DocumentType.SyntAccRevaluationDoc
                 DisplayName = BusinessObjects.Resources.Resources.AccRevaluation
                 Dim id As New DesignerBinding(Of BusinessObjects.SyntAccRevaluationPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.PartnerRevaluation
+            Case BusinessObjects.DocumentType.PartnerRevaluationDoc
                 DisplayName = BusinessObjects.Resources.Resources.PartnerRevaluation
                 Dim id As New DesignerBinding(Of BusinessObjects.PartnerRevaluationPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.AccGroupRevaluation
+            Case BusinessObjects.DocumentType.SyntAccPartGroupRevaluationDoc
                 DisplayName = BusinessObjects.Resources.Resources.AccGroupRevaluation
                 Dim id As New DesignerBinding(Of BusinessObjects.SyntAccPartGroupRevaluationPrint)(DisplayName)
                 Return id
@@ -190,13 +190,13 @@ Public Class DocPrint : Implements IDocumentPrint
                 DisplayName = BusinessObjects.Resources.Resources.Conversion
                 Dim id As New DesignerBinding(Of BusinessObjects.CurrencyConversionPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.FAStockTaking
+            Case BusinessObjects.DocumentType.FAStockTakingDoc
                 DisplayName = BusinessObjects.Resources.Resources.FAStockTaking
                 Dim id As New DesignerBinding(Of BusinessObjects.FAStockTakingPrint)(DisplayName)
                 Return id
             ' FAMOVOp, FAIM, FATMPOp, FARIOOp and FAOFFOp all bind to FAMovePrint and differ
             ' only in DisplayName. InitByDocumentType groups the same five under one Case.
-            Case BusinessObjects.DocumentType.FAMOVOp
+            Case BusinessObjects.DocumentType.FAMOV_MovementDoc
                 DisplayName = BusinessObjects.Resources.Resources.FAMOVOp
                 Dim id As New DesignerBinding(Of BusinessObjects.FAMovePrint)(DisplayName)
                 Return id
@@ -206,63 +206,63 @@ Public Class DocPrint : Implements IDocumentPrint
                 DisplayName = BusinessObjects.Resources.Resources.FAPIO
                 Dim id As New DesignerBinding(Of BusinessObjects.FAMovePrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.FATMPOp
+            Case BusinessObjects.DocumentType.FATMP_TemporaryDemountingDoc
                 DisplayName = BusinessObjects.Resources.Resources.FATMPOp
                 Dim id As New DesignerBinding(Of BusinessObjects.FAMovePrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.FARIOOp
+            Case BusinessObjects.DocumentType.FARIO_ReturnInOperationDoc
                 DisplayName = BusinessObjects.Resources.Resources.FARIOOp
                 Dim id As New DesignerBinding(Of BusinessObjects.FAMovePrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.FAOFFOp
+            Case BusinessObjects.DocumentType.FAOFF_WriteOffDoc
                 DisplayName = BusinessObjects.Resources.Resources.FAOFFOp
                 Dim id As New DesignerBinding(Of BusinessObjects.FAMovePrint)(DisplayName)
                 Return id
             ' FAPUROp and FAPPPOp both bind to FAPPPPrint, matching their shared Case in
             ' InitByDocumentType.
-            Case BusinessObjects.DocumentType.FAPUROp
+            Case BusinessObjects.DocumentType.FAPUR_PurchaseDoc
                 DisplayName = BusinessObjects.Resources.Resources.FAPUROp
                 Dim id As New DesignerBinding(Of BusinessObjects.FAPPPPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.FAPPPOp
+            Case BusinessObjects.DocumentType.FAPPP_PurchasePuttingDoc
                 DisplayName = BusinessObjects.Resources.Resources.FAPPPOp
                 Dim id As New DesignerBinding(Of BusinessObjects.FAPPPPrint)(DisplayName)
                 Return id
             ' FARECOp and FAPRTOp both bind to FARECPrint, matching their shared Case in
             ' InitByDocumentType.
-            Case BusinessObjects.DocumentType.FARECOp
+            Case BusinessObjects.DocumentType.FAREC_ReconstructionDoc
                 DisplayName = BusinessObjects.Resources.Resources.FARECOp
                 Dim id As New DesignerBinding(Of BusinessObjects.FARECPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.FAPRTOp
+            Case BusinessObjects.DocumentType.FAPRT_PartialLiquidationDoc
                 DisplayName = BusinessObjects.Resources.Resources.FAPRTOp
                 Dim id As New DesignerBinding(Of BusinessObjects.FARECPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.WgOperInsBenefitCalc
+            Case BusinessObjects.DocumentType.WG_SocBenefitCalcDoc
                 DisplayName = BusinessObjects.Resources.Resources.WgOperInsBenefitCalc
                 Dim id As New DesignerBinding(Of BusinessObjects.BenefitCalcPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.WgOperPayments
+            Case BusinessObjects.DocumentType.WG_PaymentDoc
                 DisplayName = BusinessObjects.Resources.Resources.WgOperPayments
                 Dim id As New DesignerBinding(Of BusinessObjects.PaymentsPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.WgOperPaymentsFromAcc
+            Case BusinessObjects.DocumentType.WG_PaymentsFromAccDoc
                 DisplayName = BusinessObjects.Resources.Resources.WgOperPaymentsFromAcc
                 Dim id As New DesignerBinding(Of BusinessObjects.WG_PaymentsFromAccountPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.WgOperAutoFees
+            Case BusinessObjects.DocumentType.WG_AutoFeeHoldDoc
                 DisplayName = BusinessObjects.Resources.Resources.WgOperAutoFees
                 Dim id As New DesignerBinding(Of BusinessObjects.WG_AutoFeeHoldPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.HRInOrder
+            Case BusinessObjects.DocumentType.HR_InOrderDoc
                 DisplayName = BusinessObjects.Resources.Resources.HRInOrder
                 Dim id As New DesignerBinding(Of BusinessObjects.HR_InOrderPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.HRTransferOrder
+            Case BusinessObjects.DocumentType.HR_TransferOrderDoc
                 DisplayName = BusinessObjects.Resources.Resources.HRTransferOrder
                 Dim id As New DesignerBinding(Of BusinessObjects.HR_TransferOrderPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.HROffOrder
+            Case BusinessObjects.DocumentType.HR_OffOrderDoc
                 DisplayName = BusinessObjects.Resources.Resources.HROffOrder
                 Dim id As New DesignerBinding(Of BusinessObjects.HR_OffOrderPrint)(DisplayName)
                 Return id
@@ -304,7 +304,7 @@ Public Class DocPrint : Implements IDocumentPrint
         ' with no matching name, such as 100 or 140, falls through every Case.
         Dim DType = CType(DocType, BusinessObjects.DocumentType)
         Select Case DType
-            Case BusinessObjects.DocumentType.CashInputOrder
+            Case BusinessObjects.DocumentType.CashInDoc
                 Dim l As New BindingList(Of BusinessObjects.CashInPrint)
                 ' A source of any class other than CashInPrint skips this block: nothing is
                 ' added and the caption stays "".
@@ -325,7 +325,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 ' Assigned after the If, so the caller always gets this list for this type,
                 ' empty or with one item.
                 DataSource = l
-            Case BusinessObjects.DocumentType.MemorialOrder
+            Case BusinessObjects.DocumentType.MemOrderDoc
                 Dim l As New BindingList(Of BusinessObjects.MemOrdPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MemOrdPrint)) Then
                     Dim doc As BusinessObjects.MemOrdPrint = CType(source, BusinessObjects.MemOrdPrint)
@@ -337,7 +337,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.PaymentOrder
+            Case BusinessObjects.DocumentType.PayOrdDoc
                 Dim l As New BindingList(Of BusinessObjects.PayOrdPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.PayOrdPrint)) Then
                     Dim doc As BusinessObjects.PayOrdPrint = CType(source, BusinessObjects.PayOrdPrint)
@@ -349,7 +349,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.CashOutputOrder
+            Case BusinessObjects.DocumentType.CashOutDoc
                 Dim l As New BindingList(Of BusinessObjects.CashOutPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.CashOutPrint)) Then
                     Dim doc As BusinessObjects.CashOutPrint = CType(source, BusinessObjects.CashOutPrint)
@@ -360,7 +360,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTComplectation
+            Case BusinessObjects.DocumentType.MTComplectationDoc
                 Dim l As New BindingList(Of BusinessObjects.MTComplectationPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTComplectationPrint)) Then
                     Dim doc As BusinessObjects.MTComplectationPrint = CType(source, BusinessObjects.MTComplectationPrint)
@@ -371,7 +371,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTDeComplectation
+            Case BusinessObjects.DocumentType.MTDeComplectationDoc
                 Dim l As New BindingList(Of BusinessObjects.MTDecomplectationPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTDecomplectationPrint)) Then
                     Dim doc As BusinessObjects.MTDecomplectationPrint = CType(source, BusinessObjects.MTDecomplectationPrint)
@@ -382,7 +382,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTExpense
+            Case BusinessObjects.DocumentType.MTExpenseDoc
                 Dim l As New BindingList(Of BusinessObjects.MTExpensePrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTExpensePrint)) Then
                     Dim doc As BusinessObjects.MTExpensePrint = CType(source, BusinessObjects.MTExpensePrint)
@@ -394,7 +394,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.DocMTStockTaking
+            Case BusinessObjects.DocumentType.MTStockTakingDoc
                 Dim l As New BindingList(Of BusinessObjects.MTStockTakingPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTStockTakingPrint)) Then
                     Dim doc As BusinessObjects.MTStockTakingPrint = CType(source, BusinessObjects.MTStockTakingPrint)
@@ -406,7 +406,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.ReconciliationStatement
+            Case BusinessObjects.DocumentType.ReconciliationDoc
                 Dim l As New BindingList(Of BusinessObjects.ReconciliationPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.ReconciliationPrint)) Then
                     Dim doc As BusinessObjects.ReconciliationPrint = CType(source, BusinessObjects.ReconciliationPrint)
@@ -418,7 +418,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTIncome
+            Case BusinessObjects.DocumentType.MTIncomeDoc
                 Dim l As New BindingList(Of BusinessObjects.MTIncomeGEPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTIncomeGEPrint)) Then
                     Dim doc As BusinessObjects.MTIncomeGEPrint = CType(source, BusinessObjects.MTIncomeGEPrint)
@@ -429,7 +429,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTMove
+            Case BusinessObjects.DocumentType.MTMoveDoc
                 Dim l As New BindingList(Of BusinessObjects.MTMoveGEPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTMoveGEPrint)) Then
                     Dim doc As BusinessObjects.MTMoveGEPrint = CType(source, BusinessObjects.MTMoveGEPrint)
@@ -452,7 +452,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.Invoice
+            Case BusinessObjects.DocumentType.MTInvoiceDoc
                 Dim l As New BindingList(Of BusinessObjects.MTInvoiceUnitGEPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTInvoiceUnitGEPrint)) Then
                     Dim doc As BusinessObjects.MTInvoiceUnitGEPrint = CType(source, BusinessObjects.MTInvoiceUnitGEPrint)
@@ -463,7 +463,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTReturnFromCustomer
+            Case BusinessObjects.DocumentType.MTReturnFromCustomerDoc
                 Dim l As New BindingList(Of BusinessObjects.MTReturnFromCustomerGEPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTReturnFromCustomerGEPrint)) Then
                     Dim doc As BusinessObjects.MTReturnFromCustomerGEPrint = CType(source, BusinessObjects.MTReturnFromCustomerGEPrint)
@@ -474,7 +474,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTReturnToSupplier
+            Case BusinessObjects.DocumentType.MTReturnToSupplierDoc
                 Dim l As New BindingList(Of BusinessObjects.MTReturnToSupplierPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTReturnToSupplierPrint)) Then
                     Dim doc As BusinessObjects.MTReturnToSupplierPrint = CType(source, BusinessObjects.MTReturnToSupplierPrint)
@@ -485,7 +485,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocInvoiceRetail
+            Case BusinessObjects.DocumentType.MTInvoiceRetailDoc
                 Dim l As New BindingList(Of BusinessObjects.MTInvoiceRetailPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTInvoiceRetailPrint)) Then
                     Dim doc As BusinessObjects.MTInvoiceRetailPrint = CType(source, BusinessObjects.MTInvoiceRetailPrint)
@@ -496,7 +496,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.InvoiceForPay
+            Case BusinessObjects.DocumentType.InvoiceForPayDoc
                 Dim l As New BindingList(Of BusinessObjects.InvoiceForPayPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.InvoiceForPayPrint)) Then
                     Dim doc As BusinessObjects.InvoiceForPayPrint = CType(source, BusinessObjects.InvoiceForPayPrint)
@@ -507,7 +507,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocQWIncome
+            Case BusinessObjects.DocumentType.QWIncomeDoc
                 Dim l As New BindingList(Of BusinessObjects.QWIncomePrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.QWIncomePrint)) Then
                     Dim doc As BusinessObjects.QWIncomePrint = CType(source, BusinessObjects.QWIncomePrint)
@@ -519,7 +519,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocQWExploit
+            Case BusinessObjects.DocumentType.QWExploitDoc
                 Dim l As New BindingList(Of BusinessObjects.QWExploitPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.QWExploitPrint)) Then
                     Dim doc As BusinessObjects.QWExploitPrint = CType(source, BusinessObjects.QWExploitPrint)
@@ -530,7 +530,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocQWMove
+            Case BusinessObjects.DocumentType.QWMoveDoc
                 Dim l As New BindingList(Of BusinessObjects.QWMovePrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.QWMovePrint)) Then
                     Dim doc As BusinessObjects.QWMovePrint = CType(source, BusinessObjects.QWMovePrint)
@@ -541,7 +541,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocQWOff
+            Case BusinessObjects.DocumentType.QWOffDoc
                 Dim l As New BindingList(Of BusinessObjects.QWOffPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.QWOffPrint)) Then
                     Dim doc As BusinessObjects.QWOffPrint = CType(source, BusinessObjects.QWOffPrint)
@@ -552,7 +552,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTOverheadExpenses
+            Case BusinessObjects.DocumentType.MTOverheadExpDoc
                 Dim l As New BindingList(Of BusinessObjects.MTOverheadExpPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTOverheadExpPrint)) Then
                     Dim doc As BusinessObjects.MTOverheadExpPrint = CType(source, BusinessObjects.MTOverheadExpPrint)
@@ -566,7 +566,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.DocMTRevalShort
+            Case BusinessObjects.DocumentType.MTRevaluationDoc
                 Dim l As New BindingList(Of BusinessObjects.MTRevaluationPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTRevaluationPrint)) Then
                     Dim doc As BusinessObjects.MTRevaluationPrint = CType(source, BusinessObjects.MTRevaluationPrint)
@@ -578,7 +578,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.BoughtServices
+            Case BusinessObjects.DocumentType.ReceivedServiceDoc
                 Dim l As New BindingList(Of BusinessObjects.ReceivedServicePrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.ReceivedServicePrint)) Then
                     Dim doc As BusinessObjects.ReceivedServicePrint = CType(source, BusinessObjects.ReceivedServicePrint)
@@ -589,7 +589,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.AccRevaluation
+            Case BusinessObjects.DocumentType.SyntAccRevaluationDoc
                 Dim l As New BindingList(Of BusinessObjects.SyntAccRevaluationPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.SyntAccRevaluationPrint)) Then
                     Dim doc As BusinessObjects.SyntAccRevaluationPrint = CType(source, BusinessObjects.SyntAccRevaluationPrint)
@@ -601,7 +601,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.PartnerRevaluation
+            Case BusinessObjects.DocumentType.PartnerRevaluationDoc
                 Dim l As New BindingList(Of BusinessObjects.PartnerRevaluationPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.PartnerRevaluationPrint)) Then
                     Dim doc As BusinessObjects.PartnerRevaluationPrint = CType(source, BusinessObjects.PartnerRevaluationPrint)
@@ -613,7 +613,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.AccGroupRevaluation
+            Case BusinessObjects.DocumentType.SyntAccPartGroupRevaluationDoc
                 Dim l As New BindingList(Of BusinessObjects.SyntAccPartGroupRevaluationPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.SyntAccPartGroupRevaluationPrint)) Then
                     Dim doc As BusinessObjects.SyntAccPartGroupRevaluationPrint = CType(source, BusinessObjects.SyntAccPartGroupRevaluationPrint)
@@ -637,7 +637,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.FAStockTaking
+            Case BusinessObjects.DocumentType.FAStockTakingDoc
                 Dim l As New BindingList(Of BusinessObjects.FAStockTakingPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.FAStockTakingPrint)) Then
                     Dim doc As BusinessObjects.FAStockTakingPrint = CType(source, BusinessObjects.FAStockTakingPrint)
@@ -653,10 +653,10 @@ Public Class DocPrint : Implements IDocumentPrint
             ' InitDesignerByDocumentType; a type added to one place must be added to the
             ' other.
             Case BusinessObjects.DocumentType.FAIM,
-                BusinessObjects.DocumentType.FAMOVOp,
-                BusinessObjects.DocumentType.FATMPOp,
-                BusinessObjects.DocumentType.FARIOOp,
-                BusinessObjects.DocumentType.FAOFFOp
+                BusinessObjects.DocumentType.FAMOV_MovementDoc,
+                BusinessObjects.DocumentType.FATMP_TemporaryDemountingDoc,
+                BusinessObjects.DocumentType.FARIO_ReturnInOperationDoc,
+                BusinessObjects.DocumentType.FAOFF_WriteOffDoc
                 ' The list holds FAMovePrint, so a template built from any of the five
                 ' designer bindings can consume it.
                 Dim l As New BindingList(Of BusinessObjects.FAMovePrint)
@@ -671,7 +671,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 DataSource = l
             ' Same pairing as in InitDesignerByDocumentType; both operations print through
             ' FAPPPPrint.
-            Case BusinessObjects.DocumentType.FAPUROp, BusinessObjects.DocumentType.FAPPPOp
+            Case BusinessObjects.DocumentType.FAPUR_PurchaseDoc, BusinessObjects.DocumentType.FAPPP_PurchasePuttingDoc
                 Dim l As New BindingList(Of BusinessObjects.FAPPPPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.FAPPPPrint)) Then
                     Dim doc As BusinessObjects.FAPPPPrint = CType(source, BusinessObjects.FAPPPPrint)
@@ -684,7 +684,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 DataSource = l
             ' Same pairing as in InitDesignerByDocumentType; both operations print through
             ' FARECPrint.
-            Case BusinessObjects.DocumentType.FARECOp, BusinessObjects.DocumentType.FAPRTOp
+            Case BusinessObjects.DocumentType.FAREC_ReconstructionDoc, BusinessObjects.DocumentType.FAPRT_PartialLiquidationDoc
                 Dim l As New BindingList(Of BusinessObjects.FARECPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.FARECPrint)) Then
                     Dim doc As BusinessObjects.FARECPrint = CType(source, BusinessObjects.FARECPrint)
@@ -695,7 +695,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.WgOperInsBenefitCalc
+            Case BusinessObjects.DocumentType.WG_SocBenefitCalcDoc
                 Dim l As New BindingList(Of BusinessObjects.BenefitCalcPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.BenefitCalcPrint)) Then
                     Dim doc As BusinessObjects.BenefitCalcPrint = CType(source, BusinessObjects.BenefitCalcPrint)
@@ -707,7 +707,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.WgOperPayments
+            Case BusinessObjects.DocumentType.WG_PaymentDoc
                 Dim l As New BindingList(Of BusinessObjects.PaymentsPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.PaymentsPrint)) Then
                     Dim doc As BusinessObjects.PaymentsPrint = CType(source, BusinessObjects.PaymentsPrint)
@@ -719,7 +719,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.WgOperPaymentsFromAcc
+            Case BusinessObjects.DocumentType.WG_PaymentsFromAccDoc
                 Dim l As New BindingList(Of BusinessObjects.WG_PaymentsFromAccountPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.WG_PaymentsFromAccountPrint)) Then
                     Dim doc As BusinessObjects.WG_PaymentsFromAccountPrint = CType(source, BusinessObjects.WG_PaymentsFromAccountPrint)
@@ -731,7 +731,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.WgOperAutoFees
+            Case BusinessObjects.DocumentType.WG_AutoFeeHoldDoc
                 Dim l As New BindingList(Of BusinessObjects.WG_AutoFeeHoldPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.WG_AutoFeeHoldPrint)) Then
                     Dim doc As BusinessObjects.WG_AutoFeeHoldPrint = CType(source, BusinessObjects.WG_AutoFeeHoldPrint)
@@ -745,7 +745,7 @@ Public Class DocPrint : Implements IDocumentPrint
 
 
 #Region "HR"
-            Case BusinessObjects.DocumentType.HRInOrder
+            Case BusinessObjects.DocumentType.HR_InOrderDoc
                 Dim l As New BindingList(Of BusinessObjects.HR_InOrderPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.HR_InOrderPrint)) Then
                     Dim doc As BusinessObjects.HR_InOrderPrint = CType(source, BusinessObjects.HR_InOrderPrint)
@@ -756,7 +756,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.HRTransferOrder
+            Case BusinessObjects.DocumentType.HR_TransferOrderDoc
                 Dim l As New BindingList(Of BusinessObjects.HR_TransferOrderPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.HR_TransferOrderPrint)) Then
                     Dim doc As BusinessObjects.HR_TransferOrderPrint = CType(source, BusinessObjects.HR_TransferOrderPrint)
@@ -767,7 +767,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.HROffOrder
+            Case BusinessObjects.DocumentType.HR_OffOrderDoc
                 Dim l As New BindingList(Of BusinessObjects.HR_OffOrderPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.HR_OffOrderPrint)) Then
                     Dim doc As BusinessObjects.HR_OffOrderPrint = CType(source, BusinessObjects.HR_OffOrderPrint)

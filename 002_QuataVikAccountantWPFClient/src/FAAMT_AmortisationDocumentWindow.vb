@@ -170,7 +170,7 @@ Public Class FAAMT_AmortisationDocumentWindow
         GLE_Entries.DocParams = DocParams
         MinWidth = SizeCalculator.Width(530)
         MinHeight = SizeCalculator.Height(300)
-        RegistryKey = DocumentType.FAAMT_Amortisation.ToString()
+        RegistryKey = DocumentType.FAAMT_AmortisationDoc.ToString()
         RestoreSettings(600, 500)
         ' The column was just bound for the current document, so OnEdit does not need to rebind
         ' it.
@@ -417,7 +417,7 @@ Public Class FAAMT_AmortisationDocumentWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(FAAMT_AmortisationDoc.ISN, DocumentType.FAAMT_Amortisation, FAAMT_AmortisationDoc.DocDate, FAAMT_AmortisationDoc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(FAAMT_AmortisationDoc.ISN, DocumentType.FAAMT_AmortisationDoc, FAAMT_AmortisationDoc.DocDate, FAAMT_AmortisationDoc.DocDate, "ALLDOCUMENT")
     End Sub
 #End Region
 

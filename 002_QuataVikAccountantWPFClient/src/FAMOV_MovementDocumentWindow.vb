@@ -45,19 +45,19 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' throws InvalidCastException. For Drv_PutIOForNewInvNum nothing is assigned, so the
         ' previous document stays in place.
         Select Case mFAMOV_Movement.DocType
-            Case DocumentType.Drv_PuttingIntoOperation
+            Case DocumentType.FAPIO_PuttingIntoOperationDoc
                 'FAPuttingIntoOperation
                 FAMOV_MovementDoc = DirectCast(ReLoadedDoc, FAPIO_PuttingIntoOperation)
-            Case DocumentType.Drv_InternalMovement
+            Case DocumentType.FAMOV_MovementDoc
                 'FAMOV_Movement
                 FAMOV_MovementDoc = DirectCast(ReLoadedDoc, FAMOV_Movement)
-            Case DocumentType.Drv_TemporaryDemounting
+            Case DocumentType.FATMP_TemporaryDemountingDoc
                 'FATemporaryDemounting
                 FAMOV_MovementDoc = DirectCast(ReLoadedDoc, FATMP_TemporaryDemounting)
-            Case DocumentType.Drv_ReturnInOperation
+            Case DocumentType.FARIO_ReturnInOperationDoc
                 'FAReturnInOperation
                 FAMOV_MovementDoc = DirectCast(ReLoadedDoc, FARIO_ReturnInOperation)
-            Case DocumentType.Drv_WriteOff
+            Case DocumentType.FAOFF_WriteOffDoc
                 'FAWriteOff
                 FAMOV_MovementDoc = DirectCast(ReLoadedDoc, FAOFF_WriteOff)
             Case DocumentType.Drv_PutIOForNewInvNum
@@ -78,19 +78,19 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         Get
             Dim strHelpID As String
             Select Case mFAMOV_Movement.DocType
-                Case DocumentType.Drv_PuttingIntoOperation
+                Case DocumentType.FAPIO_PuttingIntoOperationDoc
                     'FAPuttingIntoOperation
                     strHelpID = "FixedAssets_Documents_PuttingIntoOperation"
-                Case DocumentType.Drv_InternalMovement
+                Case DocumentType.FAMOV_MovementDoc
                     'FAMOV_Movement
                     strHelpID = "FixedAssets_Documents_InternalMovement"
-                Case DocumentType.Drv_TemporaryDemounting
+                Case DocumentType.FATMP_TemporaryDemountingDoc
                     'FATMP_TemporaryDemounting
                     strHelpID = "FixedAssets_Documents_TemporaryDemounting"
-                Case DocumentType.Drv_ReturnInOperation
+                Case DocumentType.FARIO_ReturnInOperationDoc
                     'FARIO_ReturnInOperation
                     strHelpID = "FixedAssets_Documents_ReturnInOperation"
-                Case DocumentType.Drv_WriteOff
+                Case DocumentType.FAOFF_WriteOffDoc
                     'FAOFF_WriteOff
                     strHelpID = "FixedAssets_Documents_WriteOff"
                 Case Else
@@ -137,7 +137,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' Write-off documents have no receiving side, so DD_FADepartmentIn and
         ' DD_ResponsePersonIn stay Nothing. Every later use of them is wrapped in this same
         ' DocType test.
-        If FAMOV_MovementDoc.DocType <> DocumentType.Drv_WriteOff Then  'FAOFF_WriteOff
+        If FAMOV_MovementDoc.DocType <> DocumentType.FAOFF_WriteOffDoc Then  'FAOFF_WriteOff
             'Новые: кому  или в какую
             DD_FADepartmentIn = AddDropDownControl(Nothing, Resources.Resources.FADepartmentIn, True, FADepartmentList, False, HorizontalAlignment.Stretch)
             DD_ResponsePersonIn = AddDropDownControl(Nothing, Resources.Resources.FAEmployeeIn, True, EmployeeDV, False, HorizontalAlignment.Stretch)
@@ -169,7 +169,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' The fill-down buttons and the two depreciation flag columns exist only outside
         ' write-off and internal movement. SetReadOnlyOnEditOnNewAfterSave repeats this test
         ' because the buttons are Nothing otherwise.
-        If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.Drv_WriteOff), CShort(DocumentType.Drv_InternalMovement)) Then ' Не показываем на внутр. перемещение и списание
+        If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.FAOFF_WriteOffDoc), CShort(DocumentType.FAMOV_MovementDoc)) Then ' Не показываем на внутр. перемещение и списание
             grFillDownButtons = AddLayoutGroup(tab, LayoutControl.LayoutGroupView.Group, Orientation.Horizontal, "")
             BE_FinIsDepreciateCurrentState = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FASelectDepreciatedCurrentState, Resources.Resources.FAFinIsDepreciateSelectAll, "", True, HorizontalAlignment.Left)
             BE_FinIsDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FASelectDepreciated, "", "", True, HorizontalAlignment.Left)
@@ -197,11 +197,11 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             ' is used. Posted documents use the plain inventory-number directory.
             If (Not FAMOV_MovementDoc.StoredInDb) OrElse FAMOV_MovementDoc.IsDraftOrDeleted Then
                 Select Case mFAMOV_Movement.DocType
-                    Case DocumentType.Drv_PuttingIntoOperation 'Ввод в эксплуатацию
+                    Case DocumentType.FAPIO_PuttingIntoOperationDoc 'Ввод в эксплуатацию
                         mFolderState = "1"
-                    Case DocumentType.Drv_ReturnInOperation 'Приведение в исходное состояние из эксплуатации
+                    Case DocumentType.FARIO_ReturnInOperationDoc 'Приведение в исходное состояние из эксплуатации
                         mFolderState = "3"
-                    Case DocumentType.Drv_TemporaryDemounting 'Временное демонтирование
+                    Case DocumentType.FATMP_TemporaryDemountingDoc 'Временное демонтирование
                         mFolderState = "2"
                 End Select
                 If String.IsNullOrWhiteSpace(mFolderState) Then
@@ -223,11 +223,11 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             BalSyntAccountCol = .AddDropDownColumn("BalSyntAccount", Resources.Resources.FAFirstCostAcc, ChartOfAccountsDV, False, False)
             BalSyntAccountCol.Width = 168
             ' Accounts are fixed on a write-off; all other types may edit them.
-            BalSyntAccountCol.AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.Drv_WriteOff, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
+            BalSyntAccountCol.AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
 
-            .AddDropDownColumn("DepSyntAccount", Resources.Resources.FAAmortAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.Drv_WriteOff, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
-            .AddDropDownColumn("ExpSyntAccount", Resources.Resources.ExpAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.Drv_WriteOff, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
-            If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.Drv_WriteOff), CShort(DocumentType.Drv_InternalMovement)) Then
+            .AddDropDownColumn("DepSyntAccount", Resources.Resources.FAAmortAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
+            .AddDropDownColumn("ExpSyntAccount", Resources.Resources.ExpAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
+            If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.FAOFF_WriteOffDoc), CShort(DocumentType.FAMOV_MovementDoc)) Then
                 .AddBooleanColumn("FinIsDepreciate", Resources.Resources.FAFinIsDepreciate)
                 .AddBooleanColumn("TaxIsDepreciate", Resources.Resources.FATaxIsDepreciate)
             End If
@@ -277,19 +277,19 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' The replacement document has the same class as the one just saved and is assigned
         ' before the base call. For Drv_PutIOForNewInvNum no new object is created.
         Select Case mFAMOV_Movement.DocType
-            Case DocumentType.Drv_PuttingIntoOperation
+            Case DocumentType.FAPIO_PuttingIntoOperationDoc
                 'FAPuttingIntoOperation
                 FAMOV_MovementDoc = New FAPIO_PuttingIntoOperation(BOS)
-            Case DocumentType.Drv_InternalMovement
+            Case DocumentType.FAMOV_MovementDoc
                 'FAMOV_Movement
                 FAMOV_MovementDoc = New FAMOV_Movement(BOS)
-            Case DocumentType.Drv_TemporaryDemounting
+            Case DocumentType.FATMP_TemporaryDemountingDoc
                 'FATMP_TemporaryDemounting
                 FAMOV_MovementDoc = New FATMP_TemporaryDemounting(BOS)
-            Case DocumentType.Drv_ReturnInOperation
+            Case DocumentType.FARIO_ReturnInOperationDoc
                 'FARIO_ReturnInOperation
                 FAMOV_MovementDoc = New FARIO_ReturnInOperation(BOS)
-            Case DocumentType.Drv_WriteOff
+            Case DocumentType.FAOFF_WriteOffDoc
                 'FAOFF_WriteOff
                 FAMOV_MovementDoc = New FAOFF_WriteOff(BOS)
             Case DocumentType.Drv_PutIOForNewInvNum
@@ -343,7 +343,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         DC_Date.IsReadOnly = OnEdit
         DD_FADepartmentOut.IsReadOnly = OnEdit
         DD_ResponsePersonOut.IsReadOnly = OnEdit
-        If mFAMOV_Movement.DocType <> DocumentType.Drv_WriteOff Then  'FAOFF_WriteOff
+        If mFAMOV_Movement.DocType <> DocumentType.FAOFF_WriteOffDoc Then  'FAOFF_WriteOff
             'Новые: кому  или в какую
             DD_FADepartmentIn.IsReadOnly = OnEdit
             DD_ResponsePersonIn.IsReadOnly = OnEdit
@@ -357,7 +357,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             InvNumCodeCol.AllowEditing = DevExpress.Utils.DefaultBoolean.Default
         End If
 
-        If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.Drv_WriteOff), CShort(DocumentType.Drv_InternalMovement)) Then ' Не показываем на внутр. перемещение и списание
+        If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.FAOFF_WriteOffDoc), CShort(DocumentType.FAMOV_MovementDoc)) Then ' Не показываем на внутр. перемещение и списание
             BE_FinIsDepreciateCurrentState.IsEnabled = Not OnEdit
             BE_FinIsDepreciated.IsEnabled = Not OnEdit
             BE_FinIsNotDepreciated.IsEnabled = Not OnEdit
@@ -380,7 +380,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
                 DD_FADepartmentOut.IsReadOnly = False
                 DD_ResponsePersonOut.IsReadOnly = False
             End If
-            If mFAMOV_Movement.DocType <> DocumentType.Drv_WriteOff Then  'FAOFF_WriteOff
+            If mFAMOV_Movement.DocType <> DocumentType.FAOFF_WriteOffDoc Then  'FAOFF_WriteOff
                 'Новые: кому  или в какую
                 DD_FADepartmentIn.Code = .DepartmentIn
                 DD_ResponsePersonIn.Code = .ResponsePersonInCode
@@ -424,19 +424,19 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' Proposes the next number from the per-type counter in BOS.Params, which AfterStore
         ' advances. Drv_PutIOForNewInvNum leaves the field unchanged.
         Select Case mFAMOV_Movement.DocType
-            Case DocumentType.Drv_PuttingIntoOperation
+            Case DocumentType.FAPIO_PuttingIntoOperationDoc
                 'FAPuttingIntoOperation
                 BE_DocNum.EditValue = BOS.Params.FAPIONumber
-            Case DocumentType.Drv_InternalMovement
+            Case DocumentType.FAMOV_MovementDoc
                 'FAMOV_Movement
                 BE_DocNum.EditValue = BOS.Params.FAMOVNumber
-            Case DocumentType.Drv_TemporaryDemounting
+            Case DocumentType.FATMP_TemporaryDemountingDoc
                 'FATMP_TemporaryDemounting
                 BE_DocNum.EditValue = BOS.Params.FATMPNumber
-            Case DocumentType.Drv_ReturnInOperation
+            Case DocumentType.FARIO_ReturnInOperationDoc
                 'FARIO_ReturnInOperation
                 BE_DocNum.EditValue = BOS.Params.FARIONumber
-            Case DocumentType.Drv_WriteOff
+            Case DocumentType.FAOFF_WriteOffDoc
                 'FAOFF_WriteOff
                 BE_DocNum.EditValue = BOS.Params.FAOFFNumber
             Case DocumentType.Drv_PutIOForNewInvNum
@@ -637,13 +637,13 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
                         .BalSyntAccount = FAInvNumLastState.BalSyntAccount
                         .DepSyntAccount = FAInvNumLastState.DepSyntAccount
                         .ExpSyntAccount = FAInvNumLastState.ExpSyntAccount
-                        If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.Drv_WriteOff), CShort(DocumentType.Drv_InternalMovement)) Then
+                        If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.FAOFF_WriteOffDoc), CShort(DocumentType.FAMOV_MovementDoc)) Then
                             ' Picking an item resets both flags: True and True by default, and
                             ' for temporary demounting financial True and tax False. Earlier
                             ' manual or fill-down choices for that row are lost.
                             Dim FinIsDepreciate As Boolean = True
                             Dim TaxIsDepreciate As Boolean = True
-                            If Me.mFAMOV_Movement.DocType = DocumentType.Drv_TemporaryDemounting Then 'Временное демонтирование
+                            If Me.mFAMOV_Movement.DocType = DocumentType.FATMP_TemporaryDemountingDoc Then 'Временное демонтирование
                                 FinIsDepreciate = True
                                 TaxIsDepreciate = False
                             End If
@@ -710,7 +710,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
 
         BarButtonCreateBasedOnDoc = New BarButtonItem
         ' Create-based-on is offered only for write-off documents, and only with permission.
-        If BOS.CSBase.AllowOperationOrView(3, 215, False) AndAlso Me.Doc.DocType = DocumentType.Drv_WriteOff Then
+        If BOS.CSBase.AllowOperationOrView(3, 215, False) AndAlso Me.Doc.DocType = DocumentType.FAOFF_WriteOffDoc Then
             With BarButtonCreateBasedOnDoc
                 .Content = Resources.CreateBasedOnDoc
                 .KeyGesture = New System.Windows.Input.KeyGesture(System.Windows.Input.Key.Y, System.Windows.Input.ModifierKeys.Control Or System.Windows.Input.ModifierKeys.Shift)
@@ -764,7 +764,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             '1.Подразделение, где сейчас находится ОС
             .DepartmentOut = DD_FADepartmentOut.Code
             .ResponsePersonOutCode = DD_ResponsePersonOut.Code
-            If mFAMOV_Movement.DocType <> DocumentType.Drv_WriteOff Then  'FAOFF_WriteOff
+            If mFAMOV_Movement.DocType <> DocumentType.FAOFF_WriteOffDoc Then  'FAOFF_WriteOff
                 'Новые: кому  или в какую
                 .DepartmentIn = DD_FADepartmentIn.Code
                 .ResponsePersonInCode = DD_ResponsePersonIn.Code
@@ -803,27 +803,27 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
     Protected Overrides Sub AfterStore(sr As StoreRequest, ByVal isNewDocument As Boolean)
         With mFAMOV_Movement
             Select Case mFAMOV_Movement.DocType
-                Case DocumentType.Drv_PuttingIntoOperation
+                Case DocumentType.FAPIO_PuttingIntoOperationDoc
                     'FAPuttingIntoOperation
                     If BOS.Params.FAPIONumber.Trim = .DocNum.Trim Then
                         BOS.Params.FAPIONumber = StringExtension.NextDocNum(.DocNum, 13)
                     End If
-                Case DocumentType.Drv_InternalMovement
+                Case DocumentType.FAMOV_MovementDoc
                     'FAMOV_Movement
                     If BOS.Params.FAMOVNumber.Trim = .DocNum.Trim Then
                         BOS.Params.FAMOVNumber = StringExtension.NextDocNum(.DocNum, 13)
                     End If
-                Case DocumentType.Drv_TemporaryDemounting
+                Case DocumentType.FATMP_TemporaryDemountingDoc
                     'FATMP_TemporaryDemounting
                     If BOS.Params.FATMPNumber.Trim = .DocNum.Trim Then
                         BOS.Params.FATMPNumber = StringExtension.NextDocNum(.DocNum, 13)
                     End If
-                Case DocumentType.Drv_ReturnInOperation
+                Case DocumentType.FARIO_ReturnInOperationDoc
                     'FARIO_ReturnInOperation
                     If BOS.Params.FARIONumber.Trim = .DocNum.Trim Then
                         BOS.Params.FARIONumber = StringExtension.NextDocNum(.DocNum, 13)
                     End If
-                Case DocumentType.Drv_WriteOff
+                Case DocumentType.FAOFF_WriteOffDoc
                     'FAOFF_WriteOff
                     If BOS.Params.FAOFFNumber.Trim = .DocNum.Trim Then
                         BOS.Params.FAOFFNumber = StringExtension.NextDocNum(.DocNum, 13)

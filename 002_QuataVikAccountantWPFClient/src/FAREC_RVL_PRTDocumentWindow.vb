@@ -75,11 +75,11 @@ Public Class FAREC_RVL_PRTDocumentWindow
         Set(value As FAREC_RVL_PRTInner)
             mFAREC_RVL_PRTInner = value
             Select Case mFAREC_RVL_PRTInner.DocType
-                Case DocumentType.FA_REC
+                Case DocumentType.FAREC_ReconstructionDoc
                     DocEditMode = EditMode.RECMode
-                Case DocumentType.FA_RVL
+                Case DocumentType.FARVL_RevaluationDoc
                     DocEditMode = EditMode.RVLMode
-                Case DocumentType.FA_PRT
+                Case DocumentType.FAPRT_PartialLiquidationDoc
                     DocEditMode = EditMode.PRTMode
             End Select
             MyBase.Doc = value
@@ -107,11 +107,11 @@ Public Class FAREC_RVL_PRTDocumentWindow
     Public Overrides ReadOnly Property HelpID As String
         Get
             Select Case mFAREC_RVL_PRTInner.DocType
-                Case DocumentType.FA_REC
+                Case DocumentType.FAREC_ReconstructionDoc
                     Return "FixedAssets_Documents_Reconstruction"
-                Case DocumentType.FA_RVL
+                Case DocumentType.FARVL_RevaluationDoc
                     Return "FixedAssets_Documents_Revaluation"
-                Case DocumentType.FA_PRT
+                Case DocumentType.FAPRT_PartialLiquidationDoc
                     Return "FixedAssets_Documents_PartialLiquidation"
                 Case Else
                     Return String.Empty
@@ -515,11 +515,11 @@ Public Class FAREC_RVL_PRTDocumentWindow
     End Sub
     Private Sub SetNextDocumentNumber()
         Select Case REC_RVL_PRTDoc.DocType
-            Case DocumentType.FA_REC
+            Case DocumentType.FAREC_ReconstructionDoc
                 BE_DocNum.EditValue = BOS.Params().FARECNumber
-            Case DocumentType.FA_RVL
+            Case DocumentType.FARVL_RevaluationDoc
                 BE_DocNum.EditValue = BOS.Params().FARVLNumber
-            Case DocumentType.FA_PRT
+            Case DocumentType.FAPRT_PartialLiquidationDoc
                 BE_DocNum.EditValue = BOS.Params().FAPRTNumber
         End Select
     End Sub
@@ -611,7 +611,7 @@ Public Class FAREC_RVL_PRTDocumentWindow
                         ' partial liquidation add the depreciation accrued up to mDate. Both
                         ' totals start at zero, so nothing is added if the call leaves them
                         ' unchanged.
-                        If .DocType <> DocumentType.FA_REC Then
+                        If .DocType <> DocumentType.FAREC_ReconstructionDoc Then
                             Dim deprsum, taxdeprsum As Decimal
                             deprsum = 0
                             taxdeprsum = 0
@@ -730,7 +730,7 @@ Public Class FAREC_RVL_PRTDocumentWindow
     End Sub
     Protected Overrides Function AllowPrint() As Boolean
         ' Revaluation documents are not printable from this window.
-        Return Doc.DocType = DocumentType.FA_REC OrElse Doc.DocType = DocumentType.FA_PRT
+        Return Doc.DocType = DocumentType.FAREC_ReconstructionDoc OrElse Doc.DocType = DocumentType.FAPRT_PartialLiquidationDoc
     End Function
     Protected Overrides Function PrintTemplates() As List(Of PrintTemplate)
         Return BOS.Cache().Templates("D").GetDocumentPrintTemplates(mFAREC_RVL_PRTInner.DocType, "")
@@ -862,18 +862,18 @@ Public Class FAREC_RVL_PRTDocumentWindow
     Protected Overrides Sub AfterStore(sr As StoreRequest, isNewDocument As Boolean)
         With REC_RVL_PRTDoc
             Select Case .DocType
-                Case DocumentType.FA_REC
+                Case DocumentType.FAREC_ReconstructionDoc
                     ' The stored counter advances only when the saved number is the one it
                     ' suggested, ignoring surrounding spaces. A number typed by the user leaves
                     ' the counter unchanged.
                     If BOS.Params().FARECNumber.Trim() = .DocNum.Trim() Then
                         BOS.Params().FARECNumber = .DocNum.NextDocNum(13)
                     End If
-                Case DocumentType.FA_RVL
+                Case DocumentType.FARVL_RevaluationDoc
                     If BOS.Params().FARVLNumber.Trim() = .DocNum.Trim() Then
                         BOS.Params().FARVLNumber = .DocNum.NextDocNum(13)
                     End If
-                Case DocumentType.FA_PRT
+                Case DocumentType.FAPRT_PartialLiquidationDoc
                     If BOS.Params().FAPRTNumber.Trim() = .DocNum.Trim() Then
                         BOS.Params().FAPRTNumber = .DocNum.NextDocNum(13)
                     End If

@@ -169,7 +169,7 @@ Public Class FASTR_StartDateDocumentWindow
 
         MinWidth = SizeCalculator.Width(650)
         MinHeight = SizeCalculator.Height(450)
-        RegistryKey = BusinessObjects.DocumentType.FASTR.ToString
+        RegistryKey = BusinessObjects.DocumentType.FASTR_StartDateDoc.ToString
         RestoreSettings(1070, 520)
         ' The grid was just built with a data view that matches the current document, so no
         ' rebinding is pending.
@@ -608,7 +608,7 @@ Public Class FASTR_StartDateDocumentWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(FASTR_StartDateDoc.ISN, DocumentType.FASTR_StartDate, FASTR_StartDateDoc.DocDate, FASTR_StartDateDoc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(FASTR_StartDateDoc.ISN, DocumentType.FASTR_StartDateDoc, FASTR_StartDateDoc.DocDate, FASTR_StartDateDoc.DocDate, "ALLDOCUMENT")
     End Sub
 
     ''' <summary>

@@ -148,7 +148,7 @@ Public Class FAStockTakingWindow
 
         MinWidth = SizeCalculator.Width(800)
         MinHeight = SizeCalculator.Height(400)
-        RegistryKey = DocumentType.FAStockTaking.ToString
+        RegistryKey = DocumentType.FAStockTakingDoc.ToString
 
         RestoreSettings(980, 440)
     End Sub
@@ -493,7 +493,7 @@ Public Class FAStockTakingWindow
         End If
     End Sub
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.FAStockTaking, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.FAStockTakingDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick
         Try
@@ -608,10 +608,10 @@ Public Class FAStockTakingWindow
         Return True
     End Function
     Protected Overrides Function PrintTemplates() As List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.FAStockTaking, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.FAStockTakingDoc, "")
     End Function
     Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.FAStockTaking, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.FAStockTakingDoc, "")
     End Function
 #End Region
 

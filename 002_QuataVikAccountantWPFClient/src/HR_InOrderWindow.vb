@@ -12,7 +12,7 @@ Public Class HR_InOrderWindow
     Inherits HR_OrdersWindow(Of HR_InOrder)
 
     Public Sub New()
-        DocType = DocumentType.HR_InOrder
+        DocType = DocumentType.HR_InOrderDoc
     End Sub
     Public Overrides ReadOnly Property HelpID As String
         Get

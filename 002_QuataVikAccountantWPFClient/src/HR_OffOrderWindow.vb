@@ -8,7 +8,7 @@ Public Class HR_OffOrderWindow
     Inherits HR_OrdersWindow(Of HR_OffOrder)
 
     Public Sub New()
-        DocType = DocumentType.HR_OffOrder
+        DocType = DocumentType.HR_OffOrderDoc
     End Sub
 
     Public Overrides ReadOnly Property HelpID As String

@@ -76,11 +76,11 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
 
         Select Case DocType
-            Case DocumentType.HR_InOrder
+            Case DocumentType.HR_InOrderDoc
                 BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.InOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
             Case DocumentType.HR_ReplacementOrder
                 BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HRTransferOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
-            Case DocumentType.HR_OffOrder
+            Case DocumentType.HR_OffOrderDoc
                 BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HROffOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
         End Select
 
@@ -90,19 +90,19 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         DD_Employee = AddDropDownControl(Nothing, QuataVik.Core.Resources.Employee, True, New Directories.EmployeesDataView(True, "", True), False, Windows.HorizontalAlignment.Stretch)
         ' Dismissal orders have no department, position or fee grid. Those fields stay Nothing for
         ' HR_OffOrder, so code using them must check DocType first.
-        If DocType <> DocumentType.HR_OffOrder Then
+        If DocType <> DocumentType.HR_OffOrderDoc Then
             DD_Department = AddDropDownControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.Department, False, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), False, Windows.HorizontalAlignment.Stretch)
             ' Department is required only for hiring orders. On transfer orders it may stay empty.
-            If DocType = DocumentType.HR_InOrder Then
+            If DocType = DocumentType.HR_InOrderDoc Then
                 DD_Department.IsRequired = True
             End If
             DD_Position = AddDropDownControl(Nothing, QuataVik.Core.Resources.Position, False, New Directories.CodeCaptionPairsDataView("POSITIONS"), False, Windows.HorizontalAlignment.Stretch)
         End If
 
-        If DocType = DocumentType.HR_InOrder Then
+        If DocType = DocumentType.HR_InOrderDoc Then
             DC_DateOn = AddDateControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.EmplDateOn, True, False, Windows.HorizontalAlignment.Left)
             DC_DateOn.Margin = New Windows.Thickness(0, 0, 10, 0)
-        ElseIf DocType = DocumentType.HR_OffOrder Then
+        ElseIf DocType = DocumentType.HR_OffOrderDoc Then
             DC_DateOff = AddDateControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.EmplDateOff, True, False, Windows.HorizontalAlignment.Left)
             DC_DateOff.Margin = New Windows.Thickness(0, 0, 10, 0)
         End If
@@ -111,7 +111,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         CB_Comment = AddComboBoxControl(Nothing, QuataVik.Core.Resources.Comment, 255, False, comments, Windows.HorizontalAlignment.Stretch)
 
         ' Minimum size is raised only when the grid is present.
-        If DocType <> DocumentType.HR_OffOrder Then
+        If DocType <> DocumentType.HR_OffOrderDoc Then
             FeesHoldsGrid = AddGrid(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.FeesHolds, Windows.HorizontalAlignment.Stretch, Windows.VerticalAlignment.Stretch, False)
             FeesHoldsTableView = FeesHoldsGrid.View
             FeeHoldCodeColumn = FeesHoldsGrid.AddDropDownColumn("Code", QuataVik.Core.Resources.Code, New Directories.WFeesHoldsDataView("3", False, False), False, True)
@@ -151,9 +151,9 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         ' The hiring or dismissal date starts equal to the order date, which comes from the
         ' payroll calculation date.
         DC_Date.EditValue = BOS.Params.WgCalcDate
-        If DocType = DocumentType.HR_InOrder Then
+        If DocType = DocumentType.HR_InOrderDoc Then
             DC_DateOn.EditValue = DC_Date.EditValue
-        ElseIf DocType = DocumentType.HR_OffOrder Then
+        ElseIf DocType = DocumentType.HR_OffOrderDoc Then
             DC_DateOff.EditValue = DC_Date.EditValue
         End If
 

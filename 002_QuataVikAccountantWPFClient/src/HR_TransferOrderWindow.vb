@@ -12,7 +12,7 @@ Public Class HR_TransferOrderWindow
     Inherits HR_OrdersWindow(Of HR_TransferOrder)
 
     Public Sub New()
-        DocType = DocumentType.HR_TransferOrder
+        DocType = DocumentType.HR_TransferOrderDoc
     End Sub
 
     Public Overrides ReadOnly Property HelpID As String

@@ -923,7 +923,7 @@ Public Class InvNumDocumentWindow
             For Each Row As DocumentTypesRow In DocTypes
                 ' Only payment orders and cash-out documents are offered. Tag keeps the type so
                 ' CreatNewDocuments can dispatch on it.
-                If CShort(Row.fType).Inlist(DocumentType.PayOrd, DocumentType.CashOut) Then
+                If CShort(Row.fType).Inlist(DocumentType.PayOrdDoc, DocumentType.CashOutDoc) Then
                     Dim Item As New MenuItem
                     Item.Header = Row.fComment
                     Item.Tag = Row.fType
@@ -948,9 +948,9 @@ Public Class InvNumDocumentWindow
     Private Sub CreatNewDocuments(sender As Object, e As RoutedEventArgs)
         Try
             Select Case CType(CType(sender, MenuItem).Tag, DocumentType)
-                Case DocumentType.PayOrd
+                Case DocumentType.PayOrdDoc
                     CreateNewPayOrdDocCommon(PPP_Or_PUR_InvNumDoc)
-                Case DocumentType.CashOut
+                Case DocumentType.CashOutDoc
                     CreateNewCashOutDocCommon(PPP_Or_PUR_InvNumDoc)
             End Select
         Catch ex As Exception

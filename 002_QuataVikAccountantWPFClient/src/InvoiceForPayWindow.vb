@@ -262,7 +262,7 @@ Public Class InvoiceForPayWindow
 
         'Store in registry
 
-        Me.RegistryKey = DocumentType.InvoiceForPay.ToString()
+        Me.RegistryKey = DocumentType.InvoiceForPayDoc.ToString()
         Me.RestoreSettings(1090, 500)
 
     End Sub
@@ -1664,7 +1664,7 @@ Public Class InvoiceForPayWindow
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         ' Opens the journal limited to the document's date at both ends and positioned on this
         ' document.
-        JumpToDocInJournal(Me.Doc.ISN, DocumentType.InvoiceForPay, Me.Doc.DocDate, Me.Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Me.Doc.ISN, DocumentType.InvoiceForPayDoc, Me.Doc.DocDate, Me.Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region
@@ -1813,11 +1813,11 @@ Public Class InvoiceForPayWindow
     ''' Выборка из с/м "Шаблоны печати"
     ''' </summary>
     Protected Overrides Function PrintTemplates() As List(Of Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.InvoiceForPay, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.InvoiceForPayDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.InvoiceForPay, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.InvoiceForPayDoc, "")
     End Function
 
 End Class

@@ -156,7 +156,7 @@ Public Class MTComplectationWindow
 
         MinWidth = SizeCalculator.Width(620)
         MinHeight = SizeCalculator.Height(250)
-        RegistryKey = DocumentType.MTComplectation.ToString
+        RegistryKey = DocumentType.MTComplectationDoc.ToString
         RestoreSettings(1090, 600)
     End Sub
 
@@ -1005,7 +1005,7 @@ Public Class MTComplectationWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.MTComplectation, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTComplectationDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     ''' <summary>
@@ -1130,11 +1130,11 @@ Public Class MTComplectationWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MTComplectation, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MTComplectationDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MTComplectation, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MTComplectationDoc, "")
     End Function
 
     Protected Overrides Function AllowChangeGridMode() As Boolean

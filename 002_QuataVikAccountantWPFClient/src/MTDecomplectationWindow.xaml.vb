@@ -168,7 +168,7 @@ Public Class MTDecomplectationWindow
         MinWidth = SizeCalculator.Width(620)
         MinHeight = SizeCalculator.Height(250)
 
-        RegistryKey = DocumentType.MTDeComplectation.ToString
+        RegistryKey = DocumentType.MTDeComplectationDoc.ToString
 
         ' 1090 by 600 is the default size when no saved window settings exist.
         MyBase.RestoreSettings(1090, 600)
@@ -816,7 +816,7 @@ Public Class MTDecomplectationWindow
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object,
                                           ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) _
         Handles BarButtonJumpTo.ItemClick
-        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MTDeComplectation, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MTDeComplectationDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 #End Region
 
@@ -936,11 +936,11 @@ Public Class MTDecomplectationWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MTDeComplectation, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MTDeComplectationDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MTDeComplectation, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MTDeComplectationDoc, "")
     End Function
 
     Protected Overrides Function AllowChangeGridMode() As Boolean

@@ -143,7 +143,7 @@ Public Class MTExpenseWindow
 
         MinWidth = Core.UI.SizeCalculator.Width(620)
         MinHeight = Core.UI.SizeCalculator.Height(250)
-        RegistryKey = BusinessObjects.DocumentType.MTExpense.ToString()
+        RegistryKey = BusinessObjects.DocumentType.MTExpenseDoc.ToString()
         RestoreSettings(1090, 440)
 
     End Sub
@@ -656,11 +656,11 @@ Public Class MTExpenseWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of Core.Directories.PrintTemplate)
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(BusinessObjects.DocumentType.MTExpense)
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(BusinessObjects.DocumentType.MTExpenseDoc)
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(BusinessObjects.DocumentType.MTExpense)
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(BusinessObjects.DocumentType.MTExpenseDoc)
     End Function
 
     Private Sub AddItemsToRibbon()
@@ -708,7 +708,7 @@ Public Class MTExpenseWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, BusinessObjects.DocumentType.MTExpense, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, BusinessObjects.DocumentType.MTExpenseDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Sub FillDocument(sr As Core.StoreRequest)

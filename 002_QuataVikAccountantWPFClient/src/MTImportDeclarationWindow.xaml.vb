@@ -204,7 +204,7 @@ Public Class MTImportDeclarationWindow
         MinWidth = SizeCalculator.Width(720)
         MinHeight = SizeCalculator.Height(250)
 
-        RegistryKey = DocumentType.MTImportDeclaration.ToString()
+        RegistryKey = DocumentType.MTImportDeclarationDoc.ToString()
 
         RestoreSettings(1110, 440)
     End Sub
@@ -987,7 +987,7 @@ Public Class MTImportDeclarationWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MTImportDeclaration, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MTImportDeclarationDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Sub FillDocument(ByVal sr As StoreRequest)

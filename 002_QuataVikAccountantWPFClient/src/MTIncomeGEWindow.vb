@@ -260,7 +260,7 @@ Public Class MTIncomeGEWindow
 
         ' Window layout settings are stored under the document type number, with 1090 by 440
         ' as the first-run size.
-        RegistryKey = CType(DocumentType.MTIncome, Integer).ToString
+        RegistryKey = CType(DocumentType.MTIncomeDoc, Integer).ToString
         RestoreSettings(1090, 440)
     End Sub
 
@@ -1127,7 +1127,7 @@ Public Class MTIncomeGEWindow
                 For Each row In BOS.Data.GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False).Execute(Nothing)
                     ' Only these document kinds are offered; the menu item Tag carries the
                     ' type for CreateNewDocuments.
-                    If CShort(row.fType).Inlist(CShort(DocumentType.PayOrd), CShort(DocumentType.MTOverHeadExp), CShort(DocumentType.MTImportDeclaration), CShort(DocumentType.MTReturnToSupplier), CShort(DocumentType.MTMove), CShort(DocumentType.CashOut), CShort(DocumentType.MTExpense), CShort(DocumentType.MTInvoice), CShort(DocumentType.MTInvoiceRetail)) Then
+                    If CShort(row.fType).Inlist(CShort(DocumentType.PayOrdDoc), CShort(DocumentType.MTOverheadExpDoc), CShort(DocumentType.MTImportDeclarationDoc), CShort(DocumentType.MTReturnToSupplierDoc), CShort(DocumentType.MTMoveDoc), CShort(DocumentType.CashOutDoc), CShort(DocumentType.MTExpenseDoc), CShort(DocumentType.MTInvoiceDoc), CShort(DocumentType.MTInvoiceRetailDoc)) Then
                         Dim mI = New MenuItem With {.Header = row.fComment, .Tag = row.fType}
                         AddHandler mI.Click, AddressOf CreateNewDocuments
                         .Items.Add(mI)
@@ -1149,17 +1149,17 @@ Public Class MTIncomeGEWindow
     Private Sub CreateNewDocuments(sender As Object, e As RoutedEventArgs)
         Try
             Select Case CType(CType(sender, MenuItem).Tag, DocumentType)
-                Case DocumentType.MTOverHeadExp : CreateNewMTOverHeadExpDocCommon(Doc)
-                Case DocumentType.MTImportDeclaration : CreateNewMTImportDeclarationDocCommon(Doc)
-                Case DocumentType.MTReturnToSupplier : CreateNewMTReturnToSupplierDocCommon(Doc)
+                Case DocumentType.MTOverheadExpDoc : CreateNewMTOverHeadExpDocCommon(Doc)
+                Case DocumentType.MTImportDeclarationDoc : CreateNewMTImportDeclarationDocCommon(Doc)
+                Case DocumentType.MTReturnToSupplierDoc : CreateNewMTReturnToSupplierDocCommon(Doc)
                 ' Payment and cash documents start with zero amounts and empty strings for the
                 ' caller to fill.
-                Case DocumentType.PayOrd : CreateNewPayOrdDocCommon(Doc, 0D, 0D, "")
-                Case DocumentType.MTMove : CreateNewMTMoveDocCommon(Doc)
-                Case DocumentType.CashOut : CreateNewCashOutDocCommon(Doc, "", 0D, 0D, "")
-                Case DocumentType.MTExpense : CreateNewMTExpenseDocCommon(Doc)
-                Case DocumentType.MTInvoice : CreateNewMTInvoiceDocCommon(Doc)
-                Case DocumentType.MTInvoiceRetail : CreateNewMTInvoiceRetailDocCommon(Doc, True)
+                Case DocumentType.PayOrdDoc : CreateNewPayOrdDocCommon(Doc, 0D, 0D, "")
+                Case DocumentType.MTMoveDoc : CreateNewMTMoveDocCommon(Doc)
+                Case DocumentType.CashOutDoc : CreateNewCashOutDocCommon(Doc, "", 0D, 0D, "")
+                Case DocumentType.MTExpenseDoc : CreateNewMTExpenseDocCommon(Doc)
+                Case DocumentType.MTInvoiceDoc : CreateNewMTInvoiceDocCommon(Doc)
+                Case DocumentType.MTInvoiceRetailDoc : CreateNewMTInvoiceRetailDocCommon(Doc, True)
             End Select
         Catch ex As Exception
             Settings.ErrorHandler(ex)
@@ -1167,7 +1167,7 @@ Public Class MTIncomeGEWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.MTIncome, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTIncomeDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region
@@ -1287,11 +1287,11 @@ Public Class MTIncomeGEWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(CType(DocumentType.MTIncome, Byte), "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(CType(DocumentType.MTIncomeDoc, Byte), "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CType(DocumentType.MTIncome, Byte), "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CType(DocumentType.MTIncomeDoc, Byte), "")
     End Function
 #End Region
 

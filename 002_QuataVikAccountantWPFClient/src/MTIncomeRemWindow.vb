@@ -117,7 +117,7 @@ Public Class MTIncomeRemWindow
         MinWidth = SizeCalculator.Width(620)
         MinHeight = SizeCalculator.Height(250)
 
-        RegistryKey = DocumentType.MTIncomeRem.ToString()
+        RegistryKey = DocumentType.MTIncomeRemDoc.ToString()
 
         RestoreSettings(1090, 600)
 
@@ -431,7 +431,7 @@ Public Class MTIncomeRemWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.MTIncomeRem, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTIncomeRemDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region

@@ -384,7 +384,7 @@ Public Class MTIncomeWindow
         MinHeight = SizeCalculator.Height(250)
 
         ' Layout settings are kept separately for warehouse and short-life receipts.
-        RegistryKey = If(IsMTIncomeDoc, DocumentType.MTIncome, DocumentType.QWIncome).ToString
+        RegistryKey = If(IsMTIncomeDoc, DocumentType.MTIncomeDoc, DocumentType.QWIncomeDoc).ToString
 
         RestoreSettings(1090, 440)
     End Sub
@@ -1496,15 +1496,15 @@ Public Class MTIncomeWindow
                     ' Warehouse receipts offer nine follow-up document types; short-life receipts
                     ' offer only a payment order and a cash out. The menu item Tag carries the
                     ' type that CreateNewDocuments switches on.
-                    If CShort(row.fType).Inlist(DocumentType.PayOrd,
-                                                DocumentType.MTOverHeadExp,
-                                                DocumentType.MTImportDeclaration,
-                                                DocumentType.MTReturnToSupplier,
-                                                DocumentType.MTMove,
-                                                DocumentType.CashOut,
-                                                DocumentType.MTExpense,
-                                                DocumentType.MTInvoice,
-                                                DocumentType.MTInvoiceRetail) Then
+                    If CShort(row.fType).Inlist(DocumentType.PayOrdDoc,
+                                                DocumentType.MTOverheadExpDoc,
+                                                DocumentType.MTImportDeclarationDoc,
+                                                DocumentType.MTReturnToSupplierDoc,
+                                                DocumentType.MTMoveDoc,
+                                                DocumentType.CashOutDoc,
+                                                DocumentType.MTExpenseDoc,
+                                                DocumentType.MTInvoiceDoc,
+                                                DocumentType.MTInvoiceRetailDoc) Then
 
                         Dim CostItem As MenuItem = New MenuItem()
                         CostItem.Header = row.fComment
@@ -1531,8 +1531,8 @@ Public Class MTIncomeWindow
 
                 For Each row As DocumentTypesRow In DocumentList
 
-                    If CShort(row.fType).Inlist(DocumentType.PayOrd,
-                                                DocumentType.CashOut) Then
+                    If CShort(row.fType).Inlist(DocumentType.PayOrdDoc,
+                                                DocumentType.CashOutDoc) Then
 
                         Dim CostItem As MenuItem = New MenuItem()
                         CostItem.Header = row.fComment
@@ -1557,9 +1557,9 @@ Public Class MTIncomeWindow
     Private Sub CreateNewDocumentsForQWIncome(sender As Object, e As RoutedEventArgs)
         Try
             Select Case CType(CType(sender, MenuItem).Tag, DocumentType)
-                Case DocumentType.PayOrd
+                Case DocumentType.PayOrdDoc
                     CreateNewPayOrdDocCommon(QWIncomeDoc, 0D, 0D, "")
-                Case DocumentType.CashOut
+                Case DocumentType.CashOutDoc
                     CreateNewCashOutDocCommon(QWIncomeDoc, "", 0D, 0D, "")
             End Select
         Catch ex As Exception
@@ -1569,23 +1569,23 @@ Public Class MTIncomeWindow
     Private Sub CreateNewDocuments(sender As Object, e As RoutedEventArgs)
         Try
             Select Case CType(CType(sender, MenuItem).Tag, DocumentType)
-                Case DocumentType.MTOverHeadExp
+                Case DocumentType.MTOverheadExpDoc
                     CreateNewMTOverHeadExpDocCommon(MTIncomeDoc)
-                Case DocumentType.MTImportDeclaration
+                Case DocumentType.MTImportDeclarationDoc
                     CreateNewMTImportDeclarationDocCommon(MTIncomeDoc)
-                Case DocumentType.MTReturnToSupplier
+                Case DocumentType.MTReturnToSupplierDoc
                     CreateNewMTReturnToSupplierDocCommon(MTIncomeDoc)
-                Case DocumentType.PayOrd
+                Case DocumentType.PayOrdDoc
                     CreateNewPayOrdDocCommon(MTIncomeDoc, 0D, 0D, "")
-                Case DocumentType.MTMove
+                Case DocumentType.MTMoveDoc
                     CreateNewMTMoveDocCommon(MTIncomeDoc)
-                Case DocumentType.CashOut
+                Case DocumentType.CashOutDoc
                     CreateNewCashOutDocCommon(MTIncomeDoc, "", 0D, 0D, "")
-                Case DocumentType.MTExpense
+                Case DocumentType.MTExpenseDoc
                     CreateNewMTExpenseDocCommon(MTIncomeDoc)
-                Case DocumentType.MTInvoice
+                Case DocumentType.MTInvoiceDoc
                     CreateNewMTInvoiceDocCommon(MTIncomeDoc)
-                Case DocumentType.MTInvoiceRetail
+                Case DocumentType.MTInvoiceRetailDoc
                     CreateNewMTInvoiceRetailDocCommon(MTIncomeDoc, True)
             End Select
         Catch ex As Exception

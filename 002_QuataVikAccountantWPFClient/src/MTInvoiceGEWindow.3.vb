@@ -324,7 +324,7 @@ Partial Public Class MTInvoiceGEWindow
         ' This button is created only when permitted. Otherwise the field stays Nothing and no
         ' handler is attached to it. The other buttons are always created, even when they are
         ' not shown.
-        If BOS.CSBase.AllowOperationOrView(DocumentType.Invoice, Operations.DocCreateNew, True) OrElse BOS.CSBase.AllowOperationOrView(DocumentType.AllDocument, Operations.ShowDocPO, True) Then
+        If BOS.CSBase.AllowOperationOrView(DocumentType.MTInvoiceDoc, Operations.DocCreateNew, True) OrElse BOS.CSBase.AllowOperationOrView(DocumentType.AllDocument, Operations.ShowDocPO, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem()
             With BarButtonCreateBasedOnDoc
                 .Content = Core.Resources.CreateBasedOnDoc
@@ -377,7 +377,7 @@ Partial Public Class MTInvoiceGEWindow
             For Each item In insert_types
                 ' Only cash receipts and customer returns are offered as documents based on
                 ' this invoice.
-                If CShort(item.fType).Inlist(DocumentType.CashIn, DocumentType.ReturnFromCustomer) Then
+                If CShort(item.fType).Inlist(DocumentType.CashInDoc, DocumentType.MTReturnFromCustomerDoc) Then
                     Dim newItem As MenuItem = New MenuItem()
                     newItem.Header = item.fComment
                     ' Tag holds the document type that CreateNewDocuments switches on.
@@ -401,9 +401,9 @@ Partial Public Class MTInvoiceGEWindow
     Private Sub CreateNewDocuments(sender As Object, e As RoutedEventArgs)
         Try
             Select Case CType(DirectCast(sender, MenuItem).Tag, DocumentType)
-                Case DocumentType.CashIn
+                Case DocumentType.CashInDoc
                     CreateNewCashInDocCommon(Doc, 0, 0, "")
-                Case DocumentType.ReturnFromCustomer
+                Case DocumentType.MTReturnFromCustomerDoc
                     CreateNewMTReturnFromCustomerDocCommon(Doc)
             End Select
         Catch ex As Exception
@@ -413,7 +413,7 @@ Partial Public Class MTInvoiceGEWindow
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         ' The invoice date is passed as both the start and end of the journal range.
-        JumpToDocInJournal(Doc.ISN, DocumentType.MTInvoice, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTInvoiceDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 #End Region
 

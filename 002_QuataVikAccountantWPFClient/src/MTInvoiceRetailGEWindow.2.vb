@@ -246,7 +246,7 @@ Partial Public Class MTInvoiceRetailGEWindow
 
         ' The key must be set before RestoreSettings so that saved settings are read under
         ' this document type's name.
-        Me.RegistryKey = DocumentType.MTInvoiceRetail.ToString
+        Me.RegistryKey = DocumentType.MTInvoiceRetailDoc.ToString
         Me.RestoreSettings(1090, 500)
     End Sub
 

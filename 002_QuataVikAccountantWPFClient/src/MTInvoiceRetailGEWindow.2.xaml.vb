@@ -264,9 +264,9 @@ Partial Public Class MTInvoiceRetailGEWindow
             ' Only CashInDocument and MTReturnFromCustomer lead to an action. Any other Tag does
             ' nothing.
             Select Case DirectCast(DirectCast(sender, System.Windows.Controls.MenuItem).Tag, BusinessObjects.DocumentType)
-                Case DocumentType.CashInDocument
+                Case DocumentType.CashInDoc
                     modDocumentWindow.CreateNewCashInDocCommon(Doc, 0, 0, "")
-                Case DocumentType.MTReturnFromCustomer
+                Case DocumentType.MTReturnFromCustomerDoc
                     modDocumentWindow.CreateNewMTReturnFromCustomerDocCommon(Doc)
             End Select
         Catch ex As Exception
@@ -277,7 +277,7 @@ Partial Public Class MTInvoiceRetailGEWindow
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
 
         ' The journal range starts and ends on the document date.
-        JumpToDocInJournal(Doc.ISN, DocumentType.MTInvoiceRetail, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTInvoiceRetailDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 End Class

@@ -174,7 +174,7 @@ Public Class MTInvoiceUnitGEWindow
 
 		MinWidth = SizeCalculator.Width(620)
 		MinHeight = SizeCalculator.Height(250)
-		RegistryKey = DocumentType.UnitInvoiceGE.ToString()
+		RegistryKey = DocumentType.MTInvoiceUnitGEDoc.ToString()
 		RestoreSettings(1090, 500)
 	End Sub
 
@@ -316,7 +316,7 @@ Public Class MTInvoiceUnitGEWindow
 	End Sub
 
 	Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-		JumpToDocInJournal(Doc.ISN, DocumentType.UnitInvoiceGE, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+		JumpToDocInJournal(Doc.ISN, DocumentType.MTInvoiceUnitGEDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
 	End Sub
 
 	Protected Overrides Sub FillDocument(ByVal sr As StoreRequest)
@@ -374,11 +374,11 @@ Public Class MTInvoiceUnitGEWindow
 
 
 	Protected Overrides Function PrintTemplates() As System.Collections.Generic.List(Of QuataVik.Core.Directories.PrintTemplate)
-		Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.UnitInvoiceGE, "")
+		Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MTInvoiceUnitGEDoc, "")
 	End Function
 
 	Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-		Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.UnitInvoiceGE, "")
+		Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MTInvoiceUnitGEDoc, "")
 	End Function
 
 	Protected Overrides Function AllowRSCreateInvoice() As Boolean

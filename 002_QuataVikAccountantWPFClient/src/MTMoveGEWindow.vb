@@ -218,7 +218,7 @@ Public Class MTMoveGEWindow
 
         Me.MinWidth = Core.UI.SizeCalculator.Width(890)
         Me.MinHeight = Core.UI.SizeCalculator.Height(250)
-        Me.RegistryKey = BusinessObjects.DocumentType.MTMove.ToString
+        Me.RegistryKey = BusinessObjects.DocumentType.MTMoveDoc.ToString
         Me.RestoreSettings(890, 480)
     End Sub
 
@@ -904,11 +904,11 @@ Public Class MTMoveGEWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of PrintTemplate)
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(BusinessObjects.DocumentType.MTMove, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(BusinessObjects.DocumentType.MTMoveDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(BusinessObjects.DocumentType.MTMove, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(BusinessObjects.DocumentType.MTMoveDoc, "")
     End Function
 
 #Region "RibbonItems"
@@ -963,7 +963,7 @@ Public Class MTMoveGEWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MTMove, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MTMoveDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region

@@ -194,7 +194,7 @@ Public Class MTOverheadExpWindow
 
         MinWidth = SizeCalculator.Width(720)
         MinHeight = SizeCalculator.Height(250)
-        RegistryKey = DocumentType.MTOverheadExpenses.ToString
+        RegistryKey = DocumentType.MTOverheadExpDoc.ToString
         RestoreSettings(1110, 440)
     End Sub
 
@@ -892,7 +892,7 @@ Public Class MTOverheadExpWindow
 
     Private Sub BE_BaseDocumentSearch_Click(ByVal sender As Object, ByVal KeyValue As Object) Handles DDC_BaseDocument.BtnSearchClicked
         If Not mBaseISN = Guid.Empty Then
-            ShowDocument(mBaseISN, DocumentType.MTIncome, False, False, -1)
+            ShowDocument(mBaseISN, DocumentType.MTIncomeDoc, False, False, -1)
         End If
     End Sub
 
@@ -1054,7 +1054,7 @@ Public Class MTOverheadExpWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.MTOverheadExpenses, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTOverheadExpDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region
@@ -1212,11 +1212,11 @@ Public Class MTOverheadExpWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of Core.Directories.PrintTemplate)
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(CByte(DocumentType.MTOverheadExpenses), "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(CByte(DocumentType.MTOverheadExpDoc), "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CByte(DocumentType.MTOverheadExpenses), "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CByte(DocumentType.MTOverheadExpDoc), "")
     End Function
 
 #End Region
@@ -1233,10 +1233,10 @@ Public Class MTOverheadExpWindow
     Private Sub CreateNewDocuments(o As Object, e As RoutedEventArgs)
         Try
             Select Case DirectCast(DirectCast(o, Controls.MenuItem).Tag, DocumentType)
-                Case DocumentType.PayOrd
+                Case DocumentType.PayOrdDoc
                     CreateNewPayOrdDocCommon(Doc, 0D, 0D, "")
 
-                Case DocumentType.CashOut
+                Case DocumentType.CashOutDoc
                     CreateNewCashOutDocCommon(Doc, "", 0D, 0D, "")
 
             End Select

@@ -22,9 +22,9 @@ Partial Public Class MTQWSelectPartyWindow
   ''' </summary>
   Private Sub InnerSaveForIncoice(ByRef MTInvoiceRow As MTInvoiceRetail.MTInvoiceSpecificationRow, ByRef MTListCount As Integer)
     If mMode = DialogWindowMode.NewObject Then
-      If (mDocType = DocumentType.MTInvoice) Then
+      If (mDocType = DocumentType.MTInvoiceDoc) Then
         MTInvoiceRow = New MTInvoiceRetail.MTInvoiceSpecificationRow(mMTInvoiceDoc)
-      ElseIf (mDocType = DocumentType.MTInvoiceRetail) Then
+      ElseIf (mDocType = DocumentType.MTInvoiceRetailDoc) Then
         MTInvoiceRow = New MTInvoiceRetail.MTInvoiceSpecificationRow(mMTInvoiceRetailDoc)
       End If
       mMTInvoicesList.Add(MTInvoiceRow)

@@ -41,7 +41,7 @@ Partial Public Class MTQWSelectPartyWindow
         AddedRows = 0
 
         IsAllowAddRowAndNotViewMode = mMTDocGrid.AllowAdd AndAlso mMode <> DialogWindowMode.View
-        IsDocTypeInvoiceOrRetail = mDocType.Inlist(DocumentType.Invoice, DocumentType.MTInvoiceRetail)
+        IsDocTypeInvoiceOrRetail = mDocType.Inlist(DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc)
         IsDocTypeMtRetToSup = mDocType = DocumentType.MTSaleRetToSup
         IsDocTypeQW = mDocType.Inlist(DocumentType.QWAct, DocumentType.QWAssign)
 
@@ -420,7 +420,7 @@ Partial Public Class MTQWSelectPartyWindow
         Dim Result As String = ""
 
         Select Case mDocType
-            Case DocumentType.Invoice, DocumentType.MTInvoiceRetail ' Счет фактура операции
+            Case DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc ' Счет фактура операции
                 Result += If(IsDocTypeInvoice, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRowCaption, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRetailRowCaption)
             Case DocumentType.MTSale, DocumentType.Input, DocumentType.SupplierInvoice ' Расходъ материалов, Вводный остаток или Заявка
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.MTExpRow

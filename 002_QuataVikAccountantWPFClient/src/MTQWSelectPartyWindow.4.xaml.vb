@@ -40,10 +40,10 @@ Partial Public Class MTQWSelectPartyWindow
             partyMethod = ""
             Select Case mDocType
 
-                Case DocumentType.Mt_inv, DocumentType.Retail
+                Case DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc
                     InnerLoadForInvoice(itemPartType, partyMethod)
 
-                Case DocumentType.MtExp
+                Case DocumentType.MTExpenseDoc
                     Dim QWSourceRow As MTExpense.MTExpenseSpecificationRow = mMTExpenseSourceRow
                     ' A copy takes mMaxRowId as its row id and leaves mOldItemCode unset.
                     If mMode = DialogWindowMode.Copy Then
@@ -76,7 +76,7 @@ Partial Public Class MTQWSelectPartyWindow
                     ExpMethod = QWSourceRow.ExpenseMethod
                     QWSourceRow = Nothing
 
-                Case DocumentType.MtMove
+                Case DocumentType.MTMoveDoc
                     InnerLoadForMTMove(partyMethod)
 
                 Case DocumentType.Expense
@@ -147,7 +147,7 @@ Partial Public Class MTQWSelectPartyWindow
                     ExpMethod = QWSourceRow.ExpenseMethod
                     QWSourceRow = Nothing
 
-                Case DocumentType.QWMove
+                Case DocumentType.QWMoveDoc
 
                     Dim QWSourceRow As QWMove.QWMoveSpecificationRow = mQWMoveSourceRow
                     If mMode = DialogWindowMode.Copy Then
@@ -172,7 +172,7 @@ Partial Public Class MTQWSelectPartyWindow
                     ExpMethod = QWSourceRow.ExpenseMethod
                     QWSourceRow = Nothing
 
-                Case DocumentType.QWOff
+                Case DocumentType.QWOffDoc
                     Dim QWSourceRow As QWOff.QWOffSpecificationRow = mQWOffSourceRow
                     If mMode = DialogWindowMode.Copy Then
                         mRowID = mMaxRowId
@@ -197,7 +197,7 @@ Partial Public Class MTQWSelectPartyWindow
                     ExpMethod = QWSourceRow.ExpenseMethod
                     QWSourceRow = Nothing
 
-                Case DocumentType.MtReturnToSupplier
+                Case DocumentType.MTReturnToSupplierDoc
                     Dim mtSourceRow As MTReturnToSupplierGE.MTRetToSupSpecificationRow = mMTRetToSupSourceRow
                     If mMode = DialogWindowMode.Copy Then
                         mRowID = mMaxRowId

@@ -26,7 +26,7 @@ Partial Public Class MTQWSelectPartyWindow
 
 
         ' Item type is required only on invoice, retail and complectation documents.
-        If (IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.dtComplectation) Then
+        If (IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc) Then
             If Not DD_ItemType.DoValidate Then
                 DD_ItemType.InnerCodeEdit.Focus()
                 Return False
@@ -104,8 +104,8 @@ Partial Public Class MTQWSelectPartyWindow
         Else
             ' Move and complectation documents require the income account, and only complectation
             ' also requires the sum.
-            If Inlist(mDocType, DocumentType.dtMTMove, DocumentType.dtComplectation) Then
-                If mDocType = DocumentType.dtComplectation Then
+            If Inlist(mDocType, DocumentType.MTMoveDoc, DocumentType.MTComplectationDoc) Then
+                If mDocType = DocumentType.MTComplectationDoc Then
                     If Not CE_Summa.DoValidate Then
                         CE_Summa.Focus()
                         Return False
@@ -117,7 +117,7 @@ Partial Public Class MTQWSelectPartyWindow
                 End If
             Else
                 ' QWExploit is the only other document type that requires the expense account.
-                If mDocType = DocumentType.dtQWExploit Then
+                If mDocType = DocumentType.QWExploitDoc Then
                     If Not DD_ExpSyntAcc.DoValidate Then
                         DD_ExpSyntAcc.InnerCodeEdit.Focus()
                         Return False
@@ -131,7 +131,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         Select Case mDocType
 
-            Case DocumentType.dtMTInvoiceRetail, DocumentType.dtMTInvoice
+            Case DocumentType.MTInvoiceRetailDoc, DocumentType.MTInvoiceDoc
 
                 If Not InnerCheckRepeatedInList() Then
                     Return False
@@ -161,13 +161,13 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 Next
 
-            Case DocumentType.dtMTMove
+            Case DocumentType.MTMoveDoc
 
                 If Not InnerCheckRepeatedInMTMoveList() Then
                     Return False
                 End If
 
-            Case DocumentType.dtQWExploit
+            Case DocumentType.QWExploitDoc
 
                 For Each row As QWExploit.QWExploitSpecificationRow In qwExploitList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
@@ -182,7 +182,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 Next
 
-            Case DocumentType.dtComplectation
+            Case DocumentType.MTComplectationDoc
 
                 For Each row As MTComplectation.MTComplectationSpecificationRow In mtComplectationList
                     ' Complectation rows match on both code and item type, so the same code under
@@ -208,7 +208,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 Next
 
-            Case DocumentType.dtQWMove
+            Case DocumentType.QWMoveDoc
 
                 For Each row As QWMove.QWMoveSpecificationRow In mQWMoveList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
@@ -222,7 +222,7 @@ Partial Public Class MTQWSelectPartyWindow
                         End If
                     End If
                 Next
-            Case DocumentType.dtQWOff
+            Case DocumentType.QWOffDoc
 
                 For Each row As QWOff.QWOffSpecificationRow In mQWOffList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
@@ -243,7 +243,7 @@ Partial Public Class MTQWSelectPartyWindow
             Case DocumentType.dtAccCommissioningOperations, DocumentType.dtAccCommissioningOperationsFromRefund, DocumentType.dtQWLossesAutomatic, DocumentType.dtMTAccProsper
 
 
-            Case DocumentType.dtMTReturnToSupplier
+            Case DocumentType.MTReturnToSupplierDoc
 
                 For Each row As MTReturnToSupplierGE.MTRetToSupSpecificationRow In mMTRetToSupList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
@@ -262,7 +262,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         ' Item types other than "1" on invoice, retail or complectation documents return here, so
         ' they skip the quantity total check below.
-        If (IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.dtComplectation) AndAlso DD_ItemType.Code <> CStr(1) Then Return True
+        If (IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc) AndAlso DD_ItemType.Code <> CStr(1) Then Return True
 
 
         ' CDec turns a Nothing summary value into 0, so a missing total also fails. This reads

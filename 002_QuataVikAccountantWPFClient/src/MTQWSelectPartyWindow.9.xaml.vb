@@ -29,7 +29,7 @@ Partial Public Class MTQWSelectPartyWindow
         ' position of the new row in its list.
         Dim MTExpenseSpecIndex As Integer = 0
         Select Case mDocType
-            Case DocumentType.Invoice, DocumentType.InvoiceRetail
+            Case DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc
                 Dim MTInvoiceSpecification As MTInvoiceRetail.MTInvoiceSpecificationRow = Nothing
                 ' The row starts as Nothing. The With block below needs InnerSaveForIncoice to
                 ' assign it, and on Add to set the index.
@@ -79,7 +79,7 @@ Partial Public Class MTQWSelectPartyWindow
                         End If
                     End If
                 End With
-            Case DocumentType.MTReturnToSupplier
+            Case DocumentType.MTReturnToSupplierDoc
                 Dim MTRetToSupSpecification As MTReturnToSupplierGE.MTRetToSupSpecificationRow
                 ' Add creates a new row and records its index for the grid. Edit writes into the
                 ' row the dialog was opened for.
@@ -208,7 +208,7 @@ Partial Public Class MTQWSelectPartyWindow
                         Next
                     End If
                 End With
-            Case DocumentType.QWExploit
+            Case DocumentType.QWExploitDoc
                 Dim MTQWExploiteSpecification As QuataVik.Accountant.BusinessObjects.QWExploit.QWExploitSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     MTQWExploiteSpecification = New Accountant.BusinessObjects.QWExploit.QWExploitSpecificationRow(qwExploitDoc)
@@ -250,7 +250,7 @@ Partial Public Class MTQWSelectPartyWindow
                         Next
                     End If
                 End With
-            Case DocumentType.MTComplectation
+            Case DocumentType.MTComplectationDoc
                 Dim RowSpecification As QuataVik.Accountant.BusinessObjects.MTComplectation.MTComplectationSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     RowSpecification = New Accountant.BusinessObjects.MTComplectation.MTComplectationSpecificationRow(mtComplectationDoc)
@@ -323,7 +323,7 @@ Partial Public Class MTQWSelectPartyWindow
                         End If
                     End If
                 End With
-            Case DocumentType.QWMove
+            Case DocumentType.QWMoveDoc
                 Dim QWMoveSpecification As QuataVik.Accountant.BusinessObjects.QWMove.QWMoveSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     QWMoveSpecification = New Accountant.BusinessObjects.QWMove.QWMoveSpecificationRow(mQWMoveDoc)
@@ -367,7 +367,7 @@ Partial Public Class MTQWSelectPartyWindow
                         Next
                     End If
                 End With
-            Case DocumentType.QWOff
+            Case DocumentType.QWOffDoc
                 Dim QWOffSpecification As QuataVik.Accountant.BusinessObjects.QWOff.QWOffSpecificationRow
                 If mMode = DialogWindowMode.Add Then
                     QWOffSpecification = New Accountant.BusinessObjects.QWOff.QWOffSpecificationRow(mQWOffDoc)

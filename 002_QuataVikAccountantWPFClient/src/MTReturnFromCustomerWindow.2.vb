@@ -204,7 +204,7 @@ Partial Public Class MTReturnFromCustomerWindow
         MinHeight = SizeCalculator.Height(Constants.MinHeightDocument)
         ' The key is the document type name, for example "MTReturnFromCustomer". It is set before
         ' RestoreSettings is called.
-        RegistryKey = Accountant.BusinessObjects.DocumentType.MTReturnFromCustomer.ToString
+        RegistryKey = Accountant.BusinessObjects.DocumentType.MTReturnFromCustomerDoc.ToString
         RestoreSettings(1090, 500)
     End Sub
     ''' <summary>

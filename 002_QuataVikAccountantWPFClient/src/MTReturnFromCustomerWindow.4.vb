@@ -171,7 +171,7 @@ Partial Public Class MTReturnFromCustomerWindow
                 Using InvoiceService
                     InvoiceService.GetUserIdentity()
                     If InvoiceService.CheckServiceUser Then
-                        Dim tempInvoice = CType(Main.BOS.CS.LoadDocument(DocumentType.MTInvoice, BaseISN, False), MTInvoiceGE)
+                        Dim tempInvoice = CType(Main.BOS.CS.LoadDocument(DocumentType.MTInvoiceDoc, BaseISN, False), MTInvoiceGE)
                         _WayBill = GetWayBill(identityProvider, CType(Doc, MTInvoiceRetailGE).WayBillID)
                         ' A waybill already tied to an invoice counts as already corrected,
                         ' even when this document's own InvoiceID is empty.

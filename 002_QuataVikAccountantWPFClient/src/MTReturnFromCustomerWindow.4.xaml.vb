@@ -21,7 +21,7 @@ Partial Public Class MTReturnFromCustomerWindow
 		TE_SupplierName.EditValue = Main.BOS.CoreParams.CompanyName
 		TE_SupplierLegalAddress.EditValue = Main.BOS.Params.CompanyAddress
 		TE_SupplierTaxCode.EditValue = Main.BOS.Params.TaxCode
-		If BaseDocument.DocType = DocumentType.MTInvoiceRetail OrElse BaseDocument.DocType = DocumentType.MTInvoiceServices Then
+		If BaseDocument.DocType = DocumentType.MTInvoiceRetailDoc OrElse BaseDocument.DocType = DocumentType.MTInvoiceServices Then
 			With CType(BaseDocument, MTInvoiceRetailGE)
 				DD_Buyer.Code = .BuyerCode
 				DD_CurrExChngRate.Rate = .CurrExChngRate
@@ -29,7 +29,7 @@ Partial Public Class MTReturnFromCustomerWindow
 				TE_Contract.Text = .Contract
 				DC_ContractDate.EditValue = .ContractDate
 				DD_BuyerSyntAcc.Code = .BuyerSyntAcc
-				If BaseDocument.DocType = DocumentType.MTInvoiceRetail Then
+				If BaseDocument.DocType = DocumentType.MTInvoiceRetailDoc Then
 					DD_VATType.Code = .VATType
 				Else
 					' Ժ¿○ 㴡ӗŹ

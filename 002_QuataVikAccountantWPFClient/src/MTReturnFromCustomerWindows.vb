@@ -233,7 +233,7 @@ Partial Public Class MTReturnFromCustomerWindow
             Dim dts As List(Of DirectoriesInner.DocumentTypesRow) = dts_provider.Execute(Nothing)
             For Each dt As DirectoriesInner.DocumentTypesRow In dts
                 ' Only payment order and cash out types are offered.
-                If dt.fType.Inlist(DocumentType.PayOrd, DocumentType.CashOut) Then
+                If dt.fType.Inlist(DocumentType.PayOrdDoc, DocumentType.CashOutDoc) Then
                     ' Tag holds the document type that CreateNewDocuments reads back.
                     Dim mi As New MenuItem() With {.Header = dt.fComment, .Tag = dt.fType}
                     AddHandler mi.Click, AddressOf CreateNewDocuments
@@ -255,9 +255,9 @@ Partial Public Class MTReturnFromCustomerWindow
         Try
             ' Any other type does nothing.
             Select Case CType(CType(sender, MenuItem).Tag, DocumentType)
-                Case DocumentType.PayOrd
+                Case DocumentType.PayOrdDoc
                     CreateNewPayOrdDocCommon(Doc, 0D, 0D, "")
-                Case DocumentType.CashOut
+                Case DocumentType.CashOutDoc
                     CreateNewCashOutDocCommon(Doc, "", 0D, 0D, "")
             End Select
         Catch ex As Exception
@@ -267,6 +267,6 @@ Partial Public Class MTReturnFromCustomerWindow
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         ' The journal is opened for the single day of the document date.
-        JumpToDocInJournal(Doc.ISN, DocumentType.MTReturnFromCustomer, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTReturnFromCustomerDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 End Class

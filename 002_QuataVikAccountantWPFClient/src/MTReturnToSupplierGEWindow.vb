@@ -388,7 +388,7 @@ Public Class MTReturnToSupplierGEWindow
         Me.MinWidth = QuataVik.Core.UI.SizeCalculator.Width(700)
         Me.MinHeight = QuataVik.Core.UI.SizeCalculator.Height(250)
 
-        RegistryKey = DocumentType.DT_MTReturnToSupplier.ToString()
+        RegistryKey = DocumentType.MTReturnToSupplierDoc.ToString()
 
         RestoreSettings(1090, 440)
 
@@ -1182,7 +1182,7 @@ Public Class MTReturnToSupplierGEWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.DT_MTReturnToSupplier, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTReturnToSupplierDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     ''' <summary>

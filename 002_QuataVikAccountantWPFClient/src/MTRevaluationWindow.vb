@@ -173,7 +173,7 @@ Public Class MTRevaluationWindow
 
         ' The registry key is set before the saved window size is restored, because
         ' RestoreSettings comes after it.
-        RegistryKey = CType(QuataVik.Accountant.BusinessObjects.DocumentType.Revaluation, DocumentType).ToString()
+        RegistryKey = CType(QuataVik.Accountant.BusinessObjects.DocumentType.MTRevaluationDoc, DocumentType).ToString()
         RestoreSettings(890, 480)
     End Sub
 
@@ -517,11 +517,11 @@ Public Class MTRevaluationWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(CType(DocumentType.Revaluation, Byte), "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(CType(DocumentType.MTRevaluationDoc, Byte), "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CType(DocumentType.Revaluation, Byte), "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CType(DocumentType.MTRevaluationDoc, Byte), "")
     End Function
 
     Protected Overrides Function AllowExportToXml() As Boolean
@@ -576,7 +576,7 @@ Public Class MTRevaluationWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.Revaluation, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTRevaluationDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 #End Region
 

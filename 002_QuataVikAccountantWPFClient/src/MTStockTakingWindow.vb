@@ -127,7 +127,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
 
         MinWidth = SizeCalculator.Width(600)
         MinHeight = SizeCalculator.Height(250)
-        RegistryKey = DocumentType.DOCMTSTOCKTAKING.ToString
+        RegistryKey = DocumentType.MTStockTakingDoc.ToString
         RestoreSettings(1240, 440)
 
     End Sub
@@ -602,11 +602,11 @@ Inherits PODocumentWindow(Of MTStockTaking)
     End Function
 
     Protected Overrides Function PrintTemplates() As System.Collections.Generic.List(Of Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.DOCMTSTOCKTAKING)
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MTStockTakingDoc)
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.DOCMTSTOCKTAKING)
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MTStockTakingDoc)
     End Function
 
 #End Region
@@ -671,7 +671,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
             ' item carries its type in Tag.
             Dim docTypesList = Main.BOS.Data().GetDocumentTypesDataProviderInnerDir(forMenu:=False, type:="DOCUMENT", forNew:=False, showDescription:=False).Execute()
             For Each row In docTypesList
-                If CShort(row.fType).Inlist(DocumentType.MTIncome, DocumentType.MTInvoice, DocumentType.MTInvoiceRetail, DocumentType.MTExpense) Then
+                If CShort(row.fType).Inlist(DocumentType.MTIncomeDoc, DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc, DocumentType.MTExpenseDoc) Then
                     Dim NewMenuItem As Controls.MenuItem = New Controls.MenuItem()
                     With NewMenuItem
                         .Header = row.fComment
@@ -701,23 +701,23 @@ Inherits PODocumentWindow(Of MTStockTaking)
             Dim DocType As DocumentType = CType(CType(sender, MenuItem).Tag, DocumentType)
 
             Select Case DocType
-                Case BusinessObjects.DocumentType.MTIncome
+                Case BusinessObjects.DocumentType.MTIncomeDoc
                     CreateNewMTIncomeDocCommon(Doc)
 
                     Exit Sub
 
-                Case BusinessObjects.DocumentType.MTInvoice
+                Case BusinessObjects.DocumentType.MTInvoiceDoc
                     CreateNewMTInvoiceDocCommon(Doc)
 
                     Exit Sub
 
 
-                Case BusinessObjects.DocumentType.MTInvoiceRetail
+                Case BusinessObjects.DocumentType.MTInvoiceRetailDoc
                     CreateNewMTInvoiceRetailDocCommon(Doc, True)
 
                     Exit Sub
 
-                Case BusinessObjects.DocumentType.MTExpense
+                Case BusinessObjects.DocumentType.MTExpenseDoc
                     CreateNewMTExpenseDocCommon(Doc)
 
                     Exit Sub
@@ -732,7 +732,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
     Private WithEvents BarButtonJumpTo As DevExpress.Xpf.Bars.BarButtonItem
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.DOCMTSTOCKTAKING, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.MTStockTakingDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region

@@ -154,7 +154,7 @@ Public Class MTVATCorrectionWindow
         Me.MinWidth = Me.Width
         Me.Height = SizeCalculator.Height(480)
         Me.MinHeight = SizeCalculator.Height(250)
-        Me.RegistryKey = QuataVik.Accountant.BusinessObjects.DocumentType.MTVATCorrection.ToString
+        Me.RegistryKey = QuataVik.Accountant.BusinessObjects.DocumentType.MTVATCorrectionDoc.ToString
         MyBase.RestoreSettings(890, 480)
     End Sub
 
@@ -476,6 +476,6 @@ Public Class MTVATCorrectionWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Me.Doc.ISN, BusinessObjects.DocumentType.MTVATCorrection, Me.Doc.DocDate, Me.Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Me.Doc.ISN, BusinessObjects.DocumentType.MTVATCorrectionDoc, Me.Doc.DocDate, Me.Doc.DocDate, "ALLDOCUMENT")
     End Sub
 End Class

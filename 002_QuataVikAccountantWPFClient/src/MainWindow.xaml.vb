@@ -1449,7 +1449,7 @@ Partial Public Class MainWindow
 
   Private Function GetHistoryItemType(docType As QuataVik.b2b.DocumentType) As HistoryItemTypes
     Select Case docType
-      Case QuataVik.b2b.DocumentType.invoice_for_payment
+      Case QuataVik.b2b.DocumentType.InvoiceForPayDoc
         Return HistoryItemTypes.IncomingB2BInvoiceForPayment
       Case QuataVik.b2b.DocumentType.waybill
         Return HistoryItemTypes.IncomingB2BWayBill

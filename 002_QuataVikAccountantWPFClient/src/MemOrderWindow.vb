@@ -117,7 +117,7 @@ Public Class MemOrderWindow
         MinWidth = SizeCalculator.Width(550)
         MinHeight = SizeCalculator.Height(400)
 
-        RegistryKey = DocumentType.MEMORIALORDER.ToString
+        RegistryKey = DocumentType.MemOrderDoc.ToString
         RestoreSettings(1000, 540)
     End Sub
 
@@ -325,7 +325,7 @@ Public Class MemOrderWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MEMORIALORDER, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.MemOrderDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Sub FillDocument(sr As StoreRequest)
@@ -479,10 +479,10 @@ Public Class MemOrderWindow
 
     Protected Overrides Function PrintTemplates() As List(Of PrintTemplate)
         ' Templates come from the "D" template cache for this document type.
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MEMORIALORDER, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.MemOrderDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MEMORIALORDER, "")
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.MemOrderDoc, "")
     End Function
 End Class

@@ -264,7 +264,7 @@ Public Class PayOrdWindow
 
         ' Set before RestoreSettings so saved size and layout are kept per document type; 890
         ' x 480 is the default.
-        RegistryKey = DocumentType.DocPaymentOrder.ToString
+        RegistryKey = DocumentType.PayOrdDoc.ToString
 
         RestoreSettings(890, 480)
     End Sub
@@ -851,7 +851,7 @@ Public Class PayOrdWindow
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
 
         ' The journal opens on the document's own date as both range ends.
-        JumpToDocInJournal(Doc.ISN, DocumentType.DocPaymentOrder, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.PayOrdDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
 
     End Sub
 
@@ -1028,12 +1028,12 @@ Public Class PayOrdWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.DocPaymentOrder, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.PayOrdDoc, "")
     End Function
 
 
     Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.DocPaymentOrder, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.PayOrdDoc, "")
     End Function
 
 End Class

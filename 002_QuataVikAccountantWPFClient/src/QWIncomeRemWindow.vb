@@ -118,7 +118,7 @@ Public Class QWIncomeRemWindow
         Me.MinHeight = SizeCalculator.Height(250)
 
         'Восстанавливаем сохраненные размеры окна.
-        RegistryKey = DocumentType.QWIncomeRem.ToString
+        RegistryKey = DocumentType.QWIncomeRemDoc.ToString
         RestoreSettings(1090, 600)
 
     End Sub
@@ -360,7 +360,7 @@ Public Class QWIncomeRemWindow
         Ribbon.ToolbarItemLinks.Add(BarButtonJumpTo.CreateLink())
     End Sub
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.QWIncomeRem, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.QWIncomeRemDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 #End Region
 

@@ -173,7 +173,7 @@ Public Class QWMoveWindow
         MinWidth = SizeCalculator.Width(700)
         MinHeight = SizeCalculator.Height(400)
 
-        RegistryKey = DocumentType.QWMoveSpecification.ToString()
+        RegistryKey = DocumentType.QWMoveDoc.ToString()
 
         RestoreSettings(1030, 550)
 
@@ -822,11 +822,11 @@ Public Class QWMoveWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.QWMoveSpecification, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.QWMoveDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.QWMoveSpecification, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.QWMoveDoc, "")
     End Function
 
 
@@ -882,7 +882,7 @@ Public Class QWMoveWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.QWMoveSpecification, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.QWMoveDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 

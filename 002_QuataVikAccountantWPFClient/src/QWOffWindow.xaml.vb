@@ -161,7 +161,7 @@ Public Class QWOffWindow
         MinWidth = SizeCalculator.Width(750)
         MinHeight = SizeCalculator.Height(400)
 
-        RegistryKey = DocumentType.QWOff.ToString
+        RegistryKey = DocumentType.QWOffDoc.ToString
 
         RestoreSettings(1030, 550)
     End Sub
@@ -719,11 +719,11 @@ Public Class QWOffWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.QWOff, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.QWOffDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.QWOff, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.QWOffDoc, "")
     End Function
 
 #End Region
@@ -779,7 +779,7 @@ Public Class QWOffWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.QWOff, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.QWOffDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region
@@ -838,7 +838,7 @@ Public Class QWOffWindow
             ' The counter advances only when the saved number is the suggested next number. A
             ' number typed by hand leaves the counter alone.
             If BOS.Params.QWOffNumber.Trim = .DocNum.Trim Then
-                BOS.Params.QWOffNumber = .DocNum.NextDocNum(DocumentType.QWOff)
+                BOS.Params.QWOffNumber = .DocNum.NextDocNum(DocumentType.QWOffDoc)
             End If
 
             WriteInHistory()

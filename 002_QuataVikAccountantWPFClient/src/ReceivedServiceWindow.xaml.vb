@@ -162,7 +162,7 @@ Public Class ReceivedServiceWindow
         MinWidth = QuataVik.Core.UI.SizeCalculator.Width(620)
         MinHeight = QuataVik.Core.UI.SizeCalculator.Height(250)
 
-        RegistryKey = QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedService.ToString()
+        RegistryKey = QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedServiceDoc.ToString()
 
         ' 700 × 370 is used when no saved window size exists under RegistryKey.
         RestoreSettings(700, 370)
@@ -688,7 +688,7 @@ Public Class ReceivedServiceWindow
             For Each rowDT As QuataVik.Accountant.BusinessObjects.DirectoriesInner.DocumentTypesRow In dt
                 Select Case rowDT.fType
                     ' Only pay orders and cash-out documents are offered from this document.
-                    Case Accountant.BusinessObjects.DocumentType.PayOrder, Accountant.BusinessObjects.DocumentType.CashOut
+                    Case Accountant.BusinessObjects.DocumentType.PayOrdDoc, Accountant.BusinessObjects.DocumentType.CashOutDoc
                         Dim mnu As New System.Windows.Controls.MenuItem
                         mnu.Header = rowDT.fComment
                         mnu.Tag = rowDT.fType
@@ -710,11 +710,11 @@ Public Class ReceivedServiceWindow
     Private Sub CreateNewDocuments(sender As Object, e As RoutedEventArgs)
         Try
             Select Case CType(CType(sender, System.Windows.Controls.MenuItem).Tag, QuataVik.Accountant.BusinessObjects.DocumentType)
-                Case Accountant.BusinessObjects.DocumentType.PayOrder
+                Case Accountant.BusinessObjects.DocumentType.PayOrdDoc
                     ' Both new documents start with zero amounts and an empty text.
                     modDocumentWindow.CreateNewPayOrdDocCommon(Doc, 0.0, 0.0, "")
 
-                Case Accountant.BusinessObjects.DocumentType.CashOut
+                Case Accountant.BusinessObjects.DocumentType.CashOutDoc
                     modDocumentWindow.CreateNewCashOutDocCommon(Doc, "", 0.0, 0.0, "")
             End Select
         Catch ex As Exception
@@ -728,7 +728,7 @@ Public Class ReceivedServiceWindow
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         ' The journal is opened filtered to this document's own date as both start and end.
-        JumpToDocInJournal(Doc.ISN, QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedService, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedServiceDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region
@@ -872,10 +872,10 @@ Public Class ReceivedServiceWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(CByte(QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedService))
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(CByte(QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedServiceDoc))
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CByte(QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedService))
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(CByte(QuataVik.Accountant.BusinessObjects.DocumentType.ReceivedServiceDoc))
     End Function
 End Class

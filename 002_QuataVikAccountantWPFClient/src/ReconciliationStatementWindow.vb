@@ -175,7 +175,7 @@ Public Class ReconciliationStatementWindow
 
         ' Set before RestoreSettings so the window settings are kept under this document type.
         ' 1090 by 500 is the size passed there.
-        RegistryKey = DocumentType.RECONCILATION_STATEMENT.ToString
+        RegistryKey = DocumentType.ReconciliationDoc.ToString
 
         RestoreSettings(1090, 500)
     End Sub
@@ -694,7 +694,7 @@ Public Class ReconciliationStatementWindow
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         ' The journal is opened on the single day of the document date.
-        JumpToDocInJournal(Doc.ISN, DocumentType.RECONCILATION_STATEMENT, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.ReconciliationDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region
@@ -824,11 +824,11 @@ Public Class ReconciliationStatementWindow
     End Function
 
     Protected Overrides Function PrintTemplates() As System.Collections.Generic.List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.RECONCILATION_STATEMENT, "")
+        Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.ReconciliationDoc, "")
     End Function
 
     Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.RECONCILATION_STATEMENT, "")
+        Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.ReconciliationDoc, "")
     End Function
 
     Private Sub AccountsTableView_CellValueChanged(sender As Object, e As CellValueChangedEventArgs) Handles AccountsTableView.CellValueChanged

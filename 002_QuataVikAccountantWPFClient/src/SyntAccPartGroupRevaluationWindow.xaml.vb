@@ -198,7 +198,7 @@ Public Class SyntAccPartGroupRevaluationWindow
 
     ' Saved window settings are keyed by document type. 1055 x 540 is the size used when nothing
     ' has been saved yet.
-    RegistryKey = CInt(DocumentType.SyntAccPartGrRevaluation).ToString
+    RegistryKey = CInt(DocumentType.SyntAccPartGroupRevaluationDoc).ToString
 
     RestoreSettings(1055, 540)
   End Sub
@@ -363,7 +363,7 @@ Public Class SyntAccPartGroupRevaluationWindow
   Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
     ' The journal is filtered to the document's own date, used as both the start and the end of
     ' the range.
-    modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.SyntAccPartGrRevaluation, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+    modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.SyntAccPartGroupRevaluationDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
   End Sub
 
 #End Region
@@ -498,11 +498,11 @@ Public Class SyntAccPartGroupRevaluationWindow
   End Function
 
   Protected Overrides Function PrintTemplates() As List(Of Core.Directories.PrintTemplate)
-    Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.SyntAccPartGrRevaluation, "")
+    Return BOS.Cache.Templates("D").GetDocumentPrintTemplates(DocumentType.SyntAccPartGroupRevaluationDoc, "")
   End Function
 
   Protected Overrides Function DefaultPrintTemplate() As Core.Directories.PrintTemplate
-    Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.SyntAccPartGrRevaluation, "")
+    Return BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(DocumentType.SyntAccPartGroupRevaluationDoc, "")
   End Function
 
 #End Region

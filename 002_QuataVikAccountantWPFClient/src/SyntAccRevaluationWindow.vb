@@ -276,7 +276,7 @@ Public Class SyntAccRevaluationWindow
 
         ' Both document kinds use the AccRevaluation key, so they share saved window settings. The
         ' key must be set before RestoreSettings reads it.
-        RegistryKey = DocumentType.AccRevaluation.ToString
+        RegistryKey = DocumentType.SyntAccRevaluationDoc.ToString
         RestoreSettings()
 
 
@@ -732,7 +732,7 @@ Public Class SyntAccRevaluationWindow
     Protected Overrides Sub onPrintPreview(ByVal template As Core.Directories.PrintTemplate, ByVal mode As PrintMode)
         ' For a partner revaluation that is unsaved or still a draft, PartnerID is set to -1 on
         ' the live document before preview, and nothing here restores it.
-        If SyntOrPartRevaluationDoc.DocType = DocumentType.PartnerRevaluation AndAlso (Not SyntOrPartRevaluationDoc.StoredInDb OrElse SyntOrPartRevaluationDoc.IsDraft) Then SyntOrPartRevaluationDoc.PartnerID = -1
+        If SyntOrPartRevaluationDoc.DocType = DocumentType.PartnerRevaluationDoc AndAlso (Not SyntOrPartRevaluationDoc.StoredInDb OrElse SyntOrPartRevaluationDoc.IsDraft) Then SyntOrPartRevaluationDoc.PartnerID = -1
 
         PrintPreview(SyntOrPartRevaluationDoc, template, mode)
     End Sub

@@ -121,7 +121,7 @@ Public Class WG_SyntEntriesWindow
 		MinWidth = SizeCalculator.Width(620)
 		MinHeight = SizeCalculator.Height(250)
 
-		Me.RegistryKey = DocumentType.WG_SyntEntries.ToString
+		Me.RegistryKey = DocumentType.WG_SyntEntriesDoc.ToString
 		Me.RestoreSettings(1090, 440)
 	End Sub
 
@@ -411,7 +411,7 @@ Public Class WG_SyntEntriesWindow
 	End Sub
 	Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
 		modDocumentWindow.JumpToDocInJournal( _
-		  Doc.ISN, DocumentType.WG_SyntEntries, _
+		  Doc.ISN, DocumentType.WG_SyntEntriesDoc, _
 		  Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
 	End Sub
 #End Region

@@ -120,7 +120,7 @@ Public Class WG_AbsencesWindow
 
       Me.MinWidth = SizeCalculator.Width(620)
       Me.MinHeight = SizeCalculator.Height(250)
-      Me.RegistryKey = DocumentType.WG_Absences.ToString
+      Me.RegistryKey = DocumentType.WG_AbsencesDoc.ToString
       Me.RestoreSettings(1090, 440)
    End Sub
 
@@ -405,7 +405,7 @@ Public Class WG_AbsencesWindow
    End Sub
 
    Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-      JumpToDocInJournal(Doc.ISN, DocumentType.WG_Absences, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+      JumpToDocInJournal(Doc.ISN, DocumentType.WG_AbsencesDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
 
    End Sub
    ''' <summary>

@@ -168,7 +168,7 @@ Public Class WG_AutoFeeHoldWindow
         Me.MinWidth = SizeCalculator.Width(620)
         Me.MinHeight = SizeCalculator.Height(250)
         ' Window size and layout are stored under the WG_ConstFeeHold key.
-        RegistryKey = DocumentType.WG_ConstFeeHold.ToString()
+        RegistryKey = DocumentType.WG_ConstFeeHoldDoc.ToString()
         RestoreSettings(1090, 440)
     End Sub
 
@@ -557,7 +557,7 @@ Public Class WG_AutoFeeHoldWindow
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         ' Обработка события нажатия на кнопку 'Перейти к в журнал'
-        JumpToDocInJournal(Doc.ISN, DocumentType.WG_AutoFeeHold, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.WG_AutoFeeHoldDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     ''' <summary>

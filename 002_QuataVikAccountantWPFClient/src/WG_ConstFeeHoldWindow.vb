@@ -120,7 +120,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
 
         MinWidth = SizeCalculator.Width(620)
         MinHeight = SizeCalculator.Height(250)
-        RegistryKey = DocumentType.WGConstFeesHolds.ToString()
+        RegistryKey = DocumentType.WG_ConstFeeHoldDoc.ToString()
         RestoreSettings(1090, 440)
 
     End Sub
@@ -533,7 +533,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.WGConstFeesHolds, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.WG_ConstFeeHoldDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Function BeforeStore(sr As Core.StoreRequest) As Boolean

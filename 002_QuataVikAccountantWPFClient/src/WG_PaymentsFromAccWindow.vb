@@ -168,7 +168,7 @@ Public Class WG_PaymentsFromAccWindow
         Me.MinWidth = Core.UI.SizeCalculator.Width(620)
         Me.MinHeight = Core.UI.SizeCalculator.Height(250)
 
-        RegistryKey = DocumentType.WG_PaymentsFromAccount.ToString
+        RegistryKey = DocumentType.WG_PaymentsFromAccDoc.ToString
 
         RestoreSettings(1090, 440)
     End Sub
@@ -392,7 +392,7 @@ Public Class WG_PaymentsFromAccWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.WG_PaymentsFromAccount, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.WG_PaymentsFromAccDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
 #End Region

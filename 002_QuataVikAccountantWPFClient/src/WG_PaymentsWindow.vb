@@ -416,7 +416,7 @@ Public Class WG_PaymentsWindow
       ' holds its type. Cash-out gets two items that differ only in header text.
       Dim docTypes As List(Of DocumentTypesRow) = BOS.Data.GetDocumentTypesDataProviderInnerDir(, "DOCUMENT").Execute
       For Each row In docTypes
-        If row.fType = DocumentType.CashOut Then
+        If row.fType = DocumentType.CashOutDoc Then
           tsMenuItem = New System.Windows.Controls.MenuItem
           tsMenuItem.Header = Resources.Resources.CashOutDocGeneral
           tsMenuItem.Tag = row.fType
@@ -429,7 +429,7 @@ Public Class WG_PaymentsWindow
           AddHandler tsMenuItem.Click, AddressOf Me.CreateNewDocuments
           CMenu.Items.Add(tsMenuItem)
 
-        ElseIf row.fType = DocumentType.PaymentOrder Then
+        ElseIf row.fType = DocumentType.PayOrdDoc Then
           tsMenuItem = New System.Windows.Controls.MenuItem
           tsMenuItem.Header = Resources.Resources.PaymentOrdersByEmpl
           tsMenuItem.Tag = row.fType
@@ -457,9 +457,9 @@ Public Class WG_PaymentsWindow
     Try
       Dim tsMenuItem As System.Windows.Controls.MenuItem = CType(sender, System.Windows.Controls.MenuItem)
       Select Case CType(tsMenuItem.Tag, DocumentType)
-        Case DocumentType.PaymentOrder
+        Case DocumentType.PayOrdDoc
           modDocumentWindow.CreateNewPaymentOrdersByEmplCommon(Doc)
-        Case DocumentType.CashOut
+        Case DocumentType.CashOutDoc
           ' The two cash-out items are told apart by header text, so the two resource strings
           ' must stay different.
           If CStr(tsMenuItem.Header) = Resources.Resources.CashOutDocGeneral Then

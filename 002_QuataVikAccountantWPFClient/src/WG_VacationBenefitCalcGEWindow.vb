@@ -137,7 +137,7 @@ Public Class WG_VacationBenefitCalcGEWindow
 
         MinWidth = SizeCalculator.Width(620)
         MinHeight = SizeCalculator.Height(250)
-        RegistryKey = DocumentType.idxWG_VacationCalc.ToString
+        RegistryKey = DocumentType.WG_VacationCalcDoc.ToString
         RestoreSettings(1090, 440)
     End Sub
 

@@ -48,8 +48,8 @@ Partial Module modDocumentWindow
         Dim LockErrMsg As String = String.Format(Resources.EmployeeResourceLocked, EmplCode)
         Dim DeleteOneRecordMsg As String = String.Format(Resources.EmployeeDeleteOneRecordFromList, EmplCode)
 
-        If d.DocType = DocumentType.CB_ConstFH OrElse d.DocType = DocumentType.CB_AutoFH OrElse
-           d.DocType = DocumentType.CB_Payments OrElse d.DocType = DocumentType.CB_PaymentsByAcc Then
+        If d.DocType = DocumentType.WG_ConstFeeHoldDoc OrElse d.DocType = DocumentType.WG_AutoFeeHoldDoc OrElse
+           d.DocType = DocumentType.WG_PaymentDoc OrElse d.DocType = DocumentType.WG_PaymentsFromAccDoc Then
             doc1 = ConvertCorrespondingFeeHoldDoc(d)
 
             Dim lst As List(Of WG_ConstFeeHold.WGConstFeeHoldSpecificationRow) = doc1.EmplList
@@ -134,14 +134,14 @@ Partial Module modDocumentWindow
                     IsDeleted = True
                 End If
             End If
-        ElseIf d.DocType = DocumentType.CB_VacationCalc OrElse d.DocType = DocumentType.CB_VacCompensation _
-           OrElse d.DocType = DocumentType.CB_SocBenefitCalc Then
+        ElseIf d.DocType = DocumentType.WG_VacationCalcDoc OrElse d.DocType = DocumentType.WG_VacCompensationDoc _
+           OrElse d.DocType = DocumentType.WG_SocBenefitCalcDoc Then
             Select Case d.DocType
-                Case DocumentType.CB_VacationCalc
+                Case DocumentType.WG_VacationCalcDoc
                     doc4 = CType(d, QuataVik.Accountant.BusinessObjects.WG_VacationCalc)
-                Case DocumentType.CB_VacCompensation
+                Case DocumentType.WG_VacCompensationDoc
                     doc4 = CType(d, QuataVik.Accountant.BusinessObjects.WG_VacCompensation)
-                Case DocumentType.CB_SocBenefitCalc
+                Case DocumentType.WG_SocBenefitCalcDoc
                     doc4 = CType(d, QuataVik.Accountant.BusinessObjects.WG_SocBenefitCalc)
                 Case Else
                     Throw New ASException(QuataVik.Core.Resources.CBDocTypeNotSupported)
@@ -177,7 +177,7 @@ Partial Module modDocumentWindow
                 doc = CType(document, FARIO_ReturnInOperation)
             Case DocumentType.FA_Temporary_demounting
                 doc = CType(document, FATMP_TemporaryDemounting)
-            Case DocumentType.FA_OFF_WriteOff
+            Case DocumentType.FAOFF_WriteOffDoc
                 doc = CType(document, FAOFF_WriteOff)
             Case Else
                 Throw New ASException(QuataVik.Core.Resources.CBDocTypeNotSupported)
@@ -192,13 +192,13 @@ Partial Module modDocumentWindow
     Private Function ConvertCorrespondingFeeHoldDoc(ByVal document As Document) As WG_ConstFeeHold
         Dim doc As WG_ConstFeeHold
         Select Case document.DocType
-            Case DocumentType.CB_ConstFH
+            Case DocumentType.WG_ConstFeeHoldDoc
                 doc = CType(document, QuataVik.Accountant.BusinessObjects.WG_ConstFeeHold)
-            Case DocumentType.CB_AutoFH
+            Case DocumentType.WG_AutoFeeHoldDoc
                 doc = CType(document, QuataVik.Accountant.BusinessObjects.WG_AutoFeeHold)
-            Case DocumentType.CB_Payments
+            Case DocumentType.WG_PaymentDoc
                 doc = CType(document, QuataVik.Accountant.BusinessObjects.WG_Payments)
-            Case DocumentType.CB_PaymentsByAcc
+            Case DocumentType.WG_PaymentsFromAccDoc
                 doc = CType(document, QuataVik.Accountant.BusinessObjects.WG_PaymentsFromAccount)
             Case Else
                 Throw New ASException(QuataVik.Core.Resources.CBDocTypeNotSupported)

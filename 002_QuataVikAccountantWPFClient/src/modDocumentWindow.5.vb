@@ -36,7 +36,7 @@ Partial Module modDocumentWindow
             End If
 
             Select Case baseDocument.DocType
-                Case DocumentType.dtMTIncome
+                Case DocumentType.MTIncomeDoc
                     Dim mtIncomeDoc As MTIncomeGE = baseDocument
                     ' A nonzero summCurr replaces the document total, and the VAT is not added to
                     ' it.
@@ -66,7 +66,7 @@ Partial Module modDocumentWindow
                         End If
                     End If
                     .SummNCC = summNCC
-                Case DocumentType.dtDbReceivedService
+                Case DocumentType.ReceivedServiceDoc
                     Dim dbReceivedServiceDoc As ReceivedService = baseDocument
                     If summCurr = 0 Then
                         .Summ = dbReceivedServiceDoc.Summ
@@ -118,7 +118,7 @@ Partial Module modDocumentWindow
                         End If
                     End If
                     .SummNCC = summNCC
-                Case DocumentType.dtMTReturnFromCustomer
+                Case DocumentType.MTReturnFromCustomerDoc
                     Dim returnFromCustomerDoc As MTReturnFromCustomer = baseDocument
                     .Summ = returnFromCustomerDoc.Summ
                     ' Return vouchers take the currency of the returned document, overriding the
@@ -135,7 +135,7 @@ Partial Module modDocumentWindow
                     If returnFromCustomerDoc.InvoiceDate IsNot Nothing Then
                         .Base += ", " + CoreResources.DateShort + " " + returnFromCustomerDoc.InvoiceDate.FormatDDMMYY
                     End If
-                Case DocumentType.dtWG_Payments
+                Case DocumentType.WG_PaymentDoc
                     ' If a document is already based on this payroll list, the user must confirm.
                     ' Any answer other than Yes, including the default No, leaves without opening
                     ' a window.
@@ -279,7 +279,7 @@ Partial Module modDocumentWindow
                             .Base += ", " + CoreResources.DateShort + " " + invNumDoc.InvoiceDate.FormatDDMMYY
                         End If
                     End If
-                Case DocumentType.dtQWIncome
+                Case DocumentType.QWIncomeDoc
                     Dim qwIncomeDoc As QWIncome = baseDocument
                     .Summ = qwIncomeDoc.Summ
                     ' The amount is used as is for the national currency amount, with no
@@ -298,7 +298,7 @@ Partial Module modDocumentWindow
 
             ' Payroll vouchers already set the receiver above. Other types take the receiver and
             ' passport from the partner record.
-            If baseDocument.DocType <> DocumentType.dtWG_Payments Then
+            If baseDocument.DocType <> DocumentType.WG_PaymentDoc Then
                 If Not String.IsNullOrWhiteSpace(.PartnerCode) Then
                     Dim p As New Partner(Main.BOS, .PartnerCode, True)
                     .ReceiverName = p.Caption
@@ -307,7 +307,7 @@ Partial Module modDocumentWindow
             End If
 
             ' Income documents are not linked through BaseISN.
-            If baseDocument.DocType <> DocumentType.dtMTIncome Then .BaseISN = baseDocument.ISN
+            If baseDocument.DocType <> DocumentType.MTIncomeDoc Then .BaseISN = baseDocument.ISN
 
             If DefaultCashDeskRow Is Nothing AndAlso Not String.IsNullOrWhiteSpace(currCode) Then .CurrCode = currCode
             ' When the voucher currency differs from the base document's, the cash desk and

@@ -16,7 +16,7 @@ Partial Module modDocumentWindow
             With doc
                 .DocDate = HostingEnvironment.CurrentDate
                 Select Case baseDocument.DocType
-                    Case DocumentType.MTInvoice
+                    Case DocumentType.MTInvoiceDoc
                         curr = CType(baseDocument, MTInvoiceGE).CurrCode
                         ' The receipt amount defaults to the full invoice total in the invoice
                         ' currency.
@@ -48,7 +48,7 @@ Partial Module modDocumentWindow
                         Else
                             .Base = base
                         End If
-                    Case DocumentType.MTInvoiceRetail
+                    Case DocumentType.MTInvoiceRetailDoc
                         ' Only the part not paid by card goes to the cash desk, e.g. total 200
                         ' with SummPlCard 80 gives 120.
                         .Summ = CType(baseDocument, MTInvoiceRetailGE).Summ - CType(baseDocument, MTInvoiceRetail).SummPlCard
@@ -116,16 +116,16 @@ Partial Module modDocumentWindow
             Dim doc As New MTInvoiceGE(BOS)
             With doc
                 Select Case baseDocument.DocType
-                    Case DocumentType.MTIncome
+                    Case DocumentType.MTIncomeDoc
                         ' Income documents use the shared builder with isRetail False. Exit Sub
                         ' stops the invoice made above from being opened as a second window.
                         CreateNewMTInvoiceRetailDocCommon(baseDocument, False)
                         Exit Sub
-                    Case DocumentType.MTStockTaking
+                    Case DocumentType.MTStockTakingDoc
                         CreateInvoiceFromMTStockTakingInner(CType(baseDocument, MTStockTaking), doc, False)
-                    Case DocumentType.FA_OFF_WriteOff
+                    Case DocumentType.FAOFF_WriteOffDoc
                         CreateInvoiceFromFAOFF_WriteOffInner(CType(baseDocument, FAOFF_WriteOff), doc)
-                    Case DocumentType.InvoiceForPay
+                    Case DocumentType.InvoiceForPayDoc
                         Dim mtExpense As String = BOS.Params.MTSaleExpenseAcc
                         Dim mtIncome As String = BOS.Params.MTSaleIncomeAcc
                         Dim fAIncome As String = BOS.Params.ProfitsAccFromFASale
@@ -265,7 +265,7 @@ Partial Module modDocumentWindow
             Dim doc As MTInvoiceRetailGE = If(isRetail, New MTInvoiceRetailGE(BOS), New MTInvoiceGE(BOS))
             With doc
                 Select Case baseDocument.DocType
-                    Case DocumentType.MTIncome
+                    Case DocumentType.MTIncomeDoc
                         Dim mtExpense As String = BOS.Params.MTSaleExpenseAcc
                         ' Retail and wholesale sales use different income accounts from the
                         ' parameters.
@@ -357,7 +357,7 @@ Partial Module modDocumentWindow
                             ' The wholesale supplier address comes from the company parameters.
                             CType(doc, MTInvoiceGE).SupplierBusinessAddress = BOS.Params.CompanyBusAddr
                         End If
-                    Case DocumentType.MTStockTaking
+                    Case DocumentType.MTStockTakingDoc
                         CreateInvoiceFromMTStockTakingInner(CType(baseDocument, MTStockTaking), doc, True)
                 End Select
             End With

@@ -26,7 +26,7 @@ Partial Module modDocumentWindow
             ' Only a stock count fills the document. For any other DocType the window still opens
             ' with an empty MTIncome.
             Select Case baseDocument.DocType
-                Case DocumentType.MTStokTake
+                Case DocumentType.MTStockTakingDoc
                     Dim MTStockTaking As MTStockTaking = DirectCast(baseDocument, MTStockTaking)
                     Dim LinePos As Integer = 0
                     For Each stsRow In MTStockTaking.MTList
@@ -173,10 +173,10 @@ Partial Module modDocumentWindow
         Dim MTExp As MTExpense = Nothing
 
         Select Case baseDocument.DocType
-            Case DocumentType.MTMove
+            Case DocumentType.MTMoveDoc
                 ' A goods movement is read as an MTIncome, and every one of its rows is expensed.
                 MTExp = FillMTExpenseFromMTIncome(DirectCast(baseDocument, MTIncome))
-            Case DocumentType.MTStokTake
+            Case DocumentType.MTStockTakingDoc
                 MTExp = New MTExpense(BOS)
                 With MTExp
                     Dim MTStockTaking As MTStockTaking = DirectCast(baseDocument, MTStockTaking)

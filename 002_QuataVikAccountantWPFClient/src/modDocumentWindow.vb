@@ -18,104 +18,104 @@ Partial Module modDocumentWindow
 
         Select Case document.DocType
 
-            Case DocumentType.CashIn
+            Case DocumentType.CashInDoc
                 res = New CashInWindow() With {.Doc = CType(document, CashIn)}
 
-            Case DocumentType.CashOut
+            Case DocumentType.CashOutDoc
                 res = New CashOutWindow() With {.Doc = CType(document, CashOut)}
 
-            Case DocumentType.PayOrd
+            Case DocumentType.PayOrdDoc
                 res = New PayOrdWindow() With {.Doc = CType(document, PayOrd)}
 
-            Case DocumentType.CurrencyConversion
+            Case DocumentType.CurrencyConversionDoc
                 res = New CurrencyConversionWindow() With {.Doc = CType(document, CurrencyConversion)}
 
-            Case DocumentType.SyntAccRevaluation
+            Case DocumentType.SyntAccRevaluationDoc
                 ' Both revaluation kinds share one window. The constructor flag is False for the
                 ' synthetic-account kind and True for the partner kind, and both set the same
                 ' property.
                 res = New SyntAccRevaluationWindow(False) With {.SyntOrPartRevaluationDoc = CType(document, SyntAccRevaluation)}
 
-            Case DocumentType.PartnerRevaluation
+            Case DocumentType.PartnerRevaluationDoc
                 res = New SyntAccRevaluationWindow(True) With {.SyntOrPartRevaluationDoc = CType(document, PartnerRevaluation)}
 
-            Case DocumentType.SyntAccPartGroupRevaluation
+            Case DocumentType.SyntAccPartGroupRevaluationDoc
                 res = New SyntAccPartGroupRevaluationWindow() With {.Doc = CType(document, SyntAccPartGroupRevaluation)}
 
-            Case DocumentType.ReceivedService
+            Case DocumentType.ReceivedServiceDoc
                 res = New ReceivedServiceWindow() With {.Doc = CType(document, ReceivedService)}
 
-            Case DocumentType.QWIncome
+            Case DocumentType.QWIncomeDoc
                 ' Short-life items income opens MTIncomeWindow with the flag False.
                 res = New MTIncomeWindow(False) With {.QWMTIncomeDoc = CType(document, QWIncome)}
 
-            Case DocumentType.QWIncomeRem
+            Case DocumentType.QWIncomeRemDoc
                 res = New QWIncomeRemWindow() With {.Doc = CType(document, QWIncomeRem)}
 
-            Case DocumentType.OverheadExp
+            Case DocumentType.MTOverheadExpDoc
                 res = New MTOverheadExpWindow() With {.Doc = CType(document, MTOverheadExp)}
 
-            Case DocumentType.MTImportDeclaration
+            Case DocumentType.MTImportDeclarationDoc
                 res = New MTImportDeclarationWindow() With {.Doc = CType(document, MTImportDeclaration)}
 
-            Case DocumentType.MTExpense
+            Case DocumentType.MTExpenseDoc
                 res = New MTExpenseWindow() With {.Doc = CType(document, MTExpense)}
 
-            Case DocumentType.MTRevaluation
+            Case DocumentType.MTRevaluationDoc
                 res = New MTRevaluationWindow() With {.Doc = CType(document, MTRevaluation)}
 
-            Case DocumentType.MTVATCorrection
+            Case DocumentType.MTVATCorrectionDoc
                 res = New MTVATCorrectionWindow() With {.Doc = CType(document, MTVATCorrection)}
 
-            Case DocumentType.MTStockTaking
+            Case DocumentType.MTStockTakingDoc
                 res = New MTStockTakingWindow() With {.Doc = CType(document, MTStockTaking)}
 
-            Case DocumentType.MemOrder
+            Case DocumentType.MemOrderDoc
                 res = New MemOrderWindow() With {.Doc = CType(document, MemOrder)}
 
-            Case DocumentType.QWExploit
+            Case DocumentType.QWExploitDoc
                 res = New QWExploitWindow() With {.Doc = CType(document, QWExploit)}
 
-            Case DocumentType.QWMove
+            Case DocumentType.QWMoveDoc
                 res = New QWMoveWindow() With {.Doc = CType(document, QWMove)}
 
-            Case DocumentType.MTComplectation
+            Case DocumentType.MTComplectationDoc
                 res = New MTComplectationWindow() With {.Doc = CType(document, MTComplectation)}
 
-            Case DocumentType.MTDecomplectation
+            Case DocumentType.MTDeComplectationDoc
                 res = New MTDecomplectationWindow() With {.Doc = CType(document, MTDecomplectation)}
 
-            Case DocumentType.MTIncomeRem
+            Case DocumentType.MTIncomeRemDoc
                 res = New MTIncomeRemWindow() With {.Doc = CType(document, MTIncomeRem)}
 
-            Case DocumentType.InvoiceForPay
+            Case DocumentType.InvoiceForPayDoc
                 res = New InvoiceForPayWindow() With {.Doc = CType(document, InvoiceForPay)}
 
-            Case DocumentType.Reconciliation
+            Case DocumentType.ReconciliationDoc
                 res = New ReconciliationStatementWindow() With {.Doc = CType(document, Reconciliation)}
 
-            Case DocumentType.MTIncomeGE
+            Case DocumentType.MTIncomeDoc
                 res = New MTIncomeGEWindow With {.Doc = CType(document, MTIncomeGE)}
 
-            Case DocumentType.MTMoveGE
+            Case DocumentType.MTMoveDoc
                 res = New MTMoveGEWindow With {.Doc = CType(document, MTMoveGE)}
 
-            Case DocumentType.MTInvoiceGE
+            Case DocumentType.MTInvoiceDoc
                 res = New MTInvoiceGEWindow With {.Doc = CType(document, MTInvoiceGE)}
 
-            Case DocumentType.MTReturnToSupplierGE
+            Case DocumentType.MTReturnToSupplierDoc
                 res = New MTReturnToSupplierGEWindow With {.Doc = CType(document, MTReturnToSupplierGE)}
 
-            Case DocumentType.MTInvoiceUnitGE
+            Case DocumentType.MTInvoiceUnitGEDoc
                 res = New MTInvoiceUnitGEWindow With {.Doc = CType(document, MTInvoiceUnitGE)}
 
-            Case DocumentType.MTInvoiceRetail
+            Case DocumentType.MTInvoiceRetailDoc
                 res = New MTInvoiceRetailGEWindow With {.Doc = CType(document, MTInvoiceRetailGE)}
 
-            Case DocumentType.MTReturnFromCustomer
+            Case DocumentType.MTReturnFromCustomerDoc
                 res = New MTReturnFromCustomerWindow With {.Doc = CType(document, MTReturnFromCustomer)}
 
-            Case DocumentType.QWOff
+            Case DocumentType.QWOffDoc
                 res = New QWOffWindow() With {.Doc = CType(document, QWOff)}
 
             ' Two document types share this window, and each sets a different property, so exactly
@@ -134,7 +134,7 @@ Partial Module modDocumentWindow
                     .Folder = InvNumDocumentWindow.CardFolder.FolderDocuments
                 End With
 
-            Case DocumentType.FAAMT_Amortisation
+            Case DocumentType.FAAMT_AmortisationDoc
                 res = New FAAMT_AmortisationDocumentWindow()
 
                 With CType(res, FAAMT_AmortisationDocumentWindow)
@@ -144,20 +144,20 @@ Partial Module modDocumentWindow
 
             ' Five fixed-asset types share one window and one property, FAMOV_MovementDoc. Adding
             ' a type here also needs a matching inner Case, or the property stays unset.
-            Case DocumentType.FAPIO_PuttingIntoOperation, DocumentType.FAMOV_Movement, DocumentType.FATMP_TemporaryDemounting, DocumentType.FARIO_ReturnInOperation, DocumentType.FAOFF_WriteOff
+            Case DocumentType.FAPIO_PuttingIntoOperationDoc, DocumentType.FAMOV_MovementDoc, DocumentType.FATMP_TemporaryDemountingDoc, DocumentType.FARIO_ReturnInOperationDoc, DocumentType.FAOFF_WriteOffDoc
                 res = New FAMOV_MovementDocumentWindow()
 
                 With CType(res, FAMOV_MovementDocumentWindow)
                     Select Case document.DocType
-                        Case DocumentType.FAMOV_Movement
+                        Case DocumentType.FAMOV_MovementDoc
                             .FAMOV_MovementDoc = CType(document, FAMOV_Movement)
-                        Case DocumentType.FAPIO_PuttingIntoOperation
+                        Case DocumentType.FAPIO_PuttingIntoOperationDoc
                             .FAMOV_MovementDoc = CType(document, FAPIO_PuttingIntoOperation)
-                        Case DocumentType.FARIO_ReturnInOperation
+                        Case DocumentType.FARIO_ReturnInOperationDoc
                             .FAMOV_MovementDoc = CType(document, FARIO_ReturnInOperation)
-                        Case DocumentType.FATMP_TemporaryDemounting
+                        Case DocumentType.FATMP_TemporaryDemountingDoc
                             .FAMOV_MovementDoc = CType(document, FATMP_TemporaryDemounting)
-                        Case DocumentType.FAOFF_WriteOff
+                        Case DocumentType.FAOFF_WriteOffDoc
                             .FAMOV_MovementDoc = CType(document, FAOFF_WriteOff)
                     End Select
                     .Folder = FAMOV_MovementDocumentWindow.CardFolder.FolderDocuments
@@ -165,22 +165,22 @@ Partial Module modDocumentWindow
 
             ' Three types share this window but each sets its own property, so only one of the
             ' three is set.
-            Case DocumentType.FAREC_Reconstruction, DocumentType.FARVL_Revaluation, DocumentType.FAPRT_PartialLiquidation
+            Case DocumentType.FAREC_ReconstructionDoc, DocumentType.FARVL_RevaluationDoc, DocumentType.FAPRT_PartialLiquidationDoc
                 res = New FAREC_RVL_PRTDocumentWindow()
 
                 With CType(res, FAREC_RVL_PRTDocumentWindow)
                     Select Case document.DocType
-                        Case DocumentType.FAREC_Reconstruction
+                        Case DocumentType.FAREC_ReconstructionDoc
                             .FAREC_ReconstructionDoc = CType(document, FAREC_Reconstruction)
-                        Case DocumentType.FARVL_Revaluation
+                        Case DocumentType.FARVL_RevaluationDoc
                             .FARVL_RevaluationDoc = CType(document, FARVL_Revaluation)
-                        Case DocumentType.FAPRT_PartialLiquidation
+                        Case DocumentType.FAPRT_PartialLiquidationDoc
                             .FAPRT_PartialLiquidationDoc = CType(document, FAPRT_PartialLiquidation)
                     End Select
                     .Folder = FAREC_RVL_PRTDocumentWindow.CardFolder.FolderDocuments
                 End With
 
-            Case DocumentType.FASTR_StartDate
+            Case DocumentType.FASTR_StartDateDoc
                 res = New FASTR_StartDateDocumentWindow()
 
                 With CType(res, FASTR_StartDateDocumentWindow)
@@ -188,38 +188,38 @@ Partial Module modDocumentWindow
                     .Folder = FASTR_StartDateDocumentWindow.CardFolder.FolderDocuments
                 End With
 
-            Case DocumentType.FAStockTaking
+            Case DocumentType.FAStockTakingDoc
                 res = New FAStockTakingWindow() With {.Doc = CType(document, FAStockTaking)}
 
-            Case DocumentType.WG_ConstFeeHold
+            Case DocumentType.WG_ConstFeeHoldDoc
                 res = New WG_ConstFeeHoldWindow() With {.Doc = CType(document, WG_ConstFeeHold)}
 
-            Case DocumentType.WG_AutoFeeHold
+            Case DocumentType.WG_AutoFeeHoldDoc
                 res = New WG_AutoFeeHoldWindow() With {.Doc = CType(document, WG_AutoFeeHold)}
 
-            Case DocumentType.WG_SocBenefitCalc
+            Case DocumentType.WG_SocBenefitCalcDoc
                 res = New WG_VacationBenefitCalcGEWindow() With {.Doc = CType(document, WG_SocBenefitCalc)}
 
-            Case DocumentType.WG_Absences
+            Case DocumentType.WG_AbsencesDoc
                 res = New WG_AbsencesWindow() With {.Doc = CType(document, WG_Absences)}
 
-            Case DocumentType.WG_Payments
+            Case DocumentType.WG_PaymentDoc
                 res = New WG_PaymentsWindow() With {.Doc = CType(document, WG_Payments)}
 
-            Case DocumentType.WG_PaymentsFromAccount
+            Case DocumentType.WG_PaymentsFromAccDoc
                 res = New WG_PaymentsFromAccWindow() With {.Doc = CType(document, WG_PaymentsFromAccount)}
 
-            Case DocumentType.WG_SyntEntries
+            Case DocumentType.WG_SyntEntriesDoc
                 res = New WG_SyntEntriesWindow() With {.Doc = CType(document, WG_SyntEntries)}
 
             Case DocumentType.WG_AffirmWages
                 res = New WG_AffirmWagesWindow() With {.Doc = CType(document, WG_AffirmWages)}
 
-            Case DocumentType.HR_InOrder
+            Case DocumentType.HR_InOrderDoc
                 res = New HR_InOrderWindow() With {.Doc = CType(document, HR_InOrder)}
-            Case DocumentType.HR_TransferOrder
+            Case DocumentType.HR_TransferOrderDoc
                 res = New HR_TransferOrderWindow() With {.Doc = CType(document, HR_TransferOrder)}
-            Case DocumentType.HR_OffOrder
+            Case DocumentType.HR_OffOrderDoc
                 res = New HR_OffOrderWindow() With {.Doc = CType(document, HR_OffOrder)}
 
         End Select

@@ -153,7 +153,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
                 ' A purchase-and-putting-into-operation document goes to PPP_InvNumDoc and every
                 ' other type goes to PUR_InvNumDoc. Edit, View, CreateCopy and the dropdown Edit
                 ' all use this same split.
-                If Doc.DocType = DocumentType.FAPurchasingAndPuttingIntoOperation Then
+                If Doc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
                     frm.PPP_InvNumDoc = Doc
                 Else
                     frm.PUR_InvNumDoc = Doc
@@ -170,7 +170,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
             If Not Row Is Nothing Then
                 Dim frm As New InvNumDocumentWindow
                 Dim Doc As Document = BOS.CS().LoadDocument(Row.Base, False)
-                If Doc.DocType = DocumentType.FAPurchasingAndPuttingIntoOperation Then
+                If Doc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
                     frm.PPP_InvNumDoc = Doc
                 Else
                     frm.PUR_InvNumDoc = Doc
@@ -191,7 +191,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
                 ' This is the only LoadDocument call in this class that passes True as the second
                 ' argument. Edit and View pass False.
                 Dim Doc As Document = BOS.CS().LoadDocument(Row.Base, True)
-                If Doc.DocType = DocumentType.FAPurchasingAndPuttingIntoOperation Then
+                If Doc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
                     frm.PPP_InvNumDoc = Doc
                 Else
                     frm.PUR_InvNumDoc = Doc
@@ -284,7 +284,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
 
                 Dim doc As Document = BOS.CS().LoadDocument(invNumRow.Base, False)
 
-                Dim isPPPDoc As Boolean = doc.DocType = DocumentType.FAPurchasingAndPuttingIntoOperation
+                Dim isPPPDoc As Boolean = doc.DocType = DocumentType.FAPPP_PurchasePuttingDoc
                 ' The validation handler gets only the dialog, so the document kind, the old code
                 ' and the ISN travel in dialog.Properties instead of in locals.
                 dialog.Properties.Add("IsPPPDoc", isPPPDoc)
@@ -507,7 +507,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
         Dim frmInvNumDocumentWindow As New InvNumDocumentWindow
         ' The stored document is found by building an InvNum from the code held in the lookup.
         Dim Doc As Document = BOS.CS().LoadDocument(New InvNum(BOS, Value).ISN, False)
-        Dim isPPPDoc As Boolean = Doc.DocType = DocumentType.FAPurchasingAndPuttingIntoOperation
+        Dim isPPPDoc As Boolean = Doc.DocType = DocumentType.FAPPP_PurchasePuttingDoc
         With frmInvNumDocumentWindow
             If isPPPDoc Then
                 .PPP_InvNumDoc = Doc

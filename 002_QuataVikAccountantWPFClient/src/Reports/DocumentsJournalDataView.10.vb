@@ -234,7 +234,7 @@ Partial Public Class DocumentsJournalDataView
                     If docRow.fDocType = DocumentType.TaxInvoice Then
                         TaxInvoice = New MTInvoiceGE(BOS, docRow.ISN)
                         If TaxInvoice IsNot Nothing Then TaxInvoices.Add(TaxInvoice)
-                    ElseIf docRow.fDocType = DocumentType.InvoiceUnit Then
+                    ElseIf docRow.fDocType = DocumentType.MTInvoiceUnitGEDoc Then
                         InvoiceUnit = New MTInvoiceUnitGE(BOS, docRow.ISN)
                         If InvoiceUnit IsNot Nothing Then InvoiceUnits.Add(InvoiceUnit)
                     End If
@@ -247,7 +247,7 @@ Partial Public Class DocumentsJournalDataView
                     If docRow.fDocType = DocumentType.TaxInvoice Then
                         TaxInvoice = New MTInvoiceGE(BOS, docRow.ISN)
                         If TaxInvoice IsNot Nothing Then TaxInvoices.Add(TaxInvoice)
-                    ElseIf docRow.fDocType = DocumentType.InvoiceUnit Then
+                    ElseIf docRow.fDocType = DocumentType.MTInvoiceUnitGEDoc Then
                         InvoiceUnit = New MTInvoiceUnitGE(BOS, docRow.ISN)
                         If InvoiceUnit IsNot Nothing Then InvoiceUnits.Add(InvoiceUnit)
                     End If

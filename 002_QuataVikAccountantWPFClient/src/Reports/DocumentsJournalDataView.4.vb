@@ -120,7 +120,7 @@ Namespace Reports
                 For Each dtTypeRow As DocumentTypesRow In dtTypes
                     ' Only the CashOut and PayOrd kinds from the document types directory become
                     ' menu items.
-                    If (CShort(dtTypeRow.fType)).Inlist(DocumentType.CashOut, DocumentType.PayOrd) Then
+                    If (CShort(dtTypeRow.fType)).Inlist(DocumentType.CashOutDoc, DocumentType.PayOrdDoc) Then
                         Dim item As New System.Windows.Controls.MenuItem
                         item.Header = dtTypeRow.fComment
                         ' The Tag holds the raw type value, which the click handler casts back to
@@ -150,9 +150,9 @@ Namespace Reports
                 Dim tag As DocumentType = CType(DirectCast(sender, MenuItem).Tag, DocumentType)
                 ' Tags other than CashOut and PayOrd do nothing.
                 Select Case tag
-                    Case BusinessObjects.DocumentType.CashOut
+                    Case BusinessObjects.DocumentType.CashOutDoc
                         CreateNewCashOutDoc()
-                    Case BusinessObjects.DocumentType.PayOrd
+                    Case BusinessObjects.DocumentType.PayOrdDoc
                         CreateNewPayOrdDoc()
                 End Select
             Catch ex As Exception
@@ -183,7 +183,7 @@ Namespace Reports
                     ' Only Income, ReceivedService and OverheadExp rows pass, and any mix of the
                     ' three is allowed.
                     If (From row As DataRow In rows
-                        Where row.fDocType <> DocumentType.Income AndAlso row.fDocType <> DocumentType.ReceivedService AndAlso row.fDocType <> DocumentType.OverheadExp
+                        Where row.fDocType <> DocumentType.MTIncomeDoc AndAlso row.fDocType <> DocumentType.ReceivedServiceDoc AndAlso row.fDocType <> DocumentType.MTOverheadExpDoc
                         Select row.fDocType).Distinct.Count > 0 Then
                         Throw New ASException(BusinessObjects.Resources.Resources.ErrDifferentDocTypeNotAllowedForPayOrd)
                     End If
@@ -204,19 +204,19 @@ Namespace Reports
                                 Throw New ASException(BusinessObjects.Resources.Resources.ErrDifferentPartNotAllowedForPayOrd)
                             End If
                             Select Case row.fDocType
-                                Case DocumentType.Income
+                                Case DocumentType.MTIncomeDoc
                                     _MTIncome = BOS.CS.LoadDocument(row.fDocType, row.ISN)
                                     With _MTIncome
                                         Info.PartnerSyntAcc = .PartnerSyntAcc : Info.InvoiceNumber = .InvoiceNumber : Info.InvoiceDate = .InvoiceDate
                                         Info.Summ = .Summ : Info.SummVAT = .SummVAT : Info.VATType = .VATType : Info.CurrExChngRate = .CurrExChngRate : Info.CurrExChngBase = .CurrExChngBase
                                     End With
-                                Case DocumentType.ReceivedService
+                                Case DocumentType.ReceivedServiceDoc
                                     _ReceivedService = BOS.CS.LoadDocument(row.fDocType, row.ISN)
                                     With _ReceivedService
                                         Info.PartnerSyntAcc = .PartnerSyntAcc : Info.InvoiceNumber = .InvoiceNumber : Info.InvoiceDate = .InvoiceDate
                                         Info.Summ = .Summ : Info.SummVAT = .SummVAT : Info.VATType = .VATType : Info.CurrExChngRate = .CurrExChngRate : Info.CurrExChngBase = .CurrExChngBase
                                     End With
-                                Case DocumentType.OverheadExp
+                                Case DocumentType.MTOverheadExpDoc
                                     _MTOverheadExp = BOS.CS.LoadDocument(row.fDocType, row.ISN)
                                     With _MTOverheadExp
                                         Info.InvoiceNumber = .InvoiceNumber : Info.InvoiceDate = .InvoiceDate
@@ -288,7 +288,7 @@ Namespace Reports
                 For Each dtTypeRow As DocumentTypesRow In dtTypes
                     ' Only the MTInvoice and OverheadExp kinds from the document types directory
                     ' are offered here.
-                    If (CShort(dtTypeRow.fType)).Inlist(DocumentType.MTInvoice, DocumentType.OverheadExp) Then
+                    If (CShort(dtTypeRow.fType)).Inlist(DocumentType.MTInvoiceDoc, DocumentType.MTOverheadExpDoc) Then
                         Dim item As New System.Windows.Controls.MenuItem
                         item.Header = dtTypeRow.fComment
                         item.Tag = dtTypeRow.fType

@@ -27,7 +27,7 @@ Namespace Reports
                 ' InvalidCastException, which the catch reports.
                 Select Case CType(CType(sender, System.Windows.Controls.MenuItem).Tag, DocumentType)
                     Case DocumentType.CashInDoc : CreateNewCashInDoc()
-                    Case DocumentType.MTReturnFromCustomer : CreateNewMTReturnFromCustomerDoc()
+                    Case DocumentType.MTReturnFromCustomerDoc : CreateNewMTReturnFromCustomerDoc()
                 End Select
             Catch ex As Exception
                 Settings.ErrorHandler(ex)
@@ -55,7 +55,7 @@ Namespace Reports
                     ' fComment. A listed type missing from the directory gets no item. Each type
                     ' listed here needs a Case in CreateNewDocumentsForMTIncomeDoc, or its item
                     ' does nothing.
-                    If RowDocType.fType.Inlist(DocumentType.PayOrd, DocumentType.OverheadExp, DocumentType.MTImportDeclaration, DocumentType.MTRetToSupOnMTIncome, DocumentType.MTMove, DocumentType.CashOutDoc, DocumentType.MTExpense, DocumentType.MTInvoice, DocumentType.MTInvoiceRetail) Then
+                    If RowDocType.fType.Inlist(DocumentType.PayOrdDoc, DocumentType.MTOverheadExpDoc, DocumentType.MTImportDeclarationDoc, DocumentType.MTReturnToSupplierDoc, DocumentType.MTMoveDoc, DocumentType.CashOutDoc, DocumentType.MTExpenseDoc, DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc) Then
                         Dim NewDocMenuItem = New System.Windows.Controls.MenuItem()
                         NewDocMenuItem.Header = RowDocType.fComment
                         ' The Tag carries the DocumentType that the click handler casts back and
@@ -84,15 +84,15 @@ Namespace Reports
         Private Sub CreateNewDocumentsForMTIncomeDoc(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
             Try
                 Select Case CType(CType(sender, System.Windows.Controls.MenuItem).Tag, DocumentType)
-                    Case DocumentType.OverheadExp : CreateNewMTOverHeadExp() 'ПО
-                    Case DocumentType.MTImportDeclaration : CreateNewMTImportDeclaration() 'ИД
-                    Case DocumentType.MTRetToSupOnMTIncome : CreateNewMTRetToSupOnMTIncome() 'ОПП
-                    Case DocumentType.PayOrd : CreateNewPayOrdDoc()
-                    Case DocumentType.MTMove : CreateNewMTMoveBasedOnMTIncome()
+                    Case DocumentType.MTOverheadExpDoc : CreateNewMTOverHeadExp() 'ПО
+                    Case DocumentType.MTImportDeclarationDoc : CreateNewMTImportDeclaration() 'ИД
+                    Case DocumentType.MTReturnToSupplierDoc : CreateNewMTRetToSupOnMTIncome() 'ОПП
+                    Case DocumentType.PayOrdDoc : CreateNewPayOrdDoc()
+                    Case DocumentType.MTMoveDoc : CreateNewMTMoveBasedOnMTIncome()
                     Case DocumentType.CashOutDoc : CreateNewCashOutDoc()
-                    Case DocumentType.MTExpense : CreateNewMTExpenseDoc()
-                    Case DocumentType.MTInvoice : CreateNewMTInvoiceDoc()
-                    Case DocumentType.MTInvoiceRetail : CreateNewMTInvoiceRetailDoc()
+                    Case DocumentType.MTExpenseDoc : CreateNewMTExpenseDoc()
+                    Case DocumentType.MTInvoiceDoc : CreateNewMTInvoiceDoc()
+                    Case DocumentType.MTInvoiceRetailDoc : CreateNewMTInvoiceRetailDoc()
                 End Select
             Catch ex As Exception
                 Settings.ErrorHandler(ex)
@@ -154,7 +154,7 @@ Namespace Reports
                 Dim providerDocType = BOS.Data().GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False)
                 Dim RowsDocType As List(Of DocumentTypesRow) = providerDocType.Execute(Nothing)
                 For Each RowDocType In RowsDocType
-                    If RowDocType.fType.Inlist(DocumentType.PayOrd, DocumentType.CashOutDoc) Then
+                    If RowDocType.fType.Inlist(DocumentType.PayOrdDoc, DocumentType.CashOutDoc) Then
                         Dim NewDocMenuItem = New System.Windows.Controls.MenuItem()
                         NewDocMenuItem.Header = RowDocType.fComment
                         NewDocMenuItem.Tag = RowDocType.fType
@@ -201,7 +201,7 @@ Namespace Reports
                         NewDocMenuItem.Tag = RowDocType.fType
                         AddHandler NewDocMenuItem.Click, New RoutedEventHandler(AddressOf CreateCashOutDocsByEmpl)
                         NewDocCMenu.Items.Add(NewDocMenuItem)
-                    ElseIf RowDocType.fType = DocumentType.PayOrd Then
+                    ElseIf RowDocType.fType = DocumentType.PayOrdDoc Then
                         ' PayOrd adds only the by-employee item, and its header comes from
                         ' resources instead of fComment.
                         NewDocMenuItem = New System.Windows.Controls.MenuItem()
@@ -234,7 +234,7 @@ Namespace Reports
                 Dim providerDocType = BOS.Data().GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False)
                 Dim RowsDocType As List(Of DocumentTypesRow) = providerDocType.Execute(Nothing)
                 For Each RowDocType In RowsDocType
-                    If RowDocType.fType.Inlist(DocumentType.PayOrd, DocumentType.CashOutDoc) Then
+                    If RowDocType.fType.Inlist(DocumentType.PayOrdDoc, DocumentType.CashOutDoc) Then
                         Dim NewDocMenuItem = New System.Windows.Controls.MenuItem()
                         NewDocMenuItem.Header = RowDocType.fComment
                         NewDocMenuItem.Tag = RowDocType.fType
@@ -259,7 +259,7 @@ Namespace Reports
         Private Sub CreateNewPayOrdAndCashOutDocuments(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
             Try
                 Select Case CType(CType(sender, System.Windows.Controls.MenuItem).Tag, DocumentType)
-                    Case DocumentType.PayOrd : CreateNewPayOrdDoc()
+                    Case DocumentType.PayOrdDoc : CreateNewPayOrdDoc()
                     Case DocumentType.CashOutDoc : CreateNewCashOutDoc()
                 End Select
             Catch ex As Exception
@@ -296,7 +296,7 @@ Namespace Reports
                     ' Any row outside MTIncome, ReceivedServ and OverheadExp aborts the action,
                     ' while mixing those three is allowed. This check and the currency check run
                     ' before any document is loaded.
-                    If Rows.Where(Function(row) row.fDocType <> DocumentType.MTIncome AndAlso row.fDocType <> DocumentType.ReceivedServ AndAlso row.fDocType <> DocumentType.OverheadExp).Select(Function(row) row.fDocType).Distinct.Count > 0 Then
+                    If Rows.Where(Function(row) row.fDocType <> DocumentType.MTIncomeDoc AndAlso row.fDocType <> DocumentType.ReceivedServiceDoc AndAlso row.fDocType <> DocumentType.MTOverheadExpDoc).Select(Function(row) row.fDocType).Distinct.Count > 0 Then
                         Throw New ASException(QuataVik.Accountant.BusinessObjects.Resources.Resources.ErrDifferentDocTypeNotAllowedForMTIncomeCashOut)
                     End If
                     ' All rows must share one currency. Reaching the Else means there is no second
@@ -326,7 +326,7 @@ Namespace Reports
                             ' PartnerSyntAcc, so an overhead document keeps the account left by
                             ' the previous row, or the initial empty string when it comes first.
                             Select Case CurrentRow.fDocType
-                                Case DocumentType.MTIncome
+                                Case DocumentType.MTIncomeDoc
                                     ' Each loaded document overwrites its variable, so the last
                                     ' selected document of each kind is the one kept. The new
                                     ' order is based on an MTIncome if any was selected, otherwise
@@ -343,7 +343,7 @@ Namespace Reports
                                         PrevValueV2.CurrExChngRate = .CurrExChngRate
                                         PrevValueV2.CurrExChngBase = .CurrExChngBase
                                     End With
-                                Case DocumentType.ReceivedServ
+                                Case DocumentType.ReceivedServiceDoc
                                     Doc2IU = BOS.CS().LoadDocument(CurrentRow.fDocType, CurrentRow.ISN, False)
                                     With Doc2IU
                                         PrevValueV2.PartnerSyntAcc = .PartnerSyntAcc
@@ -355,7 +355,7 @@ Namespace Reports
                                         PrevValueV2.CurrExChngRate = .CurrExChngRate
                                         PrevValueV2.CurrExChngBase = .CurrExChngBase
                                     End With
-                                Case DocumentType.OverheadExp
+                                Case DocumentType.MTOverheadExpDoc
                                     Doc3NR = BOS.CS().LoadDocument(CurrentRow.fDocType, CurrentRow.ISN, False)
                                     With Doc3NR
                                         PrevValueV2.InvoiceNumber = .InvoiceNumber

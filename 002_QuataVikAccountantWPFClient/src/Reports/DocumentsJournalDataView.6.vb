@@ -92,7 +92,7 @@ Partial Public Class DocumentsJournalDataView
 
                 ' Only these four stock document types become menu items, even if the provider
                 ' returns more types.
-                If drRow.fType.Inlist(DocumentType.MTIncomeDocument, DocumentType.MTInvoiceDocument, DocumentType.MTSaleWithoutInvoiceDocument, DocumentType.MTExpenseDocument) Then
+                If drRow.fType.Inlist(DocumentType.MTIncomeDoc, DocumentType.MTInvoiceDoc, DocumentType.MTSaleWithoutInvoiceDocument, DocumentType.MTExpenseDoc) Then
 
                     Dim MI As New MenuItem
                     MI.Header = drRow.fComment
@@ -130,12 +130,12 @@ Partial Public Class DocumentsJournalDataView
 
             ' Each branch ends the handler after one creator runs. A type with no branch here does
             ' nothing.
-            If docTypeValue = DocumentType.MTIncomeDocument Then
+            If docTypeValue = DocumentType.MTIncomeDoc Then
                 modDocumentWindow.CreateNewMTIncomeDocCommon(DocTemp)
                 Exit Sub
             End If
 
-            If docTypeValue = DocumentType.MTInvoiceDocument Then
+            If docTypeValue = DocumentType.MTInvoiceDoc Then
                 modDocumentWindow.CreateNewMTInvoiceDocCommon(DocTemp)
                 Exit Sub
             End If
@@ -145,7 +145,7 @@ Partial Public Class DocumentsJournalDataView
                 Exit Sub
             End If
 
-            If docTypeValue = DocumentType.MTExpenseDocument Then
+            If docTypeValue = DocumentType.MTExpenseDoc Then
                 modDocumentWindow.CreateNewMTExpenseDocCommon(DocTemp)
                 Exit Sub
             End If
@@ -193,8 +193,8 @@ Partial Public Class DocumentsJournalDataView
 
         ' Only the two invoice types build a subject. Any other type returns an empty string.
         Select Case DocType
-            Case DocumentType.MTInvoiceDocument, DocumentType.InvoiceForPayDocument
-                If DocType = DocumentType.MTInvoiceDocument Then
+            Case DocumentType.MTInvoiceDoc, DocumentType.InvoiceForPayDoc
+                If DocType = DocumentType.MTInvoiceDoc Then
                     If isWin8OrGreater Then
                         subject = Resources.SendInvoiceMailSubject
                     Else
@@ -353,7 +353,7 @@ Partial Public Class DocumentsJournalDataView
             sendingMultiplyDocuments = False
             ' One popup per partner: selecting invoices for three partners opens three mail
             ' windows in turn.
-            mailer.SendMailPopup(GetMessageSubject(DocumentType.InvoiceForPayDocument), messageBody + vbCrLf, sendingMultiplyDocuments)
+            mailer.SendMailPopup(GetMessageSubject(DocumentType.InvoiceForPayDoc), messageBody + vbCrLf, sendingMultiplyDocuments)
 
         Next
 
@@ -377,11 +377,11 @@ Partial Public Class DocumentsJournalDataView
         If Not Main.CurrentViewPanel.GetSelectedAny Then
             Dim focusedDataRow As DataRow = Main.CurrentViewPanel.FocusedRow()
             If focusedDataRow Is Nothing Then Return
-            If focusedDataRow.fDocType = DocumentType.InvoiceForPayDocument Then
+            If focusedDataRow.fDocType = DocumentType.InvoiceForPayDoc Then
                 invoiceForPayDoc = New InvoiceForPay(Main.BOS, focusedDataRow.ISN)
                 If invoiceForPayDoc Is Nothing Then Exit Sub
                 invoiceForPayList.Add(invoiceForPayDoc)
-            ElseIf focusedDataRow.fDocType = DocumentType.MTInvoiceDocument Then
+            ElseIf focusedDataRow.fDocType = DocumentType.MTInvoiceDoc Then
                 MTInvoice = New MTInvoiceGE(Main.BOS, focusedDataRow.ISN)
                 If MTInvoice Is Nothing Then Exit Sub
                 MTInvoiceList.Add(MTInvoice)
@@ -392,10 +392,10 @@ Partial Public Class DocumentsJournalDataView
         Else
             ' With a selection, rows of other document types are skipped silently.
             For Each selectedRow As DataRow In Main.CurrentViewPanel.GetSelectedRows(Of DataRow)()
-                If selectedRow.fDocType = DocumentType.InvoiceForPayDocument Then
+                If selectedRow.fDocType = DocumentType.InvoiceForPayDoc Then
                     invoiceForPayDoc = New InvoiceForPay(Main.BOS, selectedRow.ISN)
                     If invoiceForPayDoc IsNot Nothing Then invoiceForPayList.Add(invoiceForPayDoc)
-                ElseIf selectedRow.fDocType = DocumentType.MTInvoiceDocument Then
+                ElseIf selectedRow.fDocType = DocumentType.MTInvoiceDoc Then
                     MTInvoice = New MTInvoiceGE(Main.BOS, selectedRow.ISN)
                     If MTInvoice IsNot Nothing Then MTInvoiceList.Add(MTInvoice)
                 End If
@@ -537,7 +537,7 @@ Partial Public Class DocumentsJournalDataView
             End If
 
             sendingMultiplyDocuments = False
-            mailer.SendMailPopup(GetMessageSubject(DocumentType.MTInvoiceDocument), messageBody + vbCrLf, sendingMultiplyDocuments)
+            mailer.SendMailPopup(GetMessageSubject(DocumentType.MTInvoiceDoc), messageBody + vbCrLf, sendingMultiplyDocuments)
 
         Next
 

@@ -187,10 +187,10 @@ Namespace Reports
                 Dim row0 As DocumentsJournalDataProvider.DataRow = Main.CurrentViewPanel.FocusedRow
                 If row0 IsNot Nothing Then
                     With row0
-                        If .fDocType = DocumentType.MTInvoiceRetail Then
+                        If .fDocType = DocumentType.MTInvoiceRetailDoc Then
                             Doc = New MTInvoiceGE(Main.BOS, .ISN)
                             If Doc IsNot Nothing Then DocList.Add(Doc)
-                        ElseIf .fDocType = DocumentType.MTMove Then
+                        ElseIf .fDocType = DocumentType.MTMoveDoc Then
                             MTDoc = New MTMoveGE(Main.BOS, .ISN)
                             If MTDoc IsNot Nothing Then DocList.Add(MTDoc)
                         End If
@@ -200,10 +200,10 @@ Namespace Reports
                 RowCount = Main.CurrentViewPanel.GetSelectedCount
                 For Each row As DocumentsJournalDataProvider.DataRow In Main.CurrentViewPanel.GetSelectedRows(Of DocumentsJournalDataProvider.DataRow)()
                     With row
-                        If .fDocType = DocumentType.MTInvoiceRetail Then
+                        If .fDocType = DocumentType.MTInvoiceRetailDoc Then
                             Doc = New MTInvoiceGE(Main.BOS, .ISN)
                             If Doc IsNot Nothing Then DocList.Add(Doc)
-                        ElseIf .fDocType = DocumentType.MTMove Then
+                        ElseIf .fDocType = DocumentType.MTMoveDoc Then
                             MTDoc = New MTMoveGE(Main.BOS, .ISN)
                             If MTDoc IsNot Nothing Then DocList.Add(MTDoc)
                         End If
@@ -237,7 +237,7 @@ Namespace Reports
             ' without messages.
             If Docs.Count = 1 Then
                 Dim Doc = Docs(0)
-                If Doc.DocType = DocumentType.MTInvoiceRetail Then
+                If Doc.DocType = DocumentType.MTInvoiceRetailDoc Then
                     WayBillN = DirectCast(DirectCast(Docs(0), MTInvoiceGE), MTInvoiceRetailGE).WayBillN
                 Else
                     WayBillN = DirectCast(Docs(0), MTMoveGE).WayBillN
@@ -258,7 +258,7 @@ Namespace Reports
                 ' nor deleted.
                 For i = Docs.Count - 1 To 0 Step -1
                     Dim Doc = Docs(i)
-                    If Doc.DocType = DocumentType.MTInvoiceRetail Then
+                    If Doc.DocType = DocumentType.MTInvoiceRetailDoc Then
                         WayBillN = DirectCast(DirectCast(Docs(i), MTInvoiceGE), MTInvoiceRetailGE).WayBillN
                     Else
                         WayBillN = DirectCast(Docs(i), MTMoveGE).WayBillN
@@ -297,7 +297,7 @@ Namespace Reports
                 ' cursor unchanged.
                 Mouse.OverrideCursor = Cursors.Wait
                 For Each Doc As Document In DocsList
-                    If Doc.DocType = DocumentType.MTInvoiceRetail Then
+                    If Doc.DocType = DocumentType.MTInvoiceRetailDoc Then
                         If IsFirst Then
                             IncludeServices = Core.UI.MessageBox.Show(Core.GE.Resources.ExportServicesToRS, Core.Resources.CorrectWayBill,
                                                                       Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question) = Windows.MessageBoxResult.Yes

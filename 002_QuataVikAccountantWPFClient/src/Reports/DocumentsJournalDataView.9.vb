@@ -68,7 +68,7 @@ Namespace Reports
                 Dim [dataRow] = CType(CurrentViewPanel.FocusedRow, DataRow)
                 If [dataRow] IsNot Nothing Then
                     With [dataRow]
-                        If .fDocType = DocumentType.Retail Then
+                        If .fDocType = DocumentType.MTInvoiceRetailDoc Then
                             GEInvoice = New MTInvoiceGE(BOS, .ISN)
                             If GEInvoice IsNot Nothing Then
                                 DocList.Add(GEInvoice)
@@ -83,7 +83,7 @@ Namespace Reports
                 DocsCountAtFirst = CurrentViewPanel.GetSelectedCount
 
                 For Each [dataRow] In CurrentViewPanel.GetSelectedRows(Of DataRow)
-                    If [dataRow].fDocType = DocumentType.Retail Then
+                    If [dataRow].fDocType = DocumentType.MTInvoiceRetailDoc Then
                         GEInvoice = New MTInvoiceGE(BOS, [dataRow].ISN)
                         If GEInvoice IsNot Nothing Then
                             DocList.Add(GEInvoice)
@@ -128,7 +128,7 @@ Namespace Reports
             ' message at the end reports DocsCountAtFirst.
             If Docs.Count = 1 Then
                 Dim Doc As Document = Docs(0)
-                If Doc.DocType = DocumentType.Retail Then
+                If Doc.DocType = DocumentType.MTInvoiceRetailDoc Then
                     Dim geMTInvoice As MTInvoiceRetailGE = CType(Docs(0), MTInvoiceGE)
                     wayBillN = geMTInvoice.WayBillN
                     rsWaybillState = geMTInvoice.RSWayBillState
@@ -158,7 +158,7 @@ Namespace Reports
                 'Если несколько документов то отбираем те ТТН которые могут быть закрыты.
                 For I As Integer = Docs.Count - 1 To 0 Step -1
                     Dim Doc As Document = Docs(I)
-                    If Doc.DocType = DocumentType.Retail Then
+                    If Doc.DocType = DocumentType.MTInvoiceRetailDoc Then
                         Dim geMTInvoice As MTInvoiceRetailGE = CType(Docs(I), MTInvoiceGE)
                         wayBillN = geMTInvoice.WayBillN
                         rsWaybillState = geMTInvoice.RSWayBillState
@@ -198,7 +198,7 @@ Namespace Reports
                     ' Each document reports its own failures to repViewer, so the other documents
                     ' are still processed.
                     For Each Doc As Document In DocList
-                        If Doc.DocType = DocumentType.Retail Then
+                        If Doc.DocType = DocumentType.MTInvoiceRetailDoc Then
                             CloseOneWayBill(CType(Doc, MTInvoiceGE), RSWayBillsClient, repViewer, CountExported)
                         Else
                             CloseOneWayBill(CType(Doc, MTMoveGE), RSWayBillsClient, repViewer, CountExported)
@@ -339,7 +339,7 @@ Namespace Reports
                 Dim [dataRow] = CType(CurrentViewPanel.FocusedRow, DataRow)
                 If [dataRow] IsNot Nothing Then
                     With [dataRow]
-                        If .fDocType = DocumentType.Retail Then
+                        If .fDocType = DocumentType.MTInvoiceRetailDoc Then
                             GEInvoices = New MTInvoiceGE(BOS, .ISN)
                             If GEInvoices IsNot Nothing Then
                                 TaxInvoices.Add(GEInvoices)
@@ -355,7 +355,7 @@ Namespace Reports
             Else
                 DocsCountAtFirst = CurrentViewPanel.GetSelectedCount
                 For Each [dataRow] As DataRow In CurrentViewPanel.GetSelectedRows(Of DataRow)
-                    If [dataRow].fDocType = DocumentType.Retail Then
+                    If [dataRow].fDocType = DocumentType.MTInvoiceRetailDoc Then
                         GEInvoices = New MTInvoiceGE(BOS, [dataRow].ISN)
                         If GEInvoices IsNot Nothing Then
                             TaxInvoices.Add(GEInvoices)

@@ -356,7 +356,7 @@ Namespace Reports
                     Dim tmpDoc = BOS.CS.LoadDocument(row.Base, False)
                     ' A FAPPP document opens in the PIO folder, and any other document type in the
                     ' PUR folder. View and CreateCopy use the same rule.
-                    If tmpDoc.DocType = DocumentType.FAPPP Then
+                    If tmpDoc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
                         doc.PPP_InvNumDoc = tmpDoc
                         doc.Folder = InvNumDocumentWindow.CardFolder.FolderPIO
                     Else
@@ -375,7 +375,7 @@ Namespace Reports
                 If row IsNot Nothing Then
                     Dim doc As New InvNumDocumentWindow()
                     Dim tmpDoc = BOS.CS.LoadDocument(row.Base, False)
-                    If tmpDoc.DocType = DocumentType.FAPPP Then
+                    If tmpDoc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
                         doc.PPP_InvNumDoc = tmpDoc
                         doc.Folder = InvNumDocumentWindow.CardFolder.FolderPIO
                     Else
@@ -396,7 +396,7 @@ Namespace Reports
                     Dim doc As New InvNumDocumentWindow()
                     ' Differs from Edit only in the second argument of LoadDocument.
                     Dim tmpDoc = BOS.CS.LoadDocument(row.Base, True)
-                    If tmpDoc.DocType = DocumentType.FAPPP Then
+                    If tmpDoc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
                         doc.PPP_InvNumDoc = tmpDoc
                         doc.Folder = InvNumDocumentWindow.CardFolder.FolderPIO
                     Else
@@ -559,7 +559,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFAPIO()
-            CreateNewFAMoveInner(DocumentType.FAPIO)
+            CreateNewFAMoveInner(DocumentType.FAPIO_PuttingIntoOperationDoc)
         End Sub 'CreateNewFAPIO
 
         ''' <summary>
@@ -567,7 +567,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFAMOVE()
-            CreateNewFAMoveInner(DocumentType.FAMOV)
+            CreateNewFAMoveInner(DocumentType.FAMOV_MovementDoc)
         End Sub 'CreateNewFAMOVE
 
         ''' <summary>
@@ -575,7 +575,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFARIO()
-            CreateNewFAMoveInner(DocumentType.FARIO)
+            CreateNewFAMoveInner(DocumentType.FARIO_ReturnInOperationDoc)
         End Sub ' CreateNewFARIO
 
         ''' <summary>
@@ -583,7 +583,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFATMP()
-            CreateNewFAMoveInner(DocumentType.FATMP)
+            CreateNewFAMoveInner(DocumentType.FATMP_TemporaryDemountingDoc)
         End Sub 'CreateNewFATMP
 
         ''' <summary>
@@ -591,7 +591,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFAOFF()
-            CreateNewFAMoveInner(DocumentType.FAOFF)
+            CreateNewFAMoveInner(DocumentType.FAOFF_WriteOffDoc)
         End Sub 'CreateNewFAOFF
 
         ''' <summary>
@@ -653,11 +653,11 @@ Namespace Reports
             ' FATMP needs "2". FATMP rows also get TaxIsDepreciate = False. FAMOV and FAOFF leave
             ' mLastState empty and accept any state.
             Select Case mDoctype
-                Case DocumentType.FAPIO 'Ввода в эксплуатацию (в состояние 1)
+                Case DocumentType.FAPIO_PuttingIntoOperationDoc 'Ввода в эксплуатацию (в состояние 1)
                     mLastState = "1"
-                Case DocumentType.FARIO 'Перемещение по объектам в эксплуатации (из состояния 3)
+                Case DocumentType.FARIO_ReturnInOperationDoc 'Перемещение по объектам в эксплуатации (из состояния 3)
                     mLastState = "3"
-                Case DocumentType.FATMP 'временно выбывших (из состояния 2)
+                Case DocumentType.FATMP_TemporaryDemountingDoc 'временно выбывших (из состояния 2)
                     mLastState = "2"
                     mUseTaxIsDepreciate = False
             End Select
@@ -727,7 +727,7 @@ Namespace Reports
                             ' For FAOFF and FAMOV the depreciation flags keep the row's defaults.
                             ' All other types set FinIsDepreciate and take TaxIsDepreciate from
                             ' mUseTaxIsDepreciate.
-                            If Not CShort(mDoctype).Inlist(DocumentType.FAOFF, DocumentType.FAMOV) Then
+                            If Not CShort(mDoctype).Inlist(DocumentType.FAOFF_WriteOffDoc, DocumentType.FAMOV_MovementDoc) Then
                                 .FinIsDepreciate = True
                                 .TaxIsDepreciate = mUseTaxIsDepreciate
                             End If
@@ -746,14 +746,14 @@ Namespace Reports
             ' The concrete document class is picked only after all checks, so a failed check opens
             ' no window. From the callers here, Case Else is reached only by FAOFF.
             Select Case mDoctype
-                Case DocumentType.FAPIO 'Ввода в эксплуатацию
+                Case DocumentType.FAPIO_PuttingIntoOperationDoc 'Ввода в эксплуатацию
                     mFAMOV_Movement = New FAPIO_PuttingIntoOperation(BOS)
-                Case DocumentType.FAMOV 'Перемещения внутри ПФ
+                Case DocumentType.FAMOV_MovementDoc 'Перемещения внутри ПФ
                     mFAMOV_Movement = New FAMOV_Movement(BOS)
-                Case DocumentType.FARIO ' From ТТ to ТТ No Operation
+                Case DocumentType.FARIO_ReturnInOperationDoc ' From ТТ to ТТ No Operation
                     mFAMOV_Movement = New FARIO_ReturnInOperation(BOS)
 
-                Case DocumentType.FATMP 'временно выбывших
+                Case DocumentType.FATMP_TemporaryDemountingDoc 'временно выбывших
                     mFAMOV_Movement = New FATMP_TemporaryDemounting(BOS)
                 Case Else
                     mFAMOV_Movement = New FAOFF_WriteOff(BOS)
@@ -774,7 +774,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFAREC()
-            CreateNewFAREC_RVL_PRTInner(DocumentType.FAREC)
+            CreateNewFAREC_RVL_PRTInner(DocumentType.FAREC_ReconstructionDoc)
         End Sub 'CreateNewFAREC
 
         ''' <summary>
@@ -782,7 +782,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFARVL()
-            CreateNewFAREC_RVL_PRTInner(DocumentType.FARVL)
+            CreateNewFAREC_RVL_PRTInner(DocumentType.FARVL_RevaluationDoc)
         End Sub 'CreateNewFARVL
 
         ''' <summary>
@@ -790,7 +790,7 @@ Namespace Reports
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub CreateNewFAPRT()
-            CreateNewFAREC_RVL_PRTInner(DocumentType.FAPRT)
+            CreateNewFAREC_RVL_PRTInner(DocumentType.FAPRT_PartialLiquidationDoc)
         End Sub ' CreateNewFAPRT
 
         ''' <summary>
@@ -801,13 +801,13 @@ Namespace Reports
             Dim mOpName = ""
             Dim mREC_RVL_PRTDoc As FAREC_RVL_PRTInner = Nothing
             Select Case mDoctype
-                Case DocumentType.FAREC
+                Case DocumentType.FAREC_ReconstructionDoc
                     mREC_RVL_PRTDoc = New FAREC_Reconstruction(BOS)
                     mOpName = Resources_Accountant.FARECOp
-                Case DocumentType.FARVL
+                Case DocumentType.FARVL_RevaluationDoc
                     mREC_RVL_PRTDoc = New FARVL_Revaluation(BOS)
                     mOpName = Resources_Accountant.FARVLOp
-                Case DocumentType.FAPRT
+                Case DocumentType.FAPRT_PartialLiquidationDoc
                     mREC_RVL_PRTDoc = New FAPRT_PartialLiquidation(BOS)
                     mOpName = Resources_Accountant.FAPRTOp
             End Select

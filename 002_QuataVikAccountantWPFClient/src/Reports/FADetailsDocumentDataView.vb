@@ -27,10 +27,10 @@ Public Class FADetailsDocumentDataView
         DetailsDoc = BOS.CS.LoadDocument(ISN, False)
 
         DataProvider = BOS.Data.GetFADetailsDocumentDataProvider()
-        IsAmortisationTypeOfDocument = DetailsDoc.DocType = DocumentType.FAAMT_Amortisation
+        IsAmortisationTypeOfDocument = DetailsDoc.DocType = DocumentType.FAAMT_AmortisationDoc
         IsMovementTypeOfDocument = BOS.CS.IsFixedAssetsMovementTypeOfDocument(DetailsDoc.DocType)
         IsStartDateTypeOfDocument = DetailsDoc.DocType = DocumentType.FADAT_StartDate
-        IsMOV_OR_OFFTypeOfDocument = DetailsDoc.DocType.Inlist(DocumentType.FAMOV_OffBalance, DocumentType.FAMOV_Movement)
+        IsMOV_OR_OFFTypeOfDocument = DetailsDoc.DocType.Inlist(DocumentType.FAMOV_OffBalance, DocumentType.FAMOV_MovementDoc)
         IsAmortisationDocumentConverted = False
         ' Converted state is only checked for posted documents. A draft or deleted amortisation
         ' counts as not converted, which hides both useful-life columns.

@@ -819,19 +819,19 @@ Namespace Reports
                                                                                                                                          ' when the report is split by both lots and
                                                                                                                                          ' accounts, because those documents copy each row's
                                                                                                                                          ' lot and account.
-                                                                                                                                         Return row.fType = DocumentType.MTInvoice OrElse
-                                                                                                                                             row.fType = DocumentType.MTInvoiceRetail OrElse
-                                                                                                                                             row.fType = DocumentType.MTMove OrElse
-                                                                                                                                             row.fType = DocumentType.MTExpense OrElse
+                                                                                                                                         Return row.fType = DocumentType.MTInvoiceDoc OrElse
+                                                                                                                                             row.fType = DocumentType.MTInvoiceRetailDoc OrElse
+                                                                                                                                             row.fType = DocumentType.MTMoveDoc OrElse
+                                                                                                                                             row.fType = DocumentType.MTExpenseDoc OrElse
                                                                                                                                              (ShowByDifferentParties AndAlso ShowByDifferentAcc AndAlso
-                                                                                                                                             (row.fType = DocumentType.MTRevaluation OrElse row.fType = DocumentType.MTVATCorrection))
+                                                                                                                                             (row.fType = DocumentType.MTRevaluationDoc OrElse row.fType = DocumentType.MTVATCorrectionDoc))
                                                                                                                                      End Function).Select(Function(row) New With {row.fComment, row.fType})
                 ' A document type becomes a menu item only if the user has the matching access
                 ' right. The item's Tag carries the DocumentType that CreateNewDocuments reads
                 ' back.
                 For Each docType In docTypes
                     Select Case docType.fType
-                        Case DocumentType.MTInvoice
+                        Case DocumentType.MTInvoiceDoc
                             If BOS.UserAccess(4, 200, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -839,7 +839,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTInvoiceRetail
+                        Case DocumentType.MTInvoiceRetailDoc
                             If BOS.UserAccess(4, 259, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -847,7 +847,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTMove
+                        Case DocumentType.MTMoveDoc
                             If BOS.UserAccess(4, 201, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -855,7 +855,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTExpense
+                        Case DocumentType.MTExpenseDoc
                             If BOS.UserAccess(4, 199, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -863,7 +863,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTRevaluation
+                        Case DocumentType.MTRevaluationDoc
                             If BOS.UserAccess(4, 104, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -871,7 +871,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTVATCorrection
+                        Case DocumentType.MTVATCorrectionDoc
                             If BOS.UserAccess(4, 427, True) Then
                                 Dim newDocumentType As New MenuItem
                                 newDocumentType.Header = docType.fComment
@@ -901,14 +901,14 @@ Namespace Reports
                 cm.FontFamily = New FontFamily(Settings.GetFontFamily(False))
                 cm.FontSize = QuataVik.Core.UI.Settings.GetFontSize(False)
                 Dim docTypes = BOS.Data.GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False).Execute(Nothing).Where(Function(row)
-                                                                                                                                         Return row.fType = DocumentType.MTInvoice OrElse
-                                                                                                                                             row.fType = DocumentType.MTInvoiceRetail OrElse
-                                                                                                                                             row.fType = DocumentType.MTMove OrElse
-                                                                                                                                             row.fType = DocumentType.MTExpense
+                                                                                                                                         Return row.fType = DocumentType.MTInvoiceDoc OrElse
+                                                                                                                                             row.fType = DocumentType.MTInvoiceRetailDoc OrElse
+                                                                                                                                             row.fType = DocumentType.MTMoveDoc OrElse
+                                                                                                                                             row.fType = DocumentType.MTExpenseDoc
                                                                                                                                      End Function).Select(Function(row) New With {row.fComment, row.fType})
                 For Each docType In docTypes
                     Select Case docType.fType
-                        Case DocumentType.MTInvoice
+                        Case DocumentType.MTInvoiceDoc
                             If BOS.UserAccess(4, 200, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -916,7 +916,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTInvoiceRetail
+                        Case DocumentType.MTInvoiceRetailDoc
                             If BOS.UserAccess(4, 259, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -924,7 +924,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTMove
+                        Case DocumentType.MTMoveDoc
                             If BOS.UserAccess(4, 201, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -932,7 +932,7 @@ Namespace Reports
                                 AddHandler NewDocumentType.Click, AddressOf CreateNewDocuments
                                 cm.Items.Add(NewDocumentType)
                             End If
-                        Case DocumentType.MTExpense
+                        Case DocumentType.MTExpenseDoc
                             If BOS.UserAccess(4, 199, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
@@ -965,21 +965,21 @@ Namespace Reports
                 If Not IsNothing(CurrentViewPanel.FocusedRow) Then
                     ' Revaluation and VAT correction always take the full row quantities, so the
                     ' fill question is asked only for the other types.
-                    If dt <> DocumentType.MTVATCorrection AndAlso dt <> DocumentType.MTRevaluation Then
+                    If dt <> DocumentType.MTVATCorrectionDoc AndAlso dt <> DocumentType.MTRevaluationDoc Then
                         fillAvailQty = MessageBox.Show(BusinessObjects.Resources.Resources.FillAllAvailability, BusinessObjects.Common.CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes
                     End If
                     Select Case dt
-                        Case DocumentType.MTInvoice
+                        Case DocumentType.MTInvoiceDoc
                             CreateNewMTInvoiceDoc(fillAvailQty)
-                        Case DocumentType.MTInvoiceRetail
+                        Case DocumentType.MTInvoiceRetailDoc
                             CreateNewMTInvoiceRetailDoc(fillAvailQty)
-                        Case DocumentType.MTMove
+                        Case DocumentType.MTMoveDoc
                             CreateNewMTMoveDoc(fillAvailQty)
-                        Case DocumentType.MTExpense
+                        Case DocumentType.MTExpenseDoc
                             CreateNewMTExpenseDoc(fillAvailQty)
-                        Case DocumentType.MTRevaluation
+                        Case DocumentType.MTRevaluationDoc
                             CreateNewMTRevaluationDoc()
-                        Case DocumentType.MTVATCorrection
+                        Case DocumentType.MTVATCorrectionDoc
                             CreateNewMTVATCorrectionDoc()
                     End Select
                 End If
@@ -1002,7 +1002,7 @@ Namespace Reports
                             If ShowByDifferentParties Then
                                 .MTExpDocSelectedPartiesList.Add(GetCurrentPartiesListRow(Avail, FillAvailQty, RowID))
                             End If
-                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoice, RowID, EnvFeePayer))
+                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoiceDoc, RowID, EnvFeePayer))
                             RowID += 1
                         End If
                     Else
@@ -1010,7 +1010,7 @@ Namespace Reports
                             If ShowByDifferentParties Then
                                 .MTExpDocSelectedPartiesList.Add(GetCurrentPartiesListRow(Avail, FillAvailQty, RowID))
                             End If
-                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoice, RowID, EnvFeePayer))
+                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoiceDoc, RowID, EnvFeePayer))
                             RowID += 1
                         Next
                     End If
@@ -1055,7 +1055,7 @@ Namespace Reports
                             If ShowByDifferentParties Then
                                 .MTExpDocSelectedPartiesList.Add(GetCurrentPartiesListRow(Avail, FillAvailQty, RowID))
                             End If
-                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoiceRetail, RowID, EnvFeePayer, True))
+                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoiceRetailDoc, RowID, EnvFeePayer, True))
                             RowID += 1
                         End If
                     Else
@@ -1063,7 +1063,7 @@ Namespace Reports
                             If ShowByDifferentParties Then
                                 .MTExpDocSelectedPartiesList.Add(GetCurrentPartiesListRow(Avail, FillAvailQty, RowID))
                             End If
-                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoiceRetail, RowID, EnvFeePayer, True))
+                            .MTList.Add(GetCurrentMTListRow(Doc, Avail, FillAvailQty, DocumentType.MTInvoiceRetailDoc, RowID, EnvFeePayer, True))
                             RowID += 1
                         Next
                     End If
@@ -1255,7 +1255,7 @@ Namespace Reports
                 Else
                     .ExpenseSyntAcc = MT.MTSaleExpenseAcc
                 End If
-                If DocumentType = DocumentType.MTInvoiceRetail Then
+                If DocumentType = DocumentType.MTInvoiceRetailDoc Then
                     If String.IsNullOrWhiteSpace(MT.MTRetailSaleIncomeAcc) Then
                         .IncomeSyntAcc = BOS.Params.MTRetailSaleIncomeAcc
                     Else

@@ -263,7 +263,7 @@ Namespace Reports
 
                 If CurrentRow Is Nothing Then Exit Sub
 
-                modDocumentWindow.ShowDocument(CurrentRow.ISN, BusinessObjects.DocumentType.StockTaking, IsReadOnly, False, .Id)
+                modDocumentWindow.ShowDocument(CurrentRow.ISN, BusinessObjects.DocumentType.MTStockTakingDoc, IsReadOnly, False, .Id)
             End With
         End Sub
 
@@ -276,7 +276,7 @@ Namespace Reports
                 If CurrentRow Is Nothing Then Exit Sub
                 Dim KeyValue As Guid = CurrentRow.ISN
                 ' The panel row is updated only when DeleteDocument reports success.
-                If modDocumentWindow.DeleteDocument(KeyValue, BusinessObjects.DocumentType.StockTaking, False) Then
+                If modDocumentWindow.DeleteDocument(KeyValue, BusinessObjects.DocumentType.MTStockTakingDoc, False) Then
                     .Update(KeyValue, True)
                 End If
             End With

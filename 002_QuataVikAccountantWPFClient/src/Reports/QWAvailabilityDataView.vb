@@ -366,13 +366,13 @@ Namespace Reports
                 menu.FontSize = Settings.GetFontSize
                 ' Only the transfer and write-off types are taken from the document type list.
                 Dim query = From row In BOS.Data.GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False).Execute()
-                            Where row.fType = DocumentType.qwCharge OrElse row.fType = DocumentType.qwTransfer
+                            Where row.fType = DocumentType.qwCharge OrElse row.fType = DocumentType.QWMoveDoc
                             Select row.fComment, row.fType
                 Dim mi As System.Windows.Controls.MenuItem
 
                 For Each row In query
                     Select Case row.fType
-                        Case DocumentType.qwTransfer
+                        Case DocumentType.QWMoveDoc
                             ' Each document type is offered only when the user has access to it.
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.ShortLifeItemsSS, 204, True) Then
                                 mi = New System.Windows.Controls.MenuItem
@@ -422,7 +422,7 @@ Namespace Reports
 
                     ' The menu item's Tag holds the DocumentType set when the menu was built.
                     Select Case CType(CType(sender, System.Windows.Controls.MenuItem).Tag, DocumentType)
-                        Case DocumentType.qwTransfer
+                        Case DocumentType.QWMoveDoc
                             CreateNewQWMoveDoc(FillAvailQty)
                         Case DocumentType.qwCharge
                             CreateNewQWOffDoc(FillAvailQty)

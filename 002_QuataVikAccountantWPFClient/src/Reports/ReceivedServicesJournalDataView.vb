@@ -275,7 +275,7 @@ Namespace Reports
                 ' "12" stays "12". With no stored values, users with access to the materials
                 ' report start on the purchased services invoice type; other users start with no
                 ' type.
-                DD_DocType.Code = If(UseParamValues, Right("0" & mDataView.DocType, 2), If(Main.BOS.UserAccess(AccessViewTypes.Reports, AccessReports.AVG_Materials, False), Right("0" & CStr(DocumentType.PurchasedServicesInvoice), 2), String.Empty))
+                DD_DocType.Code = If(UseParamValues, Right("0" & mDataView.DocType, 2), If(Main.BOS.UserAccess(AccessViewTypes.Reports, AccessReports.AVG_Materials, False), Right("0" & CStr(DocumentType.ReceivedServiceDoc), 2), String.Empty))
 
                 AddHandler DD_DocType.EditValueChanged, AddressOf DD_DocType_EditValueChanged
 
@@ -284,7 +284,7 @@ Namespace Reports
                 Dim ItemView As IDataView
                 ' Only the purchased services invoice type offers services. Every other code,
                 ' including an empty one, offers materials.
-                If DD_DocType.Code = CStr(DocumentType.PurchasedServicesInvoice) Then
+                If DD_DocType.Code = CStr(DocumentType.ReceivedServiceDoc) Then
                     ItemView = New ServicesDataView(True, False)
                 Else
                     ItemView = New MaterialsDataView(False, True, False)
@@ -334,7 +334,7 @@ Namespace Reports
                 ' The item code is cleared because a code picked from one list would not belong to
                 ' the other list.
                 DD_ItemCode.Code = String.Empty
-                If DD_DocType.Code = CStr(DocumentType.PurchasedServicesInvoice) Then
+                If DD_DocType.Code = CStr(DocumentType.ReceivedServiceDoc) Then
                     DD_ItemCode.DataView = New ServicesDataView(True, False)
                 Else
                     DD_ItemCode.DataView = New MaterialsDataView(False, True, False)
@@ -362,7 +362,7 @@ Namespace Reports
                 Select Case DocType
                     Case BusinessObjects.DocumentType.PurchasedMaterialsExpense
                         DataView = New MaterialsDataView(False, True, False)
-                    Case BusinessObjects.DocumentType.PurchasedServicesInvoice
+                    Case BusinessObjects.DocumentType.ReceivedServiceDoc
                         DataView = New ServicesDataView(True, False)
                     Case Else
                         Throw New ASException(BusinessObjects.Resources.ChooseDocType)
