@@ -377,7 +377,7 @@ namespace DevExpress.Xpf.Spreadsheet.Internal {
 		/// </summary>
 		class FormattedTextRunProperties {
 			internal FontWeight FontWeight { get; set; }
-			internal FontStyle FontStyle { get; set; }
+			internal System.Windows.FontStyle FontStyle { get; set; }
 			internal float FontSize { get; set; }
 			internal CultureInfo CultureInfo { get; set; }
 			internal string FontFamily { get; set; }

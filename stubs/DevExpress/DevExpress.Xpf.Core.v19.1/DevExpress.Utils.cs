@@ -12,4 +12,19 @@ namespace DevExpress.Utils
         public static readonly PointFloat Empty = new PointFloat();
         public override string ToString() { return X.ToString(System.Globalization.CultureInfo.InvariantCulture) + ", " + Y.ToString(System.Globalization.CultureInfo.InvariantCulture); }
     }
+
+    /// <summary>Argument checks: a null argument throws ArgumentNullException.</summary>
+    public static class Guard
+    {
+        public static void ArgumentNotNull(object value, string name) { if (value == null) throw new System.ArgumentNullException(name); }
+    }
+
+    /// <summary>Color helpers over System.Drawing.Color.</summary>
+    public static class DXColor
+    {
+        public static readonly System.Drawing.Color Empty = System.Drawing.Color.Empty;
+        public static readonly System.Drawing.Color Black = System.Drawing.Color.Black;
+        public static bool IsEmpty(System.Drawing.Color color) { return color.IsEmpty; }
+        public static bool IsTransparentOrEmpty(System.Drawing.Color color) { return color.IsEmpty || color.A == 0; }
+    }
 }

@@ -292,4 +292,83 @@ namespace DevExpress.Xpf.Bars
     public delegate void BarMergeEventHandler(object sender, BarMergeEventArgs e);
 
     public class BarManagerActionCollection : ObservableCollection<object> { }
+
+    /// <summary>What an item link's visual part is.</summary>
+    public interface IBarItemLinkControl { BarItemLinkBase Link { get; } }
+    /// <summary>A drop-down that a split button opens.</summary>
+    public interface IPopupControl { }
+    /// <summary>An item whose value the user edits.</summary>
+    public interface IEditValueBarItem
+    {
+        object EditValue { get; set; }
+        event DevExpress.Xpf.Editors.EditValueChangedEventHandler EditValueChanged;
+    }
+
+    /// <summary>Maps an item (or link) type to the factory of its link (or link control); later registrations replace earlier ones.</summary>
+    public class BarItemLinkCreator
+    {
+        readonly System.Collections.Generic.Dictionary<Type, Func<object, object>> factories = new System.Collections.Generic.Dictionary<Type, Func<object, object>>();
+        public static BarItemLinkCreator Default { get; } = new BarItemLinkCreator();
+        public void RegisterObject(Type key, Type objectType, Func<object, object> create) { factories[key] = create; }
+        public object Create(Type key, object arg) { Func<object, object> f; return factories.TryGetValue(key, out f) ? f(arg) : null; }
+    }
+    public class BarItemLinkControlCreator : BarItemLinkCreator { public static new BarItemLinkControlCreator Default { get; } = new BarItemLinkControlCreator(); }
+
+    /// <summary>A button with a drop-down part (PopupControl).</summary>
+    public class BarSplitButtonItem : BarButtonItem
+    {
+        IPopupControl popupControl;
+        public IPopupControl PopupControl { get { return popupControl; } set { var old = popupControl; popupControl = value; OnPopupControlChanged(old, value); } }
+        protected virtual void OnPopupControlChanged(IPopupControl oldValue, IPopupControl newValue) { }
+        protected override BarItemLink CreateLinkCore() { return new BarSplitButtonItemLink(); }
+    }
+    public class BarSplitButtonItemLink : BarButtonItemLink
+    {
+        protected virtual void OnClick(IBarItemLinkControl linkControl) { var item = Item; if (item != null) item.PerformClick(); }
+    }
+    public class BarSplitButtonItemLinkControl : Control, IBarItemLinkControl
+    {
+        public BarSplitButtonItemLinkControl(BarSplitButtonItemLink link) { Link = link; }
+        public BarItemLinkBase Link { get; private set; }
+    }
+
+    /// <summary>Builds the context menus of a control.</summary>
+    public class BarManagerMenuController
+    {
+        public PopupMenu Menu { get; set; }
+        public BarManagerActionCollection ActionContainer { get; } = new BarManagerActionCollection();
+    }
+
+    public delegate void GalleryItemEventHandler(object sender, GalleryItemEventArgs e);
+    public class GalleryItemEventArgs : RoutedEventArgs
+    {
+        public GalleryItemEventArgs(Gallery gallery, GalleryItem item) { Gallery = gallery; Item = item; }
+        public Gallery Gallery { get; private set; }
+        public GalleryItem Item { get; private set; }
+    }
+    public class GalleryItem : FrameworkContentElement
+    {
+        public object Caption { get; set; }
+        public object Description { get; set; }
+        public ImageSource Glyph { get; set; }
+        public bool IsChecked { get; set; }
+    }
+    public class GalleryItemGroup : FrameworkContentElement
+    {
+        public object Caption { get; set; }
+        public ObservableCollection<GalleryItem> Items { get; } = new ObservableCollection<GalleryItem>();
+    }
+    /// <summary>Groups of items; a click on an item raises ItemClick (PerformItemClick).</summary>
+    public class Gallery : FrameworkContentElement
+    {
+        public ObservableCollection<GalleryItemGroup> Groups { get; } = new ObservableCollection<GalleryItemGroup>();
+        public object GroupsSource { get; set; }
+        public event GalleryItemEventHandler ItemClick;
+        public void PerformItemClick(GalleryItem item) { ItemClick?.Invoke(this, new GalleryItemEventArgs(this, item)); }
+    }
+    /// <summary>A popup menu that shows a gallery.</summary>
+    public class GalleryDropDownPopupMenu : PopupMenu, IPopupControl
+    {
+        public Gallery Gallery { get; set; }
+    }
 }

@@ -107,6 +107,8 @@ namespace DevExpress.Xpf.Core
         public static MessageBoxResult Show(string text, string caption) { return MessageBox.Show(text, caption); }
         public static MessageBoxResult Show(string text, string caption, MessageBoxButton button, MessageBoxImage icon)
         { return MessageBox.Show(text, caption, button, icon); }
+        public static MessageBoxResult Show(string text, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult)
+        { return MessageBox.Show(text, caption, button, icon, defaultResult); }
     }
 
     public enum DXMessageBoxStringId { Ok, Cancel, Yes, No }
@@ -150,5 +152,32 @@ namespace DevExpress.Xpf.Core
     public static class DXSerializer
     {
         public static object UseParentDataContext { get { return null; } }
+    }
+
+    /// <summary>A dialog window; the caller reads DialogResult after it closes.</summary>
+    public class DXDialog : DXWindow { }
+
+    /// <summary>Converts a value to and from its string form; a string stays as it is.</summary>
+    public class ObjectConverter : System.ComponentModel.TypeConverter
+    {
+        public override bool CanConvertFrom(System.ComponentModel.ITypeDescriptorContext context, Type sourceType) { return sourceType == typeof(string) || base.CanConvertFrom(context, sourceType); }
+        public override object ConvertFrom(System.ComponentModel.ITypeDescriptorContext context, System.Globalization.CultureInfo culture, object value) { return value; }
+    }
+
+    /// <summary>Whether a control is listed in the designer toolbox.</summary>
+    [AttributeUsage(AttributeTargets.Class)]
+    public sealed class DXToolboxBrowsableAttribute : Attribute
+    {
+        public DXToolboxBrowsableAttribute(bool browsable) { Browsable = browsable; }
+        public bool Browsable { get; private set; }
+    }
+
+    /// <summary>Designer information of an enum member: which resource shows it.</summary>
+    [AttributeUsage(AttributeTargets.Field)]
+    public sealed class FieldInfoAttribute : Attribute
+    {
+        public string Descriptor { get; set; }
+        public string FieldName { get; set; }
+        public string ResourceName { get; set; }
     }
 }

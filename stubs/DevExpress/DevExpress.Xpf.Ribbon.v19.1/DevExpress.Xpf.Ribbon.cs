@@ -210,4 +210,26 @@ namespace DevExpress.Xpf.Ribbon
         public RibbonControl Ribbon { get; set; }
         public bool DisplayShowModeSelector { get; set; }
     }
+
+    /// <summary>A ribbon item that shows a gallery in the ribbon and another in its drop-down.</summary>
+    public class RibbonGalleryBarItem : BarItem
+    {
+        public static readonly DependencyProperty GalleryProperty = DependencyProperty.Register("Gallery", typeof(Gallery), typeof(RibbonGalleryBarItem),
+            new PropertyMetadata(null, (d, e) => ((RibbonGalleryBarItem)d).OnGalleryChanged((Gallery)e.OldValue)));
+        public static readonly DependencyProperty DropDownGalleryProperty = DependencyProperty.Register("DropDownGallery", typeof(Gallery), typeof(RibbonGalleryBarItem),
+            new PropertyMetadata(null, (d, e) => ((RibbonGalleryBarItem)d).OnDropDownGalleryChanged((Gallery)e.OldValue)));
+        public RibbonGalleryBarItem() { Loaded += OnLoaded; Unloaded += OnUnloaded; }
+        public Gallery Gallery { get { return (Gallery)GetValue(GalleryProperty); } set { SetValue(GalleryProperty, value); } }
+        public Gallery DropDownGallery { get { return (Gallery)GetValue(DropDownGalleryProperty); } set { SetValue(DropDownGalleryProperty, value); } }
+        protected virtual void OnGalleryChanged(Gallery oldValue) { }
+        protected virtual void OnDropDownGalleryChanged(Gallery oldValue) { }
+        protected virtual void OnLoaded(object sender, RoutedEventArgs e) { }
+        protected virtual void OnUnloaded(object sender, RoutedEventArgs e) { }
+        protected override BarItemLink CreateLinkCore() { return new RibbonGalleryBarItemLink(); }
+    }
+    public class RibbonGalleryBarItemLink : BarItemLink { }
+    public class RibbonGalleryBarItemLinkControl : Control, IBarItemLinkControl
+    {
+        public BarItemLinkBase Link { get; set; }
+    }
 }

@@ -67,6 +67,36 @@ namespace DevExpress.Xpf.Spreadsheet
         public object GetService(Type serviceType) { return serviceType == typeof(ISpreadsheetCommandFactoryService) ? commands : null; }
         public void ShowMenu(Menu.PopupMenuShowingEventArgs e) { PopupMenuShowing?.Invoke(this, e); }
 
+        DevExpress.XtraSpreadsheet.Model.DocumentModel documentModel;
+        DevExpress.XtraSpreadsheet.Internal.InnerSpreadsheetDocumentServer innerControl;
+        EventHandler updateUI;
+        /// <summary>The workbook model behind the control; it starts with one sheet.</summary>
+        public DevExpress.XtraSpreadsheet.Model.DocumentModel DocumentModel
+        {
+            get
+            {
+                if (documentModel == null)
+                {
+                    documentModel = new DevExpress.XtraSpreadsheet.Model.DocumentModel();
+                    documentModel.Sheets.Add(documentModel.CreateWorksheet());
+                    documentModel.ActiveSheetIndex = 0;
+                }
+                return documentModel;
+            }
+        }
+        public DevExpress.XtraSpreadsheet.Internal.InnerSpreadsheetDocumentServer InnerControl { get { return innerControl ?? (innerControl = new DevExpress.XtraSpreadsheet.Internal.InnerSpreadsheetDocumentServer(DocumentModel)); } }
+        /// <summary>The groups of the table and pivot table style drop-down galleries.</summary>
+        public object TableStylePopupGalleryGroups { get; set; }
+        public object PivotTableStylePopupGalleryGroups { get; set; }
+        public event EventHandler EmptyDocumentCreated;
+        /// <summary>Raised when the selection changes or a document loads, for the UI to refresh.</summary>
+        public event EventHandler UpdateUI
+        {
+            add { if (updateUI == null) { SelectionChanged += RaiseUpdateUI; DocumentLoaded += RaiseUpdateUI; } updateUI += value; }
+            remove { updateUI -= value; if (updateUI == null) { SelectionChanged -= RaiseUpdateUI; DocumentLoaded -= RaiseUpdateUI; } }
+        }
+        void RaiseUpdateUI(object sender, EventArgs e) { updateUI?.Invoke(this, EventArgs.Empty); }
+
         sealed class CommandFactory : ISpreadsheetCommandFactoryService
         {
             readonly SpreadsheetControl owner;
@@ -78,5 +108,11 @@ namespace DevExpress.Xpf.Spreadsheet
     public class SpreadsheetFormulaBarControl : Control
     {
         public SpreadsheetControl SpreadsheetControl { get; set; }
+    }
+
+    /// <summary>A custom editor is asked for the cell being edited.</summary>
+    public class SpreadsheetCustomCellEditEventArgs : RoutedEventArgs
+    {
+        public object Editor { get; set; }
     }
 }

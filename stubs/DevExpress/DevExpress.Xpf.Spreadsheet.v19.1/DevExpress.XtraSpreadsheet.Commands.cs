@@ -28,4 +28,13 @@ namespace DevExpress.XtraSpreadsheet.Commands
             if (Id == SpreadsheetCommandId.FilePrint || Id == SpreadsheetCommandId.FileQuickPrint) printed.Add(control);
         }
     }
+
+    public static class InsertTableUICommand
+    {
+        /// <summary>The reference a table dialog shows for the range, e.g. =$A$1:$C$5.</summary>
+        public static string GetReferenceCommon(DevExpress.XtraSpreadsheet.Model.CellRange range, DevExpress.XtraSpreadsheet.Model.WorkbookDataContext context)
+        {
+            return range == null ? string.Empty : "=" + range.ToAbsoluteReference();
+        }
+    }
 }

@@ -5,4 +5,7 @@ namespace DevExpress.XtraSpreadsheet.Services
     {
         DevExpress.XtraSpreadsheet.Commands.SpreadsheetCommand CreateCommand(DevExpress.XtraSpreadsheet.Commands.SpreadsheetCommandId id);
     }
+
+    /// <summary>Makes the controllers that draw charts; a document model holds one as a service.</summary>
+    public interface IChartControllerFactoryService { }
 }

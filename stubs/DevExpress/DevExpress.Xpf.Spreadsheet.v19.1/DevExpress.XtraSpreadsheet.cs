@@ -10,4 +10,7 @@ namespace DevExpress.XtraSpreadsheet
         public bool Handled { get; set; }
     }
     public delegate void SpreadsheetUnhandledExceptionEventHandler(object sender, SpreadsheetUnhandledExceptionEventArgs e);
+
+    /// <summary>The workbook of the spreadsheet document API.</summary>
+    public class Workbook : DevExpress.Spreadsheet.Workbook { }
 }
