@@ -40,11 +40,11 @@ Partial Public Class MTInvoiceGEWindow
             errorStr = Core.GE.Resources.DocumentAlreadyExportedToRSGE
         ElseIf String.IsNullOrWhiteSpace(Doc.ShippingType) Then
             errorStr = Core.GE.Resources.ShippingTypeIsEmpty
-        ElseIf Doc.ShippingType.Inlist(WayBillTransportTypes.Dispatch, WayBillTransportTypes.Transfer) Then
+        ElseIf Doc.ShippingType.Inlist(GEConst.ShippingTypes.Distribution, GEConst.ShippingTypes.InternalShipping) Then
             errorStr = Core.GE.Resources.ShippingTypeNotSupportForRS
-        ElseIf Doc.ShippingType = CStr(WayBillTransportTypes.Car) AndAlso Doc.TransportType = CStr(WayBillTransportTypes2.Activity) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
+        ElseIf Doc.ShippingType = CStr(GEConst.ShippingTypes.SupplyWithShipping) AndAlso Doc.TransportType = CStr(GEConst.TransportTypes.Cars) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
             errorStr = Core.GE.Resources.ShippingCostTypeIsRequired
-        ElseIf Doc.ShippingType = CStr(WayBillTransportTypes.Walking) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingAddressStart) Then
+        ElseIf Doc.ShippingType = CStr(GEConst.ShippingTypes.SupplyWithOutShipping) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingAddressStart) Then
             errorStr = Core.GE.Resources.ShippingAddressStartIsRequired
         ElseIf Doc.VATType = "1" Then
             errorStr = Core.GE.Resources.InvalidVATType
@@ -67,7 +67,7 @@ Partial Public Class MTInvoiceGEWindow
             Dim PrintWayBill As Boolean = False
             Dim dShippingDate As Date = Nothing
             ' Walking shipments skip the dialog and are always activated and closed in one step.
-            If Doc.ShippingType = CStr(WayBillTransportTypes.Walking) Then
+            If Doc.ShippingType = CStr(GEConst.ShippingTypes.SupplyWithOutShipping) Then
                 PrintWayBill = True
             Else
                 Dim dg As New DialogWindow(Me)
@@ -203,11 +203,11 @@ Partial Public Class MTInvoiceGEWindow
             errorStr = Core.GE.Resources.WayBillCantBeCorrected
         ElseIf String.IsNullOrWhiteSpace(Doc.ShippingType) Then
             errorStr = Core.GE.Resources.ShippingTypeIsEmpty
-        ElseIf Doc.ShippingType.Inlist(WayBillTransportTypes.Dispatch, WayBillTransportTypes.Transfer) Then
+        ElseIf Doc.ShippingType.Inlist(GEConst.ShippingTypes.Distribution, GEConst.ShippingTypes.InternalShipping) Then
             errorStr = Core.GE.Resources.ShippingTypeNotSupportForRS
-        ElseIf Doc.ShippingType = CStr(WayBillTransportTypes.Car) AndAlso Doc.TransportType = CStr(WayBillTransportTypes2.Activity) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
+        ElseIf Doc.ShippingType = CStr(GEConst.ShippingTypes.SupplyWithShipping) AndAlso Doc.TransportType = CStr(GEConst.TransportTypes.Cars) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
             errorStr = Core.GE.Resources.ShippingCostTypeIsRequired
-        ElseIf Doc.ShippingType = CStr(WayBillTransportTypes.Walking) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingAddressStart) Then
+        ElseIf Doc.ShippingType = CStr(GEConst.ShippingTypes.SupplyWithOutShipping) AndAlso String.IsNullOrWhiteSpace(Doc.ShippingAddressStart) Then
             errorStr = Core.GE.Resources.ShippingAddressStartIsRequired
         ElseIf Doc.VATType = "1" Then
             errorStr = Core.GE.Resources.InvalidVATType

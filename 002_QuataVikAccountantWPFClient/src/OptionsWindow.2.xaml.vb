@@ -337,7 +337,7 @@ Partial Public Class OptionsWindow
     Function InitGeneralList() As Dictionary(Of Short, String)
         Return New Dictionary(Of Short, String) From {
                 {BusinessObjects.ParamManager.IgnoreEntrSumZeroID, BusinessObjects.Resources.Resources.OptionsIgnoreEntrZeroSum},
-                {ParamCodes.FilterAccPart, BusinessObjects.Resources.Resources.OptionsFilterAccPart},
+                {BusinessObjects.ParamManager.FilterOnAccPartID, BusinessObjects.Resources.Resources.OptionsFilterAccPart},
                 {BusinessObjects.ParamManager.CheckEntriesCorrID, BusinessObjects.Resources.Resources.OptionsCheckEntriesCorr},
                 {BusinessObjects.ParamManager.CheckSyntheticSubAccountCodeID, BusinessObjects.Resources.Resources.OptionCheckSyntheticSubAccountCode},
                 {BusinessObjects.ParamManager.CopyDocumentEntriesID, BusinessObjects.Resources.Resources.CopyDocumentEntries},
@@ -346,7 +346,7 @@ Partial Public Class OptionsWindow
                 {BusinessObjects.ParamManager.AllowDiscountInPurchaseID, BusinessObjects.Resources.Resources.AllowDiscountInPurchase},
                 {ParamCodes.OptionGroupReRecord, Core.Resources.OptionGroupReRecord},
                 {BusinessObjects.ParamManager.ShowPartnerTaxCodeID, Core.Resources.ShowPartnerTaxCode},
-                {ParamCodes.ImportExchangeRatesOnLogin, GE.Resources.ImportExchangeRatesOnLogin}
+                {BusinessObjects.ParamManager.ImportExchangeRatesID, GE.Resources.ImportExchangeRatesOnLogin}
             }
     End Function
 

@@ -116,7 +116,7 @@ Partial Module modDocumentWindow
                     ' name. The free-text caption is used only for ttOther.
                     If eWayBill.TransportType <> 0 Then
                         .TransportType = eWayBill.TransportType.ToString
-                        If eWayBill.TransportType = eWayBills.TransportTypes.ttOther Then
+                        If eWayBill.TransportType = GEConst.TransportTypes.Other Then
                             .TransportOtherCaption = eWayBill.TransportText.Trim
                         End If
                     Else
@@ -252,7 +252,7 @@ Partial Module modDocumentWindow
                 .ShippingType = eWayBill.Type.ToString
                 If eWayBill.TransportType <> 0 Then
                     .TransportType = eWayBill.TransportType.ToString
-                    If eWayBill.TransportType = eWayBills.TransportTypes.ttOther Then
+                    If eWayBill.TransportType = GEConst.TransportTypes.Other Then
                         .TransportOtherCaption = eWayBill.TransportText.Trim
                     End If
                 Else

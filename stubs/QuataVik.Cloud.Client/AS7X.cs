@@ -1,5 +1,6 @@
 // Stand-in for QuataVik.Cloud.Client.AS7X: the licence, token and update calls of the vendor's
-// cloud client. Every token and certificate request is refused; no update is ever available.
+// cloud client. Every token, certificate and key registration request is refused (no licence token is held
+// for any key); no update is ever available.
 using System;
 
 namespace QuataVik.Cloud.Client.AS7X
@@ -25,6 +26,26 @@ namespace QuataVik.Cloud.Client.AS7X
         {
             throw new RESTException(403, "The licence service refused the certificate upload.");
         }
+
+        /// <summary>No licence token is held for any key: the answer is always empty.</summary>
+        public string GetAppLicenseToken(string keySerialNumber)
+        {
+            return string.Empty;
+        }
+
+        /// <summary>Always refused: no key is registered.</summary>
+        public void RegisterKey(KeyRegistrationRequest request)
+        {
+            throw new RESTException(403, "The licence service refused the key registration.");
+        }
+    }
+
+    public class KeyRegistrationRequest
+    {
+        public string KeySerialNumber { get; set; }
+        public string KeyInfo { get; set; }
+        public int Application { get; set; }
+        public int Localization { get; set; }
     }
 
     public class UpdateRequest

@@ -107,7 +107,7 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 
 		' Sign-in is checked once before any import starts. If it is refused, the dialog stays
 		' open.
-		If Not Main.EnsureTBCAuthenticationCompleted(TBCDialogMode.LoginPassword) Then
+		If Not Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.LoginPassword) Then
 			args.isValid = False
 			Exit Sub
 		End If
@@ -182,20 +182,20 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 			Select Case ex.Code.Name
 				Case "CREDENTIALS_MUST_BE_CHANGED"
 					UI.MessageBox.Show(Resources.IBLoginFailedMustChangePassword, Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
-					If Main.EnsureTBCAuthenticationCompleted(TBCDialogMode.ChangePassword) Then
+					If Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.ChangePassword) Then
 						ImportTransactions(DateBegin, DateEnd, Account, CurrCode)
 					Else
 						CanceledByUser = True
 					End If
 				Case "INCORRECT_CREDENTIALS"
 					UI.MessageBox.Show(Resources.IBLoginFailedInvalidUsernamePassword, Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
-					If Main.EnsureTBCAuthenticationCompleted(TBCDialogMode.LoginPassword) Then
+					If Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.LoginPassword) Then
 						ImportTransactions(DateBegin, DateEnd, Account, CurrCode)
 					Else
 						CanceledByUser = True
 					End If
 				Case "OTP_FAILED"
-					If Main.EnsureTBCAuthenticationCompleted(TBCDialogMode.RequestToken) Then
+					If Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.RequestToken) Then
 						ImportTransactions(DateBegin, DateEnd, Account, CurrCode)
 					Else
 						CanceledByUser = True

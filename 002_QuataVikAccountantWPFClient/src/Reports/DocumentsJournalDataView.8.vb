@@ -23,7 +23,7 @@ Namespace Reports
             Dim RepeatedCodeErrorMessage = ""
             ' Internal storage shipping always activates and closes. This must run before
             ' ActionName is picked, so the report and the log name the close action.
-            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.ShippingTypes.InternalStorageShipping) Then
+            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.GEConst.ShippingTypes.SupplyWithOutShipping) Then
                 IsAlsoClose = True
             End If
             ActionName = If(IsAlsoClose, Core.GE.Resources.ExportWayBillToRSGEActivateAndClose, Core.GE.Resources.ExportWayBillToRSGEActivate)
@@ -37,17 +37,17 @@ Namespace Reports
                 AddMessageToRepViewer(repViewer, ActionName, Core.GE.Resources.ShippingTypeIsEmpty, Doc)
                 Exit Sub
             End If
-            If StringExtension.Inlist(DirectCast(Doc, MTInvoiceRetailGE).ShippingType, CStr(Core.GE.Common.ShippingTypes.ViaCentralStorageShipping), CStr(Core.GE.Common.ShippingTypes.BetweenNonCentralShipping)) Then
+            If StringExtension.Inlist(DirectCast(Doc, MTInvoiceRetailGE).ShippingType, CStr(Core.GE.Common.GEConst.ShippingTypes.Distribution), CStr(Core.GE.Common.GEConst.ShippingTypes.InternalShipping)) Then
                 AddMessageToRepViewer(repViewer, ActionName, Core.GE.Resources.ShippingTypeNotSupportForRS, Doc)
                 Exit Sub
             End If
-            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.ShippingTypes.CitiesShipping) AndAlso
-                DirectCast(Doc, MTInvoiceRetailGE).TransportType = CStr(Core.GE.Common.TransportTypes.Auto) AndAlso
+            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.GEConst.ShippingTypes.SupplyWithShipping) AndAlso
+                DirectCast(Doc, MTInvoiceRetailGE).TransportType = CStr(Core.GE.Common.GEConst.TransportTypes.Cars) AndAlso
                 String.IsNullOrWhiteSpace(DirectCast(Doc, MTInvoiceRetailGE).ShippingCostsType) Then
                 AddMessageToRepViewer(repViewer, ActionName, Core.GE.Resources.ShippingCostTypeIsRequired, Doc)
                 Exit Sub
             End If
-            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.ShippingTypes.InternalStorageShipping) AndAlso
+            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.GEConst.ShippingTypes.SupplyWithOutShipping) AndAlso
                 String.IsNullOrWhiteSpace(DirectCast(Doc, MTInvoiceRetailGE).ShippingAddressStart) Then
                 AddMessageToRepViewer(repViewer, ActionName, Core.GE.Resources.ShippingAddressStartIsRequired, Doc)
                 Exit Sub
@@ -77,7 +77,7 @@ Namespace Reports
             Dim ShippingStartDate As Date
             Dim SaveResult As Core.GE.eWayBills.WayBillSaveResult
             ' With internal storage shipping, no start date from the document is sent.
-            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType <> CStr(Core.GE.Common.ShippingTypes.InternalStorageShipping) Then
+            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType <> CStr(Core.GE.Common.GEConst.ShippingTypes.SupplyWithOutShipping) Then
                 If DirectCast(Doc, MTInvoiceRetailGE).ShippingStartDate.HasValue Then
                     ShippingStartDate = DirectCast(Doc, MTInvoiceRetailGE).ShippingStartDate.Value
                     ' A time made only of blanks around the colon counts as no time. The current
@@ -331,17 +331,17 @@ Namespace Reports
                 AddMessageToRepViewer(repViewer, Core.GE.Resources.ExportWayBillToRSGECorrect, Core.GE.Resources.ShippingTypeIsEmpty, Doc)
                 Exit Sub
             End If
-            If StringExtension.Inlist(DirectCast(Doc, MTInvoiceRetailGE).ShippingType, CStr(Core.GE.Common.ShippingTypes.ViaCentralStorageShipping), CStr(Core.GE.Common.ShippingTypes.BetweenNonCentralShipping)) Then
+            If StringExtension.Inlist(DirectCast(Doc, MTInvoiceRetailGE).ShippingType, CStr(Core.GE.Common.GEConst.ShippingTypes.Distribution), CStr(Core.GE.Common.GEConst.ShippingTypes.InternalShipping)) Then
                 AddMessageToRepViewer(repViewer, Core.GE.Resources.ExportWayBillToRSGECorrect, Core.GE.Resources.ShippingTypeNotSupportForRS, Doc)
                 Exit Sub
             End If
-            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.ShippingTypes.CitiesShipping) AndAlso
-                DirectCast(Doc, MTInvoiceRetailGE).TransportType = CStr(Core.GE.Common.TransportTypes.Auto) AndAlso
+            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.GEConst.ShippingTypes.SupplyWithShipping) AndAlso
+                DirectCast(Doc, MTInvoiceRetailGE).TransportType = CStr(Core.GE.Common.GEConst.TransportTypes.Cars) AndAlso
                 String.IsNullOrWhiteSpace(DirectCast(Doc, MTInvoiceRetailGE).ShippingCostsType) Then
                 AddMessageToRepViewer(repViewer, Core.GE.Resources.ExportWayBillToRSGECorrect, Core.GE.Resources.ShippingCostTypeIsRequired, Doc)
                 Exit Sub
             End If
-            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.ShippingTypes.InternalStorageShipping) AndAlso
+            If DirectCast(Doc, MTInvoiceRetailGE).ShippingType = CStr(Core.GE.Common.GEConst.ShippingTypes.SupplyWithOutShipping) AndAlso
                 String.IsNullOrWhiteSpace(DirectCast(Doc, MTInvoiceRetailGE).ShippingAddressStart) Then
                 AddMessageToRepViewer(repViewer, Core.GE.Resources.ExportWayBillToRSGECorrect, Core.GE.Resources.ShippingAddressStartIsRequired, Doc)
                 Exit Sub
