@@ -8,7 +8,13 @@ using Microsoft.Office.Core;
 
 namespace Microsoft.Office.Interop.Excel
 {
-    public class Application
+    /// <summary>What every Application answers, itself included as its own Application.</summary>
+    public abstract class _Application
+    {
+        public Application Application { get { return (Application)this; } }
+    }
+
+    public class Application : _Application
     {
         private XlCalculation calculation = XlCalculation.xlCalculationAutomatic;
 
@@ -39,6 +45,23 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public Range Union(Range Arg1, Range Arg2) { return Arg1.Union(Arg2); }
+
+        /// <summary>The installed add-ins; an instance made here loads none.</summary>
+        public AddIns AddIns { get; } = new AddIns();
+        public bool Visible { get; set; }
+
+        /// <summary>What Select picked last.</summary>
+        public object Selection { get; internal set; }
+
+        /// <summary>The range that Copy put on the clipboard, while in copy mode.</summary>
+        internal Range Clipboard;
+
+        /// <summary>xlCopy while a copied range waits; setting False empties the clipboard.</summary>
+        public object CutCopyMode
+        {
+            get { return Clipboard == null ? (object)false : XlCutCopyMode.xlCopy; }
+            set { if (!Convert.ToBoolean(value)) Clipboard = null; }
+        }
 
         // The settings of the last Find, which FindNext repeats.
         internal object FindWhat;
@@ -73,6 +96,35 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public IEnumerator GetEnumerator() { return items.GetEnumerator(); }
+
+        /// <summary>Opens a file that SaveAs wrote (a cell a line: address, a tab, then its formula or constant); it becomes the active workbook.</summary>
+        public Workbook Open(string Filename)
+        {
+            var wb = new Workbook(application, System.IO.Path.GetFileName(Filename)) { FullName = Filename };
+            var ws = (Worksheet)wb.Worksheets[1];
+            foreach (string line in System.IO.File.ReadAllLines(Filename))
+            {
+                int tab = line.IndexOf('\t');
+                if (tab < 0 || !Area.IsCell(line.Substring(0, tab))) throw new System.IO.InvalidDataException("Not a workbook file: " + Filename);
+                ws.Range(line.Substring(0, tab)).Formula = line.Substring(tab + 1);
+            }
+            items.Add(wb);
+            Active = wb;
+            return wb;
+        }
+    }
+
+    public class AddIn
+    {
+        public string Name { get; set; }
+        public bool Installed { get; set; }
+    }
+
+    public class AddIns : IEnumerable
+    {
+        private readonly List<AddIn> items = new List<AddIn>();
+        public int Count { get { return items.Count; } }
+        public IEnumerator GetEnumerator() { return items.GetEnumerator(); }
     }
 
     public class Workbook
@@ -92,6 +144,23 @@ namespace Microsoft.Office.Interop.Excel
         public bool IsAddin { get; set; }
 
         public void Activate() { Application.Workbooks.Active = this; }
+
+        /// <summary>The file it was opened from or saved to.</summary>
+        public string FullName { get; internal set; }
+
+        /// <summary>
+        /// Writes the first sheet's cells, a line each: the address, a tab, then the formula or constant. The format
+        /// number is taken as given; the file is always written this way.
+        /// </summary>
+        public void SaveAs(string Filename, object FileFormat = null)
+        {
+            var lines = new List<string>();
+            foreach (Cell cell in ((Worksheet)Worksheets[1]).CellsInOrder().Select(c => c.Value))
+                if (!cell.IsEmpty) lines.Add(cell.AsRange().Address.Replace("$", "") + "\t" + cell.FormulaText);
+            System.IO.File.WriteAllLines(Filename, lines);
+            FullName = Filename;
+            Name = System.IO.Path.GetFileName(Filename);
+        }
 
         /// <summary>
         /// The files that the formulas of every sheet link to (a 1-based array), or null when there is none. Only Type 1,
@@ -154,6 +223,7 @@ namespace Microsoft.Office.Interop.Excel
     public class Worksheet
     {
         internal readonly SortedDictionary<Tuple<int, int>, Cell> cells = new SortedDictionary<Tuple<int, int>, Cell>();
+        internal readonly Dictionary<int, string> ColumnFormats = new Dictionary<int, string>();
 
         internal Worksheet(Workbook workbook, string name)
         {
@@ -184,6 +254,12 @@ namespace Microsoft.Office.Interop.Excel
                 return new Range(this, new Area(used.Min(k => k.Item1), used.Min(k => k.Item2), used.Max(k => k.Item1), used.Max(k => k.Item2)));
             }
         }
+
+        /// <summary>Every row of the sheet; Rows(n) picks one.</summary>
+        public Range Rows { get { return new Range(this, new Area(1, 1, 1048576, 16384)) { Kind = RangeKind.Rows }; } }
+
+        /// <summary>Every column of the sheet; Columns(n) picks one.</summary>
+        public Range Columns { get { return new Range(this, new Area(1, 1, 1048576, 16384)) { Kind = RangeKind.Columns }; } }
 
         /// <summary>Every cell of the sheet; Cells(row, column) picks one.</summary>
         public Range Cells { get { return new Range(this, new Area(1, 1, 1048576, 16384)); } }

@@ -12,6 +12,28 @@ namespace Microsoft.Office.Interop.Excel
         xlLinkTypeExcelLinks = 1
     }
 
+    public enum XlDirection
+    {
+        xlDown = -4121,
+        xlToLeft = -4159,
+        xlToRight = -4161,
+        xlUp = -4162
+    }
+
+    public enum XlLineStyle
+    {
+        xlContinuous = 1,
+        xlDash = -4115,
+        xlDot = -4118,
+        xlLineStyleNone = -4142
+    }
+
+    public enum XlCutCopyMode
+    {
+        xlCopy = 1,
+        xlCut = 2
+    }
+
     public enum XlCalculation
     {
         xlCalculationAutomatic = -4105,

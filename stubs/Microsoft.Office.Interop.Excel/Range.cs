@@ -21,6 +21,9 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         internal Area First { get { return Areas[0]; } }
+
+        /// <summary>Whether Count and Item(n) go by cells, rows or columns.</summary>
+        internal RangeKind Kind;
         private Cell FirstCell { get { return Sheet.CellAt(First.Row1, First.Col1, false); } }
 
         public Application Application { get { return Sheet.Application; } }
@@ -89,6 +92,105 @@ namespace Microsoft.Office.Interop.Excel
                 return new Range(Sheet, new Area(r, c, r, c));
             }
         }
+
+        /// <summary>The first row and column of the range.</summary>
+        public int Row { get { return First.Row1; } }
+        public int Column { get { return First.Col1; } }
+
+        public Range Rows { get { return new Range(Sheet, Areas.ToArray()) { Kind = RangeKind.Rows }; } }
+        public Range Columns { get { return new Range(Sheet, Areas.ToArray()) { Kind = RangeKind.Columns }; } }
+
+        /// <summary>The rows, the columns or the cells of the first block, as the range was taken.</summary>
+        public int Count
+        {
+            get
+            {
+                int rows = First.Row2 - First.Row1 + 1, cols = First.Col2 - First.Col1 + 1;
+                return Kind == RangeKind.Rows ? rows : Kind == RangeKind.Columns ? cols : rows * cols;
+            }
+        }
+
+        /// <summary>The n-th row, column or cell (row by row) of the first block, counted from 1.</summary>
+        public Range this[object Index]
+        {
+            get
+            {
+                Area a = First;
+                int i = Convert.ToInt32(Index) - 1;
+                if (Kind == RangeKind.Rows) return new Range(Sheet, new Area(a.Row1 + i, a.Col1, a.Row1 + i, a.Col2)) { Kind = RangeKind.Rows };
+                if (Kind == RangeKind.Columns) return new Range(Sheet, new Area(a.Row1, a.Col1 + i, a.Row2, a.Col1 + i)) { Kind = RangeKind.Columns };
+                int width = a.Col2 - a.Col1 + 1, r = a.Row1 + i / width, c = a.Col1 + i % width;
+                return new Range(Sheet, new Area(r, c, r, c));
+            }
+        }
+
+        /// <summary>Empties the values and formulas; formats stay.</summary>
+        public object ClearContents()
+        {
+            foreach (Cell c in AllCells(false).ToList()) { c.Value = null; c.Formula = null; c.Array = null; }
+            return true;
+        }
+
+        public Font Font { get { return new Font(this); } }
+        public Borders Borders { get { return new Borders(this); } }
+
+        /// <summary>
+        /// The format of the first cell, else of its column ("General" when none). Set on whole columns it is kept
+        /// for the columns, otherwise for each cell.
+        /// </summary>
+        public object NumberFormat
+        {
+            get
+            {
+                string f = FirstCell == null ? null : FirstCell.NumberFormat;
+                if (f == null) Sheet.ColumnFormats.TryGetValue(First.Col1, out f);
+                return f ?? "General";
+            }
+            set
+            {
+                foreach (Area a in Areas)
+                    if (a.Row1 == 1 && a.Row2 == 1048576)
+                        for (int c = a.Col1; c <= a.Col2; c++) Sheet.ColumnFormats[c] = Convert.ToString(value);
+                    else
+                        foreach (Cell c in new Range(Sheet, a).AllCells(true)) c.NumberFormat = Convert.ToString(value);
+            }
+        }
+
+        public object Select()
+        {
+            Sheet.Activate();
+            Application.Selection = this;
+            return true;
+        }
+
+        /// <summary>Puts the range on the clipboard for the next Insert (copy mode).</summary>
+        public object Copy()
+        {
+            Application.Clipboard = this;
+            return true;
+        }
+
+        /// <summary>
+        /// Moves the cells at and below the first block, in its columns, down by its height (the only shift made here)
+        /// and, in copy mode, fills the freed block with the copied cells.
+        /// </summary>
+        public object Insert(object Shift = null, object CopyOrigin = null)
+        {
+            Area a = First;
+            int n = a.Row2 - a.Row1 + 1;
+            Range copied = Application.Clipboard;
+            var pattern = copied == null ? new List<Cell>() : copied.AllCells(false).Select(c => c.Clone(c.Row - copied.First.Row1, c.Col - copied.First.Col1)).ToList();
+            var moved = Sheet.CellsInOrder().Select(kv => kv.Value).Where(c => c.Row >= a.Row1 && c.Col >= a.Col1 && c.Col <= a.Col2).ToList();
+            foreach (Cell c in moved) Sheet.cells.Remove(Tuple.Create(c.Row, c.Col));
+            foreach (Cell c in moved) Sheet.cells[Tuple.Create(c.Row + n, c.Col)] = c.Clone(c.Row + n, c.Col);
+            foreach (Cell c in pattern)
+                if (c.Row < n && a.Contains(a.Row1 + c.Row, a.Col1 + c.Col))
+                    Sheet.cells[Tuple.Create(a.Row1 + c.Row, a.Col1 + c.Col)] = c.Clone(a.Row1 + c.Row, a.Col1 + c.Col);
+            return true;
+        }
+
+        /// <summary>Widths are not kept here, so there is nothing to fit.</summary>
+        public object AutoFit() { return true; }
 
         /// <summary>Calculates the formulas of the range, row by row.</summary>
         public object Calculate()
@@ -177,6 +279,15 @@ namespace Microsoft.Office.Interop.Excel
         internal string Formula;
         internal bool Locked;
         internal Area Array;
+        internal bool Bold;
+        internal string NumberFormat;
+        internal object LineStyle;
+
+        /// <summary>A copy of the cell's content and formats placed at another row and column.</summary>
+        internal Cell Clone(int row, int col)
+        {
+            return new Cell(Sheet, row, col) { Value = Value, Formula = Formula, Locked = Locked, Bold = Bold, NumberFormat = NumberFormat, LineStyle = LineStyle };
+        }
 
         internal bool IsEmpty { get { return Formula == null && (Value == null || "".Equals(Value)); } }
         internal string FormulaText { get { return Formula ?? Text(Value); } }
@@ -210,6 +321,33 @@ namespace Microsoft.Office.Interop.Excel
             if (v == null) return "";
             if (v is bool) return (bool)v ? "TRUE" : "FALSE";
             return Convert.ToString(v, CultureInfo.InvariantCulture);
+        }
+    }
+
+    internal enum RangeKind { Cells, Rows, Columns }
+
+    public class Font
+    {
+        private readonly Range range;
+        internal Font(Range range) { this.range = range; }
+
+        public object Bold
+        {
+            get { Cell c = range.Sheet.CellAt(range.Row, range.Column, false); return c != null && c.Bold; }
+            set { foreach (Range cell in range) range.Sheet.CellAt(cell.Row, cell.Column, true).Bold = Convert.ToBoolean(value); }
+        }
+    }
+
+    public class Borders
+    {
+        private readonly Range range;
+        internal Borders(Range range) { this.range = range; }
+
+        /// <summary>The line of every cell's edges in the range (xlLineStyleNone when none was set).</summary>
+        public object LineStyle
+        {
+            get { Cell c = range.Sheet.CellAt(range.Row, range.Column, false); return c == null || c.LineStyle == null ? XlLineStyle.xlLineStyleNone : c.LineStyle; }
+            set { foreach (Range cell in range) range.Sheet.CellAt(cell.Row, cell.Column, true).LineStyle = value; }
         }
     }
 
