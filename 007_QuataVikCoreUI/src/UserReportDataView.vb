@@ -573,7 +573,7 @@ Public Class UserReportDataView
                 Dim rc As Integer = c
 
                 If showCaption Then
-                    .Cells(rr, rc) = mCaption
+                    .Cells(rr, rc).Value = mCaption
 
                     .Cells(rr, rc).Font.Bold = True
                     ' The title's bold spans the width of all exported columns.
@@ -677,7 +677,7 @@ Public Class UserReportDataView
 
                             ' Interop takes the raw value object, so the cell type follows the
                             ' .NET value.
-                            .Cells(rIndex, rc + cIndex) = rows(i)(dvp1.Name)
+                            .Cells(rIndex, rc + cIndex).Value = rows(i)(dvp1.Name)
                             cIndex += 1
                         End If
                     Next
@@ -724,7 +724,7 @@ Public Class UserReportDataView
                             ' The footer sums the data rows from rstart down to the row above the
                             ' footer. The address comes back absolute, so data in rows 5 to 8 of
                             ' column C gives the footer cell in C9 the formula =Sum($C$5:$C$8).
-                            Dim r2 As String = sr.Range(sr.Cells(rstart, rc + cIndex), sr.Cells(rIndex - 1, rc + cIndex)).Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1)
+                            Dim r2 As String = sr.Range(sr.Cells(rstart, rc + cIndex), sr.Cells(rIndex - 1, rc + cIndex)).Address
                             ranf.Formula = "=Sum(" + r2 + ")"
                         End If
                         cIndex += 1
