@@ -145,7 +145,7 @@ Partial Public Class MTInvoiceGEWindow
                             ' that were sent.
                             wayBill = wayBillsClient.LoadWayBillByNumber(savedResult.WayBillNumber)
                             InheritFromRSWayBillToInvoice(wayBill, MyBase.Doc, PrintWayBill)
-                            Doc.RSWayBillStatus = RSWayBillStatuses.WayBillCreatedOnServer
+                            Doc.RSWayBillStatus = RSWayBillStatuses.OnTheWay
                             Doc.Store(New StoreRequest With {.DocLogComment = comment})
                         Else
                             savedResult.ThrowException()
@@ -285,7 +285,7 @@ Partial Public Class MTInvoiceGEWindow
             errorStr = Core.GE.Resources.DocumentMustBeSavedNotDraft
         ElseIf String.IsNullOrWhiteSpace(Doc.WayBillN) Then
             errorStr = Core.GE.Resources.WayBillMustBeActivate
-        ElseIf Doc.RSWayBillState <> RSWayBillStates.Activated Then
+        ElseIf Doc.RSWayBillState <> RSWayBillStates.ActiveState Then
             errorStr = Core.GE.Resources.WayBillIsNotActivatedState
         End If
         If String.IsNullOrWhiteSpace(errorStr) Then
@@ -320,7 +320,7 @@ Partial Public Class MTInvoiceGEWindow
                             ' Uses CloseDate.Value without a check. If the service returns no
                             ' close date, this throws and the Catch reloads the document.
                             Doc.ClosedTime = Microsoft.VisualBasic.Right(Format(wayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
-                            Doc.RSWayBillState = RSWayBillStates.Closed
+                            Doc.RSWayBillState = RSWayBillStates.ClosedState
                             Doc.Store(New StoreRequest With {.DocLogComment = comment})
                         Else
                             Throw New Core.ASException("UnKnown Error.")

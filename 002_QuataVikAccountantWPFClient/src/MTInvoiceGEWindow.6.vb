@@ -85,10 +85,10 @@ Partial Public Class MTInvoiceGEWindow
 							' Otherwise it is only created, whatever the checkbox said.
 							If invoice.Number > 0 Then
 								Doc.InvoiceN &= " " & invoice.Number.ToString
-								Doc.RSInvoiceState = RSInvoiceStates.RSInvoiceSent
+								Doc.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
 								msgStr2 = QUATAVIK.Core.GE.Resources.RSCreateInvoiceAndSendBuyer
 							Else
-								Doc.RSInvoiceState = RSInvoiceStates.RSInvoiceCreated
+								Doc.RSInvoiceState = RSInvoiceStates.CreatedState
 								msgStr2 = QuataVik.Core.Resources.RSCreateInvoice
 							End If
 							Doc.Store(New StoreRequest With {.DocLogComment = msgStr2})
@@ -126,7 +126,7 @@ Partial Public Class MTInvoiceGEWindow
 					Dim sense As eInvoicing.InvoiceStoreStatus = client.StoreInvoice(invoice, True)
 					' Both the status and a Nothing Errors list are required. The id is read
 					' from the same invoice object that was passed to StoreInvoice.
-					If sense = eInvoicing.InvoiceStoreStatus.Success AndAlso invoice.Errors Is Nothing Then
+					If sense = eInvoicing.InvoiceStoreStatus.Successed AndAlso invoice.Errors Is Nothing Then
 						id = invoice.Id
 						Doc.InvoiceID = id.ToString
 						If Not String.IsNullOrWhiteSpace(Doc.WayBillID) Then
@@ -143,10 +143,10 @@ Partial Public Class MTInvoiceGEWindow
 						Doc.InvoiceN = invoice.Series.Trim
 						If invoice.Number > 0 Then
 							Doc.InvoiceN &= " " & invoice.Number.ToString
-							Doc.RSInvoiceState = RSInvoiceStates.RSInvoiceSent
+							Doc.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
 							msgStr2 = QUATAVIK.Core.GE.Resources.RSCreateInvoiceAndSendBuyer
 						Else
-							Doc.RSInvoiceState = RSInvoiceStates.RSInvoiceCreated
+							Doc.RSInvoiceState = RSInvoiceStates.CreatedState
 							msgStr2 = QuataVik.Core.Resources.RSCreateInvoice
 						End If
 						Doc.Store(New StoreRequest With {.DocLogComment = msgStr2})
@@ -213,11 +213,11 @@ Partial Public Class MTInvoiceGEWindow
 						Dim invoice As eInvoicing.Invoce = client.GetInvoice(id, False, False)
 						If invoice Is Nothing Then
 							Throw New ASException(QUATAVIK.Core.GE.Resources.InvoiceDocumentAbsentInRSGE)
-						ElseIf invoice.Status = InvoiceStatusEnum.Canceled Then
+						ElseIf invoice.Status = eInvoicing.InvoiceStatus.Canceled Then
 							Throw New ASException(QUATAVIK.Core.GE.Resources.DocumentIsCanceled)
-						ElseIf invoice.Status = InvoiceStatusEnum.Deleted Then
+						ElseIf invoice.Status = eInvoicing.InvoiceStatus.Deleted Then
 							Throw New ASException(QUATAVIK.Core.GE.Resources.DocumentIsDeleted)
-						ElseIf invoice.Status <> InvoiceStatusEnum.Created Then
+						ElseIf invoice.Status <> eInvoicing.InvoiceStatus.Draft Then
 							Throw New ASException(QUATAVIK.Core.GE.Resources.DocumentIsNotCreatedState)
 						Else
 							client.ChangeInvoiceStatus(id, eInvoicing.InvoiceStatus.Sent)
@@ -227,7 +227,7 @@ Partial Public Class MTInvoiceGEWindow
 							' still replaced by the series and the log entry is stored.
 							If invoice.Number > 0 Then
 								Doc.InvoiceN = Doc.InvoiceN & " " & invoice.Number.ToString
-								Doc.RSInvoiceState = RSInvoiceStates.RSInvoiceSent
+								Doc.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
 							End If
 							Doc.Store(New StoreRequest With {.DocLogComment = msgStr2})
 						End If

@@ -135,7 +135,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                                 ' the invoice takes the values the service assigned.
                                 wayBill = client.LoadWayBillByNumber(saveResult.WayBillNumber)
                                 InheritFromRSWayBillToInvoice(wayBill, Doc, IsAlsoClose)
-                                Doc.RSWayBillStatus = RSWayBillStatuses.Active
+                                Doc.RSWayBillStatus = RSWayBillStatuses.OnTheWay
                                 Doc.Store(New StoreRequest With {.DocLogComment = LogComment})
                             Else
                                 saveResult.ThrowException()
@@ -260,7 +260,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 message = Core.GE.Resources.DocumentMustBeSavedNotDraft
             ElseIf String.IsNullOrWhiteSpace(Doc.WayBillN) Then
                 message = Core.GE.Resources.WayBillMustBeActivate
-            ElseIf Doc.RSWayBillState <> RSWayBillStates.Activate Then
+            ElseIf Doc.RSWayBillState <> RSWayBillStates.ActiveState Then
                 message = Core.GE.Resources.WayBillIsNotActivatedState
             End If
 
@@ -295,7 +295,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                                 End If
                                 Doc.ClosedDate = wayBill.CloseDate
                                 Doc.ClosedTime = Right(Format(wayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
-                                Doc.RSWayBillState = RSWayBillStates.Close
+                                Doc.RSWayBillState = RSWayBillStates.ClosedState
                                 Doc.Store(New StoreRequest With {.DocLogComment = LogComment})
                             Else
                                 Throw New ASException("UnKnown Error.")

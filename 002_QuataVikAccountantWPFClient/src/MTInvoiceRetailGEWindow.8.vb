@@ -122,10 +122,10 @@ Partial Public Class MTInvoiceRetailGEWindow
               ' space.
               If Invoice.Number > 0 Then
                 Doc.InvoiceN = Doc.InvoiceN & " " & Invoice.Number.ToString()
-                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.RSCreatedAndSentInvoice
+                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
                 InvoiceOperationName = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
               Else
-                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.RSCreatedInvoice
+                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.CreatedState
                 InvoiceOperationName = Core.Resources.RSCreateInvoice
               End If
               CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
@@ -168,7 +168,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             BOS.BeginTrans()
             CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.StoreOnly})
             Dim Res As eInvoicing.InvoiceStoreStatus = ws.StoreInvoice(Invoice, True)
-            If Res = eInvoicing.InvoiceStoreStatus.Successfully Then
+            If Res = eInvoicing.InvoiceStoreStatus.Successed Then
               ' Invoice.Id is read only after StoreInvoice reports success, and it becomes the
               ' stored invoice id.
               InvoiceState = Invoice.Id
@@ -189,10 +189,10 @@ Partial Public Class MTInvoiceRetailGEWindow
               Doc.InvoiceN = Invoice.Series.Trim()
               If Invoice.Number > 0 Then
                 Doc.InvoiceN = Doc.InvoiceN & " " & Invoice.Number.ToString()
-                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.RSCreatedAndSentInvoice
+                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
                 InvoiceOperationName = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
               Else
-                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.RSCreatedInvoice
+                Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.CreatedState
                 InvoiceOperationName = Core.Resources.RSCreateInvoice
               End If
               CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
@@ -243,7 +243,7 @@ Partial Public Class MTInvoiceRetailGEWindow
     ElseIf Doc.BaseISN <> Nothing AndAlso
          Not Doc.BaseISN = Guid.Empty Then
       ErrorStr = String.Format(Accountant.BusinessObjects.Resources.ExistDocumentByBaseISN, Core.Resources.Invoice)
-    ElseIf CType(Me.Doc, MTInvoiceRetail).RSInvoiceState > Core.GE.Common.RSInvoiceStates.RSCreatedInvoice Then
+    ElseIf CType(Me.Doc, MTInvoiceRetail).RSInvoiceState > Core.GE.Common.RSInvoiceStates.CreatedState Then
       ErrorStr = Core.GE.Resources.DocAlreadySendInvoice
     End If
 
@@ -286,7 +286,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             ' Without a number the state stays as it was, but the send is still logged.
             If Invoice.Number > 0 Then
               Doc.InvoiceN = Doc.InvoiceN & " " & Invoice.Number.ToString()
-              Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.RSCreatedAndSentInvoice
+              Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
             End If
             CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
 

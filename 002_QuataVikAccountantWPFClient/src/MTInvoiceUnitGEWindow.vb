@@ -481,9 +481,9 @@ Public Class MTInvoiceUnitGEWindow
 									' leaves _InvoiceID at 0. That ends in the "UnKnown
 									' Error." exception below.
 									Dim _StoreInvoiceActionResult As eInvoicing.InvoiceStoreStatus = client.StoreInvoice(_Invoice, True)
-									If _StoreInvoiceActionResult = eInvoicing.InvoiceStoreStatus.CreateSuccess Then
+									If _StoreInvoiceActionResult = eInvoicing.InvoiceStoreStatus.Successed Then
 										_InvoiceID = _Invoice.Id
-									ElseIf _StoreInvoiceActionResult = eInvoicing.InvoiceStoreStatus.ItemsFailed Then
+									ElseIf _StoreInvoiceActionResult = eInvoicing.InvoiceStoreStatus.GoodsFailed Then
 										Throw New ASException("Goods failed Error")
 									End If
 								End If
@@ -512,10 +512,10 @@ Public Class MTInvoiceUnitGEWindow
 									' counts as Confirmed, even if sending was not requested.
 									If invoice.Number > 0 Then
 										Doc.InvoiceN &= " " & invoice.Number.ToString
-										Doc.RSInvoiceState = QuataVik.Core.GE.Common.RSInvoiceStates.Confirmed
+										Doc.RSInvoiceState = QuataVik.Core.GE.Common.RSInvoiceStates.SendedToBuyerState
 										_RSDialogCaption = QuataVik.Core.GE.Resources.RSCreateInvoiceAndSendBuyer
 									Else
-										Doc.RSInvoiceState = QuataVik.Core.GE.Common.RSInvoiceStates.NotConfirmed
+										Doc.RSInvoiceState = QuataVik.Core.GE.Common.RSInvoiceStates.CreatedState
 										_RSDialogCaption = QuataVik.Core.Resources.RSCreateInvoice
 									End If
 
@@ -563,7 +563,7 @@ Public Class MTInvoiceUnitGEWindow
 				_Error = QuataVik.Core.GE.Resources.DocumentMustBeSavedNotDraft
 			ElseIf String.IsNullOrWhiteSpace(Doc.InvoiceID) Then
 				_Error = QuataVik.Core.GE.Resources.DocIsNotCreateInvoice
-			ElseIf Doc.RSInvoiceState > QuataVik.Core.GE.Common.RSInvoiceStates.NotConfirmed Then
+			ElseIf Doc.RSInvoiceState > QuataVik.Core.GE.Common.RSInvoiceStates.CreatedState Then
 				_Error = QuataVik.Core.GE.Resources.DocAlreadySendInvoice
 			End If
 			If String.IsNullOrWhiteSpace(_Error) Then
@@ -587,11 +587,11 @@ Public Class MTInvoiceUnitGEWindow
 								_Invoice = client.GetInvoice(_InvoiceID, False, False)
 								If _Invoice Is Nothing Then
 									Throw New ASException(QuataVik.Core.GE.Resources.InvoiceDocumentAbsentInRSGE)
-								ElseIf _Invoice.Status = eInvoicing.InvoiceStatus.ReverseInvoice Then
+								ElseIf _Invoice.Status = eInvoicing.InvoiceStatus.Canceled Then
 									Throw New ASException(QuataVik.Core.GE.Resources.DocumentIsCanceled)
 								ElseIf _Invoice.Status = eInvoicing.InvoiceStatus.Deleted Then
 									Throw New ASException(QuataVik.Core.GE.Resources.DocumentIsDeleted)
-								ElseIf _Invoice.Status <> eInvoicing.InvoiceStatus.Created Then
+								ElseIf _Invoice.Status <> eInvoicing.InvoiceStatus.Draft Then
 									Throw New ASException(QuataVik.Core.GE.Resources.DocumentIsNotCreatedState)
 								End If
 								client.ChangeInvoiceStatus(_InvoiceID, eInvoicing.InvoiceStatus.Confirmed)
@@ -602,7 +602,7 @@ Public Class MTInvoiceUnitGEWindow
 								Doc.InvoiceN = _Invoice.Series.Trim
 								If _Invoice.Number > 0 Then
 									Doc.InvoiceN &= " " & _Invoice.Number.ToString
-									Doc.RSInvoiceState = QuataVik.Core.GE.Common.RSInvoiceStates.Confirmed
+									Doc.RSInvoiceState = QuataVik.Core.GE.Common.RSInvoiceStates.SendedToBuyerState
 								End If
 								Doc.Store(New StoreRequest() With {.DocLogComment = _RSDialogCaption})
 

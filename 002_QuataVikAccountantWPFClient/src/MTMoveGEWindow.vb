@@ -1199,7 +1199,7 @@ Public Class MTMoveGEWindow
                                 If SaveResult.Status = 0 Then 'successful save
                                     WayBill = GEWSClient.LoadWayBillByNumber(SaveResult.WayBillNumber)
                                     modDocumentWindow.InheritFromRSWayBillToMTMove(WayBill, Doc, IsAlsoClose)
-                                    Doc.RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.Activated
+                                    Doc.RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
                                     CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.DocLogComment = ExportComment})
                                 Else 'unsuccessful save
                                     SaveResult.ThrowException()
@@ -1300,7 +1300,7 @@ Public Class MTMoveGEWindow
                 error_checking_str = Core.GE.Resources.DocumentMustBeSavedNotDraft
             ElseIf String.IsNullOrWhiteSpace(Doc.WayBillN) Then
                 error_checking_str = Core.GE.Resources.WayBillMustBeActivate
-            ElseIf Doc.RSWayBillState <> Core.GE.Common.RSWayBillStates.Activated Then
+            ElseIf Doc.RSWayBillState <> Core.GE.Common.RSWayBillStates.ActiveState Then
                 error_checking_str = Core.GE.Resources.WayBillIsNotActivatedState
             End If
             If String.IsNullOrWhiteSpace(error_checking_str) Then
@@ -1339,7 +1339,7 @@ Public Class MTMoveGEWindow
 
                                 Doc.ClosedDate = WayBill.CloseDate
                                 Doc.ClosedTime = Right(Format(WayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
-                                Doc.RSWayBillState = Core.GE.Common.RSWayBillStates.Completed
+                                Doc.RSWayBillState = Core.GE.Common.RSWayBillStates.ClosedState
                                 CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.DocLogComment = ParamCaption})
                             Else
                                 Throw New ASException("UnKnown Error.")

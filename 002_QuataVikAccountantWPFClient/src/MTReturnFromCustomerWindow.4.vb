@@ -37,7 +37,7 @@ Partial Public Class MTReturnFromCustomerWindow
             DocStatus = Core.GE.Resources.DocumentMustBeSavedNotDraft
         ElseIf String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetailGE).WayBillN) Then
             DocStatus = Core.GE.Resources.WayBillMustBeActivate
-        ElseIf CType(Doc, MTInvoiceRetailGE).RSWayBillState <> RSWayBillStates.Activated Then
+        ElseIf CType(Doc, MTInvoiceRetailGE).RSWayBillState <> RSWayBillStates.ActiveState Then
             DocStatus = Core.GE.Resources.WayBillIsNotActivatedState
         End If
         If String.IsNullOrWhiteSpace(DocStatus) Then
@@ -76,7 +76,7 @@ Partial Public Class MTReturnFromCustomerWindow
                             End If
                             CType(Doc, MTInvoiceRetailGE).ClosedDate = convertedWayBill.CloseDate
                             CType(Doc, MTInvoiceRetailGE).ClosedTime = Right(Format(convertedWayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
-                            CType(Doc, MTInvoiceRetailGE).RSWayBillState = RSWayBillStates.Closed
+                            CType(Doc, MTInvoiceRetailGE).RSWayBillState = RSWayBillStates.ClosedState
                             CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = DocLogComment})
                         Else
                             Throw New ASException("UnKnown Error.")
@@ -186,7 +186,7 @@ Partial Public Class MTReturnFromCustomerWindow
                         ' The correction is made against the InvoiceID of the base invoice,
                         ' not this document's, which is still empty at this point.
                         Dim Res As eInvoicing.InvoiceStoreStatus = InvoiceService.CorrectInvoice(CInt(CType(tempInvoice, MTInvoiceRetailGE).InvoiceID), _Invoice)
-                        If Res = eInvoicing.InvoiceStoreStatus.NoError Then
+                        If Res = eInvoicing.InvoiceStoreStatus.Successed Then
                             ' The new correction ID is read from the submitted invoice object
                             ' once the call returns NoError. It becomes this document's
                             ' InvoiceID, which later blocks a second correction.
@@ -198,7 +198,7 @@ Partial Public Class MTReturnFromCustomerWindow
                             ' Accepted status is what delivers the correction to the buyer.
                             ' Without it the invoice stays Created and can be sent later.
                             If _IsAlsoSendToBuyer Then
-                                InvoiceService.ChangeInvoiceStatus(_NewInvoiceID, eInvoicing.InvoiceStatus.Accepted)
+                                InvoiceService.ChangeInvoiceStatus(_NewInvoiceID, eInvoicing.InvoiceStatus.Forwarded)
                             End If
                             ' Re-read from the service to get the series and number it
                             ' assigned. Series "AB" with Number 12 gives InvoiceN "AB 12".
@@ -208,10 +208,10 @@ Partial Public Class MTReturnFromCustomerWindow
                             CType(Doc, MTInvoiceRetailGE).InvoiceN = _Invoice.Series.Trim
                             If _Invoice.Number > 0 Then
                                 CType(Doc, MTInvoiceRetailGE).InvoiceN &= " " & _Invoice.Number.ToString
-                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.Sent
+                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.SendedToBuyerState
                                 DocLogComment = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
                             Else
-                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.Created
+                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.CreatedState
                                 DocLogComment = Core.Resources.RSCreateInvoice
                             End If
                             CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = DocLogComment})
@@ -249,7 +249,7 @@ Partial Public Class MTReturnFromCustomerWindow
             DocStatus = Core.GE.Resources.DocumentMustBeSavedNotDraft
         ElseIf String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetailGE).InvoiceID) Then
             DocStatus = Core.GE.Resources.DocIsNotCorrectedInvoice
-        ElseIf CType(Doc, MTInvoiceRetailGE).RSInvoiceState > RSInvoiceStates.Created Then
+        ElseIf CType(Doc, MTInvoiceRetailGE).RSInvoiceState > RSInvoiceStates.CreatedState Then
             DocStatus = Core.GE.Resources.DocAlreadySendInvoice
         End If
         If String.IsNullOrWhiteSpace(DocStatus) Then
@@ -278,14 +278,14 @@ Partial Public Class MTReturnFromCustomerWindow
                                 If _Invoice.Status = -1 Then Throw New ASException(Core.GE.Resources.DocumentIsDeleted)
                                 If _Invoice.Status <> 4 Then Throw New ASException(Core.GE.Resources.DocumentIsNotCreatedState)
                             End If
-                            InvoiceService.ChangeInvoiceStatus(_ID, eInvoicing.InvoiceStatus.Accepted)
+                            InvoiceService.ChangeInvoiceStatus(_ID, eInvoicing.InvoiceStatus.Forwarded)
                             _Invoice = InvoiceService.GetInvoice(_ID, False, False)
                             CType(Doc, MTInvoiceRetailGE).InvoiceN = _Invoice.Series.Trim
                             ' The state becomes Sent only when the service has assigned a
                             ' number.
                             If _Invoice.Number > 0 Then
                                 CType(Doc, MTInvoiceRetailGE).InvoiceN &= " " & _Invoice.Number.ToString
-                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.Sent
+                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.SendedToBuyerState
                             End If
                             CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = DocLogComment})
                         Else

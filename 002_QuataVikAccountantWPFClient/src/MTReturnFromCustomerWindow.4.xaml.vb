@@ -252,7 +252,7 @@ Partial Public Class MTReturnFromCustomerWindow
 						' picks up the values the service assigned.
 						wayBill = client.LoadWayBillByNumber(r.WayBillNumber)
 						InheritFromRSWayBillToInvoice(wayBill, Doc, close)
-						DirectCast(Doc, MTInvoiceRetailGE).RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.Sold
+						DirectCast(Doc, MTInvoiceRetailGE).RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
 						Doc.Store(New Core.StoreRequest With {.DocLogComment = msg})
 					Else
 						' ThrowException jumps to the catch block, so CommitTrans is never

@@ -703,34 +703,34 @@ Public Class RSWayBillWindow
             ' then turns 0 into WayBill and negatives into Cancelled, so it must stay after
             ' this one.
             If Doc.Status = 2 Then
-                .RSWayBillState = Common.RSWayBillStates.Closed
+                .RSWayBillState = Common.RSWayBillStates.ClosedState
                 If Doc.CloseDate.HasValue Then
                     .ClosedDate = Doc.CloseDate
                     .ClosedTime = Strings.Right(Strings.Format(Doc.CloseDate, "yyyy-MM-ddTHH:mm"), 5)
                 End If
             Else
-                .RSWayBillState = Common.RSWayBillStates.Posted
+                .RSWayBillState = Common.RSWayBillStates.ActiveState
             End If
 
             .DocNum = .WayBillN.ToString.Trim
 
             If Doc.Status <= 0 Then
                 If Doc.Status = 0 Then
-                    .RSWayBillState = Common.RSWayBillStates.WayBill
+                    .RSWayBillState = Common.RSWayBillStates.DraftState
                 Else
-                    .RSWayBillState = Common.RSWayBillStates.Cancelled
+                    .RSWayBillState = Common.RSWayBillStates.CanceledState
                 End If
             End If
 
             ' A confirmed waybill is marked CreatedByDriver. Otherwise only Posted and Closed
             ' get Submitted, and the WayBill state leaves the status at its default.
             If Doc.IsConfirmed Then
-                .RSWayBillStatus = Common.RSWayBillStatuses.CreatedByDriver
+                .RSWayBillStatus = Common.RSWayBillStatuses.ConfirmedStatus
             Else
-                If .RSWayBillState = Common.RSWayBillStates.Posted Then
-                    .RSWayBillStatus = Common.RSWayBillStatuses.Submitted
-                ElseIf .RSWayBillState = Common.RSWayBillStates.Closed Then
-                    .RSWayBillStatus = Common.RSWayBillStatuses.Submitted
+                If .RSWayBillState = Common.RSWayBillStates.ActiveState Then
+                    .RSWayBillStatus = Common.RSWayBillStatuses.OnTheWay
+                ElseIf .RSWayBillState = Common.RSWayBillStates.ClosedState Then
+                    .RSWayBillStatus = Common.RSWayBillStatuses.OnTheWay
                 End If
             End If
 
@@ -753,27 +753,27 @@ Public Class RSWayBillWindow
                     ' leaves both at the document's defaults.
                     Select Case DocInvoice.Status
                         Case 0
-                            .RSInvoiceState = Common.RSInvoiceStates.Invoice
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.CreatedByEmployee
+                            .RSInvoiceState = Common.RSInvoiceStates.CreatedState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
 
                         Case 1
-                            .RSInvoiceState = Common.RSInvoiceStates.Saved
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Submitted
+                            .RSInvoiceState = Common.RSInvoiceStates.SendedToBuyerState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
                         Case 4
-                            .RSInvoiceState = Common.RSInvoiceStates.Saved
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Signed
+                            .RSInvoiceState = Common.RSInvoiceStates.SendedToBuyerState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.ConfirmedStatus
                         Case 2, 3
-                            .RSInvoiceState = Common.RSInvoiceStates.Saved
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Confirmed
+                            .RSInvoiceState = Common.RSInvoiceStates.SendedToBuyerState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.ConfirmedStatus
                         Case 7
-                            .RSInvoiceState = Common.RSInvoiceStates.Declined
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.CreatedByEmployee
+                            .RSInvoiceState = Common.RSInvoiceStates.CanceledState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
                         Case 8
-                            .RSInvoiceState = Common.RSInvoiceStates.Deleted
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Confirmed
+                            .RSInvoiceState = Common.RSInvoiceStates.DeletedState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.ConfirmedStatus
                         Case -1
-                            .RSInvoiceState = Common.RSInvoiceStates.Cancelled
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.CreatedByEmployee
+                            .RSInvoiceState = Common.RSInvoiceStates.CanceledState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
                         Case Else
                     End Select
                 Else
@@ -978,32 +978,32 @@ Public Class RSWayBillWindow
 
             End If
             If Doc.Status = 2 Then
-                .RSWayBillState = Common.RSWayBillStates.Closed
+                .RSWayBillState = Common.RSWayBillStates.ClosedState
                 If Doc.CloseDate.HasValue Then
                     .ClosedDate = Doc.CloseDate
                     .ClosedTime = Strings.Right(Strings.Format(Doc.CloseDate, "yyyy-MM-ddTHH:mm"), 5)
                 End If
             Else
-                .RSWayBillState = Common.RSWayBillStates.Posted
+                .RSWayBillState = Common.RSWayBillStates.ActiveState
             End If
 
             .DocNum = .WayBillN.ToString.Trim
 
             If Doc.Status <= 0 Then
                 If Doc.Status = 0 Then
-                    .RSWayBillState = Common.RSWayBillStates.WayBill
+                    .RSWayBillState = Common.RSWayBillStates.DraftState
                 Else
-                    .RSWayBillState = Common.RSWayBillStates.Cancelled
+                    .RSWayBillState = Common.RSWayBillStates.CanceledState
                 End If
             End If
 
             If Doc.IsConfirmed Then
-                .RSWayBillStatus = Common.RSWayBillStatuses.CreatedByDriver
+                .RSWayBillStatus = Common.RSWayBillStatuses.ConfirmedStatus
             Else
-                If .RSWayBillState = Common.RSWayBillStates.Posted Then
-                    .RSWayBillStatus = Common.RSWayBillStatuses.Submitted
-                ElseIf .RSWayBillState = Common.RSWayBillStates.Closed Then
-                    .RSWayBillStatus = Common.RSWayBillStatuses.Submitted
+                If .RSWayBillState = Common.RSWayBillStates.ActiveState Then
+                    .RSWayBillStatus = Common.RSWayBillStatuses.OnTheWay
+                ElseIf .RSWayBillState = Common.RSWayBillStates.ClosedState Then
+                    .RSWayBillStatus = Common.RSWayBillStatuses.OnTheWay
                 End If
             End If
 
@@ -1018,27 +1018,27 @@ Public Class RSWayBillWindow
 
                     Select Case DocInvoice.Status
                         Case 0
-                            .RSInvoiceState = Common.RSInvoiceStates.Invoice
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.CreatedByEmployee
+                            .RSInvoiceState = Common.RSInvoiceStates.CreatedState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
 
                         Case 1
-                            .RSInvoiceState = Common.RSInvoiceStates.Saved
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Submitted
+                            .RSInvoiceState = Common.RSInvoiceStates.SendedToBuyerState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
                         Case 4
-                            .RSInvoiceState = Common.RSInvoiceStates.Saved
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Signed
+                            .RSInvoiceState = Common.RSInvoiceStates.SendedToBuyerState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.ConfirmedStatus
                         Case 2, 3
-                            .RSInvoiceState = Common.RSInvoiceStates.Saved
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Confirmed
+                            .RSInvoiceState = Common.RSInvoiceStates.SendedToBuyerState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.ConfirmedStatus
                         Case 7
-                            .RSInvoiceState = Common.RSInvoiceStates.Declined
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.CreatedByEmployee
+                            .RSInvoiceState = Common.RSInvoiceStates.CanceledState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
                         Case 8
-                            .RSInvoiceState = Common.RSInvoiceStates.Deleted
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Confirmed
+                            .RSInvoiceState = Common.RSInvoiceStates.DeletedState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.ConfirmedStatus
                         Case -1
-                            .RSInvoiceState = Common.RSInvoiceStates.Cancelled
-                            .RSInvoiceStatus = Common.RSInvoiceStatuses.CreatedByEmployee
+                            .RSInvoiceState = Common.RSInvoiceStates.CanceledState
+                            .RSInvoiceStatus = Common.RSInvoiceStatuses.Received
                         Case Else
                     End Select
                 Else

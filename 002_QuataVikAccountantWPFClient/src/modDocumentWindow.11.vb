@@ -56,13 +56,13 @@ Partial Module modDocumentWindow
             ' Closing sets the Closed state even when the waybill has no CloseDate. In that case
             ' the closed date and time keep their previous values.
             If IsAlsoClose Then
-                MTInvoiceDoc.RSWayBillState = RSWayBillStates.Closed
+                MTInvoiceDoc.RSWayBillState = RSWayBillStates.ClosedState
                 If .CloseDate.HasValue Then
                     MTInvoiceDoc.ClosedDate = .CloseDate
                     MTInvoiceDoc.ClosedTime = Right(Format(.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
                 End If
             Else
-                MTInvoiceDoc.RSWayBillState = RSWayBillStates.Activated
+                MTInvoiceDoc.RSWayBillState = RSWayBillStates.ActiveState
             End If
 
         End With
@@ -100,13 +100,13 @@ Partial Module modDocumentWindow
             End If
 
             If IsAlsoClose Then
-                MTInvoiceRetailDoc.RSWayBillState = RSWayBillStates.Closed
+                MTInvoiceRetailDoc.RSWayBillState = RSWayBillStates.ClosedState
                 If .CloseDate.HasValue Then
                     MTInvoiceRetailDoc.ClosedDate = .CloseDate
                     MTInvoiceRetailDoc.ClosedTime = Right(Format(.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
                 End If
             Else
-                MTInvoiceRetailDoc.RSWayBillState = RSWayBillStates.Activated
+                MTInvoiceRetailDoc.RSWayBillState = RSWayBillStates.ActiveState
             End If
 
         End With
@@ -144,13 +144,13 @@ Partial Module modDocumentWindow
             End If
 
             If IsAlsoClose Then
-                MTMoveDoc.RSWayBillState = RSWayBillStates.Closed
+                MTMoveDoc.RSWayBillState = RSWayBillStates.ClosedState
                 If .CloseDate.HasValue Then
                     MTMoveDoc.ClosedDate = .CloseDate
                     MTMoveDoc.ClosedTime = Right(Format(.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
                 End If
             Else
-                MTMoveDoc.RSWayBillState = RSWayBillStates.Activated
+                MTMoveDoc.RSWayBillState = RSWayBillStates.ActiveState
             End If
 
         End With
@@ -166,7 +166,7 @@ Partial Module modDocumentWindow
                 If IsAlsoSendToBuyer Then
                     ' The status change is sent before the invoice is loaded, so the returned
                     ' invoice is read after the change.
-                    Call RSInvoiceServiceClient.ChangeInvoiceStatus(InvoiceID, eInvoicing.InvoiceStatus.SendedByBuyer)
+                    Call RSInvoiceServiceClient.ChangeInvoiceStatus(InvoiceID, eInvoicing.InvoiceStatus.Forwarded)
                 End If
                 ResultInvoice = RSInvoiceServiceClient.GetInvoice(InvoiceID, LoadGoods, DecodeTINs)
             End If

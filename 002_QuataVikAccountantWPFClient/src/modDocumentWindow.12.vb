@@ -51,20 +51,20 @@ Partial Module modDocumentWindow
                     '* Եթե ստատուսը դեռ սահմանված չէ ընդունելֆմ կամ չեղարկված ենք համարում
                     If eWayBill.Status <= 0 Then
                         If eWayBill.Status = 0 Then ' Սևագիր
-                            .RSWayBillState = Core.GE.Common.RSWayBillStates.Draft
+                            .RSWayBillState = Core.GE.Common.RSWayBillStates.DraftState
                         Else ' Ջնջված  Սպասարկող ծառայությունը սահմանում է 0 դեռ գործարքաթուղթը կարող է չեղարկված լինել սա թեև դեռ ծանուցված չէ
-                            .RSWayBillState = Core.GE.Common.RSWayBillStates.Delete
+                            .RSWayBillState = Core.GE.Common.RSWayBillStates.CanceledState
                         End If
                     End If
 
                     ' Confirmed wins. Otherwise Waiting is set only for the two import states, and
                     ' any other state leaves the status as it is.
                     If eWayBill.IsConfirmed Then
-                        .RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.Confirmed
-                    ElseIf .RSWayBillState = Core.GE.Common.RSWayBillStates.ImportBuyer Then
-                        .RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.Waiting
-                    ElseIf .RSWayBillState = Core.GE.Common.RSWayBillStates.ImportSupplayer Then
-                        .RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.Waiting
+                        .RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.ConfirmedStatus
+                    ElseIf .RSWayBillState = Core.GE.Common.RSWayBillStates.ActiveState Then
+                        .RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
+                    ElseIf .RSWayBillState = Core.GE.Common.RSWayBillStates.ClosedState Then
+                        .RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
                     End If
 
                     ' An InvoiceId of 0 means no linked tax invoice. A nonzero id that cannot be
@@ -81,35 +81,35 @@ Partial Module modDocumentWindow
                             ' unset.
                             Select Case invoice.Status
                                 Case 0
-                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.Draft
-                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Sent
+                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.CreatedState
+                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Received
 
 
                                 Case 1
-                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.Received
-                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Registered
+                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
+                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Received
 
 
                                 Case 4
 
-                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.Received
-                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Accepted
+                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
+                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.ConfirmedStatus
 
                                 Case 2, 3
-                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.Received
-                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Confirmed
+                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
+                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.ConfirmedStatus
 
                                 Case 7
-                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.Corrected
-                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Sent
+                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.CanceledState
+                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Received
 
                                 Case 8
-                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.Cancelled
-                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Confirmed
+                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.CanceledState
+                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.ConfirmedStatus
 
                                 Case -1
-                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.Deleted
-                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Sent
+                                    .RSInvoiceState = Core.GE.Common.RSInvoiceStates.DeletedState
+                                    .RSInvoiceStatus = Core.GE.Common.RSInvoiceStatuses.Received
 
                             End Select
 

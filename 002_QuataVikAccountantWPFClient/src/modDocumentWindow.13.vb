@@ -57,19 +57,19 @@ Partial Module modDocumentWindow
                     ' set by InheritFromRSWayBillToInvoice.
                     If eWayBill.Status <= 0 Then
                         If eWayBill.Status = 0 Then
-                            .RSWayBillState = RSWayBillStates.rwsWithOwner
+                            .RSWayBillState = RSWayBillStates.DraftState
                         Else
-                            .RSWayBillState = RSWayBillStates.rwsCancelled
+                            .RSWayBillState = RSWayBillStates.CanceledState
                         End If
                     End If
                     ' Confirmation takes precedence over state. Signed and delivered both map
                     ' to the signed status, and other states leave the status unchanged.
                     If eWayBill.IsConfirmed Then
-                        .RSWayBillStatus = RSWayBillStatuses.rwsConfirmed
-                    ElseIf .RSWayBillState = RSWayBillStates.rwsSigned Then
-                        .RSWayBillStatus = RSWayBillStatuses.rwsSigned
-                    ElseIf .RSWayBillState = RSWayBillStates.rwsDelivered Then
-                        .RSWayBillStatus = RSWayBillStatuses.rwsSigned
+                        .RSWayBillStatus = RSWayBillStatuses.ConfirmedStatus
+                    ElseIf .RSWayBillState = RSWayBillStates.ActiveState Then
+                        .RSWayBillStatus = RSWayBillStatuses.OnTheWay
+                    ElseIf .RSWayBillState = RSWayBillStates.ClosedState Then
+                        .RSWayBillStatus = RSWayBillStatuses.OnTheWay
                     End If
                     ' InvoiceId 0 means no linked invoice. A nonzero id whose invoice cannot
                     ' be fetched throws, so the whole import fails.
@@ -88,25 +88,25 @@ Partial Module modDocumentWindow
                             ' were.
                             Select Case RSInvoice.Status
                                 Case eInvoicing.InvoiceStatuses.rsiActive
-                                    .RSInvoiceState = RSInvoiceStates.isActive
+                                    .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
                                 Case eInvoicing.InvoiceStatuses.rsiConfirmed
-                                    .RSInvoiceState = RSInvoiceStates.isConfirmed
-                                    .RSInvoiceStatus = RSInvoiceStatuses.ProformSaved
+                                    .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
+                                    .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
                                 Case eInvoicing.InvoiceStatuses.rsiOrderPaid
-                                    .RSInvoiceState = RSInvoiceStates.isConfirmed
-                                    .RSInvoiceStatus = RSInvoiceStatuses.Paid
+                                    .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
+                                    .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
                                 Case eInvoicing.InvoiceStatuses.rsiPartiallyPaid, eInvoicing.InvoiceStatuses.rsiOrderPartiallyPaid
-                                    .RSInvoiceState = RSInvoiceStates.isConfirmed
-                                    .RSInvoiceStatus = RSInvoiceStatuses.PartiallyPaid
+                                    .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
+                                    .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
                                 Case eInvoicing.InvoiceStatuses.rsiProform
-                                    .RSInvoiceState = RSInvoiceStates.isProform
+                                    .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
                                 Case eInvoicing.InvoiceStatuses.rsiPrepayment
-                                    .RSInvoiceState = RSInvoiceStates.isPrepayment
-                                    .RSInvoiceStatus = RSInvoiceStatuses.PartiallyPaid
+                                    .RSInvoiceState = RSInvoiceStates.CreatedState
+                                    .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
                                 Case eInvoicing.InvoiceStatuses.rsiCancelled
-                                    .RSInvoiceState = RSInvoiceStates.isRejected
+                                    .RSInvoiceState = RSInvoiceStates.CanceledState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
                             End Select
                         End If
@@ -237,17 +237,17 @@ Partial Module modDocumentWindow
                 .DocNum = .WayBillN.ToString.Trim
                 If eWayBill.Status <= 0 Then
                     If eWayBill.Status = 0 Then
-                        .RSWayBillState = RSWayBillStates.rwsWithOwner
+                        .RSWayBillState = RSWayBillStates.DraftState
                     Else
-                        .RSWayBillState = RSWayBillStates.rwsCancelled
+                        .RSWayBillState = RSWayBillStates.CanceledState
                     End If
                 End If
                 If eWayBill.IsConfirmed Then
-                    .RSWayBillStatus = RSWayBillStatuses.rwsConfirmed
-                ElseIf .RSWayBillState = RSWayBillStates.rwsSigned Then
-                    .RSWayBillStatus = RSWayBillStatuses.rwsSigned
-                ElseIf .RSWayBillState = RSWayBillStates.rwsDelivered Then
-                    .RSWayBillStatus = RSWayBillStatuses.rwsSigned
+                    .RSWayBillStatus = RSWayBillStatuses.ConfirmedStatus
+                ElseIf .RSWayBillState = RSWayBillStates.ActiveState Then
+                    .RSWayBillStatus = RSWayBillStatuses.OnTheWay
+                ElseIf .RSWayBillState = RSWayBillStates.ClosedState Then
+                    .RSWayBillStatus = RSWayBillStatuses.OnTheWay
                 End If
                 .ShippingType = eWayBill.Type.ToString
                 If eWayBill.TransportType <> 0 Then

@@ -92,10 +92,10 @@ Partial Public Class DocumentsJournalDataView
                                             ' PassedAndCreatedInRS.
                                             If invoice.Number > 0 Then
                                                 TaxInvoice.InvoiceN = TaxInvoice.InvoiceN + " " + invoice.Number.ToString()
-                                                TaxInvoice.RSInvoiceState = RSInvoiceStates.PassedAndSendToBuyerByRS
+                                                TaxInvoice.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
                                                 OperationDescription = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
                                             Else
-                                                TaxInvoice.RSInvoiceState = RSInvoiceStates.PassedAndCreatedInRS
+                                                TaxInvoice.RSInvoiceState = RSInvoiceStates.CreatedState
                                                 OperationDescription = Core.Resources.RSCreateInvoice
                                             End If
                                             TaxInvoice.Store(New StoreRequest With {
@@ -155,7 +155,7 @@ Partial Public Class DocumentsJournalDataView
                                                     ' is then read from the same invoice object that was
                                                     ' passed to StoreInvoice.
                                                     RSinvState = clientInvoice.StoreInvoice(invoice, True)
-                                                    If RSinvState = eInvoicing.InvoiceStoreStatus.PassedAndExported Then
+                                                    If RSinvState = eInvoicing.InvoiceStoreStatus.Successed Then
                                                         invoiceID = invoice.Id
                                                         TaxInvoice.InvoiceID = invoiceID.ToString
                                                         If Not String.IsNullOrWhiteSpace(TaxInvoice.WayBillID) Then
@@ -164,23 +164,23 @@ Partial Public Class DocumentsJournalDataView
                                                         If IsAlsoSendToBuyer Then
                                                             ' The status change comes before the re-read, so the
                                                             ' series and number read next reflect it.
-                                                            clientInvoice.ChangeInvoiceStatus(invoiceID, eInvoicing.InvoiceStatus.SendingBuyer)
+                                                            clientInvoice.ChangeInvoiceStatus(invoiceID, eInvoicing.InvoiceStatus.Forwarded)
                                                         End If
                                                         invoice = clientInvoice.GetInvoice(invoiceID, False, False)
                                                         TaxInvoice.InvoiceN = invoice.Series.Trim
                                                         If invoice.Number > 0 Then
                                                             TaxInvoice.InvoiceN = TaxInvoice.InvoiceN + " " + invoice.Number.ToString()
-                                                            TaxInvoice.RSInvoiceState = RSInvoiceStates.PassedAndSendToBuyerByRS
+                                                            TaxInvoice.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
                                                             OperationDescription = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
                                                         Else
-                                                            TaxInvoice.RSInvoiceState = RSInvoiceStates.PassedAndCreatedInRS
+                                                            TaxInvoice.RSInvoiceState = RSInvoiceStates.CreatedState
                                                             OperationDescription = Core.Resources.RSCreateInvoice
                                                         End If
                                                         TaxInvoice.Store(New StoreRequest With {
                                                                          .DocLogComment = OperationDescription
                                                                          })
                                                         _countExported = _countExported + 1
-                                                    ElseIf RSinvState = eInvoicing.InvoiceStoreStatus.PassedAndExportFailed Then
+                                                    ElseIf RSinvState = eInvoicing.InvoiceStoreStatus.GoodsFailed Then
                                                         AddMessageToRepViewer(repViewer, operatioName, "Goods failed Error", TaxInvoice)
                                                     Else
                                                         AddMessageToRepViewer(repViewer, operatioName, "UnKnown Error.", TaxInvoice)
@@ -400,7 +400,7 @@ Partial Public Class DocumentsJournalDataView
                                 ElseIf invoince1.Status <> 0 Then
                                     AddMessageToRepViewer(repViewer, OperationDescription, Core.GE.Resources.DocumentIsNotCreatedState, taxInvoice)
                                 Else
-                                    client.ChangeInvoiceStatus(invoiceID, eInvoicing.InvoiceStatus.SendingBuyer)
+                                    client.ChangeInvoiceStatus(invoiceID, eInvoicing.InvoiceStatus.Forwarded)
                                     invoince1 = client.GetInvoice(invoiceID, False, False)
                                     taxInvoice.InvoiceN = invoince1.Series.Trim
                                     ' If the invoice still has no number after sending,
@@ -408,7 +408,7 @@ Partial Public Class DocumentsJournalDataView
                                     ' series and the invoice is counted as exported.
                                     If invoince1.Number > 0 Then
                                         taxInvoice.InvoiceN = taxInvoice.InvoiceN + " " + invoince1.Number.ToString()
-                                        taxInvoice.RSInvoiceState = RSInvoiceStates.PassedAndSendToBuyerByRS
+                                        taxInvoice.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
                                     End If
                                     taxInvoice.Store(New StoreRequest With {
                                                      .DocLogComment = OperationDescription

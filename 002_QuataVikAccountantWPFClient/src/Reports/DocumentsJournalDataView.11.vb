@@ -119,9 +119,9 @@ Partial Class DocumentsJournalDataView
 
                                     Invoice = Main.BOS.CS.SerializeOneInvoiceUnitGE(objDoc, Goods)
                                     InvoiceStoreStatus = eInvoiceClient.StoreInvoice(Invoice, True)
-                                    If InvoiceStoreStatus = InvoiceStoreStatus.STATUS_INVOICE_SAVED Then
+                                    If InvoiceStoreStatus = InvoiceStoreStatus.Successed Then
                                         InvoiceId = Invoice.Id
-                                    ElseIf InvoiceStoreStatus = InvoiceStoreStatus.STATUS_GOOD_SAVE_FAILED Then
+                                    ElseIf InvoiceStoreStatus = InvoiceStoreStatus.GoodsFailed Then
                                         AddMessageToRepViewer(repViewer, MTCaption, "Goods failed Error", objDoc)
                                     End If
                                 End If
@@ -140,7 +140,7 @@ Partial Class DocumentsJournalDataView
                                     ' Sending to the buyer is done by moving the stored invoice to
                                     ' STATUS_SAVED.
                                     If IsAlsoSendToBuyer Then
-                                        eInvoiceClient.ChangeInvoiceStatus(InvoiceId, InvoiceStatus.STATUS_SAVED)
+                                        eInvoiceClient.ChangeInvoiceStatus(InvoiceId, InvoiceStatus.Forwarded)
                                     End If
                                     ' Re-read after the status change to get the series and
                                     ' number. A number above 0 counts as sent, for example series
@@ -230,14 +230,14 @@ Partial Class DocumentsJournalDataView
                                 Invoice = eInvoiceClient.GetInvoice(InvoiceId, False, False)
                                 If Invoice Is Nothing Then
                                     AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.InvoiceDocumentAbsentInRSGE, objDoc)
-                                ElseIf Invoice.Status = InvoiceStatus.STATUS_CANCELLED Then
+                                ElseIf Invoice.Status = InvoiceStatus.Canceled Then
                                     AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocumentIsCanceled, objDoc)
-                                ElseIf Invoice.Status = InvoiceStatus.STATUS_DELETED Then
+                                ElseIf Invoice.Status = InvoiceStatus.Deleted Then
                                     AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocumentIsDeleted, objDoc)
-                                ElseIf Invoice.Status <> InvoiceStatus.STATUS_CREATED Then
+                                ElseIf Invoice.Status <> InvoiceStatus.Draft Then
                                     AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocumentIsNotCreatedState, objDoc)
                                 Else
-                                    eInvoiceClient.ChangeInvoiceStatus(InvoiceId, InvoiceStatus.STATUS_SAVED)
+                                    eInvoiceClient.ChangeInvoiceStatus(InvoiceId, InvoiceStatus.Forwarded)
                                     Invoice = eInvoiceClient.GetInvoice(InvoiceId, False, False)
                                     objDoc.InvoiceN = Invoice.Series.Trim()
                                     ' With number 0 the state is left unchanged, but InvoiceN is

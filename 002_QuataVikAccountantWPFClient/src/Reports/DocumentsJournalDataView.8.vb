@@ -111,7 +111,7 @@ Namespace Reports
                     ' before the second store.
                     WayBill = RSWayBillsClient.LoadWayBillByNumber(SaveResult.WayBillNumber)
                     InheritFromRSWayBillToInvoice(WayBill, Doc, IsAlsoClose)
-                    DirectCast(Doc, MTInvoiceRetailGE).RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.Activated
+                    DirectCast(Doc, MTInvoiceRetailGE).RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
                     DirectCast(Doc, MTInvoiceRetail).Store(New StoreRequest With {.DocLogComment = ActionName})
                     CountExported += 1
                 Else
@@ -160,7 +160,7 @@ Namespace Reports
                 If SaveResult.Status = 0 Then
                     WayBill = RSWayBillsClient.LoadWayBillByNumber(SaveResult.WayBillNumber)
                     InheritFromRSWayBillToMTMove(WayBill, Doc, IsAlsoClose)
-                    Doc.RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.Activated
+                    Doc.RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
                     Doc.Store(New StoreRequest With {.DocLogComment = ActionName})
                     CountExported += 1
                 Else

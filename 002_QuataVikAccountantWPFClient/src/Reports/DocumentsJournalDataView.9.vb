@@ -137,7 +137,7 @@ Namespace Reports
                     wayBillN = geMTMove.WayBillN
                     rsWaybillState = geMTMove.RSWayBillState
                 End If
-                If Not String.IsNullOrWhiteSpace(wayBillN) AndAlso Not Doc.IsDraftOrDeleted AndAlso rsWaybillState = RSWayBillStates.Activate Then
+                If Not String.IsNullOrWhiteSpace(wayBillN) AndAlso Not Doc.IsDraftOrDeleted AndAlso rsWaybillState = RSWayBillStates.ActiveState Then
                     'Все условия выполняются
                 Else
                     ' Messages are checked in this order: draft or deleted first, then a missing
@@ -169,7 +169,7 @@ Namespace Reports
                     End If
                     If Not String.IsNullOrWhiteSpace(wayBillN) AndAlso
                        Not Doc.IsDraftOrDeleted AndAlso
-                       rsWaybillState = RSWayBillStates.Activate Then
+                       rsWaybillState = RSWayBillStates.ActiveState Then
                         'Все условия выполняются
                     Else
                         Docs.Remove(Docs(I))
@@ -250,7 +250,7 @@ Namespace Reports
                     End If
                     Doc.ClosedDate = wayBill.CloseDate
                     Doc.ClosedTime = Right(Format(wayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
-                    Doc.RSWayBillState = RSWayBillStates.Close
+                    Doc.RSWayBillState = RSWayBillStates.ClosedState
                     Doc.Store(New QuataVik.Core.StoreRequest With {.DocLogComment = RSGEOperation})
                     CountExported += 1
                 Else
@@ -298,7 +298,7 @@ Namespace Reports
                     End If
                     Doc.ClosedDate = wayBill.CloseDate
                     Doc.ClosedTime = Right(Format(wayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
-                    Doc.RSWayBillState = RSWayBillStates.Close
+                    Doc.RSWayBillState = RSWayBillStates.ClosedState
                     Doc.Store(New QuataVik.Core.StoreRequest With {.DocLogComment = RSGEOperation})
                     CountExported += 1
                 Else
