@@ -291,7 +291,7 @@ Public MustInherit Class AsReport
             ItemLinks.Add(ContextMenuItem)
         End If
 
-        ' Document history is never offered when SystemType is BOS. When it is offered, a
+        ' Document history is never offered when SystemType is InternetTradeAdmin. When it is offered, a
         ' separator sets it apart from the other commands.
         If SettingsHelper.SystemType <> SystemTypes.InternetTradeAdmin AndAlso AllowDocumentHistory Then
             ContextMenuItem = ReportPanel.bDocumentHistory.CreateLink

@@ -75,7 +75,7 @@ Partial Public Class AsReportViewer
         RibbonControl.ToolbarItemLinks.Add(bPrintPreview.CreateLink())
         RibbonControl.ToolbarItemLinks.Add(bPrint.CreateLink())
         RibbonControl.ToolbarItemLinks.Add(bExportDocumentExcel.CreateLink())
-        ' Under ГРЦ no history link is created and DocumentHistoryFunction stays Nothing, so
+        ' Under InternetTradeAdmin no history link is created and DocumentHistoryFunction stays Nothing, so
         ' any reader of that field must allow for Nothing. SetBarStates also hides the button.
         If SettingsHelper.SystemType = SystemTypes.InternetTradeAdmin Then
             DocumentHistoryFunction = Nothing
@@ -316,7 +316,7 @@ Partial Public Class AsReportViewer
         bDataViewCreateCopy.IsEnabled = AllowCreateCopy()
         bDataViewDocument.IsEnabled = AllowPreview()
         bDocumentHistory.IsEnabled = AllowDocumentHistory()
-        ' Under ГРЦ the history button is hidden whatever AllowDocumentHistory returns.
+        ' Under InternetTradeAdmin the history button is hidden whatever AllowDocumentHistory returns.
         If SettingsHelper.SystemType = SystemTypes.InternetTradeAdmin Then bDocumentHistory.IsVisible = False
         bExportDocumentWord.IsEnabled = AllowPreview()
         bExportDocumentExcel.IsEnabled = AllowPreview()

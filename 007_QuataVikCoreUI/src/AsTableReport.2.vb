@@ -63,7 +63,7 @@ Public Class AsTableReport
         ' Margins are scaled by 100 into report units, so 0.5 becomes 50.
         xrep.Margins.Left = CSng(printparam.MarginLeft * 100)
         xrep.Margins.Right = CSng(printparam.MarginRight * 100)
-        ' Top and bottom margins from PrintInfo are applied only on the mobile table terminal;
+        ' Top and bottom margins from PrintInfo are applied only on ZigzagShop;
         ' elsewhere the report keeps its own.
         If SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
             xrep.TopMargin.HeightF = CInt(printparam.MarginTop * 100)

@@ -27,7 +27,7 @@ Public Class CSharpCompileDialog
         Caption = QuataVik.Core.Resources.MakeAssemblyFromExtensions
         Me.Name = "CompileExtensions"
         If SettingsHelper.SystemType = SystemTypes.SeedSystem Then
-            ' The help topic is attached only on production systems.
+            ' The help topic is attached only on SeedSystem.
             Me.HelpId = "Extensions"
         End If
 

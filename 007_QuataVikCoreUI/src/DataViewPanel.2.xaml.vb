@@ -153,7 +153,7 @@ Partial Public Class DataViewPanel
             cmdShowTransactions.LargeGlyph = largeGlyph
         End If
         bGridLayout.Content = My.Resources.LayoutTitle
-        ' In the BusinessExchange system type the layout command reads "Open" instead of
+        ' In the SalesManagement system type the layout command reads "Open" instead of
         ' "Edit".
         bLayoutEdit.Content = If(SettingsHelper.SystemType = SystemTypes.SalesManagement, My.Resources.Open, My.Resources.Edit)
         bLayoutLoad.Content = My.Resources.LayoutLoad

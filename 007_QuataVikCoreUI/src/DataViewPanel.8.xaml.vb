@@ -56,7 +56,7 @@ Partial Public Class DataViewPanel
             ' ShowGroupingDialog checks the same conditions.
             btnGroupColumns.IsEnabled = Grid.View Is xView AndAlso Grid.GroupCount = 0
 
-            ' For GulValiuta the history item is hidden and disabled regardless of
+            ' For InternetTradeAdmin the history item is hidden and disabled regardless of
             ' AllowDocumentHistory.
             If SettingsHelper.SystemType = SystemTypes.InternetTradeAdmin Then
                 bDocumentHistory.IsVisible = False

@@ -198,7 +198,7 @@ Partial Public MustInherit Class MainWindowBase
 
         bDataViewEdit = New BarButtonItem()
         With bDataViewEdit
-            ' The caption is chosen from SystemType once, at construction. In an Archive system
+            ' The caption is chosen from SystemType once, at construction. In a SalesManagement system
             ' the same button and Ctrl+E read as Open instead of Edit.
             .Content = If(SettingsHelper.SystemType = SystemTypes.SalesManagement, QuataVik.Core.Resources.Open, QuataVik.Core.Resources.Edit)
             .KeyGesture = New KeyGesture(Key.E, ModifierKeys.Control)

@@ -158,7 +158,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         RibbonPageExport.Caption = QuataVik.Core.Resources.ExportTo
         RibbonPageGridSettings.Caption = QuataVik.Core.Resources.DocumentGridMode
 
-        ' The tax-service commands are set up only for ka_GE localization or the BOS_365
+        ' The tax-service commands are set up only for Georgian localization or the ZigzagShop
         ' system type. Otherwise their captions and visibility are left as they are.
         If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
             RibbonRSGeorgian.Caption = QuataVik.Core.Resources.RSGE

@@ -492,7 +492,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         BarButtonAttachmentFiles.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.File)
         BarButtonAttachmentLinks.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.Link)
         BarButtonAttachmentDocs.IsEnabled = BarItemAttachments.IsEnabled AndAlso Doc.AttachmentsTypes.HasFlag(AttachType.Doc)
-        ' The tax-service commands are updated only for Russian localization or the RSGE system
+        ' The tax-service commands are updated only for Georgian localization or the ZigzagShop system
         ' type; otherwise their enabled state is left as it was.
         If SettingsHelper.Localization = Localizations.Georgia OrElse SettingsHelper.SystemType = SystemTypes.ZigzagShop Then
             BarItemRSGE.IsEnabled = Not IsReadOnly

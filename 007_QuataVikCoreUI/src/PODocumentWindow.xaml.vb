@@ -188,7 +188,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             ' Both images are loaded once and shared by the six RS buttons and their submenu.
             Dim imageRSGe16 As ImageSource = Settings.GetImage("RS_Logo_16.png", False, "")
             Dim imageRSGe32 As ImageSource = Settings.GetImage("RS_Logo_32.png", False, "")
-            ' These items exist only under Georgian localization or the Marketer system type;
+            ' These items exist only under Georgian localization or the ZigzagShop system type;
             ' otherwise every RS field stays Nothing. The same condition is repeated before the
             ' toolbar link and the RS page below and must stay identical, or
             ' BarItemRSGE.CreateLink runs on Nothing and throws.

@@ -180,7 +180,7 @@ Public Module Settings
         With SettingsHelper.GetApplicationUpdateRequest()
             .Application = SettingsHelper.SystemType
             .ApplicationVersion = SettingsHelper.AppVesion
-            ' Svc always reports localization 1, whatever the configured localization is.
+            ' SalesManagement always reports localization 1, whatever the configured localization is.
             If SettingsHelper.SystemType = SystemTypes.SalesManagement Then
                 .Localization = 1
             Else
@@ -467,8 +467,8 @@ Public Module Settings
     Public Function GetApplicationTheme(Optional ByVal GetFromRegistry As Boolean = False) As String
         ' The value is cached, and the registry is read only on first use or when
         ' GetFromRegistry is True. A stored name outside the accepted list falls back to the
-        ' system default. For example, "Office2013Green" on a work system becomes
-        ' "Office2013", while on Precondition or Bank it is accepted because it is the default
+        ' system default. For example, "Office2013Green" on an Accountant system becomes
+        ' "Office2013", while on Trade or MarketPlace it is accepted because it is the default
         ' there.
         If String.IsNullOrWhiteSpace(mApplicationThemeName) OrElse GetFromRegistry Then
             Dim result As String

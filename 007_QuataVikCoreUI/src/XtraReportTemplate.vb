@@ -82,7 +82,7 @@ Public Class XtraReportTemplate
                 lbl.Text = String.Format(Resources.PrintedByAsSystem, Settings.HostingEnvironment().ApplicationName)
                 lbl.Text += Resources.PrintedByAsSystemWebPage
 
-                ' For KA localization the text is rebuilt from the ka-GE resource. This drops the
+                ' For Georgian localization the text is rebuilt from the ka-GE resource. This drops the
                 ' web-page suffix and appends a fixed one instead.
                 If SettingsHelper.Localization = Localizations.Georgia Then
                     Dim c As New CultureInfo("ka-GE")

@@ -9,7 +9,7 @@ Imports QuataVik.Core.Application.Directories
 Namespace Directories
   ''' <summary>
   ''' Lookup list of banks for browsing, editing and drop-downs. Its extra columns depend on the
-  ''' localization: IBANCODE appears only for Armenian and SWIFTCODE only for Russian.
+  ''' localization: IBANCODE appears only for Armenia and SWIFTCODE only for Georgia.
   ''' </summary>
   Public Class BanksDataView
     Inherits DataView(Of BanksRow, BusinessObjectsServerBase)
@@ -265,7 +265,7 @@ Namespace Directories
     Protected Overrides Sub InitContextFunctions()
       If Not (Settings.HostingEnvironment().CurrentViewPanel Is Nothing) Then
         With Settings.HostingEnvironment().CurrentViewPanel
-          ' Code change is offered only in Accounting, only with a focused row, and only when
+          ' Code change is offered only in Accountant, only with a focused row, and only when
           ' editing is allowed.
           If SettingsHelper.SystemType = SystemTypes.Accountant AndAlso
              Not IsNothing(.FocusedRow) AndAlso
@@ -273,7 +273,7 @@ Namespace Directories
             .AddContextFunction("ContextFunctions", "EditOnlyCode", My.Resources.EditCodeOfDirectories, AddressOf EditOnlyCode, "", "", True, True)
           End If
 
-          ' The B2B import is offered only for the Russian localization in these three system
+          ' The B2B import is offered only for the Georgian localization in these three system
           ' types.
           If SettingsHelper.SystemType.Inlist(SystemTypes.Accountant, SystemTypes.Trade, SystemTypes.MarketPlace) _
           AndAlso SettingsHelper.Localization = Localizations.Georgia Then

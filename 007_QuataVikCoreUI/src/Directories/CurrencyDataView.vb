@@ -233,7 +233,7 @@ Namespace Directories
     Protected Overrides Sub InitContextFunctions()
       If Not (Settings.HostingEnvironment().CurrentViewPanel Is Nothing) Then
         With Settings.HostingEnvironment().CurrentViewPanel
-          ' Code change is offered only in Accounting, only with a focused row, and only when
+          ' Code change is offered only in Accountant, only with a focused row, and only when
           ' editing is allowed.
           If SettingsHelper.SystemType = SystemTypes.Accountant AndAlso
              Not IsNothing(.FocusedRow) AndAlso

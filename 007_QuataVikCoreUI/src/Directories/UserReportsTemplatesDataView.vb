@@ -35,7 +35,7 @@ Namespace Directories
 		Public Overrides ReadOnly Property HelpID As String
 			Get
 				' The help topic depends on the system type, so the same view opens a different
-				' help page in the extensions system.
+				' help page in SeedSystem.
 				If SettingsHelper.systemtype = SystemTypes.SeedSystem Then
 					Return "Extensions"
 				Else

@@ -43,7 +43,7 @@ Public Class DataViewsExtensionsDataView
 
     Overrides ReadOnly Property HelpID As String
         Get
-            ' Lite systems share one help topic, "Extensions", with the tree definitions screen.
+            ' SeedSystem shares one help topic, "Extensions", with the tree definitions screen.
             Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "DataViewsExts")
         End Get
     End Property

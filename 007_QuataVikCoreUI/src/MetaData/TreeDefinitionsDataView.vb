@@ -42,7 +42,7 @@ Public Class TreeDefinitionsDataView
 
     Overrides ReadOnly Property HelpID As String
         Get
-            ' Lite systems share the "Extensions" help topic with the data-view extensions screen.
+            ' SeedSystem shares the "Extensions" help topic with the data-view extensions screen.
             Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "TreeDefs")
         End Get
     End Property

@@ -29,7 +29,7 @@ Namespace MetaData
 
 		Public Overrides ReadOnly Property HelpID() As String
 			Get
-				' In Extensions mode every definition list opens the shared "Extensions" help
+				' In SeedSystem every definition list opens the shared "Extensions" help
 				' topic instead of its own.
 				Return If(SettingsHelper.SystemType = SystemTypes.SeedSystem, "Extensions", "UserScriptsDefs")
 			End Get

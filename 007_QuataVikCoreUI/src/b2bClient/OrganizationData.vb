@@ -39,7 +39,7 @@ Public Class OrganizationData
 
         If id <= 0 Then Exit Sub
 
-        ' FrontUI skips the authentication step; every other system type must complete it or no
+        ' MarketPlace skips the authentication step; every other system type must complete it or no
         ' dialog is shown.
         If SettingsHelper.SystemType <> SystemTypes.MarketPlace AndAlso Settings.Ensureb2bAuthenticationCompleted() = False Then Exit Sub
 
