@@ -12,7 +12,7 @@ Imports Xunit
 Public Class AccountantServiceHostFixture
     Implements IDisposable
 
-    Public ReadOnly HostPath As String = Path.Combine(Path.GetDirectoryName(GetType(AccountantServiceHostFixture).Assembly.Location), "QuataVik.Accountant.AccountantService.Host.exe")
+    Public ReadOnly HostPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuataVik.Accountant.AccountantService.Host.exe")
     Public ReadOnly Address As String
     Private ReadOnly Host As Process
 
