@@ -231,9 +231,9 @@ Public Class BestSellers
 			' The combo items come from SumTypeList in the order Materials, Service, FixedAssets,
 			' so each index here and in the mapping back after the dialog must keep that order.
 			' Any SumType other than Materials or Services selects index 2.
-			If SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.Materials Then
+			If SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumNA Then
 				cmb2.SelectedIndex = 0
-			ElseIf SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.Services Then
+			ElseIf SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumSrv Then
 				cmb2.SelectedIndex = 1
 			Else
 				cmb2.SelectedIndex = 2
@@ -274,11 +274,11 @@ Public Class BestSellers
 				DateEnd = DirectCast(.Value("DateEnd"), Date)
 				ChartKind = CType(.Value("cmbDiagramKind"), ChartType)
 				If cmb2.SelectedIndex = 0 Then
-					SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.Materials
+					SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumNA
 				ElseIf cmb2.SelectedIndex = 1 Then
-					SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.Services
+					SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumSrv
 				Else
-					SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.FixedAssets
+					SumType = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumHM
 				End If
 				MTGroup = CType(.Value("MTGroup"), String)
 				CompareMode = CType(cmb3.SelectedIndex, QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode)
@@ -399,9 +399,9 @@ Public Class BestSellers
 	End Function
 	Public Shared Function SumTypeText(ByVal SumTypePar As QuataVik.Accountant.BusinessObjects.Reports.SalesSumType) As String
 		' Any value other than Materials or Services is shown as fixed assets.
-		If SumTypePar = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.Materials Then
+		If SumTypePar = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumNA Then
 			Return BusinessObjects.Resources.Resources.Materials
-		ElseIf SumTypePar = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.Services Then
+		ElseIf SumTypePar = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumSrv Then
 			Return Resources.Services
 		Else
 			Return BusinessObjects.Resources.Resources.FixedAssets

@@ -170,7 +170,7 @@ Public Class DashBoardWindow
                     With SParams
                         .repDate1 = Settings.HostingEnvironment.DateBegin
                         .repDate2 = Settings.HostingEnvironment.DateEnd
-                        .SumType = SalesSumType.Week
+                        .SumType = SalesSumType.SumNA
                         .DiagramKind = ChartType.Bar
                         .PeriodType = ReportPeriod.Month
                     End With
@@ -265,7 +265,7 @@ Public Class DashBoardWindow
                     With BSParams
                         .repDate1 = Settings.HostingEnvironment.DateBegin
                         .repDate2 = Settings.HostingEnvironment.DateEnd
-                        .ChartSumType = SalesSumType.Week
+                        .ChartSumType = SalesSumType.SumNA
                         .TopCount = 5
                         .ChartKind = ChartType.Bar
                         .ChartCompareMode = BestSellersCompareMode.Summ

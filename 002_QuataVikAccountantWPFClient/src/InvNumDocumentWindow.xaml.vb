@@ -850,7 +850,7 @@ Public Class InvNumDocumentWindow
             BarSubItemJournals.ItemLinks.Add(ItemLink)
         End If
 
-        If Main.BOS.UserAccess(ModuleType._Core, CoreActionType.CreateNewBasedOnDoc, True) Then
+        If Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FADocumentsJournal, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem()
             With BarButtonCreateBasedOnDoc
                 .Content = Core.Resources.CreateBasedOnDoc
@@ -882,7 +882,7 @@ Public Class InvNumDocumentWindow
     End Sub
 
     Private Sub BarButtonFADocsJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonFADocsJournal.ItemClick
-        Dim doc As New DocumentsJournalDataView("FADOCUMENT", , TaxInvoiceTypes.None)
+        Dim doc As New DocumentsJournalDataView("FADOCUMENT", , BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase)
         doc.AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FADocumentsJournal)
         doc.InvNumCode = PPP_Or_PUR_InvNumDoc.InvNumCode
         doc.Show(True)

@@ -175,7 +175,7 @@ Public Class InvoiceForPayWindow
             Me.InvoiceTableView = .View
             .ToolTip = Core.Resources.ItemList
 
-            Me.ItemTypeCol = .AddDropDownColumn("ItemType", Core.Resources.TypeWord, New InvoiceRowTypesDataView(BusinessObjects.Common.CommonConst.InvoiceTypes.Material), False, False)
+            Me.ItemTypeCol = .AddDropDownColumn("ItemType", Core.Resources.TypeWord, New InvoiceRowTypesDataView(BusinessObjects.Common.CommonConst.InvoiceTypes.Invoice), False, False)
             Me.ItemTypeCol.Width = 55
 
             Me.StorageCol = .AddDropDownColumn("Storage", Core.Resources.Storage, 3, False, DevExpress.Xpf.Editors.GlyphKind.Regular)
@@ -767,7 +767,7 @@ Public Class InvoiceForPayWindow
         Dim Row As New MTInvoiceRetail.MTInvoiceSpecificationRow(Me.Doc)
 
         Row.IsStorageRequired = False
-        Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material)
+        Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials)
         Row.Storage = Me.DD_Storage.Code
         Row.Discount = Me.CE_DiscountPercent.Value
         ' The VAT flag is set only for the VAT types that compute VAT.
@@ -791,7 +791,7 @@ Public Class InvoiceForPayWindow
 
             If e.column Is Me.ItemCodeCol Then
 
-                If curRow IsNot Nothing AndAlso curRow.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.ServiceTask) Then
+                If curRow IsNot Nothing AndAlso curRow.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services) Then
                     Dim dv As IDataView = New ServicesDataView(True, True)
                     Dim MB As New ModalBrowser(dv, False)
                     MB.LookUpValue = e.value
@@ -803,7 +803,7 @@ Public Class InvoiceForPayWindow
                     If MB.Show(e.UpClick) Then
                         e.newValue = dv.ValueMember(MB.SelectedRowIndex)
                     End If
-                ElseIf curRow IsNot Nothing AndAlso curRow.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) Then
+                ElseIf curRow IsNot Nothing AndAlso curRow.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     If Not Me.DC_Date.DoValidate() Then
                         Throw New ASException(Core.Resources.ValidateEmptyDate)
                     End If
@@ -843,7 +843,7 @@ Public Class InvoiceForPayWindow
 
                 End If
             ElseIf e.column Is Me.StorageCol Then
-                If curRow Is Nothing OrElse curRow.ItemType <> CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) Then
+                If curRow Is Nothing OrElse curRow.ItemType <> CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     Return
                 End If
 
@@ -921,11 +921,11 @@ Public Class InvoiceForPayWindow
     End Sub
 
     Private Sub ChangeItemCodeColumnAdditonalView(ByVal TypeValue As String)
-        If TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) Then
+        If TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
             Me.ItemCodeCol.DataView = New MaterialsDataView(False, True, False)
-        ElseIf TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.ServiceTask) Then
+        ElseIf TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services) Then
             Me.ItemCodeCol.DataView = New ServicesDataView(True, False)
-        ElseIf TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Asset) Then
+        ElseIf TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
             Me.ItemCodeCol.DataView = New FACardFoldersDataView("4", True)
         End If
     End Sub
@@ -960,25 +960,25 @@ Public Class InvoiceForPayWindow
                     row.ServID = -1
                     row.MTID = -1
                     row.MTCode = ""
-                    row.PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material), Core.Resources.AutoSelection, "")
-                    If e.OldValue.ToString() = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) Then
+                    row.PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials), Core.Resources.AutoSelection, "")
+                    If e.OldValue.ToString() = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                         Dim RowFindPredicate As New BusinessObjects.Engines.MTRowFindPredicate(row.RowID)
                         CType(Me.doc, MTInvoiceRetail).MTExpDocSelectedPartiesList.RemoveAll(AddressOf RowFindPredicate.FindGridRowInList)
                     End If
 
-                    If e.Value.ToString() = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) Then
+                    If e.Value.ToString() = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                         row.ExpenseSyntAcc = BOS.Params().MTSaleExpenseAcc
                         row.IncomeSyntAcc = BOS.Params().MTSaleIncomeAcc
                     End If
 
                     ' A value that is not material, service or asset restores the previous
                     ' type.
-                    If e.Value.ToString() <> CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) AndAlso e.Value.ToString() <> CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.ServiceTask) AndAlso e.Value.ToString() <> CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Asset) Then
+                    If e.Value.ToString() <> CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) AndAlso e.Value.ToString() <> CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services) AndAlso e.Value.ToString() <> CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
                         row.ItemType = CStr(e.OldValue)
                     End If
 
                     ' A material row without a storage takes the header storage.
-                    If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) AndAlso String.IsNullOrWhiteSpace(row.Storage) Then
+                    If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) AndAlso String.IsNullOrWhiteSpace(row.Storage) Then
                         row.Storage = Me.DD_Storage.Code
                     End If
 
@@ -1007,12 +1007,12 @@ Public Class InvoiceForPayWindow
                         row.Price = Decimal.Zero
                         row.InitPrice = Decimal.Zero
                         row.Summa = Decimal.Zero
-                        row.PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material), Core.Resources.AutoSelection, "")
+                        row.PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials), Core.Resources.AutoSelection, "")
 
                     ElseIf e.OldValue Is Nothing OrElse e.OldValue.ToString().Trim() <> e.Value.ToString().Trim() Then 'value НЕ равен predValue
                         ' Replacing one material code with another drops the parties chosen
                         ' for the old code and returns to automatic selection.
-                        If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) AndAlso e.OldValue IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(e.OldValue.ToString()) AndAlso e.OldValue.ToString().Trim() <> e.Value.ToString().Trim() Then
+                        If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) AndAlso e.OldValue IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(e.OldValue.ToString()) AndAlso e.OldValue.ToString().Trim() <> e.Value.ToString().Trim() Then
                             CType(Me.doc, MTInvoiceRetail).MTExpDocSelectedPartiesList.RemoveAll(AddressOf RowFindPredicate.FindGridRowInList)
                             row.PartyMethod = Core.Resources.AutoSelection
                         End If
@@ -1025,9 +1025,9 @@ Public Class InvoiceForPayWindow
                         For Each CurrRow As MTInvoiceRetail.MTInvoiceSpecificationRow In InvoicesList
                             If Not Object.ReferenceEquals(row, CurrRow) AndAlso RTrim(Code) = RTrim(CurrRow.ItemCode) AndAlso CurrRow.ItemType = row.ItemType Then
                                 Dim Msg As String
-                                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) Then
+                                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                                     Msg = BusinessObjects.Resources.Resources.MTCodeRepeatedInList
-                                ElseIf row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.ServiceTask) Then
+                                ElseIf row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services) Then
                                     Msg = BusinessObjects.Resources.Resources.ServCodeRepeatedInList
                                 Else
                                     Msg = BusinessObjects.Resources.Resources.InvNumCodeRepeatedInList
@@ -1051,7 +1051,7 @@ Public Class InvoiceForPayWindow
                                     row.MTCode = ""
                                     row.InvNumCode = ""
                                     row.InvNumID = -1
-                                    row.PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material), Core.Resources.AutoSelection, "")
+                                    row.PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials), Core.Resources.AutoSelection, "")
                                     Me.InvoiceGrid.Grid.RefreshData()
                                     Return
                                 End If
@@ -1070,7 +1070,7 @@ Public Class InvoiceForPayWindow
 
                         Select Case row.ItemType
 
-                            Case CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material)
+                            Case CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials)
                                 Dim MT As New Material(BOS, Code, False, True)
 
                                 With row
@@ -1096,7 +1096,7 @@ Public Class InvoiceForPayWindow
 
                                 End With
 
-                            Case CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.ServiceTask)
+                            Case CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services)
                                 Dim Service As New Service(BOS, Code, False, True)
                                 With row
                                     .ItemName = If(String.IsNullOrWhiteSpace(Service.FullCaption), Service.Caption, Service.FullCaption)
@@ -1119,7 +1119,7 @@ Public Class InvoiceForPayWindow
 
                             ' Assets get no price lookup, so the existing price, quantity and
                             ' sum are kept.
-                            Case CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Asset)
+                            Case CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets)
                                 Dim InvNum As New InvNum(BOS)
                                 InvNum.Load(Code)
 
@@ -1155,7 +1155,7 @@ Public Class InvoiceForPayWindow
                         .Price = Decimal.Zero
                         .InitPrice = Decimal.Zero
                         .Summa = Decimal.Zero
-                        .PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material), Core.Resources.AutoSelection, "")
+                        .PartyMethod = If(row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials), Core.Resources.AutoSelection, "")
 
                     End With
                 End Try
@@ -1164,7 +1164,7 @@ Public Class InvoiceForPayWindow
 
                 ' Changing the storage of a material row with selected parties drops that
                 ' selection and returns to automatic selection.
-                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) AndAlso row.PartyMethod = Core.Resources.PartySelected Then
+                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) AndAlso row.PartyMethod = Core.Resources.PartySelected Then
                     Dim RowFindPredicate As New BusinessObjects.Engines.MTRowFindPredicate(row.RowID)
                     CType(Me.doc, MTInvoiceRetail).MTExpDocSelectedPartiesList.RemoveAll(AddressOf RowFindPredicate.FindGridRowInList)
                     row.PartyMethod = Core.Resources.AutoSelection
@@ -1173,7 +1173,7 @@ Public Class InvoiceForPayWindow
 
                 ' Changing a nonzero quantity on a material row with selected parties tells
                 ' the user and drops the selection. Changing a quantity up from zero keeps it.
-                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) AndAlso CDec(e.OldValue) <> CDec(e.Value) AndAlso CDec(e.OldValue) <> 0 AndAlso row.PartyMethod = Core.Resources.PartySelected Then
+                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) AndAlso CDec(e.OldValue) <> CDec(e.Value) AndAlso CDec(e.OldValue) <> 0 AndAlso row.PartyMethod = Core.Resources.PartySelected Then
                     UI.MessageBox.Show(BusinessObjects.Resources.Resources.ForRowSelectedParties, CommonConst.ProgramName(), MessageBoxButton.OK, MessageBoxImage.Information)
                     Dim RowFindPredicate As New BusinessObjects.Engines.MTRowFindPredicate(row.RowID)
                     CType(Me.doc, MTInvoiceRetail).MTExpDocSelectedPartiesList.RemoveAll(AddressOf RowFindPredicate.FindGridRowInList)
@@ -1248,17 +1248,17 @@ Public Class InvoiceForPayWindow
         If e.Row IsNot Nothing Then
             If e.Column Is Me.StorageCol Then
                 Dim row As MTInvoiceRetail.MTInvoiceSpecificationRow = DirectCast(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow)
-                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.ServiceTask) OrElse row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Asset) Then
+                If row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services) OrElse row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
                     e.Cancel = True
                     Return
                 End If
             ElseIf e.Column Is Me.UnitCol Then
-                If DirectCast(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow).ItemType <> CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Asset) Then
+                If DirectCast(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow).ItemType <> CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
                     e.Cancel = True
                     Return
                 End If
             ElseIf e.Column Is Me.ItemNameCol Then
-                If DirectCast(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow).ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material) Then
+                If DirectCast(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow).ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     e.Cancel = True
                     Return
                 End If
@@ -1378,7 +1378,7 @@ Public Class InvoiceForPayWindow
 
         ' A new row starts with quantity 1, so its sum equals its price.
         Dim Row1 As New MTInvoiceRetail.MTInvoiceSpecificationRow(Me.Doc)
-        Row1.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.ServiceTask)
+        Row1.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services)
         Row1.ServID = ServiceDoc.ServID
         Row1.ServCode = ServiceDoc.ServCode
 
@@ -1454,7 +1454,7 @@ Public Class InvoiceForPayWindow
         Dim Row1 As New MTInvoiceRetail.MTInvoiceSpecificationRow(Me.Doc)
         ' Loaded rows and grid-added rows also have this flag cleared.
         Row1.IsStorageRequired = False
-        Row1.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material)
+        Row1.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials)
         Row1.Storage = Me.DD_Storage.Code
         Row1.PartyMethod = Core.Resources.AutoSelection
         Row1.MTID = MaterialDoc.MTID
@@ -1492,7 +1492,7 @@ Public Class InvoiceForPayWindow
         If curRow IsNot Nothing Then
             Dim NewRow As MTInvoiceRetail.MTInvoiceSpecificationRow = New MTInvoiceRetail.MTInvoiceSpecificationRow(Me.Doc)
             curRow.Clone(NewRow)
-            NewRow.PartyMethod = If(NewRow.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceTypes.Material), Core.Resources.AutoSelection, "")
+            NewRow.PartyMethod = If(NewRow.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials), Core.Resources.AutoSelection, "")
             NewRow.RowID = maxRowId
             Me.InvoicesList.Add(NewRow)
             maxRowId += 1

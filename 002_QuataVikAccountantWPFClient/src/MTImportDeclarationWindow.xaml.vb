@@ -531,7 +531,7 @@ Public Class MTImportDeclarationWindow
 
     Private Sub BE_ChooseMTIncomeDoc_Click(sender As Object, e As RoutedEventArgs) Handles BE_ChooseMTIncomeDoc.Click
         Try
-            Dim documentsJournalDataView As New QuataVik.Accountant.WPFClient.Reports.DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.MTIncome, False)
+            Dim documentsJournalDataView As New QuataVik.Accountant.WPFClient.Reports.DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
             documentsJournalDataView.DocState = CStr(DocumentStates.DraftOrProcessedState)
             documentsJournalDataView.DialogOwnerWindow = Me
 

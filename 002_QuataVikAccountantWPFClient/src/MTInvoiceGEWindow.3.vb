@@ -324,7 +324,7 @@ Partial Public Class MTInvoiceGEWindow
         ' This button is created only when permitted. Otherwise the field stays Nothing and no
         ' handler is attached to it. The other buttons are always created, even when they are
         ' not shown.
-        If BOS.CSBase.AllowOperationOrView(DocumentType.MTInvoiceDoc, Operations.DocCreateNew, True) OrElse BOS.CSBase.AllowOperationOrView(DocumentType.AllDocument, Operations.ShowDocPO, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.Invoice, True) OrElse BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem()
             With BarButtonCreateBasedOnDoc
                 .Content = Core.Resources.CreateBasedOnDoc

@@ -132,7 +132,7 @@ Partial Public Class MTInvoiceGEWindow
 			.ToolTip = Resources.ItemList
 
 			' The row type list is limited to goods rows.
-			ItemTypeCol = .AddDropDownColumn("ItemType", Resources.TypeWord, New InvoiceRowTypesDataView(InvoiceTypes.Goods), False, False)
+			ItemTypeCol = .AddDropDownColumn("ItemType", Resources.TypeWord, New InvoiceRowTypesDataView(InvoiceTypes.Invoice), False, False)
 			ItemTypeCol.Width = 55
 
 			StorageCol = .AddDropDownColumn("Storage", Resources.Storage, 3, False, DevExpress.Xpf.Editors.GlyphKind.Regular)

@@ -109,7 +109,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             .AllowMoveUp = True
             .AllowMoveDown = True
             MTInvoiceRetailTableView = .View
-            Me.ItemTypeCol = .AddDropDownColumn("ItemType", QuataVik.Core.Resources.TypeWord, New InvoiceRowTypesDataView(Accountant.BusinessObjects.Common.CommonConst.InvoiceTypes.Sales), , )
+            Me.ItemTypeCol = .AddDropDownColumn("ItemType", QuataVik.Core.Resources.TypeWord, New InvoiceRowTypesDataView(Accountant.BusinessObjects.Common.CommonConst.InvoiceTypes.InvoiceRetail), , )
             Me.ItemTypeCol.Width = 55
             Me.StorageCol = .AddDropDownColumn("Storage", QuataVik.Core.Resources.Storage, 3, )
             Me.ItemCodeCol = .AddDropDownColumn("ItemCode", QuataVik.Core.Resources.Code, New MaterialsDataView(False, True), True)

@@ -88,7 +88,7 @@ Public Class MTOverheadExpWindow
         BE_DocNum = AddButtonEditControl(LayoutGroup, Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Resources.DocNextNumbers
-        Dim BaseDocsDataView As New Reports.DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.All, False)
+        Dim BaseDocsDataView As New Reports.DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
         BaseDocsDataView.DocState = DocumentStates.DraftOrProcessedState
         DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc, True, BaseDocsDataView, 50, HorizontalAlignment.Stretch)
         DDC_BaseDocument.ShowClearButton = True

@@ -80,7 +80,7 @@ Partial Public Class MTQWSelectPartyWindow
             CommonEventHandlers.AddIsRequiredBinding(DD_ItemType, layoutItem)
             With DD_ItemType
                 If IsDocTypeInvoiceOrRetail Then
-                    .DataView = New DirectoriesInner.InvoiceRowTypesDataView(If(IsDocTypeInvoice, CommonConst.InvoiceTypes.Service, CommonConst.InvoiceTypes.Products))
+                    .DataView = New DirectoriesInner.InvoiceRowTypesDataView(If(IsDocTypeInvoice, CommonConst.InvoiceTypes.Invoice, CommonConst.InvoiceTypes.InvoiceRetail))
                 Else
                     .DataView = New DirectoriesInner.ComplectPartTypesDataView(False)
                 End If

@@ -44,7 +44,7 @@ Partial Public Class MTReturnFromCustomerWindow
         BE_DocNum.MagicToolTip = Resources.DocNextNumbers
         ' The base document can only be a sales invoice in draft or processed state. The text is
         ' not editable, so a value can only be picked from the list or cleared.
-        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc,, New DocumentsJournalDataView("ONLYINVOICES",, Common.CommonConst.TaxInvoiceTypes.Sales) With {.DocState = Core.DocumentStates.DraftOrProcessed}, 50, HorizontalAlignment.Stretch)
+        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc,, New DocumentsJournalDataView("ONLYINVOICES",, Common.CommonConst.TaxInvoiceTypes.WrittenOff) With {.DocState = Core.DocumentStates.DraftOrProcessed}, 50, HorizontalAlignment.Stretch)
         DDC_BaseDocument.ShowClearButton = True
         DDC_BaseDocument.ShowSearchButton = True
         DDC_BaseDocument.IsTextEditable = False
@@ -92,7 +92,7 @@ Partial Public Class MTReturnFromCustomerWindow
             .AllowMoveDown = True
             MTRetFromCustTableView = .View
             .ToolTip = Resources.ItemList
-            ItemTypeCol = .AddDropDownColumn("ItemType", Resources.TypeWord, New InvoiceRowTypesDataView(Common.CommonConst.InvoiceTypes.MTReturnFromCustomer))
+            ItemTypeCol = .AddDropDownColumn("ItemType", Resources.TypeWord, New InvoiceRowTypesDataView(Common.CommonConst.InvoiceTypes.ReturnFromCustomer))
             ItemTypeCol.Width = 55
             StorageCol = .AddDropDownColumn("Storage", Resources.Storage, 3)
             ItemCodeCol = .AddDropDownColumn("ItemCode", Resources.Code, New MaterialsDataView(), ,,, True)
@@ -106,9 +106,9 @@ Partial Public Class MTReturnFromCustomerWindow
             PriceCol = .AddNumberColumn("Price", Resources.DiscountedPrice)
             SummaCol = .AddNumberColumn("Summa", Resources.Summa, , , , True)
             .AddBooleanColumn("VAT", Resources.OptionsVAT).Width = 45
-            CostPriceCol = .AddNumberColumn("CostPrice", WhichTermExcludingVATWord())
-            CostSummaCol = .AddNumberColumn("CostSumma", WhichSumExcludingVATWord(), , , , True)
-            VATSummaCol = .AddNumberColumn("VATSumma", CostsVATSummWord, , , , True)
+            CostPriceCol = .AddNumberColumn("CostPrice", BusinessObjects.Resources.Resources.SelfCostWithoutVAT)
+            CostSummaCol = .AddNumberColumn("CostSumma", BusinessObjects.Resources.Resources.SelfCostSumWithoutVAT, , , , True)
+            VATSummaCol = .AddNumberColumn("VATSumma", BusinessObjects.Resources.Resources.CostVATSumm, , , , True)
             CostSyntAccCol = .AddDropDownColumn("CostSyntAcc", Resources.CostSyntAcc, 12)
             ExpAccCol = .AddDropDownColumn("ExpenseSyntAcc", Resources.ExpAcc, 12)
             .AddDropDownColumn(DirectoriesInner.IncomeSyntAccName, Resources.EarnAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.None, "", "", True, True))

@@ -178,7 +178,7 @@ Partial Public Class MTReturnFromCustomerWindow
                                     .InvNumID = -1
                                     .ExpenseMethod = Item.ExpenseMethod
                                     .VAT = Item.VAT
-                                    .InitPrice = Main.BOS.CS.GetItemPriceByDate(Me.DC_Date.EditValue, ItemTypes.Material, invoiceType, DD_CurrCode.Code, .MTID) 'BUG 30507
+                                    .InitPrice = Main.BOS.CS.GetItemPriceByDate(Me.DC_Date.EditValue, GoodsItemType.Material, invoiceType, DD_CurrCode.Code, .MTID) 'BUG 30507
                                     ' Price is kept to 4 decimals and sum to 2. For example,
                                     ' initial price 200 with discount 15 gives 170.0000, and
                                     ' quantity 3 gives 510.00.

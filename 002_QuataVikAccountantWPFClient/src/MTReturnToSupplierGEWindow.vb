@@ -169,7 +169,7 @@ Public Class MTReturnToSupplierGEWindow
         ' One data view serves both the partner account and the transit account dropdowns.
         ' BindPartnerSyntAccDataView later gives the partner account its own view.
         Dim DV_AllMTAcc As New WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, _
-                                                                                 ChartOfAccountsPartnerIdentType.Material, "", "", False, True)
+                                                                                 ChartOfAccountsPartnerIdentType.All, "", "", False, True)
         Dim MainGroupGroup As LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
 
         DC_Date = AddDateControl(MainGroupGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
@@ -179,7 +179,7 @@ Public Class MTReturnToSupplierGEWindow
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
-        Dim DV_BaseDoc As New WPFClient.Reports.DocumentsJournalDataView("MTBASEDOCS", "", Common.CommonConst.TaxInvoiceTypes.None, False)
+        Dim DV_BaseDoc As New WPFClient.Reports.DocumentsJournalDataView("MTBASEDOCS", "", Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
         ' The base-document picker lists only documents in draft or processed state.
         DV_BaseDoc.DocState = CStr(DocumentStates.DraftOrProcessedState)
         DDC_BaseDocument = AddDropDownCommentControl(Nothing, Core.Resources.BaseDoc, False, DV_BaseDoc, 50, HorizontalAlignment.Stretch)
@@ -835,7 +835,7 @@ Public Class MTReturnToSupplierGEWindow
     Private Sub BindPartnerSyntAccDataView()
         If String.IsNullOrWhiteSpace(DD_PartnerCode.Code) Then
             DD_PartnerSyntAcc.DataView = _
-                New WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Material, "", DD_CurrCode.Code, False, True)
+                New WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", DD_CurrCode.Code, False, True)
         Else
             DD_PartnerSyntAcc.DataView = _
                 New WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Common, "", DD_CurrCode.Code, False, True)

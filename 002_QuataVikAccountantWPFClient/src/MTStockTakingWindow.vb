@@ -616,11 +616,9 @@ Inherits PODocumentWindow(Of MTStockTaking)
     Private Sub AddItemsToRibbon()
         AddRibbonPageGroupActions()
         ' The create-based-on button appears if any one of these permissions is held.
-        If BOS.CSBase().AllowOperationOrView(AccessModule.MTACCESS, AccessOperation.Add) _
-        OrElse BOS.CSBase().AllowOperationOrView(AccessModule.DOCMODULE, AccessOperation.Add) _
-        OrElse BOS.CSBase().AllowOperationOrView(AccessModule.DOCMODULE, AccessOperation.Print) _
-        OrElse BOS.CSBase().AllowOperationOrView(AccessModule.DOCMODULE, AccessOperation.Posting) _
-        OrElse BOS.CSBase().AllowOperationOrView(AccessModule.DOCMODULE, AccessOperation.UnPosting) Then
+        If BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTStockTaking) _
+        OrElse BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTIncome) _
+        OrElse BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTExpense) Then
 
             BarButtonCreateBasedOnDoc = New DevExpress.Xpf.Bars.BarButtonItem()
             With BarButtonCreateBasedOnDoc
@@ -639,7 +637,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
         ' The button object is created even without permission, because other members set
         ' IsEnabled on it unconditionally. Without permission it is just not placed on the ribbon.
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem()
-        If BOS.CSBase().AllowOperationOrView(AccessModule.MTACCESS, AccessOperation.ViewJournal) Then
+        If BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Core.UI.Settings.GetImage("doc_JumpTo_16.png", False)

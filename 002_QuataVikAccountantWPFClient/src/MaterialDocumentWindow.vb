@@ -665,7 +665,7 @@ Public Class MaterialDocumentWindow
     Private Sub BarButtonMTDocumentsJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonMTDocumentsJournal.ItemClick
         ' Every report below filters by the code text in the control, not Doc.MTCode. Edit and
         ' view lock the code, so the two match there.
-        Dim DV_ARDocumentsJournal As New Reports.DocumentsJournalDataView("MTDOCUMENT", "", CommonConst.TaxInvoiceTypes.All, False)
+        Dim DV_ARDocumentsJournal As New Reports.DocumentsJournalDataView("MTDOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
         DV_ARDocumentsJournal.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(4, 232, False)
         DV_ARDocumentsJournal.MTCode = BE_Code.Text
         DV_ARDocumentsJournal.Show(True, False)

@@ -344,11 +344,6 @@ Public Class NavigationBarsController
 
             ' The wages assistant's steps.
             Case NavigationBarCommands.WgAssistCost : ShowView(New WFeesHoldsDataView("3"), subSystem, command)
-            Case NavigationBarCommands.GeneralSalary : NewDocument(DocumentType.WG_ConstFeeHoldDoc)
-            Case NavigationBarCommands.InsBenefitRate : NewDocument(DocumentType.WG_SocBenefitCalcDoc)
-            Case NavigationBarCommands.WgEntries : ShowView(New WEntriesDataView(), subSystem, command)
-            Case NavigationBarCommands.WageSheetReports : ShowView(New CalcSheetReportViewer(), subSystem, command)
-            Case NavigationBarCommands.GenPaymentDocuments : NewDocument(DocumentType.WG_PaymentDoc)
             Case NavigationBarCommands.Bank : ShowPayOrdersForCalcMonth()
             Case NavigationBarCommands.CashOutDocInMoneyGeneral : CreateCashOutDocGeneral()
             Case NavigationBarCommands.CashOutDocInMoneyByEmpl : CreateCashOutDocsByEmployees()

@@ -721,7 +721,7 @@ Public Class PartnerDocumentWindow
 
 
     Private Sub BarButtonAllDocsJournal_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonDocumentsJournal.ItemClick
-        Dim journal As New DocumentsJournalDataView("ALLDOCUMENT", "", CommonConst.TaxInvoiceTypes.All, False)
+        Dim journal As New DocumentsJournalDataView("ALLDOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
         journal.AllowOperation = Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False)
         journal.PartnerCode = Doc.PartCode
         journal.Show()

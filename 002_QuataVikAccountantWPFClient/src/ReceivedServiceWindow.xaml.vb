@@ -633,8 +633,8 @@ Public Class ReceivedServiceWindow
 
         ' The create-based-on button exists only with either document-operation permission.
         ' Otherwise it stays Nothing and is never linked.
-        If (BOS.CSBase.AllowOperationOrView(QuataVik.Accountant.BusinessObjects.ObjectName.DOCUMENTS, QuataVik.Accountant.BusinessObjects.DocPermCode.DOCUMENTS_DOCOPERATION, True) OrElse
-            BOS.CSBase.AllowOperationOrView(QuataVik.Accountant.BusinessObjects.ObjectName.DOCUMENTS, QuataVik.Accountant.BusinessObjects.DocPermCode.DOCUMENTS_PREPAYMENTDOCOPERATION, True)) Then
+        If (BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PaymentOrder, True) OrElse
+            BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.CashOutputOrder, True)) Then
 
             BarButtonCreateBasedOnDoc = New DevExpress.Xpf.Bars.BarButtonItem
             With BarButtonCreateBasedOnDoc

@@ -69,7 +69,7 @@ Public Class SalesAnalysisReport1
         Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
         Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
         Me.AddParameter("ChartKind", Core.Resources.DiagramKind, ChartType.Pie)
-        Me.AddParameter("SumType", Core.Resources.TypeWord, SalesSumType.Summary)
+        Me.AddParameter("SumType", Core.Resources.TypeWord, SalesSumType.SumNA)
         Me.AddParameter("CalcPeriod", Core.Resources.ChartsBy, ReportPeriod.Month)
     End Sub
     Public Overrides Function Caption() As String
@@ -193,9 +193,9 @@ Public Class SalesAnalysisReport1
             ' Any SumType other than Summary or SelfCost selects index 2. This mapping and the
             ' reverse one after the dialog closes must stay in step with the order of
             ' SumTypeList.
-            If SumType = SalesSumType.Summary Then
+            If SumType = SalesSumType.SumNA Then
                 cmb2.SelectedIndex = 0
-            ElseIf SumType = SalesSumType.SelfCost Then
+            ElseIf SumType = SalesSumType.SumSrv Then
                 cmb2.SelectedIndex = 1
             Else
                 cmb2.SelectedIndex = 2
@@ -219,11 +219,11 @@ Public Class SalesAnalysisReport1
                 ' An index other than 1 or 2, including -1 when nothing is selected, is stored
                 ' as Summary.
                 If cmb2.SelectedIndex = 1 Then
-                    SumType = SalesSumType.SelfCost
+                    SumType = SalesSumType.SumSrv
                 ElseIf cmb2.SelectedIndex = 2 Then
-                    SumType = SalesSumType.Profit
+                    SumType = SalesSumType.SumHM
                 Else
-                    SumType = SalesSumType.Summary
+                    SumType = SalesSumType.SumNA
                 End If
                 CalcPeriod = cmb3.SelectedIndex
                 Return True

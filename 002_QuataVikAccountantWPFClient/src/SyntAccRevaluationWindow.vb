@@ -558,7 +558,7 @@ Public Class SyntAccRevaluationWindow
         BarButtonJumpTo = New BarButtonItem
         ' Without update rights, neither the base action group nor the jump button is added,
         ' though the button object still exists.
-        If BOS.CSBase.AllowOperationOrView(AllowType.Allow, OperType.Update, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.SyntAccRevaluation) Then
             MyBase.AddRibbonPageGroupActions()
 
             With BarButtonJumpTo

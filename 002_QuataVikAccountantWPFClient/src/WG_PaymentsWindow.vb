@@ -342,7 +342,7 @@ Public Class WG_PaymentsWindow
     ' The report button is always created, even without permission, because ConstructUI and
     ' AfterStore set IsEnabled on it unconditionally. Permission decides only whether it is
     ' linked into the ribbon.
-    If BOS.CSBase.AllowOperationOrView(CInt(DynamicPanels.DocWgPayments), CInt(MenuCodes.WgRepEntries)) Then
+    If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries, True) Then
       With BarButtonWgRepEntries
         .Content = Resources.Resources.WgRepEntries
         .Glyph = UI.Settings.GetImage("report_16.png")
@@ -359,8 +359,8 @@ Public Class WG_PaymentsWindow
 
     ' This button is created only with permission. Without it the field stays Nothing and its
     ' click handler is never attached.
-    If BOS.CSBase.AllowOperationOrView(CInt(DynamicPanels.Payments), CInt(MenuCodes.CreateBasedOnDoc)) _
-          OrElse BOS.CSBase.AllowOperationOrView(CInt(DynamicPanels.Payments), CInt(DynamicForms.CreateNewBasedOnDoc)) Then
+    If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.PaymentOrder, True) _
+          OrElse BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.CashOutputOrder, True) Then
       BarButtonCreateBasedOnDoc = New BarButtonItem
       With BarButtonCreateBasedOnDoc
         .Content = Core.Resources.CreateBasedOnDoc
@@ -377,7 +377,7 @@ Public Class WG_PaymentsWindow
 
     ' Like the report button, this one always exists so that IsEnabled can be set on it safely.
     BarButtonJumpTo = New BarButtonItem
-    If BOS.CSBase.AllowOperationOrView(CInt(DynamicPanels.Payments), CInt(MenuCodes.JumpTo)) Then
+    If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
       With BarButtonJumpTo
         .Content = Core.Resources.JumpTo
         .Glyph = UI.Settings.GetImage("doc_JumpTo_16.png")
@@ -393,7 +393,7 @@ Public Class WG_PaymentsWindow
   End Sub
 
   Private Sub BarButtonWgRepEntries_ItemClick(sender As System.Object, e As ItemClickEventArgs) Handles BarButtonWgRepEntries.ItemClick
-    modDocumentWindow.ShowDocReportByISN(CInt(MenuCodes.WgRepEntries), Doc, False)
+    modDocumentWindow.ShowDocReportByISN(NavigationBarCommands.WGEntries, Doc, False)
   End Sub
 
 

@@ -55,20 +55,20 @@ Partial Public Class WagesAssistView
         'Step 51
         Button51.Children.Add(CreateHeaderItem(BORes.Payment))
         'Step 6
-        Button6.Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn6, CInt(NavigationBarCommands.WageSheetReports), Nothing, True, ""), False))
+        Button6.Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn6, CInt(NavigationBarCommands.WG_CalculationSheet), Nothing, True, ""), False))
         'Step 22
         With Button22
             ' Children show in the order they are added, so the bold header goes first, above
             ' its links.
             .Children.Add(CreateHeaderItem(BORes.WgAstBtn22Itm1))
-            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.Salary, CInt(NavigationBarCommands.GeneralSalary), Nothing, True, ""), True))
-            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgInsBenefit, CInt(NavigationBarCommands.InsBenefitRate), Nothing, True, "")))
+            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.Salary, CInt(NavigationBarCommands.WG_ConstFeeHold), Nothing, True, ""), True))
+            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgInsBenefit, CInt(NavigationBarCommands.WG_InsBenefit), Nothing, True, "")))
         End With
 
         'Step 42
         With Button42
             .Children.Add(CreateHeaderItem(BORes.PaymentType))
-            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn42Itm2, CInt(NavigationBarCommands.GenPaymentDocuments), Nothing, True, "")))
+            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn42Itm2, CInt(NavigationBarCommands.WG_Payments), Nothing, True, "")))
             .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn42Itm3, CInt(NavigationBarCommands.Bank), Nothing, True, "")))
         End With
 

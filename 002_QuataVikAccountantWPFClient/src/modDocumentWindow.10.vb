@@ -33,7 +33,7 @@ Partial Friend Module modDocumentWindow
 
                 WageCalcDate = BOS.Params().WgCalcDate
                 Dim ReportView As DocumentsJournalDataView
-                ReportView = New DocumentsJournalDataView("WGPAYMENTS", "", CommonConst.TaxInvoiceTypes.All, False)
+                ReportView = New DocumentsJournalDataView("WGPAYMENTS", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
 
                 ReportView.DateBegin = DateSerial(WageCalcDate.Year, WageCalcDate.Month, 1)
                 ' For month 12, Month + 1 is 13, which DateSerial rolls into January 15 of the

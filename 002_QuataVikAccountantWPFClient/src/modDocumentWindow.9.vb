@@ -428,7 +428,7 @@ Partial Module modDocumentWindow
             Dim CalcDate As Date = BOS.Params().WgCalcDate.Value
             ' Restricts the journal to WGPAYMENTS documents. The date window matches the payment
             ' order journal.
-            Dim view As DocumentsJournalDataView = New DocumentsJournalDataView("WGPAYMENTS", "", CommonConst.TaxInvoiceTypes.All, True)
+            Dim view As DocumentsJournalDataView = New DocumentsJournalDataView("WGPAYMENTS", "", CommonConst.TaxInvoiceTypes.ReturnBase, True)
             view.DateBegin = DateSerial(CalcDate.Year, CalcDate.Month, 1)
             view.DateEnd = DateSerial(CalcDate.Year, CalcDate.Month + 1, 15)
             view.DialogOwnerWindow = Settings.HostingEnvironment()

@@ -351,7 +351,7 @@ Namespace Directories
             Dim focusedRow As EmployeesRow = CType(Main.CurrentViewPanel.FocusedRow(), EmployeesRow)
             If IsNothing(focusedRow) Then Return
 
-            Dim DataView As Reports.DocumentsJournalDataView = New Reports.DocumentsJournalDataView("ALLDOCUMENT", "", CommonConst.TaxInvoiceTypes.AllDocuments, False) With {.AllowOperation = Main.BOS.UserAccess(1, 311, False)}
+            Dim DataView As Reports.DocumentsJournalDataView = New Reports.DocumentsJournalDataView("ALLDOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False) With {.AllowOperation = Main.BOS.UserAccess(1, 311, False)}
             DataView.EmplCode = focusedRow.EmployeeCode
             DataView.Show(True, False)
         End Sub

@@ -264,7 +264,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
             If row IsNot Nothing Then
                 ' The journal is filtered to the focused row's InvNumCode. Whether operations are
                 ' allowed in it depends on right 183.
-                Dim reportViewer As New DocumentsJournalDataView("FADOCUMENT", "", Common.CommonConst.TaxInvoiceTypes.FondMain, False)
+                Dim reportViewer As New DocumentsJournalDataView("FADOCUMENT", "", Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
                 reportViewer.AllowOperation = BOS.UserAccess(3, 183, False)
                 reportViewer.InvNumCode = row.InvNumCode
                 reportViewer.Show(True, True)

@@ -591,7 +591,7 @@ Public Class MaterialsWithPricesDataView
         If Not CurrentViewPanel Is Nothing Then
             Dim row As BusinessObjects.Directories.MaterialsRow = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Directories.MaterialsRow)
             If Not row Is Nothing Then
-                Dim DocumentsJournal As New QuataVik.Accountant.WPFClient.Reports.DocumentsJournalDataView("MTDOCUMENT", "", Accountant.BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Mylnar, False)
+                Dim DocumentsJournal As New QuataVik.Accountant.WPFClient.Reports.DocumentsJournalDataView("MTDOCUMENT", "", Accountant.BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 
                 DocumentsJournal.AllowOperation = BOS.CSBase.AllowOperationOrView(4, 232, False)
                 DocumentsJournal.MtCode = row.MTCode

@@ -323,7 +323,7 @@ Namespace Directories
                 If currentRow IsNot Nothing Then
                     ' The whole document journal, all tax invoice types, is opened filtered to
                     ' this partner's code.
-                    Dim dataView = New DocumentsJournalDataView("ALLDOCUMENT", String.Empty, CommonConst.TaxInvoiceTypes.All, False)
+                    Dim dataView = New DocumentsJournalDataView("ALLDOCUMENT", String.Empty, CommonConst.TaxInvoiceTypes.ReturnBase, False)
                     dataView.AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, False)
                     dataView.PartnerCode = currentRow.PartCode
                     dataView.Show(True, True)

@@ -426,7 +426,7 @@ Partial Class DocumentsJournalDataView
                 TabPageB = AddTabedGroup(TabControl, Resources.General)
             End If
             ' These journals reopen the dialog at the stored position.
-            If mDataView.bMTIncomeAndMTOverheadExp OrElse (mDataView.bInvoicesDocument AndAlso mDataView.mTaxInvoiceDocType = CommonConst.TaxInvoiceTypes.RegularTaxInvoice) Then
+            If mDataView.bMTIncomeAndMTOverheadExp OrElse (mDataView.bInvoicesDocument AndAlso mDataView.mTaxInvoiceDocType = CommonConst.TaxInvoiceTypes.ReturnBase) Then
                 Top = mDataView.DialogTop
                 Left = mDataView.DialogLeft
                 WindowStartupLocation = WindowStartupLocation.Manual

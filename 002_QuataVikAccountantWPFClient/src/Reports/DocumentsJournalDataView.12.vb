@@ -103,7 +103,7 @@ Public Class ChildDocsDataView
     ''' Lists the documents derived from BaseISN.
     ''' </summary>
     Public Sub New(BaseISN As System.Guid)
-        MyBase.New("ALLDOCUMENT", "", TaxInvoiceTypes.All, False)
+        MyBase.New("ALLDOCUMENT", "", TaxInvoiceTypes.ReturnBase, False)
         ' Cleared parameters leave no filters to show or apply. The base document set here is the
         ' only selection.
         Parameters.Clear()
@@ -153,7 +153,7 @@ Public Class DocumentsJournalDataViewWithJumpTo
     Private firstTimeLoad As Boolean = True
 
     Public Sub New(ISN As System.Guid, DocType As DocumentType, StartDate As Date, EndDate As Date, Optional ReportType As String = "ALLDOCUMENT")
-        MyBase.New(ReportType, "", TaxInvoiceTypes.All, False)
+        MyBase.New(ReportType, "", TaxInvoiceTypes.ReturnBase, False)
         Me.ISN = ISN
         ' Hidden column that lets the selection criterion in AfterLoadData match on ISN.
         Columns.Add("ISN", QuataVik.Core.Resources.DocumentISN).Visible = False

@@ -196,7 +196,7 @@ Namespace Reports
 			' adjusts visibility on top of it.
 			If mReportType = "ALLDOCUMENT" Then MyBase.BeforeLoadData(dvp)
 			With dvp
-				Dim InvoiceDocShown As Boolean = bTransportationDocuments OrElse (bInvoicesDocument AndAlso mTaxInvoiceDocType <> TaxInvoiceTypes.Written)
+				Dim InvoiceDocShown As Boolean = bTransportationDocuments OrElse (bInvoicesDocument AndAlso mTaxInvoiceDocType <> TaxInvoiceTypes.WrittenOff)
 				.ColumnVisible("WayBillN") = InvoiceDocShown OrElse bTransportationDocuments
 				.ColumnVisible("InvoiceN") = InvoiceDocShown
 				.ColumnVisible("WayBillID") = (InvoiceDocShown OrElse bTransportationDocuments) AndAlso Extended
@@ -296,7 +296,7 @@ Namespace Reports
 				If bInvoicesDocument Then
 					' For received tax invoices the user picks a document type first, and nothing
 					' is created if the picker is cancelled.
-					If mTaxInvoiceDocType = TaxInvoiceTypes.Written OrElse mTaxInvoiceDocType = TaxInvoiceTypes.Received Then
+					If mTaxInvoiceDocType = TaxInvoiceTypes.WrittenOff OrElse mTaxInvoiceDocType = TaxInvoiceTypes.Received Then
 						If mTaxInvoiceDocType = TaxInvoiceTypes.Received Then
 							Dim typesView As IDataView = mDocumentTypesDataView
 							Dim browser = New ModalBrowser(typesView, False)

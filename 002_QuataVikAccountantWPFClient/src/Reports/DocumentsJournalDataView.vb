@@ -67,7 +67,7 @@ Namespace Reports
         ''' </summary>
         Public Sub New(ReportType As String, _
                        Optional Account As String = "", _
-                       Optional TaxInvoiceDocType As BusinessObjects.Common.CommonConst.TaxInvoiceTypes = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReceivedTaxAccInvoices, _
+                       Optional TaxInvoiceDocType As BusinessObjects.Common.CommonConst.TaxInvoiceTypes = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Received, _
                        Optional IncludeWGPaymentsFromAcc As Boolean = False)
 
             mReportType = ReportType
@@ -112,7 +112,7 @@ Namespace Reports
             ' gives the received journal. That journal drops the type and partner filters, the
             ' state filter, ShowDC, the DocType and PartCode columns, and every column from
             ' Comment on.
-            IsReceivedTaxInvoices = bInvoicesDocument AndAlso mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReceivedTaxAccInvoices
+            IsReceivedTaxInvoices = bInvoicesDocument AndAlso mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Received
 
             bMTIncomeAndMTOverheadExp = mReportType.Inlist("MTBASEDOCS", "CASHINDOCS", "CASHOUTDOCS")
 
@@ -127,7 +127,7 @@ Namespace Reports
                                                          "SENTINVOICESFORPAYMENT", _
                                                          "RECONCILIATIONSTATEMENTS") _
                                    OrElse (bInvoicesDocument _
-                                   AndAlso mTaxInvoiceDocType <> BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReceivedTaxAccInvoices)
+                                   AndAlso mTaxInvoiceDocType <> BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Received)
 
             IsShowFilterByInvNum = mReportType.Inlist("ALLDOCUMENT", _
                                                        "DELETEDDOCUMENT", _
@@ -291,7 +291,7 @@ Namespace Reports
 
                     ' The shipping type is shown for every tax type except received. This matches
                     ' the rule used for the currency filter.
-                    If mTaxInvoiceDocType <> BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReceivedTaxAccInvoices Then
+                    If mTaxInvoiceDocType <> BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Received Then
                         .Add("ShippingTypeCaption", GE.Resources.ShippingType).IsSystem = True
                     End If
 
@@ -476,7 +476,7 @@ Namespace Reports
         Public Overrides ReadOnly Property HelpID As String
             Get
                 If bInvoicesDocument Then
-                    If mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.SalesTaxAccInvoices Then
+                    If mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.WrittenOff Then
                         Return "Accounting_Journals_SalesInvJournal"
                     Else
                         Return String.Empty
@@ -655,9 +655,9 @@ Namespace Reports
         Public Overrides ReadOnly Property Name() As String
             Get
                 If bInvoicesDocument Then
-                    If mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.SalesTaxAccInvoices Then
+                    If mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.WrittenOff Then
                         Return "WRITEOFFTAXINVOICES"
-                    ElseIf mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReceivedTaxAccInvoices Then
+                    ElseIf mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Received Then
                         Return "RECEIVEDTAXINVOICES"
                     Else
                         Return "MTRETURNBASEDOCS"
@@ -684,9 +684,9 @@ Namespace Reports
         Private ReadOnly Property InnerCaption As String
             Get
                 If bInvoicesDocument Then
-                    If mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.SalesTaxAccInvoices Then
+                    If mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.WrittenOff Then
                         Return BusinessObjects.Resources.Resources.WriteOffTaxInvoicesJournal
-                    ElseIf mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReceivedTaxAccInvoices Then
+                    ElseIf mTaxInvoiceDocType = BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Received Then
                         Return BusinessObjects.Resources.Resources.ReceivedTaxInvoicesJournal
                     Else
                         Return (Resources.SaleDocuments)

@@ -539,7 +539,7 @@ Namespace Reports
             If CurrentViewPanel IsNot Nothing Then
                 Dim fa = DirectCast(CurrentViewPanel.FocusedRow(), FACardFoldersRow)
                 If fa IsNot Nothing Then
-                    Dim dvp As New DocumentsJournalDataView("FADOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReportsOnClientServices, False) With {.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 183, False)}
+                    Dim dvp As New DocumentsJournalDataView("FADOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False) With {.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 183, False)}
                     dvp.InvNumCode = fa.InvNumCode
                     dvp.Show(True, True)
                 End If ' .FocusedRow() Is Nothing

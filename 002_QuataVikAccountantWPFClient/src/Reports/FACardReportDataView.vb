@@ -85,7 +85,7 @@ Namespace Reports
 
             ' The same access codes with False decide whether operations are allowed inside the
             ' journal. The journal is filtered to the focused card's inventory number.
-            Dim mDocumentsJournalDataView As New DocumentsJournalDataView("FADOCUMENT", "", CommonConst.TaxInvoiceTypes.FASummaryJournal, False) With
+            Dim mDocumentsJournalDataView As New DocumentsJournalDataView("FADOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False) With
                 {
                     .AllowOperation = Main.BOS.UserAccess(3, 183, False),
                     .InvNumCode = r.InvNumCode

@@ -263,7 +263,7 @@ Namespace Reports
             ' case.
             Dim row = CType(Main.CurrentViewPanel.FocusedRow(), BusinessObjects.Reports.FATurnByOperReportDataProvider.DataRow)
             If row IsNot Nothing Then
-                Dim actv As New DocumentsJournalDataView("FADOCUMENT", "", CommonConst.TaxInvoiceTypes.WithoutTaxInvoice, False) With {
+                Dim actv As New DocumentsJournalDataView("FADOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False) With {
                     .AllowOperation = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FADocumentsJournal, False),
                     .InvNumCode = row.InvNumCode}
 

@@ -242,7 +242,7 @@ Namespace Reports
 			' No Group By here - row could be results of grouping 
 			Dim lCurrentMTAnalyticSyntheticCheckRow As BusinessObjects.Reports.MTAnalyticSyntheticCheckRow = CurrentViewPanel.FocusedRow
 			If lCurrentMTAnalyticSyntheticCheckRow IsNot Nothing Then
-				Dim lJournalDataView = New DocumentsJournalDataView("DOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.None, False)
+				Dim lJournalDataView = New DocumentsJournalDataView("DOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 				With lJournalDataView
 					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 109, False)
 					' The journal is limited to the single day of the focused row.
@@ -256,7 +256,7 @@ Namespace Reports
 			' No Group By here - row could be results of grouping 
 			Dim lCurrentMTAnalyticSyntheticCheckRow As BusinessObjects.Reports.MTAnalyticSyntheticCheckRow = CurrentViewPanel.FocusedRow
 			If lCurrentMTAnalyticSyntheticCheckRow IsNot Nothing Then
-				Dim lJournalDataView = New DocumentsJournalDataView("MTDOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.None, False)
+				Dim lJournalDataView = New DocumentsJournalDataView("MTDOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 				With lJournalDataView
 					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 232, False)
 					.DateBegin = lCurrentMTAnalyticSyntheticCheckRow.Date
@@ -284,7 +284,7 @@ Namespace Reports
 			' No Group By here - row could be results of grouping 
 			Dim lCurrentMTAnalyticSyntheticCheckRow As BusinessObjects.Reports.MTAnalyticSyntheticCheckRow = CurrentViewPanel.FocusedRow
 			If lCurrentMTAnalyticSyntheticCheckRow IsNot Nothing Then
-				Dim lJournalDataView = New DocumentsJournalDataView("ALLDOCUMENT", lCurrentMTAnalyticSyntheticCheckRow.MTAccCode, BusinessObjects.Common.CommonConst.TaxInvoiceTypes.None, False)
+				Dim lJournalDataView = New DocumentsJournalDataView("ALLDOCUMENT", lCurrentMTAnalyticSyntheticCheckRow.MTAccCode, BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 				With lJournalDataView
 					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311, False)
 					.DateBegin = lCurrentMTAnalyticSyntheticCheckRow.Date

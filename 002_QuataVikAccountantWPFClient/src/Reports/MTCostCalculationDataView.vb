@@ -111,7 +111,7 @@ Public Class MTCostCalculationDataView
         AddHandler Dialog.WindowValidation, AddressOf ParametersDialogValidation
 
         If Dialog.ShowDialog Then
-            Dim BasedocView As New DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.All, False)
+            Dim BasedocView As New DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
             BasedocView.DateBegin = CType(Dialog.Value("DateBegin"), Date)
             BasedocView.DateEnd = CType(Dialog.Value("DateEnd"), Date)
             BasedocView.PartnerCode = CType(Dialog.Value("PartnerCode"), String)

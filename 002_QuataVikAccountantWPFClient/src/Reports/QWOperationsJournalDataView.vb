@@ -253,7 +253,7 @@ Namespace Reports
             pd.AddDropDownControl("Department", BusinessObjects.Resources.Resources.FAWhereabouts, New Directories.FADepartmentsListDataView(True)).Code = If(UseParamValues, Department, String.Empty)
             pd.AddDropDownControl("EmployeeCode", BusinessObjects.Resources.Resources.FAPersonInCharge, New Directories.EmployeesDataView(True)).Code = If(UseParamValues, EmployeeCode, String.Empty)
             pd.AddDropDownControl("MaterialGroup", Resources.Group, New Directories.MTGroupDataView).Code = If(UseParamValues, MaterialGroup, String.Empty)
-            pd.AddDropDownControl("QWCode", BusinessObjects.Resources.Resources.QuickWearing, New Directories.MaterialsDataView(False, True, False), MaxPopUpWidth:=12).Code = If(UseParamValues, QWCode, String.Empty)
+            pd.AddDropDownControl("QWCode", BusinessObjects.Resources.Resources.QuickWearing, New Directories.MaterialsDataView(False, True, False), CodeLength:=12).Code = If(UseParamValues, QWCode, String.Empty)
             pd.AddMultiSelectDropDownControl("OperationTypes", BusinessObjects.Resources.Resources.MatRepOperationType, New DirectoriesInner.QWOperationsDataView, False).SelectedString = If(UseParamValues, OperationTypes, String.Empty)
 
             CType(pd.AddBooleanControl("ShowParties", Resources.ShowParties), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowParties, False)
@@ -492,7 +492,7 @@ Namespace Reports
             pd.AddDropDownControl("Department", BusinessObjects.Resources.Resources.FAWhereabouts, New Directories.FADepartmentsListDataView(True)).Code = If(UseParamValues, Department, String.Empty)
             pd.AddDropDownControl("EmployeeCode", BusinessObjects.Resources.Resources.FAPersonInCharge, New Directories.EmployeesDataView(True)).Code = If(UseParamValues, EmployeeCode, String.Empty)
             pd.AddDropDownControl("MaterialGroup", Resources.Group, New Directories.MTGroupDataView).Code = If(UseParamValues, MaterialGroup, String.Empty)
-            pd.AddDropDownControl("QWCode", BusinessObjects.Resources.Resources.QuickWearing, New Directories.MaterialsDataView(False, True, False), MaxPopUpWidth:=12).Code = If(UseParamValues, QWCode, String.Empty)
+            pd.AddDropDownControl("QWCode", BusinessObjects.Resources.Resources.QuickWearing, New Directories.MaterialsDataView(False, True, False), CodeLength:=12).Code = If(UseParamValues, QWCode, String.Empty)
 
             'Стороны
             CType(pd.AddBooleanControl("ShowParties", Resources.ShowParties), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowParties, False)

@@ -247,7 +247,7 @@ Namespace Reports
 
                 AddDropDownControl("Department", QuataVik.Accountant.BusinessObjects.Resources.Resources.FAWhereabouts, New FADepartmentsListDataView).Code = If(UseParamValues, QWTurnsDataView.Department, String.Empty)
                 AddDropDownControl("EmployeeCode", QuataVik.Accountant.BusinessObjects.Resources.Resources.FAPersonInCharge, New EmployeesDataView).Code = If(UseParamValues, QWTurnsDataView.EmployeeCode, String.Empty)
-                AddDropDownControl("QWCode", QuataVik.Accountant.BusinessObjects.Resources.Resources.QuickWearing, New MaterialsDataView, , , , , QWColumn).Code = If(UseParamValues, QWTurnsDataView.QWCode, String.Empty)
+                AddDropDownControl("QWCode", QuataVik.Accountant.BusinessObjects.Resources.Resources.QuickWearing, New MaterialsDataView, , , , , DirectoryConst.ItemSmallCodeLength).Code = If(UseParamValues, QWTurnsDataView.QWCode, String.Empty)
 
                 AddDropDownControl("MaterialGroup", Resources.Group, New MTGroupDataView).Code = If(UseParamValues, QWTurnsDataView.MaterialGroup, String.Empty)
 

@@ -275,7 +275,7 @@ Namespace Reports
                 ' "12" stays "12". With no stored values, users with access to the materials
                 ' report start on the purchased services invoice type; other users start with no
                 ' type.
-                DD_DocType.Code = If(UseParamValues, Right("0" & mDataView.DocType, 2), If(Main.BOS.UserAccess(AccessViewTypes.Reports, AccessReports.AVG_Materials, False), Right("0" & CStr(DocumentType.ReceivedServiceDoc), 2), String.Empty))
+                DD_DocType.Code = If(UseParamValues, Right("0" & mDataView.DocType, 2), If(Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTIncome, False), Right("0" & CStr(DocumentType.ReceivedServiceDoc), 2), String.Empty))
 
                 AddHandler DD_DocType.EditValueChanged, AddressOf DD_DocType_EditValueChanged
 
