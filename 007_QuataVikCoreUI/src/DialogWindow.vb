@@ -357,7 +357,7 @@ Public Class DialogWindow
     End Function
 
 
-    Public Function AddStringControl(ByVal name As String, ByVal Caption As String, ByVal length As Short, Optional ByVal IsRequired As Boolean = False, Optional ByVal storeValue As Boolean = False) As TextEditExt
+    Public Function AddStringControl(ByVal name As String, ByVal Caption As String, Optional ByVal length As Short = 0, Optional ByVal IsRequired As Boolean = False, Optional ByVal storeValue As Boolean = False) As TextEditExt
         Return AddStringControl(Nothing, name, Caption, length, IsRequired, storeValue)
     End Function
 
@@ -366,7 +366,7 @@ Public Class DialogWindow
     ''' The length caps input and also sets the width. Overloads without a container add to the root
     ''' LayoutControl.
     ''' </summary>
-    Public Function AddStringControl(ByVal container As LayoutGroup, ByVal name As String, ByVal Caption As String, ByVal length As Short, Optional ByVal IsRequired As Boolean = False, Optional ByVal storeValue As Boolean = False) As TextEditExt
+    Public Function AddStringControl(ByVal container As LayoutGroup, ByVal name As String, ByVal Caption As String, Optional ByVal length As Short = 0, Optional ByVal IsRequired As Boolean = False, Optional ByVal storeValue As Boolean = False) As TextEditExt
         CheckControlExistence(name)
         Dim li As LayoutItemWithRequired = AddLayoutItem(container, Caption)
         Dim xControl As TextEditExt = New TextEditExt
@@ -570,12 +570,12 @@ Public Class DialogWindow
 
     End Function
 
-    Public Function AddPasswordControl(ByVal name As String, ByVal Caption As String, ByVal length As Short, Optional ByVal IsRequired As Boolean = False) As PasswordBoxEditExt
+    Public Function AddPasswordControl(ByVal name As String, ByVal Caption As String, Optional ByVal length As Short = 0, Optional ByVal IsRequired As Boolean = False) As PasswordBoxEditExt
         Return AddPasswordControl(Nothing, name, Caption, length, IsRequired)
     End Function
 
 
-    Public Function AddPasswordControl(ByVal container As LayoutGroup, ByVal name As String, ByVal Caption As String, ByVal length As Short, Optional ByVal IsRequired As Boolean = False) As PasswordBoxEditExt
+    Public Function AddPasswordControl(ByVal container As LayoutGroup, ByVal name As String, ByVal Caption As String, Optional ByVal length As Short = 0, Optional ByVal IsRequired As Boolean = False) As PasswordBoxEditExt
         CheckControlExistence(name)
         Dim li As LayoutItemWithRequired = AddLayoutItem(container, Caption)
         Dim xControl As PasswordBoxEditExt = New PasswordBoxEditExt
@@ -676,7 +676,7 @@ Public Class DialogWindow
         Return AddDateControl(Nothing, name, Caption, UseLongDate, IsRequired, storeValue)
     End Function
 
-    Public Function AddDateControl(ByVal container As LayoutGroup, ByVal name As String, ByVal Caption As String, Optional ByVal UseLongDate As Boolean = False, Optional ByVal IsRequired As Boolean = False, Optional ByVal storeValue As Boolean = False) As DateEditControl
+    Public Function AddDateControl(ByVal container As LayoutGroup, ByVal name As String, Optional ByVal Caption As String = "", Optional ByVal UseLongDate As Boolean = False, Optional ByVal IsRequired As Boolean = False, Optional ByVal storeValue As Boolean = False) As DateEditControl
         CheckControlExistence(name)
         Dim li As LayoutItemWithRequired = AddLayoutItem(container, Caption)
         Dim xControl As DateEditControl = New DateEditControl
