@@ -385,7 +385,7 @@ Public Class FAAMT_AmortisationDocumentWindow
                 ' This is a second link for the reports submenu. It is separate from the link
                 ' added to the ribbon group.
                 Dim link As BarItemLink = BarButtonFAOperReport.CreateLink()
-                link.MergeType = BarItemMergeType.RemoveFromSubItem
+                link.MergeType = BarItemMergeType.Remove
                 BarSubItemReports.ItemLinks.Add(link)
             End With
         End If

@@ -228,7 +228,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
             RibbonPageGroupReportes.ItemLinks.Add(BarButtonHROperJournal.CreateLink())
             ' A second link is needed because one link can belong to only one collection.
             Dim JournalLink = BarButtonHROperJournal.CreateLink()
-            JournalLink.MergeType = BarItemMergeType.Append
+            JournalLink.MergeType = BarItemMergeType.Add
             BarSubItemJournals.ItemLinks.Add(JournalLink)
         End If
 

@@ -783,7 +783,7 @@ Public Class MTDecomplectationWindow
             Me.RibbonPageGroupReportes.ItemLinks.Add(BarButtonMTOperJournal.CreateLink())
 
             Dim linkM As BarItemLink = BarButtonMTOperJournal.CreateLink()
-            linkM.MergeType = BarItemMergeType.Merge
+            linkM.MergeType = BarItemMergeType.MergeItems
             BarSubItemJournals.ItemLinks.Add(linkM)
         End If
 

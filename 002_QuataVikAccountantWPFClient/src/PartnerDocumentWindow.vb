@@ -631,8 +631,8 @@ Public Class PartnerDocumentWindow
             ' same button.
             RibbonPageGroupReportes.ItemLinks.Add(BarButtonRemains.CreateLink)
             Dim barItemLink As BarItemLink = BarButtonRemains.CreateLink
-            ' The SubItems merge type lets this link merge into the toolbar's report sub-menu.
-            barItemLink.MergeType = BarItemMergeType.SubItems
+            ' The Replace merge type lets this link merge into the toolbar's report sub-menu.
+            barItemLink.MergeType = BarItemMergeType.Replace
             BarSubItemReports.ItemLinks.Add(barItemLink)
         End If
         'TurnOver
@@ -645,7 +645,7 @@ Public Class PartnerDocumentWindow
             End With
             RibbonPageGroupReportes.ItemLinks.Add(BarButtonPartnerTurnOver.CreateLink)
             Dim barItemLink As BarItemLink = BarButtonPartnerTurnOver.CreateLink
-            barItemLink.MergeType = BarItemMergeType.SubItems
+            barItemLink.MergeType = BarItemMergeType.Replace
             BarSubItemReports.ItemLinks.Add(barItemLink)
         End If
         'TAccount
@@ -658,7 +658,7 @@ Public Class PartnerDocumentWindow
             End With
             RibbonPageGroupReportes.ItemLinks.Add(BarButtonTAccount.CreateLink)
             Dim barItemLink As BarItemLink = BarButtonTAccount.CreateLink
-            barItemLink.MergeType = BarItemMergeType.SubItems
+            barItemLink.MergeType = BarItemMergeType.Replace
             BarSubItemReports.ItemLinks.Add(barItemLink)
         End If
         'Transactions 
@@ -671,7 +671,7 @@ Public Class PartnerDocumentWindow
             End With
             RibbonPageGroupReportes.ItemLinks.Add(BarButtonTransactionsJournal.CreateLink)
             Dim barItemLink As BarItemLink = BarButtonTransactionsJournal.CreateLink
-            barItemLink.MergeType = BarItemMergeType.SubItems
+            barItemLink.MergeType = BarItemMergeType.Replace
             BarSubItemReports.ItemLinks.Add(barItemLink)
         End If
         'DraftEntries 
@@ -684,7 +684,7 @@ Public Class PartnerDocumentWindow
             End With
             RibbonPageGroupReportes.ItemLinks.Add(BarButtonDraftEntriesJournal.CreateLink)
             Dim barItemLink As BarItemLink = BarButtonDraftEntriesJournal.CreateLink
-            barItemLink.MergeType = BarItemMergeType.SubItems
+            barItemLink.MergeType = BarItemMergeType.Replace
             BarSubItemReports.ItemLinks.Add(barItemLink)
         End If
 
@@ -698,7 +698,7 @@ Public Class PartnerDocumentWindow
             End With
             RibbonPageGroupJournals.ItemLinks.Add(BarButtonDocumentsJournal.CreateLink)
             Dim barItemLink As BarItemLink = BarButtonDocumentsJournal.CreateLink
-            barItemLink.MergeType = BarItemMergeType.SubItems
+            barItemLink.MergeType = BarItemMergeType.Replace
             BarSubItemJournals.ItemLinks.Add(barItemLink)
         End If
 

@@ -379,7 +379,7 @@ Public Class WG_AbsencesWindow
          ' CreateLink returns a new link each call, so the ribbon group and the reports
          ' sub-menu each get their own.
          Dim subLink As BarItemLink = BarButtonWgRepEntries.CreateLink
-         subLink.MergeType = BarItemMergeType.Merge
+         subLink.MergeType = BarItemMergeType.MergeItems
          BarSubItemReports.ItemLinks.Add(subLink)
       End If
 

@@ -528,7 +528,7 @@ Public Class WG_AutoFeeHoldWindow
             ' A second link is needed, because one link cannot sit in both the ribbon group
             ' and the submenu.
             Dim barLinkRepVOrd As BarItemLink = BarButtonWgRepEntries.CreateLink
-            barLinkRepVOrd.MergeType = BarItemMergeType.Append
+            barLinkRepVOrd.MergeType = BarItemMergeType.Add
             BarSubItemReports.ItemLinks.Add(barLinkRepVOrd)
         End If
 

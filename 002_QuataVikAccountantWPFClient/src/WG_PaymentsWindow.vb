@@ -349,10 +349,10 @@ Public Class WG_PaymentsWindow
         .LargeGlyph = UI.Settings.GetImage("report_32.png")
       End With
       RibbonPageGroupReportes.ItemLinks.Add(BarButtonWgRepEntries.CreateLink)
-      ' A second link to the same button, with Exclusive merge, is placed under the reports
+      ' A second link to the same button, with Replace merge, is placed under the reports
       ' sub-item.
       Dim blItem As BarItemLink = BarButtonWgRepEntries.CreateLink
-      blItem.MergeType = DevExpress.Xpf.Bars.BarItemMergeType.Exclusive
+      blItem.MergeType = DevExpress.Xpf.Bars.BarItemMergeType.Replace
       BarSubItemReports.ItemLinks.Add(blItem)
 
     End If

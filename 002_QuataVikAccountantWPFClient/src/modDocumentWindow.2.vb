@@ -205,7 +205,7 @@ Partial Module modDocumentWindow
         Dim isEntriesReGenerationRequired As Boolean = False
         ' Only EntriesApplied and EntryPreview count as having an entries list. This decides both
         ' the extra store and the regeneration of entries.
-        Dim isDocumentWithEntriesList As Boolean = StringExtension.Inlist(Document.EntryState, EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
+        Dim isDocumentWithEntriesList As Boolean = Core.StringExtension.Inlist(Document.EntryState, BusinessObjects.EntryStates.SystemGenerated_Processed, BusinessObjects.EntryStates.SystemGenerated_Draft)
         If Document.IsDeleted Then
             Throw New ASException(Core.Resources.DocIsDeleted)
         End If

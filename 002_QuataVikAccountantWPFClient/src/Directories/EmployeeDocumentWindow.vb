@@ -367,7 +367,7 @@ Public Class EmployeeDocumentWindow
             ' are merged.
             Dim BL As BarItemLink = BarButtonAllDocsJournal.CreateLink
             With BL
-                .MergeType = BarItemMergeType.Append
+                .MergeType = BarItemMergeType.Add
             End With
 
             BarSubItemJournals.ItemLinks.Add(BL)

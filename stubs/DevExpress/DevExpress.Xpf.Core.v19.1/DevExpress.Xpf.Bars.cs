@@ -90,6 +90,7 @@ namespace DevExpress.Xpf.Bars
     {
         protected override BarItemLink CreateLinkCore() { return new BarButtonItemLink(); }
         public bool AllowGlyphTheming { get; set; }
+        public DataTemplate GlyphTemplate { get; set; }
     }
 
     public class BarCheckItem : BarItem
@@ -212,6 +213,8 @@ namespace DevExpress.Xpf.Bars
     {
         public bool AllowHotCustomization { get; set; }
         public bool ShowShortcutInScreenTips { get; set; } = true;
+        /// <summary>Whether bar items must have names; read by nothing here.</summary>
+        public static bool CheckBarItemNames { get; set; } = true;
         public static readonly DependencyProperty DXContextMenuProperty = DependencyProperty.RegisterAttached("DXContextMenu", typeof(PopupMenu), typeof(BarManager), new PropertyMetadata(null));
         public static readonly DependencyProperty ShowGlyphsInPopupMenusProperty = DependencyProperty.RegisterAttached("ShowGlyphsInPopupMenus", typeof(bool), typeof(BarManager), new PropertyMetadata(true));
         public static PopupMenu GetDXContextMenu(DependencyObject d) { return (PopupMenu)d.GetValue(DXContextMenuProperty); }

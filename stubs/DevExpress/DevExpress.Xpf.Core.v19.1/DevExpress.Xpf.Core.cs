@@ -86,6 +86,8 @@ namespace DevExpress.Xpf.Core
         public static void SetThemeName(DependencyObject d, string value) { d.SetValue(ThemeNameProperty, value); }
         public static string ApplicationThemeName { get; set; }
         public static string ActualApplicationThemeName { get { return ApplicationThemeName; } }
+        /// <summary>Gives the element the theme, by its name.</summary>
+        public static void SetTheme(DependencyObject d, Theme theme) { SetThemeName(d, theme == null ? null : theme.Name); }
     }
 
     public static class ApplicationThemeHelper

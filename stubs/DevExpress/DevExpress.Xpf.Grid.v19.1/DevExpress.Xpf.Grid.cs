@@ -187,6 +187,22 @@ namespace DevExpress.Xpf.Grid
 
     public class TreeListColumn : ColumnBase { }
 
+    /// <summary>A band: a header over a group of columns; GridRow places a column on one of the band's rows.</summary>
+    public abstract class BandBase : DependencyObject
+    {
+        public static readonly DependencyProperty GridRowProperty = DependencyProperty.RegisterAttached("GridRow", typeof(int), typeof(BandBase), new PropertyMetadata(0));
+        public static int GetGridRow(DependencyObject d) { return (int)d.GetValue(GridRowProperty); }
+        public static void SetGridRow(DependencyObject d, int value) { d.SetValue(GridRowProperty, value); }
+        public string Name { get; set; }
+        public object Header { get; set; }
+        public bool Visible { get; set; } = true;
+    }
+
+    public class GridControlBand : BandBase
+    {
+        public GridColumnCollection Columns { get; } = new GridColumnCollection();
+    }
+
     public class GridColumnCollection : ObservableCollection<GridColumn>
     {
         public void BeginUpdate() { }
@@ -656,6 +672,9 @@ namespace DevExpress.Xpf.Grid
         public bool IsValidRowHandle(int rowHandle) { return rowHandle >= 0 && rowHandle < rows.Count; }
         public virtual object GetRow(int rowHandle) { return IsValidRowHandle(rowHandle) ? rows[rowHandle] : null; }
         public object GetFocusedRow() { return View == null ? CurrentItem : GetRow(View.FocusedRowHandle); }
+        /// <summary>The value of the focused row in the current column.</summary>
+        public object GetFocusedValue() { return View == null || CurrentColumn == null ? null : GetCellValue(View.FocusedRowHandle, CurrentColumn); }
+        public void SetFocusedRowCellValue(ColumnBase column, object value) { if (View != null) SetCellValue(View.FocusedRowHandle, column.FieldName, value); }
         public virtual int GetRowHandleByVisibleIndex(int visibleIndex) { return visibleIndex >= 0 && visibleIndex < rows.Count ? visibleIndex : InvalidRowHandle; }
         public virtual int GetRowVisibleIndexByHandle(int rowHandle) { return IsValidRowHandle(rowHandle) ? rowHandle : -1; }
         public int GetListIndexByRowHandle(int rowHandle) { return IsValidRowHandle(rowHandle) ? ListIndexOf(rows[rowHandle]) : -1; }
@@ -883,6 +902,7 @@ namespace DevExpress.Xpf.Grid
         public GridColumnCollection Columns { get { return columns; } }
         public GridSummaryItemCollection TotalSummary { get { return totalSummary; } }
         public GridSummaryItemCollection GroupSummary { get { return groupSummary; } }
+        public ObservableCollection<GridControlBand> Bands { get; } = new ObservableCollection<GridControlBand>();
         internal override IEnumerable<ColumnBase> ColumnsCore { get { return columns; } }
         internal override IEnumerable<SummaryItemBase> TotalSummaryCore { get { return totalSummary; } }
         public event RoutedEventHandler GroupCountChanged;
@@ -1127,6 +1147,7 @@ namespace DevExpress.Xpf.Grid
 
     public class TableView : GridViewBase
     {
+        public bool ShowBandsPanel { get; set; } = true;
         IList<GridColumn> GroupColumnsOf(int rowHandle)
         {
             int level = Grid == null ? 0 : Grid.GetRowLevelByRowHandle(rowHandle);

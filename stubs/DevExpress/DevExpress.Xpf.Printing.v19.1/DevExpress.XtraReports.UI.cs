@@ -82,6 +82,31 @@ namespace DevExpress.XtraReports.UI
         public XtraReportBase Report { get { var p = this; while (p != null && !(p is XtraReportBase)) p = p.Parent; return p as XtraReportBase; } }
         public event PrintEventHandler BeforePrint;
         protected void OnBeforePrint(PrintEventArgs e) { BeforePrint?.Invoke(this, e); }
+        /// <summary>Which of the control's own look settings win over its style's.</summary>
+        public StylePriority StylePriority { get; } = new StylePriority();
+        // Raised by a report preview when the user clicks the control; no preview runs here.
+        public event PreviewMouseEventHandler PreviewClick;
+        public event PreviewMouseEventHandler PreviewDoubleClick;
+        public event PreviewMouseEventHandler PreviewMouseDown;
+    }
+
+    public class StylePriority
+    {
+        public bool UseBackColor { get; set; } = true;
+        public bool UseBorders { get; set; } = true;
+        public bool UseFont { get; set; } = true;
+        public bool UseForeColor { get; set; } = true;
+        public bool UseTextAlignment { get; set; } = true;
+    }
+
+    public delegate void PreviewMouseEventHandler(object sender, PreviewMouseEventArgs e);
+
+    public class PreviewMouseEventArgs : EventArgs { }
+
+    /// <summary>Rich text kept as the RTF string it is given.</summary>
+    public class XRRichText : XRFieldEmbeddableControl
+    {
+        public string SerializableRtfString { get; set; }
     }
 
     public class XRFieldEmbeddableControl : XRControl { }
