@@ -126,10 +126,10 @@ Partial Public Class AccountantExcelConnector
 
     ''' <summary>
     ''' Material remainder as of RemDate, with the date defaulting to gCurrentDate. SummaType
-    ''' defaults to Amount when omitted, and Storages is passed through as given, including the
+    ''' defaults to NCCSumm when omitted, and Storages is passed through as given, including the
     ''' empty default.
     ''' </summary>
-    Public Function MTRemSum(Materials As String, Optional RemDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTRemSum
+    Public Function MTRemSum(Materials As String, Optional RemDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTRemSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         ' The If mixes a Date and an Object, so its result is Object. Assigning it to a Date
         ' converts implicitly, which relies on Option Strict Off and fails on non-date input the
@@ -146,7 +146,7 @@ Partial Public Class AccountantExcelConnector
     ''' Group counterpart of MTRemSum, taking group codes where MTRemSum takes materials. The other
     ''' arguments are forwarded unchanged.
     ''' </summary>
-    Public Function MTGroupRemSum(MTGroups As String, Optional RemDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTGroupRemSum
+    Public Function MTGroupRemSum(MTGroups As String, Optional RemDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTGroupRemSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lRemDate As Date = If(IsNothing(RemDate), gCurrentDate, RemDate)
         If InitFormulaEngine() Then
@@ -222,7 +222,7 @@ Partial Public Class AccountantExcelConnector
     ''' Receipts for the period. The dates default to the period bounds gDateBegin and gDateEnd
     ''' rather than the current date used by the remainder functions.
     ''' </summary>
-    Public Function MTTurnInSum(Materials As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTTurnInSum
+    Public Function MTTurnInSum(Materials As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTTurnInSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         ' Start and end default independently, so passing only EndDate covers gDateBegin up to
         ' that date. Passing only StartDate runs from that date to gDateEnd. Both stay Object and
@@ -240,7 +240,7 @@ Partial Public Class AccountantExcelConnector
     ''' Group counterpart of MTTurnInSum, taking group codes in place of materials. SyntAccounts and
     ''' SummaType are forwarded the same way.
     ''' </summary>
-    Public Function MTGroupTurnInSum(MTGroups As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTGroupTurnInSum
+    Public Function MTGroupTurnInSum(MTGroups As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTGroupTurnInSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)
@@ -276,7 +276,7 @@ Partial Public Class AccountantExcelConnector
     ''' <summary>
     ''' Issues for the period, with the same date defaults and argument order as MTTurnInSum.
     ''' </summary>
-    Public Function MTTurnOutSum(Materials As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTTurnOutSum
+    Public Function MTTurnOutSum(Materials As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTTurnOutSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)
@@ -287,7 +287,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function MTGroupTurnOutSum(MTGroups As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTGroupTurnOutSum
+    Public Function MTGroupTurnOutSum(MTGroups As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SyntAccounts As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTGroupTurnOutSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)
@@ -324,7 +324,7 @@ Partial Public Class AccountantExcelConnector
     ''' OpType is required and second, and it is passed to the engine as the same string without
     ''' checking. Unlike the receipt and issue functions, this one has no SyntAccounts filter.
     ''' </summary>
-    Public Function MTTurnOperSum(Materials As String, OpType As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTTurnOperSum
+    Public Function MTTurnOperSum(Materials As String, OpType As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTTurnOperSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)
@@ -335,7 +335,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function MTGroupTurnOperSum(MTGroups As String, OpType As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTGroupTurnOperSum
+    Public Function MTGroupTurnOperSum(MTGroups As String, OpType As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTGroupTurnOperSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)
@@ -377,7 +377,7 @@ Partial Public Class AccountantExcelConnector
     ''' </summary>
     Public Function MTMoveSum(Materials As String, StorageIn As String, StorageOut As String, Optional StartDate As Object = Nothing,
                               Optional EndDate As Object = Nothing,
-                              Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTMoveSum
+                              Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTMoveSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)
@@ -388,7 +388,7 @@ Partial Public Class AccountantExcelConnector
         End If
     End Function
 
-    Public Function MTGroupMoveSum(MTGroups As String, StorageIn As String, StorageOut As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTGroupMoveSum
+    Public Function MTGroupMoveSum(MTGroups As String, StorageIn As String, StorageOut As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTGroupMoveSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)
@@ -428,7 +428,7 @@ Partial Public Class AccountantExcelConnector
     ''' Sales for the period, with Storages and Partners as optional filters that default to empty
     ''' strings.
     ''' </summary>
-    Public Function MTSaleSum(Materials As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional Partners As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.Amount) As Decimal Implements IAccountantExcelConnector.MTSaleSum
+    Public Function MTSaleSum(Materials As String, Optional StartDate As Object = Nothing, Optional EndDate As Object = Nothing, Optional Storages As String = "", Optional Partners As String = "", Optional SummaType As QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes = QuataVik.Accountant.BusinessObjects.Common.CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTSaleSum
         If CalcMode OrElse Not IsConnected() Then Return 0
         Dim lStartDate As Object = If(IsNothing(StartDate), gDateBegin, StartDate)
         Dim lEndDate As Object = If(IsNothing(EndDate), gDateEnd, EndDate)

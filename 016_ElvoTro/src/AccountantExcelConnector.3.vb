@@ -15,7 +15,7 @@ Partial Public Class AccountantExcelConnector
                          Optional ByVal StartDate As Object = Nothing,
                          Optional ByVal EndDate As Object = Nothing,
                          Optional ByVal Storages As String = "",
-                         Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.Fact) As Decimal Implements IAccountantExcelConnector.MTCostSaleSumByPartner
+                         Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTCostSaleSumByPartner
 
         ' Any nonzero CalcMode or a lost connection gives 0 without reaching the engine. A cell in
         ' that state looks the same as a real zero turnover, so callers cannot tell the two apart
@@ -44,7 +44,7 @@ Partial Public Class AccountantExcelConnector
                          Optional ByVal EndDate As Object = Nothing,
                          Optional ByVal Storages As String = "",
                          Optional ByVal Partners As String = "",
-                         Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.Fact) As Decimal Implements IAccountantExcelConnector.MTGroupSaleSum
+                         Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTGroupSaleSum
 
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
 
@@ -109,7 +109,7 @@ Partial Public Class AccountantExcelConnector
                                    Optional ByVal EndDate As Object = Nothing,
                                    Optional ByVal Storages As String = "",
                                    Optional ByVal PartnerGroups As String = "",
-                                   Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.Fact) As Decimal Implements IAccountantExcelConnector.MTSaleSumByPRGroup
+                                   Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTSaleSumByPRGroup
 
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
 
@@ -130,7 +130,7 @@ Partial Public Class AccountantExcelConnector
                          Optional ByVal EndDate As Object = Nothing,
                          Optional ByVal Storages As String = "",
                          Optional ByVal PartnerGroups As String = "",
-                         Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.Fact) As Decimal Implements IAccountantExcelConnector.MTGroupSaleSumByPRGroup
+                         Optional ByVal SummaType As CommonConst.SummaTypes = CommonConst.SummaTypes.NCCSumm) As Decimal Implements IAccountantExcelConnector.MTGroupSaleSumByPRGroup
 
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
 

@@ -39,7 +39,7 @@ Partial Public Class AccountantExcelConnector
     ''' –≤–æ–∑–≤—Ä–∞—â–∞–µ—Ç –∑–Ω–∞—á–µ–Ω–∏–µ –ª–æ–∂—å, –æ–ø–∏—Å–∞–Ω–∏–µ –ø—Ä–∏—á–∏–Ω –æ—à–∏–±–∫–∏ –æ–ø–µ—Ä–∞—Ü–∏–∏ –¥–æ—Å—Ç—É–ø–Ω–æ —á–µ—Ä–µ–∑ —Ñ—É–Ω–∫—Ü–∏—é GetLastError().</returns>
     Public Function EditMaterial(Code As String, Name As String, LongName As String, Unit As String, [Group] As String, CPACode As String, SyntAcc As String, MTSaleIncomeAcc As String, MTRetailSaleIncomeAcc As String, MTSaleExpenseAcc As String, ExpMethod As String, Description As String, BarCode As String, Price As String, RetailPrice As String, CurrCode As String, CurrPrice As String, VAT As String, EcoFeeRate As String, Coeff As String, MinQty As String, MaxQty As String, ExternalCode As String) As Boolean Implements IAccountantExcelConnector.EditMaterial
         Try
-            Dim Mat As New Material
+            Dim Mat As New Exchange.Material
             With Mat
                 .Code = Code
                 .Name = Name
@@ -97,7 +97,7 @@ Partial Public Class AccountantExcelConnector
                 ' culture, or the import fails with the NotNumeric message.
                 If Not String.IsNullOrWhiteSpace(Coeff) Then
                     If Not IsNumeric(Coeff) Then
-                        Throw New ASException(String.Format(Resources.Resources.NotNumeric, Resources.Coefficient))
+                        Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.NotNumeric, Resources.Coefficient))
                     End If
                     ' Kept to two decimals, so "1.234" is stored as 1.23.
                     .Coeff = CDec(Coeff).RoundAs(2)
@@ -126,8 +126,8 @@ Partial Public Class AccountantExcelConnector
     ''' –°–æ–∑–¥–∞–µ—Ç –ø—É—Å—Ç–æ–π –æ–±—ä–µ–∫—Ç –°–æ—Ç—Ä—É–¥–Ω–∏–∫
     ''' </summary>
     ''' <returns>Employee</returns>
-    Public Function CreateEmployee() As Employee Implements IAccountantExcelConnector.CreateEmployee
-        Return New Employee
+    Public Function CreateEmployee() As Exchange.Employee Implements IAccountantExcelConnector.CreateEmployee
+        Return New Exchange.Employee
     End Function
 
     ''' <summary>
@@ -138,7 +138,7 @@ Partial Public Class AccountantExcelConnector
     ''' <param name="Amount">–°—É–º–º–∞ –∑–∞—Ä–∞–±–æ—Ç–Ω–æ–π –ø–ª–∞—Ç—ã —Å–æ—Ç—Ä—É–¥–Ω–∏–∫–∞</param>
     ''' <returns>–í–æ–∑–≤—Ä–∞—â–∞–µ—Ç –∑–Ω–∞—á–µ–Ω–∏–µ –∏—Å—Ç–∏–Ω–∞ –µ—Å–ª–∏ –æ–ø–µ—Ä–∞—Ü–∏—è –ø—Ä–æ–∏–∑–≤–µ–¥–µ–Ω–∞ —É—Å–ø–µ—à–Ω–æ. –í –æ–±—Ä–∞—Ç–Ω–æ–º —Å–ª—É—á–∞–µ
     ''' –≤–æ–∑–≤—Ä–∞—â–∞–µ—Ç –∑–Ω–∞—á–µ–Ω–∏–µ –ª–æ–∂—å, –æ–ø–∏—Å–∞–Ω–∏–µ –ø—Ä–∏—á–∏–Ω –æ—à–∏–±–∫–∏ –æ–ø–µ—Ä–∞—Ü–∏–∏ –¥–æ—Å—Ç—É–ø–Ω–æ —á–µ—Ä–µ–∑ —Ñ—É–Ω–∫—Ü–∏—é GetLastError().</returns>
-    Public Function ImportEmployee(Empl As Employee, FeeHoldCode As String, Amount As Decimal) As Boolean Implements IAccountantExcelConnector.ImportEmployee
+    Public Function ImportEmployee(Empl As Exchange.Employee, FeeHoldCode As String, Amount As Decimal) As Boolean Implements IAccountantExcelConnector.ImportEmployee
         Try
             With Empl
                 ' The transaction opens before the fee-hold lookup, so the unknown-code error
@@ -158,7 +158,7 @@ Partial Public Class AccountantExcelConnector
                             }
                         }
                     Else
-                        Throw New ASException(String.Format(Resources.Resources.WgNoSuchFeeHoldCode, FeeHoldCode))
+                        Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.WgNoSuchFeeHoldCode, FeeHoldCode))
                     End If
                 End If
                 .Import(BOS, ImportMode.PreserveState)
@@ -181,7 +181,7 @@ Partial Public Class AccountantExcelConnector
     ''' <param name="TradeUnionPercent">–ü—Ä–æ—Ü–µ–Ω—Ç –æ—Ç—á–∏—Å–ª–µ–Ω–∏–π –≤ –ø—Ä–æ—Ñ—Å–æ—é–∑</param>
     ''' <returns>–í–æ–∑–≤—Ä–∞—â–∞–µ—Ç –∑–Ω–∞—á–µ–Ω–∏–µ –∏—Å—Ç–∏–Ω–∞ –µ—Å–ª–∏ –æ–ø–µ—Ä–∞—Ü–∏—è –ø—Ä–æ–∏–∑–≤–µ–¥–µ–Ω–∞ —É—Å–ø–µ—à–Ω–æ. –í –æ–±—Ä–∞—Ç–Ω–æ–º —Å–ª—É—á–∞–µ
     ''' –≤–æ–∑–≤—Ä–∞—â–∞–µ—Ç –∑–Ω–∞—á–µ–Ω–∏–µ –ª–æ–∂—å, –æ–ø–∏—Å–∞–Ω–∏–µ –ø—Ä–∏—á–∏–Ω –æ—à–∏–±–∫–∏ –æ–ø–µ—Ä–∞—Ü–∏–∏ –¥–æ—Å—Ç—É–ø–Ω–æ —á–µ—Ä–µ–∑ —Ñ—É–Ω–∫—Ü–∏—é GetLastError().</returns>
-    Public Function EditEmployee(Empl As Employee, Birthday As String, TradeUnionPercent As String, GivenDate As String, RegistrationPlace As String, IsRegisteredInSameStay As String, StayPlace As String) As Boolean Implements IAccountantExcelConnector.EditEmployee
+    Public Function EditEmployee(Empl As Exchange.Employee, Birthday As String, TradeUnionPercent As String, GivenDate As String, RegistrationPlace As String, IsRegisteredInSameStay As String, StayPlace As String) As Boolean Implements IAccountantExcelConnector.EditEmployee
         Try
             ' Birthday and the other values arrive as text and are handed to Edit as they are.
             BOS.BeginTrans()
@@ -203,14 +203,14 @@ Partial Public Class AccountantExcelConnector
     Public Function ImportEmployeeFeeHold(EmployeeCode As String, FeeHoldCode As String, Amount As Decimal, IsDefault As Boolean) As Boolean Implements IAccountantExcelConnector.ImportEmployeeFeeHold
         Try
             If isHR Then
-                Throw New ASException(Resources.Resources.HRErrorMessage)
+                Throw New ASException(QuataVik.Accountant.BusinessObjects.Resources.Resources.HRErrorMessage)
             End If
             Dim EmplRow As Directories.EmployeesCacheRow = BOS.Cache.Employees.GetEmployeeByCode(EmployeeCode, True)
             If EmplRow Is Nothing Then
-                Throw New ASException(String.Format(Resources.Resources.EmployeeNotExist, EmployeeCode))
+                Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.EmployeeNotExist, EmployeeCode))
             End If
             If String.IsNullOrWhiteSpace(BOS.CS().GetFeeHoldProperties(FeeHoldCode, True).Code) Then
-                Throw New ASException(String.Format(Resources.Resources.WgNoSuchFeeHoldCode, FeeHoldCode))
+                Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.WgNoSuchFeeHoldCode, FeeHoldCode))
             End If
             ' StoreWages takes a list; this call always passes a single row.
             Dim EmplOrderList As New List(Of Directories.EmployeeOrdersRow)
@@ -277,12 +277,12 @@ Partial Public Class AccountantExcelConnector
                             ' With a timesheet code, hours are required. Days are cleared when the
                             ' timesheet value is 1 and are required otherwise.
                             If Spec.Hours = 0 Then
-                                Throw New Exception(Resources.Resources.ConstFeeHoldErrDaysOrHours)
+                                Throw New Exception(QuataVik.Accountant.BusinessObjects.Resources.Resources.ConstFeeHoldErrDaysOrHours)
                             Else
                                 If Tabel = 1 Then
                                     Spec.Days = 0
                                 ElseIf Spec.Days = 0 Then
-                                    Throw New Exception(Resources.Resources.ConstFeeHoldErrDaysOrHours)
+                                    Throw New Exception(QuataVik.Accountant.BusinessObjects.Resources.Resources.ConstFeeHoldErrDaysOrHours)
                                 End If
                             End If
                         End If
@@ -336,7 +336,7 @@ Partial Public Class AccountantExcelConnector
                     Else
                         ' Unlike the constant fee-hold import, an unknown employee here fails the
                         ' whole document.
-                        Throw New ASException(String.Format(Resources.Resources.EmployeeNotExist, spec.EmployeeCode))
+                        Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.EmployeeNotExist, spec.EmployeeCode))
                     End If
                 Next
                 ' The prepayment account is kept only for payment type "2".
@@ -373,7 +373,7 @@ Partial Public Class AccountantExcelConnector
         Try
             ' Available only in HR mode, the reverse of ImportEmployeeFeeHold.
             If Not isHR Then
-                Throw New ASException(Resources.Resources.HRErrorMessage)
+                Throw New ASException(QuataVik.Accountant.BusinessObjects.Resources.Resources.HRErrorMessage)
             End If
             With AffirmWagesDoc
                 If String.IsNullOrWhiteSpace(.DocumentNumber) Then

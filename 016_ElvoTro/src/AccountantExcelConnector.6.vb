@@ -14,7 +14,7 @@ Partial Public Class AccountantExcelConnector
     ''' Fills in defaults for a retail invoice, imports it in one transaction, and returns False
     ''' with the message kept in mLastErrorMessage on any failure.
     ''' </summary>
-    Public Function ImportMTInvoiceRetail(MTInvoiceRetailDoc As MTInvoiceRetailGE) As Boolean _
+    Public Function ImportMTInvoiceRetail(MTInvoiceRetailDoc As Exchange.MTInvoiceRetailGE) As Boolean _
        Implements IAccountantExcelConnector.ImportMTInvoiceRetail
         Try
             With MTInvoiceRetailDoc
@@ -39,7 +39,7 @@ Partial Public Class AccountantExcelConnector
                 ' Buyer details are filled from the partner directory only when a buyer code is
                 ' given; otherwise the caller's values stay.
                 If Not String.IsNullOrWhiteSpace(.BuyerCode) Then
-                    Dim myPartner As New Partner(BOS, .BuyerCode)
+                    Dim myPartner As New QuataVik.Accountant.BusinessObjects.Partner(BOS, .BuyerCode)
                     .BuyerName = myPartner.Caption
                     .BuyerLegalAddress = myPartner.Address
                     .BuyerSettlementAccount = myPartner.DefaultSettlementAccount
@@ -69,7 +69,7 @@ Partial Public Class AccountantExcelConnector
                 Next
             End With
             BOS.BeginTrans()
-            MTInvoiceRetailDoc.Import(BOS)
+            MTInvoiceRetailDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             ' The stored counter moves on only when this document used the value that is stored
             ' now. A number the caller supplies leaves the counter alone, and it is advanced only
@@ -87,12 +87,12 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateMTIncome() As MTIncomeGE _
+    Public Function CreateMTIncome() As Exchange.MTIncomeGE _
        Implements IAccountantExcelConnector.CreateMTIncome
-        Return New MTIncomeGE()
+        Return New Exchange.MTIncomeGE()
     End Function
 
-    Public Function ImportMTIncome(MTIncomeDoc As MTIncomeGE) As Boolean _
+    Public Function ImportMTIncome(MTIncomeDoc As Exchange.MTIncomeGE) As Boolean _
        Implements IAccountantExcelConnector.ImportMTIncome
         Try
             With MTIncomeDoc
@@ -148,7 +148,7 @@ Partial Public Class AccountantExcelConnector
                 End If
             End With
             BOS.BeginTrans()
-            MTIncomeDoc.Import(BOS)
+            MTIncomeDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If (BOS.Params.MTIncomeNumber.Trim = MTIncomeDoc.DocumentNumber.Trim) Then
                 BOS.Params.MTIncomeNumber = MTIncomeDoc.DocumentNumber.NextDocNum
@@ -163,14 +163,14 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateQWIncome() As QWIncome Implements IAccountantExcelConnector.CreateQWIncome
-        Return New QWIncome()
+    Public Function CreateQWIncome() As Exchange.QWIncome Implements IAccountantExcelConnector.CreateQWIncome
+        Return New Exchange.QWIncome()
     End Function
 
     ''' <summary>
     ''' This follows the same defaulting as ImportMTIncome, but it does not reset IncludeVATInCost.
     ''' </summary>
-    Public Function ImportQWIncome(QWIncomeDoc As QWIncome) As Boolean Implements IAccountantExcelConnector.ImportQWIncome
+    Public Function ImportQWIncome(QWIncomeDoc As Exchange.QWIncome) As Boolean Implements IAccountantExcelConnector.ImportQWIncome
         Try
             With QWIncomeDoc
                 If String.IsNullOrWhiteSpace(.DocumentNumber) Then
@@ -212,7 +212,7 @@ Partial Public Class AccountantExcelConnector
                 Next
             End With
             BOS.BeginTrans()
-            QWIncomeDoc.Import(BOS)
+            QWIncomeDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If (BOS.Params.QWIncomeNumber.Trim = QWIncomeDoc.DocumentNumber.Trim) Then
                 BOS.Params.QWIncomeNumber = QWIncomeDoc.DocumentNumber.NextDocNum
@@ -227,12 +227,12 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateMTExpense() As MTExpense _
+    Public Function CreateMTExpense() As Exchange.MTExpense _
        Implements IAccountantExcelConnector.CreateMTExpense
-        Return New MTExpense()
+        Return New Exchange.MTExpense()
     End Function
 
-    Public Function ImportMTExpense(MTExpenseDoc As MTExpense) As Boolean _
+    Public Function ImportMTExpense(MTExpenseDoc As Exchange.MTExpense) As Boolean _
        Implements IAccountantExcelConnector.ImportMTExpense
         Try
             With MTExpenseDoc
@@ -244,7 +244,7 @@ Partial Public Class AccountantExcelConnector
                 .ChiefAccountant = BOS.Params.ChiefAccountantName
             End With
             BOS.BeginTrans()
-            MTExpenseDoc.Import(BOS)
+            MTExpenseDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If (BOS.Params.MTExpenseNumber.Trim = MTExpenseDoc.DocumentNumber.Trim) Then
                 BOS.Params.MTExpenseNumber = MTExpenseDoc.DocumentNumber.NextDocNum
@@ -259,12 +259,12 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateMTMove() As MTMoveGE _
+    Public Function CreateMTMove() As Exchange.MTMoveGE _
         Implements IAccountantExcelConnector.CreateMTMove
-        Return New MTMoveGE()
+        Return New Exchange.MTMoveGE()
     End Function
 
-    Public Function ImportMTMove(MTMoveDoc As MTMoveGE) As Boolean _
+    Public Function ImportMTMove(MTMoveDoc As Exchange.MTMoveGE) As Boolean _
         Implements IAccountantExcelConnector.ImportMTMove
         Try
             With MTMoveDoc
@@ -284,7 +284,7 @@ Partial Public Class AccountantExcelConnector
                 Next
             End With
             BOS.BeginTrans()
-            MTMoveDoc.Import(BOS)
+            MTMoveDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If (BOS.Params.MTMoveNumber.Trim = MTMoveDoc.DocumentNumber.Trim) Then
                 BOS.Params.MTMoveNumber = MTMoveDoc.DocumentNumber.NextDocNum
@@ -299,12 +299,12 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateMemOrder() As MemOrder _
+    Public Function CreateMemOrder() As Exchange.MemOrder _
       Implements IAccountantExcelConnector.CreateMemOrder
-        Return New MemOrder()
+        Return New Exchange.MemOrder()
     End Function
 
-    Public Function ImportMemOrder(MemOrderDoc As MemOrder) As Boolean _
+    Public Function ImportMemOrder(MemOrderDoc As Exchange.MemOrder) As Boolean _
        Implements IAccountantExcelConnector.ImportMemOrder
         Try
             With MemOrderDoc
@@ -313,7 +313,7 @@ Partial Public Class AccountantExcelConnector
                 End If
             End With
             BOS.BeginTrans()
-            MemOrderDoc.Import(BOS)
+            MemOrderDoc.Import(BOS, ImportMode.PreserveState)
             BOS.CommitTrans()
             If (BOS.Params.MemOrderNumber.Trim = MemOrderDoc.DocumentNumber.Trim) Then
                 BOS.Params.MemOrderNumber = MemOrderDoc.DocumentNumber.NextDocNum
@@ -327,12 +327,12 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateCashIn() As CashIn _
+    Public Function CreateCashIn() As Exchange.CashIn _
        Implements IAccountantExcelConnector.CreateCashIn
-        Return New CashIn()
+        Return New Exchange.CashIn()
     End Function
 
-    Public Function ImportCashIn(CashIn As CashIn) As Boolean _
+    Public Function ImportCashIn(CashIn As Exchange.CashIn) As Boolean _
        Implements IAccountantExcelConnector.ImportCashIn
         Try
             With CashIn
@@ -345,7 +345,7 @@ Partial Public Class AccountantExcelConnector
                     If cashDeskCacheRow IsNot Nothing Then
                         .CurrencyCode = cashDeskCacheRow.Curr
                     Else
-                        Throw New ASException(String.Format(Resources.InvalidCashCode, .CashDesk))
+                        Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.InvalidCashCode, .CashDesk))
                     End If
                 End If
                 ' A default number exists only when a cash desk is given; without one, an empty
@@ -375,11 +375,11 @@ Partial Public Class AccountantExcelConnector
                     If partnerCr IsNot Nothing Then
                         .PayerName = partnerCr.Caption
                     Else
-                        Throw New ASException(String.Format(Resources.PartnerCodeIsNotExist, .PartnerCode))
+                        Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.PartnerCodeIsNotExist, .PartnerCode))
                     End If
                 End If
                 BOS.BeginTrans()
-                .Import(BOS)
+                .Import(BOS, ImportMode.PreserveState)
                 BOS.CommitTrans()
                 ' A non-empty CashDesk here always has a cache row, because an unknown code threw
                 ' above. The cash desk's incoming counter moves on only when the document used its
@@ -399,9 +399,9 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateCashOut() As CashOut _
+    Public Function CreateCashOut() As Exchange.CashOut _
        Implements IAccountantExcelConnector.CreateCashOut
-        Return New CashOut()
+        Return New Exchange.CashOut()
     End Function
 
 End Class

@@ -20,9 +20,9 @@ Partial Public Class AccountantExcelConnector
     ''' in mLastErrorMessage. The caller's object is changed in place with the defaults filled
     ''' in here.
     ''' </summary>
-    Public Function ImportCashOut(ByVal CashOut As CashOut) As Boolean Implements IAccountantExcelConnector.ImportCashOut
+    Public Function ImportCashOut(ByVal CashOut As Exchange.CashOut) As Boolean Implements IAccountantExcelConnector.ImportCashOut
         Try
-            Dim xDoc As CashOut = CashOut
+            Dim xDoc As Exchange.CashOut = CashOut
             Dim curCash As CashesRow = Nothing
 
             Dim nextDocNum As String = ""
@@ -33,7 +33,7 @@ Partial Public Class AccountantExcelConnector
                 If curCash IsNot Nothing Then
                     xDoc.CurrencyCode = curCash.Curr
                 Else
-                    Throw New ASException(String.Format(Resources.Resources.InvalidCashCode, xDoc.CashDesk))
+                    Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.InvalidCashCode, xDoc.CashDesk))
                 End If
             End If
 
@@ -62,7 +62,7 @@ Partial Public Class AccountantExcelConnector
                 If partner IsNot Nothing Then
                     xDoc.ReceiverName = partner.Caption
                 Else
-                    Throw New ASException(String.Format(Resources.Resources.PartnerCodeIsNotExist, xDoc.PartnerCode))
+                    Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.PartnerCodeIsNotExist, xDoc.PartnerCode))
                 End If
             End If
 
@@ -89,16 +89,16 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreatePayOrder() As PayOrd Implements IAccountantExcelConnector.CreatePayOrder
-        Return New PayOrd
+    Public Function CreatePayOrder() As Exchange.PayOrd Implements IAccountantExcelConnector.CreatePayOrder
+        Return New Exchange.PayOrd
     End Function
 
     ''' <summary>
     ''' Imports a payment order. The payer is always this company, whatever the input held.
     ''' </summary>
-    Public Function ImportPayOrder(ByVal PayOrd As PayOrd) As Boolean Implements IAccountantExcelConnector.ImportPayOrder
+    Public Function ImportPayOrder(ByVal PayOrd As Exchange.PayOrd) As Boolean Implements IAccountantExcelConnector.ImportPayOrder
         Try
-            Dim xDoc As PayOrd = PayOrd
+            Dim xDoc As Exchange.PayOrd = PayOrd
             If Not String.IsNullOrWhiteSpace(xDoc.PartnerCode) Then
                 Dim partner = BOS.Cache.Partners.GetPartnerByCode(xDoc.PartnerCode)
                 If partner IsNot Nothing Then
@@ -109,7 +109,7 @@ Partial Public Class AccountantExcelConnector
                     ' name is only filled in when it is blank.
                     xDoc.ReceiverTaxCode = partner.TaxCode
                 Else
-                    Throw New ASException(String.Format(Resources.Resources.PartnerCodeIsNotExist, xDoc.PartnerCode))
+                    Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.PartnerCodeIsNotExist, xDoc.PartnerCode))
                 End If
 
             End If
@@ -137,17 +137,17 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateReceivedService() As ReceivedService Implements IAccountantExcelConnector.CreateReceivedService
-        Return New ReceivedService
+    Public Function CreateReceivedService() As Exchange.ReceivedService Implements IAccountantExcelConnector.CreateReceivedService
+        Return New Exchange.ReceivedService
     End Function
 
     ''' <summary>
     ''' Imports a received-service document. A blank number takes the next one from the
     ''' parameters, and that counter is advanced after a successful commit.
     ''' </summary>
-    Public Function ImportReceivedService(ReceivedServiceDoc As ReceivedService) As Boolean Implements IAccountantExcelConnector.ImportReceivedService
+    Public Function ImportReceivedService(ReceivedServiceDoc As Exchange.ReceivedService) As Boolean Implements IAccountantExcelConnector.ImportReceivedService
         Try
-            Dim xDoc As ReceivedService = ReceivedServiceDoc
+            Dim xDoc As Exchange.ReceivedService = ReceivedServiceDoc
             If String.IsNullOrWhiteSpace(xDoc.DocumentNumber) Then
                 xDoc.DocumentNumber = BOS.Params.ReceivedSerNum
             End If
@@ -217,7 +217,7 @@ Partial Public Class AccountantExcelConnector
     ''' Imports a return from a customer. It can be linked to a base document found by type,
     ''' date and number.
     ''' </summary>
-    Public Function ImportMTReturnFromCustomer(MTRetFromCustDoc As MTReturnFromCustomerGE, Optional BaseDocType As String = "", Optional BaseDocDate As String = "", Optional BaseDocNum As String = "") As Boolean Implements IAccountantExcelConnector.ImportMTReturnFromCustomer
+    Public Function ImportMTReturnFromCustomer(MTRetFromCustDoc As MTReturnFromCustomerGE, BaseDocType As String, BaseDocDate As String, BaseDocNum As String) As Boolean Implements IAccountantExcelConnector.ImportMTReturnFromCustomer
         Try
             Dim xDoc As MTReturnFromCustomerGE = MTRetFromCustDoc
             If String.IsNullOrWhiteSpace(xDoc.DocumentNumber) Then
@@ -254,7 +254,7 @@ Partial Public Class AccountantExcelConnector
             xDoc.SupplierChiefAccountantName = BOS.Params.ChiefAccountantName
 
             If Not String.IsNullOrWhiteSpace(xDoc.BuyerCode) Then
-                Dim Partner As New Partner(BOS, xDoc.BuyerCode)
+                Dim Partner As New QuataVik.Accountant.BusinessObjects.Partner(BOS, xDoc.BuyerCode)
                 xDoc.BuyerName = Partner.Caption
                 xDoc.BuyerLegalAddress = Partner.Address
                 If String.IsNullOrWhiteSpace(xDoc.BuyerBusinessAddress) Then
@@ -278,9 +278,9 @@ Partial Public Class AccountantExcelConnector
                 Dim baseDocID As System.Guid = Nothing
                 Select Case BaseDocType
                     Case "1"
-                        baseDocID = BOS.CS.GetDocISNByTypeDateAndNumber(DocumentType.PayOrd, CDate(BaseDocDate), BaseDocNum)
+                        baseDocID = BOS.CS.GetDocISNByTypeDateAndNumber(DocumentType.PayOrdDoc, CDate(BaseDocDate), BaseDocNum)
                     Case "2"
-                        baseDocID = BOS.CS.GetDocISNByTypeDateAndNumber(DocumentType.ReceivedService, CDate(BaseDocDate), BaseDocNum)
+                        baseDocID = BOS.CS.GetDocISNByTypeDateAndNumber(DocumentType.ReceivedServiceDoc, CDate(BaseDocDate), BaseDocNum)
                 End Select
                 If baseDocID = Guid.Empty Then
                     Throw New ASException(QuataVik.Core.Resources.BaseDocNotExist)
@@ -329,8 +329,8 @@ Partial Public Class AccountantExcelConnector
         End Try
     End Function
 
-    Public Function CreateMTReturnToSupplier() As MTReturnToSupplierGE Implements IAccountantExcelConnector.CreateMTReturnToSupplier
-        Return New MTReturnToSupplierGE
+    Public Function CreateMTReturnToSupplier() As Exchange.MTReturnToSupplierGE Implements IAccountantExcelConnector.CreateMTReturnToSupplier
+        Return New Exchange.MTReturnToSupplierGE
     End Function
 
 End Class
