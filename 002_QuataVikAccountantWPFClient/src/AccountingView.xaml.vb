@@ -22,7 +22,7 @@ Partial Public Class AccountingView
         ' Marks the navigation page declared in the markup as the accounting module.
         AccountingPage.SubSystem = SubSystemTypes.AccountantSS
 
-        AccPageTitle.Text = Resources.Resources.Accounting
+        AccPageTitle.Text = BusinessObjects.Resources.Resources.Accounting
 
         Dim theme As New Theme(Settings.GetApplicationTheme())
         ThemeManager.SetTheme(Me, theme)

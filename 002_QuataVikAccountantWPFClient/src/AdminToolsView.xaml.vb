@@ -19,7 +19,7 @@ Partial Public Class AdminToolsView
 
         NavPage.SubSystem = SubSystemTypes.AdminTools
 
-        PageTitle.Text = Resources.AdministrativeTools
+        PageTitle.Text = Core.Resources.AdministrativeTools
 
         Dim theme As New Theme(Settings.GetApplicationTheme())
         ThemeManager.SetTheme(Me, theme)

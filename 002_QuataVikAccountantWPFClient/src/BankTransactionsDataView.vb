@@ -22,35 +22,35 @@ Public Class BankTransactionsDataView
     Private ShowIntialDialog As Boolean
     Public Sub New(ShowIntialDialog As Boolean)
         DataProvider = Main.BOS.Data.GetBankTransactionsDataProvider()
-        AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy")
-        AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy")
-        AddParameter("Account", Resources.Account, "")
-        AddParameter("Curr", Resources.Currency, "")
+        AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy")
+        AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy")
+        AddParameter("Account", Core.Resources.Account, "")
+        AddParameter("Curr", Core.Resources.Currency, "")
         Me.ShowIntialDialog = ShowIntialDialog
         With Columns
-            .Add("Date", Resources.DateWord)
-            .Add("Account", Resources.SettlementAccount)
-            .Add("MatchedDocDescription", Resources.Matched)
-            .Add("MatchedDocState", Resources.State)
+            .Add("Date", Core.Resources.DateWord)
+            .Add("Account", Core.Resources.SettlementAccount)
+            .Add("MatchedDocDescription", Core.Resources.Matched)
+            .Add("MatchedDocState", Core.Resources.State)
             Dim EntryColumn = .Add("MatchedDocEntryState", BusinessObjects.Resources.Resources.Entry)
             EntryColumn.Converter = New EntriesExistToImage
             EntryColumn.Format = "Image"
-            .Add("Curr", Resources.CurrShort)
-            .Add("PaidIn", Resources.Debit).FooterSum = True
-            .Add("PaidOut", Resources.Credit).FooterSum = True
-            .Add("Comment", Resources.Comment)
-            .Add("DocumentNumber", Resources.DocNumber)
-            .Add("CorrespondentAccount", Resources.CorrAcc)
-            .Add("CorrespondentName", Resources.CorrName)
+            .Add("Curr", Core.Resources.CurrShort)
+            .Add("PaidIn", Core.Resources.Debit).FooterSum = True
+            .Add("PaidOut", Core.Resources.Credit).FooterSum = True
+            .Add("Comment", Core.Resources.Comment)
+            .Add("DocumentNumber", Core.Resources.DocNumber)
+            .Add("CorrespondentAccount", Core.Resources.CorrAcc)
+            .Add("CorrespondentName", Core.Resources.CorrName)
             .Add("CorrespondentTaxCode", BusinessObjects.Resources.Resources.CorrTaxCode)
             .Add("CorrespondentBank", BusinessObjects.Resources.Resources.CorrBank)
             .Add("CorrespondentBankName", BusinessObjects.Resources.Resources.CorrBankName)
-            .Add("AdditionalInfo", Resources.AdditionalInfo)
+            .Add("AdditionalInfo", Core.Resources.AdditionalInfo)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.IBImportedTransactions
+        Return Core.Resources.IBImportedTransactions
     End Function
     Public Overrides ReadOnly Property Name As String
         Get
@@ -112,7 +112,7 @@ Public Class BankTransactionsDataView
         ' constructor's parameter defaults are used. A refresh always shows the dialog.
         If Not IsRefreshMode AndAlso Not ShowIntialDialog Then Return True
         Dim win = New DialogWindow(mDialogOwnerWindow)
-        win.Caption = Resources.IBImportedTransactions
+        win.Caption = Core.Resources.IBImportedTransactions
         win.Name = Name
         win.HelpId = HelpID
         Dim g0 = win.AddHorizontalLayoutGroup()
@@ -120,14 +120,14 @@ Public Class BankTransactionsDataView
         If Not IsRefreshMode Then
             win.AddStoreValuesButton(g0)
         End If
-        Dim e1 = win.AddDateControl(g0, "DateBegin", Resources.DatePeriod)
+        Dim e1 = win.AddDateControl(g0, "DateBegin", Core.Resources.DatePeriod)
         ' When UseParamValues is False, the period resets to the hosting environment's dates and
         ' the account and currency filters reset to empty.
         e1.EditValue = If(UseParamValues, DateBegin, Settings.HostingEnvironment().DateBegin)
         Dim e2 = win.AddDateControl(g0, "DateEnd")
         e2.EditValue = If(UseParamValues, DateEnd, Settings.HostingEnvironment().DateEnd)
-        win.AddMultiSelectDropDownControl("Account", Resources.SettlementAccount, New AccountInBanksDataView("", "")).SelectedString = If(UseParamValues, Account, String.Empty)
-        win.AddDropDownControl("CurrCode", Resources.Currency, New CurrencyDataView(True), actionsMode:=-1).Code = If(UseParamValues, Curr, String.Empty)
+        win.AddMultiSelectDropDownControl("Account", Core.Resources.SettlementAccount, New AccountInBanksDataView("", "")).SelectedString = If(UseParamValues, Account, String.Empty)
+        win.AddDropDownControl("CurrCode", Core.Resources.Currency, New CurrencyDataView(True), actionsMode:=-1).Code = If(UseParamValues, Curr, String.Empty)
         AddHandler win.WindowValidation, AddressOf ParametersDialogValidation
         If win.ShowDialog() Then
             DateBegin = win.Value("DateBegin")
@@ -162,7 +162,7 @@ Public Class BankTransactionsDataView
             ' The action is offered for an unmatched focused row, or whenever any rows are
             ' selected, even matched ones. The handler then checks each selected row itself.
             If HasWriteDocAccessAndIsAdmin AndAlso ((CurRow IsNot Nothing AndAlso (Not CurRow.MatchedDocument.HasValue)) OrElse .GetSelectedAny()) Then
-                .AddContextFunction("ContextFunctions", "EstablishCorrespondence", Resources.EstablishCorrespondenceToExistingDoc, Sub() EstablishCorrespondence())
+                .AddContextFunction("ContextFunctions", "EstablishCorrespondence", Core.Resources.EstablishCorrespondenceToExistingDoc, Sub() EstablishCorrespondence())
             End If
 
             If HasWriteDocAccessAndIsAdmin AndAlso ((CurRow IsNot Nothing AndAlso (Not CurRow.MatchedDocument.HasValue)) OrElse .GetSelectedAny()) Then
@@ -180,16 +180,16 @@ Public Class BankTransactionsDataView
             ' Unlinking is offered for a matched focused row, or for any selection. Unmatched rows
             ' in a selection are simply set to Guid.Empty again.
             If HasWriteDocAccessAndIsAdmin AndAlso ((CurRow IsNot Nothing AndAlso (CurRow.MatchedDocument.HasValue)) OrElse .GetSelectedAny()) Then
-                .AddContextFunction("ContextFunctions", "BreakCorrespondence", Resources.BreakCorrespondenceToDoc, Sub() BreakCorrespondence())
+                .AddContextFunction("ContextFunctions", "BreakCorrespondence", Core.Resources.BreakCorrespondenceToDoc, Sub() BreakCorrespondence())
             End If
 
             ' Opening ignores the selection and uses only the focused row.
             If HasWriteDocAccessAndIsAdmin AndAlso (CurRow IsNot Nothing AndAlso (CurRow.MatchedDocument.HasValue)) Then
-                .AddContextFunction("ContextFunctions", "OpenCorrespondentDoc", Resources.OpenCorrespondentDoc, Sub() OpenCorrespondentDoc())
+                .AddContextFunction("ContextFunctions", "OpenCorrespondentDoc", Core.Resources.OpenCorrespondentDoc, Sub() OpenCorrespondentDoc())
             End If
 
             If HasWriteDocAccessAndIsAdmin AndAlso (CurRow IsNot Nothing AndAlso (Not String.IsNullOrWhiteSpace(CurRow.CorrespondentAccount) OrElse Not String.IsNullOrWhiteSpace(CurRow.CorrespondentName))) Then
-                .AddContextFunction("ContextFunctions", "AddPartner", Resources.AddPartner, Sub() CreatePartner())
+                .AddContextFunction("ContextFunctions", "AddPartner", Core.Resources.AddPartner, Sub() CreatePartner())
             End If
         End With
     End Sub
@@ -224,19 +224,19 @@ Public Class BankTransactionsDataView
                 NewDocDateEnd = Row.Date
             End If
             If (Row.MatchedDocument IsNot Nothing AndAlso Row.MatchedDocument.HasValue) Then
-                Throw New ASException(Resources.IBSelectedLinesHaveCorrespondent)
+                Throw New ASException(Core.Resources.IBSelectedLinesHaveCorrespondent)
             End If
         Next
         'Диалог для установки параметров поиска
         Dim DialogWindow = New DialogWindow(Nothing)
-        DialogWindow.Caption = Resources.SpecifyCorrespondentDocumentAttributes
+        DialogWindow.Caption = Core.Resources.SpecifyCorrespondentDocumentAttributes
         Dim lg1 = DialogWindow.AddHorizontalLayoutGroup()
-        Dim e1 = DialogWindow.AddDateControl(lg1, "DateBegin", Label:=Resources.DatePeriod)
+        Dim e1 = DialogWindow.AddDateControl(lg1, "DateBegin", Label:=Core.Resources.DatePeriod)
         e1.EditValue = NewDocDateBegin
         Dim e2 = DialogWindow.AddDateControl(lg1, "DateEnd")
         e2.EditValue = NewDocDateEnd
-        DialogWindow.AddMultiSelectDropDownControl("DocTypes", Resources.TypeWord, New DirectoriesInner.DocumentTypesDataView(False, "IBCORRECPONDENT", False, False)).SelectedString = String.Empty
-        DialogWindow.AddDropDownControl("PartnerCode", Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True))
+        DialogWindow.AddMultiSelectDropDownControl("DocTypes", Core.Resources.TypeWord, New DirectoriesInner.DocumentTypesDataView(False, "IBCORRECPONDENT", False, False)).SelectedString = String.Empty
+        DialogWindow.AddDropDownControl("PartnerCode", Core.Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True))
         If DialogWindow.ShowDialog() Then
             'Поиск документов и установка коррепондентости
             Dim CorrespondentDocDataView = New CorrespondentDocumentDataView
@@ -346,23 +346,23 @@ Public Class BankTransactionsDataView
             ' A failed check throws before any row is linked, so nothing from a rejected selection
             ' reaches the database.
             If Row.Date <> docDateCommon Then
-                Throw New ASException(Resources.IBSelectedLinesHaveDifferentDates)
+                Throw New ASException(Core.Resources.IBSelectedLinesHaveDifferentDates)
             End If
             If Row.Account <> settlementAccount.SettlAccount Then
-                Throw New ASException(Resources.IBSelectedLinesHaveDifferentSettlementAccounts)
+                Throw New ASException(Core.Resources.IBSelectedLinesHaveDifferentSettlementAccounts)
             End If
             If Not Row.MatchedDocument Is Nothing Then
-                Throw New ASException(Resources.IBSelectedLinesHaveCorrespondent)
+                Throw New ASException(Core.Resources.IBSelectedLinesHaveCorrespondent)
             End If
             ' The document comment is the shared AdditionalInfo when every row has the same value,
             ' and the generic processing text otherwise.
             If Row.AdditionalInfo <> NewDocCommentCommon Then
-                NewDocCommentCommon = Resources.IBImportedTransactionProcessing
+                NewDocCommentCommon = Core.Resources.IBImportedTransactionProcessing
             End If
             Dim er As New EntriesRow(MemOrderDoc)
             ' An entry comment reads like "<DocNumberShort> 45, rent". Without a number it is just
             ' the additional info, and the comma appears only when both parts are present.
-            er.Comment = (If(String.IsNullOrWhiteSpace(Row.DocumentNumber), "", Resources.DocNumberShort + " " + Row.DocumentNumber + If(String.IsNullOrWhiteSpace(Row.AdditionalInfo), "", ", ")) + Row.AdditionalInfo)
+            er.Comment = (If(String.IsNullOrWhiteSpace(Row.DocumentNumber), "", Core.Resources.DocNumberShort + " " + Row.DocumentNumber + If(String.IsNullOrWhiteSpace(Row.AdditionalInfo), "", ", ")) + Row.AdditionalInfo)
             ' A row with PaidOut = 0 is treated as incoming and debits our settlement account. Any
             ' other row is outgoing and credits it. A row with both amounts non-zero is booked
             ' only as outgoing, for PaidOut.
@@ -427,7 +427,7 @@ Public Class BankTransactionsDataView
 
         With MemOrderDoc
             .DocDate = docDateCommon
-            .Comment = If(String.IsNullOrWhiteSpace(NewDocCommentCommon), Resources.IBImportedTransactionProcessing, NewDocCommentCommon)
+            .Comment = If(String.IsNullOrWhiteSpace(NewDocCommentCommon), Core.Resources.IBImportedTransactionProcessing, NewDocCommentCommon)
             .CurrCode = NewDocCurr
             .CurrExChngRate = NewDocExChngRate
             .CurrExChngBase = NewDocExChngBase
@@ -484,10 +484,10 @@ Public Class BankTransactionsDataView
         ' AndAlso binds tighter than OrElse, so this reads as (row 0 is matched) OrElse (row 1 is
         ' matched).
         If SelectedRows(0).MatchedDocument IsNot Nothing AndAlso SelectedRows(0).MatchedDocument.HasValue OrElse SelectedRows(1).MatchedDocument IsNot Nothing AndAlso SelectedRows(1).MatchedDocument.HasValue Then
-            Throw New ASException(Resources.IBSelectedLinesHaveCorrespondent)
+            Throw New ASException(Core.Resources.IBSelectedLinesHaveCorrespondent)
         End If
         If SelectedRows(0).Date <> SelectedRows(1).Date Then
-            Throw New ASException(Resources.IBSelectedLinesHaveDifferentDates)
+            Throw New ASException(Core.Resources.IBSelectedLinesHaveDifferentDates)
         End If
         If SelectedRows(0).DocumentNumber <> SelectedRows(1).DocumentNumber Then
             Throw New ASException(BusinessObjects.Resources.Resources.IBSelectedLinesHaveDifferentDocNums)
@@ -503,7 +503,7 @@ Public Class BankTransactionsDataView
         Dim ConversionDoc As New CurrencyConversion(Main.BOS)
         With ConversionDoc
             .DocDate = SelectedRows(0).Date
-            .Comment = If(String.IsNullOrWhiteSpace(SelectedRows(0).Comment), Resources.IBImportedTransactionProcessing, SelectedRows(0).Comment)
+            .Comment = If(String.IsNullOrWhiteSpace(SelectedRows(0).Comment), Core.Resources.IBImportedTransactionProcessing, SelectedRows(0).Comment)
             ' The row with a non-zero PaidIn becomes the debit side, and the other row's PaidOut
             ' becomes the credit side. For example, row 0 EUR PaidIn 100 and row 1 USD PaidOut 110
             ' give Db EUR 100 and Cr USD 110. If row 0 has PaidIn = 0, row 1 is taken as the
@@ -570,13 +570,13 @@ Public Class BankTransactionsDataView
     Private Sub BreakCorrespondence()
         Dim SelectedRows = New List(Of BankTransactionReportRow)()
         If Main.CurrentViewPanel.GetSelectedAny() = False Then
-            If MessageBox.Show(Resources.ConfBreakCorrespondence, "", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question, Windows.MessageBoxResult.No) = Windows.MessageBoxResult.No Then Exit Sub
+            If MessageBox.Show(Core.Resources.ConfBreakCorrespondence, "", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question, Windows.MessageBoxResult.No) = Windows.MessageBoxResult.No Then Exit Sub
             Dim currRow As BankTransactionReportRow = Main.CurrentViewPanel.FocusedRow()
             If currRow IsNot Nothing Then
                 SelectedRows.Add(currRow)
             End If
         Else
-            If MessageBox.Show(Resources.ConfBreakCorrespondenceSel, "", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question, Windows.MessageBoxResult.No) = Windows.MessageBoxResult.No Then Exit Sub
+            If MessageBox.Show(Core.Resources.ConfBreakCorrespondenceSel, "", Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question, Windows.MessageBoxResult.No) = Windows.MessageBoxResult.No Then Exit Sub
             SelectedRows = Main.CurrentViewPanel.GetSelectedRows(Of BankTransactionReportRow)()
         End If
 

@@ -18,7 +18,7 @@ Partial Public Class BankView
 
         BankPage.SubSystem = SubSystemTypes.BankSS
 
-        BankPageTitle.Text = Resources.Bank
+        BankPageTitle.Text = Core.Resources.Bank
 
         Dim theme As New Theme(Settings.GetApplicationTheme())
         ThemeManager.SetTheme(Me, theme)

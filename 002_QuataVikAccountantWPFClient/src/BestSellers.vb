@@ -81,14 +81,14 @@ Public Class BestSellers
 		BringDialog = ShowDialogOnNew
 		HelpId = "Accounting_Reports_AnalyticalReportsBestSellers"
 
-		AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-		AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+		AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
+		AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
 		' Zero selects the first member of each enum, which matches index 0 in its combo.
-		AddParameter("ChartKind", Resources.DiagramKind, CType(0, QuataVik.Core.UI.ChartType), "", True, Nothing)
-		AddParameter("SumType", Resources.TypeWord, CType(0, QuataVik.Accountant.BusinessObjects.Reports.SalesSumType), "", True, Nothing)
-		AddParameter("CompareMode", Resources.CompareFeature, CType(0, QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode), "", True, Nothing)
-		AddParameter("TopCount", Resources.Top, 5, "", True, Nothing)
-		AddParameter("MTGroup", Resources.Group, String.Empty, "", True, Nothing)
+		AddParameter("ChartKind", Core.Resources.DiagramKind, CType(0, QuataVik.Core.UI.ChartType), "", True, Nothing)
+		AddParameter("SumType", Core.Resources.TypeWord, CType(0, QuataVik.Accountant.BusinessObjects.Reports.SalesSumType), "", True, Nothing)
+		AddParameter("CompareMode", Core.Resources.CompareFeature, CType(0, QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode), "", True, Nothing)
+		AddParameter("TopCount", Core.Resources.Top, 5, "", True, Nothing)
+		AddParameter("MTGroup", Core.Resources.Group, String.Empty, "", True, Nothing)
 	End Sub
 #End Region
 
@@ -126,7 +126,7 @@ Public Class BestSellers
 							' An empty string parameter, such as MTGroup, means no filter and is
 							' shown as "All".
 							If par.Value.ToString = "" Then
-								cptn.Append(Resources.All)
+								cptn.Append(Core.Resources.All)
 							Else
 								If IsNothing(par.DataView) Then
 									cptn.Append("""") : cptn.Append(par.Value.ToString()) : cptn.Append("""")
@@ -144,10 +144,10 @@ Public Class BestSellers
 							End If
 						Else
 							If IsNothing(par.Value) Then
-								cptn.Append(Resources.All)
+								cptn.Append(Core.Resources.All)
 							Else
 								If TypeOf (par.Value) Is Boolean Then
-									cptn.Append(If(CBool(par.Value), Resources.Yes, Resources.No))
+									cptn.Append(If(CBool(par.Value), Core.Resources.Yes, Core.Resources.No))
 								Else
 									If String.IsNullOrWhiteSpace(par.Format) Then
 										cptn.Append(par.Value.ToString)
@@ -184,10 +184,10 @@ Public Class BestSellers
 
 	Private Function CompareFeaturesList() As List(Of String)
 		Dim lst As New List(Of String)
-		lst.Add(Resources.Quantity)
-		lst.Add(Resources.Income)
-		lst.Add(Resources.ProfitWord)
-		lst.Add(Resources.ProfitPercent)
+		lst.Add(Core.Resources.Quantity)
+		lst.Add(Core.Resources.Income)
+		lst.Add(Core.Resources.ProfitWord)
+		lst.Add(Core.Resources.ProfitPercent)
 		Return lst
 	End Function
 
@@ -211,7 +211,7 @@ Public Class BestSellers
 			.Name = Name
 			.HelpId = HelpId
 			Dim g = .AddHorizontalLayoutGroup(Nothing, LayoutGroupView.Group, "")
-			Dim dPicker1 = .AddDateControl(g, "DateBegin", Resources.DatePeriod, False, True, True)
+			Dim dPicker1 = .AddDateControl(g, "DateBegin", Core.Resources.DatePeriod, False, True, True)
 			' When UseParamValues is False, the period restarts from the hosting environment dates
 			' rather than from the previous run.
 			dPicker1.EditValue = If(UseParamValues, DateBegin, Settings.HostingEnvironment.DateBegin)
@@ -226,7 +226,7 @@ Public Class BestSellers
 			cmb.SelectedIndex = ChartKind
 			cmb2 = New ComboBoxExt
 			cmb2.ItemsSource = SumTypeList()
-			.AddControl("SumType", Resources.TypeWord, cmb2, True)
+			.AddControl("SumType", Core.Resources.TypeWord, cmb2, True)
 			cmb2.IsEnabled() = True
 			' The combo items come from SumTypeList in the order Materials, Service, FixedAssets,
 			' so each index here and in the mapping back after the dialog must keep that order.
@@ -240,14 +240,14 @@ Public Class BestSellers
 			End If
 			cmb3 = New ComboBoxExt
 			cmb3.ItemsSource = CompareFeaturesList()
-			.AddControl("CompareType", Resources.CompareFeature, cmb3, True)
+			.AddControl("CompareType", Core.Resources.CompareFeature, cmb3, True)
 			cmb3.IsEnabled() = True
 			' CompareMode's numeric value is used directly as the index, and the index is cast
 			' back after the dialog, so CompareFeaturesList must list items in the same order as
 			' the BestSellersCompareMode values.
 			cmb3.SelectedIndex = CompareMode
 			Dim mtgroupDataView As New Accountant.WPFClient.Directories.MTGroupDataView("", True)
-			DD_MTGroup = .AddDropDownControl("MTGroup", Resources.Group, mtgroupDataView, False, False, True, True, -1)
+			DD_MTGroup = .AddDropDownControl("MTGroup", Core.Resources.Group, mtgroupDataView, False, False, True, True, -1)
 			DD_MTGroup.Code = MTGroup
 			' Only materials can be filtered by group, and the same rule is applied when the sum
 			' type changes.
@@ -256,7 +256,7 @@ Public Class BestSellers
 			Else : DD_MTGroup.IsReadOnly = True
 			End If
 
-			Dim spn As SpinEditExt = .AddSpinEdit("TopCount", Resources.Top, 1, 20, 50, True)
+			Dim spn As SpinEditExt = .AddSpinEdit("TopCount", Core.Resources.Top, 1, 20, 50, True)
 			' The spin edit accepts 1 to 20, so a stored value outside that range falls back to
 			' the constructor default of 5.
 			If CType(Parameters("TopCount").Value, Integer) >= 1 AndAlso CType(Parameters("TopCount").Value, Integer) <= 20 Then
@@ -295,8 +295,8 @@ Public Class BestSellers
 		Dim Colms = New List(Of AsRepColumn)
 		Dim CDWt As Short = 80
 		Dim CHWt As Short = 100
-		Dim colCode As New AsRepColumn(Resources.Code, CDWt) With {.ValuesStyle = AsRepColStyle.LeftString, .CaptionAlignment = TextAlignment.Left}
-		Dim colName As New AsRepColumn(Resources.Name, 240) With {.ValuesStyle = AsRepColStyle.LeftString, .CaptionAlignment = TextAlignment.Left}
+		Dim colCode As New AsRepColumn(Core.Resources.Code, CDWt) With {.ValuesStyle = AsRepColStyle.LeftString, .CaptionAlignment = TextAlignment.Left}
+		Dim colName As New AsRepColumn(Core.Resources.Name, 240) With {.ValuesStyle = AsRepColStyle.LeftString, .CaptionAlignment = TextAlignment.Left}
 		Dim colSum As New AsRepColumn(GetRepColName(CompareMode), CHWt) With {.ValuesStyle = AsRepColStyle.Currency, .CaptionAlignment = TextAlignment.Center}
 		With colSum
 			' Quantity and percentage show three decimals and money shows two. The chart values
@@ -320,7 +320,7 @@ Public Class BestSellers
 
 			Dim strSum = SumTypeText(SumType)
 			.AddString(strSum, AsRepRowStyle.BoldLeft, Nothing, 0D)
-			.AddString(String.Format(Resources.BestSellersTopCount, CType(Parameters("TopCount").Value, Integer)), AsRepRowStyle.BoldLeft, Nothing, 0D)
+			.AddString(String.Format(Core.Resources.BestSellersTopCount, CType(Parameters("TopCount").Value, Integer)), AsRepRowStyle.BoldLeft, Nothing, 0D)
 			.AddTableDefinition("Table", Colms)
 			.AddTableColumnsHeader("Table", Nothing, Nothing)
 			' The wait cursor is held only while the rows are fetched and written to the table.
@@ -388,13 +388,13 @@ Public Class BestSellers
 		' Price is labelled Income. Any mode other than Quantity, Price or Profit falls through to
 		' the profit percentage label.
 		If Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Quantity Then
-			Return Resources.Quantity
+			Return Core.Resources.Quantity
 		ElseIf Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Price Then
-			Return Resources.Income
+			Return Core.Resources.Income
 		ElseIf Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Profit Then
-			Return Resources.ProfitWord
+			Return Core.Resources.ProfitWord
 		Else
-			Return Resources.ProfitPercent
+			Return Core.Resources.ProfitPercent
 		End If
 	End Function
 	Public Shared Function SumTypeText(ByVal SumTypePar As QuataVik.Accountant.BusinessObjects.Reports.SalesSumType) As String
@@ -402,7 +402,7 @@ Public Class BestSellers
 		If SumTypePar = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumNA Then
 			Return BusinessObjects.Resources.Resources.Materials
 		ElseIf SumTypePar = QuataVik.Accountant.BusinessObjects.Reports.SalesSumType.SumSrv Then
-			Return Resources.Services
+			Return Core.Resources.Services
 		Else
 			Return BusinessObjects.Resources.Resources.FixedAssets
 		End If
@@ -411,27 +411,27 @@ Public Class BestSellers
 	Public Shared Function GetPeriodName(ByVal PeriodType As ReportPeriod, Optional ByVal IsReturnDialogValue As Boolean = False) As String
 		Select Case PeriodType
 			Case ReportPeriod.Day
-				Return If(IsReturnDialogValue, Resources.Dayly, Resources.DateWord)
+				Return If(IsReturnDialogValue, Core.Resources.Dayly, Core.Resources.DateWord)
 			Case ReportPeriod.Month
-				Return If(IsReturnDialogValue, Resources.Monthly, Resources.Month)
+				Return If(IsReturnDialogValue, Core.Resources.Monthly, Core.Resources.Month)
 			Case Else
-				Return If(IsReturnDialogValue, Resources.Yearly, Resources.Year)
+				Return If(IsReturnDialogValue, Core.Resources.Yearly, Core.Resources.Year)
 		End Select
 
 	End Function
 
 	Public Shared Function PeriodList() As List(Of String)
 		Dim lst As New List(Of String)
-		lst.Add(Resources.Dayly)
-		lst.Add(Resources.Monthly)
-		lst.Add(Resources.Yearly)
+		lst.Add(Core.Resources.Dayly)
+		lst.Add(Core.Resources.Monthly)
+		lst.Add(Core.Resources.Yearly)
 		Return lst
 	End Function
 
 	Public Shared Function SumTypeList() As List(Of String)
 		Dim lst As New List(Of String)
 		lst.Add(BusinessObjects.Resources.Resources.Materials)
-		lst.Add(Resources.Service)
+		lst.Add(Core.Resources.Service)
 		lst.Add(BusinessObjects.Resources.Resources.FixedAssets)
 		Return lst
 	End Function

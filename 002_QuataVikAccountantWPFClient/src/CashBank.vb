@@ -47,14 +47,14 @@ Public Class CashBank
 
         Me.HelpId = "Accounting_Reports_AnalyticalReportsCashBank"
 
-        Me.AddParameter("DateBegin", Resources.DatePeriodBegin, Core.UI.Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-        Me.AddParameter("DateEnd", Resources.DatePeriodEnd, Core.UI.Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
-        Me.AddParameter("ChartKind", Resources.DiagramKind, Core.UI.ChartType.Stacked3D, "", True, Nothing)
-        Me.AddParameter("CalcPeriod", Resources.ChartsBy, ReportPeriod.Month, "", True, Nothing)
+        Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Core.UI.Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
+        Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Core.UI.Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+        Me.AddParameter("ChartKind", Core.Resources.DiagramKind, Core.UI.ChartType.Stacked3D, "", True, Nothing)
+        Me.AddParameter("CalcPeriod", Core.Resources.ChartsBy, ReportPeriod.Month, "", True, Nothing)
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.CashBankReport & " " & BOS.NCC
+        Return Core.Resources.CashBankReport & " " & BOS.NCC
     End Function
 
     Public Overrides ReadOnly Property Name() As String
@@ -82,7 +82,7 @@ Public Class CashBank
                 Else
                     If TypeOf p.Value Is String Then
                         If p.Value.ToString = "" Then
-                            CaptionStr.Append(Resources.All)
+                            CaptionStr.Append(Core.Resources.All)
                         Else
                             If IsNothing(p.DataView) Then
                                 CaptionStr.Append(ControlChars.Quote)
@@ -102,7 +102,7 @@ Public Class CashBank
                     Else
                         If Not IsNothing(p.Value) Then
                             If TypeOf p.Value Is Boolean Then
-                                CaptionStr.Append(If(CBool(p.Value), Resources.Yes, Resources.No))
+                                CaptionStr.Append(If(CBool(p.Value), Core.Resources.Yes, Core.Resources.No))
                             Else
                                 If String.IsNullOrWhiteSpace(p.Format) Then
                                     CaptionStr.Append(p.Value.ToString)
@@ -111,7 +111,7 @@ Public Class CashBank
                                 End If
                             End If
                         Else
-                            CaptionStr.Append(Resources.All)
+                            CaptionStr.Append(Core.Resources.All)
                         End If
                     End If
                 End If
@@ -163,8 +163,8 @@ Public Class CashBank
     ''' </summary>
     Public Class RemByDbCr
         Public Sub New()
-            DbCaption = Resources.Cash
-            CrCaption = Resources.Bank
+            DbCaption = Core.Resources.Cash
+            CrCaption = Core.Resources.Bank
         End Sub
         Property sDate As String
         Property DbRem As Decimal
@@ -224,13 +224,13 @@ Public Class CashBank
         If Not BringDialog AndAlso Not IsRefreshMode Then Return True
         Dim dlg As New Core.UI.DialogWindow(Nothing)
         With dlg
-            .Caption = Resources.CashBankReport
+            .Caption = Core.Resources.CashBankReport
             .Name = Me.Name
             .HelpId = Me.HelpId
 
             Dim grp = .AddHorizontalLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, "")
             If Not IsRefreshMode Then .AddStoreValuesButton(grp)
-            Dim dtBegin As Core.UI.DateEditControl = .AddDateControl(grp, "DateBegin", Resources.DatePeriod, False, True, True)
+            Dim dtBegin As Core.UI.DateEditControl = .AddDateControl(grp, "DateBegin", Core.Resources.DatePeriod, False, True, True)
             Dim dtEnd As Core.UI.DateEditControl = .AddDateControl(grp, "DateEnd", "", False, True, True)
             dtBegin.EditValue = If(UseParamValues, DateBegin, Core.UI.Settings.HostingEnvironment.DateBegin)
             dtEnd.EditValue = If(UseParamValues, DateEnd, Core.UI.Settings.HostingEnvironment.DateEnd)
@@ -242,7 +242,7 @@ Public Class CashBank
             Me.cmb.SelectedIndex = ChartKind
             cmb2 = New Core.UI.ComboBoxExt
             cmb2.ItemsSource = Forms.BestSellers.PeriodList
-            .AddControl("PeriodType", Resources.ChartsBy, cmb2, True)
+            .AddControl("PeriodType", Core.Resources.ChartsBy, cmb2, True)
             cmb2.IsEnabled = True
             cmb2.SelectedIndex = CalcPeriod
             AddHandler dlg.WindowValidation, AddressOf ValidatePeriod
@@ -269,11 +269,11 @@ Public Class CashBank
         Dim c1 As New Core.UI.AsRepColumn(strPeriod, pWidth)
         c1.ValuesStyle = Core.UI.AsRepColStyle.String
         c1.CaptionAlignment = TextAlignment.Left
-        Dim c3 As New Core.UI.AsRepColumn(Resources.Cash, bWidth)
+        Dim c3 As New Core.UI.AsRepColumn(Core.Resources.Cash, bWidth)
         c3.ValuesStyle = Core.UI.AsRepColStyle.Numeric
         c3.CaptionAlignment = TextAlignment.Center
 
-        Dim c5 As New Core.UI.AsRepColumn(Resources.Bank, sWidth)
+        Dim c5 As New Core.UI.AsRepColumn(Core.Resources.Bank, sWidth)
         c5.ValuesStyle = Core.UI.AsRepColStyle.Numeric
         c5.CaptionAlignment = TextAlignment.Center
 
@@ -331,7 +331,7 @@ Public Class CashBank
             ch.Type = ChartKind
             ch.ShowAxisXLabels = True
             ch.AxisXTitle = strPeriod
-            ch.AxisYTitle = Resources.Summa
+            ch.AxisYTitle = Core.Resources.Summa
             ch.DataSource = tbl
             ' Groups the chart by Code, giving one Cash series and one Bank series against the
             ' period labels.
@@ -359,12 +359,12 @@ Public Class CashBank
             If Mode = ReportPeriod.Day Then
                 If DateDiff(DateInterval.Day, dt, dt2) > 31 Then
                     args.isValid = False
-                    args.ErrorContent = Resources.InvalidDaysCount
+                    args.ErrorContent = Core.Resources.InvalidDaysCount
                 End If
             ElseIf Mode = ReportPeriod.Month Then
                 If DateDiff(DateInterval.Month, dt, dt2) > 36 Then
                     args.isValid = False
-                    args.ErrorContent = Resources.InvalidMonthsCount
+                    args.ErrorContent = Core.Resources.InvalidMonthsCount
                 End If
             End If
 

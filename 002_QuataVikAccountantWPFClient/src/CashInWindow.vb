@@ -53,7 +53,7 @@ Public Class CashInWindow
 
     Protected Overrides ReadOnly Property Caption() As String
         Get
-            Return Resources.CashInputOrder
+            Return Core.Resources.CashInputOrder
         End Get
     End Property
 
@@ -71,24 +71,24 @@ Public Class CashInWindow
         If Not Doc.StoredInDb Then
             BarButtonJumpTo.IsEnabled = False
         End If
-        DD_CashDesk = AddDropDownControl(Nothing, Resources.Cash, True, New Directories.CashesDataView, False, Windows.HorizontalAlignment.Stretch)
+        DD_CashDesk = AddDropDownControl(Nothing, Core.Resources.Cash, True, New Directories.CashesDataView, False, Windows.HorizontalAlignment.Stretch)
 
         Dim DocLayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal, "")
-        DC_Date = AddDateControl(DocLayoutGroup, Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
+        DC_Date = AddDateControl(DocLayoutGroup, Core.Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(DocLayoutGroup, Resources.DocNumber, True, 13, 1, Windows.HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(DocLayoutGroup, Core.Resources.DocNumber, True, 13, 1, Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
         'Տուփ չեկի տվյալները
-        TE_ECRCheckNum = AddStringControl(DocLayoutGroup, Resources.ECRCheckNum, False, 13, Windows.HorizontalAlignment.Left)
+        TE_ECRCheckNum = AddStringControl(DocLayoutGroup, Core.Resources.ECRCheckNum, False, 13, Windows.HorizontalAlignment.Left)
         TE_ECRCheckNum.IsReadOnly = True
         TE_ECRCheckNum.IsEnabled = False
-        BE_PrintECRCheck = AddButton(DocLayoutGroup, "", Resources.ECRC & " (F3)", "", Resources.ECRCheck & " (F3)", True, Windows.HorizontalAlignment.Left)
+        BE_PrintECRCheck = AddButton(DocLayoutGroup, "", Core.Resources.ECRC & " (F3)", "", Core.Resources.ECRCheck & " (F3)", True, Windows.HorizontalAlignment.Left)
 
         Dim GroupLayoutCorrAcc As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Vertical, "")
         GroupLayoutCorrAcc.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
-        DD_CorrSyntAcc = AddDropDownControl(GroupLayoutCorrAcc, Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndNoParnter), False, Windows.HorizontalAlignment.Stretch)
+        DD_CorrSyntAcc = AddDropDownControl(GroupLayoutCorrAcc, Core.Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndNoParnter), False, Windows.HorizontalAlignment.Stretch)
 
         ' The analytic controls exist only as far as ParamAnalyticsCount allows. Every other
         ' access to them checks the same count, and ControlByName returns Nothing for those that
@@ -100,37 +100,37 @@ Public Class CashInWindow
             End If
         End If
 
-        DD_CurrCode = AddDropDownControl(GroupLayoutCorrAcc, Resources.Curr, True, New CurrencyDataView(True), False, Windows.HorizontalAlignment.Stretch)
+        DD_CurrCode = AddDropDownControl(GroupLayoutCorrAcc, Core.Resources.Curr, True, New CurrencyDataView(True), False, Windows.HorizontalAlignment.Stretch)
         ' The currency is read-only because it always comes from the selected cash desk.
         DD_CurrCode.IsReadOnly = True
 
-        Dim LayoutGroupSumma As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Horizontal, Resources.Summa)
+        Dim LayoutGroupSumma As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Horizontal, Core.Resources.Summa)
         LayoutGroupSumma.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
         CE_Summa = AddNumericControl(LayoutGroupSumma, QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr, True, 16, 2, False, True, Windows.HorizontalAlignment.Left)
         SummaValueSpellInfo = AddInfoMessageControl(LayoutGroupSumma, "", "copy_16.png", Windows.HorizontalAlignment.Left, Windows.VerticalAlignment.Center)
-        SummaValueSpellInfo.MessageTitle = Resources.SummaInWords
+        SummaValueSpellInfo.MessageTitle = Core.Resources.SummaInWords
         CE_SummaNCC = AddNumericControl(LayoutGroupSumma, QuataVik.Accountant.BusinessObjects.Resources.Resources.NCOnly, True, 16, 2, False, True, Windows.HorizontalAlignment.Left)
         SummaNCCValueSpellInfo = AddInfoMessageControl(LayoutGroupSumma, "", "copy_16.png", Windows.HorizontalAlignment.Left, Windows.VerticalAlignment.Center)
-        SummaNCCValueSpellInfo.MessageTitle = Resources.SummaInWords
+        SummaNCCValueSpellInfo.MessageTitle = Core.Resources.SummaInWords
 
         Dim LayoutCommonDetails As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Vertical, "")
         LayoutCommonDetails.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
-        DD_PartnerCode = AddDropDownControl(LayoutCommonDetails, Resources.Partner, False, New Directories.PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, Windows.HorizontalAlignment.Stretch)
+        DD_PartnerCode = AddDropDownControl(LayoutCommonDetails, Core.Resources.Partner, False, New Directories.PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, Windows.HorizontalAlignment.Stretch)
 
         ' The payer, basis and enclosure boxes all offer the same STDCOMM caption list.
         Dim srcCB As IEnumerable(Of String) = (From row As CodeCaptionPairsRow In Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList Select row.Caption)
         CB_PayerName = AddComboBoxControl(LayoutCommonDetails, QuataVik.Accountant.BusinessObjects.Resources.Resources.Payer, 50, True, srcCB)
-        CB_Base = AddComboBoxControl(LayoutCommonDetails, Resources.Base, 255, False, srcCB)
+        CB_Base = AddComboBoxControl(LayoutCommonDetails, Core.Resources.Base, 255, False, srcCB)
         CB_Attached = AddComboBoxControl(LayoutCommonDetails, QuataVik.Accountant.BusinessObjects.Resources.Resources.Enclosed, 50, False, srcCB)
 
-        Dim LayoutGroupAdditional As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Vertical, Resources.Additional)
+        Dim LayoutGroupAdditional As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Vertical, Core.Resources.Additional)
         LayoutGroupAdditional.IsCollapsible = True
         LayoutGroupAdditional.IsCollapsed = True
-        Dim TE_ChiefAccName As TextEditExt = AddStringControl(LayoutGroupAdditional, Resources.ChAccPost1, False, 50, Windows.HorizontalAlignment.Stretch)
+        Dim TE_ChiefAccName As TextEditExt = AddStringControl(LayoutGroupAdditional, Core.Resources.ChAccPost1, False, 50, Windows.HorizontalAlignment.Stretch)
         TE_ChiefAccName.IsReadOnly = True
         TE_ChiefAccName.EditValue = Main.BOS.Params.ChiefAccountantName
 
-        Dim TE_CashierName As TextEditExt = AddStringControl(LayoutGroupAdditional, Resources.Cashier, False, 50, Windows.HorizontalAlignment.Stretch)
+        Dim TE_CashierName As TextEditExt = AddStringControl(LayoutGroupAdditional, Core.Resources.Cashier, False, 50, Windows.HorizontalAlignment.Stretch)
         TE_CashierName.IsReadOnly = True
         TE_CashierName.EditValue = Main.BOS.Params.CashierName
 
@@ -437,16 +437,16 @@ Public Class CashInWindow
                 ECROperator = Main.BOS.Params.ECROperator(Main.BOS.UserId)
                 ECROperatorPassword = Main.BOS.Params.ECROperatorPassword(Main.BOS.UserId)
                 If String.IsNullOrWhiteSpace(ECROperator) OrElse String.IsNullOrWhiteSpace(ECROperatorPassword) Then
-                    MessageBox.Show(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.ValidateECROperatorOrECROperatorPin, Main.BOS.UserName), Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
+                    MessageBox.Show(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.ValidateECROperatorOrECROperatorPin, Main.BOS.UserName), Core.Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
                     Return
                 End If
                 ' The operator value must be numeric before the device is initialised.
                 If Not IsNumeric(ECROperator) Then
-                    MessageBox.Show(Resources.ECRInitFailed, Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
+                    MessageBox.Show(Core.Resources.ECRInitFailed, Core.Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
                     Return
                 End If
                 If Doc.IsDraftOrDeleted Then
-                    MessageBox.Show(Resources.MustBeSaveDocBeforePrintECRCheck, Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
+                    MessageBox.Show(Core.Resources.MustBeSaveDocBeforePrintECRCheck, Core.Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
                     Return
                 End If
                 ' New or edited documents are saved first, so the receipt never prints for amounts
@@ -462,7 +462,7 @@ Public Class CashInWindow
                 End If
                 InitECR(ECR)
                 If ECR Is Nothing Then
-                    MessageBox.Show(Resources.ECRInitFailed, Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
+                    MessageBox.Show(Core.Resources.ECRInitFailed, Core.Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
                     Return
                 End If
                 Dim DocSumma As Decimal = Nothing
@@ -477,7 +477,7 @@ Public Class CashInWindow
                 If Not IsNothing(ECRTime) Then
                     ECRDate = DateSerial(ECRTime.Year, ECRTime.Month, ECRTime.Day)
                     If ECRDate <> DC_Date.EditValue.Value Then
-                        MessageBox.Show(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.DocDateDifferECRDate, ECRDate.FormatDDMMYY), Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+                        MessageBox.Show(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.DocDateDifferECRDate, ECRDate.FormatDDMMYY), Core.Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
                         ECR.DisConnect()
                         connected = False
                         Return
@@ -489,7 +489,7 @@ Public Class CashInWindow
                 connected = False
 
                 If Not IsNumeric(DefaultCashDeskRow.ECRPrintMode) Then
-                    MessageBox.Show(Resources.ECRInitFailed, Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
+                    MessageBox.Show(Core.Resources.ECRInitFailed, Core.Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
                     Return
                 End If
                 ' The receipt always uses the national currency amount, not the amount in the cash
@@ -530,7 +530,7 @@ Public Class CashInWindow
                 ' the screen and to the document.
                 TE_ECRCheckNum.Text = ECR.LastDocNumber
                 Doc.ECRCheckNum = TE_ECRCheckNum.Text
-                Doc.Store(New StoreRequest With {.DocLogComment = Resources.ECRCheckNum & " - " & TE_ECRCheckNum.Text})
+                Doc.Store(New StoreRequest With {.DocLogComment = Core.Resources.ECRCheckNum & " - " & TE_ECRCheckNum.Text})
                 If Not Main.BOS.ActiveTrans Then
                     Settings.GibraltarLogWarning("Not ActiveTrans before CommitTrans", "CashIn.PrintECRCheck", "System.Info")
                 End If
@@ -566,7 +566,7 @@ Public Class CashInWindow
             End Try
         Else
             ' An empty or invalid cash desk is raised as an error. OnF3 catches it and reports it.
-            Throw New ASException(Resources.ValidEmptyCash)
+            Throw New ASException(Core.Resources.ValidEmptyCash)
         End If
     End Sub
 
@@ -586,7 +586,7 @@ Public Class CashInWindow
         If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png")
             End With

@@ -28,35 +28,35 @@ Public Class ChangeDayOrderWindow
     End Sub
 
     Friend Function Invoke() As Nullable(Of Boolean)
-        MyBase.Caption = Resources.ChangeDocumentOrderNumber
-        TE_Current = MyBase.AddStringControl("Current", Resources.DocumentThatDayOrderNumberToBeChanged, 255, False, False)
+        MyBase.Caption = Core.Resources.ChangeDocumentOrderNumber
+        TE_Current = MyBase.AddStringControl("Current", Core.Resources.DocumentThatDayOrderNumberToBeChanged, 255, False, False)
         TE_Current.IsReadOnly = True
         CE_Value = MyBase.AddNumericControl("Value", String.Format(BusinessObjects.Resources.Resources.NewOrderNumberInDay, DocumentDate.FormatDDMMYY), 7, 0, False, True, False, False)
         CE_Value.Width = CE_Value.Width + 80
         CE_Value.AllowDefaultButton = False
         FirstButtonInfo = New ButtonInfo
         FirstButtonInfo.GlyphKind = GlyphKind.Up
-        FirstButtonInfo.ToolTip = Resources.BringToDayBegin
+        FirstButtonInfo.ToolTip = Core.Resources.BringToDayBegin
         FirstButtonInfo.IsLeft = True
         CE_Value.Buttons.Add(FirstButtonInfo)
         LeftButtonInfo = New ButtonInfo
         LeftButtonInfo.GlyphKind = GlyphKind.Prev
-        LeftButtonInfo.ToolTip = Resources.BringOneStepToDayBegin
+        LeftButtonInfo.ToolTip = Core.Resources.BringOneStepToDayBegin
         LeftButtonInfo.IsLeft = True
         CE_Value.Buttons.Add(LeftButtonInfo)
         RightButtonInfo = New ButtonInfo
         RightButtonInfo.GlyphKind = GlyphKind.Next
-        RightButtonInfo.ToolTip = Resources.BringOneStepToDayEnd
+        RightButtonInfo.ToolTip = Core.Resources.BringOneStepToDayEnd
         CE_Value.Buttons.Add(RightButtonInfo)
         LastButtonInfo = New ButtonInfo
         LastButtonInfo.GlyphKind = GlyphKind.Down
-        LastButtonInfo.ToolTip = Resources.BringToDayEnd
+        LastButtonInfo.ToolTip = Core.Resources.BringToDayEnd
         CE_Value.Buttons.Add(LastButtonInfo)
 
         MyBase.AddLine()
-        TE_Previous = MyBase.AddStringControl("Previous", Resources.DocumentWithPreviousDayOrderNumber, 255, False, False)
+        TE_Previous = MyBase.AddStringControl("Previous", Core.Resources.DocumentWithPreviousDayOrderNumber, 255, False, False)
         TE_Previous.IsReadOnly = True
-        TE_Next = MyBase.AddStringControl("Next", Resources.DocumentWithNextDayOrderNumber, 255, False, False)
+        TE_Next = MyBase.AddStringControl("Next", Core.Resources.DocumentWithNextDayOrderNumber, 255, False, False)
         TE_Next.IsReadOnly = True
         TE_Current.Text = BOS.CS.GetDocumentDescription(ISN, BusinessObjects.DocumentDescriptionMode.DayOrderNumberUsedMode)
         ' This is assigned only after TE_Previous and TE_Next exist, because the EditValueChanged
@@ -151,7 +151,7 @@ Public Class ChangeDayOrderWindow
             ' Another document already holds this number on this day, so the value is rejected.
             ' Both neighbour boxes are then blanked, the same way as when no neighbour exists.
             e.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical
-            e.ErrorContent = String.Format(Resources.DayOrderNumberAssignedAnotherDocument, value, DocumentDate.FormatDDMMYY)
+            e.ErrorContent = String.Format(Core.Resources.DayOrderNumberAssignedAnotherDocument, value, DocumentDate.FormatDDMMYY)
             e.IsValid = False
             TE_Next.Text = vbCrLf & vbCrLf
             TE_Previous.Text = vbCrLf & vbCrLf

@@ -73,7 +73,7 @@ Public Class CurrencyConversionWindow
 
     Protected Overrides ReadOnly Property Caption() As String
         Get
-            Return Resources.Resources.Conversion
+            Return BusinessObjects.Resources.Resources.Conversion
         End Get
     End Property
 
@@ -142,10 +142,10 @@ Public Class CurrencyConversionWindow
         DD_CrPartnerCode = AddDropDownControl(lgCredit, Core.Resources.Partner, False, PartnersDataView, True, HorizontalAlignment.Stretch)
         DD_CrPartnerCode.IsReadOnly = True
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_CrAnalytic1Code = AddDropDownControl(lgCredit, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
+            DD_CrAnalytic1Code = AddDropDownControl(lgCredit, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
             DD_CrAnalytic1Code.IsReadOnly = True
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_CrAnalytic2Code = AddDropDownControl(lgCredit, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
+                DD_CrAnalytic2Code = AddDropDownControl(lgCredit, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
                 DD_CrAnalytic2Code.IsReadOnly = True
             End If
         End If
@@ -170,10 +170,10 @@ Public Class CurrencyConversionWindow
         DD_DbPartnerCode = AddDropDownControl(lgDebit, Core.Resources.Partner, False, PartnersDataView, True, HorizontalAlignment.Stretch)
         DD_DbPartnerCode.IsReadOnly = True
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_DbAnalytic1Code = AddDropDownControl(lgDebit, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
+            DD_DbAnalytic1Code = AddDropDownControl(lgDebit, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
             DD_DbAnalytic1Code.IsReadOnly = True
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_DbAnalytic2Code = AddDropDownControl(lgDebit, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
+                DD_DbAnalytic2Code = AddDropDownControl(lgDebit, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
                 DD_DbAnalytic2Code.IsReadOnly = True
             End If
         End If
@@ -204,14 +204,14 @@ Public Class CurrencyConversionWindow
         ' SetReadOnlyOnEditOnNewAfterSave and OnNew rely on.
         If Doc.ParamAnalyticsCount = 0 Then
 
-            DD_TransitSyntAcc = AddDropDownControl(lg1, Resources.Resources.TransitAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
-            DD_IncSyntAcc = AddDropDownControl(lg1, Resources.Resources.ConversionIncomeAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
-            DD_ExpSyntAcc = AddDropDownControl(lg1, Resources.Resources.ConversionExpenseAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
+            DD_TransitSyntAcc = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.TransitAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
+            DD_IncSyntAcc = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.ConversionIncomeAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
+            DD_ExpSyntAcc = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.ConversionExpenseAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
             
         End If
 
 
-        TE_GenExchgRateComment = AddStringControl(lg1, Resources.Resources.GeneralExchgRate, False, 50, HorizontalAlignment.Stretch)
+        TE_GenExchgRateComment = AddStringControl(lg1, BusinessObjects.Resources.Resources.GeneralExchgRate, False, 50, HorizontalAlignment.Stretch)
         TE_GenExchgRateComment.IsReadOnly = True
 
 
@@ -223,41 +223,41 @@ Public Class CurrencyConversionWindow
             .MaskIgnoreBlank = False
             .MaskShowPlaceHolders = False
         End With
-        CEC_PrevDayRate = AddBooleanControl(lg1, Resources.Resources.PrevDayRate, HorizontalAlignment.Left, False)
+        CEC_PrevDayRate = AddBooleanControl(lg1, BusinessObjects.Resources.Resources.PrevDayRate, HorizontalAlignment.Left, False)
         GLE_Entries = AddEntriesControl(lg1, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
         GLE_Entries.AllowPattern = False
 
 
         If Doc.ParamAnalyticsCount <> 0 Then
-            Dim tgAccounts As Global.DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(tc, Resources.Resources.Accounts)
+            Dim tgAccounts As Global.DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(tc, BusinessObjects.Resources.Resources.Accounts)
 
-            DD_TransitSyntAcc = AddDropDownControl(tgAccounts, Resources.Resources.TransitAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
+            DD_TransitSyntAcc = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.TransitAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
             DD_TransitPartnerCode = AddDropDownControl(tgAccounts, Core.Resources.Partner, False, PartnersDataView, True, HorizontalAlignment.Stretch)
             DD_TransitPartnerCode.IsReadOnly = True
-            DD_TransitAnalytic1Code = AddDropDownControl(tgAccounts, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
+            DD_TransitAnalytic1Code = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
             DD_TransitAnalytic1Code.IsReadOnly = True
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_TransitAnalytic2Code = AddDropDownControl(tgAccounts, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
+                DD_TransitAnalytic2Code = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
                 DD_TransitAnalytic2Code.IsReadOnly = True
             End If
 
-            DD_IncSyntAcc = AddDropDownControl(tgAccounts, Resources.Resources.ConversionIncomeAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
+            DD_IncSyntAcc = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.ConversionIncomeAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
             DD_IncPartnerCode = AddDropDownControl(tgAccounts, Core.Resources.Partner, False, PartnersDataView, True, HorizontalAlignment.Stretch)
             DD_IncPartnerCode.IsReadOnly = True
-            DD_IncAnalytic1Code = AddDropDownControl(tgAccounts, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
+            DD_IncAnalytic1Code = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
             DD_IncAnalytic1Code.IsReadOnly = True
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_IncAnalytic2Code = AddDropDownControl(tgAccounts, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
+                DD_IncAnalytic2Code = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
                 DD_IncAnalytic2Code.IsReadOnly = True
             End If
 
-            DD_ExpSyntAcc = AddDropDownControl(tgAccounts, Resources.Resources.ConversionExpenseAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
+            DD_ExpSyntAcc = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.ConversionExpenseAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
             DD_ExpPartnerCode = AddDropDownControl(tgAccounts, Core.Resources.Partner, False, PartnersDataView, True, HorizontalAlignment.Stretch)
             DD_ExpPartnerCode.IsReadOnly = True
-            DD_ExpAnalytic1Code = AddDropDownControl(tgAccounts, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
+            DD_ExpAnalytic1Code = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False, HorizontalAlignment.Left)
             DD_ExpAnalytic1Code.IsReadOnly = True
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_ExpAnalytic2Code = AddDropDownControl(tgAccounts, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
+                DD_ExpAnalytic2Code = AddDropDownControl(tgAccounts, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False, HorizontalAlignment.Left)
                 DD_ExpAnalytic2Code.IsReadOnly = True
             End If
         End If
@@ -537,7 +537,7 @@ Public Class CurrencyConversionWindow
             Dim AccountsRow As AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(DD_DbSyntAcc.Code, True)
 
             If AccountsRow Is Nothing Then
-                Throw New QuataVik.Core.ASException(String.Format(Resources.Resources.AccNotExist, DD_DbSyntAcc.Code))
+                Throw New QuataVik.Core.ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_DbSyntAcc.Code))
             End If
             If Not AccountsRow.Ident Then
                 DD_DbPartnerCode.Code = ""
@@ -595,7 +595,7 @@ Public Class CurrencyConversionWindow
                 Dim AccountsRow As AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(DD_TransitSyntAcc.Code, True)
 
                 If AccountsRow Is Nothing Then
-                    Throw New QuataVik.Core.ASException(String.Format(Resources.Resources.AccNotExist, DD_TransitSyntAcc.Code))
+                    Throw New QuataVik.Core.ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_TransitSyntAcc.Code))
                 End If
                 If Not AccountsRow.Ident Then
                     DD_TransitPartnerCode.Code = ""
@@ -651,7 +651,7 @@ Public Class CurrencyConversionWindow
                 Dim AccountsRow As AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(DD_IncSyntAcc.Code, True)
 
                 If AccountsRow Is Nothing Then
-                    Throw New QuataVik.Core.ASException(String.Format(Resources.Resources.AccNotExist, DD_IncSyntAcc.Code))
+                    Throw New QuataVik.Core.ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_IncSyntAcc.Code))
                 End If
                 If Not AccountsRow.Ident Then
                     DD_IncPartnerCode.Code = ""
@@ -706,7 +706,7 @@ Public Class CurrencyConversionWindow
                 Dim AccountsRow As AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(DD_ExpSyntAcc.Code, True)
 
                 If AccountsRow Is Nothing Then
-                    Throw New QuataVik.Core.ASException(String.Format(Resources.Resources.AccNotExist, DD_ExpSyntAcc.Code))
+                    Throw New QuataVik.Core.ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_ExpSyntAcc.Code))
                 End If
                 If Not AccountsRow.Ident Then
                     DD_ExpPartnerCode.Code = ""
@@ -748,8 +748,8 @@ Public Class CurrencyConversionWindow
         ' For BOS.NCC the names used for the amount in words come from resources. Other currencies
         ' take them from the currency cache, and an unknown code keeps a single space.
         If DD_DbCurrCode.Code = BOS.NCC Then
-            DbCurrCodeUnitCaption = Resources.Resources.Dram
-            DbCurrCodeCentCaption = Resources.Resources.Luma
+            DbCurrCodeUnitCaption = BusinessObjects.Resources.Resources.Dram
+            DbCurrCodeCentCaption = BusinessObjects.Resources.Resources.Luma
         ElseIf Not String.IsNullOrWhiteSpace(DD_DbCurrCode.Code) Then
             If DD_DbCurrCode.DoValidate Then
                 'DoValidate - обязательно, если код '', то на пустой строке в элементе результат 0, 
@@ -839,7 +839,7 @@ Public Class CurrencyConversionWindow
             Dim AccountsRow As AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(DD_CrSyntAcc.Code, True)
 
             If AccountsRow Is Nothing Then
-                Throw New QuataVik.Core.ASException(String.Format(Resources.Resources.AccNotExist, DD_CrSyntAcc.Code))
+                Throw New QuataVik.Core.ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_CrSyntAcc.Code))
             End If
             If Not AccountsRow.Ident Then
                 DD_CrPartnerCode.Code = ""
@@ -878,8 +878,8 @@ Public Class CurrencyConversionWindow
         CrCurrCodeUnitCaption = Space(1)
         CrCurrCodeCentCaption = Space(1)
         If DD_CrCurrCode.Code = BOS.NCC Then
-            CrCurrCodeUnitCaption = Resources.Resources.Dram
-            CrCurrCodeCentCaption = Resources.Resources.Luma
+            CrCurrCodeUnitCaption = BusinessObjects.Resources.Resources.Dram
+            CrCurrCodeCentCaption = BusinessObjects.Resources.Resources.Luma
         ElseIf Not String.IsNullOrWhiteSpace(DD_CrCurrCode.Code) Then
             If DD_CrCurrCode.DoValidate Then
                 Dim CurrencyCacheRow As Core.Directories.CurrencyRow = BOS.Cache.Currencies.GetCurrencyByCode(DD_CrCurrCode.Code, True)

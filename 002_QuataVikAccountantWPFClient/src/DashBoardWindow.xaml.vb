@@ -27,11 +27,11 @@ Public Class DashBoardWindow
 
         InitMenu()
         Settings.LoadBarItemsTitles(BarManager)
-        RibbonPageHome.Caption = Resources.Home
-        RibbonPageGroupDataView.Caption = Resources.DataView
-        BarButtonHelp.Content = Resources.Help
-        RibbonPageHelp.Caption = Resources.Help
-        RibbonPageGroupHelp.Caption = Resources.Help
+        RibbonPageHome.Caption = Core.Resources.Home
+        RibbonPageGroupDataView.Caption = Core.Resources.DataView
+        BarButtonHelp.Content = Core.Resources.Help
+        RibbonPageHelp.Caption = Core.Resources.Help
+        RibbonPageGroupHelp.Caption = Core.Resources.Help
         InitPanelsDct()
         Settings.SetCoreImages(BarManager)
         Settings.SetCoreImages(RibbonPageHome)
@@ -189,7 +189,7 @@ Public Class DashBoardWindow
         End If
 
 
-        SalesPanel.Caption = Resources.Sales & " " & SParams.repDate1.FormatDDMMYY & " - " & SParams.repDate2.FormatDDMMYY
+        SalesPanel.Caption = Core.Resources.Sales & " " & SParams.repDate1.FormatDDMMYY & " - " & SParams.repDate2.FormatDDMMYY
 
         Dim st As String = BestSellers.SumTypeText(SParams.SumType)
         txtSalesCaption.Text = st
@@ -211,17 +211,17 @@ Public Class DashBoardWindow
         For i As Integer = 0 To GroupByDayData.Count - 1
             Dim Row As SalesAnalysis1 = GroupByDayData(i)
             Dim NewRow As New ChartRow
-            NewRow.Code = Resources.SelfCost
+            NewRow.Code = Core.Resources.SelfCost
             NewRow.Sum = Row.Summ
             NewRow.ChartDate = Row.strDate
             Dt.Add(NewRow)
             NewRow = New ChartRow
-            NewRow.Code = Resources.Income
+            NewRow.Code = Core.Resources.Income
             NewRow.Sum = Row.SaleSumm
             NewRow.ChartDate = Row.strDate
             Dt.Add(NewRow)
             NewRow = New ChartRow
-            NewRow.Code = Resources.ProfitWord
+            NewRow.Code = Core.Resources.ProfitWord
             NewRow.Sum = Row.Profit
             NewRow.ChartDate = Row.strDate
             Dt.Add(NewRow)
@@ -234,7 +234,7 @@ Public Class DashBoardWindow
             .Type = SParams.DiagramKind
             .ShowAxisXLabels = True
             .AxisXTitle = BestSellers.GetPeriodName(SParams.PeriodType, False)
-            .AxisYTitle = Resources.Summa
+            .AxisYTitle = Core.Resources.Summa
             .DataSource = Dt
             .SetSeriesInfo("ChartDate", "Sum", "Code")
             .VerticalAlignment = VerticalAlignment.Stretch
@@ -243,8 +243,8 @@ Public Class DashBoardWindow
 
     Public Sub LoadBestSellers(Optional ByVal rep As BestSellers = Nothing)
         Dim dt As New BindingList(Of BestSellers.BestSellersChartRow)
-        txtCode.Text = Resources.Code
-        txtCaption.Text = Resources.Name
+        txtCode.Text = Core.Resources.Code
+        txtCaption.Text = Core.Resources.Name
         Dim IsNewParams As Boolean = IsNothing(BSParams)
         If IsNewParams Then BSParams = New BestSellersParams
         Dim BestSellesList As List(Of BestSalesRow)
@@ -290,7 +290,7 @@ Public Class DashBoardWindow
 
         txtBestSellersCaption.Text = BestSellers.SumTypeText(BSParams.ChartSumType)
 
-        BestSellersPanel.Caption = Resources.BestSellers & " " & BSParams.repDate1.FormatDDMMYY & " - " & BSParams.repDate2.FormatDDMMYY
+        BestSellersPanel.Caption = Core.Resources.BestSellers & " " & BSParams.repDate1.FormatDDMMYY & " - " & BSParams.repDate2.FormatDDMMYY
 
         ' In both percent modes the list is bound to BestSalesPercRow copies, which carry only
         ' Caption, strCode and Summ. Other modes bind the rows as returned.
@@ -389,7 +389,7 @@ Public Class DashBoardWindow
 
         End If
 
-        CashBankPanel.Caption = Resources.CashBankReport & " " & CBParams.repDate1.FormatDDMMYY & " - " & CBParams.repDate2.FormatDDMMYY
+        CashBankPanel.Caption = Core.Resources.CashBankReport & " " & CBParams.repDate1.FormatDDMMYY & " - " & CBParams.repDate2.FormatDDMMYY
         Dim tmp As Generic.Dictionary(Of String, Accountant.BusinessObjects.Reports.CashBank.RemByDbCr) = rep.InitData(CBParams.repDate1, CBParams.repDate2, CBParams.PeriodType)
         Dim Dt As BindingList(Of ChartRow) = New BindingList(Of ChartRow)
         ' Each period yields two rows, debit and credit, that share its date, and the record's
@@ -416,7 +416,7 @@ Public Class DashBoardWindow
             .Type = CBParams.DiagramKind
             .ShowAxisXLabels = True
             .AxisXTitle = BestSellers.GetPeriodName(CBParams.PeriodType, False)
-            .AxisYTitle = Resources.Summa
+            .AxisYTitle = Core.Resources.Summa
             .DataSource = Dt
             .SetSeriesInfo("ChartDate", "Sum", "Code")
             .Legend.HorizontalPosition = HorizontalPosition.Left
@@ -462,7 +462,7 @@ Public Class DashBoardWindow
 
         Dim tmp As List(Of DebitorsCreditors.RemByDbCr) = rep.InitData(DBParams.repDate1, DBParams.repDate2, DBParams.PeriodType)
 
-        DebtorsPanel.Caption = Resources.DbCrRems & " " & DBParams.repDate1.FormatDDMMYY & " - " & DBParams.repDate2.FormatDDMMYY
+        DebtorsPanel.Caption = Core.Resources.DbCrRems & " " & DBParams.repDate1.FormatDDMMYY & " - " & DBParams.repDate2.FormatDDMMYY
         Dim Dt As BindingList(Of ChartRow) = New BindingList(Of ChartRow)
         ' Same layout as cash/bank: one debit row and one credit row per period.
         For Each r As DebitorsCreditors.RemByDbCr In tmp
@@ -485,7 +485,7 @@ Public Class DashBoardWindow
             .Type = DBParams.DiagramKind
             .ShowAxisXLabels = True
             .AxisXTitle = BestSellers.GetPeriodName(DBParams.PeriodType, False)
-            .AxisYTitle = Resources.Summa
+            .AxisYTitle = Core.Resources.Summa
             .DataSource = Dt
             .SetSeriesInfo("ChartDate", "Sum", "Code")
             .Legend.HorizontalPosition = HorizontalPosition.Left

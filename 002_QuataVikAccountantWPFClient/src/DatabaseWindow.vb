@@ -104,10 +104,10 @@ Public Class DatabaseWindow : Inherits DialogWindow
         End With
 
         ' Here the name is locked, but the comment and user access can still be edited.
-        If Mode = DialogWindowMode.ReadOnlyObject Then
+        If Mode = DialogWindowMode.ViewMode Then
             TEName.IsReadOnly = True
             SetFocusOnActivation = TEComment
-        ElseIf Mode = DialogWindowMode.ReadOnlyAll Then
+        ElseIf Mode = DialogWindowMode.ViewMode Then
             TEName.IsReadOnly = True
             TEComment.IsReadOnly = True
             UserDBGrid.IsReadOnly = True
@@ -183,7 +183,7 @@ Public Class DatabaseWindow : Inherits DialogWindow
                     ' The catalog entry and the access rows commit together. Any failure rolls
                     ' both back, and the outer catch shows the error and keeps the dialog open.
                     Main.BOS.BeginTrans(cnn)
-                    If Mode = DialogWindowMode.Insert Then
+                    If Mode = DialogWindowMode.NewMode Then
                         ' The source server is passed on only when it differs from the master
                         ' server. The comparison trims and ignores case.
                         If CreateCopy AndAlso Not mDB.ServerName.Trim.ToUpper = Main.BOS.MasterSQLServer.Trim.ToUpper Then
@@ -216,7 +216,7 @@ Public Class DatabaseWindow : Inherits DialogWindow
                 End Try
                 ' Runs only after the catalog commit above, so an exception here still leaves the
                 ' saved entry and access rows in place.
-                If Mode = DialogWindowMode.Insert Then
+                If Mode = DialogWindowMode.NewMode Then
                     Mouse.OverrideCursor = Cursors.Wait
                     If CreateCopy Then
                         ' A copy is made in four steps on the source server: create an empty
@@ -250,7 +250,7 @@ Public Class DatabaseWindow : Inherits DialogWindow
             args.isValid = False
             ' Focus returns to the name only when inserting, because the name is read-only
             ' otherwise.
-            If Mode = DialogWindowMode.Insert Then
+            If Mode = DialogWindowMode.NewMode Then
                 args.SetFocusWhenInvalidSave = TEName
             End If
         End Try

@@ -113,11 +113,11 @@ Public Class FAAMT_AmortisationDocumentWindow
         End If
         Dim AccountListDV As ChartOfAccountsListDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.AccountsAndGroups, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnersIdents, ChartOfAccountsPartnerIdentType.OnlyPartners), "", "", False, True)
         Dim MainGroup As LayoutGroup = Me.AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
-        DC_Date = Me.AddDateControl(MainGroup, Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
+        DC_Date = Me.AddDateControl(MainGroup, Core.Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = Me.AddButtonEditControl(MainGroup, Resources.DocNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
+        BE_DocNum = Me.AddButtonEditControl(MainGroup, Core.Resources.DocNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         ' The analytic dropdowns exist only when ParamAnalyticsCount is non-zero, and the second
         ' one only when it is 2. Every later access repeats this check because otherwise the
         ' controls are Nothing.
@@ -128,7 +128,7 @@ Public Class FAAMT_AmortisationDocumentWindow
             End If
         End If
         Dim commentList = BOS.Cache.CodeCaptionCache(BusinessObjects.AccCaptionCache.CodeCaptionCacheTypes.STDCOMM).GetList()
-        CB_Comment = AddComboBoxControl(Nothing, Resources.Comment, 255, False, commentList.Select(Function(row As CodeCaptionPairsRow) row.Caption), Windows.HorizontalAlignment.Stretch)
+        CB_Comment = AddComboBoxControl(Nothing, Core.Resources.Comment, 255, False, commentList.Select(Function(row As CodeCaptionPairsRow) row.Caption), Windows.HorizontalAlignment.Stretch)
         Dim AccountTabControl As DXTabControl = AddTabControl(Nothing)
         Dim InvNumsGroup As LayoutGroup
 
@@ -154,7 +154,7 @@ Public Class FAAMT_AmortisationDocumentWindow
             ' the grid is editable.
             InvNumCodeCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
 
-            Dim InvNumCaptionCol As DocumentGridColumn = .AddStringColumn("InvNumCaption", Resources.Name, 255, True)
+            Dim InvNumCaptionCol As DocumentGridColumn = .AddStringColumn("InvNumCaption", Core.Resources.Name, 255, True)
             InvNumCaptionCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
             InvNumCaptionCol.Width = 255
 
@@ -398,7 +398,7 @@ Public Class FAAMT_AmortisationDocumentWindow
         If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
                 ' добавляем пункты в Ribbon

@@ -124,23 +124,23 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
 
         'Row1 Дата,номер
         Dim gr As LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, LayoutControl.LayoutGroupView.Group, Orientation.Horizontal, "")
-        DC_Date = AddDateControl(gr, Resources.DateWord, True, False, HorizontalAlignment.Left)
+        DC_Date = AddDateControl(gr, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New System.Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(gr, Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(gr, Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         '''Доп параметры 
-        DD_FADepartmentOut = AddDropDownControl(Nothing, Resources.Resources.FADepartmentOut, True, FADepartmentList, False, HorizontalAlignment.Stretch)
+        DD_FADepartmentOut = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FADepartmentOut, True, FADepartmentList, False, HorizontalAlignment.Stretch)
         DD_FADepartmentOut.IsReadOnly = True
-        DD_ResponsePersonOut = AddDropDownControl(Nothing, Resources.Resources.FAEmployeeOut, True, EmployeeDV, False, HorizontalAlignment.Stretch)
+        DD_ResponsePersonOut = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAEmployeeOut, True, EmployeeDV, False, HorizontalAlignment.Stretch)
         DD_ResponsePersonOut.IsReadOnly = True
         ' Write-off documents have no receiving side, so DD_FADepartmentIn and
         ' DD_ResponsePersonIn stay Nothing. Every later use of them is wrapped in this same
         ' DocType test.
         If FAMOV_MovementDoc.DocType <> DocumentType.FAOFF_WriteOffDoc Then  'FAOFF_WriteOff
             'Новые: кому  или в какую
-            DD_FADepartmentIn = AddDropDownControl(Nothing, Resources.Resources.FADepartmentIn, True, FADepartmentList, False, HorizontalAlignment.Stretch)
-            DD_ResponsePersonIn = AddDropDownControl(Nothing, Resources.Resources.FAEmployeeIn, True, EmployeeDV, False, HorizontalAlignment.Stretch)
+            DD_FADepartmentIn = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FADepartmentIn, True, FADepartmentList, False, HorizontalAlignment.Stretch)
+            DD_ResponsePersonIn = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAEmployeeIn, True, EmployeeDV, False, HorizontalAlignment.Stretch)
         End If
         Dim dv As IDataView
         ' Any non-zero count creates group 1, and only a count of exactly 2 adds group 2.
@@ -148,22 +148,22 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' controls are not created otherwise.
         If FAMOV_MovementDoc.ParamAnalyticsCount <> 0 Then
             dv = New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.OpenCommon, True)
-            DD_AnalyticGroup1 = AddDropDownControl(Nothing, Resources.Resources.AnalyticGroup1, False, dv, False, HorizontalAlignment.Stretch)
+            DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, False, dv, False, HorizontalAlignment.Stretch)
             If FAMOV_MovementDoc.ParamAnalyticsCount = 2 Then
                 dv = New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.OpenCommon, True)
-                DD_AnalyticGroup2 = AddDropDownControl(Nothing, Resources.Resources.AnalyticGroup2, False, dv, False, HorizontalAlignment.Stretch)
+                DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, dv, False, HorizontalAlignment.Stretch)
             End If
         End If
 
         'Добавляем поле Комментарий
         Dim lst = BOS.Cache.CodeCaptionCache("STDCOMM").GetList
-        CB_Comment = AddComboBoxControl(Nothing, Resources.Comment, 255, False, lst.Select(Function(row) row.Caption), HorizontalAlignment.Stretch)
+        CB_Comment = AddComboBoxControl(Nothing, Core.Resources.Comment, 255, False, lst.Select(Function(row) row.Caption), HorizontalAlignment.Stretch)
 
         'Добавляем закладки
         Dim tc As DXTabControl = AddTabControl(Nothing)
 
         'Таблица реквизитов инвентарного номера (ИЛИ - union)
-        Dim tab As LayoutControl.LayoutGroup = AddTabedGroup(tc, Resources.Resources.FAInvNumsUnion, "")
+        Dim tab As LayoutControl.LayoutGroup = AddTabedGroup(tc, BusinessObjects.Resources.Resources.FAInvNumsUnion, "")
 
         Dim grFillDownButtons As LayoutControl.LayoutGroup
         ' The fill-down buttons and the two depreciation flag columns exist only outside
@@ -171,19 +171,19 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' because the buttons are Nothing otherwise.
         If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.FAOFF_WriteOffDoc), CShort(DocumentType.FAMOV_MovementDoc)) Then ' Не показываем на внутр. перемещение и списание
             grFillDownButtons = AddLayoutGroup(tab, LayoutControl.LayoutGroupView.Group, Orientation.Horizontal, "")
-            BE_FinIsDepreciateCurrentState = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FASelectDepreciatedCurrentState, Resources.Resources.FAFinIsDepreciateSelectAll, "", True, HorizontalAlignment.Left)
-            BE_FinIsDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FASelectDepreciated, "", "", True, HorizontalAlignment.Left)
-            BE_FinIsNotDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FADeSelectDepreciated, "", "", True, HorizontalAlignment.Left)
+            BE_FinIsDepreciateCurrentState = AddButton(grFillDownButtons, "fill_down_16.png", BusinessObjects.Resources.Resources.FASelectDepreciatedCurrentState, BusinessObjects.Resources.Resources.FAFinIsDepreciateSelectAll, "", True, HorizontalAlignment.Left)
+            BE_FinIsDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", BusinessObjects.Resources.Resources.FASelectDepreciated, "", "", True, HorizontalAlignment.Left)
+            BE_FinIsNotDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", BusinessObjects.Resources.Resources.FADeSelectDepreciated, "", "", True, HorizontalAlignment.Left)
 
             grFillDownButtons = AddLayoutGroup(tab, LayoutControl.LayoutGroupView.Group, Orientation.Horizontal, "")
-            BE_TaxIsDepreciateCurrentState = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FASelectDepreciatedCurrentState, Resources.Resources.FATaxIsDepreciateSelectAll, "", True, HorizontalAlignment.Left)
-            BE_TaxIsDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FASelectDepreciated, "", "", True, HorizontalAlignment.Left)
-            BE_TaxIsNotDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", Resources.Resources.FADeSelectDepreciated, "", "", True, HorizontalAlignment.Left)
+            BE_TaxIsDepreciateCurrentState = AddButton(grFillDownButtons, "fill_down_16.png", BusinessObjects.Resources.Resources.FASelectDepreciatedCurrentState, BusinessObjects.Resources.Resources.FATaxIsDepreciateSelectAll, "", True, HorizontalAlignment.Left)
+            BE_TaxIsDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", BusinessObjects.Resources.Resources.FASelectDepreciated, "", "", True, HorizontalAlignment.Left)
+            BE_TaxIsNotDepreciated = AddButton(grFillDownButtons, "fill_down_16.png", BusinessObjects.Resources.Resources.FADeSelectDepreciated, "", "", True, HorizontalAlignment.Left)
         End If
 
 
         ' Грид инв номеров
-        InvNumGrid = AddGrid(tab, Resources.Resources.FAInvNumsUnion, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
+        InvNumGrid = AddGrid(tab, BusinessObjects.Resources.Resources.FAInvNumsUnion, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
         With InvNumGrid
             .IsRequired = True
             .AllowAdd = False
@@ -212,24 +212,24 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             End If
             ' The column starts non-editable. SetReadOnlyOnEditOnNewAfterSave switches it to
             ' Default whenever the grid itself is editable.
-            InvNumCodeCol = .AddDropDownColumn("InvNumCode", Resources.Resources.FAInvNumUnion, InvNumList, False, False)
+            InvNumCodeCol = .AddDropDownColumn("InvNumCode", BusinessObjects.Resources.Resources.FAInvNumUnion, InvNumList, False, False)
             InvNumCodeCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
 
-            Dim InvNumCaptionCol As DocumentGridColumn = .AddStringColumn("InvNumCaption", Resources.Name, 255, True)
+            Dim InvNumCaptionCol As DocumentGridColumn = .AddStringColumn("InvNumCaption", Core.Resources.Name, 255, True)
             InvNumCaptionCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
             InvNumCaptionCol.Width = 255
 
             Dim BalSyntAccountCol As DocumentGridColumn
-            BalSyntAccountCol = .AddDropDownColumn("BalSyntAccount", Resources.Resources.FAFirstCostAcc, ChartOfAccountsDV, False, False)
+            BalSyntAccountCol = .AddDropDownColumn("BalSyntAccount", BusinessObjects.Resources.Resources.FAFirstCostAcc, ChartOfAccountsDV, False, False)
             BalSyntAccountCol.Width = 168
             ' Accounts are fixed on a write-off; all other types may edit them.
             BalSyntAccountCol.AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
 
-            .AddDropDownColumn("DepSyntAccount", Resources.Resources.FAAmortAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
-            .AddDropDownColumn("ExpSyntAccount", Resources.Resources.ExpAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
+            .AddDropDownColumn("DepSyntAccount", BusinessObjects.Resources.Resources.FAAmortAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
+            .AddDropDownColumn("ExpSyntAccount", BusinessObjects.Resources.Resources.ExpAcc, ChartOfAccountsDV, False, False).AllowEditing = If(Me.mFAMOV_Movement.DocType = DocumentType.FAOFF_WriteOffDoc, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
             If Not CShort(Me.mFAMOV_Movement.DocType).Inlist(CShort(DocumentType.FAOFF_WriteOffDoc), CShort(DocumentType.FAMOV_MovementDoc)) Then
-                .AddBooleanColumn("FinIsDepreciate", Resources.Resources.FAFinIsDepreciate)
-                .AddBooleanColumn("TaxIsDepreciate", Resources.Resources.FATaxIsDepreciate)
+                .AddBooleanColumn("FinIsDepreciate", BusinessObjects.Resources.Resources.FAFinIsDepreciate)
+                .AddBooleanColumn("TaxIsDepreciate", BusinessObjects.Resources.Resources.FATaxIsDepreciate)
             End If
         End With
         ' Created after the grid. LoadDataToControls fills it from FAMoveList and sets it as
@@ -237,7 +237,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         InvNumsList = New BindingList(Of FAMOV_Movement.FAMoveSpecificationRow)
 
         '«Проводки»
-        tab = AddTabedGroup(tc, Resources.Resources.Transactions, "")
+        tab = AddTabedGroup(tc, BusinessObjects.Resources.Resources.Transactions, "")
         GLE_Entries = AddEntriesControl(tab, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
         GLE_Entries.AllowPattern = False
 
@@ -684,7 +684,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' ShowDocReportByISN.
         If BOS.CSBase.AllowOperationOrView(3, 147, True) Then
             With BarButtonFAOperReport
-                .Content = Resources.Resources.FAReportByOper
+                .Content = BusinessObjects.Resources.Resources.FAReportByOper
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -700,7 +700,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         BarButtonJumpTo = New BarButtonItem
         If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
             End With
@@ -712,7 +712,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' Create-based-on is offered only for write-off documents, and only with permission.
         If BOS.CSBase.AllowOperationOrView(3, 215, False) AndAlso Me.Doc.DocType = DocumentType.FAOFF_WriteOffDoc Then
             With BarButtonCreateBasedOnDoc
-                .Content = Resources.CreateBasedOnDoc
+                .Content = Core.Resources.CreateBasedOnDoc
                 .KeyGesture = New System.Windows.Input.KeyGesture(System.Windows.Input.Key.Y, System.Windows.Input.ModifierKeys.Control Or System.Windows.Input.ModifierKeys.Shift)
                 .Glyph = Settings.GetImage("doc_based_on_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_based_on_32.png", False, "")
@@ -740,7 +740,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             ' A new or changed document must be saved first. Answering No, or a failed save,
             ' cancels the action. The dialog defaults to No.
             If Not Me.Doc.StoredInDb OrElse Me.IsChanged Then
-                If MessageBox.Show(Resources.ForActionMustSaveDoc, Common.CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) <> System.Windows.MessageBoxResult.Yes OrElse Not Me.SaveDocument(False) Then
+                If MessageBox.Show(Core.Resources.ForActionMustSaveDoc, Common.CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) <> System.Windows.MessageBoxResult.Yes OrElse Not Me.SaveDocument(False) Then
                     Exit Sub
                 End If
             End If

@@ -18,7 +18,7 @@ Partial Public Class FixedAssetsView
         ' Marks the navigation page declared in the markup as the fixed assets module.
         NavPage.SubSystem = SubSystemTypes.FixedAssetsSS
 
-        PageTitle.Text = Resources.Resources.FixedAssets
+        PageTitle.Text = BusinessObjects.Resources.Resources.FixedAssets
 
         Dim theme As New Theme(Settings.GetApplicationTheme())
         ThemeManager.SetTheme(Me, theme)

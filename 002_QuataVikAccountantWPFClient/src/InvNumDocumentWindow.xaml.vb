@@ -115,9 +115,9 @@ Public Class InvNumDocumentWindow
             Select Case Folder
                 Case CardFolder.FolderInvNum
                     If mGroupPurchase Then
-                        Return Resources.FAGroupPurchase
+                        Return BusinessObjects.Resources.Resources.FAGroupPurchase
                     Else
-                        Return Resources.FAFixedAsset
+                        Return BusinessObjects.Resources.Resources.FAFixedAsset
                     End If
                 Case Else
                     Return PPP_Or_PUR_InvNumDoc.Decode(True)
@@ -228,14 +228,14 @@ Public Class InvNumDocumentWindow
 
         If mGroupPurchase Then
             Dim LayoutGroupQuantity As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
-            BE_FAInvNum = AddButtonEditControl(LayoutGroupQuantity, Resources.FAInvNumsRange, True, 12)
+            BE_FAInvNum = AddButtonEditControl(LayoutGroupQuantity, BusinessObjects.Resources.Resources.FAInvNumsRange, True, 12)
             BE_FAInvNum.AllowMagicButton = True
             BE_FAInvNum.MagicToolTip = Core.Resources.DocNextNumbers
             BE_FAInvNumEnd = AddStringControl(LayoutGroupQuantity, "", True, 12)
             BE_FAInvNumEnd.IsReadOnly = True
-            CE_Quantity = AddNumericControl(Nothing, Resources.FAQuantity, True, 4)
+            CE_Quantity = AddNumericControl(Nothing, BusinessObjects.Resources.Resources.FAQuantity, True, 4)
         Else
-            BE_FAInvNum = AddButtonEditControl(Nothing, Resources.FAInvNum, True, 12)
+            BE_FAInvNum = AddButtonEditControl(Nothing, BusinessObjects.Resources.Resources.FAInvNum, True, 12)
             BE_FAInvNum.AllowMagicButton = True
             BE_FAInvNum.MagicToolTip = Core.Resources.DocNextNumbers
         End If
@@ -250,14 +250,14 @@ Public Class InvNumDocumentWindow
 		' selects the kind stored by FillDocument. Otherwise it stays Nothing, which is why later
 		' code tests for it.
 		If IsPPPDoc OrElse (Folder = CardFolder.FolderInvNum AndAlso Not PPP_Or_PUR_InvNumDoc.StoredInDb) Then
-			DC_DateExplant = AddDateControl(LayoutGroupHeader, Resources.ExploitationDate, IsPPPDoc)
+			DC_DateExplant = AddDateControl(LayoutGroupHeader, BusinessObjects.Resources.Resources.ExploitationDate, IsPPPDoc)
 		End If
 
-        DD_FAType = AddDropDownControl(Nothing, Resources.FAType, True, New FATypesListDataView(, True))
-        DD_FADepartment = AddDropDownControl(Nothing, Resources.FAWhereabouts, True, New FADepartmentsListDataView)
-        DD_ResponsePerson = AddDropDownControl(Nothing, Resources.FAPersonInCharge, True, New EmployeesDataView(True, , True), True)
+        DD_FAType = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAType, True, New FATypesListDataView(, True))
+        DD_FADepartment = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAWhereabouts, True, New FADepartmentsListDataView)
+        DD_ResponsePerson = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAPersonInCharge, True, New EmployeesDataView(True, , True), True)
         If mGroupPurchase Then
-            CEC_GenerateEntries = AddBooleanControl(Nothing, Resources.MagicToolTip)
+            CEC_GenerateEntries = AddBooleanControl(Nothing, BusinessObjects.Resources.Resources.MagicToolTip)
         End If
 
         ' The supplier account list starts unfiltered. BindPartnerSyntAccDataView narrows it once
@@ -268,42 +268,42 @@ Public Class InvNumDocumentWindow
 
         Dim LayoutGroupGeneral As LayoutGroup = AddTabedGroup(TabControlMain, Core.Resources.General)
 
-        TE_FAInvNumCard = AddStringControl(LayoutGroupGeneral, Resources.FACard, False, 8)
+        TE_FAInvNumCard = AddStringControl(LayoutGroupGeneral, BusinessObjects.Resources.Resources.FACard, False, 8)
         BE_DocNum = AddButtonEditControl(LayoutGroupGeneral, Core.Resources.DocNumber, False, 13)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         DD_PartnerCode = AddDropDownControl(LayoutGroupGeneral, Core.Resources.Supplier, False, New PartnersDataView(ShowPartnersModeType.CodeCaption), True)
-        DD_PartnerSyntAcc = AddDropDownControl(LayoutGroupGeneral, Resources.MatakararAccount, False, ChartOfAccountsDirectoryView)
+        DD_PartnerSyntAcc = AddDropDownControl(LayoutGroupGeneral, BusinessObjects.Resources.Resources.MatakararAccount, False, ChartOfAccountsDirectoryView)
         ' Analytic group controls follow ParamAnalyticsCount: none for 0, the first for any other
         ' value, and the second only for exactly 2. Every later use repeats this check because the
         ' fields stay Nothing otherwise.
         If PPP_Or_PUR_InvNumDoc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = AddDropDownControl(LayoutGroupGeneral, Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView(, , True))
+            DD_AnalyticGroup1 = AddDropDownControl(LayoutGroupGeneral, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView(, , True))
             If PPP_Or_PUR_InvNumDoc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(LayoutGroupGeneral, Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView(, , True))
+                DD_AnalyticGroup2 = AddDropDownControl(LayoutGroupGeneral, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView(, , True))
             End If
         End If
 
 		Dim LayoutGroupInvoice As LayoutGroup = AddLayoutGroup(LayoutGroupGeneral, LayoutGroupView.Group, Orientation.Horizontal, "")
-		TE_InvoiceNumber = AddStringControl(LayoutGroupInvoice, Resources.InvoiceNumber, False, 20)
+		TE_InvoiceNumber = AddStringControl(LayoutGroupInvoice, BusinessObjects.Resources.Resources.InvoiceNumber, False, 20)
 		DC_InvoiceDate = AddDateControl(LayoutGroupInvoice, Core.Resources.DateShort, False, False)
 
 		DD_VatType = AddDropDownControl(LayoutGroupGeneral, Core.Resources.AAH, False, New VATShortTypesDataView())
 
-		Dim LayoutGroupCalculation As LayoutGroup = AddTabedGroup(TabControlMain, Resources.FACalculations)
+		Dim LayoutGroupCalculation As LayoutGroup = AddTabedGroup(TabControlMain, BusinessObjects.Resources.Resources.FACalculations)
 		Dim LayoutGroupCalculationSubGroups As LayoutGroup = AddLayoutGroup(LayoutGroupCalculation, LayoutGroupView.Group, Orientation.Horizontal, "")
         LayoutGroupCalculationSubGroups.VerticalAlignment = VerticalAlignment.Top
 		LayoutGroupCalculationSubGroups.HorizontalAlignment = HorizontalAlignment.Left
 
-		Dim LayoutGroupFin As LayoutGroup = AddLayoutGroup(LayoutGroupCalculationSubGroups, LayoutGroupView.GroupBox, Orientation.Vertical, Resources.FAFinancial)
-		CE_FinUslLife = AddNumericControl(LayoutGroupFin, Resources.FADeadline, True, 4)
-		CE_FinBalSum = AddNumericControl(LayoutGroupFin, Resources.FAInitialValue, True, 16, 2)
-		CE_FinDepSum = AddNumericControl(LayoutGroupFin, Resources.FADeprecValue, False, 16, 2)
-		CE_FinLiqSum = AddNumericControl(LayoutGroupFin, Resources.LiquidationValue, False, 16, 2)
+		Dim LayoutGroupFin As LayoutGroup = AddLayoutGroup(LayoutGroupCalculationSubGroups, LayoutGroupView.GroupBox, Orientation.Vertical, BusinessObjects.Resources.Resources.FAFinancial)
+		CE_FinUslLife = AddNumericControl(LayoutGroupFin, BusinessObjects.Resources.Resources.FADeadline, True, 4)
+		CE_FinBalSum = AddNumericControl(LayoutGroupFin, BusinessObjects.Resources.Resources.FAInitialValue, True, 16, 2)
+		CE_FinDepSum = AddNumericControl(LayoutGroupFin, BusinessObjects.Resources.Resources.FADeprecValue, False, 16, 2)
+		CE_FinLiqSum = AddNumericControl(LayoutGroupFin, BusinessObjects.Resources.Resources.LiquidationValue, False, 16, 2)
 
-        CEC_FinIsDepreciate = AddBooleanControl(LayoutGroupFin, Resources.IsDepreciateSign)
+        CEC_FinIsDepreciate = AddBooleanControl(LayoutGroupFin, BusinessObjects.Resources.Resources.IsDepreciateSign)
 
-        Dim LayoutGroupTax As LayoutGroup = AddLayoutGroup(LayoutGroupCalculationSubGroups, LayoutGroupView.GroupBox, Orientation.Vertical, Resources.FATax)
+        Dim LayoutGroupTax As LayoutGroup = AddLayoutGroup(LayoutGroupCalculationSubGroups, LayoutGroupView.GroupBox, Orientation.Vertical, BusinessObjects.Resources.Resources.FATax)
 		CE_TaxUslLife = AddNumericControl(LayoutGroupTax, "", False, 4)
 		CE_TaxBalSum = AddNumericControl(LayoutGroupTax, "", False, 16, 2)
 		CE_TaxDepSum = AddNumericControl(LayoutGroupTax, "", False, 16, 2)
@@ -315,19 +315,19 @@ Public Class InvNumDocumentWindow
         ' depending on ShowPartIdentAccounts.
         Dim ChartOfAccountsListDataView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Синтетический, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.ВсеСчета, ChartOfAccountsPartnerIdentType.БалансовыеСчета))
 
-        Dim LayoutGroupAccounts As LayoutGroup = AddTabedGroup(TabControlMain, Resources.Accounts)
-		Dim LayoutGroupAccountsFin As LayoutGroup = AddLayoutGroup(LayoutGroupAccounts, LayoutGroupView.GroupBox, Orientation.Vertical, Resources.FAFinancial)
-		DD_BalSyntAccount = AddDropDownControl(LayoutGroupAccountsFin, Resources.FAFirstCostAcc, False, ChartOfAccountsListDataView)
-		DD_DepSyntAccount = AddDropDownControl(LayoutGroupAccountsFin, Resources.FAAmortAcc, False, ChartOfAccountsListDataView)
-        DD_ExpSyntAccount = AddDropDownControl(LayoutGroupAccountsFin, Resources.ExpAcc, False, ChartOfAccountsListDataView)
+        Dim LayoutGroupAccounts As LayoutGroup = AddTabedGroup(TabControlMain, BusinessObjects.Resources.Resources.Accounts)
+		Dim LayoutGroupAccountsFin As LayoutGroup = AddLayoutGroup(LayoutGroupAccounts, LayoutGroupView.GroupBox, Orientation.Vertical, BusinessObjects.Resources.Resources.FAFinancial)
+		DD_BalSyntAccount = AddDropDownControl(LayoutGroupAccountsFin, BusinessObjects.Resources.Resources.FAFirstCostAcc, False, ChartOfAccountsListDataView)
+		DD_DepSyntAccount = AddDropDownControl(LayoutGroupAccountsFin, BusinessObjects.Resources.Resources.FAAmortAcc, False, ChartOfAccountsListDataView)
+        DD_ExpSyntAccount = AddDropDownControl(LayoutGroupAccountsFin, BusinessObjects.Resources.Resources.ExpAcc, False, ChartOfAccountsListDataView)
 
         Dim LayoutGroupAdditional As LayoutGroup = AddTabedGroup(TabControlMain, Core.Resources.Additional)
-		CE_MakeYear = AddNumericControl(LayoutGroupAdditional, Resources.FAMakeYear, False, 4, , , False)
-        TE_SerialNumber = AddStringControl(LayoutGroupAdditional, Resources.FASerialNumber, False, 20)
-        TE_Passport = AddStringControl(LayoutGroupAdditional, Resources.FAPassport, False, 25)
-        TE_Brand = AddStringControl(LayoutGroupAdditional, Resources.FABrand, False, 20)
-		TE_Description = AddStringControl(LayoutGroupAdditional, Resources.FADescr, False, 255)
-        DDC_Maker = AddDropDownCommentControl(LayoutGroupAdditional, Resources.FAMaker, False, New CodeCaptionPairsDataView("STDCOMM"), 50)
+		CE_MakeYear = AddNumericControl(LayoutGroupAdditional, BusinessObjects.Resources.Resources.FAMakeYear, False, 4, , , False)
+        TE_SerialNumber = AddStringControl(LayoutGroupAdditional, BusinessObjects.Resources.Resources.FASerialNumber, False, 20)
+        TE_Passport = AddStringControl(LayoutGroupAdditional, BusinessObjects.Resources.Resources.FAPassport, False, 25)
+        TE_Brand = AddStringControl(LayoutGroupAdditional, BusinessObjects.Resources.Resources.FABrand, False, 20)
+		TE_Description = AddStringControl(LayoutGroupAdditional, BusinessObjects.Resources.Resources.FADescr, False, 255)
+        DDC_Maker = AddDropDownCommentControl(LayoutGroupAdditional, BusinessObjects.Resources.Resources.FAMaker, False, New CodeCaptionPairsDataView("STDCOMM"), 50)
 
 		' DocParams is created before any document data is loaded. The date and analytic group
 		' handlers write into it whenever those controls change.
@@ -827,7 +827,7 @@ Public Class InvNumDocumentWindow
         Dim ItemLink As BarItemLink
         If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, BusinessObjects.NavigationBarCommands.FAByOperReport, True) Then
             With BarButtonFAOperReport
-                .Content = Resources.FAReportByOper
+                .Content = BusinessObjects.Resources.Resources.FAReportByOper
                 .Glyph = Settings.GetImage("report_16.png")
                 .LargeGlyph = Settings.GetImage("report_32.png")
             End With

@@ -376,7 +376,7 @@ Public Class MTComplectationWindow
 
         ' The dialog adds rows to MTComplectPartsList itself, numbering them from maxRowId.
         ' AddedRows reports how many ids it used.
-        Dim PartySelectWin As New MTQWSelectPartyWindow(DialogWindowMode.NewRow, Me, DC_Date.EditValue.Value, DD_StorageExpense.Code, maxRowId, MTComplectPartsList, Me.MTComplectPartsGrid, Nothing)
+        Dim PartySelectWin As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_StorageExpense.Code, maxRowId, MTComplectPartsList, Me.MTComplectPartsGrid, Nothing)
         PartySelectWin.ShowDialog()
         Dim NewRowsCount As Integer = PartySelectWin.AddedRows
         ' Zero means nothing was added, so the counter and grid stay as they are.
@@ -405,7 +405,7 @@ Public Class MTComplectationWindow
             Throw New ASException(Core.Resources.ValidEmptyExpenseStorage)
         End If
 
-        Dim PartySelectWin As New MTQWSelectPartyWindow(DialogWindowMode.NewRow, Me, DC_Date.EditValue.Value, DD_StorageExpense.Code, maxRowId, MTComplectPartsList, Me.MTComplectPartsGrid, oldRow)
+        Dim PartySelectWin As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_StorageExpense.Code, maxRowId, MTComplectPartsList, Me.MTComplectPartsGrid, oldRow)
         PartySelectWin.ShowDialog()
         Dim NewRowsCount As Integer = PartySelectWin.AddedRows
         If NewRowsCount Then
@@ -438,7 +438,7 @@ Public Class MTComplectationWindow
         End If
 
         ' The current row is edited in place, so maxRowId is passed but not advanced.
-        Dim PartySelectWin As New MTQWSelectPartyWindow(If(AllowEdit, DialogWindowMode.EditRow, DialogWindowMode.ViewRow),
+        Dim PartySelectWin As New MTQWSelectPartyWindow(If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode),
                 Me, DC_Date.EditValue.Value, DD_StorageExpense.Code, maxRowId, MTComplectPartsList, Me.MTComplectPartsGrid, currentRow)
         ' ShowDialog returns a nullable Boolean; .Value takes its result.
         Result = PartySelectWin.ShowDialog.Value

@@ -74,7 +74,7 @@ Public Class MTDeComplRowAddEditDialog
         ' Rows can be changed only while the document is not yet stored or is a draft or
         ' deleted, and never in View mode.
         IsAllowAddRowAndNotViewMode = (Not DeComplectationWindow.Doc.StoredInDb Or DeComplectationWindow.Doc.IsDraftOrDeleted) _
-            And Mode <> DialogWindowMode.View
+            And Mode <> DialogWindowMode.ViewMode
         If IsAllowAddRowAndNotViewMode Then
             Dim complectMaterial As MaterialsCacheRow = BOS.Cache.Materials().GetMaterialByCode(mComplectCode, True)
 
@@ -85,7 +85,7 @@ Public Class MTDeComplRowAddEditDialog
         Me.Owner = DeComplectationWindow
         doc = DeComplectationWindow.Doc
         mSourceRow = SourceRow
-        Caption = Resources.MTComplectPart
+        Caption = BusinessObjects.Resources.Resources.MTComplectPart
 
         HelpId = DeComplectationWindow.HelpID
     End Sub
@@ -109,8 +109,8 @@ Public Class MTDeComplRowAddEditDialog
 
         CE_Quantity = AddNumericControl("Quantity", Core.Resources.Quantity, 14, 4, True)
 
-        CE_PricePart = AddNumericControl("PricePart", Resources.SummaPart, DecimalExtension.Size17With3D, 3, True)
-        CE_SummPart = AddNumericControl("SummPart", Resources.SummPart, DecimalExtension.Size17With3D, 3, True)
+        CE_PricePart = AddNumericControl("PricePart", BusinessObjects.Resources.Resources.SummaPart, DecimalExtension.Size17With3D, 3, True)
+        CE_SummPart = AddNumericControl("SummPart", BusinessObjects.Resources.Resources.SummPart, DecimalExtension.Size17With3D, 3, True)
 
         DD_AccCode = AddDropDownControl("SyntAcc", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Active, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.Active, ChartOfAccountsPartnerIdentType.ProductsAndAssets), "", "", , True),
                                        True, False, False, True, -1)
@@ -124,7 +124,7 @@ Public Class MTDeComplRowAddEditDialog
         IsEditableMode = False
         If Not mSourceRow Is Nothing Then
             With mSourceRow
-                If Mode = DialogWindowMode.Copy Then
+                If Mode = DialogWindowMode.NewMode Then
                     ' A copied or new row takes the next free row ID instead of the source
                     ' row's ID.
                     mRowID = mMaxRowID
@@ -150,7 +150,7 @@ Public Class MTDeComplRowAddEditDialog
                 CE_SummPart.Value = .SummaPart
                 DD_AccCode.Code = .SyntAcc
 
-                If Not String.IsNullOrWhiteSpace(DD_MTCode.Code) AndAlso Mode <> DialogWindowMode.View Then
+                If Not String.IsNullOrWhiteSpace(DD_MTCode.Code) AndAlso Mode <> DialogWindowMode.ViewMode Then
                     mMTComplectsRow = GetComplectPartsRowBySourceID(mSourceItemID)
                 End If
 
@@ -160,7 +160,7 @@ Public Class MTDeComplRowAddEditDialog
 
             End With
         Else
-            If Mode = DialogWindowMode.Copy Then
+            If Mode = DialogWindowMode.NewMode Then
                 mRowID = mMaxRowID
             End If
             mSourceItemID = -1
@@ -209,7 +209,7 @@ Public Class MTDeComplRowAddEditDialog
             If material Is Nothing Then
                 ' Caught below, so an unknown code only reports an error and leaves the other
                 ' fields unchanged.
-                Throw New ASException(String.Format(Resources.MaterialNotExist, DD_MTCode.Code))
+                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_MTCode.Code))
             End If
             With material
                 IsEditableMode = False
@@ -298,7 +298,7 @@ Public Class MTDeComplRowAddEditDialog
             ' A kit cannot be listed as one of its own parts. Both codes are trimmed before
             ' comparing.
             If DD_MTCode.Code.Trim = mComplectCode.Trim Then
-                Throw New ASException(Resources.InvalidCodeInMTComplectation)
+                Throw New ASException(BusinessObjects.Resources.Resources.InvalidCodeInMTComplectation)
             End If
 
             For Each mDRow As MTDecomplectationSpecificationRow In mMTDecomplectationList
@@ -306,9 +306,9 @@ Public Class MTDeComplRowAddEditDialog
                     ' AndAlso binds tighter than OrElse. In Edit mode a code that another row
                     ' already uses asks only when the code was changed, while Copy mode asks
                     ' on any match. Answering No returns before the row is written.
-                    If mDRow.RowID <> mRowID AndAlso Mode = DialogWindowMode.Edit AndAlso
-                    RTrim(DD_MTCode.Code) <> RTrim(mOldItemCode) OrElse Mode = DialogWindowMode.Copy Then
-                        If MessageBox.Show(String.Format(Resources.MTCodeRepeatedInList, DD_MTCode.Code.Trim), CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.Yes) = System.Windows.MessageBoxResult.No Then
+                    If mDRow.RowID <> mRowID AndAlso Mode = DialogWindowMode.EditMode AndAlso
+                    RTrim(DD_MTCode.Code) <> RTrim(mOldItemCode) OrElse Mode = DialogWindowMode.NewMode Then
+                        If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, DD_MTCode.Code.Trim), CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.Yes) = System.Windows.MessageBoxResult.No Then
                             Return
                         End If
                     End If
@@ -317,7 +317,7 @@ Public Class MTDeComplRowAddEditDialog
 
             Dim sRow As MTDecomplectationSpecificationRow
             ' Only Copy mode creates a row, so every other mode needs a source row.
-            If Mode = DialogWindowMode.Copy Then
+            If Mode = DialogWindowMode.NewMode Then
                 sRow = New MTDecomplectationSpecificationRow(doc)
                 mMTDecomplectationList.Add(sRow)
             Else
@@ -329,7 +329,7 @@ Public Class MTDeComplRowAddEditDialog
                 ' entry and not from the displayed fields.
                 Dim material As MaterialsCacheRow = BOS.Cache.Materials().GetMaterialByCode(DD_MTCode.Code, True)
                 If material Is Nothing Then
-                    Throw New ASException(String.Format(Resources.MaterialNotExist, DD_MTCode.Code))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_MTCode.Code))
                 End If
                 .MTID = material.MTID
                 .MTCode = material.MTCode
@@ -340,7 +340,7 @@ Public Class MTDeComplRowAddEditDialog
                 .PricePart = CE_PricePart.Value
                 .SummaPart = CE_SummPart.Value
 
-                If Mode = DialogWindowMode.Copy Then
+                If Mode = DialogWindowMode.NewMode Then
                     .RowID = mRowID
                     ' Advances the next free ID so that the following row from Next does not
                     ' reuse this one. AddedRows tells the caller how many rows were appended.
@@ -359,7 +359,7 @@ Public Class MTDeComplRowAddEditDialog
 
             ' Keeps the dialog open; in Copy mode focus returns to the code.
             args.isValid = False
-            If Mode = DialogWindowMode.Copy Then
+            If Mode = DialogWindowMode.NewMode Then
                 args.SetFocusWhenInvalidSave = DD_MTCode
             End If
         End Try

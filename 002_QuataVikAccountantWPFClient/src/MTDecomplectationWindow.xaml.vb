@@ -56,7 +56,7 @@ Public Class MTDecomplectationWindow
 #Region "Overridable properties"
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.Resources.DocMTDeComplectation
+            Return BusinessObjects.Resources.Resources.DocMTDeComplectation
         End Get
     End Property
 
@@ -89,9 +89,9 @@ Public Class MTDecomplectationWindow
 
         ' Both storage lists share one data view instance.
         DD_StorageExpense = MyBase.AddDropDownControl(Nothing,
-                               Resources.Resources.OutStorage, True, SDV)
+                               BusinessObjects.Resources.Resources.OutStorage, True, SDV)
         DD_StorageIncome = MyBase.AddDropDownControl(Nothing,
-                              Resources.Resources.InStorage, True, SDV)
+                              BusinessObjects.Resources.Resources.InStorage, True, SDV)
 
         Dim tabControl As DXTabControl = MyBase.AddTabControl()
         Dim General As LayoutGroup = MyBase.AddTabedGroup(tabControl, Core.Resources.General, "Tab_General")
@@ -99,16 +99,16 @@ Public Class MTDecomplectationWindow
         DD_Complect = MyBase.AddDropDownControl(General,
                                Core.Resources.Complect, True, New Directories.ComplectsDataView, True)
         CE_Quantity = MyBase.AddNumericControl(General, Core.Resources.Quantity, True, 14, 4)
-        DD_TransitAcc = MyBase.AddDropDownControl(General, Resources.Resources.MTComplTransitAccount, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Both, "", "", False))
+        DD_TransitAcc = MyBase.AddDropDownControl(General, BusinessObjects.Resources.Resources.MTComplTransitAccount, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Both, "", "", False))
 
         ' ParamAnalyticsCount is tested as a Boolean: any nonzero value creates group 1, and only
         ' 2 adds group 2. The analytic controls stay Nothing otherwise, so every later use repeats
         ' the same checks.
         If Doc.ParamAnalyticsCount Then
-            DD_AnalyticGroup1 = MyBase.AddDropDownControl(General, Resources.Resources.AnalyticGroup1, False, New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True))
+            DD_AnalyticGroup1 = MyBase.AddDropDownControl(General, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True))
 
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = MyBase.AddDropDownControl(General, Resources.Resources.AnalyticGroup2, False, New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True))
+                DD_AnalyticGroup2 = MyBase.AddDropDownControl(General, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True))
             End If
         End If
         ' The batch method text is not typed by the user. It changes only through the batch window
@@ -121,9 +121,9 @@ Public Class MTDecomplectationWindow
         CB_Comment = MyBase.AddComboBoxControl(General,
                                Core.Resources.Comment, 255, False, commAdds.Select(Function(row) row.Caption))
 
-        MTComplectPartsGrid = MyBase.AddGrid(General, Resources.Resources.MTComplectsParts)
+        MTComplectPartsGrid = MyBase.AddGrid(General, BusinessObjects.Resources.Resources.MTComplectsParts)
         With MTComplectPartsGrid
-            .ToolTip = Resources.Resources.MTComplectsParts
+            .ToolTip = BusinessObjects.Resources.Resources.MTComplectsParts
             .IsRequired = True
 
             .AllowMoveUp = True
@@ -144,9 +144,9 @@ Public Class MTDecomplectationWindow
             .AddStringColumn("UnitBrief", Core.Resources.Unit, 6, True).AllowEditing = DefaultBoolean.False
             QuantityCol = .AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4)
 
-            PricePart = .AddNumberColumn("PricePart", Resources.Resources.SummaPart,
+            PricePart = .AddNumberColumn("PricePart", BusinessObjects.Resources.Resources.SummaPart,
                                          15, 3, False, True)
-            SummaPart = .AddNumberColumn("SummaPart", Resources.Resources.SummPart,
+            SummaPart = .AddNumberColumn("SummaPart", BusinessObjects.Resources.Resources.SummPart,
                                          15, 3, False, True)
 
             AccCol = .AddDropDownColumn("SyntAcc", Core.Resources.Account,
@@ -156,7 +156,7 @@ Public Class MTDecomplectationWindow
         End With
         MTComplectPartsList = New BindingList(Of MTDecomplectation.MTDecomplectationSpecificationRow)
 
-        Dim RowsGroup As LayoutGroup = MyBase.AddTabedGroup(tabControl, Resources.Resources.Transactions, "Tab_Transactions")
+        Dim RowsGroup As LayoutGroup = MyBase.AddTabedGroup(tabControl, BusinessObjects.Resources.Resources.Transactions, "Tab_Transactions")
 
         GLE_Entries = MyBase.AddEntriesControl(RowsGroup)
 
@@ -391,7 +391,7 @@ Public Class MTDecomplectationWindow
         ' Inline duplication of an existing row is always refused with WrongComplectPart.
         If row IsNot Nothing Then
             Throw New ASException(
-                String.Format(Resources.Resources.WrongComplectPart, row.MTCode, DD_Complect.Code))
+                String.Format(BusinessObjects.Resources.Resources.WrongComplectPart, row.MTCode, DD_Complect.Code))
         End If
     End Sub
 
@@ -400,7 +400,7 @@ Public Class MTDecomplectationWindow
                                                         ByVal e As DocumentGridAddingRowEventArgs) _
         Handles MTComplectPartsGrid.AddingRowWithDialog
         ValidateInnerDocFields()
-        Dim dialog As New MTDeComplRowAddEditDialog(DialogWindowMode.Add, Me, maxRowId, DD_Complect.Code, CE_Quantity.Value, MTComplectPartsList, MTComplectPartsGrid)
+        Dim dialog As New MTDeComplRowAddEditDialog(DialogWindowMode.NewMode, Me, maxRowId, DD_Complect.Code, CE_Quantity.Value, MTComplectPartsList, MTComplectPartsGrid)
         dialog.Invoke()
         Dim addRows As Int32 = dialog.AddedRows
         ' AddedRows is tested as a Boolean, so any nonzero count counts as an addition. maxRowId
@@ -419,7 +419,7 @@ Public Class MTDecomplectationWindow
             MTDecomplectation.MTDecomplectationSpecificationRow)
         If row Is Nothing Then Exit Sub
         ValidateInnerDocFields()
-        Dim dialog As New MTDeComplRowAddEditDialog(DialogWindowMode.Add, Me, maxRowId, DD_Complect.Code, CE_Quantity.Value, MTComplectPartsList, MTComplectPartsGrid, row)
+        Dim dialog As New MTDeComplRowAddEditDialog(DialogWindowMode.NewMode, Me, maxRowId, DD_Complect.Code, CE_Quantity.Value, MTComplectPartsList, MTComplectPartsGrid, row)
         dialog.Invoke()
         Dim addRows As Int32 = dialog.AddedRows
         If addRows Then
@@ -436,7 +436,7 @@ Public Class MTDecomplectationWindow
             MTDecomplectation.MTDecomplectationSpecificationRow)
         If row Is Nothing Then Exit Sub
         ValidateInnerDocFields()
-        Dim dialog As New MTDeComplRowAddEditDialog(If(AllowEdit, DialogWindowMode.Edit, DialogWindowMode.View),
+        Dim dialog As New MTDeComplRowAddEditDialog(If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode),
                                                     Me, maxRowId, DD_Complect.Code, CE_Quantity.Value, MTComplectPartsList, MTComplectPartsGrid, row)
         ' Result is passed back to the grid through ByRef. The data is only refreshed when editing
         ' was allowed and the dialog confirmed.
@@ -507,7 +507,7 @@ Public Class MTDecomplectationWindow
                         ' and the Catch below blanks the rest of the row and reports the error.
                         If MTCode.Trim = DD_Complect.Code.Trim Then
                             row.MTCode = ""
-                            Throw New ASException(Resources.Resources.InvalidCodeInMTComplectation)
+                            Throw New ASException(BusinessObjects.Resources.Resources.InvalidCodeInMTComplectation)
                         End If
                         ' Only the first other row with the same code prompts. Yes, the default,
                         ' keeps the duplicate and goes on to load the material. No blanks this row
@@ -515,7 +515,7 @@ Public Class MTDecomplectationWindow
                         For Each mfMTSpecRow In MTComplectPartsList
                             If Not row Is mfMTSpecRow Then
                                 If RTrim(MTCode) = RTrim(mfMTSpecRow.MTCode) Then
-                                    If Core.UI.MessageBox.Show(String.Format(Resources.Resources.MTCodeRepeatedInList, MTCode),
+                                    If Core.UI.MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, MTCode),
                                                        CommonConst.ProgramName,
                                                        MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                                         row.MTCode = ""
@@ -689,7 +689,7 @@ Public Class MTDecomplectationWindow
         If Not DD_StorageExpense.DoValidate Then
             SetFocus(DD_StorageExpense)
             Throw New ASException(
-                String.Format(Resources.Resources.StorageNotExist, DD_StorageExpense.Code))
+                String.Format(BusinessObjects.Resources.Resources.StorageNotExist, DD_StorageExpense.Code))
         End If
 
         ValidateInnerDocFields()
@@ -708,12 +708,12 @@ Public Class MTDecomplectationWindow
         If Not DD_Complect.DoValidate Then
             SetFocus(DD_Complect)
             Throw New ASException(
-                String.Format(Resources.Resources.MaterialNotExist, DD_Complect.Code))
+                String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_Complect.Code))
         End If
 
         If CE_Quantity.Value <= 0 Then
             SetFocus(CE_Quantity)
-            Throw New ASException(Resources.Resources.ErrNegOrZeroQuantity)
+            Throw New ASException(BusinessObjects.Resources.Resources.ErrNegOrZeroQuantity)
         End If
     End Sub
 
@@ -776,7 +776,7 @@ Public Class MTDecomplectationWindow
         BarButtonMTOperJournal = New BarButtonItem
         If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.MTOperationsJournal) Then
             With BarButtonMTOperJournal
-                .Content = Resources.Resources.MTOperations
+                .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png")
                 .LargeGlyph = Settings.GetImage("report_32.png")
             End With

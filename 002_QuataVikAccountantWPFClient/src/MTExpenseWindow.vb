@@ -401,7 +401,7 @@ Public Class MTExpenseWindow
         End If
         ' The dialog inserts rows straight into MTExpensesList, starting its numbering from
         ' maxRowId.
-        Dim MT As New MTQWSelectPartyWindow(Core.UI.DialogWindowMode.Insert, Me, DC_Date.EditValue.Value, DD_Storage.Code, maxRowId, MTExpensesList, MTExpenseGrid, Nothing)
+        Dim MT As New MTQWSelectPartyWindow(Core.UI.DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_Storage.Code, maxRowId, MTExpensesList, MTExpenseGrid, Nothing)
         MT.ShowDialog()
         Dim rowsCount = MT.AddedRows
         ' AddedRows is tested as a Boolean, meaning any non-zero count. The counter skips past the
@@ -423,7 +423,7 @@ Public Class MTExpenseWindow
                 SetFocus(DD_Storage, True)
                 Throw New Core.ASException(Core.Resources.ValidateEmptyStorage)
             End If
-            Dim MT As New MTQWSelectPartyWindow(Core.UI.DialogWindowMode.Insert, Me, DC_Date.EditValue.Value, DD_Storage.Code, maxRowId, MTExpensesList, MTExpenseGrid, RowObject)
+            Dim MT As New MTQWSelectPartyWindow(Core.UI.DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_Storage.Code, maxRowId, MTExpensesList, MTExpenseGrid, RowObject)
             MT.ShowDialog()
             Dim rowsCount = MT.AddedRows
             If rowsCount Then
@@ -446,7 +446,7 @@ Public Class MTExpenseWindow
             End If
             ' Without AllowEdit the dialog opens in View mode. The grid is refreshed only after an
             ' accepted edit.
-            Dim MT As New MTQWSelectPartyWindow(If(AllowEdit, Core.UI.DialogWindowMode.Update, Core.UI.DialogWindowMode.View), Me, DC_Date.EditValue.Value, DD_Storage.Code, maxRowId, MTExpensesList, MTExpenseGrid, RowObject)
+            Dim MT As New MTQWSelectPartyWindow(If(AllowEdit, Core.UI.DialogWindowMode.EditMode, Core.UI.DialogWindowMode.ViewMode), Me, DC_Date.EditValue.Value, DD_Storage.Code, maxRowId, MTExpensesList, MTExpenseGrid, RowObject)
             Result = MT.ShowDialog().Value
             If AllowEdit Then
                 If Result Then

@@ -67,7 +67,7 @@ Public Class MTImportDeclarationWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.Resources.DocMTImportDeclaration
+            Return BusinessObjects.Resources.Resources.DocMTImportDeclaration
         End Get
     End Property
 
@@ -104,47 +104,47 @@ Public Class MTImportDeclarationWindow
 
         Dim tc As DevExpress.Xpf.Core.DXTabControl = AddTabControl(Nothing)
         Dim grPageGeneral As LayoutGroup = AddTabedGroup(tc, Core.Resources.General, "Tab_General")
-        DD_CustomsCode = AddDropDownControl(grPageGeneral, Resources.Resources.Customs, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
+        DD_CustomsCode = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.Customs, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
 
-        CE_CustomsFee = AddNumericControl(grPageGeneral, Resources.Resources.CustomsFee, False, 16, 2, False, True, HorizontalAlignment.Left)
+        CE_CustomsFee = AddNumericControl(grPageGeneral, BusinessObjects.Resources.Resources.CustomsFee, False, 16, 2, False, True, HorizontalAlignment.Left)
 
-        DD_CustomsFeeSyntAcc = AddDropDownControl(grPageGeneral, Resources.Resources.CustomsFeeSyntAcc, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
-        DD_CustomsDutySyntAcc = AddDropDownControl(grPageGeneral, Resources.Resources.CustomsDutySyntAcc, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
-        DD_CustomsValueSyntAcc = AddDropDownControl(grPageGeneral, Resources.Resources.CustomsValueSyntAcc, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
+        DD_CustomsFeeSyntAcc = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.CustomsFeeSyntAcc, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
+        DD_CustomsDutySyntAcc = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.CustomsDutySyntAcc, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
+        DD_CustomsValueSyntAcc = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.CustomsValueSyntAcc, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
 
-        DD_DbVATSyntAcc = AddDropDownControl(grPageGeneral, Resources.Resources.DbVatAccount, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
-        DD_CrVATSyntAcc = AddDropDownControl(grPageGeneral, Resources.Resources.CrVatAccount, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
+        DD_DbVATSyntAcc = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.DbVatAccount, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
+        DD_CrVATSyntAcc = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.CrVatAccount, False, chartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = AddDropDownControl(grPageGeneral, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Left)
+            DD_AnalyticGroup1 = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Left)
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(grPageGeneral, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Left)
+                DD_AnalyticGroup2 = AddDropDownControl(grPageGeneral, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Left)
             End If
         End If
 
-        TE_DeclarationNumber = AddStringControl(grPageGeneral, Resources.Resources.DeclarationNumber, False, 20, HorizontalAlignment.Left)
+        TE_DeclarationNumber = AddStringControl(grPageGeneral, BusinessObjects.Resources.Resources.DeclarationNumber, False, 20, HorizontalAlignment.Left)
         Dim coll As List(Of CodeCaptionPairsRow) = BOS.Cache.CodeCaptionCache("STDCOMM").GetList
         CB_Comment = AddComboBoxControl(grPageGeneral, Core.Resources.Comment, 255, False, coll.Select(Function(row As CodeCaptionPairsRow) row.Caption), HorizontalAlignment.Stretch)
 
-        Dim grPageMTList As LayoutGroup = AddTabedGroup(tc, Resources.Resources.MTLIST, "Tab_Materials_list")
+        Dim grPageMTList As LayoutGroup = AddTabedGroup(tc, BusinessObjects.Resources.Resources.MTLIST, "Tab_Materials_list")
         Dim gr1 As LayoutGroup = AddLayoutGroup(grPageMTList, LayoutGroupView.Group, Orientation.Horizontal, "")
         Dim gr2 As LayoutGroup = AddLayoutGroup(gr1, LayoutGroupView.Group, Orientation.Vertical, "")
         ' The "(0)" count is replaced by ChangeCNFEACaption once lines are loaded or changed.
-        DD_CNFEACode = AddDropDownCommentControl(gr2, Resources.Resources.MTImpDeclCNFEARows & " (0)", False, New DirectoriesInner.CNFEASummsForDeclarationDataView(New List(Of MTImportDeclaration.MTImportDeclarationSummsRow)), 10, HorizontalAlignment.Left)
+        DD_CNFEACode = AddDropDownCommentControl(gr2, BusinessObjects.Resources.Resources.MTImpDeclCNFEARows & " (0)", False, New DirectoriesInner.CNFEASummsForDeclarationDataView(New List(Of MTImportDeclaration.MTImportDeclarationSummsRow)), 10, HorizontalAlignment.Left)
 
-        CE_CustomsValue = AddNumericControl(gr2, Resources.Resources.CustomsValue, False, 16, 2, False, True, HorizontalAlignment.Left)
+        CE_CustomsValue = AddNumericControl(gr2, BusinessObjects.Resources.Resources.CustomsValue, False, 16, 2, False, True, HorizontalAlignment.Left)
 
         Dim gr3 As LayoutGroup = AddLayoutGroup(gr1, LayoutGroupView.Group, Orientation.Vertical, "")
-        CE_CustomsDutyPercent = AddNumericControl(gr3, Resources.Resources.CustomsDutyPercent, False, 6, 2, False, True, HorizontalAlignment.Left)
-        CE_CustomsDuty = AddNumericControl(gr3, Resources.Resources.CustomsDuty, False, 16, 2, False, True, HorizontalAlignment.Left)
+        CE_CustomsDutyPercent = AddNumericControl(gr3, BusinessObjects.Resources.Resources.CustomsDutyPercent, False, 6, 2, False, True, HorizontalAlignment.Left)
+        CE_CustomsDuty = AddNumericControl(gr3, BusinessObjects.Resources.Resources.CustomsDuty, False, 16, 2, False, True, HorizontalAlignment.Left)
 
         Dim gr4 As LayoutGroup = AddLayoutGroup(gr1, LayoutGroupView.Group, Orientation.Vertical, "")
         CE_VATPercent = AddNumericControl(gr4, Core.Resources.VATPercent, False, 6, 2, False, True, HorizontalAlignment.Left)
         CE_VATAmount = AddNumericControl(gr4, Core.Resources.SummaVAT, False, 16, 2, False, True, HorizontalAlignment.Left)
 
         DD_DistrSumBy = AddDropDownControl(grPageMTList, Core.Resources.DistributionBase, True, New DirectoriesInner.MTRvlDistributionBasesDataView(False), False, HorizontalAlignment.Left)
-        CEC_IncludeVATInCost = AddBooleanControl(grPageMTList, Resources.Resources.IncludeVATInCost, HorizontalAlignment.Left, False)
-        CEC_GroupByCNFEAColumn = AddBooleanControl(grPageMTList, Resources.Resources.GroupByCNFEAColumn, HorizontalAlignment.Left, False)
-        MTImportDeclarationGrid = AddGrid(grPageMTList, Resources.Resources.MTLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
+        CEC_IncludeVATInCost = AddBooleanControl(grPageMTList, BusinessObjects.Resources.Resources.IncludeVATInCost, HorizontalAlignment.Left, False)
+        CEC_GroupByCNFEAColumn = AddBooleanControl(grPageMTList, BusinessObjects.Resources.Resources.GroupByCNFEAColumn, HorizontalAlignment.Left, False)
+        MTImportDeclarationGrid = AddGrid(grPageMTList, BusinessObjects.Resources.Resources.MTLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
 
         With MTImportDeclarationGrid
             MTImportDeclarationTableView = .View
@@ -152,9 +152,9 @@ Public Class MTImportDeclarationWindow
             .AllowDelete = True
             .AllowAdd = False
             .AllowDublicate = False
-            BE_ChooseMTIncomeDoc = .AddButton("", Resources.Resources.ChooseMTIncomeDocs, Resources.Resources.ChooseMTIncomeDocsToolTip)
+            BE_ChooseMTIncomeDoc = .AddButton("", BusinessObjects.Resources.Resources.ChooseMTIncomeDocs, BusinessObjects.Resources.Resources.ChooseMTIncomeDocsToolTip)
             BE_ChooseMTIncomeDoc.IsTabStop = True
-            BE_Distribute = .AddButton("", Resources.Resources.DistributeByCNFEA, Resources.Resources.DistributeByCNFEAToolTip)
+            BE_Distribute = .AddButton("", BusinessObjects.Resources.Resources.DistributeByCNFEA, BusinessObjects.Resources.Resources.DistributeByCNFEAToolTip)
             BE_Distribute.IsTabStop = True
 
             Dim mtCodeCol As DocumentGridColumn = .AddDropDownColumn("MTCode", Core.Resources.Code, New MaterialsDataView(False, True, False), False, False)
@@ -164,14 +164,14 @@ Public Class MTImportDeclarationWindow
             mtNameCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
             mtNameCol.Width = 225
 
-            CNFEACodeCol = .AddDropDownColumn("CNFEACode", Resources.Resources.MTImpDeclCNFEARow, New CPACodesDataView(CommonConstants.Classifiers.CNFEA), False, False)
+            CNFEACodeCol = .AddDropDownColumn("CNFEACode", BusinessObjects.Resources.Resources.MTImpDeclCNFEARow, New CPACodesDataView(CommonConstants.Classifiers.CNFEA), False, False)
             Dim col As DocumentGridColumn = .AddStringColumn("UnitBrief", Core.Resources.Unit, 6, True)
             col.AllowEditing = DevExpress.Utils.DefaultBoolean.False
             col = .AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4, False, True, True, False)
             col.AllowEditing = DevExpress.Utils.DefaultBoolean.False
-            col = .AddNumberColumn("Summa", Resources.Resources.MTIncomeSumm, 16, 2, False, True, True, False)
+            col = .AddNumberColumn("Summa", BusinessObjects.Resources.Resources.MTIncomeSumm, 16, 2, False, True, True, False)
             col.AllowEditing = DevExpress.Utils.DefaultBoolean.False
-            CustomsDutyCol = .AddNumberColumn("CustomsDuty", Resources.Resources.CustomsDuty, 16, 2, False, True, True, False)
+            CustomsDutyCol = .AddNumberColumn("CustomsDuty", BusinessObjects.Resources.Resources.CustomsDuty, 16, 2, False, True, True, False)
             VATSummaCol = .AddNumberColumn("VATSumma", Core.Resources.SummaVAT, 16, 2, False, True, True, False)
 
             col = .AddDropDownColumn("SyntAcc", Core.Resources.Account, chartOfAccountsListDataView, False, False)
@@ -195,7 +195,7 @@ Public Class MTImportDeclarationWindow
         CE_CustomsDutyPercent.EditValue = mCustomsDutyPercent
         CE_VATPercent.EditValue = mConstVAT
 
-        Dim grPageTransactions As LayoutGroup = AddTabedGroup(tc, Resources.Resources.Transactions, "Tab_Transactions")
+        Dim grPageTransactions As LayoutGroup = AddTabedGroup(tc, BusinessObjects.Resources.Resources.Transactions, "Tab_Transactions")
         GLE_Entries = AddEntriesControl(grPageTransactions, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
 
         DocParams = New PatternParams(Settings.HostingEnvironment.CurrentDate, BOS.NCC)
@@ -562,7 +562,7 @@ Public Class MTImportDeclarationWindow
                             ' catch below, which hands it to Settings.ErrorHandler and leaves the
                             ' list unchanged.
                             If MTImportDeclarationList.FindIndex(Function(x) x.BaseISN = isn) <> -1 Then
-                                Throw New ASException(Resources.Resources.BaseISNAlreadyExists)
+                                Throw New ASException(BusinessObjects.Resources.Resources.BaseISNAlreadyExists)
                             End If
                             Dim dic As MTIncomeGE = CType(BOS.CS.LoadDocument(isn, False), MTIncomeGE)
                             For Each row In dic.MTList
@@ -723,7 +723,7 @@ Public Class MTImportDeclarationWindow
         ' of the split. The question is asked only when other lines share the code and a summary
         ' row exists for it.
         If MTImportDeclarationList.FindIndex(Function(x As MTImportDeclaration.MTImportDeclarationSpecificationRow) x.CNFEACode.Trim = row.CNFEACode.Trim AndAlso x.RowID <> row.RowID) <> -1 AndAlso (Doc.SummsList.Find(Function(x As MTImportDeclaration.MTImportDeclarationSummsRow) x.CNFEACode.Trim = row.CNFEACode.Trim) IsNot Nothing) Then
-            If MessageBox.Show(String.Format(Resources.Resources.RedistributeAmountsForOneCNFEA, row.CNFEACode.Trim), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
+            If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.RedistributeAmountsForOneCNFEA, row.CNFEACode.Trim), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
                 RedistributeSumms(row.CNFEACode.Trim, row.RowID)
             End If
         End If
@@ -752,7 +752,7 @@ Public Class MTImportDeclarationWindow
             ' The question is asked only when the old or the new code has a nonzero customs value
             ' and at least one other line sharing its amounts.
             If (SummaCNFEARowOld IsNot Nothing AndAlso SummaCNFEARowOld.TotalCustomsValue <> 0 AndAlso MTImportDeclarationList.FindIndex(Function(x) x.CNFEACode.Trim = OldText AndAlso x.RowID <> textileDeclarationRow.RowID) <> -1) OrElse (SummaCNFEARowNew IsNot Nothing AndAlso SummaCNFEARowNew.TotalCustomsValue <> 0 AndAlso MTImportDeclarationList.FindIndex(Function(x) x.CNFEACode.Trim = NewText AndAlso x.RowID <> textileDeclarationRow.RowID) <> -1) Then
-                If MessageBox.Show(String.Format(Resources.Resources.RedistributeAmountsForTwoCNFEA, OldText, NewText), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
+                If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.RedistributeAmountsForTwoCNFEA, OldText, NewText), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
                     ' The moved line is zeroed first. It no longer counts under the old code, and
                     ' if the new code has no totals to distribute, it must not carry the old
                     ' code's amounts. If the user answers No, the line keeps its old amounts under
@@ -866,7 +866,7 @@ Public Class MTImportDeclarationWindow
     ''' </summary>
     Private Sub ChangeCNFEACaption()
         Dim CNFEACodesList = MTImportDeclarationList.Select(Function(x As MTImportDeclaration.MTImportDeclarationSpecificationRow) x.CNFEACode.Trim).Distinct
-        CType(DD_CNFEACode.Parent, LayoutItem).Label = Resources.Resources.MTImpDeclCNFEARows & " (" & CNFEACodesList.Count & ")"
+        CType(DD_CNFEACode.Parent, LayoutItem).Label = BusinessObjects.Resources.Resources.MTImpDeclCNFEARows & " (" & CNFEACodesList.Count & ")"
     End Sub
 
     Private Sub CEC_GroupByCNFEAColumn_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles CEC_GroupByCNFEAColumn.EditValueChanged
@@ -925,7 +925,7 @@ Public Class MTImportDeclarationWindow
         BarButtonMTOperJournal = New DevExpress.Xpf.Bars.BarButtonItem
         If BOS.CSBase.AllowOperationOrView(4, 128, True) Then
             With BarButtonMTOperJournal
-                .Content = Resources.Resources.MTOperations
+                .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With

@@ -128,12 +128,12 @@ Public Class MTIncomeGEWindow
 
         'Shapka
         layoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
-        DC_Date = AddDateControl(layoutGroup, Resources.DateWord, True, False, HorizontalAlignment.Left)
+        DC_Date = AddDateControl(layoutGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(layoutGroup, Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(layoutGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
-        DD_Storage = AddDropDownControl(Nothing, Resources.Storage, True, New StoragesDataView(), False, HorizontalAlignment.Stretch)
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
+        DD_Storage = AddDropDownControl(Nothing, Core.Resources.Storage, True, New StoragesDataView(), False, HorizontalAlignment.Stretch)
         ' The cost calculation button exists only with this permission; otherwise B_OverHeads
         ' stays Nothing and its handler never runs.
         If BOS.CSBase.AllowOperationOrView(4, 324, True) Then
@@ -145,12 +145,12 @@ Public Class MTIncomeGEWindow
         Dim TabControl = AddTabControl(Nothing)
 
         'TAB GENERAL'''''''''''
-        layoutGroup = AddTabedGroup(TabControl, Resources.General, "Tab_General")
-        DD_CurrCode = AddDropDownControl(layoutGroup, Resources.Curr, True, New Core.UI.Directories.CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
-        DD_CurrExChngRate = AddExchangeRateControl(layoutGroup, Resources.ExchangeRate, True, HorizontalAlignment.Left)
-        DD_PartnerCode = AddDropDownControl(layoutGroup, Resources.Supplier, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Left)
+        layoutGroup = AddTabedGroup(TabControl, Core.Resources.General, "Tab_General")
+        DD_CurrCode = AddDropDownControl(layoutGroup, Core.Resources.Curr, True, New Core.UI.Directories.CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
+        DD_CurrExChngRate = AddExchangeRateControl(layoutGroup, Core.Resources.ExchangeRate, True, HorizontalAlignment.Left)
+        DD_PartnerCode = AddDropDownControl(layoutGroup, Core.Resources.Supplier, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Left)
         DD_PartnerCode.ShowComment = False
-        TE_PartnerName = AddStringControl(layoutGroup, Resources.Name, False, 50, HorizontalAlignment.Stretch)
+        TE_PartnerName = AddStringControl(layoutGroup, Core.Resources.Name, False, 50, HorizontalAlignment.Stretch)
         DD_PartnerSyntAcc = AddDropDownControl(layoutGroup, BusinessObjects.Resources.Resources.MatakararAccount, False, CurrentDocumentChartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
         DD_PrePaymentSyntAcc = AddDropDownControl(layoutGroup, BusinessObjects.Resources.Resources.GivedPrePayment, False, CurrentDocumentChartOfAccountsListDataView, False, HorizontalAlignment.Stretch)
         ' Analytic dropdowns are created only for the configured count (none, one, or two).
@@ -161,17 +161,17 @@ Public Class MTIncomeGEWindow
                 DD_AnalyticGroup2 = AddDropDownControl(layoutGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.GroupOrBalance, True), False, HorizontalAlignment.Left)
             End If
         End If
-        CB_Comment = AddComboBoxControl(layoutGroup, Resources.Comment, 255, False, BOS.Cache.CodeCaptionCache("STDCOMM").GetList.Select(Function(row) row.Caption), HorizontalAlignment.Stretch)
+        CB_Comment = AddComboBoxControl(layoutGroup, Core.Resources.Comment, 255, False, BOS.Cache.CodeCaptionCache("STDCOMM").GetList.Select(Function(row) row.Caption), HorizontalAlignment.Stretch)
         'TAB MTLIST - Meqenayi cucak կառուցման սկզբը'''''''''''''''''
         layoutGroup = AddTabedGroup(TabControl, BusinessObjects.Resources.Resources.MTLIST, "Tab_Materials_list")
         Dim layoutGroup1 As LayoutGroup = AddLayoutGroup(layoutGroup, LayoutGroupView.Group, Orientation.Horizontal)
         Dim layoutGroup_1_1 As LayoutGroup = AddLayoutGroup(layoutGroup1, LayoutGroupView.Group, Orientation.Vertical)
         DD_MTIncomeType = AddDropDownControl(layoutGroup_1_1, BusinessObjects.Resources.Resources.MTIncomeType, True, New MTIncomeTypesDataView(ReceivedTypeCaption.MTIncomeType), False, HorizontalAlignment.Stretch)
-        DD_VATType = AddDropDownControl(layoutGroup_1_1, Resources.AAH, True, New VATTypesDataView, False, HorizontalAlignment.Stretch)
+        DD_VATType = AddDropDownControl(layoutGroup_1_1, Core.Resources.AAH, True, New VATTypesDataView, False, HorizontalAlignment.Stretch)
 
         Dim layoutGroup_1_2 As LayoutGroup = AddLayoutGroup(layoutGroup1, LayoutGroupView.Group, Orientation.Vertical)
 
-        CE_DiscountPercent = AddNumericControl(layoutGroup_1_2, Resources.DiscountPercent, False, 6, 2, False, True, HorizontalAlignment.Right)
+        CE_DiscountPercent = AddNumericControl(layoutGroup_1_2, Core.Resources.DiscountPercent, False, 6, 2, False, True, HorizontalAlignment.Right)
         CEC_IncludeVATInCost = AddBooleanControl(layoutGroup, BusinessObjects.Resources.Resources.IncludeVATInCost, HorizontalAlignment.Left)
         MTIncomeGrid = AddGrid(layoutGroup, BusinessObjects.Resources.Resources.MTLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
         With MTIncomeGrid
@@ -179,56 +179,56 @@ Public Class MTIncomeGEWindow
             .AllowMoveUp = True
             .AllowMoveDown = True
             MTIncomeTableView = .View
-            MTCodeCol = .AddDropDownColumn("MTCode", Resources.Code, New MaterialsDataView(False, True, True), True, False)
+            MTCodeCol = .AddDropDownColumn("MTCode", Core.Resources.Code, New MaterialsDataView(False, True, True), True, False)
             MTCodeCol.Width = 125
             Dim MTNameCol As DocumentGridColumn = .AddStringColumn("MTName", Core.Resources.Name, 200, True)
             MTNameCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
             MTNameCol.Width = 225
-            .AddStringColumn("UnitBrief", Resources.Unit, 6, True).AllowEditing = DevExpress.Utils.DefaultBoolean.False
-            QuantityCol = .AddNumberColumn("Quantity", Resources.Quantity, 14, 4, False, True, True, False)
-            InitialCostCol = .AddNumberColumn("InitialCost", Resources.Price, 18, 4, False, False, True, False)
-            DiscountCol = .AddNumberColumn("Discount", Resources.DiscountPercent, 6, 2, False, False, True, False)
-            CostCol = .AddNumberColumn("Cost", Resources.DiscountedPrice, 18, 4, False, False, True, False)
-            SummaCol = .AddNumberColumn("Summa", Resources.Summa, 16, 2, False, True, True, False)
-            .AddBooleanColumn("VAT", Resources.OptionsVAT).Width = 45
-            SynAccColumn = .AddDropDownColumn("SyntAcc", Resources.Account, CurrentDocumentChartOfAccountsListDataView, False, False)
+            .AddStringColumn("UnitBrief", Core.Resources.Unit, 6, True).AllowEditing = DevExpress.Utils.DefaultBoolean.False
+            QuantityCol = .AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4, False, True, True, False)
+            InitialCostCol = .AddNumberColumn("InitialCost", Core.Resources.Price, 18, 4, False, False, True, False)
+            DiscountCol = .AddNumberColumn("Discount", Core.Resources.DiscountPercent, 6, 2, False, False, True, False)
+            CostCol = .AddNumberColumn("Cost", Core.Resources.DiscountedPrice, 18, 4, False, False, True, False)
+            SummaCol = .AddNumberColumn("Summa", Core.Resources.Summa, 16, 2, False, True, True, False)
+            .AddBooleanColumn("VAT", Core.Resources.OptionsVAT).Width = 45
+            SynAccColumn = .AddDropDownColumn("SyntAcc", Core.Resources.Account, CurrentDocumentChartOfAccountsListDataView, False, False)
         End With
         MTIncomesList = New BindingList(Of MTIncomeSpecificationRow)
         'End Panel
-        CE_SummVAT = AddNumericControl(layoutGroup, Resources.SummaVAT, False, 16, 2, False, True, HorizontalAlignment.Right)
+        CE_SummVAT = AddNumericControl(layoutGroup, Core.Resources.SummaVAT, False, 16, 2, False, True, HorizontalAlignment.Right)
         ' VAT type 2 is the default for a new window.
         DD_VATType.Code = "2"
         'TAB SHIPPING''''''''''''''''''
-        Dim TAB_Shipping = AddTabedGroup(TabControl, GE.Resources.Shipping, "Tab_Shipping")
+        Dim TAB_Shipping = AddTabedGroup(TabControl, Core.GE.Resources.Shipping, "Tab_Shipping")
 
         'Փոխադրման մարմին
         Dim layoutGroupNew As LayoutGroup = AddLayoutGroup(TAB_Shipping, LayoutGroupView.Group, Orientation.Horizontal)
-        TE_WayBillN = AddStringControl(layoutGroupNew, GE.Resources.WayBillN, False, 13)
+        TE_WayBillN = AddStringControl(layoutGroupNew, Core.GE.Resources.WayBillN, False, 13)
         TE_WayBillN.IsReadOnly = True
-        TE_WayBillID = AddStringControl(layoutGroupNew, GE.Resources.WayBillID, False, 10)
+        TE_WayBillID = AddStringControl(layoutGroupNew, Core.GE.Resources.WayBillID, False, 10)
         TE_WayBillID.IsReadOnly = True
         layoutGroupNew = AddLayoutGroup(TAB_Shipping, LayoutGroupView.Group, Orientation.Horizontal)
-        TE_InvoiceN = AddStringControl(layoutGroupNew, GE.Resources.InvoiceN, False, 13)
+        TE_InvoiceN = AddStringControl(layoutGroupNew, Core.GE.Resources.InvoiceN, False, 13)
         TE_InvoiceN.IsReadOnly = True
-        TE_InvoiceID = AddStringControl(layoutGroupNew, GE.Resources.InvoiceID, False, 10)
+        TE_InvoiceID = AddStringControl(layoutGroupNew, Core.GE.Resources.InvoiceID, False, 10)
         TE_InvoiceID.IsReadOnly = True
-        DD_ShippingType = AddDropDownControl(TAB_Shipping, GE.Resources.ShippingType, False, New ShippingTypesDataView(True))
-        TE_ShippingAddressStart = AddStringControl(TAB_Shipping, GE.Resources.ShippingAddressStart, False, 255)
-        CB_ShippingAddressEnd = AddComboBoxControl(TAB_Shipping, GE.Resources.ShippingAddressEnd, 255, False, Nothing)
-        DD_TransportType = AddDropDownControl(TAB_Shipping, GE.Resources.TransportType, False, New TransportTypesDataView(True))
-        TE_TransportOtherCaption = AddStringControl(TAB_Shipping, GE.Resources.OtherTransportCaption, False, 50)
-        TE_DriverID = AddStringControl(TAB_Shipping, GE.Resources.DriverID, False, 11)
-        TE_DriverPerson = AddStringControl(TAB_Shipping, GE.Resources.DriverPerson, False, 50)
+        DD_ShippingType = AddDropDownControl(TAB_Shipping, Core.GE.Resources.ShippingType, False, New ShippingTypesDataView(True))
+        TE_ShippingAddressStart = AddStringControl(TAB_Shipping, Core.GE.Resources.ShippingAddressStart, False, 255)
+        CB_ShippingAddressEnd = AddComboBoxControl(TAB_Shipping, Core.GE.Resources.ShippingAddressEnd, 255, False, Nothing)
+        DD_TransportType = AddDropDownControl(TAB_Shipping, Core.GE.Resources.TransportType, False, New TransportTypesDataView(True))
+        TE_TransportOtherCaption = AddStringControl(TAB_Shipping, Core.GE.Resources.OtherTransportCaption, False, 50)
+        TE_DriverID = AddStringControl(TAB_Shipping, Core.GE.Resources.DriverID, False, 11)
+        TE_DriverPerson = AddStringControl(TAB_Shipping, Core.GE.Resources.DriverPerson, False, 50)
         TE_DriverPerson.IsReadOnly = True
-        CB_CarNumber = AddComboBoxControl(TAB_Shipping, GE.Resources.CarNumber, 12, False, Nothing)
-        TE_ShippingTrailer = AddStringControl(TAB_Shipping, GE.Resources.ShippingTrailer, False, 50)
-        DD_ShippingCostsType = AddDropDownControl(TAB_Shipping, GE.Resources.ShippingCostsType, False, New ShippingCostsTypesDataView())
-        CE_ShippingCostsSumm = AddNumericControl(TAB_Shipping, GE.Resources.ShippingCostsSumm, False, 16, 2, False, True, HorizontalAlignment.Left)
+        CB_CarNumber = AddComboBoxControl(TAB_Shipping, Core.GE.Resources.CarNumber, 12, False, Nothing)
+        TE_ShippingTrailer = AddStringControl(TAB_Shipping, Core.GE.Resources.ShippingTrailer, False, 50)
+        DD_ShippingCostsType = AddDropDownControl(TAB_Shipping, Core.GE.Resources.ShippingCostsType, False, New ShippingCostsTypesDataView())
+        CE_ShippingCostsSumm = AddNumericControl(TAB_Shipping, Core.GE.Resources.ShippingCostsSumm, False, 16, 2, False, True, HorizontalAlignment.Left)
         layoutGroupNew = AddLayoutGroup(TAB_Shipping, LayoutGroupView.Group, Orientation.Horizontal)
-        DC_ShippingStartDate = AddDateControl(layoutGroupNew, GE.Resources.ShippingStartDate, False, False, HorizontalAlignment.Left)
+        DC_ShippingStartDate = AddDateControl(layoutGroupNew, Core.GE.Resources.ShippingStartDate, False, False, HorizontalAlignment.Left)
         TM_ShippingStartTime = AddTimeControl(layoutGroupNew, "", False, False, HorizontalAlignment.Left)
-        TE_SubmittPerson = AddStringControl(TAB_Shipping, GE.Resources.SubmittPerson, False, 50)
-        TE_ReceiverPerson = AddStringControl(TAB_Shipping, GE.Resources.ReceiverPerson, False, 50)
+        TE_SubmittPerson = AddStringControl(TAB_Shipping, Core.GE.Resources.SubmittPerson, False, 50)
+        TE_ReceiverPerson = AddStringControl(TAB_Shipping, Core.GE.Resources.ReceiverPerson, False, 50)
         ' The shipping tab is display only. Its values are loaded from the document, and
         ' FillDocument does not copy them back.
         DD_ShippingType.IsReadOnly = True
@@ -467,19 +467,19 @@ Public Class MTIncomeGEWindow
             ' hidden too.
             CType(CE_DiscountPercent.Parent, LayoutItemWithRequired).Visibility = Windows.Visibility.Visible
             If DD_CurrCode.Code = BOS.NCC Then
-                InitialCostCol.Header = Resources.Price
-                CostCol.Header = Resources.DiscountedPrice
+                InitialCostCol.Header = Core.Resources.Price
+                CostCol.Header = Core.Resources.DiscountedPrice
             Else
-                InitialCostCol.Header = Resources.FCPrice
+                InitialCostCol.Header = Core.Resources.FCPrice
                 CostCol.Header = BusinessObjects.Resources.Resources.DiscountedFCPrice
             End If
 
         Else
             CType(CE_DiscountPercent.Parent, LayoutItemWithRequired).Visibility = Windows.Visibility.Collapsed
             If DD_CurrCode.Code = BOS.NCC Then
-                CostCol.Header = Resources.Price
+                CostCol.Header = Core.Resources.Price
             Else
-                CostCol.Header = Resources.FCPrice
+                CostCol.Header = Core.Resources.FCPrice
             End If
         End If
         InitialCostCol.Visible = DiscountExists
@@ -533,24 +533,24 @@ Public Class MTIncomeGEWindow
         If String.IsNullOrWhiteSpace(DD_CurrCode.Code) OrElse DD_CurrCode.Code = BOS.NCC OrElse Not DD_CurrCode.DoValidate() Then
             DD_CurrExChngRate.IsReadOnly = True
             If DiscountExists Then
-                InitialCostCol.Header = Resources.Price
-                CostCol.Header = Resources.DiscountedPrice
+                InitialCostCol.Header = Core.Resources.Price
+                CostCol.Header = Core.Resources.DiscountedPrice
             Else
-                CostCol.Header = Resources.Price
+                CostCol.Header = Core.Resources.Price
             End If
-            SummaCol.Header = Resources.Summa
+            SummaCol.Header = Core.Resources.Summa
             DD_CurrExChngRate.Rate = 1
             DD_CurrExChngRate.Base = 1
         Else
             ' The rate stays editable only for documents that are unsaved, draft or deleted.
             DD_CurrExChngRate.IsReadOnly = Doc.StoredInDb AndAlso Not Doc.IsDraftOrDeleted
             If DiscountExists Then
-                InitialCostCol.Header = Resources.FCPrice
+                InitialCostCol.Header = Core.Resources.FCPrice
                 CostCol.Header = BusinessObjects.Resources.Resources.DiscountedFCPrice
             Else
-                CostCol.Header = Resources.FCPrice
+                CostCol.Header = Core.Resources.FCPrice
             End If
-            SummaCol.Header = Resources.FCSumma
+            SummaCol.Header = Core.Resources.FCSumma
             DD_CurrCodeValueChanged()
         End If
         DD_CurrExChngRate.DoValidate()
@@ -778,7 +778,7 @@ Public Class MTIncomeGEWindow
         ' overwritten.
         If e.NewValue IsNot Nothing AndAlso CDec(e.NewValue.ToString) <> CDec(e.OldValue.ToString) AndAlso MTIncomesList.Count > 0 Then
             If CDec(e.OldValue) <> 0 OrElse DiscountUsedInList() Then
-                If Core.UI.MessageBox.Show(String.Format(Resources.ComfirmDiscountChange), BusinessObjects.Resources.Resources.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+                If Core.UI.MessageBox.Show(String.Format(Core.Resources.ComfirmDiscountChange), BusinessObjects.Resources.Resources.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                     CalculateDiscount(CDec(e.NewValue))
                     CalcSummVAT()
                     MTIncomeGrid.Grid.RefreshData()
@@ -849,7 +849,7 @@ Public Class MTIncomeGEWindow
     Private maxRowId As Integer
     Private Sub MTIncomeGrid_AddingRowWithDialog(ByVal sender As Object, ByVal e As DocumentGridAddingRowEventArgs) Handles MTIncomeGrid.AddingRowWithDialog
         Dim VATVisible As Boolean = DD_VATType.Code.Inlist(1, 2)
-        Dim dialog = New MTIncomeRowAddEditDialog(DialogWindowMode.Add, Me,
+        Dim dialog = New MTIncomeRowAddEditDialog(DialogWindowMode.NewMode, Me,
                                                   maxRowId, MTIncomesList, MTIncomeGrid, VATVisible, DiscountExists, CE_DiscountPercent.Value, Nothing)
         dialog.Invoke()
         Dim AddedRowsAmount As Integer = dialog.AddedRows
@@ -866,7 +866,7 @@ Public Class MTIncomeGEWindow
     Private Sub MTIncomeGrid_DublicatingRowWithDialog(ByVal sender As Object, ByVal e As DocumentGridDublicatingRowEventArgs) Handles MTIncomeGrid.DublicatingRowWithDialog
         Dim row As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
         Dim VATVisible As Boolean = DD_VATType.Code.Inlist(1, 2)
-        Dim dialog = New MTIncomeRowAddEditDialog(DialogWindowMode.Add, Me, maxRowId, MTIncomesList, MTIncomeGrid, VATVisible, DiscountExists, CE_DiscountPercent.Value, row)
+        Dim dialog = New MTIncomeRowAddEditDialog(DialogWindowMode.NewMode, Me, maxRowId, MTIncomesList, MTIncomeGrid, VATVisible, DiscountExists, CE_DiscountPercent.Value, row)
         dialog.Invoke()
         Dim AddedRowsAmount As Integer = dialog.AddedRows
         If AddedRowsAmount <> 0 Then
@@ -879,7 +879,7 @@ Public Class MTIncomeGEWindow
     Private Sub MTIncomeGrid_EditingRowWithDialog(ByVal sender As Object, ByVal e As DocumentGridDublicatingRowEventArgs, ByVal AllowEdit As Boolean, ByRef Result As Boolean) Handles MTIncomeGrid.EditingRowWithDialog
         Dim row As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
         Dim VATVisible As Boolean = DD_VATType.Code.Inlist(1, 2)
-        Dim dialog = New MTIncomeRowAddEditDialog(If(AllowEdit, DialogWindowMode.Edit, DialogWindowMode.View), Me, maxRowId, MTIncomesList, MTIncomeGrid, VATVisible, DiscountExists, CE_DiscountPercent.Value, row)
+        Dim dialog = New MTIncomeRowAddEditDialog(If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode), Me, maxRowId, MTIncomesList, MTIncomeGrid, VATVisible, DiscountExists, CE_DiscountPercent.Value, row)
         ' In view mode the dialog result is ignored; only a confirmed edit triggers a refresh
         ' and VAT recalculation.
         Result = dialog.Invoke.Value
@@ -1081,7 +1081,7 @@ Public Class MTIncomeGEWindow
                       OrElse BOS.CSBase.AllowOperationOrView(1, 195, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem
             With BarButtonCreateBasedOnDoc
-                .Content = Resources.CreateBasedOnDoc
+                .Content = Core.Resources.CreateBasedOnDoc
                 .KeyGesture = New KeyGesture(Key.Y, ModifierKeys.Control Or ModifierKeys.Shift)
                 .Glyph = Settings.GetImage("doc_based_on_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_based_on_32.png", False, "")
@@ -1093,7 +1093,7 @@ Public Class MTIncomeGEWindow
         BarButtonJumpTo = New BarButtonItem
         If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
                 Me.RibbonPageGroupActions.ItemLinks.Add(.CreateLink())

@@ -59,13 +59,13 @@ Public Class MTIncomeRemRowAddEditDialog
         mStorage = Storage
         ' Fields are locked only when the grid forbids adding or the dialog is in View mode,
         ' and only for an existing source row.
-        IsAllowAddRowAndNotViewMode = mMTIncomeRemGrid.AllowAdd AndAlso mode <> DialogWindowMode.View
+        IsAllowAddRowAndNotViewMode = mMTIncomeRemGrid.AllowAdd AndAlso mode <> DialogWindowMode.ViewMode
         mConstVAT = BOS.Params.VAT
 
         Owner = IncomeWindow
         doc = IncomeWindow.Doc
         sourceRow = SourceRow
-        Caption = Resources.MTIncomeRemRowCaption
+        Caption = BusinessObjects.Resources.Resources.MTIncomeRemRowCaption
         HelpId = IncomeWindow.HelpId
 
     End Sub
@@ -82,10 +82,10 @@ Public Class MTIncomeRemRowAddEditDialog
         TE_MTName.IsReadOnly = True
         ' The result of the comparison is assigned, so the name and unit boxes are enabled
         ' only in View mode.
-        TE_MTName.IsEnabled = Mode = DialogWindowMode.View
+        TE_MTName.IsEnabled = Mode = DialogWindowMode.ViewMode
 
         TE_MTUnit.IsReadOnly = True
-        TE_MTUnit.IsEnabled = Mode = DialogWindowMode.View
+        TE_MTUnit.IsEnabled = Mode = DialogWindowMode.ViewMode
 
         CE_Quantity = AddNumericControl("Quantity", Quantity, 14, 4, True, False, True, False)
         CE_Cost = AddNumericControl("Cost", Price & " " & WithoutVAT, 18, 4, True, False, True, False)
@@ -102,7 +102,7 @@ Public Class MTIncomeRemRowAddEditDialog
         IsEditableMode = False
         If Not sourceRow Is Nothing Then
             With sourceRow
-                If Mode = DialogWindowMode.Add Then
+                If Mode = DialogWindowMode.NewMode Then
                     ' In Add mode a source row is only a template, so the new line takes the
                     ' next free RowID, not the source's ID.
                     mRowID = mMaxRowId
@@ -125,7 +125,7 @@ Public Class MTIncomeRemRowAddEditDialog
                 If Not IsAllowAddRowAndNotViewMode Then SetReadOnly()
             End With
         Else
-            If Mode = DialogWindowMode.Add Then
+            If Mode = DialogWindowMode.NewMode Then
                 mRowID = mMaxRowId
                 DD_Storage.Code = mStorage
                 DD_SyntAcc.Code = ""
@@ -174,7 +174,7 @@ Public Class MTIncomeRemRowAddEditDialog
             ' A whole-number unit truncates the quantity toward zero, e.g. 2.7 becomes 2.
             If Not result.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value) Then CE_Quantity.EditValue = Fix(CE_Quantity.Value)
         Catch ex As Exception
-            Settings.ErrorHandler(ex)
+            Core.UI.Settings.ErrorHandler(ex)
         End Try
     End Sub
 
@@ -227,7 +227,7 @@ Public Class MTIncomeRemRowAddEditDialog
         Try
             ' This local shadows the sourceRow field.
             Dim sourceRow As MTIncomeRem.MTIncomeRemSpecificationRow
-            If Mode = DialogWindowMode.Add Then
+            If Mode = DialogWindowMode.NewMode Then
                 sourceRow = New MTIncomeRem.MTIncomeRemSpecificationRow(doc)
                 ' The new row is appended before its fields are filled, so it is the last item
                 ' when rowNumber is computed below.
@@ -253,7 +253,7 @@ Public Class MTIncomeRemRowAddEditDialog
                 .VATSumma = CE_VATSumma.Value
                 .SyntAcc = DD_SyntAcc.Code
 
-                If Mode = DialogWindowMode.Add Then
+                If Mode = DialogWindowMode.NewMode Then
                     .RowID = mRowID
                     ' Advancing the maximum ID gives the next row added through Next a new
                     ' RowID.
@@ -266,10 +266,10 @@ Public Class MTIncomeRemRowAddEditDialog
             mMTIncomeRemGrid.Grid.UpdateTotalSummary()
             mMTIncomeRemGrid.View.CommitEditing()
         Catch ex As Exception
-            Settings.ErrorHandler(ex)
+            Core.UI.Settings.ErrorHandler(ex)
             ' Marks the save as failed; in Add mode focus returns to the material code.
             args.isValid = False
-            If Mode = DialogWindowMode.Add Then
+            If Mode = DialogWindowMode.NewMode Then
                 args.SetFocusWhenInvalidSave = DD_MTCode
             End If
         End Try

@@ -42,7 +42,7 @@ Public Class MTIncomeRemWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.Resources.DocMTIncomeRem
+            Return BusinessObjects.Resources.Resources.DocMTIncomeRem
         End Get
     End Property
 
@@ -69,41 +69,41 @@ Public Class MTIncomeRemWindow
         mConstVAT = BOS.Params.VAT
 
         Dim Group As LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, LayoutControl.LayoutGroupView.Group, Orientation.Horizontal)
-        DC_Date = AddDateControl(Group, Resources.DateWord)
+        DC_Date = AddDateControl(Group, Core.Resources.DateWord)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(Group, Resources.DocNumber)
+        BE_DocNum = AddButtonEditControl(Group, Core.Resources.DocNumber)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
-        DD_Storage = AddDropDownControl(Nothing, Resources.Storage, False, New StoragesDataView(), False)
-        DD_PartnerCode = AddDropDownControl(Nothing, Resources.Supplier, False, New PartnersDataView(ShowPartnersModeType.CodeCaption))
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
+        DD_Storage = AddDropDownControl(Nothing, Core.Resources.Storage, False, New StoragesDataView(), False)
+        DD_PartnerCode = AddDropDownControl(Nothing, Core.Resources.Supplier, False, New PartnersDataView(ShowPartnersModeType.CodeCaption))
         ' The analytic controls exist only when the document has analytic groups. Every other
         ' use must repeat this check, because the fields are Nothing otherwise.
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = AddDropDownControl(Nothing, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView(), False)
+            DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView(), False)
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(Nothing, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView(), False)
+                DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView(), False)
             End If
         End If
 
-        MTIncomeRemGrid = AddGrid(Nothing, Resources.Resources.MTLIST)
+        MTIncomeRemGrid = AddGrid(Nothing, BusinessObjects.Resources.Resources.MTLIST)
         With MTIncomeRemGrid
             .IsRequired = True
             .AllowMoveUp = True
             .AllowMoveDown = True
             MTIncomeRemTableView = .View
-            .AddDropDownColumn("Storage", Resources.Storage, New StoragesDataView(), False)
-            MTCodeCol = .AddDropDownColumn("MTCode", Resources.Code, New MaterialsDataView(False), True)
+            .AddDropDownColumn("Storage", Core.Resources.Storage, New StoragesDataView(), False)
+            MTCodeCol = .AddDropDownColumn("MTCode", Core.Resources.Code, New MaterialsDataView(False), True)
             MTCodeCol.Width = 125
-            With .AddStringColumn("MTName", Resources.Name, 200)
+            With .AddStringColumn("MTName", Core.Resources.Name, 200)
                 .AllowEditing = DevExpress.Utils.DefaultBoolean.False
                 .Width = 225
             End With
-            .AddStringColumn("UnitBrief", Resources.Unit, 6).AllowEditing = DevExpress.Utils.DefaultBoolean.False
-            QuantityCol = .AddNumberColumn("Quantity", Resources.Quantity)
-            CostCol = .AddNumberColumn("Cost", Resources.Price & " " & Resources.WithoutVAT, 18, 4)
-            SummaCol = .AddNumberColumn("Summa", Resources.Summa & " " & Resources.WithoutVAT)
-            VATSummaCol = .AddNumberColumn("VATSumma", Resources.SummaVAT)
-            .AddDropDownColumn("SyntAcc", Resources.Account, New ChartOfAccountsListDataView(True), False)
+            .AddStringColumn("UnitBrief", Core.Resources.Unit, 6).AllowEditing = DevExpress.Utils.DefaultBoolean.False
+            QuantityCol = .AddNumberColumn("Quantity", Core.Resources.Quantity)
+            CostCol = .AddNumberColumn("Cost", Core.Resources.Price & " " & Core.Resources.WithoutVAT, 18, 4)
+            SummaCol = .AddNumberColumn("Summa", Core.Resources.Summa & " " & Core.Resources.WithoutVAT)
+            VATSummaCol = .AddNumberColumn("VATSumma", Core.Resources.SummaVAT)
+            .AddDropDownColumn("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True), False)
         End With
 
         MTIncomeRemList = New BindingList(Of MTIncomeRem.MTIncomeRemSpecificationRow)()
@@ -112,7 +112,7 @@ Public Class MTIncomeRemWindow
         ' still accepted.
         Dim CodeComments As List(Of CodeCaptionPairsRow) = BOS.Cache.CodeCaptionCache("STDCOMM").GetList
         Dim CodeCaptions As IEnumerable(Of String) = From row In CodeComments Select row.Caption
-        CB_Comment = AddComboBoxControl(Nothing, Resources.Comment, 255, False, CodeCaptions)
+        CB_Comment = AddComboBoxControl(Nothing, Core.Resources.Comment, 255, False, CodeCaptions)
 
         MinWidth = SizeCalculator.Width(620)
         MinHeight = SizeCalculator.Height(250)
@@ -243,7 +243,7 @@ Public Class MTIncomeRemWindow
     End Sub
 
     Private Sub MTIncomeRemGrid_AddingRowWithDialog(sender As Object, e As DocumentGridAddingRowEventArgs) Handles MTIncomeRemGrid.AddingRowWithDialog
-        Dim Dialog As New MTIncomeRemRowAddEditDialog(DialogWindowMode.Add, Me, maxRowID, MTIncomeRemList, MTIncomeRemGrid, DD_Storage.Code, Nothing)
+        Dim Dialog As New MTIncomeRemRowAddEditDialog(DialogWindowMode.NewMode, Me, maxRowID, MTIncomeRemList, MTIncomeRemGrid, DD_Storage.Code, Nothing)
         Dialog.Invoke()
         Dim AddedRows As Integer = Dialog.AddedRows
         If AddedRows <> 0 Then
@@ -273,7 +273,7 @@ Public Class MTIncomeRemWindow
         If OldRow IsNot Nothing Then
             ' A row duplicated through the dialog keeps the source row's storage, not the
             ' header's.
-            Dim Dialog As New MTIncomeRemRowAddEditDialog(DialogWindowMode.Add, Me, maxRowID, MTIncomeRemList, MTIncomeRemGrid, OldRow.Storage, OldRow)
+            Dim Dialog As New MTIncomeRemRowAddEditDialog(DialogWindowMode.NewMode, Me, maxRowID, MTIncomeRemList, MTIncomeRemGrid, OldRow.Storage, OldRow)
             Dialog.Invoke()
             Dim AddedRows As Integer = Dialog.AddedRows
             If AddedRows <> 0 Then
@@ -286,7 +286,7 @@ Public Class MTIncomeRemWindow
     Private Sub MTIncomeRemGrid_EditingRowWithDialog(sender As Object, e As DocumentGridDublicatingRowEventArgs, AllowEdit As Boolean, ByRef Result As Boolean) Handles MTIncomeRemGrid.EditingRowWithDialog
         Dim OldRow As MTIncomeRem.MTIncomeRemSpecificationRow = MTIncomeRemGrid.Grid.GetRow(e.rowHandle)
         If OldRow IsNot Nothing Then
-            Dim Dialog As New MTIncomeRemRowAddEditDialog(If(AllowEdit, DialogWindowMode.Edit, DialogWindowMode.View), Me, maxRowID, MTIncomeRemList, MTIncomeRemGrid, OldRow.Storage, OldRow)
+            Dim Dialog As New MTIncomeRemRowAddEditDialog(If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode), Me, maxRowID, MTIncomeRemList, MTIncomeRemGrid, OldRow.Storage, OldRow)
             Result = Dialog.Invoke().Value
             ' A view-mode dialog changes nothing, so the grid is refreshed only after a
             ' confirmed edit.
@@ -395,7 +395,7 @@ Public Class MTIncomeRemWindow
         BarButtonMTOperJournal = New BarButtonItem
         If BOS.CSBase.AllowOperationOrView(4, 128, True) Then
             With BarButtonMTOperJournal
-                .Content = Resources.Resources.MTOperations
+                .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -413,7 +413,7 @@ Public Class MTIncomeRemWindow
         If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
             End With

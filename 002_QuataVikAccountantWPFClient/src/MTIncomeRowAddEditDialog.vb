@@ -44,7 +44,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
         Me.ExpSyntAccQW = ExpSyntAccQW
         ' This is fixed at construction. Without it, loading a source row makes every field
         ' read-only.
-        Me.IsAllowAddRowAndNotViewMode = Me.MTIncomeGrid.AllowAdd AndAlso Mode <> DialogWindowMode.View
+        Me.IsAllowAddRowAndNotViewMode = Me.MTIncomeGrid.AllowAdd AndAlso Mode <> DialogWindowMode.ViewMode
         Owner = IncomeWindow
         doc = IncomeWindow.Doc
         m_SourceRow = SourceRow
@@ -67,7 +67,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
         Me.DiscountExists = DiscountExists
         Me.DiscountPercent = DiscountPercent
         Me.IsMTIncomeDoc = True
-        Me.IsAllowAddRowAndNotViewMode = Me.MTIncomeGrid.AllowAdd AndAlso Mode <> DialogWindowMode.View
+        Me.IsAllowAddRowAndNotViewMode = Me.MTIncomeGrid.AllowAdd AndAlso Mode <> DialogWindowMode.ViewMode
         Owner = IncomeWindow
         m_SourceRow = SourceRow
         Caption = BusinessObjects.Resources.Resources.MTIncomeRowCaption
@@ -81,9 +81,9 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
 
         TE_MTName.IsReadOnly = True
         ' These fields are always read-only, and they are enabled only in View mode.
-        TE_MTName.IsEnabled = (Mode = DialogWindowMode.View)
+        TE_MTName.IsEnabled = (Mode = DialogWindowMode.ViewMode)
         TE_MTUnit.IsReadOnly = True
-        TE_MTUnit.IsEnabled = (Mode = DialogWindowMode.View)
+        TE_MTUnit.IsEnabled = (Mode = DialogWindowMode.ViewMode)
         CE_Quantity = AddNumericControl("Quantity", Core.Resources.Quantity, 14, 4, True, False, True, False)
         ' The discount and initial-price controls exist only when DiscountExists is set, and
         ' the VAT box only when IsEnableVAT is set. Every later access checks the same flag.
@@ -117,7 +117,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
             With m_SourceRow
                 ' Copy mode covers both new and copied rows, and both take a fresh id from
                 ' MaxRowId. Other modes keep the source row's id.
-                If Me.Mode = DialogWindowMode.Copy Then
+                If Me.Mode = DialogWindowMode.NewMode Then
                     Me.RowID = Me.MaxRowId
                 Else
                     Me.RowID = .RowID
@@ -143,7 +143,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
                     SetReadOnly()
                 End If
             End With
-        ElseIf Mode = DialogWindowMode.Copy Then
+        ElseIf Mode = DialogWindowMode.NewMode Then
             Me.RowID = Me.MaxRowId
             DD_SyntAcc.Code = If(IsMTIncomeDoc, "", ExpSyntAccQW)
             If IsEnableVAT Then CHK_VAT.IsChecked = True
@@ -168,7 +168,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
         If IsEnableVAT Then CHK_VAT.IsReadOnly = True
         ' The account stays editable outside View mode for documents other than goods
         ' receipts.
-        Me.DD_SyntAcc.IsReadOnly = Mode = DialogWindowMode.View OrElse IsMTIncomeDoc
+        Me.DD_SyntAcc.IsReadOnly = Mode = DialogWindowMode.ViewMode OrElse IsMTIncomeDoc
     End Sub
 
     Private Sub DD_MTCode_EditAdditionalValueChanged(sender As Object) Handles DD_MTCode.EditAdditionalValueChanged
@@ -288,7 +288,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
             Dim MTIncomeRow As MTIncomeSpecificationRow
             ' In Copy mode a new row is appended to the list before it is filled. Other modes
             ' overwrite the source row in place.
-            If Mode = DialogWindowMode.Copy Then
+            If Mode = DialogWindowMode.NewMode Then
                 MTIncomeRow = New MTIncomeSpecificationRow(doc)
                 Me.MTIncomeList.Add(MTIncomeRow)
             Else
@@ -318,7 +318,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
                 If IsEnableVAT Then .VAT = CHK_VAT.IsChecked.Value
                 .SyntAcc = Me.DD_SyntAcc.Code
 
-                If Mode = DialogWindowMode.Copy Then
+                If Mode = DialogWindowMode.NewMode Then
                     .RowID = RowID
                     ' MaxRowId advances so that the next row added with Next gets a distinct
                     ' id.
@@ -338,7 +338,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
         Catch ex As Exception
             Settings.ErrorHandler(ex)
             args.isValid = False
-            If Mode = DialogWindowMode.Copy Then args.SetFocusWhenInvalidSave = DD_MTCode
+            If Mode = DialogWindowMode.NewMode Then args.SetFocusWhenInvalidSave = DD_MTCode
         End Try
     End Sub
 

@@ -178,9 +178,9 @@ Public Class MTIncomeWindow
     Protected Overrides ReadOnly Property Caption As String
         Get
             If Not IsMTIncomeDoc Then
-                Return Resources.DOcQWIncome
+                Return BusinessObjects.Resources.Resources.DOcQWIncome
             End If
-            Return Resources.DocMTIncome
+            Return Core.Resources.DocMTIncome
         End Get
     End Property
 
@@ -208,23 +208,23 @@ Public Class MTIncomeWindow
 
         Dim Layout As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
 
-        DC_Date = AddDateControl(Layout, Resources.DateWord, True, False, HorizontalAlignment.Left)
+        DC_Date = AddDateControl(Layout, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-        BE_DocNum = AddButtonEditControl(Layout, Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(Layout, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
         If IsMTIncomeDoc Then
-            DD_Storage = AddDropDownControl(Nothing, Resources.Storage, True,
+            DD_Storage = AddDropDownControl(Nothing, Core.Resources.Storage, True,
                                             New Directories.StoragesDataView(), False)
             If Main.BOS.CSBase.AllowOperationOrView(4, 324) Then
-                B_OverHeads = AddButton(Layout, String.Empty, Resources.MTCostCalculation)
+                B_OverHeads = AddButton(Layout, String.Empty, BusinessObjects.Resources.Resources.MTCostCalculation)
             End If
         Else
-            DD_Department = AddDropDownControl(Nothing, Resources.FAWhereabouts, True,
+            DD_Department = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAWhereabouts, True,
                                                New Directories.FADepartmentsListDataView(True), False)
-            DD_ResponsePersonCode = AddDropDownControl(Nothing, Resources.FAPersonInCharge, True,
+            DD_ResponsePersonCode = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAPersonInCharge, True,
                                                        New Directories.EmployeesDataView(True, , True), False)
         End If
 
@@ -232,29 +232,29 @@ Public Class MTIncomeWindow
 
         Dim DocTab As DXTabControl = AddTabControl()
 
-        Dim Tab_General As LayoutGroup = AddTabedGroup(DocTab, Resources.General, "Tab_General")
+        Dim Tab_General As LayoutGroup = AddTabedGroup(DocTab, Core.Resources.General, "Tab_General")
 
-        DD_CurrCode = AddDropDownControl(Tab_General, Resources.Curr, True,
+        DD_CurrCode = AddDropDownControl(Tab_General, Core.Resources.Curr, True,
                                          New QuataVik.Core.UI.Directories.CurrencyDataView(True), False)
-        DD_CurrExChngRate = AddExchangeRateControl(Tab_General, Resources.ExchangeRate, True, HorizontalAlignment.Left)
+        DD_CurrExChngRate = AddExchangeRateControl(Tab_General, Core.Resources.ExchangeRate, True, HorizontalAlignment.Left)
 
-        DD_PartnerCode = AddDropDownControl(Tab_General, Resources.Supplier, False,
+        DD_PartnerCode = AddDropDownControl(Tab_General, Core.Resources.Supplier, False,
                                             New Directories.PartnersDataView(ShowPartnersModeType.CodeCaption),
                                             True, HorizontalAlignment.Left)
         DD_PartnerCode.ShowComment = False
-        TE_PartnerName = AddStringControl(Tab_General, Resources.Name, False, 50, HorizontalAlignment.Stretch)
-        DD_PartnerSyntAcc = AddDropDownControl(Tab_General, Resources.MatakararAccount, False, SyntAccDV, False)
-        DD_PrePaymentSyntAcc = AddDropDownControl(Tab_General, Resources.GivedPrePayment, False, SyntAccDV, False)
+        TE_PartnerName = AddStringControl(Tab_General, Core.Resources.Name, False, 50, HorizontalAlignment.Stretch)
+        DD_PartnerSyntAcc = AddDropDownControl(Tab_General, BusinessObjects.Resources.Resources.MatakararAccount, False, SyntAccDV, False)
+        DD_PrePaymentSyntAcc = AddDropDownControl(Tab_General, BusinessObjects.Resources.Resources.GivedPrePayment, False, SyntAccDV, False)
 
         ' ParamAnalyticsCount of 0, 1 or 2 decides how many analytic dropdowns exist. Every later
         ' use repeats the same checks.
         If QWMTIncomeDoc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = AddDropDownControl(Tab_General, Resources.AnalyticGroup1, False,
+            DD_AnalyticGroup1 = AddDropDownControl(Tab_General, BusinessObjects.Resources.Resources.AnalyticGroup1, False,
                                                    New Directories.AnalyticGroup1ListDataView("", , True), False,
                                                    HorizontalAlignment.Left)
 
             If QWMTIncomeDoc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(Tab_General, Resources.AnalyticGroup2, False,
+                DD_AnalyticGroup2 = AddDropDownControl(Tab_General, BusinessObjects.Resources.Resources.AnalyticGroup2, False,
                                                        New Directories.AnalyticGroup2ListDataView("", , True), False,
                                                        HorizontalAlignment.Left)
             End If
@@ -262,8 +262,8 @@ Public Class MTIncomeWindow
 
         Dim InvoiceGroup As LayoutGroup = AddLayoutGroup(Tab_General, LayoutGroupView.Group, Orientation.Horizontal)
 
-        TE_InvoiceNumber = AddStringControl(InvoiceGroup, Resources.InvoiceNumber, False, 20, HorizontalAlignment.Left)
-        DC_InvoiceDate = AddDateControl(InvoiceGroup, Resources.DateShort, False, False, HorizontalAlignment.Left)
+        TE_InvoiceNumber = AddStringControl(InvoiceGroup, BusinessObjects.Resources.Resources.InvoiceNumber, False, 20, HorizontalAlignment.Left)
+        DC_InvoiceDate = AddDateControl(InvoiceGroup, Core.Resources.DateShort, False, False, HorizontalAlignment.Left)
 
         Dim CommentItems As IEnumerable(Of String) =
             Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList().Select(
@@ -271,9 +271,9 @@ Public Class MTIncomeWindow
                     Return row.Caption
                 End Function)
 
-        CB_Comment = AddComboBoxControl(Tab_General, Resources.Comment, 255, False, CommentItems)
+        CB_Comment = AddComboBoxControl(Tab_General, Core.Resources.Comment, 255, False, CommentItems)
 
-        Dim Tab_DocList As LayoutGroup = AddTabedGroup(DocTab, If(IsMTIncomeDoc, Resources.MTLIST, Resources.QWLIST),
+        Dim Tab_DocList As LayoutGroup = AddTabedGroup(DocTab, If(IsMTIncomeDoc, BusinessObjects.Resources.Resources.MTLIST, BusinessObjects.Resources.Resources.QWLIST),
                                                        If(IsMTIncomeDoc, "Tab_Materials_list",
                                                           "Tab_Short_life_items_list"))
         Dim MatIncomeTypesDataView As New DirectoriesInner.MTIncomeTypesDataView(
@@ -283,21 +283,21 @@ Public Class MTIncomeWindow
 
         Dim TypeSubGroup As LayoutGroup = AddLayoutGroup(TypeGroup, LayoutGroupView.Group, Orientation.Vertical)
 
-        DD_MTIncomeType = AddDropDownControl(TypeSubGroup, If(IsMTIncomeDoc, Resources.MTIncomeType, Resources.QWInputType), True,
+        DD_MTIncomeType = AddDropDownControl(TypeSubGroup, If(IsMTIncomeDoc, BusinessObjects.Resources.Resources.MTIncomeType, BusinessObjects.Resources.Resources.QWInputType), True,
                                              MatIncomeTypesDataView, False)
 
-        DD_VATType = AddDropDownControl(TypeSubGroup, Resources.AAH, True, New DirectoriesInner.VATTypesDataView(), False)
+        DD_VATType = AddDropDownControl(TypeSubGroup, Core.Resources.AAH, True, New DirectoriesInner.VATTypesDataView(), False)
 
         If IsMTIncomeDoc Then
             Dim DiscountGroup As LayoutGroup = AddLayoutGroup(TypeGroup, LayoutGroupView.Group, Orientation.Vertical)
             CE_DiscountPercent =
-                AddNumericControl(DiscountGroup, Resources.DiscountPercent, False, 6, 2, False, True, HorizontalAlignment.Right)
+                AddNumericControl(DiscountGroup, Core.Resources.DiscountPercent, False, 6, 2, False, True, HorizontalAlignment.Right)
         End If
 
-        CEC_IncludeVATInCost = AddBooleanControl(Tab_DocList, Resources.IncludeVATInCost)
+        CEC_IncludeVATInCost = AddBooleanControl(Tab_DocList, BusinessObjects.Resources.Resources.IncludeVATInCost)
 
         MTIncomeGrid =
-            AddGrid(Tab_DocList, If(IsMTIncomeDoc, Resources.MTLIST, Resources.QWLIST), HorizontalAlignment.Stretch,
+            AddGrid(Tab_DocList, If(IsMTIncomeDoc, BusinessObjects.Resources.Resources.MTLIST, BusinessObjects.Resources.Resources.QWLIST), HorizontalAlignment.Stretch,
                     VerticalAlignment.Stretch, True)
 
         With MTIncomeGrid
@@ -309,25 +309,25 @@ Public Class MTIncomeWindow
             MTIncomeTableView = .View
 
             MTCodeCol =
-                .AddDropDownColumn("MTCode", Resources.Code,
+                .AddDropDownColumn("MTCode", Core.Resources.Code,
                                    New Directories.MaterialsDataView(False, True, True)) _
                     .SetWidth(125)
 
-            Dim MTNameCol As DocumentGridColumn = .AddStringColumn("MTName", Resources.Name, 200) _
+            Dim MTNameCol As DocumentGridColumn = .AddStringColumn("MTName", Core.Resources.Name, 200) _
                 .SetAllowEdit(True).SetWidth(225)
 
-            Dim UnitCol As DocumentGridColumn = .AddStringColumn("UnitBrief", Resources.Unit, 6).SetAllowEdit(True)
+            Dim UnitCol As DocumentGridColumn = .AddStringColumn("UnitBrief", Core.Resources.Unit, 6).SetAllowEdit(True)
 
-            QuantityCol = .AddNumberColumn("Quantity", Resources.Quantity, 14, 4, False, True, True, False)
+            QuantityCol = .AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4, False, True, True, False)
 
             If IsMTIncomeDoc Then
-                InitialCostCol = .AddNumberColumn("InitialCost", Resources.Price, 18, 4)
-                DiscountCol = .AddNumberColumn("Discount", Resources.DiscountPercent, 6, 2)
+                InitialCostCol = .AddNumberColumn("InitialCost", Core.Resources.Price, 18, 4)
+                DiscountCol = .AddNumberColumn("Discount", Core.Resources.DiscountPercent, 6, 2)
             End If
 
-            CostCol = .AddNumberColumn("Cost", Resources.DiscountedPrice, 18, 4)
-            SummaCol = .AddNumberColumn("Summa", Resources.Summa, 16, 2, False, True, True, False)
-            .AddBooleanColumn("VAT", Resources.OptionsVAT).SetWidth(45)
+            CostCol = .AddNumberColumn("Cost", Core.Resources.DiscountedPrice, 18, 4)
+            SummaCol = .AddNumberColumn("Summa", Core.Resources.Summa, 16, 2, False, True, True, False)
+            .AddBooleanColumn("VAT", Core.Resources.OptionsVAT).SetWidth(45)
 
             If IsMTIncomeDoc Then
                 ' Warehouse rows get their own account list, depending on whether
@@ -340,13 +340,13 @@ Public Class MTIncomeWindow
             End If
 
             SynAccColumn = .AddDropDownColumn("SyntAcc",
-                                              If(IsMTIncomeDoc, Resources.Account, Resources.BriefAccExpense), SyntAccDV)
+                                              If(IsMTIncomeDoc, Core.Resources.Account, BusinessObjects.Resources.Resources.BriefAccExpense), SyntAccDV)
 
         End With
 
         MTIncomesList = New BindingList(Of MTIncome.MTIncomeSpecificationRow)()
 
-        CE_SummVAT = AddNumericControl(Tab_DocList, Resources.SummaVAT, False, 16, 2, , True, HorizontalAlignment.Right)
+        CE_SummVAT = AddNumericControl(Tab_DocList, Core.Resources.SummaVAT, False, 16, 2, , True, HorizontalAlignment.Right)
 
         ' Default VAT type by localization. It is overwritten by the document's value when it is
         ' loaded.
@@ -356,19 +356,19 @@ Public Class MTIncomeWindow
             DD_VATType.Code = "2"
         End If
 
-        Dim Tab_Additional As LayoutGroup = AddTabedGroup(DocTab, Resources.Additional, "Tab_Additional")
-        TE_Trust = AddStringControl(Tab_Additional, Resources.Trust, False, 6, HorizontalAlignment.Stretch)
-        CB_Mediator = AddComboBoxControl(Tab_Additional, Resources.Mediator, 50, False, CommentItems)
+        Dim Tab_Additional As LayoutGroup = AddTabedGroup(DocTab, Core.Resources.Additional, "Tab_Additional")
+        TE_Trust = AddStringControl(Tab_Additional, Core.Resources.Trust, False, 6, HorizontalAlignment.Stretch)
+        CB_Mediator = AddComboBoxControl(Tab_Additional, Core.Resources.Mediator, 50, False, CommentItems)
         If IsMTIncomeDoc Then
-            TE_Machine = AddStringControl(Tab_Additional, Resources.Machine, False, 9, HorizontalAlignment.Stretch)
+            TE_Machine = AddStringControl(Tab_Additional, Core.Resources.Machine, False, 9, HorizontalAlignment.Stretch)
         End If
-        TE_Chief = AddStringControl(Tab_Additional, Resources.ChAccPost1, False, 50, HorizontalAlignment.Stretch)
-        CB_Allower = AddComboBoxControl(Tab_Additional, Resources.Allower, 50, False, CommentItems)
-        TE_Response = AddStringControl(Tab_Additional, Resources.Respons, False, 50, HorizontalAlignment.Stretch)
+        TE_Chief = AddStringControl(Tab_Additional, Core.Resources.ChAccPost1, False, 50, HorizontalAlignment.Stretch)
+        CB_Allower = AddComboBoxControl(Tab_Additional, Core.Resources.Allower, 50, False, CommentItems)
+        TE_Response = AddStringControl(Tab_Additional, Core.Resources.Respons, False, 50, HorizontalAlignment.Stretch)
 
         If IsMTIncomeDoc AndAlso DBParticipateInETL Then
             DD_ETLState = AddDropDownControl(Tab_Additional,
-                                             Resources.ETLState, False,
+                                             Core.Resources.ETLState, False,
                                              New DirectoriesInner.ETLStatesDataView())
         End If
 
@@ -694,18 +694,18 @@ Public Class MTIncomeWindow
             CType(CE_DiscountPercent.Parent, LayoutItemWithRequired).Visibility = Windows.Visibility.Visible
 
             If DD_CurrCode.Code = Main.BOS.NCC Then
-                InitialCostCol.Header = Resources.Price
-                CostCol.Header = Resources.DiscountedPrice
+                InitialCostCol.Header = Core.Resources.Price
+                CostCol.Header = Core.Resources.DiscountedPrice
             Else
-                InitialCostCol.Header = Resources.FCPrice
-                CostCol.Header = Resources.DiscountedFCPrice
+                InitialCostCol.Header = Core.Resources.FCPrice
+                CostCol.Header = BusinessObjects.Resources.Resources.DiscountedFCPrice
             End If
         Else
             CType(CE_DiscountPercent.Parent, LayoutItemWithRequired).Visibility = Windows.Visibility.Collapsed
             If DD_CurrCode.Code = Main.BOS.NCC Then
-                CostCol.Header = Resources.Price
+                CostCol.Header = Core.Resources.Price
             Else
-                CostCol.Header = Resources.FCPrice
+                CostCol.Header = Core.Resources.FCPrice
             End If
         End If
 
@@ -831,12 +831,12 @@ Public Class MTIncomeWindow
 
             DD_CurrExChngRate.IsReadOnly = True
             If DiscountExists Then
-                InitialCostCol.Header = Resources.Price
-                CostCol.Header = Resources.DiscountedPrice
+                InitialCostCol.Header = Core.Resources.Price
+                CostCol.Header = Core.Resources.DiscountedPrice
             Else
-                CostCol.Header = Resources.Price
+                CostCol.Header = Core.Resources.Price
             End If
-            SummaCol.Header = Resources.Summa
+            SummaCol.Header = Core.Resources.Summa
 
             DD_CurrExChngRate.Rate = 1
             DD_CurrExChngRate.Base = 1
@@ -846,12 +846,12 @@ Public Class MTIncomeWindow
             ' because that call checks it.
             DD_CurrExChngRate.IsReadOnly = QWMTIncomeDoc.StoredInDb AndAlso Not QWMTIncomeDoc.IsDraftOrDeleted
             If DiscountExists Then
-                InitialCostCol.Header = Resources.FCPrice
-                CostCol.Header = Resources.DiscountedFCPrice
+                InitialCostCol.Header = Core.Resources.FCPrice
+                CostCol.Header = BusinessObjects.Resources.Resources.DiscountedFCPrice
             Else
-                CostCol.Header = Resources.FCPrice
+                CostCol.Header = Core.Resources.FCPrice
             End If
-            SummaCol.Header = Resources.FCSumma
+            SummaCol.Header = Core.Resources.FCSumma
             DD_CurrCodeValueChanged()
         End If
 
@@ -1019,7 +1019,7 @@ Public Class MTIncomeWindow
             If CDec(e.OldValue) <> 0 OrElse DiscountUsedInList() Then
 
                 If QuataVik.Core.UI.MessageBox.Show(
-                String.Format(Resources.ComfirmDiscountChange), Resources.ProgramName,
+                String.Format(Core.Resources.ComfirmDiscountChange), BusinessObjects.Resources.Resources.ProgramName,
                 MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
 
                     CalculateDiscount(CDec(e.NewValue))
@@ -1110,7 +1110,7 @@ Public Class MTIncomeWindow
 
         Dim GenerateVAT As Boolean = DD_VATType.Code.Inlist("1", "2")
 
-        Dim MTIncomeRowAddDialog As MTIncomeRowAddEditDialog = New MTIncomeRowAddEditDialog(DialogWindowMode.Add, Me,
+        Dim MTIncomeRowAddDialog As MTIncomeRowAddEditDialog = New MTIncomeRowAddEditDialog(DialogWindowMode.NewMode, Me,
                                                                                 maxRowId, MTIncomesList, MTIncomeGrid,
                                                                                 IsMTIncomeDoc, GenerateVAT,
                                                                                 DiscountExists,
@@ -1141,7 +1141,7 @@ Public Class MTIncomeWindow
         If CurrentRow IsNot Nothing Then
             Dim GenerateVAT As Boolean = DD_VATType.Code.Inlist("1", "2")
 
-            Dim MTIncomeRowCopyDialog As MTIncomeRowAddEditDialog = New MTIncomeRowAddEditDialog(DialogWindowMode.Add, Me,
+            Dim MTIncomeRowCopyDialog As MTIncomeRowAddEditDialog = New MTIncomeRowAddEditDialog(DialogWindowMode.NewMode, Me,
                                                                                     maxRowId, MTIncomesList, MTIncomeGrid,
                                                                                     IsMTIncomeDoc, GenerateVAT,
                                                                                     DiscountExists,
@@ -1171,7 +1171,7 @@ Public Class MTIncomeWindow
             Dim GenerateVAT As Boolean = DD_VATType.Code.Inlist("1", "2")
 
             Dim MTIncomeRowEditDialog As MTIncomeRowAddEditDialog =
-                    New MTIncomeRowAddEditDialog(If(AllowEdit, DialogWindowMode.Edit, DialogWindowMode.View), Me, maxRowId, MTIncomesList, MTIncomeGrid, IsMTIncomeDoc, GenerateVAT,
+                    New MTIncomeRowAddEditDialog(If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode), Me, maxRowId, MTIncomesList, MTIncomeGrid, IsMTIncomeDoc, GenerateVAT,
                                                      DiscountExists, If(IsMTIncomeDoc, CE_DiscountPercent.Value, 0), ExpSyntAccQW, CurrentRow)
 
             ' In view mode the dialog is read-only. The grid and VAT are refreshed only after a
@@ -1360,7 +1360,7 @@ Public Class MTIncomeWindow
                 .Show(False, True)
             End With
         Else
-            QuataVik.Core.UI.MessageBox.Show(Resources.ForReportMustSaveDoc)
+            QuataVik.Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ForReportMustSaveDoc)
         End If
     End Sub
 
@@ -1399,7 +1399,7 @@ Public Class MTIncomeWindow
         BarButtonOperJournal = New BarButtonItem()
         If AllowJournalOperations Then
             With BarButtonOperJournal
-                .Content = If(IsMTIncomeDoc, Resources.MTOperations, Resources.QWOperations)
+                .Content = If(IsMTIncomeDoc, BusinessObjects.Resources.Resources.MTOperations, BusinessObjects.Resources.Resources.QWOperations)
                 .Glyph = Settings.GetImage("report_16.png")
                 .LargeGlyph = Settings.GetImage("report_32.png")
             End With
@@ -1430,7 +1430,7 @@ Public Class MTIncomeWindow
         If AllowCreateBasedOnDoc Then
             BarButtonCreateBasedOnDoc = New BarButtonItem()
             With BarButtonCreateBasedOnDoc
-                .Content = Resources.CreateBasedOnDoc
+                .Content = Core.Resources.CreateBasedOnDoc
                 ' Shortcut is Ctrl+Shift+Y.
                 .KeyGesture = New KeyGesture(Key.Y, CType(ModifierKeys.Control + ModifierKeys.Shift, ModifierKeys))
                 .Glyph = Settings.GetImage("doc_based_on_16.png")
@@ -1446,7 +1446,7 @@ Public Class MTIncomeWindow
         BarButtonJumpTo = New BarButtonItem()
         If Main.BOS.CSBase.AllowOperationOrView(1, 311) Then
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png")
             End With
@@ -1474,7 +1474,7 @@ Public Class MTIncomeWindow
             ' Follow-up documents need a saved document with no pending changes. If the user
             ' declines or saving fails, nothing is created.
             If Not QWMTIncomeDoc.StoredInDb OrElse IsChanged Then
-                If QuataVik.Core.UI.MessageBox.Show(Resources.ForActionMustSaveDoc, Common.CommonConst.ProgramName,
+                If QuataVik.Core.UI.MessageBox.Show(Core.Resources.ForActionMustSaveDoc, Common.CommonConst.ProgramName,
                                 MessageBoxButton.YesNo, MessageBoxImage.Question,
                                 MessageBoxResult.No) <> MessageBoxResult.Yes OrElse
                 Not SaveDocument(False) Then
@@ -1514,7 +1514,7 @@ Public Class MTIncomeWindow
                     End If
                 Next
 
-                NewDocumentsContextMenu.ToolTip = Resources.NewDocuments
+                NewDocumentsContextMenu.ToolTip = Core.Resources.NewDocuments
                 NewDocumentsContextMenu.PlacementTarget = Me
                 NewDocumentsContextMenu.Placement = PlacementMode.Center
                 NewDocumentsContextMenu.VerticalOffset = 0
@@ -1542,7 +1542,7 @@ Public Class MTIncomeWindow
                     End If
                 Next
 
-                NewDocumentsContextMenu.ToolTip = Resources.NewDocuments
+                NewDocumentsContextMenu.ToolTip = Core.Resources.NewDocuments
                 NewDocumentsContextMenu.PlacementTarget = Me
                 NewDocumentsContextMenu.Placement = PlacementMode.Center
                 NewDocumentsContextMenu.VerticalOffset = 0

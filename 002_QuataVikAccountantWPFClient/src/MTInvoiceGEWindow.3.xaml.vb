@@ -21,13 +21,13 @@ Partial Public Class MTInvoiceGEWindow
         ' opens.
         If Not DC_Date.DoValidate Then
             SetFocus(DC_Date, True)
-            Throw New ASException(Resources.ValidateEmptyDate)
+            Throw New ASException(Core.Resources.ValidateEmptyDate)
         End If
 
         ' VAT type codes 1 and 2 count as taxable; any other code passes False.
         Dim IsTaskHaveVAT As Boolean = DD_VATType.Code.Inlist("1", "2")
 
-        Dim frm As New MTQWSelectPartyWindow(DialogWindowMode.AddWithDialog, Me, DC_Date.EditValue, DD_Storage.Code, DD_CurrCode.Code, CE_DiscountPercent.Value, IsTaskHaveVAT, mUseDiscount, maxRowId, DD_VATType.Code, MTInvoicesList, MTInvoiceGrid, Nothing)
+        Dim frm As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue, DD_Storage.Code, DD_CurrCode.Code, CE_DiscountPercent.Value, IsTaskHaveVAT, mUseDiscount, maxRowId, DD_VATType.Code, MTInvoicesList, MTInvoiceGrid, Nothing)
         frm.ShowDialog()
         Dim RowCount As Integer = frm.AddedRows
         If RowCount <> 0 Then
@@ -45,14 +45,14 @@ Partial Public Class MTInvoiceGEWindow
         If Record IsNot Nothing Then
             If Not DC_Date.DoValidate Then
                 SetFocus(DC_Date, True)
-                Throw New ASException(Resources.ValidateEmptyDate)
+                Throw New ASException(Core.Resources.ValidateEmptyDate)
             End If
 
             Dim IsTaskHaveVAT As Boolean = DD_VATType.Code.Inlist("1", "2")
 
             ' The existing row is passed as the template while the dialog stays in add mode,
             ' so a new row is created.
-            Dim frm As New MTQWSelectPartyWindow(DialogWindowMode.AddWithDialog, Me, DC_Date.EditValue, DD_Storage.Code, DD_CurrCode.Code, CE_DiscountPercent.Value, IsTaskHaveVAT, mUseDiscount, maxRowId, DD_VATType.Code, MTInvoicesList, MTInvoiceGrid, Record)
+            Dim frm As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue, DD_Storage.Code, DD_CurrCode.Code, CE_DiscountPercent.Value, IsTaskHaveVAT, mUseDiscount, maxRowId, DD_VATType.Code, MTInvoicesList, MTInvoiceGrid, Record)
             frm.ShowDialog()
             Dim RowCount As Integer = frm.AddedRows
             If RowCount <> 0 Then
@@ -70,13 +70,13 @@ Partial Public Class MTInvoiceGEWindow
         If Record IsNot Nothing Then
             If Not DC_Date.DoValidate Then
                 SetFocus(DC_Date, True)
-                Throw New ASException(Resources.ValidateEmptyDate)
+                Throw New ASException(Core.Resources.ValidateEmptyDate)
             End If
 
             Dim IsTaskHaveVAT As Boolean = DD_VATType.Code.Inlist("1", "2")
 
             ' Without AllowEdit the dialog opens read-only.
-            Dim frm As New MTQWSelectPartyWindow(If(AllowEdit = True, DialogWindowMode.EditWithDialog, DialogWindowMode.ReadOnly), Me, DC_Date.EditValue, DD_Storage.Code, DD_CurrCode.Code, CE_DiscountPercent.Value, IsTaskHaveVAT, mUseDiscount, maxRowId, DD_VATType.Code, MTInvoicesList, MTInvoiceGrid, Record)
+            Dim frm As New MTQWSelectPartyWindow(If(AllowEdit = True, DialogWindowMode.EditMode, DialogWindowMode.ViewMode), Me, DC_Date.EditValue, DD_Storage.Code, DD_CurrCode.Code, CE_DiscountPercent.Value, IsTaskHaveVAT, mUseDiscount, maxRowId, DD_VATType.Code, MTInvoicesList, MTInvoiceGrid, Record)
             ' Result goes back to the grid through ByRef.
             Result = frm.ShowDialog
             ' The grid is refreshed and totals recomputed only for a confirmed edit; read-only
@@ -111,7 +111,7 @@ Partial Public Class MTInvoiceGEWindow
                     End If
                 ElseIf Record IsNot Nothing AndAlso Record.ItemType = "1" Then
                     If Not DC_Date.DoValidate Then
-                        Throw New ASException(Resources.ValidateEmptyDate)
+                        Throw New ASException(Core.Resources.ValidateEmptyDate)
                     End If
                     Dim dv As IDataView
                     ' The availability list uses mode 1 for national or blank currency and
@@ -179,13 +179,13 @@ Partial Public Class MTInvoiceGEWindow
                     Exit Sub
                 End If
                 If Not DC_Date.DoValidate Then
-                    Throw New ASException(Resources.ValidateEmptyDate)
+                    Throw New ASException(Core.Resources.ValidateEmptyDate)
                 End If
                 If String.IsNullOrWhiteSpace(Record.ItemCode) Then
-                    Throw New ASException(Resources.ValidateEmptyCode)
+                    Throw New ASException(Core.Resources.ValidateEmptyCode)
                 End If
                 If String.IsNullOrWhiteSpace(Record.Storage) Then
-                    Throw New ASException(Resources.ValidateEmptyStorage)
+                    Throw New ASException(Core.Resources.ValidateEmptyStorage)
                 End If
                 ' The mode argument is 2 for a document already stored and neither draft nor
                 ' deleted, otherwise 1.

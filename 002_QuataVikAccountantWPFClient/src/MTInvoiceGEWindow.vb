@@ -59,16 +59,16 @@ Partial Public Class MTInvoiceGEWindow
 
 		Dim DateAndNumGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
 
-		DC_Date = AddDateControl(DateAndNumGroup, Resources.DateWord, True, False, HorizontalAlignment.Left)
+		DC_Date = AddDateControl(DateAndNumGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
 		DC_Date.Margin = New Thickness(0, 0, 10, 0)
-		BE_DocNum = AddButtonEditControl(DateAndNumGroup, Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+		BE_DocNum = AddButtonEditControl(DateAndNumGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
 		BE_DocNum.AllowMagicButton = True
-		BE_DocNum.MagicToolTip = Resources.DocNextNumbers
+		BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
-		DD_Buyer = AddDropDownControl(Nothing, Resources.Buyer, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
+		DD_Buyer = AddDropDownControl(Nothing, Core.Resources.Buyer, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
 
 		'Shtrixkod
-		TE_BarCode = AddStringControl(Nothing, Resources.BarCode & " (F2)", False, 20, HorizontalAlignment.Stretch)
+		TE_BarCode = AddStringControl(Nothing, Core.Resources.BarCode & " (F2)", False, 20, HorizontalAlignment.Stretch)
 
 
 		Dim DocExtension As DocumentExtensionDefinition = Main.BOS.MetaDataInfo.GetDocumentExtensionDefinition("MTInvoice")
@@ -78,13 +78,13 @@ Partial Public Class MTInvoiceGEWindow
 
 		Tabs = AddTabControl(Nothing)
 		'Tab 1 - Основное
-		Dim GeneralTabGroup As LayoutGroup = AddTabedGroup(Tabs, Resources.General, "Tab_General")
+		Dim GeneralTabGroup As LayoutGroup = AddTabedGroup(Tabs, Core.Resources.General, "Tab_General")
 
-		DD_CurrCode = AddDropDownControl(GeneralTabGroup, Resources.Curr, True, New CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
-		DD_CurrExChngRate = AddExchangeRateControl(GeneralTabGroup, Resources.ExchangeRate, True, HorizontalAlignment.Left)
+		DD_CurrCode = AddDropDownControl(GeneralTabGroup, Core.Resources.Curr, True, New CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
+		DD_CurrExChngRate = AddExchangeRateControl(GeneralTabGroup, Core.Resources.ExchangeRate, True, HorizontalAlignment.Left)
 
-		TE_Contract = AddStringControl(GeneralTabGroup, Resources.Contract, False, 50, HorizontalAlignment.Left)
-		DC_ContractDate = AddDateControl(GeneralTabGroup, Resources.ContractDate, False, False, HorizontalAlignment.Left)
+		TE_Contract = AddStringControl(GeneralTabGroup, Core.Resources.Contract, False, 50, HorizontalAlignment.Left)
+		DC_ContractDate = AddDateControl(GeneralTabGroup, Core.Resources.ContractDate, False, False, HorizontalAlignment.Left)
 
 		DD_BuyerSyntAcc = AddDropDownControl(GeneralTabGroup, BusinessObjects.Resources.Resources.BuyerAcc, False, oChartOfAccDataView, False, HorizontalAlignment.Stretch)
 
@@ -104,24 +104,24 @@ Partial Public Class MTInvoiceGEWindow
 		Dim CommentList = (From row In Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList
 						   Select row.Caption
 						  )
-		CB_Comment = AddComboBoxControl(GeneralTabGroup, Resources.Comment, 255, False, CommentList, HorizontalAlignment.Stretch)
+		CB_Comment = AddComboBoxControl(GeneralTabGroup, Core.Resources.Comment, 255, False, CommentList, HorizontalAlignment.Stretch)
 
 
-		Dim ItemListTabGroup = AddTabedGroup(Tabs, Resources.ItemList, "Tab_Items_list")
+		Dim ItemListTabGroup = AddTabedGroup(Tabs, Core.Resources.ItemList, "Tab_Items_list")
 
 		' This must run right after the items tab is added, because it takes the last tab's
 		' index. With General and Items added, Count is 2 and the index is 1.
 		PriceListTabControlIndex = Tabs.Items.Count - 1
 
 		Dim KindPricesGroup As LayoutGroup = AddLayoutGroup(ItemListTabGroup, LayoutGroupView.Group, Orientation.Horizontal, "")
-		DD_VATType = AddDropDownControl(KindPricesGroup, Resources.AAH, True, New VATTypesDataView, False, HorizontalAlignment.Stretch)
+		DD_VATType = AddDropDownControl(KindPricesGroup, Core.Resources.AAH, True, New VATTypesDataView, False, HorizontalAlignment.Stretch)
 
-		CE_DiscountPercent = AddNumericControl(KindPricesGroup, Resources.DiscountPercent, False, 6, 2, True, True, HorizontalAlignment.Right)
+		CE_DiscountPercent = AddNumericControl(KindPricesGroup, Core.Resources.DiscountPercent, False, 6, 2, True, True, HorizontalAlignment.Right)
 
 
-		DD_Storage = AddDropDownControl(ItemListTabGroup, Resources.Storage, False, New StoragesDataView, False, HorizontalAlignment.Stretch)
+		DD_Storage = AddDropDownControl(ItemListTabGroup, Core.Resources.Storage, False, New StoragesDataView, False, HorizontalAlignment.Stretch)
 
-		MTInvoiceGrid = AddGrid(ItemListTabGroup, Resources.ItemList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
+		MTInvoiceGrid = AddGrid(ItemListTabGroup, Core.Resources.ItemList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
 
 		With MTInvoiceGrid
 			.IsRequired = True
@@ -129,39 +129,39 @@ Partial Public Class MTInvoiceGEWindow
 			.AllowMoveDown = True
 			MTInvoiceTableView = .View
 
-			.ToolTip = Resources.ItemList
+			.ToolTip = Core.Resources.ItemList
 
 			' The row type list is limited to goods rows.
-			ItemTypeCol = .AddDropDownColumn("ItemType", Resources.TypeWord, New InvoiceRowTypesDataView(InvoiceTypes.Invoice), False, False)
+			ItemTypeCol = .AddDropDownColumn("ItemType", Core.Resources.TypeWord, New InvoiceRowTypesDataView(InvoiceTypes.Invoice), False, False)
 			ItemTypeCol.Width = 55
 
-			StorageCol = .AddDropDownColumn("Storage", Resources.Storage, 3, False, DevExpress.Xpf.Editors.GlyphKind.Regular)
+			StorageCol = .AddDropDownColumn("Storage", Core.Resources.Storage, 3, False, DevExpress.Xpf.Editors.GlyphKind.Regular)
 
-			ItemCodeCol = .AddDropDownColumn("ItemCode", Resources.Code, New MaterialsDataView(False, True, False), True, True)
+			ItemCodeCol = .AddDropDownColumn("ItemCode", Core.Resources.Code, New MaterialsDataView(False, True, False), True, True)
 			ItemCodeCol.Width = 125
 
-			ItemNameCol = .AddStringColumn("ItemName", Resources.Name, 255, True)
+			ItemNameCol = .AddStringColumn("ItemName", Core.Resources.Name, 255, True)
 			ItemNameCol.Width = 225
 
-			UnitCol = .AddStringColumn("UnitBrief", Resources.Unit, 6, True)
+			UnitCol = .AddStringColumn("UnitBrief", Core.Resources.Unit, 6, True)
 
-			QuantityCol = .AddNumberColumn("Quantity", Resources.Quantity, 14, 4, False, True, True, False)
-			InitPriceCol = .AddNumberColumn("InitPrice", Resources.Price, 18, 4, False, False, True, False)
-			DiscountCol = .AddNumberColumn("Discount", Resources.DiscountPercent, 6, 2, True, False, True, False)
+			QuantityCol = .AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4, False, True, True, False)
+			InitPriceCol = .AddNumberColumn("InitPrice", Core.Resources.Price, 18, 4, False, False, True, False)
+			DiscountCol = .AddNumberColumn("Discount", Core.Resources.DiscountPercent, 6, 2, True, False, True, False)
 
-			PriceCol = .AddNumberColumn("Price", Resources.DiscountedPrice, 18, 4, False, False, True, False)
+			PriceCol = .AddNumberColumn("Price", Core.Resources.DiscountedPrice, 18, 4, False, False, True, False)
 
-			SummaCol = .AddNumberColumn("Summa", Resources.Summa, 16, 2, False, True, True, False)
+			SummaCol = .AddNumberColumn("Summa", Core.Resources.Summa, 16, 2, False, True, True, False)
 
 
-			VATCol = .AddBooleanColumn("VAT", Resources.OptionsVAT)
+			VATCol = .AddBooleanColumn("VAT", Core.Resources.OptionsVAT)
 			VATCol.Width = 45
 
 			ExpAccCol = .AddDropDownColumn("ExpenseSyntAcc", BusinessObjects.Resources.Resources.ExpAcc, 12, False, DevExpress.Xpf.Editors.GlyphKind.Regular)
 
 
 			.AddDropDownColumn(IncomeSyntAccName, BusinessObjects.Resources.Resources.EarnAcc, oChartOfAccDataView, False, False)
-			PartyCol = .AddDropDownColumn("PartyMethod", Resources.Party, 19, False, DevExpress.Xpf.Editors.GlyphKind.Search)
+			PartyCol = .AddDropDownColumn("PartyMethod", Core.Resources.Party, 19, False, DevExpress.Xpf.Editors.GlyphKind.Search)
 			' A party cannot be typed in. It can only be chosen through the search button.
 			DirectCast(PartyCol.EditSettings, ButtonEditSettings).IsTextEditable = False
 
@@ -169,11 +169,11 @@ Partial Public Class MTInvoiceGEWindow
 
 		MTInvoicesList = New BindingList(Of MTInvoiceSpecificationRow)
 
-		CE_VATSumma = AddNumericControl(ItemListTabGroup, Resources.SummaVAT, False, 16, 2, False, True, HorizontalAlignment.Right)
+		CE_VATSumma = AddNumericControl(ItemListTabGroup, Core.Resources.SummaVAT, False, 16, 2, False, True, HorizontalAlignment.Right)
 		' The VAT sum is shown but not typed in. The grid rows produce it.
 		CE_VATSumma.IsReadOnly = True
 
-		CE_TotalSumma = AddNumericControl(ItemListTabGroup, Resources.TotalSum, False, 16, 2, False, True, HorizontalAlignment.Right)
+		CE_TotalSumma = AddNumericControl(ItemListTabGroup, Core.Resources.TotalSum, False, 16, 2, False, True, HorizontalAlignment.Right)
 
 
 		' The VAT type is chosen by localization: code "1" for Russian and "2" for all others.
@@ -236,50 +236,50 @@ Partial Public Class MTInvoiceGEWindow
 
 
 		'Tab 3 - Поставщик
-		Dim SupplierTabGroup As LayoutGroup = AddTabedGroup(Tabs, Resources.Supplier, "Tab_Supplier")
+		Dim SupplierTabGroup As LayoutGroup = AddTabedGroup(Tabs, Core.Resources.Supplier, "Tab_Supplier")
 
-		TE_SupplierName = AddStringControl(SupplierTabGroup, Resources.Name, False, 100, HorizontalAlignment.Stretch)
+		TE_SupplierName = AddStringControl(SupplierTabGroup, Core.Resources.Name, False, 100, HorizontalAlignment.Stretch)
 		' The supplier name, legal address and tax code are read-only. The business address,
 		' account and officers stay editable.
 		TE_SupplierName.IsReadOnly = True
 
-		TE_SupplierLegalAddress = AddStringControl(SupplierTabGroup, Resources.LegalAddresses, False, 255, HorizontalAlignment.Stretch)
+		TE_SupplierLegalAddress = AddStringControl(SupplierTabGroup, Core.Resources.LegalAddresses, False, 255, HorizontalAlignment.Stretch)
 		TE_SupplierLegalAddress.IsReadOnly = True
 
-		DDC_SupplierBusinessAddress = AddDropDownCommentControl(SupplierTabGroup, Resources.BusinessAddresses, False, New StoragesDataView, 255, HorizontalAlignment.Stretch)
-		DD_SupplierSettlAcc = AddDropDownControl(SupplierTabGroup, Resources.SettlementAccount, False, New AccountInBanksDataView("", ""), False, HorizontalAlignment.Stretch)
+		DDC_SupplierBusinessAddress = AddDropDownCommentControl(SupplierTabGroup, Core.Resources.BusinessAddresses, False, New StoragesDataView, 255, HorizontalAlignment.Stretch)
+		DD_SupplierSettlAcc = AddDropDownControl(SupplierTabGroup, Core.Resources.SettlementAccount, False, New AccountInBanksDataView("", ""), False, HorizontalAlignment.Stretch)
 		DD_SupplierSettlAcc.CheckValue = False
-		TE_SupplierTaxCode = AddStringControl(SupplierTabGroup, Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
+		TE_SupplierTaxCode = AddStringControl(SupplierTabGroup, Core.Resources.OptionsTaxCode, False, 20, HorizontalAlignment.Stretch)
 		TE_SupplierTaxCode.IsReadOnly = True
 
 		Dim ManagerPositionsRows = Main.BOS.Data.GetManagerPositionsDataProviderInnerDir.Execute(Nothing)
 		Dim MajorPostValuesList = (From row In ManagerPositionsRows
 								   Select row.Caption
 								  )
-		CB_SupplierMngPost = AddComboBoxControl(SupplierTabGroup, Resources.ManagerPost, 50, False, MajorPostValuesList, HorizontalAlignment.Stretch)
+		CB_SupplierMngPost = AddComboBoxControl(SupplierTabGroup, Core.Resources.ManagerPost, 50, False, MajorPostValuesList, HorizontalAlignment.Stretch)
 
-		TE_SupplierMngName = AddStringControl(SupplierTabGroup, Resources.ManagerFIO, False, 50, HorizontalAlignment.Stretch)
+		TE_SupplierMngName = AddStringControl(SupplierTabGroup, Core.Resources.ManagerFIO, False, 50, HorizontalAlignment.Stretch)
 
 		Dim ChiefAccPositionsRows = Main.BOS.Data.GetChiefAccPositionsDataProviderInnerDir.Execute(Nothing)
 		Dim AccPostValuesList = (From row In ChiefAccPositionsRows
 								 Select row.Caption
 								)
-		CB_SupplierChiefAccPost = AddComboBoxControl(SupplierTabGroup, Resources.AccountantPost, 50, False, AccPostValuesList, HorizontalAlignment.Stretch)
+		CB_SupplierChiefAccPost = AddComboBoxControl(SupplierTabGroup, Core.Resources.AccountantPost, 50, False, AccPostValuesList, HorizontalAlignment.Stretch)
 
-		TE_SupplierChiefAccName = AddStringControl(SupplierTabGroup, Resources.ChAccFIO, False, 50, HorizontalAlignment.Stretch)
+		TE_SupplierChiefAccName = AddStringControl(SupplierTabGroup, Core.Resources.ChAccFIO, False, 50, HorizontalAlignment.Stretch)
 
 
 		'Tab 4 - Покупатель
-		Dim CustomerTabGroup As LayoutGroup = AddTabedGroup(Tabs, Resources.Buyer, "Tab_Customer")
+		Dim CustomerTabGroup As LayoutGroup = AddTabedGroup(Tabs, Core.Resources.Buyer, "Tab_Customer")
 
-		TE_BuyerName = AddStringControl(CustomerTabGroup, Resources.Name, False, 50, HorizontalAlignment.Stretch)
-		TE_BuyerLegalAddress = AddStringControl(CustomerTabGroup, Resources.LegalAddresses, False, 255, HorizontalAlignment.Stretch)
+		TE_BuyerName = AddStringControl(CustomerTabGroup, Core.Resources.Name, False, 50, HorizontalAlignment.Stretch)
+		TE_BuyerLegalAddress = AddStringControl(CustomerTabGroup, Core.Resources.LegalAddresses, False, 255, HorizontalAlignment.Stretch)
 
-		CB_BuyerBusinessAddress = AddComboBoxControl(CustomerTabGroup, Resources.BusinessAddresses, 255, False, Nothing, HorizontalAlignment.Stretch)
-		DD_BuyerSettlAcc = AddDropDownControl(CustomerTabGroup, Resources.SettlementAccount, False, New PartnerAccountsInBankDataView(-1), False, HorizontalAlignment.Stretch)
+		CB_BuyerBusinessAddress = AddComboBoxControl(CustomerTabGroup, Core.Resources.BusinessAddresses, 255, False, Nothing, HorizontalAlignment.Stretch)
+		DD_BuyerSettlAcc = AddDropDownControl(CustomerTabGroup, Core.Resources.SettlementAccount, False, New PartnerAccountsInBankDataView(-1), False, HorizontalAlignment.Stretch)
 		DD_BuyerSettlAcc.CheckValue = False
 
-		TE_BuyerTaxCode = AddButtonEditControl(CustomerTabGroup, Resources.OptionsTaxCode, False, 20, 1, HorizontalAlignment.Left)
+		TE_BuyerTaxCode = AddButtonEditControl(CustomerTabGroup, Core.Resources.OptionsTaxCode, False, 20, 1, HorizontalAlignment.Left)
 		TE_BuyerTaxCode.AllowMagicButton = True
 		TE_BuyerTaxCode.MagicToolTip = ResourcesGE.GetNameFromTIN
 		' The tax code is trimmed on every change, so stray spaces do not reach the TIN
@@ -289,11 +289,11 @@ Partial Public Class MTInvoiceGEWindow
 		CEC_BuyerForeign = AddBooleanControl(CustomerTabGroup, BusinessObjects.Resources.Resources.ForeignPartner, HorizontalAlignment.Left, False)
 
 		' The buyer post lists reuse the position captions loaded for the supplier tab.
-		CB_BuyerMngPost = AddComboBoxControl(CustomerTabGroup, Resources.ManagerPost, 50, False, MajorPostValuesList, HorizontalAlignment.Stretch)
-		TE_BuyerMngName = AddStringControl(CustomerTabGroup, Resources.ManagerFIO, False, 50, HorizontalAlignment.Stretch)
+		CB_BuyerMngPost = AddComboBoxControl(CustomerTabGroup, Core.Resources.ManagerPost, 50, False, MajorPostValuesList, HorizontalAlignment.Stretch)
+		TE_BuyerMngName = AddStringControl(CustomerTabGroup, Core.Resources.ManagerFIO, False, 50, HorizontalAlignment.Stretch)
 
-		CB_BuyerChiefAccPost = AddComboBoxControl(CustomerTabGroup, Resources.AccountantPost, 50, False, AccPostValuesList, HorizontalAlignment.Stretch)
-		TE_BuyerChiefAccName = AddStringControl(CustomerTabGroup, Resources.ChAccFIO, False, 50, HorizontalAlignment.Stretch)
+		CB_BuyerChiefAccPost = AddComboBoxControl(CustomerTabGroup, Core.Resources.AccountantPost, 50, False, AccPostValuesList, HorizontalAlignment.Stretch)
+		TE_BuyerChiefAccName = AddStringControl(CustomerTabGroup, Core.Resources.ChAccFIO, False, 50, HorizontalAlignment.Stretch)
 
 
 		'TRANSACTIONS

@@ -326,7 +326,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Dim lVAT = False
         If DD_VATType.Code = "1" Then lVAT = True
         Dim DiscountPercent As Decimal = CE_DiscountPercent.Value
-        Dim MTQWSelectPartyForm As New MTQWSelectPartyWindow(DialogWindowMode.AddRow, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, Nothing)
+        Dim MTQWSelectPartyForm As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, Nothing)
         MTQWSelectPartyForm.ShowDialog()
         Dim addedRows As Integer = MTQWSelectPartyForm.AddedRows
         ' A non-zero count converts to True, so nothing is refreshed when the dialog added no
@@ -354,7 +354,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             Dim lVAT = False
             If DD_VATType.Code = "1" Then lVAT = True
             Dim DiscountPercent As Decimal = CE_DiscountPercent.Value
-            Dim MTQWSelectPartyForm As New MTQWSelectPartyWindow(DialogWindowMode.AddRow, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, sourceRow)
+            Dim MTQWSelectPartyForm As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, sourceRow)
             MTQWSelectPartyForm.ShowDialog()
             Dim addedRows As Integer = MTQWSelectPartyForm.AddedRows
             If addedRows Then
@@ -378,9 +378,9 @@ Partial Public Class MTInvoiceRetailGEWindow
             Dim MTQSelectPartyForm As MTQWSelectPartyWindow
             ' When editing is not allowed, the same dialog opens in DelRow mode.
             If allowEdit = True Then
-                MTQSelectPartyForm = New MTQWSelectPartyWindow(DialogWindowMode.EditRow, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, sourceRow)
+                MTQSelectPartyForm = New MTQWSelectPartyWindow(DialogWindowMode.EditMode, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, sourceRow)
             Else
-                MTQSelectPartyForm = New MTQWSelectPartyWindow(DialogWindowMode.DelRow, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, sourceRow)
+                MTQSelectPartyForm = New MTQWSelectPartyWindow(DialogWindowMode.DeleteMode, Me, DC_Date.EditValue.Value, DD_Storage.Code, DiscountPercent, lVAT, mUseDiscount, maxRowId, MTInvoicesRetailList, MTInvoiceRetailGrid, sourceRow)
             End If
             Result = MTQSelectPartyForm.ShowDialog().Value
             ' The grid and totals are refreshed only in edit mode with a True result. The DelRow

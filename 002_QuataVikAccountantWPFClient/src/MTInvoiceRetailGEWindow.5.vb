@@ -36,7 +36,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 ElseIf CurrentRow.ItemType = GoodsItemType.Material Then
                     ' Stock availability depends on the document date. A failure here is
                     ' reported through the handler at the end of the method.
-                    If Not DC_Date.DoValidate Then Throw New ASException(Resources.ValidateEmptyDate)
+                    If Not DC_Date.DoValidate Then Throw New ASException(Core.Resources.ValidateEmptyDate)
                     Dim DV As IDataView = New MTAvailabilityListDataView(DC_Date.EditValue.Value, CurrentRow.Storage, "2", BOS.NCC)
                     Dim MB = New ModalBrowser(DV, False)
                     MB.LookUpValue = e.value
@@ -84,10 +84,10 @@ Partial Public Class MTInvoiceRetailGEWindow
                 ' Batches apply only to materials.
                 If CurrentRow.ItemType = GoodsItemType.OtherService Then Exit Sub
 
-                If Not DC_Date.DoValidate Then Throw New ASException(Resources.ValidateEmptyDate)
+                If Not DC_Date.DoValidate Then Throw New ASException(Core.Resources.ValidateEmptyDate)
                 ' Choosing a batch needs item code, storage and date.
-                If String.IsNullOrWhiteSpace(CurrentRow.ItemCode) Then Throw New ASException(Resources.ValidateEmptyCode)
-                If String.IsNullOrWhiteSpace(CurrentRow.Storage) Then Throw New ASException(Resources.ValidateEmptyStorage)
+                If String.IsNullOrWhiteSpace(CurrentRow.ItemCode) Then Throw New ASException(Core.Resources.ValidateEmptyCode)
+                If String.IsNullOrWhiteSpace(CurrentRow.Storage) Then Throw New ASException(Core.Resources.ValidateEmptyStorage)
                 ' The last argument is 2 for a document stored in the database that is neither
                 ' draft nor deleted, otherwise 1.
                 Dim SPW As New MTSelectPartyWindow(CurrentRow.Storage, DC_Date.EditValue.Value, CurrentRow.ItemCode, CurrentRow.ExpenseMethod, CurrentRow.UnitBrief, CurrentRow.Quantity, CurrentRow.RowID, CShort(IIf(Doc.StoredInDb AndAlso Not Doc.IsDraftOrDeleted, 2, 1)))

@@ -614,7 +614,7 @@ Public Class MTMoveGEWindow
         ' The dialog adds rows straight into MTMoveList, numbering them from maxRowId, and reports
         ' only how many it added. maxRowId is advanced by that count so later rows do not reuse
         ' those ids.
-        Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.Add, Me, Me.DC_Date.EditValue.Value, Me.DD_StorageExpense.Code, Me.DD_PrintWithSellingPrices.Code, Me.maxRowId, Me.MTMoveList, Me.MTMoveGrid, Nothing)
+        Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, Me.DC_Date.EditValue.Value, Me.DD_StorageExpense.Code, Me.DD_PrintWithSellingPrices.Code, Me.maxRowId, Me.MTMoveList, Me.MTMoveGrid, Nothing)
         dlg.ShowDialog()
         Dim addedRowsCount As Integer = dlg.AddedRows
         If addedRowsCount <> 0 Then
@@ -637,7 +637,7 @@ Public Class MTMoveGEWindow
 
             ' Same as adding with the dialog, but the dialog starts from the original row.
             ' maxRowId moves by the number of rows actually added.
-            Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.Add, Me, Me.DC_Date.EditValue.Value, Me.DD_StorageExpense.Code, Me.DD_PrintWithSellingPrices.Code, Me.maxRowId, Me.MTMoveList, Me.MTMoveGrid, original)
+            Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, Me.DC_Date.EditValue.Value, Me.DD_StorageExpense.Code, Me.DD_PrintWithSellingPrices.Code, Me.maxRowId, Me.MTMoveList, Me.MTMoveGrid, original)
             dlg.ShowDialog()
             Dim addedRowsCount As Integer = dlg.AddedRows
             If addedRowsCount <> 0 Then
@@ -661,7 +661,7 @@ Public Class MTMoveGEWindow
 
             ' AllowEdit picks Edit or View mode. The dialog outcome goes back to the grid through
             ' the ByRef Result, and the grid is refreshed only after a confirmed edit.
-            Dim dlg As New MTQWSelectPartyWindow(If(AllowEdit, DialogWindowMode.Edit, DialogWindowMode.View), Me, Me.DC_Date.EditValue.Value, Me.DD_StorageExpense.Code, Me.DD_PrintWithSellingPrices.Code, Me.maxRowId, Me.MTMoveList, Me.MTMoveGrid, MTMoveRow)
+            Dim dlg As New MTQWSelectPartyWindow(If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode), Me, Me.DC_Date.EditValue.Value, Me.DD_StorageExpense.Code, Me.DD_PrintWithSellingPrices.Code, Me.maxRowId, Me.MTMoveList, Me.MTMoveGrid, MTMoveRow)
             Result = dlg.ShowDialog().Value
             If AllowEdit Then
                 If Result Then

@@ -55,7 +55,7 @@ Public Class MTOverheadExpWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.DocMTOverheadExpenses
+            Return Core.Resources.DocMTOverheadExpenses
         End Get
     End Property
 
@@ -83,14 +83,14 @@ Public Class MTOverheadExpWindow
         Dim ChartOfAccountsDataView As New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, "", "", False, True)
         ' Construct Common Fields
         Dim LayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Horizontal, "")
-        DC_Date = AddDateControl(LayoutGroup, Resources.DateWord, True, False, HorizontalAlignment.Left)
+        DC_Date = AddDateControl(LayoutGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(LayoutGroup, Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(LayoutGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         Dim BaseDocsDataView As New Reports.DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
         BaseDocsDataView.DocState = DocumentStates.DraftOrProcessedState
-        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Resources.BaseDoc, True, BaseDocsDataView, 50, HorizontalAlignment.Stretch)
+        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Core.Resources.BaseDoc, True, BaseDocsDataView, 50, HorizontalAlignment.Stretch)
         DDC_BaseDocument.ShowClearButton = True
         DDC_BaseDocument.ShowSearchButton = True
         DDC_BaseDocument.IsTextEditable = False
@@ -99,12 +99,12 @@ Public Class MTOverheadExpWindow
         Dim TabControl = AddTabControl(Nothing)
 
         ' Construct General Tab
-        Dim GeneralTab As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(TabControl, Resources.General, "Tab_General")
+        Dim GeneralTab As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(TabControl, Core.Resources.General, "Tab_General")
 
         ' Construct Operation Fields
-        DD_CurrCode = AddDropDownControl(GeneralTab, Resources.Curr, True, New Core.UI.Directories.CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
-        DD_CurrExChngRate = AddExchangeRateControl(GeneralTab, Resources.ExchangeRate, True, HorizontalAlignment.Left)
-        DD_SupplierCode = AddDropDownControl(GeneralTab, Resources.Supplier, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
+        DD_CurrCode = AddDropDownControl(GeneralTab, Core.Resources.Curr, True, New Core.UI.Directories.CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
+        DD_CurrExChngRate = AddExchangeRateControl(GeneralTab, Core.Resources.ExchangeRate, True, HorizontalAlignment.Left)
+        DD_SupplierCode = AddDropDownControl(GeneralTab, Core.Resources.Supplier, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
         DD_SupplierSyntAcc = AddDropDownControl(GeneralTab, BusinessObjects.Resources.Resources.MatakararAccount, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
         DD_PrePaymentSyntAcc = AddDropDownControl(GeneralTab, BusinessObjects.Resources.Resources.GivedPrePayment, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
         DD_VATSyntAcc = AddDropDownControl(GeneralTab, BusinessObjects.Resources.Resources.VATAcc, False, ChartOfAccountsDataView, False, HorizontalAlignment.Stretch)
@@ -118,9 +118,9 @@ Public Class MTOverheadExpWindow
         End If
         LayoutGroup = AddLayoutGroup(GeneralTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Horizontal, "")
         TE_InvoiceNumber = AddStringControl(LayoutGroup, BusinessObjects.Resources.Resources.InvoiceNumber, False, 20, HorizontalAlignment.Left)
-        DC_InvoiceDate = AddDateControl(LayoutGroup, Resources.DateShort, False, False, HorizontalAlignment.Left)
+        DC_InvoiceDate = AddDateControl(LayoutGroup, Core.Resources.DateShort, False, False, HorizontalAlignment.Left)
         Dim CommCodes = Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList()
-        CB_Comment = AddComboBoxControl(GeneralTab, Resources.Comment, 255, False,
+        CB_Comment = AddComboBoxControl(GeneralTab, Core.Resources.Comment, 255, False,
                                        (From row In CommCodes
                                         Select row.Caption), HorizontalAlignment.Stretch)
         Dim MTIncomeTypesDataView = New DirectoriesInner.MTIncomeTypesDataView(DirectoriesInner.ReceivedTypeCaption.OverheadExpType, False)
@@ -131,18 +131,18 @@ Public Class MTOverheadExpWindow
         Dim OverheadExpGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(LayoutGroup, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Vertical, "")
         Dim OverheadDistGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(LayoutGroup, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Vertical, "")
         OverheadDistGroup.HorizontalAlignment = HorizontalAlignment.Left
-        DD_OverheadExpType = AddDropDownControl(OverheadExpGroup, Resources.OverheadExpType, True, MTIncomeTypesDataView, False, HorizontalAlignment.Left)
+        DD_OverheadExpType = AddDropDownControl(OverheadExpGroup, Core.Resources.OverheadExpType, True, MTIncomeTypesDataView, False, HorizontalAlignment.Left)
         DD_OverheadExpType.MinWidth = 300
-        DD_VATType = AddDropDownControl(OverheadExpGroup, Resources.AAH, True, New DirectoriesInner.VATShortTypesDataView(False), False, HorizontalAlignment.Left)
+        DD_VATType = AddDropDownControl(OverheadExpGroup, Core.Resources.AAH, True, New DirectoriesInner.VATShortTypesDataView(False), False, HorizontalAlignment.Left)
         CEC_IncludeVATInCost = AddBooleanControl(OverheadExpGroup, BusinessObjects.Resources.Resources.IncludeVATInCost, HorizontalAlignment.Left, False)
-        DD_Storage = AddDropDownControl(OverheadExpGroup, Resources.Storage, False, New Directories.StoragesDataView, False, HorizontalAlignment.Left)
+        DD_Storage = AddDropDownControl(OverheadExpGroup, Core.Resources.Storage, False, New Directories.StoragesDataView, False, HorizontalAlignment.Left)
         ' The storage always comes from the base receipt.
         DD_Storage.IsReadOnly = True
         DD_DistrType = AddDropDownControl(OverheadDistGroup, BusinessObjects.Resources.Resources.DistributionType, True, New DirectoriesInner.MTOverheadExpDistributionTypesDataView, False, HorizontalAlignment.Left)
-        DD_DistrSumBy = AddDropDownControl(OverheadDistGroup, Resources.DistributionBase, True, New DirectoriesInner.MTRvlDistributionBasesDataView(True), False, HorizontalAlignment.Left)
-        CE_Summ = AddNumericControl(OverheadDistGroup, Resources.Summa, True, 16, 2, False, True, HorizontalAlignment.Left)
+        DD_DistrSumBy = AddDropDownControl(OverheadDistGroup, Core.Resources.DistributionBase, True, New DirectoriesInner.MTRvlDistributionBasesDataView(True), False, HorizontalAlignment.Left)
+        CE_Summ = AddNumericControl(OverheadDistGroup, Core.Resources.Summa, True, 16, 2, False, True, HorizontalAlignment.Left)
 
-        CHK_AllowMTListEdit = AddBooleanControl(SpecificationTab, Resources.AllowListEdit, HorizontalAlignment.Left, False)
+        CHK_AllowMTListEdit = AddBooleanControl(SpecificationTab, Core.Resources.AllowListEdit, HorizontalAlignment.Left, False)
         MTOverheadExpGrid = AddGrid(SpecificationTab, BusinessObjects.Resources.Resources.MTLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
         With MTOverheadExpGrid
             MTOverheadExpTableView = .View
@@ -157,15 +157,15 @@ Public Class MTOverheadExpWindow
             IncludeCol.Width = 20
             IncludeCol.AllowEditing = DefaultBoolean.False
             IncludeCol.AllowSorting = DefaultBoolean.True
-            Dim MTCodeCol As DocumentGridColumn = .AddDropDownColumn("MTCode", Resources.Code, New Directories.MaterialsDataView(False, True, True), True, False)
+            Dim MTCodeCol As DocumentGridColumn = .AddDropDownColumn("MTCode", Core.Resources.Code, New Directories.MaterialsDataView(False, True, True), True, False)
             MTCodeCol.Width = 125
             MTCodeCol.AllowEditing = DefaultBoolean.False
-            Dim MTNameCol As DocumentGridColumn = .AddStringColumn("MTName", Resources.Name, 200, True)
+            Dim MTNameCol As DocumentGridColumn = .AddStringColumn("MTName", Core.Resources.Name, 200, True)
             MTNameCol.AllowEditing = DefaultBoolean.False
             MTNameCol.Width = 225
-            .AddStringColumn("UnitBrief", Resources.Unit, 6, True).AllowEditing = DefaultBoolean.False
-            .AddNumberColumn("Quantity", Resources.Quantity, 14, 4, False, False, True, False).AllowEditing = DefaultBoolean.False
-            CoeffCol = .AddNumberColumn("Coeff", Resources.OverHeadExpCoeff, 8, 4, False, False, True, False)
+            .AddStringColumn("UnitBrief", Core.Resources.Unit, 6, True).AllowEditing = DefaultBoolean.False
+            .AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4, False, False, True, False).AllowEditing = DefaultBoolean.False
+            CoeffCol = .AddNumberColumn("Coeff", Core.Resources.OverHeadExpCoeff, 8, 4, False, False, True, False)
             CoeffCol.AllowEditing = DefaultBoolean.False
             CoeffCol.Visible = False
             CoeffCol.ShowInColumnChooser = False
@@ -176,10 +176,10 @@ Public Class MTOverheadExpWindow
             ' The grid's account column follows the ShowPartIdentAccounts parameter, unlike
             ' the header account fields.
             ChartOfAccountsDataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, ChartOfAccountsPartnerIdentType.NonPartner), "", "", False, True)
-            .AddDropDownColumn("SyntAcc", Resources.Account, ChartOfAccountsDataView, False, False).AllowEditing = DefaultBoolean.False
+            .AddDropDownColumn("SyntAcc", Core.Resources.Account, ChartOfAccountsDataView, False, False).AllowEditing = DefaultBoolean.False
             MTOverheadExpsList = New BindingList(Of MTOverheadExp.MTOverheadExpSpecificationRow)
         End With
-        CE_SummVAT = AddNumericControl(SpecificationTab, Resources.SummaVAT, False, 16, 2, False, True, HorizontalAlignment.Right)
+        CE_SummVAT = AddNumericControl(SpecificationTab, Core.Resources.SummaVAT, False, 16, 2, False, True, HorizontalAlignment.Right)
 
         ' Setting the default VAT type runs its change handler, which sets the VAT field and
         ' checkbox states.
@@ -491,7 +491,7 @@ Public Class MTOverheadExpWindow
     Private Sub DD_CurrCode_EditValueChanged(ByVal sender As System.Object, ByVal e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles DD_CurrCode.EditValueChanged
         If String.IsNullOrWhiteSpace(DD_CurrCode.Code) OrElse DD_CurrCode.Code = Main.BOS.NCC OrElse Not DD_CurrCode.DoValidate Then
             DD_CurrExChngRate.IsReadOnly = True
-            ControlCaption(CE_Summ) = Resources.Summa
+            ControlCaption(CE_Summ) = Core.Resources.Summa
             DD_CurrExChngRate.Rate = 1
             DD_CurrExChngRate.Base = 1
         Else
@@ -978,7 +978,7 @@ Public Class MTOverheadExpWindow
         If Main.BOS.CSBase.AllowOperationOrView(1, 193, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem
             With BarButtonCreateBasedOnDoc
-                .Content = Resources.CreateBasedOnDoc
+                .Content = Core.Resources.CreateBasedOnDoc
                 .KeyGesture = New KeyGesture(Key.Y, ModifierKeys.Control Or ModifierKeys.Shift)
                 .Glyph = Settings.GetImage("doc_based_on_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_based_on_32.png", False, "")
@@ -995,7 +995,7 @@ Public Class MTOverheadExpWindow
         BarButtonJumpTo = New BarButtonItem
         If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
             End With
@@ -1021,7 +1021,7 @@ Public Class MTOverheadExpWindow
             If Not Doc.StoredInDb OrElse IsChanged Then
                 ' New documents are built from the saved document. If the user declines or the
                 ' save fails, nothing is created.
-                If Core.UI.MessageBox.Show(Resources.ForActionMustSaveDoc, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) <> MessageBoxResult.Yes OrElse Not SaveDocument(False) Then
+                If Core.UI.MessageBox.Show(Core.Resources.ForActionMustSaveDoc, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) <> MessageBoxResult.Yes OrElse Not SaveDocument(False) Then
                     Exit Sub
                 End If
             End If
@@ -1041,7 +1041,7 @@ Public Class MTOverheadExpWindow
                 End If
             Next
 
-            MenuDoc.ToolTip = Resources.NewDocuments
+            MenuDoc.ToolTip = Core.Resources.NewDocuments
 
             MenuDoc.PlacementTarget = Me
             MenuDoc.Placement = Controls.Primitives.PlacementMode.Center

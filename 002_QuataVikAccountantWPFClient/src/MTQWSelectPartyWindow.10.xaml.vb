@@ -21,7 +21,7 @@ Partial Public Class MTQWSelectPartyWindow
   ''' mMTInvoiceSourceRow and leaves MTListCount as passed.
   ''' </summary>
   Private Sub InnerSaveForIncoice(ByRef MTInvoiceRow As MTInvoiceRetail.MTInvoiceSpecificationRow, ByRef MTListCount As Integer)
-    If mMode = DialogWindowMode.NewObject Then
+    If mMode = DialogWindowMode.NewMode Then
       If (mDocType = DocumentType.MTInvoiceDoc) Then
         MTInvoiceRow = New MTInvoiceRetail.MTInvoiceSpecificationRow(mMTInvoiceDoc)
       ElseIf (mDocType = DocumentType.MTInvoiceRetailDoc) Then
@@ -88,7 +88,7 @@ Partial Public Class MTQWSelectPartyWindow
 
       If .ItemType = "1" Then
         ' Only materials get a batch method. An unset checkbox counts as automatic selection.
-        .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault(), Resources.PartySelected, Resources.AutoSelection)
+        .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault(), Core.Resources.PartySelected, Core.Resources.AutoSelection)
       Else
         .PartyMethod = ""
       End If
@@ -105,7 +105,7 @@ Partial Public Class MTQWSelectPartyWindow
 #Region " Переміщення запасів "
 
   Private Sub InnerSaveForMTMove(ByRef MTMoveRow As MTMove.MTMoveSpecificationRow, ByRef MTListCount As Integer)
-    If mMode = DialogWindowMode.NewObject Then
+    If mMode = DialogWindowMode.NewMode Then
       MTMoveRow = New MTMove.MTMoveSpecificationRow(mMTMoveDoc)
       mMTMoveList.Add(MTMoveRow)
       MTListCount = mMTMoveList.Count - 1
@@ -126,7 +126,7 @@ Partial Public Class MTQWSelectPartyWindow
       .UnitBrief = TE_Unit.Text
       .Quantity = CE_Quantity.Value
       .IncomeSyntAcc = DD_IncSyntAcc.Code
-      .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault(), Resources.PartySelected, Resources.AutoSelection)
+      .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault(), Core.Resources.PartySelected, Core.Resources.AutoSelection)
       .RowID = mRowID
     End With
 

@@ -40,7 +40,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         AddedRows = 0
 
-        IsAllowAddRowAndNotViewMode = mMTDocGrid.AllowAdd AndAlso mMode <> DialogWindowMode.View
+        IsAllowAddRowAndNotViewMode = mMTDocGrid.AllowAdd AndAlso mMode <> DialogWindowMode.ViewMode
         IsDocTypeInvoiceOrRetail = mDocType.Inlist(DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc)
         IsDocTypeMtRetToSup = mDocType = DocumentType.MTSaleRetToSup
         IsDocTypeQW = mDocType.Inlist(DocumentType.QWAct, DocumentType.QWAssign)
@@ -154,7 +154,7 @@ Partial Public Class MTQWSelectPartyWindow
             ' non-draft documents always get the plain materials directory, even for QW types.
             ' Only the remaining cases get an availability list filtered by document date and
             ' source.
-            If IsDocTypeInvoiceOrRetail OrElse mMode = DialogWindowMode.View OrElse IsStoreInDbAndAlsoNotIsDraft Then
+            If IsDocTypeInvoiceOrRetail OrElse mMode = DialogWindowMode.ViewMode OrElse IsStoreInDbAndAlsoNotIsDraft Then
                 .DataView = New Directories.MaterialsDataView(False, True, False)
             ElseIf IsDocTypeQW Then
                 .DataView = New QWAvailabilityListDataView(mDocDate, mFADep, mEmployee)
@@ -384,11 +384,11 @@ Partial Public Class MTQWSelectPartyWindow
 
         ' View leaves only Cancel visible. Edit hides only Next. Add, Copy and Delete keep all
         ' three buttons.
-        If mMode = DialogWindowMode.View Then
+        If mMode = DialogWindowMode.ViewMode Then
             NextButton.Visibility = Visibility.Collapsed
             OkButton.Visibility = Visibility.Collapsed
             SetReadOnly()
-        ElseIf mMode = DialogWindowMode.Edit Then
+        ElseIf mMode = DialogWindowMode.EditMode Then
             NextButton.Visibility = Visibility.Collapsed
             ' In edit mode a stored non-draft document also gets a locked lot grid.
             If IsStoreInDbAndAlsoNotIsDraft Then SetPartiesGridReadOnly(True)
@@ -433,13 +433,13 @@ Partial Public Class MTQWSelectPartyWindow
         Result += " [" & DateExtension.FormatDDMMYY(mDocDate) & "]"
 
         Select Case mMode
-            Case DialogWindowMode.Add, DialogWindowMode.Copy
+            Case DialogWindowMode.NewMode, DialogWindowMode.NewMode
                 Result += QuataVik.Core.Resources.CaptionNew
-            Case DialogWindowMode.Edit
+            Case DialogWindowMode.EditMode
                 Result += QuataVik.Core.Resources.CaptionEdit
-            Case DialogWindowMode.View
+            Case DialogWindowMode.ViewMode
                 Result += QuataVik.Core.Resources.CaptionView
-            Case DialogWindowMode.Delete
+            Case DialogWindowMode.DeleteMode
                 Result += QuataVik.Core.Resources.CaptionDelete
         End Select
 

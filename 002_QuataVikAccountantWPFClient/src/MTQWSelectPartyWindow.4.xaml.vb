@@ -46,7 +46,7 @@ Partial Public Class MTQWSelectPartyWindow
                 Case DocumentType.MTExpenseDoc
                     Dim QWSourceRow As MTExpense.MTExpenseSpecificationRow = mMTExpenseSourceRow
                     ' A copy takes mMaxRowId as its row id and leaves mOldItemCode unset.
-                    If mMode = DialogWindowMode.Copy Then
+                    If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
                     Else
                         mRowID = QWSourceRow.RowId
@@ -60,8 +60,8 @@ Partial Public Class MTQWSelectPartyWindow
                     ' while the row is still editable: not in view mode, and not a row stored
                     ' in the database outside a draft. Fix cuts toward zero, so 2.75 becomes
                     ' 2.
-                    If (mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
-                        MessageBox.Show(String.Format(Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                    If (mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
+                        MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                         CE_Quantity.Value = Fix(CE_Quantity.Value)
                     End If
                     ' The mask gets 14 and 4 for fractional units and 9 and 0 for whole-number
@@ -70,7 +70,7 @@ Partial Public Class MTQWSelectPartyWindow
                     partyMethod = QWSourceRow.PartyMethod
                     ' A copy does not reuse the source row's manual lot choice, so
                     ' PartySelected becomes AutoSelection.
-                    If mMode = DialogWindowMode.Copy AndAlso partyMethod = Core.Resources.PartySelected Then
+                    If mMode = DialogWindowMode.NewMode AndAlso partyMethod = Core.Resources.PartySelected Then
                         partyMethod = Core.Resources.AutoSelection
                     End If
                     ExpMethod = QWSourceRow.ExpenseMethod
@@ -81,7 +81,7 @@ Partial Public Class MTQWSelectPartyWindow
 
                 Case DocumentType.Expense
                     Dim QWSourceRow As QWExploit.QWExploitSpecificationRow = mQWExploitSourceRow
-                    If mMode = DialogWindowMode.Copy Then
+                    If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
                     Else
                         mRowID = QWSourceRow.RowID
@@ -91,14 +91,14 @@ Partial Public Class MTQWSelectPartyWindow
                     TE_ItemName.Text = QWSourceRow.MTName
                     TE_Unit.Text = QWSourceRow.UnitBrief
                     CE_Quantity.Value = QWSourceRow.Quantity
-                    If (mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
-                        MessageBox.Show(String.Format(Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                    If (mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
+                        MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                         CE_Quantity.Value = Fix(CE_Quantity.Value)
                     End If
                     CE_Quantity.Mask = GetCurrencyFormat(CShort(If(QWSourceRow.UnitFraction, 14, 9)), CShort(If(QWSourceRow.UnitFraction, 4, 0)))
                     DD_ExpSyntAcc.Code = QWSourceRow.ExpenseSyntAcc
                     partyMethod = QWSourceRow.PartyMethod
-                    If mMode = DialogWindowMode.Copy AndAlso partyMethod = Core.Resources.PartySelected Then
+                    If mMode = DialogWindowMode.NewMode AndAlso partyMethod = Core.Resources.PartySelected Then
                         partyMethod = Core.Resources.AutoSelection
                     End If
                     ExpMethod = QWSourceRow.ExpenseMethod
@@ -106,7 +106,7 @@ Partial Public Class MTQWSelectPartyWindow
 
                 Case DocumentType.AssMaterial
                     Dim QWSourceRow As MTComplectation.MTComplectationSpecificationRow = mMTComplectationSourceRow
-                    If mMode = DialogWindowMode.Copy Then
+                    If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
                     Else
                         mRowID = QWSourceRow.RowID
@@ -122,10 +122,10 @@ Partial Public Class MTQWSelectPartyWindow
                     If (DD_ItemType.Code <> CStr(1)) Then
                         CE_Summa.Value = QWSourceRow.Summa
                     End If
-                    If (mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
+                    If (mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
                         ' Type "1" uses the material message; other types use the service
                         ' message.
-                        MessageBox.Show(String.Format(If(DD_ItemType.Code = CStr(1), Resources.MTQntUnitHavntFractionalPart, Resources.ServiceQntUnitHavntFractionalPart), QWSourceRow.ItemCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                        MessageBox.Show(String.Format(If(DD_ItemType.Code = CStr(1), BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, BusinessObjects.Resources.Resources.ServiceQntUnitHavntFractionalPart), QWSourceRow.ItemCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                         CE_Quantity.Value = Fix(CE_Quantity.Value)
 
                         ' For item type "2" with a nonzero sum, truncating the quantity also
@@ -141,7 +141,7 @@ Partial Public Class MTQWSelectPartyWindow
                     partyMethod = QWSourceRow.PartyMethod
                     ' For assembly, only item type "1" is switched, matching the lot section
                     ' below.
-                    If mMode = DialogWindowMode.Copy AndAlso itemPartType = CStr(1) AndAlso partyMethod = Core.Resources.PartySelected Then
+                    If mMode = DialogWindowMode.NewMode AndAlso itemPartType = CStr(1) AndAlso partyMethod = Core.Resources.PartySelected Then
                         partyMethod = Core.Resources.AutoSelection
                     End If
                     ExpMethod = QWSourceRow.ExpenseMethod
@@ -150,7 +150,7 @@ Partial Public Class MTQWSelectPartyWindow
                 Case DocumentType.QWMoveDoc
 
                     Dim QWSourceRow As QWMove.QWMoveSpecificationRow = mQWMoveSourceRow
-                    If mMode = DialogWindowMode.Copy Then
+                    If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
                     Else
                         mRowID = QWSourceRow.RowID
@@ -160,13 +160,13 @@ Partial Public Class MTQWSelectPartyWindow
                     TE_ItemName.Text = QWSourceRow.MTName
                     TE_Unit.Text = QWSourceRow.UnitBrief
                     CE_Quantity.Value = QWSourceRow.Quantity
-                    If (mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
-                        MessageBox.Show(String.Format(Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                    If (mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
+                        MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                         CE_Quantity.Value = Fix(CE_Quantity.Value)
                     End If
                     CE_Quantity.Mask = GetCurrencyFormat(CShort(If(QWSourceRow.UnitFraction, 14, 9)), CShort(If(QWSourceRow.UnitFraction, 4, 0)))
                     partyMethod = QWSourceRow.PartyMethod
-                    If mMode = DialogWindowMode.Copy AndAlso partyMethod = Core.Resources.PartySelected Then
+                    If mMode = DialogWindowMode.NewMode AndAlso partyMethod = Core.Resources.PartySelected Then
                         partyMethod = Core.Resources.AutoSelection
                     End If
                     ExpMethod = QWSourceRow.ExpenseMethod
@@ -174,7 +174,7 @@ Partial Public Class MTQWSelectPartyWindow
 
                 Case DocumentType.QWOffDoc
                     Dim QWSourceRow As QWOff.QWOffSpecificationRow = mQWOffSourceRow
-                    If mMode = DialogWindowMode.Copy Then
+                    If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
                     Else
                         mRowID = QWSourceRow.RowID
@@ -184,14 +184,14 @@ Partial Public Class MTQWSelectPartyWindow
                     TE_ItemName.Text = QWSourceRow.MTName
                     TE_Unit.Text = QWSourceRow.UnitBrief
                     CE_Quantity.Value = QWSourceRow.Quantity
-                    If (mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
+                    If (mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not QWSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
 
-                        MessageBox.Show(String.Format(Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                        MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, QWSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                         CE_Quantity.Value = Fix(CE_Quantity.Value)
                     End If
                     CE_Quantity.Mask = GetCurrencyFormat(CShort(If(QWSourceRow.UnitFraction, 14, 9)), CShort(If(QWSourceRow.UnitFraction, 4, 0)))
                     partyMethod = QWSourceRow.PartyMethod
-                    If mMode = DialogWindowMode.Copy AndAlso partyMethod = Core.Resources.PartySelected Then
+                    If mMode = DialogWindowMode.NewMode AndAlso partyMethod = Core.Resources.PartySelected Then
                         partyMethod = Core.Resources.AutoSelection
                     End If
                     ExpMethod = QWSourceRow.ExpenseMethod
@@ -199,7 +199,7 @@ Partial Public Class MTQWSelectPartyWindow
 
                 Case DocumentType.MTReturnToSupplierDoc
                     Dim mtSourceRow As MTReturnToSupplierGE.MTRetToSupSpecificationRow = mMTRetToSupSourceRow
-                    If mMode = DialogWindowMode.Copy Then
+                    If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
                     Else
                         mRowID = mtSourceRow.RowID
@@ -214,14 +214,14 @@ Partial Public Class MTQWSelectPartyWindow
                     CE_Summa.Value = mtSourceRow.Summa
                     CE_Quantity.Value = mtSourceRow.Quantity
                     If mIsEnableVAT Then CHK_VAT.IsChecked = mtSourceRow.VAT
-                    If (mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not mtSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
+                    If (mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not mtSourceRow.UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value)) Then
 
-                        MessageBox.Show(String.Format(Resources.MTQntUnitHavntFractionalPart, mtSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                        MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, mtSourceRow.MTCode), CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                         CE_Quantity.Value = Fix(CE_Quantity.Value)
                     End If
                     CE_Quantity.Mask = GetCurrencyFormat(CShort(If(mtSourceRow.UnitFraction, 14, 9)), CShort(If(mtSourceRow.UnitFraction, 4, 0)))
                     partyMethod = mtSourceRow.PartyMethod
-                    If mMode = DialogWindowMode.Copy AndAlso partyMethod = Core.Resources.PartySelected Then
+                    If mMode = DialogWindowMode.NewMode AndAlso partyMethod = Core.Resources.PartySelected Then
                         partyMethod = Core.Resources.AutoSelection
                     End If
                     ExpMethod = mtSourceRow.ExpenseMethod
@@ -238,7 +238,7 @@ Partial Public Class MTQWSelectPartyWindow
                 ' Rows stored in the database and not a draft, or viewed with manual
                 ' selection, show the lots recorded for this row as they are, with no stock
                 ' check.
-                If IsStoreInDbAndAlsoNotIsDraft OrElse (mMode = DialogWindowMode.View AndAlso CHK_Party.IsChecked) Then
+                If IsStoreInDbAndAlsoNotIsDraft OrElse (mMode = DialogWindowMode.ViewMode AndAlso CHK_Party.IsChecked) Then
                     MTCodeSelectedPartiesList = mMTExpDocSelectedPartiesList.FindAll(AddressOf FindGridRowInList)
                     If MTCodeSelectedPartiesList Is Nothing Then MTCodeSelectedPartiesList = New List(Of MTEngine.PartyRow)
                     PartiesGrid.ItemsSource = MTCodeSelectedPartiesList
@@ -252,7 +252,7 @@ Partial Public Class MTQWSelectPartyWindow
                         ' Automatic selection: when the lots cannot cover the quantity and the
                         ' form is not view-only, warn and cut the quantity to what is
                         ' available.
-                        If Not CanDivideByParties(CE_Quantity.Value) AndAlso mMode <> DialogWindowMode.View Then
+                        If Not CanDivideByParties(CE_Quantity.Value) AndAlso mMode <> DialogWindowMode.ViewMode Then
 
                             ' This is the first total summary of available quantity across all
                             ' lots. The message shows available minus requested, for example 7
@@ -262,12 +262,12 @@ Partial Public Class MTQWSelectPartyWindow
                             ' other documents name the storage.
                             If IsDocTypeQW Then
 
-                                MessageBox.Show(String.Format(Resources.QWEngineInvalidNegativeQTY, expQty - CE_Quantity.Value,
+                                MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.QWEngineInvalidNegativeQTY, expQty - CE_Quantity.Value,
                                                 String.Format("{0},  {1}", mFADep, mEmployee),
                                                 DD_ItemCode.Code, mDocDate),
                                                 CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Warning)
                             Else
-                                MessageBox.Show(String.Format(Resources.MTEgineInavidNegativeQTY, expQty - CE_Quantity.Value,
+                                MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTEgineInavidNegativeQTY, expQty - CE_Quantity.Value,
                                                 DD_Storage.Code, DD_ItemCode.Code, mDocDate),
                                                 CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Warning)
                             End If
@@ -322,12 +322,12 @@ Partial Public Class MTQWSelectPartyWindow
                             If CE_Quantity.Value <> expQty Then
                                 If IsDocTypeQW Then
 
-                                    MessageBox.Show(String.Format(Resources.QWEngineInvalidNegativeQTY, expQty - CE_Quantity.Value,
+                                    MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.QWEngineInvalidNegativeQTY, expQty - CE_Quantity.Value,
                                                     String.Format("{0},  {1}", mFADep, mEmployee),
                                                     DD_ItemCode.Code, mDocDate),
                                                     CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Warning)
                                 Else
-                                    MessageBox.Show(String.Format(Resources.MTEgineInavidNegativeQTY, expQty - CE_Quantity.Value,
+                                    MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTEgineInavidNegativeQTY, expQty - CE_Quantity.Value,
                                                                                 DD_Storage.Code, DD_ItemCode.Code, mDocDate),
                                                                                 CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Warning)
                                 End If
@@ -387,7 +387,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         ' Runs after both branches above: a copied expense row without an expense account
         ' takes the department's expense account.
-        If mMode = DialogWindowMode.Copy AndAlso mDocType = DocumentType.Expense AndAlso String.IsNullOrWhiteSpace(DD_ExpSyntAcc.Code) Then
+        If mMode = DialogWindowMode.NewMode AndAlso mDocType = DocumentType.Expense AndAlso String.IsNullOrWhiteSpace(DD_ExpSyntAcc.Code) Then
             DD_ExpSyntAcc.Code = mDepartmentExpenseAcc
         End If
 

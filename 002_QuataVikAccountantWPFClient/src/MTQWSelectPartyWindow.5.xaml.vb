@@ -31,7 +31,7 @@ Partial Public Class MTQWSelectPartyWindow
         With mMTInvoiceSourceRow
             ' A new row takes mMaxRowId. Existing rows keep their RowID, and the old item code
             ' is remembered.
-            If mMode = DialogWindowMode.Add Then
+            If mMode = DialogWindowMode.NewMode Then
                 mRowID = mMaxRowId
             Else
                 mRowID = .RowID
@@ -54,7 +54,7 @@ Partial Public Class MTQWSelectPartyWindow
                 ' A unit without fractions cannot hold a fractional quantity. The value is
                 ' truncated toward zero, so 2.75 becomes 2. View mode and rows stored outside
                 ' a draft are left untouched.
-                If mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not .UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value) Then 'AC-3278
+                If mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not .UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value) Then 'AC-3278
                     Core.UI.MessageBox.Show(String.Format(If(DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Material), BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, BusinessObjects.Resources.Resources.ServiceQntUnitHavntFractionalPart), .ItemCode), BusinessObjects.Common.CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                     CE_Quantity.Value = Fix(CE_Quantity.Value)
                 End If
@@ -73,7 +73,7 @@ Partial Public Class MTQWSelectPartyWindow
             PartyMethod = .PartyMethod
             ' A new material row never starts as PartySelected. It falls back to
             ' AutoSelection.
-            If mMode = DialogWindowMode.Add AndAlso ItemType = CStr(BusinessObjects.MTItemType.Material) AndAlso PartyMethod = Core.Resources.PartySelected Then
+            If mMode = DialogWindowMode.NewMode AndAlso ItemType = CStr(BusinessObjects.MTItemType.Material) AndAlso PartyMethod = Core.Resources.PartySelected Then
                 PartyMethod = Core.Resources.AutoSelection
             End If
             If mIsEnableVAT Then CHK_VAT.IsChecked = .VAT
@@ -86,7 +86,7 @@ Partial Public Class MTQWSelectPartyWindow
 
     Private Sub InnerLoadForMTMove(ByRef PartyMethod As String)
         With mMTMoveSourceRow
-            If mMode = DialogWindowMode.Add Then
+            If mMode = DialogWindowMode.NewMode Then
                 mRowID = mMaxRowId
             Else
                 mRowID = .RowID
@@ -97,7 +97,7 @@ Partial Public Class MTQWSelectPartyWindow
             TE_ItemName.Text = .MTName
             TE_Unit.Text = .UnitBrief
             CE_Quantity.Value = .Quantity
-            If mMode <> DialogWindowMode.View AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not .UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value) Then 'AC-3278
+            If mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not .UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value) Then 'AC-3278
                 Core.UI.MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, .MTCode), BusinessObjects.Common.CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                 CE_Quantity.Value = Fix(CE_Quantity.Value)
             End If
@@ -106,7 +106,7 @@ Partial Public Class MTQWSelectPartyWindow
             DD_IncSyntAcc.Code = .IncomeSyntAcc
             PartyMethod = .PartyMethod
             ' For moves, every new row leaves PartySelected, whatever the item type.
-            If mMode = DialogWindowMode.Add AndAlso PartyMethod = Core.Resources.PartySelected Then
+            If mMode = DialogWindowMode.NewMode AndAlso PartyMethod = Core.Resources.PartySelected Then
                 PartyMethod = Core.Resources.AutoSelection
             End If
             ExpMethod = .ExpenseMethod
@@ -144,18 +144,18 @@ Partial Public Class MTQWSelectPartyWindow
             If IsDocTypeInvoiceOrRetail AndAlso DD_ItemType.Code <> CStr(BusinessObjects.MTItemType.Material) Then
                 ' For non-material sale rows, the expense account is also locked once the row
                 ' is stored outside a draft.
-                DD_ExpSyntAcc.IsReadOnly = mMode = DialogWindowMode.View OrElse IsStoreInDbAndAlsoNotIsDraft
+                DD_ExpSyntAcc.IsReadOnly = mMode = DialogWindowMode.ViewMode OrElse IsStoreInDbAndAlsoNotIsDraft
             Else
-                DD_ExpSyntAcc.IsReadOnly = mMode = DialogWindowMode.View
+                DD_ExpSyntAcc.IsReadOnly = mMode = DialogWindowMode.ViewMode
             End If
         End If
 
         If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.InternalOffsetting Then
-            DD_IncSyntAcc.IsReadOnly = mMode = DialogWindowMode.View
+            DD_IncSyntAcc.IsReadOnly = mMode = DialogWindowMode.ViewMode
         End If
         If mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
             ' In fixed-asset documents, a material row never has an editable income account.
-            DD_IncSyntAcc.IsReadOnly = DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Material) OrElse mMode = DialogWindowMode.View
+            DD_IncSyntAcc.IsReadOnly = DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Material) OrElse mMode = DialogWindowMode.ViewMode
             CE_Summa.IsReadOnly = True
         End If
 
@@ -324,11 +324,11 @@ Partial Public Class MTQWSelectPartyWindow
                 Exit Sub
             ElseIf e.Key = Key.Enter AndAlso Keyboard.Modifiers = ModifierKeys.Control Then
                 e.Handled = True
-                If mMode = DialogWindowMode.View Then
+                If mMode = DialogWindowMode.ViewMode Then
                     Me.DialogResult = True
-                ElseIf mMode = DialogWindowMode.Edit Then
+                ElseIf mMode = DialogWindowMode.EditMode Then
                     OkButton_Click(sender, e)
-                ElseIf mMode = DialogWindowMode.Add Then
+                ElseIf mMode = DialogWindowMode.NewMode Then
                     NextButton_Click(sender, e)
                 End If
             End If
@@ -384,14 +384,14 @@ Partial Public Class MTQWSelectPartyWindow
                     TE_ItemName.IsReadOnly = True
                     ' A material's name and unit are filled from the item. They are disabled
                     ' except in view mode.
-                    TE_ItemName.IsEnabled = mMode = DialogWindowMode.View
+                    TE_ItemName.IsEnabled = mMode = DialogWindowMode.ViewMode
                 Else
                     TE_ItemName.IsReadOnly = False
                     TE_ItemName.IsEnabled = True
                 End If
                 TE_Unit.IsReadOnly = True
                 TE_Unit.IsRequired = True
-                TE_Unit.IsEnabled = mMode = DialogWindowMode.View
+                TE_Unit.IsEnabled = mMode = DialogWindowMode.ViewMode
             End If
             TE_Unit.DoValidate()
         End If

@@ -156,7 +156,7 @@ Partial Class MTQWSelectPartyWindow
             If CHK_Party.IsChecked.GetValueOrDefault() Then ' Если партия выбрана вручную
                 ' Manual lot quantities stay read-only for a document stored in the database
                 ' that is not a draft, and in view mode.
-                ExpQuantityCol.AllowEditing = If(IsStoreInDbAndAlsoNotIsDraft OrElse mMode = DialogWindowMode.View, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
+                ExpQuantityCol.AllowEditing = If(IsStoreInDbAndAlsoNotIsDraft OrElse mMode = DialogWindowMode.ViewMode, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)
                 LI_CHK_Party.Label = QuataVik.Core.Resources.PartySelected
                 If IsEditableMode Then
                     PartiesTableView.Grid.CurrentColumn = ExpQuantityCol

@@ -147,9 +147,9 @@ Partial Public Class MTQWSelectPartyWindow
                         ' only if it is another row and the code differs from mOldItemCode, so
                         ' saving an edited row with its old code never warns, even when other rows
                         ' share that code.
-                        If (row.RowId <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
+                        If (row.RowId <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
                             ' Yes is the default button, so pressing Enter keeps the duplicate.
-                            If MessageBox.Show(String.Format(Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
+                            If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                                 DD_ItemCode.InnerCodeEdit.Focus()
                                 Return False
                             Else
@@ -171,8 +171,8 @@ Partial Public Class MTQWSelectPartyWindow
 
                 For Each row As QWExploit.QWExploitSpecificationRow In qwExploitList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
-                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
-                            If MessageBox.Show(String.Format(Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
+                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
+                            If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                                 DD_ItemCode.InnerCodeEdit.Focus()
                                 Return False
                             Else
@@ -188,14 +188,14 @@ Partial Public Class MTQWSelectPartyWindow
                     ' Complectation rows match on both code and item type, so the same code under
                     ' a different item type is not a duplicate.
                     If RTrim(DD_ItemCode.Code) = RTrim(row.ItemCode) AndAlso row.ItemType = DD_ItemType.Code Then
-                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
+                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
                             Dim msg As String
                             ' The message depends on the item type: code "1" gets the MT text and
                             ' any other code gets the service text.
                             If DD_ItemType.Code = "1" Then
-                                msg = Resources.MTCodeRepeatedInList
+                                msg = BusinessObjects.Resources.Resources.MTCodeRepeatedInList
                             Else
-                                msg = Resources.ServCodeRepeatedInList
+                                msg = BusinessObjects.Resources.Resources.ServCodeRepeatedInList
                             End If
 
                             If MessageBox.Show(String.Format(msg, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
@@ -212,8 +212,8 @@ Partial Public Class MTQWSelectPartyWindow
 
                 For Each row As QWMove.QWMoveSpecificationRow In mQWMoveList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
-                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
-                            If MessageBox.Show(String.Format(Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
+                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
+                            If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                                 DD_ItemCode.InnerCodeEdit.Focus()
                                 Return False
                             Else
@@ -226,8 +226,8 @@ Partial Public Class MTQWSelectPartyWindow
 
                 For Each row As QWOff.QWOffSpecificationRow In mQWOffList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
-                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
-                            If MessageBox.Show(String.Format(Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
+                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
+                            If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                                 DD_ItemCode.InnerCodeEdit.Focus()
                                 Return False
                             Else
@@ -247,8 +247,8 @@ Partial Public Class MTQWSelectPartyWindow
 
                 For Each row As MTReturnToSupplierGE.MTRetToSupSpecificationRow In mMTRetToSupList
                     If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
-                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
-                            If MessageBox.Show(String.Format(Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
+                        If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
+                            If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                                 DD_ItemCode.InnerCodeEdit.Focus()
                                 Return False
                             Else
@@ -286,17 +286,17 @@ Partial Public Class MTQWSelectPartyWindow
 
         For Each row As MTInvoiceRetail.MTInvoiceSpecificationRow In mMTInvoicesList
             If RTrim(DD_ItemCode.Code) = RTrim(row.ItemCode) AndAlso row.ItemType = DD_ItemType.Code Then
-                If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
+                If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
 
                     Dim msg As String
                     ' The message depends on the item type: "1" uses the MT text, "2" the service
                     ' text, and any other code the inventory-number text.
                     If DD_ItemType.Code = CStr(1) Then
-                        msg = Resources.MTCodeRepeatedInList
+                        msg = BusinessObjects.Resources.Resources.MTCodeRepeatedInList
                     ElseIf DD_ItemType.Code = CStr(2) Then
-                        msg = Resources.ServCodeRepeatedInList
+                        msg = BusinessObjects.Resources.Resources.ServCodeRepeatedInList
                     Else
-                        msg = Resources.InvNumCodeRepeatedInList
+                        msg = BusinessObjects.Resources.Resources.InvNumCodeRepeatedInList
 
                     End If
                     If MessageBox.Show(String.Format(msg, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
@@ -320,8 +320,8 @@ Partial Public Class MTQWSelectPartyWindow
 
         For Each row As MTMove.MTMoveSpecificationRow In mMTMoveList
             If RTrim(DD_ItemCode.Code) = RTrim(row.MTCode) Then
-                If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.dwmEdit AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.dwmNew Then
-                    If MessageBox.Show(String.Format(Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
+                If (row.RowID <> mRowID AndAlso mMode = DialogWindowMode.EditMode AndAlso RTrim(DD_ItemCode.Code) <> RTrim(mOldItemCode)) OrElse mMode = DialogWindowMode.NewMode Then
+                    If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, DD_ItemCode.Code), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                         DD_ItemCode.InnerCodeEdit.Focus()
                         Return False
                     Else

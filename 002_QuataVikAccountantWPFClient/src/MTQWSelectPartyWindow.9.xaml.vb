@@ -37,7 +37,7 @@ Partial Public Class MTQWSelectPartyWindow
                 With MTInvoiceSpecification
                     ' Lots are rewritten on Add, or on Edit when IsStoreInDbAndAlsoNotIsDraft is
                     ' false. Otherwise the row keeps its lots unchanged.
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         ' Only item type "1" carries lots. In the kit branch below, "1" is the one
                         ' loaded as a Material.
                         If .ItemType = CStr(1) Then
@@ -70,7 +70,7 @@ Partial Public Class MTQWSelectPartyWindow
                         End If
                         ' A row edited into a non-lot type loses its lots in the document list
                         ' only. The working list is left as it is.
-                        If mMode = DialogWindowMode.Edit AndAlso .ItemType <> CStr(1) Then
+                        If mMode = DialogWindowMode.EditMode AndAlso .ItemType <> CStr(1) Then
                             If IsDocTypeInvoice Then
                                 DirectCast(mMTInvoiceDoc, MTInvoiceRetail).MTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                             Else
@@ -83,7 +83,7 @@ Partial Public Class MTQWSelectPartyWindow
                 Dim MTRetToSupSpecification As MTReturnToSupplierGE.MTRetToSupSpecificationRow
                 ' Add creates a new row and records its index for the grid. Edit writes into the
                 ' row the dialog was opened for.
-                If mMode = DialogWindowMode.Add Then
+                If mMode = DialogWindowMode.NewMode Then
                     MTRetToSupSpecification = New MTReturnToSupplierGE.MTRetToSupSpecificationRow(mMTRetToSupDoc)
                     mMTRetToSupList.Add(MTRetToSupSpecification)
                     MTExpenseSpecIndex = mMTRetToSupList.Count - 1
@@ -117,9 +117,9 @@ Partial Public Class MTQWSelectPartyWindow
                     ' For supplier returns the sum is the entered value. It is not summed from the
                     ' chosen lots as in the other branches.
                     .Summa = CE_Summa.Value
-                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Resources.PartySelected, Resources.AutoSelection)
+                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Core.Resources.PartySelected, Core.Resources.AutoSelection)
                     .RowID = mRowID
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         mMTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                         ' The document list is emptied here even when the checkbox is off. After
                         ' the rebuild it matches the working list exactly.
@@ -136,7 +136,7 @@ Partial Public Class MTQWSelectPartyWindow
                 End With
             Case DocumentType.Expense
                 Dim MTExpenseSpecification As QuataVik.Accountant.BusinessObjects.MTExpense.MTExpenseSpecificationRow
-                If mMode = DialogWindowMode.Add Then
+                If mMode = DialogWindowMode.NewMode Then
                     MTExpenseSpecification = New Accountant.BusinessObjects.MTExpense.MTExpenseSpecificationRow(mMTExpenseDoc)
                     mMTExpenseList.Add(MTExpenseSpecification)
                     MTExpenseSpecIndex = mMTExpenseList.Count - 1
@@ -155,9 +155,9 @@ Partial Public Class MTQWSelectPartyWindow
                     .MTName = TE_ItemName.Text
                     .UnitBrief = TE_Unit.Text
                     .Quantity = CE_Quantity.Value
-                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Resources.PartySelected, Resources.AutoSelection)
+                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Core.Resources.PartySelected, Core.Resources.AutoSelection)
                     .RowId = mRowID
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         mMTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                         ' The sum starts at 0, so a row with automatic lot selection gets Summa =
                         ' 0.
@@ -190,7 +190,7 @@ Partial Public Class MTQWSelectPartyWindow
                 ' helper.
                 InnerSaveForMTMove(MTMoveSpecification, MTExpenseSpecIndex)
                 With MTMoveSpecification
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         mMTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                         Dim AllSumma As Decimal = 0
                         If CHK_Party.IsChecked.GetValueOrDefault Then
@@ -210,7 +210,7 @@ Partial Public Class MTQWSelectPartyWindow
                 End With
             Case DocumentType.QWExploitDoc
                 Dim MTQWExploiteSpecification As QuataVik.Accountant.BusinessObjects.QWExploit.QWExploitSpecificationRow
-                If mMode = DialogWindowMode.Add Then
+                If mMode = DialogWindowMode.NewMode Then
                     MTQWExploiteSpecification = New Accountant.BusinessObjects.QWExploit.QWExploitSpecificationRow(qwExploitDoc)
                     qwExploitList.Add(MTQWExploiteSpecification)
                     MTExpenseSpecIndex = qwExploitList.Count - 1
@@ -230,9 +230,9 @@ Partial Public Class MTQWSelectPartyWindow
                     .UnitBrief = TE_Unit.Text
                     .Quantity = CE_Quantity.Value
                     .ExpenseSyntAcc = DD_ExpSyntAcc.Code
-                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Resources.PartySelected, Resources.AutoSelection)
+                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Core.Resources.PartySelected, Core.Resources.AutoSelection)
                     .RowID = mRowID
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         mMTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                         Dim AllSumma As Decimal = 0
                         If CHK_Party.IsChecked.GetValueOrDefault Then
@@ -252,7 +252,7 @@ Partial Public Class MTQWSelectPartyWindow
                 End With
             Case DocumentType.MTComplectationDoc
                 Dim RowSpecification As QuataVik.Accountant.BusinessObjects.MTComplectation.MTComplectationSpecificationRow
-                If mMode = DialogWindowMode.Add Then
+                If mMode = DialogWindowMode.NewMode Then
                     RowSpecification = New Accountant.BusinessObjects.MTComplectation.MTComplectationSpecificationRow(mtComplectationDoc)
                     mtComplectationList.Add(RowSpecification)
                     MTExpenseSpecIndex = mtComplectationList.Count - 1
@@ -291,14 +291,14 @@ Partial Public Class MTQWSelectPartyWindow
                     If .ItemType = CStr(1) Then
                         .Summa = 0D
                         .SyntAcc = ""
-                        .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Resources.PartySelected, Resources.AutoSelection)
+                        .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Core.Resources.PartySelected, Core.Resources.AutoSelection)
                     Else
                         .Summa = CE_Summa.Value
                         .SyntAcc = DD_IncSyntAcc.Code
                         .PartyMethod = ""
                     End If
                     .RowID = mRowID
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         If .ItemType = CStr(1) Then
                             mMTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                             Dim AllSumma As Decimal = 0
@@ -318,14 +318,14 @@ Partial Public Class MTQWSelectPartyWindow
                         End If
                         ' Switching an edited row from material to service removes its lots from
                         ' the document list.
-                        If mMode = DialogWindowMode.Edit AndAlso .ItemType <> CStr(1) Then
+                        If mMode = DialogWindowMode.EditMode AndAlso .ItemType <> CStr(1) Then
                             mtComplectationDoc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                         End If
                     End If
                 End With
             Case DocumentType.QWMoveDoc
                 Dim QWMoveSpecification As QuataVik.Accountant.BusinessObjects.QWMove.QWMoveSpecificationRow
-                If mMode = DialogWindowMode.Add Then
+                If mMode = DialogWindowMode.NewMode Then
                     QWMoveSpecification = New Accountant.BusinessObjects.QWMove.QWMoveSpecificationRow(mQWMoveDoc)
                     mQWMoveList.Add(QWMoveSpecification)
                     MTExpenseSpecIndex = mQWMoveList.Count - 1
@@ -345,9 +345,9 @@ Partial Public Class MTQWSelectPartyWindow
                     .UnitBrief = TE_Unit.Text
                     .Quantity = CE_Quantity.Value
 
-                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Resources.PartySelected, Resources.AutoSelection)
+                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Core.Resources.PartySelected, Core.Resources.AutoSelection)
                     .RowID = mRowID
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         mMTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                         Dim AllSumma As Decimal = 0
                         If CHK_Party.IsChecked.GetValueOrDefault Then
@@ -369,7 +369,7 @@ Partial Public Class MTQWSelectPartyWindow
                 End With
             Case DocumentType.QWOffDoc
                 Dim QWOffSpecification As QuataVik.Accountant.BusinessObjects.QWOff.QWOffSpecificationRow
-                If mMode = DialogWindowMode.Add Then
+                If mMode = DialogWindowMode.NewMode Then
                     QWOffSpecification = New Accountant.BusinessObjects.QWOff.QWOffSpecificationRow(mQWOffDoc)
                     mQWOffList.Add(QWOffSpecification)
                     MTExpenseSpecIndex = mQWOffList.Count - 1
@@ -389,9 +389,9 @@ Partial Public Class MTQWSelectPartyWindow
                     .UnitBrief = TE_Unit.Text
                     .Quantity = CE_Quantity.Value
 
-                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Resources.PartySelected, Resources.AutoSelection)
+                    .PartyMethod = If(CHK_Party.IsChecked.GetValueOrDefault, Core.Resources.PartySelected, Core.Resources.AutoSelection)
                     .RowID = mRowID
-                    If mMode <> DialogWindowMode.Edit OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
+                    If mMode <> DialogWindowMode.EditMode OrElse Not IsStoreInDbAndAlsoNotIsDraft Then
                         mMTExpDocSelectedPartiesList.RemoveAll(AddressOf FindGridRowInList)
                         Dim AllSumma As Decimal = 0
                         If CHK_Party.IsChecked.GetValueOrDefault Then
@@ -415,7 +415,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         ' Row counters and grid insertion happen only on Add. An edited row is already in the
         ' grid.
-        If mMode = DialogWindowMode.Add Then
+        If mMode = DialogWindowMode.NewMode Then
             Dim GridAddRowEventArgs As New DocumentGridAddingRowEventArgs(mMTDocGrid)
             mMaxRowId += 1
             AddedRows += 1

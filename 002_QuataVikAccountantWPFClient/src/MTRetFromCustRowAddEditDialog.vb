@@ -161,7 +161,7 @@ Public Class MTRetFromCustRowAddEditDialog
             With _sourceRow
                 ' A row copied in Add mode gets the next free id, not the id of the row it was
                 ' copied from.
-                _rowId = If(Mode = DialogWindowMode.Add, _maxRowId, .RowID)
+                _rowId = If(Mode = DialogWindowMode.NewMode, _maxRowId, .RowID)
                 ' Item type is set first because its change handler clears every field except
                 ' storage. Setting it later would wipe the quantities and prices loaded below.
                 DD_ItemType.Code = .ItemType
@@ -196,9 +196,9 @@ Public Class MTRetFromCustRowAddEditDialog
                 DD_ExpSyntAcc.Code = .ExpenseSyntAcc
                 DD_IncSyntAcc.Code = .IncomeSyntAcc
 
-                If Mode = DialogWindowMode.View Then
+                If Mode = DialogWindowMode.ViewMode Then
                     SetReadOnly()
-                ElseIf Mode = DialogWindowMode.Edit Then
+                ElseIf Mode = DialogWindowMode.EditMode Then
                     ' A saved document that is neither a draft nor deleted keeps its amounts
                     ' fixed. Only the expense and income accounts can still be changed.
                     If _storedInDbAndNotDraft Then
@@ -213,14 +213,14 @@ Public Class MTRetFromCustRowAddEditDialog
                     End If
                 End If
             End With
-        ElseIf Mode = DialogWindowMode.Add Then
+        ElseIf Mode = DialogWindowMode.NewMode Then
             _rowId = _maxRowId
             ' This runs the item type handler, which does not check the editable flag, so the
             ' storage and account defaults are applied.
             DD_ItemType.Code = 1
         End If
 
-        If Mode = DialogWindowMode.Add Then
+        If Mode = DialogWindowMode.NewMode Then
             SetFocus(DD_Storage)
         Else
             SetFocus(DD_ItemCode)
@@ -583,7 +583,7 @@ Public Class MTRetFromCustRowAddEditDialog
             End If
 
             Dim mtReturnFromCustomerRow As MTInvoiceSpecificationRow
-            If Mode = DialogWindowMode.Add Then
+            If Mode = DialogWindowMode.NewMode Then
                 ' In Add mode the new row is appended to the list before its fields are
                 ' filled, so it is the last item of the list below.
                 mtReturnFromCustomerRow = New MTInvoiceSpecificationRow(_doc)
@@ -642,7 +642,7 @@ Public Class MTRetFromCustRowAddEditDialog
                 .ExpenseSyntAcc = DD_ExpSyntAcc.Code
                 .IncomeSyntAcc = DD_IncSyntAcc.Code
 
-                If Mode = DialogWindowMode.Add Then
+                If Mode = DialogWindowMode.NewMode Then
                     .RowID = _rowId
                     ' Raising the max id lets a row added next through Next get a fresh id.
                     _maxRowId += 1
@@ -663,7 +663,7 @@ Public Class MTRetFromCustRowAddEditDialog
             ' Marks the save as failed so the dialog stays open; in Add mode focus returns to
             ' the item code.
             args.isValid = False
-            If Mode = DialogWindowMode.Add Then
+            If Mode = DialogWindowMode.NewMode Then
                 args.SetFocusWhenInvalidSave = DD_ItemCode
             End If
         End Try
@@ -695,9 +695,9 @@ Public Class MTRetFromCustRowAddEditDialog
             TE_ItemName.IsReadOnly = True
             ' Name and unit come from the material directory, so they are read-only and
             ' enabled only in View mode.
-            TE_ItemName.IsEnabled = (Mode = DialogWindowMode.View)
+            TE_ItemName.IsEnabled = (Mode = DialogWindowMode.ViewMode)
             TE_UnitBrief.IsReadOnly = True
-            TE_UnitBrief.IsEnabled = (Mode = DialogWindowMode.View)
+            TE_UnitBrief.IsEnabled = (Mode = DialogWindowMode.ViewMode)
             TE_UnitBrief.IsRequired = True
             DD_Storage.IsReadOnly = False
             DD_Storage.IsEnabled = True

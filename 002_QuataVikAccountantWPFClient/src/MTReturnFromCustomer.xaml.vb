@@ -230,7 +230,7 @@ Partial Public Class MTReturnFromCustomerWindow
         ' check fails.
         If DC_Date.DoValidate Then
             If Not DC_Date.EditValue Is Nothing Then
-                Dim window As New MTRetFromCustRowAddEditDialog(DialogWindowMode.Add, Me, DD_Storage.Code, DD_VATType.Code, CE_DiscountPercent.Value, UseDiscount, maxRowId, MTRetFromCustList, MTRetFromCustGrid, False, Nothing)
+                Dim window As New MTRetFromCustRowAddEditDialog(DialogWindowMode.NewMode, Me, DD_Storage.Code, DD_VATType.Code, CE_DiscountPercent.Value, UseDiscount, maxRowId, MTRetFromCustList, MTRetFromCustGrid, False, Nothing)
                 window.Invoke()
                 ' AddedRows is the number of rows the dialog added. The counter advances by that
                 ' amount, so from 5 with 3 rows added the next free id is 8. Zero means nothing
@@ -278,7 +278,7 @@ Partial Public Class MTReturnFromCustomerWindow
                 Dim Row As MTInvoiceRetail.MTInvoiceSpecificationRow = MTRetFromCustGrid.Grid.GetRow(e.rowHandle)
 
                 If Not Row Is Nothing Then
-                    Dim window As New MTRetFromCustRowAddEditDialog(DialogWindowMode.Add, Me, DD_Storage.Code, DD_VATType.Code, CE_DiscountPercent.Value, UseDiscount, maxRowId, MTRetFromCustList, MTRetFromCustGrid, False, Row)
+                    Dim window As New MTRetFromCustRowAddEditDialog(DialogWindowMode.NewMode, Me, DD_Storage.Code, DD_VATType.Code, CE_DiscountPercent.Value, UseDiscount, maxRowId, MTRetFromCustList, MTRetFromCustGrid, False, Row)
                     window.Invoke()
                     Dim _rowID = window.AddedRows
                     If _rowID <> 0 Then
@@ -304,7 +304,7 @@ Partial Public Class MTReturnFromCustomerWindow
                     ' allowEdit chooses Edit or read-only Show mode. Whether the document has a
                     ' base is passed on too. The dialog's return value goes back to the caller
                     ' through result.
-                    Dim window As New MTRetFromCustRowAddEditDialog(If(allowEdit, DialogWindowMode.Edit, DialogWindowMode.Show), Me, DD_Storage.Code, DD_VATType.Code, CE_DiscountPercent.Value, UseDiscount, maxRowId, MTRetFromCustList, MTRetFromCustGrid, BaseISN <> Guid.Empty, Row)
+                    Dim window As New MTRetFromCustRowAddEditDialog(If(allowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode), Me, DD_Storage.Code, DD_VATType.Code, CE_DiscountPercent.Value, UseDiscount, maxRowId, MTRetFromCustList, MTRetFromCustGrid, BaseISN <> Guid.Empty, Row)
                     result = window.Invoke()
 
                     ' In Show mode nothing changes, so totals are recalculated only for a

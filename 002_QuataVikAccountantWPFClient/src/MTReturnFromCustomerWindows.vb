@@ -22,7 +22,7 @@ Partial Public Class MTReturnFromCustomerWindow
         ' DC_Date.EditValue.Value.
         If Not Me.DC_Date.DoValidate() Then
             SetFocus(Me.DC_Date, True)
-            Throw New ASException(Resources.ValidateEmptyDate)
+            Throw New ASException(Core.Resources.ValidateEmptyDate)
         End If
         'Բացասական արժեքների բացման եղանակը
         Dim neg As String
@@ -159,7 +159,7 @@ Partial Public Class MTReturnFromCustomerWindow
         BarButtonSalesJournal = New BarButtonItem
         If Main.BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.SalesJournal, True) Then
             With BarButtonSalesJournal
-                .Content = Resources.Sales
+                .Content = Core.Resources.Sales
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -188,7 +188,7 @@ Partial Public Class MTReturnFromCustomerWindow
             Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.CashOutputOrder, True) Then
             ' Without PayOrd or CashOut access this button stays Nothing and is never placed.
             BarButtonCreateBasedOnDoc = New BarButtonItem With {
-                .Content = Resources.CreateBasedOnDoc, .KeyGesture = New Windows.Input.KeyGesture(Windows.Input.Key.Y, ModifierKeys.Control Or ModifierKeys.Shift),
+                .Content = Core.Resources.CreateBasedOnDoc, .KeyGesture = New Windows.Input.KeyGesture(Windows.Input.Key.Y, ModifierKeys.Control Or ModifierKeys.Shift),
                 .Glyph = Settings.GetImage("doc_based_on_16.png", False, ""), .LargeGlyph = Settings.GetImage("doc_based_on_32.png", False, "")}
             BarManager.Items.Add(BarButtonCreateBasedOnDoc)
             RibbonPageGroupActions.ItemLinks.Add(BarButtonCreateBasedOnDoc.CreateLink)
@@ -197,7 +197,7 @@ Partial Public Class MTReturnFromCustomerWindow
         BarButtonJumpTo = New BarButtonItem
         If Main.BOS.CSBase().AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
             End With
@@ -221,7 +221,7 @@ Partial Public Class MTReturnFromCustomerWindow
         Try
             'Եթե փաստաթուղթը գրանցված չէ տվյալների բազայի մեջ կամ նույնիսկ գրանցված Է բայց ունի փոփոխություն, ապա զգուշացում
             If (Not Doc.StoredInDb OrElse IsChanged) AndAlso
-                (MUI.MessageBox.Show(Resources.ForActionMustSaveDoc,
+                (MUI.MessageBox.Show(Core.Resources.ForActionMustSaveDoc,
                                     CommonConst.ProgramName,
                                     MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) <> MessageBoxResult.Yes OrElse
                 Not Me.SaveDocument(False)) Then Exit Sub
@@ -240,7 +240,7 @@ Partial Public Class MTReturnFromCustomerWindow
                     cm.Items.Add(mi)
                 End If
             Next
-            cm.ToolTip = Resources.NewDocuments
+            cm.ToolTip = Core.Resources.NewDocuments
             cm.PlacementTarget = Me
             cm.Placement = Primitives.PlacementMode.Center
             cm.VerticalOffset = 0

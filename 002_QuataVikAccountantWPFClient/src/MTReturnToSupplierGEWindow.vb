@@ -1370,7 +1370,7 @@ Public Class MTReturnToSupplierGEWindow
 
         Dim VATIsIncludedAndAllowed As Boolean = Core.StringExtension.Inlist(DD_VATType.Code, "1", "2")
 
-        Dim MTQWSelectPartyWnd As New MTQWSelectPartyWindow(DialogWindowMode.NewRow, Me, DC_Date.EditValue.Value, "", VATIsIncludedAndAllowed, maxRowID, MTRetToSupList, MTRetToSupGrid, Nothing)
+        Dim MTQWSelectPartyWnd As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, "", VATIsIncludedAndAllowed, maxRowID, MTRetToSupList, MTRetToSupGrid, Nothing)
 
         MTQWSelectPartyWnd.ShowDialog()
 
@@ -1396,7 +1396,7 @@ Public Class MTReturnToSupplierGEWindow
 
             Dim VATIsIncludedAndAllowed As Boolean = Core.StringExtension.Inlist(DD_VATType.Code, "1", "2")
 
-            Dim MTQWSelectPartyWnd As New MTQWSelectPartyWindow(DialogWindowMode.NewRow, Me, DC_Date.EditValue.Value, editRow.Storage, VATIsIncludedAndAllowed, maxRowID, MTRetToSupList, MTRetToSupGrid, editRow)
+            Dim MTQWSelectPartyWnd As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, editRow.Storage, VATIsIncludedAndAllowed, maxRowID, MTRetToSupList, MTRetToSupGrid, editRow)
 
             MTQWSelectPartyWnd.ShowDialog()
 
@@ -1426,7 +1426,7 @@ Public Class MTReturnToSupplierGEWindow
 
             Dim VATIsIncludedAndAllowed As Boolean = Core.StringExtension.Inlist(DD_VATType.Code, "1", "2")
 
-            Dim MTQWSelectPartyWnd As New MTQWSelectPartyWindow(If(AllowEdit, DialogWindowMode.EditRow, DialogWindowMode.ViewRow), Me, DC_Date.EditValue.Value, editRow.Storage, VATIsIncludedAndAllowed, maxRowID, MTRetToSupList, MTRetToSupGrid, editRow)
+            Dim MTQWSelectPartyWnd As New MTQWSelectPartyWindow(If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode), Me, DC_Date.EditValue.Value, editRow.Storage, VATIsIncludedAndAllowed, maxRowID, MTRetToSupList, MTRetToSupGrid, editRow)
 
             Result = MTQWSelectPartyWnd.ShowDialog().Value
 

@@ -53,13 +53,13 @@ Public Class MTSelectPartyWindow
 
         ' Add any initialization after the InitializeComponent() call.
         LayoutControl.ScrollBars = DevExpress.Xpf.Core.ScrollBars.Auto
-        Title = Resources.ExpSpecification & " [" & [Date].FormatDDMMYY() & "]"
+        Title = Core.Resources.ExpSpecification & " [" & [Date].FormatDDMMYY() & "]"
         Dim imageSourceConverter = New ImageSourceConverter()
         Dim imageSource = TryCast(imageSourceConverter.ConvertFromString(SettingsHelper.AppIconPath), ImageSource)
         Me.Icon = imageSource
-        OkButton.Content = Resources.Ok
-        CancelButton.Content = Resources.Cancel
-        AutoSelectButton.Content = Resources.AutoSelect
+        OkButton.Content = Core.Resources.Ok
+        CancelButton.Content = Core.Resources.Cancel
+        AutoSelectButton.Content = Core.Resources.AutoSelect
 
         Me.Storage = Storage
         Me.[Date] = [Date]
@@ -71,7 +71,7 @@ Public Class MTSelectPartyWindow
         Me.Mode = Mode
 
         DDStorage = New DropDownControl()
-        Dim Item As LayoutItemWithRequired = AddLayoutItem(Resources.Storage)
+        Dim Item As LayoutItemWithRequired = AddLayoutItem(Core.Resources.Storage)
         DDStorage.AddIsRequiredBinding(Item)
         With DDStorage
             .AllowAdditionButtons = False
@@ -85,7 +85,7 @@ Public Class MTSelectPartyWindow
         Item.Content = DDStorage
 
         DDMT = New DropDownControl()
-        Item = AddLayoutItem(Resources.Code)
+        Item = AddLayoutItem(Core.Resources.Code)
         DDMT.AddIsRequiredBinding(Item)
         With DDMT
             .AllowAdditionButtons = False
@@ -125,18 +125,18 @@ Public Class MTSelectPartyWindow
         PartiesGrid.AllowDublicate = False
         PartiesGrid.ShowButtons = False
 
-        PartiesGrid.AddDateColumn("IncomeDate", Resources.IncomeDateShort, False).AllowEditing = DevExpress.Utils.DefaultBoolean.False
+        PartiesGrid.AddDateColumn("IncomeDate", Core.Resources.IncomeDateShort, False).AllowEditing = DevExpress.Utils.DefaultBoolean.False
 
-        PartiesGrid.AddNumberColumn("Cost", Resources.MtCurCost, 18, 4, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.False
-        PartiesGrid.AddNumberColumn("Qty", Resources.Availability, 14, 4, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.False
-        QuantityCol = PartiesGrid.AddNumberColumn("ExpQty", Resources.Quantity, 14, 4, False, True, True, False)
+        PartiesGrid.AddNumberColumn("Cost", Core.Resources.MtCurCost, 18, 4, False, False, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.False
+        PartiesGrid.AddNumberColumn("Qty", Core.Resources.Availability, 14, 4, False, True, True, False).AllowEditing = DevExpress.Utils.DefaultBoolean.False
+        QuantityCol = PartiesGrid.AddNumberColumn("ExpQty", Core.Resources.Quantity, 14, 4, False, True, True, False)
         ' Methods 3 and 4 allow no manual choice. Their OK and AutoSelect buttons are hidden, and
         ' Ctrl+Enter runs auto selection instead.
         If ExpMethod = "3" OrElse ExpMethod = "4" Then
             QuantityCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
         End If
-        PartiesGrid.AddStringColumn("SyntAcc", Resources.Account, 12, True).AllowEditing = DevExpress.Utils.DefaultBoolean.False
-        PartiesGrid.AddStringColumn("Comment", Resources.IncomeDoc, 50, True).AllowEditing = DevExpress.Utils.DefaultBoolean.False
+        PartiesGrid.AddStringColumn("SyntAcc", Core.Resources.Account, 12, True).AllowEditing = DevExpress.Utils.DefaultBoolean.False
+        PartiesGrid.AddStringColumn("Comment", Core.Resources.IncomeDoc, 50, True).AllowEditing = DevExpress.Utils.DefaultBoolean.False
         PartiesTableView = PartiesGrid.View
         PartiesGrid.HorizontalAlignment = HorizontalAlignment.Stretch
         PartiesGrid.VerticalAlignment = VerticalAlignment.Stretch
@@ -281,7 +281,7 @@ Public Class MTSelectPartyWindow
         Try
             ' Throwing here sends the message through the common error handler, and the window
             ' stays open.
-            If Not Validate() Then Throw New ASException(String.Format(Resources.FieldValueGraterZero, Resources.Quantity))
+            If Not Validate() Then Throw New ASException(String.Format(Core.Resources.FieldValueGraterZero, Core.Resources.Quantity))
         Catch ex As Exception
             Settings.ErrorHandler(ex)
             Exit Sub

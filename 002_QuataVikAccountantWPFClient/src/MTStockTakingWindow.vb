@@ -41,7 +41,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
 
     Protected Overrides ReadOnly Property Caption() As String
         Get
-            Return Resources.DocMTStockTaking
+            Return BusinessObjects.Resources.Resources.DocMTStockTaking
         End Get
     End Property
 
@@ -69,14 +69,14 @@ Inherits PODocumentWindow(Of MTStockTaking)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
         DD_Storage = AddDropDownControl(Nothing, QuataVik.Core.Resources.Storage, True, New Directories.StoragesDataView(), False)
-        DD_Group = AddDropDownControl(Nothing, Resources.MTGroupShort, False, New Directories.MTGroupDataView("", True), False)
+        DD_Group = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.MTGroupShort, False, New Directories.MTGroupDataView("", True), False)
         'TabControl
         Dim tabControl = AddTabControl()
         'TabItem General
         Dim tabItemGeneralGroup = AddTabedGroup(tabControl, Core.Resources.General)
         Dim cbComment = Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList().Select(Function(row) row.Caption)
         CB_Comment = AddComboBoxControl(tabItemGeneralGroup, Core.Resources.Comment, 255, False, cbComment, Windows.HorizontalAlignment.Stretch)
-        MTStockTakingGrid = AddGrid(tabItemGeneralGroup, Resources.MTLIST)
+        MTStockTakingGrid = AddGrid(tabItemGeneralGroup, BusinessObjects.Resources.Resources.MTLIST)
 
         With MTStockTakingGrid
             .AllowDublicate = False
@@ -236,7 +236,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
             ' Reloading replaces every row, including counted quantities, so the user confirms
             ' first. Answering No keeps the current list.
             If MTStockTakingsList.Count > 0 Then
-                If Core.UI.MessageBox.Show(Resources.ReloadFAList, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
+                If Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ReloadFAList, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
                     Exit Sub
                 End If
                 MTStockTakingsList.Clear()

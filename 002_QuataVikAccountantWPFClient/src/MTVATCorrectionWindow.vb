@@ -45,7 +45,7 @@ Public Class MTVATCorrectionWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.MTVATCorrectionDoc
+            Return BusinessObjects.Resources.Resources.MTVATCorrectionDoc
         End Get
     End Property
 
@@ -80,9 +80,9 @@ Public Class MTVATCorrectionWindow
         ' the second as well. When a group is not added, its control stays Nothing, so every
         ' later access repeats this same test.
         If Me.Doc.ParamAnalyticsCount Then
-            DD_AnalyticGroup1 = Me.AddDropDownControl(generalGroup, Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False)
+            DD_AnalyticGroup1 = Me.AddDropDownControl(generalGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView, False)
             If Me.Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = Me.AddDropDownControl(generalGroup, Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False)
+                DD_AnalyticGroup2 = Me.AddDropDownControl(generalGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView, False)
             End If
         End If
 
@@ -91,11 +91,11 @@ Public Class MTVATCorrectionWindow
         ' accepts free text up to 255 characters.
         Dim ItemsSource As System.Collections.Generic.IEnumerable(Of String) = (From row As CodeCaptionPairsRow In remarksList Select row.Caption)
         CB_Comment = MyBase.AddComboBoxControl(generalGroup, QuataVik.Core.Resources.Comment, 255, False, ItemsSource, HorizontalAlignment.Stretch)
-        MTVATCorrectionGrid = MyBase.AddGrid(generalGroup, Resources.MTLIST)
+        MTVATCorrectionGrid = MyBase.AddGrid(generalGroup, BusinessObjects.Resources.Resources.MTLIST)
         With MTVATCorrectionGrid
             MTVATCorrectionTableView = .View
             .IsRequired = True
-            .ToolTip = Resources.MTLIST
+            .ToolTip = BusinessObjects.Resources.Resources.MTLIST
             .AllowDelete = True
             ' Rows cannot be added or duplicated in the grid; they come only from the
             ' document. Rows can be deleted and reordered.
@@ -103,7 +103,7 @@ Public Class MTVATCorrectionWindow
             .AllowDublicate = False
             .AllowMoveUp = True
             .AllowMoveDown = True
-            BE_FillVATAmount = .AddButton("fill_down_16.png", Resources.FillNewVATAmount, QuataVik.Core.Resources.ButtonLoad)
+            BE_FillVATAmount = .AddButton("fill_down_16.png", BusinessObjects.Resources.Resources.FillNewVATAmount, QuataVik.Core.Resources.ButtonLoad)
             BE_FillVATAmount.IsTabStop = True
             Dim storage = .AddStringColumn("Storage", QuataVik.Core.Resources.Storage, 3, True)
             storage.AllowEditing = DevExpress.Utils.DefaultBoolean.True
@@ -120,13 +120,13 @@ Public Class MTVATCorrectionWindow
             Dim amount = .AddNumberColumn("Quantity", QuataVik.Core.Resources.Quantity, 14, 4)
             amount.AllowEditing = DevExpress.Utils.DefaultBoolean.True
             amount.Width = 60.Width
-            Dim costSumm = .AddNumberColumn("CostSumm", Resources.MatRepSum, 16, 2)
+            Dim costSumm = .AddNumberColumn("CostSumm", BusinessObjects.Resources.Resources.MatRepSum, 16, 2)
             costSumm.AllowEditing = DevExpress.Utils.DefaultBoolean.True
             costSumm.Width = 80.Width
             Dim vatSumm = .AddNumberColumn("VATSumm", QuataVik.Core.Resources.SummaVAT, 16, 2)
             vatSumm.AllowEditing = DevExpress.Utils.DefaultBoolean.True
             vatSumm.Width = 80.Width
-            Dim newVatSumm = .AddNumberColumn("NewVATSumm", Resources.NewVATAmount, 16, 2)
+            Dim newVatSumm = .AddNumberColumn("NewVATSumm", BusinessObjects.Resources.Resources.NewVATAmount, 16, 2)
             newVatSumm.Width = 80.Width
             Dim accountCode = .AddStringColumn("SyntAcc", QuataVik.Core.Resources.Account, 12, True)
             accountCode.AllowEditing = DevExpress.Utils.DefaultBoolean.True
@@ -167,7 +167,7 @@ Public Class MTVATCorrectionWindow
         ' A new correction cannot start empty: its item list must already hold rows when the
         ' window opens. If the loaded list is Nothing or has no rows, the window refuses to
         ' open as new.
-        If Me.MTVATCorrectionList Is Nothing OrElse Me.MTVATCorrectionList.Count = 0 Then Throw New QuataVik.Core.ASException(Resources.MTVATCorrectionFromRemains, 64)
+        If Me.MTVATCorrectionList Is Nothing OrElse Me.MTVATCorrectionList.Count = 0 Then Throw New QuataVik.Core.ASException(BusinessObjects.Resources.Resources.MTVATCorrectionFromRemains, 64)
         ' The next free number is set after LoadDataToControls, because that call overwrites
         ' the number box with doc.DocNum.
         Me.BE_DocNum.EditValue = BOS.Params.MTVATCorrectionNumber
@@ -309,9 +309,9 @@ Public Class MTVATCorrectionWindow
                     ' Rows with ExpenseMethod "5" are reported by item code alone. All other
                     ' rows are also identified by income date and income document.
                     If mtRow.ExpenseMethod = "5" Then
-                        Throw New QuataVik.Core.ASException(String.Format(Resources.MTNewAndOldVATAmountsAreEqualForAvg, mtRow.MTCode))
+                        Throw New QuataVik.Core.ASException(String.Format(BusinessObjects.Resources.Resources.MTNewAndOldVATAmountsAreEqualForAvg, mtRow.MTCode))
                     Else
-                        Throw New QuataVik.Core.ASException(String.Format(Resources.MTNewAndOldVATAmountsAreEqual, mtRow.IncomeDate.FormatDDMMYY, mtRow.IncomeDoc, mtRow.MTCode))
+                        Throw New QuataVik.Core.ASException(String.Format(BusinessObjects.Resources.Resources.MTNewAndOldVATAmountsAreEqual, mtRow.IncomeDate.FormatDDMMYY, mtRow.IncomeDoc, mtRow.MTCode))
                     End If
                 End If
                 mtRow = Nothing
@@ -438,7 +438,7 @@ Public Class MTVATCorrectionWindow
         ' the buttons are placed on the ribbon.
         If BOS.CSBase().AllowOperationOrView(4, 128) Then
             With Me.BarButtonMTOperJournal
-                .Content = Resources.MTOperations
+                .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = QuataVik.Core.UI.Settings.GetImage("report_16.png")
                 .LargeGlyph = QuataVik.Core.UI.Settings.GetImage("report_32.png")
                 Me.RibbonPageGroupReportes.ItemLinks.Add(.CreateLink())

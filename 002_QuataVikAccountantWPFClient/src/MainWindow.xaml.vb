@@ -64,7 +64,7 @@ Partial Public Class MainWindow
     AddHandler StatusBarWagesDate.ItemClick, AddressOf ShowWagesCalcDate
 
     mHomePanel = New DocumentPanel With {.Name = "HomePage", .CaptionImage = Settings.GetImage("home_16.png"),
-                                         .Caption = Resources.HomePanel,
+                                         .Caption = Core.Resources.HomePanel,
                                          .AllowFloat = False, .AllowMaximize = False, .AllowDock = False}
 
     RecentPanelBarItemLink.IsVisible = True
@@ -116,7 +116,7 @@ Partial Public Class MainWindow
     Me.Icon = imgSource
 
     BarButtonWebSite.LargeGlyph = GetIconImage(32)
-    BarButtonAbout.Content = Resources.Resources.HlpAbout
+    BarButtonAbout.Content = BusinessObjects.Resources.Resources.HlpAbout
 
     UI.Settings.SetCoreImages(BarManager)
     UI.Settings.SetCoreImages(RibbonPageHome)
@@ -140,7 +140,7 @@ Partial Public Class MainWindow
 
         If (Not mBOS.DemoMode) Then
           Try
-            DXSplashScreen.SetState(Resources.SearchingHardwareKey)
+            DXSplashScreen.SetState(Core.Resources.SearchingHardwareKey)
             AccKey = New AccountantKey.AccountantKey
             Dim ErrorDescription As String = ""
             ' When CheckKey fails, the registry still records the failed search before the window
@@ -148,16 +148,16 @@ Partial Public Class MainWindow
             If Not AccountantKey.NetRockey4NDUtils.CheckKey(ErrorDescription) Then
               StoreKeyInfo()
               DXSplashScreen.Close()
-              UI.MessageBox.Show(ErrorDescription, Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Error)
+              UI.MessageBox.Show(ErrorDescription, Core.Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Error)
               Close()
               Exit Sub
             End If
             TimerPing.IsEnabled = True
 
           Catch exx As Exception
-            DXSplashScreen.SetState(Resources.CantFindDongle)
+            DXSplashScreen.SetState(Core.Resources.CantFindDongle)
             DXSplashScreen.Close()
-            If UI.MessageBox.Show(Resources.FailedFindKeyConfirmTransitionToDemo, "", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
+            If UI.MessageBox.Show(Core.Resources.FailedFindKeyConfirmTransitionToDemo, "", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
               mBOS.DemoMode = True
               StatusBarDemoMode.IsVisible = True
               StatusBarKeySerial.IsVisible = False
@@ -168,7 +168,7 @@ Partial Public Class MainWindow
             End If
           End Try
         Else
-          DXSplashScreen.SetState(Resources.DemoVersion)
+          DXSplashScreen.SetState(Core.Resources.DemoVersion)
         End If
 
         ' This writes the final key state to the registry: demo, missing key, or the key's serial
@@ -251,7 +251,7 @@ Partial Public Class MainWindow
             TokenLicense = ""
           End If
 
-          If DXSplashScreen.IsActive Then DXSplashScreen.SetState(Resources.DownloadingLicense)
+          If DXSplashScreen.IsActive Then DXSplashScreen.SetState(Core.Resources.DownloadingLicense)
           Using client = New CloudClient("", SettingsHelper.B2BCloudBaseAddress)
             token = client.AS7X.GetAppLicenseToken(AccKey.SerialNumber)
             If String.IsNullOrWhiteSpace(token) Then
@@ -266,7 +266,7 @@ Partial Public Class MainWindow
           End Using
           If String.IsNullOrWhiteSpace(token) Then
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
-            UI.MessageBox.Show(Resources.ProgramVersionDoesNotMatchKey, Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Error)
+            UI.MessageBox.Show(Core.Resources.ProgramVersionDoesNotMatchKey, Core.Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Error)
             Return False
           Else
             tokenData = AppKeyTokensManager.DecodeToken(AccKey.SerialNumber, token)
@@ -277,7 +277,7 @@ Partial Public Class MainWindow
             If AccKey.LicenseIsValid(TokenLicense) Then Return True
             TokenLicense = ""
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
-            UI.MessageBox.Show(Resources.ProgramVersionDoesNotMatchLicense, Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Error)
+            UI.MessageBox.Show(Core.Resources.ProgramVersionDoesNotMatchLicense, Core.Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Error)
             Return False
           End If
         End Using
@@ -296,12 +296,12 @@ Partial Public Class MainWindow
     Dim reg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SettingsHelper.RegistryKey)
     If mBOS.DemoMode Then
       reg.SetValue("KeyVersion", "")
-      reg.SetValue("KeySN", Resources.DemoVersion)
+      reg.SetValue("KeySN", Core.Resources.DemoVersion)
       mBOS.KeySerial = String.Empty
     Else
       If AccKey Is Nothing Then
         reg.SetValue("KeyVersion", "")
-        reg.SetValue("KeySN", Resources.CantFindDongle)
+        reg.SetValue("KeySN", Core.Resources.CantFindDongle)
         mBOS.KeySerial = String.Empty
       Else
         reg.SetValue("KeyVersion", AccKey.Curversion)
@@ -468,9 +468,9 @@ Partial Public Class MainWindow
       OptionsWindow.ShowDialog()
       If OptionsWindow.DialogResult Then
         RefreshWorkPeriodStatusBar()
-        If OptionsWindow.FontOrThemeChanged Then UI.MessageBox.Show(Resources.OptionsChgInfo, Resources.Options, MessageBoxButton.OK, MessageBoxImage.Information)
-        If OptionsWindow.LanguageChanged Then UI.MessageBox.Show(Resources.LangChgInfo, Resources.Options, MessageBoxButton.OK, MessageBoxImage.Information)
-        If OptionsWindow.UseHRSystemChangedToChecked Then UI.MessageBox.Show(Resources.Resources.UseHRSystemRequiresRestart, Resources.Options, MessageBoxButton.OK, MessageBoxImage.Information)
+        If OptionsWindow.FontOrThemeChanged Then UI.MessageBox.Show(Core.Resources.OptionsChgInfo, Core.Resources.Options, MessageBoxButton.OK, MessageBoxImage.Information)
+        If OptionsWindow.LanguageChanged Then UI.MessageBox.Show(Core.Resources.LangChgInfo, Core.Resources.Options, MessageBoxButton.OK, MessageBoxImage.Information)
+        If OptionsWindow.UseHRSystemChangedToChecked Then UI.MessageBox.Show(BusinessObjects.Resources.Resources.UseHRSystemRequiresRestart, Core.Resources.Options, MessageBoxButton.OK, MessageBoxImage.Information)
       End If
     Catch ex As Exception
       ErrorHandler(ex)
@@ -685,7 +685,7 @@ Partial Public Class MainWindow
       ' The path is built from the current working directory. A missing file raises a message
       ' through ErrorHandler.
       Dim fileName As String = System.Environment.CurrentDirectory & System.IO.Path.DirectorySeparatorChar & "ASRemoteSupport.exe"
-      If Not File.Exists(fileName) Then Throw New ASException(Resources.TeamViewerNotInstalled)
+      If Not File.Exists(fileName) Then Throw New ASException(Core.Resources.TeamViewerNotInstalled)
       Process.Start(fileName)
     Catch ex As Exception
       ErrorHandler(ex)
@@ -732,9 +732,9 @@ Partial Public Class MainWindow
 
         UpdateAvailableClick(appUpdateResponse.Message, UpdateAvailable, appUpdateResponse.forcedKeyUpdate)
       ElseIf String.IsNullOrWhiteSpace(message) Then
-        UI.MessageBox.Show(Resources.NoUpdatesAreFound, Resources.CheckForUpdates)
+        UI.MessageBox.Show(Core.Resources.NoUpdatesAreFound, Core.Resources.CheckForUpdates)
       Else
-        UI.MessageBox.Show(message, Resources.CheckForUpdates)
+        UI.MessageBox.Show(message, Core.Resources.CheckForUpdates)
       End If
     Catch ex As Exception
       ErrorHandler(ex)
@@ -748,7 +748,7 @@ Partial Public Class MainWindow
   ''' </summary>
   Private Sub TryUpdateSystemWithOldMethodSupport()
     Try
-      Dim message As String = Resources.InstallUpdateQ
+      Dim message As String = Core.Resources.InstallUpdateQ
       Dim isAvailalble As Boolean = True
       Dim forcedKeyUpdate As Boolean = False
       If appUpdateResponse IsNot Nothing Then
@@ -800,7 +800,7 @@ Partial Public Class MainWindow
   End Sub
 
   Private Sub ConfirmCurDateChange()
-    If UI.MessageBox.Show(Resources.ConfirmCurDateChange, "", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
+    If UI.MessageBox.Show(Core.Resources.ConfirmCurDateChange, "", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
       CurrentDate = Date.Today
       DateBegin = DateSerial(CurrentDate.Year, CurrentDate.Month, 1)
       DateEnd = CurrentDate
@@ -830,7 +830,7 @@ Partial Public Class MainWindow
         mPingRetries += Int16.Parse("1")
         If mPingRetries = KeyPingRetryCount Then
           mPingRetries = Int16.Parse("0")
-          If MsgBox(Resources.CantFindDongle, MsgBoxStyle.Exclamation + MsgBoxStyle.RetryCancel, Resources.ErrorWord) = MsgBoxResult.Retry Then
+          If MsgBox(Core.Resources.CantFindDongle, MsgBoxStyle.Exclamation + MsgBoxStyle.RetryCancel, Core.Resources.ErrorWord) = MsgBoxResult.Retry Then
             AccKey.ReleaseUnit()
             AccKey = Nothing
             ' Reopening the key is tried at least once and then repeated for as long as it fails
@@ -841,7 +841,7 @@ Partial Public Class MainWindow
                 AccKey = New AccountantKey.AccountantKey
               Catch ex As Exception
               End Try
-            Loop While AccKey Is Nothing AndAlso MsgBox(Resources.CantFindDongle, MsgBoxStyle.Exclamation + MsgBoxStyle.RetryCancel, Resources.ErrorWord) = MsgBoxResult.Retry
+            Loop While AccKey Is Nothing AndAlso MsgBox(Core.Resources.CantFindDongle, MsgBoxStyle.Exclamation + MsgBoxStyle.RetryCancel, Core.Resources.ErrorWord) = MsgBoxResult.Retry
             If AccKey Is Nothing Then
 
               mblnCloseOnNextTimer = True
@@ -851,7 +851,7 @@ Partial Public Class MainWindow
             mblnCloseOnNextTimer = True
           End If
           If mblnCloseOnNextTimer = True Then
-            UI.MessageBox.Show(Resources.KeyWasLost, Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Information)
+            UI.MessageBox.Show(Core.Resources.KeyWasLost, Core.Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Information)
           End If
         End If
 
@@ -1077,7 +1077,7 @@ Partial Public Class MainWindow
     End If
     BOS.ClearApplicationToken()
     If Not BOS().EmergencyMode Then
-      BOS.CSBase.WriteToDbLog(GetKey(), Resources.Login, ProcessId)
+      BOS.CSBase.WriteToDbLog(GetKey(), Core.Resources.Login, ProcessId)
       Dim taxCode As String = mBOS.Params.TaxCode.Trim
       Dim crnt_version As Integer = BOS.CoreParams.DBVersion
       ' Databases older than version 7016 are backed up first. They are then upgraded in exclusive
@@ -1090,7 +1090,7 @@ Partial Public Class MainWindow
         ' repeated upgrades get different names.
         Dim backupName = BOS.DatabaseName + " " + now.FormatYYYYMMDD + " " + now.FormatHHMMSS
         Mouse.OverrideCursor = Cursors.Wait
-        Backup.BackupProcess(backupName, String.Format(Resources.Resources.VersionChangeToX, 7016), now)
+        Backup.BackupProcess(backupName, String.Format(BusinessObjects.Resources.Resources.VersionChangeToX, 7016), now)
         Mouse.OverrideCursor = Nothing
 
         mBOS.CSBase.SetDatabaseExclusiveModeOn()
@@ -1117,7 +1117,7 @@ Partial Public Class MainWindow
         blnCheckDocumentsData = True
       ElseIf crnt_version > 7016 Then
         LogOut()
-        Throw New ASException(String.Format(Resources.ExeVersOlderThenDBVers, 7016, crnt_version))
+        Throw New ASException(String.Format(Core.Resources.ExeVersOlderThenDBVers, 7016, crnt_version))
       End If
     End If
     ' Access rights are rebuilt at every login. The access dictionary is filled only for users who
@@ -1265,12 +1265,12 @@ Partial Public Class MainWindow
     If DXSplashScreen.IsActive Then DXSplashScreen.Close()
     If Not IsNothing(BOS) AndAlso BOS.IsLoggedIn Then
       If CheckOpenWindows Then
-        If UI.MessageBox.Show(Resources.ConfirmCloseAndExit, Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
+        If UI.MessageBox.Show(Core.Resources.ConfirmCloseAndExit, Core.Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
           e.Cancel = True
           Exit Sub
         End If
       Else
-        If UI.MessageBox.Show(Resources.ConfirmExit, Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
+        If UI.MessageBox.Show(Core.Resources.ConfirmExit, Core.Resources.Logout, MessageBoxButton.YesNo) <> MessageBoxResult.Yes Then
           e.Cancel = True
           Exit Sub
         End If
@@ -1377,7 +1377,7 @@ Partial Public Class MainWindow
 
                     If appUpdateResponse.isAvailalble Then
                       UpdateAvailable = appUpdateResponse.isAvailalble
-                      Dim notificationModel = New UI.ToastNotificationViewModel With {.Caption = Resources.UpdateAvailable}
+                      Dim notificationModel = New UI.ToastNotificationViewModel With {.Caption = Core.Resources.UpdateAvailable}
                       notificationModel.Text = notificationModel.Caption
                       notificationModel.HistoryItem = New UI.HistoryItem(UI.HistoryItem.ItemCategory.service)
                       With notificationModel.HistoryItem
@@ -1405,7 +1405,7 @@ Partial Public Class MainWindow
                 Dim _BeginDate As Date = DateAdd(DateInterval.Day, -NotificationsProcessor.NotificationsCheckPreviousDays, Today)
                 Dim ret = NotificationsProcessor.TryImportExchangeRates(connection, _BeginDate, _EndDate, message)
                 If ret <> NotificationsProcessorBase.ImportExchangeRatesResults.None Then
-                  Dim notificationModel = New UI.ToastNotificationViewModel With {.Caption = GE.Resources.CBExchangeRatesShort}
+                  Dim notificationModel = New UI.ToastNotificationViewModel With {.Caption = Core.GE.Resources.CBExchangeRatesShort}
                   notificationModel.HistoryItem = New UI.HistoryItem(UI.HistoryItem.ItemCategory.service)
                   If ret = NotificationsProcessorBase.ImportExchangeRatesResults.Err Then
                     notificationModel.Image = SettingsHelper.CreateCoreImageUri("error_48.png")
@@ -1413,16 +1413,16 @@ Partial Public Class MainWindow
                     notificationModel.HistoryItem.Icon = "error_16.png"
                   ElseIf ret = NotificationsProcessorBase.ImportExchangeRatesResults.Completed Then
                     notificationModel.Image = SettingsHelper.CreateCoreImageUri("accept_48.png")
-                    notificationModel.Text = GE.Resources.ImportExchangeRatesCompleted
+                    notificationModel.Text = Core.GE.Resources.ImportExchangeRatesCompleted
                     notificationModel.HistoryItem.Icon = "accept_16.png"
                   ElseIf ret = NotificationsProcessorBase.ImportExchangeRatesResults.NewRatesFound Then
                     notificationModel.Image = SettingsHelper.CreateCoreImageUri("accept_48.png")
-                    notificationModel.Text = GE.Resources.ImportExchangeRatesCompleted & " " &
+                    notificationModel.Text = Core.GE.Resources.ImportExchangeRatesCompleted & " " &
                                              FormatDDMMYY(_BeginDate) & " - " & FormatDDMMYY(_EndDate)
                     notificationModel.HistoryItem.Icon = "accept_16.png"
                   Else
                     notificationModel.Image = SettingsHelper.CreateCoreImageUri("warning_48.png")
-                    notificationModel.Text = Resources.CBAImportExchangeRatesWarning
+                    notificationModel.Text = Core.Resources.CBAImportExchangeRatesWarning
                     notificationModel.HistoryItem.Icon = "warning_16.png"
                   End If
                   With notificationModel.HistoryItem
@@ -1467,14 +1467,14 @@ Partial Public Class MainWindow
   Public Overrides Sub RefreshWorkPeriodStatusBar()
     Dim BegD, EndD As Date, IsClosed As Boolean
     mBOS.CS.GetWorkingPeriod(BegD, EndD, IsClosed)
-    StatusBarWorkPeriod.Content = Resources.WorkPeriodShort + " " + BegD.FormatDDMMYY + " - " + EndD.FormatDDMMYY
+    StatusBarWorkPeriod.Content = Core.Resources.WorkPeriodShort + " " + BegD.FormatDDMMYY + " - " + EndD.FormatDDMMYY
 
     Using conn = BOS.ConnectionManager.CreateSQLMasterDBConnection
       StatusBarWagesDate.IsVisible = BOS.ConnectionManager.CanAccessDB(BOS.UserId, BOS.DatabaseName, 2, conn)
     End Using
     StatusBarWagesDate.IsEnabled = True
     Dim WagesCalcDate As Date = mBOS.Params.WgCalcDate
-    StatusBarWagesDate.Content = String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.WGCalcMonthYear, DateExtension.MonthName(WagesCalcDate, False) & " " & Year(WagesCalcDate) & Resources.DtocShortYear)
+    StatusBarWagesDate.Content = String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.WGCalcMonthYear, DateExtension.MonthName(WagesCalcDate, False) & " " & Year(WagesCalcDate) & Core.Resources.DtocShortYear)
     StatusBarKeySerial.Content = Main.GetKeyInfo
   End Sub
 

@@ -65,7 +65,7 @@ Public Class MaterialDocumentWindow
 
     Protected Overrides ReadOnly Property Caption As String
 		Get
-			Return Resources.Resources.MaterialValue
+			Return BusinessObjects.Resources.Resources.MaterialValue
 		End Get
 	End Property
 
@@ -107,48 +107,48 @@ Public Class MaterialDocumentWindow
 
         ' The 20-character limit matches the length passed to NextDocNum in AfterStore, so the
         ' next suggested code fits this field.
-        BE_Code = AddButtonEditControl(LG_Left, Resources.Code, True, 20, 1, Windows.HorizontalAlignment.Left)
+        BE_Code = AddButtonEditControl(LG_Left, Core.Resources.Code, True, 20, 1, Windows.HorizontalAlignment.Left)
         BE_Code.AllowMagicButton = True
-        BE_Code.MagicToolTip = Resources.CodeNextNumbers
+        BE_Code.MagicToolTip = Core.Resources.CodeNextNumbers
         AddHandler BE_Code.EditValueChanged, AddressOf QuataVik.Core.UI.CommonEventHandlers.TrimEditValueChanged
 
-        TE_Caption = AddStringControl(LG_Left, Resources.Name, True, 200, HorizontalAlignment.Stretch)
-        TE_FullCaption = AddStringControl(LG_Left, Resources.FullCaption, False, 255, HorizontalAlignment.Stretch)
-        DD_Unit = AddDropDownControl(LG_Left, Resources.Resources.QntUnit, True, New Directories.QntUnitsDataView, True, HorizontalAlignment.Stretch)
-        DD_Group = AddDropDownControl(LG_Left, Resources.Group, False, New Directories.MTGroupDataView("", True), True, HorizontalAlignment.Stretch)
-        DD_CPACode = AddDropDownControl(LG_Left, Resources.ADGGAAClassification, False, New Directories.CPACodesDataView(CommonConstants.Classifiers.MT), False, HorizontalAlignment.Stretch)
-        DD_SyntAcc = AddDropDownControl(Nothing, Resources.Account, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        TE_Caption = AddStringControl(LG_Left, Core.Resources.Name, True, 200, HorizontalAlignment.Stretch)
+        TE_FullCaption = AddStringControl(LG_Left, Core.Resources.FullCaption, False, 255, HorizontalAlignment.Stretch)
+        DD_Unit = AddDropDownControl(LG_Left, BusinessObjects.Resources.Resources.QntUnit, True, New Directories.QntUnitsDataView, True, HorizontalAlignment.Stretch)
+        DD_Group = AddDropDownControl(LG_Left, Core.Resources.Group, False, New Directories.MTGroupDataView("", True), True, HorizontalAlignment.Stretch)
+        DD_CPACode = AddDropDownControl(LG_Left, Core.Resources.ADGGAAClassification, False, New Directories.CPACodesDataView(CommonConstants.Classifiers.MT), False, HorizontalAlignment.Stretch)
+        DD_SyntAcc = AddDropDownControl(Nothing, Core.Resources.Account, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
 
         Dim DXTabControl = AddTabControl(Nothing)
-        Dim LGGeneralTab = AddTabedGroup(DXTabControl, Resources.General, "Tab_General")
-        lgPrices = AddLayoutGroup(LGGeneralTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Orientation.Vertical, Resources.Prices)
-        CE_Price = AddNumericControl(lgPrices, Resources.Resources.WholeSalePriceWithNCC, False, 18, 4, False, True)
-        CE_RetailPrice = AddNumericControl(lgPrices, Resources.Resources.RetailSalePriceWithNCC, False, 18, 4, False, True)
-        DD_CurrCode = AddDropDownControl(lgPrices, Resources.Currency, False, New CurrencyDataView(True, True))
-        CE_CurrPrice = AddNumericControl(lgPrices, Resources.Resources.WholeSalePriceWithCurrency, False, 18, 4, False, True)
+        Dim LGGeneralTab = AddTabedGroup(DXTabControl, Core.Resources.General, "Tab_General")
+        lgPrices = AddLayoutGroup(LGGeneralTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Orientation.Vertical, Core.Resources.Prices)
+        CE_Price = AddNumericControl(lgPrices, BusinessObjects.Resources.Resources.WholeSalePriceWithNCC, False, 18, 4, False, True)
+        CE_RetailPrice = AddNumericControl(lgPrices, BusinessObjects.Resources.Resources.RetailSalePriceWithNCC, False, 18, 4, False, True)
+        DD_CurrCode = AddDropDownControl(lgPrices, Core.Resources.Currency, False, New CurrencyDataView(True, True))
+        CE_CurrPrice = AddNumericControl(lgPrices, BusinessObjects.Resources.Resources.WholeSalePriceWithCurrency, False, 18, 4, False, True)
         ' The price group starts hidden. OnNew always shows it, but edit and view show it only
         ' when LoadPricesFromDb accepts the stored price rows.
         EnabledPrices(False)
 
-        Dim LG_Other = AddLayoutGroup(LGGeneralTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Orientation.Vertical, Resources.Other)
-        CE_MinQTY = AddNumericControl(LG_Other, Resources.MinQty, False, 14, 4, , True)
-        TE_Description = AddMemoControl(LG_Other, Resources.Specification, False, 255, HorizontalAlignment.Stretch)
-        TE_BarCode = AddStringControl(LG_Other, Resources.BarCode & " (F2)", False, 20)
-        TE_ExternalCode = AddStringControl(LG_Other, Resources.ExternalCode, False, 20)
+        Dim LG_Other = AddLayoutGroup(LGGeneralTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Orientation.Vertical, Core.Resources.Other)
+        CE_MinQTY = AddNumericControl(LG_Other, Core.Resources.MinQty, False, 14, 4, , True)
+        TE_Description = AddMemoControl(LG_Other, Core.Resources.Specification, False, 255, HorizontalAlignment.Stretch)
+        TE_BarCode = AddStringControl(LG_Other, Core.Resources.BarCode & " (F2)", False, 20)
+        TE_ExternalCode = AddStringControl(LG_Other, Core.Resources.ExternalCode, False, 20)
 
-        CE_OverHeadExpDistrCoeff = AddNumericControl(LG_Other, Resources.OverHeadExpCoeff, True, 8, 4, , True)
+        CE_OverHeadExpDistrCoeff = AddNumericControl(LG_Other, Core.Resources.OverHeadExpCoeff, True, 8, 4, , True)
         ' Copies the width of CE_CurrPrice, so CE_CurrPrice must be created before this line.
         CE_OverHeadExpDistrCoeff.Width = CE_CurrPrice.Width
-        DD_ExpMethod = AddDropDownControl(LG_Other, Resources.MTExpenseMethod, True, New DirectoriesInner.MTExpenseMethodsDataView, False, HorizontalAlignment.Stretch)
-        CEC_VAT = AddBooleanControl(LG_Other, Resources.OptionsVAT)
+        DD_ExpMethod = AddDropDownControl(LG_Other, Core.Resources.MTExpenseMethod, True, New DirectoriesInner.MTExpenseMethodsDataView, False, HorizontalAlignment.Stretch)
+        CEC_VAT = AddBooleanControl(LG_Other, Core.Resources.OptionsVAT)
 
         ' Databases at version 7006 or lower get Resources.CaptionNew appended to the accounts tab
         ' caption; 7007 and above get no suffix.
-        Dim strDBVersionDep As String = If(Main.BOS.CoreParams().DBVersion > 7006, "", Resources.CaptionNew)
-        Dim LGAccountTab = AddTabedGroup(DXTabControl, Resources.Resources.IncomeExpenseAccounts & strDBVersionDep, "Tab_Accounts")
-        DD_MTSaleIncomeAcc = AddDropDownControl(LGAccountTab, Resources.Resources.SaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
-        DD_MTRetailSaleIncomeAcc = AddDropDownControl(LGAccountTab, Resources.Resources.RetailSaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
-        DD_MTSaleExpenseAcc = AddDropDownControl(LGAccountTab, Resources.Resources.SaleExpenseAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        Dim strDBVersionDep As String = If(Main.BOS.CoreParams().DBVersion > 7006, "", Core.Resources.CaptionNew)
+        Dim LGAccountTab = AddTabedGroup(DXTabControl, BusinessObjects.Resources.Resources.IncomeExpenseAccounts & strDBVersionDep, "Tab_Accounts")
+        DD_MTSaleIncomeAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.SaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        DD_MTRetailSaleIncomeAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.RetailSaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        DD_MTSaleExpenseAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.SaleExpenseAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
 
 
         Dim DED = Main.BOS.MetaDataInfo.GetDocumentExtensionDefinition("Product")
@@ -220,7 +220,7 @@ Public Class MaterialDocumentWindow
         Dim entryValue As String = ""
         ' Entry text is the short label, then the code, " - ", the caption and the current date
         ' and time in brackets.
-        entryValue = Resources.Resources.MaterialValueShort & " " & Doc.MTCode & " - " & Doc.Caption & " [" & Date.Now & "]"
+        entryValue = BusinessObjects.Resources.Resources.MaterialValueShort & " " & Doc.MTCode & " - " & Doc.Caption & " [" & Date.Now & "]"
         WriteDirectoryItemInHistory(HistoryItemTypes.Material, Doc.MTID, entryValue, entryValue)
     End Sub
 
@@ -412,13 +412,13 @@ Public Class MaterialDocumentWindow
             If .StoredInDb AndAlso Not String.IsNullOrWhiteSpace(.SyntAcc) Then
                 Dim mt As MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByID(.MTID, True)
                 If mt Is Nothing Then
-                    Throw New ASException(String.Format(Resources.Resources.MaterialIDNotExist, CStr(.MTID)))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialIDNotExist, CStr(.MTID)))
                 Else
                     ' The question is asked only when the cached item had no account and
                     ' ExistsSyntAccMTHI returns True. Yes sets UpdateSyntAccInMTHI, and No, which
                     ' is the default button, drops the new account.
                     If String.IsNullOrWhiteSpace(mt.SyntAcc) AndAlso Main.BOS.CS().ExistsSyntAccMTHI(.MTID) Then
-                        If MessageBox.Show(String.Format(Resources.Resources.ReplaceMTEmptyAcc, BE_Code.EditValue.ToString.Trim, .SyntAcc), _
+                        If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.ReplaceMTEmptyAcc, BE_Code.EditValue.ToString.Trim, .SyntAcc), _
                                            CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                             .UpdateSyntAccInMTHI = True
                         Else
@@ -496,7 +496,7 @@ Public Class MaterialDocumentWindow
             End If
 
             Dim entryValue As String = ""
-            entryValue = Resources.Resources.MaterialValueShort & " " & Doc.MTCode & " - " & Doc.Caption & " [" & Date.Now & "]"
+            entryValue = BusinessObjects.Resources.Resources.MaterialValueShort & " " & Doc.MTCode & " - " & Doc.Caption & " [" & Date.Now & "]"
 
             WriteDirectoryItemInHistory(HistoryItemTypes.Material, Doc.MTID, entryValue, entryValue)
 
@@ -572,7 +572,7 @@ Public Class MaterialDocumentWindow
         ' the two must stay in sync.
         If Main.BOS.CSBase.AllowOperationOrView(4, 232, True) Then
             With BarButtonMTDocumentsJournal
-                .Content = Resources.Documents
+                .Content = Core.Resources.Documents
                 .Glyph = Settings.GetImage("journal_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("journal_32.png", False, "")
             End With
@@ -588,7 +588,7 @@ Public Class MaterialDocumentWindow
         BarButtonAvailability = New BarButtonItem()
         If Main.BOS.CSBase.AllowOperationOrView(4, 131, True) Then
             With BarButtonAvailability
-                .Content = Resources.Resources.MatRepAvail
+                .Content = BusinessObjects.Resources.Resources.MatRepAvail
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -603,7 +603,7 @@ Public Class MaterialDocumentWindow
         BarButtonTurnOvers = New BarButtonItem()
         If Main.BOS.CSBase.AllowOperationOrView(4, 130, True) Then
             With BarButtonTurnOvers
-                .Content = Resources.Resources.MTTurnOver
+                .Content = BusinessObjects.Resources.Resources.MTTurnOver
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -617,7 +617,7 @@ Public Class MaterialDocumentWindow
         BarButtonTAccount = New BarButtonItem()
         If Main.BOS.CSBase.AllowOperationOrView(4, 129, True) Then
             With BarButtonTAccount
-                .Content = Resources.Resources.MaterialTAccount
+                .Content = BusinessObjects.Resources.Resources.MaterialTAccount
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -631,7 +631,7 @@ Public Class MaterialDocumentWindow
         BarButtonOpJournal = New BarButtonItem()
         If Main.BOS.CSBase.AllowOperationOrView(4, 128, True) Then
             With BarButtonOpJournal
-                .Content = Resources.Resources.MTOperations
+                .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -645,7 +645,7 @@ Public Class MaterialDocumentWindow
         BarButtonSalesJournal = New BarButtonItem()
         If Main.BOS.CSBase.AllowOperationOrView(4, 310, True) Then
             With BarButtonSalesJournal
-                .Content = Resources.Sales
+                .Content = Core.Resources.Sales
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -714,7 +714,7 @@ Public Class MaterialDocumentWindow
             RibbonPageGroupJournals = New DevExpress.Xpf.Ribbon.RibbonPageGroup()
             RibbonPageGroupJournals.AllowCollapse = False
             RibbonPageOther.Groups.Add(RibbonPageGroupJournals)
-            RibbonPageGroupJournals.Caption = Resources.Journals
+            RibbonPageGroupJournals.Caption = Core.Resources.Journals
         End If
     End Sub
  End Class

@@ -131,9 +131,9 @@ Public Class NavigationBarsController
 
             ' Group revaluations and closings start from the remains reports that hold their rows.
             Case NavigationBarCommands.SyntAccGroupRevaluation
-                ShowSyntheticAccountsRemains(Resources.Resources.RevAccFromRemains)
+                ShowSyntheticAccountsRemains(BusinessObjects.Resources.Resources.RevAccFromRemains)
             Case NavigationBarCommands.PartnersGroupRevaluation
-                ShowPartnersRemains(Resources.Resources.RevAccFromRemains)
+                ShowPartnersRemains(BusinessObjects.Resources.Resources.RevAccFromRemains)
             Case NavigationBarCommands.AnalyticGroupRevaluation, NavigationBarCommands.ClosingOfAnalytics
                 ShowView(New AccRemsByAnalyticsDataView(), subSystem, command)
             Case NavigationBarCommands.AccountsNetting

@@ -346,7 +346,7 @@ Partial Public Class OptionsWindow
                 {BusinessObjects.ParamManager.AllowDiscountInPurchaseID, BusinessObjects.Resources.Resources.AllowDiscountInPurchase},
                 {ParamCodes.OptionGroupReRecord, Core.Resources.OptionGroupReRecord},
                 {BusinessObjects.ParamManager.ShowPartnerTaxCodeID, Core.Resources.ShowPartnerTaxCode},
-                {BusinessObjects.ParamManager.ImportExchangeRatesID, GE.Resources.ImportExchangeRatesOnLogin}
+                {BusinessObjects.ParamManager.ImportExchangeRatesID, Core.GE.Resources.ImportExchangeRatesOnLogin}
             }
     End Function
 

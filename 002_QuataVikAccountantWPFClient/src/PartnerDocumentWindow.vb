@@ -65,7 +65,7 @@ Public Class PartnerDocumentWindow
 
     Protected Overrides ReadOnly Property Caption() As String
         Get
-            Return Resources.Partner
+            Return Core.Resources.Partner
         End Get
     End Property
 
@@ -92,21 +92,21 @@ Public Class PartnerDocumentWindow
 
         ' The code is required and limited to 12 characters, the same width used when the next
         ' code is derived after saving.
-        BE_Code = AddButtonEditControl(Nothing, Resources.Code, True, 12)
+        BE_Code = AddButtonEditControl(Nothing, Core.Resources.Code, True, 12)
         BE_Code.AllowMagicButton = True
-        BE_Code.MagicToolTip = Resources.CodeNextNumbers
+        BE_Code.MagicToolTip = Core.Resources.CodeNextNumbers
         ' The handler trims the value when it changes.
         AddHandler BE_Code.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
 
-        BE_TaxCode = AddButtonEditControl(Nothing, Resources.OptionsTaxCode, False, 20, 2)
+        BE_TaxCode = AddButtonEditControl(Nothing, Core.Resources.OptionsTaxCode, False, 20, 2)
         BE_TaxCode.AllowMagicButton = True
-        BE_TaxCode.MagicToolTip = GE.Resources.GetNameFromTIN
+        BE_TaxCode.MagicToolTip = Core.GE.Resources.GetNameFromTIN
         AddHandler BE_TaxCode.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
 
-        TE_Caption = AddStringControl(Nothing, Resources.Name, True, 50)
-        TE_FullCaption = AddStringControl(Nothing, Resources.FullCaption, False, 255)
+        TE_Caption = AddStringControl(Nothing, Core.Resources.Name, True, 50)
+        TE_FullCaption = AddStringControl(Nothing, Core.Resources.FullCaption, False, 255)
 
-        DD_Type = AddDropDownControl(Nothing, Resources.Group, False, New PartnerGroupDataView, True)
+        DD_Type = AddDropDownControl(Nothing, Core.Resources.Group, False, New PartnerGroupDataView, True)
 
         'Extension
         Dim documentExtensionDefinition As DocumentExtensionDefinition = Main.BOS.MetaDataInfo().GetDocumentExtensionDefinition("Partner")
@@ -115,49 +115,49 @@ Public Class PartnerDocumentWindow
         ConstructExtensionUI(documentExtensionDefinition)
 
         Dim TC_Terms As DXTabControl = AddTabControl()
-        Dim G_General As LayoutGroup = AddTabedGroup(TC_Terms, Resources.General, "Tab_General")
+        Dim G_General As LayoutGroup = AddTabedGroup(TC_Terms, Core.Resources.General, "Tab_General")
 
         CEC_VATPayer = AddBooleanControl(G_General, BusinessObjects.Resources.Resources.VATPayer, HorizontalAlignment.Left)
 
         CEC_Foreign = AddBooleanControl(G_General, BusinessObjects.Resources.Resources.ForeignPartner, HorizontalAlignment.Left)
 
-        TE_Address = AddStringControl(G_General, Resources.LegalAddresses, False, 255)
-        TE_BusinessAddress = AddStringControl(G_General, Resources.BusinessAddresses, False, 255)
+        TE_Address = AddStringControl(G_General, Core.Resources.LegalAddresses, False, 255)
+        TE_BusinessAddress = AddStringControl(G_General, Core.Resources.BusinessAddresses, False, 255)
 
-        TE_ManagerFIO = AddStringControl(G_General, Resources.ManagerFIO, False, 50)
+        TE_ManagerFIO = AddStringControl(G_General, Core.Resources.ManagerFIO, False, 50)
         ' The suggested posts are read once, when the window is built.
-        CB_ManagerPost = AddComboBoxControl(G_General, Resources.ManagerPost, 32, False, From row As CodeCaptionPairsRow In Main.BOS.Data.GetManagerPositionsDataProviderInnerDir.Execute() Select row.Caption)
+        CB_ManagerPost = AddComboBoxControl(G_General, Core.Resources.ManagerPost, 32, False, From row As CodeCaptionPairsRow In Main.BOS.Data.GetManagerPositionsDataProviderInnerDir.Execute() Select row.Caption)
 
-        TE_ChAccFIO = AddStringControl(G_General, Resources.ChAccFIO, False, 50)
-        CB_ChAccPost = AddComboBoxControl(G_General, Resources.AccountantPost, 32, False, From row As CodeCaptionPairsRow In Main.BOS.Data.GetChiefAccPositionsDataProviderInnerDir.Execute() Select row.Caption)
+        TE_ChAccFIO = AddStringControl(G_General, Core.Resources.ChAccFIO, False, 50)
+        CB_ChAccPost = AddComboBoxControl(G_General, Core.Resources.AccountantPost, 32, False, From row As CodeCaptionPairsRow In Main.BOS.Data.GetChiefAccPositionsDataProviderInnerDir.Execute() Select row.Caption)
         If SettingsHelper.Localization = Localizations.ru_RU Then
             ' This field exists only under ru_RU. Every other access to it must sit behind the
             ' same localization check, or it hits a Nothing reference.
             TE_PartStateRegister = AddStringControl(G_General, BusinessObjects.Resources.Resources.PartStateRegister, False, 32)
         End If
 
-        TE_MainAim = AddStringControl(G_General, Resources.PaymentMainAim, False, 50)
-        TE_Phone = AddStringControl(G_General, Resources.PhoneNumber, False, 50)
-        TE_Email = AddStringControl(G_General, Resources.EMailShort, False, 129)
-        TE_Contract = AddStringControl(G_General, Resources.Contract, False, 50, HorizontalAlignment.Left)
-        DC_ContractDate = AddDateControl(G_General, Resources.ContractDate, False, False, HorizontalAlignment.Left)
+        TE_MainAim = AddStringControl(G_General, Core.Resources.PaymentMainAim, False, 50)
+        TE_Phone = AddStringControl(G_General, Core.Resources.PhoneNumber, False, 50)
+        TE_Email = AddStringControl(G_General, Core.Resources.EMailShort, False, 129)
+        TE_Contract = AddStringControl(G_General, Core.Resources.Contract, False, 50, HorizontalAlignment.Left)
+        DC_ContractDate = AddDateControl(G_General, Core.Resources.ContractDate, False, False, HorizontalAlignment.Left)
 
         CE_SaleDiscountPercent = AddNumericControl(G_General, BusinessObjects.Resources.Resources.SaleDiscountPercent, False, 5, 2, False, True, HorizontalAlignment.Left)
 
-        Dim G_Settlement_Accounts As LayoutGroup = AddTabedGroup(TC_Terms, Resources.SettlementAccounts, "Tab_Settlement_Accounts")
-        SettlementAccountsGrid = AddGrid(G_Settlement_Accounts, Resources.SettlementAccounts, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
+        Dim G_Settlement_Accounts As LayoutGroup = AddTabedGroup(TC_Terms, Core.Resources.SettlementAccounts, "Tab_Settlement_Accounts")
+        SettlementAccountsGrid = AddGrid(G_Settlement_Accounts, Core.Resources.SettlementAccounts, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
         SettlementAccountsTableView = SettlementAccountsGrid.View
-        SettlementAccountColumn = SettlementAccountsGrid.AddStringColumn("SettlAccount", Resources.Account, 22, True)
+        SettlementAccountColumn = SettlementAccountsGrid.AddStringColumn("SettlAccount", Core.Resources.Account, 22, True)
         SettlementAccountColumn.Width = 150
-        SettlementAccountsGrid.AddStringColumn("Caption", Resources.Name, 50, True).Width = 250
-        DefaultColumn = SettlementAccountsGrid.AddBooleanColumn("IsDefault", Resources.Fixed)
+        SettlementAccountsGrid.AddStringColumn("Caption", Core.Resources.Name, 50, True).Width = 250
+        DefaultColumn = SettlementAccountsGrid.AddBooleanColumn("IsDefault", Core.Resources.Fixed)
         DefaultColumn.Width = 100
         SettlementAccounts = New BindingList(Of Partner.PartnerSettlementAccount)
 
-        Dim G_Business_Addresses As LayoutGroup = AddTabedGroup(TC_Terms, Resources.AdditionalBusAddrList, "Tab_Additional_addresses")
-        BusinessAddressesGrid = AddGrid(G_Business_Addresses, Resources.BusinessAddresses, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
+        Dim G_Business_Addresses As LayoutGroup = AddTabedGroup(TC_Terms, Core.Resources.AdditionalBusAddrList, "Tab_Additional_addresses")
+        BusinessAddressesGrid = AddGrid(G_Business_Addresses, Core.Resources.BusinessAddresses, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
         BusinessAddressesTableView = BusinessAddressesGrid.View
-        BusinessAddressesGrid.AddStringColumn("Caption", Resources.BusinessAddresses, 255, True).Width = 500
+        BusinessAddressesGrid.AddStringColumn("Caption", Core.Resources.BusinessAddresses, 255, True).Width = 500
         BusinessAddresses = New BindingList(Of Partner.PartnerBusinessAddressRow)
 
         ' Extension tabs follow the General, accounts and additional address tabs.
@@ -178,7 +178,7 @@ Public Class PartnerDocumentWindow
         ' Defaults are applied only when the loaded document has no caption, so a new document
         ' that arrives with data keeps its values.
         If String.IsNullOrWhiteSpace(TE_Caption.EditValue) Then
-            CB_ChAccPost.Text = Resources.ChAccPost1
+            CB_ChAccPost.Text = Core.Resources.ChAccPost1
             SetExtensionDefaultValues()
         End If
     End Sub
@@ -193,7 +193,7 @@ Public Class PartnerDocumentWindow
         Dim s As String = ""
         ' The history text is the partner label, code, caption and current time. The same entry is
         ' written on opening for edit and after every save.
-        s = Resources.Partner & " " & Doc.PartCode & " - " & Doc.Caption & " [" & Date.Now & "]"
+        s = Core.Resources.Partner & " " & Doc.PartCode & " - " & Doc.Caption & " [" & Date.Now & "]"
         WriteDirectoryItemInHistory(HistoryItemTypes.Partner, Doc.PartID, s, s)
     End Sub
 
@@ -478,7 +478,7 @@ Public Class PartnerDocumentWindow
         ' invalidPartner is filled by the check for the message. The dialog defaults to No, and
         ' answering No cancels the save. Yes lets a duplicate tax code be stored.
         If Main.BOS.CS.TaxCodeExists(BE_Code.EditValue, BE_TaxCode.EditValue, invalidPartner) AndAlso _
-         QuataVik.Core.UI.MessageBox.Show(String.Format(Resources.DublicateTaxCode, BE_TaxCode.EditValue, invalidPartner), _
+         QuataVik.Core.UI.MessageBox.Show(String.Format(Core.Resources.DublicateTaxCode, BE_TaxCode.EditValue, invalidPartner), _
                         CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
             ' A cancelled save puts focus back on the tax code.
             SetFocusAfterInvalidSave = BE_TaxCode
@@ -552,7 +552,7 @@ Public Class PartnerDocumentWindow
             End If
 
             Dim s As String = ""
-            s = Resources.Partner & " " & Doc.PartCode & " - " & Doc.Caption & " [" & Date.Now & "]"
+            s = Core.Resources.Partner & " " & Doc.PartCode & " - " & Doc.Caption & " [" & Date.Now & "]"
             WriteDirectoryItemInHistory(HistoryItemTypes.Partner, Doc.PartID, s, s)
 
             ' The list panel that opened this window is told about the saved partner, if that
@@ -639,7 +639,7 @@ Public Class PartnerDocumentWindow
         BarButtonPartnerTurnOver = New BarButtonItem
         If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersTurnOvers, True) Then
             With BarButtonPartnerTurnOver
-                .Content = Resources.TurnOver
+                .Content = Core.Resources.TurnOver
                 .Glyph = GetImage("report_16.png")
                 .LargeGlyph = GetImage("report_32.png")
             End With
@@ -692,7 +692,7 @@ Public Class PartnerDocumentWindow
         BarButtonDocumentsJournal = New BarButtonItem
         If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonDocumentsJournal
-                .Content = Resources.Documents
+                .Content = Core.Resources.Documents
                 .Glyph = GetImage("journal_16.png")
                 .LargeGlyph = GetImage("journal_32.png")
             End With
@@ -785,7 +785,7 @@ Public Class PartnerDocumentWindow
             RibbonPageGroupJournals = New RibbonPageGroup
             RibbonPageGroupJournals.AllowCollapse = False
             RibbonPageOther.Groups.Add(RibbonPageGroupJournals)
-            RibbonPageGroupJournals.Caption = Resources.Journals
+            RibbonPageGroupJournals.Caption = Core.Resources.Journals
         End If
     End Sub
 

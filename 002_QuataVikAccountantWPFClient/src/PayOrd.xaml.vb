@@ -88,7 +88,7 @@ Public Class PayOrdWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.PaymentOrder
+            Return Core.Resources.PaymentOrder
         End Get
     End Property
 
@@ -138,39 +138,39 @@ Public Class PayOrdWindow
 
         Dim LG_Date As LayoutGroup = AddLayoutGroup()
 
-        DC_Date = AddDateControl(LG_Date, Resources.DateWord)
+        DC_Date = AddDateControl(LG_Date, Core.Resources.DateWord)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(LG_Date, Resources.DocNumber, , 13, 1)
+        BE_DocNum = AddButtonEditControl(LG_Date, Core.Resources.DocNumber, , 13, 1)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
-        DC_TransDate = AddDateControl(LG_Date, Resources.Resources.TransDate, False, , HorizontalAlignment.Right)
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
+        DC_TransDate = AddDateControl(LG_Date, BusinessObjects.Resources.Resources.TransDate, False, , HorizontalAlignment.Right)
 
         Dim LG_Main As LayoutGroup = AddLayoutGroup()
         LG_Main.VerticalAlignment = VerticalAlignment.Top
 
-        Dim LG_Payer As LayoutGroup = AddLayoutGroup(LG_Main, , Orientation.Vertical, Resources.PayerBut)
+        Dim LG_Payer As LayoutGroup = AddLayoutGroup(LG_Main, , Orientation.Vertical, Core.Resources.PayerBut)
         LG_Payer.HorizontalAlignment = HorizontalAlignment.Stretch
         LG_Payer.VerticalAlignment = VerticalAlignment.Stretch
-        Dim LG_Debet As LayoutGroup = AddLayoutGroup(LG_Main, , Orientation.Vertical, Resources.Debit)
+        Dim LG_Debet As LayoutGroup = AddLayoutGroup(LG_Main, , Orientation.Vertical, Core.Resources.Debit)
         LG_Debet.HorizontalAlignment = HorizontalAlignment.Stretch
         LG_Debet.VerticalAlignment = VerticalAlignment.Stretch
 
-        TE_PayerName = AddStringControl(LG_Payer, Resources.Name, True, 255)
-        TE_PayerTaxCode = AddStringControl(LG_Payer, Resources.OptionsTaxCode, False, 20)
+        TE_PayerName = AddStringControl(LG_Payer, Core.Resources.Name, True, 255)
+        TE_PayerTaxCode = AddStringControl(LG_Payer, Core.Resources.OptionsTaxCode, False, 20)
 
         ' One view instance is shared by both account drop-downs. The receiver drop-down is
         ' switched back to it when the partner is cleared, and its Name "AccountInBanks" tells
         ' own accounts from partner accounts.
         mAccountInBanksDataView = New AccountInBanksDataView("", "")
 
-        DD_PayerSettlAcc = AddDropDownControl(LG_Debet, Resources.Resources.AccountN, True, mAccountInBanksDataView)
+        DD_PayerSettlAcc = AddDropDownControl(LG_Debet, BusinessObjects.Resources.Resources.AccountN, True, mAccountInBanksDataView)
         DD_PayerSettlAcc.ShowComment = False
         DD_PayerSettlAcc.CheckValue = False
 
-        TE_PayerBankCaption = AddStringControl(LG_Debet, Resources.Bank, False, 50)
+        TE_PayerBankCaption = AddStringControl(LG_Debet, Core.Resources.Bank, False, 50)
         TE_PayerBankCaption.IsReadOnly = True
 
-        DD_CurrCode = AddDropDownControl(LG_Debet, Resources.Curr, , New CurrencyDataView(True, False))
+        DD_CurrCode = AddDropDownControl(LG_Debet, Core.Resources.Curr, , New CurrencyDataView(True, False))
         ' Russian localization derives the currency from the payer account, so it is
         ' read-only; International requires the user to choose it.
         If SettingsHelper.Localization = Localizations.Russian Then
@@ -181,38 +181,38 @@ Public Class PayOrdWindow
 
         Dim LG_Contractors As LayoutGroup = AddLayoutGroup()
         LG_Contractors.VerticalAlignment = VerticalAlignment.Top
-        Dim LG_Receiver As LayoutGroup = AddLayoutGroup(LG_Contractors, , Orientation.Vertical, Resources.RecTO)
+        Dim LG_Receiver As LayoutGroup = AddLayoutGroup(LG_Contractors, , Orientation.Vertical, Core.Resources.RecTO)
         LG_Receiver.HorizontalAlignment = HorizontalAlignment.Stretch
         LG_Receiver.VerticalAlignment = VerticalAlignment.Stretch
-        Dim LG_Credit As LayoutGroup = AddLayoutGroup(LG_Contractors, , Orientation.Vertical, Resources.Credit)
+        Dim LG_Credit As LayoutGroup = AddLayoutGroup(LG_Contractors, , Orientation.Vertical, Core.Resources.Credit)
         LG_Credit.HorizontalAlignment = HorizontalAlignment.Stretch
         LG_Credit.VerticalAlignment = VerticalAlignment.Stretch
 
-        DD_PartnerCode = AddDropDownControl(LG_Receiver, Resources.Partner, , New Directories.PartnersDataView(ShowPartnersModeType.CodeSettlAccCaptionAim), True)
+        DD_PartnerCode = AddDropDownControl(LG_Receiver, Core.Resources.Partner, , New Directories.PartnersDataView(ShowPartnersModeType.CodeSettlAccCaptionAim), True)
         DD_PartnerCode.ShowComment = False
 
-        TE_ReceiverName = AddStringControl(LG_Receiver, Resources.Name, True, 255)
-        TE_ReceiverTaxCode = AddStringControl(LG_Receiver, Resources.OptionsTaxCode, False, 20)
+        TE_ReceiverName = AddStringControl(LG_Receiver, Core.Resources.Name, True, 255)
+        TE_ReceiverTaxCode = AddStringControl(LG_Receiver, Core.Resources.OptionsTaxCode, False, 20)
 
-        DD_ReceiverSettlAcc = AddDropDownControl(LG_Credit, Resources.Resources.AccountN, True, mAccountInBanksDataView)
+        DD_ReceiverSettlAcc = AddDropDownControl(LG_Credit, BusinessObjects.Resources.Resources.AccountN, True, mAccountInBanksDataView)
         DD_ReceiverSettlAcc.ShowComment = False
         DD_ReceiverSettlAcc.CheckValue = False
 
-        TE_ReceiverBankCaption = AddStringControl(LG_Credit, Resources.Bank, False, 50)
+        TE_ReceiverBankCaption = AddStringControl(LG_Credit, Core.Resources.Bank, False, 50)
         TE_ReceiverBankCaption.IsReadOnly = True
 
-        DD_CorrSyntAcc = AddDropDownControl(LG_Credit, Resources.CorrAcc, , New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.NonVirtualNode, ChartOfAccountsPartnerIdentType.IRS, , , , True))
+        DD_CorrSyntAcc = AddDropDownControl(LG_Credit, Core.Resources.CorrAcc, , New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.NonVirtualNode, ChartOfAccountsPartnerIdentType.IRS, , , , True))
 
-        Dim LG_Summa As LayoutGroup = AddLayoutGroup(, , , Resources.Summa)
+        Dim LG_Summa As LayoutGroup = AddLayoutGroup(, , , Core.Resources.Summa)
         LG_Summa.HorizontalAlignment = HorizontalAlignment.Stretch
 
-        CE_Summa = AddNumericControl(LG_Summa, Resources.Resources.WithCurr, True, 16, 2)
+        CE_Summa = AddNumericControl(LG_Summa, BusinessObjects.Resources.Resources.WithCurr, True, 16, 2)
         SummaValueSpellInfo = AddInfoMessageControl(LG_Summa, , "copy_16.png")
-        SummaValueSpellInfo.MessageTitle = Resources.SummaInWords
+        SummaValueSpellInfo.MessageTitle = Core.Resources.SummaInWords
 
-        CE_SummaNCC = AddNumericControl(LG_Summa, Resources.Resources.NCOnly, True, 16, 2)
+        CE_SummaNCC = AddNumericControl(LG_Summa, BusinessObjects.Resources.Resources.NCOnly, True, 16, 2)
         SummaNCCValueSpellInfo = AddInfoMessageControl(LG_Summa, , "copy_16.png")
-        SummaNCCValueSpellInfo.MessageTitle = Resources.SummaInWords
+        SummaNCCValueSpellInfo.MessageTitle = Core.Resources.SummaInWords
 
 
         Dim LG_Additional As LayoutGroup = AddLayoutGroup(, , Orientation.Vertical)
@@ -220,18 +220,18 @@ Public Class PayOrdWindow
 
         ' Suggestions come from the STDCOMM captions; any text up to 255 characters is
         ' accepted.
-        CB_PaymentAim = AddComboBoxControl(LG_Additional, Resources.PaymentAim, 255, True, (From row In Cache.CodeCaptionCache("STDCOMM").GetList() Select row.Caption))
+        CB_PaymentAim = AddComboBoxControl(LG_Additional, Core.Resources.PaymentAim, 255, True, (From row In Cache.CodeCaptionCache("STDCOMM").GetList() Select row.Caption))
 
         ' Analytic drop-downs exist only for these counts and are Nothing otherwise; every
         ' other access repeats the same guard.
         If Doc.ParamAnalyticsCount <> 0 Then 'Analytics
-            DD_AnalyticGroup1 = AddDropDownControl(LG_Additional, Resources.Resources.AnalyticGroup1, , New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.NonVirtualNode, True))
+            DD_AnalyticGroup1 = AddDropDownControl(LG_Additional, BusinessObjects.Resources.Resources.AnalyticGroup1, , New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.NonVirtualNode, True))
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(LG_Additional, Resources.Resources.AnalyticGroup2, , New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.NonVirtualNode, True))
+                DD_AnalyticGroup2 = AddDropDownControl(LG_Additional, BusinessObjects.Resources.Resources.AnalyticGroup2, , New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.NonVirtualNode, True))
             End If
         End If
 
-        Dim LG_GLE As LayoutGroup = AddLayoutGroup(, , Orientation.Vertical, Resources.Resources.Transactions)
+        Dim LG_GLE As LayoutGroup = AddLayoutGroup(, , Orientation.Vertical, BusinessObjects.Resources.Resources.Transactions)
         LG_GLE.HorizontalAlignment = HorizontalAlignment.Stretch
         GLE_Entries = AddEntriesControl(LG_GLE, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
 
@@ -690,8 +690,8 @@ Public Class PayOrdWindow
         CurrCodeCentCaption = Space(1)
 
         If DD_CurrCode.Code = BOS.NCC Then
-            CurrCodeUnitCaption = Resources.Resources.Dram
-            CurrCodeCentCaption = Resources.Resources.Luma
+            CurrCodeUnitCaption = BusinessObjects.Resources.Resources.Dram
+            CurrCodeCentCaption = BusinessObjects.Resources.Resources.Luma
         ElseIf Not String.IsNullOrWhiteSpace(DD_CurrCode.Code) AndAlso DD_CurrCode.DoValidate Then
             Dim c = Cache.Currencies.GetCurrencyByCode(DD_CurrCode.Code, True)
 
@@ -743,7 +743,7 @@ Public Class PayOrdWindow
     Private Sub CE_SummaNCC_EditValueChanged(sender As Object, e As RoutedEventArgs) Handles CE_SummaNCC.EditValueChanged
         ' The NCC amount is always spelled with the Dram and Luma resources, whatever the
         ' order currency.
-        SummaNCCValueSpellInfo.Message = If(CE_SummaNCC.DoValidate(), STOC(CE_SummaNCC.EditValue, Resources.Resources.Dram, Resources.Resources.Luma, True), "")
+        SummaNCCValueSpellInfo.Message = If(CE_SummaNCC.DoValidate(), STOC(CE_SummaNCC.EditValue, BusinessObjects.Resources.Resources.Dram, BusinessObjects.Resources.Resources.Luma, True), "")
         DocParams.ParamSumNDE = CE_SummaNCC.EditValue
     End Sub
 
@@ -840,7 +840,7 @@ Public Class PayOrdWindow
             AddRibbonPageGroupActions()
 
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png")
             End With
@@ -865,14 +865,14 @@ Public Class PayOrdWindow
             AndAlso sr.StoreMode <> StoreMode.Delete _
             AndAlso Not IsNumeric(DD_ReceiverSettlAcc.Code) _
             AndAlso Not IBAN.Check(DD_ReceiverSettlAcc.Code) _
-            AndAlso Core.UI.MessageBox.Show(Resources.Resources.ValidateInvalidRecAccKey, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
+            AndAlso Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ValidateInvalidRecAccKey, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
             SetFocus(DD_ReceiverSettlAcc)
             Return False
         ElseIf Not sr.MakeDraft AndAlso
              ((Not String.IsNullOrWhiteSpace(CurrCodeOfCreditSettlAcc) AndAlso CurrCodeOfCreditSettlAcc.Trim <> DD_CurrCode.Code.Trim) _
                 OrElse (String.IsNullOrWhiteSpace(CurrCodeOfCreditSettlAcc) AndAlso Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_ReceiverSettlAcc.Code) IsNot Nothing)) Then
             SetFocusAfterInvalidSave = DD_ReceiverSettlAcc
-            Throw New ASException(Resources.Resources.DebCrCurrInPayOrd)
+            Throw New ASException(BusinessObjects.Resources.Resources.DebCrCurrInPayOrd)
         End If
 
         Return True

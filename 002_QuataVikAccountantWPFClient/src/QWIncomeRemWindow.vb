@@ -47,7 +47,7 @@ Public Class QWIncomeRemWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.DocQWIncomeRem
+            Return BusinessObjects.Resources.Resources.DocQWIncomeRem
         End Get
     End Property
 
@@ -83,23 +83,23 @@ Public Class QWIncomeRemWindow
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
-        DD_Department = AddDropDownControl(Nothing, Resources.FAWhereabouts, False, New FADepartmentsListDataView(True),
+        DD_Department = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAWhereabouts, False, New FADepartmentsListDataView(True),
                                                        False, HorizontalAlignment.Stretch)
-        DD_ResponsePersonCode = AddDropDownControl(Nothing, Resources.FAPersonInCharge, False, New EmployeesDataView(True, "", True),
+        DD_ResponsePersonCode = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAPersonInCharge, False, New EmployeesDataView(True, "", True),
                                                            False, HorizontalAlignment.Stretch)
         DD_PartnerCode = AddDropDownControl(Nothing, Core.Resources.Supplier, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True),
                                                            True, HorizontalAlignment.Left)
 
         'Таблица QW
-        QWIncomeRemGrid = AddGrid(Nothing, Resources.QWLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
+        QWIncomeRemGrid = AddGrid(Nothing, BusinessObjects.Resources.Resources.QWLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
         With QWIncomeRemGrid
             .IsRequired = True
             .AllowMoveUp = True
             .AllowMoveDown = True
             QWIncomeRemTableView = .View
 
-            DepartmentCol = .AddDropDownColumn("Department", Resources.FAWhereabouts, New FADepartmentsListDataView(True), False, False)
-            .AddDropDownColumn("EmployeeCode", Resources.FAPersonInCharge, New EmployeesDataView(True, "", True), False, False)
+            DepartmentCol = .AddDropDownColumn("Department", BusinessObjects.Resources.Resources.FAWhereabouts, New FADepartmentsListDataView(True), False, False)
+            .AddDropDownColumn("EmployeeCode", BusinessObjects.Resources.Resources.FAPersonInCharge, New EmployeesDataView(True, "", True), False, False)
             MTCodeCol = .AddDropDownColumn("MTCode", Core.Resources.Code, New MaterialsDataView(False, True, True), True, False)
             MTCodeCol.Width = 125
             With .AddStringColumn("MTName", Core.Resources.Name, 200, True) : .AllowEditing = DevExpress.Utils.DefaultBoolean.True : .Width = 225 : End With

@@ -62,7 +62,7 @@ Public Class QWMoveWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.Resources.DocQWMove
+            Return BusinessObjects.Resources.Resources.DocQWMove
         End Get
     End Property
 
@@ -98,13 +98,13 @@ Public Class QWMoveWindow
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
 
-        DD_DepartmentOut = AddDropDownControl(Nothing, Resources.Resources.FADepartmentOut, True, DeptIDView, False, HorizontalAlignment.Stretch)
+        DD_DepartmentOut = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FADepartmentOut, True, DeptIDView, False, HorizontalAlignment.Stretch)
 
-        DD_ResponsePersonOut = AddDropDownControl(Nothing, Resources.Resources.FAEmployeeOut, True, EmplIDRespOutView, False, HorizontalAlignment.Stretch)
+        DD_ResponsePersonOut = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAEmployeeOut, True, EmplIDRespOutView, False, HorizontalAlignment.Stretch)
 
-        DD_DepartmentIn = AddDropDownControl(Nothing, Resources.Resources.FADepartmentIn, True, DeptIDView, False, HorizontalAlignment.Stretch)
+        DD_DepartmentIn = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FADepartmentIn, True, DeptIDView, False, HorizontalAlignment.Stretch)
 
-        DD_ResponsePersonIn = AddDropDownControl(Nothing, Resources.Resources.FAEmployeeIn, True, EmplIDRespOutView, False, HorizontalAlignment.Stretch)
+        DD_ResponsePersonIn = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FAEmployeeIn, True, EmplIDRespOutView, False, HorizontalAlignment.Stretch)
 
         ' The analytic drop-downs exist only when the document uses analytics. Every later
         ' access checks ParamAnalyticsCount in the same way, because the fields are Nothing
@@ -112,12 +112,12 @@ Public Class QWMoveWindow
         If Doc.ParamAnalyticsCount <> 0 Then
 
             Dim AnalyticGroup1View As IDataView = New AnalyticGroup1ListDataView("")
-            DD_AnalyticGroup1 = AddDropDownControl(Nothing, Resources.Resources.AnalyticGroup1, False, AnalyticGroup1View, False, HorizontalAlignment.Left)
+            DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, False, AnalyticGroup1View, False, HorizontalAlignment.Left)
 
             If Doc.ParamAnalyticsCount = 2 Then
 
                 Dim AnalyticGroup2View As IDataView = New AnalyticGroup2ListDataView("")
-                DD_AnalyticGroup2 = AddDropDownControl(Nothing, Resources.Resources.AnalyticGroup2, False, AnalyticGroup2View, False, HorizontalAlignment.Left)
+                DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, AnalyticGroup2View, False, HorizontalAlignment.Left)
             End If
 
         End If
@@ -132,7 +132,7 @@ Public Class QWMoveWindow
 
         Comment = AddComboBoxControl(TabGeneral, Core.Resources.Comment, 255, False, comments, HorizontalAlignment.Stretch)
 
-        QWMoveGrid = AddGrid(TabGeneral, Resources.Resources.QWLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
+        QWMoveGrid = AddGrid(TabGeneral, BusinessObjects.Resources.Resources.QWLIST, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
 
         With QWMoveGrid
             .AllowMoveUp = True
@@ -160,7 +160,7 @@ Public Class QWMoveWindow
         QWMoveList = New BindingList(Of QWMoveSpecificationRow)
 
 
-        grp = AddTabedGroup(Tabs, Resources.Resources.Transactions, "")
+        grp = AddTabedGroup(Tabs, BusinessObjects.Resources.Resources.Transactions, "")
 
         GLE_Entries = AddEntriesControl(grp, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
 
@@ -389,12 +389,12 @@ Public Class QWMoveWindow
         ' focus moves to the missing field.
         If String.IsNullOrWhiteSpace(DD_DepartmentOut.Code) Then
             SetFocus(DD_DepartmentOut)
-            Throw New ASException(Resources.Resources.EmptyDepartmentOut)
+            Throw New ASException(BusinessObjects.Resources.Resources.EmptyDepartmentOut)
         End If
 
         If String.IsNullOrWhiteSpace(DD_ResponsePersonOut.Code) Then
             SetFocus(DD_ResponsePersonOut)
-            Throw New ASException(Resources.Resources.EmptyResponsePersonOut)
+            Throw New ASException(BusinessObjects.Resources.Resources.EmptyResponsePersonOut)
         End If
 
         ' New rows start with automatic batch selection and take the next free RowID.
@@ -430,18 +430,18 @@ Public Class QWMoveWindow
 
         If String.IsNullOrWhiteSpace(DD_DepartmentOut.Code) Then
             SetFocus(DD_DepartmentOut)
-            Throw New ASException(Resources.Resources.EmptyDepartmentOut)
+            Throw New ASException(BusinessObjects.Resources.Resources.EmptyDepartmentOut)
         End If
 
         If String.IsNullOrWhiteSpace(DD_ResponsePersonOut.Code) Then
             SetFocus(DD_ResponsePersonOut)
-            Throw New ASException(Resources.Resources.EmptyResponsePersonOut)
+            Throw New ASException(BusinessObjects.Resources.Resources.EmptyResponsePersonOut)
         End If
 
         ' The dialog receives the current maxRowId and the live list and grid, and adds rows
         ' itself. AddedRows tells how many IDs it used. For example, if maxRowId is 7 and
         ' three rows are added, the counter becomes 10.
-        Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.Add, Me, DC_Date.EditValue, DD_DepartmentOut.Code, DD_ResponsePersonOut.Code, maxRowId, QWMoveList, QWMoveGrid, Nothing)
+        Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue, DD_DepartmentOut.Code, DD_ResponsePersonOut.Code, maxRowId, QWMoveList, QWMoveGrid, Nothing)
 
         dlg.ShowDialog()
 
@@ -461,15 +461,15 @@ Public Class QWMoveWindow
 
             If String.IsNullOrWhiteSpace(DD_DepartmentOut.Code) Then
                 SetFocus(DD_DepartmentOut)
-                Throw New ASException(Resources.Resources.EmptyDepartmentOut)
+                Throw New ASException(BusinessObjects.Resources.Resources.EmptyDepartmentOut)
             End If
 
             If String.IsNullOrWhiteSpace(DD_ResponsePersonOut.Code) Then
                 SetFocus(DD_ResponsePersonOut)
-                Throw New ASException(Resources.Resources.EmptyResponsePersonOut)
+                Throw New ASException(BusinessObjects.Resources.Resources.EmptyResponsePersonOut)
             End If
 
-            Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.Add, Me, DC_Date.EditValue, DD_DepartmentOut.Code, DD_ResponsePersonOut.Code, maxRowId, QWMoveList, QWMoveGrid, row)
+            Dim dlg As New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue, DD_DepartmentOut.Code, DD_ResponsePersonOut.Code, maxRowId, QWMoveList, QWMoveGrid, row)
 
             dlg.ShowDialog()
 
@@ -492,15 +492,15 @@ Public Class QWMoveWindow
 
             If String.IsNullOrWhiteSpace(DD_DepartmentOut.Code) Then
                 SetFocus(DD_DepartmentOut)
-                Throw New ASException(Resources.Resources.EmptyDepartmentOut)
+                Throw New ASException(BusinessObjects.Resources.Resources.EmptyDepartmentOut)
             End If
 
             If String.IsNullOrWhiteSpace(DD_ResponsePersonOut.Code) Then
                 SetFocus(DD_ResponsePersonOut)
-                Throw New ASException(Resources.Resources.EmptyResponsePersonOut)
+                Throw New ASException(BusinessObjects.Resources.Resources.EmptyResponsePersonOut)
             End If
 
-            Dim mode As DialogWindowMode = If(AllowEdit, DialogWindowMode.Edit, DialogWindowMode.View)
+            Dim mode As DialogWindowMode = If(AllowEdit, DialogWindowMode.EditMode, DialogWindowMode.ViewMode)
 
             Dim dlg As New MTQWSelectPartyWindow(mode, Me, DC_Date.EditValue, DD_DepartmentOut.Code, DD_ResponsePersonOut.Code, maxRowId, QWMoveList, QWMoveGrid, row)
 
@@ -549,8 +549,8 @@ Public Class QWMoveWindow
 
                 If Not DC_Date.DoValidate Then Throw New ASException(Core.Resources.ValidateEmptyDate)
                 If String.IsNullOrWhiteSpace(row.MTCode) Then Throw New ASException(Core.Resources.ValidateEmptyCode)
-                If String.IsNullOrWhiteSpace(DD_DepartmentOut.Code) Then Throw New ASException(Resources.Resources.EmptyDepartmentOut)
-                If String.IsNullOrWhiteSpace(DD_ResponsePersonOut.Code) Then Throw New ASException(Resources.Resources.EmptyResponsePersonOut)
+                If String.IsNullOrWhiteSpace(DD_DepartmentOut.Code) Then Throw New ASException(BusinessObjects.Resources.Resources.EmptyDepartmentOut)
+                If String.IsNullOrWhiteSpace(DD_ResponsePersonOut.Code) Then Throw New ASException(BusinessObjects.Resources.Resources.EmptyResponsePersonOut)
 
                 ' The last argument is 2 for a stored, non-draft, non-deleted document and 1
                 ' otherwise.
@@ -640,7 +640,7 @@ Public Class QWMoveWindow
                         'can not change elements equal to another
                         For Each tempRow In QWMoveList
                             If row IsNot Nothing AndAlso row IsNot tempRow AndAlso newMaterialCode = tempRow.MTCode Then
-                                If MessageBox.Show(String.Format(Resources.Resources.MTCodeRepeatedInList, newMaterialCode), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
+                                If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, newMaterialCode), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.No Then
                                     .MTCode = ""
                                     QWMoveGrid.Grid.RefreshData()
                                     Exit Sub
@@ -678,7 +678,7 @@ Public Class QWMoveWindow
                 ' entering the first quantity on a new row keeps its state.
                 If CDec(e.OldValue) <> CDec(e.Value) AndAlso CDec(e.OldValue) <> 0 Then
                     If .PartyMethod = Core.Resources.PartySelected Then
-                        MessageBox.Show(Resources.Resources.ForRowSelectedParties, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                        MessageBox.Show(BusinessObjects.Resources.Resources.ForRowSelectedParties, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
 
                         Dim rowFindPredicate As New MTRowFindPredicate(.RowID)
                         Doc.QWExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
@@ -749,7 +749,7 @@ Public Class QWMoveWindow
             ' automatic selection. The reset below runs either way.
             For Each i In QWMoveList
                 If i.PartyMethod <> Core.Resources.AutoSelection Then
-                    MessageBox.Show(String.Format(Resources.Resources.PartiesValuesChanged, Resources.Resources.FADepartmentOut), Caption, MessageBoxButton.OK, MessageBoxImage.Information)
+                    MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.PartiesValuesChanged, BusinessObjects.Resources.Resources.FADepartmentOut), Caption, MessageBoxButton.OK, MessageBoxImage.Information)
                     Exit For
                 End If
             Next
@@ -786,7 +786,7 @@ Public Class QWMoveWindow
         If QWMoveList.Count > 0 AndAlso RTrim(CStr(e.NewValue)) <> RTrim(CStr(e.OldValue)) Then
             For Each i In QWMoveList
                 If i.PartyMethod <> Core.Resources.AutoSelection Then
-                    MessageBox.Show(String.Format(Resources.Resources.PartiesValuesChanged, Resources.Resources.FAEmployeeOut), Caption, MessageBoxButton.OK, MessageBoxImage.Information)
+                    MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.PartiesValuesChanged, BusinessObjects.Resources.Resources.FAEmployeeOut), Caption, MessageBoxButton.OK, MessageBoxImage.Information)
                     Exit For
                 End If
             Next
@@ -846,7 +846,7 @@ Public Class QWMoveWindow
         BarButtonQWOperJournal = New BarButtonItem
         If BOS.CSBase.AllowOperationOrView(5, BusinessObjects.NavigationBarCommands.QWOperationsJournal) Then
             With BarButtonQWOperJournal
-                .Content = Resources.Resources.QWOperations
+                .Content = BusinessObjects.Resources.Resources.QWOperations
                 .Glyph = Settings.GetImage("report_16.png")
                 .LargeGlyph = Settings.GetImage("report_32.png")
 

@@ -477,7 +477,7 @@ Public Class QWOffWindow
         ValidateEmptyResponsePerson()
         ' The dialog receives the list and grid and adds rows itself. AddedRows says how many, and
         ' maxRowId advances by that count; for example, 5 with three rows added becomes 8.
-        Dim wnd As MTQWSelectPartyWindow = New MTQWSelectPartyWindow(DialogWindowMode.AddNew, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, Nothing)
+        Dim wnd As MTQWSelectPartyWindow = New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, Nothing)
         wnd.ShowDialog()
         Dim inc As Integer = wnd.AddedRows
         If inc <> 0 Then
@@ -493,7 +493,7 @@ Public Class QWOffWindow
             ValidateEmptyDepartment()
             ValidateEmptyResponsePerson()
             Dim wnd As MTQWSelectPartyWindow
-            wnd = New MTQWSelectPartyWindow(DialogWindowMode.AddNew, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, _row)
+            wnd = New MTQWSelectPartyWindow(DialogWindowMode.NewMode, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, _row)
             wnd.ShowDialog()
             Dim inc As Integer = wnd.AddedRows
             If inc <> 0 Then
@@ -515,9 +515,9 @@ Public Class QWOffWindow
             ValidateEmptyResponsePerson()
             Dim wnd As MTQWSelectPartyWindow
             If AllowEdit Then
-                wnd = New MTQWSelectPartyWindow(DialogWindowMode.Edit, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, _row)
+                wnd = New MTQWSelectPartyWindow(DialogWindowMode.EditMode, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, _row)
             Else
-                wnd = New MTQWSelectPartyWindow(DialogWindowMode.View, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, _row)
+                wnd = New MTQWSelectPartyWindow(DialogWindowMode.ViewMode, Me, DC_Date.EditValue.Value, DD_Department.Code, DD_ResponsePerson.Code, maxRowId, QWOffList, QWOffGrid, _row)
             End If
             Result = wnd.ShowDialog()
             If AllowEdit Then

@@ -67,7 +67,7 @@ Public Class ReconciliationStatementWindow
 #Region "Screen construct"
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.ReconciliationStatement
+            Return Core.Resources.ReconciliationStatement
         End Get
     End Property
 
@@ -93,24 +93,24 @@ Public Class ReconciliationStatementWindow
         'данные документа
 
         Dim DateAndNumberGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
-        DC_Date = AddDateControl(DateAndNumberGroup, Resources.DateWord, True, False, HorizontalAlignment.Left)
+        DC_Date = AddDateControl(DateAndNumberGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(DateAndNumberGroup, Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(DateAndNumberGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
 
-        DD_Partner = AddDropDownControl(Nothing, Resources.Partner, True, New Accountant.WPFClient.Directories.PartnersDataView(Accountant.WPFClient.Directories.ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
-        DD_CurrCode = AddDropDownControl(Nothing, Resources.Curr, True, New QuataVik.Core.UI.Directories.CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
+        DD_Partner = AddDropDownControl(Nothing, Core.Resources.Partner, True, New Accountant.WPFClient.Directories.PartnersDataView(Accountant.WPFClient.Directories.ShowPartnersModeType.CodeCaption, True), True, HorizontalAlignment.Stretch)
+        DD_CurrCode = AddDropDownControl(Nothing, Core.Resources.Curr, True, New QuataVik.Core.UI.Directories.CurrencyDataView(True, False, ""), False, HorizontalAlignment.Stretch)
 
         Dim PeriodGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
-        DC_PeriodStart = AddDateControl(PeriodGroup, Resources.DatePeriod, True, False, HorizontalAlignment.Left)
+        DC_PeriodStart = AddDateControl(PeriodGroup, Core.Resources.DatePeriod, True, False, HorizontalAlignment.Left)
         DC_PeriodStart.Margin = New Thickness(0, 0, 10, 0)
         DC_PeriodEnd = AddDateControl(PeriodGroup, "", True, False, HorizontalAlignment.Left)
 
         DC_PeriodEnd.Margin = New Thickness(0, 0, 10, 0)
 
-        CB_Comment = AddComboBoxControl(Nothing, Resources.Comment, 255, False, BOS.Cache.CodeCaptionCache("STDCOMM").GetList().Select(Function(row) row.Caption), HorizontalAlignment.Stretch)
+        CB_Comment = AddComboBoxControl(Nothing, Core.Resources.Comment, 255, False, BOS.Cache.CodeCaptionCache("STDCOMM").GetList().Select(Function(row) row.Caption), HorizontalAlignment.Stretch)
 
         Tabs = AddTabControl(Nothing)
 
@@ -118,43 +118,43 @@ Public Class ReconciliationStatementWindow
         ' and FillDocument skip these controls under the same flag.
         If Not bForB2BDocLoad Then
             'Сверяемые счета
-            Dim AccountsTab As LayoutGroup = AddTabedGroup(Tabs, Resources.ReconciliationAccounts, "")
+            Dim AccountsTab As LayoutGroup = AddTabedGroup(Tabs, Core.Resources.ReconciliationAccounts, "")
 
-            CEC_Exclude = AddBooleanControl(AccountsTab, Resources.Exclude, HorizontalAlignment.Left, False)
-            AccountsGrid = AddGrid(AccountsTab, Resources.DeedsList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
+            CEC_Exclude = AddBooleanControl(AccountsTab, Core.Resources.Exclude, HorizontalAlignment.Left, False)
+            AccountsGrid = AddGrid(AccountsTab, Core.Resources.DeedsList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
             AccountsGrid.IsRequired = True
             AccountsTableView = AccountsGrid.View
-            AccountsGrid.ToolTip = Resources.DeedsList
-            BE_RefreshRems = AccountsGrid.AddButton("refresh_32.png", Resources.Refresh, Resources.Refresh)
+            AccountsGrid.ToolTip = Core.Resources.DeedsList
+            BE_RefreshRems = AccountsGrid.AddButton("refresh_32.png", Core.Resources.Refresh, Core.Resources.Refresh)
             BE_RefreshRems.IsTabStop = True
 
-            AccountCol = AccountsGrid.AddDropDownColumn("Account", Resources.Account, New Accountant.WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.CodeCaption), False, False)
-            AccountCaptionCol = AccountsGrid.AddStringColumn("AccountCaption", Resources.Name, 50, True)
-            AccTypeCol = AccountsGrid.AddDropDownColumn("AccType", Resources.TypeWord, New Accountant.WPFClient.DirectoriesInner.ReconciliationAccTypesDataView, False, False)
+            AccountCol = AccountsGrid.AddDropDownColumn("Account", Core.Resources.Account, New Accountant.WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.CodeCaption), False, False)
+            AccountCaptionCol = AccountsGrid.AddStringColumn("AccountCaption", Core.Resources.Name, 50, True)
+            AccTypeCol = AccountsGrid.AddDropDownColumn("AccType", Core.Resources.TypeWord, New Accountant.WPFClient.DirectoriesInner.ReconciliationAccTypesDataView, False, False)
             AccTypeCol.Width = 55
-            DBRemCol = AccountsGrid.AddNumberColumn("DBRem", Resources.DBRem, 16, 2, False, True, True, False)
+            DBRemCol = AccountsGrid.AddNumberColumn("DBRem", Core.Resources.DBRem, 16, 2, False, True, True, False)
             DBRemCol.ReadOnly = True
-            CRRemCol = AccountsGrid.AddNumberColumn("CRRem", Resources.CRRem, 16, 2, False, True, True, False)
+            CRRemCol = AccountsGrid.AddNumberColumn("CRRem", Core.Resources.CRRem, 16, 2, False, True, True, False)
             CRRemCol.ReadOnly = True
 
             AccountsList = New BindingList(Of Reconciliation.ReconcilationAccountSpecificationRow)
         End If
 
         'наши расчеты
-        Dim OurLinesFolder As LayoutGroup = AddTabedGroup(Tabs, If(bForB2BDocLoad, Resources.PartnerCalculations, Resources.OurCalculations), "")
-        OurCalcsGrid = AddGrid(OurLinesFolder, Resources.DeedsList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
-        BE_LoadOurRows = OurCalcsGrid.AddButton("", Resources.ButtonLoad, Resources.ButtonLoad)
+        Dim OurLinesFolder As LayoutGroup = AddTabedGroup(Tabs, If(bForB2BDocLoad, Core.Resources.PartnerCalculations, Core.Resources.OurCalculations), "")
+        OurCalcsGrid = AddGrid(OurLinesFolder, Core.Resources.DeedsList, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
+        BE_LoadOurRows = OurCalcsGrid.AddButton("", Core.Resources.ButtonLoad, Core.Resources.ButtonLoad)
         BE_LoadOurRows.IsTabStop = True
         OurCalcsTableView = OurCalcsGrid.View
-        OurCalcsGrid.ToolTip = Resources.DeedsList
-        OurDateCol = OurCalcsGrid.AddDateColumn("Date", Resources.DateShort, False)
+        OurCalcsGrid.ToolTip = Core.Resources.DeedsList
+        OurDateCol = OurCalcsGrid.AddDateColumn("Date", Core.Resources.DateShort, False)
         OurDateCol.ReadOnly = True
-        OurBaseDocDescrCol = OurCalcsGrid.AddStringColumn("BaseDocDescr", Resources.BaseDoc, 50, False)
+        OurBaseDocDescrCol = OurCalcsGrid.AddStringColumn("BaseDocDescr", Core.Resources.BaseDoc, 50, False)
         OurBaseDocDescrCol.ReadOnly = True
-        OurTrasactionCommentCol = OurCalcsGrid.AddStringColumn("TransactionComment", Resources.Comment, 50, False)
-        OurDBSummCol = OurCalcsGrid.AddNumberColumn("DBSumm", Resources.Debit, 16, 2, False, True, True, False)
+        OurTrasactionCommentCol = OurCalcsGrid.AddStringColumn("TransactionComment", Core.Resources.Comment, 50, False)
+        OurDBSummCol = OurCalcsGrid.AddNumberColumn("DBSumm", Core.Resources.Debit, 16, 2, False, True, True, False)
         OurDBSummCol.ReadOnly = True
-        OurCRSummCol = OurCalcsGrid.AddNumberColumn("CRSumm", Resources.Credit, 16, 2, False, True, True, False)
+        OurCRSummCol = OurCalcsGrid.AddNumberColumn("CRSumm", Core.Resources.Credit, 16, 2, False, True, True, False)
         OurCRSummCol.ReadOnly = True
         OurCalcsList = New BindingList(Of Reconciliation.ReconcilationSpecificationRow)
         ' Rows in this grid come from the Load button, not from manual entry.
@@ -163,11 +163,11 @@ Public Class ReconciliationStatementWindow
         OurCalcsGrid.AllowDublicate = False
 
         Dim OurLineFooter As LayoutGroup = AddLayoutGroup(OurLinesFolder, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
-        CE_OurStartRem = AddNumericControl(OurLineFooter, Resources.InitRem, False, 16, 2, True, True, HorizontalAlignment.Right)
+        CE_OurStartRem = AddNumericControl(OurLineFooter, Core.Resources.InitRem, False, 16, 2, True, True, HorizontalAlignment.Right)
         CE_OurStartRem.IsReadOnly = True
-        CE_OurEndRem = AddNumericControl(OurLineFooter, Resources.EndRem, False, 16, 2, True, True, HorizontalAlignment.Right)
+        CE_OurEndRem = AddNumericControl(OurLineFooter, Core.Resources.EndRem, False, 16, 2, True, True, HorizontalAlignment.Right)
         CE_OurEndRem.IsReadOnly = True
-        CE_OurVarianceSumm = AddNumericControl(OurLineFooter, Resources.VarianceQty, False, 16, 2, True, True, HorizontalAlignment.Right)
+        CE_OurVarianceSumm = AddNumericControl(OurLineFooter, Core.Resources.VarianceQty, False, 16, 2, True, True, HorizontalAlignment.Right)
         CE_OurVarianceSumm.IsReadOnly = True
 
         MinWidth = SizeCalculator.Width(620)
@@ -483,7 +483,7 @@ Public Class ReconciliationStatementWindow
         ' A manually added row takes the statement date, so the date must be valid first.
         If Not DC_Date.DoValidate Then
             SetFocus(DC_Date, True)
-            Throw New ASException(Resources.ValidateEmptyDate)
+            Throw New ASException(Core.Resources.ValidateEmptyDate)
         End If
 
         Dim RC As New Reconciliation.ReconcilationSpecificationRow(Doc) With {.Type = 1, .Date = DC_Date.EditValue}
@@ -518,17 +518,17 @@ Public Class ReconciliationStatementWindow
 
             If Not DC_PeriodStart.DoValidate Then
                 SetFocus(DC_PeriodStart, True)
-                Throw New ASException(Resources.ValidateEmptyDate)
+                Throw New ASException(Core.Resources.ValidateEmptyDate)
             End If
 
             If Not DC_PeriodEnd.DoValidate Then
                 SetFocus(DC_PeriodEnd, True)
-                Throw New ASException(Resources.ValidateEmptyDate)
+                Throw New ASException(Core.Resources.ValidateEmptyDate)
             End If
 
             If String.IsNullOrWhiteSpace(DD_CurrCode.Code) Then
                 SetFocus(DD_CurrCode, True)
-                Throw New ASException(String.Format(Resources.FieldIsEmpty, Resources.Curr))
+                Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Curr))
             End If
             If Not String.IsNullOrWhiteSpace(DD_Partner.Code) Then
                 ' Remainder and entry queries take the partner's numeric ID rather than its
@@ -536,16 +536,16 @@ Public Class ReconciliationStatementWindow
                 ParntCode_ = (New Partner(BOS, DD_Partner.Code, True).PartID)
             Else
                 SetFocus(DD_Partner, True)
-                Throw New ASException(String.Format(Resources.FieldIsEmpty, Resources.Partner))
+                Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Partner))
             End If
             ' At least one reconciled account is required, since both the balances and the
             ' entries query are built from this list.
-            If AccountsList.Count = 0 Then Throw New ASException(String.Format(Resources.NamedListIsEpmty, Resources.ReconciliationAccounts))
+            If AccountsList.Count = 0 Then Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Core.Resources.ReconciliationAccounts))
 
             If OurCalcsList.Count > 0 Then
                 ' The default answer is No, which leaves the current rows and totals
                 ' untouched. Only Yes clears them before reloading.
-                If MessageBox.Show(Resources.RefreshCalcGrid, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then Return
+                If MessageBox.Show(Core.Resources.RefreshCalcGrid, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then Return
                 OurCalcsList.Clear()
             End If
             AccList = ""
@@ -591,13 +591,13 @@ Public Class ReconciliationStatementWindow
     Private Sub AccountsGrid_AddingRow(sender As Object, e As DocumentGridAddingRowEventArgs) Handles AccountsGrid.AddingRow
         If Not DC_Date.DoValidate Then
             SetFocus(DC_Date, True)
-            Throw New ASException(Resources.ValidateEmptyDate)
+            Throw New ASException(Core.Resources.ValidateEmptyDate)
         End If
         ' A currency is needed before accounts are added, since remainders are looked up per
         ' currency.
         If Not DD_CurrCode.DoValidate Then
             SetFocus(DD_CurrCode, True)
-            Throw New ASException(String.Format(Resources.FieldIsEmpty, Resources.Curr))
+            Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Curr))
         End If
 
         Dim RC As New Reconciliation.ReconcilationAccountSpecificationRow(Doc)
@@ -680,7 +680,7 @@ Public Class ReconciliationStatementWindow
             AddRibbonPageGroupActions()
 
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
             End With
@@ -843,7 +843,7 @@ Public Class ReconciliationStatementWindow
                     ParntCode_ = New Partner(BOS, DD_Partner.Code, True).PartID
                 Else
                     SetFocus(DD_Partner, True)
-                    Throw New ASException(String.Format(Resources.FieldIsEmpty, Resources.Partner))
+                    Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Partner))
                 End If
                 If e.Column Is AccountCol Then
                     If e.Value Is Nothing OrElse String.IsNullOrWhiteSpace(e.Value.ToString) Then
@@ -925,11 +925,11 @@ Public Class ReconciliationStatementWindow
                 ParntCode_ = New Partner(BOS, DD_Partner.Code, True).PartID
             Else
                 SetFocus(DD_Partner, True)
-                Throw New ASException(String.Format(Resources.FieldIsEmpty, Resources.Partner))
+                Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Partner))
             End If
             If Not DC_PeriodEnd.DoValidate Then
                 SetFocus(DC_PeriodEnd, True)
-                Throw New ASException(Resources.ValidateEmptyDate)
+                Throw New ASException(Core.Resources.ValidateEmptyDate)
             End If
             For Each RowA In AccountsList
                 ' Rows whose account is not found in the cache are skipped and keep their

@@ -41,7 +41,7 @@ Public Class SyntheticAccountWindow
 
 	Protected Overrides ReadOnly Property Caption() As String
 		Get
-			Return Resources.Account
+			Return Core.Resources.Account
 		End Get
 	End Property
 
@@ -62,13 +62,13 @@ Public Class SyntheticAccountWindow
 		CheckBoxLeafInfo = AddInfoMessageControl(lgAcc, "", "warning_16.png", HorizontalAlignment.Left, VerticalAlignment.Center)
 
 		' Account codes are limited to 12 characters.
-		TE_Code = AddStringControl(Nothing, Resources.Account, True, 12, HorizontalAlignment.Left)
+		TE_Code = AddStringControl(Nothing, Core.Resources.Account, True, 12, HorizontalAlignment.Left)
 		AddHandler TE_Code.EditValueChanged, AddressOf TrimEditValueChanged
-		TE_Caption = AddStringControl(Nothing, Resources.Name, True, 255, HorizontalAlignment.Stretch)
+		TE_Caption = AddStringControl(Nothing, Core.Resources.Name, True, 255, HorizontalAlignment.Stretch)
 
 		DD_Parent = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AccumulatorAcc, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.EXTERN, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.DontBe, "", "", False, True), False, HorizontalAlignment.Stretch)
 
-		DD_Type = AddDropDownControl(Nothing, Resources.TypeWord, True, New DirectoriesInner.SyntheticAccountsTypesDataView, False, HorizontalAlignment.Stretch)
+		DD_Type = AddDropDownControl(Nothing, Core.Resources.TypeWord, True, New DirectoriesInner.SyntheticAccountsTypesDataView, False, HorizontalAlignment.Stretch)
 
 		CHK_OffBalance = AddBooleanControl(Nothing, BusinessObjects.Resources.Resources.AccOffBalance, HorizontalAlignment.Left, False)
 
@@ -94,7 +94,7 @@ Public Class SyntheticAccountWindow
 		ConstructExtensionUI(MDED)
 
 		Dim lgCurrency As LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Orientation.Vertical, BusinessObjects.Resources.Resources.AvailCurrencies)
-		CurrencyGrid = AddGrid(lgCurrency, Resources.Currencies, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
+		CurrencyGrid = AddGrid(lgCurrency, Core.Resources.Currencies, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
 		CurrencyGrid.Margin = New Thickness(-10)
 
 		' Rows come only from the currency cache; only the tick column can be edited.
@@ -105,11 +105,11 @@ Public Class SyntheticAccountWindow
 		CurrencyGrid.AddBooleanColumn("IsCheckid", "").Width = 40
 		Dim cID As DocumentGridColumn
 
-		cID = CurrencyGrid.AddStringColumn("CurrencyCode", Resources.Curr, 3, True)
+		cID = CurrencyGrid.AddStringColumn("CurrencyCode", Core.Resources.Curr, 3, True)
 		cID.Width = 70
 		cID.AllowEditing = DevExpress.Utils.DefaultBoolean.[False]
 		Dim cName As DocumentGridColumn
-		cName = CurrencyGrid.AddStringColumn("CurrencyName", Resources.Name, 50, True)
+		cName = CurrencyGrid.AddStringColumn("CurrencyName", Core.Resources.Name, 50, True)
 		cName.AllowEditing = DevExpress.Utils.DefaultBoolean.[False]
 		cName.Width = 200
 		CurrencyTable = New BindingList(Of CurrencyTableRow)

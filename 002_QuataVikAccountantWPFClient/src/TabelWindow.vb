@@ -41,10 +41,10 @@ Public Class TabelWindow
         End If
     End Sub
     Friend Function Invoke() As Nullable(Of Boolean)
-        TE_Code = Me.AddStringControl("Code", Resources.Code, 2, True, False)
-        TE_Name = Me.AddStringControl("Caption", Resources.Name, 50, True, False)
+        TE_Code = Me.AddStringControl("Code", Core.Resources.Code, 2, True, False)
+        TE_Name = Me.AddStringControl("Caption", Core.Resources.Name, 50, True, False)
         CE_Hours = Me.AddNumericControl("Hours", BusinessObjects.Resources.Resources.HourCount, 5, 2, True, False, True, False)
-        CE_Year = Me.AddNumericControl("Year", Resources.Year, 4, 0, True, False, False, False)
+        CE_Year = Me.AddNumericControl("Year", Core.Resources.Year, 4, 0, True, False, False, False)
 
         ' There are exactly 12 rows. Row index i holds month i+1, which is what the
         ' Month1..Month12 mapping below relies on.
@@ -53,21 +53,21 @@ Public Class TabelWindow
             MonthsRow = New BusinessObjects.Directories.WMonthsRow
             MonthsRows.Add(MonthsRow)
         Next
-        MonthsRows.Item(0).Month = Resources.January
-        MonthsRows.Item(1).Month = Resources.February
-        MonthsRows.Item(2).Month = Resources.March
-        MonthsRows.Item(3).Month = Resources.April
-        MonthsRows.Item(4).Month = Resources.May
-        MonthsRows.Item(5).Month = Resources.June
-        MonthsRows.Item(6).Month = Resources.July
-        MonthsRows.Item(7).Month = Resources.August
-        MonthsRows.Item(8).Month = Resources.September
-        MonthsRows.Item(9).Month = Resources.October
-        MonthsRows.Item(10).Month = Resources.November
-        MonthsRows.Item(11).Month = Resources.December
+        MonthsRows.Item(0).Month = Core.Resources.January
+        MonthsRows.Item(1).Month = Core.Resources.February
+        MonthsRows.Item(2).Month = Core.Resources.March
+        MonthsRows.Item(3).Month = Core.Resources.April
+        MonthsRows.Item(4).Month = Core.Resources.May
+        MonthsRows.Item(5).Month = Core.Resources.June
+        MonthsRows.Item(6).Month = Core.Resources.July
+        MonthsRows.Item(7).Month = Core.Resources.August
+        MonthsRows.Item(8).Month = Core.Resources.September
+        MonthsRows.Item(9).Month = Core.Resources.October
+        MonthsRows.Item(10).Month = Core.Resources.November
+        MonthsRows.Item(11).Month = Core.Resources.December
         ' A new calendar starts with 0 days in every month. A copy then overwrites these values
         ' from the focused row.
-        If Mode = Core.UI.DialogWindowMode.Add Then
+        If Mode = Core.UI.DialogWindowMode.NewMode Then
             MonthsRows.Item(0).Days = 0
             MonthsRows.Item(1).Days = 0
             MonthsRows.Item(2).Days = 0
@@ -83,7 +83,7 @@ Public Class TabelWindow
         End If
         ' Edit and View load the focused row, and Add loads it only when copying. A copy keeps
         ' everything except the code, so a new one must be entered.
-        If Mode <> Core.UI.DialogWindowMode.Add OrElse CreateCopy Then
+        If Mode <> Core.UI.DialogWindowMode.NewMode OrElse CreateCopy Then
             If Not CurrentRow Is Nothing Then
                 With CurrentRow
                     MonthsRows(0).Days = .Month1
@@ -119,17 +119,17 @@ Public Class TabelWindow
             .ShowButtons = False
             .ItemsSource = MonthsRows
 
-            MonthCol = .AddStringColumn("Month", Resources.Month, 15, True)
+            MonthCol = .AddStringColumn("Month", Core.Resources.Month, 15, True)
             MonthCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
             MonthCol.AllowFocus = False
-            DaysCol = .AddNumberColumn("Days", Resources.Days, 13, 0, False, False, True, False)
+            DaysCol = .AddNumberColumn("Days", Core.Resources.Days, 13, 0, False, False, True, False)
 
         End With
-        If Mode = Core.UI.DialogWindowMode.Edit Then
+        If Mode = Core.UI.DialogWindowMode.EditMode Then
             ' The code cannot be changed here. Recoding uses the separate EditOnlyCode command.
             TE_Code.IsReadOnly = True
             Me.SetFocusOnActivation = TE_Name
-        ElseIf Mode = Core.UI.DialogWindowMode.View Then
+        ElseIf Mode = Core.UI.DialogWindowMode.ViewMode Then
             TE_Name.IsReadOnly = True
             CE_Hours.IsReadOnly = True
             CE_Year.IsReadOnly = True
@@ -149,7 +149,7 @@ Public Class TabelWindow
             ' give 0, so Validate receives 0 rather than an error.
             Me.provider.Validate(TE_Code.Text, TE_Name.Text, CInt(CE_Year.EditValue), CDec(CE_Hours.EditValue), MonthsRows)
             Main.BOS.BeginTrans()
-            If Mode = Core.UI.DialogWindowMode.Add Then
+            If Mode = Core.UI.DialogWindowMode.NewMode Then
                 ' A new calendar is saved with version 1.
                 Me.provider.Add(TE_Code.Text, TE_Name.Text, CInt(CE_Year.EditValue), CDec(CE_Hours.EditValue), False, 1, MonthsRows)
             Else
@@ -166,7 +166,7 @@ Public Class TabelWindow
             UI.Settings.ErrorHandler(e)
             args.isValid = False
             ' Focus moves to Code only in Add mode, because in Edit mode the code is read-only.
-            If Mode = Core.UI.DialogWindowMode.Add Then args.SetFocusWhenInvalidSave = TE_Code
+            If Mode = Core.UI.DialogWindowMode.NewMode Then args.SetFocusWhenInvalidSave = TE_Code
 
         End Try
     End Sub

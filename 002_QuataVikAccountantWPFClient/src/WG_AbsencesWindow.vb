@@ -81,15 +81,15 @@ Public Class WG_AbsencesWindow
       BE_DocNum = AddButtonEditControl(lg, QuataVik.Core.Resources.DocNumber, False, 13, 1)
       BE_DocNum.AllowMagicButton = True
       BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
-      DD_AbsentType = AddDropDownControl(Nothing, Resources.AbsenceType, True, New AbsenceTypesDataView)
-      DD_Department = AddDropDownControl(Nothing, Resources.Department, False, New CodeCaptionPairsDataView("DEPARTMENTS"))
+      DD_AbsentType = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AbsenceType, True, New AbsenceTypesDataView)
+      DD_Department = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.Department, False, New CodeCaptionPairsDataView("DEPARTMENTS"))
       ' The analytic group controls exist only when ParamAnalyticsCount is nonzero, and group 2
       ' only when it is 2. Every other use repeats these checks because the fields stay Nothing
       ' otherwise.
       If Doc.ParamAnalyticsCount <> 0 Then
-         DD_AnalyticGroup1 = AddDropDownControl(Nothing, Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.EachSchema, True))
+         DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.EachSchema, True))
          If Doc.ParamAnalyticsCount = 2 Then
-            DD_AnalyticGroup2 = AddDropDownControl(Nothing, Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.EachSchema, True))
+            DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.EachSchema, True))
          End If
       End If
 
@@ -107,8 +107,8 @@ Public Class WG_AbsencesWindow
 
          ' The column name "Department" is looked up by string when the header department
          ' changes.
-         .AddDropDownColumn("Department", Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), True)
-         EmplTabNumCol = .AddDropDownColumn("EmplCode", Resources.TabelNum, 12, True)
+         .AddDropDownColumn("Department", BusinessObjects.Resources.Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), True)
+         EmplTabNumCol = .AddDropDownColumn("EmplCode", BusinessObjects.Resources.Resources.TabelNum, 12, True)
          EmplNameCol = .AddStringColumn("EmplName", QuataVik.Core.Resources.Name, 50, True)
          EmplNameCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
          EmplNameCol.Width = New GridColumnWidth(225)
@@ -320,7 +320,7 @@ Public Class WG_AbsencesWindow
                   ' lookup.
                   For Each rowAbs As WG_Absences.WGAbsencesSpecificationRow In WGAbsencesList
                      If (Not row Is rowAbs) AndAlso (EmplTabelNum = rowAbs.EmplCode) Then
-                        QuataVik.Core.UI.MessageBox.Show(String.Format(Resources.ExistEmplWithTabelNumInEmplList, EmplTabelNum), CommonConst.ProgramName)
+                        QuataVik.Core.UI.MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.ExistEmplWithTabelNumInEmplList, EmplTabelNum), CommonConst.ProgramName)
                         row.EmplCode = String.Empty
                         row.EmplID = -1
                         row.EmplName = String.Empty
@@ -371,7 +371,7 @@ Public Class WG_AbsencesWindow
       ' use it. Without permission it is simply never linked into the ribbon.
       If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries, True) Then
          With BarButtonWgRepEntries
-            .Content = Resources.WgRepEntries
+            .Content = BusinessObjects.Resources.Resources.WgRepEntries
             .Glyph = Settings.GetImage("report_16.png", False, "")
             .LargeGlyph = Settings.GetImage("report_32.png", False, "")
          End With
@@ -461,7 +461,7 @@ Public Class WG_AbsencesWindow
             ' The check returns only the rows that pass. If the counts differ, answering Yes
             ' keeps every row and answering No (the default) keeps only the passing rows. If
             ' none pass, the "EmplList" error is shown on the grid through ControlByName.
-            If .EmplList.Count <> notValidateDateOnStoredInDb.Count AndAlso QuataVik.Core.UI.MessageBox.Show(Resources.ConfirmConstFeeHoldPaymentAbsentOp, Me.Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
+            If .EmplList.Count <> notValidateDateOnStoredInDb.Count AndAlso QuataVik.Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ConfirmConstFeeHoldPaymentAbsentOp, Me.Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
                .EmplList = notValidateDateOnStoredInDb
 
                If .EmplList.Count = 0 Then

@@ -64,7 +64,7 @@ Public Class WG_AutoFeeHoldWindow
 
     Protected Overrides ReadOnly Property Caption As String
         Get
-            Return Resources.WgOperAutoFees
+            Return BusinessObjects.Resources.Resources.WgOperAutoFees
         End Get
     End Property
 
@@ -109,29 +109,29 @@ Public Class WG_AutoFeeHoldWindow
         BE_DocNum.MagicToolTip = ResourcesCommon.DocNextNumbers
 
         ' Код начисления без табеля
-        DD_NonTabelFeeHold = AddDropDownControl(Nothing, Resources.WgFeesHoldsWithoutTabel, True, New WFeesHoldsDataView("3", True, False), , HorizontalAlignment.Stretch)
+        DD_NonTabelFeeHold = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.WgFeesHoldsWithoutTabel, True, New WFeesHoldsDataView("3", True, False), , HorizontalAlignment.Stretch)
 
         ' Сумма
         CE_Summa = AddNumericControl(Nothing, ResourcesCommon.Summa, , 16, 2, , , HorizontalAlignment.Left)
 
         ' Определять размер по коду начисления
-        DD_FeeHold = AddDropDownControl(Nothing, Resources.FeeHold, , New WFeesHoldsDataView("3", False, False), , HorizontalAlignment.Stretch)
+        DD_FeeHold = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.FeeHold, , New WFeesHoldsDataView("3", False, False), , HorizontalAlignment.Stretch)
 
         ' Процент от начисления
         CE_Percent = AddNumericControl(Nothing, ResourcesCommon.Percent, , 6, 2, , , HorizontalAlignment.Left)
 
         ' Вычислять по подтвержденному размеру
-        CE_ConfirmSumm = AddBooleanControl(Nothing, Resources.WgFromCalcSalary, HorizontalAlignment.Left)
+        CE_ConfirmSumm = AddBooleanControl(Nothing, BusinessObjects.Resources.Resources.WgFromCalcSalary, HorizontalAlignment.Left)
 
         ' Подразделение
-        DD_Department = AddDropDownControl(Nothing, Resources.Department, , New CodeCaptionPairsDataView("DEPARTMENTS"), , HorizontalAlignment.Stretch)
+        DD_Department = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.Department, , New CodeCaptionPairsDataView("DEPARTMENTS"), , HorizontalAlignment.Stretch)
 
         ' The analytic group controls exist only for these counts. Every later use of them
         ' repeats the same guard, because otherwise the fields are Nothing.
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = AddDropDownControl(Nothing, Resources.AnalyticGroup1, , New AnalyticGroup1ListDataView, , HorizontalAlignment.Stretch)
+            DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, , New AnalyticGroup1ListDataView, , HorizontalAlignment.Stretch)
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(Nothing, Resources.AnalyticGroup2, , New AnalyticGroup2ListDataView, , HorizontalAlignment.Stretch)
+                DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, , New AnalyticGroup2ListDataView, , HorizontalAlignment.Stretch)
             End If
         End If
 
@@ -147,8 +147,8 @@ Public Class WG_AutoFeeHoldWindow
         BE_LoadEmplList = WGAutoFHGrid.AddButton("fill_down_16.png", ResourcesCommon.ButtonLoad, ResourcesCommon.ButtonLoad)
         BE_LoadEmplList.IsTabStop = True
 
-        DepartmentCol = WGAutoFHGrid.AddDropDownColumn("Department", Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), True)
-        EmplTabNumCol = WGAutoFHGrid.AddDropDownColumn("EmplCode", Resources.TabelNum, New EmployeesDataView(True, , True))
+        DepartmentCol = WGAutoFHGrid.AddDropDownColumn("Department", BusinessObjects.Resources.Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), True)
+        EmplTabNumCol = WGAutoFHGrid.AddDropDownColumn("EmplCode", BusinessObjects.Resources.Resources.TabelNum, New EmployeesDataView(True, , True))
         EmplNameCol = WGAutoFHGrid.AddStringColumn("EmplName", ResourcesCommon.Name, 50, True)
         ' The name always comes from the employee cache when the tabel number changes.
         EmplNameCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
@@ -156,11 +156,11 @@ Public Class WG_AutoFeeHoldWindow
 
         ' This column is hidden until a fee hold with VarRs or a coefficient makes its input
         ' needed.
-        InitSummCol = WGAutoFHGrid.AddNumberColumn("Summa", Resources.WgListEntryInitSumm, , , , , , False)
+        InitSummCol = WGAutoFHGrid.AddNumberColumn("Summa", BusinessObjects.Resources.Resources.WgListEntryInitSumm, , , , , , False)
         InitSummCol.Visible = False
         InitSummCol.ShowInColumnChooser = False
 
-        SummaCol = WGAutoFHGrid.AddNumberColumn("SummaR", Resources.WgListEntryCalcSumm, , , , , , False)
+        SummaCol = WGAutoFHGrid.AddNumberColumn("SummaR", BusinessObjects.Resources.Resources.WgListEntryCalcSumm, , , , , , False)
 
         ' Список начислений
         WGAutoFHList = New BindingList(Of WG_ConstFeeHold.WGConstFeeHoldSpecificationRow)
@@ -336,7 +336,7 @@ Public Class WG_AutoFeeHoldWindow
         If String.IsNullOrWhiteSpace(DD_NonTabelFeeHold.Code) Then
             SetFocus(DD_NonTabelFeeHold, True)
             ' Throwing here cancels the row addition until a fee hold without tabel is chosen.
-            Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Resources.WgFeesHoldsWithoutTabel))
+            Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, BusinessObjects.Resources.Resources.WgFeesHoldsWithoutTabel))
         End If
 
         ' Добавляем пустую строку
@@ -431,7 +431,7 @@ Public Class WG_AutoFeeHoldWindow
                 For Each dblCheckRow In WGAutoFHList
                     If row Is dblCheckRow Then Continue For
                     If tabelNum = dblCheckRow.EmplCode Then
-                        MessageBox.Show(String.Format(Resources.ExistEmplWithTabelNumInEmplList, tabelNum), CommonConst.ProgramName)
+                        MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.ExistEmplWithTabelNumInEmplList, tabelNum), CommonConst.ProgramName)
                         row.EmplCode = ""
                         row.EmplID = -1
                         row.EmplName = ""
@@ -520,7 +520,7 @@ Public Class WG_AutoFeeHoldWindow
         BarButtonWgRepEntries = New BarButtonItem
         If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries) Then
             With BarButtonWgRepEntries
-                .Content = Resources.WgRepEntries
+                .Content = BusinessObjects.Resources.Resources.WgRepEntries
                 .Glyph = Settings.GetImage("report_16.png")
                 .LargeGlyph = Settings.GetImage("report_32.png")
             End With
@@ -578,7 +578,7 @@ Public Class WG_AutoFeeHoldWindow
                 Else
                     incorrectEntryList = BOS.CS.CheckEntriesMultiple(.EmplList, True)
                     If .EmplList.Count <> incorrectEntryList.Count Then
-                        If MessageBox.Show(Resources.ConfirmConstFeeHoldOp,
+                        If MessageBox.Show(BusinessObjects.Resources.Resources.ConfirmConstFeeHoldOp,
                                            Caption, MessageBoxButton.YesNo, MessageBoxImage.Question,
                                            MessageBoxResult.Yes) = MessageBoxResult.Yes Then
                             ' The rows returned by CheckEntriesMultiple replace the list. If
@@ -586,7 +586,7 @@ Public Class WG_AutoFeeHoldWindow
                             ' an empty document.
                             .EmplList = incorrectEntryList
                             If .EmplList.Count = 0 Then
-                                Throw New ASException(Resources.InListNotExistsRowToSave, "EmplList")
+                                Throw New ASException(BusinessObjects.Resources.Resources.InListNotExistsRowToSave, "EmplList")
                             End If
                         Else
                             ' Declining the reduced list makes this function return False. In
@@ -658,12 +658,12 @@ Public Class WG_AutoFeeHoldWindow
                 ' (или прекратить операцию импорта, т.е. не выполнять загрузку по всем сотрудникам)
                 .CheckEmployeeDateOnDateOff = False
                 If .EmplList.Count <> impErrorList.Count Then
-                    If MessageBox.Show(Resources.ConfirmConstFeeHoldPaymentAbsentOp,
+                    If MessageBox.Show(BusinessObjects.Resources.Resources.ConfirmConstFeeHoldPaymentAbsentOp,
                                        Caption, MessageBoxButton.YesNo, MessageBoxImage.Question,
                                        MessageBoxResult.No) = MessageBoxResult.No Then
                         .EmplList = impErrorList
                         If .EmplList.Count = 0 Then
-                            Throw New ASException(Resources.InListNotExistsRowToSave, "EmplList")
+                            Throw New ASException(BusinessObjects.Resources.Resources.InListNotExistsRowToSave, "EmplList")
                         End If
                     End If
                 End If
@@ -736,17 +736,17 @@ Public Class WG_AutoFeeHoldWindow
         Try
             If String.IsNullOrWhiteSpace(DD_NonTabelFeeHold.Code) Then
                 SetFocus(DD_NonTabelFeeHold, True)
-                Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Resources.WgFeesHoldsWithoutTabel))
+                Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, BusinessObjects.Resources.Resources.WgFeesHoldsWithoutTabel))
             End If
             ' A percentage needs a base fee hold, and either a percentage or a fixed amount
             ' must be nonzero. Without one of them, every result would be zero.
             If CE_Percent.Value <> 0 AndAlso String.IsNullOrWhiteSpace(DD_FeeHold.Code) Then
                 SetFocus(DD_FeeHold, True)
-                Throw New ASException(Resources.WOperAutoFeesProcNoFH)
+                Throw New ASException(BusinessObjects.Resources.Resources.WOperAutoFeesProcNoFH)
             End If
             If CE_Percent.Value = 0 AndAlso CE_Summa.Value = 0 Then
                 SetFocus(CE_Summa, True)
-                Throw New ASException(Resources.WOperAutoFeesSumOrProc)
+                Throw New ASException(BusinessObjects.Resources.Resources.WOperAutoFeesSumOrProc)
             End If
             listEmployee = BOS.Cache.Employees().GetList(DD_Department.Code)
 

@@ -66,7 +66,7 @@ Public Class WG_PaymentsFromAccWindow
 
     Protected Overrides ReadOnly Property Caption() As String
         Get
-            Return Resources.WgOperPaymentsFromAcc
+            Return BusinessObjects.Resources.Resources.WgOperPaymentsFromAcc
         End Get
     End Property
 
@@ -94,24 +94,24 @@ Public Class WG_PaymentsFromAccWindow
         BE_DocNum = AddButtonEditControl(lg, QuataVik.Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
-        DC_CalcDate = AddDateControl(lg, Resources.CalcDate, True, False, HorizontalAlignment.Left)
+        DC_CalcDate = AddDateControl(lg, BusinessObjects.Resources.Resources.CalcDate, True, False, HorizontalAlignment.Left)
         DC_CalcDate.IsReadOnly = True
 
         Dim tc As DXTabControl = AddTabControl(Nothing)
 
         '' Главная
         Dim lg1 As LayoutGroup = AddTabedGroup(tc, QuataVik.Core.Resources.General, "")
-        DD_PaymentType = AddDropDownControl(lg1, Resources.PaymentType, True, New DirectoriesInner.PaymentTypesDataView(), False, HorizontalAlignment.Stretch)
+        DD_PaymentType = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.PaymentType, True, New DirectoriesInner.PaymentTypesDataView(), False, HorizontalAlignment.Stretch)
         CE_PrePaymentSumma = AddNumericControl(lg1, QuataVik.Core.Resources.Summa, False, 16, 2, False, True, HorizontalAlignment.Left)
-        DD_PrePaymentFeeHold = AddDropDownControl(lg1, Resources.FeeHold, False, New Directories.WFeesHoldsDataView("3", False, False), False, HorizontalAlignment.Stretch)
+        DD_PrePaymentFeeHold = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.FeeHold, False, New Directories.WFeesHoldsDataView("3", False, False), False, HorizontalAlignment.Stretch)
         CE_Percent = AddNumericControl(lg1, QuataVik.Core.Resources.Percent, False, 6, 2, False, True, HorizontalAlignment.Left)
-        DD_Department = AddDropDownControl(lg1, Resources.Department, False, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), False, HorizontalAlignment.Stretch)
+        DD_Department = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.Department, False, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), False, HorizontalAlignment.Stretch)
         ' DD_AnalyticGroup1 exists only when ParamAnalyticsCount is not zero, and
         ' DD_AnalyticGroup2 only when it is 2. Every later use repeats these checks.
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = AddDropDownControl(lg1, Resources.AnalyticGroup1, False, New Directories.AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
+            DD_AnalyticGroup1 = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New Directories.AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(lg1, Resources.AnalyticGroup2, False, New Directories.AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
+                DD_AnalyticGroup2 = AddDropDownControl(lg1, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New Directories.AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
             End If
         End If
         DD_PayerSettlAcc = AddDropDownControl(lg1, QuataVik.Core.Resources.SettlementAccount, True, New Directories.AccountInBanksDataView(Main.BOS.NCC, ""), False, HorizontalAlignment.Left)
@@ -125,8 +125,8 @@ Public Class WG_PaymentsFromAccWindow
             WGPaymentsTableView = .View
             BE_LoadEmplList = .AddButton("fill_down_16.png", QuataVik.Core.Resources.ButtonLoad, QuataVik.Core.Resources.ButtonLoad)
             BE_LoadEmplList.IsTabStop = True
-            DepartmentCol = .AddDropDownColumn("Department", Resources.Department, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), True, False)
-            EmplTabNumCol = .AddDropDownColumn("EmplCode", Resources.TabelNum, 12, True, GlyphKind.Regular)
+            DepartmentCol = .AddDropDownColumn("Department", BusinessObjects.Resources.Resources.Department, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), True, False)
+            EmplTabNumCol = .AddDropDownColumn("EmplCode", BusinessObjects.Resources.Resources.TabelNum, 12, True, GlyphKind.Regular)
             EmplNameCol = .AddStringColumn("EmplName", QuataVik.Core.Resources.Name, 50, True)
             With EmplNameCol
                 .AllowEditing = DevExpress.Utils.DefaultBoolean.False
@@ -134,9 +134,9 @@ Public Class WG_PaymentsFromAccWindow
             End With
             ' Summa is the read-only in-hand amount; SummaR, the editable column, is the amount
             ' paid.
-            NetSummCol = .AddNumberColumn("Summa", Resources.WgInHand, 16, 2, False, True, True, False)
+            NetSummCol = .AddNumberColumn("Summa", BusinessObjects.Resources.Resources.WgInHand, 16, 2, False, True, True, False)
             NetSummCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
-            PaySummaCol = .AddNumberColumn("SummaR", Resources.PaymentSum, 16, 2, False, True, True, False)
+            PaySummaCol = .AddNumberColumn("SummaR", BusinessObjects.Resources.Resources.PaymentSum, 16, 2, False, True, True, False)
 
             WGPaymentsList = New BindingList(Of WG_ConstFeeHold.WGConstFeeHoldSpecificationRow)
         End With
@@ -155,7 +155,7 @@ Public Class WG_PaymentsFromAccWindow
         Dim lg2 As LayoutGroup = AddTabedGroup(tc, Resources.Transactions, "")
         DC_TransDate = AddDateControl(lg2, Resources.TransDate, False, False, HorizontalAlignment.Left)
         DD_CorrSyntAcc = AddDropDownControl(lg2, QuataVik.Core.Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Any, "", "", False, True), False, HorizontalAlignment.Left)
-        DD_PrePaySyntAcc = AddDropDownControl(lg2, Resources.GivedPrePayment, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Any, "", "", False, True), False, HorizontalAlignment.Left)
+        DD_PrePaySyntAcc = AddDropDownControl(lg2, BusinessObjects.Resources.Resources.GivedPrePayment, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Any, "", "", False, True), False, HorizontalAlignment.Left)
         DD_PrePaySyntAcc.IsReadOnly = True
         GLE_Entries = AddEntriesControl(lg2, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
 
@@ -329,7 +329,7 @@ Public Class WG_PaymentsFromAccWindow
         BarButtonWgRepEntries = New DevExpress.Xpf.Bars.BarButtonItem
         If Main.BOS.CSBase.AllowOperationOrView(2, 144, True) Then
             With BarButtonWgRepEntries
-                .Content = Resources.WgRepEntries
+                .Content = BusinessObjects.Resources.Resources.WgRepEntries
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -449,12 +449,12 @@ Public Class WG_PaymentsFromAccWindow
             End If
             dc.CheckEmployeeDateOnDateOff = False
             If dc.EmplList.Count <> errList.Count AndAlso
-            Core.UI.MessageBox.Show(Resources.ConfirmConstFeeHoldPaymentAbsentOp, Caption, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.No Then
+            Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ConfirmConstFeeHoldPaymentAbsentOp, Caption, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.No Then
                 ' errList holds the rows that passed the check, so unequal counts mean some
                 ' employees failed it. Answering No keeps only the passing rows; any other answer
                 ' keeps the whole list. If no row passes, saving stops with an error on EmplList.
                 dc.EmplList = errList
-                If dc.EmplList.Count = 0 Then Throw New ASException(Resources.InListNotExistsRowToSave, NameOf(dc.EmplList))
+                If dc.EmplList.Count = 0 Then Throw New ASException(BusinessObjects.Resources.Resources.InListNotExistsRowToSave, NameOf(dc.EmplList))
             End If
         End If
 
@@ -534,11 +534,11 @@ Public Class WG_PaymentsFromAccWindow
                 'Payment type = прямой расчет
                 If CE_Percent.Value <> 0 AndAlso String.IsNullOrWhiteSpace(DD_PrePaymentFeeHold.Code) Then
                     SetFocus(DD_PrePaymentFeeHold, True)
-                    Throw New ASException(Resources.WOperAutoFeesProcNoFH)
+                    Throw New ASException(BusinessObjects.Resources.Resources.WOperAutoFeesProcNoFH)
                 End If
                 If CE_Percent.Value = 0 AndAlso CE_PrePaymentSumma.Value = 0 Then
                     SetFocus(CE_PrePaymentSumma, True)
-                    Throw New ASException(Resources.WOperAutoFeesSumOrProc)
+                    Throw New ASException(BusinessObjects.Resources.Resources.WOperAutoFeesSumOrProc)
                 End If
 
                 Dim FH_AllowedEmpls As New List(Of WG_ConstFeeHold.WGConstFeeHoldSpecificationRow)
@@ -766,7 +766,7 @@ Public Class WG_PaymentsFromAccWindow
                             ' The new code is compared with every other row; the edited row itself
                             ' is skipped by reference.
                             If EmplRow IsNot WgmListRow AndAlso EmplCode = WgmListRow.EmplCode Then
-                                Throw New ASException(String.Format(Resources.ExistEmplWithTabelNumInEmplList, EmplCode), CommonConst.ProgramName)
+                                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ExistEmplWithTabelNumInEmplList, EmplCode), CommonConst.ProgramName)
                             End If
                         Next
 

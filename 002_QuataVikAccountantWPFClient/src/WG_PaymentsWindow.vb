@@ -65,7 +65,7 @@ Public Class WG_PaymentsWindow
 
   Protected Overrides ReadOnly Property Caption As String
     Get
-      Return Resources.Resources.WgOperPayments
+      Return BusinessObjects.Resources.Resources.WgOperPayments
     End Get
   End Property
 
@@ -100,31 +100,31 @@ Public Class WG_PaymentsWindow
     BE_DocNum.AllowMagicButton = True
     BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
-    DC_CalcDate = AddDateControl(mainGroup, Resources.Resources.CalcDate, True, False, HorizontalAlignment.Left)
+    DC_CalcDate = AddDateControl(mainGroup, BusinessObjects.Resources.Resources.CalcDate, True, False, HorizontalAlignment.Left)
     DC_CalcDate.IsReadOnly = True
 
     Dim dx As DevExpress.Xpf.Core.DXTabControl = AddTabControl(Nothing)
     Dim generalGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(dx, Core.Resources.General, "")
 
-    DD_PaymentType = AddDropDownControl(generalGroup, Resources.Resources.PaymentType, True, New PaymentTypesDataView(), False, HorizontalAlignment.Stretch)
+    DD_PaymentType = AddDropDownControl(generalGroup, BusinessObjects.Resources.Resources.PaymentType, True, New PaymentTypesDataView(), False, HorizontalAlignment.Stretch)
 
     CE_PrePaymentSumma = AddNumericControl(generalGroup, Core.Resources.Summa, False, 16, 2, False, True, HorizontalAlignment.Left)
 
-    DD_PrePaymentFeeHold = AddDropDownControl(generalGroup, Resources.Resources.FeeHold, False, New WFeesHoldsDataView("3", False, False), False, HorizontalAlignment.Stretch)
+    DD_PrePaymentFeeHold = AddDropDownControl(generalGroup, BusinessObjects.Resources.Resources.FeeHold, False, New WFeesHoldsDataView("3", False, False), False, HorizontalAlignment.Stretch)
 
     CE_Percent = AddNumericControl(generalGroup, Core.Resources.Percent, False, 6, 2, False, True, HorizontalAlignment.Left)
 
-    DD_Department = AddDropDownControl(generalGroup, Resources.Resources.Department, False, New CodeCaptionPairsDataView("DEPARTMENTS"), False, HorizontalAlignment.Stretch)
+    DD_Department = AddDropDownControl(generalGroup, BusinessObjects.Resources.Resources.Department, False, New CodeCaptionPairsDataView("DEPARTMENTS"), False, HorizontalAlignment.Stretch)
 
     ' Analytic drop-downs exist only when the document uses analytics. Otherwise they stay
     ' Nothing, so every access repeats this same count check. Their WithEvents handlers are then
     ' never attached.
     If Doc.ParamAnalyticsCount = 0 Then
     Else
-      DD_AnalyticGroup1 = AddDropDownControl(generalGroup, Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
+      DD_AnalyticGroup1 = AddDropDownControl(generalGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
 
       If Doc.ParamAnalyticsCount = 2 Then
-        DD_AnalyticGroup2 = AddDropDownControl(generalGroup, Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
+        DD_AnalyticGroup2 = AddDropDownControl(generalGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Stretch)
       End If
     End If
 
@@ -140,27 +140,27 @@ Public Class WG_PaymentsWindow
       BE_LoadEmplList = .AddButton("fill_down_16.png", Core.Resources.ButtonLoad, Core.Resources.ButtonLoad)
       BE_LoadEmplList.IsTabStop = True
 
-      DepartmentCol = .AddDropDownColumn("Department", Resources.Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), True, False)
-      EmplTabNumCol = .AddDropDownColumn("EmplCode", Resources.Resources.TabelNum, 12, True, GlyphKind.Regular)
+      DepartmentCol = .AddDropDownColumn("Department", BusinessObjects.Resources.Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), True, False)
+      EmplTabNumCol = .AddDropDownColumn("EmplCode", BusinessObjects.Resources.Resources.TabelNum, 12, True, GlyphKind.Regular)
       EmplNameCol = .AddStringColumn("EmplName", Core.Resources.Name, 50, True)
       With EmplNameCol
         .AllowEditing = DevExpress.Utils.DefaultBoolean.False
         .Width = 225
       End With
 
-      NetSummCol = .AddNumberColumn("Summa", Resources.Resources.WgInHand, 16, 2, False, True, True)
+      NetSummCol = .AddNumberColumn("Summa", BusinessObjects.Resources.Resources.WgInHand, 16, 2, False, True, True)
       NetSummCol.AllowEditing = DevExpress.Utils.DefaultBoolean.False
-      PaySummaCol = .AddNumberColumn("SummaR", Resources.Resources.PaymentSum, 16, 2, False, True, True)
+      PaySummaCol = .AddNumberColumn("SummaR", BusinessObjects.Resources.Resources.PaymentSum, 16, 2, False, True, True)
 
       WGPaymentsList = New System.ComponentModel.BindingList(Of WG_ConstFeeHold.WGConstFeeHoldSpecificationRow)
       .ItemsSource = WGPaymentsList
 
     End With
 
-    Dim correspondSignsGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(dx, Resources.Resources.Transactions, "")
-    DC_TransDate = AddDateControl(correspondSignsGroup, Resources.Resources.TransDate, False, False, HorizontalAlignment.Left)
+    Dim correspondSignsGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(dx, BusinessObjects.Resources.Resources.Transactions, "")
+    DC_TransDate = AddDateControl(correspondSignsGroup, BusinessObjects.Resources.Resources.TransDate, False, False, HorizontalAlignment.Left)
     DD_CorrSyntAcc = AddDropDownControl(correspondSignsGroup, Core.Resources.CorrAcc, False, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.NoPartners), False, HorizontalAlignment.Left)
-    DD_PrePaySyntAcc = AddDropDownControl(correspondSignsGroup, Resources.Resources.GivedPrePayment, False, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.NoPartners), False, HorizontalAlignment.Left)
+    DD_PrePaySyntAcc = AddDropDownControl(correspondSignsGroup, BusinessObjects.Resources.Resources.GivedPrePayment, False, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.NoPartners), False, HorizontalAlignment.Left)
     DD_PrePaySyntAcc.IsReadOnly = True
 
     GLE_Entries = AddEntriesControl(correspondSignsGroup, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
@@ -344,7 +344,7 @@ Public Class WG_PaymentsWindow
     ' linked into the ribbon.
     If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.SalarySS, BusinessObjects.NavigationBarCommands.WGEntries, True) Then
       With BarButtonWgRepEntries
-        .Content = Resources.Resources.WgRepEntries
+        .Content = BusinessObjects.Resources.Resources.WgRepEntries
         .Glyph = UI.Settings.GetImage("report_16.png")
         .LargeGlyph = UI.Settings.GetImage("report_32.png")
       End With
@@ -418,20 +418,20 @@ Public Class WG_PaymentsWindow
       For Each row In docTypes
         If row.fType = DocumentType.CashOutDoc Then
           tsMenuItem = New System.Windows.Controls.MenuItem
-          tsMenuItem.Header = Resources.Resources.CashOutDocGeneral
+          tsMenuItem.Header = BusinessObjects.Resources.Resources.CashOutDocGeneral
           tsMenuItem.Tag = row.fType
           AddHandler tsMenuItem.Click, AddressOf Me.CreateNewDocuments
           CMenu.Items.Add(tsMenuItem)
 
           tsMenuItem = New System.Windows.Controls.MenuItem
-          tsMenuItem.Header = Resources.Resources.CashOutDocsByEmpl
+          tsMenuItem.Header = BusinessObjects.Resources.Resources.CashOutDocsByEmpl
           tsMenuItem.Tag = row.fType
           AddHandler tsMenuItem.Click, AddressOf Me.CreateNewDocuments
           CMenu.Items.Add(tsMenuItem)
 
         ElseIf row.fType = DocumentType.PayOrdDoc Then
           tsMenuItem = New System.Windows.Controls.MenuItem
-          tsMenuItem.Header = Resources.Resources.PaymentOrdersByEmpl
+          tsMenuItem.Header = BusinessObjects.Resources.Resources.PaymentOrdersByEmpl
           tsMenuItem.Tag = row.fType
           AddHandler tsMenuItem.Click, AddressOf Me.CreateNewDocuments
           CMenu.Items.Add(tsMenuItem)
@@ -462,7 +462,7 @@ Public Class WG_PaymentsWindow
         Case DocumentType.CashOutDoc
           ' The two cash-out items are told apart by header text, so the two resource strings
           ' must stay different.
-          If CStr(tsMenuItem.Header) = Resources.Resources.CashOutDocGeneral Then
+          If CStr(tsMenuItem.Header) = BusinessObjects.Resources.Resources.CashOutDocGeneral Then
             modDocumentWindow.CreateNewCashOutDocCommon(Doc, "")
           Else
             modDocumentWindow.CreateNewCashOutDocsByEmplCommon(Doc)
@@ -543,10 +543,10 @@ Public Class WG_PaymentsWindow
         ' list. Any other answer replaces it with the checked list, and an empty result stops
         ' the save with an error bound to "EmplList", which ControlByName maps to the grid.
         If .EmplList.Count <> arr.Count Then
-          If Core.UI.MessageBox.Show(Resources.Resources.ConfirmConstFeeHoldPaymentAbsentOp, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
+          If Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ConfirmConstFeeHoldPaymentAbsentOp, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
             .EmplList = arr
             If .EmplList.Count = 0 Then
-              Throw New QuataVik.Core.ASException(Resources.Resources.InListNotExistsRowToSave, "EmplList")
+              Throw New QuataVik.Core.ASException(BusinessObjects.Resources.Resources.InListNotExistsRowToSave, "EmplList")
             End If
           End If
         End If
@@ -610,11 +610,11 @@ Public Class WG_PaymentsWindow
       If DD_PaymentType.Code.Trim = "2" Then
         If CE_Percent.Value <> 0 AndAlso String.IsNullOrWhiteSpace(DD_PrePaymentFeeHold.Code) Then
           SetFocus(DD_PrePaymentFeeHold)
-          Throw New ASException(Resources.Resources.WOperAutoFeesProcNoFH)
+          Throw New ASException(BusinessObjects.Resources.Resources.WOperAutoFeesProcNoFH)
         End If
         If CE_Percent.Value = 0 AndAlso CE_PrePaymentSumma.Value = 0 Then
           SetFocus(CE_PrePaymentSumma)
-          Throw New ASException(Resources.Resources.WOperAutoFeesSumOrProc)
+          Throw New ASException(BusinessObjects.Resources.Resources.WOperAutoFeesSumOrProc)
         End If
         Dim arr As New List(Of WG_ConstFeeHold.WGConstFeeHoldSpecificationRow)
 
@@ -855,7 +855,7 @@ Public Class WG_PaymentsWindow
           ' and the row is reset to no employee.
           For Each eRow As WG_ConstFeeHold.WGConstFeeHoldSpecificationRow In WGPaymentsList
             If wgFHRow IsNot eRow AndAlso tabNum = eRow.EmplCode Then
-              Throw New ASException(String.Format(Resources.Resources.ExistEmplWithTabelNumInEmplList, tabNum), CommonConst.ProgramName)
+              Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ExistEmplWithTabelNumInEmplList, tabNum), CommonConst.ProgramName)
             End If
           Next
           With wgFHRow

@@ -84,28 +84,28 @@ Public Class WG_VacationBenefitCalcGEWindow
 
         Dim g As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
 
-        DC_Date = AddDateControl(g, Resources.DateWord, True, False, HorizontalAlignment.Left)
+        DC_Date = AddDateControl(g, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(g, Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(g, Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
-        BE_DocNum.MagicToolTip = Resources.DocNextNumbers
-        DD_BenefitType = AddDropDownControl(Nothing, Resources.Resources.WgInsBenefit, True, New BenefitTypesDataView(), False, HorizontalAlignment.Stretch)
-        DD_Employee = AddDropDownControl(Nothing, Resources.Employee, True, New EmployeesDataView(True, "", True), False, HorizontalAlignment.Stretch)
+        BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
+        DD_BenefitType = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.WgInsBenefit, True, New BenefitTypesDataView(), False, HorizontalAlignment.Stretch)
+        DD_Employee = AddDropDownControl(Nothing, Core.Resources.Employee, True, New EmployeesDataView(True, "", True), False, HorizontalAlignment.Stretch)
         Dim stdcomment = From c In BOS.Cache.CodeCaptionCache("STDCOMM").GetList Select c.Caption
-        CB_Comment = AddComboBoxControl(Nothing, Resources.Comment, 255, False, stdcomment, HorizontalAlignment.Stretch)
+        CB_Comment = AddComboBoxControl(Nothing, Core.Resources.Comment, 255, False, stdcomment, HorizontalAlignment.Stretch)
         Dim FMTabSheet As DevExpress.Xpf.Core.DXTabControl = AddTabControl(Nothing)
-        Dim TabMain As LayoutGroup = AddTabedGroup(FMTabSheet, Resources.General, "")
+        Dim TabMain As LayoutGroup = AddTabedGroup(FMTabSheet, Core.Resources.General, "")
 
         Dim gr As LayoutGroup = AddLayoutGroup(TabMain, LayoutGroupView.Group, Orientation.Horizontal, "")
-        DC_PeriodStart = AddDateControl(gr, Resources.DatePeriod, True, False, HorizontalAlignment.Left)
+        DC_PeriodStart = AddDateControl(gr, Core.Resources.DatePeriod, True, False, HorizontalAlignment.Left)
         DC_PeriodStart.Margin = New Thickness(0, 0, 10, 0)
         DC_PeriodEnd = AddDateControl(gr, "", True, False, HorizontalAlignment.Left)
         DC_PeriodEnd.Margin = New Thickness(0, 0, 10, 0)
-        CE_AvgWage = AddNumericControl(TabMain, Resources.Resources.WgAverageWages, False, 16, 2, False, True, HorizontalAlignment.Left)
-        DD_TimeSheet = AddDropDownControl(TabMain, Resources.Resources.Tabel, False, New WTabelsDataView(False), False, HorizontalAlignment.Left)
-        DD_ExpAcc = AddDropDownControl(TabMain, Resources.Resources.ExpAcc, False, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, HorizontalAlignment.Left)
+        CE_AvgWage = AddNumericControl(TabMain, BusinessObjects.Resources.Resources.WgAverageWages, False, 16, 2, False, True, HorizontalAlignment.Left)
+        DD_TimeSheet = AddDropDownControl(TabMain, BusinessObjects.Resources.Resources.Tabel, False, New WTabelsDataView(False), False, HorizontalAlignment.Left)
+        DD_ExpAcc = AddDropDownControl(TabMain, BusinessObjects.Resources.Resources.ExpAcc, False, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, HorizontalAlignment.Left)
 
-        WGDaySummGrid = AddGrid(TabMain, Resources.Resources.WgListEntryDay & "/" & Resources.Summa, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
+        WGDaySummGrid = AddGrid(TabMain, BusinessObjects.Resources.Resources.WgListEntryDay & "/" & Core.Resources.Summa, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
         With WGDaySummGrid
             .IsRequired = True
             .InnerButtonsPanel.Visibility = Windows.Visibility.Hidden
@@ -115,22 +115,22 @@ Public Class WG_VacationBenefitCalcGEWindow
 
             WGDaySummTableView = .View
 
-            YearMonthCol = .AddStringColumn("YearMonth", Resources.Month, 50, True)
+            YearMonthCol = .AddStringColumn("YearMonth", Core.Resources.Month, 50, True)
             With YearMonthCol
                 .ReadOnly = True
                 .AllowFocus = False
                 .TabStop = False
                 .Width = 200
             End With
-            WorkingDays = .AddNumberColumn("WorkingDays", Resources.Resources.WorkingDays, 2, 0, False, False, True, False)
+            WorkingDays = .AddNumberColumn("WorkingDays", BusinessObjects.Resources.Resources.WorkingDays, 2, 0, False, False, True, False)
             With WorkingDays
                 .ReadOnly = True
                 .AllowFocus = False
                 .TabStop = False
                 .Width = 100
             End With
-            DayCol = .AddNumberColumn("Day", Resources.Resources.WgListEntryDay, 2, 0, False, True, True, False)
-            SummCol = .AddNumberColumn("Summ", Resources.Summa, 16, 2, False, True, True, False)
+            DayCol = .AddNumberColumn("Day", BusinessObjects.Resources.Resources.WgListEntryDay, 2, 0, False, True, True, False)
+            SummCol = .AddNumberColumn("Summ", Core.Resources.Summa, 16, 2, False, True, True, False)
             WGDaySummList = New List(Of WG_VacationCalc.MonthsDaySumm)
         End With
 
@@ -268,7 +268,7 @@ Public Class WG_VacationBenefitCalcGEWindow
         BarButtonWgRepEntries = New BarButtonItem()
         If BOS.CSBase().AllowOperationOrView(2, 144, True) Then
             With BarButtonWgRepEntries
-                .Content = Resources.Resources.WgRepEntries
+                .Content = BusinessObjects.Resources.Resources.WgRepEntries
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
             End With
@@ -282,7 +282,7 @@ Public Class WG_VacationBenefitCalcGEWindow
         If BOS.CSBase().AllowOperationOrView(1, 311, True) Then
             Me.AddRibbonPageGroupActions()
             With BarButtonJumpTo
-                .Content = Resources.JumpTo
+                .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("doc_JumpTo_32.png", False, "")
             End With
@@ -462,7 +462,7 @@ Public Class WG_VacationBenefitCalcGEWindow
             ' the hire month sets the message.
             DateOn = DateSerial(Year(DateOn), Month(DateOn), 1)
             If CalcDate < DateOn Then
-                msg = String.Format(Resources.Resources.DataOnIsMoreThanCalcDt, DD_Employee.Code)
+                msg = String.Format(BusinessObjects.Resources.Resources.DataOnIsMoreThanCalcDt, DD_Employee.Code)
                 ' Leaving here means only the hire message is shown when both checks would fail.
                 Exit Sub
             End If
@@ -477,7 +477,7 @@ Public Class WG_VacationBenefitCalcGEWindow
             ' month sets the message.
             DateOff = DateSerial(Year(DateOff), Month(DateOff) + 1, 1)
             If CalcDate >= DateOff Then
-                msg = String.Format(Resources.Resources.DataOffIsLessThanCalcDt, DD_Employee.Code)
+                msg = String.Format(BusinessObjects.Resources.Resources.DataOffIsLessThanCalcDt, DD_Employee.Code)
             End If
         End If
 

@@ -18,7 +18,7 @@ Partial Public Class WagesView
         NavPage.SubSystem = SubSystemTypes.SalarySS
 
         ' Uses the Salary resource, the same caption the wages tile shows on the other screens.
-        PageTitle.Text = Resources.Resources.Salary
+        PageTitle.Text = BusinessObjects.Resources.Resources.Salary
 
         Dim theme As New Theme(Settings.GetApplicationTheme())
         ThemeManager.SetTheme(Me, theme)

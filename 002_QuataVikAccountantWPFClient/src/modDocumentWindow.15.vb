@@ -59,23 +59,23 @@ Partial Module modDocumentWindow
         ' through the same conversion.
         Select Case fieldName.ToUpper
             Case "Partner".ToUpper
-                GetFieldName = Resources.Partner
+                GetFieldName = Core.Resources.Partner
             Case "DocNum".ToUpper
-                GetFieldName = Resources.DocNumber
+                GetFieldName = Core.Resources.DocNumber
             Case "PayerName".ToUpper
-                GetFieldName = Resources.PayerName
+                GetFieldName = Core.Resources.PayerName
             Case "PayerSettlAcc".ToUpper
-                GetFieldName = Resources.PayerSettlAcc
+                GetFieldName = Core.Resources.PayerSettlAcc
             Case "PayerBankCode".ToUpper
-                GetFieldName = Resources.PayerBankCode
+                GetFieldName = Core.Resources.PayerBankCode
             Case "PayerBankName".ToUpper
-                GetFieldName = Resources.PayerBankName
+                GetFieldName = Core.Resources.PayerBankName
             Case "PayerTaxCode".ToUpper
-                GetFieldName = Resources.PayerTaxCode
+                GetFieldName = Core.Resources.PayerTaxCode
             Case "ReceiverName".ToUpper
-                GetFieldName = Resources.ReceiverName
+                GetFieldName = Core.Resources.ReceiverName
             Case "ReceiverFullName".ToUpper
-                GetFieldName = Resources.ReceiverFullName
+                GetFieldName = Core.Resources.ReceiverFullName
             Case "PartnererName".ToUpper
                 ' The partner name captions are read from the business-objects resource set. Any
                 ' key used with that qualifier must exist in that set.
@@ -83,23 +83,23 @@ Partial Module modDocumentWindow
             Case "PartnererFullName".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.PartnerFullName
             Case "ReceiverSettlAcc".ToUpper
-                GetFieldName = Resources.ReceiverSettlAcc
+                GetFieldName = Core.Resources.ReceiverSettlAcc
             Case "ReceiverBankCode".ToUpper
-                GetFieldName = Resources.ReceiverBankCode
+                GetFieldName = Core.Resources.ReceiverBankCode
             Case "ReceiverBankName".ToUpper
-                GetFieldName = Resources.ReceiverBankName
+                GetFieldName = Core.Resources.ReceiverBankName
             Case "ReceiverTaxCode".ToUpper
-                GetFieldName = Resources.ReceiverTaxCode
+                GetFieldName = Core.Resources.ReceiverTaxCode
             Case "PaymentAim".ToUpper
-                GetFieldName = Resources.PaymentAim
+                GetFieldName = Core.Resources.PaymentAim
             Case "CorrSyntAcc".ToUpper
-                GetFieldName = Resources.CorrAcc
+                GetFieldName = Core.Resources.CorrAcc
             Case "AnalyticGroup1".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1
             Case "AnalyticGroup2".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2
             Case "Base".ToUpper
-                GetFieldName = Resources.Base
+                GetFieldName = Core.Resources.Base
             Case "Attached".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Appendix
             ' DocDate and Date are two names for the same template field and both get the Date
@@ -109,14 +109,14 @@ Partial Module modDocumentWindow
             Case "OrderDate".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.OrderDate
             Case "DocDateToSymbol".ToUpper
-                GetFieldName = Resources.DateInWords
+                GetFieldName = Core.Resources.DateInWords
             ' Document comments and transaction comments share one caption.
             Case "Comment".ToUpper, "TransComment".ToUpper
                 GetFieldName = Resources.Comment
             Case "Summ".ToUpper
                 GetFieldName = Resources.Summa
             Case "SumInWords".ToUpper
-                GetFieldName = Resources.SummaInWords
+                GetFieldName = Core.Resources.SummaInWords
             ' All three spellings resolve to the same national-currency sum caption.
             Case "SummAMD".ToUpper, "SumAMD".ToUpper, "SumNCC".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.SummAMD
@@ -132,15 +132,15 @@ Partial Module modDocumentWindow
             Case "NPassport".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.NPassport
             Case "SumInWordsCur".ToUpper
-                GetFieldName = Resources.SummaInWordsCur
+                GetFieldName = Core.Resources.SummaInWordsCur
             Case "SumInWordsCur_En".ToUpper      'ADS#35227
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.SummaInWordsCurEng
             Case "CurrencyName".ToUpper
-                GetFieldName = Resources.CurrencyName
+                GetFieldName = Core.Resources.CurrencyName
             Case "CurrencyCode".ToUpper
-                GetFieldName = Resources.CurrencyCode
+                GetFieldName = Core.Resources.CurrencyCode
             Case "CompanyName".ToUpper
-                GetFieldName = Resources.CompanyName
+                GetFieldName = Core.Resources.CompanyName
             Case "TaxCode".ToUpper
                 GetFieldName = Resources.OptionsTaxCode
             Case "StorageIncome".ToUpper
@@ -154,14 +154,14 @@ Partial Module modDocumentWindow
                 ' caption, then ")", with no space before the parenthesis. For example, "List" and
                 ' "Extended" give "List(extended)". The mix of + and & has the same effect here
                 ' because every operand is a String.
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTLIST & "(" + Resources.Extended.ToLower() & ")"
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTLIST & "(" + Core.Resources.Extended.ToLower() & ")"
             ' Material and fixed-asset column lists share one caption.
             Case "MTColStList".ToUpper, "FAColStList".ToUpper
-                GetFieldName = Resources.MTColStList
+                GetFieldName = Core.Resources.MTColStList
             Case "Code".ToUpper
                 GetFieldName = Resources.Code
             Case "UnitBrief".ToUpper
-                GetFieldName = Resources.Unit
+                GetFieldName = Core.Resources.Unit
             Case "Quantity".ToUpper
                 GetFieldName = Resources.Quantity
             Case "IncomeAcc".ToUpper
@@ -169,9 +169,9 @@ Partial Module modDocumentWindow
             Case "ExpenseAcc".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.OutputAcc
             Case "Price".ToUpper
-                GetFieldName = Resources.Price
+                GetFieldName = Core.Resources.Price
             Case "DiscountPercent".ToUpper
-                GetFieldName = Resources.DiscountPercent
+                GetFieldName = Core.Resources.DiscountPercent
             Case "EntriesList".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Transactions
             Case "Trans".ToUpper
@@ -181,13 +181,13 @@ Partial Module modDocumentWindow
             ' The debit account code and the debit amount both display as "Debit". The same
             ' applies to credit in the next case.
             Case "SyntAccountCodeDb".ToUpper, "DBSumm".ToUpper
-                GetFieldName = Resources.Debit
+                GetFieldName = Core.Resources.Debit
             Case "SyntAccountCodeCr".ToUpper, "CRSumm".ToUpper
-                GetFieldName = Resources.Credit
+                GetFieldName = Core.Resources.Credit
             Case "CurrCodeDb".ToUpper
-                GetFieldName = Resources.CurrDb
+                GetFieldName = Core.Resources.CurrDb
             Case "CurrCodeCr".ToUpper
-                GetFieldName = Resources.CurrCr
+                GetFieldName = Core.Resources.CurrCr
             Case "PartDb".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.PartDb
             Case "PartCr".ToUpper
@@ -198,11 +198,11 @@ Partial Module modDocumentWindow
             ' Accountant and chief accountant fields share the post caption. The next case pairs
             ' the name fields in the same way.
             Case "AccountantPost".ToUpper, "ChiefAccountantPost".ToUpper
-                GetFieldName = Resources.AccountantPost
+                GetFieldName = Core.Resources.AccountantPost
             Case "AccountantName".ToUpper, "ChiefAccountantFIO".ToUpper
-                GetFieldName = Resources.ChAccFIO
+                GetFieldName = Core.Resources.ChAccFIO
             Case "RoundRateName".ToUpper
-                GetFieldName = Resources.DegreeOfRound
+                GetFieldName = Core.Resources.DegreeOfRound
             Case "RoundRateNameEng".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.DegreeOfRoundEng
             Case "ManagerPost".ToUpper
@@ -212,13 +212,13 @@ Partial Module modDocumentWindow
             Case "ManagerName".ToUpper
                 GetFieldName = QuataVik.Core.Resources.ManagerFIO
             Case "Bank".ToUpper
-                GetFieldName = Resources.Bank
+                GetFieldName = Core.Resources.Bank
             ' Name, Caption and AccTypeCaption all show the short name caption.
             Case "Name".ToUpper, "Caption".ToUpper, "AccTypeCaption".ToUpper
                 GetFieldName = Resources.Name
             ' FullName and FullCaption both show the full caption.
             Case "FullName".ToUpper, "FullCaption".ToUpper
-                GetFieldName = Resources.FullCaption
+                GetFieldName = Core.Resources.FullCaption
             Case "FirstName".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.FirstName
             Case "LastName".ToUpper
@@ -226,45 +226,45 @@ Partial Module modDocumentWindow
             Case "MiddleName".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MiddleName
             Case "Address".ToUpper
-                GetFieldName = Resources.Address
+                GetFieldName = Core.Resources.Address
             Case "SettlementAccount".ToUpper
-                GetFieldName = Resources.SettlementAccount
+                GetFieldName = Core.Resources.SettlementAccount
             Case "StateRegNumber".ToUpper
-                GetFieldName = Resources.OptionsStateRegister
+                GetFieldName = Core.Resources.OptionsStateRegister
             Case "Passport".ToUpper
-                GetFieldName = Resources.Passport
+                GetFieldName = Core.Resources.Passport
             Case "Contract".ToUpper
-                GetFieldName = Resources.Contract
+                GetFieldName = Core.Resources.Contract
             Case "ContractDate".ToUpper
-                GetFieldName = Resources.ContractDate
+                GetFieldName = Core.Resources.ContractDate
             Case "RowNumber".ToUpper
-                GetFieldName = Resources.RowN
+                GetFieldName = Core.Resources.RowN
             Case "Buyer".ToUpper
-                GetFieldName = Resources.Buyer
+                GetFieldName = Core.Resources.Buyer
             Case "Supplier".ToUpper
-                GetFieldName = Resources.Supplier
+                GetFieldName = Core.Resources.Supplier
             Case "SupBookNPageNRowN".ToUpper
-                GetFieldName = Resources.SupBookNPageNRowN
+                GetFieldName = Core.Resources.SupBookNPageNRowN
             Case "PartnerAcc".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MatakararAccount 'ADS#28393
             Case "Allower".ToUpper
-                GetFieldName = Resources.Allower
+                GetFieldName = Core.Resources.Allower
             Case "Mediator".ToUpper
-                GetFieldName = Resources.Mediator
+                GetFieldName = Core.Resources.Mediator
             Case "SupBookN".ToUpper
-                GetFieldName = Resources.SupBookN
+                GetFieldName = Core.Resources.SupBookN
             Case "SupBookPageN".ToUpper
-                GetFieldName = Resources.PageN
+                GetFieldName = Core.Resources.PageN
             ' This shows the same row number caption as RowNumber.
             Case "SupBookRowN".ToUpper
-                GetFieldName = Resources.RowN
+                GetFieldName = Core.Resources.RowN
             Case "Response".ToUpper
-                GetFieldName = Resources.Stockkeeper
+                GetFieldName = Core.Resources.Stockkeeper
             Case "InvoiceNumber".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.InvoiceNumber
             ' Cost shows the same caption as Price.
             Case "Cost".ToUpper
-                GetFieldName = Resources.Price
+                GetFieldName = Core.Resources.Price
             Case "CostCur".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.PriceCur
             Case "Department".ToUpper
@@ -272,7 +272,7 @@ Partial Module modDocumentWindow
             ' The incoming person in charge shows the stockkeeper caption, the same caption used
             ' for Response above.
             Case "IncomePersonInChargeCaption".ToUpper
-                GetFieldName = Resources.Stockkeeper
+                GetFieldName = Core.Resources.Stockkeeper
             Case "PersonInChargeCaption".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.PersonInChargeCaption
             Case "PersonInChargeCode".ToUpper
@@ -281,41 +281,41 @@ Partial Module modDocumentWindow
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.QWLIST
             ' TotalSumm and TotalDSumm share the total caption.
             Case "TotalSumm".ToUpper, "TotalDSumm".ToUpper
-                GetFieldName = Resources.TotalSum
+                GetFieldName = Core.Resources.TotalSum
             Case "TotalCurDSumm".ToUpper
                 ' The total caption, one space, then the lower-cased currency caption, for example
                 ' "Total with currency".
-                GetFieldName = Resources.TotalSum & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
+                GetFieldName = Core.Resources.TotalSum & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
             Case "TotalSummCur".ToUpper
-                GetFieldName = Resources.CommonSummaCur
+                GetFieldName = Core.Resources.CommonSummaCur
             Case "Storage".ToUpper
-                GetFieldName = Resources.Storage
+                GetFieldName = Core.Resources.Storage
             ' SyntAcc and Account both show the account caption.
             Case "SyntAcc".ToUpper
-                GetFieldName = Resources.Account
+                GetFieldName = Core.Resources.Account
             Case "OldCost".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.OldCost
             Case "NewCost".ToUpper
-                GetFieldName = Resources.NewPrice
+                GetFieldName = Core.Resources.NewPrice
             Case "MTIncomeSumm".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTIncomeSumm
             Case "DistributedSumm".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.DistributedSumm
             Case "Trust".ToUpper
-                GetFieldName = Resources.Trust
+                GetFieldName = Core.Resources.Trust
             Case "Machine".ToUpper
-                GetFieldName = Resources.Machine
+                GetFieldName = Core.Resources.Machine
             Case "Demand".ToUpper
-                GetFieldName = Resources.Demand
+                GetFieldName = Core.Resources.Demand
             Case "General".ToUpper
                 GetFieldName = Resources.General
             Case "Expenses".ToUpper
-                GetFieldName = Resources.Expenses
+                GetFieldName = Core.Resources.Expenses
             Case "ReceivedSumms".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.ReceivedSumms
             ' BaseDoc and DocDescr share the base document caption.
             Case "BaseDoc".ToUpper, "DocDescr".ToUpper
-                GetFieldName = Resources.BaseDoc
+                GetFieldName = Core.Resources.BaseDoc
             Case "DocumentType".ToUpper
                 GetFieldName = Resources.DocumentType
             Case "Document".ToUpper
@@ -327,7 +327,7 @@ Partial Module modDocumentWindow
             Case "CompanyName_Address".ToUpper
                 ' The company and address captions are joined by a comma with no space after it,
                 ' for example "Company,Address".
-                GetFieldName = Resources.CompanyName & "," & Resources.Address
+                GetFieldName = Core.Resources.CompanyName & "," & Core.Resources.Address
             Case "Date1".ToUpper
                 ' Date1 to Date3 append the digit directly to the Date caption with no space, for
                 ' example "Date1". This keeps the three columns apart in the template.
@@ -349,52 +349,52 @@ Partial Module modDocumentWindow
             Case "InitRem".ToUpper, "StartRem".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.InitRem
             Case "ExpSumm".ToUpper
-                GetFieldName = Resources.ExpSumm
+                GetFieldName = Core.Resources.ExpSumm
 
             Case "EndRem".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.EndRem
             Case "RowCountInWords".ToUpper
-                GetFieldName = Resources.RowCountInWords
+                GetFieldName = Core.Resources.RowCountInWords
             Case "RowCountInWordsEng".ToUpper
-                GetFieldName = Resources.RowCountInWordsEng
+                GetFieldName = Core.Resources.RowCountInWordsEng
             Case "TotalActualQuantity".ToUpper
-                GetFieldName = Resources.TotalActualQuantity
+                GetFieldName = Core.Resources.TotalActualQuantity
             Case "TotalActualQuantityInWords".ToUpper
-                GetFieldName = Resources.TotalActualQuantityInWords
+                GetFieldName = Core.Resources.TotalActualQuantityInWords
             Case "TotalActualQuantityInWordsEng".ToUpper
-                GetFieldName = Resources.TotalActualQuantityInWordsEng
+                GetFieldName = Core.Resources.TotalActualQuantityInWordsEng
             Case "TotalActualValue".ToUpper
-                GetFieldName = Resources.TotalActualValue
+                GetFieldName = Core.Resources.TotalActualValue
             Case "TotalActualValueInWords".ToUpper
-                GetFieldName = Resources.TotalActualValueInWords
+                GetFieldName = Core.Resources.TotalActualValueInWords
             Case "TotalActualValueInWordsEng".ToUpper
-                GetFieldName = Resources.TotalActualValueInWordsEng
+                GetFieldName = Core.Resources.TotalActualValueInWordsEng
             Case "TotalAccQuantity".ToUpper
-                GetFieldName = Resources.TotalAccQuantity
+                GetFieldName = Core.Resources.TotalAccQuantity
             Case "TotalAccValue".ToUpper
-                GetFieldName = Resources.TotalAccValue
+                GetFieldName = Core.Resources.TotalAccValue
             Case "CommissionHeadName".ToUpper
-                GetFieldName = Resources.CommissionHeadName
+                GetFieldName = Core.Resources.CommissionHeadName
             Case "CommissionHeadPosition".ToUpper
-                GetFieldName = Resources.CommissionHeadPosition
+                GetFieldName = Core.Resources.CommissionHeadPosition
             Case "CommissionMember1Name".ToUpper
                 ' Commission members are numbered by appending the digit to the shared name and
                 ' position captions, for example "Member name1" and "Member position2".
-                GetFieldName = Resources.CommissionMemberName & "1"
+                GetFieldName = Core.Resources.CommissionMemberName & "1"
             Case "CommissionMember1Position".ToUpper
-                GetFieldName = Resources.CommissionMemberPosition & "1"
+                GetFieldName = Core.Resources.CommissionMemberPosition & "1"
             Case "CommissionMember2Name".ToUpper
-                GetFieldName = Resources.CommissionMemberName & "2"
+                GetFieldName = Core.Resources.CommissionMemberName & "2"
             Case "CommissionMember2Position".ToUpper
-                GetFieldName = Resources.CommissionMemberPosition & "2"
+                GetFieldName = Core.Resources.CommissionMemberPosition & "2"
             Case "AccQty".ToUpper
-                GetFieldName = Resources.AccQTY
+                GetFieldName = Core.Resources.AccQTY
             Case "AccValue".ToUpper
-                GetFieldName = Resources.AccValue
+                GetFieldName = Core.Resources.AccValue
             Case "ActualQTY".ToUpper
-                GetFieldName = Resources.ActualQTY
+                GetFieldName = Core.Resources.ActualQTY
             Case "ActualValue".ToUpper
-                GetFieldName = Resources.ActualValue
+                GetFieldName = Core.Resources.ActualValue
             Case "FASerialNumber".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.FASerialNumber
             Case "FAInvNum".ToUpper
@@ -414,66 +414,66 @@ Partial Module modDocumentWindow
             Case "IncomeDate".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.IncomeDate
             Case "AccSumm".ToUpper
-                GetFieldName = Resources.AccSumm
+                GetFieldName = Core.Resources.AccSumm
             Case "ActualSumm".ToUpper
-                GetFieldName = Resources.ActualSumm
+                GetFieldName = Core.Resources.ActualSumm
             Case "SurplusQty".ToUpper
-                GetFieldName = Resources.SurplusQty
+                GetFieldName = Core.Resources.SurplusQty
             Case "SurplusValue".ToUpper
-                GetFieldName = Resources.SurplusValue
+                GetFieldName = Core.Resources.SurplusValue
             Case "SurplusSumm".ToUpper
-                GetFieldName = Resources.SurplusSumm
+                GetFieldName = Core.Resources.SurplusSumm
             Case "DeficitQty".ToUpper
-                GetFieldName = Resources.DeficitQty
+                GetFieldName = Core.Resources.DeficitQty
             Case "DeficitValue".ToUpper
-                GetFieldName = Resources.DeficitValue
+                GetFieldName = Core.Resources.DeficitValue
             Case "DeficitSumm".ToUpper
-                GetFieldName = Resources.DeficitSumm
+                GetFieldName = Core.Resources.DeficitSumm
             Case "TotalSurplusQuantity".ToUpper
-                GetFieldName = Resources.TotalSurplusQuantity
+                GetFieldName = Core.Resources.TotalSurplusQuantity
             Case "TotalSurplusValue".ToUpper
-                GetFieldName = Resources.TotalSurplusValue
+                GetFieldName = Core.Resources.TotalSurplusValue
             Case "TotalSurplusSumm".ToUpper
-                GetFieldName = Resources.TotalSurplusSumm
+                GetFieldName = Core.Resources.TotalSurplusSumm
             Case "TotalDeficitQuantity".ToUpper
-                GetFieldName = Resources.TotalDeficitQuantity
+                GetFieldName = Core.Resources.TotalDeficitQuantity
             Case "TotalDeficitValue".ToUpper
-                GetFieldName = Resources.TotalDeficitValue
+                GetFieldName = Core.Resources.TotalDeficitValue
             Case "TotalDeficitSumm".ToUpper
-                GetFieldName = Resources.TotalDeficitSumm
+                GetFieldName = Core.Resources.TotalDeficitSumm
             Case "ExploitDate".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.ExploitDate
 
             Case "TotalQty".ToUpper
-                GetFieldName = Resources.TotalQty
+                GetFieldName = Core.Resources.TotalQty
             Case "DepartmentIn".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.FADepartmentIn
             Case "DepartmentOut".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.FADepartmentOut
             Case "AddressLabel".ToUpper
-                GetFieldName = Resources.AddressLabel
+                GetFieldName = Core.Resources.AddressLabel
             Case "TaxCodeStateRegNumPassportLabel".ToUpper
-                GetFieldName = Resources.TaxCodeStateRegNumPassportLabel
+                GetFieldName = Core.Resources.TaxCodeStateRegNumPassportLabel
             Case "TaxCodeStateRegNumPassport".ToUpper
-                GetFieldName = Resources.TaxCodeStateRegNumPassport
+                GetFieldName = Core.Resources.TaxCodeStateRegNumPassport
             Case "LegalAddresses".ToUpper
-                GetFieldName = Resources.LegalAddresses
+                GetFieldName = Core.Resources.LegalAddresses
             Case "DocumentsTotalLabel".ToUpper
-                GetFieldName = Resources.DocumentsTotalLabel
+                GetFieldName = Core.Resources.DocumentsTotalLabel
             Case "TotalCost".ToUpper
-                GetFieldName = Resources.TotalCost
+                GetFieldName = Core.Resources.TotalCost
             Case "TotalCostCur".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.TotalCostCur
             Case "Complect".ToUpper
-                GetFieldName = Resources.Complect
+                GetFieldName = Core.Resources.Complect
             Case "MTComplectation".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTComplectWithParty
             Case "MTComplectationWithoutParty".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTComplectationWithoutParty
             Case "List".ToUpper
-                GetFieldName = Resources.List
+                GetFieldName = Core.Resources.List
             Case "PassportNum".ToUpper
-                GetFieldName = Resources.PassportNum
+                GetFieldName = Core.Resources.PassportNum
             Case "FAType".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.FAType
             Case "FABrand".ToUpper
@@ -494,7 +494,7 @@ Partial Module modDocumentWindow
             Case "DocType".ToUpper
                 GetFieldName = Resources.DocumentType
             Case "IncomeDate".ToUpper
-                GetFieldName = Resources.IncomeDate
+                GetFieldName = Core.Resources.IncomeDate
             Case "BalSumBeforeOp".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.BalSumBeforeOp
             Case "BalSumAfterOp".ToUpper
@@ -508,7 +508,7 @@ Partial Module modDocumentWindow
             Case "QntUnit".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.QntUnit
             Case "Value".ToUpper
-                GetFieldName = Resources.Value
+                GetFieldName = Core.Resources.Value
             Case "BeforeRec".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.BeforeReconstruction
             Case "AfterRec".ToUpper
@@ -516,17 +516,17 @@ Partial Module modDocumentWindow
             Case "Payer".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Payer
             Case "RecTO".ToUpper
-                GetFieldName = Resources.RecTO
+                GetFieldName = Core.Resources.RecTO
             Case "UserDescription".ToUpper
-                GetFieldName = Resources.UserDescription
+                GetFieldName = Core.Resources.UserDescription
             Case "Position".ToUpper
-                GetFieldName = Resources.Position
+                GetFieldName = Core.Resources.Position
             Case "Profession".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Profession
             Case "Month_Year".ToUpper
                 ' The month and year captions are joined by "/" with no spaces, for example
                 ' "Month/Year".
-                GetFieldName = Resources.Month & "/" & Resources.Year
+                GetFieldName = Core.Resources.Month & "/" & Core.Resources.Year
             Case "IncludeInAvg".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.IncludeInAvg
             Case "AverageWagesList".ToUpper
@@ -534,7 +534,7 @@ Partial Module modDocumentWindow
             Case "TotalFor12Months".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.TotalFor12Months
             Case "Formula".ToUpper
-                GetFieldName = Resources.Formula
+                GetFieldName = Core.Resources.Formula
             Case "SummWithPartial".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.SummWithPartial
             Case "VacationSumm".ToUpper
@@ -547,19 +547,19 @@ Partial Module modDocumentWindow
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgVacationThirdMonth
 
             Case "Month".ToUpper
-                GetFieldName = Resources.Month
+                GetFieldName = Core.Resources.Month
             Case "Days".ToUpper
-                GetFieldName = Resources.Days
+                GetFieldName = Core.Resources.Days
             Case "Employee".ToUpper
-                GetFieldName = Resources.Employee
+                GetFieldName = Core.Resources.Employee
             Case "Section".ToUpper
-                GetFieldName = Resources.SectionShort
+                GetFieldName = Core.Resources.SectionShort
             Case "Year".ToUpper
-                GetFieldName = Resources.Year
+                GetFieldName = Core.Resources.Year
             Case "NameDir".ToUpper
-                GetFieldName = Resources.NameFromDirectory
+                GetFieldName = Core.Resources.NameFromDirectory
             Case "FullNameDir".ToUpper
-                GetFieldName = Resources.FullNameFromDirectory
+                GetFieldName = Core.Resources.FullNameFromDirectory
             Case "ItemList".ToUpper
                 GetFieldName = Resources.ItemList
                 '#520,
@@ -570,7 +570,7 @@ Partial Module modDocumentWindow
             Case "Month_AtEmpl_AtNatBudget".ToUpper
                 ' Combines five captions as "Month/Year Employer/Budget". There is one space
                 ' between the two pairs and a "/" inside each pair.
-                GetFieldName = Resources.Month & "/" & Resources.Year & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtEmployer & "/" & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtNationBudget '#679,
+                GetFieldName = Core.Resources.Month & "/" & Core.Resources.Year & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtEmployer & "/" & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtNationBudget '#679,
             Case "Groove".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Groove '#558, '#700, 
             Case "EmplList".ToUpper
@@ -591,16 +591,16 @@ Partial Module modDocumentWindow
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.StayPlace
 
             Case "AccountInBank".ToUpper
-                GetFieldName = Resources.HeaderAccountInBank 'ADS#904  #791  #782,   #644,
+                GetFieldName = Core.Resources.HeaderAccountInBank 'ADS#904  #791  #782,   #644,
             ' This label has no .ToUpper call, but it is already all capitals, so "fio", "Fio" and
             ' "FIO" still match. A new label written without .ToUpper must also be all capitals,
             ' or it will never match.
             Case "FIO"
-                GetFieldName = Resources.FIO '#719,
+                GetFieldName = Core.Resources.FIO '#719,
             Case "InHand".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgInHand '#613,
             Case "Cashier".ToUpper
-                GetFieldName = Resources.Cashier '#613,
+                GetFieldName = Core.Resources.Cashier '#613,
             Case "CalculatedBy".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgCalculatedBy '#669, 
             Case "CalculatedSalary".ToUpper
@@ -610,22 +610,22 @@ Partial Module modDocumentWindow
             Case "Salary".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Salary '#562, 
             Case "Respons".ToUpper
-                GetFieldName = Resources.Respons '#1028, '#1084,
+                GetFieldName = Core.Resources.Respons '#1028, '#1084,
                 'GE
                 'Մատ.կարարի տեղեկատու 
             Case "MTListWithSalePrice".ToUpper 'E U V W
                 ' Builds the list caption followed by the lower-cased sale price and sum captions
                 ' in parentheses, separated by "/". For example, "List", "Sale price" and "Sum"
                 ' give "List(sale price/sum)".
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTLIST & "(" + Resources.MTTAccSalePrice.ToLower() & "/" + Resources.Summa.ToLower() & ")"
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTLIST & "(" + Core.Resources.MTTAccSalePrice.ToLower() & "/" + Core.Resources.Summa.ToLower() & ")"
             Case "SalePrice".ToUpper 'E U V W
-                GetFieldName = Resources.MTTAccSalePrice
+                GetFieldName = Core.Resources.MTTAccSalePrice
             Case "SaleSum".ToUpper 'E U V W
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MatRepSaleTotalSum
             Case "SummaVAT".ToUpper 'E U V W
-                GetFieldName = Resources.SummaVAT
+                GetFieldName = Core.Resources.SummaVAT
             Case "VATPercent".ToUpper 'E U V W
-                GetFieldName = Resources.VATPercent
+                GetFieldName = Core.Resources.VATPercent
 
                 'GE
                 'Հարկային հաշիվ-ապրանքագիր
@@ -650,42 +650,42 @@ Partial Module modDocumentWindow
             Case "TaxCode8".ToUpper
                 GetFieldName = Resources.OptionsTaxCode & "_8"
             Case "TaxCodeSeparated".ToUpper
-                GetFieldName = Resources.TaxCodeSeparated
+                GetFieldName = Core.Resources.TaxCodeSeparated
             Case "TaxInvoiceNumber".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.TaxInvoiceNumber
             Case "TaxInvoiceSeries".ToUpper
-                GetFieldName = Resources.TaxInvoiceSeries
+                GetFieldName = Core.Resources.TaxInvoiceSeries
             Case "SubmissionDate".ToUpper
-                GetFieldName = Resources.SubmissionDate
+                GetFieldName = Core.Resources.SubmissionDate
             Case "SuppDate".ToUpper
                 GetFieldName = Resources.DeliveryDate '"Delivery date"
 
             Case "Day".ToUpper 'ADS#29226
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgListEntryDay
             Case "BusinessAddresses".ToUpper 'ADS#31251
-                GetFieldName = Resources.BusinessAddresses 'ADS#31251
+                GetFieldName = Core.Resources.BusinessAddresses 'ADS#31251
                 ''#531,
             Case "TotalVATSumm".ToUpper
                 ' The VAT caption is placed in parentheses directly after the total caption, with
                 ' no space, for example "Total(VAT)".
-                GetFieldName = Resources.TotalSum & "(" & Resources.OptionsVAT & ")"
+                GetFieldName = Core.Resources.TotalSum & "(" & Core.Resources.OptionsVAT & ")"
             Case "TotalSumWithVAT".ToUpper
-                GetFieldName = Resources.TotalSum & "(" & Resources.CostWithVAT & ")"
+                GetFieldName = Core.Resources.TotalSum & "(" & Core.Resources.CostWithVAT & ")"
             Case "TotalCurVATSumm".ToUpper
                 ' This matches TotalVATSumm, with one space and the lower-cased currency caption
                 ' added after the closing parenthesis, for example "Total(VAT) with currency".
-                GetFieldName = Resources.TotalSum & "(" & Resources.OptionsVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
+                GetFieldName = Core.Resources.TotalSum & "(" & Core.Resources.OptionsVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
             Case "TotalCurSumWithVAT".ToUpper
-                GetFieldName = Resources.TotalSum & "(" & Resources.CostWithVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
+                GetFieldName = Core.Resources.TotalSum & "(" & Core.Resources.CostWithVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
 
             Case "SumVAT".ToUpper 'E U V W
                 ' Per-row counterparts of the totals above. They use the Summa caption in place of
                 ' TotalSum but follow the same parenthesis format.
-                GetFieldName = Resources.Summa & "(" & Resources.OptionsVAT & ")"
+                GetFieldName = Core.Resources.Summa & "(" & Core.Resources.OptionsVAT & ")"
             Case "SumWithVAT".ToUpper 'E U V W
-                GetFieldName = Resources.Summa & "(" & Resources.CostWithVAT & ")"
+                GetFieldName = Core.Resources.Summa & "(" & Core.Resources.CostWithVAT & ")"
             Case "RowCount".ToUpper ''#553,
-                GetFieldName = Resources.RowCount
+                GetFieldName = Core.Resources.RowCount
             Case "OldSum".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.OldSum
             Case "DiffSum".ToUpper
@@ -695,7 +695,7 @@ Partial Module modDocumentWindow
             Case "NewSum".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.NewSum
             Case "TotalExciseSumm".ToUpper
-                GetFieldName = Resources.ExciseSumm
+                GetFieldName = Core.Resources.ExciseSumm
             ' The captions from here on come from the GE resource set. Those keys must exist there
             ' rather than in the general resource sets.
             Case "DocDateDay".ToUpper
@@ -764,11 +764,11 @@ Partial Module modDocumentWindow
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.InvSumm
             ' IsDefault shows the Fixed caption.
             Case "IsDefault".ToUpper
-                GetFieldName = Resources.Fixed
+                GetFieldName = Core.Resources.Fixed
             Case "BankCode".ToUpper
-                GetFieldName = Resources.BankCode
+                GetFieldName = Core.Resources.BankCode
             Case "SelfCost".ToUpper
-                GetFieldName = Resources.SelfCost
+                GetFieldName = Core.Resources.SelfCost
             Case "MatRepSum".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MatRepSum
             Case "CurSum".ToUpper
@@ -776,49 +776,49 @@ Partial Module modDocumentWindow
                 ' plain sum or price caption, for example "Price with currency".
                 GetFieldName = Resources.Summa & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
             Case "CurPrice".ToUpper
-                GetFieldName = Resources.Price & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
+                GetFieldName = Core.Resources.Price & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
             Case "CurSumVAT".ToUpper
-                GetFieldName = Resources.Summa & "(" & Resources.OptionsVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
+                GetFieldName = Core.Resources.Summa & "(" & Core.Resources.OptionsVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
             Case "CurSumWithVAT".ToUpper
-                GetFieldName = Resources.Summa & "(" & Resources.CostWithVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
+                GetFieldName = Core.Resources.Summa & "(" & Core.Resources.CostWithVAT & ") " & QuataVik.Accountant.BusinessObjects.Resources.Resources.WithCurr.ToLower()
             Case "Company".ToUpper
-                GetFieldName = Resources.Company
+                GetFieldName = Core.Resources.Company
             Case "BusAddress".ToUpper
-                GetFieldName = Resources.BusinessAddress
+                GetFieldName = Core.Resources.BusinessAddress
             Case "CashierFIO".ToUpper
-                GetFieldName = Resources.OptionCashierFIO
+                GetFieldName = Core.Resources.OptionCashierFIO
             ' The label upper-cases to "EMAIL", so any casing of "email" matches.
             Case "eMail".ToUpper
                 GetFieldName = Resources.Email
             ' PhoneNumber and Phone share one caption, and the mobile number has its own caption
             ' in the next case.
             Case "PhoneNumber".ToUpper, "Phone".ToUpper
-                GetFieldName = Resources.PhoneNumber
+                GetFieldName = Core.Resources.PhoneNumber
             Case "MobilePhone".ToUpper
-                GetFieldName = Resources.MobilePhone
+                GetFieldName = Core.Resources.MobilePhone
             Case "PeriodStartDate".ToUpper
                 GetFieldName = Resources.DatePeriodBegin
             Case "PeriodEndDate".ToUpper
                 GetFieldName = Resources.DatePeriodEnd
             Case "VarianceSumm".ToUpper
-                GetFieldName = Resources.VarianceQty
+                GetFieldName = Core.Resources.VarianceQty
             Case "OurCalcList".ToUpper
-                GetFieldName = Resources.OurCalculations
+                GetFieldName = Core.Resources.OurCalculations
             ' Both reconciliation account lists show the same caption.
             Case "AccList".ToUpper, "MyAccList".ToUpper
-                GetFieldName = Resources.ReconciliationAccounts
+                GetFieldName = Core.Resources.ReconciliationAccounts
             Case "PartnerAcclist".ToUpper
                 ' The two captions are concatenated with no separator between them. Any spacing
                 ' has to come from the resource texts themselves.
-                GetFieldName = Resources.ReconciliationAccounts & Resources.Partner
+                GetFieldName = Core.Resources.ReconciliationAccounts & Core.Resources.Partner
             Case "Account".ToUpper
-                GetFieldName = Resources.Account
+                GetFieldName = Core.Resources.Account
             Case "AccType".ToUpper
                 GetFieldName = Resources.TypeWord
             Case "Group".ToUpper
                 GetFieldName = Resources.Group
             Case "Description".ToUpper
-                GetFieldName = Resources.Specification
+                GetFieldName = Core.Resources.Specification
             Case "InitialSum".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.StartingSumm
             Case "InitialPrice".ToUpper

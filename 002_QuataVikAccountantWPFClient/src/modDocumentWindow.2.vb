@@ -28,7 +28,7 @@ Partial Module modDocumentWindow
             ' report instead, and the method returns without showing a window.
             If forCreateCopy AndAlso Doc.DocType.Inlist(DocumentType.adMaterialTransitionalAVAT, DocumentType.Sale, DocumentType.PayToSupplier) Then
                 If Doc.DocType = DocumentType.Sale Then
-                    ShowSyntheticAccountsRemains(Resources.Resources.RevAccFromRemains)
+                    ShowSyntheticAccountsRemains(BusinessObjects.Resources.Resources.RevAccFromRemains)
                     Exit Sub
                 ElseIf Doc.DocType = DocumentType.PayToSupplier OrElse Doc.DocType = DocumentType.adMaterialTransitionalAVAT Then
                     ShowMTAvailabilityDataViewForCreateDocs(Doc.DocType)
@@ -101,7 +101,7 @@ Partial Module modDocumentWindow
     ''' MTVATCorrectionFromRemains. Only PayToSupplier turns on ShowVATSumma.
     ''' </summary>
     Friend Sub ShowMTAvailabilityDataViewForCreateDocs(doctype As DocumentType)
-        Dim stMessagetext = If(doctype = DocumentType.adMaterialTransitionalAVAT, Resources.Resources.RevMaterialFromRemains, Resources.Resources.MTVATCorrectionFromRemains)
+        Dim stMessagetext = If(doctype = BusinessObjects.DocumentType.adMaterialTransitionalAVAT, BusinessObjects.Resources.Resources.RevMaterialFromRemains, BusinessObjects.Resources.Resources.MTVATCorrectionFromRemains)
 
         Dim arw = New Reports.MTAvailabilityDataView
         MessageBox.Show(stMessagetext, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
@@ -212,7 +212,7 @@ Partial Module modDocumentWindow
         ' Count is used as a Boolean here, so any stored entry counts. Answering No ends the
         ' method with False. Answering Yes also skips the per-line confirmation further down.
         If Not isDocumentWithEntriesList AndAlso Document.GetStoredEntriesList.Count Then
-            If MessageBox.Show(Resources.Resources.FAConfInvNumEntriesDel, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
+            If MessageBox.Show(BusinessObjects.Resources.Resources.FAConfInvNumEntriesDel, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
                 isPeriodeOpen = False
             Else
                 isEntriesReGenerationRequired = True
@@ -223,11 +223,11 @@ Partial Module modDocumentWindow
             ' All three messages name the line by its inventory number code, so the code is looked
             ' up once here.
             Dim strInvNumCode As String = New InvNum(BOS, intInvNumID).InvNumCode
-            Dim FADeletedOneRecordFromList As String = Resources.Resources.FADeletedOneRecordFromList
+            Dim FADeletedOneRecordFromList As String = BusinessObjects.Resources.Resources.FADeletedOneRecordFromList
             FADeletedOneRecordFromList = String.Format(FADeletedOneRecordFromList, strInvNumCode)
             Dim ConfRecordDel As String = Core.Resources.ConfRecordDel
             ConfRecordDel = String.Format(ConfRecordDel, strInvNumCode)
-            Dim FARecordLockedMessage As String = Resources.Resources.FAInvNumResourceLocked
+            Dim FARecordLockedMessage As String = BusinessObjects.Resources.Resources.FAInvNumResourceLocked
             FARecordLockedMessage = String.Format(FARecordLockedMessage, strInvNumCode)
 
             ' The three supported document kinds follow the same steps. An empty list throws, and
@@ -242,7 +242,7 @@ Partial Module modDocumentWindow
                     ' instead, with a warning placed in front of the confirmation text.
                     ' DeleteDoc's answer becomes the return value.
                     If docAmT_AmortisationDoc.FAAmortList(0).InvNumID = intInvNumID Then
-                        isPeriodeOpen = DeleteDoc(Document, Resources.Resources.FADeleteLastRecordWarning)
+                        isPeriodeOpen = DeleteDoc(Document, BusinessObjects.Resources.Resources.FADeleteLastRecordWarning)
                     Else
                         Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                     End If
@@ -302,7 +302,7 @@ Partial Module modDocumentWindow
                     Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Resources.Resources.FAInvNumsUnion))
                 ElseIf docSTR_StartDate.FASTRList.Count = 1 Then
                     If docSTR_StartDate.FASTRList(0).InvNumID = intInvNumID Then
-                        isPeriodeOpen = DeleteDoc(Document, Resources.Resources.FADeleteLastRecordWarning)
+                        isPeriodeOpen = DeleteDoc(Document, BusinessObjects.Resources.Resources.FADeleteLastRecordWarning)
                     Else
                         Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                     End If
@@ -357,7 +357,7 @@ Partial Module modDocumentWindow
                     Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Resources.Resources.FAInvNumsUnion))
                 ElseIf FAMove_MovementDoc.FAMoveList.Count = 1 Then
                     If FAMove_MovementDoc.FAMoveList(0).InvNumID = intInvNumID Then
-                        isPeriodeOpen = DeleteDoc(Document, Resources.Resources.FADeleteLastRecordWarning)
+                        isPeriodeOpen = DeleteDoc(Document, BusinessObjects.Resources.Resources.FADeleteLastRecordWarning)
                     Else
                         Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                     End If

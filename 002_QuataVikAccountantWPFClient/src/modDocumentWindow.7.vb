@@ -26,7 +26,7 @@ Partial Module modDocumentWindow
         ' Other document types leave the partner, currency and accounts empty. The amount is then
         ' whatever the caller passed.
         Select Case baseDocument.DocType
-            Case DocumentType.dcIncome
+            Case BusinessObjects.DocumentType.dcIncome
                 Dim doc As MTIncomeGE = DirectCast(baseDocument, MTIncomeGE)
                 PartnerCode = doc.PartnerCode
                 CurrCode = doc.CurrCode
@@ -42,7 +42,7 @@ Partial Module modDocumentWindow
                 End If
                 CorrSyntAcc = doc.PartnerSyntAcc
 
-            Case DocumentType.dcQuickWorkIncome
+            Case BusinessObjects.DocumentType.dcQuickWorkIncome
                 Dim doc As QWIncome = DirectCast(baseDocument, QWIncome)
                 PartnerCode = doc.PartnerCode
                 CurrCode = doc.CurrCode
@@ -54,7 +54,7 @@ Partial Module modDocumentWindow
                 InvoiceDate = doc.InvoiceDate
 
 
-            Case DocumentType.dcOverheadExp
+            Case BusinessObjects.DocumentType.dcOverheadExp
                 Dim doc As MTOverheadExp = DirectCast(baseDocument, MTOverheadExp)
                 PartnerCode = doc.SupplierCode
                 CurrCode = doc.CurrCode
@@ -66,7 +66,7 @@ Partial Module modDocumentWindow
                 End If
                 CorrSyntAcc = doc.SupplierSyntAcc
                 InvoiceDate = doc.InvoiceDate
-            Case DocumentType.dcMTImportDeclaration
+            Case BusinessObjects.DocumentType.dcMTImportDeclaration
                 Dim doc As MTImportDeclaration = DirectCast(baseDocument, MTImportDeclaration)
                 PartnerCode = doc.CustomsCode
                 CurrCode = BOS.NCC
@@ -77,7 +77,7 @@ Partial Module modDocumentWindow
                 If Not String.IsNullOrWhiteSpace(doc.DeclarationNumber) Then PaymentAim += ", " & DeclarationNumber & " " & doc.DeclarationNumber
 
 
-            Case DocumentType.dcReceivedService
+            Case BusinessObjects.DocumentType.dcReceivedService
                 Dim doc As ReceivedService = DirectCast(baseDocument, ReceivedService)
                 PartnerCode = doc.PartnerCode
                 CurrCode = doc.CurrCode
@@ -90,7 +90,7 @@ Partial Module modDocumentWindow
                 CorrSyntAcc = doc.PartnerSyntAcc
                 InvoiceDate = doc.InvoiceDate
 
-            Case DocumentType.dcReturnFromCustomer
+            Case BusinessObjects.DocumentType.dcReturnFromCustomer
                 Dim doc As MTReturnFromCustomer = DirectCast(baseDocument, MTReturnFromCustomer)
                 PartnerCode = doc.BuyerCode
                 CurrCode = doc.CurrCode
@@ -101,7 +101,7 @@ Partial Module modDocumentWindow
                 CorrSyntAcc = doc.BuyerSyntAcc
                 InvoiceDate = doc.InvoiceDate
 
-            Case DocumentType.dcInvNum, DocumentType.dcInvAcc
+            Case BusinessObjects.DocumentType.dcInvNum, BusinessObjects.DocumentType.dcInvAcc
                 Dim doc As InvNum = DirectCast(baseDocument, InvNum)
                 PartnerCode = doc.PartnerCode
                 CurrCode = BOS.NCC
@@ -117,7 +117,7 @@ Partial Module modDocumentWindow
         Dim PayOrdDoc As New PayOrd(BOS)
 
         With PayOrdDoc
-            .DocDate = Settings.HostingEnvironment.CurrentDate
+            .DocDate = Core.UI.Settings.HostingEnvironment.CurrentDate
             .PayerName = BOS.CoreParams.CompanyName
             .PayerTaxCode = BOS.Params.TaxAreaCode & BOS.Params.TaxCode
 
@@ -194,7 +194,7 @@ Partial Module modDocumentWindow
         With mtOverheadExpDoc
             ' Only an income base supplies item lines. For other types the write-off opens with an
             ' empty list but still gets accounts and dates.
-            If baseDocument.DocType = DocumentType.dcIncome Then
+            If baseDocument.DocType = BusinessObjects.DocumentType.dcIncome Then
 
                 Dim doc As MTIncomeGE = CType(baseDocument, MTIncomeGE)
 
@@ -235,7 +235,7 @@ Partial Module modDocumentWindow
                 .AnalyticGroup2 = baseDocument.AnalyticGroup2
             End If
             ' The invoice date is today. The expense date and BaseISN come from the base document.
-            .InvoiceDate = Settings.HostingEnvironment.CurrentDate
+            .InvoiceDate = Core.UI.Settings.HostingEnvironment.CurrentDate
             .OverheadExpDate = baseDocument.DocDate
             .BaseISN = baseDocument.ISN
         End With
@@ -255,7 +255,7 @@ Partial Module modDocumentWindow
 
         Dim Doc As New MTImportDeclaration(BOS)
         With Doc
-            If baseDocument.DocType = DocumentType.dcIncome Then
+            If baseDocument.DocType = BusinessObjects.DocumentType.dcIncome Then
 
                 Dim BaseIncomeDoc As MTIncomeGE = CType(baseDocument, MTIncomeGE)
                 ' Rows are numbered from 0, so MaxRowId ends as the next free id, which equals the
@@ -344,7 +344,7 @@ Partial Module modDocumentWindow
 
         Dim newDoc As New MTReturnToSupplierGE(BOS)
         Select Case baseDocument.DocType
-            Case DocumentType.dcIncome
+            Case BusinessObjects.DocumentType.dcIncome
                 ' Only the link to the base income is set here. No item lines are copied.
                 newDoc.MaxRowID = 0
                 newDoc.BaseISN = baseDocument.ISN

@@ -1377,7 +1377,7 @@ Friend Module modFinReports
                     AddSpecialDateButton(group, DC_CurDateBegin, DC_CurDateEnd)
 
                     group = AddHorizontalLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, "")
-                    DC_PrvDateBegin = AddDateControl(group, "PrvDateBegin", Resources.PreviousReportPeriod, False, True, True)
+                    DC_PrvDateBegin = AddDateControl(group, "PrvDateBegin", BusinessObjects.Resources.Resources.PreviousReportPeriod, False, True, True)
                     DC_PrvDateEnd = AddDateControl(group, "PrvDateEnd", "", False, True, True)
                     DC_PrvDateBegin.IsReadOnly = True
                     DC_PrvDateEnd.IsReadOnly = True
@@ -1390,7 +1390,7 @@ Friend Module modFinReports
             End Select
 
             AddLine()
-            Dim NC_Div As DevExpress.Xpf.Editors.PopupCalcEdit = DirectCast(AddNumericControl("RoundRate", Resources.QntUnit, 16, 0, True, False, True, True), DevExpress.Xpf.Editors.PopupCalcEdit)
+            Dim NC_Div As DevExpress.Xpf.Editors.PopupCalcEdit = DirectCast(AddNumericControl("RoundRate", BusinessObjects.Resources.Resources.QntUnit, 16, 0, True, False, True, True), DevExpress.Xpf.Editors.PopupCalcEdit)
             ' Under Armenian localization amounts default to thousands; otherwise to single units.
             NC_Div.Value = If(SettingsHelper.Localization = Localizations.Armenian, 1000, 1)
             Dim SE_RndLvl As DevExpress.Xpf.Editors.SpinEdit = DirectCast(AddSpinEdit("RndLvl", Core.Resources.DegreeOfRound, 0D, 2D, 50.0, True), DevExpress.Xpf.Editors.SpinEdit)
@@ -1401,18 +1401,18 @@ Friend Module modFinReports
             Dim VariantCode As Byte
             Select Case Command
                 Case 121
-                    Caption = Resources.FinacialReport1
+                    Caption = BusinessObjects.Resources.Resources.FinacialReport1
                     ' The balance sheet command looks up print templates under variant 100. Forms
                     ' 2 to 4 use their own command number.
                     VariantCode = 100
                 Case 122
-                    Caption = Resources.Form02
+                    Caption = BusinessObjects.Resources.Resources.Form02
                     VariantCode = 122
                 Case 123
-                    Caption = Resources.Form03
+                    Caption = BusinessObjects.Resources.Resources.Form03
                     VariantCode = 123
                 Case 124
-                    Caption = Resources.Form04
+                    Caption = BusinessObjects.Resources.Resources.Form04
                     VariantCode = 124
                 Case Else
                     Throw New ASException(Core.Resources.PrintTemplateNotFound)

@@ -80,19 +80,19 @@ Namespace Directories
         End Sub
 
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
 
 		Public Overrides Sub CreateCopy()
-            ShowEditDialog(DialogWindowMode.Add, True)
+            ShowEditDialog(DialogWindowMode.NewMode, True)
         End Sub
 
 		Public Overrides Sub Edit()
-			ShowEditDialog(DialogWindowMode.Edit)
+			ShowEditDialog(DialogWindowMode.EditMode)
 		End Sub
 
 		Public Overrides Sub View()
-			ShowEditDialog(DialogWindowMode.View)
+			ShowEditDialog(DialogWindowMode.ViewMode)
 		End Sub
 
 		Protected Overrides Sub InitContextFunctions()
@@ -165,20 +165,20 @@ Namespace Directories
 
 			Dim W = dlg.AddDropDownControl(nameOf(AccCorrsRow.SyntAcc), Core.Resources.Debit, dvCh, False, False, False, True, -1)
 			W.IsRequired = True
-			W.IsReadOnly = (mode = DialogWindowMode.View)
+			W.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 			W = dlg.AddDropDownControl(nameOf(AccCorrsRow.CorrSyntAcc), Core.Resources.Credit, dvCh, False, False, False, True, -1)
 			W.IsRequired = True
-			W.IsReadOnly = (mode = DialogWindowMode.View)
+			W.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
 			' Kept in a field because the validation handlers read the description text from it.
 			' It is replaced every time a dialog opens.
 			ME_Description = New MemoEditControl
 			ME_Description.Width = 500
 			ME_Description.MaxLength = 4000
-			ME_Description.IsReadOnly = (mode = DialogWindowMode.View)
+			ME_Description.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 			dlg.AddControl(nameOf(AccCorrsRow.Description), Core.Resources.Contents, ME_Description, False)
 
-			If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+			If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
 				If Main.CurrentViewPanel IsNot Nothing Then
                     row = DirectCast(Main.CurrentViewPanel.FocusedRow(), AccCorrsRow)
                 End If
@@ -189,9 +189,9 @@ Namespace Directories
                 End If
 			End If
 
-			If mode = DialogWindowMode.Add Then
+			If mode = DialogWindowMode.NewMode Then
 				AddHandler dlg.WindowValidation, AddressOf AddValidation
-			ElseIf mode = DialogWindowMode.Edit Then
+			ElseIf mode = DialogWindowMode.EditMode Then
 				If row IsNot Nothing Then
                     dlg.Properties.Add(nameOf(AccCorrsRow.TS), row.TS)
                     dlg.Properties.Add(nameOf(AccCorrsRow.SyntAcc) & "Old", row.SyntAcc)

@@ -229,7 +229,7 @@ Public Class AccountInBanksDataView
     End Sub
 
     Public Overrides Sub Add()
-        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.Add, Me)
+        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.NewMode, Me)
         dlg.Invoke()
     End Sub
 
@@ -238,17 +238,17 @@ Public Class AccountInBanksDataView
     ''' new row.
     ''' </summary>
     Public Overrides Sub CreateCopy()
-        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.Add, Me)
+        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.NewMode, Me)
         dlg.Invoke(True)
     End Sub
 
     Public Overrides Sub Edit()
-        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.Edit, Me)
+        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.EditMode, Me)
         dlg.Invoke()
     End Sub
 
     Public Overrides Sub View()
-        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.View, Me)
+        Dim dlg As New AccountInBanksEditDialog(DialogWindowMode.ViewMode, Me)
         dlg.Invoke()
     End Sub
 
@@ -349,31 +349,31 @@ Public Class AccountInBanksDataView
             TE_SettlAccount = AddStringControl("SettlAccount", CoreResources.SettlementAccount, 22, True, False)
             ' SettlAccount is part of the row key, so it is fixed once the row exists. Edit
             ' changes every other field of that account.
-            TE_SettlAccount.IsReadOnly = Mode = DialogWindowMode.Edit OrElse Mode = DialogWindowMode.View
+            TE_SettlAccount.IsReadOnly = Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode
             ' Trims the account number on every change, before the bank lookup handler reads it.
             AddHandler TE_SettlAccount.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
 
             TE_Caption = AddStringControl("Caption", CoreResources.Name, 50, True, False)
-            TE_Caption.IsReadOnly = Mode = DialogWindowMode.View
+            TE_Caption.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
             DD_CurrCode = AddDropDownControl("CurrCode", CoreResources.Curr, New CurrencyDataView(True, False, ""), True, False, False, True, -1)
-            DD_CurrCode.IsReadOnly = Mode = DialogWindowMode.View
+            DD_CurrCode.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
             ' The account list starts with no currency filter. DD_CurrCode_EditValueChanged
             ' replaces it with one filtered by the selected currency.
             DD_SyntAcc = AddDropDownControl("SyntAcc", CoreResources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.WithoutPartnerIdent), "", "", False, True), False, False, False, True, -1)
-            DD_SyntAcc.IsReadOnly = Mode = DialogWindowMode.View
+            DD_SyntAcc.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
-            AddBooleanControl("IsDefault", CoreResources.Fixed, False).IsReadOnly = Mode = DialogWindowMode.View
-            AddStringControl("NextNum", CoreResources.DocNextNumbers, 13, False, False).IsReadOnly = Mode = DialogWindowMode.View
+            AddBooleanControl("IsDefault", CoreResources.Fixed, False).IsReadOnly = Mode = DialogWindowMode.ViewMode
+            AddStringControl("NextNum", CoreResources.DocNextNumbers, 13, False, False).IsReadOnly = Mode = DialogWindowMode.ViewMode
 
             If SettingsHelper.Localization = Localizations.GE Then
-                AddDropDownControl("BankingModeCode", CoreResources.ElSupportSystem, New BankingModesDataView(), False, False, False, True, -1).IsReadOnly = Mode = DialogWindowMode.View
+                AddDropDownControl("BankingModeCode", CoreResources.ElSupportSystem, New BankingModesDataView(), False, False, False, True, -1).IsReadOnly = Mode = DialogWindowMode.ViewMode
             End If
 
             ' Edit, View and copy prefill from the focused row. With no panel or no focused row,
             ' the fields stay empty.
-            If Mode = DialogWindowMode.Edit OrElse Mode = DialogWindowMode.View OrElse forCreateCopy Then
+            If Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                 If Not CurrentViewPanel Is Nothing Then ss = CurrentViewPanel.FocusedRow
                 If Not ss Is Nothing Then
                     ' A copy takes every field from the focused row except the account number,
@@ -390,7 +390,7 @@ Public Class AccountInBanksDataView
                 End If
             End If
 
-            If Mode = DialogWindowMode.Edit Then
+            If Mode = DialogWindowMode.EditMode Then
                 If Not ss Is Nothing Then
                     ' Currency is editable, but the stored row is found by SettlAccount plus its
                     ' original currency. OldCurr and TS are kept so EditValidation can pass them
@@ -410,7 +410,7 @@ Public Class AccountInBanksDataView
                 ' The bank name is looked up only in Add mode, including copies, and only for
                 ' non-blank text. A match overwrites whatever caption is already there, even one
                 ' copied from another row.
-                If Mode = DialogWindowMode.Add AndAlso Not String.IsNullOrWhiteSpace(TE_SettlAccount.Text) Then
+                If Mode = DialogWindowMode.NewMode AndAlso Not String.IsNullOrWhiteSpace(TE_SettlAccount.Text) Then
                     Dim bankCaption As String = BOS.CS().GetBankCaptionBySettlementAccount(TE_SettlAccount.Text)
                     ' An empty lookup result leaves the current caption untouched.
                     If Not String.IsNullOrWhiteSpace(bankCaption) Then
@@ -425,7 +425,7 @@ Public Class AccountInBanksDataView
 
         Private Sub DD_CurrCode_EditValueChanged(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles DD_CurrCode.EditValueChanged
             Try
-                If Mode <> DialogWindowMode.View Then
+                If Mode <> DialogWindowMode.ViewMode Then
                     ' The account list is rebuilt for the chosen currency. DoValidate then
                     ' rechecks the current selection against the narrowed list.
                     DD_SyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.WithoutPartnerIdent), "", DD_CurrCode.Code, False, True)
@@ -438,10 +438,10 @@ Public Class AccountInBanksDataView
 
         Private Sub AccountInBanksEditDialog_WindowValidation(window As DialogWindow, args As DialogWindowValidationArgs) Handles Me.WindowValidation
             Try
-                If Mode = DialogWindowMode.Add Then
+                If Mode = DialogWindowMode.NewMode Then
                     AddValidation()
 
-                ElseIf Mode = DialogWindowMode.Edit Then
+                ElseIf Mode = DialogWindowMode.EditMode Then
                     EditValidation()
                 End If
             Catch ex As Exception
@@ -449,7 +449,7 @@ Public Class AccountInBanksDataView
                 args.isValid = False
                 ' On a failed Add, focus returns to the account number, the field that identifies
                 ' the new row.
-                If Mode = DialogWindowMode.Add Then
+                If Mode = DialogWindowMode.NewMode Then
                     args.SetFocusWhenInvalidSave = TE_SettlAccount
                 End If
             End Try

@@ -58,16 +58,16 @@ Namespace Directories
             End Get
         End Property
         Public Overrides Sub Add()
-            ShowStandardEditDialog(DialogWindowMode.Add, False)
+            ShowStandardEditDialog(DialogWindowMode.NewMode, False)
         End Sub
         Public Overrides Sub CreateCopy()
-            ShowStandardEditDialog(DialogWindowMode.Add, True)
+            ShowStandardEditDialog(DialogWindowMode.NewMode, True)
         End Sub
         Public Overrides Sub Edit()
-            ShowStandardEditDialog(DialogWindowMode.Edit, False)
+            ShowStandardEditDialog(DialogWindowMode.EditMode, False)
         End Sub
         Public Overrides Sub View()
-            ShowStandardEditDialog(DialogWindowMode.View, False)
+            ShowStandardEditDialog(DialogWindowMode.ViewMode, False)
         End Sub
         Public Overrides Sub Delete()
             Dim row As BusinessObjects.Directories.AnalyticGroup1Row
@@ -99,18 +99,18 @@ Namespace Directories
                 Dim code As TextEditExt = .AddStringControl("Code", Resources.Code, 12, True, False)
                 ' Code can be typed only in Add, which includes a copy. Edit and View show the
                 ' stored code.
-                code.IsReadOnly = (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View)
-                If mode = DialogWindowMode.Add Then
+                code.IsReadOnly = (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode)
+                If mode = DialogWindowMode.NewMode Then
                     code.EditValue = Main.BOS.Params.NextAnalyticGroup1
                 End If
                 Dim name As TextEditExt = .AddStringControl("Caption", Resources.Name, 255, True, False)
-                name.IsReadOnly = (mode = DialogWindowMode.View)
+                name.IsReadOnly = (mode = DialogWindowMode.ViewMode)
                 Dim accumulativeGroup As CheckEditExt = .AddBooleanControl("Accumulative", BusinessObjects.Resources.Resources.AccumulativGroup, False)
                 ' The parent list offers only accumulative groups.
                 .AddDropDownControl("Parent", Resources.Parent, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.AccumulativeGroup, True), False, False, False, True, -1)
                 ' Edit, View and copy preload the fields from the focused row. A copy skips Code,
                 ' so it keeps the suggested next code from the Add branch.
-                If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+                If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     row = Me.Main.CurrentViewPanel.FocusedRow()
                     If row IsNot Nothing Then
                         Dim parentCode As String = ""
@@ -144,9 +144,9 @@ Namespace Directories
                     End If
                 End If
 
-                If mode = DialogWindowMode.Add Then
+                If mode = DialogWindowMode.NewMode Then
                     AddHandler .WindowValidation, AddressOf AddStandardValidation
-                ElseIf mode = DialogWindowMode.Edit Then
+                ElseIf mode = DialogWindowMode.EditMode Then
                     ' The accumulative flag becomes read-only when GetAnalyticCodeUsage returns
                     ' True for this code.
                     accumulativeGroup.IsReadOnly = Main.BOS.CS.GetAnalyticCodeUsage(CStr(dialog.Value("Code")), 1)
@@ -229,7 +229,7 @@ Namespace Directories
             With Me.Main.CurrentViewPanel
                 ' The recode function appears only when a row is focused and editing is allowed.
                 If Not IsNothing(.FocusedRow) AndAlso AllowEdit Then
-                    .AddContextFunction("ContextFunctions", "EditOnlyCode", Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, "", "", True, True)
+                    .AddContextFunction("ContextFunctions", "EditOnlyCode", Core.Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, "", "", True, True)
                 End If
             End With
         End Sub
@@ -240,11 +240,11 @@ Namespace Directories
                 Dim dataProvider As BusinessObjects.Directories.AnalyticGroup1DataProvider = DirectCast(Me.DataProvider, BusinessObjects.Directories.AnalyticGroup1DataProvider)
                 ' This check runs before the recode dialog is built.
                 dataProvider.ValidateEditOnlyCode(CType(row, BusinessObjects.Directories.CodeCaptionPairsRow).Code)
-                Dim dialog As New DialogWindow(Nothing) With {.Caption = String.Concat(Resources.EditCodeOfDirectories, " - ", BusinessObjects.Resources.Resources.AnalyticGroup1)}
+                Dim dialog As New DialogWindow(Nothing) With {.Caption = String.Concat(Core.Resources.EditCodeOfDirectories, " - ", BusinessObjects.Resources.Resources.AnalyticGroup1)}
                 ' OldCode lists groups of any node type and is read-only. It only shows the
                 ' current code.
-                dialog.AddDropDownControl("OldCode", Resources.OldCode, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.Undefined, True), True, False, False, True, -1).IsReadOnly = True
-                Dim newCode As TextEditExt = dialog.AddStringControl("NewCode", Resources.NewCode, 12, True, False)
+                dialog.AddDropDownControl("OldCode", Core.Resources.OldCode, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.Undefined, True), True, False, False, True, -1).IsReadOnly = True
+                Dim newCode As TextEditExt = dialog.AddStringControl("NewCode", Core.Resources.NewCode, 12, True, False)
                 dialog.Value("OldCode") = CType(row, BusinessObjects.Directories.CodeCaptionPairsRow).Code
                 dialog.SetFocusOnActivation = newCode
                 dialog.Properties.Add("TS", CType(row, BusinessObjects.Directories.CodeCaptionPairsRow).TS)
@@ -262,7 +262,7 @@ Namespace Directories
                 Dim oldCode As String = DirectCast(dialog.Value("OldCode"), String).Trim()
                 ' Both codes are trimmed before this comparison, so codes that differ only by
                 ' spaces are rejected here. No transaction has been opened at that point.
-                If newCode = oldCode Then Throw New Core.ASException(Resources.NewCodeEqualToOldCode)
+                If newCode = oldCode Then Throw New Core.ASException(Core.Resources.NewCodeEqualToOldCode)
                 Main.BOS.BeginTrans()
                 dataProvider.EditOnlyAnalytic1Code(oldCode, newCode, DirectCast(dialog.Properties("Path"), String), CType(dialog.Properties("TS"), Byte()))
                 Main.BOS.CommitTrans()

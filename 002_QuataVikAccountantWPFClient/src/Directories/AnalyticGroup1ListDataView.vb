@@ -104,7 +104,7 @@ Public Class AnalyticGroup1ListDataView
                 .Top = Top,
                 .Left = Left,
                 .Caption = BusinessObjects.Resources.Resources.AnalyticGroup1,
-                .Mode = DialogWindowMode.AddNew,
+                .Mode = DialogWindowMode.NewMode,
                 .HelpId = HelpID
                 }
             With dw
@@ -153,7 +153,7 @@ Public Class AnalyticGroup1ListDataView
                 .Top = Top,
                 .Left = Left,
                 .Caption = BusinessObjects.Resources.Resources.AnalyticGroup1,
-                .Mode = DialogWindowMode.Edit,
+                .Mode = DialogWindowMode.EditMode,
                 .HelpId = HelpID
             }
             With dw

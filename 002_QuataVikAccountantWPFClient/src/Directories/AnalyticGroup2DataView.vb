@@ -16,13 +16,13 @@ Namespace Directories
             DataProvider = BOS.Data.GetAnalyticGroup2DataProvider()
             With Columns
                 If ShowAsTree Then
-                    .Add("CodeForTree", Resources.Code)
+                    .Add("CodeForTree", Core.Resources.Code)
                 Else
-                    .Add("Code", Resources.Code)
+                    .Add("Code", Core.Resources.Code)
                 End If
-                .Add("Caption", Resources.Name)
+                .Add("Caption", Core.Resources.Name)
                 .Add("Accumulative", BusinessObjects.Resources.Resources.AccumulativGroup)
-                .Add("Parent", Resources.Parent)
+                .Add("Parent", Core.Resources.Parent)
             End With
         End Sub
 
@@ -85,7 +85,7 @@ Namespace Directories
 #Region " Operation Add "
 
         Public Overrides Sub Add()
-            ShowStandardEditDialog(DialogWindowMode.Add, False)
+            ShowStandardEditDialog(DialogWindowMode.NewMode, False)
         End Sub
 
 #End Region
@@ -93,7 +93,7 @@ Namespace Directories
 #Region " Operation CreateCopy "
 
         Public Overrides Sub CreateCopy()
-            ShowStandardEditDialog(DialogWindowMode.Add, True)
+            ShowStandardEditDialog(DialogWindowMode.NewMode, True)
         End Sub
 
 #End Region
@@ -101,7 +101,7 @@ Namespace Directories
 #Region " Operation Edit "
 
         Public Overrides Sub Edit()
-            ShowStandardEditDialog(DialogWindowMode.Edit, False)
+            ShowStandardEditDialog(DialogWindowMode.EditMode, False)
         End Sub
 
 #End Region
@@ -109,7 +109,7 @@ Namespace Directories
 #Region " Operation View "
 
         Public Overrides Sub View()
-            ShowStandardEditDialog(DialogWindowMode.View, False)
+            ShowStandardEditDialog(DialogWindowMode.ViewMode, False)
         End Sub
 
 #End Region
@@ -126,7 +126,7 @@ Namespace Directories
                 ' The confirmation defaults to No, so pressing Enter does not delete.
                 ' ValidateDelete runs before this prompt, so the user is not asked to confirm a
                 ' deletion the provider will refuse.
-                If MessageBox.Show(String.Format(Resources.ConfRecordDel, Code.Trim()), BusinessObjects.Common.CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
+                If MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, Code.Trim()), BusinessObjects.Common.CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                     BOS.BeginTrans()
                     dp.Delete(Code, row.TS)
                     BOS.CommitTrans()
@@ -153,26 +153,26 @@ Namespace Directories
                 }
 
             'Код
-            With dlg.AddStringControl("Code", Resources.Code, 12, True, False)
+            With dlg.AddStringControl("Code", Core.Resources.Code, 12, True, False)
                 ' Copy also opens in Add mode, so the code stays editable for both Add and Copy
                 ' and gets the suggested next code.
-                .IsReadOnly = mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View
-                If mode = DialogWindowMode.Add Then
+                .IsReadOnly = mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode
+                If mode = DialogWindowMode.NewMode Then
                     .EditValue = BOS.Params.NextAnalyticGroup2
                 End If
             End With
 
             'Наименование
-            Dim captionEditor = dlg.AddStringControl("Caption", Resources.Name, 255, True, False)
-            captionEditor.IsReadOnly = mode = DialogWindowMode.View
+            Dim captionEditor = dlg.AddStringControl("Caption", Core.Resources.Name, 255, True, False)
+            captionEditor.IsReadOnly = mode = DialogWindowMode.ViewMode
 
             'Признак группы
             Dim isGroupEditor = dlg.AddBooleanControl("Accumulative", BusinessObjects.Resources.Resources.AccumulativGroup, False)
 
             'Группировка
-            dlg.AddDropDownControl("Parent", Resources.Parent, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Group, True), False, False, False, True, -1)
+            dlg.AddDropDownControl("Parent", Core.Resources.Parent, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Group, True), False, False, False, True, -1)
 
-            If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+            If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                 row = Main.CurrentViewPanel.FocusedRow
                 If row IsNot Nothing Then
                     Dim parent As String = ""
@@ -210,9 +210,9 @@ Namespace Directories
             End If
 
             ' Add mode covers both Add and Copy, so both save through AddStandardValidation.
-            If mode = DialogWindowMode.Add Then
+            If mode = DialogWindowMode.NewMode Then
                 AddHandler dlg.WindowValidation, AddressOf AddStandardValidation
-            ElseIf mode = DialogWindowMode.Edit Then
+            ElseIf mode = DialogWindowMode.EditMode Then
                 'Определим возможность редактирования признака группировки
                 isGroupEditor.IsReadOnly = BOS.CS.GetAnalyticCodeUsage(CStr(dlg.Value("Code")), 2)
 
@@ -308,7 +308,7 @@ Namespace Directories
                 ' The code-change command is offered only when a row is focused and editing is
                 ' allowed.
                 If Not IsNothing(.FocusedRow) AndAlso AllowEdit Then
-                    .AddContextFunction("ContextFunctions", "EditOnlyCode", Resources.EditCodeOfDirectories,
+                    .AddContextFunction("ContextFunctions", "EditOnlyCode", Core.Resources.EditCodeOfDirectories,
                                         AddressOf myFuncEditOnlyCode, "", "", True, True)
                 End If
             End With
@@ -327,12 +327,12 @@ Namespace Directories
                 Dp.ValidateEditOnlyCode(analyticRow.Code)
 
                 Dim dlg As New DialogWindow(Nothing) With {
-                        .Caption = Resources.EditCodeOfDirectories & " - " & BusinessObjects.Resources.Resources.AnalyticGroup2
+                        .Caption = Core.Resources.EditCodeOfDirectories & " - " & BusinessObjects.Resources.Resources.AnalyticGroup2
                     }
-                Dim oldCodeEditor = dlg.AddDropDownControl("OldCode", Resources.OldCode,
+                Dim oldCodeEditor = dlg.AddDropDownControl("OldCode", Core.Resources.OldCode,
                                                                 New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Node, True), True, False, False, True, -1)
                 oldCodeEditor.IsReadOnly = True
-                Dim NewCodeControl As TextEditExt = dlg.AddStringControl("NewCode", Resources.NewCode, 12, True, False)
+                Dim NewCodeControl As TextEditExt = dlg.AddStringControl("NewCode", Core.Resources.NewCode, 12, True, False)
 
                 dlg.Value("OldCode") = analyticRow.Code
                 dlg.SetFocusOnActivation = NewCodeControl
@@ -357,7 +357,7 @@ Namespace Directories
                 Dim OldCode As String = DirectCast(dialog.Value("OldCode"), String).Trim
                 ' Both codes are trimmed first, so a code that differs only by spaces counts as
                 ' unchanged and is rejected.
-                If NewCode = OldCode Then Throw New ASException(Resources.NewCodeEqualToOldCode)
+                If NewCode = OldCode Then Throw New ASException(Core.Resources.NewCodeEqualToOldCode)
                 BOS.BeginTrans()
                 Dp.EditOnlyAnalytic2Code(OldCode, NewCode, DirectCast(dialog.Properties("Path"), String), CType(dialog.Properties("TS"), Byte()))
                 BOS.CommitTrans()

@@ -102,7 +102,7 @@ Public Class AnalyticGroup2ListDataView
             .Top = Top,
             .Left = Left,
             .Caption = BusinessObjects.Resources.Resources.AnalyticGroup2,
-            .Mode = DialogWindowMode.AddNew,
+            .Mode = DialogWindowMode.NewMode,
             .HelpId = HelpID
         }
             With dw
@@ -151,7 +151,7 @@ Public Class AnalyticGroup2ListDataView
                 .Top = Top,
                 .Left = Left,
                 .Caption = BusinessObjects.Resources.Resources.AnalyticGroup2,
-                .Mode = DialogWindowMode.Edit,
+                .Mode = DialogWindowMode.EditMode,
                 .HelpId = HelpID
             }
             With dw

@@ -23,28 +23,28 @@ Namespace Directories
             ServersList = CType(DataProvider, BackupsDataProvider).GetListOfDatabaseServers()
             ' The parameter must exist before ServerName is assigned, because the property reads
             ' and writes Parameters("ServerName").
-            AddParameter("ServerName", Resources.Server, String.Empty)
+            AddParameter("ServerName", Core.Resources.Server, String.Empty)
             ' The view starts on the server of the current session.
             ServerName = BOS.SqlServer
 
             With Me.Columns
-                .Add("DBName", Resources.Name)
-                .Add("Caption", Resources.Comment)
-                Dim UncompSizeColumn As DataViewColumn = .Add("UncompSize", Resources.UnCompressedSize)
+                .Add("DBName", Core.Resources.Name)
+                .Add("Caption", Core.Resources.Comment)
+                Dim UncompSizeColumn As DataViewColumn = .Add("UncompSize", Core.Resources.UnCompressedSize)
                 ' Both size columns are totalled in the footer.
                 UncompSizeColumn.Format = DecimalExtension.GetCurrencyFormat()
                 UncompSizeColumn.FooterSum = True
-                Dim CompSizeColumn As DataViewColumn = .Add("CompSize", Resources.CompressedSize)
+                Dim CompSizeColumn As DataViewColumn = .Add("CompSize", Core.Resources.CompressedSize)
                 CompSizeColumn.Format = DecimalExtension.GetCurrencyFormat()
                 CompSizeColumn.FooterSum = True
-                .Add("DateCreated", Resources.DateWord)
-                .Add("Time", Resources.Time)
-                .Add("User", Resources.UserName)
+                .Add("DateCreated", Core.Resources.DateWord)
+                .Add("Time", Core.Resources.Time)
+                .Add("User", Core.Resources.UserName)
             End With
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.Backups
+            Return Core.Resources.Backups
         End Function
 
         Public Overrides ReadOnly Property Name() As String
@@ -128,11 +128,11 @@ Namespace Directories
             End Sub
 
             Public Overrides Sub Prepare(ByVal useParamValues As Boolean, ByVal isRefreshMode As Boolean)
-                Caption = Resources.Servers
+                Caption = Core.Resources.Servers
                 Name = "Servers"
                 HelpId = DataView.HelpID
 
-                DD_ServerName = AddDropDownControl(Nothing, "Code", Resources.Server,
+                DD_ServerName = AddDropDownControl(Nothing, "Code", Core.Resources.Server,
                     New ServersDataView(DataView.ServersList), True, False, False, False, 200)
 
                 ' With parameter values the current server is preselected. Otherwise the first
@@ -156,16 +156,16 @@ Namespace Directories
                     ' Group delete needs a selection, and restore and export need a focused row.
                     ' Import does not depend on any row, so it is always offered.
                     If CurrentViewPanel.GetSelectedAny() Then
-                        .AddContextFunction("ContextFunctions", "GroupDelete", Resources.DeleteSelected, AddressOf DeleteSelectedBackups, "groupDelete_16.png")
+                        .AddContextFunction("ContextFunctions", "GroupDelete", Core.Resources.DeleteSelected, AddressOf DeleteSelectedBackups, "groupDelete_16.png")
                     End If
                     If Not IsNothing(.FocusedRow()) Then
-                        .AddContextFunction("ContextFunctions", "Restore", Resources.Restore, AddressOf Restore)
-                        .AddContextMenuGroup("Export", Resources.Export)
-                        .AddContextFunction("Export", "SaveAs", Resources.File, AddressOf SaveAs, "usb_flash_drive_16.png", "usb_flash_drive_32.png")
+                        .AddContextFunction("ContextFunctions", "Restore", Core.Resources.Restore, AddressOf Restore)
+                        .AddContextMenuGroup("Export", Core.Resources.Export)
+                        .AddContextFunction("Export", "SaveAs", Core.Resources.File, AddressOf SaveAs, "usb_flash_drive_16.png", "usb_flash_drive_32.png")
                         .AddContextFunction("Export", "ExportToDropBox", "DropBox", AddressOf ExportToDropBox, "DropBox_16.png", "DropBox_32.png")
                     End If
-                    .AddContextMenuGroup("Import", Resources.Import)
-                    .AddContextFunction("Import", "ImportFile", Resources.File, AddressOf ImportFile, "usb_flash_drive_16.png", "usb_flash_drive_32.png")
+                    .AddContextMenuGroup("Import", Core.Resources.Import)
+                    .AddContextFunction("Import", "ImportFile", Core.Resources.File, AddressOf ImportFile, "usb_flash_drive_16.png", "usb_flash_drive_32.png")
                     .AddContextFunction("Import", "ExportFromDropBox", "DropBox", AddressOf ImportFromDropBox, "DropBox_16.png", "DropBox_32.png")
                 End With
             End If
@@ -175,13 +175,13 @@ Namespace Directories
         Public Overrides Sub Add()
             Dim DataProvider As BackupsDataProvider = CType(Me.DataProvider, BackupsDataProvider)
             Dim dlg As New DialogWindow()
-            dlg.Caption = Resources.CreateBackup
+            dlg.Caption = Core.Resources.CreateBackup
             dlg.HelpId = HelpID
 
             Dim DDCtl As DropDownControl
             If DialogSupported Then
                 'Стоит предложить базу с сервера с которого мы начали работу. Поэтому создаем DataView так Чтоб при входе в окно изначально сразу стоял на текущей базе
-                DDCtl = dlg.AddDropDownControl("Name", Resources.Name, New DatabasesDataView(ServerName), True, False, False, True)
+                DDCtl = dlg.AddDropDownControl("Name", Core.Resources.Name, New DatabasesDataView(ServerName), True, False, False, True)
                 ' Server names are compared trimmed and case-insensitively. On the session's
                 ' server the session's database is offered; on any other server the provider's
                 ' first database is offered.
@@ -193,10 +193,10 @@ Namespace Directories
             Else
                 ' With one server there is no server choice, so the list uses an empty server name
                 ' and the session's database is preselected.
-                DDCtl = dlg.AddDropDownControl("Name", Resources.Name, New DatabasesDataView(""), True, False, False, True)
+                DDCtl = dlg.AddDropDownControl("Name", Core.Resources.Name, New DatabasesDataView(""), True, False, False, True)
                 DDCtl.Code = BOS.DatabaseName
             End If
-            dlg.AddStringControl("Comment", Resources.Comment, 50, True)
+            dlg.AddStringControl("Comment", Core.Resources.Comment, 50, True)
             AddHandler dlg.WindowValidation, AddressOf AddValidation
 
             If dlg.ShowDialog() Then
@@ -223,9 +223,9 @@ Namespace Directories
                     ' Existence is checked before the confirmation, so a missing file raises an
                     ' error naming the path and file, and no prompt is shown.
                     If Not BOS.CS().FileExists(ServerName, DataProvider.BackupPath + "\" + FocusedRow.FileName) Then
-                        Throw New ASException(String.Format(Resources.ErrFileIsntExists, DataProvider.BackupPath, FocusedRow.FileName))
+                        Throw New ASException(String.Format(Core.Resources.ErrFileIsntExists, DataProvider.BackupPath, FocusedRow.FileName))
                     End If
-                    If MessageBox.Show(Resources.ConfirmBckpDel, CommonConst.ProgramName(),
+                    If MessageBox.Show(Core.Resources.ConfirmBckpDel, CommonConst.ProgramName(),
                                     MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
 
                         ' The file is removed through a connection to master on ServerName, not by
@@ -245,7 +245,7 @@ Namespace Directories
             If CurrentViewPanel IsNot Nothing Then
                 Dim DataProvider As BackupsDataProvider = CType(Me.DataProvider, BackupsDataProvider)
                 ' The default answer is No, and No leaves every file in place.
-                If MessageBox.Show(Resources.ConfirmSelectedRowsDelete, CommonConst.ProgramName(),
+                If MessageBox.Show(Core.Resources.ConfirmSelectedRowsDelete, CommonConst.ProgramName(),
                                    MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then Exit Sub
                 Mouse.OverrideCursor = Cursors.Wait
                 With DataProvider
@@ -255,7 +255,7 @@ Namespace Directories
                         ' last-backup dates stay cleared.
                         For Each r As BackupsRow In CurrentViewPanel.GetSelectedRows(Of BackupsRow)()
                             If Not BOS.CS().FileExists(con, .BackupPath & "\" & r.FileName) Then
-                                Throw New ASException(String.Format(Resources.ErrFileIsntExists, .BackupPath, r.FileName))
+                                Throw New ASException(String.Format(Core.Resources.ErrFileIsntExists, .BackupPath, r.FileName))
                             End If
                             BOS.CS().DeleteBackupFile(con, .BackupPath & "\" & r.FileName)
                             BOS.CS.UpdateDBLastBackupDate(r.DBName, Nothing)
@@ -278,24 +278,24 @@ Namespace Directories
                         ' restored only when this view's server is BOS.MasterSQLServer.
                         If .DBName.ToUpper = "AccMaster60".ToUpper Then
                             If ServerName.Trim().ToUpper <> BOS.MasterSQLServer.Trim().ToUpper() Then
-                                Throw New ASException(String.Format(Resources.BackupAndDBOnDiffServers, "AccMaster60"))
+                                Throw New ASException(String.Format(Core.Resources.BackupAndDBOnDiffServers, "AccMaster60"))
                             End If
-                            Message = String.Format(Resources.RestoreAccdMasterDB, "AccMaster60")
+                            Message = String.Format(Core.Resources.RestoreAccdMasterDB, "AccMaster60")
                         Else
                             ' Any other backup can be restored only over the session's own
                             ' database on the session's own server. A backup of a different
                             ' database, or one listed from another server, is refused before the
                             ' prompt.
                             If .DBName.ToUpper <> BOS.DatabaseName.ToUpper Then
-                                Throw New ASException(String.Format(Resources.CantRestoreDBFrAnDB, .DBName))
+                                Throw New ASException(String.Format(Core.Resources.CantRestoreDBFrAnDB, .DBName))
                             End If
                             If ServerName.Trim().ToUpper <> BOS.SqlServer.Trim().ToUpper() Then
-                                Throw New ASException(String.Format(Resources.BackupAndDBOnDiffServers, .DBName))
+                                Throw New ASException(String.Format(Core.Resources.BackupAndDBOnDiffServers, .DBName))
                             End If
                             If Not BOS.CS().FileExists(ServerName, DataProvider.BackupPath + "\" + .FileName) Then
-                                Throw New ASException(String.Format(Resources.ErrFileIsntExists, DataProvider.BackupPath, .FileName))
+                                Throw New ASException(String.Format(Core.Resources.ErrFileIsntExists, DataProvider.BackupPath, .FileName))
                             End If
-                            Message = String.Format(Resources.DBCurDataRemove, BOS.DatabaseName)
+                            Message = String.Format(Core.Resources.DBCurDataRemove, BOS.DatabaseName)
                         End If
 
                         If MessageBox.Show(Message, CommonConst.ProgramName(),
@@ -310,10 +310,10 @@ Namespace Directories
                         ' logged out with LogOut(False).
                         Dim CurDBVersion As Integer = BOS.CoreParams.DBVersion
                         If CurDBVersion < 7016 Then
-                            MessageBox.Show(String.Format(Resources.DBVersOlderThenExeVers, CurDBVersion, 7016) & vbCr & Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
+                            MessageBox.Show(String.Format(Core.Resources.DBVersOlderThenExeVers, CurDBVersion, 7016) & vbCr & Core.Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
                         ElseIf CurDBVersion > 7016 Then
-                            MessageBox.Show(String.Format(Resources.ExeVersOlderThenDBVers, 7016, CurDBVersion),
+                            MessageBox.Show(String.Format(Core.Resources.ExeVersOlderThenDBVers, 7016, CurDBVersion),
                                    CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
 
@@ -404,7 +404,7 @@ Namespace Directories
                 ' If a file with that name already exists there, the import stops before anything
                 ' is copied.
                 If BOS.CS().FileExists(ServerName, DataProvider.BackupPath + "\" + ofd.SafeFileName) Then
-                    Throw New ASException(String.Format(Resources.FileAlreadyExists, DataProvider.BackupPath + "\" + ofd.SafeFileName))
+                    Throw New ASException(String.Format(Core.Resources.FileAlreadyExists, DataProvider.BackupPath + "\" + ofd.SafeFileName))
                 End If
                 Dim FileTransferProgressWindow As New FileTransferProgressWindow(ofd.FileName, ofd.SafeFileName, DataProvider, True)
                 FileTransferProgressWindow.ShowDialog()
@@ -426,7 +426,7 @@ Namespace Directories
                 If Not BOS.DBManager.ExistDB(dbName, ServerName) Then
                     ' ErrFileIsntExists is reused here with the Databases label in the path slot
                     ' and the database name in the file slot.
-                    Throw New ASException(String.Format(Resources.ErrFileIsntExists, Resources.Databases, dbName))
+                    Throw New ASException(String.Format(Core.Resources.ErrFileIsntExists, Core.Resources.Databases, dbName))
                 End If
             Catch ex As Exception
                 Settings.ErrorHandler(ex)

@@ -21,8 +21,8 @@ Namespace Directories
 
             DataProvider = New CPACodesDataProvider(BOS, filter)
             With Columns
-                .Add("Code", Resources.Code)
-                .Add("Caption", Resources.Name)
+                .Add("Code", Core.Resources.Code)
+                .Add("Caption", Core.Resources.Name)
                 .Add("Type").Visible = False
             End With
         End Sub
@@ -92,16 +92,16 @@ Namespace Directories
         End Sub
 
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
         Public Overrides Sub CreateCopy()
-            ShowEditDialog(DialogWindowMode.Add, forCreateCopy:=True)
+            ShowEditDialog(DialogWindowMode.NewMode, forCreateCopy:=True)
         End Sub
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
         Public Overrides Sub Delete()
             If CurrentViewPanel Is Nothing Then Exit Sub
@@ -111,7 +111,7 @@ Namespace Directories
             ' The code is checked before the confirmation prompt is shown.
             CPACodesDP.ValidateDelete(row.Code)
             ' The last argument makes No the default button, so pressing Enter keeps the record.
-            If MessageBox.Show(String.Format(Resources.ConfRecordDel, row.Code), CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
+            If MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, row.Code), CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                 BOS.BeginTrans()
                 CPACodesDP.Delete(row.Code, row.TS)
                 BOS.CommitTrans()
@@ -122,21 +122,21 @@ Namespace Directories
         Private Sub ShowEditDialog(ByVal mode As DialogWindowMode, Optional ByVal forCreateCopy As Boolean = False)
             Dim row As CPAClassifierRow = Nothing
             Dim dlg As DialogWindow = New DialogWindow()
-            dlg.Caption = Resources.CPAClassification
+            dlg.Caption = Core.Resources.CPAClassification
             dlg.Mode = mode
             dlg.HelpId = HelpID
             ' The maximum length of 10 matches ValueMemberLength, the width of the drop-down
             ' lookup value.
-            Dim te = dlg.AddStringControl("Code", Resources.Code, 10, True)
+            Dim te = dlg.AddStringControl("Code", Core.Resources.Code, 10, True)
             ' The code is the key that Edit and Delete send to the provider, so it is editable
             ' only when adding or copying.
-            te.IsReadOnly = (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View)
+            te.IsReadOnly = (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode)
             AddHandler te.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
 
-            Dim te1 = dlg.AddStringControl("Caption", Resources.Name, 255, True)
-            te1.IsReadOnly = (mode = DialogWindowMode.View)
+            Dim te1 = dlg.AddStringControl("Caption", Core.Resources.Name, 255, True)
+            te1.IsReadOnly = (mode = DialogWindowMode.ViewMode)
             ' A copy takes only the name from the focused row, and the user must enter a new code.
-            If (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy) Then
+            If (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy) Then
                 If (CurrentViewPanel IsNot Nothing) Then
                     row = CType(CurrentViewPanel.FocusedRow(), CPAClassifierRow)
                 End If
@@ -147,9 +147,9 @@ Namespace Directories
                     dlg.Value("Caption") = row.Caption
                 End If
             End If
-            If (mode = DialogWindowMode.Add) Then
+            If (mode = DialogWindowMode.NewMode) Then
                 AddHandler dlg.WindowValidation, AddressOf AddValidation
-            ElseIf (mode = DialogWindowMode.Edit) Then
+            ElseIf (mode = DialogWindowMode.EditMode) Then
                 If (row IsNot Nothing) Then
                     ' TS is stored only in Edit mode, and EditValidation reads it back for the
                     ' provider's Edit call.

@@ -100,22 +100,22 @@ Namespace Directories
         End Sub
 
         Public Overrides Sub Add()
-            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.Add, Me)
+            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.NewMode, Me)
             _dialog.Invoke()
         End Sub
 
         Public Overrides Sub CreateCopy()
-            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.Add, Me)
+            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.NewMode, Me)
             _dialog.Invoke(True)
         End Sub
 
         Public Overrides Sub Edit()
-            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.Edit, Me)
+            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.EditMode, Me)
             _dialog.Invoke()
         End Sub
 
         Public Overrides Sub View()
-            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.View, Me)
+            Dim _dialog As New CashDesksEditDialog(Core.UI.DialogWindowMode.ViewMode, Me)
             _dialog.Invoke()
         End Sub
 
@@ -278,12 +278,12 @@ Namespace Directories
                 Dim _code As Core.UI.TextEditExt = AddStringControl("Code", Core.Resources.Code, 8, True)
                 ' Code can change only through the rename context function, so it is locked in
                 ' Edit and View.
-                _code.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.Edit OrElse MyBase.Mode = Core.UI.DialogWindowMode.View
+                _code.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.EditMode OrElse MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
                 AddHandler _code.EditValueChanged, AddressOf Core.UI.CommonEventHandlers.TrimEditValueChanged
                 Dim _caption As Core.UI.TextEditExt = AddStringControl("Caption", Core.Resources.Name, 50, True, False)
-                _caption.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.View
+                _caption.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
                 Me.DD_CurrCode = AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), True)
-                If MyBase.Mode = Core.UI.DialogWindowMode.Edit Then
+                If MyBase.Mode = Core.UI.DialogWindowMode.EditMode Then
                     If Not Main.CurrentViewPanel Is Nothing Then _row = Main.CurrentViewPanel.FocusedRow
                     If Not _row Is Nothing Then
                         ' In Edit the currency is locked only when the provider reports operations
@@ -293,20 +293,20 @@ Namespace Directories
                 Else
                     ' Add and copy always reach this branch in Add mode, so the currency is
                     ' editable there.
-                    Me.DD_CurrCode.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.View
+                    Me.DD_CurrCode.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
                 End If
                 ' This first account list has no currency filter; DD_CurrCode_EditValueChanged
                 ' replaces it once a currency is set.
                 Me.DD_SyntAcc = AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.None, If(Main.BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.AllAnalyticTypes, ChartOfAccountsPartnerIdentType.PartnerTypes), isSelect:=True))
-                Me.DD_SyntAcc.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.View
+                Me.DD_SyntAcc.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
                 Dim _default As Core.UI.BooleanEditExt = AddBooleanControl("IsDefault", Core.Resources.Fixed, False)
-                _default.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.View
+                _default.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
 
                 Dim _nextNumIn As Core.UI.TextEditExt = AddStringControl("NextNumIn", Core.Resources.DocNextCashInNumbers, 13)
-                _nextNumIn.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.View
+                _nextNumIn.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
 
                 Dim _nextNumOut As Core.UI.TextEditExt = AddStringControl("NextNumOut", Core.Resources.DocNextCashOutNumbers, 13)
-                _nextNumOut.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.View
+                _nextNumOut.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
 
                 ' The fiscal register controls exist only for administrators, so every read of
                 ' their values must check IsAdmin too.
@@ -323,7 +323,7 @@ Namespace Directories
 
                 ' A copy opens in Add mode but is filled from the focused row, leaving Code empty
                 ' so a new code must be typed.
-                If MyBase.Mode = Core.UI.DialogWindowMode.Edit OrElse MyBase.Mode = Core.UI.DialogWindowMode.View OrElse forCreateCopy Then
+                If MyBase.Mode = Core.UI.DialogWindowMode.EditMode OrElse MyBase.Mode = Core.UI.DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     _row = Main.CurrentViewPanel.FocusedRow
                     If Not _row Is Nothing Then
                         If Not forCreateCopy Then Me.Value("Code") = _row.Code
@@ -350,7 +350,7 @@ Namespace Directories
                                 Me.Value("ECRPrintMode") = _row.ECRPrintMode
                             End If
 
-                        ElseIf MyBase.Mode = Core.UI.DialogWindowMode.Edit Then
+                        ElseIf MyBase.Mode = Core.UI.DialogWindowMode.EditMode Then
                             ' A non-administrator has no controls for these values, so in Edit
                             ' they are kept in Properties for EditValidation to pass on.
                             Me.Properties.Add("ECRType", _Ecr.ECRType)
@@ -369,7 +369,7 @@ Namespace Directories
                     End If
                 End If
 
-                If MyBase.Mode = Core.UI.DialogWindowMode.Edit Then
+                If MyBase.Mode = Core.UI.DialogWindowMode.EditMode Then
                     ' EditValidation reads this TS, so it must be stored for every Edit with a
                     ' focused row.
                     If Not _row Is Nothing Then Me.Properties.Add("TS", _row.TS)
@@ -385,7 +385,7 @@ Namespace Directories
             Private Sub DD_CurrCode_EditValueChanged(ByVal sender As Object, ByVal e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles DD_CurrCode.EditValueChanged
                 Try
                     ' View mode never changes the currency, and the account list is left as it is.
-                    If MyBase.Mode = Core.UI.DialogWindowMode.View Then Exit Sub
+                    If MyBase.Mode = Core.UI.DialogWindowMode.ViewMode Then Exit Sub
                     ' Accounts are narrowed to the chosen currency, and DoValidate checks the
                     ' current account again against the new list.
                     Me.DD_SyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.None, If(Main.BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.AllAnalyticTypes, ChartOfAccountsPartnerIdentType.PartnerTypes), "", Me.DD_CurrCode.Code, isSelect:=True)
@@ -401,16 +401,16 @@ Namespace Directories
             Private Sub CashDesksEditDialog_WindowValidation(window As Core.UI.DialogWindow, args As Core.UI.DialogWindowValidationArgs) Handles MyBase.WindowValidation
                 Try
                     ' View mode has no branch, so closing it saves nothing.
-                    If MyBase.Mode = Core.UI.DialogWindowMode.Add Then
+                    If MyBase.Mode = Core.UI.DialogWindowMode.NewMode Then
                         AddValidation()
-                    ElseIf MyBase.Mode = Core.UI.DialogWindowMode.Edit Then
+                    ElseIf MyBase.Mode = Core.UI.DialogWindowMode.EditMode Then
                         EditValidation()
                     End If
                 Catch ex As Exception
                     Core.UI.Settings.ErrorHandler(ex)
                     args.isValid = False
                     ' Focus returns to Code only in Add, since Code is read-only in Edit.
-                    If MyBase.Mode = Core.UI.DialogWindowMode.Add Then args.SetFocusWhenInvalidSave = MyBase.GetUIElement("Code")
+                    If MyBase.Mode = Core.UI.DialogWindowMode.NewMode Then args.SetFocusWhenInvalidSave = MyBase.GetUIElement("Code")
                 End Try
             End Sub
 

@@ -312,7 +312,7 @@ Namespace Directories
             End Sub
 
             Public Overrides Sub Prepare(ByVal useParamValues As Boolean, ByVal isRefreshMode As Boolean)
-                Caption = Resources.Resources.ChartOfAccount
+                Caption = BusinessObjects.Resources.Resources.ChartOfAccount
                 Name = mDataView.Name
                 HelpId = mDataView.HelpID
             End Sub

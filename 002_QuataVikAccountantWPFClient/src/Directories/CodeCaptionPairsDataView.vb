@@ -122,17 +122,17 @@ Public Class CodeCaptionPairsDataView
     End Sub
 
     Public Overrides Sub Add()
-        ShowEditDialog(DialogWindowMode.Add)
+        ShowEditDialog(DialogWindowMode.NewMode)
     End Sub
     Public Overrides Sub CreateCopy()
-        ShowEditDialog(DialogWindowMode.Add, True)
+        ShowEditDialog(DialogWindowMode.NewMode, True)
     End Sub
 
     Public Overrides Sub Edit()
-        ShowEditDialog(DialogWindowMode.Edit)
+        ShowEditDialog(DialogWindowMode.EditMode)
     End Sub
     Public Overrides Sub View()
-        ShowEditDialog(DialogWindowMode.View)
+        ShowEditDialog(DialogWindowMode.ViewMode)
     End Sub
     Public Overrides Sub Delete()
         If Not Main.CurrentViewPanel Is Nothing Then
@@ -185,14 +185,14 @@ Public Class CodeCaptionPairsDataView
             Dim txtCode = .AddStringControl("Code", QuataVik.Core.Resources.Code, dp.LengthCodeField, True, False)
             ' The code is the row's key and is read-only when editing. Codes change only through
             ' the separate code-change function.
-            txtCode.IsReadOnly = ((mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View))
+            txtCode.IsReadOnly = ((mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode))
             AddHandler txtCode.EditValueChanged, New EditValueChangedEventHandler(AddressOf CommonEventHandlers.TrimEditValueChanged)
 
             Dim txtCaption = .AddStringControl("Caption", QuataVik.Core.Resources.Name, dp.LengthCaptionField, True, False)
-            txtCaption.IsReadOnly = (mode = DialogWindowMode.View)
+            txtCaption.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
             ' Copy reuses this prefill but leaves the code empty, so a new code must be typed.
-            If (mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View) OrElse (forCreateCopy = True) Then
+            If (mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode) OrElse (forCreateCopy = True) Then
                 If Not Main.CurrentViewPanel Is Nothing Then
                     ' When the visible grid is this list, the focused row supplies the values.
                     ' Otherwise the dialog was opened from a drop-down elsewhere, and the passed
@@ -210,9 +210,9 @@ Public Class CodeCaptionPairsDataView
                 End If
             End If
 
-            If mode = DialogWindowMode.Add Then 'add new
+            If mode = DialogWindowMode.NewMode Then 'add new
                 AddHandler .WindowValidation, AddressOf AddValidation
-            ElseIf mode = DialogWindowMode.Edit Then 'edit
+            ElseIf mode = DialogWindowMode.EditMode Then 'edit
                 ' The focused row's TS takes priority, and the ts argument is used only when no
                 ' row was taken from this grid.
                 If Not row Is Nothing Then
@@ -426,7 +426,7 @@ Public Class CodeCaptionPairsDataView
     Protected Overrides Function AddNew(ByRef Value As String, ByRef Comment As String, ByVal Owner As System.Windows.Window, ByVal Top As Double, ByVal Left As Double) As Boolean
         Dim Code As String = ""
         Dim Caption As String = ""
-        Dim retVal = ShowEditDialog(DialogWindowMode.Add, False, Owner, Top, Left, Nothing, Code, Caption)
+        Dim retVal = ShowEditDialog(DialogWindowMode.NewMode, False, Owner, Top, Left, Nothing, Code, Caption)
         If retVal Then
             Value = Code
             Comment = Caption
@@ -441,7 +441,7 @@ Public Class CodeCaptionPairsDataView
         Dim row = Main.BOS.Cache.CodeCaptionCache(sTableName).GetRowByCode(Code, True)
         Dim Caption = row.Caption
         Dim ts = row.TS
-        Dim retVal = ShowEditDialog(DialogWindowMode.Edit, False, Owner, Top, Left, ts, Code, Caption)
+        Dim retVal = ShowEditDialog(DialogWindowMode.EditMode, False, Owner, Top, Left, ts, Code, Caption)
         If retVal Then
             Value = Code
             Comment = Caption

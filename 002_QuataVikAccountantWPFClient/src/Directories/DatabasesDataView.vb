@@ -40,14 +40,14 @@ Namespace Directories
             DataProvider = BOS.Data.GetDatabasesDataProvider(ServerName, ShowAccMaster)
 
             With Columns
-                .Add("Name", Resources.Name)
-                .Add("Caption", Resources.Comment)
+                .Add("Name", Core.Resources.Name)
+                .Add("Caption", Core.Resources.Comment)
             End With
 
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.Databases
+            Return Core.Resources.Databases
         End Function
 
         Public Overrides ReadOnly Property Name() As String
@@ -109,7 +109,7 @@ Namespace Directories
             Dim ad As New AccountingDatabase(BOS)
             ' Access is granted on the new object before the window opens.
             ad.GrantAccessForCurrentUser()
-            Dim dw As New DatabaseWindow(DialogWindowMode.ADD, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), False)
+            Dim dw As New DatabaseWindow(DialogWindowMode.NewMode, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), False)
             dw.Invoke()
 
         End Sub
@@ -124,7 +124,7 @@ Namespace Directories
                 ' The copy starts from a clone of the focused database and opens in ADD mode. The
                 ' last argument is True here and False for a plain Add.
                 Dim ad As AccountingDatabase = (New AccountingDatabase(BOS, drow.Name)).Clone
-                Dim dw As New DatabaseWindow(DialogWindowMode.ADD, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), True)
+                Dim dw As New DatabaseWindow(DialogWindowMode.NewMode, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), True)
                 dw.Invoke()
             End If
         End Sub
@@ -136,7 +136,7 @@ Namespace Directories
             Dim drow As DatabasesRow = CType(CurrentViewPanel.FocusedRow, DatabasesRow)
             If drow IsNot Nothing Then
                 Dim ad As New AccountingDatabase(BOS, drow.Name)
-                Dim dw As New DatabaseWindow(DialogWindowMode.EDIT, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), False)
+                Dim dw As New DatabaseWindow(DialogWindowMode.EditMode, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), False)
                 dw.Invoke()
             End If
         End Sub
@@ -148,7 +148,7 @@ Namespace Directories
             Dim drow As DatabasesRow = CType(CurrentViewPanel.FocusedRow, DatabasesRow)
             If drow IsNot Nothing Then
                 Dim ad As New AccountingDatabase(BOS, drow.Name)
-                Dim dw As New DatabaseWindow(DialogWindowMode.VIEW, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), False)
+                Dim dw As New DatabaseWindow(DialogWindowMode.ViewMode, ad, DirectCast(DataProvider, BusinessObjects.Directories.DatabasesDataProvider), False)
                 dw.Invoke()
             End If
         End Sub
@@ -201,17 +201,17 @@ Namespace Directories
             With CurrentViewPanel
                 ' No context functions are added when no row is focused.
                 If Not IsNothing(.FocusedRow) Then
-                    .AddContextFunction("ContextFunctions", "RestoreDatabase", Resources.Restore, AddressOf RestoreDatabase, "", "", True, True)
-                    .AddContextFunction("ContextFunctions", "ShowDatabaseSystemInfo", Resources.DatabaseSystemInfo, AddressOf DatabaseSystemInfo, "", "", False, True)
-                    .AddContextFunction("ContextFunctions", "ReIndex", Resources.ReIndex, AddressOf ReIndex, "", "", False, True)
-                    .AddContextFunction("ContextFunctions", "MoveDBToAnotherServer", Resources.MoveDBToAnotherServer, AddressOf MoveDBToAnotherServer, "", "", False, True)
+                    .AddContextFunction("ContextFunctions", "RestoreDatabase", Core.Resources.Restore, AddressOf RestoreDatabase, "", "", True, True)
+                    .AddContextFunction("ContextFunctions", "ShowDatabaseSystemInfo", Core.Resources.DatabaseSystemInfo, AddressOf DatabaseSystemInfo, "", "", False, True)
+                    .AddContextFunction("ContextFunctions", "ReIndex", Core.Resources.ReIndex, AddressOf ReIndex, "", "", False, True)
+                    .AddContextFunction("ContextFunctions", "MoveDBToAnotherServer", Core.Resources.MoveDBToAnotherServer, AddressOf MoveDBToAnotherServer, "", "", False, True)
 
                     ' The cross-database reports are offered only when more than one row is
                     ' selected.
                     If .GetSelectedCount > 1 Then
-                        .AddContextMenuGroup("Reports", Resources.Reports, "")
+                        .AddContextMenuGroup("Reports", Core.Resources.Reports, "")
                         .AddContextFunction("Reports", "Remains", BusinessObjects.Resources.Resources.Balance, ShowDatabaseReports(DataView.SyntheticAccountRemains), "report_16.png", "", False, True)
-                        .AddContextFunction("Reports", "TurnOver", Resources.TurnOver, ShowDatabaseReports(DataView.SynthAccTurnOvers), "report_16.png", "", False, True)
+                        .AddContextFunction("Reports", "TurnOver", Core.Resources.TurnOver, ShowDatabaseReports(DataView.SynthAccTurnOvers), "report_16.png", "", False, True)
                         .AddContextFunction("Reports", "TransactionJournal", BusinessObjects.Resources.Resources.TransactionsJournal, ShowDatabaseReports(DataView.TransactionJournal), "report_16.png", "", False, True)
 
                         .AddContextSeparator("Reports")
@@ -242,14 +242,14 @@ Namespace Directories
             End If
             ' Throws before any prompt if the database is not present on its server.
             If Not BOS.DBManager.ExistDB(drow.Name, drow.ServerName) Then
-                Throw New ASException(String.Format(Resources.DbNotExists, drow.Name))
+                Throw New ASException(String.Format(Core.Resources.DbNotExists, drow.Name))
             End If
-            If MessageBox.Show(Resources.ConfirmRestore, CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
-                Dim DLG As New DialogWindow(Nothing) With {.Caption = Resources.Restore}
+            If MessageBox.Show(Core.Resources.ConfirmRestore, CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+                Dim DLG As New DialogWindow(Nothing) With {.Caption = Core.Resources.Restore}
                 ' The backup list is limited to the focused row's server.
                 Dim DVBackup As New BackupsDataView With {.ServerName = drow.ServerName}
 
-                DD_Backup = DLG.AddDropDownControl("Backup", Resources.Backup, DVBackup, True, False, False, True, -1)
+                DD_Backup = DLG.AddDropDownControl("Backup", Core.Resources.Backup, DVBackup, True, False, False, True, -1)
 
                 ' Browse button add
                 BrowseButton = New ButtonInfo
@@ -266,7 +266,7 @@ Namespace Directories
                     If InStr(CStr(DLG.Value("Backup")), "AccMaster60") > 0 Then
                         Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidMasterRestore, "AccMaster60"))
                     End If
-                    If MessageBox.Show(String.Format(Resources.DBCurDataRemove, drow.Name), CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+                    If MessageBox.Show(String.Format(Core.Resources.DBCurDataRemove, drow.Name), CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                         Dim BackupWindow As New BackupRestoreProgressWindow(BOS, drow.ServerName, drow.Name, BackupDirectory, CStr(DLG.Value("Backup")), False, "")
                         BackupWindow.ShowDialog()
                     End If
@@ -276,10 +276,10 @@ Namespace Directories
                     If drow.Name = BOS.DatabaseName Then
                         Dim dbVersion As Integer = BOS.CoreParams.DBVersion
                         If dbVersion < 7016 Then
-                            MessageBox.Show(String.Format(Resources.DBVersOlderThenExeVers, dbVersion, 7016) + vbCr + Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
+                            MessageBox.Show(String.Format(Core.Resources.DBVersOlderThenExeVers, dbVersion, 7016) + vbCr + Core.Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
                         ElseIf dbVersion > 7016 Then
-                            MessageBox.Show(String.Format(Resources.ExeVersOlderThenDBVers, 7016, dbVersion), CommonConst.ProgramName(), MessageBoxButton.OK)
+                            MessageBox.Show(String.Format(Core.Resources.ExeVersOlderThenDBVers, 7016, dbVersion), CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
                         End If
                     End If
@@ -300,7 +300,7 @@ Namespace Directories
                         ' Saved before the throw so the catch block can select the file that is
                         ' already on the server.
                         PreviousName = OFD.SafeFileName
-                        Throw New ASException(String.Format(Resources.FileAlreadyExists, BackupDirectory + "\" + OFD.SafeFileName), "FileExists")
+                        Throw New ASException(String.Format(Core.Resources.FileAlreadyExists, BackupDirectory + "\" + OFD.SafeFileName), "FileExists")
                     End If
                     Mouse.OverrideCursor = Cursors.Wait
                     ' The source path is the full local path, and the target keeps only the file
@@ -331,9 +331,9 @@ Namespace Directories
             Dim bStatistic As Boolean
 
             Dim drow As DatabasesRow = CType(CurrentViewPanel.FocusedRow, DatabasesRow)
-            DLG.Caption = Resources.DatabaseSystemInfo
+            DLG.Caption = Core.Resources.DatabaseSystemInfo
             With DLG
-                .AddBooleanControl(PropName, Resources.ShowStatisticInfo, False)
+                .AddBooleanControl(PropName, Core.Resources.ShowStatisticInfo, False)
             End With
 
             ' Nothing happens when the dialog is cancelled, even if a row is focused.
@@ -375,19 +375,19 @@ Namespace Directories
 
             Dim DatabaseName As String = drow.Name
             If Not BOS.DBManager.ExistDB(DatabaseName, drow.ServerName) Then
-                Throw New ASException(String.Format(Resources.DbNotExists, DatabaseName))
+                Throw New ASException(String.Format(Core.Resources.DbNotExists, DatabaseName))
             End If
 
             Dim databaseVersion As Integer = BOS.CSBase.GetDBVersionByDBName(drow.ServerName, DatabaseName)
             ' Reindexing requires the database version to be exactly 7016. Both older and newer
             ' databases are refused.
             If Not databaseVersion = 7016 Then
-                Throw New ASException(String.Format(Resources.DifferentProgramAndDBVersions, DatabaseName, databaseVersion, 7016))
+                Throw New ASException(String.Format(Core.Resources.DifferentProgramAndDBVersions, DatabaseName, databaseVersion, 7016))
             End If
 
             ' Defaults to False, and the prompt's default button is No.
             Dim DeleteIncorrectSymbols As Boolean = False
-            If MessageBox.Show(Resources.DeleteIncorrectSymbols, CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+            If MessageBox.Show(Core.Resources.DeleteIncorrectSymbols, CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                 DeleteIncorrectSymbols = True
             End If
 
@@ -480,13 +480,13 @@ Namespace Directories
             If drow Is Nothing Then
                 Exit Sub
             End If
-            Dim DLG As New DialogWindow(Nothing) With {.Caption = Resources.MoveDBToAnotherServer, .Name = "MoveDBToAnotherServer", .HelpId = HelpID}
+            Dim DLG As New DialogWindow(Nothing) With {.Caption = Core.Resources.MoveDBToAnotherServer, .Name = "MoveDBToAnotherServer", .HelpId = HelpID}
             Dim LG As LayoutGroup = DLG.AddHorizontalLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, "")
 
-            TE_ServerName = DLG.AddStringControl(LG, "ServerName", Resources.Server, 32, False, False)
+            TE_ServerName = DLG.AddStringControl(LG, "ServerName", Core.Resources.Server, 32, False, False)
             TE_ServerName.Text = drow.ServerName
 
-            BE_CheckConnection = DLG.AddButton(LG, "CheckConnection", "", Resources.CheckConnection, "", "", False, HorizontalAlignment.Left, 16, 16)
+            BE_CheckConnection = DLG.AddButton(LG, "CheckConnection", "", Core.Resources.CheckConnection, "", "", False, HorizontalAlignment.Left, 16, 16)
             ' Clears the label so the button sits next to the server field without a caption.
             CType(BE_CheckConnection.Parent, LayoutItemWithRequired).Label = ""
 
@@ -511,10 +511,10 @@ Namespace Directories
                     ' does not depend on any company database existing there.
                     BOS.ConnectionManager.CreateConnection("master", TE_ServerName.Text, False)
                     Mouse.OverrideCursor = Nothing
-                    MessageBox.Show(String.Format(Resources.ConnectionEstablished, TE_ServerName.Text), BusinessObjects.Resources.Resources.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
+                    MessageBox.Show(String.Format(Core.Resources.ConnectionEstablished, TE_ServerName.Text), BusinessObjects.Resources.Resources.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
                 Catch
                     Mouse.OverrideCursor = Nothing
-                    Throw New ASException(String.Format(Resources.ConnectionFailed, TE_ServerName.Text))
+                    Throw New ASException(String.Format(Core.Resources.ConnectionFailed, TE_ServerName.Text))
                 End Try
             Catch ex As Exception
                 Settings.ErrorHandler(ex)

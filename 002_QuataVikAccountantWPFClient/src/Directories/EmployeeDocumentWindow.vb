@@ -168,7 +168,7 @@ Public Class EmployeeDocumentWindow
         ' been stored. AfterStore enables it, and OnNewAfterSave disables it again.
         If Not Doc.StoredInDb Then BarButtonAllDocsJournal.IsEnabled = False
         ' Maximum length 12 matches the width passed to NextDocNum in AfterStore.
-        BE_TabCode = AddButtonEditControl(lgV, Resources.Resources.TabelNum, True, 12, 1)
+        BE_TabCode = AddButtonEditControl(lgV, BusinessObjects.Resources.Resources.TabelNum, True, 12, 1)
         BE_TabCode.AllowMagicButton = True
         BE_TabCode.MagicToolTip = Core.Resources.CodeNextNumbers
         AddHandler BE_TabCode.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
@@ -176,20 +176,20 @@ Public Class EmployeeDocumentWindow
         Dim lgH2 As LayoutGroup = AddLayoutGroup(lgV, 0, Orientation.Horizontal)
         ' First, last and middle names are read-only here. TE_FullName_EditValueChanged derives
         ' them from the full name, and they are not written to Doc in FillDocument.
-        TE_FirstName = AddStringControl(lgH2, Resources.Resources.FirstName, False, 12, HorizontalAlignment.Left)
-        TE_LastName = AddStringControl(lgH2, Resources.Resources.LastName, False, 12, HorizontalAlignment.Left)
+        TE_FirstName = AddStringControl(lgH2, BusinessObjects.Resources.Resources.FirstName, False, 12, HorizontalAlignment.Left)
+        TE_LastName = AddStringControl(lgH2, BusinessObjects.Resources.Resources.LastName, False, 12, HorizontalAlignment.Left)
         TE_LastName.IsTabStop = False
         TE_LastName.IsReadOnly = True
         TE_FirstName.IsTabStop = False
         TE_FirstName.IsReadOnly = True
-        TE_MiddleName = AddStringControl(lgH2, Resources.Resources.MiddleName, False, 12)
+        TE_MiddleName = AddStringControl(lgH2, BusinessObjects.Resources.Resources.MiddleName, False, 12)
         TE_MiddleName.IsTabStop = False
         TE_MiddleName.IsReadOnly = True
-        DD_Department = AddDropDownControl(lgV, Resources.Resources.Department, True, New CodeCaptionPairsDataView("DEPARTMENTS"), True)
+        DD_Department = AddDropDownControl(lgV, BusinessObjects.Resources.Resources.Department, True, New CodeCaptionPairsDataView("DEPARTMENTS"), True)
         DD_Position = AddDropDownControl(lgV, Core.Resources.Position, False, New CodeCaptionPairsDataView("POSITIONS"))
-        DC_DatePositionStart = AddDateControl(lgV, Resources.Resources.PositionStartDate, False)
+        DC_DatePositionStart = AddDateControl(lgV, BusinessObjects.Resources.Resources.PositionStartDate, False)
         If UseHRSystem Then DC_DatePositionStart.IsReadOnly = True
-        BE_TaxCode = AddButtonEditControl(Nothing, Resources.Resources.IDNumber, False, 11, 1)
+        BE_TaxCode = AddButtonEditControl(Nothing, BusinessObjects.Resources.Resources.IDNumber, False, 11, 1)
         BE_TaxCode.AllowMagicButton = True
         BE_TaxCode.MagicToolTip = Core.GE.Resources.GetNameFromTIN
         AddHandler BE_TaxCode.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
@@ -202,45 +202,45 @@ Public Class EmployeeDocumentWindow
         Dim TC_MainTabControl As DevExpress.Xpf.Core.DXTabControl = AddTabControl()
 
         Dim LG_General As LayoutGroup = AddTabedGroup(TC_MainTabControl, Core.Resources.General, "Tab_General")
-        DD_Profession = AddDropDownControl(LG_General, Resources.Resources.Profession, False, New CodeCaptionPairsDataView("PROFESSIONS"))
+        DD_Profession = AddDropDownControl(LG_General, BusinessObjects.Resources.Resources.Profession, False, New CodeCaptionPairsDataView("PROFESSIONS"))
         DD_Sex = AddDropDownControl(LG_General, Core.Resources.Sex, False, New Core.UI.DirectoriesInner.SexDataView)
         DC_BirthDate = AddDateControl(LG_General, Core.Resources.DateOfBirth, False)
-        DD_WGContract = AddDropDownControl(LG_General, Resources.Resources.WagesContractType, True, New DirectoriesInner.WGContractsDataView)
+        DD_WGContract = AddDropDownControl(LG_General, BusinessObjects.Resources.Resources.WagesContractType, True, New DirectoriesInner.WGContractsDataView)
         ' Display only. It is loaded from Doc.DefaultAccrual but FillDocument never writes it
         ' back.
-        DD_DefaultAccrual = AddDropDownControl(LG_General, Resources.Resources.DefaultAccrual, False, New WFeesHoldsDataView("3", False), False, HorizontalAlignment.Left)
+        DD_DefaultAccrual = AddDropDownControl(LG_General, BusinessObjects.Resources.Resources.DefaultAccrual, False, New WFeesHoldsDataView("3", False), False, HorizontalAlignment.Left)
         DD_DefaultAccrual.IsReadOnly = True
-        DC_DateOn = AddDateControl(LG_General, Resources.Resources.EmplDateOn, False)
+        DC_DateOn = AddDateControl(LG_General, BusinessObjects.Resources.Resources.EmplDateOn, False)
 		If UseHRSystem Then DC_DateOn.IsRequired = True
-		TE_InOrderNum = AddStringControl(LG_General, Resources.Resources.InOrderNumber,,16)
-		DC_DateOff = AddDateControl(LG_General, Resources.Resources.EmplDateOff)
-		TE_OffOrderNum = AddStringControl(LG_General, Resources.Resources.OffOrderNumber,,16)
+		TE_InOrderNum = AddStringControl(LG_General, BusinessObjects.Resources.Resources.InOrderNumber,,16)
+		DC_DateOff = AddDateControl(LG_General, BusinessObjects.Resources.Resources.EmplDateOff)
+		TE_OffOrderNum = AddStringControl(LG_General, BusinessObjects.Resources.Resources.OffOrderNumber,,16)
 		If UseHRSystem Then
 			DC_DateOff.IsReadOnly = True
 			TE_OffOrderNum.IsReadOnly = True
 		End If
 
-		Dim LG_Legislative As LayoutGroup = AddTabedGroup(TC_MainTabControl, Resources.Resources.EmployeeLaw, "Tab_Legislative")
-        CE_Resident = AddBooleanControl(LG_Legislative, Resources.Resources.EmplResident)
-        CE_IncomeTax = AddBooleanControl(LG_Legislative, Resources.Resources.EmplIncomeTax)
-        CE_EmployeeSocial = AddBooleanControl(LG_Legislative, Resources.Resources.EmployeeSocialTax)
-        CE_EmployerSocial = AddBooleanControl(LG_Legislative, Resources.Resources.EmployerSocialTax)
+		Dim LG_Legislative As LayoutGroup = AddTabedGroup(TC_MainTabControl, BusinessObjects.Resources.Resources.EmployeeLaw, "Tab_Legislative")
+        CE_Resident = AddBooleanControl(LG_Legislative, BusinessObjects.Resources.Resources.EmplResident)
+        CE_IncomeTax = AddBooleanControl(LG_Legislative, BusinessObjects.Resources.Resources.EmplIncomeTax)
+        CE_EmployeeSocial = AddBooleanControl(LG_Legislative, BusinessObjects.Resources.Resources.EmployeeSocialTax)
+        CE_EmployerSocial = AddBooleanControl(LG_Legislative, BusinessObjects.Resources.Resources.EmployerSocialTax)
         ' Choosing an account decides whether a partner is required. See
         ' DD_SalaryAcc_EditValueChanged.
-        DD_SalaryAcc = AddDropDownControl(LG_Legislative, Resources.Resources.EmplSalaryFundAccount, False, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.NotDefined))
+        DD_SalaryAcc = AddDropDownControl(LG_Legislative, BusinessObjects.Resources.Resources.EmplSalaryFundAccount, False, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.NotDefined))
         Dim PartnerDV As PartnersDataView = New PartnersDataView(ShowPartnersModeType.CodeCaption, True)
-        DD_PartnerCode = AddDropDownControl(LG_Legislative, Resources.Resources.EmployeePartner, False, PartnerDV, True)
+        DD_PartnerCode = AddDropDownControl(LG_Legislative, BusinessObjects.Resources.Resources.EmployeePartner, False, PartnerDV, True)
         AddLayoutGroup(LG_Legislative, 0, Orientation.Horizontal)
 
         Dim LG_Addresses As LayoutGroup = AddTabedGroup(TC_MainTabControl, Core.Resources.Addresses, "Tab_Addresses")
-        CE_RA1 = AddBooleanControl(LG_Addresses, Resources.Resources.RegistrationPlace)
+        CE_RA1 = AddBooleanControl(LG_Addresses, BusinessObjects.Resources.Resources.RegistrationPlace)
         DD_Region1 = AddDropDownControl(LG_Addresses, Core.Resources.Region, False, New LocationsDataView("1"))
         DD_Commune1 = AddDropDownControl(LG_Addresses, Core.Resources.Commune, False, New LocationsDataView("2"))
         TE_City1 = AddStringControl(LG_Addresses, Core.Resources.City)
         Dim lgH17 As LayoutGroup = AddLayoutGroup(LG_Addresses, 0, Orientation.Horizontal)
         TE_Street1 = AddStringControl(lgH17, Core.Resources.LongAddress, False, , HorizontalAlignment.Left)
-        CE_RegSameStay = AddBooleanControl(LG_Addresses, Resources.Resources.RegPlaceSameStayPlace)
-        CE_RA2 = AddBooleanControl(LG_Addresses, Resources.Resources.StayPlace)
+        CE_RegSameStay = AddBooleanControl(LG_Addresses, BusinessObjects.Resources.Resources.RegPlaceSameStayPlace)
+        CE_RA2 = AddBooleanControl(LG_Addresses, BusinessObjects.Resources.Resources.StayPlace)
         DD_Region2 = AddDropDownControl(LG_Addresses, Core.Resources.Region, False, New LocationsDataView("1"))
         DD_Commune2 = AddDropDownControl(LG_Addresses, Core.Resources.Commune, False, New LocationsDataView("2"))
         TE_City2 = AddStringControl(LG_Addresses, Core.Resources.City)
@@ -248,11 +248,11 @@ Public Class EmployeeDocumentWindow
         TE_Street2 = AddStringControl(lgH18, Core.Resources.LongAddress, False, , HorizontalAlignment.Left)
         DD_Country2 = AddDropDownControl(LG_Addresses, Core.Resources.Country, False, New CodeCaptionPairsDataView("COUNTRIES"))
         Dim lgH19 As LayoutGroup = AddLayoutGroup(LG_Addresses, 0, Orientation.Horizontal)
-        TE_AddressLine1 = AddStringControl(lgH19, Resources.Resources.AddressLines, False, , HorizontalAlignment.Left)
+        TE_AddressLine1 = AddStringControl(lgH19, BusinessObjects.Resources.Resources.AddressLines, False, , HorizontalAlignment.Left)
         TE_PostalNumber = AddStringControl(LG_Addresses, Core.Resources.PostalNum, , 15)
 
-        Dim LG_FeesHolds As LayoutGroup = AddTabedGroup(TC_MainTabControl, Resources.Resources.FeesHolds, "Tab_Accrual_deductions")
-        FeesHoldsGrid = AddGrid(LG_FeesHolds, Resources.Resources.FeesHolds)
+        Dim LG_FeesHolds As LayoutGroup = AddTabedGroup(TC_MainTabControl, BusinessObjects.Resources.Resources.FeesHolds, "Tab_Accrual_deductions")
+        FeesHoldsGrid = AddGrid(LG_FeesHolds, BusinessObjects.Resources.Resources.FeesHolds)
         FeesHoldsTableView = FeesHoldsGrid.View
         ' The order-date column exists only in HR mode. Its values come from the hire date and are
         ' never typed.
@@ -268,19 +268,19 @@ Public Class EmployeeDocumentWindow
         FeeHoldIsDefaultColumn = FeesHoldsGrid.AddBooleanColumn("IsDefault", Core.Resources.Fixed)
         FeesHolds = New BindingList(Of Employee.EmplFeeHold)
 
-        Dim LG_OtherData As LayoutGroup = AddTabedGroup(TC_MainTabControl, Resources.Resources.OtherInformation, "Tab_Other_data")
-        TE_DepositAcc = AddStringControl(LG_OtherData, Resources.Resources.EmplDepositAccount, False, 22)
-        Dim DocNumCaption As String = Resources.Resources.DocumentNum
-        DD_IDDocType = AddDropDownControl(LG_OtherData, Resources.Resources.IDDocType, False, New DirectoriesInner.IDDocTypesDataView)
+        Dim LG_OtherData As LayoutGroup = AddTabedGroup(TC_MainTabControl, BusinessObjects.Resources.Resources.OtherInformation, "Tab_Other_data")
+        TE_DepositAcc = AddStringControl(LG_OtherData, BusinessObjects.Resources.Resources.EmplDepositAccount, False, 22)
+        Dim DocNumCaption As String = BusinessObjects.Resources.Resources.DocumentNum
+        DD_IDDocType = AddDropDownControl(LG_OtherData, BusinessObjects.Resources.Resources.IDDocType, False, New DirectoriesInner.IDDocTypesDataView)
         TE_PassportNumber = AddStringControl(LG_OtherData, DocNumCaption, , 25)
-        DC_GiveDate = AddDateControl(LG_OtherData, Resources.Resources.GiveDate, False)
-        TE_GivenBy = AddStringControl(LG_OtherData, Resources.Resources.GiveBy, False, 3)
-        TE_Nationality = AddStringControl(LG_OtherData, Resources.Resources.Nationality)
+        DC_GiveDate = AddDateControl(LG_OtherData, BusinessObjects.Resources.Resources.GiveDate, False)
+        TE_GivenBy = AddStringControl(LG_OtherData, BusinessObjects.Resources.Resources.GiveBy, False, 3)
+        TE_Nationality = AddStringControl(LG_OtherData, BusinessObjects.Resources.Resources.Nationality)
         TE_Phone = AddStringControl(LG_OtherData, Core.Resources.Phone)
         TE_MobilePhone = AddStringControl(LG_OtherData, Core.Resources.MobilePhone)
         TE_Email = AddStringControl(LG_OtherData, Core.Resources.EMailShort, , 129)
 
-        TE_EmployeeLanguages = AddStringControl(LG_OtherData, Resources.Resources.EmployeeLanguages, ,200)
+        TE_EmployeeLanguages = AddStringControl(LG_OtherData, BusinessObjects.Resources.Resources.EmployeeLanguages, ,200)
 
         ' The combo box lists captions only. The employee therefore stores the marital status
         ' caption text, not a code.
@@ -288,25 +288,25 @@ Public Class EmployeeDocumentWindow
         Dim MSCaptions As IEnumerable(Of String) = MaritalStatuses.Select(Function(row As CodeCaptionPairsRow) As String
                                                                               Return row.Caption
                                                                           End Function)
-        CB_MaritalStatus = AddComboBoxControl(LG_OtherData, Resources.Resources.MaritalStatus, 200, False, MSCaptions)
+        CB_MaritalStatus = AddComboBoxControl(LG_OtherData, BusinessObjects.Resources.Resources.MaritalStatus, 200, False, MSCaptions)
 
-        Dim lght1 As LayoutGroup = AddLayoutGroup(LG_OtherData, 1, Orientation.Vertical, Resources.Resources.Education)
+        Dim lght1 As LayoutGroup = AddLayoutGroup(LG_OtherData, 1, Orientation.Vertical, BusinessObjects.Resources.Resources.Education)
         lght1.IsCollapsible = True
         lght1.IsCollapsed = True
-        TE_Education = AddStringControl(lght1, Resources.Resources.Education, ,200)
-        TE_Institute = AddStringControl(lght1, Resources.Resources.Institute, ,200)
-        DC_EduBeginDate = AddDateControl(lght1, Resources.Resources.EduBeginDate, , False, HorizontalAlignment.Left)
-        DC_EduEndDate = AddDateControl(lght1, Resources.Resources.EduEndDate, , False, HorizontalAlignment.Left)
-        TE_EduCertificateNumber = AddStringControl(lght1, Resources.Resources.EduCertificateNumber, , 200)
+        TE_Education = AddStringControl(lght1, BusinessObjects.Resources.Resources.Education, ,200)
+        TE_Institute = AddStringControl(lght1, BusinessObjects.Resources.Resources.Institute, ,200)
+        DC_EduBeginDate = AddDateControl(lght1, BusinessObjects.Resources.Resources.EduBeginDate, , False, HorizontalAlignment.Left)
+        DC_EduEndDate = AddDateControl(lght1, BusinessObjects.Resources.Resources.EduEndDate, , False, HorizontalAlignment.Left)
+        TE_EduCertificateNumber = AddStringControl(lght1, BusinessObjects.Resources.Resources.EduCertificateNumber, , 200)
 
-        Dim lght2 As LayoutGroup = AddLayoutGroup(LG_OtherData, 1, Orientation.Vertical, Resources.Resources.MilitaryService)
+        Dim lght2 As LayoutGroup = AddLayoutGroup(LG_OtherData, 1, Orientation.Vertical, BusinessObjects.Resources.Resources.MilitaryService)
         lght2.IsCollapsible = True
         lght2.IsCollapsed = True
         TE_MilitaryService = AddStringControl(lght2, Core.Resources.Description,, 200)
-        DC_MilitaryServiceBeginDate = AddDateControl(lght2, Resources.Resources.Start, , False, HorizontalAlignment.Left)
-        DC_MilitaryServiceEndDate = AddDateControl(lght2, Resources.Resources.Finish, , False, HorizontalAlignment.Left)
+        DC_MilitaryServiceBeginDate = AddDateControl(lght2, BusinessObjects.Resources.Resources.Start, , False, HorizontalAlignment.Left)
+        DC_MilitaryServiceEndDate = AddDateControl(lght2, BusinessObjects.Resources.Resources.Finish, , False, HorizontalAlignment.Left)
 
-        Dim lgh3 As LayoutGroup = AddLayoutGroup(LG_OtherData, 1, Orientation.Vertical, Resources.Resources.FamilyMembers)
+        Dim lgh3 As LayoutGroup = AddLayoutGroup(LG_OtherData, 1, Orientation.Vertical, BusinessObjects.Resources.Resources.FamilyMembers)
         lgh3.IsCollapsible = True
         lgh3.IsCollapsed = True
         Dim lg As LayoutGroup = AddLayoutGroup(lgh3, 0, Orientation.Horizontal)
@@ -992,7 +992,7 @@ Public Class EmployeeDocumentWindow
 			Dim AccRow As AccountsCacheRow = Main.BOS.Cache.Accounts.GetAccountByCode(DD_SalaryAcc.Code)
 			If AccRow Is Nothing Then
 				' An account code not found in the cache stops the change with a message.
-				Throw New ASException(String.Format(Resources.Resources.AccNotExist, DD_SalaryAcc.Code))
+				Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_SalaryAcc.Code))
 			End If
 
 			' An account that identifies partners requires a partner. Otherwise the partner is
@@ -1141,7 +1141,7 @@ Public Class EmployeeDocumentWindow
 		' moves to the date.
 		If Not DC_DateOn.DoValidate Then
 			SetFocus(DC_DateOn, True)
-			Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, Resources.Resources.EmplDateOn))
+			Throw New ASException(String.Format(Core.Resources.FieldIsEmpty, BusinessObjects.Resources.Resources.EmplDateOn))
 		End If
 		FeesHolds.Add(New Employee.EmplFeeHold(Me.Doc))
 		If UseHRSystem Then

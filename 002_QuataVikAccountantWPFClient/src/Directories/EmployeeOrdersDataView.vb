@@ -66,7 +66,7 @@ Namespace Directories
                 Dim eCacheRow = Main.BOS.Cache.Employees.GetEmployeeByID(MyEmplID, True)
                 ' ONEEMPLOYEE needs an EmplID that exists in the cache. The default -1 makes the
                 ' constructor throw.
-                If eCacheRow Is Nothing Then Throw New ASException(String.Format(Resources.Resources.EmployeeIDNotExist, MyEmplID))
+                If eCacheRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.EmployeeIDNotExist, MyEmplID))
                 MyEmplCode = eCacheRow.EmployeeCode
                 MyEmplName = eCacheRow.Caption
             End If
@@ -75,47 +75,47 @@ Namespace Directories
             If mDirectoryType = "ALLEMPLOYEESEXTENDED" Then
                 ' The filter parameters exist only in the extended list. EmplListType defaults to
                 ' "1", the same default the filter dialog uses.
-                AddParameter("EmplListType", Resources.Resources.WgEmplListType, "1", "", True, Nothing)
-                AddParameter("EmplListDate", Resources.DateWord, Nothing, "dd/MM/yyyy", True, Nothing)
-                AddParameter("Department", Resources.Resources.Department, "", "", True, Nothing)
-                AddParameter("EmployeeCode", Resources.Employee, "", "", True, Nothing)
-                AddParameter("FeeHoldCode", Resources.Resources.FeeHold, "", "", True, Nothing)
+                AddParameter("EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, "1", "", True, Nothing)
+                AddParameter("EmplListDate", Core.Resources.DateWord, Nothing, "dd/MM/yyyy", True, Nothing)
+                AddParameter("Department", BusinessObjects.Resources.Resources.Department, "", "", True, Nothing)
+                AddParameter("EmployeeCode", Core.Resources.Employee, "", "", True, Nothing)
+                AddParameter("FeeHoldCode", BusinessObjects.Resources.Resources.FeeHold, "", "", True, Nothing)
             End If
 
             If mDirectoryType = "ALLEMPLOYEES" Then
                 ' In ALLEMPLOYEES only the date parameter exists, seeded with the same OrderDate
                 ' given to the provider. The other parameter properties rely on parameters added
                 ' only in the extended list.
-                AddParameter("EmplListDate", Resources.DateWord, OrderDate, "", True, Nothing)
+                AddParameter("EmplListDate", Core.Resources.DateWord, OrderDate, "", True, Nothing)
             End If
 
             DataProvider = Main.BOS.Data.GetEmployeeOrdersDataProvider(mDirectoryType, MyEmplID, MyFHCode, MyDepCode, OrderDate)
 
             With Columns
-                If mDirectoryType = "ALLEMPLOYEESEXTENDED" Then .Add("Department", Resources.Resources.Department)
-                If mDirectoryType = "ONEEMPLOYEE" AndAlso bWgUseHRSystem = True Then .Add("OrderDate", Resources.DateWord)
+                If mDirectoryType = "ALLEMPLOYEESEXTENDED" Then .Add("Department", BusinessObjects.Resources.Resources.Department)
+                If mDirectoryType = "ONEEMPLOYEE" AndAlso bWgUseHRSystem = True Then .Add("OrderDate", Core.Resources.DateWord)
                 If mDirectoryType <> "ONEEMPLOYEE" Then
-                    .Add("EmplCode", Resources.Resources.TabelNum)
-                    .Add("EmplName", Resources.Name)
+                    .Add("EmplCode", BusinessObjects.Resources.Resources.TabelNum)
+                    .Add("EmplName", Core.Resources.Name)
                 End If
-                If mDirectoryType = "ALLEMPLOYEESEXTENDED" Then .Add("Position", Resources.Position)
+                If mDirectoryType = "ALLEMPLOYEESEXTENDED" Then .Add("Position", Core.Resources.Position)
                 ' ALLEMPLOYEES shows one line per employee with its amount, so fee/hold columns
                 ' and the fixed flag are hidden.
-                .Add("FeeHoldCode", Resources.Resources.FeeHold).Visible = (mDirectoryType <> "ALLEMPLOYEES")
-                .Add("FeeHoldName", Resources.Name).Visible = (mDirectoryType <> "ALLEMPLOYEES")
-                .Add("Summa", Resources.Summa)
-                .Add("IsDefault", Resources.Fixed).Visible = (mDirectoryType <> "ALLEMPLOYEES")
+                .Add("FeeHoldCode", BusinessObjects.Resources.Resources.FeeHold).Visible = (mDirectoryType <> "ALLEMPLOYEES")
+                .Add("FeeHoldName", Core.Resources.Name).Visible = (mDirectoryType <> "ALLEMPLOYEES")
+                .Add("Summa", Core.Resources.Summa)
+                .Add("IsDefault", Core.Resources.Fixed).Visible = (mDirectoryType <> "ALLEMPLOYEES")
             End With
         End Sub
 
         Public Overrides Function Caption() As String
             Select Case mDirectoryType
                 Case "ONEEMPLOYEE"
-                    Return String.Format(Resources.Resources.EmployeeFeeHold, MyEmplCode & " - " & MyEmplName)
+                    Return String.Format(BusinessObjects.Resources.Resources.EmployeeFeeHold, MyEmplCode & " - " & MyEmplName)
                 Case "ALLEMPLOYEES"
-                    Return Resources.Resources.EmplFessHolds
+                    Return BusinessObjects.Resources.Resources.EmplFessHolds
                 Case "ALLEMPLOYEESEXTENDED"
-                    Return Resources.Resources.WOrdersList
+                    Return BusinessObjects.Resources.Resources.WOrdersList
                 Case Else
                     Return ""
             End Select
@@ -199,15 +199,15 @@ Namespace Directories
         End Sub
 
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
 
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
 
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
 
         Public Overrides Sub Delete()
@@ -217,7 +217,7 @@ Namespace Directories
             Dim provider As EmployeeOrdersDataProvider = DataProvider
             ' Only the extended list shows the employee in the prompt, for example "E01 - F10".
             ' The default button is No.
-            If QuataVik.Core.UI.MessageBox.Show(String.Format(Resources.ConfRecordDel, If(mDirectoryType = "ALLEMPLOYEESEXTENDED", row.EmplCode & " - ", "") & row.FeeHoldCode), Common.CommonConst.ProgramName,
+            If QuataVik.Core.UI.MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, If(mDirectoryType = "ALLEMPLOYEESEXTENDED", row.EmplCode & " - ", "") & row.FeeHoldCode), Common.CommonConst.ProgramName,
                    MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                 DeleteOneRow(row)
             End If
@@ -226,26 +226,26 @@ Namespace Directories
         Private Sub ShowEditDialog(mode As DialogWindowMode, Optional forCreateCopy As Boolean = False)
             Dim currentRow As EmployeeOrdersRow = Nothing
             Dim dialog = New DialogWindow(Nothing)
-            dialog.Caption = If(mDirectoryType = "ONEEMPLOYEE", String.Format(Resources.Resources.EmployeeFeeHold, MyEmplCode & " - " & MyEmplName), Resources.Resources.EmplFeeHold)
+            dialog.Caption = If(mDirectoryType = "ONEEMPLOYEE", String.Format(BusinessObjects.Resources.Resources.EmployeeFeeHold, MyEmplCode & " - " & MyEmplName), BusinessObjects.Resources.Resources.EmplFeeHold)
             dialog.Mode = mode
 
             If mDirectoryType = "ALLEMPLOYEESEXTENDED" Then
                 ' Employee and fee/hold together form the row key passed to Edit, Delete and
                 ' Update, so both can be changed only when adding.
-                Dim DC_EmplCode = dialog.AddDropDownControl("EmplCode", Resources.Employee, New EmployeesDataView(True, "", True), True, False, False, True, -1)
-                DC_EmplCode.IsReadOnly = Not (mode = DialogWindowMode.Add)
+                Dim DC_EmplCode = dialog.AddDropDownControl("EmplCode", Core.Resources.Employee, New EmployeesDataView(True, "", True), True, False, False, True, -1)
+                DC_EmplCode.IsReadOnly = Not (mode = DialogWindowMode.NewMode)
             End If
 
-            Dim DC_FeeHold = dialog.AddDropDownControl("FeeHold", Resources.Resources.FeeHold, New WFeesHoldsDataView("3", False, False), True, False, False, True, -1)
-            DC_FeeHold.IsReadOnly = Not (mode = DialogWindowMode.Add)
-            Dim CE_OrderSumm = dialog.AddNumericControl("OrderSumm", Resources.Summa, 16, 2, True, False, True, False)
-            CE_OrderSumm.IsReadOnly = (mode = DialogWindowMode.View)
+            Dim DC_FeeHold = dialog.AddDropDownControl("FeeHold", BusinessObjects.Resources.Resources.FeeHold, New WFeesHoldsDataView("3", False, False), True, False, False, True, -1)
+            DC_FeeHold.IsReadOnly = Not (mode = DialogWindowMode.NewMode)
+            Dim CE_OrderSumm = dialog.AddNumericControl("OrderSumm", Core.Resources.Summa, 16, 2, True, False, True, False)
+            CE_OrderSumm.IsReadOnly = (mode = DialogWindowMode.ViewMode)
             ' Kept in a field because DC_FeeHold_EditValueChanged must reach the checkbox of the
             ' dialog being shown. Each new dialog replaces it.
-            CCE_IsDefault = dialog.AddBooleanControl("IsDefault", Resources.Fixed, False)
-            CCE_IsDefault.IsReadOnly = (mode = DialogWindowMode.View)
+            CCE_IsDefault = dialog.AddBooleanControl("IsDefault", Core.Resources.Fixed, False)
+            CCE_IsDefault.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
-            If Equals(mode, DialogWindowMode.Edit) OrElse Equals(mode, DialogWindowMode.View) OrElse forCreateCopy Then
+            If Equals(mode, DialogWindowMode.EditMode) OrElse Equals(mode, DialogWindowMode.ViewMode) OrElse forCreateCopy Then
                 ' Для режимов редактирования, просмотра, создания копии - рассчет начальных значений
                 If CurrentViewPanel IsNot Nothing Then
                     currentRow = CurrentViewPanel.FocusedRow
@@ -265,11 +265,11 @@ Namespace Directories
                 End If
             End If
 
-            If Equals(mode, DialogWindowMode.Add) Then
+            If Equals(mode, DialogWindowMode.NewMode) Then
                 AddHandler dialog.WindowValidation, AddressOf AddValidation
                 ' Only Add watches the fee/hold, since that field is read-only in the other modes.
                 AddHandler DC_FeeHold.EditValueChanged, AddressOf DC_FeeHold_EditValueChanged
-            ElseIf Equals(mode, DialogWindowMode.Edit) Then
+            ElseIf Equals(mode, DialogWindowMode.EditMode) Then
                 ' The TS read when the dialog opened is passed to provider.Edit together with the
                 ' key.
                 If currentRow IsNot Nothing Then dialog.Properties.Add("TS", currentRow.TS)
@@ -465,7 +465,7 @@ Namespace Directories
                 ' only while rows are selected.
                 If bWgUseHRSystem = False AndAlso mDirectoryType = "ALLEMPLOYEESEXTENDED" Then
                     If .GetSelectedAny AndAlso AllowDelete Then
-                        .AddContextFunction("ContextFunctions", "GroupDelete", Resources.DeleteSelected, AddressOf DeleteSelectedRows, "groupDelete_16.png", "", True, True)
+                        .AddContextFunction("ContextFunctions", "GroupDelete", Core.Resources.DeleteSelected, AddressOf DeleteSelectedRows, "groupDelete_16.png", "", True, True)
                     End If
                 End If
             End With
@@ -476,7 +476,7 @@ Namespace Directories
             ' OrElse skips the question when nothing is selected, so the prompt appears only for a
             ' non-empty selection. Any answer other than No lets the deletion go ahead.
             If CurrentViewPanel.GetSelectedAny = False OrElse
-               QuataVik.Core.UI.MessageBox.Show(Resources.ConfirmSelectedRowsDelete, Common.CommonConst.ProgramName,
+               QuataVik.Core.UI.MessageBox.Show(Core.Resources.ConfirmSelectedRowsDelete, Common.CommonConst.ProgramName,
                MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) <> MessageBoxResult.No Then
 
                 Dim provider As EmployeeOrdersDataProvider = DataProvider
@@ -573,7 +573,7 @@ Namespace Directories
 
             Friend Function MyShowDialog(UseParamValues As Boolean, IsRefreshMode As Boolean) As Boolean
                 UseParameterValues = UseParamValues
-                Caption = Resources.Resources.WOrdersList
+                Caption = BusinessObjects.Resources.Resources.WOrdersList
                 Name = WOrdersListDataView.Name
                 HelpID = WOrdersListDataView.HelpID
 
@@ -582,8 +582,8 @@ Namespace Directories
                 ' The store-values button is left out when the dialog reopens for a refresh.
                 If Not IsRefreshMode Then AddStoreValuesButton(Group)
 
-                DD_EmplListType = AddDropDownControl(Group, "EmplListType", Resources.Resources.WgEmplListType, mEmplListType, True, False, True, True, -1)
-                DC_EmplListDate = AddDateControl("EmplListDate", Resources.DateWord, True, False, True)
+                DD_EmplListType = AddDropDownControl(Group, "EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, mEmplListType, True, False, True, True, -1)
+                DC_EmplListDate = AddDateControl("EmplListDate", Core.Resources.DateWord, True, False, True)
                 If UseParamValues Then
                     DC_EmplListDate.EditValue = WOrdersListDataView.EmplListDate
                 Else
@@ -596,9 +596,9 @@ Namespace Directories
                 ' The date is set before the list type, so when the handler runs for type "4" with
                 ' restored values it finds that date and keeps it.
                 DD_EmplListType.Code = If(UseParamValues, WOrdersListDataView.EmplListType, "1")
-                AddDropDownControl("EmployeeCode", Resources.Employee, mEmployees, False, False, True, True, -1).Code = If(UseParamValues, WOrdersListDataView.EmployeeCode, String.Empty)
-                AddDropDownControl("Department", Resources.Resources.Department, mDepartments, False, False, True, True, -1).Code = If(UseParamValues, WOrdersListDataView.Department, String.Empty)
-                AddDropDownControl("FeeHoldCode", Resources.Resources.FeeHoldCode, mFeeHolds, False, False, True, True, -1).Code = If(UseParamValues, WOrdersListDataView.FeeHoldCode, String.Empty)
+                AddDropDownControl("EmployeeCode", Core.Resources.Employee, mEmployees, False, False, True, True, -1).Code = If(UseParamValues, WOrdersListDataView.EmployeeCode, String.Empty)
+                AddDropDownControl("Department", BusinessObjects.Resources.Resources.Department, mDepartments, False, False, True, True, -1).Code = If(UseParamValues, WOrdersListDataView.Department, String.Empty)
+                AddDropDownControl("FeeHoldCode", BusinessObjects.Resources.Resources.FeeHoldCode, mFeeHolds, False, False, True, True, -1).Code = If(UseParamValues, WOrdersListDataView.FeeHoldCode, String.Empty)
                 If ShowDialog() Then
                     WOrdersListDataView.EmplListType = CStr(Me("EmplListType"))
                     WOrdersListDataView.EmplListDate = Me.Value("EmplListDate")

@@ -43,35 +43,35 @@ Namespace Directories
             mShowImages = ShowImages
 
             With Columns
-                .Add(NameOf(EmployeesRow.EmployeeCode), Resources.Resources.TabelNum)
-                .Add(NameOf(EmployeesRow.Caption), Resources.FIO)
-                .Add(NameOf(EmployeesRow.DepartmentCode), Resources.Resources.Department)
-                .Add(NameOf(EmployeesRow.Department), Resources.Name)
-                .Add(NameOf(EmployeesRow.Position), Resources.Position)
-                .Add(NameOf(EmployeesRow.DatePositionStart), Resources.Resources.PositionStartDate).Format = "dd/MM/yyyy"
-                .Add(NameOf(EmployeesRow.SocCardNum), Resources.Resources.IDNumber)
-                .Add(NameOf(EmployeesRow.WgContractCaption), Resources.Resources.WagesContractType)
-                .Add(NameOf(EmployeesRow.DateOn), Resources.Resources.EmplDateOn).Format = "dd/MM/yyyy"
-                .Add(NameOf(EmployeesRow.DateOff), Resources.Resources.EmplDateOff).Format = "dd/MM/yyyy"
-                .Add(NameOf(EmployeesRow.Birthday), Resources.DateOfBirth).Format = "dd/MM/yyyy"
-                .Add(NameOf(EmployeesRow.SexCaption), Resources.Sex)
-                .Add(NameOf(EmployeesRow.Phone), Resources.Phone)
-                .Add(NameOf(EmployeesRow.Passport), Resources.Resources.DocumentNum)
-                .Add(NameOf(EmployeesRow.DepositAcc), Resources.Resources.EmplDepositAccount)
-                .Add(NameOf(EmployeesRow.Profession), Resources.Resources.Profession)
-                .Add(NameOf(EmployeesRow.Resident), Resources.Resources.EmplResident)
-                .Add(NameOf(EmployeesRow.IncomeTax), Resources.Resources.EmplIncomeTax)
-                .Add(NameOf(EmployeesRow.EmployeeSocial), Resources.Resources.EmployeeSocialTax)
-                .Add(NameOf(EmployeesRow.EmployerSocial), Resources.Resources.EmployerSocialTax)
-                .Add(NameOf(EmployeesRow.SalaryAcc), Resources.Resources.EmplSalaryFundAccount)
-                .Add(NameOf(EmployeesRow.PartnerCode), Resources.Partner)
-                .Add(NameOf(EmployeesRow.PartnerName), Resources.PartnerName)
-                .Add(NameOf(EmployeesRow.UserName), Resources.UserName)
-                .Add(NameOf(EmployeesRow.ChangeDate), Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
+                .Add(NameOf(EmployeesRow.EmployeeCode), BusinessObjects.Resources.Resources.TabelNum)
+                .Add(NameOf(EmployeesRow.Caption), Core.Resources.FIO)
+                .Add(NameOf(EmployeesRow.DepartmentCode), BusinessObjects.Resources.Resources.Department)
+                .Add(NameOf(EmployeesRow.Department), Core.Resources.Name)
+                .Add(NameOf(EmployeesRow.Position), Core.Resources.Position)
+                .Add(NameOf(EmployeesRow.DatePositionStart), BusinessObjects.Resources.Resources.PositionStartDate).Format = "dd/MM/yyyy"
+                .Add(NameOf(EmployeesRow.SocCardNum), BusinessObjects.Resources.Resources.IDNumber)
+                .Add(NameOf(EmployeesRow.WgContractCaption), BusinessObjects.Resources.Resources.WagesContractType)
+                .Add(NameOf(EmployeesRow.DateOn), BusinessObjects.Resources.Resources.EmplDateOn).Format = "dd/MM/yyyy"
+                .Add(NameOf(EmployeesRow.DateOff), BusinessObjects.Resources.Resources.EmplDateOff).Format = "dd/MM/yyyy"
+                .Add(NameOf(EmployeesRow.Birthday), Core.Resources.DateOfBirth).Format = "dd/MM/yyyy"
+                .Add(NameOf(EmployeesRow.SexCaption), Core.Resources.Sex)
+                .Add(NameOf(EmployeesRow.Phone), Core.Resources.Phone)
+                .Add(NameOf(EmployeesRow.Passport), BusinessObjects.Resources.Resources.DocumentNum)
+                .Add(NameOf(EmployeesRow.DepositAcc), BusinessObjects.Resources.Resources.EmplDepositAccount)
+                .Add(NameOf(EmployeesRow.Profession), BusinessObjects.Resources.Resources.Profession)
+                .Add(NameOf(EmployeesRow.Resident), BusinessObjects.Resources.Resources.EmplResident)
+                .Add(NameOf(EmployeesRow.IncomeTax), BusinessObjects.Resources.Resources.EmplIncomeTax)
+                .Add(NameOf(EmployeesRow.EmployeeSocial), BusinessObjects.Resources.Resources.EmployeeSocialTax)
+                .Add(NameOf(EmployeesRow.EmployerSocial), BusinessObjects.Resources.Resources.EmployerSocialTax)
+                .Add(NameOf(EmployeesRow.SalaryAcc), BusinessObjects.Resources.Resources.EmplSalaryFundAccount)
+                .Add(NameOf(EmployeesRow.PartnerCode), Core.Resources.Partner)
+                .Add(NameOf(EmployeesRow.PartnerName), Core.Resources.PartnerName)
+                .Add(NameOf(EmployeesRow.UserName), Core.Resources.UserName)
+                .Add(NameOf(EmployeesRow.ChangeDate), Core.Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
                 ' The image column and the photo tooltip both depend on ShowImages. ToolTipContent
                 ' returns Nothing when it is off.
                 If ShowImages Then
-                    With .Add(NameOf(EmployeesRow.ImageExists), Resources.Image)
+                    With .Add(NameOf(EmployeesRow.ImageExists), Core.Resources.Image)
                         .Converter = New BooleanToImageExists
                         .Format = "Image"
                     End With
@@ -88,7 +88,7 @@ Namespace Directories
             ' An extended view shows its schema caption. The plain view uses the Employees
             ' resource.
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return Resources.Employees
+                Return Core.Resources.Employees
             Else
                 Return DataProvider.Schema.Caption
             End If
@@ -133,7 +133,7 @@ Namespace Directories
 
                 Return New Controls.ToolTip With {.Content = LayoutItem}
             Else
-                Return New Controls.ToolTip With {.Content = Resources.NoImage}
+                Return New Controls.ToolTip With {.Content = Core.Resources.NoImage}
             End If
         End Function
 
@@ -252,8 +252,8 @@ Namespace Directories
             Dim Employee As Employee = New Employee(Main.BOS, EmplRow.EmployeeID)
             Employee.ValidateDelete(IsContainWorder)
 
-            Dim Msg As String = String.Format(Resources.ConfRecordDel, Employee.EmployeeCode)
-            If IsContainWorder Then Msg = String.Format(Resources.Resources.ExistWorderbyEmpl, Employee.EmployeeCode) & vbNewLine & Msg
+            Dim Msg As String = String.Format(Core.Resources.ConfRecordDel, Employee.EmployeeCode)
+            If IsContainWorder Then Msg = String.Format(BusinessObjects.Resources.Resources.ExistWorderbyEmpl, Employee.EmployeeCode) & vbNewLine & Msg
             ' The default button is No, so pressing Enter keeps the record.
             If QuataVik.Core.UI.MessageBox.Show(Msg, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                 Employee.Delete(False)
@@ -299,7 +299,7 @@ Namespace Directories
             End Sub
 
             Public Overrides Sub Prepare(UseParamValues As Boolean, IsRefreshMode As Boolean)
-                Caption = Resources.Employees
+                Caption = Core.Resources.Employees
                 Name = mDataView.Name
                 HelpId = mDataView.HelpID
             End Sub
@@ -313,18 +313,18 @@ Namespace Directories
                 If IsNothing(.FocusedRow()) Then Return
 
                 If Main.BOS.Params.AllowEditCodeOfDirectories(Main.BOS.UserId) Then
-                    .AddContextFunction("ContextFunctions", "EditOnlyEmplCode", Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyEmplCode, "", "", True, True)
+                    .AddContextFunction("ContextFunctions", "EditOnlyEmplCode", Core.Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyEmplCode, "", "", True, True)
                 End If
 
                 ' Both branches add the same EmployeeOrders item. Only the access right checked
                 ' differs, depending on the HR system parameter.
                 If bWgUseHRSystem Then
                     If Main.BOS.UserAccess(2, 433, True) Then
-                        .AddContextFunction("ContextFunctions", "EmployeeOrders", Resources.Resources.EmplFessHolds, AddressOf myFuncEmployeeOrders, "", "", False, True)
+                        .AddContextFunction("ContextFunctions", "EmployeeOrders", BusinessObjects.Resources.Resources.EmplFessHolds, AddressOf myFuncEmployeeOrders, "", "", False, True)
                     End If
                 Else
                     If Main.BOS.UserAccess(2, 220, True) Then
-                        .AddContextFunction("ContextFunctions", "EmployeeOrders", Resources.Resources.EmplFessHolds, AddressOf myFuncEmployeeOrders, "", "", False, True)
+                        .AddContextFunction("ContextFunctions", "EmployeeOrders", BusinessObjects.Resources.Resources.EmplFessHolds, AddressOf myFuncEmployeeOrders, "", "", False, True)
                     End If
                 End If
 
@@ -333,13 +333,13 @@ Namespace Directories
                 If AllowOperation Then
                     If .GetSelectedAny() Then
                         .AddContextSeparator(NameOf(EditSelected))
-                        .AddContextFunction("ContextFunctions", NameOf(EditSelected), Resources.EditSelected, AddressOf EditSelected, "groupEdit_16.png", "", True, True)
-                        If mDocExtensionDef IsNot Nothing Then .AddContextFunction("EmployeesGroupEdit", NameOf(EmployeeExtensionsGroupEdit), Resources.DocExtensionsGroupEdit, AddressOf EmployeeExtensionsGroupEdit, "groupEdit_16.png", "", True, True)
+                        .AddContextFunction("ContextFunctions", NameOf(EditSelected), Core.Resources.EditSelected, AddressOf EditSelected, "groupEdit_16.png", "", True, True)
+                        If mDocExtensionDef IsNot Nothing Then .AddContextFunction("EmployeesGroupEdit", NameOf(EmployeeExtensionsGroupEdit), Core.Resources.DocExtensionsGroupEdit, AddressOf EmployeeExtensionsGroupEdit, "groupEdit_16.png", "", True, True)
                     End If
                 End If
 
                 If Main.BOS.UserAccess(1, 311, True) Then
-                    .AddContextFunction("ContextFunctions", "Documents", Resources.Documents, AddressOf myFuncShowEmployeeDocuments, "journal_16.png", "", False, True)
+                    .AddContextFunction("ContextFunctions", "Documents", Core.Resources.Documents, AddressOf myFuncShowEmployeeDocuments, "journal_16.png", "", False, True)
                 End If
 
             End With
@@ -361,12 +361,12 @@ Namespace Directories
             Dim focusedRow As EmployeesRow = CType(Main.CurrentViewPanel.FocusedRow(), EmployeesRow)
             If IsNothing(focusedRow) Then Return
 
-            Dim Dialog As New DialogWindow(Nothing) With {.Caption = Resources.EditCodeOfDirectories & " - " & Resources.Employee}
-            Dim CmbOldCode As DropDownSearchEdit = Dialog.AddDropDownControl("OldEmplCode", Resources.OldCode, New EmployeesDataView(True, "", True), True, False, False, True, -1)
+            Dim Dialog As New DialogWindow(Nothing) With {.Caption = Core.Resources.EditCodeOfDirectories & " - " & Core.Resources.Employee}
+            Dim CmbOldCode As DropDownSearchEdit = Dialog.AddDropDownControl("OldEmplCode", Core.Resources.OldCode, New EmployeesDataView(True, "", True), True, False, False, True, -1)
             ' The old code is shown for reference only. It is the key the validation handler uses
             ' to reload the employee.
             With CmbOldCode : .IsReadOnly = True : End With
-            Dim edtNewEmplCode As TextEditExt = Dialog.AddStringControl("NewEmplCode", Resources.NewCode, 12, True, False)
+            Dim edtNewEmplCode As TextEditExt = Dialog.AddStringControl("NewEmplCode", Core.Resources.NewCode, 12, True, False)
 
             Dialog.Value("OldEmplCode") = focusedRow.EmployeeCode
             Dialog.SetFocusOnActivation = edtNewEmplCode
@@ -386,7 +386,7 @@ Namespace Directories
                 Dim EmplDoc As Employee = New Employee(Main.BOS, CType(dialog.Value("OldEmplCode"), String))
                 ' Both codes are trimmed before comparing, so a new code that differs only by
                 ' surrounding spaces is rejected as unchanged.
-                If Code = EmplDoc.EmployeeCode.Trim Then Throw New ASException(Resources.NewCodeEqualToOldCode)
+                If Code = EmplDoc.EmployeeCode.Trim Then Throw New ASException(Core.Resources.NewCodeEqualToOldCode)
                 Main.BOS.BeginTrans()
                 EmplDoc.EditOnlyEmplCode(Code)
                 Main.BOS.CommitTrans()
@@ -418,10 +418,10 @@ Namespace Directories
             ' Only the selected rows are edited here. The focused row is not used as a fallback,
             ' unlike EmployeeExtensionsGroupEdit.
             Dim employesList As List(Of EmployeesRow) = Main.CurrentViewPanel.GetSelectedRows(Of EmployeesRow)
-            Dim errorRepViewer As EnumerateErrorsReportViewer = New EnumerateErrorsReportViewer(Resources.ASerrWindow, "GroupEditEmployees")
+            Dim errorRepViewer As EnumerateErrorsReportViewer = New EnumerateErrorsReportViewer(Core.Resources.ASerrWindow, "GroupEditEmployees")
 
             Dim dialog As DialogWindow = New DialogWindow(Nothing) With {
-                        .Caption = Resources.EditSelected,
+                        .Caption = Core.Resources.EditSelected,
                         .Name = "EditSelectedEmployees"}
 
             Dim controlsNames As List(Of String) = AddControlsInEditSelectedDialog(dialog)
@@ -455,8 +455,8 @@ Namespace Directories
             Dim names As List(Of String) = New List(Of String)
             names.AddRange(New String() {"EmployeeSocial", "EmployerSocial"})
 
-            AddChangeDemandBooleanControl(dialog, names(0), Resources.Resources.EmployeeSocialTax, False, Nothing)
-            AddChangeDemandBooleanControl(dialog, names(1), Resources.Resources.EmployerSocialTax, False, Nothing)
+            AddChangeDemandBooleanControl(dialog, names(0), BusinessObjects.Resources.Resources.EmployeeSocialTax, False, Nothing)
+            AddChangeDemandBooleanControl(dialog, names(1), BusinessObjects.Resources.Resources.EmployerSocialTax, False, Nothing)
             Return names
         End Function
 
@@ -467,7 +467,7 @@ Namespace Directories
                 Main.BOS.BeginTrans()
                 ' IsGroupEdited and the comment mark this store in the document log as a group
                 ' edit.
-                employee.Store(New StoreRequest() With {.IsGroupEdited = True, .DocLogComment = Resources.EditSelected})
+                employee.Store(New StoreRequest() With {.IsGroupEdited = True, .DocLogComment = Core.Resources.EditSelected})
                 Main.BOS.CommitTrans()
             Catch ex As Exception
                 ' Rollback is conditional because ApplyValuesFromEditSelectedDialog can throw
@@ -495,7 +495,7 @@ Namespace Directories
         Private Sub EmployeeExtensionsGroupEdit()
             If mDocExtensionDef Is Nothing Then Return
             Dim employesList As List(Of EmployeesRow) = New List(Of EmployeesRow)
-            Dim errorRepViewer As EnumerateErrorsReportViewer = New EnumerateErrorsReportViewer(Resources.ASerrWindow, "EmployeeExtensionsGroupEdit")
+            Dim errorRepViewer As EnumerateErrorsReportViewer = New EnumerateErrorsReportViewer(Core.Resources.ASerrWindow, "EmployeeExtensionsGroupEdit")
             Dim dialog As DialogWindow = New DialogWindow(Nothing)
             AddHandler dialog.WindowValidation, AddressOf GroupEditExtDialogValidation
 
@@ -504,12 +504,12 @@ Namespace Directories
                 If .GetSelectedAny Then employesList = .GetSelectedRows(Of EmployeesRow)() Else employesList.Add(CType(.FocusedRow, EmployeesRow))
             End With
 
-            dialog.Caption = Resources.EditSelected
+            dialog.Caption = Core.Resources.EditSelected
             dialog.Name = "EmployeeExtensionsGroupEdit"
             ' A fresh list is built for each call. GroupEditExtDialogValidation and
             ' EditOneEmployeeExt both read this field, so it must match the dialog being shown.
             mExtensionDataItems = New List(Of DataItem)
-            ConstructExtensionUIDialog(mDocExtensionDef, mExtensionDataItems, dialog, Resources.Employees)
+            ConstructExtensionUIDialog(mDocExtensionDef, mExtensionDataItems, dialog, Core.Resources.Employees)
 
             If dialog.ShowDialog Then
                 Mouse.OverrideCursor = Cursors.Wait
@@ -535,7 +535,7 @@ Namespace Directories
                 Main.BOS.BeginTrans()
                 ' This store sets only the log comment. IsGroupEdited is left unset, unlike
                 ' EditOneEmployee.
-                employeeDoc.Store(New StoreRequest() With {.DocLogComment = Resources.DocExtensionsGroupEdit})
+                employeeDoc.Store(New StoreRequest() With {.DocLogComment = Core.Resources.DocExtensionsGroupEdit})
                 Main.BOS.CommitTrans()
             Catch ex As Exception
                 ' Rollback is conditional because applying extension values can fail before a

@@ -108,22 +108,22 @@ Namespace Directories
 
         ''' <summary>Добавить еще одно Подразделение</summary>
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
 
         ''' <summary>Добавить копию Подразделение</summary>
         Public Overrides Sub CreateCopy()
-            ShowEditDialog(DialogWindowMode.Add, True)
+            ShowEditDialog(DialogWindowMode.NewMode, True)
         End Sub
 
         ''' <summary>Редактировать выбранное Подразделение</summary>
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
 
         ''' <summary>Посмотреть выбранное Подразделение</summary>
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
 
         Public Overrides Sub Delete()
@@ -159,16 +159,16 @@ Namespace Directories
             Dim uiCode As TextEditExt = dw.AddStringControl("Code", CoreRes.Code, 3, True, False)
             ' The code is the row's key for Edit and Update. It is locked here, and a code is
             ' changed only through the separate EditCodeOfDirectories context function.
-            uiCode.IsReadOnly = ((mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View))
+            uiCode.IsReadOnly = ((mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode))
             AddHandler uiCode.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
             Dim uiCaption As TextEditExt = dw.AddStringControl("Caption", CoreRes.Name, 50, True, False)
-            uiCaption.IsReadOnly = (mode = DialogWindowMode.View)
-            dw.AddDropDownControl("EmplCode", AccRes.FAPersonInCharge, New EmployeesDataView(True, "", True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.View)
-            dw.AddDropDownControl("ExpAcc", AccRes.ExpAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.NotIdentified), "", "", False, True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.View)
+            uiCaption.IsReadOnly = (mode = DialogWindowMode.ViewMode)
+            dw.AddDropDownControl("EmplCode", AccRes.FAPersonInCharge, New EmployeesDataView(True, "", True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+            dw.AddDropDownControl("ExpAcc", AccRes.ExpAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.NotIdentified), "", "", False, True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
             ' A copy takes every field from the focused row except Code. The dialog stays in Add
             ' mode, so the copy is saved as a new row under a newly entered code.
-            If (mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View) OrElse forCreateCopy Then
+            If (mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode) OrElse forCreateCopy Then
                 If CurrentViewPanel IsNot Nothing Then
                     dr = CurrentViewPanel.FocusedRow()
                 End If
@@ -182,9 +182,9 @@ Namespace Directories
                     dw.Value("ExpAcc") = dr.ExpAcc
                 End If
             End If
-            If mode = DialogWindowMode.Add Then
+            If mode = DialogWindowMode.NewMode Then
                 AddHandler dw.WindowValidation, AddressOf AddValidation
-            ElseIf mode = DialogWindowMode.Edit Then
+            ElseIf mode = DialogWindowMode.EditMode Then
                 If dr IsNot Nothing Then
                     dw.Properties.Add("TS", dr.TS)
                 End If

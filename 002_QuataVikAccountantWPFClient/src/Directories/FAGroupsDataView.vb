@@ -18,14 +18,14 @@ Public Class FAGroupsDataView
     Public Sub New()
         DataProvider = BOS.Data.GetFAGroupsDataProvider()
         With Columns
-            .Add("Code", Resources.Code)
-            .Add("Caption", Resources.Name)
-            .Add("DepPercent", Resources.FADepPercent)
+            .Add("Code", Core.Resources.Code)
+            .Add("Caption", Core.Resources.Name)
+            .Add("DepPercent", BusinessObjects.Resources.Resources.FADepPercent)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.FAGroups
+        Return BusinessObjects.Resources.Resources.FAGroups
     End Function
 
     Public Overrides ReadOnly Property Name() As String
@@ -89,20 +89,20 @@ Public Class FAGroupsDataView
     End Property
 
     Public Overrides Sub Add()
-        ShowEditDialog(DialogWindowMode.Add)
+        ShowEditDialog(DialogWindowMode.NewMode)
     End Sub
 
     Public Overrides Sub CreateCopy()
-        ShowEditDialog(DialogWindowMode.Add, True)
+        ShowEditDialog(DialogWindowMode.NewMode, True)
     End Sub
 
 
     Public Overrides Sub Edit()
-        ShowEditDialog(DialogWindowMode.Edit)
+        ShowEditDialog(DialogWindowMode.EditMode)
     End Sub
 
     Public Overrides Sub View()
-        ShowEditDialog(DialogWindowMode.View)
+        ShowEditDialog(DialogWindowMode.ViewMode)
     End Sub
 
     Public Overrides Sub Delete()
@@ -114,7 +114,7 @@ Public Class FAGroupsDataView
             ' deleted is rejected without asking the user first.
             fAGroupsDataProvider.ValidateDelete(row.Code)
 
-            If MessageBox.Show(string.Format(Resources.ConfRecordDel, row.Code), Common.CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
+            If MessageBox.Show(string.Format(Core.Resources.ConfRecordDel, row.Code), Common.CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                 BOS.BeginTrans()
                 ' The TS read with the focused row is passed along with the code.
                 fAGroupsDataProvider.Delete(row.Code, row.TS)
@@ -133,24 +133,24 @@ Public Class FAGroupsDataView
     Private Sub ShowEditDialog(ByVal mode As DialogWindowMode, Optional ByVal forCreateCopy As Boolean = False)
         Dim row As FAGroupsRow = Nothing
         Dim dlgWindow As New DialogWindow(Nothing)
-        dlgWindow.Caption = Resources.FAGroup
+        dlgWindow.Caption = BusinessObjects.Resources.Resources.FAGroup
         dlgWindow.Mode = mode
         dlgWindow.HelpId = HelpID
 
         ' The maximum length of 2 matches ValueMemberLength, which this list reports when used as
         ' a drop-down.
-        Dim codeTextBox As TextEditExt = dlgWindow.AddStringControl("Code", Resources.Code, 2, True, False)
+        Dim codeTextBox As TextEditExt = dlgWindow.AddStringControl("Code", Core.Resources.Code, 2, True, False)
         ' Code is the key, so it can only be typed when adding.
-        codeTextBox.IsReadOnly = mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View
+        codeTextBox.IsReadOnly = mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode
         AddHandler codeTextBox.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
 
-        Dim nameTextBox As TextEditExt = dlgWindow.AddStringControl("Caption", Resources.Name, 50, True, False)
-        nameTextBox.IsReadOnly = mode = DialogWindowMode.View
+        Dim nameTextBox As TextEditExt = dlgWindow.AddStringControl("Caption", Core.Resources.Name, 50, True, False)
+        nameTextBox.IsReadOnly = mode = DialogWindowMode.ViewMode
 
-        Dim depPercentTextBox As PopupCalcEditExt = dlgWindow.AddNumericControl("DepPercent", Resources.FADepPercent, 6, 2, False, False, True, False)
-        depPercentTextBox.IsReadOnly = mode = DialogWindowMode.View
+        Dim depPercentTextBox As PopupCalcEditExt = dlgWindow.AddNumericControl("DepPercent", BusinessObjects.Resources.Resources.FADepPercent, 6, 2, False, False, True, False)
+        depPercentTextBox.IsReadOnly = mode = DialogWindowMode.ViewMode
 
-        If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+        If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
             If Not Main.CurrentViewPanel Is Nothing Then
                 row = Main.CurrentViewPanel.FocusedRow
             End If
@@ -162,9 +162,9 @@ Public Class FAGroupsDataView
             dlgWindow.Value("DepPercent") = If(row Is Nothing, 0, row.DepPercent)
         End If
 
-        If mode = DialogWindowMode.Add Then
+        If mode = DialogWindowMode.NewMode Then
             AddHandler dlgWindow.WindowValidation, AddressOf AddValidation
-        ElseIf mode = DialogWindowMode.Edit Then
+        ElseIf mode = DialogWindowMode.EditMode Then
             If Not row Is Nothing Then
                 dlgWindow.Properties.Add("TS", row.TS)
             End If

@@ -17,15 +17,15 @@ Namespace Directories
         Public Sub New()
             DataProvider = BOS.Data.GetFAInitValuesDataProvider()
             With Columns
-                .Add("Code", Resources.Code)
+                .Add("Code", Core.Resources.Code)
                 ' Year is displayed with four digits and no decimals.
-                .Add("Year", Resources.Year).Format = DecimalExtension.GetNumberFormat(4, 0)
-                .Add("InitValue", Resources.FAInitValueForYear)
+                .Add("Year", Core.Resources.Year).Format = DecimalExtension.GetNumberFormat(4, 0)
+                .Add("InitValue", BusinessObjects.Resources.Resources.FAInitValueForYear)
             End With
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.FAInitSumms
+            Return BusinessObjects.Resources.Resources.FAInitSumms
         End Function
 
         Public Overrides ReadOnly Property Name() As String
@@ -88,20 +88,20 @@ Namespace Directories
         End Property
 
         Public Overrides Sub CreateCopy()
-            ShowEditDialog(DialogWindowMode.Add, True)
+            ShowEditDialog(DialogWindowMode.NewMode, True)
         End Sub
 
 
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
 
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
 
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
 
         Public Overrides Sub Delete()
@@ -112,7 +112,7 @@ Namespace Directories
                 If Not row Is Nothing Then
                     Dim fAInitValuesDataProvider As FAInitValuesDataProvider = DataProvider
                     With row
-                        If MessageBox.Show(string.Format(Resources.ConfRecordDel, .Code), Common.CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
+                        If MessageBox.Show(string.Format(Core.Resources.ConfRecordDel, .Code), Common.CommonConst.ProgramName(), System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                             BOS.BeginTrans()
                             ' The TS read with the row is passed together with both key parts.
                             fAInitValuesDataProvider.Delete(.Code, .Year, .TS)
@@ -160,24 +160,24 @@ Namespace Directories
         Private Sub ShowEditDialog(ByVal mode As DialogWindowMode, Optional ByVal forCreateCopy As Boolean = False)
             Dim row As FAInitValuesRow = Nothing
             Dim dlgWindow As New DialogWindow(Nothing)
-            dlgWindow.Caption = Resources.FAInitSumms
+            dlgWindow.Caption = BusinessObjects.Resources.Resources.FAInitSumms
             dlgWindow.Mode = mode
             dlgWindow.HelpId = HelpID
 
             ' Group codes are picked from FAGroupsDataView, which supplies Code as the value and
             ' Caption as the comment.
-            Dim faGroup As TextEditExt = dlgWindow.AddDropDownControl("Code", Resources.Code, New FAGroupsDataView, True, False, False, True, -1)
+            Dim faGroup As TextEditExt = dlgWindow.AddDropDownControl("Code", Core.Resources.Code, New FAGroupsDataView, True, False, False, True, -1)
             ' Both Code and Year form the key, so both are editable only when adding.
-            faGroup.IsReadOnly = mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View
+            faGroup.IsReadOnly = mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode
 
-            Dim yearTextBox As PopupCalcEditExt = dlgWindow.AddNumericControl("Year", Resources.Year, 4, 0, True, False, False, False)
-            yearTextBox.IsReadOnly = mode = DialogWindowMode.View OrElse mode = DialogWindowMode.Edit
+            Dim yearTextBox As PopupCalcEditExt = dlgWindow.AddNumericControl("Year", Core.Resources.Year, 4, 0, True, False, False, False)
+            yearTextBox.IsReadOnly = mode = DialogWindowMode.ViewMode OrElse mode = DialogWindowMode.EditMode
 
 
-            Dim initValueTextBox As PopupCalcEditExt = dlgWindow.AddNumericControl("InitValue", Resources.FAInitValueForYear, 16, 2, False, False, True, False)
-            initValueTextBox.IsReadOnly = mode = DialogWindowMode.View
+            Dim initValueTextBox As PopupCalcEditExt = dlgWindow.AddNumericControl("InitValue", BusinessObjects.Resources.Resources.FAInitValueForYear, 16, 2, False, False, True, False)
+            initValueTextBox.IsReadOnly = mode = DialogWindowMode.ViewMode
 
-            If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+            If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                 If Not Main.CurrentViewPanel Is Nothing Then
                     row = Main.CurrentViewPanel.FocusedRow
                 End If
@@ -195,9 +195,9 @@ Namespace Directories
                 End If
             End If
 
-            If mode = DialogWindowMode.Add Then
+            If mode = DialogWindowMode.NewMode Then
                 AddHandler dlgWindow.WindowValidation, AddressOf AddValidation
-            ElseIf mode = DialogWindowMode.Edit Then
+            ElseIf mode = DialogWindowMode.EditMode Then
                 If Not row Is Nothing Then
                     dlgWindow.Properties.Add("TS", row.TS)
                 End If

@@ -25,15 +25,15 @@ Namespace Directories
                 End If
                 .Add("Caption", Core.Resources.Name)
                 .Add("Parent", Core.Resources.Parent)
-                .Add("BalAcc", Resources.Resources.FAFirstCostAcc)
-                .Add("DepAcc", Resources.Resources.FAAmortAcc)
-                .Add("UsLife", Resources.Resources.FADeadline)
-                .Add("FAGroup", Resources.Resources.FAGroup)
+                .Add("BalAcc", BusinessObjects.Resources.Resources.FAFirstCostAcc)
+                .Add("DepAcc", BusinessObjects.Resources.Resources.FAAmortAcc)
+                .Add("UsLife", BusinessObjects.Resources.Resources.FADeadline)
+                .Add("FAGroup", BusinessObjects.Resources.Resources.FAGroup)
             End With
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.Resources.FATypes
+            Return BusinessObjects.Resources.Resources.FATypes
         End Function
 
         Public Overrides ReadOnly Property Name As String
@@ -95,19 +95,19 @@ Namespace Directories
         End Property
 
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
 
         Public Overrides Sub CreateCopy()
-            ShowEditDialog(DialogWindowMode.Add, True)
+            ShowEditDialog(DialogWindowMode.NewMode, True)
         End Sub
 
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
 
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
 
         Public Overrides Sub Delete()
@@ -149,25 +149,25 @@ Namespace Directories
 
             Dim dialog As New DialogWindow(Nothing)
             With dialog
-                .Caption = Resources.Resources.FAType
+                .Caption = BusinessObjects.Resources.Resources.FAType
                 .Mode = mode
                 .HelpId = HelpID
                 ' Code is limited to 3 characters and is read-only in Edit and View. It is the key
                 ' that Edit and Delete pass to the provider.
                 Dim code = .AddStringControl("Code", Core.Resources.Code, 3, True, False)
-                code.IsReadOnly = (mode = DialogWindowMode.Edit Or mode = DialogWindowMode.View)
+                code.IsReadOnly = (mode = DialogWindowMode.EditMode Or mode = DialogWindowMode.ViewMode)
                 AddHandler code.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
                 Dim captionEdit = .AddStringControl("Caption", Core.Resources.Name, 50, True, False)
-                captionEdit.IsReadOnly = (mode = DialogWindowMode.View)
-                .AddDropDownControl("BalAcc", Resources.Resources.FAFirstCostAcc, dvBalAcc, False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.View)
-                .AddDropDownControl("DepAcc", Resources.Resources.FAAmortAcc, dvBalAcc, False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.View)
-                .AddNumericControl("UsLife", Resources.Resources.FADeadline, 4, 0, False, False, True, False).IsReadOnly = (mode = DialogWindowMode.View)
-                .AddDropDownControl("FAGroup", Resources.Resources.FAGroup, New FAGroupsDataView, False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.View)
-                .AddDropDownControl("Parent", Core.Resources.Parent, New FATypesListDataView("", True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.View)
+                captionEdit.IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                .AddDropDownControl("BalAcc", BusinessObjects.Resources.Resources.FAFirstCostAcc, dvBalAcc, False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                .AddDropDownControl("DepAcc", BusinessObjects.Resources.Resources.FAAmortAcc, dvBalAcc, False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                .AddNumericControl("UsLife", BusinessObjects.Resources.Resources.FADeadline, 4, 0, False, False, True, False).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                .AddDropDownControl("FAGroup", BusinessObjects.Resources.Resources.FAGroup, New FAGroupsDataView, False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                .AddDropDownControl("Parent", Core.Resources.Parent, New FATypesListDataView("", True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
                 ' Edit, View and Copy start from the focused row. A copy leaves Code empty so that
                 ' a new code must be entered.
-                If (mode = DialogWindowMode.Edit Or mode = DialogWindowMode.View) Or forCreateCopy Then
+                If (mode = DialogWindowMode.EditMode Or mode = DialogWindowMode.ViewMode) Or forCreateCopy Then
                     If CurrentViewPanel IsNot Nothing Then
                         row = CType(CurrentViewPanel.FocusedRow(), FATypesRow)
                     End If
@@ -202,9 +202,9 @@ Namespace Directories
                     End If
                 End If
 
-                If mode = DialogWindowMode.Add Then
+                If mode = DialogWindowMode.NewMode Then
                     AddHandler .WindowValidation, AddressOf AddValidation
-                ElseIf mode = DialogWindowMode.Edit Then
+                ElseIf mode = DialogWindowMode.EditMode Then
                     ' The TS and old parent kept here are read back by EditValidation when the
                     ' record is saved.
                     If row IsNot Nothing Then

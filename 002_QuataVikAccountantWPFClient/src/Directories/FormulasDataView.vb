@@ -17,12 +17,12 @@ Public Class FormulasDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetFormulasDataProvider
         With Columns
-            .Add("Code", Resources.Code)
-            .Add("Caption", Resources.Name)
+            .Add("Code", Core.Resources.Code)
+            .Add("Caption", Core.Resources.Name)
         End With
     End Sub
     Public Overrides Function Caption() As String
-        Return Resources.Formulas
+        Return Core.Resources.Formulas
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -86,16 +86,16 @@ Public Class FormulasDataView
         End With
     End Sub
     Public Overrides Sub Add()
-        ShowEditDialog(DialogWindowMode.Add)
+        ShowEditDialog(DialogWindowMode.NewMode)
     End Sub
     Public Overrides Sub CreateCopy()
-        ShowEditDialog(DialogWindowMode.Add, True)
+        ShowEditDialog(DialogWindowMode.NewMode, True)
     End Sub
     Public Overrides Sub Edit()
-        ShowEditDialog(DialogWindowMode.Edit)
+        ShowEditDialog(DialogWindowMode.EditMode)
     End Sub
     Public Overrides Sub View()
-        ShowEditDialog(DialogWindowMode.View)
+        ShowEditDialog(DialogWindowMode.ViewMode)
     End Sub
     Protected Overrides Sub InitContextFunctions()
         ' Calculate and view functions are offered only while a row has focus.
@@ -138,7 +138,7 @@ Public Class FormulasDataView
             With CType(DataProvider, FormulasDataProvider)
                 ' Delete validation runs before the user is asked to confirm.
                 .ValidateDelete(rw.Code)
-                If MessageBox.Show(String.Format(Resources.ConfRecordDel, rw.Code), CommonConst.ProgramName,
+                If MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, rw.Code), CommonConst.ProgramName,
                             System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                     BOS.BeginTrans()
                     ' The row's TS goes with the code, so the delete is tied to the version shown
@@ -156,20 +156,20 @@ Public Class FormulasDataView
         Dim dialog As New DialogWindow
         Dim code As TextEditExt
         With dialog
-            .Caption = Resources.Formula
+            .Caption = Core.Resources.Formula
             .Mode = mode
             .HelpId = Me.HelpID
 
-            code = .AddStringControl("Code", Resources.Code, 20)
+            code = .AddStringControl("Code", Core.Resources.Code, 20)
             ' Code is the key passed to Edit and Delete, so it can only be typed in Add mode,
             ' which includes copies.
-            code.IsReadOnly = (mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View)
-            Dim excludeNames As TextEditExt = .AddStringControl("Caption", Resources.Name, 50)
-            excludeNames.IsReadOnly = (mode = DialogWindowMode.View)
-            Dim exel As TextEditExt = .AddStringControl("Expression", Resources.Formula, 0, , False)
-            exel.IsReadOnly = (mode = DialogWindowMode.View)
+            code.IsReadOnly = (mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode)
+            Dim excludeNames As TextEditExt = .AddStringControl("Caption", Core.Resources.Name, 50)
+            excludeNames.IsReadOnly = (mode = DialogWindowMode.ViewMode)
+            Dim exel As TextEditExt = .AddStringControl("Expression", Core.Resources.Formula, 0, , False)
+            exel.IsReadOnly = (mode = DialogWindowMode.ViewMode)
             CType(exel, DevExpress.Xpf.Editors.TextEditBase).TextWrapping = System.Windows.TextWrapping.Wrap
-            If (mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View) OrElse forCreateCopy Then
+            If (mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode) OrElse forCreateCopy Then
                 If CurrentViewPanel IsNot Nothing Then rw = CType(CurrentViewPanel.FocusedRow, FormulasRow)
                 If rw IsNot Nothing Then
                     ' A copy takes the caption and expression but leaves Code blank, so the copy
@@ -181,9 +181,9 @@ Public Class FormulasDataView
                 End If
             End If
 
-            If mode = DialogWindowMode.Add Then
+            If mode = DialogWindowMode.NewMode Then
                 AddHandler .WindowValidation, AddressOf AddValidation
-            ElseIf mode = DialogWindowMode.Edit Then
+            ElseIf mode = DialogWindowMode.EditMode Then
                 ' The TS read from the focused row when the dialog opened is passed to Edit, so
                 ' the save is tied to that version of the row.
                 If rw IsNot Nothing Then .Properties.Add("TS", rw.TS)
@@ -297,8 +297,8 @@ Public Class FormulasDataView
             ' matched by code; a single code is fetched on its own through GetUpdatedRows.
             IsSelectedRow = mFormulasCodeList.Count > 1
             mDtpFormulas = Main.BOS.Data.GetFormulasDataProvider
-            AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin)
-            AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd)
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin)
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd)
             FormulasCount = RowCount
             ' The chart can be turned on only when at most 10 rows are selected. With no selection
             ' the count is 0, so the focused-row case always allows it.
@@ -346,7 +346,7 @@ Public Class FormulasDataView
             If IsRefreshMode = False Then
                 d.AddStoreValuesButton(lgParameters)
             End If
-            Dim dtDateBegin As DateEditControl = d.AddDateControl(lgParameters, "DateBegin", Resources.DatePeriod, False)
+            Dim dtDateBegin As DateEditControl = d.AddDateControl(lgParameters, "DateBegin", Core.Resources.DatePeriod, False)
             dtDateBegin.EditValue = If(UseParamValues, DateBegin, Settings.HostingEnvironment.DateBegin)
             Dim dtDateEnd As DateEditControl = d.AddDateControl(lgParameters, "DateEnd", "", False)
             dtDateEnd.EditValue = If(UseParamValues, DateEnd, Settings.HostingEnvironment.DateEnd)
@@ -449,17 +449,17 @@ Public Class FormulasDataView
             Const colPCode As Short = 120
             Const colPName As Short = 340
             Const colPValue As Short = 340
-            Dim acol As New AsRepColumn(Resources.Code, colPCode)
+            Dim acol As New AsRepColumn(Core.Resources.Code, colPCode)
             acol.ValuesStyle = AsRepColStyle.Text
-            Dim acol1 As New AsRepColumn(Resources.Name, colPName)
+            Dim acol1 As New AsRepColumn(Core.Resources.Name, colPName)
             acol1.ValuesStyle = AsRepColStyle.Text
             Dim acol2 As AsRepColumn
             If mCalculationMode Then
-                acol2 = New AsRepColumn(Resources.Value, colPValue)
+                acol2 = New AsRepColumn(Core.Resources.Value, colPValue)
                 acol2.ValuesStyle = AsRepColStyle.Number
             Else
                 ' The formula text column is 100 wider than the value column: 440.
-                acol2 = New AsRepColumn(Resources.Formula, colPValue + 100)
+                acol2 = New AsRepColumn(Core.Resources.Formula, colPValue + 100)
                 acol2.ValuesStyle = AsRepColStyle.Text
             End If
             coll.Add(acol)
@@ -477,7 +477,7 @@ Public Class FormulasDataView
                 If mCalculationMode Then
                     .AddString(BOResources.FormulasCalculation & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY, AsRepRowStyle.Group)
                 Else
-                    .AddString(Resources.Formulas, AsRepRowStyle.Group)
+                    .AddString(Core.Resources.Formulas, AsRepRowStyle.Group)
                 End If
 
                 .AddTableDefinition("Table", coll)
@@ -653,11 +653,11 @@ Public Class FormulasDataView
                         .Type = ChartKind
                         .ShowAxisXLabels = CalcPeriod <> DiagramPeriodKind.ByPeriod
                         If CalcPeriod = DiagramPeriodKind.ByPeriod Then
-                            .AxisXTitle = Resources.Formulas
+                            .AxisXTitle = Core.Resources.Formulas
                         Else
-                            .AxisXTitle = Resources.DateWord
+                            .AxisXTitle = Core.Resources.DateWord
                         End If
-                        .AxisYTitle = Resources.Summa
+                        .AxisYTitle = Core.Resources.Summa
                         ch.DataSource = lstFormulas
                         ' Pie and doughnut use the caption as the argument. A period split puts
                         ' periods on the X axis with one series per formula. A whole-period chart

@@ -123,22 +123,22 @@ Namespace Directories
         End Property
 
         Public Overrides Sub Add()
-            Dim ced As New ComplectsEditDialog(DialogWindowMode.Add, Me)
+            Dim ced As New ComplectsEditDialog(DialogWindowMode.NewMode, Me)
             ced.Invoke()
         End Sub
 
         Public Overrides Sub CreateCopy()
-            Dim ced As New ComplectsEditDialog(DialogWindowMode.Add, Me)
+            Dim ced As New ComplectsEditDialog(DialogWindowMode.NewMode, Me)
             ced.Invoke(True)
         End Sub
 
         Public Overrides Sub Edit()
-            Dim ced As New ComplectsEditDialog(DialogWindowMode.Edit, Me)
+            Dim ced As New ComplectsEditDialog(DialogWindowMode.EditMode, Me)
             ced.Invoke()
         End Sub
 
         Public Overrides Sub View()
-            Dim ced As New ComplectsEditDialog(DialogWindowMode.View, Me)
+            Dim ced As New ComplectsEditDialog(DialogWindowMode.ViewMode, Me)
             ced.Invoke()
         End Sub
 
@@ -219,27 +219,27 @@ Namespace Directories
                     ' The kit is read-only in Edit because provider.Edit receives the old type and
                     ' old source but only one kit ID. The kit of the edited row therefore cannot
                     ' change.
-                    DD_MTDest.IsReadOnly = MyClass.Mode = DialogWindowMode.Edit OrElse MyClass.Mode = DialogWindowMode.View
+                    DD_MTDest.IsReadOnly = MyClass.Mode = DialogWindowMode.EditMode OrElse MyClass.Mode = DialogWindowMode.ViewMode
                 End If
                 DD_Type = AddDropDownControl("Type", QuataVik.Core.Resources.TypeWord, New DirectoriesInner.ComplectPartTypesDataView(False), True, False, False, True, -1)
-                DD_Type.IsReadOnly = MyClass.Mode = DialogWindowMode.View
+                DD_Type.IsReadOnly = MyClass.Mode = DialogWindowMode.ViewMode
 
                 DD_MTSource = AddDropDownControl("MTSource", QuataVik.Core.Resources.Code, mdv, True, False, False, True, 12)
-                DD_MTSource.IsReadOnly = MyClass.Mode = DialogWindowMode.View
+                DD_MTSource.IsReadOnly = MyClass.Mode = DialogWindowMode.ViewMode
 
 
                 CE_QTY = AddNumericControl("QTY", QuataVik.Core.Resources.Quantity, 15, 3, True, False, True, False)
-                CE_QTY.IsReadOnly = MyClass.Mode = DialogWindowMode.View
+                CE_QTY.IsReadOnly = MyClass.Mode = DialogWindowMode.ViewMode
 
                 CE_ComplectQTY = AddNumericControl("ComplectQTY", QuataVik.Core.Resources.ComplectQty, 15, 3, True, False, True, False)
-                CE_ComplectQTY.IsReadOnly = MyClass.Mode = DialogWindowMode.View
+                CE_ComplectQTY.IsReadOnly = MyClass.Mode = DialogWindowMode.ViewMode
                 ' A new entry starts with a kit quantity of 1.
                 CE_ComplectQTY.EditValue = Decimal.One
 
                 CE_SummPart = AddNumericControl("SummPart", Accountant.BusinessObjects.Resources.Resources.SummaPart, 15, 3, False, False, True, False)
-                CE_SummPart.IsReadOnly = MyClass.Mode = DialogWindowMode.View
+                CE_SummPart.IsReadOnly = MyClass.Mode = DialogWindowMode.ViewMode
 
-                If MyClass.Mode = DialogWindowMode.Edit OrElse MyClass.Mode = DialogWindowMode.View OrElse forCreateCopy Then
+                If MyClass.Mode = DialogWindowMode.EditMode OrElse MyClass.Mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     DD_Type.Code = If(mtcpr Is Nothing, "", mtcpr.Type)
                     DD_MTSource.Code = If(mtcpr Is Nothing, "", mtcpr.MTSource)
                     If MyClass.bShowMTDestColumn Then
@@ -253,7 +253,7 @@ Namespace Directories
                     CE_QTY.EditValue = If(mtcpr Is Nothing, Decimal.Zero, mtcpr.QTY)
                     CE_ComplectQTY.EditValue = If(mtcpr Is Nothing, Decimal.Zero, mtcpr.ComplectQTY)
                     CE_SummPart.EditValue = If(mtcpr Is Nothing, Decimal.Zero, mtcpr.SummPart)
-                    If MyClass.Mode = DialogWindowMode.Edit Then
+                    If MyClass.Mode = DialogWindowMode.EditMode Then
                         ' The original type and source are kept because they are part of the row
                         ' key. If the user changes them, EditValidation still needs these to find
                         ' the row being replaced.
@@ -288,7 +288,7 @@ Namespace Directories
                     MyClass.Properties.Add("MTDestCode", mtcr.MTCode)
                 End If
 
-                If MyClass.Mode = DialogWindowMode.Edit Then
+                If MyClass.Mode = DialogWindowMode.EditMode Then
                     If mtcpr IsNot Nothing Then
                         ' TS is kept only for Edit and passed back to provider.Edit.
                         MyClass.Properties.Add("TS", mtcpr.TS)
@@ -403,10 +403,10 @@ Namespace Directories
             ''' </summary>
             Private Sub ComplectsDialog_WindowValidation(window As DialogWindow, args As DialogWindowValidationArgs) Handles Me.WindowValidation
                 Try
-                    If MyClass.Mode = DialogWindowMode.Add Then
+                    If MyClass.Mode = DialogWindowMode.NewMode Then
                         AddValidation()
 
-                    ElseIf MyClass.Mode = DialogWindowMode.Edit Then
+                    ElseIf MyClass.Mode = DialogWindowMode.EditMode Then
                         EditValidation()
 
                     End If

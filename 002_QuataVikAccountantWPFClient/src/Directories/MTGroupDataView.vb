@@ -87,19 +87,19 @@ Namespace Directories
         End Property
 
 		Public Overrides Sub Add()
-			ShowStandardEditDialog(DialogWindowMode.Add)
+			ShowStandardEditDialog(DialogWindowMode.NewMode)
 		End Sub
 
 		Public Overrides Sub CreateCopy()
-			ShowStandardEditDialog(DialogWindowMode.Add, True)
+			ShowStandardEditDialog(DialogWindowMode.NewMode, True)
 		End Sub
 
 		Public Overrides Sub Edit()
-			ShowStandardEditDialog(DialogWindowMode.Edit)
+			ShowStandardEditDialog(DialogWindowMode.EditMode)
 		End Sub
 
 		Public Overrides Sub View()
-			ShowStandardEditDialog(DialogWindowMode.View)
+			ShowStandardEditDialog(DialogWindowMode.ViewMode)
 		End Sub
 
 		Public Overrides Sub Delete()
@@ -140,9 +140,9 @@ Namespace Directories
 			Dim mTextEditExt = mW.AddStringControl("Code", QuataVik.Core.Resources.Code, 5, True)
 			' The code cannot be changed here in Edit or View. Renaming a code goes through the
 			' separate EditOnlyCode function.
-			mTextEditExt.IsReadOnly = (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View)
+			mTextEditExt.IsReadOnly = (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode)
 
-            If mode = DialogWindowMode.Add Then
+            If mode = DialogWindowMode.NewMode Then
                 ' Add and CreateCopy both open in Add mode, so a copy also starts with the next
                 ' free code.
                 mTextEditExt.EditValue = BOS.Params.NextMTGroup
@@ -153,14 +153,14 @@ Namespace Directories
             AddHandler mTextEditExt.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
 
             mTextEditExt = mW.AddStringControl("Caption", QuataVik.Core.Resources.Name, 50, True)
-            mTextEditExt.IsReadOnly = (mode = DialogWindowMode.View)
+            mTextEditExt.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
             ' The nested view uses the defaults: no parent account, tree mode.
             mW.AddDropDownControl("Parent", QuataVik.Core.Resources.Parent, New MTGroupDataView, False,
 									  isReadOnly:=False, canAddNew:=False)
 
             ' A copy takes the caption and parent of the focused row but keeps the suggested code.
-            If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+            If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                 If CurrentViewPanel IsNot Nothing Then mF = CType(CurrentViewPanel.FocusedRow, MTGroupRow)
                 If mF IsNot Nothing Then
                     Dim mParentCode As String
@@ -194,9 +194,9 @@ Namespace Directories
                     End If
                 End If
             End If
-            If mode = DialogWindowMode.Add Then
+            If mode = DialogWindowMode.NewMode Then
                 AddHandler mW.WindowValidation, AddressOf AddStandardValidation
-            ElseIf mode = DialogWindowMode.Edit Then
+            ElseIf mode = DialogWindowMode.EditMode Then
                 If mF IsNot Nothing Then
                     ' EditStandardValidation reads TS and ParentOld back from these properties.
                     mW.Properties.Add("TS", mF.TS)
@@ -440,7 +440,7 @@ Namespace Directories
 					.Top = Top,
 					.Left = Left,
 					.Caption = QuataVik.Accountant.BusinessObjects.Resources.Resources.MaterGrps,
-					.Mode = DialogWindowMode.Add,
+					.Mode = DialogWindowMode.NewMode,
 					.HelpId = HelpID
 				}
 
@@ -490,7 +490,7 @@ Namespace Directories
 					.Top = Top,
 					.Left = Left,
 					.Caption = QuataVik.Accountant.BusinessObjects.Resources.Resources.MaterGrps,
-					.Mode = DialogWindowMode.Edit,
+					.Mode = DialogWindowMode.EditMode,
 					.HelpId = HelpID
 				}
 				Dim mF As MTGroupRow

@@ -31,27 +31,27 @@ Public Class MaterialsWithPricesDataView
         mAllowOperationWithAdditionButtons = BOS.UserAccess(4, 152, False)
 
         With Columns
-            .Add("MTCode", Resources.Code)
-            .Add("Caption", Resources.Name)
+            .Add("MTCode", Core.Resources.Code)
+            .Add("Caption", Core.Resources.Name)
             .Add("UnitBrief", BusinessObjects.Resources.Resources.QntUnit)
-            .Add("Group", Resources.Group)
-            .Add("CPACode", Resources.ADGGAAClassification)
-            .Add("SyntAcc", Resources.Account)
+            .Add("Group", Core.Resources.Group)
+            .Add("CPACode", Core.Resources.ADGGAAClassification)
+            .Add("SyntAcc", Core.Resources.Account)
             .Add("Price", BusinessObjects.Resources.Resources.WholeSalePriceWithNCC).Format = GetNumberFormat(18, 4)
             .Add("RetailPrice", BusinessObjects.Resources.Resources.RetailSalePriceWithNCC).Format = GetNumberFormat(18, 4)
-            .Add("Description", Resources.Specification)
-            .Add("BarCode", Resources.BarCode)
-            .Add("ExternalCode", Resources.ExternalCode)
-            .Add("ExpenseMethod", Resources.MTExpenseMethod)
-            .Add("Coeff", Resources.OverHeadExpCoeff).Format = GetNumberFormat(7, 4)
-            .Add("MinQty", Resources.MinQty).Format = GetNumberFormat(14, 4)
-            .Add("VAT", Resources.OptionsVAT)
-            .Add("FullCaption", Resources.FullCaption)
+            .Add("Description", Core.Resources.Specification)
+            .Add("BarCode", Core.Resources.BarCode)
+            .Add("ExternalCode", Core.Resources.ExternalCode)
+            .Add("ExpenseMethod", Core.Resources.MTExpenseMethod)
+            .Add("Coeff", Core.Resources.OverHeadExpCoeff).Format = GetNumberFormat(7, 4)
+            .Add("MinQty", Core.Resources.MinQty).Format = GetNumberFormat(14, 4)
+            .Add("VAT", Core.Resources.OptionsVAT)
+            .Add("FullCaption", Core.Resources.FullCaption)
             ' The log columns are added under the same flag that builds the data provider with log
             ' columns, so the two must stay in step.
             If IsAddLogsColumns Then
-                .Add("UserName", Resources.UserName)
-                .Add("ChangeDate", Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
+                .Add("UserName", Core.Resources.UserName)
+                .Add("ChangeDate", Core.Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
             End If
             .Add("MTSaleIncomeAcc", BusinessObjects.Resources.Resources.SaleIncomeAcc)
             .Add("MTRetailSaleIncomeAcc", BusinessObjects.Resources.Resources.RetailSaleIncomeAcc)
@@ -59,7 +59,7 @@ Public Class MaterialsWithPricesDataView
 
             ' The image column, the card view and the image tooltip all depend on ShowImages.
             If ShowImages Then
-                With .Add("ImageExists", Resources.Image)
+                With .Add("ImageExists", Core.Resources.Image)
                     .Converter = New BooleanToImageExists
                     .Format = "Image"
                 End With
@@ -128,7 +128,7 @@ Public Class MaterialsWithPricesDataView
 
         ' An empty byte array counts the same as no image.
         If IsNothing(row.Image) OrElse row.Image.Length < 1 Then
-            Return New System.Windows.Controls.ToolTip() With {.Content = Resources.NoImage}
+            Return New System.Windows.Controls.ToolTip() With {.Content = Core.Resources.NoImage}
         End If
 
         Dim result As New LayoutItemWithRequired()
@@ -281,7 +281,7 @@ Public Class MaterialsWithPricesDataView
                 Dim NCC As Boolean
                 doc = New BusinessObjects.Material(BOS, oid, False, True)
                 doc.ValidateDelete(NCC)
-                Dim Message As String = String.Format(Resources.ConfRecordDel, doc.MTCode)
+                Dim Message As String = String.Format(Core.Resources.ConfRecordDel, doc.MTCode)
 
                 If NCC Then
                     Message = String.Format(BusinessObjects.Resources.Resources.MTCodeHasAlsoComplect, doc.MTCode) & vbCrLf &
@@ -335,13 +335,13 @@ Public Class MaterialsWithPricesDataView
         If Not CurrentViewPanel Is Nothing Then
             With CurrentViewPanel
                 If Me.AllowDelete AndAlso .GetSelectedAny() Then
-                    .AddContextFunction("ContextFunctions", "GroupDelete", Resources.DeleteSelected, AddressOf DeleteSelectedRows, "groupDelete_16.png", "", False, True)
+                    .AddContextFunction("ContextFunctions", "GroupDelete", Core.Resources.DeleteSelected, AddressOf DeleteSelectedRows, "groupDelete_16.png", "", False, True)
                     .AddContextSeparator("ContextFunctions")
                 End If
 
                 If Not IsNothing(.FocusedRow) Then
                     If BOS.UserAccess(4, 304, True) Then
-                        .AddContextFunction("ContextFunctions", "ShowPriceList", Resources.Prices, AddressOf myFuncShowPriceList, "", "", False, True)
+                        .AddContextFunction("ContextFunctions", "ShowPriceList", Core.Resources.Prices, AddressOf myFuncShowPriceList, "", "", False, True)
                     End If
 
                     If BOS.UserAccess(4, 250, True) Then
@@ -351,25 +351,25 @@ Public Class MaterialsWithPricesDataView
 
                 If Not IsNothing(.FocusedRow) OrElse .GetSelectedAny Then
                     If BOS.UserAccess(4, 197, True) Then
-                        .AddContextFunction("ContextFunctions", "CreateDoc", Resources.CreateDoc, AddressOf CreateNewMTIncomeDoc, "", "", False, True)
+                        .AddContextFunction("ContextFunctions", "CreateDoc", Core.Resources.CreateDoc, AddressOf CreateNewMTIncomeDoc, "", "", False, True)
                     End If
 
                 End If
 
                 If Not IsNothing(.FocusedRow) Then
                     .AddContextSeparator("ContextFunctions")
-                    .AddContextFunction("ContextFunctions", "GoodsReports", Resources.Reports, AddressOf myFuncGoodsReports, "report_16.png", "", True, True)
+                    .AddContextFunction("ContextFunctions", "GoodsReports", Core.Resources.Reports, AddressOf myFuncGoodsReports, "report_16.png", "", True, True)
                     If BOS.UserAccess(4, 232, True) Then
-                        .AddContextFunction("ContextFunctions", "Documents", Resources.Documents, AddressOf myFuncShowMaterialDocuments, "journal_16.png", "", False, True)
+                        .AddContextFunction("ContextFunctions", "Documents", Core.Resources.Documents, AddressOf myFuncShowMaterialDocuments, "journal_16.png", "", False, True)
                     End If
 
                     If BOS.Params.AllowEditCodeOfDirectories(BOS.UserId) Then
-                        .AddContextFunction("ContextFunctions", "EditOnlyMTCode", Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyMTCode, "", "", True, True)
+                        .AddContextFunction("ContextFunctions", "EditOnlyMTCode", Core.Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyMTCode, "", "", True, True)
                     End If
                 End If
 
                 If BOS.UserAccess(4, 344, True) Then
-                    .AddContextFunction("ContextFunctions", "ShowPartnersMT", Resources.Suppliers, AddressOf myFuncShowPartnersMT, "", "", False, True)
+                    .AddContextFunction("ContextFunctions", "ShowPartnersMT", Core.Resources.Suppliers, AddressOf myFuncShowPartnersMT, "", "", False, True)
                 End If
                 If BOS.IsAdmin Then
                     .AddContextSeparator("ContextFunctions")
@@ -377,10 +377,10 @@ Public Class MaterialsWithPricesDataView
                 End If
                 If Me.AllowOperation AndAlso .GetSelectedAny Then
                     .AddContextSeparator("EditSelected")
-                    .AddContextFunction("ContextFunctions", "EditSelected", Resources.EditSelected, AddressOf EditSelected, "groupEdit_16.png", "", True, True)
+                    .AddContextFunction("ContextFunctions", "EditSelected", Core.Resources.EditSelected, AddressOf EditSelected, "groupEdit_16.png", "", True, True)
 
                     If mDocExtensionDef IsNot Nothing Then
-                        .AddContextFunction("GoodsGroupEdit", "ProductExtensionsGroupEdit", Resources.ExtensionsFieldsGroupEdit, AddressOf ProductExtensionsGroupEdit, "groupEdit_16.png", "", True, True)
+                        .AddContextFunction("GoodsGroupEdit", "ProductExtensionsGroupEdit", Core.Resources.ExtensionsFieldsGroupEdit, AddressOf ProductExtensionsGroupEdit, "groupEdit_16.png", "", True, True)
                     End If
                 End If
 
@@ -497,7 +497,7 @@ Public Class MaterialsWithPricesDataView
     ''' </summary>
     Private Sub DeleteSelectedRows()
         If Not CurrentViewPanel Is Nothing Then
-            If MessageBox.Show(Resources.ConfirmSelectedRowsDelete, CommonConst.ProgramName(),
+            If MessageBox.Show(Core.Resources.ConfirmSelectedRowsDelete, CommonConst.ProgramName(),
                                                 System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                 System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
 
@@ -529,12 +529,12 @@ Public Class MaterialsWithPricesDataView
             Dim row As BusinessObjects.Directories.MaterialsRow = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Directories.MaterialsRow)
 
             If Not row Is Nothing Then
-                Dim dialog As New DialogWindow(Nothing) With {.Caption = Resources.EditCodeOfDirectories & " - " & BusinessObjects.Resources.Resources.MaterialValue}
+                Dim dialog As New DialogWindow(Nothing) With {.Caption = Core.Resources.EditCodeOfDirectories & " - " & BusinessObjects.Resources.Resources.MaterialValue}
 
-                Dim oldMTCodeTextEdit As TextEditExt = dialog.AddDropDownControl("OldMTCode", Resources.OldCode, New MaterialsDataView(False, True, False), True, False, False, True, -1)
+                Dim oldMTCodeTextEdit As TextEditExt = dialog.AddDropDownControl("OldMTCode", Core.Resources.OldCode, New MaterialsDataView(False, True, False), True, False, False, True, -1)
                 oldMTCodeTextEdit.IsReadOnly = True
                 ' The new code is limited to 20 characters, which matches ValueMemberLength.
-                Dim newMTCodeTextEdit As TextEditExt = dialog.AddStringControl("NewMTCode", Resources.NewCode, 20, True, False)
+                Dim newMTCodeTextEdit As TextEditExt = dialog.AddStringControl("NewMTCode", Core.Resources.NewCode, 20, True, False)
 
                 dialog.Value("OldMTCode") = row.MTCode
                 dialog.SetFocusOnActivation = newMTCodeTextEdit
@@ -558,7 +558,7 @@ Public Class MaterialsWithPricesDataView
             ' Both sides are trimmed, so a new code that differs from the old one only by
             ' surrounding spaces is rejected as equal.
             If newMTCodeValue = materials.MTCode.Trim Then
-                Throw New QuataVik.Core.ASException(Resources.NewCodeEqualToOldCode)
+                Throw New QuataVik.Core.ASException(Core.Resources.NewCodeEqualToOldCode)
             End If
             BOS.BeginTrans()
             materials.EditOnlyMTCode(newMTCodeValue)
@@ -612,11 +612,11 @@ Public Class MaterialsWithPricesDataView
     ''' </summary>
     Protected Sub EditSelected()
         Dim selectedRows As List(Of BusinessObjects.Directories.MaterialsRow) = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Directories.MaterialsRow)()
-        Dim errorsReport As New EnumerateErrorsReportViewer(Resources.ASerrWindow, "GroupEditMaterials")
+        Dim errorsReport As New EnumerateErrorsReportViewer(Core.Resources.ASerrWindow, "GroupEditMaterials")
         Dim dialogWindow As DialogWindow = New DialogWindow(Nothing)
 
         With dialogWindow
-            .Caption = Resources.EditSelected
+            .Caption = Core.Resources.EditSelected
             .Name = "EditSelectedMaterials"
             Dim fieldNames As List(Of String) = AddControlsInEditSelectedDialog(dialogWindow)
 
@@ -668,19 +668,19 @@ Public Class MaterialsWithPricesDataView
         ' parameter.
         Dim chartOfAccountsType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType = If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdentAccount, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.StorageMovingAccount)
 
-        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "Group", Resources.Group, New MTGroupDataView("", True), False, False, False, True, -1, Nothing, True)
-        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "CPACode", Resources.ADGGAAClassification, New CPACodesDataView(CommonConstants.Classifiers.ASG), False, False, False, True, -1, Nothing, True)
-        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "SyntAcc", Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ActiveAndPassive, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)
+        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "Group", Core.Resources.Group, New MTGroupDataView("", True), False, False, False, True, -1, Nothing, True)
+        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "CPACode", Core.Resources.ADGGAAClassification, New CPACodesDataView(CommonConstants.Classifiers.ASG), False, False, False, True, -1, Nothing, True)
+        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ActiveAndPassive, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "MTSaleIncomeAcc", BusinessObjects.Resources.Resources.SaleIncomeAcc, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ActiveAndPassive, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "MTRetailSaleIncomeAcc", BusinessObjects.Resources.Resources.RetailSaleIncomeAcc, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ActiveAndPassive, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "MTSaleExpenseAcc", BusinessObjects.Resources.Resources.SaleExpenseAcc, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ActiveAndPassive, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)
 
-        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "ExpMethod", Resources.MTExpenseMethod, New MTExpenseMethodsDataView, False, False, False, True, -1, Nothing, True)
-        DialogChangeDemandControls.AddChangeDemandBooleanControl(dialog, "VAT", Resources.OptionsVAT, False, Nothing)
+        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "ExpMethod", Core.Resources.MTExpenseMethod, New MTExpenseMethodsDataView, False, False, False, True, -1, Nothing, True)
+        DialogChangeDemandControls.AddChangeDemandBooleanControl(dialog, "VAT", Core.Resources.OptionsVAT, False, Nothing)
 
         ' Precision 7,4 and 14,4 match the grid formats of the Coeff and MinQty columns.
-        DialogChangeDemandControls.AddChangeDemandNumericControl(dialog, "Coeff", Resources.OverHeadExpCoeff, 7, 4, True, False, True, False, Nothing)
-        DialogChangeDemandControls.AddChangeDemandNumericControl(dialog, "MinQty", Resources.MinQty, 14, 4, False, False, True, False, Nothing)
+        DialogChangeDemandControls.AddChangeDemandNumericControl(dialog, "Coeff", Core.Resources.OverHeadExpCoeff, 7, 4, True, False, True, False, Nothing)
+        DialogChangeDemandControls.AddChangeDemandNumericControl(dialog, "MinQty", Core.Resources.MinQty, 14, 4, False, False, True, False, Nothing)
 
         Return result
     End Function
@@ -698,7 +698,7 @@ Public Class MaterialsWithPricesDataView
 
             BOS.BeginTrans()
 
-            product.Store(New StoreRequest() With {.IsGroupEdited = True, .DocLogComment = Resources.EditSelected})
+            product.Store(New StoreRequest() With {.IsGroupEdited = True, .DocLogComment = Core.Resources.EditSelected})
             BOS.CommitTrans()
         Catch ex As Exception
             If BOS.ActiveTrans() Then
@@ -785,7 +785,7 @@ Public Class MaterialsWithPricesDataView
         End If
 
         Dim selectedRows As List(Of BusinessObjects.Directories.MaterialsRow) = New List(Of BusinessObjects.Directories.MaterialsRow)
-        Dim errorsReport As New EnumerateErrorsReportViewer(Resources.ASerrWindow, "ProductExtensionsGroupEdit")
+        Dim errorsReport As New EnumerateErrorsReportViewer(Core.Resources.ASerrWindow, "ProductExtensionsGroupEdit")
         Dim dialogWindow = New DialogWindow(Nothing)
         AddHandler dialogWindow.WindowValidation, New DialogWindow.WindowValidationEventHandler(AddressOf GroupEditExtDialogValidation)
         With CurrentViewPanel
@@ -795,7 +795,7 @@ Public Class MaterialsWithPricesDataView
                 selectedRows.Add(CType(.FocusedRow, BusinessObjects.Directories.MaterialsRow))
             End If
         End With
-        dialogWindow.Caption = Resources.EditSelected
+        dialogWindow.Caption = Core.Resources.EditSelected
         dialogWindow.Name = "ProductExtensionsGroupEdit"
         MetaDataModule.ConstructExtensionUIDialog(mDocExtensionDef, mExtensionDataItems, dialogWindow, BusinessObjects.Resources.Resources.Materials)
 
@@ -831,7 +831,7 @@ Public Class MaterialsWithPricesDataView
             MetaDataModule.ApplyExtensionValuesFromDialog(productDoc, mExtensionDataItems, dialog)
             BOS.BeginTrans()
 
-            productDoc.Store(New StoreRequest() With {.DocLogComment = Resources.DocExtensionsGroupEdit})
+            productDoc.Store(New StoreRequest() With {.DocLogComment = Core.Resources.DocExtensionsGroupEdit})
 
             BOS.CommitTrans()
         Catch ex As Exception
@@ -870,7 +870,7 @@ Public Class MaterialsWithPricesDataView
                     CurrentViewPanel.Refresh(False)
                 End If
 
-                MessageBox.Show(String.Format(Resources.ImportCompletedWithErrors, importedCount, importedErrorsCount), Resources.ImportSuccessfullyCompleted)
+                MessageBox.Show(String.Format(Core.Resources.ImportCompletedWithErrors, importedCount, importedErrorsCount), Core.Resources.ImportSuccessfullyCompleted)
             Else
                 MessageBox.Show(Core.GE.Resources.NoDataForImport, Core.GE.Resources.Import_eWayBillBarCodes)
             End If

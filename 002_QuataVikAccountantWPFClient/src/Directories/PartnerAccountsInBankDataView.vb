@@ -25,12 +25,12 @@ Namespace Directories
 
             With Columns
                 If bShowPartColumn Then
-                    .Add("PartCode", Resources.Partner)
-                    .Add("PartCaption", Resources.PartnerName)
+                    .Add("PartCode", Core.Resources.Partner)
+                    .Add("PartCaption", Core.Resources.PartnerName)
                 End If
-                .Add("SettlAccount", Resources.SettlementAccount)
-                .Add("Caption", Resources.Name)
-                .Add("IsDefault", Resources.Fixed)
+                .Add("SettlAccount", Core.Resources.SettlementAccount)
+                .Add("Caption", Core.Resources.Name)
+                .Add("IsDefault", Core.Resources.Fixed)
             End With
         End Sub
 
@@ -106,19 +106,19 @@ Namespace Directories
         End Sub
 
         Public Overrides Sub Add()
-            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.AddNew, Me).Invoke()
+            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.NewMode, Me).Invoke()
         End Sub
 
         Public Overrides Sub CreateCopy()
-            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.AddNew, Me).Invoke(True)
+            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.NewMode, Me).Invoke(True)
         End Sub
 
         Public Overrides Sub Edit()
-            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.Edit, Me).Invoke()
+            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.EditMode, Me).Invoke()
         End Sub
 
         Public Overrides Sub View()
-            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.View, Me).Invoke()
+            Call New PartnerAccountsInBankEditDialog(DialogWindowMode.ViewMode, Me).Invoke()
         End Sub
 
         Public Overrides Sub Delete()
@@ -131,7 +131,7 @@ Namespace Directories
                 ' the prompt.
                 .ValidateDelete(par.PartID, par.IsDefault)
 
-                If MessageBox.Show(String.Format(Resources.ConfRecordDel, If(bShowPartColumn, par.PartCode & " - " & par.SettlAccount, par.SettlAccount)), _
+                If MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, If(bShowPartColumn, par.PartCode & " - " & par.SettlAccount, par.SettlAccount)), _
                      CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                     BOS.BeginTrans()
                     ' The TS captured when the list was loaded is passed with the key.
@@ -220,31 +220,31 @@ Namespace Directories
                 With Me
 
                     If bShowPartColumn Then
-                        With CType(.AddDropDownControl("PartCode", Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True), DropDownControl)
+                        With CType(.AddDropDownControl("PartCode", Core.Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True), DropDownControl)
                             If Not IsNothing(formedPar) Then
                                 .Code = formedPar.PartCode
                             End If
                             ' The partner is part of the row key, so it is locked once the row
                             ' exists.
-                            .IsReadOnly = Mode = DialogWindowMode.Edit OrElse Mode = DialogWindowMode.View
+                            .IsReadOnly = Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode
                         End With
 
                     End If
 
-                    TE_SettlAccount = .AddStringControl("SettlAccount", Resources.SettlementAccount, 22, True)
+                    TE_SettlAccount = .AddStringControl("SettlAccount", Core.Resources.SettlementAccount, 22, True)
                     ' Besides this trim handler, the WithEvents handler below also runs on every
                     ' change.
                     AddHandler TE_SettlAccount.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
-                    TE_SettlAccount.IsReadOnly = Mode = DialogWindowMode.View
+                    TE_SettlAccount.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
-                    TE_Caption = .AddStringControl("Caption", Resources.Name, 50, True)
-                    TE_Caption.IsReadOnly = Mode = DialogWindowMode.View
+                    TE_Caption = .AddStringControl("Caption", Core.Resources.Name, 50, True)
+                    TE_Caption.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
-                    CE_IsDefault = .AddBooleanControl("IsDefault", Resources.Fixed)
-                    CE_IsDefault.IsReadOnly = Mode = DialogWindowMode.View
+                    CE_IsDefault = .AddBooleanControl("IsDefault", Core.Resources.Fixed)
+                    CE_IsDefault.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
 
-                    If Mode = DialogWindowMode.Edit OrElse Mode = DialogWindowMode.View OrElse forCreateCopy Then
+                    If Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                         If Not IsNothing(formedPar) Then
                             If Not forCreateCopy Then
                                 .Value("SettlAccount") = formedPar.SettlAccount
@@ -260,7 +260,7 @@ Namespace Directories
                             End With
                         End If
                     End If
-                    If Not (Mode = DialogWindowMode.Edit OrElse Mode = DialogWindowMode.View) Then
+                    If Not (Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode) Then
                         With CE_IsDefault
                             ' In the all-partners list with no focused row the partner is not yet
                             ' known, so the flag is locked and checked. AddValidation recounts for
@@ -280,7 +280,7 @@ Namespace Directories
                     If Not bShowPartColumn Then
                         Properties.Add("PartID", MyintPartID)
                     End If
-                    If Mode = DialogWindowMode.Edit Then
+                    If Mode = DialogWindowMode.EditMode Then
                         If Not IsNothing(formedPar) Then
                             ' The account number can itself be edited, so the old number is kept
                             ' to locate the row. The TS is kept alongside it.
@@ -301,7 +301,7 @@ Namespace Directories
             ''' </summary>
             Private Sub TE_SettlAccount_EditValueChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles TE_SettlAccount.EditValueChanged
                 Try
-                    If Not Mode = DialogWindowMode.View Then
+                    If Not Mode = DialogWindowMode.ViewMode Then
                         If Not String.IsNullOrWhiteSpace(TE_SettlAccount.Text) Then
                             Dim strBankCaption As String = BOS.CS.GetBankCaptionBySettlementAccount(TE_SettlAccount.Text)
                             If Not String.IsNullOrWhiteSpace(strBankCaption) Then
@@ -321,15 +321,15 @@ Namespace Directories
             ''' </summary>
             Private Sub PartnerAccountsInBankEditDialog_WindowValidation(ByVal window As DialogWindow, ByVal args As DialogWindowValidationArgs) Handles Me.WindowValidation
                 Try
-                    If Mode = DialogWindowMode.AddNew Then
+                    If Mode = DialogWindowMode.NewMode Then
                         AddValidation()
-                    ElseIf Mode = DialogWindowMode.Edit Then
+                    ElseIf Mode = DialogWindowMode.EditMode Then
                         EditValidation()
                     End If
                 Catch exc As Exception
                     Settings.ErrorHandler(exc)
                     args.isValid = False
-                    If Mode = DialogWindowMode.AddNew Then args.SetFocusWhenInvalidSave = TE_SettlAccount
+                    If Mode = DialogWindowMode.NewMode Then args.SetFocusWhenInvalidSave = TE_SettlAccount
                 End Try
             End Sub
 

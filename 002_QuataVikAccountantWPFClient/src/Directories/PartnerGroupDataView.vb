@@ -76,16 +76,16 @@ Public Class PartnerGroupDataView
         End Get
     End Property
     Public Overrides Sub Add()
-        ShowStandardEditDialog(DialogWindowMode.AddNew, False)
+        ShowStandardEditDialog(DialogWindowMode.NewMode, False)
     End Sub
     Public Overrides Sub CreateCopy()
-        ShowStandardEditDialog(DialogWindowMode.AddNew, True)
+        ShowStandardEditDialog(DialogWindowMode.NewMode, True)
     End Sub
     Public Overrides Sub Edit()
-        ShowStandardEditDialog(DialogWindowMode.Edit, False)
+        ShowStandardEditDialog(DialogWindowMode.EditMode, False)
     End Sub
     Public Overrides Sub View()
-        ShowStandardEditDialog(DialogWindowMode.View, False)
+        ShowStandardEditDialog(DialogWindowMode.ViewMode, False)
     End Sub
     Public Overrides Sub Delete()
         If IsNothing(CurrentViewPanel) Then Exit Sub
@@ -120,19 +120,19 @@ Public Class PartnerGroupDataView
             With editCode
                 ' The code is fixed in edit and view; it can be typed only when adding, including
                 ' copies.
-                .IsReadOnly = (mode = DialogWindowMode.Edit Or mode = DialogWindowMode.View)
-                If mode = DialogWindowMode.AddNew Then
+                .IsReadOnly = (mode = DialogWindowMode.EditMode Or mode = DialogWindowMode.ViewMode)
+                If mode = DialogWindowMode.NewMode Then
                     .EditValue = BOS.Params.NextPartGroup
                     ' Only a typed code gets the trim handler, since only AddNew allows typing.
                     AddHandler editCode.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
                 End If
             End With
             editName = .AddStringControl("Caption", QuataVik.Core.Resources.Name, 50, True, False)
-            editName.IsReadOnly = (mode = DialogWindowMode.View)
+            editName.IsReadOnly = (mode = DialogWindowMode.ViewMode)
             ' The parent list is always a tree with no parent account filter.
             .AddDropDownControl("Parent", QuataVik.Core.Resources.Parent, New PartnerGroupDataView("", True), False, False, False, True, -1)
 
-            If (mode = DialogWindowMode.Edit Or mode = DialogWindowMode.View Or forCreateCopy) Then
+            If (mode = DialogWindowMode.EditMode Or mode = DialogWindowMode.ViewMode Or forCreateCopy) Then
                 If Not IsNothing(CurrentViewPanel) Then
                     row = CurrentViewPanel.FocusedRow
                 End If
@@ -159,9 +159,9 @@ Public Class PartnerGroupDataView
                     dialog.Value("Caption") = row.Caption
                 End If
             End If
-            If mode = DialogWindowMode.AddNew Then
+            If mode = DialogWindowMode.NewMode Then
                 AddHandler .WindowValidation, AddressOf AddStandardValidation
-            ElseIf mode = DialogWindowMode.Edit Then
+            ElseIf mode = DialogWindowMode.EditMode Then
                 If Not IsNothing(row) Then
                     ' Only an edit of a found row stores its timestamp and old parent, which
                     ' EditStandardValidation reads back.
@@ -392,7 +392,7 @@ Public Class PartnerGroupDataView
             dialog.Left = Left
 
             dialog.Caption = QuataVik.Accountant.BusinessObjects.Resources.Resources.PartnerGroup
-            dialog.Mode = DialogWindowMode.AddNew
+            dialog.Mode = DialogWindowMode.NewMode
             dialog.HelpId = HelpID
             With dialog
                 Dim editCode As TextEditExt = .AddStringControl("Code", QuataVik.Core.Resources.Code, 5, True, False)
@@ -436,7 +436,7 @@ Public Class PartnerGroupDataView
             dialog.Left = Left
 
             dialog.Caption = QuataVik.Accountant.BusinessObjects.Resources.Resources.PartnerGroup
-            dialog.Mode = DialogWindowMode.Edit
+            dialog.Mode = DialogWindowMode.EditMode
             dialog.HelpId = HelpID
             With dialog
                 Dim editCode As TextEditExt = .AddStringControl("Code", QuataVik.Core.Resources.Code, 5, True, False)

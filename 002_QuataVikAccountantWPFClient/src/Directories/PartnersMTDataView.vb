@@ -30,7 +30,7 @@ Namespace Directories
             ' The result gates adding and editing from the drop-down only. Toolbar operations go
             ' through AllowOperation.
             mAllowOperationWithAdditionButtons = BOS.UserAccess(4, 344)
-            AddParameter("ItemCode", Resources.MaterialValue, "")
+            AddParameter("ItemCode", BusinessObjects.Resources.Resources.MaterialValue, "")
             AddParameter("PartnerCode", QuataVik.Core.Resources.Partner, "")
 
             With Columns
@@ -50,7 +50,7 @@ Namespace Directories
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.PartnersMTDirectory
+            Return BusinessObjects.Resources.Resources.PartnersMTDirectory
         End Function
 
         Public Overrides ReadOnly Property Name() As String
@@ -198,7 +198,7 @@ Namespace Directories
             With New DialogWindow()
                 .Name = Name
                 .HelpId = HelpID
-                .Caption = Resources.PartnersMTDirectory
+                .Caption = BusinessObjects.Resources.Resources.PartnersMTDirectory
                 Dim ParametersGroup As LayoutGroup = .AddHorizontalLayoutGroup(Nothing, LayoutGroupView.Group, "")
                 .AddStoreValuesButton(ParametersGroup)
                 ' The dialog starts empty unless current parameter values were requested.
@@ -254,22 +254,22 @@ Namespace Directories
 #Region "Add / Edit"
         ''' <summary> Добавление записи </summary>
         Public Overrides Sub Add()
-            Call (New MTMappingEditDialog(DialogWindowMode.Add, Me)).Invoke
+            Call (New MTMappingEditDialog(DialogWindowMode.NewMode, Me)).Invoke
         End Sub
 
         ''' <summary> Создание копии записи </summary>
         Public Overrides Sub CreateCopy()
-            Call (New MTMappingEditDialog(DialogWindowMode.Add, Me)).Invoke(True)
+            Call (New MTMappingEditDialog(DialogWindowMode.NewMode, Me)).Invoke(True)
         End Sub
 
         ''' <summary> Редактирование записи </summary>
         Public Overrides Sub Edit()
-            Call (New MTMappingEditDialog(DialogWindowMode.Edit, Me)).Invoke
+            Call (New MTMappingEditDialog(DialogWindowMode.EditMode, Me)).Invoke
         End Sub
 
         ''' <summary> Просмотр записи </summary>
         Public Overrides Sub View()
-            Call (New MTMappingEditDialog(DialogWindowMode.View, Me)).Invoke
+            Call (New MTMappingEditDialog(DialogWindowMode.ViewMode, Me)).Invoke
         End Sub
 
         Private Class MTMappingEditDialog : Inherits DialogWindow
@@ -292,7 +292,7 @@ Namespace Directories
                 Me.Mode = windowMode
                 HelpId = idv.HelpID
                 provider = idv.InnerDataProvider
-                Caption = Resources.PartnersMTDirectory
+                Caption = BusinessObjects.Resources.Resources.PartnersMTDirectory
                 PartCode = idv.PartnerCode
             End Sub
 
@@ -305,26 +305,26 @@ Namespace Directories
                 DD_Partner = AddDropDownControl("Partner", QuataVik.Core.Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, True, False, True, 12)
                 ' When the view was opened with a fixed PartnerCode filter, the partner cannot be
                 ' changed in the dialog.
-                DD_Partner.IsReadOnly = Mode = DialogWindowMode.View OrElse Not String.IsNullOrWhiteSpace(PartCode)
+                DD_Partner.IsReadOnly = Mode = DialogWindowMode.ViewMode OrElse Not String.IsNullOrWhiteSpace(PartCode)
                 TE_TIN = AddStringControl("TIN", QuataVik.Core.Resources.OptionsTaxCode, 20, False, False)
                 TE_TIN.IsReadOnly = True
                 TE_PartItemCode = AddStringControl("PartItemCode", QuataVik.Core.Resources.ExternalCode, 60, True, False)
-                TE_PartItemCode.IsReadOnly = (Mode = DialogWindowMode.View)
+                TE_PartItemCode.IsReadOnly = (Mode = DialogWindowMode.ViewMode)
                 TE_PartItemName = AddStringControl("PartItemName", QuataVik.Core.Resources.ExternalName, 150, True, False)
-                TE_PartItemName.IsReadOnly = (Mode = DialogWindowMode.View)
+                TE_PartItemName.IsReadOnly = (Mode = DialogWindowMode.ViewMode)
                 DD_ExternalQntUnit = AddDropDownControl("ExternalUnit", QuataVik.Core.Resources.ExternalUnit, New QntUnitsDataView(), True)
-                DD_ExternalQntUnit.IsReadOnly = Mode = DialogWindowMode.View
+                DD_ExternalQntUnit.IsReadOnly = Mode = DialogWindowMode.ViewMode
                 CE_Coeff = AddNumericControl("Coeff", QuataVik.Core.Resources.Coefficient, 16, 5, True, False, True, False)
-                CE_Coeff.IsReadOnly = Mode = DialogWindowMode.View
+                CE_Coeff.IsReadOnly = Mode = DialogWindowMode.ViewMode
                 DD_Item = AddDropDownControl("Item", QuataVik.Core.Resources.InternalCode, MaterialsDataView, False, True, False, True, 12)
-                DD_Item.IsReadOnly = Mode = DialogWindowMode.View
+                DD_Item.IsReadOnly = Mode = DialogWindowMode.ViewMode
                 DD_InternalQntUnit = AddDropDownControl("InternalUnit", QuataVik.Core.Resources.InternalUnit, New QntUnitsDataView(), False, False, False)
                 DD_InternalQntUnit.IsReadOnly = True
 
                 DD_Partner.Code = PartCode
                 ' A copy opens in Add mode with the focused row's values filled in, so saving
                 ' creates a new mapping through AddValidation and stores no old-key values.
-                If Mode = DialogWindowMode.Edit OrElse Mode = DialogWindowMode.View OrElse forCreateCopy Then
+                If Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     DD_Partner.Code = If(row Is Nothing, "", row.PartCode)
                     TE_TIN.Text = If(row Is Nothing, "", row.PartTIN)
                     TE_PartItemCode.Text = If(row Is Nothing, "", row.PartItemCode)
@@ -336,7 +336,7 @@ Namespace Directories
                     DD_Item.Code = If(row Is Nothing, "", row.ItemCode)
                     DD_InternalQntUnit.Code = If(row Is Nothing, "", row.ItemUnit)
 
-                    If Mode = DialogWindowMode.Edit Then
+                    If Mode = DialogWindowMode.EditMode Then
                         ' Old key values are kept so Edit can find the stored row even when
                         ' partner, code or unit were changed in the dialog. They exist only in
                         ' Edit mode, which is also the only mode that runs EditValidation.
@@ -351,7 +351,7 @@ Namespace Directories
                     CE_Coeff.Value = CDec(1)
                 End If
 
-                If Mode = DialogWindowMode.Edit Then
+                If Mode = DialogWindowMode.EditMode Then
                     ' TS is added only when a row was focused. EditValidation reads it
                     ' unconditionally.
                     If row IsNot Nothing Then Properties.Add("TS", row.TS)
@@ -359,7 +359,7 @@ Namespace Directories
                     ' supplier code once a partner is known.
                     SetFocusOnActivation = DD_Item
                 Else
-                    If Not Mode = DialogWindowMode.View AndAlso Not String.IsNullOrWhiteSpace(DD_Partner.Code) Then SetFocusOnActivation = TE_PartItemCode
+                    If Not Mode = DialogWindowMode.ViewMode AndAlso Not String.IsNullOrWhiteSpace(DD_Partner.Code) Then SetFocusOnActivation = TE_PartItemCode
                 End If
 
                 Call ShowDialog()
@@ -369,7 +369,7 @@ Namespace Directories
                 Try
                     If Not String.IsNullOrWhiteSpace(DD_Partner.Code) Then
                         Dim PartnerCacheRow As PartnersCacheRow = BOS.Cache.Partners.GetPartnerByCode(DD_Partner.Code)
-                        If PartnerCacheRow Is Nothing Then Throw New ASException(String.Format(Resources.PartnerCodeIsNotExist, DD_Partner.Code.Trim))
+                        If PartnerCacheRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.PartnerCodeIsNotExist, DD_Partner.Code.Trim))
                         TE_TIN.Text = PartnerCacheRow.TaxCode
                     End If
                 Catch ex As Exception
@@ -381,7 +381,7 @@ Namespace Directories
                 Try
                     If Not String.IsNullOrWhiteSpace(DD_Item.Code) Then
                         Dim _MaterialsCacheRow As MaterialsCacheRow = BOS.Cache.Materials.GetMaterialByCode(DD_Item.Code)
-                        If _MaterialsCacheRow Is Nothing Then Throw New ASException(String.Format(Resources.MaterialNotExist, DD_Item.Code.Trim))
+                        If _MaterialsCacheRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_Item.Code.Trim))
                         DD_InternalQntUnit.Code = _MaterialsCacheRow.Unit
                     Else
                         DD_InternalQntUnit.Code = ""
@@ -403,9 +403,9 @@ Namespace Directories
             Private Sub MTMappingDialog_WindowValidation(ByVal window As DialogWindow, ByVal args As DialogWindowValidationArgs) Handles Me.WindowValidation
                 Try
                     ' View mode sets no validity here, so isValid keeps the value it already had.
-                    If Mode = DialogWindowMode.Add Then
+                    If Mode = DialogWindowMode.NewMode Then
                         args.isValid = AddValidation()
-                    ElseIf Mode = DialogWindowMode.Edit Then
+                    ElseIf Mode = DialogWindowMode.EditMode Then
                         args.isValid = EditValidation()
                     End If
                 Catch ex As Exception
@@ -423,11 +423,11 @@ Namespace Directories
                 Dim ItemID As Integer = -1
 
                 partnerRow = BOS.Cache.Partners.GetPartnerByCode(DD_Partner.Code)
-                If partnerRow Is Nothing Then Throw New ASException(String.Format(Resources.PartnerCodeIsNotExist, DD_Partner.Code.Trim))
+                If partnerRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.PartnerCodeIsNotExist, DD_Partner.Code.Trim))
 
                 If Not String.IsNullOrWhiteSpace(DD_Item.Code) Then
                     Dim MaterialsCacheRow As MaterialsCacheRow = BOS.Cache.Materials.GetMaterialByCode(DD_Item.Code)
-                    If MaterialsCacheRow Is Nothing Then Throw New ASException(String.Format(Resources.MaterialNotExist, DD_Item.Code.Trim))
+                    If MaterialsCacheRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_Item.Code.Trim))
                     ItemID = MaterialsCacheRow.MTID
                 End If
 
@@ -463,11 +463,11 @@ Namespace Directories
                 Dim ItemID As Integer = -1
 
                 PartnersCacheRow = BOS.Cache.Partners.GetPartnerByCode(DD_Partner.Code)
-                If PartnersCacheRow Is Nothing Then Throw New ASException(String.Format(Resources.PartnerCodeIsNotExist, DD_Partner.Code.Trim))
+                If PartnersCacheRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.PartnerCodeIsNotExist, DD_Partner.Code.Trim))
 
                 If Not String.IsNullOrWhiteSpace(DD_Item.Code) Then
                     Dim MaterialsCacheRow As MaterialsCacheRow = BOS.Cache.Materials.GetMaterialByCode(DD_Item.Code)
-                    If MaterialsCacheRow Is Nothing Then Throw New ASException(String.Format(Resources.MaterialNotExist, DD_Item.Code.Trim))
+                    If MaterialsCacheRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_Item.Code.Trim))
                     ItemID = MaterialsCacheRow.MTID
                 End If
 
@@ -540,8 +540,8 @@ Namespace Directories
                         .AddContextSeparator("ContextFunctions")
                     End If
                     .AddContextFunction("ContextFunctions", "Import_eWayBillBarCodes", QuataVik.Core.GE.Resources.Import_eWayBillBarCodes, CType(AddressOf Import_eWayBillPartnersMT, ButtonClickFunction), "RS_Logo_16.png", "RS_Logo_32.png", True)
-                    .AddContextFunction("ContextFunctions", "AssignMTCode", Resources.AssignMTCode, CType(AddressOf myFuncAssignInternalItemCode, ButtonClickFunction))
-                    .AddContextFunction("ContextFunctions", "AddNewMT", Resources.AddNewMT, CType(AddressOf AddNewMTOrService, ButtonClickFunction))
+                    .AddContextFunction("ContextFunctions", "AssignMTCode", BusinessObjects.Resources.Resources.AssignMTCode, CType(AddressOf myFuncAssignInternalItemCode, ButtonClickFunction))
+                    .AddContextFunction("ContextFunctions", "AddNewMT", Core.Resources.AddNewMT, CType(AddressOf AddNewMTOrService, ButtonClickFunction))
                 End If
             End With
         End Sub
@@ -552,12 +552,12 @@ Namespace Directories
             ' Nothing happens without a focused mapping row.
             If Main.CurrentViewPanel IsNot Nothing AndAlso CType(Main.CurrentViewPanel.FocusedRow(), PartnerMTRow) IsNot Nothing Then
                 With New DialogWindow() With {
-                    .Caption = Resources.AssignMTCode,
+                    .Caption = BusinessObjects.Resources.Resources.AssignMTCode,
                     .Name = "AssignMTCode",
                     .HelpId = HelpID
                 }
 
-                    .AddDropDownControl("MTCode", Resources.Materials, New MaterialsDataView(True, True, False), , , , True)
+                    .AddDropDownControl("MTCode", BusinessObjects.Resources.Resources.Materials, New MaterialsDataView(True, True, False), , , , True)
                     AddHandler .WindowValidation, AddressOf AssignInternalMTCodeValidation
                     .ShowDialog()
                 End With
@@ -568,7 +568,7 @@ Namespace Directories
             Try
                 Dim materialCode As String = DirectCast(dialog.Value("MTCode"), String)
                 Dim materialItem As New Material(BOS, materialCode)
-                If materialItem Is Nothing Then Throw New ASException(String.Format(Resources.MaterialNotExist, materialCode))
+                If materialItem Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, materialCode))
 
                 ' Without a selection only the focused row is changed. With a selection, all
                 ' selected rows are changed and the focused row counts only if it is selected.
@@ -600,7 +600,7 @@ Namespace Directories
             Try
                 Dim serviceCode As String = DirectCast(dialog.Value("ServiceCode"), String)
                 Dim serviceItem As New Service(BOS, serviceCode)
-                If serviceItem Is Nothing Then Throw New ASException(String.Format(Resources.ServiceNotExist, serviceCode))
+                If serviceItem Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ServiceNotExist, serviceCode))
 
                 If Not Main.CurrentViewPanel.GetSelectedAny() Then
                     Dim row As PartnerMTRow = CType(Main.CurrentViewPanel.FocusedRow(), PartnerMTRow)
@@ -651,8 +651,8 @@ Namespace Directories
                     With newMTCodeDialog
                         .Name = "AddNewMTCode"
                         .HelpId = HelpID
-                        .Caption = Resources.AssignMTCode
-                        .AddDropDownControl("MTGroup", Resources.MTGroupShort, New MTGroupDataView("", True), False, False, False, True)
+                        .Caption = BusinessObjects.Resources.Resources.AssignMTCode
+                        .AddDropDownControl("MTGroup", BusinessObjects.Resources.Resources.MTGroupShort, New MTGroupDataView("", True), False, False, False, True)
                         If .ShowDialog Then
                             AddNewMTOrFindMTForOneRow(CurrentRow, CStr(newMTCodeDialog.Value("MTGroup")))
                         End If
@@ -669,8 +669,8 @@ Namespace Directories
                 With newMTCodeDialog
                     .Name = "AddNewMTOrServiceCode"
                     .HelpId = HelpID
-                    .Caption = Resources.AssignMTCode
-                    .AddDropDownControl("MTGroup", Resources.MTGroupShort, New MTGroupDataView("", True), False, False, False, True)
+                    .Caption = BusinessObjects.Resources.Resources.AssignMTCode
+                    .AddDropDownControl("MTGroup", BusinessObjects.Resources.Resources.MTGroupShort, New MTGroupDataView("", True), False, False, False, True)
                     If .ShowDialog Then
                         For Each CurrentRow As PartnerMTRow In PartnerNewList
                             ' The same rule applies here: rows that already have an internal code

@@ -25,37 +25,37 @@ Namespace Directories
             DataProvider = Main.BOS.Data.GetPartnersWithLogDataProvider(onlyB2BSupplierPartners)
             showOnlyB2BSupplierPartners = onlyB2BSupplierPartners
             With Columns
-                .Add("PartCode", Resources.Code)
-                .Add("Caption", Resources.Name)
-                .Add("PartnerFullCaption", Resources.FullCaption)
-                .Add("TaxCode", Resources.OptionsTaxCode)
-                .Add("Type", Resources.Group)
-                .Add("TypeCaption", Resources.Name)
-                .Add("SettlAcc", Resources.SettlementAccount)
+                .Add("PartCode", Core.Resources.Code)
+                .Add("Caption", Core.Resources.Name)
+                .Add("PartnerFullCaption", Core.Resources.FullCaption)
+                .Add("TaxCode", Core.Resources.OptionsTaxCode)
+                .Add("Type", Core.Resources.Group)
+                .Add("TypeCaption", Core.Resources.Name)
+                .Add("SettlAcc", Core.Resources.SettlementAccount)
                 .Add("Foreign", Accountant.BusinessObjects.Resources.ForeignPartner)
                 .Add("VATPayer", Accountant.BusinessObjects.Resources.VATPayer)
-                .Add("Address", Resources.LegalAddresses)
-                .Add("BusinessAddress", Resources.BusinessAddresses)
-                .Add("ManagerFIO", Resources.ManagerFIO)
-                .Add("ManagerPost", Resources.ManagerPost)
-                .Add("ChiefaccFIO", Resources.ChAccFIO)
-                .Add("ChiefaccPost", Resources.AccountantPost)
-                .Add("MainAIM", Resources.PaymentMainAim)
-                .Add("Phone", Resources.PhoneNumber)
-                .Add("Email", Resources.EMailShort)
+                .Add("Address", Core.Resources.LegalAddresses)
+                .Add("BusinessAddress", Core.Resources.BusinessAddresses)
+                .Add("ManagerFIO", Core.Resources.ManagerFIO)
+                .Add("ManagerPost", Core.Resources.ManagerPost)
+                .Add("ChiefaccFIO", Core.Resources.ChAccFIO)
+                .Add("ChiefaccPost", Core.Resources.AccountantPost)
+                .Add("MainAIM", Core.Resources.PaymentMainAim)
+                .Add("Phone", Core.Resources.PhoneNumber)
+                .Add("Email", Core.Resources.EMailShort)
                 ' The PartStateRegister column exists only under Armenian localization, so column
                 ' positions after this point differ by localization.
                 If SettingsHelper.Localization = Localizations.Armenian Then
                     .Add("PartStateRegister", Accountant.BusinessObjects.Resources.PartStateRegister)
                 End If
-                .Add("FullCaption", Resources.FullCaption)
-                .Add("Contract", Resources.Contract)
-                .Add("ContractDate", Resources.ContractDate)
+                .Add("FullCaption", Core.Resources.FullCaption)
+                .Add("Contract", Core.Resources.Contract)
+                .Add("ContractDate", Core.Resources.ContractDate)
                 .Add("SaleDiscountPercent", Accountant.BusinessObjects.Resources.SaleDiscountPercent)
-                .Add("UserName", Resources.UserName)
+                .Add("UserName", Core.Resources.UserName)
                 ' H is the 24-hour hour without a leading zero, so morning hours show one digit (0
                 ' to 9) and later hours two (10 to 23).
-                .Add("ChangeDate", Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
+                .Add("ChangeDate", Core.Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
             End With
 
             ' AllowEdit is read only here, at construction. If it is False at this point,
@@ -68,9 +68,9 @@ Namespace Directories
             ' A data-view extension name overrides the caption, including the B2B suffix.
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
                 If showOnlyB2BSupplierPartners Then
-                    Return Resources.Partners & " ( " & Resources.B2BMTList & " ) "
+                    Return Core.Resources.Partners & " ( " & Core.Resources.B2BMTList & " ) "
                 Else
-                    Return Resources.Partners
+                    Return Core.Resources.Partners
                 End If
             Else
                 Return DataProvider.Schema.Caption
@@ -197,7 +197,7 @@ Namespace Directories
                     ' ConfRecordDel otherwise. Both are formatted with the partner code, and No is
                     ' the default button.
                     objToDel.ValidateDelete(q1)
-                    If Core.UI.MessageBox.Show(If(q1, String.Format(Accountant.BusinessObjects.Resources.ValidatePartHaveZRemains, objToDel.PartCode), String.Format(Resources.ConfRecordDel, objToDel.PartCode)), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+                    If Core.UI.MessageBox.Show(If(q1, String.Format(Accountant.BusinessObjects.Resources.ValidatePartHaveZRemains, objToDel.PartCode), String.Format(Core.Resources.ConfRecordDel, objToDel.PartCode)), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                         objToDel.Delete(False)
                         ' Updating with the deleted PartID lets the panel drop or refresh that row
                         ' without a full reload.
@@ -232,7 +232,7 @@ Namespace Directories
             End Sub
 
             Public Overrides Sub Prepare(ByVal useParamValues As Boolean, ByVal isRefreshMode As Boolean)
-                MyBase.Caption = Resources.Partners
+                MyBase.Caption = Core.Resources.Partners
                 MyBase.Name = mDataView.Name
                 MyBase.HelpId = mDataView.HelpID
             End Sub
@@ -262,7 +262,7 @@ Namespace Directories
 
         Private Sub DeleteSelectedRows()
             If Main.CurrentViewPanel IsNot Nothing Then
-                If Core.UI.MessageBox.Show(Resources.ConfirmSelectedRowsDelete, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+                If Core.UI.MessageBox.Show(Core.Resources.ConfirmSelectedRowsDelete, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                     Mouse.OverrideCursor = Cursors.Wait
                     ' Each partner is deleted and committed in its own transaction, so the
                     ' selection is processed row by row, not as one batch.
@@ -334,11 +334,11 @@ Namespace Directories
             If Main.CurrentViewPanel IsNot Nothing Then
                 Dim currentRow = DirectCast(Main.CurrentViewPanel.FocusedRow, PartnersRow)
                 If currentRow IsNot Nothing Then
-                    Dim dialog As New DialogWindow With {.Caption = Resources.EditCodeOfDirectories & " - " & Resources.Partner}
+                    Dim dialog As New DialogWindow With {.Caption = Core.Resources.EditCodeOfDirectories & " - " & Core.Resources.Partner}
                     ' The old code is shown read-only. The validation handler reads it back to
                     ' find the partner.
-                    dialog.AddDropDownControl("OldPartCode", Resources.OldCode, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, False, False, True, -1).IsReadOnly = True
-                    Dim newPartCodeElem = dialog.AddStringControl("NewPartCode", Resources.NewCode, 12, True, False)
+                    dialog.AddDropDownControl("OldPartCode", Core.Resources.OldCode, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, False, False, True, -1).IsReadOnly = True
+                    Dim newPartCodeElem = dialog.AddStringControl("NewPartCode", Core.Resources.NewCode, 12, True, False)
                     dialog.Value("OldPartCode") = currentRow.PartCode
                     dialog.SetFocusOnActivation = newPartCodeElem
                     ' The rename runs inside the validation handler, so the dialog closes only
@@ -360,7 +360,7 @@ Namespace Directories
                 ' holds only the code.
                 Dim partner = New Partner(Main.BOS, DirectCast(dialog.Value("OldPartCode"), String), True)
                 If newPartCode = partner.PartCode.Trim() Then
-                    Throw New ASException(Resources.NewCodeEqualToOldCode)
+                    Throw New ASException(Core.Resources.NewCodeEqualToOldCode)
                 End If
                 Main.BOS.BeginTrans()
                 partner.EditOnlyPartCode(newPartCode)
@@ -380,9 +380,9 @@ Namespace Directories
             ' The selection is captured before the dialog opens, so rows selected while it is open
             ' are not edited.
             Dim currentRows = Main.CurrentViewPanel.GetSelectedRows(Of PartnersRow)()
-            Dim errorRepViewer As New EnumerateErrorsReportViewer(Resources.ASerrWindow, "GroupEditpartners") 'создание формы для вывода ошибок
+            Dim errorRepViewer As New EnumerateErrorsReportViewer(Core.Resources.ASerrWindow, "GroupEditpartners") 'создание формы для вывода ошибок
             Dim dialog As New DialogWindow With {
-                    .Caption = Resources.EditSelected,
+                    .Caption = Core.Resources.EditSelected,
                     .Name = "EditSelectedPartners"
             }
             ' Every control added to the dialog must also be appended to this list in the same
@@ -414,7 +414,7 @@ Namespace Directories
         Private Function AddControlsInEditSelectedDialog(ByVal dialog As DialogWindow) As List(Of String)
             'запоминаем порядок контролов, для последующей фильтрации в групповом редактировании
             Dim changeOrderControls As New List(Of String)({"Group"})
-            DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "Group", Resources.Group, New PartnerGroupDataView("", True), False, True, False, True, -1, Nothing, True)
+            DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "Group", Core.Resources.Group, New PartnerGroupDataView("", True), False, True, False, True, -1, Nothing, True)
             changeOrderControls.Add("Foreign")
             DialogChangeDemandControls.AddChangeDemandBooleanControl(dialog, "Foreign", Accountant.BusinessObjects.Resources.ForeignPartner, False, Nothing)
             changeOrderControls.AddRange(New String() {"VATPayer", "SaleDiscountPercent"})
@@ -431,7 +431,7 @@ Namespace Directories
                 ' group edit.
                 partner.Store(New StoreRequest With {
                         .IsGroupEdited = True,
-                        .DocLogComment = Resources.EditSelected
+                        .DocLogComment = Core.Resources.EditSelected
                 })
                 Main.BOS.CommitTrans()
             Catch ex As Exception
@@ -467,7 +467,7 @@ Namespace Directories
         Private Sub PartnerExtensionsGroupEdit()
             If mDocExtensionDef IsNot Nothing Then
                 Dim currentRows As New List(Of PartnersRow)
-                Dim errorRepViewer As New EnumerateErrorsReportViewer(Resources.ASerrWindow, "PartnerExtensionsGroupEdit") 'создание формы для вывода ошибок
+                Dim errorRepViewer As New EnumerateErrorsReportViewer(Core.Resources.ASerrWindow, "PartnerExtensionsGroupEdit") 'создание формы для вывода ошибок
                 Dim dialog = New DialogWindow
                 AddHandler dialog.WindowValidation, AddressOf GroupEditExtDialogValidation
                 With Main.CurrentViewPanel
@@ -479,14 +479,14 @@ Namespace Directories
                         currentRows.Add(DirectCast(.FocusedRow, PartnersRow))
                     End If
                 End With
-                dialog.Caption = Resources.EditSelected
+                dialog.Caption = Core.Resources.EditSelected
                 dialog.Name = "PartnerExtensionsGroupEdit"
                 ' Rebuilt for every run. ConstructExtensionUIDialog fills it, and both the
                 ' validation handler and EditOnePartnerExt read it, so it must be filled before
                 ' ShowDialog and not replaced until the loop finishes.
                 mExtensionDataItems = New List(Of DataItem)
 
-                MetaDataModule.ConstructExtensionUIDialog(mDocExtensionDef, mExtensionDataItems, dialog, Resources.Partners)
+                MetaDataModule.ConstructExtensionUIDialog(mDocExtensionDef, mExtensionDataItems, dialog, Core.Resources.Partners)
 
                 If dialog.ShowDialog Then
                     Mouse.OverrideCursor = Cursors.Wait
@@ -515,7 +515,7 @@ Namespace Directories
                 'применяем расширения
                 MetaDataModule.ApplyExtensionValuesFromDialog(partnerDoc, mExtensionDataItems, dialog)
                 Main.BOS.BeginTrans()
-                partnerDoc.Store(New StoreRequest With {.DocLogComment = Resources.DocExtensionsGroupEdit})
+                partnerDoc.Store(New StoreRequest With {.DocLogComment = Core.Resources.DocExtensionsGroupEdit})
                 Main.BOS.CommitTrans()
             Catch ex As Exception
                 If Main.BOS.ActiveTrans Then Main.BOS.RollBackTrans()
@@ -532,7 +532,7 @@ Namespace Directories
                 .Name = "Import_eWayBillPartners"
                 .HelpId = HelpID
                 Dim periodGroup = .AddHorizontalLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, "")
-                Dim DateBeginControl = .AddDateControl(periodGroup, "DateBegin", Resources.DatePeriod, False, True, False)
+                Dim DateBeginControl = .AddDateControl(periodGroup, "DateBegin", Core.Resources.DatePeriod, False, True, False)
                 DateBeginControl.EditValue = Settings.HostingEnvironment.DateBegin
                 Dim DateEndControl = .AddDateControl(periodGroup, "DateEnd", "", False, True, False)
                 DateEndControl.EditValue = Settings.HostingEnvironment.DateEnd
@@ -574,7 +574,7 @@ Namespace Directories
                     If Main.CurrentViewPanel IsNot Nothing Then
                         Main.CurrentViewPanel.Refresh(False)
                     End If
-                    Core.UI.MessageBox.Show(String.Format(Resources.ImportCompletedWithErrors, count, 0), Resources.ImportSuccessfullyCompleted)
+                    Core.UI.MessageBox.Show(String.Format(Core.Resources.ImportCompletedWithErrors, count, 0), Core.Resources.ImportSuccessfullyCompleted)
                 Else
                     Core.UI.MessageBox.Show(Core.GE.Resources.NoDataForImport, Core.GE.Resources.Import_eWayBillPartners)
                 End If
@@ -593,7 +593,7 @@ Namespace Directories
                     If Main.CurrentViewPanel IsNot Nothing Then
                         Main.CurrentViewPanel.Refresh(False)
                     End If
-                    Core.UI.MessageBox.Show(String.Format(Resources.ImportCompletedWithErrors, count, 0), Resources.ImportSuccessfullyCompleted)
+                    Core.UI.MessageBox.Show(String.Format(Core.Resources.ImportCompletedWithErrors, count, 0), Core.Resources.ImportSuccessfullyCompleted)
                 Else
                     Core.UI.MessageBox.Show(Core.GE.Resources.NoDataForImport, Core.GE.Resources.Import_eWayBillPartners)
                 End If

@@ -27,42 +27,42 @@ Namespace Directories
                 If IsServicePriceList Then
                     Dim ServiceRow As ServicesCacheRow
                     ServiceRow = Main.BOS.Cache.Services.GetServiceByID(MyintServOrMTID)
-                    If ServiceRow Is Nothing Then Throw New ASException(String.Format(Resources.Resources.ServiceIDNotExist, MyintServOrMTID))
+                    If ServiceRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ServiceIDNotExist, MyintServOrMTID))
                     MyItemCode = ServiceRow.ServCode
                     MyItemCaption = ServiceRow.Caption
                 Else
                     Dim MaterialRow As MaterialsCacheRow
                     MaterialRow = Main.BOS.Cache.Materials.GetMaterialByID(MyintServOrMTID)
-                    If MaterialRow Is Nothing Then Throw New ASException(String.Format(Resources.Resources.MaterialIDNotExist, MyintServOrMTID))
+                    If MaterialRow Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialIDNotExist, MyintServOrMTID))
                     MyItemCode = MaterialRow.MTCode
                     MyItemCaption = MaterialRow.Caption
                 End If
             End If
 
-            AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
-            AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
             ' The item filter takes bShowCodeColumn. In single-item mode ItemCode is never read
             ' when parameters are applied.
-            AddParameter("ItemCode", If(IsServicePriceList, Resources.Service, Resources.Resources.MaterialValue), "", "", bShowCodeColumn)
-            AddParameter("Type", Resources.TypeWord, "")
-            AddParameter("CurrCode", Resources.Curr, "")
+            AddParameter("ItemCode", If(IsServicePriceList, Core.Resources.Service, BusinessObjects.Resources.Resources.MaterialValue), "", "", bShowCodeColumn)
+            AddParameter("Type", Core.Resources.TypeWord, "")
+            AddParameter("CurrCode", Core.Resources.Curr, "")
 
             With Columns
-                .Add("Date", Resources.DateWord)
+                .Add("Date", Core.Resources.DateWord)
                 If bShowCodeColumn Then
                     ' The column name depends on the list kind. BeforeLoadData sorts by the same
                     ' name, so the two must stay in step.
-                    .Add(If(IsServicePriceList, "ServCode", "MTCode"), Resources.Code)
-                    .Add("Caption", Resources.Name)
+                    .Add(If(IsServicePriceList, "ServCode", "MTCode"), Core.Resources.Code)
+                    .Add("Caption", Core.Resources.Name)
                 End If
-                .Add("TypeCaption", Resources.TypeWord)
-                .Add("CurrCode", Resources.Curr)
-                With .Add("Price", Resources.Price)
+                .Add("TypeCaption", Core.Resources.TypeWord)
+                .Add("CurrCode", Core.Resources.Curr)
+                With .Add("Price", Core.Resources.Price)
                     ' 18 digits with 4 decimals matches the numeric control used for Price in the
                     ' edit dialog.
                     .Format = 18.GetNumberFormat(4)
                 End With
-                .Add("UnitBrief", Resources.Resources.QntUnit)
+                .Add("UnitBrief", BusinessObjects.Resources.Resources.QntUnit)
             End With
         End Sub
 
@@ -75,9 +75,9 @@ Namespace Directories
                 Dim str As String
 
                 If bShowCodeColumn Then
-                    str = If(IsServicePriceList, Resources.Resources.ServPrices, Resources.Resources.MTPrices)
+                    str = If(IsServicePriceList, BusinessObjects.Resources.Resources.ServPrices, BusinessObjects.Resources.Resources.MTPrices)
                 Else
-                    str = String.Format(Resources.Resources.PricesByItem, MyItemCode, MyItemCaption)
+                    str = String.Format(BusinessObjects.Resources.Resources.PricesByItem, MyItemCode, MyItemCaption)
 
                 End If
                 Return str
@@ -179,7 +179,7 @@ Namespace Directories
                     .AddStoreValuesButton(lg)
                 End If
 
-                Dim DC_DateBegin As DateEditControl = .AddDateControl(lg, "DateBegin", Resources.DatePeriod, isRequired:=True)
+                Dim DC_DateBegin As DateEditControl = .AddDateControl(lg, "DateBegin", Core.Resources.DatePeriod, isRequired:=True)
                 With DC_DateBegin
                     ' If the parameter is Nothing, the control is left empty even when the hosting
                     ' environment's dates would otherwise be used.
@@ -193,17 +193,17 @@ Namespace Directories
                 If bShowCodeColumn Then
                     Dim DC_ItemCode As DropDownControl
                     If IsServicePriceList Then
-                        DC_ItemCode = .AddDropDownControl("ItemCode", Resources.Service, New ServicesDataView())
+                        DC_ItemCode = .AddDropDownControl("ItemCode", Core.Resources.Service, New ServicesDataView())
                     Else
-                        DC_ItemCode = .AddDropDownControl("ItemCode", Resources.Resources.MaterialValue, New MaterialsDataView(), , , True, True, 12)
+                        DC_ItemCode = .AddDropDownControl("ItemCode", BusinessObjects.Resources.Resources.MaterialValue, New MaterialsDataView(), , , True, True, 12)
                     End If
                     ' When stored values are not used, the filters start empty rather than keeping
                     ' the last choice.
                     DC_ItemCode.Code = If(UseParamValues, ItemCode, String.Empty)
                 End If
-                Dim DC_Type As DropDownControl = .AddDropDownControl("Type", Resources.TypeWord, New DirectoriesInner.PriceListTypesDataView)
+                Dim DC_Type As DropDownControl = .AddDropDownControl("Type", Core.Resources.TypeWord, New DirectoriesInner.PriceListTypesDataView)
                 DC_Type.Code = If(UseParamValues, Type, String.Empty)
-                Dim DC_CurrCode As DropDownControl = .AddDropDownControl("CurrCode", Resources.curr, New Core.UI.Directories.CurrencyDataView(True))
+                Dim DC_CurrCode As DropDownControl = .AddDropDownControl("CurrCode", Core.Resources.curr, New Core.UI.Directories.CurrencyDataView(True))
                 DC_CurrCode.Code = If(UseParamValues, CurrCode, String.Empty)
 
                 AddHandler .WindowValidation, AddressOf ParametersDialogValidation
@@ -333,14 +333,14 @@ Namespace Directories
         Public Overrides Sub Add()
             Dim dlg As PriceListsEditDialog
 
-            dlg = New PriceListsEditDialog(DialogWindowMode.Add, Me)
+            dlg = New PriceListsEditDialog(DialogWindowMode.NewMode, Me)
             dlg.Invoke()
         End Sub
 
         Public Overrides Sub CreateCopy()
             Dim dlg As PriceListsEditDialog
 
-            dlg = New PriceListsEditDialog(DialogWindowMode.Add, Me)
+            dlg = New PriceListsEditDialog(DialogWindowMode.NewMode, Me)
             ' A copy opens in Add mode but is prefilled from the focused row. Saving it therefore
             ' inserts a new price and leaves the source row unchanged.
             dlg.Invoke(True)
@@ -349,14 +349,14 @@ Namespace Directories
         Public Overrides Sub Edit()
             Dim dlg As PriceListsEditDialog
 
-            dlg = New PriceListsEditDialog(DialogWindowMode.Edit, Me)
+            dlg = New PriceListsEditDialog(DialogWindowMode.EditMode, Me)
             dlg.Invoke()
         End Sub
 
         Public Overrides Sub View()
             Dim dlg As PriceListsEditDialog
 
-            dlg = New PriceListsEditDialog(DialogWindowMode.View, Me)
+            dlg = New PriceListsEditDialog(DialogWindowMode.ViewMode, Me)
             dlg.Invoke()
         End Sub
         Public Overrides Sub Delete()
@@ -368,7 +368,7 @@ Namespace Directories
                 PriceListRow = Main.CurrentViewPanel.FocusedRow
                 ' With no focused row there is nothing to delete, and no prompt is shown.
                 If PriceListRow Is Nothing Then Exit Sub
-                ans = MessageBox.Show(String.Format(If(IsServicePriceList, Resources.Resources.ConfServPriceAtDateDel, Resources.Resources.ConfMTPriceAtDateDel),
+                ans = MessageBox.Show(String.Format(If(IsServicePriceList, BusinessObjects.Resources.Resources.ConfServPriceAtDateDel, BusinessObjects.Resources.Resources.ConfMTPriceAtDateDel),
                                                     PriceListRow.ItemCode.Trim(), PriceListRow.Date.FormatDDMMYY), Common.CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No)
                 If ans <> System.Windows.MessageBoxResult.Yes Then Exit Sub
 
@@ -398,7 +398,7 @@ Namespace Directories
                     ' Group delete is offered only to admins, only when deletion is allowed and
                     ' only when rows are selected.
                     If AllowDelete AndAlso .GetSelectedAny() Then
-                        .AddContextFunction("ContextFunctions", "GroupDelete", Resources.DeleteSelected, AddressOf DeleteSelectedRows, "groupDelete_16.png", "", False)
+                        .AddContextFunction("ContextFunctions", "GroupDelete", Core.Resources.DeleteSelected, AddressOf DeleteSelectedRows, "groupDelete_16.png", "", False)
                         .AddContextSeparator("ContextFunctions")
                     End If
                 End If
@@ -406,7 +406,7 @@ Namespace Directories
         End Sub
         Private Sub DeleteSelectedRows()
             If Main.CurrentViewPanel Is Nothing Then Exit Sub
-            Dim ans As System.Windows.MessageBoxResult = MessageBox.Show(Resources.ConfirmSelectedRowsDelete,
+            Dim ans As System.Windows.MessageBoxResult = MessageBox.Show(Core.Resources.ConfirmSelectedRowsDelete,
                                             Common.CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo,
                                             System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No)
             If ans <> System.Windows.MessageBoxResult.Yes Then Return
@@ -425,7 +425,7 @@ Namespace Directories
         ''' </summary>
         Private Sub DeleteRow(row As PriceListsRow)
             DeletePriceListRow(row)
-            WriteToDirLog(Resources.Price & QuataVik.Core.Resources.CaptionDelete, row)
+            WriteToDirLog(Core.Resources.Price & QuataVik.Core.Resources.CaptionDelete, row)
             UpdateCurrentViewPanel(row)
         End Sub
         Private Overloads Sub DeletePriceListRow(row As PriceListsRow)
@@ -482,7 +482,7 @@ Namespace Directories
                     MyItemCode = .MyItemCode
                     bShowCodeColumn = .bShowCodeColumn
                 End With
-                Me.Caption = If(IsServicePriceList, Resources.Resources.ServicePrice, Resources.Resources.MaterialPrice)
+                Me.Caption = If(IsServicePriceList, BusinessObjects.Resources.Resources.ServicePrice, BusinessObjects.Resources.Resources.MaterialPrice)
 
             End Sub
 
@@ -492,29 +492,29 @@ Namespace Directories
                 ' currentRow may be Nothing. Edit, View and copy then open with empty fields.
                 If Main.CurrentViewPanel IsNot Nothing Then currentRow = Main.CurrentViewPanel.FocusedRow
 
-                DC_Date = AddDateControl("Date", Resources.DateWord, False, True, False)
-                DC_Date.IsReadOnly = (Mode = DialogWindowMode.View)
+                DC_Date = AddDateControl("Date", Core.Resources.DateWord, False, True, False)
+                DC_Date.IsReadOnly = (Mode = DialogWindowMode.ViewMode)
                 If IsServicePriceList Then
-                    DD_Code = AddDropDownControl("Code", Resources.Service, New ServicesDataView(True, False), True, False, False, True, 6)
+                    DD_Code = AddDropDownControl("Code", Core.Resources.Service, New ServicesDataView(True, False), True, False, False, True, 6)
                 Else
-                    DD_Code = AddDropDownControl("Code", Resources.Resources.MaterialValue, New MaterialsDataView(False, True, False), True, False, False, True, 12)
+                    DD_Code = AddDropDownControl("Code", BusinessObjects.Resources.Resources.MaterialValue, New MaterialsDataView(False, True, False), True, False, False, True, 12)
                 End If
                 ' In Edit and View the item cannot change. The old and new keys in EditValidation
                 ' depend on that, since both are built from the same item ID.
-                DD_Code.IsReadOnly = (Mode = DialogWindowMode.Edit) OrElse (Mode = DialogWindowMode.View)
+                DD_Code.IsReadOnly = (Mode = DialogWindowMode.EditMode) OrElse (Mode = DialogWindowMode.ViewMode)
                 If Not bShowCodeColumn Then
                     ' A view bound to one item always edits that item.
                     DD_Code.Code = MyItemCode
                     DD_Code.IsReadOnly = True
                 End If
-                DD_Type = AddDropDownControl("Type", Resources.TypeWord, New DirectoriesInner.PriceListTypesDataView(False), True, False, False, True, -1)
-                DD_Type.IsReadOnly = (Mode = DialogWindowMode.View)
-                DD_CurrCode = AddDropDownControl("CurrCode", Resources.Curr, New Core.UI.Directories.CurrencyDataView(True, False, ""), True, False, False, True, -1)
-                DD_CurrCode.IsReadOnly = (Mode = DialogWindowMode.View)
-                CE_Price = AddNumericControl("Price", Resources.Price, 18, 4, True, False, True, False)
-                CE_Price.IsReadOnly = (Mode = DialogWindowMode.View)
+                DD_Type = AddDropDownControl("Type", Core.Resources.TypeWord, New DirectoriesInner.PriceListTypesDataView(False), True, False, False, True, -1)
+                DD_Type.IsReadOnly = (Mode = DialogWindowMode.ViewMode)
+                DD_CurrCode = AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True, False, ""), True, False, False, True, -1)
+                DD_CurrCode.IsReadOnly = (Mode = DialogWindowMode.ViewMode)
+                CE_Price = AddNumericControl("Price", Core.Resources.Price, 18, 4, True, False, True, False)
+                CE_Price.IsReadOnly = (Mode = DialogWindowMode.ViewMode)
 
-                If Mode = DialogWindowMode.Edit OrElse Mode = DialogWindowMode.View OrElse forCreateCopy Then
+                If Mode = DialogWindowMode.EditMode OrElse Mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     If currentRow IsNot Nothing Then
                         DC_Date.EditValue = currentRow.Date
                         ' Type is set before currency. If the type change resets the currency, the
@@ -526,7 +526,7 @@ Namespace Directories
                             DD_Code.Code = currentRow.ItemCode
                         End If
                         CE_Price.EditValue = currentRow.Price
-                        If Mode = DialogWindowMode.Edit Then
+                        If Mode = DialogWindowMode.EditMode Then
                             ' The original key values are stored here because the user may change
                             ' date, type and currency. EditValidation needs them to find the row
                             ' being edited.
@@ -555,7 +555,7 @@ Namespace Directories
                     Properties.Add("ItemID", MyintServOrMTID)
                     Properties.Add("ItemCode", MyItemCode)
                 End If
-                If Mode = DialogWindowMode.Edit AndAlso currentRow IsNot Nothing Then
+                If Mode = DialogWindowMode.EditMode AndAlso currentRow IsNot Nothing Then
                     ' TS is stored only in Edit mode, where EditValidation reads it.
                     Properties.Add("TS", currentRow.TS)
                 End If
@@ -564,7 +564,7 @@ Namespace Directories
 
             Private Sub DD_Type_EditValueChanged(ByVal sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles DD_Type.EditValueChanged
                 Try
-                    If Mode = DialogWindowMode.View Then
+                    If Mode = DialogWindowMode.ViewMode Then
                         Exit Sub
                     End If
 
@@ -594,9 +594,9 @@ Namespace Directories
             Private Sub PriceListsDialog_WindowValidation(ByVal window As DialogWindow, ByVal args As DialogWindowValidationArgs) _
                                                           Handles Me.WindowValidation
                 Try
-                    If Mode = DialogWindowMode.Add Then
+                    If Mode = DialogWindowMode.NewMode Then
                         AddValidation()
-                    ElseIf Mode = DialogWindowMode.Edit Then
+                    ElseIf Mode = DialogWindowMode.EditMode Then
                         EditValidation()
                     End If
                 Catch exp As Exception
@@ -623,14 +623,14 @@ Namespace Directories
                     If IsServicePriceList Then
                         ServiceRow = Main.BOS.Cache.Services.GetServiceByCode(DD_Code.Code, True)
                         If ServiceRow Is Nothing Then
-                            Throw New ASException(String.Format(Resources.Resources.ServiceNotExist, DD_Code.Code.Trim))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ServiceNotExist, DD_Code.Code.Trim))
                         End If
                         ServOrMTID = ServiceRow.ServID
                         ServCode = ServiceRow.ServCode
                     Else
                         MaterialRow = Main.BOS.Cache.Materials.GetMaterialByCode(DD_Code.Code, True)
                         If MaterialRow Is Nothing Then
-                            Throw New ASException(String.Format(Resources.Resources.MaterialNotExist, DD_Code.Code.Trim))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_Code.Code.Trim))
                         End If
                         ServOrMTID = MaterialRow.MTID
                         ServCode = MaterialRow.MTCode
@@ -645,7 +645,7 @@ Namespace Directories
                 BOS.CommitTrans()
                 ' The log entry is written after the commit, so it is not part of the insert's
                 ' transaction.
-                Dim logComment = Resources.Price & QuataVik.Core.Resources.CaptionNew
+                Dim logComment = Core.Resources.Price & QuataVik.Core.Resources.CaptionNew
                 If IsServicePriceList Then
                     Dim service As New Service(Main.BOS, ServOrMTID, False, True)
                     service.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edit)
@@ -681,14 +681,14 @@ Namespace Directories
                     If IsServicePriceList Then
                         ServiceRow = Main.BOS.Cache.Services.GetServiceByCode(DD_Code.Code, True)
                         If ServiceRow Is Nothing Then
-                            Throw New ASException(String.Format(Resources.Resources.ServiceNotExist, DD_Code.Code.Trim))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ServiceNotExist, DD_Code.Code.Trim))
                         End If
                         ServOrMTID = ServiceRow.ServID
                         ServCode = ServiceRow.ServCode
                     Else
                         MaterialRow = Main.BOS.Cache.Materials.GetMaterialByCode(DD_Code.Code, True)
                         If MaterialRow Is Nothing Then
-                            Throw New ASException(String.Format(Resources.Resources.MaterialNotExist, DD_Code.Code.Trim))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.MaterialNotExist, DD_Code.Code.Trim))
                         End If
                         ServOrMTID = MaterialRow.MTID
                         ServCode = MaterialRow.MTCode
@@ -707,7 +707,7 @@ Namespace Directories
                                 DirectCast(Properties.Item("TS"), Byte()), ServCode)
                 BOS.CommitTrans()
 
-                Dim logComment = Resources.Price & Resources.CaptionEdit
+                Dim logComment = Core.Resources.Price & Core.Resources.CaptionEdit
                 If IsServicePriceList Then
                     Dim service As New Service(Main.BOS, ServOrMTID, False, True)
                     service.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edit)

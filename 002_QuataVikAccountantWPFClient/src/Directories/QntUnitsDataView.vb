@@ -23,10 +23,10 @@ Namespace Directories
       mAllowOperationWithAdditionButtons = Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, BusinessObjects.NavigationBarCommands.QntUnits, False) OrElse Main.BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, BusinessObjects.NavigationBarCommands.QntUnits, False)
 
       With Columns
-        .Add("Code", Resources.Code)
-        .Add("Caption", Resources.Name)
-        .Add("Brief", Resources.Brief)
-        .Add("Fraction", Resources.Fraction)
+        .Add("Code", Core.Resources.Code)
+        .Add("Caption", Core.Resources.Name)
+        .Add("Brief", Core.Resources.Brief)
+        .Add("Fraction", Core.Resources.Fraction)
       End With
     End Sub
 
@@ -34,7 +34,7 @@ Namespace Directories
 
 #Region "Common properties"
     Public Overrides Function Caption() As String
-      Return Resources.MeasureUnits
+      Return Core.Resources.MeasureUnits
     End Function
 
     Public Overrides ReadOnly Property Name As String
@@ -97,19 +97,19 @@ Namespace Directories
 
 #Region "Context Edit functions"
     Public Overrides Sub Add()
-      ShowEditDialog(DialogWindowMode.Add)
+      ShowEditDialog(DialogWindowMode.NewMode)
     End Sub
 
     Public Overrides Sub CreateCopy()
-      ShowEditDialog(DialogWindowMode.Add, True)
+      ShowEditDialog(DialogWindowMode.NewMode, True)
     End Sub
 
     Public Overrides Sub Edit()
-      ShowEditDialog(DialogWindowMode.Edit)
+      ShowEditDialog(DialogWindowMode.EditMode)
     End Sub
 
     Public Overrides Sub View()
-      ShowEditDialog(DialogWindowMode.View)
+      ShowEditDialog(DialogWindowMode.ViewMode)
     End Sub
 
     Public Overrides Sub Delete()
@@ -121,7 +121,7 @@ Namespace Directories
             ' before the confirmation, so a unit that can't be deleted is refused without asking.
             .ValidateDelete(r.Code)
             ' No is the default button, so pressing Enter does not delete.
-            If UI.MessageBox.Show(String.Format(Resources.ConfRecordDel, r.Code), BusinessObjects.Common.CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+            If UI.MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, r.Code), BusinessObjects.Common.CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
               Main.BOS.BeginTrans()
               ' The row's TS goes with the code, as it was read when the row was loaded.
               .Delete(r.Code, r.TS)
@@ -222,19 +222,19 @@ Namespace Directories
       Dim dialog As New UI.DialogWindow With {
         .Caption = BusinessObjects.Resources.Resources.QntUnit, .Mode = mode, .HelpId = HelpID}
 
-      Dim codeEdit As TextEditExt = dialog.AddStringControl("Code", Resources.Code, 3, True)
+      Dim codeEdit As TextEditExt = dialog.AddStringControl("Code", Core.Resources.Code, 3, True)
       ' The code can't change here. Changing it goes only through EditOnlyCode.
-      codeEdit.IsReadOnly = mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View
+      codeEdit.IsReadOnly = mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode
       AddHandler codeEdit.EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
-      Dim nameEdit As TextEditExt = dialog.AddStringControl("Caption", Resources.Name, 50, True)
-      nameEdit.IsReadOnly = mode = DialogWindowMode.View
-      Dim briefEdit As TextEditExt = dialog.AddStringControl("Brief", Resources.Brief, 6, True)
-      briefEdit.IsReadOnly = mode = DialogWindowMode.View
-      Dim fractionEdit = dialog.AddBooleanControl("Fraction", Resources.Fraction)
-      fractionEdit.IsReadOnly = mode = DialogWindowMode.View
+      Dim nameEdit As TextEditExt = dialog.AddStringControl("Caption", Core.Resources.Name, 50, True)
+      nameEdit.IsReadOnly = mode = DialogWindowMode.ViewMode
+      Dim briefEdit As TextEditExt = dialog.AddStringControl("Brief", Core.Resources.Brief, 6, True)
+      briefEdit.IsReadOnly = mode = DialogWindowMode.ViewMode
+      Dim fractionEdit = dialog.AddBooleanControl("Fraction", Core.Resources.Fraction)
+      fractionEdit.IsReadOnly = mode = DialogWindowMode.ViewMode
 
       ' With no focused row, a copy opens as a plain empty add.
-      If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+      If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
         If Main.CurrentViewPanel IsNot Nothing Then row = Main.CurrentViewPanel.FocusedRow
         If row IsNot Nothing Then
           If Not forCreateCopy Then dialog.Value("Code") = row.Code
@@ -244,9 +244,9 @@ Namespace Directories
         End If
       End If
 
-      If mode = DialogWindowMode.Add Then
+      If mode = DialogWindowMode.NewMode Then
         AddHandler dialog.WindowValidation, AddressOf AddValidation
-      ElseIf mode = DialogWindowMode.Edit Then
+      ElseIf mode = DialogWindowMode.EditMode Then
         If row IsNot Nothing Then
           ' EditValidation passes UnitID and TS to the provider, so both must be stored here.
           dialog.Properties.Add("TS", row.TS)
@@ -382,12 +382,12 @@ Namespace Directories
       Try
         Dim dialog As New UI.DialogWindow With {.Owner = Owner,
                                                 .Top = Top, .Left = Left, .Caption = BusinessObjects.Resources.Resources.QntUnit,
-                                                .Mode = DialogWindowMode.Add, .HelpId = HelpID}
+                                                .Mode = DialogWindowMode.NewMode, .HelpId = HelpID}
         With dialog
-          .AddStringControl("Code", Resources.Code, 3, True)
-          .AddStringControl("Caption", Resources.Name, 50, True)
-          .AddStringControl("Brief", Resources.Brief, 6, True)
-          .AddBooleanControl("Fraction", Resources.Fraction)
+          .AddStringControl("Code", Core.Resources.Code, 3, True)
+          .AddStringControl("Caption", Core.Resources.Name, 50, True)
+          .AddStringControl("Brief", Core.Resources.Brief, 6, True)
+          .AddBooleanControl("Fraction", Core.Resources.Fraction)
 
           If dialog.ShowDialog() Then
             Dim provider As BusinessObjects.Directories.QntUnitsDataProvider = CType(DataProvider, BusinessObjects.Directories.QntUnitsDataProvider)
@@ -420,14 +420,14 @@ Namespace Directories
 
         Dim dialog As New UI.DialogWindow With {.Owner = Owner,
                                                 .Top = Top, .Left = Left, .Caption = BusinessObjects.Resources.Resources.QntUnit,
-                                                .Mode = DialogWindowMode.Edit, .HelpId = HelpID}
+                                                .Mode = DialogWindowMode.EditMode, .HelpId = HelpID}
         With dialog
-          Dim codeEdit As TextEditExt = .AddStringControl("Code", Resources.Code, 3, True)
+          Dim codeEdit As TextEditExt = .AddStringControl("Code", Core.Resources.Code, 3, True)
           codeEdit.EditValue = Value
           codeEdit.IsReadOnly = True
-          .AddStringControl("Caption", Resources.Name, 50, True).EditValue = textRow.Caption
-          .AddStringControl("Brief", Resources.Brief, 6, True).EditValue = textRow.Brief
-          .AddBooleanControl("Fraction", Resources.Fraction).EditValue = textRow.Fraction
+          .AddStringControl("Caption", Core.Resources.Name, 50, True).EditValue = textRow.Caption
+          .AddStringControl("Brief", Core.Resources.Brief, 6, True).EditValue = textRow.Brief
+          .AddBooleanControl("Fraction", Core.Resources.Fraction).EditValue = textRow.Fraction
 
           If dialog.ShowDialog() Then
             Dim provider As BusinessObjects.Directories.QntUnitsDataProvider = CType(DataProvider, BusinessObjects.Directories.QntUnitsDataProvider)

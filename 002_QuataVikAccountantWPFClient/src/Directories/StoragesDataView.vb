@@ -19,21 +19,21 @@ Namespace Directories
         Public Sub New()
             DataProvider = Main.BOS.Data.GetStoragesDataProvider()
             With Me.Columns
-                .Add("Code", Resources.Code)
-                .Add("Caption", Resources.Name)
-                .Add("Response", Resources.Stockkeeper)
-                .Add("Address", Resources.Address)
+                .Add("Code", Core.Resources.Code)
+                .Add("Caption", Core.Resources.Name)
+                .Add("Response", Core.Resources.Stockkeeper)
+                .Add("Address", Core.Resources.Address)
                 ' IsDefault exists only in the Armenian localization. The grid, sort, dialog and
                 ' both save handlers repeat this same check.
                 If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
-                    .Add("IsDefault", Resources.Fixed)
+                    .Add("IsDefault", Core.Resources.Fixed)
                 End If
 
             End With
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.Storages
+            Return Core.Resources.Storages
         End Function
 
         Public Overrides ReadOnly Property Name() As String
@@ -100,19 +100,19 @@ Namespace Directories
         End Sub
 
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.EditNew)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
 
         Public Overrides Sub CreateCopy()
-            ShowEditDialog(DialogWindowMode.EditNew, True)
+            ShowEditDialog(DialogWindowMode.NewMode, True)
         End Sub
 
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
 
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
 
         Public Overrides Sub Delete()
@@ -125,7 +125,7 @@ Namespace Directories
             ' opens.
             DP.ValidateDelete(dr.Code)
             ' No is the default button, so pressing Enter does not delete.
-            If MessageBox.Show(String.Format(Resources.ConfRecordDel, dr.Code), CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
+            If MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, dr.Code), CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No) = System.Windows.MessageBoxResult.Yes Then
                 BOS.BeginTrans()
                 ' The timestamp read with the row is passed, as Edit and the code change also do.
                 DP.Delete(dr.Code, dr.TS)
@@ -141,28 +141,28 @@ Namespace Directories
         Private Sub ShowEditDialog(ByVal mode As DialogWindowMode, Optional ByVal forCreateCopy As Boolean = False)
             Dim C As StoragesRow = Nothing
             Dim oWindow As DialogWindow = New DialogWindow
-            oWindow.Caption = Resources.Storage
+            oWindow.Caption = Core.Resources.Storage
             oWindow.Mode = mode
             oWindow.HelpId = Me.HelpID
 
-            Dim txtCode As TextEditExt = oWindow.AddStringControl("Code", Resources.Code)
+            Dim txtCode As TextEditExt = oWindow.AddStringControl("Code", Core.Resources.Code)
             ' The code can only be typed for new rows and copies; existing codes change through
             ' the separate code-change command.
-            txtCode.IsReadOnly = (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View)
+            txtCode.IsReadOnly = (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode)
             AddHandler txtCode.EditValueChanged, New DevExpress.Xpf.Editors.EditValueChangedEventHandler(AddressOf Core.UI.CommonEventHandlers.TrimEditValueChanged)
 
-            Dim txtCaption As TextEditExt = oWindow.AddStringControl("Caption", Resources.Name, 50)
-            txtCaption.IsReadOnly = (mode = DialogWindowMode.View)
+            Dim txtCaption As TextEditExt = oWindow.AddStringControl("Caption", Core.Resources.Name, 50)
+            txtCaption.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
-            oWindow.AddStringControl("Response", Resources.Stockkeeper, 50).IsReadOnly = (mode = DialogWindowMode.View)
-            oWindow.AddStringControl("Address", Resources.Address, 255).IsReadOnly = (mode = DialogWindowMode.View)
+            oWindow.AddStringControl("Response", Core.Resources.Stockkeeper, 50).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+            oWindow.AddStringControl("Address", Core.Resources.Address, 255).IsReadOnly = (mode = DialogWindowMode.ViewMode)
             'Armenian
             If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
-                oWindow.AddBooleanControl("IsDefault", Resources.Fixed).IsReadOnly = (mode = DialogWindowMode.View)
+                oWindow.AddBooleanControl("IsDefault", Core.Resources.Fixed).IsReadOnly = (mode = DialogWindowMode.ViewMode)
             End If
 
             ' Copy reads the focused row even though its mode is EditNew.
-            If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+            If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                 If CurrentViewPanel IsNot Nothing Then
                     C = CType(CurrentViewPanel.FocusedRow(), StoragesRow)
                 End If
@@ -182,9 +182,9 @@ Namespace Directories
                 End If
             End If
 
-            If mode = DialogWindowMode.EditNew Then
+            If mode = DialogWindowMode.NewMode Then
                 AddHandler oWindow.WindowValidation, New DialogWindow.WindowValidationEventHandler(AddressOf AddValidation)
-            ElseIf mode = DialogWindowMode.Edit Then
+            ElseIf mode = DialogWindowMode.EditMode Then
                 If C IsNot Nothing Then
                     ' The timestamp is kept on the dialog so EditValidation can pass it to Edit.
                     oWindow.Properties.Add("TS", C.TS)
@@ -274,7 +274,7 @@ Namespace Directories
             With CurrentViewPanel
                 If Not IsNothing(.FocusedRow) Then
                     If AllowEdit Then
-                        .AddContextFunction(Resources.PopupMenu, "EditOnlyCode", Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, , , True)
+                        .AddContextFunction(Resources.PopupMenu, "EditOnlyCode", Core.Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, , , True)
                     End If
                 End If
             End With
@@ -289,12 +289,12 @@ Namespace Directories
             DP.ValidateDelete(dr.Code)
 
             Dim Wnd As QuataVik.Core.UI.DialogWindow = New QuataVik.Core.UI.DialogWindow() With _
-            {.Caption = Resources.EditCodeOfDirectories + " - " + Resources.Storage}
+            {.Caption = Core.Resources.EditCodeOfDirectories + " - " + Core.Resources.Storage}
 
             With Wnd
-                .AddDropDownControl("OldCode", Resources.OldCode, New StoragesDataView(), True, isReadOnly:=True)
+                .AddDropDownControl("OldCode", Core.Resources.OldCode, New StoragesDataView(), True, isReadOnly:=True)
                 ' The new code is limited to 3 characters, the same as ValueMemberLength.
-                Dim eNewCode As QuataVik.Core.UI.TextEditExt = .AddStringControl("NewCode", Resources.NewCode, 3, True)
+                Dim eNewCode As QuataVik.Core.UI.TextEditExt = .AddStringControl("NewCode", Core.Resources.NewCode, 3, True)
                 .Value("OldCode") = dr.Code
                 .SetFocusOnActivation = eNewCode
                 .Properties.Add("TS", dr.TS)
@@ -310,7 +310,7 @@ Namespace Directories
                 Dim NewCode As String = CType(dialog.Value("NewCode"), String).Trim
                 Dim OldCode As String = CType(dialog.Value("OldCode"), String).Trim
                 If (NewCode = OldCode) Then
-                    Throw New ASException(Resources.NewCodeEqualToOldCode)
+                    Throw New ASException(Core.Resources.NewCodeEqualToOldCode)
                 End If
                 BOS.BeginTrans()
                 DP.EditOnlyStorageCode(OldCode, NewCode, CType(dialog.Properties("TS"), Byte()))

@@ -26,8 +26,8 @@ Namespace Directories
             With Columns
                 ' These column formats match the dialog controls (13,0 for amounts and 6,2 for the
                 ' percent). Change both together.
-                .Add("InitSumma", Resources.WgListEntryInitSumm).Format = GetCurrencyFormat(13, 0)
-                .Add("EndSumma", Resources.WgListEntryEndSumm).Format = GetCurrencyFormat(13, 0)
+                .Add("InitSumma", BusinessObjects.Resources.Resources.WgListEntryInitSumm).Format = GetCurrencyFormat(13, 0)
+                .Add("EndSumma", BusinessObjects.Resources.Resources.WgListEntryEndSumm).Format = GetCurrencyFormat(13, 0)
                 .Add("Percent", Core.Resources.Percent).Format = GetNumberFormat(6, 2)
             End With
 
@@ -35,9 +35,9 @@ Namespace Directories
 
         Public Overrides Function Caption() As String
             Select Case sTableName
-                Case "INCOMETAX" : Caption = Resources.IncomeTax
-                Case "PENSIONTAX" : Caption = Resources.PensionTax
-                Case "INDIVIDUALPENSIONTAX" : Caption = Resources.IndividualPensionTax
+                Case "INCOMETAX" : Caption = BusinessObjects.Resources.Resources.IncomeTax
+                Case "PENSIONTAX" : Caption = BusinessObjects.Resources.Resources.PensionTax
+                Case "INDIVIDUALPENSIONTAX" : Caption = BusinessObjects.Resources.Resources.IndividualPensionTax
                 Case Else : Throw New ASException(String.Format(Core.Resources.InvalidTableName, sTableName))
             End Select
         End Function
@@ -117,15 +117,15 @@ Namespace Directories
         End Sub
 
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
 
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
 
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
 
         Public Overrides Sub Delete()
@@ -169,14 +169,14 @@ Namespace Directories
 
                 ' The lower bound is never typed in. Add and Edit send only EndSumma and Percent
                 ' to the provider.
-                CType(.AddNumericControl("INITSUMM", Resources.WgListEntryInitSumm, 13, 0, False, False, True, False), BaseEdit).IsReadOnly = True
-                Dim endSumControl As PopupCalcEditExt = .AddNumericControl("ENDSUMM", Resources.WgListEntryEndSumm, 13, 0, True, False, True, False)
-                CType(endSumControl, BaseEdit).IsReadOnly = mode = DialogWindowMode.View
+                CType(.AddNumericControl("INITSUMM", BusinessObjects.Resources.Resources.WgListEntryInitSumm, 13, 0, False, False, True, False), BaseEdit).IsReadOnly = True
+                Dim endSumControl As PopupCalcEditExt = .AddNumericControl("ENDSUMM", BusinessObjects.Resources.Resources.WgListEntryEndSumm, 13, 0, True, False, True, False)
+                CType(endSumControl, BaseEdit).IsReadOnly = mode = DialogWindowMode.ViewMode
                 ' View makes every field read-only and attaches no validation handler, so nothing
                 ' is saved from it.
-                CType(.AddNumericControl("PERCENT", Core.Resources.Percent, 6, 2, True, False, False, False), BaseEdit).IsReadOnly = (mode = DialogWindowMode.View)
+                CType(.AddNumericControl("PERCENT", Core.Resources.Percent, 6, 2, True, False, False, False), BaseEdit).IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
-                If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View Then
+                If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode Then
                     If Main.CurrentViewPanel IsNot Nothing Then
                         Row = CType(Main.CurrentViewPanel.FocusedRow, TaxDeductionScaleRow)
                     End If
@@ -194,10 +194,10 @@ Namespace Directories
                     .Value("PERCENT") = Decimal.Zero
                 End If
 
-                If mode = DialogWindowMode.Add Then
+                If mode = DialogWindowMode.NewMode Then
                     AddHandler .WindowValidation, AddressOf AddValidation
                     .SetFocusOnActivation = endSumControl
-                ElseIf mode = DialogWindowMode.Edit Then
+                ElseIf mode = DialogWindowMode.EditMode Then
                     If Row IsNot Nothing Then
                         ' EditStandardValidation reads these back to identify the row being saved.
                         .Properties.Add("TS", Row.TS)

@@ -17,14 +17,14 @@ Namespace Directories
             mUserName = UserName
 
             With MyBase.Columns
-                .Add("Menu", Resources.UserAccessMenu)
-                .Add("View", Resources.UserAccessView)
-                .Add("Operation", Resources.UserAccessOper)
+                .Add("Menu", Core.Resources.UserAccessMenu)
+                .Add("View", Core.Resources.UserAccessView)
+                .Add("Operation", Core.Resources.UserAccessOper)
             End With
 
         End Sub
         Public Overrides Function Caption() As String
-            Return String.Format(Resources.UserAccessHeader, mUserName, BOS.DatabaseName)
+            Return String.Format(Core.Resources.UserAccessHeader, mUserName, BOS.DatabaseName)
         End Function
         Public Overrides ReadOnly Property Name() As String
             Get
@@ -49,10 +49,10 @@ Namespace Directories
                         Dim row As UserAccessRow = .FocusedRow
                         If Not row Is Nothing Then
                             If row.IsViewChangeable Then
-                                .AddContextFunction("ContextFunctions", "EditUserViewAccess", Resources.EditUserAccessView, New ButtonClickFunction(AddressOf EditUserViewAccess))
+                                .AddContextFunction("ContextFunctions", "EditUserViewAccess", Core.Resources.EditUserAccessView, New ButtonClickFunction(AddressOf EditUserViewAccess))
                             End If
                             If row.IsOperChangeable Then
-                                .AddContextFunction("ContextFunctions", "EditUserOperAccess", Resources.EditUserAccessOper, New ButtonClickFunction(AddressOf EditUserOperAccess))
+                                .AddContextFunction("ContextFunctions", "EditUserOperAccess", Core.Resources.EditUserAccessOper, New ButtonClickFunction(AddressOf EditUserOperAccess))
                             End If
                         End If
                     End If
@@ -111,15 +111,15 @@ Namespace Directories
         Public Sub New()
             MyBase.DataProvider = BOS.Data.GetUsersDataProvider()
             With MyBase.Columns
-                .Add("Name", Resources.UserNameWord)
-                .Add("Caption", Resources.UserDescription)
-                .Add("Login", Resources.UserLoginEnable)
-                .Add("Admin", Resources.UserIsAdmin)
+                .Add("Name", Core.Resources.UserNameWord)
+                .Add("Caption", Core.Resources.UserDescription)
+                .Add("Login", Core.Resources.UserLoginEnable)
+                .Add("Admin", Core.Resources.UserIsAdmin)
             End With
         End Sub
 
         Public Overrides Function Caption() As String
-            Return (Resources.Users)
+            Return (Core.Resources.Users)
         End Function
         Public Overrides ReadOnly Property Name() As String
             Get
@@ -171,16 +171,16 @@ Namespace Directories
             Return Data(Index).Caption
         End Function
         Public Overrides Sub Add()
-            ShowEditDialog(DialogWindowMode.Add)
+            ShowEditDialog(DialogWindowMode.NewMode)
         End Sub
         Public Overrides Sub CreateCopy()
-            ShowEditDialog(DialogWindowMode.Add, forCreateCopy:=True)
+            ShowEditDialog(DialogWindowMode.NewMode, forCreateCopy:=True)
         End Sub
         Public Overrides Sub Edit()
-            ShowEditDialog(DialogWindowMode.Edit)
+            ShowEditDialog(DialogWindowMode.EditMode)
         End Sub
         Public Overrides Sub View()
-            ShowEditDialog(DialogWindowMode.View)
+            ShowEditDialog(DialogWindowMode.ViewMode)
         End Sub
         Public Overrides Sub [Delete]()
             If CurrentViewPanel IsNot Nothing Then
@@ -188,7 +188,7 @@ Namespace Directories
                 If lRow IsNot Nothing Then
                     With DirectCast(MyBase.DataProvider, UsersDataProvider)
                         .ValidateDelete(lRow.UserID, lRow.Name)
-                        If (MessageBox.Show(String.Format(Resources.ConfRecordDel, lRow.Name), CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No)) = System.Windows.MessageBoxResult.Yes Then
+                        If (MessageBox.Show(String.Format(Core.Resources.ConfRecordDel, lRow.Name), CommonConst.ProgramName, System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Question, System.Windows.MessageBoxResult.No)) = System.Windows.MessageBoxResult.Yes Then
                             Try
                                 Using lConnection As SqlConnection = BOS.ConnectionManager.CreateSQLMasterDBConnection
                                     Try
@@ -215,7 +215,7 @@ Namespace Directories
             If Not Main.CurrentViewPanel Is Nothing Then
                 With Main.CurrentViewPanel
                     If Not IsNothing(.FocusedRow) Then
-                        .AddContextFunction("ContextFunctions", "ShowUserAccess", Resources.EditAccessMenuList, New ButtonClickFunction(AddressOf UserAccess))
+                        .AddContextFunction("ContextFunctions", "ShowUserAccess", Core.Resources.EditAccessMenuList, New ButtonClickFunction(AddressOf UserAccess))
                         .AddContextFunction("ContextFunctions", "ShowDocOptions", QuataVik.Core.Resources.DocOptions, New ButtonClickFunction(AddressOf DocOptions), isBeginGroup:=True)
 
                     End If
@@ -265,37 +265,37 @@ Namespace Directories
             Dim lDialog As DialogWindow = New DialogWindow()
             mPasswordChanged = False
             With lDialog
-                .Caption = Resources.UserName
+                .Caption = Core.Resources.UserName
                 .Mode = mode
                 .HelpId = Me.HelpID
-                Dim lTextEdit = .AddStringControl("Name", Resources.UserNameWord, CommonConstants.LenMaxUsrName, True, False)
-                lTextEdit.IsReadOnly = (mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View)
+                Dim lTextEdit = .AddStringControl("Name", Core.Resources.UserNameWord, CommonConstants.LenMaxUsrName, True, False)
+                lTextEdit.IsReadOnly = (mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode)
                 lTextEdit.CharacterCasing = System.Windows.Controls.CharacterCasing.Upper
                 Dim lCaptionTextEdit = .AddStringControl("Caption", QuataVik.Core.Resources.UserDescription, 50, True, False)
-                lCaptionTextEdit.IsReadOnly = mode = DialogWindowMode.View
-                Dim lTextPassword = .AddPasswordControl("Password", Resources.Password, 16, True)
+                lCaptionTextEdit.IsReadOnly = mode = DialogWindowMode.ViewMode
+                Dim lTextPassword = .AddPasswordControl("Password", Core.Resources.Password, 16, True)
                 Dim lTextConfirmPassword As PasswordBoxEditExt
-                lTextPassword.IsReadOnly = mode = DialogWindowMode.View
+                lTextPassword.IsReadOnly = mode = DialogWindowMode.ViewMode
                 lDialog.Value("Password") = ""
 
                 AddHandler lTextPassword.EditValueChanged, AddressOf Password_Changed
-                lTextConfirmPassword = .AddPasswordControl("ConfirmPassword", Resources.ConfirmPassword, 16, True)
-                lTextConfirmPassword.IsReadOnly = mode = DialogWindowMode.View
-                Dim lLocked = .AddBooleanControl("Login", Resources.UserLoginEnable, False)
-                lLocked.IsReadOnly = mode = DialogWindowMode.View
-                Dim lAdmin = .AddBooleanControl("Admin", Resources.UserIsAdmin, False)
-                lAdmin.IsReadOnly = ((mode = DialogWindowMode.Edit) AndAlso (lRow IsNot Nothing) AndAlso (ldataProvider.UserID = lRow.UserID)) OrElse (mode = DialogWindowMode.View)
+                lTextConfirmPassword = .AddPasswordControl("ConfirmPassword", Core.Resources.ConfirmPassword, 16, True)
+                lTextConfirmPassword.IsReadOnly = mode = DialogWindowMode.ViewMode
+                Dim lLocked = .AddBooleanControl("Login", Core.Resources.UserLoginEnable, False)
+                lLocked.IsReadOnly = mode = DialogWindowMode.ViewMode
+                Dim lAdmin = .AddBooleanControl("Admin", Core.Resources.UserIsAdmin, False)
+                lAdmin.IsReadOnly = ((mode = DialogWindowMode.EditMode) AndAlso (lRow IsNot Nothing) AndAlso (ldataProvider.UserID = lRow.UserID)) OrElse (mode = DialogWindowMode.ViewMode)
 
                 .Value("ConfirmPassword") = .Value("Password")
                 .AddLine()
 
                 ' ARMKASA
-                .AddStringControl("ECROperator", Resources.ECROperator, 12, False)
-                .AddPasswordControl("ECROperatorPassword", Resources.ECROperatorPassword, 16, False)
+                .AddStringControl("ECROperator", Core.Resources.ECROperator, 12, False)
+                .AddPasswordControl("ECROperatorPassword", Core.Resources.ECROperatorPassword, 16, False)
                 ' ARMKASA
 
 
-                If (mode = DialogWindowMode.Edit) OrElse (mode = DialogWindowMode.View) OrElse (forCreateCopy) Then
+                If (mode = DialogWindowMode.EditMode) OrElse (mode = DialogWindowMode.ViewMode) OrElse (forCreateCopy) Then
                     If Not lRow Is Nothing Then
                         If (Not forCreateCopy) Then .Value("Name") = lRow.Name
                         .Value("Caption") = lRow.Caption
@@ -312,9 +312,9 @@ Namespace Directories
                     .Value("Admin") = True
                 End If
 
-                If mode = DialogWindowMode.Add Then
+                If mode = DialogWindowMode.NewMode Then
                     AddHandler .WindowValidation, AddressOf AddValidation
-                ElseIf mode = DialogWindowMode.Edit Then
+                ElseIf mode = DialogWindowMode.EditMode Then
                     If Not lRow Is Nothing Then
                         .Properties.Add("TS", lRow.TS)
                         .Properties.Add("UserID", lRow.UserID)
@@ -335,7 +335,7 @@ Namespace Directories
                     Dim lAdmin As Boolean = .Value("Admin")
 
                     Validation(lPassword, .Value("ConfirmPassword"), lLogin, lAdmin)
-                    If (Not mPasswordChanged) AndAlso (.Mode = DialogWindowMode.Add) Then
+                    If (Not mPasswordChanged) AndAlso (.Mode = DialogWindowMode.NewMode) Then
                         lPassword = ""
                     End If
                     Dim lNewUserID As Short

@@ -145,20 +145,20 @@ Public Class WFeesHoldsDataView
     End Sub
 #Region " Edit "
     Public Overrides Sub Add()
-        ShowEditDialog(DialogWindowMode.Add)
+        ShowEditDialog(DialogWindowMode.NewMode)
     End Sub
 
     Public Overrides Sub CreateCopy()
-        ShowEditDialog(DialogWindowMode.Add, True)
+        ShowEditDialog(DialogWindowMode.NewMode, True)
     End Sub
 
 
     Public Overrides Sub Edit()
-        ShowEditDialog(DialogWindowMode.Edit)
+        ShowEditDialog(DialogWindowMode.EditMode)
     End Sub
 
     Public Overrides Sub View()
-        ShowEditDialog(DialogWindowMode.View)
+        ShowEditDialog(DialogWindowMode.ViewMode)
     End Sub
 
 
@@ -210,55 +210,55 @@ Public Class WFeesHoldsDataView
         With dialog.AddStringControl("Code", QuataVik.Core.Resources.Code, 3, True, False)
             ' The code is the record key, so it is locked in Edit and View. Changing it goes
             ' through the separate re-code function.
-            .IsReadOnly = (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode)
             ' The code is trimmed as it is typed. This keeps it in line with the trimmed
             ' comparisons used when re-coding.
             AddHandler .EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
         End With
 
         Dim captionControl = dialog.AddStringControl("Caption", QuataVik.Core.Resources.Name, 50, True, False)
-        captionControl.IsReadOnly = (mode = DialogWindowMode.View)
+        captionControl.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
 
         With dialog.AddDropDownControl("Tabel", Accountant.BusinessObjects.Resources.Resources.FeesHoldsTabCode, New WTabelsDataView(True), False, False, False, True, -1)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
         With dialog.AddNumericControl("Coeff", QuataVik.Core.Resources.Coefficient, 15, 4, False, False, True, False)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
         With dialog.AddDropDownControl("IncomeType", Accountant.BusinessObjects.Resources.Resources.WgIncomeType, New DirectoriesInner.IncomeTypesDataView, True, False, False, True, -1)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
         sPos = Accountant.BusinessObjects.Resources.Resources.NetSumm
         With dialog.AddBooleanControl("VarRs", sPos, False)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
         With dialog.AddBooleanControl("IncomeTax", Accountant.BusinessObjects.Resources.Resources.EmplIncomeTax, False)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
         With dialog.AddBooleanControl("CalcDue", Accountant.BusinessObjects.Resources.Resources.FeesHoldsOnlyForDue, False)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
         With dialog.AddBooleanControl("EmployeeSocial", Accountant.BusinessObjects.Resources.Resources.EmployeeSocialTax, False)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
         With dialog.AddBooleanControl("EmployerSocial", Accountant.BusinessObjects.Resources.Resources.EmployerSocialTax, False)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
         dialog.AddLine()
         With dialog.AddDropDownControl("AccCode", Accountant.BusinessObjects.Resources.Resources.ExpAcc, accountList, False, False, False, True, -1)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
 
         ' Create-copy runs in Add mode. It fills every field from the focused row except Code, so
         ' the user must enter a new code and the save goes through AddValidation.
-        If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+        If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
             If CurrentViewPanel IsNot Nothing Then row = CType(CurrentViewPanel.FocusedRow, WFeesHoldsRow)
             If row IsNot Nothing Then
                 If Not forCreateCopy Then dialog.Value("Code") = row.Code
@@ -277,9 +277,9 @@ Public Class WFeesHoldsDataView
             End If
         End If
 
-        If mode = DialogWindowMode.Add Then
+        If mode = DialogWindowMode.NewMode Then
             AddHandler dialog.WindowValidation, AddressOf AddValidation
-        ElseIf mode = DialogWindowMode.Edit Then
+        ElseIf mode = DialogWindowMode.EditMode Then
             If row IsNot Nothing Then
                 ' The TS is stored on the dialog so EditValidation can hand it to prov.Edit
                 ' together with the edited values.
@@ -301,22 +301,22 @@ Public Class WFeesHoldsDataView
         dialog.HelpID = HelpID
 
         With dialog.AddStringControl("Code", QuataVik.Core.Resources.Code, 3, True, False)
-            .IsReadOnly = (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode)
             AddHandler .EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
         End With
 
         Dim captionControl = dialog.AddStringControl("Caption", QuataVik.Core.Resources.Name, 50, True, False)
-        captionControl.IsReadOnly = (mode = DialogWindowMode.View)
+        captionControl.IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
         With dialog.AddNumericControl("Coeff", QuataVik.Core.Resources.Coefficient, 15, 4, False, False, True, False)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
         With dialog.AddDropDownControl("AccCode", QuataVik.Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Concrete, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.Optional, ChartOfAccountsPartnerIdentType.No), "", "", False, True), False, False, False, True, -1)
-            .IsReadOnly = (mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
-        If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+        If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
             If CurrentViewPanel IsNot Nothing Then row = CType(CurrentViewPanel.FocusedRow, WFeesHoldsRow)
             If row IsNot Nothing Then
                 If Not forCreateCopy Then dialog.Value("Code") = row.Code
@@ -330,9 +330,9 @@ Public Class WFeesHoldsDataView
             End If
         End If
 
-        If mode = DialogWindowMode.Add Then
+        If mode = DialogWindowMode.NewMode Then
             AddHandler dialog.WindowValidation, AddressOf AddValidation
-        ElseIf mode = DialogWindowMode.Edit Then
+        ElseIf mode = DialogWindowMode.EditMode Then
             If row IsNot Nothing Then
                 dialog.Properties.Add("TS", row.TS)
             End If
@@ -356,7 +356,7 @@ Public Class WFeesHoldsDataView
         dialog.HelpID = HelpID
 
         With dialog.AddStringControl("Code", QuataVik.Core.Resources.Code, 3, True, False)
-            .IsReadOnly = (mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View)
+            .IsReadOnly = (mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode)
             AddHandler .EditValueChanged, AddressOf CommonEventHandlers.TrimEditValueChanged
         End With
 
@@ -369,8 +369,8 @@ Public Class WFeesHoldsDataView
         ' IncomeTax under the same SysFeeIsBenefit test, so the two checks must stay in step.
         If BOS.CS.SysFeeIsBenefit(row.Code) Then
             With dialog.AddBooleanControl("IncomeTax", Accountant.BusinessObjects.Resources.Resources.EmplIncomeTax, False)
-                .IsReadOnly = (mode = DialogWindowMode.View)
-                If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+                .IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     .IsChecked = row.IncomeTax
                 End If
             End With
@@ -397,21 +397,21 @@ Public Class WFeesHoldsDataView
                     accCaption = QuataVik.Core.Resources.Account
             End Select
             With dialog.AddDropDownControl("AccCode", accCaption, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Concrete, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.Optional, ChartOfAccountsPartnerIdentType.No), "", "", False, True), False, False, False, True, -1)
-                .IsReadOnly = (mode = DialogWindowMode.View)
-                If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+                .IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     .Code = row.AccCode
                 End If
             End With
         End If
 
-        If mode = DialogWindowMode.Edit OrElse mode = DialogWindowMode.View OrElse forCreateCopy Then
+        If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
             If Not forCreateCopy Then dialog.Value("Code") = row.Code
             dialog.Value("Caption") = row.Caption
         End If
 
         ' Only Edit registers a save handler. View only displays the item, and built-in items are
         ' never added.
-        If mode = DialogWindowMode.Edit Then
+        If mode = DialogWindowMode.EditMode Then
             dialog.Properties.Add("TS", row.TS)
             AddHandler dialog.WindowValidation, AddressOf EditValidation
             dialog.SetFocusOnActivation = captionControl

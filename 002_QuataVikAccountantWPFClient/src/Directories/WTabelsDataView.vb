@@ -151,24 +151,24 @@ Public Class WTabelsDataView
 #Region "Data Manupulation Calls"
 
     Public Overrides Sub Add()
-        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.Add, DataProvider, False)
+        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.NewMode, DataProvider, False)
         Form.Invoke()
     End Sub
 
     Public Overrides Sub CreateCopy()
         ' Copy also opens in Add mode. The True flag makes the dialog prefill from the focused row
         ' but leave the code empty.
-        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.Add, DataProvider, True)
+        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.NewMode, DataProvider, True)
         Form.Invoke()
     End Sub
 
     Public Overrides Sub Edit()
-        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.Edit, DataProvider, False)
+        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.EditMode, DataProvider, False)
         Form.Invoke()
     End Sub
 
     Public Overrides Sub View()
-        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.View, DataProvider, False)
+        Dim Form = New TabelWindow(QuataVik.Core.UI.DialogWindowMode.ViewMode, DataProvider, False)
         Form.Invoke()
     End Sub
 

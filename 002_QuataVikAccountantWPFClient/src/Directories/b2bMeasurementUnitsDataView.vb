@@ -11,8 +11,8 @@ Namespace Directories
         Public Sub New()
             With Columns
                 .Clear()
-                .Add("Brief", Resources.Brief)
-                .Add("Caption", Resources.Name)
+                .Add("Brief", Core.Resources.Brief)
+                .Add("Caption", Core.Resources.Name)
             End With
         End Sub
 

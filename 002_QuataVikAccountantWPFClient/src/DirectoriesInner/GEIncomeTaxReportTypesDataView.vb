@@ -18,8 +18,8 @@ Namespace DirectoriesInner
             With Columns
                 ' Code is the value member and Caption the comment member; each Source string
                 ' names the row property read for that role.
-                piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-                piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+                piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+                piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
             End With
 #Enable Warning BC42021 ' Данному выражению не могут быть необходимы несколько конструкторов.
         End Sub

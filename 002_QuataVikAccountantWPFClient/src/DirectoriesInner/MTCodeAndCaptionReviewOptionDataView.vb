@@ -14,13 +14,13 @@ Namespace DirectoriesInner
 			With Columns
 				' The first column added becomes the value member and the second the comment.
 				' Every list here follows this order.
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
 		Public Overrides Function Caption() As String
-			Return Resources.Code & " " & Resources.Name
+			Return Core.Resources.Code & " " & Core.Resources.Name
 		End Function
 
 		Public Overrides ReadOnly Property Name As String
@@ -75,8 +75,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetFamilyMembersTypesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -107,8 +107,8 @@ Namespace DirectoriesInner
 			' branches only label that choice.
 			DataProvider = Main.BOS.Data.GetMonthsDataProviderInnerDir(bShowMonths, bShowQrt)
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -119,7 +119,7 @@ Namespace DirectoriesInner
 			If bShowQrt AndAlso bShowMonths Then
 				Return Accountant.BusinessObjects.Resources.Resources.MonthsQuarters
 			ElseIf bShowMonths Then
-				Return Resources.Months
+				Return Core.Resources.Months
 			Else
 				Return Accountant.BusinessObjects.Resources.Resources.Quarters
 			End If
@@ -152,8 +152,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetBenefitTypesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -182,8 +182,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetAbsenceTypesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -212,8 +212,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetEmployeesStatusDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -238,8 +238,8 @@ Namespace DirectoriesInner
 			' provider with True would give a different list under this same key.
 			DataProvider = Main.BOS.Data.GetWGContractsDataProviderInnerDir(False)
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -261,8 +261,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetGEIDDocTypesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -287,8 +287,8 @@ Namespace DirectoriesInner
 			With Columns
 				' These lists bind fCode/fCaption, matching the fCodefCaptionPairsRow row type,
 				' not Code/Caption. The column names must follow the row type's properties.
-				piValueMember = GetPropertyInfo(.Add("fCode", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("fCaption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("fCode", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("fCaption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -311,8 +311,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetPensionParticipationTypeDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("fCode", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("fCaption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("fCode", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("fCaption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -335,8 +335,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetIncomeTypesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("fCode", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("fCaption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("fCode", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("fCaption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -361,8 +361,8 @@ Namespace DirectoriesInner
 			' Main.BOS.Data like its siblings.
 			DataProvider = New QuataVik.Accountant.BusinessObjects.DirectoriesInner.PaymentTypesDataProvider(Main.BOS)
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("fCode", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("fCaption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("fCode", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("fCaption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -384,8 +384,8 @@ Namespace DirectoriesInner
 			DataProvider = Main.BOS.Data.GetFADocumentTypesDataProviderInnerDir
 			With Columns
 				' Document-type rows expose fType/fComment, so those serve as code and name here.
-				piValueMember = GetPropertyInfo(.Add("fType", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("fComment", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("fType", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("fComment", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -415,8 +415,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetFACalculationsDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -439,8 +439,8 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetFAGroupByListDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -463,13 +463,13 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetFAStatesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
 		Public Overrides Function Caption() As String
-			Return Resources.State
+			Return Core.Resources.State
 		End Function
 
 		Public Overrides ReadOnly Property Name As String
@@ -486,15 +486,15 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetFADocWordTemplateTypesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
 		Public Overrides Function Caption() As String
 			' Shares its title with FAStockTakingWordTemplatesDataProviderDataView. Only the Name
 			' key tells the two lists apart.
-			Return Resources.Preview
+			Return Core.Resources.Preview
 		End Function
 
 		Public Overrides ReadOnly Property Name As String
@@ -512,15 +512,15 @@ Namespace DirectoriesInner
 			MyBase.New()
 			DataProvider = Main.BOS.Data.GetFAStockTakingWordTemplateTypesDataProviderInnerDir
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
 		Public Overrides Function Caption() As String
 			' Same title as the fixed-asset document template list. The Name key below is the
 			' distinguishing value.
-			Return Resources.Preview
+			Return Core.Resources.Preview
 		End Function
 
 		Public Overrides ReadOnly Property Name As String
@@ -546,13 +546,13 @@ Namespace DirectoriesInner
 			Next
 			DataProvider = New DynamicColumnsProvider(dict)
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
 		Public Overrides Function Caption() As String
-			Return Resources.Column
+			Return Core.Resources.Column
 		End Function
 
 		Public Overrides ReadOnly Property Name As String
@@ -584,8 +584,8 @@ Namespace DirectoriesInner
 			Next
 			DataProvider = New DynamicColumnsProvider(dict)
 			With Columns
-				piValueMember = GetPropertyInfo(.Add("Code", Resources.Code).Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piValueMember = GetPropertyInfo(.Add("Code", Core.Resources.Code).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
@@ -599,17 +599,17 @@ Namespace DirectoriesInner
 			Next
 			DataProvider = New DynamicColumnsProvider(dict)
 			With Columns
-				Dim col As DataViewColumn = .Add("Code", Resources.Code)
+				Dim col As DataViewColumn = .Add("Code", Core.Resources.Code)
 				' Only this overload marks the code column as Integer. The TemplateKind overload
 				' leaves the code column at its default type.
 				col.Type = DataColumnType.Integer
 				piValueMember = GetPropertyInfo(col.Source)
-				piCommentMember = GetPropertyInfo(.Add("Caption", Resources.Name).Source)
+				piCommentMember = GetPropertyInfo(.Add("Caption", Core.Resources.Name).Source)
 			End With
 		End Sub
 
 		Public Overrides Function Caption() As String
-			Return Resources.PrintTemplate
+			Return Core.Resources.PrintTemplate
 		End Function
 
 		Public Overrides ReadOnly Property Name As String

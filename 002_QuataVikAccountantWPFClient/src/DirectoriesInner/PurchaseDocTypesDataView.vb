@@ -17,14 +17,14 @@ Namespace DirectoriesInner
             With Columns
                 ' The Source string of each column selects the row property used as value (fCode)
                 ' and as comment (fComment).
-                piValueMember = GetPropertyInfo(.Add("fCode", Resources.TypeWord).Source)
-                piCommentMember = GetPropertyInfo(.Add("fComment", Resources.Comment).Source)
+                piValueMember = GetPropertyInfo(.Add("fCode", Core.Resources.TypeWord).Source)
+                piCommentMember = GetPropertyInfo(.Add("fComment", Core.Resources.Comment).Source)
             End With
 #Enable Warning BC42021 ' Данному выражению не могут быть необходимы несколько конструкторов.
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.DocumentTypes
+            Return Core.Resources.DocumentTypes
         End Function
 
         Public Overrides ReadOnly Property Name As String

@@ -23,8 +23,8 @@ Public Class SyntheticAccountsTypesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetSyntheticAccountsTypesDataProviderInnerDir(False)
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Core.Resources.Name).Source)
         End With
     End Sub
 
@@ -54,8 +54,8 @@ Public Class SyntheticAccountsBalanceTypesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetSyntheticAccountsBalanceTypesDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fType, Resources.TypeWord).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Resources.Comment).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fType, Core.Resources.TypeWord).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Core.Resources.Comment).Source)
         End With
     End Sub
 
@@ -83,13 +83,13 @@ Public Class ReportCurrsDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetReportCurrsDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.ReportCurr
+        Return Core.Resources.ReportCurr
     End Function
 
     Public Overrides ReadOnly Property Name() As String
@@ -111,13 +111,13 @@ Public Class ManagerPositionsDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetManagerPositionsDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.ManagerPost
+        Return Core.Resources.ManagerPost
     End Function
 
     Public Overrides ReadOnly Property Name() As String
@@ -144,13 +144,13 @@ Public Class ChiefAccPositionsDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetChiefAccPositionsDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.AccountantPost
+        Return Core.Resources.AccountantPost
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -176,13 +176,13 @@ Public Class CBImportedDocTypesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetCBImportedDocTypesDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fType, Resources.TypeWord).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Resources.Comment).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fType, Core.Resources.TypeWord).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Core.Resources.Comment).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.PaymentsTypes
+        Return Core.Resources.PaymentsTypes
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -202,13 +202,13 @@ Public Class BankingModesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetBankingModesDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.ElSupportSystems
+        Return Core.Resources.ElSupportSystems
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -227,8 +227,8 @@ Public Class VATInclusionMethodsDataView
         ' ETL states and ECR types views do the same.
         DataProvider = New BusinessObjects.DirectoriesInner.VATInclusionMethodsDataProvider(Main.BOS)
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Core.Resources.Name).Source)
         End With
     End Sub
 
@@ -278,7 +278,7 @@ Public Class DocumentTypesDataView
         If ReportType = "MTDOCUMENT" Then
             Return BusinessObjects.Resources.Resources.MTDocumentTypes
         Else
-            Return Resources.DocumentTypes
+            Return Core.Resources.DocumentTypes
         End If
     End Function
 
@@ -320,13 +320,13 @@ Public Class VATTypesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetVATTypesDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.VATTypes
+        Return Core.Resources.VATTypes
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -353,8 +353,8 @@ Public Class VATShortTypesDataView
         _isRetail = isRetail
         DataProvider = Main.BOS.Data().GetVATShortTypesDataProviderInnerDir(_isRetail)
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.Code, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.Caption, Core.Resources.Name).Source)
         End With
     End Sub
 
@@ -363,7 +363,7 @@ Public Class VATShortTypesDataView
     ''' apart from the full one.
     ''' </summary>
     Public Overrides Function Caption() As String
-        Return Resources.VATTypes
+        Return Core.Resources.VATTypes
     End Function
 
     Public Overrides ReadOnly Property Name() As String
@@ -385,13 +385,13 @@ Public Class TaxInvExportFormsDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetTaxInvExportFormsDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fExportForm, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fExportForm, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.TaxInvoiceExportForm
+        Return Core.Resources.TaxInvoiceExportForm
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -412,13 +412,13 @@ Public Class ETLStatesDataView
     Public Sub New()
         DataProvider = New BusinessObjects.DirectoriesInner.ETLStatesDataProvider(Main.BOS)
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.ETLStates
+        Return Core.Resources.ETLStates
     End Function
 
     Public Overrides ReadOnly Property Name() As String
@@ -449,14 +449,14 @@ Public Class TaxInvoiceTypesDataView
     Public Sub New(Optional ByVal bAccDoc As Boolean = False)
         DataProvider = Main.BOS.Data().GetTaxInvoiceTypesDataProviderInnerDir(False, False)
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Name).Source)
         End With
         MybAccDoc = bAccDoc
     End Sub
 
     Public Overrides Function Caption() As String
-        Dim sName = Resources.TaxAccType
+        Dim sName = Core.Resources.TaxAccType
         Return sName
     End Function
 
@@ -479,13 +479,13 @@ Public Class TaxInvoiceFormsDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetTaxInvoiceFormsDataProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.TaxInvoicesForm
+        Return Core.Resources.TaxInvoicesForm
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -512,13 +512,13 @@ Public Class DocumentStatesTypesDataView
                                                                                   IsIncludeDraft)
         With Columns
             ' The code column is captioned as the state, not as a code.
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.State).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Resources.Comment).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.State).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fComment, Core.Resources.Comment).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.DocumentStates
+        Return Core.Resources.DocumentStates
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -539,13 +539,13 @@ Public Class ECRPrintModesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetECRPrintModesProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Name).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Name).Source)
         End With
     End Sub
 
     Public Overrides Function Caption() As String
-        Return Resources.ECRPrintModes
+        Return Core.Resources.ECRPrintModes
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -565,8 +565,8 @@ Public Class ASECRCheckItemCodesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetASECRCheckItemCodesProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Description).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Description).Source)
         End With
     End Sub
 
@@ -575,7 +575,7 @@ Public Class ASECRCheckItemCodesDataView
     ''' the two directories apart.
     ''' </summary>
     Public Overrides Function Caption() As String
-        Return Resources.ASECRCheckNamesHeader
+        Return Core.Resources.ASECRCheckNamesHeader
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -595,8 +595,8 @@ Public Class ASECRCheckItemNamesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetASECRCheckItemNamesProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Description).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Description).Source)
         End With
     End Sub
 
@@ -605,7 +605,7 @@ Public Class ASECRCheckItemNamesDataView
     ''' the two directories apart.
     ''' </summary>
     Public Overrides Function Caption() As String
-        Return Resources.ASECRCheckNamesHeader
+        Return Core.Resources.ASECRCheckNamesHeader
     End Function
     Public Overrides ReadOnly Property Name() As String
         Get
@@ -626,8 +626,8 @@ Public Class RSGEExportAsMaterialCodesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetRSGEExportAsItemCodesProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Description).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Description).Source)
         End With
     End Sub
 
@@ -653,8 +653,8 @@ Public Class RSGEExportAsMaterialNamesDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetRSGEExportAsItemNamesProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
-            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Resources.Description).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
+            piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, Core.Resources.Description).Source)
         End With
     End Sub
 
@@ -681,7 +681,7 @@ Public Class ECRTypesDataView
     Public Sub New()
         DataProvider = New BusinessObjects.DirectoriesInner.ECRTypesDataProvider(Main.BOS)
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
             piCommentMember = GetPropertyInfo(.Add(BaseColumnNames.fCaption, BusinessObjects.Resources.Resources.TemplatesDescription).Source)
         End With
     End Sub
@@ -722,7 +722,7 @@ Public Class AvailableCOMPortsDataView
     Public Sub New()
         DataProvider = Main.BOS.Data().GetAvailableCOMPortsProviderInnerDir()
         With Columns
-            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Resources.Code).Source)
+            piValueMember = GetPropertyInfo(.Add(BaseColumnNames.fCode, Core.Resources.Code).Source)
             ' The caption column is added but hidden. The grid shows only the port code, and the
             ' hidden caption is still used as the comment member.
             With .Add(BaseColumnNames.fCaption, BusinessObjects.Resources.Resources.TemplatesDescription)

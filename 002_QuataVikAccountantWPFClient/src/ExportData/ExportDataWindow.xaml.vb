@@ -33,18 +33,18 @@ Namespace ExportData
             InitializeComponent()
             ' CenterOwner needs this Owner to position the window.
             Owner = Settings.HostingEnvironment
-            Title = Resources.ExportData
+            Title = Core.Resources.ExportData
             HelpId = "AdminTools_ExportData"
-            Data.Header = Resources.NameOfDirectories
-            ProgressCount.Header = Resources.RepCount
+            Data.Header = Core.Resources.NameOfDirectories
+            ProgressCount.Header = Core.Resources.RepCount
             ExportDataRows = ExportDataRow.GetList
             ExportDataRowsGrid.ItemsSource = ExportDataRows
             ExportDataRowsView.AllowMoveColumnToDropArea = False
             ExportDataRowsView.IsColumnMenuEnabled = False
             ExportDataRowsView.AllowSorting = False
             ExportDataRowsGrid.Columns(0).AllowSorting = DevExpress.Utils.DefaultBoolean.True
-            StartButton.Content = Resources.Ok
-            CancelButton.Content = Resources.Cancel
+            StartButton.Content = Core.Resources.Ok
+            CancelButton.Content = Core.Resources.Cancel
             worker = New BackgroundWorker()
             InnerState = ExportDataRowState.None
             ' Start stays disabled until a tick changes.

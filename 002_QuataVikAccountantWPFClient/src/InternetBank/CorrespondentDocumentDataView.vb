@@ -23,23 +23,23 @@ Namespace InternetBank
 			AddParameter("DateBegin", Resources.DatePeriodBegin, UI.Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
 			AddParameter("DateEnd", Resources.DatePeriodEnd, UI.Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
 			AddParameter("DocType", Resources.TypeWord, "", "", True, Nothing)
-			AddParameter("PartnerCode", Resources.Partner, "", "", True, Nothing)
+			AddParameter("PartnerCode", Core.Resources.Partner, "", "", True, Nothing)
 
 			With Columns
 				.Add("Date", Resources.DateWord)
-				.Add("DocNum", Resources.DocNumber)
+				.Add("DocNum", Core.Resources.DocNumber)
 				.Add("DocType", Resources.TypeWord)
 				.Add("Summ", Resources.Summa).FooterSum = True
 				.Add("Comment", Resources.Comment)
-				.Add("PartCode", Resources.Partner)
-				.Add("PartName", Resources.PartnerName)
+				.Add("PartCode", Core.Resources.Partner)
+				.Add("PartName", Core.Resources.PartnerName)
 				.Add("DocState", Resources.State)
 			End With
 
 		End Sub
 
 		Public Overrides Function Caption() As String
-			Return Resources.EstablishCorrespondenceToExistingDoc
+			Return Core.Resources.EstablishCorrespondenceToExistingDoc
 		End Function
 
 		Public Overrides ReadOnly Property Name() As String

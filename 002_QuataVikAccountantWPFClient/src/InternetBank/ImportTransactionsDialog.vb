@@ -26,19 +26,19 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 
 		MyBase.New()
 
-		Caption = Resources.IBImportTransactions
+		Caption = Core.Resources.IBImportTransactions
 		Name = "ImportTransactions"
 		HelpId = "Bank_Operations_ImportOnlineTBC"
 
 		'Layout
 		Dim lg As DevExpress.Xpf.LayoutControl.LayoutGroup = AddHorizontalLayoutGroup()
 		AddStoreValuesButton(lg)
-		DC_DateBegin = AddDateControl(lg, "DateBegin", Resources.DatePeriod)
+		DC_DateBegin = AddDateControl(lg, "DateBegin", Core.Resources.DatePeriod)
 		DC_DateBegin.EditValue = UI.Settings.HostingEnvironment.DateBegin
 		DC_DateEnd = AddDateControl(lg, "DateEnd", "")
 		DC_DateEnd.EditValue = UI.Settings.HostingEnvironment.DateEnd
-		MSDD_Accounts = AddMultiSelectDropDownControl("Accounts", Resources.SettlementAccounts, New AccountInBanksDataView(), False)
-		DD_CurrCode = AddDropDownControl("CurrCode", Resources.Curr, New CurrencyDataView(), False)
+		MSDD_Accounts = AddMultiSelectDropDownControl("Accounts", Core.Resources.SettlementAccounts, New AccountInBanksDataView(), False)
+		DD_CurrCode = AddDropDownControl("CurrCode", Core.Resources.Curr, New CurrencyDataView(), False)
 
 	End Sub
 
@@ -77,7 +77,7 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 								String.Format(BusinessObjects.Resources.Resources.ExistsTransactionsImportedFromFileByAcc,
 									DateBegin.FormatDDMMYY,
 									DateEnd.FormatDDMMYY),
-								   Resources.IBImportTransactions,
+								   Core.Resources.IBImportTransactions,
 								   MessageBoxButton.YesNo,
 								   MessageBoxImage.Question,
 								   MessageBoxResult.Yes,
@@ -94,7 +94,7 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 				If UI.MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.ExistsTransactionsImportedFromFile,
 					DateBegin.FormatDDMMYY,
 					DateEnd.FormatDDMMYY),
-					Resources.IBImportTransactions,
+					Core.Resources.IBImportTransactions,
 					MessageBoxButton.YesNo,
 					MessageBoxImage.Question,
 					MessageBoxResult.Yes,
@@ -147,7 +147,7 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 				' If nothing was imported and no errors were collected, an informational not-found
 				' message is raised. If errors were collected, the report below is shown instead.
 				If repViewer Is Nothing OrElse Not repViewer.HasErrors Then
-					Throw New QuataVik.Core.ASException(Resources.IBTransactionsToImportNotFound, MessageBoxImage.Information)
+					Throw New QuataVik.Core.ASException(Core.Resources.IBTransactionsToImportNotFound, MessageBoxImage.Information)
 				End If
 			End If
 		End If
@@ -181,14 +181,14 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 			Mouse.OverrideCursor = Nothing
 			Select Case ex.Code.Name
 				Case "CREDENTIALS_MUST_BE_CHANGED"
-					UI.MessageBox.Show(Resources.IBLoginFailedMustChangePassword, Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
+					UI.MessageBox.Show(Core.Resources.IBLoginFailedMustChangePassword, Core.Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
 					If Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.ChangePassword) Then
 						ImportTransactions(DateBegin, DateEnd, Account, CurrCode)
 					Else
 						CanceledByUser = True
 					End If
 				Case "INCORRECT_CREDENTIALS"
-					UI.MessageBox.Show(Resources.IBLoginFailedInvalidUsernamePassword, Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
+					UI.MessageBox.Show(Core.Resources.IBLoginFailedInvalidUsernamePassword, Core.Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
 					If Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.LoginPassword) Then
 						ImportTransactions(DateBegin, DateEnd, Account, CurrCode)
 					Else

@@ -21,25 +21,25 @@ Module Utils
 			Try
 				info.Connection.KeepConnected()
 			Catch ex As System.ServiceModel.EndpointNotFoundException
-				Throw New QuataVik.Core.ASException(Resources.IBEndpointNotFound)
+				Throw New QuataVik.Core.ASException(Core.Resources.IBEndpointNotFound)
 			Catch ex As System.ServiceModel.Security.MessageSecurityException
 				' This matches the exact English inner-exception text, so a localized runtime
 				' message falls to Case Else.
 				Select Case ex.InnerException.Message
 
 					Case "An error occurred when verifying security for the message."
-						Throw New QuataVik.Core.ASException(Resources.IBSecurityErrors)
+						Throw New QuataVik.Core.ASException(Core.Resources.IBSecurityErrors)
 
 					Case Else
-						Throw New QuataVik.Core.ASException(Resources.IBRepeatOperationErrors)
+						Throw New QuataVik.Core.ASException(Core.Resources.IBRepeatOperationErrors)
 
 				End Select
 			Catch ex As System.ServiceModel.CommunicationObjectFaultedException
-				Throw New QuataVik.Core.ASException(Resources.IBCommunicationErrors)
+				Throw New QuataVik.Core.ASException(Core.Resources.IBCommunicationErrors)
 			Catch ex As System.ServiceModel.FaultException
-				Throw New QuataVik.Core.ASException(Resources.IBAccessDenied)
+				Throw New QuataVik.Core.ASException(Core.Resources.IBAccessDenied)
 			Catch ex As System.ServiceModel.Security.SecurityAccessDeniedException
-				Throw New QuataVik.Core.ASException(Resources.IBServerError)
+				Throw New QuataVik.Core.ASException(Core.Resources.IBServerError)
 			End Try
 		End If
 		If result = 1 Then

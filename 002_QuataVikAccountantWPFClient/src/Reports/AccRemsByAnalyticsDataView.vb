@@ -24,29 +24,29 @@ Namespace Reports
             ' The provider gets the same two flags as the column set below, so both change
             ' together when AnalyticsCount changes.
             DataProvider = Main.BOS.Data().GetAccountsAnalyticRemsDataProvider(IsAnalytic1Enabled, IsAnalytic2Enabled)
-            AddParameter("Date", Resources.DateWord, UI.Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
+            AddParameter("Date", Core.Resources.DateWord, UI.Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
             With Columns
-                .Add("SyntAcc", Resources.Account)
-                .Add("AccCaption", Resources.Name)
-                .Add("PartCode", Resources.Partner)
-                .Add("PartCaption", Resources.Name)
-                .Add("PartGroup", Resources.Group)
-                .Add("CurrCode", Resources.CurrShort)
+                .Add("SyntAcc", Core.Resources.Account)
+                .Add("AccCaption", Core.Resources.Name)
+                .Add("PartCode", Core.Resources.Partner)
+                .Add("PartCaption", Core.Resources.Name)
+                .Add("PartGroup", Core.Resources.Group)
+                .Add("CurrCode", Core.Resources.CurrShort)
                 If IsAnalytic1Enabled Then
-                    .Add("Analytic1Code", Resources.Resources.AnalyticGroup1Short)
-                    .Add("Analytic1Caption", Resources.Name)
+                    .Add("Analytic1Code", BusinessObjects.Resources.Resources.AnalyticGroup1Short)
+                    .Add("Analytic1Caption", Core.Resources.Name)
                 End If
                 If IsAnalytic2Enabled Then
-                    .Add("Analytic2Code", Resources.Resources.AnalyticGroup2Short)
-                    .Add("Analytic2Caption", Resources.Name)
+                    .Add("Analytic2Code", BusinessObjects.Resources.Resources.AnalyticGroup2Short)
+                    .Add("Analytic2Caption", Core.Resources.Name)
                 End If
 
                 ' Each balance column gets a footer total over the shown rows. Debit and credit
                 ' are kept separate, in row currency and in NCC.
-                .Add("CurrRemDb", Resources.Resources.InitRemDb).FooterSum = True
-                .Add("CurrRemCr", Resources.Resources.InitRemCr).FooterSum = True
-                .Add("NCCRemDb", Resources.Resources.InitRemDbNC).FooterSum = True
-                .Add("NCCRemCr", Resources.Resources.InitRemCrNC).FooterSum = True
+                .Add("CurrRemDb", BusinessObjects.Resources.Resources.InitRemDb).FooterSum = True
+                .Add("CurrRemCr", BusinessObjects.Resources.Resources.InitRemCr).FooterSum = True
+                .Add("NCCRemDb", BusinessObjects.Resources.Resources.InitRemDbNC).FooterSum = True
+                .Add("NCCRemCr", BusinessObjects.Resources.Resources.InitRemCrNC).FooterSum = True
             End With
         End Sub
 
@@ -65,7 +65,7 @@ Namespace Reports
 
         Private ReadOnly Property InnerCaption As String
             Get
-                Return String.Format(Resources.Resources.AnalyticRemainsByDate, Me.Date.FormatDDMMYY)
+                Return String.Format(BusinessObjects.Resources.Resources.AnalyticRemainsByDate, Me.Date.FormatDDMMYY)
             End Get
         End Property
 
@@ -135,13 +135,13 @@ Namespace Reports
         ''' </summary>
         Protected Overrides Function ShowDialog(UseParamValues As Boolean, IsRefreshMode As Boolean) As Boolean
             Dim dw As New UI.DialogWindow
-            dw.Caption = String.Format(Resources.Resources.RemainsforDate, Me.Date.FormatDDMMYY)
+            dw.Caption = String.Format(BusinessObjects.Resources.Resources.RemainsforDate, Me.Date.FormatDDMMYY)
 
             dw.Name = Name
             dw.HelpId = HelpID
 
             Dim lg As LayoutGroup = dw.AddHorizontalLayoutGroup()
-            Dim DateEdit As DateEditControl = dw.AddDateControl(lg, "Date", Resources.DateWord)
+            Dim DateEdit As DateEditControl = dw.AddDateControl(lg, "Date", Core.Resources.DateWord)
             ' UseParamValues keeps the current report date. Otherwise the dialog starts from the
             ' host's current date.
             DateEdit.EditValue = If(UseParamValues, Me.Date, Core.UI.Settings.HostingEnvironment.CurrentDate)
@@ -179,7 +179,7 @@ Namespace Reports
                 dvp.AddContextFunction(
                     "ContextFunctions",
                     "CloseAnalytics",
-                    Resources.Resources.ClosingOfAnalytics,
+                    BusinessObjects.Resources.Resources.ClosingOfAnalytics,
                     AddressOf myFuncCloseAnalyticAccounts,
                     , , , True)
 
@@ -187,14 +187,14 @@ Namespace Reports
                     dvp.AddContextFunction(
                         "ContextFunctions",
                         "CreateAnalyticRevaluation",
-                        Resources.Resources.AnalyticRevaluation,
+                        BusinessObjects.Resources.Resources.AnalyticRevaluation,
                         AddressOf myFuncCreateAnalyticRevaluation,
                         , , , True)
                 ElseIf dvp.GetSelectedCount() > 1 AndAlso Main.BOS.UserAccess(1, 307, True) Then
                     dvp.AddContextFunction(
                         "ContextFunctions",
                         "CreateAnalyticRevaluation",
-                        Resources.Resources.AnalyticGroupRevaluation,
+                        BusinessObjects.Resources.Resources.AnalyticGroupRevaluation,
                         AddressOf myFuncCreateAnalyticRevaluation,
                         , , , True)
                 End If
@@ -256,7 +256,7 @@ Namespace Reports
                 If Not row Is Nothing Then
                     ' A single row must be in a currency other than NCC. A blank or NCC currency
                     ' raises ASException with NCC in the message.
-                    If String.IsNullOrWhiteSpace(row.CurrCode.Trim) OrElse row.CurrCode = Main.BOS.NCC Then Throw New ASException(String.Format(Resources.RvlAMDisntCurrency, Main.BOS.NCC))
+                    If String.IsNullOrWhiteSpace(row.CurrCode.Trim) OrElse row.CurrCode = Main.BOS.NCC Then Throw New ASException(String.Format(Core.Resources.RvlAMDisntCurrency, Main.BOS.NCC))
                     GetDocumentWindow(New SyntAccRevaluation(Main.BOS) With {.DocDate = Core.UI.Settings.HostingEnvironment.CurrentDate, .SyntAcc = row.SyntAcc, .PartnerCode = row.PartCode, .CurrCode = row.CurrCode, .AnalyticGroup1 = row.Analytic1Code, .AnalyticGroup2 = row.Analytic2Code}).Show(False)
                 End If
             Else
@@ -267,7 +267,7 @@ Namespace Reports
                     If row.CurrCode <> Main.BOS.NCC Then rows.Add(row)
                 Next
                 ' The error is raised only when every selected row is in NCC.
-                If rows.Count = 0 Then Throw New ASException(Resources.Resources.NotExistRev)
+                If rows.Count = 0 Then Throw New ASException(BusinessObjects.Resources.Resources.NotExistRev)
                 ' One remaining row opens the same single-row document as the single-selection
                 ' path. Two or more build one group document.
                 If rows.Count = 1 Then

@@ -49,23 +49,23 @@ Namespace Reports
                         ' режим выбора по партнерам - для вывода остатков по одному контрагенту или по всем
 
                         If bShowPartColumn Then
-                            Return Resources.Resources.PartnerInitialRems
+                            Return BusinessObjects.Resources.Resources.PartnerInitialRems
                         Else
-                            Return Resources.Resources.PartInitialRems
+                            Return BusinessObjects.Resources.Resources.PartInitialRems
                         End If
                     Else
                         ' режим выбора только по проводкам
-                        Return Resources.Resources.InitialRems
+                        Return BusinessObjects.Resources.Resources.InitialRems
                     End If
                 Else
                     ' режим выбора по аналитикам
 
                     If mByPartnerRem OrElse mByAnalytic2Rem Then
                         ' режим выбора по партнерам, а также по аналитикам
-                        Return Resources.Resources.AnalyticsInitialRems
+                        Return BusinessObjects.Resources.Resources.AnalyticsInitialRems
                     Else
                         ' режим выбора для обычного (без партнера)
-                        Return Resources.Resources.InitialRems
+                        Return BusinessObjects.Resources.Resources.InitialRems
                     End If
                 End If
             End Get
@@ -108,51 +108,51 @@ Namespace Reports
             DataProvider = BOS.Data.GetAccountsInitialRemsDataProvider(mByPartnerRem, mByAnalytic1Rem, mByAnalytic2Rem, mSyntheticAcc, mPartnerID)
 
             With Columns
-                .Add("SyntAcc", Resources.Account)
-                .Add("AccCaption", Resources.Name)
-                .Add("CurrCode", Resources.CurrShort)
+                .Add("SyntAcc", Core.Resources.Account)
+                .Add("AccCaption", Core.Resources.Name)
+                .Add("CurrCode", Core.Resources.CurrShort)
 
                 ' Without any dimension, the grid shows the Ident column under the Partner heading
                 ' instead of partner codes. Analytic1 and Analytic2 below follow the same rule.
                 If Not mByPartnerRem AndAlso Not mByAnalytic1Rem AndAlso Not mByAnalytic2Rem Then
-                    .Add("Ident", Resources.Partner)
+                    .Add("Ident", Core.Resources.Partner)
                 End If
 
                 If mByPartnerRem AndAlso bShowPartColumn Then
-                    .Add("PartCode", Resources.Partner)
-                    .Add("PartCaption", Resources.Name)
+                    .Add("PartCode", Core.Resources.Partner)
+                    .Add("PartCaption", Core.Resources.Name)
                     If BOS.Params().ShowPartnerTaxCode Then
-                        .Add("PartTaxCode", Resources.OptionsTaxCode)
+                        .Add("PartTaxCode", Core.Resources.OptionsTaxCode)
                     End If
-                    .Add("PartGroup", Resources.Group)
+                    .Add("PartGroup", Core.Resources.Group)
                 End If
 
                 If bAnalytic1Enabled Then
                     If Not mByPartnerRem AndAlso Not mByAnalytic1Rem AndAlso Not mByAnalytic2Rem Then
-                        .Add("Analytic1", Resources.Resources.AnalyticGroup1Short)
+                        .Add("Analytic1", BusinessObjects.Resources.Resources.AnalyticGroup1Short)
                     Else
                         If mByAnalytic1Rem Then
-                            .Add("Analytic1Code", Resources.Resources.AnalyticGroup1Short)
-                            .Add("Analytic1Caption", Resources.Name)
+                            .Add("Analytic1Code", BusinessObjects.Resources.Resources.AnalyticGroup1Short)
+                            .Add("Analytic1Caption", Core.Resources.Name)
                         End If
                     End If
 
                     If bAnalytic2Enabled Then
                         If Not mByPartnerRem AndAlso Not mByAnalytic1Rem AndAlso Not mByAnalytic2Rem Then
-                            .Add("Analytic2", Resources.Resources.AnalyticGroup2Short)
+                            .Add("Analytic2", BusinessObjects.Resources.Resources.AnalyticGroup2Short)
                         Else
                             If mByAnalytic2Rem Then
-                                .Add("Analytic2Code", Resources.Resources.AnalyticGroup2Short)
-                                .Add("Analytic2Caption", Resources.Name)
+                                .Add("Analytic2Code", BusinessObjects.Resources.Resources.AnalyticGroup2Short)
+                                .Add("Analytic2Caption", Core.Resources.Name)
                             End If
                         End If
                     End If
                 End If
 
-                .Add("InitCurrRemDb", Resources.Resources.InitRemDb).FooterSum = True
-                .Add("InitCurrRemCr", Resources.Resources.InitRemCr).FooterSum = True
-                .Add("InitNCCRemDb", Resources.Resources.InitRemDbNC).FooterSum = True
-                .Add("InitNCCRemCr", Resources.Resources.InitRemCrNC).FooterSum = True
+                .Add("InitCurrRemDb", BusinessObjects.Resources.Resources.InitRemDb).FooterSum = True
+                .Add("InitCurrRemCr", BusinessObjects.Resources.Resources.InitRemCr).FooterSum = True
+                .Add("InitNCCRemDb", BusinessObjects.Resources.Resources.InitRemDbNC).FooterSum = True
+                .Add("InitNCCRemCr", BusinessObjects.Resources.Resources.InitRemCrNC).FooterSum = True
             End With
 
         End Sub
@@ -280,17 +280,17 @@ Namespace Reports
 #Region "Диалоги 'DataViews'"
 
         Public Overrides Sub Add()
-            Dim dialog As New InitialRemsEditDialog(DialogWindowMode.Add, Me)
+            Dim dialog As New InitialRemsEditDialog(DialogWindowMode.NewMode, Me)
             dialog.Invoke()
         End Sub
 
         Public Overrides Sub Edit()
-            Dim dialog As New InitialRemsEditDialog(DialogWindowMode.Edit, Me)
+            Dim dialog As New InitialRemsEditDialog(DialogWindowMode.EditMode, Me)
             dialog.Invoke()
         End Sub
 
         Public Overrides Sub View()
-            Dim dialog As New InitialRemsEditDialog(DialogWindowMode.View, Me)
+            Dim dialog As New InitialRemsEditDialog(DialogWindowMode.ViewMode, Me)
             dialog.Invoke()
         End Sub
 
@@ -319,13 +319,13 @@ Namespace Reports
 
             Dim acc = BOS.Cache.Accounts.GetAccountByCode(accCode, True)
             If acc Is Nothing Then
-                Throw New ASException(String.Format(Resources.Resources.AccNotExist, accCode))
+                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, accCode))
             End If
             ' Rows of accounts kept by partner or analytic group cannot be deleted from a view
             ' that hides those dimensions. They are removed from the detailed view opened through
             ' the context menu.
             If (acc.Ident AndAlso Not mByPartnerRem) OrElse (acc.Analytic1 AndAlso Not mByAnalytic1Rem) OrElse (acc.Analytic2 AndAlso Not mByAnalytic2Rem) Then
-                Throw New ASException(String.Format(Resources.Resources.ValidateAnalyticRemDel, accCode))
+                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidateAnalyticRemDel, accCode))
             End If
 
             Dim msg As String = ""
@@ -334,11 +334,11 @@ Namespace Reports
             Dim ValidCode As Int16 = InnerDataProvider.ValidateDelete(accCode, partID, analytic1Code, analytic2Code, currCode)
             Select Case ValidCode
                 Case 0 '	Удаление разрешено
-                    msg = Resources.ConfRecordDel
+                    msg = Core.Resources.ConfRecordDel
                 Case 1 '	Нулевые остатки по счету
-                    msg = Resources.Resources.ValidateAccHaveZRemains
+                    msg = BusinessObjects.Resources.Resources.ValidateAccHaveZRemains
                 Case 2 '	По счету есть остатки
-                    msg = Resources.Resources.ValidateAccHaveRemDel
+                    msg = BusinessObjects.Resources.Resources.ValidateAccHaveRemDel
             End Select
 
             ' The format argument lists partner, account, currency and analytic codes, leaving out
@@ -388,7 +388,7 @@ Namespace Reports
                 ' This is offered only for a summary row whose account carries a dimension this
                 ' view hides. It opens that account's detailed view.
                 If (Not mByPartnerRem AndAlso r.Ident) OrElse (Not mByAnalytic1Rem AndAlso r.Analytic1) OrElse (Not mByAnalytic2Rem AndAlso r.Analytic2) Then
-                    .AddContextFunction("ContextFunctions", "ShowInitRemIn", Resources.Resources.InitRemIn, _
+                    .AddContextFunction("ContextFunctions", "ShowInitRemIn", BusinessObjects.Resources.Resources.InitRemIn, _
                             New ButtonClickFunction(AddressOf myFuncShowInitRemIn), "", "", False, True)
                 End If
             End With
@@ -407,12 +407,12 @@ Namespace Reports
             Dim accCode As String = r.SyntAcc
             Dim acc = BOS.Cache.Accounts.GetAccountByCode(accCode, True)
             If acc Is Nothing Then
-                Throw New ASException(String.Format(Resources.Resources.AccNotExist, accCode))
+                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, accCode))
             End If
 
             ' Detailed balances are entered only for leaf accounts.
             If Not acc.Leaf Then
-                Throw New ASException(Resources.Resources.ValidateParentAcc)
+                Throw New ASException(BusinessObjects.Resources.Resources.ValidateParentAcc)
             End If
 
             ' The detailed view takes the account's own dimension flags and partner 0, so all
@@ -474,7 +474,7 @@ Namespace Reports
                 bForSpecifiedSyntheticAcc = idvt.bForSpecifiedSyntheticAcc
                 bShowPartColumn = idvt.bShowPartColumn
 
-                Caption = Resources.Resources.InitRemIn
+                Caption = BusinessObjects.Resources.Resources.InitRemIn
             End Sub
 
             ''' <summary>
@@ -488,74 +488,74 @@ Namespace Reports
                     r = DirectCast(Main.CurrentViewPanel.FocusedRow, AccountsInitialRemsRow)
                 End If
 
-                DD_SyntheticAcc = AddDropDownControl("SyntheticAcc", Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(mByPartnerRem OrElse mByAnalytic1Rem OrElse mByAnalytic2Rem, ChartOfAccountsPartnerIdentType.Show, ChartOfAccountsPartnerIdentType.Hide), "", "", False, True), True, False, False, True, -1)
+                DD_SyntheticAcc = AddDropDownControl("SyntheticAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(mByPartnerRem OrElse mByAnalytic1Rem OrElse mByAnalytic2Rem, ChartOfAccountsPartnerIdentType.Show, ChartOfAccountsPartnerIdentType.Hide), "", "", False, True), True, False, False, True, -1)
                 ' The account can be chosen only when adding in a view not bound to one account.
-                DD_SyntheticAcc.IsReadOnly = Mode <> DialogWindowMode.Add OrElse bForSpecifiedSyntheticAcc
-                DD_CurrCode = AddDropDownControl("CurrCode", Resources.Curr, New CurrencyDataView(True, False, ""), True, False, False, True, -1)
-                DD_CurrCode.IsReadOnly = Mode <> DialogWindowMode.Add
+                DD_SyntheticAcc.IsReadOnly = Mode <> DialogWindowMode.NewMode OrElse bForSpecifiedSyntheticAcc
+                DD_CurrCode = AddDropDownControl("CurrCode", Core.Resources.Curr, New CurrencyDataView(True, False, ""), True, False, False, True, -1)
+                DD_CurrCode.IsReadOnly = Mode <> DialogWindowMode.NewMode
 
                 If mByPartnerRem Then
-                    DD_PartCode = AddDropDownControl("PartCode", Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, True, False, True, -1)
+                    DD_PartCode = AddDropDownControl("PartCode", Core.Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, True, False, True, -1)
                     ' In a view bound to one partner, the partner cannot be changed.
-                    DD_PartCode.IsReadOnly = Mode <> DialogWindowMode.Add OrElse Not bShowPartColumn
+                    DD_PartCode.IsReadOnly = Mode <> DialogWindowMode.NewMode OrElse Not bShowPartColumn
                 End If
 
                 If mByAnalytic1Rem Then
-                    DD_Analytic1Code = AddDropDownControl("Analytic1Code", Resources.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Leaf, False), False, False, False, True, -1)
+                    DD_Analytic1Code = AddDropDownControl("Analytic1Code", BusinessObjects.Resources.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Leaf, False), False, False, False, True, -1)
                     ' Analytic codes are locked under the same condition as the partner.
-                    DD_Analytic1Code.IsReadOnly = Mode <> DialogWindowMode.Add OrElse Not bShowPartColumn
+                    DD_Analytic1Code.IsReadOnly = Mode <> DialogWindowMode.NewMode OrElse Not bShowPartColumn
                 End If
 
                 If mByAnalytic2Rem Then
-                    DD_Analytic2Code = AddDropDownControl("Analytic2Code", Resources.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Leaf, False), False, False, False, True, -1)
-                    DD_Analytic2Code.IsReadOnly = Mode <> DialogWindowMode.Add OrElse Not bShowPartColumn
+                    DD_Analytic2Code = AddDropDownControl("Analytic2Code", BusinessObjects.Resources.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Leaf, False), False, False, False, True, -1)
+                    DD_Analytic2Code.IsReadOnly = Mode <> DialogWindowMode.NewMode OrElse Not bShowPartColumn
                 End If
 
                 Dim IncomingRemLayoutGroup As LayoutGroup = AddHorizontalLayoutGroup(Nothing, LayoutGroupView.Group, "")
-                Dim DebetLayoutGroup As LayoutGroup = AddVerticalLayoutGroup(IncomingRemLayoutGroup, LayoutGroupView.GroupBox, Resources.Debit)
-                Dim CreditLayoutGroup As LayoutGroup = AddVerticalLayoutGroup(IncomingRemLayoutGroup, LayoutGroupView.GroupBox, Resources.Credit)
+                Dim DebetLayoutGroup As LayoutGroup = AddVerticalLayoutGroup(IncomingRemLayoutGroup, LayoutGroupView.GroupBox, Core.Resources.Debit)
+                Dim CreditLayoutGroup As LayoutGroup = AddVerticalLayoutGroup(IncomingRemLayoutGroup, LayoutGroupView.GroupBox, Core.Resources.Credit)
 
-                CE_InitCurrRemDb = AddNumericControl(DebetLayoutGroup, "InitCurrRemDb", Resources.Resources.InitRemWithCurr, 16, 2, False, False, True, False)
-                CE_InitCurrRemDb.IsReadOnly = Mode = DialogWindowMode.View
-                CE_InitNCCRemDb = AddNumericControl(DebetLayoutGroup, "InitNCCRemDb", Resources.Resources.InitRemWithNCC, 16, 2, False, False, True, False)
-                CE_InitNCCRemDb.IsReadOnly = Mode = DialogWindowMode.View
+                CE_InitCurrRemDb = AddNumericControl(DebetLayoutGroup, "InitCurrRemDb", BusinessObjects.Resources.Resources.InitRemWithCurr, 16, 2, False, False, True, False)
+                CE_InitCurrRemDb.IsReadOnly = Mode = DialogWindowMode.ViewMode
+                CE_InitNCCRemDb = AddNumericControl(DebetLayoutGroup, "InitNCCRemDb", BusinessObjects.Resources.Resources.InitRemWithNCC, 16, 2, False, False, True, False)
+                CE_InitNCCRemDb.IsReadOnly = Mode = DialogWindowMode.ViewMode
                 CE_InitCurrRemCr = AddNumericControl(CreditLayoutGroup, "InitCurrRemCr", "", 16, 2, False, False, True, False)
-                CE_InitCurrRemCr.IsReadOnly = Mode = DialogWindowMode.View
+                CE_InitCurrRemCr.IsReadOnly = Mode = DialogWindowMode.ViewMode
                 CE_InitNCCRemCr = AddNumericControl(CreditLayoutGroup, "InitNCCRemCr", "", 16, 2, False, False, True, False)
-                CE_InitNCCRemCr.IsReadOnly = Mode = DialogWindowMode.View
+                CE_InitNCCRemCr.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
                 ' Edit and View always load the focused row. Add uses a focused row only to
                 ' prefill the account; otherwise it starts from the view's fixed account or
                 ' partner.
-                If Mode <> DialogWindowMode.Add OrElse (Not IsNothing(Main.CurrentViewPanel) AndAlso Not IsNothing(Main.CurrentViewPanel.FocusedRow)) Then
+                If Mode <> DialogWindowMode.NewMode OrElse (Not IsNothing(Main.CurrentViewPanel) AndAlso Not IsNothing(Main.CurrentViewPanel.FocusedRow)) Then
 
                     ' This stays True only while Edit or View fills the form, so the change
                     ' handlers return early. Without it they would zero or recompute the loaded
                     ' amounts. In Add it is False and the handlers run.
-                    IsNotNewModeAndFromLoaded = (Mode <> DialogWindowMode.Add)
+                    IsNotNewModeAndFromLoaded = (Mode <> DialogWindowMode.NewMode)
 
                     Dim acc As String = If(Not r Is Nothing, r.SyntAcc, "")
                     Dim ch = BOS.Cache.Accounts.GetAccountByCode(acc, True)
                     If ch Is Nothing Then
-                        Throw New ASException(String.Format(Resources.Resources.AccNotExist, acc))
+                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, acc))
                     End If
                     ' The row's account must not need a partner or analytic group that this view
                     ' leaves out. In Add the account is simply not prefilled; in Edit and View the
                     ' dialog refuses to open.
                     If (ch.Ident AndAlso Not mByPartnerRem) OrElse (ch.Analytic1 AndAlso Not mByAnalytic1Rem) OrElse (ch.Analytic2 AndAlso Not mByAnalytic2Rem) Then
-                        If Mode = DialogWindowMode.Add Then
+                        If Mode = DialogWindowMode.NewMode Then
                             acc = ""
                         Else
                             If BOS.Params.AnalyticsCount = 0 Then
-                                Throw New ASException(String.Format(Resources.Resources.ValidateAccEditWithPart, ch.Acc))
+                                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidateAccEditWithPart, ch.Acc))
                             Else
-                                Throw New ASException(String.Format(Resources.Resources.ValidateAccEditWithAnalytics, ch.Acc))
+                                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidateAccEditWithAnalytics, ch.Acc))
                             End If
                         End If
                     Else
                         ' The prefill is cleared only when the view carries all three dimensions
                         ' and the account uses none of them.
-                        If mByPartnerRem AndAlso Not ch.Ident AndAlso mByAnalytic1Rem AndAlso Not ch.Analytic1 AndAlso mByAnalytic2Rem AndAlso Not ch.Analytic2 AndAlso Mode = DialogWindowMode.Add Then
+                        If mByPartnerRem AndAlso Not ch.Ident AndAlso mByAnalytic1Rem AndAlso Not ch.Analytic1 AndAlso mByAnalytic2Rem AndAlso Not ch.Analytic2 AndAlso Mode = DialogWindowMode.NewMode Then
                             acc = ""
                         End If
                     End If
@@ -600,7 +600,7 @@ Namespace Reports
                         Dim isReadOnlyCr As Boolean = False
                         Dim isReadOnlyDb As Boolean = False
                         Dim isCurrNational As Boolean = (DD_CurrCode.Code = BOS.NCC())
-                        If Mode <> DialogWindowMode.Add Then
+                        If Mode <> DialogWindowMode.NewMode Then
                             ' Add starts from zero amounts; only Edit and View read the stored
                             ' balance. When the view lacks partners, part stays -1, and analytic
                             ' codes stay empty for groups it does not carry.
@@ -640,14 +640,14 @@ Namespace Reports
                                 End If
                         End Select
 
-                        If Mode <> DialogWindowMode.View Then
+                        If Mode <> DialogWindowMode.ViewMode Then
                             CE_InitCurrRemDb.IsReadOnly = isReadOnlyDb
                             ' When the currency is national, the national amount cannot be typed
                             ' because it must equal the currency amount.
                             CE_InitNCCRemDb.IsReadOnly = If(isReadOnlyDb = True, True, isCurrNational)
                             CE_InitCurrRemCr.IsReadOnly = isReadOnlyCr
                             CE_InitNCCRemCr.IsReadOnly = If(isReadOnlyCr = True, True, isCurrNational)
-                            If Mode = DialogWindowMode.Edit Then
+                            If Mode = DialogWindowMode.EditMode Then
                                 If isReadOnlyDb Then
                                     ' Edit focuses the side that can be typed.
                                     SetFocusOnActivation = CE_InitCurrRemCr
@@ -696,13 +696,13 @@ Namespace Reports
                     If Not String.IsNullOrWhiteSpace(DD_SyntheticAcc.Code) AndAlso DD_SyntheticAcc.DoValidate Then
                         Dim acc = BOS.Cache.Accounts.GetAccountByCode(DD_SyntheticAcc.Code, True)
                         If acc Is Nothing Then
-                            Throw New ASException(String.Format(Resources.Resources.AccNotExist, DD_SyntheticAcc.Code))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_SyntheticAcc.Code))
                         End If
                         If (acc.Ident AndAlso Not mByPartnerRem) OrElse (acc.Analytic1 AndAlso Not mByAnalytic1Rem) OrElse (acc.Analytic2 AndAlso Not mByAnalytic2Rem) Then
                             If BOS.Params.AnalyticsCount = 0 Then
-                                Throw New ASException(String.Format(Resources.Resources.ValidateAccEditWithPart, acc.Acc))
+                                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidateAccEditWithPart, acc.Acc))
                             Else
-                                Throw New ASException(String.Format(Resources.Resources.ValidateAccEditWithAnalytics, acc.Acc))
+                                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidateAccEditWithAnalytics, acc.Acc))
                             End If
                         Else
 
@@ -811,7 +811,7 @@ Namespace Reports
                     If Not String.IsNullOrWhiteSpace(DD_SyntheticAcc.Code) Then
                         Dim acc = BOS.Cache.Accounts.GetAccountByCode(DD_SyntheticAcc.Code, True)
                         If acc Is Nothing Then
-                            Throw New ASException(String.Format(Resources.Resources.AccNotExist, DD_SyntheticAcc.Code))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_SyntheticAcc.Code))
                         End If
                         Select Case acc.Type
 
@@ -940,7 +940,7 @@ Namespace Reports
                     ' A balance is either a debit or a credit, so the two sides may not both hold
                     ' positive amounts.
                     If (CE_InitCurrRemDb.Value > 0 OrElse CE_InitNCCRemDb.Value > 0) AndAlso (CE_InitCurrRemCr.Value > 0 OrElse CE_InitNCCRemCr.Value > 0) Then
-                        Throw New ASException(Resources.Resources.ValidateDbOrCrRems)
+                        Throw New ASException(BusinessObjects.Resources.Resources.ValidateDbOrCrRems)
                     End If
 
                     Dim currCode As String = DD_CurrCode.Code
@@ -983,7 +983,7 @@ Namespace Reports
 
                     BOS.BeginTrans()
 
-                    If Mode = DialogWindowMode.Add Then
+                    If Mode = DialogWindowMode.NewMode Then
                         ' Add folds the side into the sign: debit stays positive and credit is
                         ' negated. A credit of 500.00 in the national currency is stored as sumNC
                         ' = -500.00 and sumCur = -500.00.
@@ -994,10 +994,10 @@ Namespace Reports
                         sumCur = If(currCode = BOS.NCC(), sumNC, sumCur)
 
                         provider.Add(DD_SyntheticAcc.Code, partID, Analytic1, Analytic2, currCode, sumNC, sumCur)
-                    ElseIf Mode = DialogWindowMode.Edit Then
+                    ElseIf Mode = DialogWindowMode.EditMode Then
                         Dim acc = BOS.Cache.Accounts.GetAccountByCode(DD_SyntheticAcc.Code, True)
                         If acc Is Nothing Then
-                            Throw New ASException(String.Format(Resources.Resources.AccNotExist, DD_SyntheticAcc.Code))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, DD_SyntheticAcc.Code))
                         End If
                         ' In Edit the amounts stay unsigned and the side is passed in Db. Add
                         ' instead carries the side in the sign.

@@ -32,17 +32,17 @@ Public Class AnalyticsRemainesDataView
 		mSyntheticAccountsBalanceTypesDataView = New SyntheticAccountsBalanceTypesDataView
 		mSyntheticAccountsBalanceTypesDataView.GetRowByValue("1")
 		Me.DataProvider = Main.BOS.Data.GetAnalyticRemsDataProvider(mAnalyticNumber, mRemRepCurr, SelectedRows)
-		AddParameter("Date", Resources.DateWord, UI.Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
-		AddParameter("AnalyticCode", Resources.Partner, "", , Not bSelectedRows)
-		AddParameter("SyntAcc", Resources.Account, "", , Not bSelectedRows)
+		AddParameter("Date", Core.Resources.DateWord, UI.Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
+		AddParameter("AnalyticCode", Core.Resources.Partner, "", , Not bSelectedRows)
+		AddParameter("SyntAcc", Core.Resources.Account, "", , Not bSelectedRows)
 		' This mirrors the condition in ShowDialog that decides whether the currency control is
 		' added.
-		AddParameter("CurrCode", Resources.Curr, "", , Not bSelectedRows OrElse Not mRemRepCurr)
-		AddParameter("ReportCurrTypes", Resources.ReportCurr, "", , True, mReportCurrsDataView)
+		AddParameter("CurrCode", Core.Resources.Curr, "", , Not bSelectedRows OrElse Not mRemRepCurr)
+		AddParameter("ReportCurrTypes", Core.Resources.ReportCurr, "", , True, mReportCurrsDataView)
 		AddParameter("SyntAccBalanceTypes", BusinessObjects.Resources.AccTypeBalance, "", , Not bSelectedRows, mSyntheticAccountsBalanceTypesDataView)
-		AddParameter("ShowNames", Resources.ShowNames, False)
-		AddParameter("ShowNullRows", Resources.ShowZeroRows, False)
-		AddParameter("SubTotalType", Resources.ShowSubTotals, "")
+		AddParameter("ShowNames", Core.Resources.ShowNames, False)
+		AddParameter("ShowNullRows", Core.Resources.ShowZeroRows, False)
+		AddParameter("SubTotalType", Core.Resources.ShowSubTotals, "")
 		With Me.Columns
 			If mAnalyticNumber = 1 Then
 				.Add("AnalyticCode", BusinessObjects.Resources.AnalyticGroup1)
@@ -271,7 +271,7 @@ Public Class AnalyticsRemainesDataView
 		Dim gr = dwindow.AddHorizontalLayoutGroup
 		' The store-values button is offered only when the dialog isn't opened for a refresh.
 		If IsRefreshMode = False Then dwindow.AddStoreValuesButton(gr)
-		Dim ceDate = dwindow.AddDateControl(gr, "Date", Resources.DateWord, , , Not IsShowFromSyntAcc)
+		Dim ceDate = dwindow.AddDateControl(gr, "Date", Core.Resources.DateWord, , , Not IsShowFromSyntAcc)
 		' Without UseParamValues the dialog starts from the current date and empty filters,
 		' ignoring earlier choices.
 		ceDate.EditValue = If(UseParamValues, [Date], UI.Settings.HostingEnvironment.CurrentDate)
@@ -282,26 +282,26 @@ Public Class AnalyticsRemainesDataView
 			dwindow.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.UseData, True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, AnalyticCode, String.Empty)
 		End If
 		If Not bSelectedRows Then
-			dwindow.AddDropDownControl("SyntAcc", Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.UseData, , , , , True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, SyntAcc, String.Empty)
+			dwindow.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.UseData, , , , , True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, SyntAcc, String.Empty)
 		End If
 		If Not bSelectedRows OrElse Not mRemRepCurr Then _
-			dwindow.AddDropDownControl("CurrCode", Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, CurrCode, String.Empty)
+			dwindow.AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, CurrCode, String.Empty)
 
 		' A fresh dialog defaults the report currency and balance type to "1".
-		dwindow.AddDropDownControl("ReportCurrTypes", Resources.ReportCurr, mReportCurrsDataView, True, , Not IsShowFromSyntAcc).Code = If(UseParamValues, ReportCurrTypes, "1")
+		dwindow.AddDropDownControl("ReportCurrTypes", Core.Resources.ReportCurr, mReportCurrsDataView, True, , Not IsShowFromSyntAcc).Code = If(UseParamValues, ReportCurrTypes, "1")
 
 		If Not bSelectedRows Then
 			dwindow.AddDropDownControl("SyntAccBalanceTypes", BusinessObjects.Resources.AccTypeBalance, mSyntheticAccountsBalanceTypesDataView, True, , Not IsShowFromSyntAcc).Code = If(UseParamValues, SyntAccBalanceTypes, "1")
 		End If
 
 		dwindow.AddLine()
-		Dim cePartnerLegal As CheckEdit = dwindow.AddBooleanControl("ShowNames", Resources.ShowNames, True)
+		Dim cePartnerLegal As CheckEdit = dwindow.AddBooleanControl("ShowNames", Core.Resources.ShowNames, True)
 		' A fresh dialog shows names checked, although the parameter itself defaults to False.
 		cePartnerLegal.IsChecked = If(UseParamValues, ShowNames, True)
-		Dim cePartnerLedgerTurnOver As CheckEdit = dwindow.AddBooleanControl("ShowNullRows", Resources.ShowZeroRows, True)
+		Dim cePartnerLedgerTurnOver As CheckEdit = dwindow.AddBooleanControl("ShowNullRows", Core.Resources.ShowZeroRows, True)
 		cePartnerLedgerTurnOver.IsChecked = If(UseParamValues, ShowNullRows, False)
 		dwindow.AddLine()
-		dwindow.AddDropDownControl("SubTotalType", Resources.ShowSubTotals, New AnalyticsSubTotalsTypesDataView(mAnalyticNumber), False, False, True, True, -1).Code = If(UseParamValues, Me.SubTotalType, String.Empty)
+		dwindow.AddDropDownControl("SubTotalType", Core.Resources.ShowSubTotals, New AnalyticsSubTotalsTypesDataView(mAnalyticNumber), False, False, True, True, -1).Code = If(UseParamValues, Me.SubTotalType, String.Empty)
 
 		If dwindow.ShowDialog Then
 			[Date] = dwindow.Value("Date")

@@ -45,33 +45,33 @@ Namespace Reports
 			AddParameter("SyntAcc", Core.Resources.Account, "", "")
 			AddParameter("CurrCode", Core.Resources.Curr, "", "")
 			AddParameter("ReportCurrTypes", Core.Resources.ReportCurr, "", "", True, mReportCurrsDataView)
-			AddParameter("SyntAccBalanceTypes", Resources.Resources.AccTypeBalance, "", "", True, mSyntheticAccountsBalanceTypesDataView)
+			AddParameter("SyntAccBalanceTypes", BusinessObjects.Resources.Resources.AccTypeBalance, "", "", True, mSyntheticAccountsBalanceTypesDataView)
 			AddParameter("ShowNames", Core.Resources.ShowNames, False, "")
 			AddParameter("ShowNullRows", Core.Resources.ShowZeroRows, False, "")
 			AddParameter("SubTotalType", Core.Resources.ShowSubTotals, "", "")
 
 			With Columns
 				If mAnalyticNumber = 1 Then
-					.Add("AnalyticCode", Resources.Resources.AnalyticGroup1)
+					.Add("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup1)
 				Else
-					.Add("AnalyticCode", Resources.Resources.AnalyticGroup2)
+					.Add("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup2)
 				End If
 				.Add("AnalyticCaption", Core.Resources.Name)
 				.Add("SyntAcc", Core.Resources.Account)
 				.Add("CurrCode", Core.Resources.Curr)
-				.Add("StartRemDbCurr", Resources.Resources.TurnStartRemDBCur)
-				.Add("StartRemCrCurr", Resources.Resources.TurnStartRemCRCur)
-				.Add("StartRemDbNCC", Resources.Resources.InitRemDbNC).FooterSum = True
-				.Add("StartRemCrNCC", Resources.Resources.InitRemCrNC).FooterSum = True
-				.Add("TurnOverDbCurr", Resources.Resources.TurnOverDBCur)
-				.Add("TurnOverCrCurr", Resources.Resources.TurnOverCRCur)
-				.Add("TurnOverDbNCC", Resources.Resources.TurnOverDBAmd).FooterSum = True
-				.Add("TurnOverCrNCC", Resources.Resources.TurnOverCRAmd).FooterSum = True
-				.Add("EndRemDbCurr", Resources.Resources.TurnEndRemDBCur)
-				.Add("EndRemCrCurr", Resources.Resources.TurnEndRemCRCur)
-				.Add("EndRemDbNCC", Resources.Resources.TurnEndRemDBAmd).FooterSum = True
-				.Add("EndRemCrNCC", Resources.Resources.TurnEndRemCRAmd).FooterSum = True
-				.Add("OffBalance", Resources.Resources.AccOffBalanceShort)
+				.Add("StartRemDbCurr", BusinessObjects.Resources.Resources.TurnStartRemDBCur)
+				.Add("StartRemCrCurr", BusinessObjects.Resources.Resources.TurnStartRemCRCur)
+				.Add("StartRemDbNCC", BusinessObjects.Resources.Resources.InitRemDbNC).FooterSum = True
+				.Add("StartRemCrNCC", BusinessObjects.Resources.Resources.InitRemCrNC).FooterSum = True
+				.Add("TurnOverDbCurr", BusinessObjects.Resources.Resources.TurnOverDBCur)
+				.Add("TurnOverCrCurr", BusinessObjects.Resources.Resources.TurnOverCRCur)
+				.Add("TurnOverDbNCC", BusinessObjects.Resources.Resources.TurnOverDBAmd).FooterSum = True
+				.Add("TurnOverCrNCC", BusinessObjects.Resources.Resources.TurnOverCRAmd).FooterSum = True
+				.Add("EndRemDbCurr", BusinessObjects.Resources.Resources.TurnEndRemDBCur)
+				.Add("EndRemCrCurr", BusinessObjects.Resources.Resources.TurnEndRemCRCur)
+				.Add("EndRemDbNCC", BusinessObjects.Resources.Resources.TurnEndRemDBAmd).FooterSum = True
+				.Add("EndRemCrNCC", BusinessObjects.Resources.Resources.TurnEndRemCRAmd).FooterSum = True
+				.Add("OffBalance", BusinessObjects.Resources.Resources.AccOffBalanceShort)
 			End With
 
 		End Sub
@@ -201,9 +201,9 @@ Namespace Reports
 		Private ReadOnly Property InnerCaption As String
 			Get
 				If mAnalyticNumber = 1 Then
-					Return String.Format(Resources.Resources.Analytic1TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
+					Return String.Format(BusinessObjects.Resources.Resources.Analytic1TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
 				Else
-					Return String.Format(Resources.Resources.Analytic2TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
+					Return String.Format(BusinessObjects.Resources.Resources.Analytic2TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
 				End If
 			End Get
 		End Property
@@ -211,9 +211,9 @@ Namespace Reports
 			Dim mCurrencyName As String
 			Dim res As String = ""
 			If mAnalyticNumber = 1 Then
-				res = String.Format(Resources.Resources.Analytic1TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
+				res = String.Format(BusinessObjects.Resources.Resources.Analytic1TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
 			Else
-				res = String.Format(Resources.Resources.Analytic2TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
+				res = String.Format(BusinessObjects.Resources.Resources.Analytic2TurnOverForDate, DateBegin.FormatDDMMYY, DateEnd.FormatDDMMYY)
 			End If
 
 			' The currency suffix is added only for ReportCurrTypes "1" and a non-blank code. For
@@ -242,9 +242,9 @@ Namespace Reports
 			Dim ci As ComboBoxInputElement
 
 			If mAnalyticNumber = 1 Then
-				dlg.Caption = Resources.Resources.Analytic1TurnOvers
+				dlg.Caption = BusinessObjects.Resources.Resources.Analytic1TurnOvers
 			Else
-				dlg.Caption = Resources.Resources.Analytic2TurnOvers
+				dlg.Caption = BusinessObjects.Resources.Resources.Analytic2TurnOvers
 			End If
 			dlg.Name = Name
 			dlg.HelpId = HelpID
@@ -260,9 +260,9 @@ Namespace Reports
 			dc1.EditValue = If(UseParamValues, DateEnd, Settings.HostingEnvironment.DateEnd)
 			dlg.AddSpecialDateButton(p, dc, dc1)
 			If mAnalyticNumber = 1 Then
-				ci = dlg.AddDropDownControl("AnalyticCode", Resources.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.ChartOfAccountsGroup, True))
+				ci = dlg.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.ChartOfAccountsGroup, True))
 			Else
-				ci = dlg.AddDropDownControl("AnalyticCode", Resources.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.ChartOfAccountsGroup, True))
+				ci = dlg.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.ChartOfAccountsGroup, True))
 			End If
 			ci.Code = If(UseParamValues, AnalyticCode, String.Empty)
 			ci = dlg.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.ChartOfAccountsGroup, ChartOfAccountsPartnerIdentType.AnalyticGroupsP1P2, "", "", False, True))
@@ -276,7 +276,7 @@ Namespace Reports
 			' parameters themselves start empty.
 			ci.Code = If(UseParamValues, ReportCurrTypes, "1")
 
-			ci = dlg.AddDropDownControl("SyntAccBalanceTypes", Resources.Resources.AccTypeBalance, mSyntheticAccountsBalanceTypesDataView, True)
+			ci = dlg.AddDropDownControl("SyntAccBalanceTypes", BusinessObjects.Resources.Resources.AccTypeBalance, mSyntheticAccountsBalanceTypesDataView, True)
 			ci.Code = If(UseParamValues, SyntAccBalanceTypes, "1")
 
 

@@ -30,11 +30,11 @@ Namespace Reports
             Me.DialogSupported = True
             ' The "dd/MM/yy" format is for display only. Only the month and year of this value
             ' drive the data query.
-            Me.AddParameter("RepDate", Resources.DatePeriod, BOS.Params.WgCalcDate, "dd/MM/yy", True, Nothing)
-            Me.AddParameter("EmployeeCode", Resources.Employee, "", "", Not IsForSelectedEmployees, Nothing)
+            Me.AddParameter("RepDate", Core.Resources.DatePeriod, BOS.Params.WgCalcDate, "dd/MM/yy", True, Nothing)
+            Me.AddParameter("EmployeeCode", Core.Resources.Employee, "", "", Not IsForSelectedEmployees, Nothing)
             Me.AddParameter("Department", BusinessObjects.Resources.Resources.Department, "", "", Not IsForSelectedEmployees, Nothing)
             Me.AddParameter("ShowHours", BusinessObjects.Resources.Resources.ShowHoursInRList, False, "", True, Nothing)
-            Me.AddParameter("Extended", Resources.Extended, False, "", True, Nothing)
+            Me.AddParameter("Extended", Core.Resources.Extended, False, "", True, Nothing)
         End Sub
 
         Public Property RepDate As DateTime
@@ -201,7 +201,7 @@ Namespace Reports
                 RowCell = New AsRepRowCell()
                 With RowCell
                     .ColumnSpan = 1
-                    .sValue = BusinessObjects.Resources.Resources.WgRepRList & Resources.ArmenianBut & RepDate.MonthName() & " " & Year(RepDate) & Resources.DtocShortYear
+                    .sValue = BusinessObjects.Resources.Resources.WgRepRList & Core.Resources.ArmenianBut & RepDate.MonthName() & " " & Year(RepDate) & Core.Resources.DtocShortYear
                     .Alignment = TextAlignment.Left
                     .ValueStyle = AsRepColStyle.Text
                 End With
@@ -248,7 +248,7 @@ Namespace Reports
                                 End With
                                 HeaderRow.Add(RowCell)
                                 RowCell = New AsRepRowCell()
-                                RowCell.sValue = Resources.Total & " " & BusinessObjects.Resources.Resources.FeeHoldShort
+                                RowCell.sValue = Core.Resources.Total & " " & BusinessObjects.Resources.Resources.FeeHoldShort
                                 RowCell.FontWeight = FontWeights.Bold
                                 With RowCell
                                     .Borders.Add(BorderType.All)
@@ -520,7 +520,7 @@ Namespace Reports
                 End With
                 HeaderRow.Add(RowCel)
                 RowCel = New AsRepRowCell()
-                RowCel.sValue = Resources.Total
+                RowCel.sValue = Core.Resources.Total
                 RowCel.FontWeight = FontWeights.Bold
                 With RowCel
                     .Borders.Add(BorderType.All)
@@ -713,7 +713,7 @@ Namespace Reports
             If Not IsForSelectedEmployees Then
                 ' The employee and department editors exist only when no ID list was given, which
                 ' is why they are read back only in that case.
-                Dim fiedit = dlgWindow.AddDropDownControl("EmployeeCode", Resources.Employee, New Directories.EmployeesDataView(True), Not UseParamValues, False, , True)
+                Dim fiedit = dlgWindow.AddDropDownControl("EmployeeCode", Core.Resources.Employee, New Directories.EmployeesDataView(True), Not UseParamValues, False, , True)
                 fiedit.Code = If(UseParamValues, EmployeeCode, String.Empty)
                 Dim _DepartmentAllEditor = dlgWindow.AddDropDownControl("Department", BusinessObjects.Resources.Resources.Department, New Directories.CodeCaptionPairsDataView("DEPARTMENTS"), , , True)
                 _DepartmentAllEditor.Code = If(UseParamValues, Department, String.Empty)
@@ -722,7 +722,7 @@ Namespace Reports
             Dim ShowHoursTextCheckEditor As CheckEdit = dlgWindow.AddBooleanControl("ShowHours", BusinessObjects.Resources.Resources.ShowHoursInRList, True)
             ShowHoursTextCheckEditor.IsChecked = If(UseParamValues, ShowHours, True)
 
-            Dim ExtendedCheckEditor As CheckEdit = dlgWindow.AddBooleanControl("Extended", Resources.Extended, True)
+            Dim ExtendedCheckEditor As CheckEdit = dlgWindow.AddBooleanControl("Extended", Core.Resources.Extended, True)
             ExtendedCheckEditor.IsChecked = If(UseParamValues, Extended, False)
 
             If dlgWindow.ShowDialog() Then
@@ -749,14 +749,14 @@ Namespace Reports
             Dim lResult As List(Of AsRepColumn)
 
             lResult = New List(Of AsRepColumn)
-            Dim Col As AsRepColumn = New AsRepColumn(Resources.Code, 50)
+            Dim Col As AsRepColumn = New AsRepColumn(Core.Resources.Code, 50)
             With Col
                 .ValuesStyle = AsRepColStyle.Text
                 .CaptionAlignment = TextAlignment.Left
                 .DataAlignment = TextAlignment.Left
             End With
             lResult.Add(Col)
-            Col = New AsRepColumn(Resources.Name, 200)
+            Col = New AsRepColumn(Core.Resources.Name, 200)
             With Col
                 .ValuesStyle = AsRepColStyle.Text
                 .CaptionAlignment = TextAlignment.Left

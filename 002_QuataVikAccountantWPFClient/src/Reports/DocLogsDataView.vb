@@ -21,30 +21,30 @@ Namespace Reports
             DataProvider = Main.BOS.Data.GetDocLogsDataProvider
             ' Document dates start at the hosting period. Operation dates start empty, so by
             ' default there is no operation-date bound.
-            AddParameter("DocStartDate", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-            AddParameter("DocEndDate", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
-            AddParameter("OpStartDate", Resources.OperationDatePeriodBegin, Nothing, "dd/MM/yy", True, Nothing)
-            AddParameter("OpEndDate", Resources.OperationDatePeriodEnd, Nothing, "dd/MM/yy", True, Nothing)
-            AddParameter("DocType", Resources.TypeWord, String.Empty, "", True, mDocumentTypesDataView)
-            AddParameter("UserName", Resources.User, String.Empty, "", True, Nothing)
+            AddParameter("DocStartDate", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
+            AddParameter("DocEndDate", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+            AddParameter("OpStartDate", Core.Resources.OperationDatePeriodBegin, Nothing, "dd/MM/yy", True, Nothing)
+            AddParameter("OpEndDate", Core.Resources.OperationDatePeriodEnd, Nothing, "dd/MM/yy", True, Nothing)
+            AddParameter("DocType", Core.Resources.TypeWord, String.Empty, "", True, mDocumentTypesDataView)
+            AddParameter("UserName", Core.Resources.User, String.Empty, "", True, Nothing)
             With Columns
-                .Add("Date", Resources.DateWord).Format = "dd/MM/yy H:mm:ss"
-                .Add("UserName", Resources.UserName)
-                .Add("StateName", Resources.State)
-                .Add("OpName", Resources.Operation)
-                .Add("CompName", Resources.CompName)
-                .Add("Comment", Resources.Comment)
-                .Add("DocDate", Resources.DocDateShort)
-                .Add("OrderNum", Resources.OrderNumber).Format = DecimalExtension.GetNumberFormat(3, 0)
-                .Add("DocNum", Resources.DocNumber)
-                .Add("DocType", Resources.TypeWord)
-                .Add("CurrCode", Resources.Curr)
-                .Add("Summ", Resources.Summa)
-                .Add("DocComment", Resources.DocComment)
+                .Add("Date", Core.Resources.DateWord).Format = "dd/MM/yy H:mm:ss"
+                .Add("UserName", Core.Resources.UserName)
+                .Add("StateName", Core.Resources.State)
+                .Add("OpName", Core.Resources.Operation)
+                .Add("CompName", Core.Resources.CompName)
+                .Add("Comment", Core.Resources.Comment)
+                .Add("DocDate", Core.Resources.DocDateShort)
+                .Add("OrderNum", Core.Resources.OrderNumber).Format = DecimalExtension.GetNumberFormat(3, 0)
+                .Add("DocNum", Core.Resources.DocNumber)
+                .Add("DocType", Core.Resources.TypeWord)
+                .Add("CurrCode", Core.Resources.Curr)
+                .Add("Summ", Core.Resources.Summa)
+                .Add("DocComment", Core.Resources.DocComment)
             End With
         End Sub
         Public Overrides Function Caption() As String
-            Return Resources.DocumentsLog
+            Return Core.Resources.DocumentsLog
         End Function
         Public Overrides ReadOnly Property Name As String
             Get
@@ -191,7 +191,7 @@ Namespace Reports
             lDialog.HelpId = HelpID
             Dim lGroup As LayoutControl.LayoutGroup = lDialog.AddHorizontalLayoutGroup(Nothing, LayoutControl.LayoutGroupView.Group, "")
             If Not IsRefreshMode Then lDialog.AddStoreValuesButton(lGroup)
-            Dim lStartDate As Core.UI.DateEditControl = lDialog.AddDateControl(lGroup, "DocStartDate", Resources.DatePeriod, False, False, Not UseParamValues)
+            Dim lStartDate As Core.UI.DateEditControl = lDialog.AddDateControl(lGroup, "DocStartDate", Core.Resources.DatePeriod, False, False, Not UseParamValues)
             lStartDate.EditValue = If(UseParamValues, DocStartDate, Settings.HostingEnvironment.DateBegin)
             Dim lEndDate As Core.UI.DateEditControl = lDialog.AddDateControl(lGroup, "DocEndDate", "", False, False, Not UseParamValues)
             lEndDate.EditValue = If(UseParamValues, DocEndDate, Settings.HostingEnvironment.DateEnd)
@@ -199,14 +199,14 @@ Namespace Reports
             ' lStartDate and lEndDate are reused for the operation-date pair. The first
             ' special-date button is already bound to the document-date controls.
             lGroup = lDialog.AddHorizontalLayoutGroup(Nothing, LayoutControl.LayoutGroupView.Group, "")
-            lStartDate = lDialog.AddDateControl(lGroup, "OpStartDate", Resources.OperationDatePeriod, False, False, Not UseParamValues)
+            lStartDate = lDialog.AddDateControl(lGroup, "OpStartDate", Core.Resources.OperationDatePeriod, False, False, Not UseParamValues)
             lStartDate.EditValue = If(UseParamValues, OpStartDate, Nothing)
             lEndDate = lDialog.AddDateControl(lGroup, "OpEndDate", "", False, False, Not UseParamValues)
             lEndDate.EditValue = If(UseParamValues, OpEndDate, Nothing)
             lDialog.AddSpecialDateButton(lGroup, lStartDate, lEndDate)
-            lDialog.AddMultiSelectDropDownControl("DocTypes", Resources.TypeWord, mDocumentTypesDataView, False, True).SelectedString =
+            lDialog.AddMultiSelectDropDownControl("DocTypes", Core.Resources.TypeWord, mDocumentTypesDataView, False, True).SelectedString =
                 If(UseParamValues, DocType, String.Empty)
-            lDialog.AddDropDownControl("UserName", Resources.User, New Directories.UsersDataView(), False, False, True, True, -1).Code =
+            lDialog.AddDropDownControl("UserName", Core.Resources.User, New Directories.UsersDataView(), False, False, True, True, -1).Code =
                 If(UseParamValues, UserName, String.Empty)
             If lDialog.ShowDialog() Then
                 DocStartDate = lDialog.Value("DocStartDate")

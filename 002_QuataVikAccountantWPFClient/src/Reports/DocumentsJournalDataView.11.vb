@@ -52,7 +52,7 @@ Partial Class DocumentsJournalDataView
 
                 Dim Invoice As Invoce
                 Dim DocLogComment = ""
-                Dim MTCaption = If(IsAlsoSendToBuyer, GE.Resources.RSCreateInvoiceAndSendBuyer, Resources.RSCreateInvoice)
+                Dim MTCaption = If(IsAlsoSendToBuyer, Core.GE.Resources.RSCreateInvoiceAndSendBuyer, Core.Resources.RSCreateInvoice)
 
                 Dim IsAlsoWayBillExists As Boolean
                 Dim IsOnlyFA As Boolean
@@ -67,14 +67,14 @@ Partial Class DocumentsJournalDataView
                     ' A document that already carries an InvoiceID is reported and skipped, so
                     ' running the action again does not create a second invoice.
                     If Not String.IsNullOrWhiteSpace(objDoc.InvoiceID) Then
-                        AddMessageToRepViewer(repViewer, MTCaption, GE.Resources.DocAlreadyCreateInvoice, objDoc)
+                        AddMessageToRepViewer(repViewer, MTCaption, Core.GE.Resources.DocAlreadyCreateInvoice, objDoc)
 
                     Else
                         If objDoc.VATType = "1" Then
-                            AddMessageToRepViewer(repViewer, MTCaption, GE.Resources.InvalidVATType, objDoc)
+                            AddMessageToRepViewer(repViewer, MTCaption, Core.GE.Resources.InvalidVATType, objDoc)
 
                         ElseIf Not IsAlsoWayBillExists AndAlso String.IsNullOrWhiteSpace(objDoc.BuyerTaxCode) Then
-                            AddMessageToRepViewer(repViewer, MTCaption, GE.Resources.EmptyBuyerTIN, objDoc)
+                            AddMessageToRepViewer(repViewer, MTCaption, Core.GE.Resources.EmptyBuyerTIN, objDoc)
 
                         Else
                             Try
@@ -151,10 +151,10 @@ Partial Class DocumentsJournalDataView
                                     If Invoice.Number > 0 Then
                                         objDoc.InvoiceN += " " & Invoice.Number.ToString()
                                         objDoc.RSInvoiceState = GE.Common.RSInvoiceStates.Sent
-                                        DocLogComment = GE.Resources.RSCreateInvoiceAndSendBuyer
+                                        DocLogComment = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
                                     Else
                                         objDoc.RSInvoiceState = GE.Common.RSInvoiceStates.Created
-                                        DocLogComment = Resources.RSCreateInvoice
+                                        DocLogComment = Core.Resources.RSCreateInvoice
                                     End If
 
                                     objDoc.Store(New StoreRequest With {
@@ -210,13 +210,13 @@ Partial Class DocumentsJournalDataView
                 Mouse.OverrideCursor = Cursors.Wait
 
                 Dim Invoice As Invoce
-                Dim DocLogComment = Resources.RSSendInvoice
+                Dim DocLogComment = Core.Resources.RSSendInvoice
                 Dim InvoiceId As Integer
                 For Each objDoc As MTInvoiceUnitGE In TaxInvoices
                     If String.IsNullOrWhiteSpace(objDoc.InvoiceID) Then
-                        AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocIsNotCreateInvoice, objDoc)
+                        AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.DocIsNotCreateInvoice, objDoc)
                     ElseIf objDoc.RSInvoiceState > GE.Common.RSInvoiceStates.Created Then
-                        AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocAlreadySendInvoice, objDoc)
+                        AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.DocAlreadySendInvoice, objDoc)
                     Else
                         Try
                             Main.BOS.BeginTrans()
@@ -229,13 +229,13 @@ Partial Class DocumentsJournalDataView
                             If InvoiceId > 0 Then
                                 Invoice = eInvoiceClient.GetInvoice(InvoiceId, False, False)
                                 If Invoice Is Nothing Then
-                                    AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.InvoiceDocumentAbsentInRSGE, objDoc)
+                                    AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.InvoiceDocumentAbsentInRSGE, objDoc)
                                 ElseIf Invoice.Status = InvoiceStatus.Canceled Then
-                                    AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocumentIsCanceled, objDoc)
+                                    AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.DocumentIsCanceled, objDoc)
                                 ElseIf Invoice.Status = InvoiceStatus.Deleted Then
-                                    AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocumentIsDeleted, objDoc)
+                                    AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.DocumentIsDeleted, objDoc)
                                 ElseIf Invoice.Status <> InvoiceStatus.Draft Then
-                                    AddMessageToRepViewer(repViewer, DocLogComment, GE.Resources.DocumentIsNotCreatedState, objDoc)
+                                    AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.DocumentIsNotCreatedState, objDoc)
                                 Else
                                     eInvoiceClient.ChangeInvoiceStatus(InvoiceId, InvoiceStatus.Forwarded)
                                     Invoice = eInvoiceClient.GetInvoice(InvoiceId, False, False)
@@ -393,7 +393,7 @@ Partial Class DocumentsJournalDataView
                 AddStoreValuesButton(Group)
             End If
 
-            Dim DateBegin As DateEditControl = AddDateControl(Group, "DateBegin", Resources.DatePeriod, False, Not mDataView.IsDeletedDocJournal,
+            Dim DateBegin As DateEditControl = AddDateControl(Group, "DateBegin", Core.Resources.DatePeriod, False, Not mDataView.IsDeletedDocJournal,
                                                              Not useParamValues)
             DateBegin.EditValue = If(useParamValues, mDataView.DateBegin, Settings.HostingEnvironment.DateBegin)
             Dim DateEnd As DateEditControl = AddDateControl(Group, "DateEnd", "", False, Not mDataView.IsDeletedDocJournal,
@@ -403,7 +403,7 @@ Partial Class DocumentsJournalDataView
 
             If mDataView.IsDeletedDocJournal Then
                 Group = AddHorizontalLayoutGroup(Nothing)
-                DateBegin = AddDateControl(Group, "DelStartDate", Resources.RemovalDatePeriod, False, False, Not useParamValues)
+                DateBegin = AddDateControl(Group, "DelStartDate", Core.Resources.RemovalDatePeriod, False, False, Not useParamValues)
                 ' Removal dates start empty unless stored values are used.
                 DateBegin.EditValue = If(useParamValues, mDataView.DelStartDate, CType(Nothing, Date?))
                 DateEnd = AddDateControl(Group, "DelEndDate", "", False, False, Not useParamValues)
@@ -423,7 +423,7 @@ Partial Class DocumentsJournalDataView
             ' ALLDOCUMENT.
             If mDataView.mReportType = "ALLDOCUMENT" Then
                 TabControl = AddTabControl(Nothing)
-                TabPageB = AddTabedGroup(TabControl, Resources.General)
+                TabPageB = AddTabedGroup(TabControl, Core.Resources.General)
             End If
             ' These journals reopen the dialog at the stored position.
             If mDataView.bMTIncomeAndMTOverheadExp OrElse (mDataView.bInvoicesDocument AndAlso mDataView.mTaxInvoiceDocType = CommonConst.TaxInvoiceTypes.ReturnBase) Then
@@ -440,14 +440,14 @@ Partial Class DocumentsJournalDataView
 
                 ' The document type filter is shown only for journal kinds not matched above.
                 strSelectedTypes = If(useParamValues, mDataView.DocType, String.Empty)
-                Dim multiSelDropDownControl As MultiSelectDropDownControl = AddMultiSelectDropDownControl(TabPageB, "DocTypes", Resources.TypeWord,
+                Dim multiSelDropDownControl As MultiSelectDropDownControl = AddMultiSelectDropDownControl(TabPageB, "DocTypes", Core.Resources.TypeWord,
                                                                                                           mDataView.mDocumentTypesDataView,
                                                                                                           False, Not useParamValues)
                 multiSelDropDownControl.SelectedString = strSelectedTypes
             End If
             If mDataView.IsShowFilterByCurrCode Then
                 strSelectedTypes = If(useParamValues, mDataView.CurrCode, String.Empty)
-                Dim DropDownControlCurr As DropDownControl = AddDropDownControl(TabPageB, "CurrCode", Resources.Curr, New CurrencyDataView(True, False), False, False, Not useParamValues)
+                Dim DropDownControlCurr As DropDownControl = AddDropDownControl(TabPageB, "CurrCode", Core.Resources.Curr, New CurrencyDataView(True, False), False, False, Not useParamValues)
                 DropDownControlCurr.Code = strSelectedTypes
             End If
 
@@ -455,20 +455,20 @@ Partial Class DocumentsJournalDataView
             If Not mDataView.bWGDocument AndAlso Not mDataView.bWGPayments AndAlso Not mDataView.IsReceivedTaxInvoices AndAlso Not mDataView.IsFASystemAmortDocs AndAlso
                 Not mDataView.bTransportationDocuments AndAlso Not mDataView.IsPurchaseOrderDocs AndAlso Not mDataView.bHRDocument Then
                 strSelectedTypes = If(useParamValues, mDataView.PartnerCode, String.Empty)
-                Dim DropDownControlPartner As DropDownControl = AddDropDownControl(TabPageB, "PartnerCode", Resources.Partner,
+                Dim DropDownControlPartner As DropDownControl = AddDropDownControl(TabPageB, "PartnerCode", Core.Resources.Partner,
                                                                                New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, False, Not useParamValues)
                 DropDownControlPartner.Code = strSelectedTypes
             End If
             ' Purchase orders show the same PartnerCode filter captioned as supplier.
             If mDataView.IsPurchaseOrderDocs Then
                 strSelectedTypes = If(useParamValues, mDataView.PartnerCode, String.Empty)
-                Dim DropDownControlPartner As DropDownControl = AddDropDownControl(TabPageB, "PartnerCode", Resources.Supplier,
+                Dim DropDownControlPartner As DropDownControl = AddDropDownControl(TabPageB, "PartnerCode", Core.Resources.Supplier,
                                                                                New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, False, Not useParamValues)
                 DropDownControlPartner.Code = strSelectedTypes
             End If
             If mDataView.IsShowFilteringByEmplID Then
                 strSelectedTypes = If(useParamValues, mDataView.EmplCode, String.Empty)
-                Dim DropDownControl As DropDownControl = AddDropDownControl(TabPageB, "EmplCode", Resources.Employee, New EmployeesDataView(True), False, False,
+                Dim DropDownControl As DropDownControl = AddDropDownControl(TabPageB, "EmplCode", Core.Resources.Employee, New EmployeesDataView(True), False, False,
                                                                                Not useParamValues)
                 DropDownControl.Code = strSelectedTypes
             End If
@@ -489,12 +489,12 @@ Partial Class DocumentsJournalDataView
 
             If Not mDataView.IsReceivedTaxInvoices AndAlso Not mDataView.IsDeletedDocJournal AndAlso Not mDataView.IsPurchaseOrderDocs AndAlso Not mDataView.IsSentInvoicesForPayment AndAlso
                 Not mDataView.IsReconciliationStatementDoc AndAlso Not mDataView.bWGPayments Then
-                Dim objDropDownControl As IDropDownControl = AddDropDownControl(TabPageB, "DocStates", Resources.State, mDataView.mDocumentStatesTypesDataView, False, False,
+                Dim objDropDownControl As IDropDownControl = AddDropDownControl(TabPageB, "DocStates", Core.Resources.State, mDataView.mDocumentStatesTypesDataView, False, False,
                                                                                 Not useParamValues)
                 ' Defaults to DraftOrProcessedState when no stored state exists.
                 objDropDownControl.Code = If(useParamValues AndAlso Not mDataView.DocState Is Nothing, mDataView.DocState, CStr(DocumentStates.DraftOrProcessedState))
                 If mDataView.bInvoicesDocument OrElse mDataView.bTransportationDocuments Then
-                    Dim chextended As CheckEdit = CType(AddBooleanControl(TabPageB, "Extended", Resources.Extended, True, False), CheckEdit)
+                    Dim chextended As CheckEdit = CType(AddBooleanControl(TabPageB, "Extended", Core.Resources.Extended, True, False), CheckEdit)
                     chextended.IsChecked = If(useParamValues, mDataView.Extended, False)
                 End If
             End If

@@ -61,7 +61,7 @@ Namespace Reports
                             ' baseDoc is overwritten on every pass. The document passed on at the
                             ' end is therefore the last row in kind order.
                             baseDoc = BOS.CS.LoadDocument(doc.fDocType, doc.ISN)
-                            Dim strFA_Bank As String = If(doc.fDocType = DocumentType.RetOperRealization, Resources.Resources.MatOperRealization, Core.Resources.DocInvoiceRetailShort)
+                            Dim strFA_Bank As String = If(doc.fDocType = DocumentType.RetOperRealization, BusinessObjects.Resources.Resources.MatOperRealization, Core.Resources.DocInvoiceRetailShort)
                             If String.IsNullOrWhiteSpace(FA_Bank_Comment) Then
                                 FA_Bank_Comment = " N " & baseDoc.DocNum.Trim
                                 FA_Bank_Comment = strFA_Bank & FA_Bank_Comment

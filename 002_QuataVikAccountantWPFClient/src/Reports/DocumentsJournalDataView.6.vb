@@ -103,7 +103,7 @@ Partial Public Class DocumentsJournalDataView
                     CM.Items.Add(MI)
                 End If
             Next
-            CM.ToolTip = Resources.NewDocuments
+            CM.ToolTip = Core.Resources.NewDocuments
             ' The menu opens centred on the hosting layout manager, not at the mouse pointer.
             CM.PlacementTarget = Settings.HostingEnvironment.LayoutManager
             CM.Placement = Controls.Primitives.PlacementMode.Center
@@ -196,23 +196,23 @@ Partial Public Class DocumentsJournalDataView
             Case DocumentType.MTInvoiceDoc, DocumentType.InvoiceForPayDoc
                 If DocType = DocumentType.MTInvoiceDoc Then
                     If isWin8OrGreater Then
-                        subject = Resources.SendInvoiceMailSubject
+                        subject = Core.Resources.SendInvoiceMailSubject
                     Else
-                        subject = Resources.ResourceManager.GetString("SendInvoiceMailSubject", SettingsHelper.EN_Culture)
+                        subject = BusinessObjects.Resources.Resources.ResourceManager.GetString("SendInvoiceMailSubject", SettingsHelper.EN_Culture)
                     End If
                 Else
                     If isWin8OrGreater Then
-                        subject = Resources.SendInvoiceForPayMailSubject
+                        subject = Core.Resources.SendInvoiceForPayMailSubject
                     Else
-                        subject = Resources.ResourceManager.GetString("SendInvoiceForPayMailSubject", SettingsHelper.EN_Culture)
+                        subject = BusinessObjects.Resources.Resources.ResourceManager.GetString("SendInvoiceForPayMailSubject", SettingsHelper.EN_Culture)
                     End If
                 End If
                 ' The supplier part is appended only when the company name is not blank.
                 If Not String.IsNullOrWhiteSpace(strSupplierInfo) Then
                     If isWin8OrGreater Then
-                        subject = subject & " " & String.Format(Resources.FromSupplier, strSupplierInfo)
+                        subject = subject & " " & String.Format(Core.Resources.FromSupplier, strSupplierInfo)
                     Else
-                        subject = subject & " " & String.Format(Resources.ResourceManager.GetString("FromSupplier", SettingsHelper.EN_Culture), QuataVik.Core.Text.StringConverter.TranslitGeorgian(strSupplierInfo))
+                        subject = subject & " " & String.Format(BusinessObjects.Resources.Resources.ResourceManager.GetString("FromSupplier", SettingsHelper.EN_Culture), QuataVik.Core.Text.StringConverter.TranslitGeorgian(strSupplierInfo))
                     End If
                 End If
 
@@ -248,7 +248,7 @@ Partial Public Class DocumentsJournalDataView
             If loadedInvoice.IsDraft Then
                 For Each mtInv As MTInvoiceRetail.MTInvoiceSpecificationRow In loadedInvoice.MTList
                     If mtInv.Summa = 0D Then
-                        Throw New QuataVik.Core.ASException(Resources.ExistsRowWithZeroAmountInSelection)
+                        Throw New QuataVik.Core.ASException(Core.Resources.ExistsRowWithZeroAmountInSelection)
                     End If
                 Next
             End If
@@ -266,7 +266,7 @@ Partial Public Class DocumentsJournalDataView
             End If
 
         Next
-        If invoiceForPayListByPartnerDic.Count = 0 Then Throw New ASException(String.Format(Resources.SelectedDocsNotForSending, Main.CurrentViewPanel.GetSelectedCount))
+        If invoiceForPayListByPartnerDic.Count = 0 Then Throw New ASException(String.Format(Core.Resources.SelectedDocsNotForSending, Main.CurrentViewPanel.GetSelectedCount))
 
         Dim isOSVersionWindows8OrGreater As Boolean = QuataVik.Core.SettingsHelper.IsOSVersionWindows8OrGreater()
         ' The supplier block is built once and reused in every partner's message.
@@ -298,7 +298,7 @@ Partial Public Class DocumentsJournalDataView
             ' The blank report with a bookmark and continuous page numbering is the fallback. The
             ' first document's own template replaces it below.
             reportToPrint = New XtraReportTemplate
-            reportToPrint.Bookmark = Resources.Documents
+            reportToPrint.Bookmark = Core.Resources.Documents
             reportToPrint.CreateDocument()
             reportToPrint.PrintingSystem.ContinuousPageNumbering = True
             For Each invForPay As InvoiceForPay In keyValuePairObj.Value
@@ -322,9 +322,9 @@ Partial Public Class DocumentsJournalDataView
                 index = index + 1
                 If isOSVersionWindows8OrGreater Then
                     ' Each invoice adds one body line with its date and sum, in group order.
-                    messageBody = messageBody & vbCrLf & Resources.DateWord & Resources.ArmenianBut & " " & invForPay.DocDate.FormatDDMMYY & ", " & Resources.Summa & Resources.ArmenianBut & " " & invForPay.Summ.CurrencyFormat
+                    messageBody = messageBody & vbCrLf & Core.Resources.DateWord & Core.Resources.ArmenianBut & " " & invForPay.DocDate.FormatDDMMYY & ", " & Core.Resources.Summa & Core.Resources.ArmenianBut & " " & invForPay.Summ.CurrencyFormat
                 Else
-                    messageBody = messageBody & vbCrLf & Resources.ResourceManager.GetString("DateWord") & Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.DocDate.FormatDDMMYY & ", " & Resources.ResourceManager.GetString("Summa") & Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.Summ.CurrencyFormat
+                    messageBody = messageBody & vbCrLf & BusinessObjects.Resources.Resources.ResourceManager.GetString("DateWord") & BusinessObjects.Resources.Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.DocDate.FormatDDMMYY & ", " & BusinessObjects.Resources.Resources.ResourceManager.GetString("Summa") & BusinessObjects.Resources.Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.Summ.CurrencyFormat
                 End If
 
             Next
@@ -332,9 +332,9 @@ Partial Public Class DocumentsJournalDataView
             If isOSVersionWindows8OrGreater Then
                 ' The collected lines fill the body template through String.Format, so the
                 ' resource text must contain a {0} placeholder.
-                messageBody = String.Format(Resources.SendInvoiceForPayMailBody, messageBody)
+                messageBody = String.Format(Core.Resources.SendInvoiceForPayMailBody, messageBody)
             Else
-                messageBody = String.Format(Resources.ResourceManager.GetString("SendInvoiceForPayMailBody", SettingsHelper.EN_Culture), messageBody)
+                messageBody = String.Format(BusinessObjects.Resources.Resources.ResourceManager.GetString("SendInvoiceForPayMailBody", SettingsHelper.EN_Culture), messageBody)
             End If
 
             ' The PDF is written to the temp folder before the mailer attaches it, because the
@@ -441,7 +441,7 @@ Partial Public Class DocumentsJournalDataView
             If loadedInvoice.IsDraft Then
                 For Each mtInv As MTInvoiceRetail.MTInvoiceSpecificationRow In loadedInvoice.MTList
                     If mtInv.Summa = 0D Then
-                        Throw New QuataVik.Core.ASException(Resources.ExistsRowWithZeroAmountInSelection)
+                        Throw New QuataVik.Core.ASException(Core.Resources.ExistsRowWithZeroAmountInSelection)
                     End If
                 Next
             End If
@@ -458,7 +458,7 @@ Partial Public Class DocumentsJournalDataView
             End If
 
         Next
-        If invoiceForPayListByPartnerDic.Count = 0 Then Throw New ASException(String.Format(Resources.SelectedDocsNotForSending, Main.CurrentViewPanel.GetSelectedCount))
+        If invoiceForPayListByPartnerDic.Count = 0 Then Throw New ASException(String.Format(Core.Resources.SelectedDocsNotForSending, Main.CurrentViewPanel.GetSelectedCount))
 
         Dim isOSVersionWindows8OrGreater As Boolean = QuataVik.Core.SettingsHelper.IsOSVersionWindows8OrGreater()
         Dim strSupplierInfo As String = Main.BOS.CSBase.GetMessageBodySupplierInfo(Main.BOS.Params.TaxCode, Main.BOS.Params.CompanyName.Trim)
@@ -487,7 +487,7 @@ Partial Public Class DocumentsJournalDataView
 
             index = 0
             reportToPrint = New XtraReportTemplate
-            reportToPrint.Bookmark = Resources.Documents
+            reportToPrint.Bookmark = Core.Resources.Documents
             reportToPrint.CreateDocument()
             reportToPrint.PrintingSystem.ContinuousPageNumbering = True
             For Each invForPay As MTInvoiceGE In keyValuePairObj.Value
@@ -510,9 +510,9 @@ Partial Public Class DocumentsJournalDataView
                 End Try
                 index = index + 1
                 If isOSVersionWindows8OrGreater Then
-                    messageBody = messageBody & vbCrLf & Resources.DateWord & Resources.ArmenianBut & " " & invForPay.DocDate.FormatDDMMYY & ", " & Resources.Summa & Resources.ArmenianBut & " " & invForPay.Summ.CurrencyFormat
+                    messageBody = messageBody & vbCrLf & Core.Resources.DateWord & Core.Resources.ArmenianBut & " " & invForPay.DocDate.FormatDDMMYY & ", " & Core.Resources.Summa & Core.Resources.ArmenianBut & " " & invForPay.Summ.CurrencyFormat
                 Else
-                    messageBody = messageBody & vbCrLf & Resources.ResourceManager.GetString("DateWord") & Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.DocDate.FormatDDMMYY & ", " & Resources.ResourceManager.GetString("Summa") & Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.Summ.CurrencyFormat
+                    messageBody = messageBody & vbCrLf & BusinessObjects.Resources.Resources.ResourceManager.GetString("DateWord") & BusinessObjects.Resources.Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.DocDate.FormatDDMMYY & ", " & BusinessObjects.Resources.Resources.ResourceManager.GetString("Summa") & BusinessObjects.Resources.Resources.ResourceManager.GetString("ArmenianBut") & " " & invForPay.Summ.CurrencyFormat
                 End If
 
             Next
@@ -520,9 +520,9 @@ Partial Public Class DocumentsJournalDataView
             If isOSVersionWindows8OrGreater Then
                 ' The per-invoice lines are placed into the {0} slot of the goods-invoice body
                 ' template.
-                messageBody = String.Format(Resources.SendInvoicePDFMailBody, messageBody)
+                messageBody = String.Format(Core.Resources.SendInvoicePDFMailBody, messageBody)
             Else
-                messageBody = String.Format(Resources.ResourceManager.GetString("SendInvoicePDFMailBody", SettingsHelper.EN_Culture), messageBody)
+                messageBody = String.Format(BusinessObjects.Resources.Resources.ResourceManager.GetString("SendInvoicePDFMailBody", SettingsHelper.EN_Culture), messageBody)
             End If
 
             attachmentFileName = IO.Path.Combine(SettingsHelper.GetTempPath, attachmentFileName)

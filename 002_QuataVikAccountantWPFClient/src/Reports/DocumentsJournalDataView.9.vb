@@ -21,7 +21,7 @@ Namespace Reports
             Try
                 '! Загружаем ТТН из RSGE.
                 Dim wayBill As WayBill = RSWayBillsClient.LoadWayBillByNumber(Doc.WayBillN)
-                If wayBill Is Nothing Then Throw New QuataVik.Core.ASException(Resources.WayBillAbsentInRSGE)
+                If wayBill Is Nothing Then Throw New QuataVik.Core.ASException(Core.GE.Resources.WayBillAbsentInRSGE)
                 '! Корректируем ТТН RSGE.
                 Main.BOS.CS.CorrectWayBillForMTMove(wayBill, Doc)
                 ' The seller id is taken from the service session of this client.
@@ -38,15 +38,15 @@ Namespace Reports
                 ' A status of 0 means the service accepted the correction. Only then is the log
                 ' comment stored and the document counted.
                 If waybillSaveResult.Status = 0 Then
-                    Doc.Store(New QuataVik.Core.StoreRequest With {.DocLogComment = Resources.WayBillCorrectedinRSGELogComment})
+                    Doc.Store(New QuataVik.Core.StoreRequest With {.DocLogComment = Core.GE.Resources.WayBillCorrectedinRSGELogComment})
                     CountExported += 1
                 Else
-                    AddMessageToRepViewer(repViewer, Resources.ExportWayBillToRSGECorrect, waybillSaveResult.ErrorMessage, Doc)
+                    AddMessageToRepViewer(repViewer, Core.GE.Resources.ExportWayBillToRSGECorrect, waybillSaveResult.ErrorMessage, Doc)
                 End If
                 BOS.CommitTrans()
             Catch ex As Exception
                 BOS.RollBackTrans()
-                AddMessageToRepViewer(repViewer, Resources.ExportWayBillToRSGECorrect, ex.Message, Doc)
+                AddMessageToRepViewer(repViewer, Core.GE.Resources.ExportWayBillToRSGECorrect, ex.Message, Doc)
             End Try
         End Sub
 
@@ -106,7 +106,7 @@ Namespace Reports
                         For Each Doc As Document In DocList
                             CurrentViewPanel.Update(Doc.ISN, True)
                         Next
-                        MessageBox.Show(String.Format(Resources.DocumentsClosedCount, CountExported), QuataVik.Core.Resources.CloseWayBill, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Information)
+                        MessageBox.Show(String.Format(Core.GE.Resources.DocumentsClosedCount, CountExported), QuataVik.Core.Resources.CloseWayBill, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Information)
                     End If
                     If repViewer IsNot Nothing AndAlso repViewer.HasErrors Then
                         repViewer.Show(False, True)
@@ -143,13 +143,13 @@ Namespace Reports
                     ' Messages are checked in this order: draft or deleted first, then a missing
                     ' waybill number, then a state other than Activate.
                     If Doc.IsDraftOrDeleted Then
-                        MessageBox.Show(Resources.DocumentNotForClosingInRSGE + Chr(13) + Chr(10) +
-                                        Resources.DocumentMustBeSavedNotDraft, QuataVik.Core.Resources.CloseWayBill)
+                        MessageBox.Show(Core.GE.Resources.DocumentNotForClosingInRSGE + Chr(13) + Chr(10) +
+                                        Core.GE.Resources.DocumentMustBeSavedNotDraft, QuataVik.Core.Resources.CloseWayBill)
                     Else
                         If String.IsNullOrWhiteSpace(wayBillN) Then
-                            MessageBox.Show(Resources.WayBillMustBeActivate, QuataVik.Core.Resources.CloseWayBill)
+                            MessageBox.Show(Core.GE.Resources.WayBillMustBeActivate, QuataVik.Core.Resources.CloseWayBill)
                         Else
-                            MessageBox.Show(Resources.WayBillIsNotActivatedState, QuataVik.Core.Resources.CloseWayBill)
+                            MessageBox.Show(Core.GE.Resources.WayBillIsNotActivatedState, QuataVik.Core.Resources.CloseWayBill)
                         End If
                     End If
                     Return False
@@ -177,7 +177,7 @@ Namespace Reports
                 Next
             End If
             If Docs.Count = 0 Then
-                MessageBox.Show(String.Format(Resources.SelectedDocumentsNotForClosingInRSGE, DocsCountAtFirst))
+                MessageBox.Show(String.Format(Core.GE.Resources.SelectedDocumentsNotForClosingInRSGE, DocsCountAtFirst))
                 Return False
             Else
                 Return True
@@ -217,14 +217,14 @@ Namespace Reports
             wayBill = RSWayBillsClient.LoadWayBillByNumber(Doc.WayBillN)
             If wayBill Is Nothing Then
                 AddMessageToRepViewer(repViewer, RSGEOperation,
-                                      Resources.WayBillAbsentInRSGE, Doc)
+                                      Core.GE.Resources.WayBillAbsentInRSGE, Doc)
                 Exit Sub
             End If
             ' Only a waybill that the service reports with status 1 is closed. Any other status is
             ' reported with the not-activated message, and nothing is stored.
             If Not wayBill.Status = 1 Then
                 AddMessageToRepViewer(repViewer, RSGEOperation,
-                                      Resources.WayBillIsNotActivatedState, Doc)
+                                      Core.GE.Resources.WayBillIsNotActivatedState, Doc)
                 Exit Sub
             End If
             ' The first store and the service close share one transaction, so an exception after
@@ -273,12 +273,12 @@ Namespace Reports
             wayBill = RSWayBillsClient.LoadWayBillByNumber(Doc.WayBillN)
             If wayBill Is Nothing Then
                 AddMessageToRepViewer(repViewer, RSGEOperation,
-                                      Resources.WayBillAbsentInRSGE, Doc)
+                                      Core.GE.Resources.WayBillAbsentInRSGE, Doc)
                 Exit Sub
             End If
             If Not wayBill.Status = 1 Then
                 AddMessageToRepViewer(repViewer, RSGEOperation,
-                                      Resources.WayBillIsNotActivatedState, Doc)
+                                      Core.GE.Resources.WayBillIsNotActivatedState, Doc)
                 Exit Sub
             End If
             Try
@@ -381,7 +381,7 @@ Namespace Reports
                 Dim dialog As New DialogWindow(Nothing)
                 dialog.Name = "CreateInvoice"
                 dialog.Caption = QuataVik.Core.Resources.RSCreateInvoice
-                With dialog.AddBooleanControl("IsAlsoSendToBuyer", Resources.IsAlsoSendToBuyer, False)
+                With dialog.AddBooleanControl("IsAlsoSendToBuyer", Core.GE.Resources.IsAlsoSendToBuyer, False)
                     .EditValue = False
                 End With
                 If dialog.ShowDialog() Then
@@ -446,8 +446,8 @@ Namespace Reports
         ''' </summary>
         Private Function CheckInvoicesForCreateInvoiceToRSGE(ByVal TaxInvoices As List(Of Document), ByVal TaxInvoicesCountAtFirst As Integer) As Boolean
             If TaxInvoices.Count = 1 AndAlso TaxInvoices(0).IsDraftOrDeleted Then
-                MessageBox.Show(Resources.InvoiceNotForExportToRSGE + Chr(13) + Chr(10) +
-                                Resources.DocumentMustBeSavedNotDraft, QuataVik.Core.Resources.RSCreateInvoice)
+                MessageBox.Show(Core.GE.Resources.InvoiceNotForExportToRSGE + Chr(13) + Chr(10) +
+                                Core.GE.Resources.DocumentMustBeSavedNotDraft, QuataVik.Core.Resources.RSCreateInvoice)
                 Return False
             Else
                 'Проверка для каждого из документов
@@ -458,7 +458,7 @@ Namespace Reports
                 Next
             End If
             If TaxInvoices.Count = 0 Then
-                MessageBox.Show(String.Format(Resources.SelectedInvoicesNotForExportToRSGE, TaxInvoicesCountAtFirst))
+                MessageBox.Show(String.Format(Core.GE.Resources.SelectedInvoicesNotForExportToRSGE, TaxInvoicesCountAtFirst))
                 Return False
             Else
                 Return True

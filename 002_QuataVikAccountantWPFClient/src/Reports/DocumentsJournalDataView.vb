@@ -257,11 +257,11 @@ Namespace Reports
                 If bInvoicesDocument Then
                     If Not IsReceivedTaxInvoices Then
                         .Add("DocType", Resources.TypeWord)
-                        .Add("WayBillN", GE.Resources.WayBillN).IsSystem = True
-                        .Add("InvoiceN", GE.Resources.InvoiceN).IsSystem = True
+                        .Add("WayBillN", Core.GE.Resources.WayBillN).IsSystem = True
+                        .Add("InvoiceN", Core.GE.Resources.InvoiceN).IsSystem = True
                     End If
                 ElseIf bTransportationDocuments Then
-                    .Add("WayBillN", GE.Resources.WayBillN).IsSystem = True
+                    .Add("WayBillN", Core.GE.Resources.WayBillN).IsSystem = True
                 ElseIf Not bMTIncomeAndMTOverheadExp _
                     AndAlso Not IsPurchaseOrderDocs _
                         AndAlso Not IsSentInvoicesForPayment _
@@ -292,7 +292,7 @@ Namespace Reports
                     ' The shipping type is shown for every tax type except received. This matches
                     ' the rule used for the currency filter.
                     If mTaxInvoiceDocType <> BusinessObjects.Common.CommonConst.TaxInvoiceTypes.Received Then
-                        .Add("ShippingTypeCaption", GE.Resources.ShippingType).IsSystem = True
+                        .Add("ShippingTypeCaption", Core.GE.Resources.ShippingType).IsSystem = True
                     End If
 
                 ElseIf IsPurchaseDocuments Then
@@ -364,12 +364,12 @@ Namespace Reports
                     .Add("Comment", Resources.Comment)
 
                     If bInvoicesDocument OrElse bTransportationDocuments Then
-                        .Add("RSWayBillStateCaption", GE.Resources.RSWayBillState)
-                        .Add("RSWayBillStatusCaption", GE.Resources.RSWayBillStatus)
+                        .Add("RSWayBillStateCaption", Core.GE.Resources.RSWayBillState)
+                        .Add("RSWayBillStatusCaption", Core.GE.Resources.RSWayBillStatus)
 
                         If bInvoicesDocument Then
-                            .Add("RSInvoiceStateCaption", GE.Resources.RSInvoiceState)
-                            .Add("RSInvoiceStatusCaption", GE.Resources.RSInvoiceStatus)
+                            .Add("RSInvoiceStateCaption", Core.GE.Resources.RSInvoiceState)
+                            .Add("RSInvoiceStatusCaption", Core.GE.Resources.RSInvoiceStatus)
                         End If
                     End If
 
@@ -398,13 +398,13 @@ Namespace Reports
                     End If
 
                     If bInvoicesDocument OrElse bTransportationDocuments Then
-                        .Add("WayBillID", GE.Resources.WayBillID).IsSystem = True
+                        .Add("WayBillID", Core.GE.Resources.WayBillID).IsSystem = True
 
                         If bInvoicesDocument Then
-                            .Add("InvoiceID", GE.Resources.InvoiceID).IsSystem = True
+                            .Add("InvoiceID", Core.GE.Resources.InvoiceID).IsSystem = True
                         End If
 
-                        With .Add("ShippingStartDate", GE.Resources.ShippingStartDate)
+                        With .Add("ShippingStartDate", Core.GE.Resources.ShippingStartDate)
                             .IsSystem = True
                             .Format = "dd/MM/yy HH:mm"
                         End With

@@ -29,22 +29,22 @@ Public Class FAAmortReportDataView
         AddParameter("EndDate", Core.Resources.DatePeriodEnd, Date.Today, "dd/MM/yy", True, Nothing)
         ' The Calc parameter and the dialog's multi-select control share the one calculations
         ' lookup held in mFACalculationsDataView.
-        AddParameter("Calc", Resources.FACalculation, "", "", True, mFACalculationsDataView)
-        AddParameter("Type", Resources.FAType, "", "", True, Nothing)
-        AddParameter("InvNumCode", Resources.FAInvNum, "", "", True, Nothing)
+        AddParameter("Calc", BusinessObjects.Resources.Resources.FACalculation, "", "", True, mFACalculationsDataView)
+        AddParameter("Type", BusinessObjects.Resources.Resources.FAType, "", "", True, Nothing)
+        AddParameter("InvNumCode", BusinessObjects.Resources.Resources.FAInvNum, "", "", True, Nothing)
 
         With Columns
-            .Add("Card", Resources.FACard).IsSystem = True
-            .Add("InvNumCode", Resources.FAInvNum).IsSystem = True
+            .Add("Card", BusinessObjects.Resources.Resources.FACard).IsSystem = True
+            .Add("InvNumCode", BusinessObjects.Resources.Resources.FAInvNum).IsSystem = True
             .Add("Caption", Core.Resources.Name).IsSystem = True
-            .Add("CalcCaption", Resources.FACalculation).IsSystem = True
+            .Add("CalcCaption", BusinessObjects.Resources.Resources.FACalculation).IsSystem = True
             ' The footer shows the total depreciation over all displayed rows.
-            With .Add("DeprAMT", Resources.FADeprAMT)
+            With .Add("DeprAMT", BusinessObjects.Resources.Resources.FADeprAMT)
                 .FooterSum = True
                 .IsSystem = True
             End With
             .Add("Type", Core.Resources.TypeWord).IsSystem = True
-            .Add("Group", Resources.FAGroup).IsSystem = True
+            .Add("Group", BusinessObjects.Resources.Resources.FAGroup).IsSystem = True
             With .Add("DateIn", Core.Resources.IncomeDate)
                 .Format = "dd/MM/yyyy"
                 .IsSystem = True
@@ -57,7 +57,7 @@ Public Class FAAmortReportDataView
         mPotentiallyColumns.AddRange(Columns.ViewList)
 
         For Each c As Core.DataColumn In BOS.Cache.FATypes.
-             GetDataViewColumns(Resources.FAType, "", Resources.FAType & " - ", False, True)
+             GetDataViewColumns(BusinessObjects.Resources.Resources.FAType, "", BusinessObjects.Resources.Resources.FAType & " - ", False, True)
             mPotentiallyColumns.Add(New DataViewColumn(c, True))
         Next
     End Sub
@@ -75,14 +75,14 @@ Public Class FAAmortReportDataView
         ' Only the exact value "1" adds the financial label. A blank value or any other value
         ' leaves the caption without a suffix.
         Select Case Calc
-            Case "1" : s = " (" & Resources.FAFinancial & ")"
+            Case "1" : s = " (" & BusinessObjects.Resources.Resources.FAFinancial & ")"
             Case Else : s = ""
         End Select
         Return InnerCaption & " " & StartDate.FormatDDMMYY & " - " & EndDate.FormatDDMMYY & s
     End Function
     Private ReadOnly Property InnerCaption As String
         Get
-            Return Resources.FAReportAmort
+            Return BusinessObjects.Resources.Resources.FAReportAmort
         End Get
     End Property
 
@@ -219,13 +219,13 @@ Public Class FAAmortReportDataView
             AddSpecialDateButton(HostGroup, StartDate, EndDate)
 
             ' A fresh dialog preselects method "1", while the parameter itself defaults to blank.
-            AddMultiSelectDropDownControl(GeneralGroupTab, "Calc", Resources.FACalculation, mDataView.mFACalculationsDataView, True, True).
+            AddMultiSelectDropDownControl(GeneralGroupTab, "Calc", BusinessObjects.Resources.Resources.FACalculation, mDataView.mFACalculationsDataView, True, True).
               SelectedString = If(useParamValues, mDataView.Calc, "1")
 
-            AddDropDownControl(GeneralGroupTab, "Type", Resources.FAType,
+            AddDropDownControl(GeneralGroupTab, "Type", BusinessObjects.Resources.Resources.FAType,
                                         New FATypesListDataView("", True), False, False, True, True, -1).Code =
                 If(useParamValues, mDataView.Type, String.Empty)
-            AddDropDownControl(GeneralGroupTab, "InvNumCode", Resources.FAInvNum,
+            AddDropDownControl(GeneralGroupTab, "InvNumCode", BusinessObjects.Resources.Resources.FAInvNum,
                                         New FAInvNumsDataView(True), False, False, True, True, -1).Code =
                 If(useParamValues, mDataView.InvNumCode, String.Empty)
 

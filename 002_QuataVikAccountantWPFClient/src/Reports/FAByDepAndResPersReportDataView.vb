@@ -28,25 +28,25 @@ Public Class FAByDepAndResPersReportDataView
         AddParameter("EndDate", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
         ' The Calc parameter and the dialog's multi-select control share the one calculations
         ' lookup held in mFACalculationsDataView.
-        AddParameter("Calc", Resources.FACalculation, "", "", True, mFACalculationsDataView)
-        AddParameter("Department", Resources.FAWhereabouts, "", "", True, Nothing)
-        AddParameter("EmplCode", Resources.FAPersonInCharge, "", "", True, Nothing)
-        AddParameter("Type", Resources.FAType, "", "", True, Nothing)
-        AddParameter("InvNumCode", Resources.FAInvNum, "", "", True, Nothing)
+        AddParameter("Calc", BusinessObjects.Resources.Resources.FACalculation, "", "", True, mFACalculationsDataView)
+        AddParameter("Department", BusinessObjects.Resources.Resources.FAWhereabouts, "", "", True, Nothing)
+        AddParameter("EmplCode", BusinessObjects.Resources.Resources.FAPersonInCharge, "", "", True, Nothing)
+        AddParameter("Type", BusinessObjects.Resources.Resources.FAType, "", "", True, Nothing)
+        AddParameter("InvNumCode", BusinessObjects.Resources.Resources.FAInvNum, "", "", True, Nothing)
 
         With Columns
-            .Add("Card", Resources.FACard).IsSystem = True
-            .Add("InvNumCode", Resources.FAInvNum).IsSystem = True
+            .Add("Card", BusinessObjects.Resources.Resources.FACard).IsSystem = True
+            .Add("InvNumCode", BusinessObjects.Resources.Resources.FAInvNum).IsSystem = True
             .Add("Caption", Core.Resources.Name).IsSystem = True
-            .Add("CalcCaption", Resources.FACalculation).IsSystem = True
-            .Add("Department", Resources.FAWhereabouts).IsSystem = True
-            .Add("EmplCode", Resources.FAPersonInCharge).IsSystem = True
-            With .Add("DeprAMT", Resources.FADeprAMT)
+            .Add("CalcCaption", BusinessObjects.Resources.Resources.FACalculation).IsSystem = True
+            .Add("Department", BusinessObjects.Resources.Resources.FAWhereabouts).IsSystem = True
+            .Add("EmplCode", BusinessObjects.Resources.Resources.FAPersonInCharge).IsSystem = True
+            With .Add("DeprAMT", BusinessObjects.Resources.Resources.FADeprAMT)
                 .FooterSum = True
                 .IsSystem = True
             End With
             .Add("Type", Core.Resources.TypeWord).IsSystem = True
-            .Add("Group", Resources.FAGroup).IsSystem = True
+            .Add("Group", BusinessObjects.Resources.Resources.FAGroup).IsSystem = True
             With .Add("DateIn", Core.Resources.IncomeDate)
                 .Format = "dd/MM/yyyy"
                 .IsSystem = True
@@ -59,15 +59,15 @@ Public Class FAByDepAndResPersReportDataView
         mPotentiallyColumns.AddRange(Columns.ViewList)
 
         For Each c As Core.DataColumn In BOS.Cache.FATypes().
-             GetDataViewColumns(Resources.FAType, "", Resources.FAType & " - ", False, True)
+             GetDataViewColumns(BusinessObjects.Resources.Resources.FAType, "", BusinessObjects.Resources.Resources.FAType & " - ", False, True)
             mPotentiallyColumns.Add(New DataViewColumn(c, True))
         Next
         For Each c As Core.DataColumn In BOS.Cache.FADepartments().
-             GetDataViewColumns(Resources.FAWhereabouts, "", Resources.FADepartmentIn & " - ", False, False, True)
+             GetDataViewColumns(BusinessObjects.Resources.Resources.FAWhereabouts, "", BusinessObjects.Resources.Resources.FADepartmentIn & " - ", False, False, True)
             mPotentiallyColumns.Add(New DataViewColumn(c, True))
         Next
         For Each c As Core.DataColumn In BOS.Cache.Employees.
-             GetDataViewColumns(Resources.FAPersonInCharge, "", Resources.FAEmployeeIn & " - ", False, True)
+             GetDataViewColumns(BusinessObjects.Resources.Resources.FAPersonInCharge, "", BusinessObjects.Resources.Resources.FAEmployeeIn & " - ", False, True)
             mPotentiallyColumns.Add(New DataViewColumn(c, True))
         Next
 
@@ -86,11 +86,11 @@ Public Class FAByDepAndResPersReportDataView
         ' value gives the tax label.
         Return InnerCaption & " " & StartDate.FormatDDMMYY & " - " & EndDate.FormatDDMMYY & If(
             String.IsNullOrWhiteSpace(Calc), "", " (" & If(Calc = "1",
-                  Resources.FAFinancial, Resources.FATax) & ")")
+                  BusinessObjects.Resources.Resources.FAFinancial, BusinessObjects.Resources.Resources.FATax) & ")")
     End Function
     Private ReadOnly Property InnerCaption As String
         Get
-            Return Resources.FAReportByDepAndResPers
+            Return BusinessObjects.Resources.Resources.FAReportByDepAndResPers
         End Get
     End Property
 
@@ -257,21 +257,21 @@ Public Class FAByDepAndResPersReportDataView
             AddSpecialDateButton(HostGroup, StartDate, EndDate)
 
             ' A fresh dialog preselects method "1", while the parameter itself defaults to blank.
-            AddMultiSelectDropDownControl(GeneralGroupTab, "Calc", Resources.FACalculation, mDataView.mFACalculationsDataView, True, True).
+            AddMultiSelectDropDownControl(GeneralGroupTab, "Calc", BusinessObjects.Resources.Resources.FACalculation, mDataView.mFACalculationsDataView, True, True).
               SelectedString = If(useParamValues, mDataView.Calc, "1")
 
-            AddDropDownControl(GeneralGroupTab, "Department", Resources.FAWhereabouts,
+            AddDropDownControl(GeneralGroupTab, "Department", BusinessObjects.Resources.Resources.FAWhereabouts,
                                         New FADepartmentsListDataView(False), False, False, True, True, -1).Code =
                 If(useParamValues, mDataView.Department, String.Empty)
             ' This control is registered as "Employee", not "EmplCode". ApplyParams reads it under
             ' that name and stores the value in EmplCode.
-            AddDropDownControl(GeneralGroupTab, "Employee", Resources.FAPersonInCharge,
+            AddDropDownControl(GeneralGroupTab, "Employee", BusinessObjects.Resources.Resources.FAPersonInCharge,
                                         New EmployeesDataView(True, "", True), False, False, True, True, -1).Code =
                 If(useParamValues, mDataView.EmplCode, String.Empty)
-            AddDropDownControl(GeneralGroupTab, "Type", Resources.FAType,
+            AddDropDownControl(GeneralGroupTab, "Type", BusinessObjects.Resources.Resources.FAType,
                                         New FATypesListDataView("", True), False, False, True, True, -1).Code =
                 If(useParamValues, mDataView.Type, String.Empty)
-            AddDropDownControl(GeneralGroupTab, "InvNumCode", Resources.FAInvNum,
+            AddDropDownControl(GeneralGroupTab, "InvNumCode", BusinessObjects.Resources.Resources.FAInvNum,
                                         New FAInvNumsDataView(True), False, False, True, True, -1).Code =
                 If(useParamValues, mDataView.InvNumCode, String.Empty)
 

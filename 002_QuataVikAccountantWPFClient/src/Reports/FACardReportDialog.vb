@@ -61,24 +61,24 @@ Namespace Reports
                 ' financial one.
                 AddMultiSelectDropDownControl(mTabCommonParameters,
                                               "Calc",
-                                              Resources.Resources.FACalculation,
+                                              BusinessObjects.Resources.Resources.FACalculation,
                                               FACardReportDataView.mFACalculationsDataView,
                                               True, True).SelectedString = If(UseParamValues, mDataView.Calc, "1")
                 AddDropDownControl(mTabCommonParameters,
                                    "Department",
-                                   Resources.Resources.FAWhereabouts,
+                                   BusinessObjects.Resources.Resources.FAWhereabouts,
                                    New FADepartmentsListDataView(False),
                                    False,
                                    False, True, True, -1).Code = If(UseParamValues, mDataView.Department, String.Empty)
                 AddDropDownControl(mTabCommonParameters,
                                    "Employee",
-                                   Resources.Resources.FAPersonInCharge,
+                                   BusinessObjects.Resources.Resources.FAPersonInCharge,
                                    New EmployeesDataView(True, "", True),
                                    False, False, True, True, -1).Code = If(UseParamValues, mDataView.EmplCode, String.Empty)
 
                 AddDropDownControl(mTabCommonParameters,
                                    "Type",
-                                   Resources.Resources.FAType,
+                                   BusinessObjects.Resources.Resources.FAType,
                                    New FATypesListDataView("", True),
                                    False, False, True, True, -1).Code = If(UseParamValues, mDataView.FAType, String.Empty)
                 DD_State = AddDropDownControl(mTabCommonParameters,
@@ -90,7 +90,7 @@ Namespace Reports
                 DD_State.Code = If(UseParamValues, mDataView.State, String.Empty)
                 DD_InvNumCode = AddDropDownControl(mTabCommonParameters,
                                    "InvNumCode",
-                                   Resources.Resources.FAInvNum,
+                                   BusinessObjects.Resources.Resources.FAInvNum,
                                    New FAInvNumsDataView(True),
                                    False,
                                    False, True, True, -1)
@@ -101,7 +101,7 @@ Namespace Reports
                 ' Keep this after DD_State, DD_InvNumCode and CE_Extended are assigned. The change
                 ' handler dereferences all three, and before that it would throw and only reach
                 ' Settings.ErrorHandler.
-                DD_FAGroupBy = AddDropDownControl(mTabCommonParameters, "FAGroupBy", Resources.Resources.FAGroupBy, New FAGroupByListDataView, False, False, True, True, -1)
+                DD_FAGroupBy = AddDropDownControl(mTabCommonParameters, "FAGroupBy", BusinessObjects.Resources.Resources.FAGroupBy, New FAGroupByListDataView, False, False, True, True, -1)
 
                 DD_FAGroupBy.Code = If(UseParamValues, mDataView.FAGroupBy, String.Empty)
 

@@ -22,8 +22,8 @@ Namespace Reports
             _faCalculationsDataView = New FACalculationsDataView
             _faCalculationsDataView.GetRowByValue("1")
 
-            AddParameter("StartDate", Resources.DatePeriodBegin, Date.Today, "dd/MM/yy", True, Nothing)
-            AddParameter("EndDate", Resources.DatePeriodEnd, Date.Today, "dd/MM/yy", True, Nothing)
+            AddParameter("StartDate", Core.Resources.DatePeriodBegin, Date.Today, "dd/MM/yy", True, Nothing)
+            AddParameter("EndDate", Core.Resources.DatePeriodEnd, Date.Today, "dd/MM/yy", True, Nothing)
 
             AddParameter("Calc", QuataVik.Accountant.BusinessObjects.Resources.Resources.FACalculation, "", "", True,
                                                                                                                     _faCalculationsDataView)
@@ -292,7 +292,7 @@ Namespace Reports
 
                 Dim parentDatesLG = AddHorizontalLayoutGroup(Nothing, LayoutGroupView.Group, "")
                 Dim parentLG = AddTabControl(Nothing)
-                Dim additionalParamsLG = AddTabedGroup(parentLG, Resources.General)
+                Dim additionalParamsLG = AddTabedGroup(parentLG, Core.Resources.General)
 
                 ' The store-values button and the column selection tab appear only when the dialog
                 ' first opens, not on refresh.
@@ -300,7 +300,7 @@ Namespace Reports
                     AddStoreValuesButton(parentDatesLG)
                 End If
 
-                Dim startDateControl = AddDateControl(parentDatesLG, "StartDate", Resources.DatePeriod, False)
+                Dim startDateControl = AddDateControl(parentDatesLG, "StartDate", Core.Resources.DatePeriod, False)
                 ' Without parameter values the period starts from the hosting environment's range,
                 ' and the calculation defaults to "1".
                 startDateControl.EditValue = If(useParamValues, _ownerDataView.StartDate, Core.UI.Settings.HostingEnvironment.DateBegin)

@@ -29,27 +29,27 @@ Namespace Reports
             IsForSelectedEmployees = SelectedRows IsNot Nothing
             DataProvider = BOS.Data.GetHROperationsJournalDataProvider(SelectedRows)
 
-            AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy")
-            AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy")
-            AddParameter("Employee", Resources.Employee, "", "", Not IsForSelectedEmployees)
-            AddParameter("Department", Resources.Department, "", "", Not IsForSelectedEmployees)
-            AddParameter("Position", Resources.Position, "")
-            AddParameter("DocType", Resources.MatRepOperationType, "")
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy")
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy")
+            AddParameter("Employee", Core.Resources.Employee, "", "", Not IsForSelectedEmployees)
+            AddParameter("Department", BusinessObjects.Resources.Resources.Department, "", "", Not IsForSelectedEmployees)
+            AddParameter("Position", Core.Resources.Position, "")
+            AddParameter("DocType", BusinessObjects.Resources.Resources.MatRepOperationType, "")
             With Columns
-                .Add("Date", Resources.DateWord)
-                .Add("DocNum", Resources.DocNumber)
-                .Add("DocType", Resources.TypeWord)
-                .Add("EmplCode", Resources.TabelNum)
-                .Add("EmplCaption", Resources.Name)
-                .Add("Department", Resources.Department)
-                .Add("DepartmentCaption", Resources.Name)
-                .Add("Position", Resources.Position)
-                .Add("PositionCaption", Resources.Name)
-                .Add("FHCode", Resources.FeeHoldCode)
-                .Add("FHCaption", Resources.FeeHoldName)
+                .Add("Date", Core.Resources.DateWord)
+                .Add("DocNum", Core.Resources.DocNumber)
+                .Add("DocType", Core.Resources.TypeWord)
+                .Add("EmplCode", BusinessObjects.Resources.Resources.TabelNum)
+                .Add("EmplCaption", Core.Resources.Name)
+                .Add("Department", BusinessObjects.Resources.Resources.Department)
+                .Add("DepartmentCaption", Core.Resources.Name)
+                .Add("Position", Core.Resources.Position)
+                .Add("PositionCaption", Core.Resources.Name)
+                .Add("FHCode", BusinessObjects.Resources.Resources.FeeHoldCode)
+                .Add("FHCaption", BusinessObjects.Resources.Resources.FeeHoldName)
                 ' The sum column has a footer total over the loaded rows.
-                .Add("Summ", Resources.CalcSumm).FooterSum = True
-                .Add("Comment", Resources.Comment)
+                .Add("Summ", BusinessObjects.Resources.Resources.CalcSumm).FooterSum = True
+                .Add("Comment", Core.Resources.Comment)
             End With
         End Sub
 
@@ -115,12 +115,12 @@ Namespace Reports
 
         Public Overrides ReadOnly Property DataViewGroup() As String
             Get
-                Return Resources.HROperationsJournal
+                Return BusinessObjects.Resources.Resources.HROperationsJournal
             End Get
         End Property
 
         Public Overrides Function Caption() As String
-            Return String.Format(Resources.HROperationsJournalReport, DateBegin.FormatDDMMYY(), DateEnd.FormatDDMMYY())
+            Return String.Format(BusinessObjects.Resources.Resources.HROperationsJournalReport, DateBegin.FormatDDMMYY(), DateEnd.FormatDDMMYY())
         End Function
 
         Public Overrides ReadOnly Property HelpID() As String
@@ -191,7 +191,7 @@ Namespace Reports
             If Not IsRefreshMode Then
                 Dialog.AddStoreValuesButton(PeriodLayout)
             End If
-            Dim dateBeginControl = Dialog.AddDateControl(PeriodLayout, "DateBegin", Resources.DatePeriod,
+            Dim dateBeginControl = Dialog.AddDateControl(PeriodLayout, "DateBegin", Core.Resources.DatePeriod,
                                                          False, True, Not UseParamValues)
             ' When parameter values are not used, the period restarts from the hosting
             ' environment's default dates instead of the last values entered.
@@ -203,14 +203,14 @@ Namespace Reports
             Dialog.AddSpecialDateButton(PeriodLayout, dateBeginControl, dateEndControl)
 
             If Not IsForSelectedEmployees Then
-                Dim vdEmployee = Dialog.AddDropDownControl("Employee", Resources.Employee, EmployeeView)
+                Dim vdEmployee = Dialog.AddDropDownControl("Employee", Core.Resources.Employee, EmployeeView)
                 vdEmployee.Code = If(UseParamValues, Employee, String.Empty)
-                Dim vdDepartment = Dialog.AddDropDownControl("Department", Resources.Department, DepartmentView)
+                Dim vdDepartment = Dialog.AddDropDownControl("Department", BusinessObjects.Resources.Resources.Department, DepartmentView)
                 vdDepartment.Code = If(UseParamValues, Department, String.Empty)
             End If
-            Dim vdPosition = Dialog.AddDropDownControl("Position", Resources.Position, PositionView)
+            Dim vdPosition = Dialog.AddDropDownControl("Position", Core.Resources.Position, PositionView)
             vdPosition.Code = If(UseParamValues, Position, String.Empty)
-            Dim MultiSelectDropdown = Dialog.AddMultiSelectDropDownControl("DocTypes", Resources.TypeWord, DocTypeView, False, True)
+            Dim MultiSelectDropdown = Dialog.AddMultiSelectDropDownControl("DocTypes", Core.Resources.TypeWord, DocTypeView, False, True)
             MultiSelectDropdown.SelectedString = If(UseParamValues, DocType, String.Empty)
 
             ' Validation checks that the period is well formed before the dialog can close with a
@@ -355,7 +355,7 @@ Namespace Reports
     ''' period and no parameter dialog.
     ''' </summary>
     Public Class HROperationsJournalByISNDataView : Inherits HROperationsJournalDataView
-        Private JournalCaption As String = Resources.HROperationsJournal
+        Private JournalCaption As String = BusinessObjects.Resources.Resources.HROperationsJournal
 
         Public Sub New(ByVal ISN As Guid, Optional ByVal sCaption As String = "")
             MyBase.New()
@@ -364,7 +364,7 @@ Namespace Reports
             For Each Key In Parameters
                 Parameters(Key.Key).IncludeCaptionToolTip = False
             Next
-            AddParameter("DocISN", Resources.DocumentISN, Guid.Empty,)
+            AddParameter("DocISN", Core.Resources.DocumentISN, Guid.Empty,)
             DocISN = ISN
             ' A non-blank caption is appended after a separator. For example, "X" gives the
             ' journal caption followed by " - X".

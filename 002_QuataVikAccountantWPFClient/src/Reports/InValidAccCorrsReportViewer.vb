@@ -86,11 +86,11 @@ Namespace Reports
                 Dim lCurrentRecord As BusinessObjects.SyntAccountsCorrsChecker.InValidAccCorrsPairs = RowInfo
                 Dim lChartOfAccountsDV As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ExtractingAccount,
                                                                                      BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrencyPartnerIdent, "", "", False, True)
-                Dim lSyntDialog As New UI.DialogWindow() With {.Caption = BusinessObjects.Resources.Resources.AccCorrs, .Mode = UI.DialogWindowMode.ControlsAdd}
+                Dim lSyntDialog As New UI.DialogWindow() With {.Caption = BusinessObjects.Resources.Resources.AccCorrs, .Mode = UI.DialogWindowMode.NewMode}
 
-                lSyntDialog.AddDropDownControl("SyntAcc", Resources.Debit, lChartOfAccountsDV).IsRequired = True
-                lSyntDialog.AddDropDownControl("CorrSyntAcc", Resources.Credit, lChartOfAccountsDV).IsRequired = True
-                lSyntDialog.SetFocusOnActivation = lSyntDialog.AddStringControl("Description", Resources.Contents, 4000, False)
+                lSyntDialog.AddDropDownControl("SyntAcc", Core.Resources.Debit, lChartOfAccountsDV).IsRequired = True
+                lSyntDialog.AddDropDownControl("CorrSyntAcc", Core.Resources.Credit, lChartOfAccountsDV).IsRequired = True
+                lSyntDialog.SetFocusOnActivation = lSyntDialog.AddStringControl("Description", Core.Resources.Contents, 4000, False)
 
                 ' The dialog opens filled with the selected pair, but the user can change either
                 ' account before saving.
@@ -119,11 +119,11 @@ Namespace Reports
             End Try
         End Sub
         Protected Overrides Function GetDefaultFunction() As String
-            Return Resources.NewAdd
+            Return Core.Resources.NewAdd
         End Function
         Protected Overrides Sub FillContextMenu(RowInfo As Object)
 
-            AddContextMenuFunction(Resources.Details, New UI.ContextMenuFunction(AddressOf myFuncDetails))
+            AddContextMenuFunction(Core.Resources.Details, New UI.ContextMenuFunction(AddressOf myFuncDetails))
 
         End Sub
         Private Sub myFuncDetails(ByVal RowInfo As Object)

@@ -18,21 +18,21 @@ Namespace Reports
 			DataProvider = BOS.Data.GetMTAnalyticSyntheticCheckDataProvider(mCheckByAnalyse)
 
 			If mCheckByAnalyse Then
-				AddParameter("DateBegin", Resources.DatePeriodBegin, UI.Settings.HostingEnvironment().DateBegin, "dd/MM/yy", True)
-				AddParameter("DateEnd", Resources.DatePeriodEnd, UI.Settings.HostingEnvironment().DateEnd, "dd/MM/yy", True)
-				AddParameter("Precision", Resources.Accuracy, 0D, DecimalExtension.GetCurrencyFormat(), True)
+				AddParameter("DateBegin", Core.Resources.DatePeriodBegin, UI.Settings.HostingEnvironment().DateBegin, "dd/MM/yy", True)
+				AddParameter("DateEnd", Core.Resources.DatePeriodEnd, UI.Settings.HostingEnvironment().DateEnd, "dd/MM/yy", True)
+				AddParameter("Precision", Core.Resources.Accuracy, 0D, DecimalExtension.GetCurrencyFormat(), True)
 			Else
-				AddParameter("AsOfDate", Resources.DateWord, UI.Settings.HostingEnvironment().CurrentDate, "dd/MM/yy", True)
+				AddParameter("AsOfDate", Core.Resources.DateWord, UI.Settings.HostingEnvironment().CurrentDate, "dd/MM/yy", True)
 			End If
 			' Unlike the others, this parameter's last flag is True only in as-of-date mode.
-			AddParameter("MTAccountCode", Resources.Account, "", "", Not mCheckByAnalyse)
+			AddParameter("MTAccountCode", Core.Resources.Account, "", "", Not mCheckByAnalyse)
 
 			With Columns
 				If mCheckByAnalyse Then
-					.Add("Date", Resources.DateWord)
+					.Add("Date", Core.Resources.DateWord)
 				End If
-				.Add("MTAccCode", Resources.Account)
-				.Add("MTAccCaption", Resources.Name)
+				.Add("MTAccCode", Core.Resources.Account)
+				.Add("MTAccCaption", Core.Resources.Name)
 				' All three sum columns get footer totals, so the variance total can be checked
 				' against the other two totals.
 				.Add("AnalyticSumm", BusinessObjects.Resources.Resources.AnalyticSumm).FooterSum = True
@@ -148,24 +148,24 @@ Namespace Reports
 					.AddStoreValuesButton(lCommandsGroup)
 				End If
 				If mCheckByAnalyse Then
-					Dim lDateBegin = .AddDateControl(lCommandsGroup, "DateBegin", Resources.DatePeriod)
+					Dim lDateBegin = .AddDateControl(lCommandsGroup, "DateBegin", Core.Resources.DatePeriod)
 					' UseParamValues restores the current parameters; otherwise the dates fall
 					' back to the hosting environment's period and precision resets to 0.
 					lDateBegin.EditValue = If(UseParamValues, DateBegin, UI.Settings.HostingEnvironment().DateBegin)
 					Dim lDateEnd = .AddDateControl(lCommandsGroup, "DateEnd", "")
 					lDateEnd.EditValue = If(UseParamValues, DateEnd, UI.Settings.HostingEnvironment().DateEnd)
 					.AddSpecialDateButton(lCommandsGroup, lDateBegin, lDateEnd)
-					.AddNumericControl("Precision", Resources.Accuracy).EditValue = If(UseParamValues, Precision, 0D)
+					.AddNumericControl("Precision", Core.Resources.Accuracy).EditValue = If(UseParamValues, Precision, 0D)
 					' Period validation is attached only in period mode, because only that mode
 					' has both dates.
 					AddHandler lDialog.WindowValidation, AddressOf ParametersDialogValidation
 				Else
-					Dim lAsOfDate = .AddDateControl(lCommandsGroup, "AsOfDate", Resources.DateWord)
+					Dim lAsOfDate = .AddDateControl(lCommandsGroup, "AsOfDate", Core.Resources.DateWord)
 					lAsOfDate.EditValue = If(UseParamValues, AsOfDate, UI.Settings.HostingEnvironment().CurrentDate)
 					.AddSpecialDateButton(lCommandsGroup, lAsOfDate)
 					' Partner-identified accounts are offered only when
 					' BOS.Params.ShowPartIdentAccounts is set.
-					lDialog.AddDropDownControl("MTAccountCode", Resources.Account, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ExtractingAccount,
+					lDialog.AddDropDownControl("MTAccountCode", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ExtractingAccount,
 					   If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrencyPartnerIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrency), "", "", False, True)).Code =
 						If(UseParamValues, MTAccountCode, String.Empty)
 				End If
@@ -212,7 +212,7 @@ Namespace Reports
                         If mCheckByAnalyse Then
                             ' Each entry appears only if its access check passes; the journal's
                             ' own AllowOperation is then computed separately.
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 109, True) Then .AddContextFunction("ContextFunctions", "ShowDocumentsJournal", Resources.DocumentsJournal, New ButtonClickFunction(AddressOf myFuncShowDocumentsJournal))
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 109, True) Then .AddContextFunction("ContextFunctions", "ShowDocumentsJournal", Core.Resources.DocumentsJournal, New ButtonClickFunction(AddressOf myFuncShowDocumentsJournal))
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 232, True) Then .AddContextFunction("ContextFunctions", "ShowMTDocumentsJournal", BusinessObjects.Resources.Resources.MTDocumentsJournalShort, New ButtonClickFunction(AddressOf myFuncShowMTDocumentsJournal))
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 128, True) Then .AddContextFunction("ContextFunctions", "ShowMTOperationsJournal", BusinessObjects.Resources.Resources.MTOperationsJournal, New ButtonClickFunction(AddressOf myFuncShowMTOperationsJournal))
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311, True) Then .AddContextFunction("ContextFunctions", "SuspiciousDocumentsJournal", BusinessObjects.Resources.Resources.SuspiciousDocumentsJournal, New ButtonClickFunction(AddressOf myFuncShowSuspiciousDocumentsJournal))

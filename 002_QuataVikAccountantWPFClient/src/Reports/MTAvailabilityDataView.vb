@@ -38,18 +38,18 @@ Namespace Reports
             ' These keys must match the strings used by the property accessors and by
             ' BeforeLoadData. The defaults ("" for codes, False for flags, "1" for display
             ' options) are what a fresh view starts with.
-            AddParameter("AsOfDate", Resources.DateWord, Settings.HostingEnvironment.CurrentDate, "dd/MM/yy", True, Nothing)
-            AddParameter("Storage", Resources.Storage, "", "", True, Nothing)
-            AddParameter("MaterialGroup", Resources.Group, "", "", True, Nothing)
+            AddParameter("AsOfDate", Core.Resources.DateWord, Settings.HostingEnvironment.CurrentDate, "dd/MM/yy", True, Nothing)
+            AddParameter("Storage", Core.Resources.Storage, "", "", True, Nothing)
+            AddParameter("MaterialGroup", Core.Resources.Group, "", "", True, Nothing)
             AddParameter("MaterialCode", BusinessObjects.Resources.Resources.MaterialValue, "", "", True, Nothing)
             AddParameter("ShowByDifferentAcc", BusinessObjects.Resources.Resources.ByDiffAcc, False, "", True, Nothing)
-            AddParameter("AccountCode", Resources.Account, "", "", True, Nothing)
-            AddParameter("ShowByDifferentParties", Resources.ByDiffParties, False, "", True, Nothing)
+            AddParameter("AccountCode", Core.Resources.Account, "", "", True, Nothing)
+            AddParameter("ShowByDifferentParties", Core.Resources.ByDiffParties, False, "", True, Nothing)
             AddParameter("ShowVATSumma", BusinessObjects.Resources.Resources.ShowVATSumma, False, "", True, Nothing)
             AddParameter("PriceListType", BusinessObjects.Resources.Resources.MatRepShowPrices, "", "", True, Nothing)
-            AddParameter("CurrCode", Resources.Currency, "", "", True, Nothing)
-            AddParameter("MinQtys", Resources.MinQtys, "", "", True, Nothing)
-            AddParameter("SubTotalType", Resources.ShowSubTotals, "", "", True, Nothing)
+            AddParameter("CurrCode", Core.Resources.Currency, "", "", True, Nothing)
+            AddParameter("MinQtys", Core.Resources.MinQtys, "", "", True, Nothing)
+            AddParameter("SubTotalType", Core.Resources.ShowSubTotals, "", "", True, Nothing)
             AddParameter("MTCodeCaptionOption", BusinessObjects.Resources.Resources.ShowMTCodeCaption, "1", "", True, Nothing)
             AddParameter("MTGroupCodeCaptionOption", BusinessObjects.Resources.Resources.ShowMTGroupCodeCaption, "1", "", True, Nothing)
             AddParameter("StorageCodeCaptionOption", BusinessObjects.Resources.Resources.ShowStorageCodeCaption, "1", "", True, Nothing)
@@ -60,42 +60,42 @@ Namespace Reports
 
             With MyBase.Columns()
                 If _isFromDatabasesDataView Then
-                    .Add("DatabaseName", Resources.Database).isSystem = True
+                    .Add("DatabaseName", Core.Resources.Database).isSystem = True
                 End If
-                .Add("MTCode", Resources.Code).isSystem = True
-                .Add("Caption", Resources.Name).isSystem = True
-                .Add("MTCodeCaption", $"{Resources.Code} - {Resources.Name}").isSystem = True
+                .Add("MTCode", Core.Resources.Code).isSystem = True
+                .Add("Caption", Core.Resources.Name).isSystem = True
+                .Add("MTCodeCaption", $"{Core.Resources.Code} - {Core.Resources.Name}").isSystem = True
                 With CType(.Add("UnitBrief", BusinessObjects.Resources.Resources.QntUnit), DataColumn)
                     .Group = BusinessObjects.Resources.Resources.MaterialValue
                 End With
-                .Add("Storage", Resources.Storage).isSystem = True
-                .Add("StorageAndCaption", Resources.Storage).isSystem = True
-                .Add("StorageCaption", Resources.Name).isSystem = True
+                .Add("Storage", Core.Resources.Storage).isSystem = True
+                .Add("StorageAndCaption", Core.Resources.Storage).isSystem = True
+                .Add("StorageCaption", Core.Resources.Name).isSystem = True
                 CType(.Add("Cost", BusinessObjects.Resources.Resources.MatRepCurrentCost), DataColumn).Format = RoundedRoundedMoneyFormat
-                Dim c As DataViewColumn = .Add("Quantity", Resources.Quantity)
+                Dim c As DataViewColumn = .Add("Quantity", Core.Resources.Quantity)
                 c.FooterSum = True
                 CType(c, DataColumn).Format = RoundedRoundedSquareFormat
-                Dim mq As DataViewColumn = .Add("MinQty", Resources.MinQty)
+                Dim mq As DataViewColumn = .Add("MinQty", Core.Resources.MinQty)
                 CType(mq, DataColumn).Format = RoundedRoundedSquareFormat
                 mq.isSystem = True
-                Dim dq As DataViewColumn = .Add("DiffQty", Resources.VarianceQty)
+                Dim dq As DataViewColumn = .Add("DiffQty", Core.Resources.VarianceQty)
                 CType(dq, DataColumn).Format = RoundedRoundedSquareFormat
                 dq.isSystem = True
-                .Add("CostSumma", Resources.Summa).FooterSum = True
-                Dim ma As DataViewColumn = .Add("CostVATPrice", Resources.PriceVAT)
+                .Add("CostSumma", Core.Resources.Summa).FooterSum = True
+                Dim ma As DataViewColumn = .Add("CostVATPrice", Core.Resources.PriceVAT)
                 ma.FooterSum = True
                 ma.isSystem = True
-                Dim cv As DataViewColumn = .Add("CostVATSumm", Resources.SummaVAT)
+                Dim cv As DataViewColumn = .Add("CostVATSumm", Core.Resources.SummaVAT)
                 cv.FooterSum = True
                 cv.isSystem = True
-                Dim sp As DataViewColumn = .Add("SalePrice", Resources.MTTAccSalePrice)
+                Dim sp As DataViewColumn = .Add("SalePrice", Core.Resources.MTTAccSalePrice)
                 sp.FooterSum = True
                 CType(sp, DataColumn).Format = RoundedRoundedSquareFormat
                 sp.isSystem = True
                 Dim ss As DataViewColumn = .Add("SaleSumm", BusinessObjects.Resources.Resources.MatRepSaleTotalSum)
                 ss.FooterSum = True
                 ss.isSystem = True
-                .Add("CurrCode", Resources.Curr).isSystem = True
+                .Add("CurrCode", Core.Resources.Curr).isSystem = True
                 Dim spc As DataViewColumn = .Add("SalePriceCur", BusinessObjects.Resources.Resources.MatRepSalePriceCur)
                 spc.FooterSum = True
                 CType(spc, DataColumn).Format = RoundedRoundedMoneyFormat
@@ -110,24 +110,24 @@ Namespace Reports
                 Dim rss As DataViewColumn = .Add("RetailSaleSumm", BusinessObjects.Resources.Resources.MatRepSaleRetailTotalSum)
                 rss.FooterSum = True
                 rss.isSystem = True
-                .Add("MTAccCode", Resources.Account).isSystem = True
-                .Add("Group", Resources.Group).isSystem = True
-                .Add("GroupCaption", Resources.Name).isSystem = True
-                .Add("IncomeDate", Resources.IncomeDateShort).isSystem = True
-                .Add("PartyPartCode", Resources.Supplier).isSystem = True
-                .Add("PartyPartCaption", Resources.Name).isSystem = True
+                .Add("MTAccCode", Core.Resources.Account).isSystem = True
+                .Add("Group", Core.Resources.Group).isSystem = True
+                .Add("GroupCaption", Core.Resources.Name).isSystem = True
+                .Add("IncomeDate", Core.Resources.IncomeDateShort).isSystem = True
+                .Add("PartyPartCode", Core.Resources.Supplier).isSystem = True
+                .Add("PartyPartCaption", Core.Resources.Name).isSystem = True
                 If BOS.Params().ShowPartnerTaxCode Then
-                    .Add("PartyPartTaxCode", Resources.SupplierTaxCode).isSystem = True
+                    .Add("PartyPartTaxCode", Core.Resources.SupplierTaxCode).isSystem = True
                 End If
                 Dim ia As DataViewColumn = .Add("PartyCost", BusinessObjects.Resources.Resources.MTIncomeCost)
                 CType(ia, DataColumn).Format = RoundedRoundedMoneyFormat
                 ia.isSystem = True
-                Dim ib As DataViewColumn = .Add("PartyCostVAT", BusinessObjects.Resources.Resources.MTIncomeCost + " " + Resources.WithoutVAT)
+                Dim ib As DataViewColumn = .Add("PartyCostVAT", BusinessObjects.Resources.Resources.MTIncomeCost + " " + Core.Resources.WithoutVAT)
                 CType(ib, DataColumn).Format = RoundedRoundedMoneyFormat
                 ib.isSystem = True
-                .Add("DocType", Resources.DocumentType).isSystem = True
-                .Add("DocNum", Resources.DocNumber).isSystem = True
-                Dim imEx As DataViewColumn = .Add("ImageExists", Resources.Image)
+                .Add("DocType", Core.Resources.DocumentType).isSystem = True
+                .Add("DocNum", Core.Resources.DocNumber).isSystem = True
+                Dim imEx As DataViewColumn = .Add("ImageExists", Core.Resources.Image)
                 imEx.Converter = New Converters.BooleanToImageExists
                 CType(imEx, DataColumn).Format = "Image"
                 ' This snapshots the columns added so far. A column added after this point is not
@@ -206,7 +206,7 @@ Namespace Reports
                 lid.Content = iEdit
                 Return New Controls.ToolTip With {.Content = lid}
             Else
-                Return New Controls.ToolTip With {.Content = Resources.NoImage}
+                Return New Controls.ToolTip With {.Content = Core.Resources.NoImage}
             End If
         End Function
 
@@ -624,7 +624,7 @@ Namespace Reports
                         ' This is true when both flags are on or both are off. The both-on case
                         ' also offers revaluation and VAT correction in ShowCreateNewDocuments.
                         If Not (ShowByDifferentParties Xor ShowByDifferentAcc) Then
-                            .AddContextFunction("ContextFunctions", "CreateDoc", Resources.CreateDoc, AddressOf ShowCreateNewDocuments, "", "", False, True)
+                            .AddContextFunction("ContextFunctions", "CreateDoc", Core.Resources.CreateDoc, AddressOf ShowCreateNewDocuments, "", "", False, True)
                         End If
                     End If
                 End With
@@ -882,7 +882,7 @@ Namespace Reports
 
                     End Select
                 Next
-                cm.ToolTip = Resources.NewDocuments()
+                cm.ToolTip = Core.Resources.NewDocuments()
                 cm.PlacementTarget = Settings.HostingEnvironment.LayoutManager
                 cm.Placement = Primitives.PlacementMode.Center
                 cm.VerticalOffset = 0
@@ -942,7 +942,7 @@ Namespace Reports
                             End If
                     End Select
                 Next
-                cm.ToolTip = Resources.NewDocuments()
+                cm.ToolTip = Core.Resources.NewDocuments()
                 cm.PlacementTarget = Settings.HostingEnvironment.LayoutManager
                 cm.Placement = Primitives.PlacementMode.Center
                 cm.VerticalOffset = 0
@@ -1232,9 +1232,9 @@ Namespace Reports
                 .MTCode = CurrentRow.MTCode
                 .ExpenseMethod = MT.ExpenseMethod
                 If ShowByDifferentParties Then
-                    .PartyMethod = Resources.PartySelected
+                    .PartyMethod = Core.Resources.PartySelected
                 Else
-                    .PartyMethod = Resources.AutoSelection
+                    .PartyMethod = Core.Resources.AutoSelection
                 End If
                 ' Without filling, each row's quantity starts at 1.
                 .Quantity = If(FillAvailQty, CurrentRow.Quantity, 1)
@@ -1282,9 +1282,9 @@ Namespace Reports
                 .MTID = CurrentRow.MTID
                 .ExpenseMethod = MT.ExpenseMethod
                 If ShowByDifferentParties Then
-                    .PartyMethod = Resources.PartySelected
+                    .PartyMethod = Core.Resources.PartySelected
                 Else
-                    .PartyMethod = Resources.AutoSelection
+                    .PartyMethod = Core.Resources.AutoSelection
                 End If
                 .Quantity = If(FillAvailQty, CurrentRow.Quantity, 1)
                 .UnitFraction = MT.UnitFraction
@@ -1304,9 +1304,9 @@ Namespace Reports
                 .MTID = CurrentRow.MTID
                 .ExpenseMethod = MT.ExpenseMethod
                 If ShowByDifferentParties Then
-                    .PartyMethod = Resources.PartySelected
+                    .PartyMethod = Core.Resources.PartySelected
                 Else
-                    .PartyMethod = Resources.AutoSelection
+                    .PartyMethod = Core.Resources.AutoSelection
                 End If
                 .Quantity = If(FillAvailQty, CurrentRow.Quantity, 1)
                 .UnitFraction = MT.UnitFraction
@@ -1390,7 +1390,7 @@ Namespace Reports
                 If Not isRefreshMode Then
                     MyBase.AddStoreValuesButton(Main)
                 End If
-                Dim AsOfDateControl = MyBase.AddDateControl(Main, "AsOfDate", Resources.DateWord)
+                Dim AsOfDateControl = MyBase.AddDateControl(Main, "AsOfDate", Core.Resources.DateWord)
                 AsOfDateControl.EditValue = If(useParamValues, _dataView.AsOfDate, Settings.HostingEnvironment.CurrentDate)
                 MyBase.AddSpecialDateButton(Main, AsOfDateControl, Nothing)
 
@@ -1400,34 +1400,34 @@ Namespace Reports
                 ' The Add* calls below then receive Nothing as their container.
                 If Not _dataView._isFromDatabasesDataView Then
                     Tabs = MyBase.AddTabControl()
-                    GeneralTabItem = MyBase.AddTabedGroup(Tabs, Resources.General)
+                    GeneralTabItem = MyBase.AddTabedGroup(Tabs, Core.Resources.General)
                 End If
-                Dim DD_StorageCode = MyBase.AddDropDownControl(GeneralTabItem, "Storage", Resources.Storage, New QuataVik.Accountant.WPFClient.Directories.StoragesDataView())
+                Dim DD_StorageCode = MyBase.AddDropDownControl(GeneralTabItem, "Storage", Core.Resources.Storage, New QuataVik.Accountant.WPFClient.Directories.StoragesDataView())
                 DD_StorageCode.Code = If(useParamValues, _dataView.Storage, String.Empty)
-                Dim DD_GroupCode = MyBase.AddDropDownControl(GeneralTabItem, "MaterialGroup", Resources.Group, New QuataVik.Accountant.WPFClient.Directories.MTGroupDataView())
+                Dim DD_GroupCode = MyBase.AddDropDownControl(GeneralTabItem, "MaterialGroup", Core.Resources.Group, New QuataVik.Accountant.WPFClient.Directories.MTGroupDataView())
                 DD_GroupCode.Code = If(useParamValues, _dataView.MaterialGroup, String.Empty)
                 Dim MTCodeControl = MyBase.AddDropDownControl(GeneralTabItem, "MaterialCode", BusinessObjects.Resources.Resources.MaterialValue, New QuataVik.Accountant.WPFClient.Directories.MaterialsDataView(), False, False, Not useParamValues, True, 12)
                 MTCodeControl.Code = If(useParamValues, _dataView.MaterialCode, String.Empty)
                 MyBase.AddLine(GeneralTabItem)
                 CE_ShowByDiffAcc = MyBase.AddBooleanControl(GeneralTabItem, "ShowByDifferentAcc", BusinessObjects.Resources.Resources.ByDiffAcc, Not isRevalMode)
-                DD_AccCode = MyBase.AddDropDownControl(GeneralTabItem, "AccountCode", Resources.Account, New QuataVik.Accountant.WPFClient.Directories.ChartOfAccountsListDataView() With {.AllowedChartOfAccountsType = If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnersAndItems, ChartOfAccountsPartnerIdentType.Without)})
+                DD_AccCode = MyBase.AddDropDownControl(GeneralTabItem, "AccountCode", Core.Resources.Account, New QuataVik.Accountant.WPFClient.Directories.ChartOfAccountsListDataView() With {.AllowedChartOfAccountsType = If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnersAndItems, ChartOfAccountsPartnerIdentType.Without)})
                 DD_AccCode.Code = If(useParamValues, _dataView.AccountCode, String.Empty)
                 DD_AccCode.IsReadOnly = True
                 ' This must stay after DD_AccCode is created, because the checkbox's change
                 ' handler writes DD_AccCode.IsReadOnly.
                 CE_ShowByDiffAcc.IsChecked = If(useParamValues, _dataView.ShowByDifferentAcc, False)
                 MyBase.AddLine(GeneralTabItem)
-                CK_SHowByDiffParties = MyBase.AddBooleanControl(GeneralTabItem, "ShowByDiffParties", Resources.ByDiffParties, Not isRevalMode)
+                CK_SHowByDiffParties = MyBase.AddBooleanControl(GeneralTabItem, "ShowByDiffParties", Core.Resources.ByDiffParties, Not isRevalMode)
 
                 MyBase.AddLine(GeneralTabItem)
-                DD_MinQtys = MyBase.AddDropDownControl(GeneralTabItem, "MinQtys", Resources.MinQtys, New QuataVik.Accountant.WPFClient.DirectoriesInner.AvailabilityMinQtysDataView, False, False, Not isRevalMode)
+                DD_MinQtys = MyBase.AddDropDownControl(GeneralTabItem, "MinQtys", Core.Resources.MinQtys, New QuataVik.Accountant.WPFClient.DirectoriesInner.AvailabilityMinQtysDataView, False, False, Not isRevalMode)
                 ' A code that validates fires DD_ShowMinQtys_EditValueChanged, which unchecks
                 ' CK_SHowByDiffParties. Minimum quantities and the lot breakdown exclude each
                 ' other in both directions.
                 DD_MinQtys.Code = If(useParamValues, _dataView.MinQtys, String.Empty)
 
                 DD_PriceListType = MyBase.AddMultiSelectDropDownControl(GeneralTabItem, "PriceListType", BusinessObjects.Resources.Resources.MatRepShowPrices, New QuataVik.Accountant.WPFClient.DirectoriesInner.PriceListTypesDataView(False))
-                DD_CurCode = MyBase.AddDropDownControl(GeneralTabItem, "CurrCode", Resources.Currency, New QuataVik.Core.UI.Directories.CurrencyDataView(True), False, False)
+                DD_CurCode = MyBase.AddDropDownControl(GeneralTabItem, "CurrCode", Core.Resources.Currency, New QuataVik.Core.UI.Directories.CurrencyDataView(True), False, False)
                 DD_CurCode.Code = If(useParamValues, _dataView.CurrCode, String.Empty)
                 DD_CurCode.IsReadOnly = True
                 CType(MyBase.AddBooleanControl(GeneralTabItem, "ShowVATSumma", BusinessObjects.Resources.Resources.ShowVATSumma, Not isRevalMode), Editors.CheckEdit).IsChecked = If(useParamValues, _dataView.ShowVATSumma, False)
@@ -1439,12 +1439,12 @@ Namespace Reports
                 ' wins. Checking it clears the minimum-quantity code set above.
                 CK_SHowByDiffParties.IsChecked = If(useParamValues, _dataView.ShowByDifferentParties, False)
                 MyBase.AddLine(GeneralTabItem)
-                DD_SubTotalType = MyBase.AddDropDownControl(GeneralTabItem, "SubTotalType", Resources.ShowSubTotals, New QuataVik.Accountant.WPFClient.DirectoriesInner.MTSubTotalsTypesDataView(False))
+                DD_SubTotalType = MyBase.AddDropDownControl(GeneralTabItem, "SubTotalType", Core.Resources.ShowSubTotals, New QuataVik.Accountant.WPFClient.DirectoriesInner.MTSubTotalsTypesDataView(False))
                 ' This is set last among the handled controls. Choosing "4" forces
                 ' CE_ShowByDiffAcc on, overriding the value restored above.
                 DD_SubTotalType.Code = If(useParamValues, _dataView.SubTotalType, String.Empty)
 
-                Dim additionalGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = MyBase.AddVerticalLayoutGroup(GeneralTabItem, DevExpress.Xpf.LayoutControl.LayoutGroupView.Tabs, Resources.Additional)
+                Dim additionalGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = MyBase.AddVerticalLayoutGroup(GeneralTabItem, DevExpress.Xpf.LayoutControl.LayoutGroupView.Tabs, Core.Resources.Additional)
                 additionalGroup.Orientation = System.Windows.Controls.Orientation.Vertical
                 additionalGroup.HorizontalAlignment = HorizontalAlignment.Left
                 additionalGroup.Width = 650

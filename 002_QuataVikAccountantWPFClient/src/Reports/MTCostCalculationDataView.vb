@@ -120,14 +120,14 @@ Public Class MTCostCalculationDataView
             ShowVATSumma = CType(Dialog.Value("ShowVATSumma"), Boolean)
 
             Dim Browser = New ModalBrowser(BasedocView, False)
-            Browser.Owner = Settings.HostingEnvironment
+            Browser.Owner = Core.UI.Settings.HostingEnvironment
             Browser.WindowStartupLocation = WindowStartupLocation.CenterScreen
 
             If Browser.Show(False) Then
                 BaseISN = CType(BasedocView, IDataView).KeyMember(Browser.SelectedRowIndex)
                 ' AddColumns loads the document as MTIncomeGE, so any other document type is
                 ' rejected here before columns are built.
-                If Not (CType(Main.BOS.CS.LoadDocument(BaseISN, False), AccountantPersistableObject).DocType = DocumentType.MTIncome) Then Return False
+                If Not (CType(Main.BOS.CS.LoadDocument(BaseISN, False), AccountantPersistableObject).DocType = BusinessObjects.DocumentType.MTIncome) Then Return False
                 ' This must follow setting BaseISN and ShowVATSumma, because the overhead list and
                 ' the VAT columns depend on both.
                 AddColumns()
@@ -167,11 +167,11 @@ Public Class MTCostCalculationDataView
     Public Overrides Sub Edit()
         ' mBaseDoc is assigned only in AddColumns, so Edit and View depend on columns having been
         ' built for a receipt.
-        ShowDocument(mBaseDoc.ISN, DocumentType.Undefined, False, False, -1)
+        ShowDocument(mBaseDoc.ISN, BusinessObjects.DocumentType.Undefined, False, False, -1)
     End Sub
 
     Public Overrides Sub View()
-        ShowDocument(mBaseDoc.ISN, DocumentType.Undefined, True, False, -1)
+        ShowDocument(mBaseDoc.ISN, BusinessObjects.DocumentType.Undefined, True, False, -1)
     End Sub
 
 #Region "AddColumns"
@@ -180,7 +180,7 @@ Public Class MTCostCalculationDataView
         With dialog
             ' Checks that the chosen start and end dates form a valid period before the dialog can
             ' close.
-            Settings.ValidateWrongPeriod(CDate(.Value("DateBegin")), CDate(.Value("DateEnd")), True)
+            Core.UI.Settings.ValidateWrongPeriod(CDate(.Value("DateBegin")), CDate(.Value("DateEnd")), True)
         End With
     End Sub
 
@@ -221,7 +221,7 @@ Public Class MTCostCalculationDataView
 
                 ' A return from a customer gets no distributed-sum column; it appears only as a
                 ' VAT column when VAT is shown.
-                If IsnDoctype.Value <> DocumentType.MTReturnFromCustomer Then
+                If IsnDoctype.Value <> BusinessObjects.DocumentType.MTReturnFromCustomer Then
                     ' The ID is built from the document GUID with hyphens removed, so every
                     ' overhead document gets its own column. For example, a GUID with hyphens
                     ' becomes "Col_" followed by its 32 hex digits. The data field name is this ID

@@ -42,17 +42,17 @@ Namespace Reports
 
             ' Parameter keys must match the strings used by the properties below and by
             ' ApplyParams.
-            AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
-            AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
-            AddParameter("Storage", Resources.Storage, "")
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
+            AddParameter("Storage", Core.Resources.Storage, "")
             AddParameter("MaterialGroup", Accountant.BusinessObjects.Resources.Resources.MaterialGroup, "")
             AddParameter("MaterialCode", Accountant.BusinessObjects.Resources.Resources.MaterialValue, "")
-            AddParameter("AccountCode", Resources.Account, "")
-            AddParameter("PartnerCode", Resources.Partner, "")
+            AddParameter("AccountCode", Core.Resources.Account, "")
+            AddParameter("PartnerCode", Core.Resources.Partner, "")
             AddParameter("OperationTypes", Accountant.BusinessObjects.Resources.Resources.MatRepOperationType, "")
-            AddParameter("ShowParties", Resources.ByDiffParties, False)
+            AddParameter("ShowParties", Core.Resources.ByDiffParties, False)
 
-            AddParameter("CurrCode", Resources.Currency, "")
+            AddParameter("CurrCode", Core.Resources.Currency, "")
             AddParameter("ShowCurrencies", Accountant.BusinessObjects.Resources.Resources.ShowCurrencies, False)
             AddParameter("ShowSalePrice", Accountant.BusinessObjects.Resources.Resources.MatRepShowPrices, False)
             AddParameter("ShowVATSumma", Accountant.BusinessObjects.Resources.Resources.ShowVATSumma, False)
@@ -71,19 +71,19 @@ Namespace Reports
                 If _isFromDatabasesDataView Then
                     ' Present only in by-databases mode, so the column set differs between the two
                     ' modes.
-                    .Add("DatabaseName", Resources.Database).isSystem = True
+                    .Add("DatabaseName", Core.Resources.Database).isSystem = True
                 End If
-                .Add("Date", Resources.DateWord)
-                .Add("DocNum", Resources.DocNumber)
+                .Add("Date", Core.Resources.DateWord)
+                .Add("DocNum", Core.Resources.DocNumber)
                 .Add("OperationCaption", Accountant.BusinessObjects.Resources.Resources.MatRepOperationType)
                 .Add("InputOutput", Accountant.BusinessObjects.Resources.Resources.InputOutput)
-                .Add("Storage", Resources.Storage)
-                .Add("StorageCaption", Resources.Name)
-                .Add("MTCodeCaption", String.Format("{0} - {1}", Resources.Code(), Resources.Name()))
+                .Add("Storage", Core.Resources.Storage)
+                .Add("StorageCaption", Core.Resources.Name)
+                .Add("MTCodeCaption", String.Format("{0} - {1}", Core.Resources.Code(), Core.Resources.Name()))
                 .Add("MTCode", Accountant.BusinessObjects.Resources.Resources.MaterialValue)
-                .Add("Caption", Resources.Name)
+                .Add("Caption", Core.Resources.Name)
                 .Add("UnitBrief", Accountant.BusinessObjects.Resources.Resources.QntUnit)
-                .Add("MTAccCode", Resources.Account)
+                .Add("MTAccCode", Core.Resources.Account)
                 .Add("CorrObjectCode", Accountant.BusinessObjects.Resources.Resources.MatRepCorObject)
                 .Add("CorrObjectCaption", Accountant.BusinessObjects.Resources.Resources.MatRepCorObjectName)
 
@@ -99,36 +99,36 @@ Namespace Reports
                 ' Every optional column is always added here. Whether it shows is decided in
                 ' BeforeLoadData, so column keys must match those used there.
                 .Add("Cost", Accountant.BusinessObjects.Resources.Resources.MatRepCurrentCost).Format = numFormat
-                With .Add("Quantity", Resources.Quantity)
+                With .Add("Quantity", Core.Resources.Quantity)
                     .FooterSum = True
                     .Format = DecimalExtension.GetCurrencyFormat(14, 4)
                 End With
                 .Add("CostSumm", Accountant.BusinessObjects.Resources.Resources.MatRepSum).FooterSum = True
                 .Add("CostVATSumm", Accountant.BusinessObjects.Resources.Resources.CostVATSumm).FooterSum = True
-                .Add("CostVATPrice", Resources.PriceVAT)
-                .Add("CurrCode", Resources.Curr)
+                .Add("CostVATPrice", Core.Resources.PriceVAT)
+                .Add("CurrCode", Core.Resources.Curr)
                 .Add("CurrCost", Accountant.BusinessObjects.Resources.Resources.MatRepCurrentCurrCost).Format = numFormat
-                .Add("SalePrice", Resources.MTTAccSalePrice).Format = numFormat
+                .Add("SalePrice", Core.Resources.MTTAccSalePrice).Format = numFormat
                 .Add("SaleSumm", Accountant.BusinessObjects.Resources.Resources.MatRepSaleTotalSum).FooterSum = True
                 .Add("SaleVATSumm", Accountant.BusinessObjects.Resources.Resources.SaleVATSumm).FooterSum = True
                 .Add("SaleVATPrice", Accountant.BusinessObjects.Resources.Resources.SaleVATPrice).FooterSum = True
                 .Add("SalePriceCurr", Accountant.BusinessObjects.Resources.Resources.MatRepSalePriceCur).Format = numFormat
                 .Add("SaleSummCurr", Accountant.BusinessObjects.Resources.Resources.MatRepSaleTotalSumCur).FooterSum = True
-                .Add("Comment", Resources.Comment)
-                .Add("Group", Resources.Group)
-                .Add("GroupCaption", Resources.Name())
-                .Add("Description", Resources.Specification)
-                .Add("CPACode", Resources.ADGGAAClassification)
-                .Add("BarCode", Resources.BarCode)
-                .Add("VAT", Resources.OptionsVAT)
-                .Add("FullCaption", Resources.FullCaption)
-                .Add("IncomeDate", Resources.IncomeDateShort)
-                .Add("PartyPartCode", Resources.Supplier)
-                .Add("PartyPartCaption", Resources.Name)
-                .Add("DocType", Resources.DocumentType)
-                .Add("PartyDocNum", Resources.DocNumber)
+                .Add("Comment", Core.Resources.Comment)
+                .Add("Group", Core.Resources.Group)
+                .Add("GroupCaption", Core.Resources.Name())
+                .Add("Description", Core.Resources.Specification)
+                .Add("CPACode", Core.Resources.ADGGAAClassification)
+                .Add("BarCode", Core.Resources.BarCode)
+                .Add("VAT", Core.Resources.OptionsVAT)
+                .Add("FullCaption", Core.Resources.FullCaption)
+                .Add("IncomeDate", Core.Resources.IncomeDateShort)
+                .Add("PartyPartCode", Core.Resources.Supplier)
+                .Add("PartyPartCaption", Core.Resources.Name)
+                .Add("DocType", Core.Resources.DocumentType)
+                .Add("PartyDocNum", Core.Resources.DocNumber)
                 .Add("PartyCost", Accountant.BusinessObjects.Resources.Resources.MTIncomeCost).Format = numFormat
-                .Add("PartyCostVAT", Accountant.BusinessObjects.Resources.Resources.MTIncomeCost + " " + Resources.WithoutVAT).Format = numFormat
+                .Add("PartyCostVAT", Accountant.BusinessObjects.Resources.Resources.MTIncomeCost + " " + Core.Resources.WithoutVAT).Format = numFormat
             End With
         End Sub
 
@@ -414,18 +414,18 @@ Namespace Reports
                     AddStoreValuesButton(byDateGroup)
                 End If
 
-                Dim dateBegin = AddDateControl(byDateGroup, "DateBegin", Resources.DatePeriod, False, True, Not useParamValues)
+                Dim dateBegin = AddDateControl(byDateGroup, "DateBegin", Core.Resources.DatePeriod, False, True, Not useParamValues)
                 dateBegin.EditValue = If(useParamValues, mDataView.DateBegin, Settings.HostingEnvironment.DateBegin)
                 Dim dateEnd = AddDateControl(byDateGroup, "DateEnd", "", False, True, Not useParamValues)
                 dateEnd.EditValue = If(useParamValues, mDataView.DateEnd, Settings.HostingEnvironment.DateEnd)
 
                 AddSpecialDateButton(byDateGroup, dateBegin, dateEnd)
 
-                AddDropDownControl("Storage", Resources.Storage,
+                AddDropDownControl("Storage", Core.Resources.Storage,
                           New StoragesDataView,
                           False, False, True, True, -1).Code = If(useParamValues, mDataView.Storage, String.Empty)
 
-                AddDropDownControl("MaterialGroup", Resources.Group,
+                AddDropDownControl("MaterialGroup", Core.Resources.Group,
                           New MTGroupDataView("", True),
                           False, False, True, True, -1).Code = If(useParamValues, mDataView.MaterialGroup, String.Empty)
 
@@ -433,14 +433,14 @@ Namespace Reports
                           New MaterialsDataView(False, True, False),
                           False, False, Not useParamValues, True, 12).Code = If(useParamValues, mDataView.MaterialCode, String.Empty)
 
-                AddDropDownControl("AccountCode", Resources.Account,
+                AddDropDownControl("AccountCode", Core.Resources.Account,
                           New Directories.ChartOfAccountsListDataView(True,
                                  Nothing, IIf(BOS.Params.ShowPartIdentAccounts,
                                        ChartOfAccountsPartnerIdentType.Partner_PartnIdentAccounts,
                                        ChartOfAccountsPartnerIdentType.Partner_Object), "", "", False, True),
                           False, False, Not useParamValues, True, -1).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
 
-                AddDropDownControl("PartnerCode", Resources.Partner,
+                AddDropDownControl("PartnerCode", Core.Resources.Partner,
                           New PartnersDataView(ShowPartnersModeType.CodeCaption, True),
                           False, False, True, True, -1).Code = If(useParamValues, mDataView.PartnerCode, String.Empty)
 
@@ -448,8 +448,8 @@ Namespace Reports
                           New MTOperationsDataView(False),
                           False, True).SelectedString = If(useParamValues, mDataView.OperationTypes, String.Empty)
 
-                AddBooleanControl("ShowParties", Resources.ShowParties, True).IsChecked = If(useParamValues, mDataView.ShowParties, False)
-                AddDropDownControl("CurrCode", Resources.Currency,
+                AddBooleanControl("ShowParties", Core.Resources.ShowParties, True).IsChecked = If(useParamValues, mDataView.ShowParties, False)
+                AddDropDownControl("CurrCode", Core.Resources.Currency,
                           New QuataVik.Core.UI.Directories.CurrencyDataView(True, False, ""),
                           False, False, True, True, -1).Code = If(useParamValues, mDataView.CurrCode, String.Empty)
                 AddLine()
@@ -457,7 +457,7 @@ Namespace Reports
                 AddBooleanControl("ShowSalePrice", Accountant.BusinessObjects.Resources.Resources.MatRepShowPrices, True).IsChecked = If(useParamValues, mDataView.ShowSalePrice, False)
                 AddBooleanControl("ShowVATSumma", Accountant.BusinessObjects.Resources.Resources.ShowVATSumma, True).IsChecked = If(useParamValues, mDataView.ShowVATSumma, False)
 
-                Dim additionalGroup = AddVerticalLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Resources.Additional)
+                Dim additionalGroup = AddVerticalLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Core.Resources.Additional)
                 additionalGroup.Orientation = Orientation.Vertical
                 additionalGroup.HorizontalAlignment = HorizontalAlignment.Left
                 additionalGroup.Width = 650
@@ -536,13 +536,13 @@ Namespace Reports
                         ' Group delete needs delete rights, a selection and an admin user.
                         If AllowDelete AndAlso
                            Main.CurrentViewPanel.GetSelectedAny AndAlso BOS.IsAdmin Then
-                            .AddContextFunction("ContextFunctions", "GroupDelete", Resources.DeleteSelected, AddressOf DeleteSelectedDocs, "groupDelete_16.png")
+                            .AddContextFunction("ContextFunctions", "GroupDelete", Core.Resources.DeleteSelected, AddressOf DeleteSelectedDocs, "groupDelete_16.png")
                         End If
 
                         ' Draft is offered for the focused row when nothing is selected. For a
                         ' selection it needs the DraftSelected setting.
                         If Not .GetSelectedAny OrElse BOS.Params.DraftSelected Then
-                            .AddContextFunction("ContextFunctions", "SetDocDraftState", Resources.SetDocDraft, AddressOf SetDocDraftState)
+                            .AddContextFunction("ContextFunctions", "SetDocDraftState", Core.Resources.SetDocDraft, AddressOf SetDocDraftState)
                         End If
                     End If
                 End With
@@ -557,7 +557,7 @@ Namespace Reports
 
                 ' The confirmation is asked only when rows are selected.
                 If Main.CurrentViewPanel.GetSelectedAny AndAlso
-                    Core.UI.MessageBox.Show(Resources.ConfirmSelectedDocsDelete, CommonConst.ProgramName,
+                    Core.UI.MessageBox.Show(Core.Resources.ConfirmSelectedDocsDelete, CommonConst.ProgramName,
                             MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
 
                     Exit Sub
@@ -606,7 +606,7 @@ Namespace Reports
                 Dim DocISNs = New List(Of Guid)
 
                 If Main.CurrentViewPanel.GetSelectedAny Then
-                    If Core.UI.MessageBox.Show(Resources.ConfSelDocDraft, CommonConst.ProgramName,
+                    If Core.UI.MessageBox.Show(Core.Resources.ConfSelDocDraft, CommonConst.ProgramName,
                             MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
                         Exit Sub
                     End If
@@ -632,7 +632,7 @@ Namespace Reports
                             doc = BOS.CS.LoadDocument(.Base)
 
                             If doc IsNot Nothing AndAlso doc.AllowStoreAsDraft Then
-                                If Core.UI.MessageBox.Show(String.Format(Resources.ConfDocDraft, doc.Decode(True)), CommonConst.ProgramName,
+                                If Core.UI.MessageBox.Show(String.Format(Core.Resources.ConfDocDraft, doc.Decode(True)), CommonConst.ProgramName,
                                            MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
                                     Exit Sub
                                 End If
@@ -648,7 +648,7 @@ Namespace Reports
                 ' Nothing eligible was collected, for example when every selected document refuses
                 ' drafts.
                 If Docs.Count = 0 Then
-                    Throw New Core.ASException(Resources.OperationNotWritten)
+                    Throw New Core.ASException(Core.Resources.OperationNotWritten)
                 ElseIf Docs.Count <> 1 Then
                     Dim SortedDocs = New List(Of Document)
                     SortedDocs.AddRange(Docs.OrderByDescending(Function(row) row.DocDate).ThenByDescending(Function(row) row.DocOrderNum))

@@ -44,14 +44,14 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
         DialogSupported = True
 
-        AddParameter("DateBegin", Resources.DatePeriodBegin,
+        AddParameter("DateBegin", Core.Resources.DatePeriodBegin,
                      Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True)
-        AddParameter("DateEnd", Resources.DatePeriodEnd,
+        AddParameter("DateEnd", Core.Resources.DatePeriodEnd,
                      Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True)
         AddParameter("MaterialCode", BusinessObjects.Resources.Resources.MaterialValue, "", , Not bMiniDialog)
-        AddParameter("Storage", Resources.Storage, "", , Not bMiniDialog)
-        AddParameter("AccountCode", Resources.Account, "", , Not bMiniDialog)
-        AddParameter("ShowParties", Resources.ByDiffParties, False, , True)
+        AddParameter("Storage", Core.Resources.Storage, "", , Not bMiniDialog)
+        AddParameter("AccountCode", Core.Resources.Account, "", , Not bMiniDialog)
+        AddParameter("ShowParties", Core.Resources.ByDiffParties, False, , True)
 
         AddParameter("GroupByCorrObject", BusinessObjects.Resources.Resources.MTTAccDlgGroupByCorObj, False, , True)
         AddParameter("ShowDailyRems", BusinessObjects.Resources.Resources.MTTAccDlgShowDailyRem, False, , True)
@@ -426,7 +426,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             ' when grouped. With VAT, the extra 2 in iColumnChar is taken back off.
             cell = New AsRepRowCell With {
                 .ColumnSpan = iColumnChar - If(GroupByCorrObject, 4, 2) - If(ShowVATSumma, 2, 0),
-                .sValue = String.Format(Resources.MTTAccCaptionUnit,
+                .sValue = String.Format(Core.Resources.MTTAccCaptionUnit,
                                         TAccMaterial.UnitBrief.Trim) & " / " & BusinessObjects.Resources.Resources.MTTAccPrice,
                 .FontWeight = FontWeights.Bold,
                 .FontSize = CInt(Settings.GetFontSize()) + 1
@@ -456,7 +456,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
             cell = New AsRepRowCell With {
                 .ColumnSpan = 2,
-                .sValue = Resources.Summarized,
+                .sValue = Core.Resources.Summarized,
                 .Alignment = TextAlignment.Center,
                 .FontWeight = FontWeights.Bold,
                 .FontSize = CInt(Settings.GetFontSize()) + 1
@@ -467,7 +467,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             If ShowVATSumma Then
                 cell = New AsRepRowCell With {
                     .ColumnSpan = 2,
-                    .sValue = Resources.SummaVAT,
+                    .sValue = Core.Resources.SummaVAT,
                     .Alignment = TextAlignment.Center,
                     .FontWeight = FontWeights.Bold,
                     .FontSize = CInt(Settings.GetFontSize()) + 1
@@ -499,7 +499,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             'DateAsRemSaldo
             cell = New SimpleCurrencyRepRowCell With {
                     .ColumnSpan = 2 + If(GroupByCorrObject, 0, 3) + If(GroupByCorrObject OrElse StorageCodeCaptionOption <> "2", 0, 1),
-                    .sValue = String.Format(Resources.RemInStartDay, DateToSymbol(DateBegin, False, False)),
+                    .sValue = String.Format(Core.Resources.RemInStartDay, DateToSymbol(DateBegin, False, False)),
                     .Alignment = TextAlignment.Right
             }
             ' The label spans the columns before the quantity pair: 5 in the plain layout, 6 with
@@ -636,7 +636,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                                 ' 2 blank for operation and comment.
                                 cell = New ShowDailyRemsCurrencyRepRowCell With {
                                         .ColumnSpan = 5 + If(StorageCodeCaptionOption <> "2", 0, 1),
-                                        .sValue = String.Format(Resources.RemInEndDay, FormatDDMMYY(PrevDate))
+                                        .sValue = String.Format(Core.Resources.RemInEndDay, FormatDDMMYY(PrevDate))
                                 }
                                 cells.Add(cell)
 
@@ -798,7 +798,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             'DateAsRemSaldo
             cell = New SimpleCurrencyRepRowCell With {
                     .ColumnSpan = 2 + If(GroupByCorrObject, 0, 3) + If(GroupByCorrObject OrElse StorageCodeCaptionOption <> "2", 0, 1),
-                    .sValue = Resources.TheTurn,
+                    .sValue = Core.Resources.TheTurn,
                     .Alignment = TextAlignment.Right
             }
             cells.Add(cell)
@@ -879,7 +879,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             'DateAsRemSaldo
             cell = New SimpleCurrencyRepRowCell With {
                 .ColumnSpan = 2 + If(GroupByCorrObject, 0, 3) + If(GroupByCorrObject OrElse StorageCodeCaptionOption <> "2", 0, 1),
-                .sValue = String.Format(Resources.RemInEndDay, DateToSymbol(DateEnd, False, False)),
+                .sValue = String.Format(Core.Resources.RemInEndDay, DateToSymbol(DateEnd, False, False)),
                 .Alignment = TextAlignment.Right
             }
             cells.Add(cell)
@@ -976,7 +976,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
         Dim repCol As AsRepColumn
 
         If Not GroupByCorrObject Then
-            repCol = New AsRepColumn(Resources.DateWord, 120) With {
+            repCol = New AsRepColumn(Core.Resources.DateWord, 120) With {
                 .ValuesStyle = AsRepColStyle.Date,
                 .CaptionAlignment = TextAlignment.Left,
                 .DataAlignment = TextAlignment.Left
@@ -995,14 +995,14 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             ' Storage column width is 150 under option "3" and 63 otherwise; option "2" adds a
             ' separate Name column instead.
             If StorageCodeCaptionOption <> "3" Then
-                repCol = New AsRepColumn(Resources.Storage, 63)
+                repCol = New AsRepColumn(Core.Resources.Storage, 63)
             Else
-                repCol = New AsRepColumn(Resources.Storage, 150)
+                repCol = New AsRepColumn(Core.Resources.Storage, 150)
             End If
             GetListOfRepColumns.Add(repCol)
 
             If StorageCodeCaptionOption = "2" Then
-                repCol = New AsRepColumn(Resources.Name, 150)
+                repCol = New AsRepColumn(Core.Resources.Name, 150)
                 GetListOfRepColumns.Add(repCol)
             End If
 
@@ -1035,10 +1035,10 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
         If Not GroupByCorrObject Then
 
-            repCol = New AsRepColumn(Resources.DocNumber, 130)
+            repCol = New AsRepColumn(Core.Resources.DocNumber, 130)
             GetListOfRepColumns.Add(repCol)
 
-            repCol = New AsRepColumn(Resources.MTTAccSalePrice, 160) With {
+            repCol = New AsRepColumn(Core.Resources.MTTAccSalePrice, 160) With {
             .ValuesStyle = AsRepColStyle.Currency,
             .CaptionAlignment = TextAlignment.Right,
             .CurrencyPrecision = 4
@@ -1081,31 +1081,31 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
         If Not GroupByCorrObject Then
 
-            repCol = New AsRepColumn(Resources.Operation, 150)
+            repCol = New AsRepColumn(Core.Resources.Operation, 150)
             GetListOfRepColumns.Add(repCol)
 
-            repCol = New AsRepColumn(Resources.Comment, 250)
+            repCol = New AsRepColumn(Core.Resources.Comment, 250)
             GetListOfRepColumns.Add(repCol)
         End If
 
         If ShowParties Then
-            repCol = New AsRepColumn(Resources.IncomeDateShort, 120) With {
+            repCol = New AsRepColumn(Core.Resources.IncomeDateShort, 120) With {
                 .ValuesStyle = AsRepColStyle.Date,
                 .CaptionAlignment = TextAlignment.Left,
                 .DataAlignment = TextAlignment.Left
             }
             GetListOfRepColumns.Add(repCol)
 
-            repCol = New AsRepColumn(Resources.Supplier, 120)
+            repCol = New AsRepColumn(Core.Resources.Supplier, 120)
             GetListOfRepColumns.Add(repCol)
 
-            repCol = New AsRepColumn(Resources.Name, 500)
+            repCol = New AsRepColumn(Core.Resources.Name, 500)
             GetListOfRepColumns.Add(repCol)
 
-            repCol = New AsRepColumn(Resources.DocNumber, 130)
+            repCol = New AsRepColumn(Core.Resources.DocNumber, 130)
             GetListOfRepColumns.Add(repCol)
 
-            repCol = New AsRepColumn(Resources.DocumentType, 250)
+            repCol = New AsRepColumn(Core.Resources.DocumentType, 250)
             GetListOfRepColumns.Add(repCol)
 
         End If
@@ -1164,7 +1164,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
             Dim bHideReportSetOfPeriods As Boolean = MTTAccountRepViewer.IsShowFromTurns
 
-            dateControlBegin = AddDateControl(TAccountDialogGroup, "DateBegin", Resources.DatePeriod, False, True, Not bHideReportSetOfPeriods)
+            dateControlBegin = AddDateControl(TAccountDialogGroup, "DateBegin", Core.Resources.DatePeriod, False, True, Not bHideReportSetOfPeriods)
             ' With UseParamValues the current report parameters are shown; otherwise the
             ' environment's period, empty codes and unchecked boxes.
             dateControlBegin.EditValue = If(UseParamValues, MTTAccountRepViewer.DateBegin, Settings.HostingEnvironment.DateBegin)
@@ -1178,11 +1178,11 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 materialDropDown.Code = If(UseParamValues, MTTAccountRepViewer.MaterialCode, String.Empty)
 
                 Dim oDropDownStorage As Core.UI.DropDownControl
-                oDropDownStorage = AddDropDownControl("Storage", Resources.Storage, New Directories.StoragesDataView, False, False, Not UseParamValues, True, -1)
+                oDropDownStorage = AddDropDownControl("Storage", Core.Resources.Storage, New Directories.StoragesDataView, False, False, Not UseParamValues, True, -1)
                 oDropDownStorage.Code = If(UseParamValues, MTTAccountRepViewer.Storage, String.Empty)
 
                 Dim oDropDownAccount As Core.UI.DropDownControl
-                oDropDownAccount = AddDropDownControl("AccountCode", Resources.Account,
+                oDropDownAccount = AddDropDownControl("AccountCode", Core.Resources.Account,
                     New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All,
                         If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithPartIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithoutPartIdent),
                         "", "", False, True),
@@ -1194,7 +1194,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
             Dim CheckEditShowParties, CE_ShowVATSumma As DevExpress.Xpf.Editors.CheckEdit
 
-            CheckEditShowParties = AddBooleanControl("ShowParties", Resources.ShowParties, True)
+            CheckEditShowParties = AddBooleanControl("ShowParties", Core.Resources.ShowParties, True)
             CheckEditShowParties.IsChecked = If(UseParamValues, MTTAccountRepViewer.ShowParties, False)
 
             CE_GroupByCorrObject = AddBooleanControl("GroupByCorrObject", BusinessObjects.Resources.Resources.MTTAccDlgGroupByCorObj, True)
@@ -1205,7 +1205,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             CE_ShowVATSumma.IsChecked = If(UseParamValues, MTTAccountRepViewer.ShowVATSumma, False)
 
             Dim gGroup As DevExpress.Xpf.LayoutControl.LayoutGroup
-            gGroup = AddVerticalLayoutGroup(, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Resources.Additional)
+            gGroup = AddVerticalLayoutGroup(, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Core.Resources.Additional)
             gGroup.Orientation = Orientation.Vertical
             gGroup.HorizontalAlignment = HorizontalAlignment.Left
             gGroup.Width = 650

@@ -33,25 +33,25 @@ Namespace Reports
         DataProvider = New MTTurnOversDataProvider(BOS)
       End If
 
-      AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
-      AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
-      AddParameter("Storage", Resources.Storage, "")
-      AddParameter("MaterialGroup", Resources.Group, "")
+      AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
+      AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
+      AddParameter("Storage", Core.Resources.Storage, "")
+      AddParameter("MaterialGroup", Core.Resources.Group, "")
 
-      AddParameter("MaterialCode", Resources.Resources.MaterialValue, "")
-      AddParameter("AccountCode", Resources.Account, "")
+      AddParameter("MaterialCode", BusinessObjects.Resources.Resources.MaterialValue, "")
+      AddParameter("AccountCode", Core.Resources.Account, "")
 
-      AddParameter("ShowByDifferentParties", Resources.ByDiffParties, False)
-      AddParameter("ShowByOperations", Resources.Resources.OperationDetail, False)
-      AddParameter("ShowSaleSum", Resources.Resources.SaleSum, False)
-      AddParameter("ShowVATSumma", Resources.Resources.ShowVATSumma, False)
-      AddParameter("SubTotalType", Resources.ShowSubTotals, False)
+      AddParameter("ShowByDifferentParties", Core.Resources.ByDiffParties, False)
+      AddParameter("ShowByOperations", BusinessObjects.Resources.Resources.OperationDetail, False)
+      AddParameter("ShowSaleSum", BusinessObjects.Resources.Resources.SaleSum, False)
+      AddParameter("ShowVATSumma", BusinessObjects.Resources.Resources.ShowVATSumma, False)
+      AddParameter("SubTotalType", Core.Resources.ShowSubTotals, False)
 
       ' Each caption option defaults to "1"; BeforeLoadData decodes the options into column
       ' visibility.
-      AddParameter("MTCodeCaptionOption", Resources.Resources.ShowMTCodeCaption, "1")
-      AddParameter("MTGroupCodeCaptionOption", Resources.Resources.ShowMTGroupCodeCaption, "1")
-      AddParameter("StorageCodeCaptionOption", Resources.Resources.ShowStorageCodeCaption, "1")
+      AddParameter("MTCodeCaptionOption", BusinessObjects.Resources.Resources.ShowMTCodeCaption, "1")
+      AddParameter("MTGroupCodeCaptionOption", BusinessObjects.Resources.Resources.ShowMTGroupCodeCaption, "1")
+      AddParameter("StorageCodeCaptionOption", BusinessObjects.Resources.Resources.ShowStorageCodeCaption, "1")
 
       With Me.Columns
 
@@ -59,11 +59,11 @@ Namespace Reports
         ' Operation column captions are the operation's short label followed by one of these
         ' suffixes. VAT columns add strVAT1 as well, e.g. label & strSUM & " (" & VAT caption &
         ' ")".
-        Dim strQRY As String = Resources.Resources.QTYIn
-        Dim strSUM As String = Resources.Resources.SUMMAIn
-        Dim strOutQRY As String = Resources.Resources.QTYOut
-        Dim strOutSUM As String = Resources.SUMMAOut
-        Dim strVAT1 As String = " (" & Resources.SummaVAT & ")"
+        Dim strQRY As String = BusinessObjects.Resources.Resources.QTYIn
+        Dim strSUM As String = BusinessObjects.Resources.Resources.SUMMAIn
+        Dim strOutQRY As String = BusinessObjects.Resources.Resources.QTYOut
+        Dim strOutSUM As String = Core.Resources.SUMMAOut
+        Dim strVAT1 As String = " (" & Core.Resources.SummaVAT & ")"
 
         Dim sumFormat = DecimalExtension.GetCurrencyFormat
         ' Quantity columns use this (14, 4) format; sum columns without an explicit Format keep
@@ -71,338 +71,338 @@ Namespace Reports
         Dim qtyFormat = DecimalExtension.GetCurrencyFormat(14, 4)
 
         If _isFromDatabasesDataView Then
-          .Add("DatabaseName", Resources.Database).isSystem = True
+          .Add("DatabaseName", Core.Resources.Database).isSystem = True
         End If
-        .Add("MTCode", Resources.Code).isSystem = True
-        .Add("Caption", Resources.Name).isSystem = True
+        .Add("MTCode", Core.Resources.Code).isSystem = True
+        .Add("Caption", Core.Resources.Name).isSystem = True
         ' Combined caption is "Code - Name", built with String.Format.
-        .Add("MTCodeCaption", String.Format("{0} - {1}", Resources.Code, Resources.Name)).isSystem = True
-        .Add("UnitBrief", Resources.Resources.QntUnit).Group = Resources.Resources.MaterialValue
-        .Add("Storage", Resources.Storage).isSystem = True
-        .Add("StorageAndCaption", Resources.Storage).isSystem = True
-        .Add("StorageCaption", Resources.Name).isSystem = True
-        .Add("Cost", Resources.Resources.MatRepCurrentCost).Format = sumFormat
-        With .Add("StartRemQuantity", Resources.Resources.MatRepStartQty)
+        .Add("MTCodeCaption", String.Format("{0} - {1}", Core.Resources.Code, Core.Resources.Name)).isSystem = True
+        .Add("UnitBrief", BusinessObjects.Resources.Resources.QntUnit).Group = BusinessObjects.Resources.Resources.MaterialValue
+        .Add("Storage", Core.Resources.Storage).isSystem = True
+        .Add("StorageAndCaption", Core.Resources.Storage).isSystem = True
+        .Add("StorageCaption", Core.Resources.Name).isSystem = True
+        .Add("Cost", BusinessObjects.Resources.Resources.MatRepCurrentCost).Format = sumFormat
+        With .Add("StartRemQuantity", BusinessObjects.Resources.Resources.MatRepStartQty)
           .FooterSum = True
           .Format = qtyFormat
         End With
-        .Add("StartRemSum", Resources.Resources.MatRepStartSum).FooterSum = True
-        With .Add("StartRemSumVAT", Resources.Resources.MatRepStartVATSum)
+        .Add("StartRemSum", BusinessObjects.Resources.Resources.MatRepStartSum).FooterSum = True
+        With .Add("StartRemSumVAT", BusinessObjects.Resources.Resources.MatRepStartVATSum)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("IncomeDbQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTIncome & strQRY)
-          .FooterSum = True
-          .Format = qtyFormat
-          .isSystem = True
-        End With
-        With .Add("IncomeDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTIncome & strSUM)
-          .FooterSum = True
-          .isSystem = True
-        End With
-        With .Add("IncomeDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTIncome & strSUM & strVAT1)
-          .FooterSum = True
-          .isSystem = True
-        End With
-        With .Add("ReturnFromCustDbQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnFromCust & strQRY)
+        With .Add("IncomeDbQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTIncome & strQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("ReturnFromCustDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnFromCust & strSUM)
+        With .Add("IncomeDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTIncome & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ReturnFromCustDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnFromCust & strSUM & strVAT1)
+        With .Add("IncomeDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTIncome & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("MoveDbQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strQRY)
+        With .Add("ReturnFromCustDbQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnFromCust & strQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("MoveDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strSUM)
+        With .Add("ReturnFromCustDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnFromCust & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("MoveDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strSUM & strVAT1)
+        With .Add("ReturnFromCustDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnFromCust & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ComplectDbQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strQRY)
+        With .Add("MoveDbQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("ComplectDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strSUM)
+        With .Add("MoveDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ComplectDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strSUM & strVAT1)
+        With .Add("MoveDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("DeComplectDbQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strQRY)
+        With .Add("ComplectDbQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("DeComplectDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strSUM)
+        With .Add("ComplectDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("DeComplectDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strSUM & strVAT1)
+        With .Add("ComplectDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalDbQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strQRY)
+        With .Add("DeComplectDbQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("RevalDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strSUM)
+        With .Add("DeComplectDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strSUM & strVAT1)
+        With .Add("DeComplectDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("OverHeadDbQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strQRY)
+        With .Add("RevalDbQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("OverHeadDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strSUM)
+        With .Add("RevalDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("OverHeadDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strSUM & strVAT1)
+        With .Add("RevalDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ImportDeclarationDbSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTImpDecl & strSUM)
-          .FooterSum = True
-          .isSystem = True
-        End With
-        With .Add("ImportDeclarationDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTImpDecl & strSUM & strVAT1)
-          .FooterSum = True
-          .isSystem = True
-        End With
-        With .Add("VATCorrectionDbSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblVARCorr & strSUM & strVAT1)
-          .FooterSum = True
-          .isSystem = True
-        End With
-        With .Add("InvoiceCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTInvRetail & strOutQRY)
+        With .Add("OverHeadDbQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("InvoiceCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTInvRetail & strOutSUM)
+        With .Add("OverHeadDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("InvoiceCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTInvRetail & strOutSUM & strVAT1)
+        With .Add("OverHeadDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("SaleSum", Resources.Resources.MatRepSaleTotalSum)
+        With .Add("ImportDeclarationDbSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTImpDecl & strSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("SaleSumVAT", Resources.Resources.SaleVATSumm)
+        With .Add("ImportDeclarationDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTImpDecl & strSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ExpenseCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTExpense & strOutQRY)
+        With .Add("VATCorrectionDbSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblVARCorr & strSUM & strVAT1)
+          .FooterSum = True
+          .isSystem = True
+        End With
+        With .Add("InvoiceCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTInvRetail & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("ExpenseCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTExpense & strOutSUM)
+        With .Add("InvoiceCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTInvRetail & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ExpenseCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTExpense & strOutSUM & strVAT1)
+        With .Add("InvoiceCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTInvRetail & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("MoveCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strOutQRY)
+        With .Add("SaleSum", BusinessObjects.Resources.Resources.MatRepSaleTotalSum)
+          .FooterSum = True
+          .isSystem = True
+        End With
+        With .Add("SaleSumVAT", BusinessObjects.Resources.Resources.SaleVATSumm)
+          .FooterSum = True
+          .isSystem = True
+        End With
+        With .Add("ExpenseCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTExpense & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("MoveCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strOutSUM)
+        With .Add("ExpenseCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTExpense & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("MoveCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strOutSUM & strVAT1)
+        With .Add("ExpenseCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTExpense & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ComplectCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strOutQRY)
+        With .Add("MoveCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("ComplectCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strOutSUM)
+        With .Add("MoveCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ComplectCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strOutSUM & strVAT1)
+        With .Add("MoveCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTMove & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("DeComplectCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strOutQRY)
+        With .Add("ComplectCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("DeComplectCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strOutSUM)
+        With .Add("ComplectCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("DeComplectCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strOutSUM & strVAT1)
+        With .Add("ComplectCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTComplection & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ReturnToSupCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnToSup & strOutQRY)
+        With .Add("DeComplectCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("ReturnToSupCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnToSup & strOutSUM)
+        With .Add("DeComplectCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("ReturnToSupCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnToSup & strOutSUM & strVAT1)
+        With .Add("DeComplectCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTDeComplection & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strOutQRY)
+        With .Add("ReturnToSupCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnToSup & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("RevalCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strOutSUM)
+        With .Add("ReturnToSupCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnToSup & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strOutSUM & strVAT1)
+        With .Add("ReturnToSupCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReturnToSup & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("OverHeadCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strOutQRY)
+        With .Add("RevalCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("OverHeadCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strOutSUM)
+        With .Add("RevalCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("OverHeadCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strOutSUM & strVAT1)
+        With .Add("RevalCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTReval & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("QWExploitCrQuantity", Resources.Resources.MTTrnOvrRep_ShrtLblMTQWExploit & strOutQRY)
+        With .Add("OverHeadCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("QWExploitCrSum", Resources.Resources.MTTrnOvrRep_ShrtLblMTQWExploit & strOutSUM)
+        With .Add("OverHeadCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("QWExploitCrSumVAT", Resources.Resources.MTTrnOvrRep_ShrtLblMTQWExploit & strOutSUM & strVAT1)
+        With .Add("OverHeadCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTOverhead & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("TurnOverDbQuantity", Resources.Resources.MatOperInput)
+        With .Add("QWExploitCrQuantity", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTQWExploit & strOutQRY)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("TurnOverDbSum", Resources.Resources.MatRepDebitSum)
+        With .Add("QWExploitCrSum", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTQWExploit & strOutSUM)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("TurnOverDbSumVAT", Resources.Resources.MatRepDebitVATSum)
+        With .Add("QWExploitCrSumVAT", BusinessObjects.Resources.Resources.MTTrnOvrRep_ShrtLblMTQWExploit & strOutSUM & strVAT1)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("TurnOverCrQuantity", Resources.Resources.MatOperExpense)
+        With .Add("TurnOverDbQuantity", BusinessObjects.Resources.Resources.MatOperInput)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("TurnOverCrSum", Resources.Resources.MatRepCreditSum)
+        With .Add("TurnOverDbSum", BusinessObjects.Resources.Resources.MatRepDebitSum)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("TurnOverCrSumVAT", Resources.Resources.MatRepCreditVATSum)
+        With .Add("TurnOverDbSumVAT", BusinessObjects.Resources.Resources.MatRepDebitVATSum)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalOverheadDbQuantity", Resources.Resources.MatRepDbQtyInternal)
+        With .Add("TurnOverCrQuantity", BusinessObjects.Resources.Resources.MatOperExpense)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("RevalOverheadDbSum", Resources.Resources.MatRepDbSumInternal)
+        With .Add("TurnOverCrSum", BusinessObjects.Resources.Resources.MatRepCreditSum)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalOverheadDbSumVAT", Resources.Resources.MatRepDbSumInternal)
+        With .Add("TurnOverCrSumVAT", BusinessObjects.Resources.Resources.MatRepCreditVATSum)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalOverheadCrQuantity", Resources.Resources.MatRepCrQtyInternal)
+        With .Add("RevalOverheadDbQuantity", BusinessObjects.Resources.Resources.MatRepDbQtyInternal)
           .FooterSum = True
           .Format = qtyFormat
           .isSystem = True
         End With
-        With .Add("RevalOverheadCrSum", Resources.Resources.MatRepCrSumInternal)
+        With .Add("RevalOverheadDbSum", BusinessObjects.Resources.Resources.MatRepDbSumInternal)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("RevalOverheadCrSumVAT", Resources.Resources.MatRepDbSumVATInternal)
+        With .Add("RevalOverheadDbSumVAT", BusinessObjects.Resources.Resources.MatRepDbSumInternal)
           .FooterSum = True
           .isSystem = True
         End With
-        With .Add("EndRemQuantity", Resources.Resources.MatRepEndQty)
+        With .Add("RevalOverheadCrQuantity", BusinessObjects.Resources.Resources.MatRepCrQtyInternal)
+          .FooterSum = True
+          .Format = qtyFormat
+          .isSystem = True
+        End With
+        With .Add("RevalOverheadCrSum", BusinessObjects.Resources.Resources.MatRepCrSumInternal)
+          .FooterSum = True
+          .isSystem = True
+        End With
+        With .Add("RevalOverheadCrSumVAT", BusinessObjects.Resources.Resources.MatRepDbSumVATInternal)
+          .FooterSum = True
+          .isSystem = True
+        End With
+        With .Add("EndRemQuantity", BusinessObjects.Resources.Resources.MatRepEndQty)
           .FooterSum = True
           .Format = qtyFormat
         End With
-        .Add("EndRemSum", Resources.Resources.MatRepEndSum).FooterSum = True
-        With .Add("EndRemSumVAT", Resources.Resources.MatRepEndVATSum)
+        .Add("EndRemSum", BusinessObjects.Resources.Resources.MatRepEndSum).FooterSum = True
+        With .Add("EndRemSumVAT", BusinessObjects.Resources.Resources.MatRepEndVATSum)
           .FooterSum = True
           .isSystem = True
         End With
-        .Add("MTAccCode", Resources.Account)
-        .Add("Group", Resources.Group).isSystem = True
-        .Add("GroupCaption", Resources.Name).isSystem = True
+        .Add("MTAccCode", Core.Resources.Account)
+        .Add("Group", Core.Resources.Group).isSystem = True
+        .Add("GroupCaption", Core.Resources.Name).isSystem = True
 
-        .Add("IncomeDate", Resources.IncomeDateShort).isSystem = True
-        .Add("PartyPartCode", Resources.Supplier).isSystem = True
-        .Add("PartyPartCaption", Resources.Name).isSystem = True
+        .Add("IncomeDate", Core.Resources.IncomeDateShort).isSystem = True
+        .Add("PartyPartCode", Core.Resources.Supplier).isSystem = True
+        .Add("PartyPartCaption", Core.Resources.Name).isSystem = True
 
         ' The supplier tax code column exists only when the setting is on at construction time.
         If BOS.Params.ShowPartnerTaxCode Then
-          .Add("PartyPartTaxCode", Resources.SupplierTaxCode).isSystem = True
+          .Add("PartyPartTaxCode", Core.Resources.SupplierTaxCode).isSystem = True
         End If
 
-        With .Add("PartyCost", Resources.Resources.MTIncomeCost)
+        With .Add("PartyCost", BusinessObjects.Resources.Resources.MTIncomeCost)
           .Format = sumFormat
           .isSystem = True
         End With
-        With .Add("PartyCostVAT", Resources.Resources.MTIncomeCost & " " & Resources.WithoutVAT)
+        With .Add("PartyCostVAT", BusinessObjects.Resources.Resources.MTIncomeCost & " " & Core.Resources.WithoutVAT)
           .Format = sumFormat
           .isSystem = True
         End With
-        .Add("DocType", Resources.DocumentType).isSystem = True
-        .Add("DocNum", Resources.DocNumber).isSystem = True
+        .Add("DocType", Core.Resources.DocumentType).isSystem = True
+        .Add("DocNum", Core.Resources.DocNumber).isSystem = True
 
         ' PotentiallyColumns is a snapshot of the columns registered above. Columns added to
         ' Me.Columns after this point do not appear in it. In single-database mode the material
@@ -412,7 +412,7 @@ Namespace Reports
         mPotentiallyColumns.AddRange(Me.Columns.ViewList)
         If Not _isFromDatabasesDataView Then
           For Each col In
-            BOS.Cache.Materials.GetDataViewColumns(Resources.Resources.MaterialValue)
+            BOS.Cache.Materials.GetDataViewColumns(BusinessObjects.Resources.Resources.MaterialValue)
             mPotentiallyColumns.Add(New DataViewColumn(col, True))
           Next
         End If
@@ -588,7 +588,7 @@ Namespace Reports
     ''' </summary>
     Public Overrides Function Caption() As String
       If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-        Return If(ShowByDifferentParties, Resources.Resources.MatRepTurnOverByParties, Resources.Resources.MatRepTurnOver) & " " &
+        Return If(ShowByDifferentParties, BusinessObjects.Resources.Resources.MatRepTurnOverByParties, BusinessObjects.Resources.Resources.MatRepTurnOver) & " " &
       DateExtension.FormatDDMMYY(DateBegin) & " - " & DateExtension.FormatDDMMYY(DateEnd)
       Else
         Return DataProvider.Schema.Caption & " " & DateExtension.FormatDDMMYY(DateBegin) & " - " & DateExtension.FormatDDMMYY(DateEnd)
@@ -837,7 +837,7 @@ Namespace Reports
         With Main.CurrentViewPanel
           If Not IsNothing(.FocusedRow) Then
             If BOS.UserAccess(4, 129, True) Then
-              .AddContextFunction("ContextFunctions", "ShowMTTAccount", Resources.Resources.MaterialTAccount, AddressOf myFuncShowMTTAccount)
+              .AddContextFunction("ContextFunctions", "ShowMTTAccount", BusinessObjects.Resources.Resources.MaterialTAccount, AddressOf myFuncShowMTTAccount)
             End If
           End If
         End With
@@ -896,7 +896,7 @@ Namespace Reports
       End Sub
 
       Public Overrides Sub Prepare(ByVal useParamValues As Boolean, ByVal isRefreshMode As Boolean)
-        Me.Caption = Resources.Resources.MatRepTurnOver
+        Me.Caption = BusinessObjects.Resources.Resources.MatRepTurnOver
         Me.Name = mDataView.Name
         Me.HelpId = mDataView.HelpID
 
@@ -910,7 +910,7 @@ Namespace Reports
 
         ' Without useParamValues the dialog starts from the hosting environment period, empty
         ' codes, unchecked options and caption option "1".
-        With Me.AddDateControl(layout, "DateBegin", Resources.DatePeriod)
+        With Me.AddDateControl(layout, "DateBegin", Core.Resources.DatePeriod)
           .EditValue = If(useParamValues, mDataView.DateBegin, Settings.HostingEnvironment.DateBegin)
         End With
         With Me.AddDateControl(layout, "DateEnd", "")
@@ -924,36 +924,36 @@ Namespace Reports
         ' passed as Nothing to the Add calls below.
         If Not mDataView._isFromDatabasesDataView Then
           tabControl = Me.AddTabControl()
-          generalLayout = Me.AddTabedGroup(tabControl, Resources.General)
+          generalLayout = Me.AddTabedGroup(tabControl, Core.Resources.General)
         End If
 
-        Me.AddDropDownControl(generalLayout, "Storage", Resources.Storage, New StoragesDataView()).Code = If(useParamValues, mDataView.Storage, String.Empty)
-        Me.AddDropDownControl(generalLayout, "MaterialGroup", Resources.Group, New MTGroupDataView()).Code = If(useParamValues, mDataView.MaterialGroup, String.Empty)
+        Me.AddDropDownControl(generalLayout, "Storage", Core.Resources.Storage, New StoragesDataView()).Code = If(useParamValues, mDataView.Storage, String.Empty)
+        Me.AddDropDownControl(generalLayout, "MaterialGroup", Core.Resources.Group, New MTGroupDataView()).Code = If(useParamValues, mDataView.MaterialGroup, String.Empty)
 
 
-        Me.AddDropDownControl(generalLayout, "MaterialCode", Resources.Resources.MaterialValue, New MaterialsDataView(), , , Not useParamValues, , 12).Code = If(useParamValues, mDataView.MaterialCode, String.Empty)
+        Me.AddDropDownControl(generalLayout, "MaterialCode", BusinessObjects.Resources.Resources.MaterialValue, New MaterialsDataView(), , , Not useParamValues, , 12).Code = If(useParamValues, mDataView.MaterialCode, String.Empty)
         ' Partner-identified accounts are listed alongside analytic ones only when
         ' ShowPartIdentAccounts is on.
-        Me.AddDropDownControl(generalLayout, "AccountCode", Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Group, _
+        Me.AddDropDownControl(generalLayout, "AccountCode", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Group, _
         If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.Both, ChartOfAccountsPartnerIdentType.AnalyticAccount))).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
 
         Me.AddLine(generalLayout)
 
-        Me.AddBooleanControl(generalLayout, "ShowByDifferentParties", Resources.ByDiffParties, True).IsChecked = (If(useParamValues, mDataView.ShowByDifferentParties, False))
-        CE_ShowByOper = Me.AddBooleanControl(generalLayout, "ShowByOperations", Resources.Resources.OperationDetail, True)
-        CE_ShowSaleSumm = Me.AddBooleanControl(generalLayout, "ShowSaleSum", Resources.Resources.SaleSum, True)
+        Me.AddBooleanControl(generalLayout, "ShowByDifferentParties", Core.Resources.ByDiffParties, True).IsChecked = (If(useParamValues, mDataView.ShowByDifferentParties, False))
+        CE_ShowByOper = Me.AddBooleanControl(generalLayout, "ShowByOperations", BusinessObjects.Resources.Resources.OperationDetail, True)
+        CE_ShowSaleSumm = Me.AddBooleanControl(generalLayout, "ShowSaleSum", BusinessObjects.Resources.Resources.SaleSum, True)
         CE_ShowSaleSumm.IsChecked = (If(useParamValues, mDataView.ShowSaleSum, False))
         ' Starts locked; the ShowByOperations handler unlocks it when operation detail is checked.
         CE_ShowSaleSumm.IsReadOnly = True
-        Me.AddBooleanControl(generalLayout, "ShowVATSumma", Resources.Resources.ShowVATSumma, True).IsChecked = (If(useParamValues, mDataView.ShowVATSumma, False))
+        Me.AddBooleanControl(generalLayout, "ShowVATSumma", BusinessObjects.Resources.Resources.ShowVATSumma, True).IsChecked = (If(useParamValues, mDataView.ShowVATSumma, False))
 
         ' Keep this after the sale-sum check box is created and made read-only. Setting it raises
         ' CE_ShowByOper_EditValueChanged, which reads CE_ShowSaleSumm; if it ran earlier, the
         ' handler would meet Nothing or be overridden by the IsReadOnly = True below it.
         CE_ShowByOper.IsChecked = (If(useParamValues, mDataView.ShowByOperations, False))
         Me.AddLine(generalLayout)
-        Me.AddDropDownControl(generalLayout, "SubTotalType", Resources.ShowSubTotals, New DirectoriesInner.MTSubTotalsTypesDataView(False)).Code = If(useParamValues, mDataView.SubTotalType, String.Empty)
-        Dim layoutAdditional = Me.AddVerticalLayoutGroup(generalLayout, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Resources.Additional)
+        Me.AddDropDownControl(generalLayout, "SubTotalType", Core.Resources.ShowSubTotals, New DirectoriesInner.MTSubTotalsTypesDataView(False)).Code = If(useParamValues, mDataView.SubTotalType, String.Empty)
+        Dim layoutAdditional = Me.AddVerticalLayoutGroup(generalLayout, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Core.Resources.Additional)
         layoutAdditional.Orientation = System.Windows.Controls.Orientation.Vertical
         layoutAdditional.HorizontalAlignment = System.Windows.HorizontalAlignment.Left
         layoutAdditional.Width = 650
@@ -963,9 +963,9 @@ Namespace Reports
         ' These dialog control names differ from the parameter names ("MTCodeCaption" against
         ' "MTCodeCaptionOption"). ApplyParams maps them back by these exact strings, so rename
         ' both places together.
-        Me.AddDropDownControl(layoutAdditional, "MTCodeCaption", Resources.Resources.ShowMTCodeCaption, New DirectoriesInner.MTCodeAndCaptionReviewOptionDataView(), True).Code = If(useParamValues, mDataView.MTCodeCaptionOption, "1")
-        Me.AddDropDownControl(layoutAdditional, "MTGroupCodeCaption", Resources.Resources.ShowMTGroupCodeCaption, New DirectoriesInner.CodeAndCaptionReviewOptionDataView(), True).Code = If(useParamValues, mDataView.MTGroupCodeCaptionOption, "1")
-        Me.AddDropDownControl(layoutAdditional, "StorageCodeCaption", Resources.Resources.ShowStorageCodeCaption, New DirectoriesInner.CodeAndCaptionReviewOptionDataView(), True).Code = If(useParamValues, mDataView.StorageCodeCaptionOption, "1")
+        Me.AddDropDownControl(layoutAdditional, "MTCodeCaption", BusinessObjects.Resources.Resources.ShowMTCodeCaption, New DirectoriesInner.MTCodeAndCaptionReviewOptionDataView(), True).Code = If(useParamValues, mDataView.MTCodeCaptionOption, "1")
+        Me.AddDropDownControl(layoutAdditional, "MTGroupCodeCaption", BusinessObjects.Resources.Resources.ShowMTGroupCodeCaption, New DirectoriesInner.CodeAndCaptionReviewOptionDataView(), True).Code = If(useParamValues, mDataView.MTGroupCodeCaptionOption, "1")
+        Me.AddDropDownControl(layoutAdditional, "StorageCodeCaption", BusinessObjects.Resources.Resources.ShowStorageCodeCaption, New DirectoriesInner.CodeAndCaptionReviewOptionDataView(), True).Code = If(useParamValues, mDataView.StorageCodeCaptionOption, "1")
 
         ' The columns-selection tab needs the tab control, which exists only in single-database
         ' mode, so both conditions must stay.

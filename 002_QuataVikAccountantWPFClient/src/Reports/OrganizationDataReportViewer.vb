@@ -17,7 +17,7 @@ Namespace Reports
         End Sub
 
         Public Overrides Function Caption() As String
-            Return Resources.OrganizationData
+            Return Core.Resources.OrganizationData
         End Function
 
         Public Overrides ReadOnly Property Name As String
@@ -43,7 +43,7 @@ Namespace Reports
                 ' configured size.
                 Dim row As New AsRepRowCell() With
                             {
-                            .ColumnSpan = 2, .sValue = Resources.OrganizationData,
+                            .ColumnSpan = 2, .sValue = Core.Resources.OrganizationData,
                             .Alignment = TextAlignment.Center, .FontWeight = FontWeights.Bold, .FontSize = UI.Settings.GetFontSize() + 2}
                 cells.Add(row)
                 ReportPanel.AddTableSpanRow(tablename, cells)
@@ -51,12 +51,12 @@ Namespace Reports
 
                 .AddString("")
                 Dim rowvals As List(Of Object) = New List(Of Object)
-                rowvals.Add(Resources.CompanyName)
+                rowvals.Add(Core.Resources.CompanyName)
                 rowvals.Add(Main.BOS.CoreParams.CompanyName)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.SettlementAccount)
+                rowvals.Add(Core.Resources.SettlementAccount)
                 ' The bank row is looked up from this same settlement account, so both rows
                 ' describe one account.
                 Dim strAcc As String = Main.BOS.CS().GetDefaultSettlementAccount()
@@ -64,52 +64,52 @@ Namespace Reports
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.Bank)
+                rowvals.Add(Core.Resources.Bank)
                 rowvals.Add(Main.BOS.CS.GetBankCaptionBySettlementAccount(strAcc))
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.BusinessAddresses)
+                rowvals.Add(Core.Resources.BusinessAddresses)
                 rowvals.Add(Main.BOS.Params.CompanyBusAddr)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.LegalAddresses)
+                rowvals.Add(Core.Resources.LegalAddresses)
                 rowvals.Add(Main.BOS.Params.CompanyAddress)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.Phone)
+                rowvals.Add(Core.Resources.Phone)
                 rowvals.Add(Main.BOS.Params.Phone)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.Email)
+                rowvals.Add(Core.Resources.Email)
                 rowvals.Add(Main.BOS.Params.Email)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.OptionsTaxCode)
+                rowvals.Add(Core.Resources.OptionsTaxCode)
                 rowvals.Add(Main.BOS.Params.TaxCode)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.ManagerPost)
+                rowvals.Add(Core.Resources.ManagerPost)
                 rowvals.Add(Main.BOS.Params.ManagerPost)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.ManagerFIO)
+                rowvals.Add(Core.Resources.ManagerFIO)
                 rowvals.Add(Main.BOS.Params.ManagerName)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.AccountantPost)
+                rowvals.Add(Core.Resources.AccountantPost)
                 rowvals.Add(Main.BOS.Params.ChiefAccountantPost)
                 ReportPanel.AddTableRow(tablename, rowvals)
 
                 rowvals = New List(Of Object)
-                rowvals.Add(Resources.ChAccFIO)
+                rowvals.Add(Core.Resources.ChAccFIO)
                 rowvals.Add(Main.BOS.Params.ChiefAccountantName)
                 ReportPanel.AddTableRow(tablename, rowvals)
             End With

@@ -764,7 +764,7 @@ Namespace Reports
                 End If
 
 
-                Dim dateControl As DateEditControl = AddDateControl(lg, "Date", Resources.DateWord, False,
+                Dim dateControl As DateEditControl = AddDateControl(lg, "Date", Core.Resources.DateWord, False,
                                                                     True,
                                                                     Not _dataView.isShowFromSyntAcc)
                 dateControl.EditValue = If(useParamValues, _dataView.Date, Settings.HostingEnvironment.CurrentDate)
@@ -779,15 +779,15 @@ Namespace Reports
                 If Not _dataView._isFromDatabasesDataView Then
                     'Tabpage General
                     tabc = AddTabControl(Nothing)
-                    tabg = AddTabedGroup(tabc, Resources.General)
+                    tabg = AddTabedGroup(tabc, Core.Resources.General)
                 End If
-                Dim partnerGroupCtrl = AddDropDownControl(tabg, "PartnerGroup", Resources.PartnersGroup,
+                Dim partnerGroupCtrl = AddDropDownControl(tabg, "PartnerGroup", Core.Resources.PartnersGroup,
                                                           New Directories.PartnerGroupDataView("", True),
                                                           False, False, True, True, -1)
                 partnerGroupCtrl.Code = If(useParamValues, _dataView.PartnerGroup, String.Empty)
 
                 'Partner
-                Dim partnerCtrl = AddDropDownControl(tabg, "PartnerCode", Resources.Partner,
+                Dim partnerCtrl = AddDropDownControl(tabg, "PartnerCode", Core.Resources.Partner,
                                                      New Directories.PartnersDataView(
                                                          Directories.ShowPartnersModeType.CodeCaption, True),
                                                      False, False, True, True, -1)
@@ -798,7 +798,7 @@ Namespace Reports
                 ' only controls that exist, so hidden filters keep their previous values.
                 If Not _dataView._isSelectedRows Then
                     'Account
-                    Dim accountCtrl = AddDropDownControl(tabg, "AccountCode", Resources.Account,
+                    Dim accountCtrl = AddDropDownControl(tabg, "AccountCode", Core.Resources.Account,
                                                          New Directories.ChartOfAccountsListDataView(
                                                              True,
                                                              BusinessObjects.Directories.ChartOfAccountsNodeType.Synthetic,
@@ -810,7 +810,7 @@ Namespace Reports
 
                 If Not _dataView._isSelectedRows OrElse Not _dataView._remRepCurr Then
                     'Currency
-                    Dim currencyCtrl = AddDropDownControl(tabg, "CurrCode", Resources.Curr,
+                    Dim currencyCtrl = AddDropDownControl(tabg, "CurrCode", Core.Resources.Curr,
                                                           New UI.Directories.CurrencyDataView(True, False, ""),
                                                           False, False, Not _dataView.isShowFromSyntAcc, True, -1)
                     currencyCtrl.Code = If(useParamValues, _dataView.CurrCode, String.Empty)
@@ -818,7 +818,7 @@ Namespace Reports
 
 
                 'ReportCurrTypes
-                Dim reportCurrTypesCtrl = AddDropDownControl(tabg, "ReportCurrTypes", Resources.ReportCurr,
+                Dim reportCurrTypesCtrl = AddDropDownControl(tabg, "ReportCurrTypes", Core.Resources.ReportCurr,
                                                              _dataView._reportCurrsDataView, True, False,
                                                              Not _dataView.isShowFromSyntAcc AndAlso
                                                              Not _dataView.isShowForReval, True, -1)
@@ -839,12 +839,12 @@ Namespace Reports
 
                 AddLine(tabg)
 
-                Dim showNamesCtrl = AddBooleanControl(tabg, "ShowNames", Resources.ShowNames, True, False)
+                Dim showNamesCtrl = AddBooleanControl(tabg, "ShowNames", Core.Resources.ShowNames, True, False)
                 ' The dialog defaults to showing names, although the parameter itself defaults to
                 ' False.
                 showNamesCtrl.IsChecked = If(useParamValues, _dataView.ShowNames, True)
 
-                Dim showNullRowsCtrl = AddBooleanControl(tabg, "ShowNullRows", Resources.ShowZeroRows, True, False)
+                Dim showNullRowsCtrl = AddBooleanControl(tabg, "ShowNullRows", Core.Resources.ShowZeroRows, True, False)
                 showNullRowsCtrl.IsChecked = If(useParamValues, _dataView.ShowNullRows, False)
 
                 Dim showExpByDateCtrl = AddBooleanControl(tabg, "ShowExpByDate", Accounting.Resources.ShowDetailByDate,
@@ -854,7 +854,7 @@ Namespace Reports
                 AddLine(tabg)
 
                 'SubTotalType
-                Dim subTotalTypeCtrl = AddDropDownControl(tabg, "SubTotalType", Resources.ShowSubTotals,
+                Dim subTotalTypeCtrl = AddDropDownControl(tabg, "SubTotalType", Core.Resources.ShowSubTotals,
                                                           New DirectoriesInner.PartnerSubTotalsTypesDataView,
                                                           False, False, True, True, -1)
                 subTotalTypeCtrl.Code = If(useParamValues, _dataView.SubTotalType, String.Empty)

@@ -51,31 +51,31 @@ Public Class PartnersTurnOverDataView
             DataProvider = New PartnersTurnOverDataProvider(Main.BOS, _remRepCurr, _selectedRows)
         End If
 
-        AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy", True, Nothing)
-        AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy", True, Nothing)
-        AddParameter("PartnerGroup", Resources.PartnersGroup, String.Empty, "", True, Nothing)
-        AddParameter("PartnerCode", Resources.Partner, String.Empty, "", True, Nothing)
+        AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy", True, Nothing)
+        AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy", True, Nothing)
+        AddParameter("PartnerGroup", Core.Resources.PartnersGroup, String.Empty, "", True, Nothing)
+        AddParameter("PartnerCode", Core.Resources.Partner, String.Empty, "", True, Nothing)
         ' The last-but-one argument for AccountCode, CurrCode and SyntAccBalanceTypes repeats the
         ' conditions under which Prepare adds those controls, so the two places must change
         ' together.
-        AddParameter("AccountCode", Resources.Account, String.Empty, "", Not _isSelectedRows, Nothing)
-        AddParameter("CurrCode", Resources.Curr, String.Empty, "", Not _isSelectedRows OrElse Not _remRepCurr, Nothing)
-        AddParameter("ReportCurrTypes", Resources.ReportCurr, String.Empty, "", True, _reportCurrsDataView)
+        AddParameter("AccountCode", Core.Resources.Account, String.Empty, "", Not _isSelectedRows, Nothing)
+        AddParameter("CurrCode", Core.Resources.Curr, String.Empty, "", Not _isSelectedRows OrElse Not _remRepCurr, Nothing)
+        AddParameter("ReportCurrTypes", Core.Resources.ReportCurr, String.Empty, "", True, _reportCurrsDataView)
         AddParameter("SyntAccBalanceTypes", BusinessObjects.Resources.Resources.AccTypeBalance, String.Empty, "", Not _isSelectedRows, _syntheticAccountsBalanceTypesDataView)
-        AddParameter("ShowNames", Resources.ShowNames, False, "", True, Nothing)
-        AddParameter("ShowNullRows", Resources.ShowZeroRows, False, "", True, Nothing)
-        AddParameter("SubTotalType", Resources.ShowSubTotals, String.Empty, "", True, Nothing)
+        AddParameter("ShowNames", Core.Resources.ShowNames, False, "", True, Nothing)
+        AddParameter("ShowNullRows", Core.Resources.ShowZeroRows, False, "", True, Nothing)
+        AddParameter("SubTotalType", Core.Resources.ShowSubTotals, String.Empty, "", True, Nothing)
         AddParameter("OldVersion", BusinessObjects.Resources.Resources.OldVersion, False, "", True, Nothing)
         With Columns
 
             If _isFromDatabasesDataView Then
-                .Add("DatabaseName", Resources.Database).isSystem = True
+                .Add("DatabaseName", Core.Resources.Database).isSystem = True
             End If
 
-            .Add("PartCode", Resources.Partner).isSystem = True
-            .Add("PartCaption", Resources.Name).isSystem = True
-            .Add("AccountCode", Resources.Account)
-            .Add("CurrCode", Resources.Curr).isSystem = True
+            .Add("PartCode", Core.Resources.Partner).isSystem = True
+            .Add("PartCaption", Core.Resources.Name).isSystem = True
+            .Add("AccountCode", Core.Resources.Account)
+            .Add("CurrCode", Core.Resources.Curr).isSystem = True
             .Add("StartRemDbCurr", BusinessObjects.Resources.Resources.TurnStartRemDBCur).isSystem = True
             .Add("StartRemCrCurr", BusinessObjects.Resources.Resources.TurnStartRemCRCur).isSystem = True
             With .Add("StartRemDbNCC", BusinessObjects.Resources.Resources.InitRemDbNC)
@@ -114,7 +114,7 @@ Public Class PartnersTurnOverDataView
             _potentiallyColumns = New List(Of DataViewColumn)()
             _potentiallyColumns.AddRange(.ViewList)
             If Not _isFromDatabasesDataView Then
-                For Each column As DataColumn In Main.BOS.Cache.Partners().GetDataViewColumns(Resources.Partner, String.Empty, String.Empty, False, False, True, False)
+                For Each column As DataColumn In Main.BOS.Cache.Partners().GetDataViewColumns(Core.Resources.Partner, String.Empty, String.Empty, False, False, True, False)
                     _potentiallyColumns.Add(New DataViewColumn(column, True))
                 Next
             End If
@@ -365,7 +365,7 @@ Public Class PartnersTurnOverDataView
                 AddStoreValuesButton(dateGroup)
             End If
 
-            Dim beginDate As DateEditControl = AddDateControl(dateGroup, "DateBegin", Resources.DatePeriod, False, True, Not _dataView.isShowFromSyntAcc)
+            Dim beginDate As DateEditControl = AddDateControl(dateGroup, "DateBegin", Core.Resources.DatePeriod, False, True, Not _dataView.isShowFromSyntAcc)
             ' Without stored values the period resets to the hosting environment's dates, not to
             ' the last values used here.
             beginDate.EditValue = If(useParamValues, _dataView.DateBegin, Settings.HostingEnvironment().DateBegin)
@@ -380,20 +380,20 @@ Public Class PartnersTurnOverDataView
             Dim generalGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing
             If Not _dataView._isFromDatabasesDataView Then
                 tabControl = AddTabControl(Nothing)
-                generalGroup = AddTabedGroup(tabControl, Resources.General)
+                generalGroup = AddTabedGroup(tabControl, Core.Resources.General)
             End If
 
-            AddDropDownControl(generalGroup, "PartnerGroup", Resources.PartnersGroup, New PartnerGroupDataView("", True), False, False, True, True, -1).Code = If(useParamValues, _dataView.PartnerGroup, String.Empty)
-            AddDropDownControl(generalGroup, "PartnerCode", Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, False, True, True, -1).Code = If(useParamValues, _dataView.PartnerCode, String.Empty)
+            AddDropDownControl(generalGroup, "PartnerGroup", Core.Resources.PartnersGroup, New PartnerGroupDataView("", True), False, False, True, True, -1).Code = If(useParamValues, _dataView.PartnerGroup, String.Empty)
+            AddDropDownControl(generalGroup, "PartnerCode", Core.Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, False, True, True, -1).Code = If(useParamValues, _dataView.PartnerCode, String.Empty)
             If Not _dataView._isSelectedRows Then
-                AddDropDownControl(generalGroup, "AccountCode", Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.CodeCaption, "", "", False, True), False, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.AccountCode, String.Empty)
+                AddDropDownControl(generalGroup, "AccountCode", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.CodeCaption, "", "", False, True), False, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.AccountCode, String.Empty)
             End If
             If Not _dataView._isSelectedRows OrElse Not _dataView._remRepCurr Then
-                AddDropDownControl(generalGroup, "CurrCode", Resources.Curr, New CurrencyDataView(True, False, ""), False, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.CurrCode, String.Empty)
+                AddDropDownControl(generalGroup, "CurrCode", Core.Resources.Curr, New CurrencyDataView(True, False, ""), False, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.CurrCode, String.Empty)
             End If
             ' The dialog defaults to "1" (NCC only). The constructor default is String.Empty,
             ' which shows both column sets.
-            AddDropDownControl(generalGroup, "ReportCurrTypes", Resources.ReportCurr, _dataView._reportCurrsDataView, True, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.ReportCurrTypes, "1")
+            AddDropDownControl(generalGroup, "ReportCurrTypes", Core.Resources.ReportCurr, _dataView._reportCurrsDataView, True, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.ReportCurrTypes, "1")
             If Not _dataView._isSelectedRows Then
                 AddDropDownControl(generalGroup, "SyntAccBalanceTypes", BusinessObjects.Resources.Resources.AccTypeBalance, _dataView._syntheticAccountsBalanceTypesDataView, True, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.SyntAccBalanceTypes, "1")
 
@@ -401,11 +401,11 @@ Public Class PartnersTurnOverDataView
             AddLine(generalGroup)
             ' The dialog defaults ShowNames to True, while the constructor parameter starts as
             ' False.
-            CType(AddBooleanControl(generalGroup, "ShowNames", Resources.ShowNames, True, False), CheckEdit).IsChecked = If(useParamValues, _dataView.ShowNames, True)
-            CType(AddBooleanControl(generalGroup, "ShowNullRows", Resources.ShowZeroRows, True, False), CheckEdit).IsChecked = If(useParamValues, _dataView.ShowNullRows, False)
+            CType(AddBooleanControl(generalGroup, "ShowNames", Core.Resources.ShowNames, True, False), CheckEdit).IsChecked = If(useParamValues, _dataView.ShowNames, True)
+            CType(AddBooleanControl(generalGroup, "ShowNullRows", Core.Resources.ShowZeroRows, True, False), CheckEdit).IsChecked = If(useParamValues, _dataView.ShowNullRows, False)
 
             AddLine(generalGroup)
-            AddDropDownControl(generalGroup, "SubTotalType", Resources.ShowSubTotals, New PartnerSubTotalsTypesDataView(), False, False, True, True, -1).Code = If(useParamValues, _dataView.SubTotalType, String.Empty)
+            AddDropDownControl(generalGroup, "SubTotalType", Core.Resources.ShowSubTotals, New PartnerSubTotalsTypesDataView(), False, False, True, True, -1).Code = If(useParamValues, _dataView.SubTotalType, String.Empty)
             AddLine(generalGroup)
             Dim oldVersionItem As LayoutItemWithRequired = AddLayoutItem(generalGroup, BusinessObjects.Resources.Resources.OldVersion)
             oldVersionItem.Foreground = Brushes.Red

@@ -1003,7 +1003,7 @@ Namespace Reports
             End With
             ' This is checked before anything is written, so a mixed selection produces no file.
             If Not AllFromOneAccount Then
-                Throw New ASException(GE.Resources.SelectedRowsPayerAccSame)
+                Throw New ASException(Core.GE.Resources.SelectedRowsPayerAccSame)
             End If
             If PayOrders.Count <> 0 Then
                 InnerExportPayOrderToXML_For_TBCBank(PayOrders)

@@ -18,43 +18,43 @@ Namespace Reports
 
             With Me
                 ' The date defaults to the current working date.
-                .AddParameter("AsOfDate", Resources.DateWord, Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
+                .AddParameter("AsOfDate", Core.Resources.DateWord, Core.UI.Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
                 .AddParameter("Department", BusinessObjects.Resources.Resources.FAWhereabouts, "", "")
                 .AddParameter("EmployeeCode", BusinessObjects.Resources.Resources.FAPersonInCharge, "", "")
-                .AddParameter("MaterialGroup", Resources.Group, "", "")
+                .AddParameter("MaterialGroup", Core.Resources.Group, "", "")
                 .AddParameter("QWCode", BusinessObjects.Resources.Resources.QuickWearing, "", "")
                 ' This flag also changes the report name, the caption and which columns are
                 ' visible.
-                .AddParameter("ShowByDifferentParties", Resources.ByDiffParties, False)
+                .AddParameter("ShowByDifferentParties", Core.Resources.ByDiffParties, False)
                 .AddParameter("ShowAlsoBadRows", BusinessObjects.Resources.Resources.ShowAlsoBadRows, False)
                 ' An empty value means no subtotals.
-                .AddParameter("SubTotalType", Resources.ShowSubTotals, "")
+                .AddParameter("SubTotalType", Core.Resources.ShowSubTotals, "")
 
                 With .Columns
-                    .Add("QWCode", Resources.Code)
-                    .Add("Caption", Resources.Name)
+                    .Add("QWCode", Core.Resources.Code)
+                    .Add("Caption", Core.Resources.Name)
                     .Add("UnitBrief", BusinessObjects.Resources.Resources.QntUnit)
                     .Add("Department", BusinessObjects.Resources.Resources.FAWhereabouts)
                     .Add("EmployeeCode", BusinessObjects.Resources.Resources.PersonInChargeCode)
                     .Add("EmployeeName", BusinessObjects.Resources.Resources.PersonInChargeCaption)
                     .Add("Cost", BusinessObjects.Resources.Resources.MatRepCurrentCost).Format = DecimalExtension.GetCurrencyFormat(18, 4)
-                    With .Add("Quantity", Resources.Quantity)
+                    With .Add("Quantity", Core.Resources.Quantity)
                         .FooterSum = True
                         .Format = DecimalExtension.GetCurrencyFormat(14, 4)
                     End With
-                    .Add("CostSumma", Resources.Summa).FooterSum = True
-                    .Add("QWAccCode", Resources.Account)
-                    .Add("Group", Resources.Group)
-                    .Add("Description", Resources.Specification)
+                    .Add("CostSumma", Core.Resources.Summa).FooterSum = True
+                    .Add("QWAccCode", Core.Resources.Account)
+                    .Add("Group", Core.Resources.Group)
+                    .Add("Description", Core.Resources.Specification)
                     .Add("IncomeDate", BusinessObjects.Resources.Resources.ExploitationDateShort)
 
-                    .Add("PartyPartCode", Resources.Supplier)
-                    .Add("PartyPartCaption", Resources.Name)
+                    .Add("PartyPartCode", Core.Resources.Supplier)
+                    .Add("PartyPartCaption", Core.Resources.Name)
                     .Add("PartyCost", BusinessObjects.Resources.Resources.MTIncomeCost).Format = DecimalExtension.GetCurrencyFormat(18, 4)
-                    .Add("PartyCostVAT", BusinessObjects.Resources.Resources.MTIncomeCost & " " & Resources.CostWithoutVAT).Format = DecimalExtension.GetCurrencyFormat(18, 4)
-                    .Add("PartyVAT", Resources.OptionsVAT)
-                    .Add("DocType", Resources.DocumentType)
-                    .Add("DocNum", Resources.DocNumber)
+                    .Add("PartyCostVAT", BusinessObjects.Resources.Resources.MTIncomeCost & " " & Core.Resources.CostWithoutVAT).Format = DecimalExtension.GetCurrencyFormat(18, 4)
+                    .Add("PartyVAT", Core.Resources.OptionsVAT)
+                    .Add("DocType", Core.Resources.DocumentType)
+                    .Add("DocNum", Core.Resources.DocNumber)
                 End With
             End With
         End Sub
@@ -198,7 +198,7 @@ Namespace Reports
                     .AddStoreValuesButton(LG)
                 End If
 
-                Dim DC = .AddDateControl(LG, "AsOfDate", Resources.DateWord)
+                Dim DC = .AddDateControl(LG, "AsOfDate", Core.Resources.DateWord)
                 ' The cast to Date? gives both branches of If one type.
                 DC.EditValue = If(UseParamValues, AsOfDate, CType(Settings.HostingEnvironment.CurrentDate, Date?))
                 .AddSpecialDateButton(LG, DC)
@@ -209,7 +209,7 @@ Namespace Reports
                 .AddDropDownControl("EmployeeCode", BusinessObjects.Resources.Resources.FAPersonInCharge,
                                   New Directories.EmployeesDataView(True)).Code = If(UseParamValues, EmployeeCode, String.Empty)
 
-                .AddDropDownControl("MaterialGroup", Resources.Group, New Directories.MTGroupDataView("", True)).Code = If(UseParamValues, MaterialGroup, String.Empty)
+                .AddDropDownControl("MaterialGroup", Core.Resources.Group, New Directories.MTGroupDataView("", True)).Code = If(UseParamValues, MaterialGroup, String.Empty)
 
                 .AddDropDownControl("QWCode", BusinessObjects.Resources.Resources.QuickWearing, New Directories.MaterialsDataView(False, True, False), False, False, True, True, 12).Code = If(UseParamValues, QWCode, String.Empty)
 
@@ -217,13 +217,13 @@ Namespace Reports
 
                 ' The control key "ShowByDiffParties" differs from the parameter name; the read
                 ' after the dialog must use the same key.
-                .AddBooleanControl("ShowByDiffParties", Resources.ByDiffParties).IsChecked = If(UseParamValues, ShowByDifferentParties, False)
+                .AddBooleanControl("ShowByDiffParties", Core.Resources.ByDiffParties).IsChecked = If(UseParamValues, ShowByDifferentParties, False)
 
                 .AddBooleanControl("ShowAlsoBadRows", BusinessObjects.Resources.Resources.ShowAlsoBadRows).IsChecked = If(UseParamValues, ShowAlsoBadRows, False)
 
                 .AddLine()
 
-                .AddDropDownControl("SubTotalType", Resources.ShowSubTotals, New DirectoriesInner.MTSubTotalsTypesDataView(True)).Code = If(UseParamValues, SubTotalType, "")
+                .AddDropDownControl("SubTotalType", Core.Resources.ShowSubTotals, New DirectoriesInner.MTSubTotalsTypesDataView(True)).Code = If(UseParamValues, SubTotalType, "")
 
                 If .ShowDialog Then
                     AsOfDate = CDate(.Value("AsOfDate"))
@@ -347,7 +347,7 @@ Namespace Reports
                     ' Creating documents needs a focused row, so the menu entry is added only when
                     ' one exists.
                     If Not IsNothing(.FocusedRow) Then
-                        .AddContextFunction("ContextFunctions", "CreateDoc", Resources.CreateDoc, New ButtonClickFunction(AddressOf ShowCreateNewDocuments))
+                        .AddContextFunction("ContextFunctions", "CreateDoc", Core.Resources.CreateDoc, New ButtonClickFunction(AddressOf ShowCreateNewDocuments))
                     End If
                 End With
             End If
@@ -392,7 +392,7 @@ Namespace Reports
                     End Select
                 Next
 
-                menu.ToolTip = Resources.NewDocuments
+                menu.ToolTip = Core.Resources.NewDocuments
                 menu.PlacementTarget = Settings.HostingEnvironment.LayoutManager
                 menu.Placement = System.Windows.Controls.Primitives.PlacementMode.Center
                 menu.VerticalOffset = 0
@@ -572,9 +572,9 @@ Namespace Reports
                 If ShowByDifferentParties Then
                     ' PartySelected marks lines whose batches were given explicitly; otherwise
                     ' batches are chosen automatically.
-                    .PartyMethod = Resources.PartySelected
+                    .PartyMethod = Core.Resources.PartySelected
                 Else
-                    .PartyMethod = Resources.AutoSelection
+                    .PartyMethod = Core.Resources.AutoSelection
                 End If
 
                 .MTID = CurrentRow.QWID
@@ -601,9 +601,9 @@ Namespace Reports
                 .MTName = M.Caption
 
                 If ShowByDifferentParties Then
-                    .PartyMethod = Resources.PartySelected
+                    .PartyMethod = Core.Resources.PartySelected
                 Else
-                    .PartyMethod = Resources.AutoSelection
+                    .PartyMethod = Core.Resources.AutoSelection
                 End If
 
                 .MTID = CurrentRow.QWID

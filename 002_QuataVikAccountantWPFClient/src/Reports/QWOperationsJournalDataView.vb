@@ -23,7 +23,7 @@ Namespace Reports
             AddParameter("MaterialGroup", BusinessObjects.Resources.Resources.MaterialGroup, "")
             AddParameter("QWCode", BusinessObjects.Resources.Resources.QuickWearing, "")
             AddParameter("OperationTypes", BusinessObjects.Resources.Resources.MatRepOperationType, "")
-            AddParameter("ShowParties", Resources.ByDiffParties, False)
+            AddParameter("ShowParties", Core.Resources.ByDiffParties, False)
             AddParameter("CurrCode", Resources.Currency, "")
             AddParameter("ShowCurrencies", BusinessObjects.Resources.Resources.ShowCurrencies, False)
 
@@ -31,7 +31,7 @@ Namespace Reports
             ' the same strings.
             With Columns
                 .Add("Date", Resources.DateWord)
-                .Add("DocNum", Resources.DocNumber)
+                .Add("DocNum", Core.Resources.DocNumber)
                 .Add("OperationCaption", BusinessObjects.Resources.Resources.MatRepOperationType)
                 .Add("InputOutput", BusinessObjects.Resources.Resources.InputOutput)
                 .Add("Department", BusinessObjects.Resources.Resources.FAWhereabouts)
@@ -40,7 +40,7 @@ Namespace Reports
                 .Add("QWCode", BusinessObjects.Resources.Resources.QuickWearing)
                 .Add("Caption", Resources.Name)
                 .Add("UnitBrief", BusinessObjects.Resources.Resources.QntUnit)
-                .Add("QWAccCode", Resources.Account)
+                .Add("QWAccCode", Core.Resources.Account)
                 .Add("CorrObjectCode", BusinessObjects.Resources.Resources.MatRepCorObject)
                 .Add("CorrObjectCaption", BusinessObjects.Resources.Resources.MatRepCorObjectName)
                 .Add("Cost", BusinessObjects.Resources.Resources.MatRepCurrentCost).Format = DecimalExtension.GetCurrencyFormat(18, 4)
@@ -50,19 +50,19 @@ Namespace Reports
                     .Format = DecimalExtension.GetCurrencyFormat(14, 4)
                 End With
                 .Add("CostSumm", BusinessObjects.Resources.Resources.MatRepSum).FooterSum = True
-                .Add("CurrCode", Resources.Curr)
+                .Add("CurrCode", Core.Resources.Curr)
                 .Add("CurrCost", BusinessObjects.Resources.Resources.MatRepCurrentCurrCost).Format = DecimalExtension.GetCurrencyFormat(18, 4)
                 .Add("Comment", Resources.Comment)
                 .Add("Group", Resources.Group)
-                .Add("Description", Resources.Specification)
+                .Add("Description", Core.Resources.Specification)
                 .Add("IncomeDate", BusinessObjects.Resources.Resources.ExploitationDateShort)
-                .Add("PartyPartCode", Resources.Supplier)
+                .Add("PartyPartCode", Core.Resources.Supplier)
                 .Add("PartyPartCaption", Resources.Name)
                 .Add("DocType", Resources.DocumentType)
-                .Add("PartyDocNum", Resources.DocNumber)
+                .Add("PartyDocNum", Core.Resources.DocNumber)
                 .Add("PartyCost", BusinessObjects.Resources.Resources.MTIncomeCost).Format = DecimalExtension.GetCurrencyFormat(18, 4)
-                .Add("PartyCostVAT", BusinessObjects.Resources.Resources.MTIncomeCost & " " & Resources.CostWithoutVAT).Format = DecimalExtension.GetCurrencyFormat(18, 4)
-                .Add("PartyVAT", Resources.OptionsVAT)
+                .Add("PartyCostVAT", BusinessObjects.Resources.Resources.MTIncomeCost & " " & Core.Resources.CostWithoutVAT).Format = DecimalExtension.GetCurrencyFormat(18, 4)
+                .Add("PartyVAT", Core.Resources.OptionsVAT)
             End With
         End Sub
 
@@ -256,7 +256,7 @@ Namespace Reports
             pd.AddDropDownControl("QWCode", BusinessObjects.Resources.Resources.QuickWearing, New Directories.MaterialsDataView(False, True, False), CodeLength:=12).Code = If(UseParamValues, QWCode, String.Empty)
             pd.AddMultiSelectDropDownControl("OperationTypes", BusinessObjects.Resources.Resources.MatRepOperationType, New DirectoriesInner.QWOperationsDataView, False).SelectedString = If(UseParamValues, OperationTypes, String.Empty)
 
-            CType(pd.AddBooleanControl("ShowParties", Resources.ShowParties), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowParties, False)
+            CType(pd.AddBooleanControl("ShowParties", Core.Resources.ShowParties), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowParties, False)
             pd.AddDropDownControl("CurrCode", Resources.Currency, New Core.UI.Directories.CurrencyDataView(True, False)).Code = If(UseParamValues, CurrCode, String.Empty)
             pd.AddLine()
             CType(pd.AddBooleanControl("ShowCurrencies", BusinessObjects.Resources.Resources.ShowCurrencies), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowCurrencies, False)
@@ -434,7 +434,7 @@ Namespace Reports
             MyBase.New()
             ' The parameter must exist before DocISN is assigned, because the property reads and
             ' writes Parameters("DocISN").
-            AddParameter("DocISN", Resources.DocumentISN, Guid.Empty)
+            AddParameter("DocISN", Core.Resources.DocumentISN, Guid.Empty)
             DocISN = ISN
             If Not String.IsNullOrWhiteSpace(sCaption) Then
                 ' JournalCaption's field initializer has already run after MyBase.New, so the
@@ -495,7 +495,7 @@ Namespace Reports
             pd.AddDropDownControl("QWCode", BusinessObjects.Resources.Resources.QuickWearing, New Directories.MaterialsDataView(False, True, False), CodeLength:=12).Code = If(UseParamValues, QWCode, String.Empty)
 
             'Стороны
-            CType(pd.AddBooleanControl("ShowParties", Resources.ShowParties), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowParties, False)
+            CType(pd.AddBooleanControl("ShowParties", Core.Resources.ShowParties), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowParties, False)
             pd.AddDropDownControl("CurrCode", Resources.Currency, New Core.UI.Directories.CurrencyDataView(True, False)).Code = If(UseParamValues, CurrCode, String.Empty)
 
             'Прочие настройки

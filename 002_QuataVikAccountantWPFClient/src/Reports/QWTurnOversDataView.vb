@@ -19,27 +19,27 @@ Namespace Reports
             DataProvider = Main.BOS.Data.GetQWTurnOversDataProvider
 
             'Add Parameters
-            AddParameter("DateBegin", Resources.DatePeriodBegin, HostingEnvironment().DateBegin, "dd/MM/yy")
-            AddParameter("DateEnd", Resources.DatePeriodEnd, HostingEnvironment().DateEnd, "dd/MM/yy")
-            AddParameter("Department", Resources.Storage, "")
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, HostingEnvironment().DateBegin, "dd/MM/yy")
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, HostingEnvironment().DateEnd, "dd/MM/yy")
+            AddParameter("Department", Core.Resources.Storage, "")
             AddParameter("EmployeeCode", QuataVik.Accountant.BusinessObjects.Resources.Resources.FAPersonInCharge, "")
 
-            AddParameter("MaterialGroup", Resources.group, "")
+            AddParameter("MaterialGroup", Core.Resources.group, "")
             AddParameter("QWCode", QuataVik.Accountant.BusinessObjects.Resources.Resources.MaterialValue, "")
             ' ShowByDifferentParties switches the batch columns on in BeforeLoadData and changes
             ' Name and Caption.
-            AddParameter("ShowByDifferentParties", Resources.ByDiffParties, False)
-            AddParameter("SubTotalType", Resources.ShowSubTotals, False)
+            AddParameter("ShowByDifferentParties", Core.Resources.ByDiffParties, False)
+            AddParameter("SubTotalType", Core.Resources.ShowSubTotals, False)
 
 
             'Add Columns
             With Columns
 
-                .Add("QWCode", Resources.Code)
-                .Add("Caption", Resources.Name)
+                .Add("QWCode", Core.Resources.Code)
+                .Add("Caption", Core.Resources.Name)
                 .Add("Department", QuataVik.Accountant.BusinessObjects.Resources.Resources.Department)
-                .Add("EmployeeCode", Resources.Respons)
-                .Add("EmployeeName", Resources.Name)
+                .Add("EmployeeCode", Core.Resources.Respons)
+                .Add("EmployeeName", Core.Resources.Name)
 
                 .Add("UnitBrief", QuataVik.Accountant.BusinessObjects.Resources.Resources.QntUnit)
                 ' Unit cost is shown with up to 18 digits and 4 decimals. Quantities below use 14
@@ -74,19 +74,19 @@ Namespace Reports
                 .Add("EndRemSum", QuataVik.Accountant.BusinessObjects.Resources.Resources.MatRepEndSum).FooterSum = True
 
 
-                .Add("QWAccCode", Resources.Account)
+                .Add("QWAccCode", Core.Resources.Account)
 
-                .Add("MaterialGroup", Resources.Group)
-                .Add("Description", Resources.Specification)
+                .Add("MaterialGroup", Core.Resources.Group)
+                .Add("Description", Core.Resources.Specification)
 
                 .Add("IncomeDate", QuataVik.Accountant.BusinessObjects.Resources.Resources.ExploitationDateShort)
-                .Add("PartyPartCode", Resources.Supplier)
-                .Add("PartyPartCaption", Resources.Name)
+                .Add("PartyPartCode", Core.Resources.Supplier)
+                .Add("PartyPartCaption", Core.Resources.Name)
                 .Add("PartyCost", QuataVik.Accountant.BusinessObjects.Resources.Resources.MTIncomeCost).Format = DecimalExtension.GetCurrencyFormat(18, 4)
-                .Add("PartyCostVAT", QuataVik.Accountant.BusinessObjects.Resources.Resources.MTIncomeCost & " " & Resources.CostWithoutVAT).Format = DecimalExtension.GetCurrencyFormat(18, 4)
-                .Add("PartyVAT", Resources.OptionsVAT)
-                .Add("DocType", Resources.DocumentType)
-                .Add("DocNum", Resources.DocNumber)
+                .Add("PartyCostVAT", QuataVik.Accountant.BusinessObjects.Resources.Resources.MTIncomeCost & " " & Core.Resources.CostWithoutVAT).Format = DecimalExtension.GetCurrencyFormat(18, 4)
+                .Add("PartyVAT", Core.Resources.OptionsVAT)
+                .Add("DocType", Core.Resources.DocumentType)
+                .Add("DocNum", Core.Resources.DocNumber)
             End With
         End Sub
 
@@ -226,7 +226,7 @@ Namespace Reports
 
                 Dim layout As DevExpress.Xpf.LayoutControl.LayoutGroup
                 Dim DateBegin As DateEditControl, DateEnd As DateEditControl
-                Caption = Resources.QWRepTurnOver
+                Caption = BusinessObjects.Resources.Resources.QWRepTurnOver
                 Name = QWTurnsDataView.Name
                 HelpId = QWTurnsDataView.HelpID
                 layout = AddHorizontalLayoutGroup()
@@ -236,7 +236,7 @@ Namespace Reports
                     AddStoreValuesButton(layout)
                 End If
                 'Specify controls and their parameters
-                DateBegin = AddDateControl(layout, "DateBegin", Resources.DatePeriod)
+                DateBegin = AddDateControl(layout, "DateBegin", Core.Resources.DatePeriod)
                 ' When UseParamValues is False the dialog starts from the hosting environment
                 ' period with empty filters and no batch split, not from the last values used.
                 DateBegin.EditValue = If(UseParamValues, QWTurnsDataView.DateBegin, Settings.HostingEnvironment.DateBegin)
@@ -249,16 +249,16 @@ Namespace Reports
                 AddDropDownControl("EmployeeCode", QuataVik.Accountant.BusinessObjects.Resources.Resources.FAPersonInCharge, New EmployeesDataView).Code = If(UseParamValues, QWTurnsDataView.EmployeeCode, String.Empty)
                 AddDropDownControl("QWCode", QuataVik.Accountant.BusinessObjects.Resources.Resources.QuickWearing, New MaterialsDataView, , , , , DirectoryConst.ItemSmallCodeLength).Code = If(UseParamValues, QWTurnsDataView.QWCode, String.Empty)
 
-                AddDropDownControl("MaterialGroup", Resources.Group, New MTGroupDataView).Code = If(UseParamValues, QWTurnsDataView.MaterialGroup, String.Empty)
+                AddDropDownControl("MaterialGroup", Core.Resources.Group, New MTGroupDataView).Code = If(UseParamValues, QWTurnsDataView.MaterialGroup, String.Empty)
 
                 AddLine()
-                With AddBooleanControl("ShowByDifferentParties", Resources.ByDiffParties, True)
+                With AddBooleanControl("ShowByDifferentParties", Core.Resources.ByDiffParties, True)
                     .IsChecked = If(UseParamValues, QWTurnsDataView.ShowByDifferentParties, False)
                 End With
 
                 AddLine()
 
-                AddDropDownControl("SubTotalType", Resources.ShowSubTotals, New DirectoriesInner.MTSubTotalsTypesDataView).Code = If(UseParamValues, QWTurnsDataView.SubTotalType, String.Empty)
+                AddDropDownControl("SubTotalType", Core.Resources.ShowSubTotals, New DirectoriesInner.MTSubTotalsTypesDataView).Code = If(UseParamValues, QWTurnsDataView.SubTotalType, String.Empty)
 
                 ' On confirm the period is checked by ValidateWrongPeriod before the dialog can
                 ' close.

@@ -34,14 +34,14 @@ Namespace Reports
             mDocumentStatesTypesDataView = New DocumentStatesTypesDataView(True, True, True)
 
             'задаем параметры
-            AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-            AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
             ' The filters start empty. An empty supplier or item becomes -1 when the parameters
             ' are passed to the provider.
-            AddParameter("DocType", Resources.DocumentType, "", "", True, Nothing)
-            AddParameter("PartnerCode", Resources.Partner, "", "", True, Nothing)
-            AddParameter("ItemCode", Resources.Service, "", "", True, Nothing)
-            AddParameter("DocState", Resources.State, "", "", True, Nothing)
+            AddParameter("DocType", Core.Resources.DocumentType, "", "", True, Nothing)
+            AddParameter("PartnerCode", Core.Resources.Partner, "", "", True, Nothing)
+            AddParameter("ItemCode", Core.Resources.Service, "", "", True, Nothing)
+            AddParameter("DocState", Core.Resources.State, "", "", True, Nothing)
 
             ' The columns must be filled before Quantity and Summ can be looked up for footer
             ' totals.
@@ -64,7 +64,7 @@ Namespace Reports
             mPotentiallyColumns.AddRange(Columns.ViewList)
 
             'заполняется из кеша - поставщики
-            For Each DataCol As DataColumn In Main.BOS.Cache.Partners.GetDataViewColumns(Resources.Supplier, "", "", False, False, True, False)
+            For Each DataCol As DataColumn In Main.BOS.Cache.Partners.GetDataViewColumns(Core.Resources.Supplier, "", "", False, False, True, False)
                 mPotentiallyColumns.Add(New DataViewColumn(DataCol, True))
             Next
 
@@ -72,7 +72,7 @@ Namespace Reports
                 mPotentiallyColumns.Add(New DataViewColumn(DataCol, True))
             Next
 
-            For Each DataCol As DataColumn In Main.BOS.Cache.Services.GetDataViewColumns(Resources.Service, "", "", False, False, False)
+            For Each DataCol As DataColumn In Main.BOS.Cache.Services.GetDataViewColumns(Core.Resources.Service, "", "", False, False, False)
                 mPotentiallyColumns.Add(New DataViewColumn(DataCol, True))
             Next
 
@@ -257,7 +257,7 @@ Namespace Reports
                     AddStoreValuesButton(G1)
                 End If
 
-                Dim DateBeginDateEdit = AddDateControl(G1, "DateBegin", Resources.DatePeriod, False, True, Not UseParamValues)
+                Dim DateBeginDateEdit = AddDateControl(G1, "DateBegin", Core.Resources.DatePeriod, False, True, Not UseParamValues)
                 ' Without stored parameter values, the dates fall back to the period set in the
                 ' hosting environment.
                 DateBeginDateEdit.EditValue = If(UseParamValues, mDataView.DateBegin, Settings.HostingEnvironment.DateBegin)
@@ -268,9 +268,9 @@ Namespace Reports
                 AddSpecialDateButton(G1, DateBeginDateEdit, DateEndDateEdit)
 
                 Dim Tab As DXTabControl = AddTabControl(Nothing)
-                Dim General = AddTabedGroup(Tab, Resources.General)
+                Dim General = AddTabedGroup(Tab, Core.Resources.General)
 
-                DD_DocType = AddDropDownControl(General, "DocType", Resources.DocumentType, New PurchaseDocTypesDataView(), True, False, True, True, -1)
+                DD_DocType = AddDropDownControl(General, "DocType", Core.Resources.DocumentType, New PurchaseDocTypesDataView(), True, False, True, True, -1)
                 ' Stored type codes are left-padded to two characters, so "5" becomes "05" and
                 ' "12" stays "12". With no stored values, users with access to the materials
                 ' report start on the purchased services invoice type; other users start with no
@@ -279,7 +279,7 @@ Namespace Reports
 
                 AddHandler DD_DocType.EditValueChanged, AddressOf DD_DocType_EditValueChanged
 
-                AddDropDownControl(General, "PartnerCode", Resources.Supplier, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, False, True, True, -1).Code = If(UseParamValues, mDataView.PartnerCode, String.Empty)
+                AddDropDownControl(General, "PartnerCode", Core.Resources.Supplier, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, False, True, True, -1).Code = If(UseParamValues, mDataView.PartnerCode, String.Empty)
 
                 Dim ItemView As IDataView
                 ' Only the purchased services invoice type offers services. Every other code,
@@ -292,7 +292,7 @@ Namespace Reports
                 DD_ItemCode = AddDropDownControl(General, "ItemCode", BusinessObjects.Resources.MaterialOrService, ItemView, False, False, True, True, 6)
                 DD_ItemCode.Code = If(UseParamValues, mDataView.ItemCode, String.Empty)
 
-                AddDropDownControl(General, "DocState", Resources.DocumentState, New DocumentStatesTypesDataView(True, True, True), False, False, True, True, -1).Code = If(UseParamValues, mDataView.DocState, String.Empty)
+                AddDropDownControl(General, "DocState", Core.Resources.DocumentState, New DocumentStatesTypesDataView(True, True, True), False, False, True, True, -1).Code = If(UseParamValues, mDataView.DocState, String.Empty)
 
                 If Not IsRefreshMode Then
                     AddColumnsSelectionTab(Tab, General, Nothing)

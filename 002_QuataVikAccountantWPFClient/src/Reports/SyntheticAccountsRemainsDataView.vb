@@ -51,60 +51,60 @@ Namespace Reports
                 DataProvider = New BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider(BOS)
             End If
 
-            AddParameter("Date", Resources.DateWord, Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
-            AddParameter("AccountCode", Resources.Account, "")
-            AddParameter("CurrCode", Resources.Curr, "")
-            AddParameter("ReportCurrTypes", Resources.ReportCurr, "", "", , mReportCurrsDataView)
+            AddParameter("Date", Core.Resources.DateWord, Settings.HostingEnvironment.CurrentDate, "dd/MM/yy")
+            AddParameter("AccountCode", Core.Resources.Account, "")
+            AddParameter("CurrCode", Core.Resources.Curr, "")
+            AddParameter("ReportCurrTypes", Core.Resources.ReportCurr, "", "", , mReportCurrsDataView)
             AddParameter("SyntAccBalanceTypes", QuataVik.Accountant.BusinessObjects.Resources.Resources.AccTypeBalance, "", "", , mSyntheticAccountsBalanceTypesDataView)
 
-            AddParameter("ShowLastLevel", Resources.Resources.ShowLastLevel, False)
-            AddParameter("ShowNames", Resources.ShowNames, False)
-            AddParameter("ShowPartners", Resources.ShowPartners, False)
+            AddParameter("ShowLastLevel", BusinessObjects.Resources.Resources.ShowLastLevel, False)
+            AddParameter("ShowNames", Core.Resources.ShowNames, False)
+            AddParameter("ShowPartners", Core.Resources.ShowPartners, False)
             ' The analytic options and columns follow AnalyticsCount. A count of 0 gives none, 1
             ' gives the first level, and 2 gives both. Every later read of ShowAnalytics1/2, or of
             ' the analytic checkboxes, is guarded by the same test.
             If AnalyticsCount <> 0 Then
-                AddParameter("ShowAnalytics1", Resources.Resources.ShowAnalytics1, False)
-                If AnalyticsCount = 2 Then AddParameter("ShowAnalytics2", Resources.Resources.ShowAnalytics2, False)
+                AddParameter("ShowAnalytics1", BusinessObjects.Resources.Resources.ShowAnalytics1, False)
+                If AnalyticsCount = 2 Then AddParameter("ShowAnalytics2", BusinessObjects.Resources.Resources.ShowAnalytics2, False)
             End If
-            AddParameter("ShowNullRows", Resources.ShowZeroRows, False)
-            AddParameter("ShowAsTree", Resources.TreeView, False)
+            AddParameter("ShowNullRows", Core.Resources.ShowZeroRows, False)
+            AddParameter("ShowAsTree", Core.Resources.TreeView, False)
 
 
             With Columns
-                If _isFromDatabasesDataView Then .Add("DatabaseName", Resources.Database).isSystem = True
+                If _isFromDatabasesDataView Then .Add("DatabaseName", Core.Resources.Database).isSystem = True
 
-                .Add("AccCode", Resources.Account).isSystem = True
-                .Add("CurrCode", Resources.Curr).isSystem = True
-                .Add("Caption", Resources.Name).isSystem = True
-                .Add("PartCode", Resources.Resources.PartnerShort).isSystem = True
-                .Add("PartCaption", Resources.Name).isSystem = True
+                .Add("AccCode", Core.Resources.Account).isSystem = True
+                .Add("CurrCode", Core.Resources.Curr).isSystem = True
+                .Add("Caption", Core.Resources.Name).isSystem = True
+                .Add("PartCode", BusinessObjects.Resources.Resources.PartnerShort).isSystem = True
+                .Add("PartCaption", Core.Resources.Name).isSystem = True
                 If AnalyticsCount <> 0 Then
-                    .Add("Analytic1Code", Resources.Resources.AnalyticGroup1Short).isSystem = True
-                    .Add("Analytic1Caption", Resources.Name).isSystem = True
+                    .Add("Analytic1Code", BusinessObjects.Resources.Resources.AnalyticGroup1Short).isSystem = True
+                    .Add("Analytic1Caption", Core.Resources.Name).isSystem = True
                 End If
                 If AnalyticsCount = 2 Then
-                    .Add("Analytic2Code", Resources.Resources.AnalyticGroup2Short).isSystem = True
-                    .Add("Analytic2Caption", Resources.Name).isSystem = True
+                    .Add("Analytic2Code", BusinessObjects.Resources.Resources.AnalyticGroup2Short).isSystem = True
+                    .Add("Analytic2Caption", Core.Resources.Name).isSystem = True
                 End If
-                .Add("RemDbCurr", Resources.CurrDb).isSystem = True
-                .Add("RemCrCurr", Resources.CurrCr).isSystem = True
-                With .Add("RemDbNCC", Resources.Resources.DebitNC)
+                .Add("RemDbCurr", Core.Resources.CurrDb).isSystem = True
+                .Add("RemCrCurr", Core.Resources.CurrCr).isSystem = True
+                With .Add("RemDbNCC", BusinessObjects.Resources.Resources.DebitNC)
                     .FooterSum = True
                     .isSystem = True
                 End With
-                With .Add("RemCrNCC", Resources.Resources.CreditNC)
+                With .Add("RemCrNCC", BusinessObjects.Resources.Resources.CreditNC)
                     .FooterSum = True
                     .isSystem = True
                 End With
-                .Add("PartnerRow", Resources.Resources.PartnerShort).isSystem = True
+                .Add("PartnerRow", BusinessObjects.Resources.Resources.PartnerShort).isSystem = True
                 If AnalyticsCount <> 0 Then
-                    .Add("Analytic1Row", Resources.Resources.AnalyticGroup1).isSystem = True
+                    .Add("Analytic1Row", BusinessObjects.Resources.Resources.AnalyticGroup1).isSystem = True
                 End If
                 If AnalyticsCount = 2 Then
-                    .Add("Analytic2Row", Resources.Resources.AnalyticGroup2).isSystem = True
+                    .Add("Analytic2Row", BusinessObjects.Resources.Resources.AnalyticGroup2).isSystem = True
                 End If
-                .Add("OffBalance", Resources.Resources.AccOffBalanceShort).isSystem = True
+                .Add("OffBalance", BusinessObjects.Resources.Resources.AccOffBalanceShort).isSystem = True
 
                 ' The snapshot is taken after every report column has been added, so all of them
                 ' are choosable. Partner directory columns are appended only outside database
@@ -112,7 +112,7 @@ Namespace Reports
                 mPotentiallyColumns = New List(Of DataViewColumn)
                 mPotentiallyColumns.AddRange(.ViewList)
                 If Not _isFromDatabasesDataView Then
-                    For Each dc As Core.DataColumn In BOS.Cache.Partners.GetDataViewColumns(Resources.Partner, , , False, False, True)
+                    For Each dc As Core.DataColumn In BOS.Cache.Partners.GetDataViewColumns(Core.Resources.Partner, , , False, False, True)
                         mPotentiallyColumns.Add(New DataViewColumn(dc, True))
                     Next
                 End If
@@ -299,16 +299,16 @@ Namespace Reports
         ''' </summary>
         Public Overrides Function Caption() As String
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return Resources.Resources.Balance & " " & Resources.At & " " & [Date].FormatDDMMYY
+                Return BusinessObjects.Resources.Resources.Balance & " " & Core.Resources.At & " " & [Date].FormatDDMMYY
             Else
-                Return DataProvider.Schema.Caption & " " & Resources.At & " " & [Date].FormatDDMMYY
+                Return DataProvider.Schema.Caption & " " & Core.Resources.At & " " & [Date].FormatDDMMYY
             End If
         End Function
 
         Public Overrides Function CaptionToolTip() As String
             ' The currency code is appended only when ReportCurrTypes is "1" and a currency filter
             ' is set. For example, a CurrCode of " EUR " adds " - (EUR)".
-            Return String.Format(Resources.Resources.RemainsforDate, [Date].FormatDDMMYY) & If(Not String.IsNullOrWhiteSpace(CurrCode) AndAlso ReportCurrTypes = "1", " - (" & CurrCode.Trim & ")", "")
+            Return String.Format(BusinessObjects.Resources.Resources.RemainsforDate, [Date].FormatDDMMYY) & If(Not String.IsNullOrWhiteSpace(CurrCode) AndAlso ReportCurrTypes = "1", " - (" & CurrCode.Trim & ")", "")
         End Function
 
         ''' <summary>
@@ -413,13 +413,13 @@ Namespace Reports
             End Sub
 
             Public Overrides Sub Prepare(useParamValues As Boolean, isRefreshMode As Boolean)
-                Caption = Resources.Resources.Balance
+                Caption = BusinessObjects.Resources.Resources.Balance
                 ' The "Reval" suffix gives the revaluation variant of the dialog a name distinct
                 ' from the ordinary one.
                 Name = mDataView.Name & If(mDataView.IsShowForReval, "Reval", "")
                 HelpId = mDataView.HelpID
                 Dim mainGroup As LayoutGroup = AddHorizontalLayoutGroup(Nothing, LayoutGroupView.Group)
-                Dim dateCE As DateEditControl = AddDateControl(mainGroup, "Date", Resources.DateWord)
+                Dim dateCE As DateEditControl = AddDateControl(mainGroup, "Date", Core.Resources.DateWord)
                 ' Without stored parameter values, the date falls back to the current working
                 ' date, the account and currency lookups to empty, and both type lookups to "1".
                 dateCE.EditValue = If(useParamValues, mDataView.Date, Settings.HostingEnvironment.CurrentDate)
@@ -435,26 +435,26 @@ Namespace Reports
                 ' controls below are added with a Nothing group.
                 If Not mDataView._isFromDatabasesDataView Then
                     Tabcontrol = AddTabControl()
-                    DefineOptionsGroup = Me.AddTabedGroup(Tabcontrol, Resources.General)
+                    DefineOptionsGroup = Me.AddTabedGroup(Tabcontrol, Core.Resources.General)
                 End If
 
-                Dim accLookUp As DropDownControl = AddDropDownControl(DefineOptionsGroup, "AccountCode", Resources.Account, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All))
+                Dim accLookUp As DropDownControl = AddDropDownControl(DefineOptionsGroup, "AccountCode", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All))
                 accLookUp.Code = If(useParamValues, mDataView.AccountCode, String.Empty)
-                Dim currLookUp As DropDownControl = AddDropDownControl(DefineOptionsGroup, "CurrCode", Resources.Curr, New Core.UI.Directories.CurrencyDataView(True))
+                Dim currLookUp As DropDownControl = AddDropDownControl(DefineOptionsGroup, "CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True))
                 currLookUp.Code = If(useParamValues, mDataView.CurrCode, String.Empty)
 
-                Dim repairedReportCurrTypes As DropDownControl = AddDropDownControl(DefineOptionsGroup, "ReportCurrTypes", Resources.ReportCurr, mDataView.mReportCurrsDataView, True, False, Not mDataView.IsShowForReval)
+                Dim repairedReportCurrTypes As DropDownControl = AddDropDownControl(DefineOptionsGroup, "ReportCurrTypes", Core.Resources.ReportCurr, mDataView.mReportCurrsDataView, True, False, Not mDataView.IsShowForReval)
                 repairedReportCurrTypes.Code = If(useParamValues, mDataView.ReportCurrTypes, "1")
-                Dim repairedSyntAccBalanceTypes As DropDownControl = AddDropDownControl(DefineOptionsGroup, "SyntAccBalanceTypes", Resources.Resources.AccTypeBalance, mDataView.mSyntheticAccountsBalanceTypesDataView, True, False, Not mDataView.IsShowForReval)
+                Dim repairedSyntAccBalanceTypes As DropDownControl = AddDropDownControl(DefineOptionsGroup, "SyntAccBalanceTypes", BusinessObjects.Resources.Resources.AccTypeBalance, mDataView.mSyntheticAccountsBalanceTypesDataView, True, False, Not mDataView.IsShowForReval)
                 repairedSyntAccBalanceTypes.Code = If(useParamValues, mDataView.SyntAccBalanceTypes, "1")
                 AddLine(DefineOptionsGroup)
 
 
                 ' CE_ShowLastLevel is created in every mode because ApplyParams reads it
                 ' unconditionally.
-                CE_ShowLastLevel = AddBooleanControl(DefineOptionsGroup, "ShowLastLevel", Resources.Resources.ShowLastLevel, Not mDataView.IsShowForReval, False)
+                CE_ShowLastLevel = AddBooleanControl(DefineOptionsGroup, "ShowLastLevel", BusinessObjects.Resources.Resources.ShowLastLevel, Not mDataView.IsShowForReval, False)
 
-                Dim ShowNames As CheckEdit = AddBooleanControl(DefineOptionsGroup, "ShowNames", Resources.ShowNames)
+                Dim ShowNames As CheckEdit = AddBooleanControl(DefineOptionsGroup, "ShowNames", Core.Resources.ShowNames)
                 ShowNames.IsChecked = If(useParamValues, mDataView.ShowNames, True)
 
 
@@ -462,21 +462,21 @@ Namespace Reports
                 ' revaluation mode. ApplyParams reads them under the same condition, so the two
                 ' blocks must stay in step.
                 If Not mDataView.IsShowForReval Then
-                    CE_ShowPartners = AddBooleanControl(DefineOptionsGroup, "ShowPartners", Resources.ShowPartners)
+                    CE_ShowPartners = AddBooleanControl(DefineOptionsGroup, "ShowPartners", Core.Resources.ShowPartners)
                     If mDataView.AnalyticsCount <> 0 Then
-                        CE_ShowAnalytic1 = AddBooleanControl(DefineOptionsGroup, "ShowAnalytics1", Resources.Resources.ShowAnalytics1)
+                        CE_ShowAnalytic1 = AddBooleanControl(DefineOptionsGroup, "ShowAnalytics1", BusinessObjects.Resources.Resources.ShowAnalytics1)
                         If mDataView.AnalyticsCount = 2 Then
-                            CE_ShowAnalytic2 = AddBooleanControl(DefineOptionsGroup, "ShowAnalytics2", Resources.Resources.ShowAnalytics2)
+                            CE_ShowAnalytic2 = AddBooleanControl(DefineOptionsGroup, "ShowAnalytics2", BusinessObjects.Resources.Resources.ShowAnalytics2)
                         End If
                     End If
 
 
-                    Dim _ShowNullRows As CheckEdit = AddBooleanControl(DefineOptionsGroup, "ShowNullRows", Resources.ShowZeroRows)
+                    Dim _ShowNullRows As CheckEdit = AddBooleanControl(DefineOptionsGroup, "ShowNullRows", Core.Resources.ShowZeroRows)
                     _ShowNullRows.IsChecked = If(useParamValues, mDataView.ShowNullRows, False)
 
 
                     If Not mDataView._isFromDatabasesDataView Then
-                        CE_ShowAsTree = AddBooleanControl(DefineOptionsGroup, "ShowAsTree", Resources.TreeView)
+                        CE_ShowAsTree = AddBooleanControl(DefineOptionsGroup, "ShowAsTree", Core.Resources.TreeView)
                         ' On refresh the tree option is collapsed and not applied back, so a
                         ' refresh cannot switch between tree and flat layouts. The column
                         ' selection tab is offered only outside refresh mode.
@@ -654,49 +654,49 @@ Namespace Reports
                 If .GetSelectedCount > 1 Then
 
                     If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, True) Then
-                        .AddContextFunction("ContextFunctions", "ShowTAccount", Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
+                        .AddContextFunction("ContextFunctions", "ShowTAccount", BusinessObjects.Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
                     End If
                     ' Partner rows exist only in tree mode, so the partner T-account is opened
                     ' with showAsTree True and reads the codes in swapped form.
                     If ShowAsTree Then
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
-                            .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
+                            .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
                         End If
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
-                            .AddContextFunction("ContextFunctions", "ShowPartnerRemains", Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
+                            .AddContextFunction("ContextFunctions", "ShowPartnerRemains", BusinessObjects.Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                         End If
                         If AnalyticsCount <> 0 Then
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 404, True) Then
-                                .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
+                                .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", BusinessObjects.Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
                             End If
                             If AnalyticsCount = 2 Then
                                 If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 406, True) Then
-                                    .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
+                                    .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", BusinessObjects.Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
                                 End If
                             End If
                         End If
                     Else
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
-                            .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(False), "", "", False, True)
+                            .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(False), "", "", False, True)
                         End If
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
-                            .AddContextFunction("ContextFunctions", "ShowPartnerRemains", Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
+                            .AddContextFunction("ContextFunctions", "ShowPartnerRemains", BusinessObjects.Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                         End If
                     End If
                     ' Revaluation and closing are offered only when ReportCurrTypes is not "1".
                     If ReportCurrTypes <> "1" Then
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
-                            .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", Resources.Resources.SyntAccGroupRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
+                            .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", BusinessObjects.Resources.Resources.SyntAccGroupRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
                         End If
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 261, True) Then
-                            .AddContextFunction("ContextFunctions", "CloseSyntAccounts", Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
+                            .AddContextFunction("ContextFunctions", "CloseSyntAccounts", BusinessObjects.Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
                         End If
                         If ShowAsTree Then
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
-                                .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", Resources.Resources.PartnersGroupRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
+                                .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", BusinessObjects.Resources.Resources.PartnersGroupRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
                             End If
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 262, True) Then
-                                .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
+                                .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", BusinessObjects.Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
                             End If
                         End If
                     End If
@@ -720,16 +720,16 @@ Namespace Reports
                     If Not row.PartnerRow AndAlso Not row.Analytic1Row AndAlso Not row.Analytic2Row Then
 
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, True) Then
-                            .AddContextFunction("ContextFunctions", "ShowTAccount", Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
+                            .AddContextFunction("ContextFunctions", "ShowTAccount", BusinessObjects.Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
                         End If
                         If Not String.IsNullOrWhiteSpace(row.PartCode) Then
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
-                                .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(), "", "", False, True)
+                                .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(), "", "", False, True)
                             End If
                         End If
                         If row.Ident Then
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
-                                .AddContextFunction("ContextFunctions", "ShowPartnerRemains", Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
+                                .AddContextFunction("ContextFunctions", "ShowPartnerRemains", BusinessObjects.Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                             End If
                         End If
                         ' Analytic balances are offered for accumulating accounts, and for any
@@ -737,21 +737,21 @@ Namespace Reports
                         If (Not row.Leaf OrElse ShowAsTree) Then
                             If AnalyticsCount <> 0 Then
                                 If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 404, True) Then
-                                    .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
+                                    .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", BusinessObjects.Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
                                 End If
                                 If AnalyticsCount = 2 Then
                                     If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 406, True) Then
-                                        .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
+                                        .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", BusinessObjects.Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
                                     End If
                                 End If
                             End If
                         End If
                         If ReportCurrTypes <> "1" AndAlso BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 106, False) Then
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 102, True) Then
-                                .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", Resources.Resources.AccRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
+                                .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", BusinessObjects.Resources.Resources.AccRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
                             End If
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 261, True) Then
-                                .AddContextFunction("ContextFunctions", "CloseSyntAccounts", Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
+                                .AddContextFunction("ContextFunctions", "CloseSyntAccounts", BusinessObjects.Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
                             End If
 
                         End If
@@ -759,29 +759,29 @@ Namespace Reports
                         ' False.
                         If row.Leaf AndAlso row.Ident = False Then
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 131, True) Then
-                                .AddContextFunction("ContextFunctions", "ShowMTTAvailability", Resources.Resources.MatRepAvail, AddressOf ShowMTAvailibility, "", "", False, True)
+                                .AddContextFunction("ContextFunctions", "ShowMTTAvailability", BusinessObjects.Resources.Resources.MatRepAvail, AddressOf ShowMTAvailibility, "", "", False, True)
                             End If
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 129, True) Then
-                                .AddContextFunction("ContextFunctions", "ShowMTTAccount", Resources.Resources.MaterialTAccount, AddressOf ShowMTTAccount, "", "", False, True)
+                                .AddContextFunction("ContextFunctions", "ShowMTTAccount", BusinessObjects.Resources.Resources.MaterialTAccount, AddressOf ShowMTTAccount, "", "", False, True)
                             End If
                         End If
                     ElseIf row.PartnerRow Then
                         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
-                            .AddContextFunction("ContextFunctions", "ShowPartTAccount", Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
+                            .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
                         End If
                         If ReportCurrTypes <> "1" Then
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
-                                .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", Resources.Resources.PartnerRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
+                                .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", BusinessObjects.Resources.Resources.PartnerRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
                             End If
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 262, True) Then
-                                .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
+                                .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", BusinessObjects.Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
                             End If
                         End If
                     End If
                     ' The journal is offered for every single row, analytic sub-rows included. The
                     ' lambda captures the row chosen above.
                     If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 108, False) Then
-                        .AddContextFunction("ContextFunctions", "ShowTransactionsJournal", Resources.Resources.TransactionsJournal, Sub() ShowTransactionsJournal(row), "", "", False, True)
+                        .AddContextFunction("ContextFunctions", "ShowTransactionsJournal", BusinessObjects.Resources.Resources.TransactionsJournal, Sub() ShowTransactionsJournal(row), "", "", False, True)
                     End If
                 End If
             End With
@@ -971,10 +971,10 @@ Namespace Reports
                 ' False, is rejected with a message.
                 Dim acc = BOS.Cache.Accounts.GetAccountByCode(row.AccCode.Trim)
                 If acc Is Nothing Then
-                    Throw New ASException(String.Format(Resources.Resources.AccNotExist, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, row.AccCode.Trim))
                 End If
                 If Not acc.Ident AndAlso acc.Leaf Then
-                    Throw New ASException(Resources.Resources.NotByPartAcc)
+                    Throw New ASException(BusinessObjects.Resources.Resources.NotByPartAcc)
                 End If
 
                 Dim v = New PartnersRemainsDataView()
@@ -1012,7 +1012,7 @@ Namespace Reports
                     selectedAccAndAnalyticsAndCurrCodeList.Add(selectedAccAndAnalyticAndCurrCode)
                 Next
                 If selectedAccAndAnalyticsAndCurrCodeList.Count = 0 Then
-                    Throw New ASException(Resources.Resources.NotValidSelection)
+                    Throw New ASException(BusinessObjects.Resources.Resources.NotValidSelection)
                 End If
 
                 Dim v = New PartnersRemainsDataView(ReportCurrTypes <> "1", selectedAccAndAnalyticsAndCurrCodeList)
@@ -1099,7 +1099,7 @@ Namespace Reports
 
                 Dim acc = BOS.Cache.Accounts.GetAccountByCode(row.AccCode.Trim)
                 If acc Is Nothing Then
-                    Throw New ASException(String.Format(Resources.Resources.AccNotExist, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, row.AccCode.Trim))
                 End If
                 ' A single row is accepted for any accumulating account, or for a leaf account
                 ' that carries the requested analytic.
@@ -1118,7 +1118,7 @@ Namespace Reports
                         .Show(True, True)
                     End With
                 Else
-                    Throw New ASException(If(analyticNumber = 1, Resources.Resources.NotByAnalytic1Acc, Resources.Resources.NotByAnalytic2Acc))
+                    Throw New ASException(If(analyticNumber = 1, BusinessObjects.Resources.Resources.NotByAnalytic1Acc, BusinessObjects.Resources.Resources.NotByAnalytic2Acc))
                 End If
             Else
                 Dim selectedAccAndAnalyticsAndCurrCodeList = New List(Of ListOfSelectedSyntheticAccAndAnalyticAndCurrCode)
@@ -1149,7 +1149,7 @@ Namespace Reports
                     selectedAccAndAnalyticsAndCurrCodeList.Add(selectedAccAndAnalyticAndCurrCode)
                 Next
                 If selectedAccAndAnalyticsAndCurrCodeList.Count = 0 Then
-                    Throw New ASException(Resources.Resources.NotValidSelection)
+                    Throw New ASException(BusinessObjects.Resources.Resources.NotValidSelection)
                 End If
 
                 Dim v = New AnalyticsRemainesDataView(analyticNumber, ReportCurrTypes <> "1", selectedAccAndAnalyticsAndCurrCodeList)
@@ -1188,20 +1188,20 @@ Namespace Reports
                 ' accumulating account, kept by partner, by analytic 1, by analytic 2, then a
                 ' blank or NCC currency.
                 If Not row.Leaf Then
-                    Throw New ASException(String.Format(Resources.Resources.ErrEntEnAccIsAccumulate, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrEntEnAccIsAccumulate, row.AccCode.Trim))
                 End If
 
                 If row.Ident Then
-                    Throw New ASException(String.Format(Resources.Resources.RemsexistWithPart, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.RemsexistWithPart, row.AccCode.Trim))
                 End If
                 If row.Analytic1 Then
-                    Throw New ASException(String.Format(Resources.Resources.RemsexistWithAnalytic1, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.RemsexistWithAnalytic1, row.AccCode.Trim))
                 End If
                 If row.Analytic2 Then
-                    Throw New ASException(String.Format(Resources.Resources.RemsexistWithAnalytic2, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.RemsexistWithAnalytic2, row.AccCode.Trim))
                 End If
                 If String.IsNullOrWhiteSpace(row.CurrCode.Trim) OrElse row.CurrCode = BOS.NCC Then
-                    Throw New ASException(String.Format(Resources.RvlAMDisntCurrency, BOS.NCC))
+                    Throw New ASException(String.Format(Core.Resources.RvlAMDisntCurrency, BOS.NCC))
                 End If
 
 
@@ -1235,9 +1235,9 @@ Namespace Reports
                 Next
                 If selectedRows.Count = 0 Then
                     If deniedCount > 0 Then
-                        Throw New ASException(Resources.Resources.ValidPartOrAnalyticsAccRevaluation)
+                        Throw New ASException(BusinessObjects.Resources.Resources.ValidPartOrAnalyticsAccRevaluation)
                     Else
-                        Throw New ASException(Resources.Resources.NotExistRev)
+                        Throw New ASException(BusinessObjects.Resources.Resources.NotExistRev)
                     End If
                 End If
 
@@ -1286,7 +1286,7 @@ Namespace Reports
                 ' This is called for a partner row, whose codes are swapped: PartCode is the
                 ' account and AccCode is the partner.
                 If String.IsNullOrWhiteSpace(row.CurrCode.Trim) OrElse row.CurrCode = BOS.NCC Then
-                    Throw New ASException(String.Format(Resources.RvlAMDisntCurrency, BOS.NCC))
+                    Throw New ASException(String.Format(Core.Resources.RvlAMDisntCurrency, BOS.NCC))
                 End If
 
                 Dim currentPartnerRevaluation As New BusinessObjects.PartnerRevaluation(BOS)
@@ -1309,7 +1309,7 @@ Namespace Reports
                     End If
                 Next
                 If selectedRows.Count = 0 Then
-                    Throw New ASException(Resources.Resources.NotExistRev)
+                    Throw New ASException(BusinessObjects.Resources.Resources.NotExistRev)
                 End If
 
                 If selectedRows.Count = 1 Then
@@ -1362,17 +1362,17 @@ Namespace Reports
                 End If
 
                 If Not row.Leaf Then
-                    Throw New ASException(String.Format(Resources.Resources.ErrEntEnAccIsAccumulate, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrEntEnAccIsAccumulate, row.AccCode.Trim))
                 End If
 
                 ' An account kept by partner alone gets its own message. Any analytic breakdown
                 ' gets the analytic message.
                 If row.Ident AndAlso Not row.Analytic1 AndAlso Not row.Analytic2 Then
-                    Throw New ASException(String.Format(Resources.Resources.ValidIdentAccRemClosing, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidIdentAccRemClosing, row.AccCode.Trim))
                 End If
 
                 If row.Analytic1 OrElse row.Analytic2 Then
-                    Throw New ASException(String.Format(Resources.Resources.ValidAnalyticAccRemClosing, row.AccCode.Trim))
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidAnalyticAccRemClosing, row.AccCode.Trim))
                 End If
 
                 ' Account-level rows carry PartID -1. Partner closing below passes the real
@@ -1391,7 +1391,7 @@ Namespace Reports
                 Next
                 ' If nothing qualifies and nothing was denied, the empty list is still passed on.
                 If deniedCount > 0 AndAlso AccountsForClosing.Count = 0 Then
-                    Throw New ASException(Resources.Resources.ValidPartOrAnalyticsAccRemClosing)
+                    Throw New ASException(BusinessObjects.Resources.Resources.ValidPartOrAnalyticsAccRemClosing)
                 End If
             End If
             ' Closing uses the report date, whereas revaluations use the current working date. The

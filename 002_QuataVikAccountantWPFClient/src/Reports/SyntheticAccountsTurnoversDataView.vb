@@ -58,15 +58,15 @@ Namespace Reports
                 DataProvider = New BusinessObjects.Reports.SyntheticAccountsTurnoversDataProvider(BOS)
             End If
 
-            AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-            AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
-            AddParameter("AccountCode", Resources.Account, "", "", True, Nothing)
-            AddParameter("CurrCode", Resources.Curr, "", "", True, Nothing)
-            AddParameter("ReportCurrTypes", Resources.ReportCurr, "", "", True, mReportCurrsDataView)
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+            AddParameter("AccountCode", Core.Resources.Account, "", "", True, Nothing)
+            AddParameter("CurrCode", Core.Resources.Curr, "", "", True, Nothing)
+            AddParameter("ReportCurrTypes", Core.Resources.ReportCurr, "", "", True, mReportCurrsDataView)
             AddParameter("SyntAccBalanceTypes", BusinessObjects.Resources.AccTypeBalance, "", "", True, mSyntheticAccountsBalanceTypesDataView)
             AddParameter("ShowLastLevel", BusinessObjects.Resources.ShowLastLevel, False, "", True, Nothing)
-            AddParameter("ShowNames", Resources.ShowNames, False, "", True, Nothing)
-            AddParameter("ShowPartners", Resources.ShowPartners, False, "", True, Nothing)
+            AddParameter("ShowNames", Core.Resources.ShowNames, False, "", True, Nothing)
+            AddParameter("ShowPartners", Core.Resources.ShowPartners, False, "", True, Nothing)
             ' The analytic parameters exist only when enabled, so ShowAnalytic1 and ShowAnalytic2
             ' may only be read behind an IsAnalytic check.
             If IsAnalytic1Enabled Then
@@ -75,26 +75,26 @@ Namespace Reports
             If IsAnalytic2Enabled Then
                 AddParameter("ShowAnalytic2", BusinessObjects.Resources.ShowAnalytics2, False, "", True, Nothing)
             End If
-            AddParameter("ShowNullRows", Resources.ShowZeroRows, False, "", True, Nothing)
+            AddParameter("ShowNullRows", Core.Resources.ShowZeroRows, False, "", True, Nothing)
 
-            AddParameter("ShowAsTree", Resources.TreeView, False, "", True, Nothing)
+            AddParameter("ShowAsTree", Core.Resources.TreeView, False, "", True, Nothing)
 
             With Columns
                 If _isFromDatabasesDataView Then
-                    .Add("DatabaseName", Resources.Database).isSystem = True
+                    .Add("DatabaseName", Core.Resources.Database).isSystem = True
                 End If
-                .Add("AccCode", Resources.Account).isSystem = True
-                .Add("CurrCode", Resources.Curr).isSystem = True
-                .Add("Caption", Resources.Name).isSystem = True
+                .Add("AccCode", Core.Resources.Account).isSystem = True
+                .Add("CurrCode", Core.Resources.Curr).isSystem = True
+                .Add("Caption", Core.Resources.Name).isSystem = True
                 .Add("PartCode", BusinessObjects.Resources.PartnerShort).isSystem = True
-                .Add("PartCaption", Resources.Name).isSystem = True
+                .Add("PartCaption", Core.Resources.Name).isSystem = True
                 If IsAnalytic1Enabled Then
                     .Add("Analytic1Code", BusinessObjects.Resources.AnalyticGroup1Short).isSystem = True
-                    .Add("Analytic1Caption", Resources.Name).isSystem = True
+                    .Add("Analytic1Caption", Core.Resources.Name).isSystem = True
                 End If
                 If IsAnalytic2Enabled Then
                     .Add("Analytic2Code", BusinessObjects.Resources.AnalyticGroup2Short).isSystem = True
-                    .Add("Analytic2Caption", Resources.Name).isSystem = True
+                    .Add("Analytic2Caption", Core.Resources.Name).isSystem = True
                 End If
                 .Add("StartRemDbCurr", BusinessObjects.Resources.TurnStartRemDBCur).isSystem = True
                 .Add("StartRemCrCurr", BusinessObjects.Resources.TurnStartRemCRCur).isSystem = True
@@ -320,7 +320,7 @@ Namespace Reports
             ' With a data-view extension, the schema caption replaces the standard turnover title;
             ' the period is appended either way.
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return Resources.TurnOver & " " & DateBegin.FormatDDMMYY() & " - " & DateEnd.FormatDDMMYY()
+                Return Core.Resources.TurnOver & " " & DateBegin.FormatDDMMYY() & " - " & DateEnd.FormatDDMMYY()
             Else
                 Return DataProvider.Schema.Caption & " " & DateBegin.FormatDDMMYY() & " - " & DateEnd.FormatDDMMYY()
             End If

@@ -45,12 +45,12 @@ Public Class TAccountReportViewer : Inherits AsReport
 
         DialogSupported = True
 
-        AddParameter("DateBegin", Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True)
-        AddParameter("DateEnd", Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True)
-        AddParameter("AccountCode", Resources.Account, "", , True)
-        AddParameter("PartnerCode", Resources.Partner, "", , bByPartner)
-        AddParameter("CurrCode", Resources.Curr, "", , True)
-        AddParameter("ReportCurrTypes", Resources.Curr, "3", , False)
+        AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True)
+        AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True)
+        AddParameter("AccountCode", Core.Resources.Account, "", , True)
+        AddParameter("PartnerCode", Core.Resources.Partner, "", , bByPartner)
+        AddParameter("CurrCode", Core.Resources.Curr, "", , True)
+        AddParameter("ReportCurrTypes", Core.Resources.Curr, "3", , False)
         AddParameter("GroupByCorrObject", BusinessObjects.Resources.Resources.MTTAccDlgGroupByCorObj, False, , True)
         HelpId = If(bByPartner, "Accounting_Reports_PartnerTAccount", "Accounting_Reports_TAccount")
     End Sub
@@ -153,17 +153,17 @@ Public Class TAccountReportViewer : Inherits AsReport
             .Name = Name
             .HelpId = HelpId
             Dim group As DevExpress.Xpf.LayoutControl.LayoutGroup = .AddHorizontalLayoutGroup()
-            Dim dateControlBegin = .AddDateControl(group, "DateBegin", Resources.DatePeriod, False, True, True)
+            Dim dateControlBegin = .AddDateControl(group, "DateBegin", Core.Resources.DatePeriod, False, True, True)
             Dim dateControlEnd = .AddDateControl(group, "DateEnd", "", False, True, True)
             .AddSpecialDateButton(group, dateControlBegin, dateControlEnd)
             dateControlBegin.EditValue = DateBegin
             dateControlEnd.EditValue = DateEnd
             .AddLine()
-            .AddDropDownControl("AccountCode", Resources.Account, New Directories.ChartOfAccountsDataView(True), True, False, True, True, -1).Code = AccountCode
+            .AddDropDownControl("AccountCode", Core.Resources.Account, New Directories.ChartOfAccountsDataView(True), True, False, True, True, -1).Code = AccountCode
             If bByPartner Then
-                .AddDropDownControl("PartnerCode", Resources.Partner, New Directories.PartnersDataView(), False, False, True, True, -1).Code = PartnerCode
+                .AddDropDownControl("PartnerCode", Core.Resources.Partner, New Directories.PartnersDataView(), False, False, True, True, -1).Code = PartnerCode
             End If
-            .AddDropDownControl("CurrCode", Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), False, False, True, True, -1).Code = CurrCode
+            .AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), False, False, True, True, -1).Code = CurrCode
             .AddBooleanControl("GroupByCorrObject", BusinessObjects.Resources.Resources.MTTAccDlgGroupByCorObj, True).IsChecked = GroupByCorrObject
             If Not .ShowDialog() Then Return False
             Settings.ValidateWrongPeriod(.Value("DateBegin"), .Value("DateEnd"), True)
@@ -223,7 +223,7 @@ Public Class TAccountReportViewer : Inherits AsReport
             .AddString(String.Format("{0} - {1}", DateBegin.ToShortDateString, DateEnd.ToShortDateString), AsRepRowStyle.SubCaptionRow)
             .AddTableColumnsHeader(TableName)
 
-            .AddTableRow(TableName, TotalRow(Resources.DatePeriodBegin, data.StartRemDbCurr, data.StartRemCrCurr, data.StartRemDbNCC, data.StartRemCrNCC))
+            .AddTableRow(TableName, TotalRow(Core.Resources.DatePeriodBegin, data.StartRemDbCurr, data.StartRemCrCurr, data.StartRemDbNCC, data.StartRemCrNCC))
             For Each row As TAccountRow In data.TAccountRows
                 Dim values As New List(Of Object)
                 If Not GroupByCorrObject Then
@@ -243,8 +243,8 @@ Public Class TAccountReportViewer : Inherits AsReport
                 .AddTableRow(TableName, values, If(GroupByCorrObject, Nothing, row))
                 If IsCanceled Then Exit Sub
             Next
-            .AddTableRow(TableName, TotalRow(Resources.TurnOver, data.TurnOverDbCurr, data.TurnOverCrCurr, data.TurnOverDbNCC, data.TurnOverCrNCC))
-            .AddTableRow(TableName, TotalRow(Resources.DatePeriodEnd, data.EndRemDbCurr, data.EndRemCrCurr, data.EndRemDbNCC, data.EndRemCrNCC))
+            .AddTableRow(TableName, TotalRow(Core.Resources.TurnOver, data.TurnOverDbCurr, data.TurnOverCrCurr, data.TurnOverDbNCC, data.TurnOverCrNCC))
+            .AddTableRow(TableName, TotalRow(Core.Resources.DatePeriodEnd, data.EndRemDbCurr, data.EndRemCrCurr, data.EndRemDbNCC, data.EndRemCrNCC))
         End With
     End Sub
 
@@ -270,19 +270,19 @@ Public Class TAccountReportViewer : Inherits AsReport
     Private Function GetListOfRepColumns() As List(Of AsRepColumn)
         Dim columns As New List(Of AsRepColumn)
         If Not GroupByCorrObject Then
-            columns.Add(New AsRepColumn(Resources.DateWord, 90) With {.ValuesStyle = AsRepColStyle.DateStyle})
-            columns.Add(New AsRepColumn(Resources.DocNumber, 100))
+            columns.Add(New AsRepColumn(Core.Resources.DateWord, 90) With {.ValuesStyle = AsRepColStyle.DateStyle})
+            columns.Add(New AsRepColumn(Core.Resources.DocNumber, 100))
         End If
-        columns.Add(New AsRepColumn(Resources.Account, 90))
+        columns.Add(New AsRepColumn(Core.Resources.Account, 90))
         columns.Add(New AsRepColumn(BusinessObjects.Resources.Resources.MTTAccCorObject, 100))
         columns.Add(New AsRepColumn(BusinessObjects.Resources.Resources.MTTAccCorObjectName, 180))
         If ShowCurrAmounts Then
-            columns.Add(New AsRepColumn(Resources.Debit & " " & Resources.Curr, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
-            columns.Add(New AsRepColumn(Resources.Credit & " " & Resources.Curr, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
+            columns.Add(New AsRepColumn(Core.Resources.Debit & " " & Core.Resources.Curr, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
+            columns.Add(New AsRepColumn(Core.Resources.Credit & " " & Core.Resources.Curr, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
         End If
-        columns.Add(New AsRepColumn(Resources.Debit, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
-        columns.Add(New AsRepColumn(Resources.Credit, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
-        If Not GroupByCorrObject Then columns.Add(New AsRepColumn(Resources.Comment, 250))
+        columns.Add(New AsRepColumn(Core.Resources.Debit, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
+        columns.Add(New AsRepColumn(Core.Resources.Credit, 120) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .DataAlignment = TextAlignment.Right})
+        If Not GroupByCorrObject Then columns.Add(New AsRepColumn(Core.Resources.Comment, 250))
         Return columns
     End Function
 

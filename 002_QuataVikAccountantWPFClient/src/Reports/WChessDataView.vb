@@ -32,7 +32,7 @@ Namespace Reports
 
             ' The department and employee parameters are only active when no preselected list was
             ' given.
-            AddParameter("Department", Resources.Resources.Department, "", "", Not IsForSelectedEmployees)
+            AddParameter("Department", BusinessObjects.Resources.Resources.Department, "", "", Not IsForSelectedEmployees)
             AddParameter("EmployeeCode", QuataVik.Core.Resources.Employee, "", "", Not IsForSelectedEmployees)
 
             ' Each key is a code that becomes an OP column name, and each value is that column's
@@ -41,14 +41,14 @@ Namespace Reports
             Dim DicHolds As Dictionary(Of String, String) = BOS.CS.GetFeesHoldsForWChess("2")
 
             With Columns
-                .Add("Department", Resources.Resources.Department)
-                .Add("EmplTabCode", Resources.Resources.TabelNum)
+                .Add("Department", BusinessObjects.Resources.Resources.Department)
+                .Add("EmplTabCode", BusinessObjects.Resources.Resources.TabelNum)
                 .Add("EmployeeName", QuataVik.Core.Resources.Name)
                 .Add("Position", QuataVik.Core.Resources.Position)
-                .Add("SocCardNum", Resources.Resources.IDNumber)
+                .Add("SocCardNum", BusinessObjects.Resources.Resources.IDNumber)
                 ' The net-pay column OP951 is added before the accruals, so it comes right after
                 ' the identity columns.
-                .AddDynamic("OP" + "951".Trim(), Resources.Resources.WgInHand, "OP" + "951".Trim(), DataColumnType.Number).FooterSum = True
+                .AddDynamic("OP" + "951".Trim(), BusinessObjects.Resources.Resources.WgInHand, "OP" + "951".Trim(), DataColumnType.Number).FooterSum = True
 
                 ' Keys are trimmed so that the name matches the one AfterLoadData looks up. For
                 ' example, key "105 " gives "OP105".
@@ -56,19 +56,19 @@ Namespace Reports
                     .AddDynamic("OP" + KVP.Key.Trim(), KVP.Value, "OP" + KVP.Key.Trim(), DataColumnType.Number).FooterSum = True
                 Next
 
-                .Add("TotalFees", Resources.Resources.WgTotalFees).FooterSum = True
+                .Add("TotalFees", BusinessObjects.Resources.Resources.WgTotalFees).FooterSum = True
 
                 For Each KVP As KeyValuePair(Of String, String) In DicHolds
                     ' Code 971 uses the PayedSalary caption instead of the one from the
                     ' dictionary.
                     If KVP.Key = "971" Then
-                        .AddDynamic("OP" + KVP.Key.Trim(), Resources.Resources.PayedSalary, "OP" + KVP.Key.Trim(), DataColumnType.Number).FooterSum = True
+                        .AddDynamic("OP" + KVP.Key.Trim(), BusinessObjects.Resources.Resources.PayedSalary, "OP" + KVP.Key.Trim(), DataColumnType.Number).FooterSum = True
                     Else
                         .AddDynamic("OP" + KVP.Key.Trim(), KVP.Value, "OP" + KVP.Key.Trim(), DataColumnType.Number).FooterSum = True
                     End If
                 Next
 
-                .Add("TotalHolds", Resources.Resources.WgTotalHolds).FooterSum = True
+                .Add("TotalHolds", BusinessObjects.Resources.Resources.WgTotalHolds).FooterSum = True
 
             End With
         End Sub
@@ -77,13 +77,13 @@ Namespace Reports
 
             ' The period runs to the last day of EndDate's month. For example, an end month of
             ' February in a leap year ends on day 29.
-            Caption = Resources.Resources.WgRepChess + " " + StartDate.FormatDDMMYY + " - " + DateSerial(Year(EndDate), Month(EndDate), DateTime.DaysInMonth(Year(EndDate), Month(EndDate))).FormatDDMMYY
+            Caption = BusinessObjects.Resources.Resources.WgRepChess + " " + StartDate.FormatDDMMYY + " - " + DateSerial(Year(EndDate), Month(EndDate), DateTime.DaysInMonth(Year(EndDate), Month(EndDate))).FormatDDMMYY
 
         End Function
 
         Public Overrides Function CaptionToolTip() As String
 
-            Return String.Format(Resources.Resources.WgRepChessItogiInPeriod, StartDate.FormatDDMMYY,
+            Return String.Format(BusinessObjects.Resources.Resources.WgRepChessItogiInPeriod, StartDate.FormatDDMMYY,
                 DateSerial(Year(EndDate), Month(EndDate), DateTime.DaysInMonth(Year(EndDate), Month(EndDate))).FormatDDMMYY)
 
         End Function
@@ -174,7 +174,7 @@ Namespace Reports
             Dim empDataView As New EmployeesDataView(True, "", True)
 
             Dim dlg As New DialogWindow
-            dlg.Caption = Resources.Resources.WgRepChess
+            dlg.Caption = BusinessObjects.Resources.Resources.WgRepChess
             dlg.Name = Name
             dlg.HelpId = HelpID
 

@@ -190,9 +190,9 @@ Public Class WEditEntriesDataView
             If CurrentRow Is Nothing Then Exit Sub
             BOS.CS.CheckEntriesSingle(CurrentRow.EmplID, False, Nothing)
             If BOS.CS.ExistsWEntriesRows(CurrentRow.EmplID, WEditEntriesDataView.CalcDate, WEditEntriesDataView.CalcDate, CreateListCondition("971", "fFEEHOLD", " ", True)) Then
-                Throw New ASException(String.Format(Resources.WgExistPaymsCantEdit, CurrentRow.EmployeeCode))
+                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.WgExistPaymsCantEdit, CurrentRow.EmployeeCode))
             End If
-            Caption = Resources.FeeHoldEdit
+            Caption = BusinessObjects.Resources.Resources.FeeHoldEdit
             ' A non-blank TabCode marks a timesheet-based entry, which gets day, hour and
             ' read-only initial-sum fields.
             If Not String.IsNullOrWhiteSpace(CurrentRow.TabCode) Then
@@ -205,15 +205,15 @@ Public Class WEditEntriesDataView
                     TabelHours = CurrentRow.GenHours
                 End If
                 CE_Day = AddNumericControl("Days", QuataVik.Core.Resources.Days, 3, 0, False, False, True, False)
-                CE_Hours = AddNumericControl("Hours", Resources.HourCount, 6, 2, False, False, True, False)
-                CE_Summ = AddNumericControl("Summ", Resources.WgListEntryInitSumm, 16, 2, False, False, True, False)
+                CE_Hours = AddNumericControl("Hours", BusinessObjects.Resources.Resources.HourCount, 6, 2, False, False, True, False)
+                CE_Summ = AddNumericControl("Summ", BusinessObjects.Resources.Resources.WgListEntryInitSumm, 16, 2, False, False, True, False)
                 CE_Summ.Value = CurrentRow.Summ
                 CE_Summ.IsReadOnly = True
             End If
             ' Entries whose type is not "9" always get an editable calculated sum, starting at
             ' zero until it is set below.
             If CurrentRow.FHType <> "9" Then
-                CE_SummR = AddNumericControl("SummR", Resources.WgListEntryCalcSumm, 16, 2, False, False, True, False)
+                CE_SummR = AddNumericControl("SummR", BusinessObjects.Resources.Resources.WgListEntryCalcSumm, 16, 2, False, False, True, False)
                 CE_SummR.Value = 0
             Else
                 ' Codes 990 and 991 edit only the day count.
@@ -221,7 +221,7 @@ Public Class WEditEntriesDataView
                     CE_Day = AddNumericControl("Days", QuataVik.Core.Resources.Days, 3, 0, False, False, True, False)
                     CE_Day.Value = CurrentRow.Days
                 Else
-                    CE_Summ = AddNumericControl("Summ", Resources.WgAverageByDay, 16, 2, False, False, True, False)
+                    CE_Summ = AddNumericControl("Summ", BusinessObjects.Resources.Resources.WgAverageByDay, 16, 2, False, False, True, False)
                     CE_Summ.Value = CurrentRow.Summ
                     CE_Summ.IsReadOnly = True
                     CE_Day = AddNumericControl("Days", QuataVik.Core.Resources.Days, 3, 0, False, False, True, False)
@@ -276,7 +276,7 @@ Public Class WEditEntriesDataView
                 Dim MonthDifference As Integer
                 Dim EntryKey As WEditEntriesRowKey
                 Dim Doc As Document
-                User = String.Format(Resources.EmployeeEditOneRecord, CurrentRow.EmployeeCode)
+                User = String.Format(BusinessObjects.Resources.Resources.EmployeeEditOneRecord, CurrentRow.EmployeeCode)
                 SummaR = Properties("SummaR")
                 Days = Properties("Days")
                 Hours = Properties("Hours")
@@ -290,7 +290,7 @@ Public Class WEditEntriesDataView
                         ' are taken after BeginTrans and held until CommitTrans.
                         BOS.BeginTrans()
                         BOS.AppLock("Document", Doc.ISN.ToString, DocChanged, "Exclusive", "Transaction", 0, "public")
-                        BOS.AppLock("Employee", CurrentRow.EmplID.ToString, String.Format(Resources.EmployeeResourceLocked, CurrentRow.EmployeeCode), "Exclusive", "Transaction", 0, "public")
+                        BOS.AppLock("Employee", CurrentRow.EmplID.ToString, String.Format(BusinessObjects.Resources.Resources.EmployeeResourceLocked, CurrentRow.EmployeeCode), "Exclusive", "Transaction", 0, "public")
                         EntryKey = .Properties("EntryKey")
                         If EntryKey.FeeHoldCode = "942" Then EntryKey.Clone.FeeHoldCode = "943"
                         If BOS.CS.SysFeeIsBenefit(EntryKey.FeeHoldCode) Then
@@ -352,7 +352,7 @@ Public Class WEditEntriesDataView
                                 If Not (Row Is Nothing) Then Row.Days = CInt(dialog.Value("Days"))
                                 .Store(New StoreRequest With {.MakeDraft = False, .DocLogComment = User, .IsDataChanged = False})
                             End With
-                        ElseIf Doc.DocType = DocumentType.wgConstantFH Then
+                        ElseIf Doc.DocType = BusinessObjects.DocumentType.wgConstantFH Then
                             With DirectCast(Doc, WG_ConstFeeHold)
                                 mEmplID = CurrentRow.EmplID
                                 Dim Row As WG_ConstFeeHold.WGConstFeeHoldSpecificationRow = .EmplList.Find(AddressOf FindEmplInList)

@@ -15,7 +15,7 @@ Namespace Reports
         Public Sub New()
             DataProvider = New WEmplListOperDataProvider(Main.BOS)
             ' "2" is the list of employees not dismissed, as of the wage calculation date.
-            With AddParameter("EmplListType", Resources.WgEmplListType, "2")
+            With AddParameter("EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, "2")
             End With
             With AddParameter("EmplListDate", Core.Resources.DateWord, Main.BOS.Params.WgCalcDate, "dd/MM/yyyy")
             End With
@@ -23,28 +23,28 @@ Namespace Reports
             End With
 
             With Columns
-                .Add("EmplTabCode", Resources.TabelNum)
+                .Add("EmplTabCode", BusinessObjects.Resources.Resources.TabelNum)
                 .Add("EmployeeName", Core.Resources.Name)
-                .Add("DepartmentCode", Resources.Department)
+                .Add("DepartmentCode", BusinessObjects.Resources.Resources.Department)
                 .Add("Department", Core.Resources.Name)
                 .Add("Position", Core.Resources.Position)
-                .Add("Profession", Resources.Profession)
+                .Add("Profession", BusinessObjects.Resources.Resources.Profession)
                 .Add("ContractTypeCaption", Resources.WagesContractType)
-                With .Add("DateOn", Resources.EmplDateOn)
+                With .Add("DateOn", BusinessObjects.Resources.Resources.EmplDateOn)
                     .Format = "dd/MM/yyyy"
                 End With
-                With .Add("DateOff", Resources.EmplDateOff)
+                With .Add("DateOff", BusinessObjects.Resources.Resources.EmplDateOff)
                     .Format = "dd/MM/yyyy"
                 End With
                 .Add("SettlementAccount", Core.Resources.SettlementAccount)
-                .Add("WGSyntAcc", Resources.EmplSalaryFundAccount)
-                .Add("SocCardNum", Resources.IDNumber)
+                .Add("WGSyntAcc", BusinessObjects.Resources.Resources.EmplSalaryFundAccount)
+                .Add("SocCardNum", BusinessObjects.Resources.Resources.IDNumber)
             End With
         End Sub
 
         Public Overrides Function Caption() As String
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return Resources.WgOperEmployeeList
+                Return BusinessObjects.Resources.Resources.WgOperEmployeeList
             Else
                 Return DataProvider.Schema.Caption
             End If
@@ -114,10 +114,10 @@ Namespace Reports
                     .AddContextFunction("ContextFunctions", "OpenEmployee", Core.Resources.Employees, AddressOf myFuncOpenEmployee)
                 End If
                 If Main.BOS.UserAccess(2, 140) Then
-                    .AddContextFunction("ContextFunctions", "WgRepCalcSheet", Resources.WgRepRList, AddressOf myFuncShowCalcSheet)
+                    .AddContextFunction("ContextFunctions", "WgRepCalcSheet", BusinessObjects.Resources.Resources.WgRepRList, AddressOf myFuncShowCalcSheet)
                 End If
                 If Main.BOS.UserAccess(2, 144) Then
-                    .AddContextFunction("ContextFunctions", "WgRepWGEntries", Resources.WgRepEntries, AddressOf myFuncShowEntries)
+                    .AddContextFunction("ContextFunctions", "WgRepWGEntries", BusinessObjects.Resources.Resources.WgRepEntries, AddressOf myFuncShowEntries)
                 End If
             End With
         End Sub

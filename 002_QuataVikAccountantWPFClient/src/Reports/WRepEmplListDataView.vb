@@ -19,7 +19,7 @@ Namespace Reports
             DataProvider = New WRepEmplListDataProvider(Main.BOS)
             ' The default list type "1" is the full list, the same default the dialog uses when
             ' stored values are ignored.
-            With AddParameter("EmplListType", Resources.WgEmplListType, "1")
+            With AddParameter("EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, "1")
             End With
             ' No date by default. A date is only asked for by list types that the dialog unlocks.
             With AddParameter("EmplListDate", Core.Resources.DateWord, Nothing, "dd/MM/yyyy")
@@ -33,54 +33,54 @@ Namespace Reports
 
             'Колонки
             With Columns
-                .Add("EmplTabCode", Resources.TabelNum)
+                .Add("EmplTabCode", BusinessObjects.Resources.Resources.TabelNum)
                 .Add("EmployeeName", Core.Resources.Name)
-                .Add("DepartmentCode", Resources.Department)
+                .Add("DepartmentCode", BusinessObjects.Resources.Resources.Department)
                 .Add("Department", Core.Resources.Name)
                 .Add("Position", Core.Resources.Position)
-                With .Add("DatePositionStart", Resources.PositionStartDate)
+                With .Add("DatePositionStart", BusinessObjects.Resources.Resources.PositionStartDate)
                     .Format = "dd/MM/yyyy"
                 End With
-                .Add("SocCard", Resources.IDNumber)
+                .Add("SocCard", BusinessObjects.Resources.Resources.IDNumber)
                 .Add("ContractTypeCaption", Resources.WagesContractType)
-                With .Add("DateOn", Resources.EmplDateOn)
+                With .Add("DateOn", BusinessObjects.Resources.Resources.EmplDateOn)
                     .Format = "dd/MM/yyyy"
                 End With
-                .Add("InOrderNum", Resources.InOrderNumber)
-                With .Add("DateOff", Resources.EmplDateOff)
+                .Add("InOrderNum", BusinessObjects.Resources.Resources.InOrderNumber)
+                With .Add("DateOff", BusinessObjects.Resources.Resources.EmplDateOff)
                     .Format = "dd/MM/yyyy"
                 End With
-                .Add("OffOrderNum", Resources.OffOrderNumber)
+                .Add("OffOrderNum", BusinessObjects.Resources.Resources.OffOrderNumber)
                 .Add("SettlAcc", Core.Resources.SettlementAccount)
-                .Add("WGSyntAcc", Resources.EmplSalaryFundAccount)
-                .Add("Profession", Resources.Profession)
+                .Add("WGSyntAcc", BusinessObjects.Resources.Resources.EmplSalaryFundAccount)
+                .Add("Profession", BusinessObjects.Resources.Resources.Profession)
                 ' Private
                 .Add("SexCaption", Core.Resources.Sex)
                 With .Add("BirthDay", Core.Resources.DateOfBirth)
                     .Format = "dd/MM/yyyy"
                 End With
-                .Add("Passport", Resources.DocumentNum)
-                With .Add("GiveDate", Resources.GiveDate)
+                .Add("Passport", BusinessObjects.Resources.Resources.DocumentNum)
+                With .Add("GiveDate", BusinessObjects.Resources.Resources.GiveDate)
                     .Format = "dd/MM/yyyy"
                 End With
-                .Add("GivenBy", Resources.GiveBy)
-                .Add("OtherDocNum", Resources.OtherDocNum)
+                .Add("GivenBy", BusinessObjects.Resources.Resources.GiveBy)
+                .Add("OtherDocNum", BusinessObjects.Resources.Resources.OtherDocNum)
                 .Add("Phone", Core.Resources.Phone)
                 .Add("MobilePhone", Core.Resources.MobilePhone)
                 .Add("EMail", Core.Resources.Email)
-                .Add("Region1", Resources.Registration & " " & Core.Resources.Region)
-                .Add("Commune1", Resources.Registration & " " & Core.Resources.Commune)
-                .Add("City1", Resources.Registration & " " & Core.Resources.City)
-                .Add("Street1", Resources.Registration & " " & Core.Resources.Street)
-                .Add("House1", Resources.Registration & " " & Resources.Building)
-                .Add("Apt1", Resources.Registration & " " & Resources.Apt)
-                .Add("Country2", Resources.Residence & " " & Core.Resources.Country)
-                .Add("Region2", Resources.Residence & " " & Core.Resources.Region)
-                .Add("Commune2", Resources.Residence & " " & Core.Resources.Commune)
-                .Add("City2", Resources.Residence & " " & Core.Resources.City)
-                .Add("Street2", Resources.Residence & " " & Core.Resources.Street)
-                .Add("House2", Resources.Residence & " " & Resources.Building)
-                .Add("Apt2", Resources.Residence & " " & Resources.Apt)
+                .Add("Region1", BusinessObjects.Resources.Resources.Registration & " " & Core.Resources.Region)
+                .Add("Commune1", BusinessObjects.Resources.Resources.Registration & " " & Core.Resources.Commune)
+                .Add("City1", BusinessObjects.Resources.Resources.Registration & " " & Core.Resources.City)
+                .Add("Street1", BusinessObjects.Resources.Resources.Registration & " " & Core.Resources.Street)
+                .Add("House1", BusinessObjects.Resources.Resources.Registration & " " & BusinessObjects.Resources.Resources.Building)
+                .Add("Apt1", BusinessObjects.Resources.Resources.Registration & " " & BusinessObjects.Resources.Resources.Apt)
+                .Add("Country2", BusinessObjects.Resources.Resources.Residence & " " & Core.Resources.Country)
+                .Add("Region2", BusinessObjects.Resources.Resources.Residence & " " & Core.Resources.Region)
+                .Add("Commune2", BusinessObjects.Resources.Resources.Residence & " " & Core.Resources.Commune)
+                .Add("City2", BusinessObjects.Resources.Resources.Residence & " " & Core.Resources.City)
+                .Add("Street2", BusinessObjects.Resources.Resources.Residence & " " & Core.Resources.Street)
+                .Add("House2", BusinessObjects.Resources.Resources.Residence & " " & BusinessObjects.Resources.Resources.Building)
+                .Add("Apt2", BusinessObjects.Resources.Resources.Residence & " " & BusinessObjects.Resources.Resources.Apt)
                 With .Add("ImageExists", Core.Resources.Image)
                     .Converter = New BooleanToImageExists
                     .Format = "Image"
@@ -101,15 +101,15 @@ Namespace Reports
                 ' of a date.
                 Select Case EmplListType
                     Case "1"
-                        Return Resources.WgRepEmployList & " (" & Resources.WgAllEmployees & ")"
+                        Return BusinessObjects.Resources.Resources.WgRepEmployList & " (" & BusinessObjects.Resources.Resources.WgAllEmployees & ")"
                     Case "3"
-                        Return Resources.WgRepEmployList & " (" & Resources.WgFiredEmployees & ")" & S
+                        Return BusinessObjects.Resources.Resources.WgRepEmployList & " (" & BusinessObjects.Resources.Resources.WgFiredEmployees & ")" & S
                     Case "2"
-                        Return Resources.WgRepEmployList & " (" & Resources.WgNoFiredEmployees & ")" & S
+                        Return BusinessObjects.Resources.Resources.WgRepEmployList & " (" & BusinessObjects.Resources.Resources.WgNoFiredEmployees & ")" & S
                     Case "4"
-                        Return Resources.WgRepEmployList & " (" & String.Format(Resources.WgEmplListAsOfDateCaption, EmplListDate.FormatDDMMYY()) & ")"
+                        Return BusinessObjects.Resources.Resources.WgRepEmployList & " (" & String.Format(BusinessObjects.Resources.Resources.WgEmplListAsOfDateCaption, EmplListDate.FormatDDMMYY()) & ")"
                     Case Else
-                        Return Resources.WgRepEmployList
+                        Return BusinessObjects.Resources.Resources.WgRepEmployList
                 End Select
             Else
                 Return DataProvider.Schema.Caption
@@ -252,36 +252,36 @@ Namespace Reports
                 If IsNothing(.FocusedRow) Then Exit Sub
 
                 If Main.BOS.UserAccess(2, 140) Then
-                    .AddContextFunction("ContextFunctions", "WgRepCalcSheet", Resources.WgRepRList, AddressOf myFuncShowWGEmployeesCalcSheet)
+                    .AddContextFunction("ContextFunctions", "WgRepCalcSheet", BusinessObjects.Resources.Resources.WgRepRList, AddressOf myFuncShowWGEmployeesCalcSheet)
                 End If
                 If Main.BOS.UserAccess(2, 141) Then
-                    .AddContextFunction("ContextFunctions", "WgRepTotalReport", Resources.WgRepItogi, AddressOf myFuncShowWGEmployeesTotalReport)
+                    .AddContextFunction("ContextFunctions", "WgRepTotalReport", BusinessObjects.Resources.Resources.WgRepItogi, AddressOf myFuncShowWGEmployeesTotalReport)
                 End If
                 If Main.BOS.UserAccess(2, 143) Then
-                    .AddContextFunction("ContextFunctions", "WgRepChess", Resources.WgRepChess, AddressOf myFuncShowWGChess)
+                    .AddContextFunction("ContextFunctions", "WgRepChess", BusinessObjects.Resources.Resources.WgRepChess, AddressOf myFuncShowWGChess)
                 End If
                 If Main.BOS.UserAccess(2, 144) Then
-                    .AddContextFunction("ContextFunctions", "WgRepWGEntries", Resources.WgRepEntries, AddressOf myFuncShowWGEmployeeEntries)
+                    .AddContextFunction("ContextFunctions", "WgRepWGEntries", BusinessObjects.Resources.Resources.WgRepEntries, AddressOf myFuncShowWGEmployeeEntries)
                 End If
 
                 ' The HR journal needs both the HR system parameter and its own access code.
                 If Main.BOS.Params.WgUseHRSystem AndAlso Main.BOS.UserAccess(2, 435) Then
-                    .AddContextFunction("ContextFunctions", "WgRepHROperationJournal", Resources.HROperationsJournal, AddressOf myFuncShowHROperationJournal)
+                    .AddContextFunction("ContextFunctions", "WgRepHROperationJournal", BusinessObjects.Resources.Resources.HROperationsJournal, AddressOf myFuncShowHROperationJournal)
                 End If
 
                 If Main.BOS.UserAccess(2, 140) Then
-                    .AddContextFunction("ContextFunctions", "SendWgRepRListByEmail", Resources.SendWgRepRListByEmail,
+                    .AddContextFunction("ContextFunctions", "SendWgRepRListByEmail", BusinessObjects.Resources.Resources.SendWgRepRListByEmail,
                                         AddressOf SendWgRepRListByEmail, "send_mail_16.png")
                 End If
                 .AddContextSeparator()
                 If Main.BOS.UserAccess(2, 273) Then
-                    .AddContextFunction("ContextFunctions", "WGIncomeTaxReport", Resources.WgIncomeTaxReport, AddressOf myFuncShowWGIncomeTaxReport, "doc_export_excel_16.png")
+                    .AddContextFunction("ContextFunctions", "WGIncomeTaxReport", BusinessObjects.Resources.Resources.WgIncomeTaxReport, AddressOf myFuncShowWGIncomeTaxReport, "doc_export_excel_16.png")
                 End If
                 If Main.BOS.UserAccess(2, 274) Then
-                    .AddContextFunction("ContextFunctions", "WGSocialTaxReport", Resources.WGSocTaxReport, AddressOf myFuncShowWGSocTaxReport, "doc_export_excel_16.png")
+                    .AddContextFunction("ContextFunctions", "WGSocialTaxReport", BusinessObjects.Resources.Resources.WGSocTaxReport, AddressOf myFuncShowWGSocTaxReport, "doc_export_excel_16.png")
                 End If
                 If Main.BOS.UserAccess(2, 247) Then
-                    .AddContextFunction("ContextFunctions", "EmployeeTimeSheet", Resources.ShowTemplatesCaption5, AddressOf myFuncShowEmployeeTimeSheet, "doc_export_excel_16.png")
+                    .AddContextFunction("ContextFunctions", "EmployeeTimeSheet", BusinessObjects.Resources.Resources.ShowTemplatesCaption5, AddressOf myFuncShowEmployeeTimeSheet, "doc_export_excel_16.png")
                 End If
 
             End With
@@ -307,17 +307,17 @@ Namespace Reports
             ' of them.
             For Each EmployeeID In DataList
                 Dim Empl = Main.BOS.Cache.Employees.GetEmployeeByID(EmployeeID)
-                If Empl Is Nothing Then Throw New ASException(String.Format(Resources.EmployeeIDNotExist, EmployeeID))
-                If String.IsNullOrWhiteSpace(Empl.Email) Then Throw New ASException(String.Format(Resources.EmployerEmailIsEmpty, Empl.EmployeeCode))
+                If Empl Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.EmployeeIDNotExist, EmployeeID))
+                If String.IsNullOrWhiteSpace(Empl.Email) Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.EmployerEmailIsEmpty, Empl.EmployeeCode))
             Next
 
-            Dim SendWgRepRListByEmailDialog = New DialogWindow(Nothing) With {.Caption = Resources.SendWgRepRListByEmail, .Name = "SendWgRepRListByEmail"}
+            Dim SendWgRepRListByEmailDialog = New DialogWindow(Nothing) With {.Caption = BusinessObjects.Resources.Resources.SendWgRepRListByEmail, .Name = "SendWgRepRListByEmail"}
             With SendWgRepRListByEmailDialog
                 Dim gCtrlGroup = .AddHorizontalLayoutGroup()
                 .AddStoreValuesButton(gCtrlGroup)
                 ' The period defaults to the current calculation month, WgCalcDate.
-                .AddMonthYearControl(gCtrlGroup, "RepDate", Resources.MonthYear, True, True).EditValue = Main.BOS.Params.WgCalcDate
-                .AddBooleanControl("ShowHours", Resources.ShowHoursInRList).IsChecked = True
+                .AddMonthYearControl(gCtrlGroup, "RepDate", BusinessObjects.Resources.Resources.MonthYear, True, True).EditValue = Main.BOS.Params.WgCalcDate
+                .AddBooleanControl("ShowHours", BusinessObjects.Resources.Resources.ShowHoursInRList).IsChecked = True
                 .AddBooleanControl("Extended", Core.Resources.Extended, True).IsChecked = False
                 If SendWgRepRListByEmailDialog.ShowDialog() Then
                     Dim TempPath = Core.SettingsHelper.GetTempPath()
@@ -326,15 +326,15 @@ Namespace Reports
                     Dim win8OrGreater = Core.SettingsHelper.IsOSVersionWindows8OrGreater()
                     Dim SeeAttachedFile As String
                     If win8OrGreater Then
-                        SeeAttachedFile = Resources.SeeAttachedFile
+                        SeeAttachedFile = BusinessObjects.Resources.Resources.SeeAttachedFile
                     Else
-                        SeeAttachedFile = Resources.ResourceManager.GetString("SeeAttachedFile", SettingsHelper.EN_Culture)
+                        SeeAttachedFile = BusinessObjects.Resources.Resources.ResourceManager.GetString("SeeAttachedFile", SettingsHelper.EN_Culture)
                     End If
                     ' Employees are looked up again because the cache is read a second time after
                     ' the dialog closes.
                     For Each EmployeeID In DataList
                         Dim Empl = Main.BOS.Cache.Employees.GetEmployeeByID(EmployeeID)
-                        If Empl Is Nothing Then Throw New ASException(String.Format(Resources.EmployeeIDNotExist, EmployeeID))
+                        If Empl Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.EmployeeIDNotExist, EmployeeID))
 
                         Dim CalcSheetReportViewer = New CalcSheetReportViewer(Nothing) _
                             With {.RepDate = SendWgRepRListByEmailDialog.Value("RepDate"), .EmployeeCode = Empl.EmployeeCode, _
@@ -350,7 +350,7 @@ Namespace Reports
                         CalcSheetReportViewer.ReportPanel.ExportToPdf(FPath, False)
                         Dim Subj_Text As String
                         If win8OrGreater Then
-                            Subj_Text = Resources.WgRepRList & Core.Resources.ArmenianBut & CalcSheetReportViewer.RepDate.MonthName & " " & CStr(Year(CalcSheetReportViewer.RepDate)) & Core.Resources.DtocShortYear
+                            Subj_Text = BusinessObjects.Resources.Resources.WgRepRList & Core.Resources.ArmenianBut & CalcSheetReportViewer.RepDate.MonthName & " " & CStr(Year(CalcSheetReportViewer.RepDate)) & Core.Resources.DtocShortYear
                         Else
                             Subj_Text = String.Format("Salary calculation for {0}.", CalcSheetReportViewer.RepDate.ToString("MMMM yyyy", SettingsHelper.EN_Culture))
                         End If
@@ -604,7 +604,7 @@ Namespace Reports
             Public Overrides Sub Prepare(useParamValues As Boolean, isRefreshMode As Boolean)
                 UseParameterValues = useParamValues
 
-                Caption = Resources.WgRepEmployList
+                Caption = BusinessObjects.Resources.Resources.WgRepEmployList
                 Name = mDataView.Name
                 HelpId = mDataView.HelpID
 
@@ -612,7 +612,7 @@ Namespace Reports
                     Dim cg = .AddHorizontalLayoutGroup()
                     ' Stored values can be saved only on a fresh dialog, not on a refresh.
                     If Not isRefreshMode Then .AddStoreValuesButton(cg)
-                    DD_EmplListType = .AddDropDownControl(cg, "EmplListType", Resources.WgEmplListType, mEmplListType)
+                    DD_EmplListType = .AddDropDownControl(cg, "EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, mEmplListType)
                     DC_EmplListDate = .AddDateControl("EmplListDate", Core.Resources.DateWord)
                     If useParamValues Then
                         DC_EmplListDate.EditValue = mDataView.EmplListDate

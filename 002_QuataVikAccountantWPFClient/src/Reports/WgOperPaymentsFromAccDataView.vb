@@ -32,24 +32,24 @@ Namespace Reports
 #Region "Constructor"
         Public Sub New()
             DataProvider = Main.BOS.Data().GetWgOperPaymentsFromAccDataProvider()
-            AddParameter("DateBegin", Resources.DatePeriodBegin, HostingEnvironment.DateBegin)
-            AddParameter("DateEnd", Resources.DatePeriodEnd, HostingEnvironment.DateEnd)
+            AddParameter("DateBegin", Core.Resources.DatePeriodBegin, HostingEnvironment.DateBegin)
+            AddParameter("DateEnd", Core.Resources.DatePeriodEnd, HostingEnvironment.DateEnd)
             With Columns
-                .Add("Date", Resources.DateWord)
-                .Add("DocNum", Resources.DocNumber)
-                .Add("CurrCode", Resources.CurrShort)
-                .Add("Summ", Resources.Summa)
-                .Add("ExportedToBank", Resources.Exported)
-                .Add("SettlementAccount", Resources.SettlementAccount)
-                .Add("Comment", Resources.Comment)
-                .Add("EmplCode", Resources.Employee)
-                .Add("EmplName", Resources.Name)
-                .Add("DocState", Resources.State)
+                .Add("Date", Core.Resources.DateWord)
+                .Add("DocNum", Core.Resources.DocNumber)
+                .Add("CurrCode", Core.Resources.CurrShort)
+                .Add("Summ", Core.Resources.Summa)
+                .Add("ExportedToBank", Core.Resources.Exported)
+                .Add("SettlementAccount", Core.Resources.SettlementAccount)
+                .Add("Comment", Core.Resources.Comment)
+                .Add("EmplCode", Core.Resources.Employee)
+                .Add("EmplName", Core.Resources.Name)
+                .Add("DocState", Core.Resources.State)
                 Dim column = .Add("EntryExists", BusinessObjects.Resources.Resources.Entry)
                 column.Converter = New Converters.EntriesExistToImage
                 column.Format = "Image"
-                .Add("UserName", Resources.UserName)
-                .Add("ChangeDate", Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
+                .Add("UserName", Core.Resources.UserName)
+                .Add("ChangeDate", Core.Resources.LastChange).Format = "dd/MM/yy H:mm:ss"
             End With
         End Sub
 #End Region
@@ -132,7 +132,7 @@ Namespace Reports
                 md.AddStoreValuesButton(layoutGroup)
             End If
             ' Период
-            Dim cntr As DateEditControl = md.AddDateControl(layoutGroup, "DateBegin", Resources.DatePeriod, publicvalidation:=IsRefreshMode)
+            Dim cntr As DateEditControl = md.AddDateControl(layoutGroup, "DateBegin", Core.Resources.DatePeriod, publicvalidation:=IsRefreshMode)
             cntr.EditValue = If(UseParamValues, DateBegin, HostingEnvironment.DateBegin)
             cntr = md.AddDateControl(layoutGroup, "DateEnd", publicvalidation:=IsRefreshMode)
             cntr.EditValue = If(UseParamValues, DateEnd, HostingEnvironment.DateEnd)
@@ -277,8 +277,8 @@ Namespace Reports
                     ' The bank export functions are added only for an administrator or a user for
                     ' whom CanAccessDB(6) is true.
                     If Not (Main.BOS.IsAdmin OrElse Main.BOS.CS.CanAccessDB(6)) Then Exit Sub
-                    .AddContextFunction("ContextFunctions", "ExportToBank", Resources.ExportToBank, AddressOf ExportToBank,)
-                    .AddContextFunction("ContextFunction", "ExportPayOrderToXML_For_TBCBank", GE.Resources.ExportXMLToTBCBankFormat, AddressOf ExportPayOrderToXML_For_TBCBank,)
+                    .AddContextFunction("ContextFunctions", "ExportToBank", Core.Resources.ExportToBank, AddressOf ExportToBank,)
+                    .AddContextFunction("ContextFunction", "ExportPayOrderToXML_For_TBCBank", Core.GE.Resources.ExportXMLToTBCBankFormat, AddressOf ExportPayOrderToXML_For_TBCBank,)
                 End If
             End With
         End Sub
@@ -291,8 +291,8 @@ Namespace Reports
                     If Not docRow Is Nothing Then
                         ' With no selection, the focused row is exported. An already exported row
                         ' goes ahead only on an explicit Yes, and No is the default.
-                        If (docRow.ExportedToBank AndAlso MessageBox.Show(Resources.DocumentAlreadyExprotedToBank,
-                                                                  Resources.ExportToBank, MessageBoxButton.YesNo,
+                        If (docRow.ExportedToBank AndAlso MessageBox.Show(Core.Resources.DocumentAlreadyExprotedToBank,
+                                                                  Core.Resources.ExportToBank, MessageBoxButton.YesNo,
                                                                   MessageBoxImage.Question,
                                                                   MessageBoxResult.No) <> MessageBoxResult.Yes) Then Exit Sub
 
@@ -310,8 +310,8 @@ Namespace Reports
                         documents.Add(doc)
                     Next
 
-                    If (notExportedDocsExistencePresent AndAlso MessageBox.Show(Resources.DocumentAlreadyExprotedToBank,
-                                                             Resources.ExportToBank, MessageBoxButton.YesNo,
+                    If (notExportedDocsExistencePresent AndAlso MessageBox.Show(Core.Resources.DocumentAlreadyExprotedToBank,
+                                                             Core.Resources.ExportToBank, MessageBoxButton.YesNo,
                                                              MessageBoxImage.Question,
                                                              MessageBoxResult.No) = MessageBoxResult.No) Then Exit Sub
                 End If
@@ -345,7 +345,7 @@ Namespace Reports
                     ' The error viewer is created on the first failure only and shown once after
                     ' all documents are processed.
                     If errorsViewer Is Nothing Then
-                        errorsViewer = New EnumerateErrorsReportViewer(Resources.CBExportErrorsCaption, "ExportToBankErrors")
+                        errorsViewer = New EnumerateErrorsReportViewer(Core.Resources.CBExportErrorsCaption, "ExportToBankErrors")
                     End If
                     errorsViewer.AddError(ex.Message, doc.ISN)
                 End Try
@@ -369,7 +369,7 @@ Namespace Reports
                 ' False and no exception is raised.
                 Select Case se.Code.Name
                     Case "CREDENTIALS_MUST_BE_CHANGED"
-                        MessageBox.Show(Resources.IBLoginFailedMustChangePassword, Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
+                        MessageBox.Show(Core.Resources.IBLoginFailedMustChangePassword, Core.Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
 
                         If Not Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.ChangePassword) Then Exit Sub
                         ' The retry runs inside this Catch, so a failure there is not caught by
@@ -378,7 +378,7 @@ Namespace Reports
                         ExportToTBCService(document, Exported)
 
                     Case "INCORRECT_CREDENTIALS"
-                        MessageBox.Show(Resources.IBLoginFailedInvalidUsernamePassword, Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
+                        MessageBox.Show(Core.Resources.IBLoginFailedInvalidUsernamePassword, Core.Resources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
 
                         If Not Main.EnsureTBCAuthenticationCompleted(GEConst.TBCDialogMode.LoginPassword) Then Exit Sub
                         ExportToTBCService(document, Exported)
@@ -440,11 +440,11 @@ Namespace Reports
                 End With
 
                 If NeedToAsk = 0 Then
-                    Throw New ASException(GE.Resources.SelectedRowsPayerAccSame)
+                    Throw New ASException(Core.GE.Resources.SelectedRowsPayerAccSame)
                 End If
 
                 If PaymentDocList.Count = 0 Then
-                    Throw New ASException(String.Format(Resources.NamedListIsEpmty, BusinessObjects.Resources.Resources.WgOperPaymentsFromAcc))
+                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, BusinessObjects.Resources.Resources.WgOperPaymentsFromAcc))
                 End If
 
                 InnerExportPayOrderToXML_For_TBCBank(PaymentDocList)

@@ -18,14 +18,14 @@ Namespace InternetBank.cba
 			DataProvider = cbaClient.GetAvailableCurrenciesDataProvider(BOS)
 
 			With Columns
-				.Add("Curr", Resources.Code)
-				.Add("Caption", Resources.Name)
+				.Add("Curr", Core.Resources.Code)
+				.Add("Caption", Core.Resources.Name)
 			End With
 
 		End Sub
 
 		Public Overrides Function Caption() As String
-			Return Resources.Currencies
+			Return Core.Resources.Currencies
 		End Function
 
 		Public Overrides ReadOnly Property Name() As String

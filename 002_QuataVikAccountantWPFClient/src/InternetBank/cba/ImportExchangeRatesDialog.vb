@@ -35,11 +35,11 @@ Namespace InternetBank.cba
 			'Layout
 			Dim lg As DevExpress.Xpf.LayoutControl.LayoutGroup = AddHorizontalLayoutGroup()
 			AddStoreValuesButton(lg)
-			DC_DateBegin = AddDateControl(lg, "DateBegin", Resources.DatePeriod)
+			DC_DateBegin = AddDateControl(lg, "DateBegin", Core.Resources.DatePeriod)
 			DC_DateBegin.EditValue = UI.Settings.HostingEnvironment.DateBegin
 			DC_DateEnd = AddDateControl(lg, "DateEnd", "")
 			DC_DateEnd.EditValue = UI.Settings.HostingEnvironment.DateEnd
-			MSDD_Currencies = AddMultiSelectDropDownControl("Currencies", Resources.Currencies, New AvailableCurrenciesDataView(cbaClient), True)
+			MSDD_Currencies = AddMultiSelectDropDownControl("Currencies", Core.Resources.Currencies, New AvailableCurrenciesDataView(cbaClient), True)
 
 		End Sub
 
@@ -69,7 +69,7 @@ Namespace InternetBank.cba
 			If ratesList.Count > 0 Then
 				cbaClient.StoreExchangeRates(BOS, DateBegin, DateEnd, CurrList, ratesList)
 			Else
-				Throw New QuataVik.Core.ASException(Resources.ExchangeRatesToImportNotFound)
+				Throw New QuataVik.Core.ASException(Core.Resources.ExchangeRatesToImportNotFound)
 			End If
 			Mouse.OverrideCursor = Nothing
 			Dim dv As RatesOfExchangeDataView = New RatesOfExchangeDataView(False)
