@@ -39,7 +39,7 @@ Public Class About
         Get
             Dim bi As New System.Windows.Media.Imaging.BitmapImage
             Dim splashScreenImagePath As String
-            If SettingsHelper.Localization = Localizations.GE Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 splashScreenImagePath = SettingsHelper.CreateAppImageUri("SplashScreenGE.png", "SplashScreen/")
             Else
                 splashScreenImagePath = SettingsHelper.CreateAppImageUri("SplashScreen.png", "SplashScreen/")

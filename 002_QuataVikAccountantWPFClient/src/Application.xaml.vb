@@ -34,7 +34,7 @@ Class Application
     ''' any later step, so text built afterwards uses that culture.
     ''' </summary>
     Private Sub Application_Startup(ByVal sender As Object, ByVal e As System.Windows.StartupEventArgs) Handles Me.Startup
-        SettingsHelper.InitCore(SystemTypes.Accountant, Localizations.Armenian, "AccMaster60", QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName.Version)
+        SettingsHelper.InitCore(SystemTypes.Accountant, Localizations.Armenia, "AccMaster60", QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName.Version)
         DevExpress.Xpf.Core.DXSplashScreen.Show(Of SplashScreenWindow)()
 
         DevExpress.Xpf.Core.DXSplashScreen.SetState("")

@@ -295,9 +295,9 @@ Public Class BestSellers
 		Dim Colms = New List(Of AsRepColumn)
 		Dim CDWt As Short = 80
 		Dim CHWt As Short = 100
-		Dim colCode As New AsRepColumn(Core.Resources.Code, CDWt) With {.ValuesStyle = AsRepColStyle.LeftString, .CaptionAlignment = TextAlignment.Left}
-		Dim colName As New AsRepColumn(Core.Resources.Name, 240) With {.ValuesStyle = AsRepColStyle.LeftString, .CaptionAlignment = TextAlignment.Left}
-		Dim colSum As New AsRepColumn(GetRepColName(CompareMode), CHWt) With {.ValuesStyle = AsRepColStyle.Currency, .CaptionAlignment = TextAlignment.Center}
+		Dim colCode As New AsRepColumn(Core.Resources.Code, CDWt) With {.ValuesStyle = AsRepColStyle.TextStyle, .CaptionAlignment = TextAlignment.Left}
+		Dim colName As New AsRepColumn(Core.Resources.Name, 240) With {.ValuesStyle = AsRepColStyle.TextStyle, .CaptionAlignment = TextAlignment.Left}
+		Dim colSum As New AsRepColumn(GetRepColName(CompareMode), CHWt) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .CaptionAlignment = TextAlignment.Center}
 		With colSum
 			' Quantity and percentage show three decimals and money shows two. The chart values
 			' below use the same decimals.
@@ -373,7 +373,7 @@ Public Class BestSellers
 			ch.DataSource = rows
 			' The field names are strings that must match the BestSellersChartRow properties, so
 			' renaming a property breaks the chart.
-			If ChartKind = ChartType.Pie OrElse ChartKind = ChartType.Doughnut Then
+			If ChartKind = ChartType.Pie2D OrElse ChartKind = ChartType.Pie2D Then
 				ch.SetSeriesInfo("Caption", "Sum", "ForPie")
 			Else
 				ch.SetSeriesInfo("Code", "Sum", "Caption")

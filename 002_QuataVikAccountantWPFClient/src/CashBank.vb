@@ -49,7 +49,7 @@ Public Class CashBank
 
         Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Core.UI.Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
         Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Core.UI.Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
-        Me.AddParameter("ChartKind", Core.Resources.DiagramKind, Core.UI.ChartType.Stacked3D, "", True, Nothing)
+        Me.AddParameter("ChartKind", Core.Resources.DiagramKind, Core.UI.ChartType.Bars2d, "", True, Nothing)
         Me.AddParameter("CalcPeriod", Core.Resources.ChartsBy, ReportPeriod.Month, "", True, Nothing)
     End Sub
 
@@ -267,14 +267,14 @@ Public Class CashBank
 
         Dim strPeriod As String = Forms.BestSellers.GetPeriodName(CalcPeriod, False)
         Dim c1 As New Core.UI.AsRepColumn(strPeriod, pWidth)
-        c1.ValuesStyle = Core.UI.AsRepColStyle.String
+        c1.ValuesStyle = Core.UI.AsRepColStyle.TextStyle
         c1.CaptionAlignment = TextAlignment.Left
         Dim c3 As New Core.UI.AsRepColumn(Core.Resources.Cash, bWidth)
-        c3.ValuesStyle = Core.UI.AsRepColStyle.Numeric
+        c3.ValuesStyle = Core.UI.AsRepColStyle.NumericStyle
         c3.CaptionAlignment = TextAlignment.Center
 
         Dim c5 As New Core.UI.AsRepColumn(Core.Resources.Bank, sWidth)
-        c5.ValuesStyle = Core.UI.AsRepColStyle.Numeric
+        c5.ValuesStyle = Core.UI.AsRepColStyle.NumericStyle
         c5.CaptionAlignment = TextAlignment.Center
 
         Cols.Add(c1)

@@ -171,7 +171,7 @@ Public Class DashBoardWindow
                         .repDate1 = Settings.HostingEnvironment.DateBegin
                         .repDate2 = Settings.HostingEnvironment.DateEnd
                         .SumType = SalesSumType.SumNA
-                        .DiagramKind = ChartType.Bar
+                        .DiagramKind = ChartType.Bars2d
                         .PeriodType = ReportPeriod.Month
                     End With
                 End If
@@ -267,7 +267,7 @@ Public Class DashBoardWindow
                         .repDate2 = Settings.HostingEnvironment.DateEnd
                         .ChartSumType = SalesSumType.SumNA
                         .TopCount = 5
-                        .ChartKind = ChartType.Bar
+                        .ChartKind = ChartType.Bars2d
                         .ChartCompareMode = BestSellersCompareMode.Summ
                     End With
                 End If
@@ -344,7 +344,7 @@ Public Class DashBoardWindow
             ' Pie types plot one point per item, labelled by code and name, all in the single
             ' "1" series. Other types use the bare code as the argument and code plus name as
             ' the series, giving one series per item.
-            If BSParams.ChartKind = ChartType.Pie OrElse BSParams.ChartKind = ChartType.ThreeDPie Then
+            If BSParams.ChartKind = ChartType.Pie2D OrElse BSParams.ChartKind = ChartType.Pie3D Then
                 .SetSeriesInfo("Code", "Sum", "ForPie")
             Else
                 .SetSeriesInfo("Caption", "Sum", "Code")
@@ -370,7 +370,7 @@ Public Class DashBoardWindow
                         .repDate1 = Settings.HostingEnvironment.DateBegin
                         .repDate2 = Settings.HostingEnvironment.DateEnd
                         .PeriodType = ReportPeriod.Month
-                        .DiagramKind = ChartType.Area
+                        .DiagramKind = ChartType.Lines
 
                     End With
                 End If
@@ -378,7 +378,7 @@ Public Class DashBoardWindow
             ' With no report passed, a fresh CashBank is built from the current parameters
             ' only to fetch data. Its third argument is True only for ChartType.Pie, not for
             ' ThreeDPie.
-            rep = New CashBank(CBParams.repDate1, CBParams.repDate2, CBParams.DiagramKind = ChartType.Pie)
+            rep = New CashBank(CBParams.repDate1, CBParams.repDate2, CBParams.DiagramKind = ChartType.Pie2D)
         Else
             With CBParams
                 .repDate1 = rep.DateBegin
@@ -442,14 +442,14 @@ Public Class DashBoardWindow
                         .repDate1 = Settings.HostingEnvironment.DateBegin
                         .repDate2 = Settings.HostingEnvironment.DateEnd
                         .PeriodType = ReportPeriod.Month
-                        .DiagramKind = ChartType.Area
+                        .DiagramKind = ChartType.Lines
 
                     End With
                 End If
             End If
             ' As in LoadCashBank, a fresh report is built from the current parameters, and
             ' only ChartType.Pie makes the third argument True.
-            rep = New DebitorsCreditors(DBParams.repDate1, DBParams.repDate2, DBParams.DiagramKind = ChartType.Pie)
+            rep = New DebitorsCreditors(DBParams.repDate1, DBParams.repDate2, DBParams.DiagramKind = ChartType.Pie2D)
         Else
             With DBParams
                 .repDate1 = rep.DateBegin

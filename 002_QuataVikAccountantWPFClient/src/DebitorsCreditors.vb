@@ -255,13 +255,13 @@ Public Class DebitorsCreditors
         Dim s = BestSellers.GetPeriodName(CalcPeriod, False)
 
         Dim ColCap0 As New AsRepColumn(s, sWidth)
-        ColCap0.ValuesStyle = AsRepColStyle.StringLeft
+        ColCap0.ValuesStyle = AsRepColStyle.TextStyle
         ColCap0.CaptionAlignment = TextAlignment.Left
         Dim ColCap1 As New AsRepColumn(QuataVik.Core.Resources.DebitorRems, rWidth)
-        ColCap1.ValuesStyle = AsRepColStyle.Nominal
+        ColCap1.ValuesStyle = AsRepColStyle.CurrencyStyle
         ColCap1.CaptionAlignment = TextAlignment.Center
         Dim ColCap2 As New AsRepColumn(QuataVik.Core.Resources.CreditorRems, pWidth)
-        ColCap2.ValuesStyle = AsRepColStyle.Nominal
+        ColCap2.ValuesStyle = AsRepColStyle.CurrencyStyle
         ColCap2.CaptionAlignment = TextAlignment.Center
         AsCols.Add(ColCap0)
         AsCols.Add(ColCap1)

@@ -14,7 +14,7 @@ Public Class HelpProvider
     ''' </summary>
     Public Shared Sub Show(HelpID As String)
         If String.IsNullOrWhiteSpace(HelpID) Then
-            If SettingsHelper.Localization = Localizations.Georgian Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 System.Diagnostics.Process.Start("http://help-ge.example/accountant7/index.html")
             Else
                 System.Diagnostics.Process.Start("http://help.example/acc7/index.html")
@@ -22,7 +22,7 @@ Public Class HelpProvider
             End If
         Else
 
-            If SettingsHelper.Localization = Localizations.Georgian Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 System.Diagnostics.Process.Start($"http://help-ge.example/accountant7/index.html?{HelpID}.htm")
             Else
                 System.Diagnostics.Process.Start($"http://help.example/acc7/index.html?{HelpID}.htm")

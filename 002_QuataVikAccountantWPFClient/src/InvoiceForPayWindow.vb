@@ -209,7 +209,7 @@ Public Class InvoiceForPayWindow
 
         ' This default depends on localization; LoadDataToControls replaces it with the
         ' document's value.
-        If SettingsHelper.Localization = Core.Localizations.Georgian Then
+        If SettingsHelper.Localization = Core.Localizations.Georgia Then
             Me.DD_VATType.Code = "1"
         Else
             Me.DD_VATType.Code = "2"
@@ -704,7 +704,7 @@ Public Class InvoiceForPayWindow
             Dim PartnerDoc As New Partner(BOS, Me.DD_Buyer.Code, True)
             ' In Georgian localization the name is always replaced; elsewhere only when the
             ' field is editable. The tax code below follows the same rule.
-            If SettingsHelper.Localization = Core.Localizations.Georgian OrElse Not Me.TE_BuyerName.IsReadOnly Then
+            If SettingsHelper.Localization = Core.Localizations.Georgia OrElse Not Me.TE_BuyerName.IsReadOnly Then
                 Me.TE_BuyerName.Text = PartnerDoc.Caption
             End If
 
@@ -719,7 +719,7 @@ Public Class InvoiceForPayWindow
             ' buyer the list uses -1.
             Me.DD_BuyerSettlAcc.DataView = New PartnerAccountsInBankDataView(PartnerDoc.PartID)
 
-            If SettingsHelper.Localization = Core.Localizations.Georgian OrElse Not Me.TE_BuyerTaxCode.IsReadOnly Then
+            If SettingsHelper.Localization = Core.Localizations.Georgia OrElse Not Me.TE_BuyerTaxCode.IsReadOnly Then
                 Me.TE_BuyerTaxCode.Text = PartnerDoc.TaxCode
             End If
             Me.CB_BuyerMngPost.EditValue = PartnerDoc.ManagerPost
@@ -735,14 +735,14 @@ Public Class InvoiceForPayWindow
             End If
             PartnerDoc = Nothing
         Else
-            If SettingsHelper.Localization = Core.Localizations.Georgian OrElse Not Me.TE_BuyerName.IsReadOnly Then
+            If SettingsHelper.Localization = Core.Localizations.Georgia OrElse Not Me.TE_BuyerName.IsReadOnly Then
                 Me.TE_BuyerName.Text = ""
             End If
             Me.TE_BuyerLegalAddress.Text = ""
             Me.CB_BuyerBusinessAddress.Text = ""
             Me.CB_BuyerBusinessAddress.ItemsSource = Nothing
             Me.DD_BuyerSettlAcc.Code = ""
-            If SettingsHelper.Localization = Core.Localizations.Georgian OrElse Not Me.TE_BuyerTaxCode.IsReadOnly Then
+            If SettingsHelper.Localization = Core.Localizations.Georgia OrElse Not Me.TE_BuyerTaxCode.IsReadOnly Then
                 Me.TE_BuyerTaxCode.Text = ""
             End If
             Me.CB_BuyerMngPost.EditValue = ""

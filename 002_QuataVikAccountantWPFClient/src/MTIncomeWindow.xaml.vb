@@ -350,7 +350,7 @@ Public Class MTIncomeWindow
 
         ' Default VAT type by localization. It is overwritten by the document's value when it is
         ' loaded.
-        If Localization = Localizations.AM Then
+        If Localization = Localizations.Armenia Then
             DD_VATType.Code = "1"
         Else
             DD_VATType.Code = "2"
@@ -960,7 +960,7 @@ Public Class MTIncomeWindow
             DD_VATType.IsReadOnly = False
 
             If String.IsNullOrWhiteSpace(DD_VATType.Code) Then
-                If Localization = QuataVik.Core.Localizations.AM Then
+                If Localization = QuataVik.Core.Localizations.Armenia Then
                     DD_VATType.Code = "1"
                 Else
                     DD_VATType.Code = "2"

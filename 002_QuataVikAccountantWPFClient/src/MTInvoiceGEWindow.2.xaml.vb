@@ -275,7 +275,7 @@ Partial Public Class MTInvoiceGEWindow
             With partnerRow
                 ' Name and tax code are overwritten only under hy localization or when the
                 ' field is editable.
-                If SettingsHelper.Localization = Core.Localizations.hy OrElse Not TE_BuyerName.IsReadOnly Then TE_BuyerName.Text = .Caption
+                If SettingsHelper.Localization = Core.Localizations.Armenia OrElse Not TE_BuyerName.IsReadOnly Then TE_BuyerName.Text = .Caption
                 TE_BuyerLegalAddress.Text = .Address
                 CB_BuyerBusinessAddress.Text = .BusinessAddress
 
@@ -290,7 +290,7 @@ Partial Public Class MTInvoiceGEWindow
                 DD_BuyerSettlAcc.Code = .DefaultSettlementAccount
                 DD_BuyerSettlAcc.DataView = New PartnerAccountsInBankDataView(.PartID)
 
-                If SettingsHelper.Localization = Core.Localizations.hy OrElse Not TE_BuyerTaxCode.IsReadOnly Then TE_BuyerTaxCode.Text = .TaxCode
+                If SettingsHelper.Localization = Core.Localizations.Armenia OrElse Not TE_BuyerTaxCode.IsReadOnly Then TE_BuyerTaxCode.Text = .TaxCode
                 CB_BuyerMngPost.EditValue = .ManagerPost
                 TE_BuyerMngName.Text = .ManagerFIO
                 CB_BuyerChiefAccPost.EditValue = .ChiefaccPost
@@ -302,7 +302,7 @@ Partial Public Class MTInvoiceGEWindow
             End With
         Else
 
-            If SettingsHelper.Localization = Core.Localizations.hy OrElse Not TE_BuyerName.IsReadOnly Then TE_BuyerName.Text = ""
+            If SettingsHelper.Localization = Core.Localizations.Armenia OrElse Not TE_BuyerName.IsReadOnly Then TE_BuyerName.Text = ""
             TE_BuyerLegalAddress.Text = ""
             CB_BuyerBusinessAddress.Text = ""
             CB_BuyerBusinessAddress.ItemsSource = Nothing
@@ -312,7 +312,7 @@ Partial Public Class MTInvoiceGEWindow
 
             DD_BuyerSettlAcc.Code = ""
 
-            If SettingsHelper.Localization = Core.Localizations.hy OrElse Not TE_BuyerTaxCode.IsReadOnly Then TE_BuyerTaxCode.Text = ""
+            If SettingsHelper.Localization = Core.Localizations.Armenia OrElse Not TE_BuyerTaxCode.IsReadOnly Then TE_BuyerTaxCode.Text = ""
             CB_BuyerMngPost.EditValue = ""
             TE_BuyerMngName.Text = ""
             CB_BuyerChiefAccPost.EditValue = ""

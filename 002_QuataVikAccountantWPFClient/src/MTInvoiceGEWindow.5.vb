@@ -114,7 +114,7 @@ Partial Public Class MTInvoiceGEWindow
             comment = If(PrintWayBill, Core.GE.Resources.ExportWayBillToRSGEActivateAndClose, Core.GE.Resources.ExportWayBillToRSGEActivate)
             Try
                 Dim identityProvider As New RSIdentityProvider(Me)
-                Using wayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf identityProvider.GetRSIdentity)
+                Using wayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                     wayBillsClient.GetUserIdentity()
                     ' When CheckServiceUser is False, the method ends without storing anything and
                     ' without showing a message.
@@ -223,7 +223,7 @@ Partial Public Class MTInvoiceGEWindow
         If String.IsNullOrWhiteSpace(errorStr) Then
             Try
                 Dim identityProvider As New RSIdentityProvider(Me)
-                Using wayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf identityProvider.GetRSIdentity)
+                Using wayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                     wayBillsClient.GetUserIdentity()
                     If wayBillsClient.CheckServiceUser Then
                         Mouse.OverrideCursor = Cursors.Wait
@@ -293,7 +293,7 @@ Partial Public Class MTInvoiceGEWindow
             comment = Core.Resources.CloseWayBill
             Try
                 Dim identityProvider As New RSIdentityProvider(Me)
-                Using wayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf identityProvider.GetRSIdentity)
+                Using wayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                     wayBillsClient.GetUserIdentity()
                     If wayBillsClient.CheckServiceUser Then
                         Mouse.OverrideCursor = Cursors.Wait

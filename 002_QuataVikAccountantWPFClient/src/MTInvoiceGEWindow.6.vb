@@ -63,7 +63,7 @@ Partial Public Class MTInvoiceGEWindow
 				' service builds the invoice from the waybill. Every other case builds the
 				' invoice locally below.
 				If wt AndAlso Not wts Then
-					Using client = New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf provider.GetRSIdentity)
+					Using client = New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf provider.GetRSIdentity)
 						client.GetUserIdentity()
 						' A failed service-user check ends silently, before the transaction
 						' begins.
@@ -106,7 +106,7 @@ Partial Public Class MTInvoiceGEWindow
 					' document.
 					Exit Sub
 				End If
-				Using client = New eInvoicingClient(eWayBillsClientBufferSize.Large, AddressOf provider.GetRSIdentity)
+				Using client = New eInvoicingClient(eWayBillsClientBufferSize.Big, AddressOf provider.GetRSIdentity)
 					client.GetUserIdentity()
 					If Not client.CheckServiceUser() Then Exit Sub
 					' DocDate must fall before the first day of next month. If today is the
@@ -199,7 +199,7 @@ Partial Public Class MTInvoiceGEWindow
 		If String.IsNullOrWhiteSpace(MsgStr) Then
 			Try
 				Dim provider As New RSIdentityProvider(Me)
-				Using client = New eInvoicingClient(eWayBillsClientBufferSize.Large, AddressOf provider.GetRSIdentity)
+				Using client = New eInvoicingClient(eWayBillsClientBufferSize.Big, AddressOf provider.GetRSIdentity)
 					client.GetUserIdentity()
 					If Not client.CheckServiceUser() Then Exit Sub
 					Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait

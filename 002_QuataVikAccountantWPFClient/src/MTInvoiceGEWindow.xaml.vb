@@ -30,7 +30,7 @@ Partial Public Class MTInvoiceGEWindow
             ' Only the Georgian localization uses the core Invoice text. Every other localization
             ' falls back to MatOperRealization. The setting is read on each access, so the caption
             ' follows it.
-            If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Georgian Then
+            If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Georgia Then
                 result = QuataVik.Core.Resources.Invoice
             Else
                 result = QuataVik.Accountant.BusinessObjects.Resources.Resources.MatOperRealization

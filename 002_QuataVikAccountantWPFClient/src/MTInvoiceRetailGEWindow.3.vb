@@ -126,7 +126,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         CB_BuyerChiefAccPost.IsReadOnly = True
         TE_BuyerChiefAccName.IsReadOnly = True
         ' The state registration number editor is used only under the ge localization.
-        If SettingsHelper.Localization = Localizations.ge Then
+        If SettingsHelper.Localization = Localizations.Georgia Then
             TE_BuyerStateRegNum.IsReadOnly = True
         End If
 
@@ -212,7 +212,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             TE_BuyerMngName.Text = .BuyerMngName
             CB_BuyerChiefAccPost.EditValue = .BuyerChiefAccPost
             TE_BuyerChiefAccName.Text = .BuyerChiefAccName
-            If SettingsHelper.Localization = Localizations.ge Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 TE_BuyerStateRegNum.Text = .BuyerStateRegNum
             End If
             CB_Comment.Text = .Comment

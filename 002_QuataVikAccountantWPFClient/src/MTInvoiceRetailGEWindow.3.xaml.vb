@@ -70,7 +70,7 @@ Partial Class MTInvoiceRetailGEWindow
             .BuyerChiefAccName = TE_BuyerChiefAccName.Text
             ' The state registration number is copied only under AM localization. Otherwise
             ' the document keeps its existing value.
-            If SettingsHelper.Localization = Localizations.AM Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 .BuyerStateRegNum = TE_BuyerStateRegNum.Text
             End If
 

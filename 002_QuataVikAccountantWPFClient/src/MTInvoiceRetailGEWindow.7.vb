@@ -107,7 +107,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 LogComment = If(IsAlsoClose, Core.GE.Resources.ExportWayBillToRSGEActivateAndClose, Core.GE.Resources.ExportWayBillToRSGEActivate)
                 Try
                     Dim identityProvider As New RSIdentityProvider(Me)
-                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf identityProvider.GetRSIdentity)
+                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                         client.GetUserIdentity()
                         ' If the user check fails, nothing is stored and no message is shown here.
                         If client.CheckServiceUser() Then
@@ -207,7 +207,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             If String.IsNullOrWhiteSpace(message) Then
                 Try
                     Dim identityProvider As New RSIdentityProvider(Me)
-                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf identityProvider.GetRSIdentity)
+                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                         client.GetUserIdentity()
                         If client.CheckServiceUser() Then
                             Mouse.OverrideCursor = Cursors.Wait
@@ -268,7 +268,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 Dim LogComment As String = Core.Resources.CloseWayBill
                 Try
                     Dim identityProvider As New RSIdentityProvider(Me)
-                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf identityProvider.GetRSIdentity)
+                    Using client As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                         client.GetUserIdentity()
                         If client.CheckServiceUser() Then
                             Mouse.OverrideCursor = Cursors.Wait

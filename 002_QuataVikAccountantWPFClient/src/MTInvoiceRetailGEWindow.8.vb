@@ -90,7 +90,7 @@ Partial Public Class MTInvoiceRetailGEWindow
       Dim InvoiceState As Integer
       Dim RSWayBill As Core.GE.eWayBills.WayBill
       If WayBill AndAlso Not NotSendWayBill Then
-        Using ws = New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Large, New Core.GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
+        Using ws = New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Big, New Core.GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
           ws.GetUserIdentity()
           If ws.CheckServiceUser() Then
             RSWayBill = ws.LoadWayBillByNumber(Doc.WayBillN)
@@ -141,7 +141,7 @@ Partial Public Class MTInvoiceRetailGEWindow
           End If
         End Using
       Else
-        Using ws = New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Large, New Core.GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
+        Using ws = New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Big, New Core.GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
           ws.GetUserIdentity()
           If ws.CheckServiceUser() Then
             ' The document date must fall before the first day of next month. If today is in
@@ -257,7 +257,7 @@ Partial Public Class MTInvoiceRetailGEWindow
 
     Try
       Dim RSIP As New Core.UI.GE.GE.RSIdentityProvider(Me)
-      Using ws = New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Large, New Core.GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
+      Using ws = New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Big, New Core.GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
         ws.GetUserIdentity()
         If ws.CheckServiceUser() Then
           Dim Invoice As eInvoicing.Invoce

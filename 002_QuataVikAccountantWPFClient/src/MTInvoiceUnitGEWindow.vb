@@ -429,7 +429,7 @@ Public Class MTInvoiceUnitGEWindow
 						Dim _InvoiceID As Integer = 0
 						Dim _IdentityProvider As New RSIdentityProvider(Me)
 						Dim _NewWayBillNumber As Integer = -1
-						Dim client As New eInvoicingClient(eWayBillsClientBufferSize.Large, AddressOf _IdentityProvider.GetRSIdentity)
+						Dim client As New eInvoicingClient(eWayBillsClientBufferSize.Big, AddressOf _IdentityProvider.GetRSIdentity)
 						Using (client)
 							client.GetUserIdentity()
 							If client.CheckServiceUser() Then
@@ -447,7 +447,7 @@ Public Class MTInvoiceUnitGEWindow
 								' number is kept in _NewWayBillNumber.
 								If _IsOnlyServices AndAlso Not _HasUnknownPlace Then
 									If Doc.WayBillList.Count > 0 Then
-										Using ws As New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf _IdentityProvider.GetRSIdentity)
+										Using ws As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf _IdentityProvider.GetRSIdentity)
 											ws.GetUserIdentity()
 											If ws.CheckServiceUser() Then
 												For Each _Row As MTInvoiceUnitGE.WayBillRow In Doc.WayBillList
@@ -569,7 +569,7 @@ Public Class MTInvoiceUnitGEWindow
 			If String.IsNullOrWhiteSpace(_Error) Then
 				Try
 					Dim _IdentityProvider As New RSIdentityProvider(Me)
-					Dim client As New eInvoicingClient(eWayBillsClientBufferSize.Large, AddressOf _IdentityProvider.GetRSIdentity)
+					Dim client As New eInvoicingClient(eWayBillsClientBufferSize.Big, AddressOf _IdentityProvider.GetRSIdentity)
 					Using (client)
 						client.GetUserIdentity()
 

@@ -44,7 +44,7 @@ Partial Public Class MTReturnFromCustomerWindow
             Dim DocLogComment As String = Core.Resources.CloseWayBill
             Try
                 Dim identityProvider As New RSIdentityProvider(Me)
-                Using wayBillService As New eWayBillsClient(eWayBillsClientBufferSize.Bufer500KB, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
+                Using wayBillService As New eWayBillsClient(eWayBillsClientBufferSize.Big, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
                     wayBillService.GetUserIdentity()
                     If wayBillService.CheckServiceUser() Then
                         Mouse.OverrideCursor = Cursors.Wait
@@ -114,7 +114,7 @@ Partial Public Class MTReturnFromCustomerWindow
             Dim identityProvider As New RSIdentityProvider(Me)
             Try
                 ' A single name lookup uses the smaller 20KB buffer.
-                Using Client As New eWayBillsClient(eWayBillsClientBufferSize.Bufer20KB, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
+                Using Client As New eWayBillsClient(eWayBillsClientBufferSize.Small, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
                     Name = Client.GetNameFromTIN(TE_BuyerTaxCode.Text)
                 End Using
             Catch ex As Exception
@@ -167,7 +167,7 @@ Partial Public Class MTReturnFromCustomerWindow
                 Dim _WayBill As eWayBills.WayBill
                 Dim _NewInvoiceID As Integer
                 Dim identityProvider As New RSIdentityProvider(Me)
-                Dim InvoiceService As New eInvoicingClient(eWayBillsClientBufferSize.Bufer500KB, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
+                Dim InvoiceService As New eInvoicingClient(eWayBillsClientBufferSize.Big, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
                 Using InvoiceService
                     InvoiceService.GetUserIdentity()
                     If InvoiceService.CheckServiceUser Then
@@ -255,7 +255,7 @@ Partial Public Class MTReturnFromCustomerWindow
         If String.IsNullOrWhiteSpace(DocStatus) Then
             Try
                 Dim identityProvider As New RSIdentityProvider(Me)
-                Using InvoiceService As New eInvoicingClient(eWayBillsClientBufferSize.Bufer500KB, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
+                Using InvoiceService As New eInvoicingClient(eWayBillsClientBufferSize.Big, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
                     InvoiceService.GetUserIdentity()
                     If InvoiceService.CheckServiceUser Then
                         Mouse.OverrideCursor = Cursors.Wait

@@ -231,7 +231,7 @@ Partial Public Class MTReturnFromCustomerWindow
 		End With
 		Try
 			Dim rsProvider As New RSIdentityProvider(Me)
-			Using client As New eWayBillsClient(Core.GE.eWayBillsClientBufferSize.XXLarge, AddressOf rsProvider.GetRSIdentity)
+			Using client As New eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf rsProvider.GetRSIdentity)
 				client.GetUserIdentity()
 				' If the service user check fails, the method ends without a message.
 				If client.CheckServiceUser Then
@@ -305,7 +305,7 @@ Partial Public Class MTReturnFromCustomerWindow
 		End If
 		Try
 			Dim rsProvider As New RSIdentityProvider(Me)
-			Using client As New eWayBillsClient(Core.GE.eWayBillsClientBufferSize.XXLarge, AddressOf rsProvider.GetRSIdentity)
+			Using client As New eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf rsProvider.GetRSIdentity)
 				client.GetUserIdentity()
 				If client.CheckServiceUser Then
 					Mouse.OverrideCursor = Cursors.Wait

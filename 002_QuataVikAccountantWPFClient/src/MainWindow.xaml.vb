@@ -638,7 +638,7 @@ Partial Public Class MainWindow
 
   Private Sub BarButtonKB_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonKB.ItemClick
     Try
-      If SettingsHelper.Localization = Localizations.GE Then
+      If SettingsHelper.Localization = Localizations.Georgia Then
         System.Diagnostics.Process.Start("http://help.ge-partner.example/accountant/index.html?kbarticles.htm")
       Else
         System.Diagnostics.Process.Start("http://support.vendor.example/knowledgeBase/BrowseKnowledgeBase.aspx?subjectid=1cd7994d-811b-e311-a603-00155d640a02")
@@ -650,7 +650,7 @@ Partial Public Class MainWindow
 
   Private Sub BarButtonYouTube_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonYouTube.ItemClick
     Try
-      If SettingsHelper.Localization = Localizations.GE Then
+      If SettingsHelper.Localization = Localizations.Georgia Then
         System.Diagnostics.Process.Start("http://www.youtube.com/ExamplePartnerChannel")
       Else
         System.Diagnostics.Process.Start("https://www.youtube.com/playlist?list=PLAYLIST_ID_PLACEHOLDER")
@@ -670,7 +670,7 @@ Partial Public Class MainWindow
 
   Private Sub BarButtonWebSite_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonWebSite.ItemClick
     Try
-      If SettingsHelper.Localization = Localizations.GE Then
+      If SettingsHelper.Localization = Localizations.Georgia Then
         System.Diagnostics.Process.Start("http://www.ge-partner.example")
       Else
         System.Diagnostics.Process.Start("http://www.vendor.example")
@@ -694,7 +694,7 @@ Partial Public Class MainWindow
 
   Private Sub BarButtonLiveChat_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonLiveChat.ItemClick
     Try
-      If SettingsHelper.Localization <> Localizations.GE Then
+      If SettingsHelper.Localization <> Localizations.Georgia Then
         ' The query text is URL-encoded: %3D is "=", %20 is a space and %26 is "&". The key serial
         ' is added only when a key is present.
         Dim url = New Text.StringBuilder("https://secure.livechatinc.com/licence/LIVECHAT_LICENCE_ID/v2/open_chat.cgi?groups=0")

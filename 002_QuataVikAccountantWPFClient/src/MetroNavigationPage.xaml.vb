@@ -140,7 +140,7 @@ Public Class MetroNavigationPage
                         text1.Inlines.Add(subtmp1)
 
 
-                        If SettingsHelper.Localization = Localizations.Armenian Then
+                        If SettingsHelper.Localization = Localizations.Armenia Then
                             ' Hyperlink raises RequestNavigate only when NavigateUri is set.
                             ' NavigateToCommand marks the event handled and runs the command
                             ' instead.

@@ -88,7 +88,7 @@ Partial Public Class OptionsWindow
                     End If
                     langs.Add(New LanguageItem() _
                                    With {.Caption = QuataVik.Core.Resources.English, .Tag = "EN-US", .ItemImage = Settings.GetImage("flag_great_britain_16.png", False, "")})
-                    If SettingsHelper.Localization = Localizations.LocalizationKa Then
+                    If SettingsHelper.Localization = Localizations.Georgia Then
                         langs.Add(New LanguageItem() _
                                    With {.Caption = QuataVik.Core.Resources.Armenian, .Tag = "HY-AM", .ItemImage = Settings.GetImage("flag_armenia_16.png", False, "")})
                     End If

@@ -350,7 +350,7 @@ Public Class PartnerDocumentWindow
         Dim wcfIdentity As New GE.RSIdentityProvider(Me)
         Try
             ' Using disposes the service client even when a call throws.
-            Using SR As New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf wcfIdentity.GetRSIdentity)
+            Using SR As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf wcfIdentity.GetRSIdentity)
                 s = SR.GetNameFromTIN(BE_TaxCode.Text)
                 CEC_VATPayer.IsChecked = SR.IsVATPayer(BE_TaxCode.Text)
             End Using

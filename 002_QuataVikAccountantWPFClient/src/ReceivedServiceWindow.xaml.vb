@@ -146,7 +146,7 @@ Public Class ReceivedServiceWindow
 
         CE_SummVAT = AddNumericControl(grdItemList, QuataVik.Core.Resources.SummaVAT)
 
-        If QuataVik.Core.SettingsHelper.Localization = Core.Localizations.Armenian Then
+        If QuataVik.Core.SettingsHelper.Localization = Core.Localizations.Armenia Then
             DD_VATType.Code = "1"
         Else
             DD_VATType.Code = "2"
@@ -444,7 +444,7 @@ Public Class ReceivedServiceWindow
             If String.IsNullOrWhiteSpace(DD_VATType.Code) Then
                 ' The default VAT type depends on localization: "1" for Armenian, "2" otherwise.
                 ' The same rule applies in ConstructUI.
-                If QuataVik.Core.SettingsHelper.Localization = Core.Localizations.Armenian Then
+                If QuataVik.Core.SettingsHelper.Localization = Core.Localizations.Armenia Then
                     DD_VATType.Code = "1"
                 Else
                     DD_VATType.Code = "2"

@@ -68,7 +68,7 @@ Public Class SalesAnalysisReport1
         ' dd/MM/yy.
         Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
         Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
-        Me.AddParameter("ChartKind", Core.Resources.DiagramKind, ChartType.Pie)
+        Me.AddParameter("ChartKind", Core.Resources.DiagramKind, ChartType.Pie2D)
         Me.AddParameter("SumType", Core.Resources.TypeWord, SalesSumType.SumNA)
         Me.AddParameter("CalcPeriod", Core.Resources.ChartsBy, ReportPeriod.Month)
     End Sub

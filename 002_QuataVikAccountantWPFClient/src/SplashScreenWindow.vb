@@ -35,7 +35,7 @@ Partial Public Class SplashScreenWindow
         Dim uriS As String
         ' Georgian localization selects SplashScreenGE.png. Every other localization uses
         ' SplashScreen.png from the same folder.
-        If SettingsHelper.Localization = Localizations.Georgian Then
+        If SettingsHelper.Localization = Localizations.Georgia Then
             uriS = SettingsHelper.CreateAppImageUri("SplashScreenGE.png", "SplashScreen/")
         Else
             uriS = SettingsHelper.CreateAppImageUri("SplashScreen.png", "SplashScreen/")

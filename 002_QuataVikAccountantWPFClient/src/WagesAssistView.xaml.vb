@@ -101,7 +101,7 @@ Partial Public Class WagesAssistView
         hl.Foreground = New BrushConverter().ConvertFrom("#222222")
         ' WPF raises RequestNavigate on a click only when NavigateUri is set, so every link
         ' needs a URI even though the handlers never navigate to it.
-        If SettingsHelper.Localization = Localizations.Georgian Then
+        If SettingsHelper.Localization = Localizations.Georgia Then
             hl.NavigateUri = New Uri("http://www.partner.example")
         Else
             hl.NavigateUri = New Uri("http://www.vendor.example")

@@ -1392,7 +1392,7 @@ Friend Module modFinReports
             AddLine()
             Dim NC_Div As DevExpress.Xpf.Editors.PopupCalcEdit = DirectCast(AddNumericControl("RoundRate", BusinessObjects.Resources.Resources.QntUnit, 16, 0, True, False, True, True), DevExpress.Xpf.Editors.PopupCalcEdit)
             ' Under Armenian localization amounts default to thousands; otherwise to single units.
-            NC_Div.Value = If(SettingsHelper.Localization = Localizations.Armenian, 1000, 1)
+            NC_Div.Value = If(SettingsHelper.Localization = Localizations.Armenia, 1000, 1)
             Dim SE_RndLvl As DevExpress.Xpf.Editors.SpinEdit = DirectCast(AddSpinEdit("RndLvl", Core.Resources.DegreeOfRound, 0D, 2D, 50.0, True), DevExpress.Xpf.Editors.SpinEdit)
             SE_RndLvl.Value = 1
 
@@ -1447,7 +1447,7 @@ Friend Module modFinReports
                         ' The Armenian balance sheet is filled from BalanceForm rows matched by
                         ' row code. The other balance sheet fills named cells through the formula
                         ' engine. In both, the previous year end is passed as the first date.
-                        If SettingsHelper.Localization = Localizations.Armenian Then
+                        If SettingsHelper.Localization = Localizations.Armenia Then
                             BalancePreviewExcel(CDate(Value("PrvYearEnd")), CDate(Value("CurYearEnd")), TemplateName, CDec(Value("RoundRate")), CInt(Value("RndLvl")))
                         Else
                             BalancePreviewExcelInt(CDate(Value("PrvYearEnd")), CDate(Value("CurYearEnd")), TemplateName, CDec(Value("RoundRate")), CInt(Value("RndLvl")))

@@ -154,7 +154,7 @@ Public Class AccountInBanksDataView
             .Add("NextNum", CoreResources.DocNextNumbers)
             ' The banking mode column exists only under GE localization, matching the extra field
             ' in the edit dialog.
-            If SettingsHelper.Localization = Localizations.GE Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 .Add("BankingModeCaption", CoreResources.ElSupportSystem)
             End If
         End With
@@ -367,7 +367,7 @@ Public Class AccountInBanksDataView
             AddBooleanControl("IsDefault", CoreResources.Fixed, False).IsReadOnly = Mode = DialogWindowMode.ViewMode
             AddStringControl("NextNum", CoreResources.DocNextNumbers, 13, False, False).IsReadOnly = Mode = DialogWindowMode.ViewMode
 
-            If SettingsHelper.Localization = Localizations.GE Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 AddDropDownControl("BankingModeCode", CoreResources.ElSupportSystem, New BankingModesDataView(), False, False, False, True, -1).IsReadOnly = Mode = DialogWindowMode.ViewMode
             End If
 
@@ -384,7 +384,7 @@ Public Class AccountInBanksDataView
                     DD_SyntAcc.Code = ss.SyntAcc
                     Value("IsDefault") = ss.IsDefault
                     Value("NextNum") = ss.NextNum
-                    If SettingsHelper.Localization = Localizations.GE Then
+                    If SettingsHelper.Localization = Localizations.Georgia Then
                         Value("BankingModeCode") = ss.BankingModeCode
                     End If
                 End If
@@ -465,7 +465,7 @@ Public Class AccountInBanksDataView
             Dim NextNum As String = Value("NextNum")
             Dim BankingModeCode As String = ""
             Curr = DD_CurrCode.Code
-            If SettingsHelper.Localization = Localizations.GE Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 BankingModeCode = Value("BankingModeCode")
             End If
 
@@ -495,7 +495,7 @@ Public Class AccountInBanksDataView
             Dim IsDefault As Boolean = Value("IsDefault")
             Dim NextNum As String = Value("NextNum")
             Dim BankingModeCode As String = ""
-            If SettingsHelper.Localization = Localizations.GE Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 BankingModeCode = Value("BankingModeCode")
             End If
 

@@ -116,7 +116,7 @@ Public Class DatabaseSystemInfoReport
         colDef.Add(New AsRepColumn(wCol1))
         ' Row counts are whole numbers, so they use the Integer style with no decimal places and
         ' are right-aligned.
-        colDef.Add(New AsRepColumn(wCol2) With {.ValuesStyle = AsRepColStyle.Integer,
+        colDef.Add(New AsRepColumn(wCol2) With {.ValuesStyle = AsRepColStyle.NumericStyle,
                                                 .CurrencyPrecision = 0,
                                                 .DataAlignment = TextAlignment.Right})
         ReportPanel.AddTableDefinition("DatabaseDirectoryInfo", colDef)
@@ -176,9 +176,9 @@ Public Class DatabaseSystemInfoReport
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.Name
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Top)
-            .Borders.Add(BorderType.Left)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.TopBorder)
+            .Borders.Add(BorderType.LeftBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells = New List(Of AsRepRowCell)
@@ -186,9 +186,9 @@ Public Class DatabaseSystemInfoReport
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.RowCount
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Left)
-            .Borders.Add(BorderType.Top)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.LeftBorder)
+            .Borders.Add(BorderType.TopBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
@@ -306,16 +306,16 @@ Public Class DatabaseSystemInfoReport
         Const wCol1 As Short = 330, wCol2 As Short = 160, wCol3 As Short = 200, wCol4 As Short = 200
         Dim colDef As List(Of AsRepColumn) = New List(Of AsRepColumn)
         colDef.Add(New AsRepColumn(wCol1))
-        colDef.Add(New AsRepColumn(wCol2) With {.ValuesStyle = AsRepColStyle.Integer,
+        colDef.Add(New AsRepColumn(wCol2) With {.ValuesStyle = AsRepColStyle.NumericStyle,
                                                 .CurrencyPrecision = 0,
                                                 .DataAlignment = TextAlignment.Right})
-        colDef.Add(New AsRepColumn(wCol3) With {.ValuesStyle = AsRepColStyle.Integer,
+        colDef.Add(New AsRepColumn(wCol3) With {.ValuesStyle = AsRepColStyle.NumericStyle,
                                                 .CurrencyPrecision = 0,
                                                 .DataAlignment = TextAlignment.Right})
         ' The date period arrives as ready-made text. It is shown unchanged in a String column,
         ' right-aligned to match the counts.
         colDef.Add(New AsRepColumn(wCol4) With {.DataAlignment = TextAlignment.Right,
-                                                .ValuesStyle = AsRepColStyle.String})
+                                                .ValuesStyle = AsRepColStyle.TextStyle})
         ReportPanel.AddTableDefinition("DatabaseDocumentsInfo", colDef)
         ' This list fixes which document types appear and in what order. Types present in
         ' DocumentsInfo but absent here are not shown.
@@ -389,36 +389,36 @@ Public Class DatabaseSystemInfoReport
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.Name
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Top)
-            .Borders.Add(BorderType.Left)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.TopBorder)
+            .Borders.Add(BorderType.LeftBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.RowCount
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Left)
-            .Borders.Add(BorderType.Top)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.LeftBorder)
+            .Borders.Add(BorderType.TopBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.ListOfRowsCount
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Left)
-            .Borders.Add(BorderType.Top)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.LeftBorder)
+            .Borders.Add(BorderType.TopBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.DatePeriod
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Left)
-            .Borders.Add(BorderType.Top)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.LeftBorder)
+            .Borders.Add(BorderType.TopBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
@@ -489,11 +489,11 @@ Public Class DatabaseSystemInfoReport
         Const wCol1 As Short = 330, wCol2 As Short = 160, wCol3 As Short = 200
         Dim colDef As List(Of AsRepColumn) = New List(Of AsRepColumn)
         colDef.Add(New AsRepColumn(wCol1))
-        colDef.Add(New AsRepColumn(wCol2) With {.ValuesStyle = AsRepColStyle.Integer,
+        colDef.Add(New AsRepColumn(wCol2) With {.ValuesStyle = AsRepColStyle.NumericStyle,
                                                 .CurrencyPrecision = 0,
                                                 .DataAlignment = TextAlignment.Right})
         ' The date period is ready-made text and is shown unchanged.
-        colDef.Add(New AsRepColumn(wCol3) With {.ValuesStyle = AsRepColStyle.String,
+        colDef.Add(New AsRepColumn(wCol3) With {.ValuesStyle = AsRepColStyle.TextStyle,
                                                 .DataAlignment = TextAlignment.Right})
         ReportPanel.AddTableDefinition("DatabaseJournalsInfo", colDef)
 
@@ -528,27 +528,27 @@ Public Class DatabaseSystemInfoReport
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.Name
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Top)
-            .Borders.Add(BorderType.Left)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.TopBorder)
+            .Borders.Add(BorderType.LeftBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.RowCount
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Left)
-            .Borders.Add(BorderType.Top)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.LeftBorder)
+            .Borders.Add(BorderType.TopBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.DatePeriod
         With rowCell
-            .Borders.Add(BorderType.Bottom)
-            .Borders.Add(BorderType.Left)
-            .Borders.Add(BorderType.Top)
+            .Borders.Add(BorderType.BottomBorder)
+            .Borders.Add(BorderType.LeftBorder)
+            .Borders.Add(BorderType.TopBorder)
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)

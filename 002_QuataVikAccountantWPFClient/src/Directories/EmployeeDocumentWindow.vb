@@ -1085,7 +1085,7 @@ Public Class EmployeeDocumentWindow
 			Dim Name As String = ""
 			Try
 				Using provider As New RSIdentityProvider(Me)
-                    Using serviceClient As New eWayBillsClient(eWayBillsClientBufferSize._1, New RSIdentityCallback(AddressOf provider.GetRSIdentity))
+                    Using serviceClient As New eWayBillsClient(eWayBillsClientBufferSize.Small, New RSIdentityCallback(AddressOf provider.GetRSIdentity))
                         Name = serviceClient.GetNameFromTIN(BE_TaxCode.Text)
                     End Using
                 End Using

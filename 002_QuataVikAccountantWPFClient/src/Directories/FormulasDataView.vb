@@ -404,20 +404,20 @@ Public Class FormulasDataView
                         ChartKind = d.Value("cmbDiagramKind")
                         ' Pie and doughnut charts always use the whole period, whatever the
                         ' checkbox says.
-                        If d.Value("calcByMonth") AndAlso ChartKind <> ChartType.PieChart AndAlso ChartKind <> ChartType.DoughnutChart Then
+                        If d.Value("calcByMonth") AndAlso ChartKind <> ChartType.Pie2D AndAlso ChartKind <> ChartType.Pie2D Then
                             CalcPeriod = DiagramPeriodKind.ByDays
                         Else
                             CalcPeriod = DiagramPeriodKind.ByPeriod
                         End If
                     Else
-                        ChartKind = ChartType.Bar
+                        ChartKind = ChartType.Bars2d
                     End If
                 End If
 
                 ' Whenever no chart is drawn, the kind goes back to Bar, so the next dialog opens
                 ' on Bar.
                 If Not ShowChart Then
-                    ChartKind = ChartType.Bar
+                    ChartKind = ChartType.Bars2d
                 End If
                 Return True
             Else
@@ -450,17 +450,17 @@ Public Class FormulasDataView
             Const colPName As Short = 340
             Const colPValue As Short = 340
             Dim acol As New AsRepColumn(Core.Resources.Code, colPCode)
-            acol.ValuesStyle = AsRepColStyle.Text
+            acol.ValuesStyle = AsRepColStyle.TextStyle
             Dim acol1 As New AsRepColumn(Core.Resources.Name, colPName)
-            acol1.ValuesStyle = AsRepColStyle.Text
+            acol1.ValuesStyle = AsRepColStyle.TextStyle
             Dim acol2 As AsRepColumn
             If mCalculationMode Then
                 acol2 = New AsRepColumn(Core.Resources.Value, colPValue)
-                acol2.ValuesStyle = AsRepColStyle.Number
+                acol2.ValuesStyle = AsRepColStyle.NumericStyle
             Else
                 ' The formula text column is 100 wider than the value column: 440.
                 acol2 = New AsRepColumn(Core.Resources.Formula, colPValue + 100)
-                acol2.ValuesStyle = AsRepColStyle.Text
+                acol2.ValuesStyle = AsRepColStyle.TextStyle
             End If
             coll.Add(acol)
             coll.Add(acol1)
@@ -645,7 +645,7 @@ Public Class FormulasDataView
                     ch = New AsChart
                     With ch
                         .ChartTitle = BOResources.FormulasCalculation & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY
-                        If ChartKind = ChartType.PieChart AndAlso CalcPeriod <> DiagramPeriodKind.ByPeriod Then
+                        If ChartKind = ChartType.Pie2D AndAlso CalcPeriod <> DiagramPeriodKind.ByPeriod Then
                             .ShowLegend = False
                         Else
                             .ShowLegend = True
@@ -662,7 +662,7 @@ Public Class FormulasDataView
                         ' Pie and doughnut use the caption as the argument. A period split puts
                         ' periods on the X axis with one series per formula. A whole-period chart
                         ' gets one bar per formula.
-                        If (ch.Type = ChartType.PieChart) Or (ch.Type = ChartType.DoughnutChart) Then
+                        If (ch.Type = ChartType.Pie2D) Or (ch.Type = ChartType.Pie2D) Then
                             .SetSeriesInfo("Caption", "FormulaValue", "Rownum")
                         ElseIf CalcPeriod = DiagramPeriodKind.ByDays Then
                             .SetSeriesInfo("Rownum", "FormulaValue", "Caption")

@@ -98,7 +98,7 @@ Namespace Directories
                     Partner.PartCode = PartCode
                     Partner.TaxCode = If(Groups(i).BuyerTIN Is Nothing, "", Groups(i).BuyerTIN)
                     Dim RSIdentityProvider = New Global.QuataVik.Core.UI.GE.GE.RSIdentityProvider()
-                    Dim RSGEClient As New eWayBillsClient(eWayBillsClientBufferSize.ClientBufferSize1, AddressOf RSIdentityProvider.GetRSIdentity)
+                    Dim RSGEClient As New eWayBillsClient(eWayBillsClientBufferSize.Small, AddressOf RSIdentityProvider.GetRSIdentity)
 
                     ' A buyer is marked foreign when the tax service returns no name for its tax
                     ' code, including an empty code.
@@ -207,7 +207,7 @@ ON_ERROR_NEXT_ROW:
                     Partner.PartCode = PartCode
                     Partner.TaxCode = If(Invoce.BuyerTIN Is Nothing, "", Invoce.BuyerTIN)
                     Dim RSIdentityProvider = New Global.QuataVik.Core.UI.GE.GE.RSIdentityProvider()
-                    Dim RSGEClient As New eWayBillsClient(eWayBillsClientBufferSize.ClientBufferSize1, AddressOf RSIdentityProvider.GetRSIdentity)
+                    Dim RSGEClient As New eWayBillsClient(eWayBillsClientBufferSize.Small, AddressOf RSIdentityProvider.GetRSIdentity)
 
                     If String.IsNullOrWhiteSpace(RSGEClient.GetNameFromTIN(Partner.TaxCode)) Then
                         Partner.Foreign = True

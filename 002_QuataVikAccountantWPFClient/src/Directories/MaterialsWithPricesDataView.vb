@@ -849,7 +849,7 @@ Public Class MaterialsWithPricesDataView
     ''' </summary>
     Private Sub Import_eWayBillBarCodes()
         Dim rsProvider As New Core.UI.GE.GE.RSIdentityProvider()
-        Using eWayBillsClient As New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Large, AddressOf rsProvider.GetRSIdentity)
+        Using eWayBillsClient As New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf rsProvider.GetRSIdentity)
             eWayBillsClient.GetUserIdentity()
 
             If Not eWayBillsClient.CheckServiceUser() Then

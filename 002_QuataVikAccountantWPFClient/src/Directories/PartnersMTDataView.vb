@@ -773,7 +773,7 @@ Namespace Directories
             If PartCacheRow IsNot Nothing Then
                 BuyerWayBillsRequest.SellerTIN = PartCacheRow.TaxCode
             End If
-            Dim client As QuataVik.Core.GE.eWayBillsClient = New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.None, JWTTokenProvider)
+            Dim client As QuataVik.Core.GE.eWayBillsClient = New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.Small, JWTTokenProvider)
             ' Full waybills are loaded inside the Using block, because the client is disposed when
             ' it ends.
             Using client

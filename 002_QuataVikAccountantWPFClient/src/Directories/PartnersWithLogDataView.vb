@@ -45,7 +45,7 @@ Namespace Directories
                 .Add("Email", Core.Resources.EMailShort)
                 ' The PartStateRegister column exists only under Armenian localization, so column
                 ' positions after this point differ by localization.
-                If SettingsHelper.Localization = Localizations.Armenian Then
+                If SettingsHelper.Localization = Localizations.Armenia Then
                     .Add("PartStateRegister", Accountant.BusinessObjects.Resources.PartStateRegister)
                 End If
                 .Add("FullCaption", Core.Resources.FullCaption)
@@ -561,7 +561,7 @@ Namespace Directories
             Dim rsIdentityProvider = New RSIdentityProvider
             ' Using disposes the client on every exit, including the early return when
             ' CheckServiceUser fails. GetUserIdentity is called before that check.
-            Using service As New eWayBillsClient(eWayBillsClientBufferSize.Larg, AddressOf rsIdentityProvider.GetRSIdentity)
+            Using service As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf rsIdentityProvider.GetRSIdentity)
                 service.GetUserIdentity()
                 If Not service.CheckServiceUser() Then Exit Sub
                 Dim processForm As New ProgressImportPartnersFromWayBills(service, DateBegin, DateEnd)
@@ -583,7 +583,7 @@ Namespace Directories
 
         Private Sub Import_eInvoicePartnersInner(ByVal DateBegin As Date, ByVal DateEnd As Date)
             Dim rsIdentityProvider = New RSIdentityProvider
-            Using service As New eInvoicingClient(eWayBillsClientBufferSize.Larg, AddressOf rsIdentityProvider.GetRSIdentity)
+            Using service As New eInvoicingClient(eWayBillsClientBufferSize.Big, AddressOf rsIdentityProvider.GetRSIdentity)
                 service.GetUserIdentity()
                 If Not service.CheckServiceUser() Then Exit Sub
                 Dim processForm As New ProgressImportPartnersFromInvoices(service, DateBegin, DateEnd)

@@ -25,7 +25,7 @@ Namespace Directories
                 .Add("Address", Core.Resources.Address)
                 ' IsDefault exists only in the Armenian localization. The grid, sort, dialog and
                 ' both save handlers repeat this same check.
-                If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+                If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                     .Add("IsDefault", Core.Resources.Fixed)
                 End If
 
@@ -89,7 +89,7 @@ Namespace Directories
             With dvp
                 If Not .IsSorted Then
                     'Armenian 
-                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                         ' In Armenian, default storages are listed first, then by code.
                         .ColumnSortOrder("IsDefault") = DevExpress.Data.ColumnSortOrder.Descending
                     End If
@@ -157,7 +157,7 @@ Namespace Directories
             oWindow.AddStringControl("Response", Core.Resources.Stockkeeper, 50).IsReadOnly = (mode = DialogWindowMode.ViewMode)
             oWindow.AddStringControl("Address", Core.Resources.Address, 255).IsReadOnly = (mode = DialogWindowMode.ViewMode)
             'Armenian
-            If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+            If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                 oWindow.AddBooleanControl("IsDefault", Core.Resources.Fixed).IsReadOnly = (mode = DialogWindowMode.ViewMode)
             End If
 
@@ -175,7 +175,7 @@ Namespace Directories
                     oWindow.Value("Response") = C.Response
                     oWindow.Value("Address") = C.Address
                     'Armenian
-                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                         oWindow.Value("IsDefault") = C.IsDefault
                     End If
 
@@ -208,7 +208,7 @@ Namespace Directories
                     Dim Code As String = CType(.Value("Code"), String)
                     Dim IsDefault As Boolean = False
                     'Armenian
-                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                         ' Outside Armenian, IsDefault is always saved as False.
                         IsDefault = CType(.Value("IsDefault"), Boolean)
                     End If
@@ -245,7 +245,7 @@ Namespace Directories
                     Dim Code As String = CType(.Value("Code"), String)
                     Dim IsDefault As Boolean = False
                     'Armenian
-                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenian Then
+                    If QuataVik.Core.SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                         IsDefault = CType(.Value("IsDefault"), Boolean)
                     End If
                     BOS.BeginTrans()

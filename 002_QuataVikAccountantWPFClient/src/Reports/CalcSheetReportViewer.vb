@@ -194,7 +194,7 @@ Namespace Reports
                 RowCell.ColumnSpan = 1
                 RowCell.sValue = BOS.CoreParams.CompanyName
                 RowCell.Alignment = TextAlignment.Left
-                RowCell.ValueStyle = AsRepColStyle.Text
+                RowCell.ValueStyle = AsRepColStyle.TextStyle
                 HeaderRow.Add(RowCell)
                 ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.Header)
                 HeaderRow = New List(Of AsRepRowCell)
@@ -203,7 +203,7 @@ Namespace Reports
                     .ColumnSpan = 1
                     .sValue = BusinessObjects.Resources.Resources.WgRepRList & Core.Resources.ArmenianBut & RepDate.MonthName() & " " & Year(RepDate) & Core.Resources.DtocShortYear
                     .Alignment = TextAlignment.Left
-                    .ValueStyle = AsRepColStyle.Text
+                    .ValueStyle = AsRepColStyle.TextStyle
                 End With
                 HeaderRow.Add(RowCell)
                 ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.Header)
@@ -213,7 +213,7 @@ Namespace Reports
                     .ColumnSpan = 1
                     .sValue = BusinessObjects.Resources.Resources.Department & " " & CalculationSheet.Department & "; " & BusinessObjects.Resources.Resources.TabShort & " " & CalculationSheet.EmployeeCode & ";  " & CalculationSheet.EmployeeName & "  " & BusinessObjects.Resources.Resources.WgGetting
                     .Alignment = TextAlignment.Left
-                    .ValueStyle = AsRepColStyle.Text
+                    .ValueStyle = AsRepColStyle.TextStyle
                 End With
                 HeaderRow.Add(RowCell)
                 ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.Header)
@@ -243,16 +243,16 @@ Namespace Reports
                                 RowCell = New AsRepRowCell()
                                 RowCell.sValue = ""
                                 With RowCell
-                                    .Borders.Add(BorderType.All)
-                                    .Borders.Add(BorderType.Top)
+                                    .Borders.Add(BorderType.AllBorders)
+                                    .Borders.Add(BorderType.TopBorder)
                                 End With
                                 HeaderRow.Add(RowCell)
                                 RowCell = New AsRepRowCell()
                                 RowCell.sValue = Core.Resources.Total & " " & BusinessObjects.Resources.Resources.FeeHoldShort
                                 RowCell.FontWeight = FontWeights.Bold
                                 With RowCell
-                                    .Borders.Add(BorderType.All)
-                                    .Borders.Add(BorderType.Bottom)
+                                    .Borders.Add(BorderType.AllBorders)
+                                    .Borders.Add(BorderType.BottomBorder)
                                 End With
                                 HeaderRow.Add(RowCell)
                                 RowCell = New AsRepRowCell()
@@ -265,15 +265,15 @@ Namespace Reports
                                         .ColumnSpan = 1
                                     End If
                                     .sValue = ""
-                                    .Borders.Add(BorderType.All)
-                                    .Borders.Add(BorderType.Top)
+                                    .Borders.Add(BorderType.AllBorders)
+                                    .Borders.Add(BorderType.TopBorder)
                                 End With
                                 HeaderRow.Add(RowCell)
                                 RowCell = New AsRepRowCell()
                                 With RowCell
                                     .sValue = SumRecieved
-                                    .Borders.Add(BorderType.All)
-                                    .Borders.Add(BorderType.Top)
+                                    .Borders.Add(BorderType.AllBorders)
+                                    .Borders.Add(BorderType.TopBorder)
                                     .FontWeight = FontWeights.Bold
                                     .Alignment = TextAlignment.Right
                                     .ValueStyle = AsRepColStyle.ApplyAlignment
@@ -282,15 +282,15 @@ Namespace Reports
                                 RowCell = New AsRepRowCell()
                                 With RowCell
                                     .sValue = ""
-                                    .Borders.Add(BorderType.All)
-                                    .Borders.Add(BorderType.Top)
+                                    .Borders.Add(BorderType.AllBorders)
+                                    .Borders.Add(BorderType.TopBorder)
                                 End With
                                 HeaderRow.Add(RowCell)
                                 RowCell = New AsRepRowCell()
                                 With RowCell
                                     .sValue = SumSpent
-                                    .Borders.Add(BorderType.All)
-                                    .Borders.Add(BorderType.Top)
+                                    .Borders.Add(BorderType.AllBorders)
+                                    .Borders.Add(BorderType.TopBorder)
                                     .FontWeight = FontWeights.Bold
                                     .Alignment = TextAlignment.Right
                                     .ValueStyle = AsRepColStyle.ApplyAlignment
@@ -299,8 +299,8 @@ Namespace Reports
                                 RowCell = New AsRepRowCell()
                                 With RowCell
                                     .sValue = ""
-                                    .Borders.Add(BorderType.All)
-                                    .Borders.Add(BorderType.Top)
+                                    .Borders.Add(BorderType.AllBorders)
+                                    .Borders.Add(BorderType.TopBorder)
                                 End With
                                 HeaderRow.Add(RowCell)
                                 ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.Header)
@@ -515,16 +515,16 @@ Namespace Reports
                 RowCel = New AsRepRowCell()
                 RowCel.sValue = ""
                 With RowCel
-                    .Borders.Add(BorderType.All)
-                    .Borders.Add(BorderType.Top)
+                    .Borders.Add(BorderType.AllBorders)
+                    .Borders.Add(BorderType.TopBorder)
                 End With
                 HeaderRow.Add(RowCel)
                 RowCel = New AsRepRowCell()
                 RowCel.sValue = Core.Resources.Total
                 RowCel.FontWeight = FontWeights.Bold
                 With RowCel
-                    .Borders.Add(BorderType.All)
-                    .Borders.Add(BorderType.Top)
+                    .Borders.Add(BorderType.AllBorders)
+                    .Borders.Add(BorderType.TopBorder)
                 End With
                 HeaderRow.Add(RowCel)
                 RowCel = New AsRepRowCell()
@@ -535,15 +535,15 @@ Namespace Reports
                         .ColumnSpan = 1
                     End If
                     .sValue = ""
-                    .Borders.Add(BorderType.All)
-                    .Borders.Add(BorderType.Top)
+                    .Borders.Add(BorderType.AllBorders)
+                    .Borders.Add(BorderType.TopBorder)
                 End With
                 HeaderRow.Add(RowCel)
                 RowCel = New AsRepRowCell()
                 With RowCel
                     .sValue = SumRecieved
-                    .Borders.Add(BorderType.All)
-                    .Borders.Add(BorderType.Top)
+                    .Borders.Add(BorderType.AllBorders)
+                    .Borders.Add(BorderType.TopBorder)
                     .FontWeight = FontWeights.Bold
                     .Alignment = TextAlignment.Right
                     .ValueStyle = AsRepColStyle.ApplyAlignment
@@ -552,15 +552,15 @@ Namespace Reports
                 RowCel = New AsRepRowCell()
                 With RowCel
                     .sValue = ""
-                    .Borders.Add(BorderType.All)
-                    .Borders.Add(BorderType.Top)
+                    .Borders.Add(BorderType.AllBorders)
+                    .Borders.Add(BorderType.TopBorder)
                 End With
                 HeaderRow.Add(RowCel)
                 RowCel = New AsRepRowCell()
                 With RowCel
                     .sValue = SumSpent
-                    .Borders.Add(BorderType.All)
-                    .Borders.Add(BorderType.Top)
+                    .Borders.Add(BorderType.AllBorders)
+                    .Borders.Add(BorderType.TopBorder)
                     .FontWeight = FontWeights.Bold
                     .Alignment = TextAlignment.Right
                     .ValueStyle = AsRepColStyle.ApplyAlignment
@@ -569,8 +569,8 @@ Namespace Reports
                 RowCel = New AsRepRowCell()
                 With RowCel
                     .sValue = ""
-                    .Borders.Add(BorderType.All)
-                    .Borders.Add(BorderType.Top)
+                    .Borders.Add(BorderType.AllBorders)
+                    .Borders.Add(BorderType.TopBorder)
                 End With
                 HeaderRow.Add(RowCel)
                 ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.Header)
@@ -751,21 +751,21 @@ Namespace Reports
             lResult = New List(Of AsRepColumn)
             Dim Col As AsRepColumn = New AsRepColumn(Core.Resources.Code, 50)
             With Col
-                .ValuesStyle = AsRepColStyle.Text
+                .ValuesStyle = AsRepColStyle.TextStyle
                 .CaptionAlignment = TextAlignment.Left
                 .DataAlignment = TextAlignment.Left
             End With
             lResult.Add(Col)
             Col = New AsRepColumn(Core.Resources.Name, 200)
             With Col
-                .ValuesStyle = AsRepColStyle.Text
+                .ValuesStyle = AsRepColStyle.TextStyle
                 .CaptionAlignment = TextAlignment.Left
                 .DataAlignment = TextAlignment.Left
             End With
             lResult.Add(Col)
             Col = New AsRepColumn(BusinessObjects.Resources.Resources.WgListEntryDay, 50)
             With Col
-                .ValuesStyle = AsRepColStyle.Text
+                .ValuesStyle = AsRepColStyle.TextStyle
                 .CaptionAlignment = TextAlignment.Right
                 .DataAlignment = TextAlignment.Right
             End With
@@ -791,7 +791,7 @@ Namespace Reports
             With Col
                 .Caption = ""
                 .WidthD = 15
-                .ValuesStyle = AsRepColStyle.Text
+                .ValuesStyle = AsRepColStyle.TextStyle
             End With
             lResult.Add(Col)
             Col = New AsRepColumn(BusinessObjects.Resources.Resources.Holds, 160)
@@ -804,13 +804,13 @@ Namespace Reports
             With Col
                 .Caption = ""
                 .WidthD = 15
-                .ValuesStyle = AsRepColStyle.Text
+                .ValuesStyle = AsRepColStyle.TextStyle
             End With
             lResult.Add(Col)
             If forTotal Then
                 For Each Col In lResult
                     Col.DataBorders = New Collections.ObjectModel.ObservableCollection(Of BorderType)
-                    Col.DataBorders.Add(BorderType.Top)
+                    Col.DataBorders.Add(BorderType.TopBorder)
                 Next
             End If
 
@@ -828,7 +828,7 @@ Namespace Reports
             Dim Col As AsRepColumn = New AsRepColumn(2000)
             With Col
                 .Caption = ""
-                .ValuesStyle = AsRepColStyle.Text
+                .ValuesStyle = AsRepColStyle.TextStyle
                 .DataAlignment = TextAlignment.Left
             End With
             lResult.Add(Col)

@@ -31,7 +31,7 @@ Partial Public Class DocumentsJournalDataView
 
         ' If CheckServiceUser fails, the loop never runs: no messages are added, CountExported is
         ' unchanged and the result is False.
-        Using client As New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Large, AddressOf IDProvider.GetRSIdentity)
+        Using client As New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf IDProvider.GetRSIdentity)
             client.GetUserIdentity()
             If client.CheckServiceUser() Then
                 Windows.Input.Mouse.OverrideCursor = Windows.Input.Cursors.Wait
@@ -124,7 +124,7 @@ Partial Public Class DocumentsJournalDataView
                                 ' A separate invoicing client is opened, identity-checked and
                                 ' disposed in Finally for each invoice. If CheckServiceUser fails,
                                 ' that invoice is skipped without a message.
-                                Dim clientInvoice As New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Large, AddressOf IDProvider.GetRSIdentity)
+                                Dim clientInvoice As New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf IDProvider.GetRSIdentity)
                                 Try
                                     clientInvoice.GetUserIdentity()
                                     If clientInvoice.CheckServiceUser Then
@@ -363,7 +363,7 @@ Partial Public Class DocumentsJournalDataView
         Dim OperationDescription As String
         Dim invoiceID As Integer
 
-        Using client As New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Large, AddressOf IDProvider.GetRSIdentity)
+        Using client As New Core.GE.eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf IDProvider.GetRSIdentity)
             client.GetUserIdentity()
             If client.CheckServiceUser Then
                 Windows.Input.Mouse.OverrideCursor = Windows.Input.Cursors.Wait

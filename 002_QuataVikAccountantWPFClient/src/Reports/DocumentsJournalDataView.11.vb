@@ -87,7 +87,7 @@ Partial Class DocumentsJournalDataView
                                 ' service user check fails, InvoiceId stays 0 and the invoice is
                                 ' built from the document below.
                                 If IsAlsoWayBillExists AndAlso Not IsOnlyFA AndAlso objDoc.WayBillList.Count > 0 Then
-                                    Using eWayBillClient As eWayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.MAX_RECEIVED_MESSAGE_SIZE, AddressOf RSIdentity.GetRSIdentity)
+                                    Using eWayBillClient As eWayBillsClient = New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf RSIdentity.GetRSIdentity)
                                         eWayBillClient.GetUserIdentity()
 
                                         If eWayBillClient.CheckServiceUser Then
@@ -204,7 +204,7 @@ Partial Class DocumentsJournalDataView
         Dim CountSuccessExport = 0
         Dim RSIdentity As New RSIdentityProvider
 
-        Using eInvoiceClient As eInvoicingClient = New eInvoicingClient(eWayBillsClientBufferSize.MAX_RECEIVED_MESSAGE_SIZE, AddressOf RSIdentity.GetRSIdentity)
+        Using eInvoiceClient As eInvoicingClient = New eInvoicingClient(eWayBillsClientBufferSize.Big, AddressOf RSIdentity.GetRSIdentity)
             eInvoiceClient.GetUserIdentity()
             If eInvoiceClient.CheckServiceUser Then
                 Mouse.OverrideCursor = Cursors.Wait

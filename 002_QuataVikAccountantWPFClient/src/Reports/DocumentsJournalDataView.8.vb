@@ -287,7 +287,7 @@ Namespace Reports
         Private Function CorrectWayBillToRSGE(DocsList As List(Of Document), ByRef repViewer As EnumerateErrorsReportViewer) As Integer
             CorrectWayBillToRSGE = 0
             Dim identityProvider = New Core.UI.GE.GE.RSIdentityProvider()
-            Using RSWayBillsClient As New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Maximum, AddressOf identityProvider.GetRSIdentity)
+            Using RSWayBillsClient As New Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                 RSWayBillsClient.GetUserIdentity()
                 'Check service user
                 If Not RSWayBillsClient.CheckServiceUser Then Exit Function

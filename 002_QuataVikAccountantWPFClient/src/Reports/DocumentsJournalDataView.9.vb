@@ -191,7 +191,7 @@ Namespace Reports
         Private Function CloseWayBills(ByVal DocList As List(Of Document), ByRef repViewer As EnumerateErrorsReportViewer) As Integer
             Dim CountExported As Integer = 0
             Dim identityProvider As New RSIdentityProvider
-            Using RSWayBillsClient As New eWayBillsClient(eWayBillsClientBufferSize.Large, AddressOf identityProvider.GetRSIdentity)
+            Using RSWayBillsClient As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf identityProvider.GetRSIdentity)
                 RSWayBillsClient.GetUserIdentity()
                 If RSWayBillsClient.CheckServiceUser Then
                     Mouse.OverrideCursor = Cursors.Wait

@@ -442,7 +442,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             }
             ' Group caption borders are on top in multi-item mode and at the bottom for a single
             ' material. The total rows below switch borders on the same flag.
-            cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
             cells.Add(cell)
 
             ' Blank pair over document number and sale price, which exist only without grouping.
@@ -461,7 +461,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 .FontWeight = FontWeights.Bold,
                 .FontSize = CInt(Settings.GetFontSize()) + 1
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
             cells.Add(cell)
 
             If ShowVATSumma Then
@@ -472,7 +472,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                     .FontWeight = FontWeights.Bold,
                     .FontSize = CInt(Settings.GetFontSize()) + 1
                 }
-                cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+                cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
 
                 cells.Add(cell)
             End If
@@ -521,13 +521,13 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             cell = New SimpleCurrencyRepRowCell With {
                 .sValue = IIf(DateAsRemSaldoNegativ, DateAsRemSaldoValue, "")
             }
-            cell.Borders.Add(BorderType.Bottom)
+            cell.Borders.Add(BorderType.BottomBorder)
             cells.Add(cell)
 
             cell = New SimpleCurrencyRepRowCell With {
                  .sValue = IIf(DateAsRemSaldoNegativ, "", DateAsRemSaldoValue)
             }
-            cell.Borders.Add(BorderType.Bottom)
+            cell.Borders.Add(BorderType.BottomBorder)
             cells.Add(cell)
             'End DateAsRemSaldoQuantity
 
@@ -546,13 +546,13 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = IIf(DateAsRemSaldoNegativ, DateAsRemSaldoValue, "")
             }
-            cell.Borders.Add(BorderType.Bottom)
+            cell.Borders.Add(BorderType.BottomBorder)
             cells.Add(cell)
 
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = IIf(DateAsRemSaldoNegativ, "", DateAsRemSaldoValue)
             }
-            cell.Borders.Add(BorderType.Bottom)
+            cell.Borders.Add(BorderType.BottomBorder)
             cells.Add(cell)
             'End DateAsRemSaldoSum
 
@@ -564,13 +564,13 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 cell = New SimpleCurrencyRepRowCell With {
                      .sValue = IIf(DateAsRemSaldoNegativ, DateAsRemSaldoValue, "")
                 }
-                cell.Borders.Add(BorderType.Bottom)
+                cell.Borders.Add(BorderType.BottomBorder)
                 cells.Add(cell)
 
                 cell = New SimpleCurrencyRepRowCell With {
                         .sValue = IIf(DateAsRemSaldoNegativ, "", DateAsRemSaldoValue)
                 }
-                cell.Borders.Add(BorderType.Bottom)
+                cell.Borders.Add(BorderType.BottomBorder)
                 cells.Add(cell)
                 'End DateAsRemSaldoSumVAT
             End If
@@ -808,15 +808,15 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = TAccStartTotal.TurnAllDbQuantity
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
-            cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
+            cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
             cells.Add(cell)
 
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = TAccStartTotal.TurnAllCrQuantity
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
-            cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
+            cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
             cells.Add(cell)
             'End DateAsRemSaldoQuantity
 
@@ -832,15 +832,15 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = TAccStartTotal.TurnAllDbSum
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
-            cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
+            cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
             cells.Add(cell)
 
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = TAccStartTotal.TurnAllCrSum
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
-            cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
+            cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
             cells.Add(cell)
             'End DateAsRemSaldoSum
 
@@ -850,15 +850,15 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                     .sValue = TAccStartTotal.TurnAllDbSumVAT
                 }
 
-                cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
-                cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+                cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
+                cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
                 cells.Add(cell)
 
                 cell = New SimpleCurrencyRepRowCell With {
                     .sValue = TAccStartTotal.TurnAllCrSumVAT
                 }
-                cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
-                cell.Borders.Add(If(bSelectedRows, BorderType.Top, BorderType.Bottom))
+                cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
+                cell.Borders.Add(If(bSelectedRows, BorderType.TopBorder, BorderType.BottomBorder))
                 cells.Add(cell)
                 'End DateAsRemSaldoSumVAT
             End If
@@ -892,13 +892,13 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             cell = New SimpleCurrencyRepRowCell With {
                 .sValue = IIf(DateAsRemSaldoNegativ, DateAsRemSaldoValue, "")
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
             cells.Add(cell)
 
             cell = New SimpleCurrencyRepRowCell With {
                  .sValue = IIf(DateAsRemSaldoNegativ, "", DateAsRemSaldoValue)
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
             cells.Add(cell)
             'End DateAsRemSaldoQuantity
 
@@ -917,13 +917,13 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = IIf(DateAsRemSaldoNegativ, DateAsRemSaldoValue, "")
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
             cells.Add(cell)
 
             cell = New SimpleCurrencyRepRowCell With {
                     .sValue = IIf(DateAsRemSaldoNegativ, "", DateAsRemSaldoValue)
             }
-            cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
+            cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
             cells.Add(cell)
             'End DateAsRemSaldoSum
 
@@ -935,13 +935,13 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 cell = New SimpleCurrencyRepRowCell With {
                     .sValue = IIf(DateAsRemSaldoNegativ, DateAsRemSaldoValue, "")
                 }
-                cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
+                cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
                 cells.Add(cell)
 
                 cell = New SimpleCurrencyRepRowCell With {
                     .sValue = IIf(DateAsRemSaldoNegativ, "", DateAsRemSaldoValue)
             }
-                cell.Borders.Add(If(bSelectedRows, BorderType.Left, BorderType.Bottom))
+                cell.Borders.Add(If(bSelectedRows, BorderType.LeftBorder, BorderType.BottomBorder))
                 cells.Add(cell)
                 'End DateAsRemSaldoSumVAT
             End If
@@ -977,7 +977,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
         If Not GroupByCorrObject Then
             repCol = New AsRepColumn(Core.Resources.DateWord, 120) With {
-                .ValuesStyle = AsRepColStyle.Date,
+                .ValuesStyle = AsRepColStyle.DateStyle,
                 .CaptionAlignment = TextAlignment.Left,
                 .DataAlignment = TextAlignment.Left
             }
@@ -1007,7 +1007,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             End If
 
             repCol = New AsRepColumn(BusinessObjects.Resources.Resources.MTTAccPrice, 160) With {
-                .ValuesStyle = AsRepColStyle.Currency,
+                .ValuesStyle = AsRepColStyle.CurrencyStyle,
                 .CaptionAlignment = TextAlignment.Right,
                 .CurrencyPrecision = 4
             }
@@ -1018,17 +1018,17 @@ Public Class MTTAccountReportViewer : Inherits AsReport
         ' Quantity columns show 4 decimals for fractional units and 0 otherwise. The sum columns
         ' below leave precision at the column default.
         repCol = New AsRepColumn(BusinessObjects.Resources.Resources.MatOperInput, 160) With {
-            .ValuesStyle = AsRepColStyle.Currency,
+            .ValuesStyle = AsRepColStyle.CurrencyStyle,
             .CaptionAlignment = TextAlignment.Right,
-            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.RightSingle},
+            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.RightBorder},
             .CurrencyPrecision = CShort(If(ForUnitFraction, 4, 0))
         }
         GetListOfRepColumns.Add(repCol)
 
         repCol = New AsRepColumn(BusinessObjects.Resources.Resources.MatOperExpense, 160) With {
-            .ValuesStyle = AsRepColStyle.Currency,
+            .ValuesStyle = AsRepColStyle.CurrencyStyle,
             .CaptionAlignment = TextAlignment.Right,
-            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.LeftSingle},
+            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.LeftBorder},
             .CurrencyPrecision = CShort(If(ForUnitFraction, 4, 0))
         }
         GetListOfRepColumns.Add(repCol)
@@ -1039,7 +1039,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             GetListOfRepColumns.Add(repCol)
 
             repCol = New AsRepColumn(Core.Resources.MTTAccSalePrice, 160) With {
-            .ValuesStyle = AsRepColStyle.Currency,
+            .ValuesStyle = AsRepColStyle.CurrencyStyle,
             .CaptionAlignment = TextAlignment.Right,
             .CurrencyPrecision = 4
         }
@@ -1048,32 +1048,32 @@ Public Class MTTAccountReportViewer : Inherits AsReport
         End If
 
         repCol = New AsRepColumn(BusinessObjects.Resources.Resources.MatOperInput, 160) With {
-            .ValuesStyle = AsRepColStyle.Currency,
+            .ValuesStyle = AsRepColStyle.CurrencyStyle,
             .CaptionAlignment = TextAlignment.Right,
-            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.RightSingle}
+            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.RightBorder}
         }
         GetListOfRepColumns.Add(repCol)
 
         repCol = New AsRepColumn(BusinessObjects.Resources.Resources.MatOperExpense, 160) With {
-            .ValuesStyle = AsRepColStyle.Currency,
+            .ValuesStyle = AsRepColStyle.CurrencyStyle,
             .CaptionAlignment = TextAlignment.Right,
-            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.LeftSingle}
+            .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.LeftBorder}
         }
         GetListOfRepColumns.Add(repCol)
 
         If ShowVATSumma Then
 
             repCol = New AsRepColumn(BusinessObjects.Resources.Resources.MatOperInput, 160) With {
-                .ValuesStyle = AsRepColStyle.Currency,
+                .ValuesStyle = AsRepColStyle.CurrencyStyle,
                 .CaptionAlignment = TextAlignment.Right,
-                .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.RightSingle}
+                .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.RightBorder}
             }
             GetListOfRepColumns.Add(repCol)
 
             repCol = New AsRepColumn(BusinessObjects.Resources.Resources.MatOperExpense, 160) With {
-                .ValuesStyle = AsRepColStyle.Currency,
+                .ValuesStyle = AsRepColStyle.CurrencyStyle,
                 .CaptionAlignment = TextAlignment.Right,
-                .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.LeftSingle}
+                .DataBorders = New ObjectModel.ObservableCollection(Of BorderType) From {BorderType.LeftBorder}
             }
             GetListOfRepColumns.Add(repCol)
 
@@ -1090,7 +1090,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
 
         If ShowParties Then
             repCol = New AsRepColumn(Core.Resources.IncomeDateShort, 120) With {
-                .ValuesStyle = AsRepColStyle.Date,
+                .ValuesStyle = AsRepColStyle.DateStyle,
                 .CaptionAlignment = TextAlignment.Left,
                 .DataAlignment = TextAlignment.Left
             }
@@ -1116,7 +1116,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
     ''' </summary>
     Private Class ShowDailyRemsCurrencyRepRowCell : Inherits AsRepRowCell
         Public Sub New()
-            ValueStyle = AsRepColStyle.Currency
+            ValueStyle = AsRepColStyle.CurrencyStyle
             FontStyle = FontStyles.Italic
             FontWeight = FontWeights.Bold
         End Sub
@@ -1127,7 +1127,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
     ''' </summary>
     Private Class SimpleCurrencyRepRowCell : Inherits AsRepRowCell
         Public Sub New()
-            ValueStyle = AsRepColStyle.Currency
+            ValueStyle = AsRepColStyle.CurrencyStyle
             FontWeight = FontWeights.Bold
         End Sub
     End Class

@@ -122,12 +122,12 @@ Namespace Reports
         Private Function GetListOfRepColumns() As List(Of AsRepColumn)
             Dim listCaptions As New List(Of AsRepColumn)
             Dim Caption As New AsRepColumn(250) With
-                   {.ValuesStyle = AsRepColStyle.Simple,
+                   {.ValuesStyle = AsRepColStyle.TextStyle,
                     .CaptionAlignment = TextAlignment.Left,
                     .DataAlignment = TextAlignment.Left}
             listCaptions.Add(Caption)
             Caption = New AsRepColumn(400) With
-                    {.ValuesStyle = AsRepColStyle.Simple,
+                    {.ValuesStyle = AsRepColStyle.TextStyle,
                      .CaptionAlignment = TextAlignment.Left,
                      .DataAlignment = TextAlignment.Left,
                      .DataFontWeight = FontWeights.Bold}

@@ -73,26 +73,26 @@ Namespace Reports
             }
 
             Dim rowCells As New List(Of AsRepRowCell) From {
-                New AsRepRowCell(Core.Resources.Code, 210) With {.FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}},
-                New AsRepRowCell() With {.sValue = Core.Resources.Name, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}},
-                New AsRepRowCell() With {.sValue = Core.Resources.Unit, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}},
-                New AsRepRowCell() With {.sValue = Core.Resources.Specification, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}},
-                New AsRepRowCell() With {.sValue = Core.Resources.Group, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}},
-                New AsRepRowCell() With {.sValue = Core.Resources.GroupName, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}}
+                New AsRepRowCell(Core.Resources.Code, 210) With {.FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}},
+                New AsRepRowCell() With {.sValue = Core.Resources.Name, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}},
+                New AsRepRowCell() With {.sValue = Core.Resources.Unit, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}},
+                New AsRepRowCell() With {.sValue = Core.Resources.Specification, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}},
+                New AsRepRowCell() With {.sValue = Core.Resources.Group, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}},
+                New AsRepRowCell() With {.sValue = Core.Resources.GroupName, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}}
             }
 
             ' Each type adds two columns and two headers. Example: two types with currency gives 6
             ' + 4 + 1 = 11 columns.
             For Each id In PriceListTypes
-                columns.Add(New AsRepColumn() With {.WidthD = 70, .ValuesStyle = AsRepColStyle.NumberFormat, .DataAlignment = TextAlignment.Right, .DataBorders = New ObservableCollection(Of BorderType) From {BorderType.LeftBorder}})
-                columns.Add(New AsRepColumn() With {.WidthD = 150, .ValuesStyle = AsRepColStyle.Text, .DataBorders = New ObservableCollection(Of BorderType) From {BorderType.LeftBorder}})
-                rowCells.Add(New AsRepRowCell() With {.sValue = Core.Resources.DateWord, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}})
-                rowCells.Add(New AsRepRowCell() With {.sValue = PriceTypeCaptionByCode(id), .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}})
+                columns.Add(New AsRepColumn() With {.WidthD = 70, .ValuesStyle = AsRepColStyle.NumericStyle, .DataAlignment = TextAlignment.Right, .DataBorders = New ObservableCollection(Of BorderType) From {BorderType.LeftBorder}})
+                columns.Add(New AsRepColumn() With {.WidthD = 150, .ValuesStyle = AsRepColStyle.TextStyle, .DataBorders = New ObservableCollection(Of BorderType) From {BorderType.LeftBorder}})
+                rowCells.Add(New AsRepRowCell() With {.sValue = Core.Resources.DateWord, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}})
+                rowCells.Add(New AsRepRowCell() With {.sValue = PriceTypeCaptionByCode(id), .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}})
             Next
 
             If isCurrencyMTInstalled Then
                 columns.Add(New AsRepColumn() With {.WidthD = 60})
-                rowCells.Add(New AsRepRowCell() With {.sValue = Core.Resources.Curr, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.Bottom}})
+                rowCells.Add(New AsRepRowCell() With {.sValue = Core.Resources.Curr, .FontWeight = FontWeights.Bold, .BackGround = System.Windows.Media.Colors.LightGray, .Borders = New ObservableCollection(Of BorderType) From {BorderType.BottomBorder}})
             End If
 
             ' Clears the panel so a rebuild does not append to the previous table.
@@ -101,18 +101,18 @@ Namespace Reports
 
             ' Header rows span columns.Count, so they must be added after every column is defined.
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Main.BOS.CoreParams.CompanyName, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count, .FontStyle = FontStyles.Normal, .FontSize = 20, .FontWeight = FontWeights.ExtraBold,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.All}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
 
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Main.BOS.Params.CompanyAddress, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count, .FontStyle = FontStyles.Italic, .FontWeight = FontWeights.Bold,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.All}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Main.BOS.Params.Phone, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.All}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
 
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = DataView.Date.DateToSymbol(False, True), .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.All}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
 
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Core.Resources.PriceList, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count, .FontStyle = FontStyles.Normal, .FontSize = 17, .FontWeight = FontWeights.Bold, .Alignment = TextAlignment.Center,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.All}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
 
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", rowCells, AsRepRowStyle.Cell, Nothing)
 

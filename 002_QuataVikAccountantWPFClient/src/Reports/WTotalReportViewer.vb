@@ -257,7 +257,7 @@ Namespace Reports
                         CellList.Add(cell)
 
                         cell = New WithBorderRepRowCell
-                        cell.ValueStyle = AsRepColStyle.Numeric2Style
+                        cell.ValueStyle = AsRepColStyle.CurrencyStyle
                         cell.sValue = TotalRep.FeesSumm
                         cell.FontWeight = FontWeights.Bold
                         CellList.Add(cell)
@@ -297,7 +297,7 @@ Namespace Reports
                         CellList.Add(cell)
 
                         cell = New WithBorderRepRowCell
-                        cell.ValueStyle = AsRepColStyle.Numeric2Style
+                        cell.ValueStyle = AsRepColStyle.CurrencyStyle
                         cell.FontWeight = FontWeights.Bold
                         cell.sValue = TotalRep.HoldsSumm
                         CellList.Add(cell)
@@ -343,7 +343,7 @@ Namespace Reports
                         CellList.Add(cell)
 
                         cell = New BoldRepRowCell
-                        cell.ValueStyle = AsRepColStyle.Numeric2Style
+                        cell.ValueStyle = AsRepColStyle.CurrencyStyle
                         cell.sValue = TotalRep.PayedSumm
                         CellList.Add(cell)
 
@@ -365,7 +365,7 @@ Namespace Reports
                             CellList.Add(cell)
 
                             cell = New BoldRepRowCell
-                            cell.ValueStyle = AsRepColStyle.Numeric2Style
+                            cell.ValueStyle = AsRepColStyle.CurrencyStyle
                             cell.sValue = TotalRep.PrePayedSumm
                             CellList.Add(cell)
 
@@ -407,7 +407,7 @@ Namespace Reports
                         CellList.Add(cell)
 
                         cell = New BoldRepRowCell
-                        cell.ValueStyle = AsRepColStyle.Numeric2Style
+                        cell.ValueStyle = AsRepColStyle.CurrencyStyle
                         cell.sValue = TotalRep.NetSumm
                         CellList.Add(cell)
 
@@ -542,7 +542,7 @@ Namespace Reports
                 MyBase.New()
                 ' Adds to the collection the base constructor provides, giving subtotal amounts an
                 ' underline.
-                Borders.Add(BorderType.Bottom)
+                Borders.Add(BorderType.BottomBorder)
             End Sub
         End Class
 
@@ -572,7 +572,7 @@ Namespace Reports
 
             col = New AsRepColumn(160)
             col.Caption = ""
-            col.ValuesStyle = AsRepColStyle.Numeric2Style
+            col.ValuesStyle = AsRepColStyle.CurrencyStyle
             col.DataAlignment = TextAlignment.Right
             lst.Add(col)
 
@@ -610,20 +610,20 @@ Namespace Reports
 
             col = New AsRepColumn(128)
             col.Caption = Accountant.BusinessObjects.Resources.Resources.WgIncomeSumm
-            col.ValuesStyle = AsRepColStyle.Numeric2Style
+            col.ValuesStyle = AsRepColStyle.CurrencyStyle
             col.CaptionAlignment = TextAlignment.Right
             lst.Add(col)
 
             col = New AsRepColumn(Accountant.BusinessObjects.Resources.Resources.Fees, 128)
             col.Caption = Accountant.BusinessObjects.Resources.Resources.WgIncTaxSumm
-            col.ValuesStyle = AsRepColStyle.Numeric2Style
+            col.ValuesStyle = AsRepColStyle.CurrencyStyle
             col.CaptionAlignment = TextAlignment.Right
             lst.Add(col)
 
             If bExistMandPens Then
                 col = New AsRepColumn(Accountant.BusinessObjects.Resources.Resources.Fees, 144)
                 col.Caption = Accountant.BusinessObjects.Resources.Resources.MandatoryPension
-                col.ValuesStyle = AsRepColStyle.Numeric2Style
+                col.ValuesStyle = AsRepColStyle.CurrencyStyle
                 col.CaptionAlignment = TextAlignment.Right
                 lst.Add(col)
             End If
@@ -631,7 +631,7 @@ Namespace Reports
             If bExistStampFee Then
                 col = New AsRepColumn(Accountant.BusinessObjects.Resources.Resources.Fees, 144)
                 col.Caption = Accountant.BusinessObjects.Resources.Resources.StampFee
-                col.ValuesStyle = AsRepColStyle.Numeric2Style
+                col.ValuesStyle = AsRepColStyle.CurrencyStyle
                 col.CaptionAlignment = TextAlignment.Right
                 lst.Add(col)
             End If
@@ -650,7 +650,7 @@ Namespace Reports
             ' Borders is replaced with a new collection, so this cell carries only the bottom
             ' border.
             cell.Borders = New System.Collections.ObjectModel.ObservableCollection(Of BorderType)
-            cell.Borders.Add(BorderType.Bottom)
+            cell.Borders.Add(BorderType.BottomBorder)
             CellList.Add(cell)
 
             Return CellList
