@@ -81,7 +81,7 @@ Public Class MTComplectationWindow
             BarButtonJumpTo.IsEnabled = False
         End If
         ' One account data view serves both the kit account and the transit account dropdowns.
-        Dim chartAccDataView As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Account, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllPartnerIdentTypes, "", "", False, True)
+        Dim chartAccDataView As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllPartnerIdentTypes, "", "", False, True)
         Dim storageDataView As New Directories.StoragesDataView
         Dim docMainGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(docMainGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
@@ -103,9 +103,9 @@ Public Class MTComplectationWindow
         ' group, and only exactly 2 builds the second. When a group is not built its control
         ' stays Nothing, so every later use repeats these same checks.
         If Doc.ParamAnalyticsCount Then
-            DD_AnalyticGroup1 = AddDropDownControl(generalTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.Account, True), False, HorizontalAlignment.Stretch)
+            DD_AnalyticGroup1 = AddDropDownControl(generalTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, True), False, HorizontalAlignment.Stretch)
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(generalTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.Account, True), False, HorizontalAlignment.Stretch)
+                DD_AnalyticGroup2 = AddDropDownControl(generalTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, True), False, HorizontalAlignment.Stretch)
             End If
         End If
 
@@ -458,7 +458,7 @@ Public Class MTComplectationWindow
             If e.column Is ItemAccCol Then
 
                 If currentRow.ItemType = "1" Then Exit Sub
-                Dim chartAccDataView As IDataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Account, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllPartnerIdentTypes, "", "", False, True)
+                Dim chartAccDataView As IDataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllPartnerIdentTypes, "", "", False, True)
                 Dim modalBr As New ModalBrowser(chartAccDataView, False)
 
                 modalBr.LookUpValue = e.value

@@ -123,7 +123,7 @@ Public Class MTIncomeGEWindow
         End If
         ' One data view is shared by both header account fields and the grid account column.
         ' BindPartnerSyntAccDataView later replaces it for the header fields only.
-        Dim CurrentDocumentChartOfAccountsListDataView As New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.GroupOrBalance,
+        Dim CurrentDocumentChartOfAccountsListDataView As New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode,
                                                                                                       ChartOfAccountsPartnerIdentType.Optional, "", "", False, True)
 
         'Shapka
@@ -156,9 +156,9 @@ Public Class MTIncomeGEWindow
         ' Analytic dropdowns are created only for the configured count (none, one, or two).
         ' Every later access checks the same count, because missing controls stay Nothing.
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = AddDropDownControl(layoutGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.GroupOrBalance, True), False, HorizontalAlignment.Left)
+            DD_AnalyticGroup1 = AddDropDownControl(layoutGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.InnerNode, True), False, HorizontalAlignment.Left)
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(layoutGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.GroupOrBalance, True), False, HorizontalAlignment.Left)
+                DD_AnalyticGroup2 = AddDropDownControl(layoutGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.InnerNode, True), False, HorizontalAlignment.Left)
             End If
         End If
         CB_Comment = AddComboBoxControl(layoutGroup, Core.Resources.Comment, 255, False, BOS.Cache.CodeCaptionCache("STDCOMM").GetList.Select(Function(row) row.Caption), HorizontalAlignment.Stretch)
@@ -714,10 +714,10 @@ Public Class MTIncomeGEWindow
         ' With a partner selected, only accounts that require partner identification are
         ' offered, filtered by currency. Both account fields share the new view.
         If String.IsNullOrWhiteSpace(DD_PartnerCode.Code) Then
-            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.GroupOrBalance,
+            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode,
                                                                          ChartOfAccountsPartnerIdentType.Optional, "", DD_CurrCode.Code, False, True)
         Else
-            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.GroupOrBalance,
+            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode,
                                                                          ChartOfAccountsPartnerIdentType.Yes, "", DD_CurrCode.Code, False, True)
         End If
         DD_PrePaymentSyntAcc.DataView = DD_PartnerSyntAcc.DataView

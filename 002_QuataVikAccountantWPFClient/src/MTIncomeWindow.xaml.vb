@@ -204,7 +204,7 @@ Public Class MTIncomeWindow
         End If
 
         Dim SyntAccDV As Directories.ChartOfAccountsListDataView =
-            New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Account)
+            New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf)
 
         Dim Layout As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
 
@@ -333,7 +333,7 @@ Public Class MTIncomeWindow
                 ' Warehouse rows get their own account list, depending on whether
                 ' partner-identified accounts are shown. Short-life rows reuse the header account
                 ' list.
-                SyntAccDV = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Account,
+                SyntAccDV = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf,
                                                                         If(Main.BOS.Params.ShowPartIdentAccounts,
                                                                            ChartOfAccountsPartnerIdentType.All,
                                                                            ChartOfAccountsPartnerIdentType.WithoutPartnerIdent))
@@ -936,10 +936,10 @@ Public Class MTIncomeWindow
         ' currency.
         If String.IsNullOrWhiteSpace(DD_PartnerCode.Code) Then
             DD_PartnerSyntAcc.DataView =
-                New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Account, ChartOfAccountsPartnerIdentType.All, , DD_CurrCode.Code)
+                New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, , DD_CurrCode.Code)
         Else
             DD_PartnerSyntAcc.DataView =
-                New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Account,
+                New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf,
                                                             ChartOfAccountsPartnerIdentType.TypeNotPermitted, , DD_CurrCode.Code)
         End If
 

@@ -131,9 +131,9 @@ Public Class MTMoveGEWindow
         ' one only when it is 2. Every later access repeats this guard, because otherwise the
         ' fields are Nothing.
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_AnalyticGroup1 = Me.AddDropDownControl(TabedLayoutGroup1, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1, , New Accountant.WPFClient.Directories.AnalyticGroup1ListDataView("", Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.None), , Windows.HorizontalAlignment.Stretch)
+            DD_AnalyticGroup1 = Me.AddDropDownControl(TabedLayoutGroup1, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1, , New Accountant.WPFClient.Directories.AnalyticGroup1ListDataView("", Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All), , Windows.HorizontalAlignment.Stretch)
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = Me.AddDropDownControl(TabedLayoutGroup1, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2, , New Accountant.WPFClient.Directories.AnalyticGroup2ListDataView("", Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.None), , Windows.HorizontalAlignment.Stretch)
+                DD_AnalyticGroup2 = Me.AddDropDownControl(TabedLayoutGroup1, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2, , New Accountant.WPFClient.Directories.AnalyticGroup2ListDataView("", Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All), , Windows.HorizontalAlignment.Stretch)
             End If
         End If
         CB_Comment = Me.AddComboBoxControl(TabedLayoutGroup1, Core.Resources.Comment, 255S, False, From row As BusinessObjects.Directories.CodeCaptionPairsRow In Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList

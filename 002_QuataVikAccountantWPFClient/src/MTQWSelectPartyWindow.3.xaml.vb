@@ -293,7 +293,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         ' One data view instance backs both account drop-downs. It is created even when neither
         ' drop-down is shown.
-        Dim ExpIncSyntAccounts = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Account, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
+        Dim ExpIncSyntAccounts = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
         ' Account items get a Nothing parent, so they sit outside the two-column groups.
         If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.SupplierInvoice Then
             DD_ExpSyntAcc = New DropDownControl

@@ -332,7 +332,7 @@ Partial Public Class OptionsWindow
 																				   True,
 																				   "EmployerSocialTaxExpenseAcc",
 																				   New ChartOfAccountsListDataView(
-																				   True, BusinessObjects.Directories.ChartOfAccountsNodeType.Passive),
+																				   True, BusinessObjects.Directories.ChartOfAccountsNodeType.All),
 																				   False, LayoutItemLabelPosition.Left, Nothing)
 			CType(ddEmployerSocialTaxAccount.Content, DropDownControl).ShowComment = False
 			.Add(ddEmployerSocialTaxAccount)
@@ -342,7 +342,7 @@ Partial Public Class OptionsWindow
 			ddEmployerSocialTaxAccount = AddDropDown(MTComplTransitAccount, BOS.Params().TransitAccForVacCalc,
 											   True,
 											   "TransitAccForVacCalc",
-											   New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Passive), False, LayoutItemLabelPosition.Left, Nothing)
+											   New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All), False, LayoutItemLabelPosition.Left, Nothing)
 			CType(ddEmployerSocialTaxAccount.Content, DropDownControl).ShowComment = False
 			.Add(ddEmployerSocialTaxAccount)
 

@@ -63,7 +63,7 @@ Partial Public Class OptionsWindow
             ' NewValue as column 1.
             DG.AddStringColumn("ParCaption", BusinessObjects.Resources.Resources.AccName, 255, True)
 
-            Dim BalDatav As Directories.ChartOfAccountsListDataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Account, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
+            Dim BalDatav As Directories.ChartOfAccountsListDataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
             DG.AddDropDownColumn("NewValue", QuataVik.Core.Resources.Account, BalDatav, False, False)
 
             DG.AllowAdd = False

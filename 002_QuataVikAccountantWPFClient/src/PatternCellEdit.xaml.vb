@@ -410,7 +410,7 @@ Public Class PatternAccountCellEdit
 
         'Поле счета, если не ? счет
         Dim lit As LayoutItem = OptionsWindow.AddDropDown(BusinessObjects.Resources.Resources.EntPatternEditCGetAcc, Account, True, "Edit_ACC",
-                  New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Account, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, LayoutItemLabelPosition.Top, Me)
+                  New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, LayoutItemLabelPosition.Top, Me)
         ' Edit_ACC lists accounts of node type Account and serves index 1 only.
         Dim ACCCtrl As DropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(lit, "Edit_ACC"), DropDownControl)
         ACCCtrl.Width = ACCCtrl.RecommendedWidth
@@ -975,7 +975,7 @@ Public Class PatternAccountCellEdit
         '          Форма ввода Аналитик 1
         '
         Dim lit2 As LayoutItemWithRequired = OptionsWindow.AddDropDown(BusinessObjects.Resources.Resources.AnalyticGroup1, Analytic1Code, True, "Edit_Analytic1",
-                  New Directories.AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Account, True),
+                  New Directories.AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Leaf, True),
                   False, LayoutItemLabelPosition.Top, Me)
         Dim PartCtrl As DropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(lit2, "Edit_Analytic1"), DropDownControl)
         PartCtrl.Width = PartCtrl.RecommendedWidth
@@ -1151,7 +1151,7 @@ Public Class PatternAccountCellEdit
         '          Форма ввода Аналитик 2
         '
         Dim lit2 As LayoutItemWithRequired = OptionsWindow.AddDropDown(BusinessObjects.Resources.Resources.AnalyticGroup2, Analytic2Code, True, "Edit_Analytic2",
-                  New Directories.AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Account, True), False, LayoutItemLabelPosition.Top, Me)
+                  New Directories.AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Leaf, True), False, LayoutItemLabelPosition.Top, Me)
         Dim PartCtrl As DropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(lit2, "Edit_Analytic2"), DropDownControl)
         PartCtrl.Width = PartCtrl.RecommendedWidth
         Dim aBinding As New Binding("SelectedIndex")

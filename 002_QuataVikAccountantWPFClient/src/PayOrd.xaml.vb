@@ -201,7 +201,7 @@ Public Class PayOrdWindow
         TE_ReceiverBankCaption = AddStringControl(LG_Credit, Core.Resources.Bank, False, 50)
         TE_ReceiverBankCaption.IsReadOnly = True
 
-        DD_CorrSyntAcc = AddDropDownControl(LG_Credit, Core.Resources.CorrAcc, , New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.NonVirtualNode, ChartOfAccountsPartnerIdentType.IRS, , , , True))
+        DD_CorrSyntAcc = AddDropDownControl(LG_Credit, Core.Resources.CorrAcc, , New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.IRS, , , , True))
 
         Dim LG_Summa As LayoutGroup = AddLayoutGroup(, , , Core.Resources.Summa)
         LG_Summa.HorizontalAlignment = HorizontalAlignment.Stretch
@@ -225,9 +225,9 @@ Public Class PayOrdWindow
         ' Analytic drop-downs exist only for these counts and are Nothing otherwise; every
         ' other access repeats the same guard.
         If Doc.ParamAnalyticsCount <> 0 Then 'Analytics
-            DD_AnalyticGroup1 = AddDropDownControl(LG_Additional, BusinessObjects.Resources.Resources.AnalyticGroup1, , New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.NonVirtualNode, True))
+            DD_AnalyticGroup1 = AddDropDownControl(LG_Additional, BusinessObjects.Resources.Resources.AnalyticGroup1, , New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Leaf, True))
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_AnalyticGroup2 = AddDropDownControl(LG_Additional, BusinessObjects.Resources.Resources.AnalyticGroup2, , New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.NonVirtualNode, True))
+                DD_AnalyticGroup2 = AddDropDownControl(LG_Additional, BusinessObjects.Resources.Resources.AnalyticGroup2, , New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Leaf, True))
             End If
         End If
 
@@ -582,7 +582,7 @@ Public Class PayOrdWindow
                         DD_CurrCode.Code = .Curr
                         ' Russian localization filters correspondent accounts by currency
                         ' here; International does it in the currency handler.
-                        DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.NonVirtualNode, ChartOfAccountsPartnerIdentType.IRS, , DD_CurrCode.Code, , True)
+                        DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.IRS, , DD_CurrCode.Code, , True)
                         DD_CorrSyntAcc.DoValidate()
                     End If
 
@@ -706,7 +706,7 @@ Public Class PayOrdWindow
         ' Correspondent accounts are refiltered by currency on every currency change in
         ' International localization.
         If SettingsHelper.Localization = Localizations.International Then
-            DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.NonVirtualNode, ChartOfAccountsPartnerIdentType.IRS, , DD_CurrCode.Code, False, True)
+            DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.IRS, , DD_CurrCode.Code, False, True)
             DD_CorrSyntAcc.DoValidate()
         End If
 

@@ -39,32 +39,32 @@ Partial Module modDocumentWindow
         If SyntAcc1Row.Ident Then
             If SyntAcc1Row.Analytic1 Then
                 If SyntAcc1Row.Analytic2 Then
-                    SyntAcc1Type = Common.CommonConst.AccType.PartnerAnalytic1Analytic2
+                    SyntAcc1Type = Common.CommonConst.AccType.IdentAnalytic1AndAnalytic2
                 Else
-                    SyntAcc1Type = Common.CommonConst.AccType.PartnerAnalytic1
+                    SyntAcc1Type = Common.CommonConst.AccType.IdentAndAnalytic1
                 End If
             ElseIf SyntAcc1Row.Analytic2 Then
-                SyntAcc1Type = Common.CommonConst.AccType.PartnerAnalytic2
+                SyntAcc1Type = Common.CommonConst.AccType.IdentAndAnalytic2
             Else
-                SyntAcc1Type = Common.CommonConst.AccType.Partner
+                SyntAcc1Type = Common.CommonConst.AccType.OnlyIdent
             End If
         Else
             If SyntAcc1Row.Analytic1 Then
                 If SyntAcc1Row.Analytic2 Then
-                    SyntAcc1Type = Common.CommonConst.AccType.Analytic1Analytic2
+                    SyntAcc1Type = Common.CommonConst.AccType.Analytic1AndAnalytic2
                 Else
-                    SyntAcc1Type = Common.CommonConst.AccType.Analytic1
+                    SyntAcc1Type = Common.CommonConst.AccType.OnlyAnalytic1
                 End If
             ElseIf SyntAcc1Row.Analytic2 Then
-                SyntAcc1Type = Common.CommonConst.AccType.Analytic2
+                SyntAcc1Type = Common.CommonConst.AccType.OnlyAnalytic2
             Else
-                SyntAcc1Type = Common.CommonConst.AccType.No
+                SyntAcc1Type = Common.CommonConst.AccType.SyntAcc
             End If
         End If
 
 
         Select Case SyntAcc1Type
-            Case Common.CommonConst.AccType.No
+            Case Common.CommonConst.AccType.SyntAcc
                 Dim dpSyntAccTabel As New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 ' A null currency remainder is passed on as 0. -1 and empty strings fill the
                 ' partner and analytic keys that this account type does not use.
@@ -74,14 +74,14 @@ Partial Module modDocumentWindow
                                                                      If(DpSyntAccRow.RemDbCurr.HasValue, DpSyntAccRow.RemDbCurr.Value, 0), DpSyntAccRow.RemDbNCC,
                                                                      If(DpSyntAccRow.RemCrCurr.HasValue, DpSyntAccRow.RemCrCurr.Value, 0), DpSyntAccRow.RemCrNCC, TotalRemNCC)
                 Next
-            Case Common.CommonConst.AccType.Partner
+            Case Common.CommonConst.AccType.OnlyIdent
                 Dim DpPSRemPartnersTabel As New List(Of BusinessObjects.Reports.PartnersRemainsDataProvider.DataRow)
                 DpPSRemPartnersTabel = New BusinessObjects.Reports.PartnersRemainsDataProvider(BOS, False, Nothing) With {.Date = BeginDate, .ReportCurrTypes = "3", .SyntAccBalanceTypes = If(SyntAcc1Row.OffBalance, "2", "1"), .AccountCode = SyntAccount1, .ShowNullRows = False}.Execute
                 For Each DpPSRemPartnerRow As BusinessObjects.Reports.PartnersRemainsDataProvider.DataRow In DpPSRemPartnersTabel
                     CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, DpPSRemPartnerRow.CurrCode, DpPSRemPartnerRow.PartID, DpPSRemPartnerRow.PartCode, "", "",
                                                                      DpPSRemPartnerRow.RemDbCurr, DpPSRemPartnerRow.RemDbNCC, DpPSRemPartnerRow.RemCrCurr, DpPSRemPartnerRow.RemCrNCC, TotalRemNCC)
                 Next
-            Case Common.CommonConst.AccType.Analytic1
+            Case Common.CommonConst.AccType.OnlyAnalytic1
                 Dim DpAnalytic1RemTabel As New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 DpAnalytic1RemTabel = New BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider(BOS) With {.Date = BeginDate, .ReportCurrTypes = "3", .SyntAccBalanceTypes = If(SyntAcc1Row.OffBalance, "2", "1"), .AccountCode = SyntAccount1, .ShowNullRows = False, .ShowPartners = False, .ShowAnalytics1 = True, .ShowAnalytics2 = False}.Execute
                 For Each DpAnalytic1RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpAnalytic1RemTabel
@@ -93,7 +93,7 @@ Partial Module modDocumentWindow
                         End With
                     End If
                 Next
-            Case Common.CommonConst.AccType.Analytic2
+            Case Common.CommonConst.AccType.OnlyAnalytic2
                 Dim DpAnalytic2RemTabel As New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 DpAnalytic2RemTabel = New BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider(BOS) With {.Date = BeginDate, .ReportCurrTypes = "3", .SyntAccBalanceTypes = If(SyntAcc1Row.OffBalance, "2", "1"), .AccountCode = SyntAccount1, .ShowNullRows = False, .ShowPartners = False, .ShowAnalytics1 = False, .ShowAnalytics2 = True}.Execute
                 For Each DpAnalytic2RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpAnalytic2RemTabel
@@ -103,7 +103,7 @@ Partial Module modDocumentWindow
                         End With
                     End If
                 Next
-            Case Common.CommonConst.AccType.PartnerAnalytic1
+            Case Common.CommonConst.AccType.IdentAndAnalytic1
                 Dim DpPAnalytic1RemTabel As New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 DpPAnalytic1RemTabel = New BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider(BOS) With {.Date = BeginDate, .ReportCurrTypes = "3", .SyntAccBalanceTypes = If(SyntAcc1Row.OffBalance, "2", "1"), .AccountCode = SyntAccount1, .ShowNullRows = False, .ShowPartners = True, .ShowAnalytics1 = True, .ShowAnalytics2 = False}.Execute
                 For Each DpPAnalytic1RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpPAnalytic1RemTabel
@@ -113,7 +113,7 @@ Partial Module modDocumentWindow
                         End With
                     End If
                 Next
-            Case Common.CommonConst.AccType.PartnerAnalytic2
+            Case Common.CommonConst.AccType.IdentAndAnalytic2
                 Dim DpPAnalytic2RemTabel As New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 DpPAnalytic2RemTabel = New BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider(BOS) With {.Date = BeginDate, .ReportCurrTypes = "3", .SyntAccBalanceTypes = If(SyntAcc1Row.OffBalance, "2", "1"), .AccountCode = SyntAccount1, .ShowNullRows = False, .ShowPartners = True, .ShowAnalytics1 = False, .ShowAnalytics2 = True}.Execute
                 For Each DpPAnalytic2RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpPAnalytic2RemTabel
@@ -124,7 +124,7 @@ Partial Module modDocumentWindow
 
                     End If
                 Next
-            Case Common.CommonConst.AccType.Analytic1Analytic2
+            Case Common.CommonConst.AccType.Analytic1AndAnalytic2
                 Dim DpA1A2RemTabel As New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 DpA1A2RemTabel = New BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider(BOS) With {.Date = BeginDate, .ReportCurrTypes = "3", .SyntAccBalanceTypes = If(SyntAcc1Row.OffBalance, "2", "1"), .AccountCode = SyntAccount1, .ShowNullRows = False, .ShowPartners = False, .ShowAnalytics1 = True, .ShowAnalytics2 = True}.Execute
                 For Each DpA1A2RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpA1A2RemTabel
@@ -137,7 +137,7 @@ Partial Module modDocumentWindow
 
                     End If
                 Next
-            Case Common.CommonConst.AccType.PartnerAnalytic1Analytic2
+            Case Common.CommonConst.AccType.IdentAnalytic1AndAnalytic2
                 Dim DpPA1A2RemTabel As New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 DpPA1A2RemTabel = New BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider(BOS) With {.Date = BeginDate, .ReportCurrTypes = "3", .SyntAccBalanceTypes = If(SyntAcc1Row.OffBalance, "2", "1"), .AccountCode = SyntAccount1, .ShowNullRows = False, .ShowPartners = True, .ShowAnalytics1 = True, .ShowAnalytics2 = True}.Execute
                 For Each DpPA1A2RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpPA1A2RemTabel
@@ -196,24 +196,24 @@ Partial Module modDocumentWindow
             SyntAcc1RemNCC = -SyntAccount1RemCrNCC
         End If
         Select Case AccType
-            Case BusinessObjects.Common.CommonConst.AccType.No
+            Case BusinessObjects.Common.CommonConst.AccType.SyntAcc
                 ' Each branch queries account 2 with the same currency and with the partner and
                 ' analytic keys this AccType carries. The keys match what the caller read for
                 ' account 1.
                 BOS.CS.GetRemByAccount(SyntAccount2, CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
-            Case BusinessObjects.Common.CommonConst.AccType.Partner
+            Case BusinessObjects.Common.CommonConst.AccType.OnlyIdent
                 BOS.CS.GetRemByPartner(SyntAccount2, PartID, CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
-            Case BusinessObjects.Common.CommonConst.AccType.Analytic1
+            Case BusinessObjects.Common.CommonConst.AccType.OnlyAnalytic1
                 BOS.CS.GetRemByPartAndAnalytics(SyntAccount2, -1, Analytic1Code, "", CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
-            Case BusinessObjects.Common.CommonConst.AccType.Analytic2
+            Case BusinessObjects.Common.CommonConst.AccType.OnlyAnalytic2
                 BOS.CS.GetRemByPartAndAnalytics(SyntAccount2, -1, "", Analytic2Code, CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
-            Case BusinessObjects.Common.CommonConst.AccType.PartnerAnalytic1
+            Case BusinessObjects.Common.CommonConst.AccType.IdentAndAnalytic1
                 BOS.CS.GetRemByPartAndAnalytics(SyntAccount2, PartID, Analytic1Code, "", CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
-            Case BusinessObjects.Common.CommonConst.AccType.PartnerAnalytic2
+            Case BusinessObjects.Common.CommonConst.AccType.IdentAndAnalytic2
                 BOS.CS.GetRemByPartAndAnalytics(SyntAccount2, PartID, "", Analytic2Code, CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
-            Case BusinessObjects.Common.CommonConst.AccType.Analytic1Analytic2
+            Case BusinessObjects.Common.CommonConst.AccType.Analytic1AndAnalytic2
                 BOS.CS.GetRemByPartAndAnalytics(SyntAccount2, -1, Analytic1Code, Analytic2Code, CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
-            Case BusinessObjects.Common.CommonConst.AccType.PartnerAnalytic1Analytic2
+            Case BusinessObjects.Common.CommonConst.AccType.IdentAnalytic1AndAnalytic2
                 BOS.CS.GetRemByPartAndAnalytics(SyntAccount2, PartID, Analytic1Code, Analytic2Code, CurrCode, RemDate, SyntAcc2RemCurr, SyntAcc2RemNCC)
 
         End Select

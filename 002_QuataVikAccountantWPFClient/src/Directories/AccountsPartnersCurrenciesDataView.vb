@@ -14,7 +14,7 @@ Namespace Directories
 		Private mContent As EntriesDropDownContent
 
 		Public Sub New(ByVal Content As EntriesDropDownContent,
-                       Optional NodeType As ChartOfAccountsNodeType = ChartOfAccountsNodeType.None,
+                       Optional NodeType As ChartOfAccountsNodeType = ChartOfAccountsNodeType.All,
                        Optional PartnerIdentType As ChartOfAccountsPartnerIdentType = ChartOfAccountsPartnerIdentType.None,
                        Optional Account As String = "",
                        Optional Partner As String = "",

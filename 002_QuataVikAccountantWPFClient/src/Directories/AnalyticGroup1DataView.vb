@@ -107,7 +107,7 @@ Namespace Directories
                 name.IsReadOnly = (mode = DialogWindowMode.ViewMode)
                 Dim accumulativeGroup As CheckEditExt = .AddBooleanControl("Accumulative", BusinessObjects.Resources.Resources.AccumulativGroup, False)
                 ' The parent list offers only accumulative groups.
-                .AddDropDownControl("Parent", Resources.Parent, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.AccumulativeGroup, True), False, False, False, True, -1)
+                .AddDropDownControl("Parent", Resources.Parent, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.InnerNode, True), False, False, False, True, -1)
                 ' Edit, View and copy preload the fields from the focused row. A copy skips Code,
                 ' so it keeps the suggested next code from the Add branch.
                 If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
@@ -243,7 +243,7 @@ Namespace Directories
                 Dim dialog As New DialogWindow(Nothing) With {.Caption = String.Concat(Core.Resources.EditCodeOfDirectories, " - ", BusinessObjects.Resources.Resources.AnalyticGroup1)}
                 ' OldCode lists groups of any node type and is read-only. It only shows the
                 ' current code.
-                dialog.AddDropDownControl("OldCode", Core.Resources.OldCode, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.Undefined, True), True, False, False, True, -1).IsReadOnly = True
+                dialog.AddDropDownControl("OldCode", Core.Resources.OldCode, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True), True, False, False, True, -1).IsReadOnly = True
                 Dim newCode As TextEditExt = dialog.AddStringControl("NewCode", Core.Resources.NewCode, 12, True, False)
                 dialog.Value("OldCode") = CType(row, BusinessObjects.Directories.CodeCaptionPairsRow).Code
                 dialog.SetFocusOnActivation = newCode

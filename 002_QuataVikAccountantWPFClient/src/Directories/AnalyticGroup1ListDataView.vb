@@ -11,7 +11,7 @@ Public Class AnalyticGroup1ListDataView
     ''' </summary>
     Private provider As BusinessObjects.Directories.AnalyticGroup1DataProvider
 
-    Public Sub New(Optional ParentAccount As String = "", Optional NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType = BusinessObjects.Directories.ChartOfAccountsNodeType.AllNodes, Optional ShowAsTree As Boolean = True)
+    Public Sub New(Optional ParentAccount As String = "", Optional NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType = BusinessObjects.Directories.ChartOfAccountsNodeType.All, Optional ShowAsTree As Boolean = True)
         DataProvider = New BusinessObjects.DropDownDataProviders.AnalyticGroup1ListDataProvider(BOS, NodeType, ParentAccount, ShowAsTree)
         ' The Add and Edit dialogs write through this provider.
         provider = BOS.Data.GetAnalyticGroup1DataProvider

@@ -170,7 +170,7 @@ Namespace Directories
             Dim isGroupEditor = dlg.AddBooleanControl("Accumulative", BusinessObjects.Resources.Resources.AccumulativGroup, False)
 
             'Группировка
-            dlg.AddDropDownControl("Parent", Core.Resources.Parent, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Group, True), False, False, False, True, -1)
+            dlg.AddDropDownControl("Parent", Core.Resources.Parent, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.InnerNode, True), False, False, False, True, -1)
 
             If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                 row = Main.CurrentViewPanel.FocusedRow

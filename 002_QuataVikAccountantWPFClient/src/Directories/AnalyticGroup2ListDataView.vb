@@ -7,7 +7,7 @@ Public Class AnalyticGroup2ListDataView
 
     Private provider As BusinessObjects.Directories.AnalyticGroup2DataProvider
 
-    Public Sub New(Optional ParentAccount As String = "", Optional NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType = BusinessObjects.Directories.ChartOfAccountsNodeType.AllNodes, Optional ShowAsTree As Boolean = True)
+    Public Sub New(Optional ParentAccount As String = "", Optional NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType = BusinessObjects.Directories.ChartOfAccountsNodeType.All, Optional ShowAsTree As Boolean = True)
         ' ParentAccount, NodeType and the tree flag only shape the list shown. Writes go through
         ' the provider field below.
         DataProvider = New BusinessObjects.DropDownDataProviders.AnalyticGroup2ListDataProvider(BOS, NodeType, ParentAccount, ShowAsTree)

@@ -11,7 +11,7 @@ Public Class ChartOfAccountsListDataView
     ''' what it returns.
     ''' </summary>
     Public Sub New(Optional ShortMode As Boolean = True,
-                   Optional NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType = BusinessObjects.Directories.ChartOfAccountsNodeType.AllNodes,
+                   Optional NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType = BusinessObjects.Directories.ChartOfAccountsNodeType.All,
                    Optional StdCOAType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType = 6,
                    Optional ParentAccount As String = "",
                    Optional Currency As String = "",

@@ -260,12 +260,12 @@ Namespace Reports
 			dc1.EditValue = If(UseParamValues, DateEnd, Settings.HostingEnvironment.DateEnd)
 			dlg.AddSpecialDateButton(p, dc, dc1)
 			If mAnalyticNumber = 1 Then
-				ci = dlg.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.ChartOfAccountsGroup, True))
+				ci = dlg.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.InnerNode, True))
 			Else
-				ci = dlg.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.ChartOfAccountsGroup, True))
+				ci = dlg.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.InnerNode, True))
 			End If
 			ci.Code = If(UseParamValues, AnalyticCode, String.Empty)
-			ci = dlg.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.ChartOfAccountsGroup, ChartOfAccountsPartnerIdentType.AnalyticGroupsP1P2, "", "", False, True))
+			ci = dlg.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode, ChartOfAccountsPartnerIdentType.AnalyticGroupsP1P2, "", "", False, True))
 			ci.Code = If(UseParamValues, SyntAcc, String.Empty)
 
 			ci = dlg.AddDropDownControl("CurrCode", Core.Resources.Curr, New CurrencyDataView(True, False, ""))

@@ -84,7 +84,7 @@ Namespace Reports
         Public Overrides Sub Add(ByVal RowInfo As Object)
             If RowInfo IsNot Nothing Then
                 Dim lCurrentRecord As BusinessObjects.SyntAccountsCorrsChecker.InValidAccCorrsPairs = RowInfo
-                Dim lChartOfAccountsDV As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ExtractingAccount,
+                Dim lChartOfAccountsDV As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf,
                                                                                      BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrencyPartnerIdent, "", "", False, True)
                 Dim lSyntDialog As New UI.DialogWindow() With {.Caption = BusinessObjects.Resources.Resources.AccCorrs, .Mode = UI.DialogWindowMode.NewMode}
 

@@ -165,7 +165,7 @@ Namespace Reports
 					.AddSpecialDateButton(lCommandsGroup, lAsOfDate)
 					' Partner-identified accounts are offered only when
 					' BOS.Params.ShowPartIdentAccounts is set.
-					lDialog.AddDropDownControl("MTAccountCode", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.ExtractingAccount,
+					lDialog.AddDropDownControl("MTAccountCode", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf,
 					   If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrencyPartnerIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrency), "", "", False, True)).Code =
 						If(UseParamValues, MTAccountCode, String.Empty)
 				End If

@@ -934,7 +934,7 @@ Namespace Reports
         Me.AddDropDownControl(generalLayout, "MaterialCode", BusinessObjects.Resources.Resources.MaterialValue, New MaterialsDataView(), , , Not useParamValues, , 12).Code = If(useParamValues, mDataView.MaterialCode, String.Empty)
         ' Partner-identified accounts are listed alongside analytic ones only when
         ' ShowPartIdentAccounts is on.
-        Me.AddDropDownControl(generalLayout, "AccountCode", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Group, _
+        Me.AddDropDownControl(generalLayout, "AccountCode", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode, _
         If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.Both, ChartOfAccountsPartnerIdentType.AnalyticAccount))).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
 
         Me.AddLine(generalLayout)

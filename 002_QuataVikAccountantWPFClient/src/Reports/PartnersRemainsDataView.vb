@@ -801,7 +801,7 @@ Namespace Reports
                     Dim accountCtrl = AddDropDownControl(tabg, "AccountCode", Core.Resources.Account,
                                                          New Directories.ChartOfAccountsListDataView(
                                                              True,
-                                                             BusinessObjects.Directories.ChartOfAccountsNodeType.Synthetic,
+                                                             BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf,
                                                              BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All,
                                                              "", "", False, True),
                                                          False, False, Not _dataView.isShowFromSyntAcc, True, -1)

@@ -784,7 +784,7 @@ Namespace Reports
                     tabGeneral = AddTabedGroup(tabControl, HFW.Resources.General)
                 End If
 
-                AddDropDownControl(tabGeneral, "AccountCode", HFW.Resources.Account, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Synthetic, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, False, True, True, -1).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
+                AddDropDownControl(tabGeneral, "AccountCode", HFW.Resources.Account, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, False, True, True, -1).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
                 AddDropDownControl(tabGeneral, "CurrCode", HFW.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True, False, ""), False, False, True, True, -1).Code = If(useParamValues, mDataView.CurrCode, String.Empty)
                 ' Without stored values, currency type and balance type both start at "1".
                 AddDropDownControl(tabGeneral, "ReportCurrTypes", HFW.Resources.ReportCurr, mDataView.mReportCurrsDataView, True, False, True, True, -1).Code = If(useParamValues, mDataView.ReportCurrTypes, "1")

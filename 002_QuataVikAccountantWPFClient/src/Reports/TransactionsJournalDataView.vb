@@ -742,11 +742,11 @@ Public Class TransactionsJournalDataView
         ''' <summary>
         ''' These lookup views are created once per dialog and reused on every drop-down click.
         ''' </summary>
-        Private mChartOfAccounts As ChartOfAccountsListDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Sintetic, ChartOfAccountsPartnerIdentType.All)
+        Private mChartOfAccounts As ChartOfAccountsListDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All)
         Private mPartGroupsDataView As PartnerGroupDataView = New PartnerGroupDataView("", True)
         Private mPartnersDataView As PartnersDataView = New PartnersDataView(ShowPartnersModeType.CodeCaption, True)
-        Private mAnalytic1GroupsDataView As AnalyticGroup1ListDataView = New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Sintetic, False)
-        Private mAnalytic2GroupsDataView As AnalyticGroup2ListDataView = New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Sintetic, False)
+        Private mAnalytic1GroupsDataView As AnalyticGroup1ListDataView = New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Leaf, False)
+        Private mAnalytic2GroupsDataView As AnalyticGroup2ListDataView = New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Leaf, False)
         Public Sub New(ByVal DataView As TransactionsJournalDataView)
             Call MyBase.New(DataView, Nothing)
             mDataView = DataView
