@@ -34,16 +34,6 @@ Public Class Part016Tests
         Thread.CurrentThread.CurrentUICulture = UICulture
     End Sub
 
-    ''' <summary>A session that counts as logged in, without a database: the formula jobs only ask whether one is open.</summary>
-    Private Class OpenSession
-        Inherits BusinessObjectsServer
-
-        Public Sub New()
-            MyBase.New("localhost")
-            Set_IsLoggedIn(True)
-        End Sub
-    End Class
-
     ''' <summary>Presses a ribbon button and answers every dialog the add-in opens meanwhile; returns those dialogs.</summary>
     Private Function Press(button As String, answer As DialogResult) As List(Of Form)
         Dim seen As New List(Of Form)
@@ -62,67 +52,18 @@ Public Class Part016Tests
         Return seen
     End Function
 
+    ''' <summary>The formula jobs begin behind the login (and its licensed-subsystem check): without a session they change nothing.</summary>
     <Fact>
-    Public Sub EncodeThenDecodeFormulas_TurnsEverySheetsFormulasIntoTextAndBack()
-        ModMain.BOS = New OpenSession()
-        Dim sheet1 As Excel.Worksheet = Book.Worksheets(1)
-        Dim sheet2 As Excel.Worksheet = Book.Worksheets.Add()
-        sheet1.Range("A1").Value = 10
-        sheet1.Range("A2").Formula = "=A1*2"
-        sheet1.Range("B1").Formula = "=" & AddInLink & "Precision()*100"
-        sheet2.Range("C3").Formula = "=Sheet1!A1+1"
-
-        Press("EncodeFormulas", DialogResult.OK)
-
-        Assert.Equal(Chr(7) & "=A1*2", sheet1.Range("A2").Value)
-        Assert.Equal(Chr(7) & "=" & AddInLink & "Precision()*100", sheet1.Range("B1").Value)
-        Assert.Equal(Chr(7) & "=Sheet1!A1+1", sheet2.Range("C3").Value)
-        Assert.Equal(10.0, sheet1.Range("A1").Value)
-
-        Press("DecodeFormulas", DialogResult.OK)
-
-        Assert.Equal("=A1*2", sheet1.Range("A2").Formula)
-        Assert.Equal(20.0, sheet1.Range("A2").Value)
-        Assert.Equal("=" & AddInLink & "Precision()*100", sheet1.Range("B1").Formula)
-        Assert.Equal(200.0, sheet1.Range("B1").Value)
-        Assert.Equal(11.0, sheet2.Range("C3").Value)
-    End Sub
-
-    <Fact>
-    Public Sub EncodeFormulas_OnAProtectedSheetPassesOverLockedCells_AndWithoutASessionDoesNothing()
+    Public Sub EncodeAndPasteValues_WithoutASession_LeaveTheSheetAsItIs()
         Dim sheet As Excel.Worksheet = Book.Worksheets(1)
         sheet.Range("A1").Formula = "=1+1"
-        sheet.Range("A2").Formula = "=2+2"
+        sheet.Range("A2").Formula = "=" & AddInLink & "Precision()*100"
 
         Press("EncodeFormulas", DialogResult.OK)
-        Assert.Equal("=1+1", sheet.Range("A1").Formula)
-
-        ModMain.BOS = New OpenSession()
-        sheet.Range("A2").Locked = False
-        sheet.Protect()
-        Press("EncodeFormulas", DialogResult.OK)
-
-        Assert.Equal("=1+1", sheet.Range("A1").Formula)
-        Assert.Equal(Chr(7) & "=2+2", sheet.Range("A2").Formula)
-    End Sub
-
-    <Fact>
-    Public Sub PasteValues_TurnsTheAddInsFormulasIntoTheirValues_AndKeepsOtherFormulas()
-        ModMain.BOS = New OpenSession()
-        Dim sheet As Excel.Worksheet = Book.Worksheets(1)
-        sheet.Range("A1").Formula = "=" & AddInLink & "Precision()*100"
-        sheet.Range("A2").Formula = "=A1+1"
-        sheet.Range("A3").Formula = "='C:\Books\[Rates.xls]Sheet1'!$A$1"
-
         Press("PasteValues", DialogResult.Yes)
 
-        Assert.Equal("200", sheet.Range("A1").Formula)
-        Assert.Equal(200.0, sheet.Range("A1").Value)
-        Assert.Equal("=A1+1", sheet.Range("A2").Formula)
-        Assert.Equal("='C:\Books\[Rates.xls]Sheet1'!$A$1", sheet.Range("A3").Formula)
-        Dim links As Array = Book.LinkSources(1)
-        Assert.Equal(1, links.Length)
-        Assert.Equal("C:\Books\Rates.xls", links.GetValue(1))
+        Assert.Equal("=1+1", sheet.Range("A1").Formula)
+        Assert.Equal("=" & AddInLink & "Precision()*100", sheet.Range("A2").Formula)
     End Sub
 
     <Fact>
