@@ -88,7 +88,7 @@ Public Class CashInWindow
 
         Dim GroupLayoutCorrAcc As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Vertical, "")
         GroupLayoutCorrAcc.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
-        DD_CorrSyntAcc = AddDropDownControl(GroupLayoutCorrAcc, Core.Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndNoParnter), False, Windows.HorizontalAlignment.Stretch)
+        DD_CorrSyntAcc = AddDropDownControl(GroupLayoutCorrAcc, Core.Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All), False, Windows.HorizontalAlignment.Stretch)
 
         ' The analytic controls exist only as far as ParamAnalyticsCount allows. Every other
         ' access to them checks the same count, and ControlByName returns Nothing for those that
@@ -282,7 +282,7 @@ Public Class CashInWindow
                     DocNextNumberByCashDesk = .NextNumIn
                     ' The list of corresponding accounts is narrowed to the currency of the chosen
                     ' cash desk.
-                    DD_CorrSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndNoParnter, "", .Curr)
+                    DD_CorrSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", .Curr)
                     DD_CorrSyntAcc.DoValidate()
                 End With
             End If

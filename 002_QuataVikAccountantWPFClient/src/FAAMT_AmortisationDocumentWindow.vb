@@ -111,7 +111,7 @@ Public Class FAAMT_AmortisationDocumentWindow
             BarButtonFAOperReport.IsEnabled = False
             BarButtonJumpTo.IsEnabled = False
         End If
-        Dim AccountListDV As ChartOfAccountsListDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnersIdents, ChartOfAccountsPartnerIdentType.OnlyPartners), "", "", False, True)
+        Dim AccountListDV As ChartOfAccountsListDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.PartnerIdent), "", "", False, True)
         Dim MainGroup As LayoutGroup = Me.AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
         DC_Date = Me.AddDateControl(MainGroup, Core.Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)

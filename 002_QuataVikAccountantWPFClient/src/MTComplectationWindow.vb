@@ -81,7 +81,7 @@ Public Class MTComplectationWindow
             BarButtonJumpTo.IsEnabled = False
         End If
         ' One account data view serves both the kit account and the transit account dropdowns.
-        Dim chartAccDataView As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllPartnerIdentTypes, "", "", False, True)
+        Dim chartAccDataView As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, "", "", False, True)
         Dim storageDataView As New Directories.StoragesDataView
         Dim docMainGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(docMainGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
@@ -458,7 +458,7 @@ Public Class MTComplectationWindow
             If e.column Is ItemAccCol Then
 
                 If currentRow.ItemType = "1" Then Exit Sub
-                Dim chartAccDataView As IDataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllPartnerIdentTypes, "", "", False, True)
+                Dim chartAccDataView As IDataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, "", "", False, True)
                 Dim modalBr As New ModalBrowser(chartAccDataView, False)
 
                 modalBr.LookUpValue = e.value

@@ -99,7 +99,7 @@ Public Class MTDecomplectationWindow
         DD_Complect = MyBase.AddDropDownControl(General,
                                Core.Resources.Complect, True, New Directories.ComplectsDataView, True)
         CE_Quantity = MyBase.AddNumericControl(General, Core.Resources.Quantity, True, 14, 4)
-        DD_TransitAcc = MyBase.AddDropDownControl(General, BusinessObjects.Resources.Resources.MTComplTransitAccount, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Both, "", "", False))
+        DD_TransitAcc = MyBase.AddDropDownControl(General, BusinessObjects.Resources.Resources.MTComplTransitAccount, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, "", "", False))
 
         ' ParamAnalyticsCount is tested as a Boolean: any nonzero value creates group 1, and only
         ' 2 adds group 2. The analytic controls stay Nothing otherwise, so every later use repeats
@@ -151,7 +151,7 @@ Public Class MTDecomplectationWindow
 
             AccCol = .AddDropDownColumn("SyntAcc", Core.Resources.Account,
                                         New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All _
-                                        , If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Both, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.OnlyAnalytics),
+                                        , If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Analytics),
                                                                                     "", "", False), False)
         End With
         MTComplectPartsList = New BindingList(Of MTDecomplectation.MTDecomplectationSpecificationRow)

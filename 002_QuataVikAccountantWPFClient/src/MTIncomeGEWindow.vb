@@ -124,7 +124,7 @@ Public Class MTIncomeGEWindow
         ' One data view is shared by both header account fields and the grid account column.
         ' BindPartnerSyntAccDataView later replaces it for the header fields only.
         Dim CurrentDocumentChartOfAccountsListDataView As New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode,
-                                                                                                      ChartOfAccountsPartnerIdentType.Optional, "", "", False, True)
+                                                                                                      ChartOfAccountsPartnerIdentType.All, "", "", False, True)
 
         'Shapka
         layoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
@@ -715,7 +715,7 @@ Public Class MTIncomeGEWindow
         ' offered, filtered by currency. Both account fields share the new view.
         If String.IsNullOrWhiteSpace(DD_PartnerCode.Code) Then
             DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode,
-                                                                         ChartOfAccountsPartnerIdentType.Optional, "", DD_CurrCode.Code, False, True)
+                                                                         ChartOfAccountsPartnerIdentType.All, "", DD_CurrCode.Code, False, True)
         Else
             DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode,
                                                                          ChartOfAccountsPartnerIdentType.Yes, "", DD_CurrCode.Code, False, True)

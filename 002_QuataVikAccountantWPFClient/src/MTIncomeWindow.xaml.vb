@@ -336,7 +336,7 @@ Public Class MTIncomeWindow
                 SyntAccDV = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf,
                                                                         If(Main.BOS.Params.ShowPartIdentAccounts,
                                                                            ChartOfAccountsPartnerIdentType.All,
-                                                                           ChartOfAccountsPartnerIdentType.WithoutPartnerIdent))
+                                                                           ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent))
             End If
 
             SynAccColumn = .AddDropDownColumn("SyntAcc",

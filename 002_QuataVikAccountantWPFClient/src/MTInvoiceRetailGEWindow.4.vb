@@ -156,7 +156,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         If String.IsNullOrWhiteSpace(DD_Buyer.Code) Then
             DD_BuyerSyntAcc.dataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.NCC, "", Main.BOS.NCC, False, True)
         Else
-            DD_BuyerSyntAcc.dataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.Partner, "", Main.BOS.NCC, False, True)
+            DD_BuyerSyntAcc.dataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.PartnerIdent, "", Main.BOS.NCC, False, True)
         End If
         ' The current account is checked again against the newly bound list.
         DD_BuyerSyntAcc.DoValidate()

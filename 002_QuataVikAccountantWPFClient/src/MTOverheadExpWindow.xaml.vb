@@ -175,7 +175,7 @@ Public Class MTOverheadExpWindow
             DistrSummaCol.AllowEditing = DefaultBoolean.False
             ' The grid's account column follows the ShowPartIdentAccounts parameter, unlike
             ' the header account fields.
-            ChartOfAccountsDataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, ChartOfAccountsPartnerIdentType.NonPartner), "", "", False, True)
+            ChartOfAccountsDataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
             .AddDropDownColumn("SyntAcc", Core.Resources.Account, ChartOfAccountsDataView, False, False).AllowEditing = DefaultBoolean.False
             MTOverheadExpsList = New BindingList(Of MTOverheadExp.MTOverheadExpSpecificationRow)
         End With
@@ -577,7 +577,7 @@ Public Class MTOverheadExpWindow
         If String.IsNullOrWhiteSpace(DD_SupplierCode.Code) Then
             DD_SupplierSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, "", DD_CurrCode.Code, False, True)
         Else
-            DD_SupplierSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Partner, "", DD_CurrCode.Code, False, True)
+            DD_SupplierSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerIdent, "", DD_CurrCode.Code, False, True)
         End If
         DD_PrePaymentSyntAcc.DataView = DD_SupplierSyntAcc.DataView
         DD_SupplierSyntAcc.DoValidate()

@@ -179,9 +179,9 @@ Partial Public Class MTReturnFromCustomerWindow
         ' With no buyer, accounts are filtered by the Partner ident type; with a buyer, by
         ' Analytic.
         If String.IsNullOrWhiteSpace(DD_Buyer.Code) Then
-            DD_BuyerSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Partner, "", DD_CurrCode.Code, False, True)
+            DD_BuyerSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, "", DD_CurrCode.Code, False, True)
         Else
-            DD_BuyerSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Analytic, "", DD_CurrCode.Code, False, True)
+            DD_BuyerSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Analytics, "", DD_CurrCode.Code, False, True)
         End If
         ' Rechecks the existing account against the rebuilt list.
         DD_BuyerSyntAcc.DoValidate()
@@ -344,7 +344,7 @@ Partial Public Class MTReturnFromCustomerWindow
                 If e.column Is StorageCol Then
                     dataView = New Directories.StoragesDataView
                 ElseIf e.column Is CostSyntAccCol OrElse e.column Is ExpAccCol Then
-                    dataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Partner, "", "", False, True)
+                    dataView = New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, "", "", False, True)
                 End If
             End If
 

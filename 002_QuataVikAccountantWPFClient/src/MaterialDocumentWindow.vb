@@ -117,7 +117,7 @@ Public Class MaterialDocumentWindow
         DD_Unit = AddDropDownControl(LG_Left, BusinessObjects.Resources.Resources.QntUnit, True, New Directories.QntUnitsDataView, True, HorizontalAlignment.Stretch)
         DD_Group = AddDropDownControl(LG_Left, Core.Resources.Group, False, New Directories.MTGroupDataView("", True), True, HorizontalAlignment.Stretch)
         DD_CPACode = AddDropDownControl(LG_Left, Core.Resources.ADGGAAClassification, False, New Directories.CPACodesDataView(CommonConstants.Classifiers.MT), False, HorizontalAlignment.Stretch)
-        DD_SyntAcc = AddDropDownControl(Nothing, Core.Resources.Account, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        DD_SyntAcc = AddDropDownControl(Nothing, Core.Resources.Account, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), , , False, True), False, HorizontalAlignment.Stretch)
 
         Dim DXTabControl = AddTabControl(Nothing)
         Dim LGGeneralTab = AddTabedGroup(DXTabControl, Core.Resources.General, "Tab_General")
@@ -146,9 +146,9 @@ Public Class MaterialDocumentWindow
         ' caption; 7007 and above get no suffix.
         Dim strDBVersionDep As String = If(Main.BOS.CoreParams().DBVersion > 7006, "", Core.Resources.CaptionNew)
         Dim LGAccountTab = AddTabedGroup(DXTabControl, BusinessObjects.Resources.Resources.IncomeExpenseAccounts & strDBVersionDep, "Tab_Accounts")
-        DD_MTSaleIncomeAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.SaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
-        DD_MTRetailSaleIncomeAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.RetailSaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
-        DD_MTSaleExpenseAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.SaleExpenseAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.WithPartIdent, ChartOfAccountsPartnerIdentType.WithoutPartIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        DD_MTSaleIncomeAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.SaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        DD_MTRetailSaleIncomeAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.RetailSaleIncomeAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), , , False, True), False, HorizontalAlignment.Stretch)
+        DD_MTSaleExpenseAcc = AddDropDownControl(LGAccountTab, BusinessObjects.Resources.Resources.SaleExpenseAcc, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), , , False, True), False, HorizontalAlignment.Stretch)
 
 
         Dim DED = Main.BOS.MetaDataInfo.GetDocumentExtensionDefinition("Product")

@@ -153,12 +153,12 @@ Public Class SyntAccRevaluationWindow
 
         Dim DataView As ChartOfAccountsListDataView
         If Not IsPartnerRevaluationDoc Then
-            DataView = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.PartIdentNo}
+            DataView = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent}
         Else
             ' This branch runs only for partner revaluation, so the If always yields PartIdentYes
             ' and only accounts kept per partner are listed. The other branch lists only accounts
             ' without partner identification.
-            DataView = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(IsPartnerRevaluationDoc, ChartOfAccountsPartnerIdentType.PartIdentYes, ChartOfAccountsPartnerIdentType.PartIdentAll)}
+            DataView = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(IsPartnerRevaluationDoc, ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.All)}
         End If
         With DataView
             .AccountFilterStr = ""
@@ -214,8 +214,8 @@ Public Class SyntAccRevaluationWindow
             _Layout_I.HorizontalAlignment = HorizontalAlignment.Stretch
             ' Without analytics there is no partner field for these accounts, so partner-kept
             ' accounts are offered only when ShowPartIdentAccounts is set.
-            DD_IncomeSyntAcc = AddDropDownControl(_Layout_I, AccResources.IncomeAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartIdentAll, ChartOfAccountsPartnerIdentType.PartIdentNo), .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
-            DD_ExpenseSyntAcc = AddDropDownControl(_Layout_I, AccResources.ExpenseAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartIdentAll, ChartOfAccountsPartnerIdentType.PartIdentNo), .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
+            DD_IncomeSyntAcc = AddDropDownControl(_Layout_I, AccResources.IncomeAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
+            DD_ExpenseSyntAcc = AddDropDownControl(_Layout_I, AccResources.ExpenseAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
             CE_RoundDegree = AddNumericControl(_Layout_I, Core.Resources.DegreeOfRound, , 1, 0, , True, System.Windows.HorizontalAlignment.Left)
             With CE_RoundDegree
                 .MaskType = MaskType.RegEx
@@ -243,7 +243,7 @@ Public Class SyntAccRevaluationWindow
             Dim _LayoutII As LayoutGroup = AddTabedGroup(TabControl, AccResources.Accounts)
             ' With analytics the partner field exists, so partner-kept accounts are always
             ' offered.
-            DD_IncomeSyntAcc = AddDropDownControl(_LayoutII, AccResources.IncomeAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.PartIdentAll, .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
+            DD_IncomeSyntAcc = AddDropDownControl(_LayoutII, AccResources.IncomeAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.All, .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
             DD_IncAccPartnerCode = AddDropDownControl(_LayoutII, Core.Resources.Partner, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, System.Windows.HorizontalAlignment.Stretch)
             DD_IncAccPartnerCode.IsReadOnly = True
             If IsAnalytic1Enabled Then
@@ -256,7 +256,7 @@ Public Class SyntAccRevaluationWindow
                 DD_IncAccAnalytic2Code.IsReadOnly = True
             End If
 
-            DD_ExpenseSyntAcc = AddDropDownControl(_LayoutII, AccResources.ExpenseAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.PartIdentAll, .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
+            DD_ExpenseSyntAcc = AddDropDownControl(_LayoutII, AccResources.ExpenseAccount, False, New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.All, .AccountFilterStr = "", .CurrencyFilterStr = "", .CheckRestForDate = False, .ExcludePartGroups = True}, , System.Windows.HorizontalAlignment.Stretch)
             DD_ExpAccPartnerCode = AddDropDownControl(_LayoutII, Core.Resources.Partner, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, System.Windows.HorizontalAlignment.Stretch)
             DD_ExpAccPartnerCode.IsReadOnly = True
             If IsAnalytic1Enabled Then
@@ -490,9 +490,9 @@ Public Class SyntAccRevaluationWindow
         ' validated again, since it may not belong to the new currency.
         Dim CH_Of_Acc_LDV As ChartOfAccountsListDataView
         If Not IsPartnerRevaluationDoc Then
-            CH_Of_Acc_LDV = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.PartIdentNo, .AccountFilterStr = "", .CurrencyFilterStr = DD_CurrCode.Code, .CheckRestForDate = False, .ExcludePartGroups = True}
+            CH_Of_Acc_LDV = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent, .AccountFilterStr = "", .CurrencyFilterStr = DD_CurrCode.Code, .CheckRestForDate = False, .ExcludePartGroups = True}
         Else
-            CH_Of_Acc_LDV = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(IsPartnerRevaluationDoc, ChartOfAccountsPartnerIdentType.PartIdentYes, ChartOfAccountsPartnerIdentType.PartIdentAll), .AccountFilterStr = "", .CurrencyFilterStr = DD_CurrCode.Code, .CheckRestForDate = False, .ExcludePartGroups = True}
+            CH_Of_Acc_LDV = New ChartOfAccountsListDataView With {.OnlyHasCurrencyAccounts = True, .PartIdent = If(IsPartnerRevaluationDoc, ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.All), .AccountFilterStr = "", .CurrencyFilterStr = DD_CurrCode.Code, .CheckRestForDate = False, .ExcludePartGroups = True}
         End If
         DD_SyntAcc.DataView = CH_Of_Acc_LDV
         DD_SyntAcc.DoValidate()

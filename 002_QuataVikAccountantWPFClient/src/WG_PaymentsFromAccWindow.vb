@@ -154,8 +154,8 @@ Public Class WG_PaymentsFromAccWindow
         '' Проводки
         Dim lg2 As LayoutGroup = AddTabedGroup(tc, Resources.Transactions, "")
         DC_TransDate = AddDateControl(lg2, Resources.TransDate, False, False, HorizontalAlignment.Left)
-        DD_CorrSyntAcc = AddDropDownControl(lg2, QuataVik.Core.Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Any, "", "", False, True), False, HorizontalAlignment.Left)
-        DD_PrePaySyntAcc = AddDropDownControl(lg2, BusinessObjects.Resources.Resources.GivedPrePayment, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Any, "", "", False, True), False, HorizontalAlignment.Left)
+        DD_CorrSyntAcc = AddDropDownControl(lg2, QuataVik.Core.Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, HorizontalAlignment.Left)
+        DD_PrePaySyntAcc = AddDropDownControl(lg2, BusinessObjects.Resources.Resources.GivedPrePayment, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, HorizontalAlignment.Left)
         DD_PrePaySyntAcc.IsReadOnly = True
         GLE_Entries = AddEntriesControl(lg2, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
 

@@ -159,8 +159,8 @@ Public Class WG_PaymentsWindow
 
     Dim correspondSignsGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(dx, BusinessObjects.Resources.Resources.Transactions, "")
     DC_TransDate = AddDateControl(correspondSignsGroup, BusinessObjects.Resources.Resources.TransDate, False, False, HorizontalAlignment.Left)
-    DD_CorrSyntAcc = AddDropDownControl(correspondSignsGroup, Core.Resources.CorrAcc, False, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.NoPartners), False, HorizontalAlignment.Left)
-    DD_PrePaySyntAcc = AddDropDownControl(correspondSignsGroup, BusinessObjects.Resources.Resources.GivedPrePayment, False, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.NoPartners), False, HorizontalAlignment.Left)
+    DD_CorrSyntAcc = AddDropDownControl(correspondSignsGroup, Core.Resources.CorrAcc, False, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), False, HorizontalAlignment.Left)
+    DD_PrePaySyntAcc = AddDropDownControl(correspondSignsGroup, BusinessObjects.Resources.Resources.GivedPrePayment, False, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), False, HorizontalAlignment.Left)
     DD_PrePaySyntAcc.IsReadOnly = True
 
     GLE_Entries = AddEntriesControl(correspondSignsGroup, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)

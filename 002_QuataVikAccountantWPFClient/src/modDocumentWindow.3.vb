@@ -288,7 +288,7 @@ Partial Module modDocumentWindow
         DlgWindow.HelpId = If(IsPartnerClosing, "Accounting_Operations_PartnerRemainsClosing", "Accounting_Operations_AccountsRemainsClosing")
         ' Partner closing offers only accounts with partner identification, and account
         ' closing only those without. The list is filtered by BOS.NCC.
-        DlgWindow.AddDropDownControl("SyntCorrAccount", QuataVik.Core.Resources.CorrAcc, New ChartOfAccountsListDataView(True, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All, If(IsPartnerClosing, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithIdent, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithoutIdent), "", BOS.NCC, False, True), True, False, False, True, -1)
+        DlgWindow.AddDropDownControl("SyntCorrAccount", QuataVik.Core.Resources.CorrAcc, New ChartOfAccountsListDataView(True, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All, If(IsPartnerClosing, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", BOS.NCC, False, True), True, False, False, True, -1)
 
         If DlgWindow.ShowDialog Then
             Dim CurrSyntAcc As String = DirectCast(DlgWindow.Value("SyntCorrAccount"), String)
@@ -428,7 +428,7 @@ Partial Module modDocumentWindow
         DlgWindow.Caption = DocComment
         DlgWindow.HelpId = "Accounting_Operations_AnalyticalAccountsRemainsClosing"
         ' Only accounts with partner identification are offered here.
-        DlgWindow.AddDropDownControl("SyntCorrAccount", QuataVik.Core.Resources.CorrAcc, New ChartOfAccountsListDataView(True, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithIdent, "", BOS.NCC, False, True), True, False, False, True, -1)
+        DlgWindow.AddDropDownControl("SyntCorrAccount", QuataVik.Core.Resources.CorrAcc, New ChartOfAccountsListDataView(True, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, "", BOS.NCC, False, True), True, False, False, True, -1)
 
         If DlgWindow.ShowDialog Then
             Dim CurrSyntAcc As String = DirectCast(DlgWindow.Value("SyntCorrAccount"), String)
@@ -542,11 +542,11 @@ Partial Module modDocumentWindow
         ' Both account lists use the same filter, so the same account can appear in both.
         CommandWindow.AddDropDownControl("SyntAccount1", QuataVik.Core.Resources.Account & " 1",
                                          New ChartOfAccountsListDataView(True, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All,
-                                                                         QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithIdent, "", "", False, True), True, False, True, True, -1)
+                                                                         QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, "", "", False, True), True, False, True, True, -1)
 
         CommandWindow.AddDropDownControl("SyntAccount2", QuataVik.Core.Resources.Account & " 2",
                                          New ChartOfAccountsListDataView(True, QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsNodeType.All,
-                                                                         QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithIdent, "", "", False, True), True, False, True, True, -1)
+                                                                         QuataVik.Accountant.BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, "", "", False, True), True, False, True, True, -1)
 
         AddHandler CommandWindow.WindowValidation, AddressOf AccountsNettingDialoqValidation
         ' The result of ShowDialog is not used here.

@@ -361,7 +361,7 @@ Public Class AccountInBanksDataView
 
             ' The account list starts with no currency filter. DD_CurrCode_EditValueChanged
             ' replaces it with one filtered by the selected currency.
-            DD_SyntAcc = AddDropDownControl("SyntAcc", CoreResources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.WithoutPartnerIdent), "", "", False, True), False, False, False, True, -1)
+            DD_SyntAcc = AddDropDownControl("SyntAcc", CoreResources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True), False, False, False, True, -1)
             DD_SyntAcc.IsReadOnly = Mode = DialogWindowMode.ViewMode
 
             AddBooleanControl("IsDefault", CoreResources.Fixed, False).IsReadOnly = Mode = DialogWindowMode.ViewMode
@@ -428,7 +428,7 @@ Public Class AccountInBanksDataView
                 If Mode <> DialogWindowMode.ViewMode Then
                     ' The account list is rebuilt for the chosen currency. DoValidate then
                     ' rechecks the current selection against the narrowed list.
-                    DD_SyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.WithoutPartnerIdent), "", DD_CurrCode.Code, False, True)
+                    DD_SyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", DD_CurrCode.Code, False, True)
                     DD_SyntAcc.DoValidate()
                 End If
             Catch ex As Exception

@@ -666,7 +666,7 @@ Public Class MaterialsWithPricesDataView
 
         ' All four account pickers use the same chart type, chosen by the ShowPartIdentAccounts
         ' parameter.
-        Dim chartOfAccountsType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType = If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdentAccount, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.StorageMovingAccount)
+        Dim chartOfAccountsType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType = If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.StorageMovingAccount)
 
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "Group", Core.Resources.Group, New MTGroupDataView("", True), False, False, False, True, -1, Nothing, True)
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "CPACode", Core.Resources.ADGGAAClassification, New CPACodesDataView(CommonConstants.Classifiers.ASG), False, False, False, True, -1, Nothing, True)

@@ -434,7 +434,7 @@ Namespace Directories
                 ' The prompt appears only when both unit codes are filled and differ after
                 ' trimming. The default answer is No, and No keeps the dialog open without saving.
                 If Not String.IsNullOrWhiteSpace(DD_InternalQntUnit.Code) AndAlso Not String.IsNullOrWhiteSpace(DD_ExternalQntUnit.Code) AndAlso Not DD_InternalQntUnit.Code.Trim = DD_ExternalQntUnit.Code.Trim Then
-                    If MessageBox.Show(QuataVik.Core.Resources.InternalExternalUnitsDiff, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No, Me, 15, "") = MessageBoxResult.No Then
+                    If Core.UI.MessageBox.Show(QuataVik.Core.Resources.InternalExternalUnitsDiff, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No, Me, 15, "") = MessageBoxResult.No Then
                         result = False
                     End If
                 End If
@@ -472,7 +472,7 @@ Namespace Directories
                 End If
 
                 If Not String.IsNullOrWhiteSpace(DD_InternalQntUnit.Code) AndAlso Not String.IsNullOrWhiteSpace(DD_ExternalQntUnit.Code) AndAlso Not DD_InternalQntUnit.Code.Trim = DD_ExternalQntUnit.Code.Trim Then
-                    If MessageBox.Show(QuataVik.Core.Resources.InternalExternalUnitsDiff, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No, Me, 15, "") = MessageBoxResult.No Then
+                    If Core.UI.MessageBox.Show(QuataVik.Core.Resources.InternalExternalUnitsDiff, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No, Me, 15, "") = MessageBoxResult.No Then
                         result = False
                     End If
                 End If
@@ -498,7 +498,7 @@ Namespace Directories
             If row IsNot Nothing Then
                 With InnerDataProvider
                     ' The default answer is No, so pressing Enter does not delete.
-                    If MessageBox.Show(String.Format(QuataVik.Core.Resources.ConfRecordDel, row.PartCode), Common.CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+                    If Core.UI.MessageBox.Show(String.Format(QuataVik.Core.Resources.ConfRecordDel, row.PartCode), Common.CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                         BOS.BeginTrans()
                         .Delete(row.PARTID, row.PartItemCode, row.PartItemUnit, row.PartItemUnitID, row.TS)
                         BOS.CommitTrans()
@@ -687,7 +687,7 @@ Namespace Directories
 #End Region
 
         Private Sub DeleteSelectedRows()
-            If Main.CurrentViewPanel IsNot Nothing AndAlso MessageBox.Show(QuataVik.Core.Resources.ConfirmSelectedRowsDelete, Common.CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
+            If Main.CurrentViewPanel IsNot Nothing AndAlso Core.UI.MessageBox.Show(QuataVik.Core.Resources.ConfirmSelectedRowsDelete, Common.CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                 ' The wait cursor is reset only after the loop completes.
                 Mouse.OverrideCursor = Cursors.Wait
                 ' Each row is deleted in its own transaction. A failure part-way leaves the rows
@@ -822,7 +822,7 @@ Namespace Directories
             Next
 
             Mouse.OverrideCursor = Nothing
-            MessageBox.Show(String.Format(Core.Resources.ImportCompletedWithErrors, ImportedWayBill, ReplacedWayBill), Core.Resources.ImportSuccessfullyCompleted)
+            Core.UI.MessageBox.Show(String.Format(Core.Resources.ImportCompletedWithErrors, ImportedWayBill, ReplacedWayBill), Core.Resources.ImportSuccessfullyCompleted)
             Return ImportedWayBill <> 0
         End Function
 

@@ -81,7 +81,7 @@ Namespace Reports
                                 ' Answering No leaves without creating anything. Yes sets
                                 ' IsDiffPartner so the question is never asked again for this
                                 ' selection.
-                                If MessageBox.Show(QuataVik.Accountant.BusinessObjects.Resources.Resources.ErrDifferentPartnerSyntAccMTInvoice, CommonConst.ProgramName,
+                                If Core.UI.MessageBox.Show(QuataVik.Accountant.BusinessObjects.Resources.Resources.ErrDifferentPartnerSyntAccMTInvoice, CommonConst.ProgramName,
                                                        MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then Exit Sub
                                 IsDiffPartner = True
                             End If
@@ -229,7 +229,7 @@ Namespace Reports
                             ElseIf PartnerSyntAcc <> Info.PartnerSyntAcc AndAlso Not IsDiffPartner Then
                                 ' Answering No leaves without creating anything. Yes suppresses
                                 ' further prompts for the remaining rows.
-                                If MessageBox.Show(BusinessObjects.Resources.Resources.ErrDifferentPartnerSyntAcc, CommonConst.ProgramName,
+                                If Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ErrDifferentPartnerSyntAcc, CommonConst.ProgramName,
                                                        MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then Exit Sub
                                 IsDiffPartner = True
                             End If

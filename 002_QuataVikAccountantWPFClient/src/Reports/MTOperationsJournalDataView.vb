@@ -436,7 +436,7 @@ Namespace Reports
                 AddDropDownControl("AccountCode", Core.Resources.Account,
                           New Directories.ChartOfAccountsListDataView(True,
                                  Nothing, IIf(BOS.Params.ShowPartIdentAccounts,
-                                       ChartOfAccountsPartnerIdentType.Partner_PartnIdentAccounts,
+                                       ChartOfAccountsPartnerIdentType.PartnerIdent,
                                        ChartOfAccountsPartnerIdentType.Partner_Object), "", "", False, True),
                           False, False, Not useParamValues, True, -1).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
 

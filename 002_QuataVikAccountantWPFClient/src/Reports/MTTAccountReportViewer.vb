@@ -1184,7 +1184,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 Dim oDropDownAccount As Core.UI.DropDownControl
                 oDropDownAccount = AddDropDownControl("AccountCode", Core.Resources.Account,
                     New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All,
-                        If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithPartIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.WithoutPartIdent),
+                        If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent),
                         "", "", False, True),
                     False, False, Not UseParamValues, True, -1)
                 oDropDownAccount.Code = If(UseParamValues, MTTAccountRepViewer.AccountCode, String.Empty)

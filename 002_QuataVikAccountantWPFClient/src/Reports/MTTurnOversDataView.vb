@@ -935,7 +935,7 @@ Namespace Reports
         ' Partner-identified accounts are listed alongside analytic ones only when
         ' ShowPartIdentAccounts is on.
         Me.AddDropDownControl(generalLayout, "AccountCode", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode, _
-        If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.Both, ChartOfAccountsPartnerIdentType.AnalyticAccount))).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
+        If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.Analytics))).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
 
         Me.AddLine(generalLayout)
 

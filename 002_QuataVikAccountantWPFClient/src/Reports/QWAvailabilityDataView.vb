@@ -417,7 +417,7 @@ Namespace Reports
 
                 If Not IsNothing(CurrentViewPanel.FocusedRow) Then
                     ' The question defaults to No, so by default each line gets quantity 1.
-                    FillAvailQty = MessageBox.Show(BusinessObjects.Resources.Resources.FillAllAvailability, Common.CommonConst.ProgramName,
+                    FillAvailQty = Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.FillAllAvailability, Common.CommonConst.ProgramName,
                                                    MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes
 
                     ' The menu item's Tag holds the DocumentType set when the menu was built.

@@ -57,7 +57,7 @@ Namespace Reports
 
 			' One chart-of-accounts view instance feeds both the income and the expense account
 			' drop-downs.
-			Dim COADataView As New Accountant.WPFClient.Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllTypes)
+			Dim COADataView As New Accountant.WPFClient.Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All)
 			Dim Dialog As New QuataVik.Core.UI.DialogWindow
 			' The dialog title is the plain journal title, without the document suffix.
 			Dialog.Caption = QuataVik.Accountant.BusinessObjects.Resources.SalesJournal
