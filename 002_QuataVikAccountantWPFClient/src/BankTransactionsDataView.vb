@@ -634,7 +634,7 @@ Public Class BankTransactionsDataView
                             dw.ImpTransIDUpdateList = New List(Of Object)()
                             dw.ImpTransIDUpdateList.Add(CurRow.Id)
                             dw.Show()
-                        Case DocumentType.CurrTransf
+                        Case DocumentType.CurrencyConversionDoc
                             Dim dw = New CurrencyConversionWindow()
                             dw.Doc = CorrsepondentDocument
                             dw.dvpID = Main.CurrentViewPanel.Id

@@ -186,7 +186,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 DisplayName = BusinessObjects.Resources.Resources.AccGroupRevaluation
                 Dim id As New DesignerBinding(Of BusinessObjects.SyntAccPartGroupRevaluationPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.Conversion
+            Case BusinessObjects.DocumentType.CurrencyConversionDoc
                 DisplayName = BusinessObjects.Resources.Resources.Conversion
                 Dim id As New DesignerBinding(Of BusinessObjects.CurrencyConversionPrint)(DisplayName)
                 Return id
@@ -625,7 +625,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 End If
                 DataSource = l
 
-            Case BusinessObjects.DocumentType.Conversion
+            Case BusinessObjects.DocumentType.CurrencyConversionDoc
                 Dim l As New BindingList(Of BusinessObjects.CurrencyConversionPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.CurrencyConversionPrint)) Then
                     Dim doc As BusinessObjects.CurrencyConversionPrint = CType(source, BusinessObjects.CurrencyConversionPrint)

@@ -78,7 +78,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         Select Case DocType
             Case DocumentType.HR_InOrderDoc
                 BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.InOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
-            Case DocumentType.HR_ReplacementOrder
+            Case DocumentType.HR_TransferOrderDoc
                 BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HRTransferOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
             Case DocumentType.HR_OffOrderDoc
                 BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HROffOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)

@@ -79,7 +79,7 @@ Partial Public Class MTQWSelectPartyWindow
                 Case DocumentType.MTMoveDoc
                     InnerLoadForMTMove(partyMethod)
 
-                Case DocumentType.Expense
+                Case DocumentType.MTExpenseDoc
                     Dim QWSourceRow As QWExploit.QWExploitSpecificationRow = mQWExploitSourceRow
                     If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
@@ -387,7 +387,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         ' Runs after both branches above: a copied expense row without an expense account
         ' takes the department's expense account.
-        If mMode = DialogWindowMode.NewMode AndAlso mDocType = DocumentType.Expense AndAlso String.IsNullOrWhiteSpace(DD_ExpSyntAcc.Code) Then
+        If mMode = DialogWindowMode.NewMode AndAlso mDocType = DocumentType.MTExpenseDoc AndAlso String.IsNullOrWhiteSpace(DD_ExpSyntAcc.Code) Then
             DD_ExpSyntAcc.Code = mDepartmentExpenseAcc
         End If
 

@@ -140,7 +140,7 @@ Partial Public Class MTQWSelectPartyWindow
             End If
         End If
 
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.MTMoveMaterial Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.MTMoveDoc Then
             If IsDocTypeInvoiceOrRetail AndAlso DD_ItemType.Code <> CStr(BusinessObjects.MTItemType.Material) Then
                 ' For non-material sale rows, the expense account is also locked once the row
                 ' is stored outside a draft.

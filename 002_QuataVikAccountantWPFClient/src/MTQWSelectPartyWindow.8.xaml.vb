@@ -137,7 +137,7 @@ Partial Public Class MTQWSelectPartyWindow
                     Return False
                 End If
 
-            Case DocumentType.dtExpense
+            Case DocumentType.MTExpenseDoc
 
                 For Each row As MTExpense.MTExpenseSpecificationRow In mMTExpenseList
                     ' RTrim means trailing spaces are ignored in the comparison, but leading

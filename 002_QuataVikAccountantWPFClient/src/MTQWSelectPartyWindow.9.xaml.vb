@@ -134,7 +134,7 @@ Partial Public Class MTQWSelectPartyWindow
                         Next
                     End If
                 End With
-            Case DocumentType.Expense
+            Case DocumentType.MTExpenseDoc
                 Dim MTExpenseSpecification As QuataVik.Accountant.BusinessObjects.MTExpense.MTExpenseSpecificationRow
                 If mMode = DialogWindowMode.NewMode Then
                     MTExpenseSpecification = New Accountant.BusinessObjects.MTExpense.MTExpenseSpecificationRow(mMTExpenseDoc)
@@ -410,7 +410,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 End With
             ' These types have no branch, so no specification row is written for them here.
-            Case DocumentType.GroupMTExpense, DocumentType.GroupExpense, DocumentType.QWExpense, DocumentType.QWGroupExpense, DocumentType.GroupQWExploit, DocumentType.GroupQWMove
+            Case DocumentType.MTExpenseDoc, DocumentType.GroupExpense, DocumentType.QWExpense, DocumentType.QWGroupExpense, DocumentType.QWExploitDoc, DocumentType.QWMoveDoc
         End Select
 
         ' Row counters and grid insertion happen only on Add. An edited row is already in the

@@ -1449,11 +1449,11 @@ Partial Public Class MainWindow
 
   Private Function GetHistoryItemType(docType As QuataVik.b2b.DocumentType) As HistoryItemTypes
     Select Case docType
-      Case QuataVik.b2b.DocumentType.InvoiceForPayDoc
+      Case QuataVik.b2b.DocumentType.InvoiceForPayment
         Return HistoryItemTypes.IncomingB2BInvoiceForPayment
       Case QuataVik.b2b.DocumentType.waybill
         Return HistoryItemTypes.IncomingB2BWayBill
-      Case QuataVik.b2b.DocumentType.po
+      Case QuataVik.b2b.DocumentType.PurchaseOrder
         Return HistoryItemTypes.IncomingB2BPurchaseOrder
       ' Any other document type maps to a reconciliation statement.
       Case Else

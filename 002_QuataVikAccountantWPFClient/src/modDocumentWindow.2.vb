@@ -233,7 +233,7 @@ Partial Module modDocumentWindow
             ' The three supported document kinds follow the same steps. An empty list throws, and
             ' a single line leads to deleting the document. Otherwise the line is confirmed,
             ' checked, locked, removed and the document is stored again. Any other type throws.
-            If Document.DocType = DocumentType.FAAmortisation Then
+            If Document.DocType = DocumentType.FAAMT_AmortisationDoc Then
                 Dim docAmT_AmortisationDoc As FAAMT_Amortisation = DirectCast(Document, FAAMT_Amortisation)
                 If docAmT_AmortisationDoc.FAAmortList.Count = 0 Then
                     Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Resources.Resources.FAInvNumsUnion))
@@ -296,7 +296,7 @@ Partial Module modDocumentWindow
                     End If
 
                 End If
-            ElseIf Document.DocType = DocumentType.FASTR_StartDate Then
+            ElseIf Document.DocType = DocumentType.FASTR_StartDateDoc Then
                 Dim docSTR_StartDate As FASTR_StartDate = DirectCast(Document, FASTR_StartDate)
                 If docSTR_StartDate.FASTRList.Count = 0 Then
                     Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Resources.Resources.FAInvNumsUnion))

@@ -169,13 +169,13 @@ Partial Module modDocumentWindow
     Private Function ConvertCorrespondingMoveDoc(ByVal document As Document) As FAMOV_Movement
         Dim doc As FAMOV_Movement
         Select Case document.DocType
-            Case DocumentType.FA_Put_into_operation
+            Case DocumentType.FAPIO_PuttingIntoOperationDoc
                 doc = CType(document, FAPIO_PuttingIntoOperation)
-            Case DocumentType.FA_MOV
+            Case DocumentType.FAMOV_MovementDoc
                 doc = CType(document, FAMOV_Movement)
-            Case DocumentType.FA_Return_in_operation
+            Case DocumentType.FARIO_ReturnInOperationDoc
                 doc = CType(document, FARIO_ReturnInOperation)
-            Case DocumentType.FA_Temporary_demounting
+            Case DocumentType.FATMP_TemporaryDemountingDoc
                 doc = CType(document, FATMP_TemporaryDemounting)
             Case DocumentType.FAOFF_WriteOffDoc
                 doc = CType(document, FAOFF_WriteOff)

@@ -92,7 +92,7 @@ Partial Module modDocumentWindow
                         End If
                     End If
                     .SummNCC = summNCC
-                Case DocumentType.dtDbOverHeadsExp
+                Case DocumentType.MTOverheadExpDoc
                     Dim dbOverHeadsExpDoc As MTOverheadExp = baseDocument
                     If summCurr = 0 Then
                         .Summ = dbOverHeadsExpDoc.Summ
@@ -260,7 +260,7 @@ Partial Module modDocumentWindow
                     ' This runs after the entries are built, because rows that matched the first
                     ' employee's account used it as their debit account.
                     If Not AllCorrSyntAccEquals Then .CorrSyntAcc = ""
-                Case DocumentType.dtInvNum, DocumentType.dtSalesInvoice
+                Case DocumentType.dtInvNum, DocumentType.MTInvoiceDoc
                     Dim invNumDoc As InvNum = baseDocument
                     .Summ = invNumDoc.Summ
                     If invNumDoc.VATType = "1" Then

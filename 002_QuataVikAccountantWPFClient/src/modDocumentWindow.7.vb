@@ -26,7 +26,7 @@ Partial Module modDocumentWindow
         ' Other document types leave the partner, currency and accounts empty. The amount is then
         ' whatever the caller passed.
         Select Case baseDocument.DocType
-            Case BusinessObjects.DocumentType.dcIncome
+            Case BusinessObjects.DocumentType.MTIncomeDoc
                 Dim doc As MTIncomeGE = DirectCast(baseDocument, MTIncomeGE)
                 PartnerCode = doc.PartnerCode
                 CurrCode = doc.CurrCode
@@ -42,7 +42,7 @@ Partial Module modDocumentWindow
                 End If
                 CorrSyntAcc = doc.PartnerSyntAcc
 
-            Case BusinessObjects.DocumentType.dcQuickWorkIncome
+            Case BusinessObjects.DocumentType.QWIncomeDoc
                 Dim doc As QWIncome = DirectCast(baseDocument, QWIncome)
                 PartnerCode = doc.PartnerCode
                 CurrCode = doc.CurrCode
@@ -54,7 +54,7 @@ Partial Module modDocumentWindow
                 InvoiceDate = doc.InvoiceDate
 
 
-            Case BusinessObjects.DocumentType.dcOverheadExp
+            Case BusinessObjects.DocumentType.MTOverheadExpDoc
                 Dim doc As MTOverheadExp = DirectCast(baseDocument, MTOverheadExp)
                 PartnerCode = doc.SupplierCode
                 CurrCode = doc.CurrCode
@@ -66,7 +66,7 @@ Partial Module modDocumentWindow
                 End If
                 CorrSyntAcc = doc.SupplierSyntAcc
                 InvoiceDate = doc.InvoiceDate
-            Case BusinessObjects.DocumentType.dcMTImportDeclaration
+            Case BusinessObjects.DocumentType.MTImportDeclarationDoc
                 Dim doc As MTImportDeclaration = DirectCast(baseDocument, MTImportDeclaration)
                 PartnerCode = doc.CustomsCode
                 CurrCode = BOS.NCC
@@ -77,7 +77,7 @@ Partial Module modDocumentWindow
                 If Not String.IsNullOrWhiteSpace(doc.DeclarationNumber) Then PaymentAim += ", " & DeclarationNumber & " " & doc.DeclarationNumber
 
 
-            Case BusinessObjects.DocumentType.dcReceivedService
+            Case BusinessObjects.DocumentType.ReceivedServiceDoc
                 Dim doc As ReceivedService = DirectCast(baseDocument, ReceivedService)
                 PartnerCode = doc.PartnerCode
                 CurrCode = doc.CurrCode
@@ -90,7 +90,7 @@ Partial Module modDocumentWindow
                 CorrSyntAcc = doc.PartnerSyntAcc
                 InvoiceDate = doc.InvoiceDate
 
-            Case BusinessObjects.DocumentType.dcReturnFromCustomer
+            Case BusinessObjects.DocumentType.MTReturnFromCustomerDoc
                 Dim doc As MTReturnFromCustomer = DirectCast(baseDocument, MTReturnFromCustomer)
                 PartnerCode = doc.BuyerCode
                 CurrCode = doc.CurrCode
@@ -194,7 +194,7 @@ Partial Module modDocumentWindow
         With mtOverheadExpDoc
             ' Only an income base supplies item lines. For other types the write-off opens with an
             ' empty list but still gets accounts and dates.
-            If baseDocument.DocType = BusinessObjects.DocumentType.dcIncome Then
+            If baseDocument.DocType = BusinessObjects.DocumentType.MTIncomeDoc Then
 
                 Dim doc As MTIncomeGE = CType(baseDocument, MTIncomeGE)
 
@@ -255,7 +255,7 @@ Partial Module modDocumentWindow
 
         Dim Doc As New MTImportDeclaration(BOS)
         With Doc
-            If baseDocument.DocType = BusinessObjects.DocumentType.dcIncome Then
+            If baseDocument.DocType = BusinessObjects.DocumentType.MTIncomeDoc Then
 
                 Dim BaseIncomeDoc As MTIncomeGE = CType(baseDocument, MTIncomeGE)
                 ' Rows are numbered from 0, so MaxRowId ends as the next free id, which equals the
@@ -344,7 +344,7 @@ Partial Module modDocumentWindow
 
         Dim newDoc As New MTReturnToSupplierGE(BOS)
         Select Case baseDocument.DocType
-            Case BusinessObjects.DocumentType.dcIncome
+            Case BusinessObjects.DocumentType.MTIncomeDoc
                 ' Only the link to the base income is set here. No item lines are copied.
                 newDoc.MaxRowID = 0
                 newDoc.BaseISN = baseDocument.ISN

@@ -38,7 +38,7 @@ Partial Module modDocumentWindow
                     Dim cmbAccount As DropDownControl = .AddDropDownControl("PayerSettlAcc", String.Concat(Res.Debit, " ", AccRes.AccountN), New AccountInBanksDataView("", ""), True, False, True, True, -1)
                     ' A payments-from-account document already names its paying account. Any other
                     ' payroll type falls back to the default account.
-                    If constFeeHold.DocType = DocumentType.WGPaymentsFromAccount Then
+                    If constFeeHold.DocType = DocumentType.WG_PaymentsFromAccDoc Then
                         Dim pd As WG_PaymentsFromAccount = CType(constFeeHold, WG_PaymentsFromAccount)
                         cmbAccount.Code = pd.SettlementAccount
                         pd = Nothing

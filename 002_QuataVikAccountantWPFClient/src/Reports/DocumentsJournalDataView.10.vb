@@ -231,7 +231,7 @@ Partial Public Class DocumentsJournalDataView
                 Dim row As DataRow = CType(Main.CurrentViewPanel.FocusedRow, DataRow)
                 If row IsNot Nothing Then
                     Dim docRow As DataRow = row
-                    If docRow.fDocType = DocumentType.TaxInvoice Then
+                    If docRow.fDocType = DocumentType.MTInvoiceDoc Then
                         TaxInvoice = New MTInvoiceGE(BOS, docRow.ISN)
                         If TaxInvoice IsNot Nothing Then TaxInvoices.Add(TaxInvoice)
                     ElseIf docRow.fDocType = DocumentType.MTInvoiceUnitGEDoc Then
@@ -244,7 +244,7 @@ Partial Public Class DocumentsJournalDataView
                 TaxInvoicesCount = Main.CurrentViewPanel.GetSelectedCount
                 Dim rows = Main.CurrentViewPanel.GetSelectedRows(Of DataRow)()
                 For Each docRow As DataRow In rows
-                    If docRow.fDocType = DocumentType.TaxInvoice Then
+                    If docRow.fDocType = DocumentType.MTInvoiceDoc Then
                         TaxInvoice = New MTInvoiceGE(BOS, docRow.ISN)
                         If TaxInvoice IsNot Nothing Then TaxInvoices.Add(TaxInvoice)
                     ElseIf docRow.fDocType = DocumentType.MTInvoiceUnitGEDoc Then
@@ -313,7 +313,7 @@ Partial Public Class DocumentsJournalDataView
             Else
                 ' Any document that is not a TaxInvoice is cast to MTInvoiceUnitGE. RSSendInvoice
                 ' only adds these two types, and any other type would make DirectCast throw.
-                If TaxInvoices.Item(0).DocType = DocumentType.TaxInvoice Then
+                If TaxInvoices.Item(0).DocType = DocumentType.MTInvoiceDoc Then
                     WayBillID = DirectCast(TaxInvoices.Item(0), MTInvoiceGE).InvoiceID
                 Else
                     WayBillID = DirectCast(TaxInvoices.Item(0), MTInvoiceUnitGE).InvoiceID
@@ -329,7 +329,7 @@ Partial Public Class DocumentsJournalDataView
         Else
             For I As Integer = TaxInvoices.Count - 1 To 0 Step -1
                 Dim doc As Document = TaxInvoices.Item(I)
-                If TaxInvoices.Item(I).DocType = DocumentType.TaxInvoice Then
+                If TaxInvoices.Item(I).DocType = DocumentType.MTInvoiceDoc Then
                     WayBillID = DirectCast(TaxInvoices.Item(I), MTInvoiceGE).InvoiceID
                 Else
                     WayBillID = DirectCast(TaxInvoices.Item(I), MTInvoiceUnitGE).InvoiceID

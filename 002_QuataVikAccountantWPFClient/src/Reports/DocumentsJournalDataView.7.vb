@@ -38,7 +38,7 @@ Namespace Reports
                 End If
 
                 With CurrentRow
-                    If .fDocType = DocumentType.TI Then
+                    If .fDocType = DocumentType.MTInvoiceDoc Then
                         InvoiceGe = New MTInvoiceGE(Main.BOS, .ISN)
                         If InvoiceGe IsNot Nothing Then
                             TaxInvoicesGe.Add(InvoiceGe)
@@ -48,7 +48,7 @@ Namespace Reports
             Else
                 CountOfSelected = Main.CurrentViewPanel.GetSelectedCount()
                 For Each selectedRow As DataRow In Main.CurrentViewPanel.GetSelectedRows(Of DataRow)()
-                    If selectedRow.fDocType = DocumentType.TI Then
+                    If selectedRow.fDocType = DocumentType.MTInvoiceDoc Then
                         InvoiceGe = New MTInvoiceGE(Main.BOS, selectedRow.ISN)
                         If InvoiceGe IsNot Nothing Then
                             TaxInvoicesGe.Add(InvoiceGe)
@@ -275,7 +275,7 @@ Namespace Reports
                 End If
 
                 With CurrentRow
-                    If .fDocType = DocumentType.TI Then
+                    If .fDocType = DocumentType.MTInvoiceDoc Then
                         invoiceGe = New MTInvoiceGE(Main.BOS, .ISN)
                         If invoiceGe IsNot Nothing Then
                             doclist.Add(invoiceGe)
@@ -290,7 +290,7 @@ Namespace Reports
             Else
                 CountOfSelected = Main.CurrentViewPanel.GetSelectedCount()
                 For Each selectedRow As DataRow In Main.CurrentViewPanel.GetSelectedRows(Of DataRow)()
-                    If selectedRow.fDocType = DocumentType.TI Then
+                    If selectedRow.fDocType = DocumentType.MTInvoiceDoc Then
                         invoiceGe = New MTInvoiceGE(Main.BOS, selectedRow.ISN)
                         If invoiceGe IsNot Nothing Then
                             doclist.Add(invoiceGe)
@@ -358,7 +358,7 @@ Namespace Reports
             Dim msgres As String = ""
             If Docs.Count = 1 Then
                 With Docs(0)
-                    If .DocType = DocumentType.TI Then
+                    If .DocType = DocumentType.MTInvoiceDoc Then
                         msgres = DirectCast(Docs(0), MTInvoiceGE).WayBillN
                     Else
                         msgres = DirectCast(Docs(0), MTMoveGE).WayBillN
@@ -380,7 +380,7 @@ Namespace Reports
                 ' indexes still to be visited.
                 For i As Integer = Docs.Count - 1 To 0 Step -1
                     With Docs(i)
-                        If .DocType = DocumentType.TI Then
+                        If .DocType = DocumentType.MTInvoiceDoc Then
                             msgres = DirectCast(Docs(i), MTInvoiceGE).WayBillN
                         Else
                             msgres = DirectCast(Docs(i), MTMoveGE).WayBillN
@@ -426,7 +426,7 @@ Namespace Reports
                     Mouse.OverrideCursor = Cursors.Wait
 
                     For Each doc In DocList
-                        If doc.DocType = DocumentType.TI Then
+                        If doc.DocType = DocumentType.MTInvoiceDoc Then
                             ' The services question is asked at most once, on the first tax
                             ' invoice in the batch, and that answer is reused for every later tax
                             ' invoice. Move documents never trigger it.

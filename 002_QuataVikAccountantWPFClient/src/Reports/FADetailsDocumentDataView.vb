@@ -29,7 +29,7 @@ Public Class FADetailsDocumentDataView
         DataProvider = BOS.Data.GetFADetailsDocumentDataProvider()
         IsAmortisationTypeOfDocument = DetailsDoc.DocType = DocumentType.FAAMT_AmortisationDoc
         IsMovementTypeOfDocument = BOS.CS.IsFixedAssetsMovementTypeOfDocument(DetailsDoc.DocType)
-        IsStartDateTypeOfDocument = DetailsDoc.DocType = DocumentType.FADAT_StartDate
+        IsStartDateTypeOfDocument = DetailsDoc.DocType = DocumentType.FASTR_StartDateDoc
         IsMOV_OR_OFFTypeOfDocument = DetailsDoc.DocType.Inlist(DocumentType.FAMOV_OffBalance, DocumentType.FAMOV_MovementDoc)
         IsAmortisationDocumentConverted = False
         ' Converted state is only checked for posted documents. A draft or deleted amortisation

@@ -127,7 +127,7 @@ Public Class MTCostCalculationDataView
                 BaseISN = CType(BasedocView, IDataView).KeyMember(Browser.SelectedRowIndex)
                 ' AddColumns loads the document as MTIncomeGE, so any other document type is
                 ' rejected here before columns are built.
-                If Not (CType(Main.BOS.CS.LoadDocument(BaseISN, False), AccountantPersistableObject).DocType = BusinessObjects.DocumentType.MTIncome) Then Return False
+                If Not (CType(Main.BOS.CS.LoadDocument(BaseISN, False), AccountantPersistableObject).DocType = BusinessObjects.DocumentType.MTIncomeDoc) Then Return False
                 ' This must follow setting BaseISN and ShowVATSumma, because the overhead list and
                 ' the VAT columns depend on both.
                 AddColumns()
@@ -221,7 +221,7 @@ Public Class MTCostCalculationDataView
 
                 ' A return from a customer gets no distributed-sum column; it appears only as a
                 ' VAT column when VAT is shown.
-                If IsnDoctype.Value <> BusinessObjects.DocumentType.MTReturnFromCustomer Then
+                If IsnDoctype.Value <> BusinessObjects.DocumentType.MTReturnFromCustomerDoc Then
                     ' The ID is built from the document GUID with hyphens removed, so every
                     ' overhead document gets its own column. For example, a GUID with hyphens
                     ' becomes "Col_" followed by its 32 hex digits. The data field name is this ID

@@ -249,7 +249,7 @@ Namespace Reports
         'Add
         Public Overrides Sub Add()
             ' A new order opens with an empty ISN. -1 is passed when no view panel is current.
-            modDocumentWindow.ShowDocument(Guid.Empty, DocumentType.SBOX_PAYORD, False, False, If(Main.CurrentViewPanel Is Nothing, -1, Main.CurrentViewPanel.Id))
+            modDocumentWindow.ShowDocument(Guid.Empty, DocumentType.PayOrdDoc, False, False, If(Main.CurrentViewPanel Is Nothing, -1, Main.CurrentViewPanel.Id))
         End Sub
 
         'Edit
@@ -272,7 +272,7 @@ Namespace Reports
             With Main.CurrentViewPanel
                 If IsNothing(.FocusedRow) Then Exit Sub
 
-                modDocumentWindow.ShowDocument(CType(.FocusedRow(), PayOrdJournalRow).ISN, DocumentType.SBOX_PAYORD, IsReadOnly, forCreateCopy, .Id)
+                modDocumentWindow.ShowDocument(CType(.FocusedRow(), PayOrdJournalRow).ISN, DocumentType.PayOrdDoc, IsReadOnly, forCreateCopy, .Id)
             End With
         End Sub
 
@@ -286,7 +286,7 @@ Namespace Reports
 
                 Dim ISN As Guid = CType(.FocusedRow(), PayOrdJournalRow).ISN
                 ' The row is refreshed only when DeleteDocument reports success.
-                If modDocumentWindow.DeleteDocument(ISN, DocumentType.SBOX_PAYORD) Then
+                If modDocumentWindow.DeleteDocument(ISN, DocumentType.PayOrdDoc) Then
                     .Update(ISN)
                 End If
 

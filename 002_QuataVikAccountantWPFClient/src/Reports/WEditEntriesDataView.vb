@@ -352,7 +352,7 @@ Public Class WEditEntriesDataView
                                 If Not (Row Is Nothing) Then Row.Days = CInt(dialog.Value("Days"))
                                 .Store(New StoreRequest With {.MakeDraft = False, .DocLogComment = User, .IsDataChanged = False})
                             End With
-                        ElseIf Doc.DocType = BusinessObjects.DocumentType.wgConstantFH Then
+                        ElseIf Doc.DocType = BusinessObjects.DocumentType.WG_ConstFeeHoldDoc Then
                             With DirectCast(Doc, WG_ConstFeeHold)
                                 mEmplID = CurrentRow.EmplID
                                 Dim Row As WG_ConstFeeHold.WGConstFeeHoldSpecificationRow = .EmplList.Find(AddressOf FindEmplInList)

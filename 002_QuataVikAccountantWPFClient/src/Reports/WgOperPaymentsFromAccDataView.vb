@@ -208,7 +208,7 @@ Namespace Reports
             End Get
         End Property
         Public Overrides Sub Add()
-            ShowDocument(Guid.Empty, DocumentType.WG_OperPayment, , , Main.CurrentViewPanel.Id)
+            ShowDocument(Guid.Empty, DocumentType.WG_PaymentDoc, , , Main.CurrentViewPanel.Id)
         End Sub
         Public Overrides Sub Edit()
             ShowDoc()
@@ -226,7 +226,7 @@ Namespace Reports
             With Main.CurrentViewPanel
                 If Not IsNothing(.FocusedRow) Then
                     Dim docRow As WgOperPaymentsFromAccJournalRow = .FocusedRow
-                    ShowDocument(docRow.ISN, DocumentType.WG_OperPayment, IsReadOnly, forCreateCopy, .Id)
+                    ShowDocument(docRow.ISN, DocumentType.WG_PaymentDoc, IsReadOnly, forCreateCopy, .Id)
                 End If
             End With
         End Sub
@@ -236,7 +236,7 @@ Namespace Reports
                 If Not IsNothing(.FocusedRow) Then
                     Dim docISN As Guid = DirectCast(.FocusedRow, WgOperPaymentsFromAccJournalRow).ISN
                     ' The journal row is refreshed only when deletion succeeded.
-                    If DeleteDocument(docISN, DocumentType.WG_OperPayment) Then .Update(docISN, True)
+                    If DeleteDocument(docISN, DocumentType.WG_PaymentDoc) Then .Update(docISN, True)
                 End If
             End With
         End Sub
