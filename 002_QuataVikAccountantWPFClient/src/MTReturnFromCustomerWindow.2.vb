@@ -138,7 +138,7 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_InvoiceID.IsReadOnly = True
         CB_ShippingAddressStart = AddComboBoxControl(contTab, Core.GE.Resources.ShippingAddressStart, 255)
         TE_ShippingAddressEnd = AddStringControl(contTab, Core.GE.Resources.ShippingAddressEnd, , 255,, HorizontalAlignment.Stretch)
-        DD_TransportType = AddDropDownControl(contTab, Core.GE.Resources.TransportType, False, New TransportTypesDataView(False))
+        DD_TransportType = AddDropDownControl(contTab, Core.GE.Resources.TransportType, False, New QuataVik.Core.UI.GE.DirectoriesInner.TransportTypesDataView(False))
         TE_TransportOtherCaption = AddStringControl(contTab, Core.GE.Resources.OtherTransportCaption)
         CEC_DriverForeign = AddBooleanControl(contTab, BusinessObjects.Resources.Resources.ForeignPartner, , False)
         DDC_DriverID = AddDropDownCommentControl(contTab, Core.GE.Resources.DriverID, , New PartnersDataView(ShowPartnersModeType.TINCode), 50, HorizontalAlignment.Stretch)

@@ -177,7 +177,7 @@ Partial Public Class MTReturnFromCustomerWindow
 			err = Core.GE.Resources.DocumentMustBeSavedNotDraft
 		ElseIf Not String.IsNullOrWhiteSpace(Doc.WayBillN) Then
 			err = Core.GE.Resources.DocumentAlreadyExportedToRSGE
-		ElseIf Doc.TransportType = TransportTypes.DoorToDoor AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
+		ElseIf Doc.TransportType = Core.GE.Common.GEConst.TransportTypes.Cars AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
 			err = Core.GE.Resources.ShippingCostTypeIsRequired
 		ElseIf Doc.VATType = "1" Then
 			err = Core.GE.Resources.InvalidVATType
@@ -292,7 +292,7 @@ Partial Public Class MTReturnFromCustomerWindow
 			err = Core.GE.Resources.DocumentNotExportedToRSGE
 		ElseIf Not String.IsNullOrWhiteSpace(Doc.InvoiceID) Then
 			err = Core.GE.Resources.WayBillCantBeCorrected
-		ElseIf Doc.TransportType = TransportTypes.DoorToDoor AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
+		ElseIf Doc.TransportType = Core.GE.Common.GEConst.TransportTypes.Cars AndAlso String.IsNullOrWhiteSpace(Doc.ShippingCostsType) Then
 			err = Core.GE.Resources.ShippingCostTypeIsRequired
 		ElseIf Doc.VATType = "1" Then
 			err = Core.GE.Resources.InvalidVATType

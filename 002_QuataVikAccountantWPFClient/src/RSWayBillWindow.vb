@@ -144,7 +144,7 @@ Public Class RSWayBillWindow
             BE_CreateDoc = AddButton(gmroh, "", QuataVik.Core.Resources.CreateDoc, "", QuataVik.Core.Resources.CreateDoc)
         End If
         TE_Status = AddStringControl(Nothing, QuataVik.Core.GE.Resources.RSWayBillStatus, False, 10)
-        DD_ShippingType = AddDropDownControl(Nothing, QuataVik.Core.GE.Resources.ShippingType, False, New DirectoriesInner.ShippingTypesDataView(True), False, HorizontalAlignment.Stretch)
+        DD_ShippingType = AddDropDownControl(Nothing, QuataVik.Core.GE.Resources.ShippingType, False, New QuataVik.Core.UI.GE.DirectoriesInner.ShippingTypesDataView(True), False, HorizontalAlignment.Stretch)
         TE_ShippingAddressStart = AddStringControl(Nothing, QuataVik.Core.GE.Resources.ShippingAddressStart, False, 255, HorizontalAlignment.Stretch)
         TE_ShippingAddressEnd = AddStringControl(Nothing, QuataVik.Core.GE.Resources.ShippingAddressEnd, False, 255, HorizontalAlignment.Stretch)
         Dim gmrohDATE As LayoutGroup = AddLayoutGroup(Nothing, 0, Orientation.Horizontal)
@@ -200,7 +200,7 @@ Public Class RSWayBillWindow
         gmrohOtherInfo.IsCollapsible = True
         gmrohOtherInfo.IsCollapsed = True
 
-        DD_TransportType = AddDropDownControl(gmrohOtherInfo, QuataVik.Core.GE.Resources.TransportType, False, New DirectoriesInner.TransportTypesDataView(True), False, HorizontalAlignment.Stretch)
+        DD_TransportType = AddDropDownControl(gmrohOtherInfo, QuataVik.Core.GE.Resources.TransportType, False, New QuataVik.Core.UI.GE.DirectoriesInner.TransportTypesDataView(True), False, HorizontalAlignment.Stretch)
 
         TE_TransportOtherCaption = AddStringControl(gmrohOtherInfo, QuataVik.Core.GE.Resources.OtherTransportCaption, False, 50)
 
@@ -211,7 +211,7 @@ Public Class RSWayBillWindow
 
         TE_CarNumber = AddStringControl(gmrohOtherInfo, QuataVik.Core.GE.Resources.CarNumber, False, 12, HorizontalAlignment.Stretch)
 
-        DD_ShippingCostsType = AddDropDownControl(gmrohOtherInfo, QuataVik.Core.GE.Resources.ShippingCostsType, False, New DirectoriesInner.ShippingCostsTypesDataView, False, HorizontalAlignment.Stretch)
+        DD_ShippingCostsType = AddDropDownControl(gmrohOtherInfo, QuataVik.Core.GE.Resources.ShippingCostsType, False, New QuataVik.Core.UI.GE.DirectoriesInner.ShippingCostsTypesDataView, False, HorizontalAlignment.Stretch)
 
         CE_ShippingCostsSumm = AddNumericControl(gmrohOtherInfo, QuataVik.Core.GE.Resources.ShippingCostsSumm, False, 16, 2, False, True, HorizontalAlignment.Left)
 
