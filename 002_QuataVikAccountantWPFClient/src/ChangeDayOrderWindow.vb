@@ -58,7 +58,7 @@ Public Class ChangeDayOrderWindow
         TE_Previous.IsReadOnly = True
         TE_Next = MyBase.AddStringControl("Next", Core.Resources.DocumentWithNextDayOrderNumber, 255, False, False)
         TE_Next.IsReadOnly = True
-        TE_Current.Text = BOS.CS.GetDocumentDescription(ISN, BusinessObjects.DocumentDescriptionMode.DayOrderNumberUsedMode)
+        TE_Current.Text = BOS.CS.GetDocumentDescription(ISN, BusinessObjects.DocumentDescriptionMode.ChangeDayOrderNumber)
         ' This is assigned only after TE_Previous and TE_Next exist, because the EditValueChanged
         ' handler writes to both of them.
         CE_Value.Value = DocumentOrderNumber
@@ -70,7 +70,7 @@ Public Class ChangeDayOrderWindow
         Dim newDocNum As Integer = CInt(CE_Value.Value)
         Dim docISN As Guid? = BOS.CS.GetNextDocumentByOrderNumber(newDocNum, DocumentDate, True, Me.ISN)
         If docISN.HasValue Then
-            TE_Next.Text = BOS.CS.GetDocumentDescription(docISN.Value, BusinessObjects.DocumentDescriptionMode.DayOrderNumberUsedMode)
+            TE_Next.Text = BOS.CS.GetDocumentDescription(docISN.Value, BusinessObjects.DocumentDescriptionMode.ChangeDayOrderNumber)
         Else
             ' With no neighbour on this side, the box shows two line breaks instead of a
             ' description.
@@ -78,7 +78,7 @@ Public Class ChangeDayOrderWindow
         End If
         docISN = BOS.CS.GetNextDocumentByOrderNumber(newDocNum, DocumentDate, False, Me.ISN)
         If docISN.HasValue Then
-            TE_Previous.Text = BOS.CS.GetDocumentDescription(docISN.Value, BusinessObjects.DocumentDescriptionMode.DayOrderNumberUsedMode)
+            TE_Previous.Text = BOS.CS.GetDocumentDescription(docISN.Value, BusinessObjects.DocumentDescriptionMode.ChangeDayOrderNumber)
         Else
             TE_Previous.Text = vbCrLf & vbCrLf
         End If

@@ -189,7 +189,7 @@ Public MustInherit Class POEntriesDocumentWindow(Of T As Document)
             .Id = Doc.DocISN().ToString()
             ' The timestamp is formatted by CStr in the current culture. Details repeats the
             ' same text.
-            .Description = Main.BOS.CS().GetDocumentDescription(Doc, DocumentDescriptionMode.LongDate) & " [" & CStr(DateTime.Now) & "]"
+            .Description = Main.BOS.CS().GetDocumentDescription(Doc, DocumentDescriptionMode.TypeDateNum) & " [" & CStr(DateTime.Now) & "]"
             .Details = .Description
             .Icon = "doc_16.png"
         End With

@@ -1342,7 +1342,7 @@ Public Class MTOverheadExpWindow
             If mBaseMTIncomeDoc Is Nothing Then
                 DDC_BaseDocument.Text = ""
             Else
-                DDC_BaseDocument.Text = Main.BOS.CS().GetDocumentDescription(mBaseMTIncomeDoc, DocumentDescriptionMode.Full)
+                DDC_BaseDocument.Text = Main.BOS.CS().GetDocumentDescription(mBaseMTIncomeDoc, DocumentDescriptionMode.TypeDateNum)
             End If
         End Set
     End Property

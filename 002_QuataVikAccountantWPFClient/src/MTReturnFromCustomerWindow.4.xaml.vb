@@ -132,7 +132,7 @@ Partial Public Class MTReturnFromCustomerWindow
 			If empty Then
 				DDC_BaseDocument.Text = String.Empty
 			Else
-				DDC_BaseDocument.Text = Main.BOS.CS.GetDocumentDescription(mBaseDocument, DocumentDescriptionMode.SimpleDocDesc)
+				DDC_BaseDocument.Text = Main.BOS.CS.GetDocumentDescription(mBaseDocument, DocumentDescriptionMode.TypeNum)
 			End If
 			CostSyntAccCol.Visible = empty
 			CostSyntAccCol.ShowInColumnChooser = empty

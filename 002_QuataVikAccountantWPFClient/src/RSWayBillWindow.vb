@@ -917,7 +917,7 @@ Public Class RSWayBillWindow
             ' window appear only for a stored document.
             If Not String.IsNullOrWhiteSpace(Message) Then
                 ' The description carries the current local time in brackets.
-                Dim Descr As String = Main.BOS.CS.GetDocumentDescription(DocMTIncomeGE, DocumentDescriptionMode.Short) & " [" & Date.Now & "]"
+                Dim Descr As String = Main.BOS.CS.GetDocumentDescription(DocMTIncomeGE, DocumentDescriptionMode.TypeNum) & " [" & Date.Now & "]"
                 ShowDocumentNotification(QuataVik.Core.GE.Resources.ReceivedWayBill, Message, Descr, DocMTIncomeGE.DocISN.ToString)
                 modDocumentWindow.GetDocumentWindow(DocMTIncomeGE).Show()
             End If
@@ -1139,7 +1139,7 @@ Public Class RSWayBillWindow
                 End Try
             End Try
             If Not String.IsNullOrWhiteSpace(Message) Then
-                Dim Descr As String = Main.BOS.CS.GetDocumentDescription(DocMTReturnToSupplierGE, DocumentDescriptionMode.Short) & " [" & Date.Now & "]"
+                Dim Descr As String = Main.BOS.CS.GetDocumentDescription(DocMTReturnToSupplierGE, DocumentDescriptionMode.TypeNum) & " [" & Date.Now & "]"
                 ShowDocumentNotification(QuataVik.Core.GE.Resources.ReceivedWayBill, Message, Descr, DocMTReturnToSupplierGE.DocISN.ToString)
                 modDocumentWindow.GetDocumentWindow(DocMTReturnToSupplierGE).Show()
             End If

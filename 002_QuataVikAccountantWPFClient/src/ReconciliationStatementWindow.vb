@@ -630,7 +630,7 @@ Public Class ReconciliationStatementWindow
             If accList.Contains(transactionRow.AccountCodeDb) AndAlso accList.Contains(transactionRow.AccountCodeCr) Then AddRowToOurCalcsList = False
         End If
         If AddRowToOurCalcsList Then
-            Dim RC As New Reconciliation.ReconcilationSpecificationRow(Doc) With {.Type = 1, .Date = transactionRow.Date, .BaseDocISN = transactionRow.Base, .TransactionComment = transactionRow.Comment, .BaseDocDescr = BOS.CS().GetDocumentDescription(transactionRow.Base, DocumentDescriptionMode.ShortDescription)}
+            Dim RC As New Reconciliation.ReconcilationSpecificationRow(Doc) With {.Type = 1, .Date = transactionRow.Date, .BaseDocISN = transactionRow.Base, .TransactionComment = transactionRow.Comment, .BaseDocDescr = BOS.CS().GetDocumentDescription(transactionRow.Base, DocumentDescriptionMode.TypeNum)}
 
             With RC
                 ' The second test overrides the first. If only the debit account is in the

@@ -209,27 +209,27 @@ Partial Friend Module modDocumentWindow
         Try
             Select Case ReportType
                 Case NavigationBarCommands.SalesJournal
-                    Dim Report As New SalesJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
+                    Dim Report As New SalesJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.TypeDateNum))
                     Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.SalesJournal, False)
                     Report.Show(True, isOpenAsChild)
                 Case NavigationBarCommands.MTOperationsJournal
-                    Dim Report As New MTOperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
+                    Dim Report As New MTOperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.TypeDateNum))
                     Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, False)
                     Report.Show(True, isOpenAsChild)
                 Case NavigationBarCommands.HR_OperationsJournal
-                    Dim Report As New HROperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
+                    Dim Report As New HROperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.TypeDateNum))
                     Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.HR_OperationsJournal, False)
                     Report.Show(True, isOpenAsChild)
                 Case NavigationBarCommands.FAByOperReport
-                    Dim Report As New FAOperReportByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
+                    Dim Report As New FAOperReportByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.TypeDateNum))
                     Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAByOperReport, False)
                     Report.Show(True, isOpenAsChild)
                 Case NavigationBarCommands.QWOperationsJournal
-                    Dim Report As New QWOperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
+                    Dim Report As New QWOperationsJournalByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.TypeDateNum))
                     Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.ShortLifeItemsSS, NavigationBarCommands.QWOperationsJournal, False)
                     Report.Show(True, isOpenAsChild)
                 Case NavigationBarCommands.WGEntries
-                    Dim Report As New WEntriesByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.Normal))
+                    Dim Report As New WEntriesByISNDataView(Doc.ISN, BOS.CS.GetDocumentDescription(Doc, DocumentDescriptionMode.TypeDateNum))
                     Report.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, False)
                     Report.Show(True, isOpenAsChild)
             End Select

@@ -50,7 +50,7 @@ Partial Module modDocumentWindow
                     xrt.LoadLayout(stream)
                 End If
                 xrt.CreateDocument()
-                ModPrint.DocumentPrint(xrt, mode, 0, BOS.CS().GetDocumentDescription(doc, DocumentDescriptionMode.SeriesNumberDate))
+                ModPrint.DocumentPrint(xrt, mode, 0, BOS.CS().GetDocumentDescription(doc, DocumentDescriptionMode.TypeDateNum))
             Else
 
                 Dim t = New TemplateBinding()
@@ -175,7 +175,7 @@ Partial Module modDocumentWindow
             .Id = doc.DocISN.ToString
             ' doc must be a Document, or the cast throws. The description gets the current date
             ' and time appended, so each entry records when the document was opened.
-            .Description = BOS.CS.GetDocumentDescription(CType(doc, Document), DocumentDescriptionMode.SeriesNumberDate) & " [" & Date.Now & "]"
+            .Description = BOS.CS.GetDocumentDescription(CType(doc, Document), DocumentDescriptionMode.TypeDateNum) & " [" & Date.Now & "]"
             .Details = .Description
             .Icon = "doc_16.png"
         End With

@@ -277,7 +277,7 @@ Partial Module modDocumentWindow
                     ' CreateDocument must run before the bookmarks are read, because BookmarkNodes
                     ' is filled only when the document is generated.
                     xrt.CreateDocument()
-                    xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.Full)
+                    xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.TypeDateNum)
                     ' This is guarded for a report with no bookmarks and for an empty title.
                     If xrt.PrintingSystem.Document.BookmarkNodes.Count > 0 AndAlso sTitle <> "" Then
                         xrt.PrintingSystem.Document.BookmarkNodes(0).Text = sTitle
@@ -334,7 +334,7 @@ Partial Module modDocumentWindow
                             xrt.LoadLayout(stream)
                         End If
                         xrt.CreateDocument()
-                        xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.Full)
+                        xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.TypeDateNum)
                         If xrt.PrintingSystem.Document.BookmarkNodes.Count > 0 AndAlso sTitle <> "" Then
                             xrt.PrintingSystem.Document.BookmarkNodes(0).Text = sTitle
                         End If
@@ -396,7 +396,7 @@ Partial Module modDocumentWindow
                             xrt.LoadLayout(stream)
                         End If
                         xrt.CreateDocument()
-                        xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.Full)
+                        xrt.Tag = BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.TypeDateNum)
                         If xrt.PrintingSystem.Document.BookmarkNodes.Count > 0 AndAlso sTitle <> "" Then
                             xrt.PrintingSystem.Document.BookmarkNodes(0).Text = sTitle
                         End If

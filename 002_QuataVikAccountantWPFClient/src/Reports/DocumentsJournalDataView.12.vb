@@ -112,7 +112,7 @@ Public Class ChildDocsDataView
     End Sub
 
     Public Overrides Function Caption() As String
-        Return String.Format("{0}({1})", QuataVik.Core.Resources.BaseDoc, Main.BOS.CS().GetDocumentDescription(mBaseISN, DocumentDescriptionMode.Full))
+        Return String.Format("{0}({1})", QuataVik.Core.Resources.BaseDoc, Main.BOS.CS().GetDocumentDescription(mBaseISN, DocumentDescriptionMode.TypeDateNum))
     End Function
 
     Public Overrides ReadOnly Property Name As String

@@ -410,7 +410,7 @@ Namespace Reports
             Dim ActivatedWayBillCount As Integer = 0
 
             Dim RSIP As New RSIdentityProvider
-            Using crs As New QuataVik.Core.GE.eWayBillsClient(GE.eWayBillsClientBufferSize.Medium,
+            Using crs As New QuataVik.Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Medium,
                                                              New GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
 
                 ' The identity is fetched first, because the service-user check depends on it.

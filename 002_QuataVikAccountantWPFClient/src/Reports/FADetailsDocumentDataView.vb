@@ -50,7 +50,7 @@ Public Class FADetailsDocumentDataView
             .IsAmortisationDocumentConverted = IsAmortisationDocumentConverted
         End With
 
-        mCaption = BOS.CS.GetDocumentDescription(DetailsDoc, DocumentDescriptionMode.LongNumber) & " (" & Resources.FADetails & ")"
+        mCaption = BOS.CS.GetDocumentDescription(DetailsDoc, DocumentDescriptionMode.TypeDateNum) & " (" & Resources.FADetails & ")"
 
         If IsMovementTypeOfDocument Then
             Dim Movement As FAMOV_Movement = DetailsDoc
@@ -115,7 +115,7 @@ Public Class FADetailsDocumentDataView
                     ' and the provider see its current state. If the reload fails, a warning is
                     ' shown and the previous document and caption stay in use.
                     DetailsDoc = BOS.CS.LoadDocument(DetailsDoc.ISN, False)
-                    mCaption = BOS.CS.GetDocumentDescription(DetailsDoc, DocumentDescriptionMode.LongNumber) & " (" & Resources.FADetails & ")"
+                    mCaption = BOS.CS.GetDocumentDescription(DetailsDoc, DocumentDescriptionMode.TypeDateNum) & " (" & Resources.FADetails & ")"
                 Catch ex As Exception
                     QuataVik.Core.UI.MessageBox.Show(ex.Message, QuataVik.Core.Resources.ErrorWord, MessageBoxButton.OK, MessageBoxImage.Warning)
                 End Try

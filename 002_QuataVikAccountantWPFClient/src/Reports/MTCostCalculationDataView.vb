@@ -188,7 +188,7 @@ Public Class MTCostCalculationDataView
 
         ' This description is used both in the caption and as the header of the receipt's own sum
         ' column.
-        mBaseDocDescription = Main.BOS.CS.GetDocumentDescription(BaseISN, DocumentDescriptionMode.Number)
+        mBaseDocDescription = Main.BOS.CS.GetDocumentDescription(BaseISN, DocumentDescriptionMode.TypeNum)
         mBaseDoc = CType(Main.BOS.CS().LoadDocument(BaseISN, False), MTIncomeGE)
         mSupplierCode = mBaseDoc.PartnerCode.Trim
         mSupplierName = CType(mBaseDoc, Document).PartnerName.Trim
@@ -217,7 +217,7 @@ Public Class MTCostCalculationDataView
             Dim ColumnID As String
             Dim Descr As String
             For Each IsnDoctype In OverHeadDocIsns
-                Descr = Main.BOS.CS.GetDocumentDescription(IsnDoctype.Key, DocumentDescriptionMode.Number)
+                Descr = Main.BOS.CS.GetDocumentDescription(IsnDoctype.Key, DocumentDescriptionMode.TypeNum)
 
                 ' A return from a customer gets no distributed-sum column; it appears only as a
                 ' VAT column when VAT is shown.

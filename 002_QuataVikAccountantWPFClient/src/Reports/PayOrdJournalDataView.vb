@@ -420,7 +420,7 @@ Namespace Reports
 
             ' Nothing is sent unless the TBC login completes. If the user cancels it, the method
             ' ends with no error report.
-            If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
+            If Main.EnsureTBCAuthenticationCompleted(Core.GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
 
                 Dim Erp AS EnumerateErrorsReportViewer = Nothing
                 If ExportAsBatch Then
@@ -556,18 +556,18 @@ Namespace Reports
                     Case "CREDENTIALS_MUST_BE_CHANGED"
                         MessageBox.Show(QuataVik.Core.Resources.IBLoginFailedMustChangePassword, QuataVik.Core.Resources.InternetBank,
                                         System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.ChangePassword) Then
+                        If Main.EnsureTBCAuthenticationCompleted(Core.GE.Common.GEConst.TBCDialogMode.ChangePassword) Then
                             ExportToTBCService(document, Exported)
                         End If
 
                     Case "INCORRECT_CREDENTIALS"
                         MessageBox.Show(QuataVik.Core.Resources.IBLoginFailedInvalidUsernamePassword, QuataVik.Core.Resources.InternetBank,
                                         System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
+                        If Main.EnsureTBCAuthenticationCompleted(Core.GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
                             ExportToTBCService(document, Exported)
                         End If
                     Case "OTP_FAILED"
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.RequestToken) Then
+                        If Main.EnsureTBCAuthenticationCompleted(Core.GE.Common.GEConst.TBCDialogMode.RequestToken) Then
                             ExportToTBCService(document, Exported)
                         End If
                     ' Other SOAP faults and any other exception are rethrown as ASException
@@ -596,18 +596,18 @@ Namespace Reports
                     Case "CREDENTIALS_MUST_BE_CHANGED"
                         MessageBox.Show(QuataVik.Core.Resources.IBLoginFailedMustChangePassword, QuataVik.Core.Resources.InternetBank,
                                         System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.ChangePassword) Then
+                        If Main.EnsureTBCAuthenticationCompleted(Core.GE.Common.GEConst.TBCDialogMode.ChangePassword) Then
                             ExportToTBCService(Account, CurrCode, PayOrders, Exported)
                         End If
 
                     Case "INCORRECT_CREDENTIALS"
                         MessageBox.Show(QuataVik.Core.Resources.IBLoginFailedInvalidUsernamePassword, QuataVik.Core.Resources.InternetBank,
                                         System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
+                        If Main.EnsureTBCAuthenticationCompleted(Core.GE.Common.GEConst.TBCDialogMode.LoginPassword) Then
                             ExportToTBCService(Account, CurrCode, PayOrders, Exported)
                         End If
                     Case "OTP_FAILED"
-                        If Main.EnsureTBCAuthenticationCompleted(GE.Common.GEConst.TBCDialogMode.RequestToken) Then
+                        If Main.EnsureTBCAuthenticationCompleted(Core.GE.Common.GEConst.TBCDialogMode.RequestToken) Then
                             ExportToTBCService(Account, CurrCode, PayOrders, Exported)
                         End If
                     Case Else
@@ -974,7 +974,7 @@ Namespace Reports
                     If row IsNot Nothing Then
                         With row
                             PayOrd = New PayOrd(Main.BOS, row.ISN)
-                            If PayOrd IsNot Nothing AndAlso GE.Common.GECommon.Is_TBC_Account(PayOrd.PayerSettlAcc) Then
+                            If PayOrd IsNot Nothing AndAlso Core.GE.Common.GECommon.Is_TBC_Account(PayOrd.PayerSettlAcc) Then
                                 PayOrders.Add(PayOrd)
                             End If
                         End With
@@ -990,7 +990,7 @@ Namespace Reports
                                 AccNumber = PayOrd.PayerSettlAcc
                             End If
                             ' adding payment doc to list if payer account of payment docs is same
-                            If GE.Common.GECommon.Is_TBC_Account(PayOrd.PayerSettlAcc) Then
+                            If Core.GE.Common.GECommon.Is_TBC_Account(PayOrd.PayerSettlAcc) Then
                                 If AccNumber = PayOrd.PayerSettlAcc Then
                                     PayOrders.Add(PayOrd)
                                 Else
