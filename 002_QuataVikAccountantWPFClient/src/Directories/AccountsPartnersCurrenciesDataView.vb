@@ -30,18 +30,18 @@ Namespace Directories
             ' Partners add a tax code column and currencies add unit and small-change names. Any
             ' other Content value gets no columns.
             Select Case mContent
-                Case EntriesDropDownContent.Accounts
+                Case EntriesDropDownContent.Acc
                     With Columns
                         .Add("Acc", Core.Resources.Account)
                         .Add("AccCaption", Core.Resources.Name)
                     End With
-                Case EntriesDropDownContent.Partners
+                Case EntriesDropDownContent.Partner
                     With Columns
                         .Add("Partner", Core.Resources.Code)
                         .Add("PartnerCaption", Core.Resources.Name)
                         .Add("TaxCode", Core.Resources.OptionsTaxCode)
                     End With
-                Case EntriesDropDownContent.Currencies
+                Case EntriesDropDownContent.Currency
                     With Columns
                         .Add("Curr", Core.Resources.Code)
                         .Add("CurrCaption", Core.Resources.Name)
@@ -54,11 +54,11 @@ Namespace Directories
         Public Overrides ReadOnly Property Name As String
             Get
                 Select Case mContent
-                    Case EntriesDropDownContent.Accounts
+                    Case EntriesDropDownContent.Acc
                         Return "ChartOfAcc"
-                    Case EntriesDropDownContent.Currencies
+                    Case EntriesDropDownContent.Currency
                         Return "Currencies"
-                    Case EntriesDropDownContent.Partners
+                    Case EntriesDropDownContent.Partner
                         Return "Partners"
                     Case Else
                         Return String.Empty
@@ -68,11 +68,11 @@ Namespace Directories
 
         Public Overrides Function Caption() As String
             Select Case mContent
-                Case EntriesDropDownContent.Accounts
+                Case EntriesDropDownContent.Acc
                     Return BusinessObjects.Resources.Resources.ChartOfAccount
-                Case EntriesDropDownContent.Currencies
+                Case EntriesDropDownContent.Currency
                     Return Core.Resources.Currencies
-                Case EntriesDropDownContent.Partners
+                Case EntriesDropDownContent.Partner
                     Return Core.Resources.Partners
                 Case Else
                     Return String.Empty
@@ -85,11 +85,11 @@ Namespace Directories
                 ' sorted.
                 If Not .IsSorted Then
                     Select Case mContent
-                        Case EntriesDropDownContent.Accounts
+                        Case EntriesDropDownContent.Acc
                             .ColumnSortOrder(nameOf(AccountsPartnersCurrenciesRow.Acc)) = DevExpress.Data.ColumnSortOrder.Ascending
-                        Case EntriesDropDownContent.Partners
+                        Case EntriesDropDownContent.Partner
                             .ColumnSortOrder(nameOf(AccountsPartnersCurrenciesRow.Partner)) = DevExpress.Data.ColumnSortOrder.Ascending
-                        Case EntriesDropDownContent.Currencies
+                        Case EntriesDropDownContent.Currency
                             .ColumnSortOrder(nameOf(AccountsPartnersCurrenciesRow.Curr)) = DevExpress.Data.ColumnSortOrder.Ascending
                     End Select
                 End If
@@ -117,11 +117,11 @@ Namespace Directories
         ''' </summary>
         Protected Overrides Function ValueMemberLength() As Short
             Select Case mContent
-                Case EntriesDropDownContent.Accounts
+                Case EntriesDropDownContent.Acc
                     Return 12
-                Case EntriesDropDownContent.Currencies
+                Case EntriesDropDownContent.Currency
                     Return 3
-                Case EntriesDropDownContent.Partners
+                Case EntriesDropDownContent.Partner
                     Return 12
                 Case Else
                     Return 0
@@ -134,11 +134,11 @@ Namespace Directories
         ''' </summary>
         Protected Overrides Function ValueMember(Index As Integer) As String
             Select Case mContent
-                Case EntriesDropDownContent.Accounts
+                Case EntriesDropDownContent.Acc
                     Return Data(Index).Acc
-                Case EntriesDropDownContent.Currencies
+                Case EntriesDropDownContent.Currency
                     Return Data(Index).Curr
-                Case EntriesDropDownContent.Partners
+                Case EntriesDropDownContent.Partner
                     Return Data(Index).Partner
                 Case Else
                     Return String.Empty
@@ -150,11 +150,11 @@ Namespace Directories
         ''' </summary>
         Protected Overrides Function CommentMember(Index As Integer) As String
             Select Case mContent
-                Case EntriesDropDownContent.Accounts
+                Case EntriesDropDownContent.Acc
                     Return Data(Index).AccCaption
-                Case EntriesDropDownContent.Currencies
+                Case EntriesDropDownContent.Currency
                     Return Data(Index).CurrCaption
-                Case EntriesDropDownContent.Partners
+                Case EntriesDropDownContent.Partner
                     Return Data(Index).PartnerCaption
                 Case Else
                     Return String.Empty

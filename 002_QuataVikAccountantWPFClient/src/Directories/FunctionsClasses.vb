@@ -44,9 +44,9 @@ Namespace Directories
             mWayBills = mRSWayBillsClient.GetWaybills(Request)
             ' Cancellation is checked only after the fetch returns. An empty or missing result
             ' ends the work with State left unchanged.
-            If State = ProgressState.Cancelling OrElse mWayBills Is Nothing OrElse mWayBills.Count = 0 Then Return
+            If State = ProgressState.Aborting OrElse mWayBills Is Nothing OrElse mWayBills.Count = 0 Then Return
 
-            State = ProgressState.OK
+            State = ProgressState.Finished
             Dim PartCode As String = BOS.Params.NextPartner
             Dim Groups = mWayBills.GroupBy(Function(Row) New With {.BuyerTIN = Row.BuyerTIN, .BuyerName = Row.BuyerName}, Function(e, f) New With {e.BuyerTIN, e.BuyerName, .GroupRow = f})
             Dim GroupsCount As Integer = Groups.Count
@@ -59,7 +59,7 @@ Namespace Directories
 
             Dim BuyerAddress As Partner.PartnerBusinessAddressRow = Nothing
             For i = 0 To GroupsCount - 1
-                If State = ProgressState.Cancelling Then Exit For
+                If State = ProgressState.Aborting Then Exit For
                 ' The last group sets the index to the full waybill count, so rounding in the step
                 ' cannot leave progress short of the total.
                 If i = GroupsCount - 1 Then
@@ -159,7 +159,7 @@ ON_ERROR_NEXT_ROW:
             Get
                 ' While initializing, the list may not be loaded yet, so -1 is returned instead of
                 ' reading it.
-                If State = ProgressState.Initializing Then
+                If State = ProgressState.PrepareRows Then
                     Return -1
                 Else
                     Return mWayBills.Count
@@ -191,11 +191,11 @@ ON_ERROR_NEXT_ROW:
 
         Protected Overrides Sub DoWork()
             mInvoices = mRSInvoicingClient.GetSellerInvoices(Request)
-            If State = ProgressState.Cancelling OrElse mInvoices Is Nothing OrElse mInvoices.Count = 0 Then Return
-            State = ProgressState.OK
+            If State = ProgressState.Aborting OrElse mInvoices Is Nothing OrElse mInvoices.Count = 0 Then Return
+            State = ProgressState.Finished
             Dim PartCode As String = BOS.Params.NextPartner
             For Each Row In mInvoices
-                If State = ProgressState.Cancelling Then Return
+                If State = ProgressState.Aborting Then Return
                 itemIndex += 1
                 ' The list row is only used for its Id. Buyer fields come from the full invoice,
                 ' and an invoice that returns nothing is skipped but still counted in progress.
@@ -246,7 +246,7 @@ ON_ERROR_NEXT_TASK:
 
         Protected Overrides ReadOnly Property TotalCount As Integer
             Get
-                If State = ProgressState.Initializing Then
+                If State = ProgressState.PrepareRows Then
                     Return -1
                 Else
                     Return mInvoices.Count

@@ -33,8 +33,8 @@ Namespace Directories
             mRSServiceWayBillBarCodesList = mRSWayBillsClient.GetBarCodes("")
 
             ' A cancel, a missing list or an empty list ends the job with nothing imported.
-            If State = ProgressState.Cancelled OrElse mRSServiceWayBillBarCodesList Is Nothing OrElse mRSServiceWayBillBarCodesList.Count = 0 Then Return
-            State = ProgressState.Running
+            If State = ProgressState.Aborting OrElse mRSServiceWayBillBarCodesList Is Nothing OrElse mRSServiceWayBillBarCodesList.Count = 0 Then Return
+            State = ProgressState.RowProcessing
 
             Dim QntUnitsSortedList As List(Of QntUnitsRow) = BOS.Cache.QntUnits().GetList()
             Dim strMeasureUnitText As String = ""
@@ -44,7 +44,7 @@ Namespace Directories
             Dim newMTCode As String = ""
 
             For Each item As Barcode In mRSServiceWayBillBarCodesList
-                If State = ProgressState.Cancelled Then Return
+                If State = ProgressState.Aborting Then Return
                 ItemIndex += 1
                 intMeasureUnitID = CType(item.UnitId, Short)
                 strMeasureUnitText = item.UnitText
@@ -147,7 +147,7 @@ Namespace Directories
             Get
                 ' Before the work starts the list has not been fetched yet, so -1 is returned
                 ' instead of reading it.
-                If State = ProgressState.NotStarted Then Return -1
+                If State = ProgressState.PrepareRows Then Return -1
                 Return mRSServiceWayBillBarCodesList.Count
             End Get
         End Property

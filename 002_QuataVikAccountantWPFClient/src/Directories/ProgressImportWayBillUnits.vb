@@ -36,7 +36,7 @@ Namespace Directories
 
             ' The service call can be slow, so an abort during it is honoured before any rows are
             ' written.
-            If State = ProgressState.Aborted Then
+            If State = ProgressState.Aborting Then
                 Exit Sub
             End If
             ' A missing or empty service list ends the import with ImportedCount at 0.
@@ -44,7 +44,7 @@ Namespace Directories
                 Exit Sub
             End If
 
-            State = ProgressState.Running
+            State = ProgressState.RowProcessing
 
 
             Dim SortedList As New List(Of WayBillUnit)
@@ -63,7 +63,7 @@ Namespace Directories
             Dim strNewName As String = ""
             Dim shUnitID As Short
             For Each RSServiceWayBillUnitRecord As WayBillUnit In SortedList
-                If State = ProgressState.Aborted Then
+                If State = ProgressState.Aborting Then
                     Exit Sub
                 End If
                 ItemIndex += 1
@@ -108,7 +108,7 @@ Namespace Directories
         Protected Overrides ReadOnly Property TotalCount As Integer
             Get
                 ' -1 reports an unknown total while the service list is still being fetched.
-                If State = ProgressState.Indeterminated Then Return -1
+                If State = ProgressState.PrepareRows Then Return -1
                 Return mRSServiceWayBillUnitsList.Count
             End Get
         End Property
