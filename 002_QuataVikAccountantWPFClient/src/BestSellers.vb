@@ -316,11 +316,11 @@ Public Class BestSellers
 			' This covers the three title lines added next: the caption with the period, the sum
 			' type and the top count.
 			.UnmovableHeaderLinesCount = 3
-			.AddString(Caption() & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY, AsRepRowStyle.BoldLeft, Nothing, 0D)
+			.AddString(Caption() & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY, AsRepRowStyle.CaptionRow, Nothing, 0D)
 
 			Dim strSum = SumTypeText(SumType)
-			.AddString(strSum, AsRepRowStyle.BoldLeft, Nothing, 0D)
-			.AddString(String.Format(Core.Resources.BestSellersTopCount, CType(Parameters("TopCount").Value, Integer)), AsRepRowStyle.BoldLeft, Nothing, 0D)
+			.AddString(strSum, AsRepRowStyle.CaptionRow, Nothing, 0D)
+			.AddString(String.Format(Core.Resources.BestSellersTopCount, CType(Parameters("TopCount").Value, Integer)), AsRepRowStyle.CaptionRow, Nothing, 0D)
 			.AddTableDefinition("Table", Colms)
 			.AddTableColumnsHeader("Table", Nothing, Nothing)
 			' The wait cursor is held only while the rows are fetched and written to the table.

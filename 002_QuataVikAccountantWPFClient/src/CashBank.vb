@@ -284,7 +284,7 @@ Public Class CashBank
             .ClearAll()
             ' Keeps the two lines added below fixed: the subtitle and the column header.
             .UnmovableHeaderLinesCount = 2
-            .AddString(Caption() & "  " & DateBegin.FormatDDMMYY() & " - " & DateEnd.FormatDDMMYY(), Core.UI.AsRepRowStyle.Subtitle0Black, Nothing, 0D)
+            .AddString(Caption() & "  " & DateBegin.FormatDDMMYY() & " - " & DateEnd.FormatDDMMYY(), Core.UI.AsRepRowStyle.CaptionRow, Nothing, 0D)
             .AddTableDefinition("Table", Cols)
             .AddTableColumnsHeader("Table", Nothing, Nothing)
 

@@ -291,7 +291,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Dim ServRow As ServicesCacheRow = Nothing
         Dim MTGroupCaption As CodeCaptionPairsRow = Nothing
 
-        If Row.ItemType = CStr(QuataVik.Core.AccItemType.atMaterial) Then
+        If Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
             MTRow = BOS.Cache.Materials.GetMaterialByID(Row.MTID, True)
             If MTRow Is Nothing Then
                 Throw New QuataVik.Core.ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.MaterialNotExist, Row.ItemCode))
@@ -306,25 +306,25 @@ Partial Public Class MTInvoiceRetailGEWindow
         GetItemNameAndAlsoCode = ""
         Select Case mASECRCheckItemNameMode
             Case "1"
-                If Row.ItemType = CStr(QuataVik.Core.AccItemType.atMaterial) Then
+                If Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     GetItemNameAndAlsoCode = MTRow.Caption
                 Else
                     GetItemNameAndAlsoCode = ServRow.Caption
                 End If
             Case "2"
-                If Row.ItemType = CStr(QuataVik.Core.AccItemType.atMaterial) Then
+                If Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     GetItemNameAndAlsoCode = MTRow.FullCaption
                 Else
                     GetItemNameAndAlsoCode = ServRow.FullCaption
                 End If
             Case "3"
-                If Row.ItemType = CStr(QuataVik.Core.AccItemType.atMaterial) Then
+                If Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     GetItemNameAndAlsoCode = MTRow.Description
                 Else
                     GetItemNameAndAlsoCode = ServRow.Caption
                 End If
             Case "4"
-                If Row.ItemType = CStr(QuataVik.Core.AccItemType.atMaterial) Then
+                If Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     ' Mode "4" uses the group caption for materials whose group is in the
                     ' dictionary and falls back to the material caption otherwise. Services always
                     ' use their caption.
@@ -346,14 +346,14 @@ Partial Public Class MTInvoiceRetailGEWindow
         ReturnedCode = ""
         Select Case mASECRCheckItemCodeMode
             Case "1"
-                If Row.ItemType = CStr(QuataVik.Core.AccItemType.atMaterial) Then
+                If Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     ReturnedCode = MTRow.MTCode
                 Else
                     ReturnedCode = ServRow.ServCode
                 End If
             ' Code mode "2" gives the group code for materials and the service code for services.
             Case "2"
-                If Row.ItemType = CStr(QuataVik.Core.AccItemType.atMaterial) Then
+                If Row.ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     ReturnedCode = MTRow.Group
                 Else
                     ReturnedCode = ServRow.ServCode

@@ -50,12 +50,12 @@ Partial Public Class MTQWSelectPartyWindow
 
             ' Fixed assets skip the fraction check. Their mask is set by
             ' ChangeItemCodeColumnAdditonalView.
-            If DD_ItemType.Code <> CStr(BusinessObjects.MTItemType.FixedAsset) Then
+            If DD_ItemType.Code <> CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
                 ' A unit without fractions cannot hold a fractional quantity. The value is
                 ' truncated toward zero, so 2.75 becomes 2. View mode and rows stored outside
                 ' a draft are left untouched.
                 If mMode <> DialogWindowMode.ViewMode AndAlso Not IsStoreInDbAndAlsoNotIsDraft AndAlso Not .UnitFraction AndAlso CE_Quantity.Value <> Fix(CE_Quantity.Value) Then 'AC-3278
-                    Core.UI.MessageBox.Show(String.Format(If(DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Material), BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, BusinessObjects.Resources.Resources.ServiceQntUnitHavntFractionalPart), .ItemCode), BusinessObjects.Common.CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
+                    Core.UI.MessageBox.Show(String.Format(If(DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials), BusinessObjects.Resources.Resources.MTQntUnitHavntFractionalPart, BusinessObjects.Resources.Resources.ServiceQntUnitHavntFractionalPart), .ItemCode), BusinessObjects.Common.CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                     CE_Quantity.Value = Fix(CE_Quantity.Value)
                 End If
                 ' Fractional units get the mask arguments (14, 4). Whole units get (9, 0).
@@ -73,7 +73,7 @@ Partial Public Class MTQWSelectPartyWindow
             PartyMethod = .PartyMethod
             ' A new material row never starts as PartySelected. It falls back to
             ' AutoSelection.
-            If mMode = DialogWindowMode.NewMode AndAlso ItemType = CStr(BusinessObjects.MTItemType.Material) AndAlso PartyMethod = Core.Resources.PartySelected Then
+            If mMode = DialogWindowMode.NewMode AndAlso ItemType = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) AndAlso PartyMethod = Core.Resources.PartySelected Then
                 PartyMethod = Core.Resources.AutoSelection
             End If
             If mIsEnableVAT Then CHK_VAT.IsChecked = .VAT
@@ -141,7 +141,7 @@ Partial Public Class MTQWSelectPartyWindow
         End If
 
         If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.MTMoveDoc Then
-            If IsDocTypeInvoiceOrRetail AndAlso DD_ItemType.Code <> CStr(BusinessObjects.MTItemType.Material) Then
+            If IsDocTypeInvoiceOrRetail AndAlso DD_ItemType.Code <> CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                 ' For non-material sale rows, the expense account is also locked once the row
                 ' is stored outside a draft.
                 DD_ExpSyntAcc.IsReadOnly = mMode = DialogWindowMode.ViewMode OrElse IsStoreInDbAndAlsoNotIsDraft
@@ -155,7 +155,7 @@ Partial Public Class MTQWSelectPartyWindow
         End If
         If mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
             ' In fixed-asset documents, a material row never has an editable income account.
-            DD_IncSyntAcc.IsReadOnly = DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Material) OrElse mMode = DialogWindowMode.ViewMode
+            DD_IncSyntAcc.IsReadOnly = DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) OrElse mMode = DialogWindowMode.ViewMode
             CE_Summa.IsReadOnly = True
         End If
 
@@ -303,7 +303,7 @@ Partial Public Class MTQWSelectPartyWindow
         ' AndAlso binds tighter than OrElse, so this reads as (invoice or retail with a
         ' material item) or a return to supplier. An empty storage takes focus over the item
         ' code.
-        If IsDocTypeInvoiceOrRetail AndAlso DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Material) OrElse IsDocTypeMtRetToSup Then
+        If IsDocTypeInvoiceOrRetail AndAlso DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) OrElse IsDocTypeMtRetToSup Then
             If String.IsNullOrWhiteSpace(DD_Storage.Code) Then DD_Storage.InnerCodeEdit.Focus()
         End If
     End Sub
@@ -354,21 +354,21 @@ Partial Public Class MTQWSelectPartyWindow
     End Sub
 
     Private Sub ChangeItemCodeColumnAdditonalView(ByVal TypeValue As String)
-        If TypeValue = CStr(BusinessObjects.MTItemType.Material) Then
+        If TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
             DD_ItemCode.DataView = New Directories.MaterialsDataView(False, True, False)
 
-        ElseIf TypeValue = CStr(BusinessObjects.MTItemType.Service) Then
+        ElseIf TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services) Then
 
             DD_ItemCode.DataView = New Directories.ServicesDataView(True, IsDocTypeInvoiceOrRetail)
 
-        ElseIf TypeValue = CStr(BusinessObjects.MTItemType.FixedAsset) Then
+        ElseIf TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
             DD_ItemCode.DataView = New Reports.FACardFoldersDataView("4", True)
             ' Fixed-asset quantities always allow four decimals.
             CE_Quantity.Mask = Core.DecimalExtension.GetCurrencyFormat(14, 4)
         End If
 
         If IsDocTypeInvoiceOrRetail Then
-            If TypeValue = CStr(BusinessObjects.MTItemType.FixedAsset) Then
+            If TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
                 ' In a sale, a fixed asset's name and unit are free text, and the unit is not
                 ' required.
                 TE_ItemName.Text = ""
@@ -380,7 +380,7 @@ Partial Public Class MTQWSelectPartyWindow
                 TE_Unit.IsEnabled = True
 
             Else
-                If TypeValue = CStr(BusinessObjects.MTItemType.Material) Then
+                If TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     TE_ItemName.IsReadOnly = True
                     ' A material's name and unit are filled from the item. They are disabled
                     ' except in view mode.
@@ -396,7 +396,7 @@ Partial Public Class MTQWSelectPartyWindow
             TE_Unit.DoValidate()
         End If
 
-        If TypeValue = CStr(BusinessObjects.MTItemType.Material) Then
+        If TypeValue = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
             DD_Storage.IsRequired = True
             ' In fixed-asset documents a material has no income account, and its sum is forced
             ' to 0.
@@ -479,7 +479,7 @@ Partial Public Class MTQWSelectPartyWindow
             Dim DataView As Core.UI.IDataView = Nothing
             ' Returns to supplier always browse availability, whatever the item type.
             If Not IsDocTypeMtRetToSup Then
-                If DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Material) Then
+                If DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
                     If mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
                         ' Fixed-asset documents browse the dialog's default storage with an
                         ' empty mode and no currency.
@@ -493,9 +493,9 @@ Partial Public Class MTQWSelectPartyWindow
                         DataView = New Reports.MTAvailabilityListDataView(mDocDate, DD_Storage.Code, "3", mCurrCode)
                     End If
 
-                ElseIf DD_ItemType.Code = CStr(BusinessObjects.MTItemType.Service) Then
+                ElseIf DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Services) Then
                     DataView = New Directories.ServicesDataView(True, IsDocTypeInvoiceOrRetail)
-                ElseIf DD_ItemType.Code = CStr(BusinessObjects.MTItemType.FixedAsset) Then
+                ElseIf DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.FixedAssets) Then
                     DataView = New Reports.FACardFoldersDataView("4", True)
                 End If
             Else

@@ -251,9 +251,9 @@ Public Class SalesAnalysisReport1
             .ClearAll()
 
             .UnmovableHeaderLinesCount = 2
-            .AddString(Caption() & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY, AsRepRowStyle.Underlined)
+            .AddString(Caption() & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY, AsRepRowStyle.CaptionRow)
             Dim SolesType As String = BestSellers.SumTypeText(SumType)
-            .AddString(SolesType, AsRepRowStyle.Underlined)
+            .AddString(SolesType, AsRepRowStyle.CaptionRow)
             .AddTableDefinition("Table", Columns)
             .AddTableColumnsHeader("Table")
 

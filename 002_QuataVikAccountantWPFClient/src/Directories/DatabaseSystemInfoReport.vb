@@ -171,7 +171,7 @@ Public Class DatabaseSystemInfoReport
         rowCell.FontSize = 12
         rowCell.FontWeight = FontWeights.Bold
         rowCells.Add(rowCell)
-        ReportPanel.AddTableSpanRow("DatabaseDirectoryInfo", rowCells, AsRepRowStyle.StatisticInfoReportLine)
+        ReportPanel.AddTableSpanRow("DatabaseDirectoryInfo", rowCells, AsRepRowStyle.TableRow)
 
         rowCell = New AsRepRowCell()
         rowCell.sValue = QuataVik.Core.Resources.Name
@@ -192,7 +192,7 @@ Public Class DatabaseSystemInfoReport
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
-        ReportPanel.AddTableSpanRow("DatabaseDirectoryInfo", rowCells, AsRepRowStyle.StatisticInfoReportLine)
+        ReportPanel.AddTableSpanRow("DatabaseDirectoryInfo", rowCells, AsRepRowStyle.TableRow)
 
         With ReportPanel
             For i As Integer = 0 To dirList.Count - 1
@@ -383,7 +383,7 @@ Public Class DatabaseSystemInfoReport
         rowCells.Add(rowCell)
         ' The title row spans two of the four columns. The header row below supplies one cell for
         ' each column.
-        ReportPanel.AddTableSpanRow("DatabaseDocumentsInfo", rowCells, AsRepRowStyle.StatisticInfoReportLine)
+        ReportPanel.AddTableSpanRow("DatabaseDocumentsInfo", rowCells, AsRepRowStyle.TableRow)
 
         rowCells = New List(Of AsRepRowCell)
         rowCell = New AsRepRowCell()
@@ -422,7 +422,7 @@ Public Class DatabaseSystemInfoReport
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
-        ReportPanel.AddTableSpanRow("DatabaseDocumentsInfo", rowCells, AsRepRowStyle.StatisticInfoReportLine)
+        ReportPanel.AddTableSpanRow("DatabaseDocumentsInfo", rowCells, AsRepRowStyle.TableRow)
         ' docInfo is reused on every pass. TryGetValue overwrites it, so a missed key never
         ' carries over a previous value.
         Dim r As List(Of Object), docInfo As BusinessObjects.Directories.DocInfo = Nothing
@@ -522,7 +522,7 @@ Public Class DatabaseSystemInfoReport
         rowCell.FontSize = 12
         rowCell.FontWeight = FontWeights.Bold
         rowCells.Add(rowCell)
-        ReportPanel.AddTableSpanRow("DatabaseJournalsInfo", rowCells, AsRepRowStyle.StatisticInfoReportLine)
+        ReportPanel.AddTableSpanRow("DatabaseJournalsInfo", rowCells, AsRepRowStyle.TableRow)
 
         rowCells = New List(Of AsRepRowCell)
         rowCell = New AsRepRowCell()
@@ -552,7 +552,7 @@ Public Class DatabaseSystemInfoReport
             .FontWeight = FontWeights.Bold
         End With
         rowCells.Add(rowCell)
-        ReportPanel.AddTableSpanRow("DatabaseJournalsInfo", rowCells, AsRepRowStyle.StatisticInfoReportLine)
+        ReportPanel.AddTableSpanRow("DatabaseJournalsInfo", rowCells, AsRepRowStyle.TableRow)
         ' journalInfo is reused on every pass and is overwritten by each TryGetValue.
         Dim r As List(Of Object), journalInfo As BusinessObjects.Directories.JournalInfo = Nothing
         With ReportPanel

@@ -475,9 +475,9 @@ Public Class FormulasDataView
                 ' The title line and the column header stay fixed while scrolling.
                 .UnmovableHeaderLinesCount = 2
                 If mCalculationMode Then
-                    .AddString(BOResources.FormulasCalculation & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY, AsRepRowStyle.Group)
+                    .AddString(BOResources.FormulasCalculation & "  " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY, AsRepRowStyle.CaptionRow)
                 Else
-                    .AddString(Core.Resources.Formulas, AsRepRowStyle.Group)
+                    .AddString(Core.Resources.Formulas, AsRepRowStyle.CaptionRow)
                 End If
 
                 .AddTableDefinition("Table", coll)

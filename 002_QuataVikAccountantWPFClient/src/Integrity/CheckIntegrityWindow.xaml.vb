@@ -378,11 +378,11 @@ Namespace Integrity
             If iCount >= 1000000 Then ixWidth += 1
 
             If LastHeader <> header Then
-                Rep.AddString("", AsRepRowStyle.Normal, Nothing, 0D)
+                Rep.AddString("", AsRepRowStyle.StringRow, Nothing, 0D)
                 ' The header is indented by the number column width so it lines up with the
                 ' message text.
-                Rep.AddString(Space(ixWidth) & header, AsRepRowStyle.Bold, Nothing, 0D)
-                Rep.AddString("", AsRepRowStyle.Normal, Nothing, 0D)
+                Rep.AddString(Space(ixWidth) & header, AsRepRowStyle.CaptionRow, Nothing, 0D)
+                Rep.AddString("", AsRepRowStyle.StringRow, Nothing, 0D)
 
                 LastHeader = header
                 ' Numbering restarts at 1 for each header.
@@ -397,20 +397,20 @@ Namespace Integrity
                 For Each s As String In ss
 
                     If FirstStep Then
-                        Rep.AddString((CStr(iCount) & ". ").LeftAlign(ixWidth) & s, AsRepRowStyle.Normal, Nothing, 0D)
+                        Rep.AddString((CStr(iCount) & ". ").LeftAlign(ixWidth) & s, AsRepRowStyle.StringRow, Nothing, 0D)
                         FirstStep = False
 
                     Else
                         ' Continuation lines of a multi-line message are indented by the number
                         ' width and carry no number.
-                        Rep.AddString(Space(ixWidth) & s, AsRepRowStyle.Normal, Nothing, 0D)
+                        Rep.AddString(Space(ixWidth) & s, AsRepRowStyle.StringRow, Nothing, 0D)
 
                     End If
 
                 Next
 
             Else
-                Rep.AddString((CStr(iCount) & ". ").LeftAlign(ixWidth) & msg, AsRepRowStyle.Normal, Nothing, 0D)
+                Rep.AddString((CStr(iCount) & ". ").LeftAlign(ixWidth) & msg, AsRepRowStyle.StringRow, Nothing, 0D)
 
             End If
 

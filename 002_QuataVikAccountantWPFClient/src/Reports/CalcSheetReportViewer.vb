@@ -196,7 +196,7 @@ Namespace Reports
                 RowCell.Alignment = TextAlignment.Left
                 RowCell.ValueStyle = AsRepColStyle.TextStyle
                 HeaderRow.Add(RowCell)
-                ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.Header)
+                ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.TableColumnsHeader)
                 HeaderRow = New List(Of AsRepRowCell)
                 RowCell = New AsRepRowCell()
                 With RowCell
@@ -206,7 +206,7 @@ Namespace Reports
                     .ValueStyle = AsRepColStyle.TextStyle
                 End With
                 HeaderRow.Add(RowCell)
-                ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.Header)
+                ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.TableColumnsHeader)
                 HeaderRow = New List(Of AsRepRowCell)
                 RowCell = New AsRepRowCell()
                 With RowCell
@@ -216,7 +216,7 @@ Namespace Reports
                     .ValueStyle = AsRepColStyle.TextStyle
                 End With
                 HeaderRow.Add(RowCell)
-                ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.Header)
+                ReportPanel.AddTableSpanRow(sTitle1, HeaderRow, AsRepRowStyle.TableColumnsHeader)
                 ReportPanel.AddString("")
                 sTitle2 = CalculationSheet.EmployeeCode & "Table2"
                 Dim TableCoulumns As List(Of AsRepColumn) = GetListOfRepColumns(False)
@@ -303,7 +303,7 @@ Namespace Reports
                                     .Borders.Add(BorderType.TopBorder)
                                 End With
                                 HeaderRow.Add(RowCell)
-                                ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.Header)
+                                ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.TableColumnsHeader)
 
                             End If
                         End If
@@ -573,7 +573,7 @@ Namespace Reports
                     .Borders.Add(BorderType.TopBorder)
                 End With
                 HeaderRow.Add(RowCel)
-                ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.Header)
+                ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.TableColumnsHeader)
 
                 ' Cash line. The label and column follow the sign of SumRecieved minus SumSpent;
                 ' the amount shown is the 951 sum. For example, 100000 received and 120000 spent
@@ -637,7 +637,7 @@ Namespace Reports
                 End With
                 HeaderRow.Add(RowCell)
 
-                ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.Header)
+                ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.TableColumnsHeader)
 
                 ' The warning appears when the net of this sheet differs from the 951 amount. For
                 ' example, 100000 received and 80000 spent with 951 equal to 20000 passes, but 951
@@ -672,7 +672,7 @@ Namespace Reports
                         .sValue = BOS.Params.ManagerName
                     End With
                     HeaderRow.Add(RowCell)
-                    ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.Header)
+                    ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.TableColumnsHeader)
                     ReportPanel.AddString("")
                     HeaderRow = New List(Of AsRepRowCell)
                     RowCell = New AsRepRowCell()
@@ -688,7 +688,7 @@ Namespace Reports
                         .sValue = BOS.Params.ChiefAccountantName
                     End With
                     HeaderRow.Add(RowCell)
-                    ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.Header)
+                    ReportPanel.AddTableSpanRow(sTitle2, HeaderRow, AsRepRowStyle.TableColumnsHeader)
                     ReportPanel.AddString("")
                 End If
                 ' Compared by reference, so no page break follows the last sheet.

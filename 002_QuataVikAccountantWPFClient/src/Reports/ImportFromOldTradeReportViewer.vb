@@ -41,17 +41,17 @@ Namespace Reports
                 ' Four lines are added before the data rows: title, subtitle, blank line and
                 ' column header. Change this count if that set changes.
                 .UnmovableHeaderLinesCount = 4
-                With .AddString(If(mOldTrade, BusinessObjects.Resources.Resources.DataImportFromOldTrade, BusinessObjects.Resources.Resources.DataImportFromASTrade), AsRepRowStyle.Normal, Nothing, 0D)
+                With .AddString(If(mOldTrade, BusinessObjects.Resources.Resources.DataImportFromOldTrade, BusinessObjects.Resources.Resources.DataImportFromASTrade), AsRepRowStyle.StringRow, Nothing, 0D)
                     .Alignment = Windows.TextAlignment.Center
                     .FontWeight = Windows.FontWeights.Bold
                     .FontSize = CInt(Settings.GetFontSize(False)) + 4
                 End With
-                With .AddString(RepHeadersFooters(0), AsRepRowStyle.Normal, Nothing, 0D)
+                With .AddString(RepHeadersFooters(0), AsRepRowStyle.StringRow, Nothing, 0D)
                     .Alignment = Windows.TextAlignment.Center
                     .FontWeight = Windows.FontWeights.Bold
                     .FontSize = CInt(Settings.GetFontSize(False)) + 1
                 End With
-                .AddString("", AsRepRowStyle.Normal, Nothing, 0D)
+                .AddString("", AsRepRowStyle.StringRow, Nothing, 0D)
                 ' Name is the table key for the definition, the header and every data row, so all
                 ' of them must use the same value.
                 .AddTableDefinition(Name, GetListOfRepColumns())
@@ -63,7 +63,7 @@ Namespace Reports
                 ' line is actually added.
                 If CInt(RepHeadersFooters(1)) <> 0 Then
                     .UnmovableFooterLinesCount += 1
-                    With .AddString(String.Format(If(Directory, BusinessObjects.Resources.Resources.NotImportedItemsCount, Core.Resources.NotImportedDocsCount), RepHeadersFooters(1)), AsRepRowStyle.Normal, Nothing, 0D)
+                    With .AddString(String.Format(If(Directory, BusinessObjects.Resources.Resources.NotImportedItemsCount, Core.Resources.NotImportedDocsCount), RepHeadersFooters(1)), AsRepRowStyle.StringRow, Nothing, 0D)
                         .Alignment = Windows.TextAlignment.Left
                         .FontWeight = Windows.FontWeights.Bold
                         .FontSize = CInt(Settings.GetFontSize(False))
@@ -71,7 +71,7 @@ Namespace Reports
                 End If
                 If CInt(RepHeadersFooters(2)) <> 0 Then
                     .UnmovableFooterLinesCount += 1
-                    With .AddString(String.Format(If(Directory, Core.Resources.ImportedItemsCount, Core.Resources.ImportedDocsCount), RepHeadersFooters(2)), AsRepRowStyle.Normal, Nothing, 0D)
+                    With .AddString(String.Format(If(Directory, Core.Resources.ImportedItemsCount, Core.Resources.ImportedDocsCount), RepHeadersFooters(2)), AsRepRowStyle.StringRow, Nothing, 0D)
                         .Alignment = Windows.TextAlignment.Left
                         .FontSize = CInt(Settings.GetFontSize(False))
                     End With
@@ -115,7 +115,7 @@ Namespace Reports
                 rowCell = New AsRepRowCell() With {.sValue = Row.Type} : cells.Add(rowCell)
                 rowCell = New AsRepRowCell() With {.sValue = Row.DocNumOrCode} : cells.Add(rowCell)
                 rowCell = New AsRepRowCell() With {.sValue = Row.Reason} : cells.Add(rowCell)
-                .AddTableSpanRow(Name, cells, AsRepRowStyle.Data, Nothing)
+                .AddTableSpanRow(Name, cells, AsRepRowStyle.TableRow, Nothing)
             End With
         End Sub
 

@@ -51,7 +51,7 @@ Namespace Reports
                 lColumns.Add(New AsRepColumn(BusinessObjects.Resources.Resources.ReportTAccTheAccountDb, xColumnWidth))
                 lColumns.Add(New AsRepColumn(BusinessObjects.Resources.Resources.ReportTAccTheAccountCr, xColumnWidth))
 
-                .AddString(BusinessObjects.Resources.Resources.InvalidEntries, AsRepRowStyle.StyleTableHeader)
+                .AddString(BusinessObjects.Resources.Resources.InvalidEntries, AsRepRowStyle.TableColumnsHeader)
 
                 .AddTableDefinition("InValidAccCorrsPair", lColumns)
                 .AddTableColumnsHeader("InValidAccCorrsPair")

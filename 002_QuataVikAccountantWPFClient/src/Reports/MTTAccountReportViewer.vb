@@ -365,7 +365,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 }
                 cells.Add(cell)
             End If
-            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Piece)
+            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.TableRow)
             .UnmovableHeaderLinesCount += If(bSelectedRows, 0, 1)
             'End Caption
 
@@ -391,7 +391,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 }
                 cells.Add(cell)
             End If
-            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Piece)
+            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.TableRow)
             .UnmovableHeaderLinesCount += If(bSelectedRows, 0, 1)
             'End Storage
 
@@ -415,7 +415,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 }
                 cells.Add(cell)
             End If
-            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Piece)
+            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.TableRow)
             .UnmovableHeaderLinesCount += If(bSelectedRows, 0, 1)
             'End Account
 
@@ -489,7 +489,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 cells.Add(cell)
             End If
 
-            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Piece)
+            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.TableRow)
             .UnmovableHeaderLinesCount += If(bSelectedRows, 0, 1)
             'End Header
 
@@ -584,7 +584,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 cells.Add(cell)
             End If
 
-            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Piece)
+            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.TableRow)
             'End Start Total
 
             .AddTableColumnsHeader(sListOfRepColumnName)
@@ -687,7 +687,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                                 ' Inside With TAccRow a leading dot would mean the journal row, so
                                 ' the panel is named explicitly; the same applies to AddTableRow
                                 ' below.
-                                ReportPanel.AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Saldo)
+                                ReportPanel.AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.StringRow)
 
                                 PrevDate = .Date
 
@@ -871,7 +871,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 cells.Add(cell)
             End If
 
-            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Piece)
+            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.TableRow)
             'End Turn Total
 
             cells = New List(Of AsRepRowCell)
@@ -954,7 +954,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                 cells.Add(cell)
             End If
 
-            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.Piece)
+            .AddTableSpanRow(sListOfRepColumnName, cells, AsRepRowStyle.TableRow)
             'End End Total
 
         End With

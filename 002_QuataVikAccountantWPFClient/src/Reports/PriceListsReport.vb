@@ -101,20 +101,20 @@ Namespace Reports
 
             ' Header rows span columns.Count, so they must be added after every column is defined.
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Main.BOS.CoreParams.CompanyName, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count, .FontStyle = FontStyles.Normal, .FontSize = 20, .FontWeight = FontWeights.ExtraBold,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.TableRow, Nothing)
 
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Main.BOS.Params.CompanyAddress, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count, .FontStyle = FontStyles.Italic, .FontWeight = FontWeights.Bold,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.TableRow, Nothing)
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Main.BOS.Params.Phone, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.TableRow, Nothing)
 
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = DataView.Date.DateToSymbol(False, True), .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.TableRow, Nothing)
 
             Me.ReportPanel.AddTableSpanRow("PriceListsReport", New List(Of AsRepRowCell) From {New AsRepRowCell() With {.sValue = Core.Resources.PriceList, .ForeGround = System.Windows.Media.Colors.Red, .ColumnSpan = columns.Count, .FontStyle = FontStyles.Normal, .FontSize = 17, .FontWeight = FontWeights.Bold, .Alignment = TextAlignment.Center,
-            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.Cell, Nothing)
+            .Borders = New ObservableCollection(Of BorderType) From {BorderType.AllBorders}}}, AsRepRowStyle.TableRow, Nothing)
 
-            Me.ReportPanel.AddTableSpanRow("PriceListsReport", rowCells, AsRepRowStyle.Cell, Nothing)
+            Me.ReportPanel.AddTableSpanRow("PriceListsReport", rowCells, AsRepRowStyle.TableRow, Nothing)
 
             With Me.ReportPanel
                 Dim PD As Object

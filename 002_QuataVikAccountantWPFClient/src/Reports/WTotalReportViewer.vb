@@ -122,7 +122,7 @@ Namespace Reports
                 ' An empty result prints a message and returns False instead of building the
                 ' tables.
                 If TotalRep.WTotalReportRows.Count = 0 Then
-                    ReportPanel.AddString(BusinessObjects.Resources.Resources.WgNoInform, AsRepRowStyle.Normal, Nothing, 0D)
+                    ReportPanel.AddString(BusinessObjects.Resources.Resources.WgNoInform, AsRepRowStyle.StringRow, Nothing, 0D)
                     Return False
                 End If
 
@@ -158,7 +158,7 @@ Namespace Reports
                 bExistMandPens = True
             End If
 
-            ReportPanel.AddString("", AsRepRowStyle.Normal, Nothing, 0D)
+            ReportPanel.AddString("", AsRepRowStyle.StringRow, Nothing, 0D)
 
             Dim listCol As List(Of AsRepColumn) = GetListOfFirstTableRepColumns()
             ReportPanel.AddTableDefinition("FirstTable", listCol)
@@ -176,7 +176,7 @@ Namespace Reports
             cell.FontWeight = FontWeights.Bold
             CellList.Add(cell)
 
-            Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+            Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
 
             ' The scope line is written only outside list mode and when no employee code is set.
             ' An unknown department code leaves Caption empty, so no line is added.
@@ -198,10 +198,10 @@ Namespace Reports
                     cell.ValueStyle = AsRepColStyle.TextStyle
                     CellList.Add(cell)
 
-                    Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                    Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
                 End If
             End If
-            ReportPanel.AddString(" ", AsRepRowStyle.Normal, Nothing, 0D)
+            ReportPanel.AddString(" ", AsRepRowStyle.StringRow, Nothing, 0D)
 
             For i = 0 To TotalRep.WTotalReportRows.Count - 1
                 Dim TotalRepRow As BusinessObjects.Reports.WTotalReportRow = TotalRep.WTotalReportRows(i)
@@ -266,7 +266,7 @@ Namespace Reports
                         cell.sValue = ""
                         CellList.Add(cell)
 
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
                         bWasFeeSums = False
                     End If
 
@@ -306,7 +306,7 @@ Namespace Reports
                         cell.sValue = ""
                         CellList.Add(cell)
 
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
                         bWasHoldSums = False
                     End If
 
@@ -331,7 +331,7 @@ Namespace Reports
                         cell.sValue = ""
                         CellList.Add(cell)
 
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
 
                         CellList = New List(Of AsRepRowCell)
                         cell = New BoldRepRowCell
@@ -351,7 +351,7 @@ Namespace Reports
                         cell.sValue = ""
                         CellList.Add(cell)
 
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
 
                         If TotalRep.PrePayedSumm <> 0 Then
 
@@ -373,7 +373,7 @@ Namespace Reports
                             cell.sValue = ""
                             CellList.Add(cell)
 
-                            Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                            Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
                         End If
 
                     End If
@@ -395,7 +395,7 @@ Namespace Reports
                         cell.sValue = ""
                         CellList.Add(cell)
 
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
 
                         CellList = New List(Of AsRepRowCell)
                         cell = New BoldRepRowCell
@@ -415,7 +415,7 @@ Namespace Reports
                         cell.sValue = ""
                         CellList.Add(cell)
 
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
                     End If
 
                     If TotalRep.NetSumm < 0 Then
@@ -434,7 +434,7 @@ Namespace Reports
                         cell.sValue = ""
                         CellList.Add(cell)
 
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
 
                         CellList = New List(Of AsRepRowCell)
                         cell = New BoldRepRowCell
@@ -453,7 +453,7 @@ Namespace Reports
                         cell = New BoldRepRowCell
                         cell.sValue = ""
                         CellList.Add(cell)
-                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                        Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
                     End If
                     ' Only the first type "9" row is read. Any rows sorted after it, including
                     ' held-back "987"/"989" rows, are never reached.
@@ -464,7 +464,7 @@ Namespace Reports
             Next
 
             If SpecialRow.Count > 0 Then
-                ReportPanel.AddString("", AsRepRowStyle.Normal, Nothing, 0D)
+                ReportPanel.AddString("", AsRepRowStyle.StringRow, Nothing, 0D)
                 ReportPanel.AddTableRow("FirstTable", SpecialRow, Nothing)
             End If
 
@@ -476,8 +476,8 @@ Namespace Reports
             If Not TotalRep.HasAsterisk AndAlso TotalRep.FeesSumm - TotalRep.HoldsSumm <> TotalRep.NetSumm + TotalRep.PayedSumm Then
 
                 ' The Totals2 table is used here only to draw a full-width rule above the notice.
-                Me.ReportPanel.AddTableSpanRow("Totals2", GetBorderCellsForLine, AsRepRowStyle.Data, Nothing)
-                Me.ReportPanel.AddString(" ", AsRepRowStyle.Normal, Nothing, 0D)
+                Me.ReportPanel.AddTableSpanRow("Totals2", GetBorderCellsForLine, AsRepRowStyle.TableRow, Nothing)
+                Me.ReportPanel.AddString(" ", AsRepRowStyle.StringRow, Nothing, 0D)
                 CellList = New List(Of AsRepRowCell)
                 cell = New AsRepRowCell
                 cell.ColumnSpan = 3
@@ -486,10 +486,10 @@ Namespace Reports
                 cell.ValueStyle = AsRepColStyle.TextStyle
                 CellList.Add(cell)
 
-                Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.Data, Nothing)
+                Me.ReportPanel.AddTableSpanRow("FirstTable", CellList, AsRepRowStyle.TableRow, Nothing)
             End If
 
-            Me.ReportPanel.AddString(" ", AsRepRowStyle.Normal, Nothing, 0D)
+            Me.ReportPanel.AddString(" ", AsRepRowStyle.StringRow, Nothing, 0D)
         End Sub
 
         Public Overrides Function ShowDialog(ByVal UseParamValues As Boolean, ByVal IsRefreshMode As Boolean) As Boolean
