@@ -120,7 +120,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 DisplayName = BusinessObjects.Resources.Resources.DocMTMove
                 Dim id As New DesignerBinding(Of BusinessObjects.MTMoveGEPrint)(DisplayName)
                 Return id
-            Case BusinessObjects.DocumentType.MatOperRealization
+            Case BusinessObjects.DocumentType.MTInvoiceDoc
                 DisplayName = BusinessObjects.Resources.Resources.MatOperRealization
                 Dim id As New DesignerBinding(Of BusinessObjects.MTInvoiceGEPrint)(DisplayName)
                 Return id
@@ -441,7 +441,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.MatOperRealization
+            Case BusinessObjects.DocumentType.MTInvoiceDoc
                 Dim l As New BindingList(Of BusinessObjects.MTInvoiceGEPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTInvoiceGEPrint)) Then
                     Dim doc As BusinessObjects.MTInvoiceGEPrint = CType(source, BusinessObjects.MTInvoiceGEPrint)

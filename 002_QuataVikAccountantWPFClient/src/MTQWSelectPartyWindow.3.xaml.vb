@@ -55,7 +55,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         ' Only these types get the two-column layout. For all others MainGroup, LeftGroup and
         ' RightGroup stay Nothing, and items are added with a Nothing parent.
-        Dim isUseRows As Boolean = IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.ComplectPart OrElse IsDocTypeMtRetToSup
+        Dim isUseRows As Boolean = IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc OrElse IsDocTypeMtRetToSup
 
         Dim MainGroup As LayoutGroup = Nothing
         Dim LeftGroup As LayoutGroup = Nothing
@@ -74,7 +74,7 @@ Partial Public Class MTQWSelectPartyWindow
         Dim layoutItem As LayoutItemWithRequired
 
         ' This condition implies isUseRows, so LeftGroup is never Nothing here.
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.ComplectPart Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc Then
             DD_ItemType = New DropDownControl With {.Name = "ItemType"}
             layoutItem = AddLayoutItem(QuataVik.Core.Resources.TypeWord, LeftGroup)
             CommonEventHandlers.AddIsRequiredBinding(DD_ItemType, layoutItem)
@@ -257,7 +257,7 @@ Partial Public Class MTQWSelectPartyWindow
 
         End If
 
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.ComplectPart OrElse IsDocTypeMtRetToSup Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc OrElse IsDocTypeMtRetToSup Then
             ' The caption switches to the discounted-sum text only when invoice or retail rows use
             ' discounts. The sum is required only for invoice and retail. Complect-part and
             ' return-to-supplier rows may leave it empty.
@@ -307,14 +307,14 @@ Partial Public Class MTQWSelectPartyWindow
             layoutItem.Content = DD_ExpSyntAcc
         End If
 
-        If IsDocTypeInvoiceOrRetail OrElse mDocType.Inlist(DocumentType.Input, DocumentType.ComplectPart) Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType.Inlist(DocumentType.MTIncomeDoc, DocumentType.MTComplectationDoc) Then
             DD_IncSyntAcc = New DropDownControl
             Dim IncSyntAccText = ""
             If IsDocTypeInvoiceOrRetail Then
                 IncSyntAccText = QuataVik.Accountant.BusinessObjects.Resources.Resources.EarnAcc
-            ElseIf mDocType = DocumentType.Input Then
+            ElseIf mDocType = DocumentType.MTIncomeDoc Then
                 IncSyntAccText = QuataVik.Accountant.BusinessObjects.Resources.Resources.InputAcc
-            ElseIf mDocType = DocumentType.ComplectPart Then
+            ElseIf mDocType = DocumentType.MTComplectationDoc Then
                 IncSyntAccText = QuataVik.Core.Resources.Account
             End If
             layoutItem = AddLayoutItem(IncSyntAccText, Nothing)
@@ -422,9 +422,9 @@ Partial Public Class MTQWSelectPartyWindow
         Select Case mDocType
             Case DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc ' Счет фактура операции
                 Result += If(IsDocTypeInvoice, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRowCaption, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRetailRowCaption)
-            Case DocumentType.MTSale, DocumentType.Input, DocumentType.SupplierInvoice ' Расходъ материалов, Вводный остаток или Заявка
+            Case DocumentType.MTSale, DocumentType.MTIncomeDoc, DocumentType.SupplierInvoice ' Расходъ материалов, Вводный остаток или Заявка
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.MTExpRow
-            Case DocumentType.ComplectPart
+            Case DocumentType.MTComplectationDoc
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.MTExpenseRow
             Case DocumentType.QWAct, DocumentType.QWAssign
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.QWExpenseRow

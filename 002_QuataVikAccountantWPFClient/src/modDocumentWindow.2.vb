@@ -26,11 +26,11 @@ Partial Module modDocumentWindow
 
             ' Copies of these three types are not opened. The user is sent to the matching balance
             ' report instead, and the method returns without showing a window.
-            If forCreateCopy AndAlso Doc.DocType.Inlist(DocumentType.adMaterialTransitionalAVAT, DocumentType.Sale, DocumentType.PayToSupplier) Then
-                If Doc.DocType = DocumentType.Sale Then
+            If forCreateCopy AndAlso Doc.DocType.Inlist(DocumentType.MTRevaluationDoc, DocumentType.SyntAccRevaluationDoc, DocumentType.MTVATCorrectionDoc) Then
+                If Doc.DocType = DocumentType.SyntAccRevaluationDoc Then
                     ShowSyntheticAccountsRemains(BusinessObjects.Resources.Resources.RevAccFromRemains)
                     Exit Sub
-                ElseIf Doc.DocType = DocumentType.PayToSupplier OrElse Doc.DocType = DocumentType.adMaterialTransitionalAVAT Then
+                ElseIf Doc.DocType = DocumentType.MTVATCorrectionDoc OrElse Doc.DocType = DocumentType.MTRevaluationDoc Then
                     ShowMTAvailabilityDataViewForCreateDocs(Doc.DocType)
                     Exit Sub
                 End If
@@ -97,11 +97,11 @@ Partial Module modDocumentWindow
     End Sub
 
     ''' <summary>
-    ''' adMaterialTransitionalAVAT gets RevMaterialFromRemains and PayToSupplier gets
-    ''' MTVATCorrectionFromRemains. Only PayToSupplier turns on ShowVATSumma.
+    ''' MTRevaluationDoc gets RevMaterialFromRemains and MTVATCorrectionDoc gets
+    ''' MTVATCorrectionFromRemains. Only MTVATCorrectionDoc turns on ShowVATSumma.
     ''' </summary>
     Friend Sub ShowMTAvailabilityDataViewForCreateDocs(doctype As DocumentType)
-        Dim stMessagetext = If(doctype = BusinessObjects.DocumentType.adMaterialTransitionalAVAT, BusinessObjects.Resources.Resources.RevMaterialFromRemains, BusinessObjects.Resources.Resources.MTVATCorrectionFromRemains)
+        Dim stMessagetext = If(doctype = BusinessObjects.DocumentType.MTRevaluationDoc, BusinessObjects.Resources.Resources.RevMaterialFromRemains, BusinessObjects.Resources.Resources.MTVATCorrectionFromRemains)
 
         Dim arw = New Reports.MTAvailabilityDataView
         MessageBox.Show(stMessagetext, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
@@ -109,7 +109,7 @@ Partial Module modDocumentWindow
             arw.ShowForReval = True
             arw.ShowByDifferentParties = True
             arw.ShowByDifferentAcc = True
-            arw.ShowVATSumma = (doctype = DocumentType.PayToSupplier)
+            arw.ShowVATSumma = (doctype = DocumentType.MTVATCorrectionDoc)
             arw.Show(True, False)
         End If
     End Sub

@@ -120,13 +120,13 @@ Partial Module modDocumentWindow
 
             ' Two document types share this window, and each sets a different property, so exactly
             ' one of them is set.
-            Case DocumentType.PUR_InvNum, DocumentType.PPP_InvNum
+            Case DocumentType.FAPUR_PurchaseDoc, DocumentType.FAPPP_PurchasePuttingDoc
                 res = New InvNumDocumentWindow()
 
                 With CType(res, InvNumDocumentWindow)
-                    If document.DocType = DocumentType.PUR_InvNum Then
+                    If document.DocType = DocumentType.FAPUR_PurchaseDoc Then
                         .PUR_InvNumDoc = CType(document, InvNum)
-                    ElseIf document.DocType = DocumentType.PPP_InvNum Then
+                    ElseIf document.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
                         .PPP_InvNumDoc = CType(document, FAPPP_PurchasePutting)
                     End If
                     ' The fixed-asset windows below all get FolderDocuments as their folder after

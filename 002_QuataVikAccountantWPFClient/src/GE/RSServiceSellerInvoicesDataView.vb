@@ -198,7 +198,7 @@ Public Class RSServiceSellerInvoicesDataView
                 If Main.BOS.CS.ExistsInvoiceByInvoiceID(eInv.Id.ToString(), DocIsn) Then
                     ' The document is opened as a realization and is read-only unless the base
                     ' view allows operations.
-                    modDocumentWindow.ShowDocument(DocIsn, QuataVik.Accountant.BusinessObjects.DocumentType.MatOperRealization, Not MyBase.AllowOperation)
+                    modDocumentWindow.ShowDocument(DocIsn, QuataVik.Accountant.BusinessObjects.DocumentType.MTInvoiceDoc, Not MyBase.AllowOperation)
                 Else
                     Throw New ASException(String.Format(QuataVik.Core.GE.Resources.InvoiceDocNotExistsWithThisID, QuataVik.Accountant.BusinessObjects.Resources.Resources.MatOperRealization, eInv.Id.ToString()))
                 End If
