@@ -119,6 +119,7 @@ Public Enum NavigationBarCommands As Short
     ClosingOfAnalytics = 408
     AssignTaxInvNums = 270
     ImportTaxInvoice = 271
+    ImportWayBills = 326
     ImportReceivedWayBills = 328
     ImportReceivedInvoices = 354
 

@@ -317,7 +317,7 @@ Public Class UserAccessManager
             ' for the other folders inside this With block.
             Dim OperationsFolder = SubSysRoot.AddChild(New AsNavigationTreeNode(CType(NavigationBarCommands.MTOperations, Short), Core.Resources.Operations, "action_16.png", False, False, True, "", 0, "", True))
             With OperationsFolder
-                .AddChild(New AsNavigationTreeNode(CType(NavigationBarCommands.ImportReceivedWayBills, Short), Core.GE.Resources.ImportWayBills, "action_16.png", True, False, True, "", 0, "", False))
+                .AddChild(New AsNavigationTreeNode(CType(NavigationBarCommands.ImportWayBills, Short), Core.GE.Resources.ImportWayBills, "action_16.png", True, False, True, "", 0, "", False))
                 .AddChild(New AsNavigationTreeNode(CType(NavigationBarCommands.ImportReceivedWayBills, Short), Core.GE.Resources.ImportReceivedWayBills, "action_16.png", True, False, True, "", 0, "", False))
                 ' These two invoice imports repeat the commands in the accounting Operations
                 ' folder.
