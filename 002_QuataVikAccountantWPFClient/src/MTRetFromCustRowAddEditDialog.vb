@@ -39,7 +39,7 @@ Public Class MTRetFromCustRowAddEditDialog
     Private DD_ExpSyntAcc As DropDownControl
     Private DD_IncSyntAcc As DropDownControl
     Private _mtRetFromCustGrid As DocumentGridControl
-    Private _mtRetFromCustList As BindingList(Of MTInvoiceSpecificationRow)
+    Private _mtRetFromCustList As System.ComponentModel.BindingList(Of MTInvoiceSpecificationRow)
     Private ReadOnly _sourceRow As MTInvoiceSpecificationRow
     Private ReadOnly _doc As MTInvoiceRetail
     Private ReadOnly _discountPercent As Decimal
@@ -64,7 +64,7 @@ Public Class MTRetFromCustRowAddEditDialog
     Sub New(ByVal Mode As DialogWindowMode, ByVal ReturnFromCustomerWindow As MTReturnFromCustomerWindow,
             ByVal Storage As String, ByVal VATType As String, ByVal DiscountPercent As Decimal,
             ByVal UseDiscount As Boolean, ByVal MaxRowId As Integer,
-            ByVal MTRetFromCustList As BindingList(Of MTInvoiceSpecificationRow),
+            ByVal MTRetFromCustList As System.ComponentModel.BindingList(Of MTInvoiceSpecificationRow),
             ByVal MTRetFromCustGrid As DocumentGridControl, ByVal WithBaseDoc As Boolean,
             Optional SourceRow As MTInvoiceSpecificationRow = Nothing)
 

@@ -347,7 +347,7 @@ Public Class PartnerDocumentWindow
         ' The service is called only for a valid, non-blank tax code.
         If Not BE_TaxCode.DoValidate OrElse String.IsNullOrWhiteSpace(BE_TaxCode.Text) Then Return
         Dim s As String = ""
-        Dim wcfIdentity As New GE.RSIdentityProvider(Me)
+        Dim wcfIdentity As New Core.UI.GE.GE.RSIdentityProvider(Me)
         Try
             ' Using disposes the service client even when a call throws.
             Using SR As New eWayBillsClient(eWayBillsClientBufferSize.Big, AddressOf wcfIdentity.GetRSIdentity)

@@ -156,7 +156,7 @@ Partial Module modDocumentWindow
         End With
     End Sub
 
-    Friend Function GetInvoice(RSIdentityProvider As GE.RSIdentityProvider, InvoiceID As Integer, Optional IsAlsoSendToBuyer As Boolean = False, Optional LoadGoods As Boolean = False, Optional DecodeTINs As Boolean = False) As eInvoicing.Invoce
+    Friend Function GetInvoice(RSIdentityProvider As Core.UI.GE.GE.RSIdentityProvider, InvoiceID As Integer, Optional IsAlsoSendToBuyer As Boolean = False, Optional LoadGoods As Boolean = False, Optional DecodeTINs As Boolean = False) As eInvoicing.Invoce
         Dim ResultInvoice As eInvoicing.Invoce = Nothing
         Using RSInvoiceServiceClient As New eInvoicingClient(eWayBillsClientBufferSize.Small, New RSIdentityCallback(AddressOf RSIdentityProvider.GetRSIdentity))
             Call RSInvoiceServiceClient.GetUserIdentity()
@@ -174,7 +174,7 @@ Partial Module modDocumentWindow
         Return ResultInvoice
     End Function
 
-    Friend Function GetWayBill(RSIdentityProvider As GE.RSIdentityProvider, WayBillID As String) As WayBill
+    Friend Function GetWayBill(RSIdentityProvider As Core.UI.GE.GE.RSIdentityProvider, WayBillID As String) As WayBill
         Dim ResultWayBill As WayBill = Nothing
         Using RSWayBillServiceClient As New eWayBillsClient(eWayBillsClientBufferSize.Small, New RSIdentityCallback(AddressOf RSIdentityProvider.GetRSIdentity))
             Call RSWayBillServiceClient.GetUserIdentity()
@@ -186,7 +186,7 @@ Partial Module modDocumentWindow
         Return ResultWayBill
     End Function
 
-    Friend Function ReferWayBillToInvoice(RSIdentityProvider As GE.RSIdentityProvider, WayBillId As Integer, InvoiceID As Integer) As Integer
+    Friend Function ReferWayBillToInvoice(RSIdentityProvider As Core.UI.GE.GE.RSIdentityProvider, WayBillId As Integer, InvoiceID As Integer) As Integer
         ' -1 is returned when the service user check fails.
         Dim ResultWayBillID As Integer = -1
         Using RSWayBillServiceClient As New eWayBillsClient(eWayBillsClientBufferSize.Small, New RSIdentityCallback(AddressOf RSIdentityProvider.GetRSIdentity))
@@ -198,7 +198,7 @@ Partial Module modDocumentWindow
         Return ResultWayBillID
     End Function
 
-    Friend Function IncludeServices(RSIdentityProvider As GE.RSIdentityProvider, MTInvoiceDoc As MTInvoiceRetail, WayBillID As String) As Boolean
+    Friend Function IncludeServices(RSIdentityProvider As Core.UI.GE.GE.RSIdentityProvider, MTInvoiceDoc As MTInvoiceRetail, WayBillID As String) As Boolean
         ' A blank waybill id gives True without contacting the service.
         If Not String.IsNullOrWhiteSpace(WayBillID) Then
             Dim WayBill As eWayBills.WayBill = GetWayBill(RSIdentityProvider, WayBillID)

@@ -82,14 +82,13 @@ Namespace My
         '''   Provides access to WPF Window instances.
         ''' </summary>
         <EditorBrowsable(EditorBrowsableState.Never)> _
-        <MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         Friend NotInheritable Class MyWindows
 
             ''' <summary>
             ''' MyWindows keeps one cached instance per window type, each exposed as a property:
             ''' reading creates the window on demand, and assigning Nothing forgets it. The
-            ''' attribute above names Create__Instance__ and Dispose__Instance__ by string, so
-            ''' renaming those methods does not update it. This ThreadStatic set gives each thread
+            ''' properties are written out below, so no MyGroupCollection attribute has the
+            ''' compiler generate them a second time. This ThreadStatic set gives each thread
             ''' its own record of types under construction. Do not give it an initializer, because
             ''' that would run once and leave every other thread with Nothing.
             ''' </summary>

@@ -40,7 +40,7 @@ Partial Class DocumentsJournalDataView
         Dim CountSuccessExport = 0
         Dim RSIdentity As New RSIdentityProvider
 
-        Using eInvoiceClient As GE.eInvoicingClient = New eInvoicingClient(Core.GE.eWayBillsClientBufferSize.MAX_RECEIVED_MESSAGE_SIZE, AddressOf RSIdentity.GetRSIdentity)
+        Using eInvoiceClient As Core.GE.eInvoicingClient = New eInvoicingClient(Core.GE.eWayBillsClientBufferSize.MAX_RECEIVED_MESSAGE_SIZE, AddressOf RSIdentity.GetRSIdentity)
             eInvoiceClient.GetUserIdentity()
             ' When the service user check fails, no document is processed, the result is False and
             ' CountExported is unchanged.

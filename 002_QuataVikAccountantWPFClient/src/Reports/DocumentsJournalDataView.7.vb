@@ -411,7 +411,7 @@ Namespace Reports
 
             Dim RSIP As New RSIdentityProvider
             Using crs As New QuataVik.Core.GE.eWayBillsClient(Core.GE.eWayBillsClientBufferSize.Medium,
-                                                             New GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
+                                                             New Core.GE.RSIdentityCallback(AddressOf RSIP.GetRSIdentity))
 
                 ' The identity is fetched first, because the service-user check depends on it.
                 crs.GetUserIdentity()

@@ -863,7 +863,7 @@ Namespace Reports
         End Sub
 
         Public Overrides Function Preview(Optional ByVal RowHandle As Integer = -1, _
-                                   Optional ByVal Template As PrintTemplate = Nothing) As Object
+                                   Optional ByVal Template As Core.Directories.PrintTemplate = Nothing) As Object
             If Main.CurrentViewPanel Is Nothing Then Return Nothing
 
             ' A RowHandle of -1 means the focused row. Any other value picks that row.

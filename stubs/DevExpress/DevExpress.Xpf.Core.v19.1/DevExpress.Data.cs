@@ -7,6 +7,13 @@ namespace DevExpress.Data
     public enum UnboundColumnType { Bound, Integer, Decimal, DateTime, String, Boolean, Object }
     public enum CustomSummaryProcess { Start, Calculate, Finalize }
 
+    /// <summary>A data source that names itself and its fields for the report designer's field list.</summary>
+    public interface IDisplayNameProvider
+    {
+        string GetDataSourceDisplayName();
+        string GetFieldDisplayName(string[] fieldAccessors);
+    }
+
     /// <summary>One step of a custom summary: Start, then Calculate per row, then Finalize.</summary>
     public class CustomSummaryEventArgs : System.EventArgs
     {

@@ -940,7 +940,16 @@ namespace DevExpress.Xpf.Grid
 
         public DataControlBase DataControl { get; internal set; }
         public int FocusedRowHandle { get { return (int)GetValue(FocusedRowHandleProperty); } set { SetValue(FocusedRowHandleProperty, value); } }
-        public object FocusedRow { get { return DataControl == null ? null : DataControl.GetRow(FocusedRowHandle); } }
+        public object FocusedRow { get { return DataControl == null ? null : DataControl.GetRow(FocusedRowHandle); } set { SetValue(FocusedRowProperty, value); } }
+        /// <summary>Set (or bound, as the client's XAML does), it focuses the row that holds the item.</summary>
+        public static readonly DependencyProperty FocusedRowProperty = DependencyProperty.Register("FocusedRow", typeof(object), typeof(DataViewBase),
+            new PropertyMetadata(null, (d, e) => ((DataViewBase)d).FocusRowOf(e.NewValue)));
+        void FocusRowOf(object item)
+        {
+            var dc = DataControl;
+            if (dc == null) return;
+            for (int h = 0; h < dc.VisibleRowCount; h++) if (Equals(dc.GetRow(h), item)) { FocusedRowHandle = h; return; }
+        }
         public FormatConditionCollection FormatConditions { get { return formatConditions; } }
         public bool AllowEditing { get; set; } = true;
         public bool AllowSorting { get; set; } = true;
