@@ -154,7 +154,7 @@ Public Class CashInWindow
         ' The default cash desk is applied only when the base class has not prefilled a payer or
         ' an amount.
         If String.IsNullOrWhiteSpace(CB_PayerName.EditValue) AndAlso CE_Summa.Value = 0 Then
-            Dim defaultCash As Directories.CashesRow = GetDefaultCashDeskRow()
+            Dim defaultCash As BusinessObjects.Directories.CashesRow = GetDefaultCashDeskRow()
             If defaultCash IsNot Nothing Then
                 ' Filling in the default cash desk runs its change handler, which looks up rates.
                 ' The flag keeps any rate errors silent during this setup.
@@ -380,7 +380,7 @@ Public Class CashInWindow
 
         ' This local variable has the same name as the field. Me. below refers to the field. The
         ' cache is read again because another save may have moved the number on.
-        Dim DocNextNumberByCashDesk As Directories.CashesRow = Main.BOS.Cache.Cashes.GetCashByCode(DD_CashDesk.Code)
+        Dim DocNextNumberByCashDesk As BusinessObjects.Directories.CashesRow = Main.BOS.Cache.Cashes.GetCashByCode(DD_CashDesk.Code)
         If DocNextNumberByCashDesk IsNot Nothing Then
             Me.DocNextNumberByCashDesk = DocNextNumberByCashDesk.NextNumIn
         End If

@@ -333,7 +333,7 @@ Partial Public Class MTInvoiceGEWindow
         ' An empty key or an unknown storage code leaves the address fields unchanged.
         If KeyValue Is Nothing Then Return
 
-        Dim Storage As Directories.StoragesRow = BOS.Cache.Storages.GetStorageByCode(KeyValue, True)
+        Dim Storage As BusinessObjects.Directories.StoragesRow = BOS.Cache.Storages.GetStorageByCode(KeyValue, True)
         If Storage Is Nothing Then Return
         DDC_SupplierBusinessAddress.Text = Storage.Address
         ' The shipping start address is copied from the address text just set.

@@ -168,11 +168,11 @@ Partial Public Class MTReturnFromCustomerWindow
         ' Each list is fetched once and its caption query is shared by the supplier and buyer
         ' combo boxes. The query runs over the list already in memory, so showing the captions
         ' twice does not fetch the data again.
-        Dim managerPostList As List(Of DirectoriesInner.CodeCaptionPairsRow) = Main.BOS.Data().GetManagerPositionsDataProviderInnerDir().Execute()
+        Dim managerPostList As List(Of Core.DirectoriesInner.CodeCaptionPairsRow) = Main.BOS.Data().GetManagerPositionsDataProviderInnerDir().Execute()
         Dim postsManagers = From row In managerPostList Select row.Caption
         CB_SupplierMngPost = AddComboBoxControl(tab3, Core.Resources.ManagerPost,,, postsManagers, HorizontalAlignment.Stretch)
         TE_SupplierMngName = AddStringControl(tab3, Core.Resources.ManagerFIO)
-        Dim accMLP As List(Of DirectoriesInner.CodeCaptionPairsRow) = Main.BOS.Data().GetChiefAccPositionsDataProviderInnerDir().Execute()
+        Dim accMLP As List(Of Core.DirectoriesInner.CodeCaptionPairsRow) = Main.BOS.Data().GetChiefAccPositionsDataProviderInnerDir().Execute()
         Dim accMLPs = From row In accMLP Select row.Caption
         CB_SupplierChiefAccPost = AddComboBoxControl(tab3, Core.Resources.AccountantPost,,, accMLPs, HorizontalAlignment.Stretch)
         TE_SupplierChiefAccName = AddStringControl(tab3, Core.Resources.ChAccFIO)

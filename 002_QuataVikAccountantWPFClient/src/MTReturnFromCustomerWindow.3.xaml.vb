@@ -190,7 +190,7 @@ Partial Public Class MTReturnFromCustomerWindow
       ' Storage address and responsible person are copied only into unsaved documents. Blank
       ' values overwrite nothing.
       If Not Doc.StoredInDb Then
-         Dim storageRow As Directories.StoragesRow = BOS.Cache.Storages().GetStorageByCode(DD_Storage.Code, True)
+         Dim storageRow As BusinessObjects.Directories.StoragesRow = BOS.Cache.Storages().GetStorageByCode(DD_Storage.Code, True)
          If storageRow IsNot Nothing Then
             If Not String.IsNullOrWhiteSpace(storageRow.Address) Then
                DDC_SupplierBusinessAddress.Text = storageRow.Address

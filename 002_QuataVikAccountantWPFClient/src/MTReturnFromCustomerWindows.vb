@@ -140,7 +140,7 @@ Partial Public Class MTReturnFromCustomerWindow
     ''' person name keep their current values.
     ''' </summary>
     Private Sub DDC_DriverID_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles DDC_DriverID.EditValueChanged
-        Dim partner As Directories.PartnersCacheRow = Main.BOS.CS().GetPartnerByTaxCode(DDC_DriverID.Text)
+        Dim partner As BusinessObjects.Directories.PartnersCacheRow = Main.BOS.CS().GetPartnerByTaxCode(DDC_DriverID.Text)
         If partner IsNot Nothing Then
             CEC_DriverForeign.IsChecked = partner.Foreign
             TE_DriverPerson.Text = partner.Caption
@@ -229,9 +229,9 @@ Partial Public Class MTReturnFromCustomerWindow
         .FontFamily = New Media.FontFamily(Settings.GetFontFamily(False)),
         .FontSize = Settings.GetFontSize(False)}
             'Ենթածրագրերի էլեմենտի պատրաստումը
-            Dim dts_provider As DataProvider(Of DirectoriesInner.DocumentTypesRow, BusinessObjectsServer) = Main.BOS.Data().GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False)
-            Dim dts As List(Of DirectoriesInner.DocumentTypesRow) = dts_provider.Execute(Nothing)
-            For Each dt As DirectoriesInner.DocumentTypesRow In dts
+            Dim dts_provider As DataProvider(Of BusinessObjects.DirectoriesInner.DocumentTypesRow, BusinessObjectsServer) = Main.BOS.Data().GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False)
+            Dim dts As List(Of BusinessObjects.DirectoriesInner.DocumentTypesRow) = dts_provider.Execute(Nothing)
+            For Each dt As BusinessObjects.DirectoriesInner.DocumentTypesRow In dts
                 ' Only payment order and cash out types are offered.
                 If dt.fType.Inlist(DocumentType.PayOrdDoc, DocumentType.CashOutDoc) Then
                     ' Tag holds the document type that CreateNewDocuments reads back.

@@ -509,7 +509,7 @@ Public Class ReconciliationStatementWindow
     End Sub
 
     Private Sub BE_LoadOurRows_Click(sender As Object, e As RoutedEventArgs) Handles BE_LoadOurRows.Click
-        Dim TransactionsList As New List(Of Reports.TransactionsJournalShortRow)
+        Dim TransactionsList As New List(Of BusinessObjects.Reports.TransactionsJournalShortRow)
         Dim ParntCode_ As Integer
         Dim ReconcileRem As Decimal = 0, ReconcileDTurn As Decimal = 0, ReconcileCTurn As Decimal = 0, TurnSumm As Decimal = 0, AccList As String = "", RowTurnSumm As Decimal
         Dim AccList_ As List(Of String)
@@ -567,7 +567,7 @@ Public Class ReconciliationStatementWindow
                 AccList = Mid(AccList, 2)
                 TransactionsList = BOS.CS().GetEntriesList(DC_PeriodStart.EditValue, DC_PeriodEnd.EditValue, AccList, ParntCode_, DD_CurrCode.Code)
                 RowTurnSumm = 0
-                For Each iTransaction As Reports.TransactionsJournalShortRow In TransactionsList
+                For Each iTransaction As BusinessObjects.Reports.TransactionsJournalShortRow In TransactionsList
                     If AddRowToOurCalcsList(iTransaction, AccList_, RowTurnSumm) Then
                         TurnSumm += RowTurnSumm
                     End If
@@ -622,7 +622,7 @@ Public Class ReconciliationStatementWindow
 #End Region
 
 #Region "Daily Functions"
-    Private Function AddRowToOurCalcsList(transactionRow As Reports.TransactionsJournalShortRow, accList As List(Of String), ByRef RowTurnSumm As Decimal) As Boolean
+    Private Function AddRowToOurCalcsList(transactionRow As BusinessObjects.Reports.TransactionsJournalShortRow, accList As List(Of String), ByRef RowTurnSumm As Decimal) As Boolean
         AddRowToOurCalcsList = True
         ' With Exclude on, an entry whose debit and credit accounts are both in the reconciled
         ' list is skipped. Such an entry only moves money between reconciled accounts.

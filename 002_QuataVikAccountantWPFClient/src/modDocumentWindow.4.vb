@@ -12,9 +12,9 @@ Partial Module modDocumentWindow
         ' Netting an account against itself is rejected before any lookup or balance query runs.
         If SyntAccount1 = SyntAccount2 Then Throw New ASException(BusinessObjects.Resources.Resources.AccNettingAccMustBeDifferent)
 
-        Dim SyntAcc1Row As Directories.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(SyntAccount1, True)
+        Dim SyntAcc1Row As BusinessObjects.Directories.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(SyntAccount1, True)
         If SyntAcc1Row Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, SyntAccount1))
-        Dim SyntAcc2Row As Directories.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(SyntAccount2, True)
+        Dim SyntAcc2Row As BusinessObjects.Directories.AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(SyntAccount2, True)
         If SyntAcc2Row Is Nothing Then Throw New ASException(String.Format(BusinessObjects.Resources.Resources.AccNotExist, SyntAccount2))
 
         ' The account type is derived from account 1 alone and is then used to pick the balance

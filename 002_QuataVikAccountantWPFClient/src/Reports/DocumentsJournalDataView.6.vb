@@ -86,9 +86,9 @@ Partial Public Class DocumentsJournalDataView
 
             ' mReportType is passed to the document-types provider, so the menu lists only the
             ' types that provider returns for it.
-            Dim dRowList As List(Of DirectoriesInner.DocumentTypesRow) = Main.BOS.Data.GetDocumentTypesDataProviderInnerDir(False, mReportType).Execute
+            Dim dRowList As List(Of BusinessObjects.DirectoriesInner.DocumentTypesRow) = Main.BOS.Data.GetDocumentTypesDataProviderInnerDir(False, mReportType).Execute
 
-            For Each drRow As DirectoriesInner.DocumentTypesRow In dRowList
+            For Each drRow As BusinessObjects.DirectoriesInner.DocumentTypesRow In dRowList
 
                 ' Only these four stock document types become menu items, even if the provider
                 ' returns more types.
@@ -230,7 +230,7 @@ Partial Public Class DocumentsJournalDataView
         Dim loadedInvoice As InvoiceForPay
         Dim mailer As MAPI
         Dim messageBody As String
-        Dim partnerCacheObject As Directories.PartnersCacheRow
+        Dim partnerCacheObject As BusinessObjects.Directories.PartnersCacheRow
         Dim attachmentFileName As String
         Dim index As Integer
         Dim reportToPrint1 As XtraReportTemplate
@@ -424,7 +424,7 @@ Partial Public Class DocumentsJournalDataView
         Dim loadedInvoice As MTInvoiceGE
         Dim mailer As MAPI
         Dim messageBody As String
-        Dim partnerCacheObject As Directories.PartnersCacheRow
+        Dim partnerCacheObject As BusinessObjects.Directories.PartnersCacheRow
         Dim attachmentFileName As String
         Dim index As Integer
         Dim reportToPrint1 As XtraReportTemplate

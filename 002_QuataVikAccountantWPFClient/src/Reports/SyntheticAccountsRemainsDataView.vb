@@ -707,9 +707,9 @@ Namespace Reports
                     ' choice.
                     Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                     If .GetSelectedCount = 1 Then
-                        row = .GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                        row = .GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                     Else
-                        row = CType(.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                        row = CType(.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                     End If
                     If IsNothing(row) Then
                         Exit Sub
@@ -787,7 +787,7 @@ Namespace Reports
             End With
         End Sub
 
-        Private Sub ShowTransactionsJournal(remainRow As Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+        Private Sub ShowTransactionsJournal(remainRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
             Dim _TransactionsJournalDataView As New TransactionsJournalDataView(False, False, True, True)
             _TransactionsJournalDataView.AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 108, False)
             ' For a partner row the codes are swapped back: the partner code goes into the partner
@@ -825,9 +825,9 @@ Namespace Reports
 
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
 
                 Dim v = New TAccountReportViewer(True)
@@ -850,7 +850,7 @@ Namespace Reports
                 Dim selectedAccAndPartnerAndCurrCodeList = New List(Of ListOfSelectedSyntheticAccAndPartnerAndCurrCode)
                 Dim selectedAccAndPartnerAndCurrCode As ListOfSelectedSyntheticAccAndPartnerAndCurrCode
 
-                For Each r In CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                For Each r In CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
 
                     ' Rows without a partner are skipped. In tree mode only partner rows count; in
                     ' flat mode only rows with a PartCode count.
@@ -890,9 +890,9 @@ Namespace Reports
 
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
 
                 If IsNothing(row) Then
@@ -914,7 +914,7 @@ Namespace Reports
                 Dim ShowCurrCode As Boolean = CurrentViewPanel.ColumnVisible("CurrCode")
 
                 Dim Added As Boolean = False
-                For Each r In CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                For Each r In CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                     ' Partner and analytic sub-rows are skipped. When the currency column is
                     ' shown, rows without a currency code are skipped too.
                     If r.PartnerRow OrElse r.Analytic1Row OrElse r.Analytic2Row OrElse (ShowCurrCode AndAlso String.IsNullOrWhiteSpace(r.CurrCode)) Then
@@ -958,9 +958,9 @@ Namespace Reports
             If CurrentViewPanel.GetSelectedCount <= 1 Then
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
 
                 If IsNothing(row) Then
@@ -1039,9 +1039,9 @@ Namespace Reports
 
             Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
             If CurrentViewPanel.GetSelectedCount = 1 Then
-                row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
             Else
-                row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
             End If
 
             If IsNothing(row) Then
@@ -1063,9 +1063,9 @@ Namespace Reports
 
             Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
             If CurrentViewPanel.GetSelectedCount = 1 Then
-                row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
             Else
-                row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
             End If
 
             If IsNothing(row) Then
@@ -1088,9 +1088,9 @@ Namespace Reports
             If CurrentViewPanel.GetSelectedCount <= 1 Then
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
 
                 If IsNothing(row) Then
@@ -1175,9 +1175,9 @@ Namespace Reports
             If CurrentViewPanel.GetSelectedCount <= 1 Then
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
 
                 If IsNothing(row) Then
@@ -1216,7 +1216,7 @@ Namespace Reports
                 GetDocumentWindow(currentSyntAccRevaluation).Show(False)
 
             Else
-                Dim selectedRows As List(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow) = New List(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                Dim selectedRows As List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow) = New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 Dim deniedCount As Integer = 0
 
                 For Each r In CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
@@ -1274,9 +1274,9 @@ Namespace Reports
             If CurrentViewPanel.GetSelectedCount <= 1 Then
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
 
                 If IsNothing(row) Then
@@ -1299,7 +1299,7 @@ Namespace Reports
                 GetDocumentWindow(currentPartnerRevaluation).Show(False)
 
             Else
-                Dim selectedRows As List(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow) = New List(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                Dim selectedRows As List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow) = New List(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
 
                 For Each r In CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                     If r.PartnerRow Then
@@ -1353,9 +1353,9 @@ Namespace Reports
             If CurrentViewPanel.GetSelectedCount <= 1 Then
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
                 If IsNothing(row) Then
                     Exit Sub
@@ -1377,7 +1377,7 @@ Namespace Reports
 
                 ' Account-level rows carry PartID -1. Partner closing below passes the real
                 ' PartID.
-                AccountsForClosing.Add(New Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = row.AccCode.Trim, .CurrCode = row.CurrCode, .PartID = -1})
+                AccountsForClosing.Add(New BusinessObjects.Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = row.AccCode.Trim, .CurrCode = row.CurrCode, .PartID = -1})
             Else
                 Dim deniedCount As Integer = 0
                 For Each r In CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
@@ -1385,7 +1385,7 @@ Namespace Reports
                         If r.Ident OrElse r.Analytic1 OrElse r.Analytic2 Then
                             deniedCount += 1
                         Else
-                            AccountsForClosing.Add(New Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = r.AccCode.Trim, .CurrCode = r.CurrCode, .PartID = -1})
+                            AccountsForClosing.Add(New BusinessObjects.Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = r.AccCode.Trim, .CurrCode = r.CurrCode, .PartID = -1})
                         End If
                     End If
                 Next
@@ -1411,22 +1411,22 @@ Namespace Reports
             If CurrentViewPanel.GetSelectedCount <= 1 Then
                 Dim row As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow
                 If CurrentViewPanel.GetSelectedCount = 1 Then
-                    row = CurrentViewPanel.GetSelectedRows(Of Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
+                    row = CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)()(0)
                 Else
-                    row = CType(CurrentViewPanel.FocusedRow, Reports.SyntheticAccountsRemainsDataProvider.DataRow)
+                    row = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                 End If
 
                 If IsNothing(row) Then
                     Exit Sub
                 End If
 
-                AccountsForClosing.Add(New Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = row.PartCode.Trim, .CurrCode = row.CurrCode, .PartID = BOS.Cache.Partners.GetPartnerByCode(row.AccCode, True).PartID, .PartCode = row.AccCode.Trim})
+                AccountsForClosing.Add(New BusinessObjects.Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = row.PartCode.Trim, .CurrCode = row.CurrCode, .PartID = BOS.Cache.Partners.GetPartnerByCode(row.AccCode, True).PartID, .PartCode = row.AccCode.Trim})
             Else
                 For Each r In CurrentViewPanel.GetSelectedRows(Of BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
                     ' Only partner rows are taken. Other selected rows are ignored without a
                     ' message.
                     If r.PartnerRow Then
-                        AccountsForClosing.Add(New Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = r.PartCode.Trim, .CurrCode = r.CurrCode, .PartID = BOS.Cache.Partners.GetPartnerByCode(r.AccCode, True).PartID, .PartCode = r.AccCode.Trim})
+                        AccountsForClosing.Add(New BusinessObjects.Reports.PartnersRemainsDataProvider.DataRow(Nothing) With {.AccountCode = r.PartCode.Trim, .CurrCode = r.CurrCode, .PartID = BOS.Cache.Partners.GetPartnerByCode(r.AccCode, True).PartID, .PartCode = r.AccCode.Trim})
                     End If
                 Next
             End If

@@ -35,7 +35,7 @@ Namespace Reports
         ''' regardless of BOS.Params, the by-databases provider is used, and a DatabaseName column
         ''' is added. Nothing gives the single-database report.
         ''' </summary>
-        Public Sub New(Optional listOfDatabases As List(Of Directories.DatabasesRow) = Nothing)
+        Public Sub New(Optional listOfDatabases As List(Of Core.Directories.DatabasesRow) = Nothing)
 
             ' Set first because parameters, columns, names, the context menu and the dialog all
             ' branch on it.

@@ -1157,6 +1157,8 @@ namespace DevExpress.Xpf.Grid
     public class TableView : GridViewBase
     {
         public bool ShowBandsPanel { get; set; } = true;
+        /// <summary>Raised by a grid that posts an edited row to its source; no row is edited here.</summary>
+        public event RowEventHandler RowUpdated;
         IList<GridColumn> GroupColumnsOf(int rowHandle)
         {
             int level = Grid == null ? 0 : Grid.GetRowLevelByRowHandle(rowHandle);

@@ -57,7 +57,7 @@ namespace DevExpress.Spreadsheet.Functions
     {
         string Name { get; }
         ParameterInfo[] Parameters { get; }
-        ParameterInfo ReturnType { get; }
+        ParameterType ReturnType { get; }
         bool Volatile { get; }
         ParameterValue Evaluate(IList<ParameterValue> parameters, EvaluationContext context);
         string GetName(CultureInfo culture);
