@@ -55,7 +55,7 @@ Partial Public Class MTInvoiceGEWindow
 
 		' This one chart-of-accounts view is shared by the buyer, prepayment and VAT account
 		' drop-downs and by the income account column.
-		Dim oChartOfAccDataView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.None, ChartOfAccountsPartnerIdentType.All, String.Empty, String.Empty, False, True)
+		Dim oChartOfAccDataView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, String.Empty, String.Empty, False, True)
 
 		Dim DateAndNumGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
 
@@ -95,9 +95,9 @@ Partial Public Class MTInvoiceGEWindow
 
 		'АНАЛИТИКА
 		If Doc.ParamAnalyticsCount <> 0 Then
-			DD_AnalyticGroup1 = AddDropDownControl(GeneralTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView(String.Empty, ChartOfAccountsNodeType.None, True), False, HorizontalAlignment.Left)
+			DD_AnalyticGroup1 = AddDropDownControl(GeneralTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView(String.Empty, ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Left)
 			If Doc.ParamAnalyticsCount = 2 Then
-				DD_AnalyticGroup2 = AddDropDownControl(GeneralTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView(String.Empty, ChartOfAccountsNodeType.None, True), False, HorizontalAlignment.Left)
+				DD_AnalyticGroup2 = AddDropDownControl(GeneralTabGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView(String.Empty, ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Left)
 			End If
 		End If
 

@@ -37,7 +37,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         ' This one data view is shared by the buyer, VAT and acquiring account drop-downs and
         ' the income column. A change to its filter arguments affects all four.
         Dim DV_AccountsDirectory As New QuataVik.Accountant.WPFClient.Directories.ChartOfAccountsListDataView(
-            True, ChartOfAccountsNodeType.Both, ChartOfAccountsPartnerIdentType.Any, "", "", False, True)
+            True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
 
         Dim g As LayoutGroup = Me.AddLayoutGroup(Me.CentralPanel, LayoutGroupView.Group, Orientation.Horizontal)
         Me.DC_Date = Me.AddDateControl(g, QuataVik.Core.Resources.DateWord, True, , HorizontalAlignment.Left)
@@ -74,9 +74,9 @@ Partial Public Class MTInvoiceRetailGEWindow
         ' count other than 2 gives only the first group, and otherwise the fields stay
         ' Nothing, so code reading them must check for Nothing.
         If Doc.ParamAnalyticsCount <> 0 Then
-            Me.DD_AnalyticGroup1 = Me.AddDropDownControl(Tab_General, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1, , New QuataVik.Accountant.WPFClient.Directories.AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.Both, True), , HorizontalAlignment.Left)
+            Me.DD_AnalyticGroup1 = Me.AddDropDownControl(Tab_General, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup1, , New QuataVik.Accountant.WPFClient.Directories.AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, True), , HorizontalAlignment.Left)
             If Doc.ParamAnalyticsCount = 2 Then
-                Me.DD_AnalyticGroup2 = Me.AddDropDownControl(Tab_General, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2, , New QuataVik.Accountant.WPFClient.Directories.AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Both, True), , HorizontalAlignment.Left)
+                Me.DD_AnalyticGroup2 = Me.AddDropDownControl(Tab_General, Accountant.BusinessObjects.Resources.Resources.AnalyticGroup2, , New QuataVik.Accountant.WPFClient.Directories.AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True), , HorizontalAlignment.Left)
             End If
         End If
         ' GetList() is likewise called once, here. The Caption projection runs again each time

@@ -106,7 +106,7 @@ Public Class SyntAccPartGroupRevaluationWindow
 
     ' Which partner-identified accounts the account lists offer depends on
     ' ShowPartIdentAccounts.
-    Dim ChartOfAccountsDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.None, If(BOS.Params.ShowPartIdentAccounts,
+    Dim ChartOfAccountsDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params.ShowPartIdentAccounts,
                                                                   ChartOfAccountsPartnerIdentType.Ident_Or_Zero_Code, ChartOfAccountsPartnerIdentType.OnlyZero_Code))
 
     Dim MainGroup As LayoutGroup = AddLayoutGroup()
@@ -127,23 +127,23 @@ Public Class SyntAccPartGroupRevaluationWindow
     If IsAnalytic1Enabled Then
       DD_IncAccPartnerCode = AddDropDownControl(GeneralGroup, Core.Resources.Partner, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True)
       DD_IncAccPartnerCode.IsReadOnly = True
-      DD_IncAccAnalytic1Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.None, False))
+      DD_IncAccAnalytic1Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, False))
       DD_IncAccAnalytic1Code.IsReadOnly = True
     End If
     If IsAnalytic2Enabled Then
-      DD_IncAccAnalytic2Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.None, False))
+      DD_IncAccAnalytic2Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, False))
       DD_IncAccAnalytic2Code.IsReadOnly = True
     End If
     DD_ExpenseSyntAcc = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.ExpenseAccount, False, ChartOfAccountsDataView)
     If IsAnalytic1Enabled Then
       DD_ExpAccPartnerCode = AddDropDownControl(GeneralGroup, Core.Resources.Partner, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True)
-      DD_ExpAccAnalytic1Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.None, False))
+      DD_ExpAccAnalytic1Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, False))
 
       DD_ExpAccAnalytic1Code.IsReadOnly = True
     End If
     If IsAnalytic2Enabled Then
 
-      DD_ExpAccAnalytic2Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.None, False))
+      DD_ExpAccAnalytic2Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, False))
 
       DD_ExpAccAnalytic2Code.IsReadOnly = True
     End If
