@@ -27,11 +27,11 @@ Public Class DashBoardWindow
 
         InitMenu()
         Settings.LoadBarItemsTitles(BarManager)
-        RibbonPageHome.Caption = Core.Resources.Home
-        RibbonPageGroupDataView.Caption = Core.Resources.DataView
-        BarButtonHelp.Content = Core.Resources.Help
-        RibbonPageHelp.Caption = Core.Resources.Help
-        RibbonPageGroupHelp.Caption = Core.Resources.Help
+        RibbonPageHome.Caption = QuataVik.Core.Resources.Home
+        RibbonPageGroupDataView.Caption = QuataVik.Core.Resources.DataView
+        BarButtonHelp.Content = QuataVik.Core.Resources.Help
+        RibbonPageHelp.Caption = QuataVik.Core.Resources.Help
+        RibbonPageGroupHelp.Caption = QuataVik.Core.Resources.Help
         InitPanelsDct()
         Settings.SetCoreImages(BarManager)
         Settings.SetCoreImages(RibbonPageHome)
@@ -189,7 +189,7 @@ Public Class DashBoardWindow
         End If
 
 
-        SalesPanel.Caption = Core.Resources.Sales & " " & SParams.repDate1.FormatDDMMYY & " - " & SParams.repDate2.FormatDDMMYY
+        SalesPanel.Caption = QuataVik.Core.Resources.Sales & " " & SParams.repDate1.FormatDDMMYY & " - " & SParams.repDate2.FormatDDMMYY
 
         Dim st As String = BestSellers.SumTypeText(SParams.SumType)
         txtSalesCaption.Text = st
@@ -211,17 +211,17 @@ Public Class DashBoardWindow
         For i As Integer = 0 To GroupByDayData.Count - 1
             Dim Row As SalesAnalysis1 = GroupByDayData(i)
             Dim NewRow As New ChartRow
-            NewRow.Code = Core.Resources.SelfCost
+            NewRow.Code = QuataVik.Core.Resources.SelfCost
             NewRow.Sum = Row.Summ
             NewRow.ChartDate = Row.strDate
             Dt.Add(NewRow)
             NewRow = New ChartRow
-            NewRow.Code = Core.Resources.Income
+            NewRow.Code = QuataVik.Core.Resources.Income
             NewRow.Sum = Row.SaleSumm
             NewRow.ChartDate = Row.strDate
             Dt.Add(NewRow)
             NewRow = New ChartRow
-            NewRow.Code = Core.Resources.ProfitWord
+            NewRow.Code = QuataVik.Core.Resources.ProfitWord
             NewRow.Sum = Row.Profit
             NewRow.ChartDate = Row.strDate
             Dt.Add(NewRow)
@@ -234,7 +234,7 @@ Public Class DashBoardWindow
             .Type = SParams.DiagramKind
             .ShowAxisXLabels = True
             .AxisXTitle = BestSellers.GetPeriodName(SParams.PeriodType, False)
-            .AxisYTitle = Core.Resources.Summa
+            .AxisYTitle = QuataVik.Core.Resources.Summa
             .DataSource = Dt
             .SetSeriesInfo("ChartDate", "Sum", "Code")
             .VerticalAlignment = VerticalAlignment.Stretch
@@ -243,8 +243,8 @@ Public Class DashBoardWindow
 
     Public Sub LoadBestSellers(Optional ByVal rep As BestSellers = Nothing)
         Dim dt As New BindingList(Of BestSellers.BestSellersChartRow)
-        txtCode.Text = Core.Resources.Code
-        txtCaption.Text = Core.Resources.Name
+        txtCode.Text = QuataVik.Core.Resources.Code
+        txtCaption.Text = QuataVik.Core.Resources.Name
         Dim IsNewParams As Boolean = IsNothing(BSParams)
         If IsNewParams Then BSParams = New BestSellersParams
         Dim BestSellesList As List(Of BestSalesRow)
@@ -290,7 +290,7 @@ Public Class DashBoardWindow
 
         txtBestSellersCaption.Text = BestSellers.SumTypeText(BSParams.ChartSumType)
 
-        BestSellersPanel.Caption = Core.Resources.BestSellers & " " & BSParams.repDate1.FormatDDMMYY & " - " & BSParams.repDate2.FormatDDMMYY
+        BestSellersPanel.Caption = QuataVik.Core.Resources.BestSellers & " " & BSParams.repDate1.FormatDDMMYY & " - " & BSParams.repDate2.FormatDDMMYY
 
         ' In both percent modes the list is bound to BestSalesPercRow copies, which carry only
         ' Caption, strCode and Summ. Other modes bind the rows as returned.
@@ -389,7 +389,7 @@ Public Class DashBoardWindow
 
         End If
 
-        CashBankPanel.Caption = Core.Resources.CashBankReport & " " & CBParams.repDate1.FormatDDMMYY & " - " & CBParams.repDate2.FormatDDMMYY
+        CashBankPanel.Caption = QuataVik.Core.Resources.CashBankReport & " " & CBParams.repDate1.FormatDDMMYY & " - " & CBParams.repDate2.FormatDDMMYY
         Dim tmp As Generic.Dictionary(Of String, Accountant.BusinessObjects.Reports.CashBank.RemByDbCr) = rep.InitData(CBParams.repDate1, CBParams.repDate2, CBParams.PeriodType)
         Dim Dt As BindingList(Of ChartRow) = New BindingList(Of ChartRow)
         ' Each period yields two rows, debit and credit, that share its date, and the record's
@@ -416,7 +416,7 @@ Public Class DashBoardWindow
             .Type = CBParams.DiagramKind
             .ShowAxisXLabels = True
             .AxisXTitle = BestSellers.GetPeriodName(CBParams.PeriodType, False)
-            .AxisYTitle = Core.Resources.Summa
+            .AxisYTitle = QuataVik.Core.Resources.Summa
             .DataSource = Dt
             .SetSeriesInfo("ChartDate", "Sum", "Code")
             .Legend.HorizontalPosition = HorizontalPosition.Left
@@ -462,7 +462,7 @@ Public Class DashBoardWindow
 
         Dim tmp As List(Of DebitorsCreditors.RemByDbCr) = rep.InitData(DBParams.repDate1, DBParams.repDate2, DBParams.PeriodType)
 
-        DebtorsPanel.Caption = Core.Resources.DbCrRems & " " & DBParams.repDate1.FormatDDMMYY & " - " & DBParams.repDate2.FormatDDMMYY
+        DebtorsPanel.Caption = QuataVik.Core.Resources.DbCrRems & " " & DBParams.repDate1.FormatDDMMYY & " - " & DBParams.repDate2.FormatDDMMYY
         Dim Dt As BindingList(Of ChartRow) = New BindingList(Of ChartRow)
         ' Same layout as cash/bank: one debit row and one credit row per period.
         For Each r As DebitorsCreditors.RemByDbCr In tmp
@@ -485,7 +485,7 @@ Public Class DashBoardWindow
             .Type = DBParams.DiagramKind
             .ShowAxisXLabels = True
             .AxisXTitle = BestSellers.GetPeriodName(DBParams.PeriodType, False)
-            .AxisYTitle = Core.Resources.Summa
+            .AxisYTitle = QuataVik.Core.Resources.Summa
             .DataSource = Dt
             .SetSeriesInfo("ChartDate", "Sum", "Code")
             .Legend.HorizontalPosition = HorizontalPosition.Left

@@ -236,7 +236,7 @@ Partial Module modDocumentWindow
             If Document.DocType = DocumentType.FAAMT_AmortisationDoc Then
                 Dim docAmT_AmortisationDoc As FAAMT_Amortisation = DirectCast(Document, FAAMT_Amortisation)
                 If docAmT_AmortisationDoc.FAAmortList.Count = 0 Then
-                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Resources.Resources.FAInvNumsUnion))
+                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, BusinessObjects.Resources.Resources.FAInvNumsUnion))
                 ElseIf docAmT_AmortisationDoc.FAAmortList.Count = 1 Then
                     ' If the only line is the one being removed, the whole document is deleted
                     ' instead, with a warning placed in front of the confirmation text.
@@ -244,7 +244,7 @@ Partial Module modDocumentWindow
                     If docAmT_AmortisationDoc.FAAmortList(0).InvNumID = intInvNumID Then
                         isPeriodeOpen = DeleteDoc(Document, BusinessObjects.Resources.Resources.FADeleteLastRecordWarning)
                     Else
-                        Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
+                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                     End If
                 Else
                     If isEntriesReGenerationRequired OrElse MessageBox.Show(ConfRecordDel, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
@@ -256,7 +256,7 @@ Partial Module modDocumentWindow
                             End If
                         Next
                         If Not bAmountMsST Then
-                            Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                         End If
 
                         ' Locks are taken inside the transaction, first on the document and then
@@ -299,12 +299,12 @@ Partial Module modDocumentWindow
             ElseIf Document.DocType = DocumentType.FASTR_StartDateDoc Then
                 Dim docSTR_StartDate As FASTR_StartDate = DirectCast(Document, FASTR_StartDate)
                 If docSTR_StartDate.FASTRList.Count = 0 Then
-                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Resources.Resources.FAInvNumsUnion))
+                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, BusinessObjects.Resources.Resources.FAInvNumsUnion))
                 ElseIf docSTR_StartDate.FASTRList.Count = 1 Then
                     If docSTR_StartDate.FASTRList(0).InvNumID = intInvNumID Then
                         isPeriodeOpen = DeleteDoc(Document, BusinessObjects.Resources.Resources.FADeleteLastRecordWarning)
                     Else
-                        Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
+                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                     End If
                 Else
                     If isEntriesReGenerationRequired OrElse MessageBox.Show(ConfRecordDel, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
@@ -316,7 +316,7 @@ Partial Module modDocumentWindow
                             End If
                         Next
                         If Not bAmountMsST Then
-                            Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                         End If
 
                         BOS.AppLock("Document", Document.ISN.ToString, Core.Resources.DocChanged, , "Transaction")
@@ -354,12 +354,12 @@ Partial Module modDocumentWindow
                 ' IsFixedAssetsMovementTypeOfDocument accepts.
                 Dim FAMove_MovementDoc As FAMOV_Movement = ConvertCorrespondingMoveDoc(Document)
                 If FAMove_MovementDoc.FAMoveList.Count = 0 Then
-                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Resources.Resources.FAInvNumsUnion))
+                    Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, BusinessObjects.Resources.Resources.FAInvNumsUnion))
                 ElseIf FAMove_MovementDoc.FAMoveList.Count = 1 Then
                     If FAMove_MovementDoc.FAMoveList(0).InvNumID = intInvNumID Then
                         isPeriodeOpen = DeleteDoc(Document, BusinessObjects.Resources.Resources.FADeleteLastRecordWarning)
                     Else
-                        Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
+                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                     End If
                 Else
                     If isEntriesReGenerationRequired OrElse MessageBox.Show(ConfRecordDel, CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
@@ -371,7 +371,7 @@ Partial Module modDocumentWindow
                             End If
                         Next
                         If Not bAmountMsST Then
-                            Throw New ASException(String.Format(Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
+                            Throw New ASException(String.Format(BusinessObjects.Resources.Resources.FAInvNumIsMissingFromList, strInvNumCode))
                         End If
 
                         BOS.AppLock("Document", Document.ISN.ToString, Core.Resources.DocChanged, , "Transaction")
