@@ -107,36 +107,36 @@ Public Class MTVATCorrectionWindow
             BE_FillVATAmount.IsTabStop = True
             Dim storage = .AddStringColumn("Storage", QuataVik.Core.Resources.Storage, 3, True)
             storage.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            storage.Width = 60.Width
+            storage.Width = SizeCalculator.Width(60)
             Dim mtCode = .AddStringColumn("MTCode", QuataVik.Core.Resources.Code, 20, True)
             mtCode.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            mtCode.Width = 125.Width
+            mtCode.Width = SizeCalculator.Width(125)
             Dim mtName = .AddStringColumn("MTName", QuataVik.Core.Resources.Name, 200, True)
             mtName.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            mtName.Width = 225.Width
+            mtName.Width = SizeCalculator.Width(225)
             Dim unitBrief = .AddStringColumn("UnitBrief", QuataVik.Core.Resources.Unit, 6, True)
             unitBrief.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            unitBrief.Width = 60.Width
+            unitBrief.Width = SizeCalculator.Width(60)
             Dim amount = .AddNumberColumn("Quantity", QuataVik.Core.Resources.Quantity, 14, 4)
             amount.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            amount.Width = 60.Width
+            amount.Width = SizeCalculator.Width(60)
             Dim costSumm = .AddNumberColumn("CostSumm", BusinessObjects.Resources.Resources.MatRepSum, 16, 2)
             costSumm.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            costSumm.Width = 80.Width
+            costSumm.Width = SizeCalculator.Width(80)
             Dim vatSumm = .AddNumberColumn("VATSumm", QuataVik.Core.Resources.SummaVAT, 16, 2)
             vatSumm.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            vatSumm.Width = 80.Width
+            vatSumm.Width = SizeCalculator.Width(80)
             Dim newVatSumm = .AddNumberColumn("NewVATSumm", BusinessObjects.Resources.Resources.NewVATAmount, 16, 2)
-            newVatSumm.Width = 80.Width
+            newVatSumm.Width = SizeCalculator.Width(80)
             Dim accountCode = .AddStringColumn("SyntAcc", QuataVik.Core.Resources.Account, 12, True)
             accountCode.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            accountCode.Width = 60.Width
+            accountCode.Width = SizeCalculator.Width(60)
             Dim incomeDate = .AddDateColumn("IncomeDate", QuataVik.Core.Resources.IncomeDate, False)
             incomeDate.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            incomeDate.Width = 65.Width
+            incomeDate.Width = SizeCalculator.Width(65)
             Dim incomeDoc = .AddStringColumn("IncomeDoc", QuataVik.Core.Resources.IncomeDoc, 50, True)
             incomeDoc.AllowEditing = DevExpress.Utils.DefaultBoolean.True
-            incomeDoc.Width = 200.Width
+            incomeDoc.Width = SizeCalculator.Width(200)
         End With
         ' The list exists only after ConstructUI has run. Before that it is Nothing, which
         ' OnNew also checks for.

@@ -71,7 +71,7 @@ Namespace Directories
         End Sub
         Public Overrides Sub Delete()
             Dim row As BusinessObjects.Directories.AnalyticGroup1Row
-            row = Me.Main.CurrentViewPanel.FocusedRow()
+            row = Main.CurrentViewPanel.FocusedRow()
             If row IsNot Nothing Then
                 Dim dataProvider As BusinessObjects.Directories.AnalyticGroup1DataProvider = Me.DataProvider
                 Dim code As String = CType(row, BusinessObjects.Directories.CodeCaptionPairsRow).Code
@@ -84,7 +84,7 @@ Namespace Directories
                     dataProvider.Delete(code, CType(row, BusinessObjects.Directories.CodeCaptionPairsRow).TS)
                     Main.BOS.CommitTrans()
                     ' Only the deleted code's row is updated, and the list is not reloaded.
-                    Me.Main.CurrentViewPanel.Update(code, True)
+                    Main.CurrentViewPanel.Update(code, True)
                 End If
             End If
         End Sub
@@ -111,7 +111,7 @@ Namespace Directories
                 ' Edit, View and copy preload the fields from the focused row. A copy skips Code,
                 ' so it keeps the suggested next code from the Add branch.
                 If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
-                    row = Me.Main.CurrentViewPanel.FocusedRow()
+                    row = Main.CurrentViewPanel.FocusedRow()
                     If row IsNot Nothing Then
                         Dim parentCode As String = ""
                         If Not String.IsNullOrWhiteSpace(row.Parent) Then
@@ -130,8 +130,8 @@ Namespace Directories
                     ' In plain Add the focused row serves as a template. An accumulative row
                     ' becomes the parent of the new group, any other row gives no parent. Its
                     ' caption is copied, but the new group always starts as non-accumulative.
-                    If Not IsNothing(Me.Main.CurrentViewPanel.FocusedRow()) Then
-                        row = CType(Me.Main.CurrentViewPanel.FocusedRow(), BusinessObjects.Directories.AnalyticGroup1Row)
+                    If Not IsNothing(Main.CurrentViewPanel.FocusedRow()) Then
+                        row = CType(Main.CurrentViewPanel.FocusedRow(), BusinessObjects.Directories.AnalyticGroup1Row)
                         If row IsNot Nothing Then
                             If row.Accumulative Then
                                 .Value("Parent") = CType(row, BusinessObjects.Directories.CodeCaptionPairsRow).Code
@@ -177,7 +177,7 @@ Namespace Directories
                     ' returned without an exception.
                     Main.BOS.Params.NextAnalyticGroup1 = QuataVik.Core.StringExtension.NextDocNum(code, 12)
                     Main.BOS.CommitTrans()
-                    Me.Main.CurrentViewPanel.Refresh(False)
+                    Main.CurrentViewPanel.Refresh(False)
                 End With
             Catch ex As Exception
                 Core.UI.Settings.ErrorHandler(ex)
@@ -202,21 +202,21 @@ Namespace Directories
                     ' An unchanged parent keeps the row in place, so refreshing just that row is
                     ' enough. A new parent moves it in the tree, so the list is reloaded first.
                     If parentOld = parent.Trim Then
-                        Me.Main.CurrentViewPanel.Update(code, True)
+                        Main.CurrentViewPanel.Update(code, True)
                     Else
-                        Me.Main.CurrentViewPanel.Refresh(False)
+                        Main.CurrentViewPanel.Refresh(False)
                         Dim refresh As Boolean = True
-                        Dim rows = Me.Main.CurrentViewPanel.MatchedRows(code)
+                        Dim rows = Main.CurrentViewPanel.MatchedRows(code)
                         ' If the reloaded list holds the code exactly once and it already shows
                         ' the new parent, only that row is updated. Otherwise the list is reloaded
                         ' again and focus is moved back to the edited code.
                         If rows.Count = 1 AndAlso CType(rows(0), BusinessObjects.Directories.AnalyticGroup1Row).Parent.Trim = parent.Trim Then
                             refresh = False
-                            Me.Main.CurrentViewPanel.Update(code, True)
+                            Main.CurrentViewPanel.Update(code, True)
                         End If
                         If refresh Then
-                            Me.Main.CurrentViewPanel.Refresh(False)
-                            Me.Main.CurrentViewPanel.FocusRowByValue(code)
+                            Main.CurrentViewPanel.Refresh(False)
+                            Main.CurrentViewPanel.FocusRowByValue(code)
                         End If
                     End If
                 End With
@@ -226,7 +226,7 @@ Namespace Directories
             End Try
         End Sub
         Protected Overrides Sub InitContextFunctions()
-            With Me.Main.CurrentViewPanel
+            With Main.CurrentViewPanel
                 ' The recode function appears only when a row is focused and editing is allowed.
                 If Not IsNothing(.FocusedRow) AndAlso AllowEdit Then
                     .AddContextFunction("ContextFunctions", "EditOnlyCode", Core.Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, "", "", True, True)
@@ -235,7 +235,7 @@ Namespace Directories
         End Sub
         Private Sub myFuncEditOnlyCode()
             Dim row As BusinessObjects.Directories.AnalyticGroup1Row = Nothing
-            row = CType(Me.Main.CurrentViewPanel.FocusedRow(), BusinessObjects.Directories.AnalyticGroup1Row)
+            row = CType(Main.CurrentViewPanel.FocusedRow(), BusinessObjects.Directories.AnalyticGroup1Row)
             If row IsNot Nothing Then
                 Dim dataProvider As BusinessObjects.Directories.AnalyticGroup1DataProvider = DirectCast(Me.DataProvider, BusinessObjects.Directories.AnalyticGroup1DataProvider)
                 ' This check runs before the recode dialog is built.
@@ -266,7 +266,7 @@ Namespace Directories
                 Main.BOS.BeginTrans()
                 dataProvider.EditOnlyAnalytic1Code(oldCode, newCode, DirectCast(dialog.Properties("Path"), String), CType(dialog.Properties("TS"), Byte()))
                 Main.BOS.CommitTrans()
-                Me.Main.CurrentViewPanel.Refresh(False)
+                Main.CurrentViewPanel.Refresh(False)
             Catch ex As Exception
                 QuataVik.Core.UI.Settings.ErrorHandler(ex)
                 args.isValid = False
