@@ -133,7 +133,7 @@ Public MustInherit Class DataView(Of T, B As BusinessObjectsServerBase)
         Return sb.ToString
     End Function
 
-    Public Overridable Function GetButtonsToolTip(ByVal sender As Object) As Windows.Controls.ToolTip Implements IDataView.GetButtonsToolTip
+    Public Overridable Function ToolTipContent(ByVal sender As Object) As Windows.Controls.ToolTip Implements IDataView.GetButtonsToolTip
         Return Nothing
     End Function
 

@@ -223,6 +223,13 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         ExtensionManager.SetExtensionUIReadOnly(isReadOnly)
     End Sub
 
+    ''' <summary>
+    ''' Loads the document's values into the window's controls; here, its extension controls.
+    ''' </summary>
+    Protected Overridable Sub LoadDataToControls()
+        LoadDataToExtensionControls()
+    End Sub
+
     Protected Sub LoadDataToExtensionControls()
         If Doc.ExtensionDefinition IsNot Nothing Then
             ' The script handler is initialized before data is loaded into the controls, and only
