@@ -7,18 +7,18 @@ Partial Module modDocumentWindow
 
     ''' <summary>
     ''' Opens a document window. An empty DocISN creates a new document of DocType and needs a type
-    ''' other than None. forCreateCopy loads an existing document as the source of a copy.
+    ''' other than 0 (no type). forCreateCopy loads an existing document as the source of a copy.
     ''' </summary>
-    Friend Sub ShowDocument(DocISN As Guid, Optional DocType As DocumentType = DocumentType.None, Optional IsReadOnly As Boolean = False, Optional forCreateCopy As Boolean = False, Optional dvpId As Integer = -1)
+    Friend Sub ShowDocument(DocISN As Guid, Optional DocType As DocumentType = 0, Optional IsReadOnly As Boolean = False, Optional forCreateCopy As Boolean = False, Optional dvpId As Integer = -1)
         Dim Doc As Document = Nothing
         If DocISN = Guid.Empty Then
-            If DocType = DocumentType.None Then
+            If DocType = 0 Then
                 Throw New ASException(Core.Resources.GUIDisEmpty)
             Else
                 Doc = BOS.CS.CreateNewDocument(DocType)
             End If
         Else
-            If DocType = DocumentType.None Then
+            If DocType = 0 Then
                 Doc = BOS.CS.LoadDocument(DocISN, forCreateCopy)
             Else
                 Doc = BOS.CS.LoadDocument(DocType, DocISN, forCreateCopy)
@@ -133,9 +133,9 @@ Partial Module modDocumentWindow
     ''' Loads the document by id, and also by type when one is given, then deletes it after
     ''' confirmation. Returns False when nothing was loaded or the user declined.
     ''' </summary>
-    Friend Function DeleteDocument(DocISN As Guid, Optional DocumentType As DocumentType = DocumentType.None, Optional IsFullDelete As Boolean = False) As Boolean
+    Friend Function DeleteDocument(DocISN As Guid, Optional DocumentType As DocumentType = 0, Optional IsFullDelete As Boolean = False) As Boolean
         Dim Document As Document
-        If DocumentType = DocumentType.None Then
+        If DocumentType = 0 Then
             Document = BOS.CS.LoadDocument(DocISN)
         Else
             Document = BOS.CS.LoadDocument(DocumentType, DocISN)

@@ -15,14 +15,14 @@ Namespace Directories
 
 		Public Sub New(ByVal Content As EntriesDropDownContent,
                        Optional NodeType As ChartOfAccountsNodeType = ChartOfAccountsNodeType.All,
-                       Optional PartnerIdentType As ChartOfAccountsPartnerIdentType = ChartOfAccountsPartnerIdentType.None,
+                       Optional PartnerIdentType As ChartOfAccountsPartnerIdentType = ChartOfAccountsPartnerIdentType.All,
                        Optional Account As String = "",
                        Optional Partner As String = "",
                        Optional Currency As String = "",
                        Optional IsEnableKeyValuesDictionary As Boolean = False)
 			mContent = Content
             ' The node type, partner identification, account, partner and currency filters are
-            ' passed straight to the provider. Their defaults (None and empty strings) are given
+            ' passed straight to the provider. Their defaults (All and empty strings) are given
             ' in this constructor's signature.
             DataProvider = BOS.Data().GetAccountsPartnersCurrenciesDataProvider(
                 mContent, NodeType, PartnerIdentType, Account, Partner, Currency, IsEnableKeyValuesDictionary)
