@@ -19,6 +19,8 @@ namespace DevExpress.Xpf.Core
         public bool IsMinimizable { get; set; } = true;
         public bool ShowIcon { get; set; } = true;
         public bool ShowTitle { get; set; } = true;
+        /// <summary>The window's template parts, by number; the suite names none of them.</summary>
+        public enum OtherParts { }
     }
 
     public class DXDialogWindow : DXWindow { }

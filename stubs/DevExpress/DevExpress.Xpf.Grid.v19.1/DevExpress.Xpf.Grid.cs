@@ -113,6 +113,7 @@ namespace DevExpress.Xpf.Grid
         public bool AllowSorting { get; set; } = true;
         public bool AllowColumnFiltering { get; set; } = true;
         public bool AllowFocus { get; set; } = true;
+        public bool TabStop { get; set; } = true;
         public bool AllowBestFit { get; set; } = true;
         public bool ShowInColumnChooser { get; set; } = true;
         public bool AllowSearchPanel { get; set; } = true;
