@@ -112,7 +112,7 @@ Public Class MTDeComplRowAddEditDialog
         CE_PricePart = AddNumericControl("PricePart", BusinessObjects.Resources.Resources.SummaPart, DecimalExtension.Size17With3D, 3, True)
         CE_SummPart = AddNumericControl("SummPart", BusinessObjects.Resources.Resources.SummPart, DecimalExtension.Size17With3D, 3, True)
 
-        DD_AccCode = AddDropDownControl("SyntAcc", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.Active, ChartOfAccountsPartnerIdentType.ProductsAndAssets), "", "", , True),
+        DD_AccCode = AddDropDownControl("SyntAcc", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", , True),
                                        True, False, False, True, -1)
 
         Return ShowDialog()

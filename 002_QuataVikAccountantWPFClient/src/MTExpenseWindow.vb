@@ -84,7 +84,7 @@ Public Class MTExpenseWindow
 
         Dim L1 As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(TC1, Core.Resources.General, "Tab_General")
 
-        DD_ExpenseSyntAcc = AddDropDownControl(L1, BusinessObjects.Resources.Resources.ExpAcc, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.One, If(Main.BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.TwoOrPartyIdentifier, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.ThreeOrPartner), "", Main.BOS.NCC, False, True))
+        DD_ExpenseSyntAcc = AddDropDownControl(L1, BusinessObjects.Resources.Resources.ExpAcc, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, If(Main.BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", Main.BOS.NCC, False, True))
         ' ParamAnalyticsCount is tested as a Boolean: any non-zero value creates group 1, and
         ' exactly 2 also creates group 2. Otherwise the fields stay Nothing, so every later access
         ' repeats these same checks.

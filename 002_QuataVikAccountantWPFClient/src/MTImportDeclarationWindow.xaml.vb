@@ -93,7 +93,7 @@ Public Class MTImportDeclarationWindow
         ' parameter rate.
         mCustomsDutyPercent = 5
 
-        Dim chartOfAccountsListDataView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.GoodsAndServices, "", "", False, True)
+        Dim chartOfAccountsListDataView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
 
         Dim gr As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
         DC_Date = AddDateControl(gr, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)

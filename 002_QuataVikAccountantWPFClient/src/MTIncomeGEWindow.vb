@@ -718,7 +718,7 @@ Public Class MTIncomeGEWindow
                                                                          ChartOfAccountsPartnerIdentType.All, "", DD_CurrCode.Code, False, True)
         Else
             DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode,
-                                                                         ChartOfAccountsPartnerIdentType.Yes, "", DD_CurrCode.Code, False, True)
+                                                                         ChartOfAccountsPartnerIdentType.PartnerIdent, "", DD_CurrCode.Code, False, True)
         End If
         DD_PrePaymentSyntAcc.DataView = DD_PartnerSyntAcc.DataView
         DD_PartnerSyntAcc.DoValidate()

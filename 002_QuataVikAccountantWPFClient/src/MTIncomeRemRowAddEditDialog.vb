@@ -91,7 +91,7 @@ Public Class MTIncomeRemRowAddEditDialog
         CE_Cost = AddNumericControl("Cost", Price & " " & WithoutVAT, 18, 4, True, False, True, False)
         CE_Summa = AddNumericControl("Summa", Summa & " " & WithoutVAT, 16, 2, True, False, True, False)
         CE_VATSumma = AddNumericControl("VATSumma", SummaVAT, 16, 2, False, False, True, False)
-        Dim AccData = New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Materials, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.Currency), "", "", False, True)
+        Dim AccData = New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
         DD_SyntAcc = AddDropDownControl("SyntAcc", Account, AccData, True, False, False, True, -1)
         Return MyBase.ShowDialog()
     End Function

@@ -99,9 +99,9 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
 
         Dim accView As Directories.ChartOfAccountsListDataView
         If IsMTIncomeDoc Then
-            accView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.NotUse, ChartOfAccountsPartnerIdentType.AllowPartnerCode), "", "", False, True)
+            accView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
         Else
-            accView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.NotUse, "", "", False, True)
+            accView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent, "", "", False, True)
         End If
         DD_SyntAcc = AddDropDownControl("SyntAcc", If(IsMTIncomeDoc, Core.Resources.Account, BusinessObjects.Resources.Resources.BriefAccExpense), accView, True, False, False, True, -1)
 

@@ -940,7 +940,7 @@ Public Class MTIncomeWindow
         Else
             DD_PartnerSyntAcc.DataView =
                 New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf,
-                                                            ChartOfAccountsPartnerIdentType.TypeNotPermitted, , DD_CurrCode.Code)
+                                                            ChartOfAccountsPartnerIdentType.PartnerIdent, , DD_CurrCode.Code)
         End If
 
         ' The prepayment account shares the partner account list. Both are revalidated because a

@@ -331,9 +331,9 @@ Partial Public Class MTInvoiceGEWindow
     ''' </summary>
     Private Sub BindPartnerSyntAccDataView()
         If String.IsNullOrWhiteSpace(DD_Buyer.Code) Then
-            DD_BuyerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.None, "", DD_CurrCode.Code, False, True)
+            DD_BuyerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, "", DD_CurrCode.Code, False, True)
         Else
-            DD_BuyerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.PartnerRows, "", DD_CurrCode.Code, False, True)
+            DD_BuyerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.PartnerIdent, "", DD_CurrCode.Code, False, True)
         End If
 
         DD_PrePaymentSyntAcc.DataView = DD_BuyerSyntAcc.DataView

@@ -164,7 +164,7 @@ Partial Public Class MTInvoiceGEWindow
                     Exit Sub
                 End If
                 Dim dv As IDataView
-                dv = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.NoAddAnalytic, "", "", False, True)
+                dv = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.AllExceptAnalytics, "", "", False, True)
                 Dim dlg As New ModalBrowser(dv, False)
                 dlg.LookUpValue = e.value
                 dlg.Owner = e.Owner

@@ -154,7 +154,7 @@ Partial Public Class MTInvoiceRetailGEWindow
 
     Private Sub BindPartnerSyntAccDataView()
         If String.IsNullOrWhiteSpace(DD_Buyer.Code) Then
-            DD_BuyerSyntAcc.dataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.NCC, "", Main.BOS.NCC, False, True)
+            DD_BuyerSyntAcc.dataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, "", Main.BOS.NCC, False, True)
         Else
             DD_BuyerSyntAcc.dataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.PartnerIdent, "", Main.BOS.NCC, False, True)
         End If

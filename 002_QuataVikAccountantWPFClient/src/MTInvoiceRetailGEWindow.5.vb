@@ -69,7 +69,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             ElseIf e.column Is ExpAccCol Then
                 ' Services carry no expense account, so the lookup does nothing for them.
                 If CurrentRow.ItemType = GoodsItemType.OtherService Then Exit Sub
-                Dim DV As IDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.AllMaterialAccounts, "", "", False, True)
+                Dim DV As IDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
                 Dim MB = New ModalBrowser(DV, False)
                 MB.LookUpValue = e.value
                 MB.Owner = e.Owner

@@ -80,7 +80,7 @@ Public Class MTOverheadExpWindow
 
         ' One account list is shared by the supplier, prepayment and VAT account fields. The
         ' grid gets its own list further down.
-        Dim ChartOfAccountsDataView As New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, "", "", False, True)
+        Dim ChartOfAccountsDataView As New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
         ' Construct Common Fields
         Dim LayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(LayoutGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
@@ -175,7 +175,7 @@ Public Class MTOverheadExpWindow
             DistrSummaCol.AllowEditing = DefaultBoolean.False
             ' The grid's account column follows the ShowPartIdentAccounts parameter, unlike
             ' the header account fields.
-            ChartOfAccountsDataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
+            ChartOfAccountsDataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
             .AddDropDownColumn("SyntAcc", Core.Resources.Account, ChartOfAccountsDataView, False, False).AllowEditing = DefaultBoolean.False
             MTOverheadExpsList = New BindingList(Of MTOverheadExp.MTOverheadExpSpecificationRow)
         End With
@@ -575,7 +575,7 @@ Public Class MTOverheadExpWindow
     ''' </summary>
     Private Sub BindSupplierSyntAccDataView()
         If String.IsNullOrWhiteSpace(DD_SupplierCode.Code) Then
-            DD_SupplierSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerAndEmployee, "", DD_CurrCode.Code, False, True)
+            DD_SupplierSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", DD_CurrCode.Code, False, True)
         Else
             DD_SupplierSyntAcc.DataView = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerIdent, "", DD_CurrCode.Code, False, True)
         End If

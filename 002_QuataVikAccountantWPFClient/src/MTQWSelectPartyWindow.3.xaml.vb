@@ -42,8 +42,8 @@ Partial Public Class MTQWSelectPartyWindow
 
         IsAllowAddRowAndNotViewMode = mMTDocGrid.AllowAdd AndAlso mMode <> DialogWindowMode.ViewMode
         IsDocTypeInvoiceOrRetail = mDocType.Inlist(DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc)
-        IsDocTypeMtRetToSup = mDocType = DocumentType.MTSaleRetToSup
-        IsDocTypeQW = mDocType.Inlist(DocumentType.QWAct, DocumentType.QWAssign)
+        IsDocTypeMtRetToSup = mDocType = DocumentType.MTReturnToSupplierDoc
+        IsDocTypeQW = mDocType.Inlist(DocumentType.QWOffDoc, DocumentType.QWMoveDoc)
 
         LayoutControl.ScrollBars = DevExpress.Xpf.Core.ScrollBars.Auto
 
@@ -295,7 +295,7 @@ Partial Public Class MTQWSelectPartyWindow
         ' drop-down is shown.
         Dim ExpIncSyntAccounts = New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
         ' Account items get a Nothing parent, so they sit outside the two-column groups.
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.SupplierInvoice Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.QWExploitDoc Then
             DD_ExpSyntAcc = New DropDownControl
             layoutItem = AddLayoutItem(If(IsDocTypeInvoiceOrRetail, QuataVik.Accountant.BusinessObjects.Resources.Resources.ExpAcc, QuataVik.Accountant.BusinessObjects.Resources.Resources.BriefAccExpense), Nothing)
             CommonEventHandlers.AddIsRequiredBinding(DD_ExpSyntAcc, layoutItem)
@@ -422,11 +422,11 @@ Partial Public Class MTQWSelectPartyWindow
         Select Case mDocType
             Case DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc ' Счет фактура операции
                 Result += If(IsDocTypeInvoice, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRowCaption, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRetailRowCaption)
-            Case DocumentType.MTSale, DocumentType.MTIncomeDoc, DocumentType.SupplierInvoice ' Расходъ материалов, Вводный остаток или Заявка
+            Case DocumentType.MTExpenseDoc, DocumentType.MTIncomeDoc, DocumentType.QWExploitDoc ' Расходъ материалов, Вводный остаток или Заявка
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.MTExpRow
             Case DocumentType.MTComplectationDoc
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.MTExpenseRow
-            Case DocumentType.QWAct, DocumentType.QWAssign
+            Case DocumentType.QWOffDoc, DocumentType.QWMoveDoc
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.QWExpenseRow
         End Select
 

@@ -104,7 +104,7 @@ Partial Public Class MTQWSelectPartyWindow
                     ExpMethod = QWSourceRow.ExpenseMethod
                     QWSourceRow = Nothing
 
-                Case DocumentType.AssMaterial
+                Case DocumentType.MTComplectationDoc
                     Dim QWSourceRow As MTComplectation.MTComplectationSpecificationRow = mMTComplectationSourceRow
                     If mMode = DialogWindowMode.NewMode Then
                         mRowID = mMaxRowId
@@ -348,7 +348,7 @@ Partial Public Class MTQWSelectPartyWindow
             End If
             ' Invoice, retail and assembly rows skip this call; the others run it only under
             ' automatic selection.
-            If Not IsDocTypeInvoiceOrRetail AndAlso mDocType <> DocumentType.AssMaterial Then
+            If Not IsDocTypeInvoiceOrRetail AndAlso mDocType <> DocumentType.MTComplectationDoc Then
                 If Not CHK_Party.IsChecked Then
                     CHK_Party_Changed()
                 End If
@@ -363,7 +363,7 @@ Partial Public Class MTQWSelectPartyWindow
         Else
             mRowID = mMaxRowId
             ' New invoice, retail or assembly rows without an item type default to type 1.
-            If (IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.AssMaterial) AndAlso String.IsNullOrWhiteSpace(DD_ItemType.Code) Then
+            If (IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc) AndAlso String.IsNullOrWhiteSpace(DD_ItemType.Code) Then
                 DD_ItemType.Code = 1
                 If IsDocTypeInvoiceOrRetail OrElse IsDocTypeMtRetToSup Then
                     ' New rows start with VAT checked when VAT is enabled.

@@ -115,7 +115,7 @@ Partial Public Class MTQWSelectPartyWindow
 #End Region
 
     Private Sub SetReadOnly()
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.MTComplectationDoc Then
             DD_ItemType.IsReadOnly = True
             DD_Storage.IsReadOnly = True
         End If
@@ -150,10 +150,10 @@ Partial Public Class MTQWSelectPartyWindow
             End If
         End If
 
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.InternalOffsetting Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.MTMoveDoc Then
             DD_IncSyntAcc.IsReadOnly = mMode = DialogWindowMode.ViewMode
         End If
-        If mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
+        If mDocType = BusinessObjects.DocumentType.MTComplectationDoc Then
             ' In fixed-asset documents, a material row never has an editable income account.
             DD_IncSyntAcc.IsReadOnly = DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) OrElse mMode = DialogWindowMode.ViewMode
             CE_Summa.IsReadOnly = True
@@ -400,7 +400,7 @@ Partial Public Class MTQWSelectPartyWindow
             DD_Storage.IsRequired = True
             ' In fixed-asset documents a material has no income account, and its sum is forced
             ' to 0.
-            If mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
+            If mDocType = BusinessObjects.DocumentType.MTComplectationDoc Then
                 DD_IncSyntAcc.Code = ""
                 DD_IncSyntAcc.IsReadOnly = True
                 DD_IncSyntAcc.IsEnabled = False
@@ -434,7 +434,7 @@ Partial Public Class MTQWSelectPartyWindow
             DD_Storage.IsReadOnly = True
             DD_Storage.IsEnabled = False
             DD_Storage.IsRequired = False
-            If mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
+            If mDocType = BusinessObjects.DocumentType.MTComplectationDoc Then
                 DD_IncSyntAcc.IsReadOnly = False
                 DD_IncSyntAcc.IsEnabled = True
                 CE_Summa.IsReadOnly = False
@@ -475,12 +475,12 @@ Partial Public Class MTQWSelectPartyWindow
     Private Sub DD_ItemCode_ClickDropDown(ByVal sender As Object, ByVal e As Core.UI.DropDownControlEventArgs) Handles DD_ItemCode.ClickDropDown
         ' For these document types the built-in dropdown is replaced by a modal browser. The
         ' event is always cancelled, even when no data view matches the item type.
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.FixedAssetsMT OrElse IsDocTypeMtRetToSup Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = BusinessObjects.DocumentType.MTComplectationDoc OrElse IsDocTypeMtRetToSup Then
             Dim DataView As Core.UI.IDataView = Nothing
             ' Returns to supplier always browse availability, whatever the item type.
             If Not IsDocTypeMtRetToSup Then
                 If DD_ItemType.Code = CStr(BusinessObjects.Common.CommonConst.InvoiceRowType.Materials) Then
-                    If mDocType = BusinessObjects.DocumentType.FixedAssetsMT Then
+                    If mDocType = BusinessObjects.DocumentType.MTComplectationDoc Then
                         ' Fixed-asset documents browse the dialog's default storage with an
                         ' empty mode and no currency.
                         DataView = New Reports.MTAvailabilityListDataView(mDocDate, mStorage, "", Nothing)

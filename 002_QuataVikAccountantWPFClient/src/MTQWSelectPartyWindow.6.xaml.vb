@@ -16,7 +16,7 @@ Partial Public Class MTQWSelectPartyWindow
 
     Private Sub DD_ItemCode_EditAdditionalValueChanged(sender As Object) Handles DD_ItemCode.EditAdditionalValueChanged
         Dim DD_ItemTypeCodeMode As String = GoodsItemType.Material
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.ApndcInvcCrtngFromStorage Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc Then
             ' The type is used only when it is filled and validates. Otherwise the item is treated
             ' as a material.
             If Not String.IsNullOrWhiteSpace(DD_ItemType.Code) AndAlso DD_ItemType.DoValidate() Then DD_ItemTypeCodeMode = DD_ItemType.Code
@@ -51,7 +51,7 @@ Partial Public Class MTQWSelectPartyWindow
         If Not String.IsNullOrWhiteSpace(DD_ItemCode.Code) AndAlso DD_ItemCode.DoValidate Then
             If IsEditableMode Then
                 Dim DD_ItemTypeCodeMode As String = GoodsItemType.Material
-                If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.ApndcInvcCrtngFromStorage Then
+                If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc Then
                     DD_ItemTypeCodeMode = DD_ItemType.Code
                 End If
                 Try
@@ -73,7 +73,7 @@ Partial Public Class MTQWSelectPartyWindow
                                 DirectCast(PartiesGrid.Grid.Columns("Comment"), GridColumn).Visible = True
                                 DirectCast(PartiesGrid.Grid.Columns("Cost"), GridColumn).Header = QuataVik.Core.Resources.MtCurCost
                             End If
-                            If mDocType = DocumentType.Retl_sale Then
+                            If mDocType = DocumentType.MTInvoiceRetailDoc Then
                                 ' The material's own account takes priority, and the global
                                 ' parameter is used only when it is blank.
                                 If String.IsNullOrWhiteSpace(MtDoc.MTRetailSaleIncomeAcc) Then
@@ -87,7 +87,7 @@ Partial Public Class MTQWSelectPartyWindow
                                 Else
                                     DD_ExpSyntAcc.Code = MtDoc.MTSaleExpenseAcc
                                 End If
-                            ElseIf mDocType = DocumentType.Mtl_sale Then
+                            ElseIf mDocType = DocumentType.MTInvoiceDoc Then
                                 If String.IsNullOrWhiteSpace(MtDoc.MTSaleIncomeAcc) Then
                                     DD_IncSyntAcc.Code = Main.BOS.Params().MTSaleIncomeAcc
                                 Else
@@ -158,10 +158,10 @@ Partial Public Class MTQWSelectPartyWindow
                 If mIsEnableVAT Then CHK_VAT.IsChecked = .VAT
             End If
 
-            If mDocType = DocumentType.Mtl_cntr Then
+            If mDocType = DocumentType.MTComplectationDoc Then
                 DD_IncSyntAcc.Code = .SyntAcc
                 DD_IncSyntAcc.DoValidate()
-            ElseIf mDocType = DocumentType.RetnToGD Then
+            ElseIf mDocType = DocumentType.MTExpenseDoc Then
                 DD_ExpSyntAcc.Code = mDepartmentExpenseAcc
                 DD_ExpSyntAcc.DoValidate()
             End If
@@ -216,7 +216,7 @@ Partial Public Class MTQWSelectPartyWindow
                 ' Fix truncates toward zero, so 2.7 becomes 2 and -2.7 becomes -2.
                 CE_Quantity.EditValue = Fix(CE_Quantity.Value)
             End If
-            If mDocType = DocumentType.ApndcInvcCrtngFromStorage Then
+            If mDocType = DocumentType.MTComplectationDoc Then
                 ' A zero quantity gives a zero sum without a price lookup.
                 If CE_Quantity.Value = 0 Then
                     CE_Summa.EditValue = 0D
@@ -234,7 +234,7 @@ Partial Public Class MTQWSelectPartyWindow
 
     Private Sub CleanSelectedPartiesList(Optional ByVal ItemTypeOldValue As String = "")
         Dim ItemType As String = GoodsItemType.Material
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.ApndcInvcCrtngFromStorage Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc Then
             ItemType = DD_ItemType.Code
         End If
         ' A non-empty old type of Material also unticks, so switching away from a material drops
@@ -273,7 +273,7 @@ Partial Public Class MTQWSelectPartyWindow
         ' IsEditableMode turned off.
         If e.NewValue Is Nothing OrElse Not IsEditableMode Then Exit Sub
         Dim ItemType As String = GoodsItemType.Material
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.ApndcInvcCrtngFromStorage Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc Then
             ItemType = DD_ItemType.Code
         End If
         ' A quantity pushed in from the grid skips party validation, but the sum below is still
@@ -313,7 +313,7 @@ Partial Public Class MTQWSelectPartyWindow
             End If
             CE_Summa.DoValidate()
             IsEditableMode = True
-        ElseIf mDocType = DocumentType.ApndcInvcCrtngFromStorage AndAlso ItemType = GoodsItemType.OtherService Then
+        ElseIf mDocType = DocumentType.MTComplectationDoc AndAlso ItemType = GoodsItemType.OtherService Then
             ' Without an ID, the service is looked up again from the code field.
             CE_Summa.EditValue = (GetServicePriceByDate() * CE_Quantity.Value).RoundAs(2)
             CE_Summa.DoValidate()

@@ -108,7 +108,7 @@ Partial Class MTQWSelectPartyWindow
                 CE_DiscountPrice.EditValue = 0D
             End If
             CE_Summa.EditValue = 0D
-            If DD_ItemType.Code = CStr(ItemType.MT) Then
+            If DD_ItemType.Code = GoodsItemType.Material Then
                 ' Accounts are only filled when empty, so accounts the user chose stay for the
                 ' next line.
                 If String.IsNullOrWhiteSpace(DD_ExpSyntAcc.Code) Then DD_ExpSyntAcc.Code = BOS.Params.MTSaleExpenseAcc
@@ -118,12 +118,12 @@ Partial Class MTQWSelectPartyWindow
                 DD_ExpSyntAcc.Code = ""
                 DD_IncSyntAcc.Code = ""
             End If
-        ElseIf mDocType = DocumentType.DepartmentExpense Then
+        ElseIf mDocType = DocumentType.MTExpenseDoc Then
             'В документе акты внутреннего потребления счет расхода должен подставляться всегда
             DD_ExpSyntAcc.Code = mDepartmentExpenseAcc
-        ElseIf mDocType = DocumentType.MatCost OrElse mDocType = DocumentType.FreeStorageTransfer Then
+        ElseIf mDocType = DocumentType.MTMoveDoc OrElse mDocType = DocumentType.MTComplectationDoc Then
             DD_IncSyntAcc.Code = ""
-            If mDocType = DocumentType.FreeStorageTransfer Then
+            If mDocType = DocumentType.MTComplectationDoc Then
                 CE_Summa.EditValue = 0D
             End If
         End If
@@ -146,13 +146,13 @@ Partial Class MTQWSelectPartyWindow
     Private Sub CHK_Party_Changed()
         ' Only invoice, retail and free storage transfer documents let the user pick the item
         ' type. All others are treated as stock items.
-        Dim LocalItemType As String = CStr(ItemType.MT)
+        Dim LocalItemType As String = GoodsItemType.Material
 
-        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.FreeStorageTransfer Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc Then
             LocalItemType = DD_ItemType.Code
         End If
 
-        If LocalItemType = CStr(ItemType.MT) Then
+        If LocalItemType = GoodsItemType.Material Then
             If CHK_Party.IsChecked.GetValueOrDefault() Then ' Если партия выбрана вручную
                 ' Manual lot quantities stay read-only for a document stored in the database
                 ' that is not a draft, and in view mode.
@@ -214,7 +214,7 @@ Partial Class MTQWSelectPartyWindow
             Dim LocalStorage As String = mStorage
             ' These document types pick the storage in the dialog. The others use the storage
             ' passed to the window.
-            If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.FreeStorageTransfer OrElse IsDocTypeMtRetToSup Then
+            If IsDocTypeInvoiceOrRetail OrElse mDocType = DocumentType.MTComplectationDoc OrElse IsDocTypeMtRetToSup Then
                 LocalStorage = DD_Storage.Code
             End If
             If Not String.IsNullOrWhiteSpace(LocalStorage) AndAlso Not String.IsNullOrWhiteSpace(DD_ItemCode.Code) AndAlso DD_ItemCode.DoValidate Then

@@ -104,7 +104,7 @@ Partial Public Class MTQWSelectPartyWindow
         Else
             ' Move and complectation documents require the income account, and only complectation
             ' also requires the sum.
-            If Inlist(mDocType, DocumentType.MTMoveDoc, DocumentType.MTComplectationDoc) Then
+            If mDocType.Inlist(DocumentType.MTMoveDoc, DocumentType.MTComplectationDoc) Then
                 If mDocType = DocumentType.MTComplectationDoc Then
                     If Not CE_Summa.DoValidate Then
                         CE_Summa.Focus()
@@ -240,7 +240,7 @@ Partial Public Class MTQWSelectPartyWindow
 
             ' These document types do not check for duplicates, nor does any type not listed in
             ' this Select.
-            Case DocumentType.dtAccCommissioningOperations, DocumentType.dtAccCommissioningOperationsFromRefund, DocumentType.dtQWLossesAutomatic, DocumentType.dtMTAccProsper
+            Case DocumentType.FAPIO_PuttingIntoOperationDoc, DocumentType.FARIO_ReturnInOperationDoc, DocumentType.QWOffDoc, DocumentType.MTRevaluationDoc
 
 
             Case DocumentType.MTReturnToSupplierDoc

@@ -184,7 +184,7 @@ Partial Public Class MTQWSelectPartyWindow
                         Next
                     End If
                 End With
-            Case DocumentType.Move
+            Case DocumentType.MTMoveDoc
                 Dim MTMoveSpecification As MTMove.MTMoveSpecificationRow = Nothing
                 ' The row and the index come back through the arguments, as with the invoice
                 ' helper.
@@ -410,7 +410,7 @@ Partial Public Class MTQWSelectPartyWindow
                     End If
                 End With
             ' These types have no branch, so no specification row is written for them here.
-            Case DocumentType.MTExpenseDoc, DocumentType.GroupExpense, DocumentType.QWExpense, DocumentType.QWGroupExpense, DocumentType.QWExploitDoc, DocumentType.QWMoveDoc
+            Case DocumentType.MTExpenseDoc, DocumentType.MTComplectationDoc, DocumentType.QWOffDoc, DocumentType.MTReturnToSupplierDoc, DocumentType.QWExploitDoc, DocumentType.QWMoveDoc
         End Select
 
         ' Row counters and grid insertion happen only on Add. An edited row is already in the

@@ -32,7 +32,7 @@ Partial Public Class MTReturnFromCustomerWindow
         ' This chart-of-accounts view is shared by the buyer and VAT account drop-downs, where the
         ' partner is identified by invoice. The income account column further down builds its own
         ' view with no partner identification.
-        Dim coa As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.IdentInvoice)
+        Dim coa As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerIdent)
         ' The VAT rate is read from the parameters once, when the window is built. Later changes
         ' to the parameters do not reach an open window.
         ConstVAT = Main.BOS.Params.VAT
@@ -111,7 +111,7 @@ Partial Public Class MTReturnFromCustomerWindow
             VATSummaCol = .AddNumberColumn("VATSumma", BusinessObjects.Resources.Resources.CostVATSumm, , , , True)
             CostSyntAccCol = .AddDropDownColumn("CostSyntAcc", BusinessObjects.Resources.Resources.CostSyntAcc, 12)
             ExpAccCol = .AddDropDownColumn("ExpenseSyntAcc", BusinessObjects.Resources.Resources.ExpAcc, 12)
-            .AddDropDownColumn(DirectoriesInner.IncomeSyntAccName, BusinessObjects.Resources.Resources.EarnAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.None, "", "", True, True))
+            .AddDropDownColumn(DirectoriesInner.IncomeSyntAccName, BusinessObjects.Resources.Resources.EarnAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", True, True))
         End With
         ' The list holds MTInvoiceRetail.MTInvoiceSpecificationRow rows, so return rows use the
         ' retail invoice row type.

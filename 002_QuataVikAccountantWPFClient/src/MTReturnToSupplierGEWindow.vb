@@ -838,7 +838,7 @@ Public Class MTReturnToSupplierGEWindow
                 New WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", DD_CurrCode.Code, False, True)
         Else
             DD_PartnerSyntAcc.DataView = _
-                New WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.Common, "", DD_CurrCode.Code, False, True)
+                New WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerIdent, "", DD_CurrCode.Code, False, True)
         End If
         DD_PartnerSyntAcc.DoValidate()
     End Sub

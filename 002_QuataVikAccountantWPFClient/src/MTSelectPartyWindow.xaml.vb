@@ -72,7 +72,7 @@ Public Class MTSelectPartyWindow
 
         DDStorage = New DropDownControl()
         Dim Item As LayoutItemWithRequired = AddLayoutItem(Core.Resources.Storage)
-        DDStorage.AddIsRequiredBinding(Item)
+        CommonEventHandlers.AddIsRequiredBinding(DDStorage, Item)
         With DDStorage
             .AllowAdditionButtons = False
             .DataView = New QuataVik.Accountant.WPFClient.Directories.StoragesDataView()
@@ -86,7 +86,7 @@ Public Class MTSelectPartyWindow
 
         DDMT = New DropDownControl()
         Item = AddLayoutItem(Core.Resources.Code)
-        DDMT.AddIsRequiredBinding(Item)
+        CommonEventHandlers.AddIsRequiredBinding(DDMT, Item)
         With DDMT
             .AllowAdditionButtons = False
             .CodeWidth = 12
@@ -107,7 +107,7 @@ Public Class MTSelectPartyWindow
 
         Item = AddLayoutItem(QuataVik.Accountant.BusinessObjects.Resources.Resources.QntUnit)
         TEQntUnit = New TextEditExt()
-        TEQntUnit.AddIsRequiredBinding(Item)
+        CommonEventHandlers.AddIsRequiredBinding(TEQntUnit, Item)
         TEQntUnit.IsRequired = True
         TEQntUnit.IsReadOnly = True
         TEQntUnit.MaxLength = 6
