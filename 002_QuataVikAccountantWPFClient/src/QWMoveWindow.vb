@@ -859,7 +859,7 @@ Public Class QWMoveWindow
         End If
 
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, DocumentType.GR) Then
+        If BOS.CSBase.AllowOperationOrView(1, 311) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

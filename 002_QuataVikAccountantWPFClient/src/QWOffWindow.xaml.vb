@@ -144,7 +144,7 @@ Public Class QWOffWindow
             SummaColumn = .AddNumberColumn("Summa", CoreResources.Summa, 16, 2, False, True, True, False)
             SummaColumn.AllowEditing = DevExpress.Utils.DefaultBoolean.False
 
-            Dim PartyColumn As DocumentGridColumn = .AddDropDownColumn("PartyMethod", CoreResources.Party)
+            Dim PartyColumn As DocumentGridColumn = .AddDropDownColumn("PartyMethod", CoreResources.Party, 19)
             CType(PartyColumn.EditSettings, DevExpress.Xpf.Editors.Settings.ButtonEditSettings).IsTextEditable = False
         End With
         QWOffList = New BindingList(Of QWOff.QWOffSpecificationRow)

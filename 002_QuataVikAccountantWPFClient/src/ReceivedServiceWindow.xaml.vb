@@ -115,7 +115,7 @@ Public Class ReceivedServiceWindow
 
         Dim grdItemList As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(_tabControl, QuataVik.Core.Resources.ItemList)
 
-        Dim mTIncomeTypesDataView As New QuataVik.Accountant.WPFClient.DirectoriesInner.MTIncomeTypesDataView(QuataVik.Accountant.WPFClient.DirectoriesInner.ReceivedTypeCaption.ServiceIncomType, False)
+        Dim mTIncomeTypesDataView As New QuataVik.Accountant.WPFClient.DirectoriesInner.MTIncomeTypesDataView(QuataVik.Accountant.WPFClient.ReceivedTypeCaption.ServiceIncomType, False)
         DD_ReceivedType = AddDropDownControl(grdItemList, QuataVik.Accountant.BusinessObjects.Resources.Resources.ServiceIncomType, True, mTIncomeTypesDataView)
         DD_VATType = AddDropDownControl(grdItemList, QuataVik.Core.Resources.AAH, True, New QuataVik.Accountant.WPFClient.DirectoriesInner.VATTypesDataView)
         CEC_IncludeVATInExpense = AddBooleanControl(grdItemList, QuataVik.Accountant.BusinessObjects.Resources.Resources.IncludeVATInExpense)

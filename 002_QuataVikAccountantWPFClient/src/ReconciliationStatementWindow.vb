@@ -128,7 +128,7 @@ Public Class ReconciliationStatementWindow
             BE_RefreshRems = AccountsGrid.AddButton("refresh_32.png", Core.Resources.Refresh, Core.Resources.Refresh)
             BE_RefreshRems.IsTabStop = True
 
-            AccountCol = AccountsGrid.AddDropDownColumn("Account", Core.Resources.Account, New Accountant.WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.CodeCaption), False, False)
+            AccountCol = AccountsGrid.AddDropDownColumn("Account", Core.Resources.Account, New Accountant.WPFClient.Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf), False, False)
             AccountCaptionCol = AccountsGrid.AddStringColumn("AccountCaption", Core.Resources.Name, 50, True)
             AccTypeCol = AccountsGrid.AddDropDownColumn("AccType", Core.Resources.TypeWord, New Accountant.WPFClient.DirectoriesInner.ReconciliationAccTypesDataView, False, False)
             AccTypeCol.Width = 55
@@ -201,7 +201,7 @@ Public Class ReconciliationStatementWindow
             ' FindAccInList compares against mAccount, so mAccount must be set to this row's
             ' account just before FindIndex. When two parameters hold the same account, it is
             ' added only once.
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then
@@ -219,7 +219,7 @@ Public Class ReconciliationStatementWindow
             ReconcilationRow.AccType = 1
             ReconcilationRow.Account = BOS.Params.CreditForServAcc
             mAccount = ReconcilationRow.Account
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then
@@ -235,7 +235,7 @@ Public Class ReconciliationStatementWindow
             ReconcilationRow.AccType = 1
             ReconcilationRow.Account = BOS.Params.FAPartnerAccPur
             mAccount = ReconcilationRow.Account
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then
@@ -251,7 +251,7 @@ Public Class ReconciliationStatementWindow
             ReconcilationRow.AccType = 2
             ReconcilationRow.Account = BOS.Params.DepositMTAcc
             mAccount = ReconcilationRow.Account
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then
@@ -267,7 +267,7 @@ Public Class ReconciliationStatementWindow
             ReconcilationRow.AccType = 2
             ReconcilationRow.Account = BOS.Params.DepositServAcc
             mAccount = ReconcilationRow.Account
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then
@@ -283,7 +283,7 @@ Public Class ReconciliationStatementWindow
             ReconcilationRow.AccType = 3
             ReconcilationRow.Account = BOS.Params.SaleDbAccount
             mAccount = ReconcilationRow.Account
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then
@@ -299,7 +299,7 @@ Public Class ReconciliationStatementWindow
             ReconcilationRow.AccType = 3
             ReconcilationRow.Account = BOS.Params.RetailSaleDbAcc
             mAccount = ReconcilationRow.Account
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then
@@ -315,7 +315,7 @@ Public Class ReconciliationStatementWindow
             ReconcilationRow.AccType = 4
             ReconcilationRow.Account = BOS.Params.GetDepositAcc
             mAccount = ReconcilationRow.Account
-            If AccountsList.FindIndex(AddressOf FindAccInList) < 0 Then
+            If AccountsList.ToList().FindIndex(AddressOf FindAccInList) < 0 Then
                 AccountRow = BOS.Cache.Accounts().GetAccountByCode(ReconcilationRow.Account, True)
 
                 If AccountRow IsNot Nothing Then

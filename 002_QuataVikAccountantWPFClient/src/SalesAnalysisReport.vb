@@ -242,10 +242,10 @@ Public Class SalesAnalysisReport1
         Dim othCount As Int16 = 120
 
         Dim CaptionCol As String = BestSellers.GetPeriodName(CalcPeriod, False)
-        Columns.Add(New AsRepColumn(CaptionCol, tc1) With {.ValuesStyle = AsRepColStyle.Base, .CaptionAlignment = TextAlignment.Left})
-        Columns.Add(New AsRepColumn(GetColName("1", SumType), tc2) With {.ValuesStyle = AsRepColStyle.Entered, .CaptionAlignment = TextAlignment.Center})
-        Columns.Add(New AsRepColumn(GetColName("2", SumType), othCount) With {.ValuesStyle = AsRepColStyle.Entered, .CaptionAlignment = TextAlignment.Center})
-        Columns.Add(New AsRepColumn(GetColName("3", SumType), othCount) With {.ValuesStyle = AsRepColStyle.Entered, .CaptionAlignment = TextAlignment.Center})
+        Columns.Add(New AsRepColumn(CaptionCol, tc1) With {.ValuesStyle = AsRepColStyle.TextStyle, .CaptionAlignment = TextAlignment.Left})
+        Columns.Add(New AsRepColumn(GetColName("1", SumType), tc2) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .CaptionAlignment = TextAlignment.Center})
+        Columns.Add(New AsRepColumn(GetColName("2", SumType), othCount) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .CaptionAlignment = TextAlignment.Center})
+        Columns.Add(New AsRepColumn(GetColName("3", SumType), othCount) With {.ValuesStyle = AsRepColStyle.CurrencyStyle, .CaptionAlignment = TextAlignment.Center})
 
         With ReportPanel
             .ClearAll()

@@ -107,7 +107,7 @@ Public Class SyntAccPartGroupRevaluationWindow
     ' Which partner-identified accounts the account lists offer depends on
     ' ShowPartIdentAccounts.
     Dim ChartOfAccountsDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params.ShowPartIdentAccounts,
-                                                                  ChartOfAccountsPartnerIdentType.Ident_Or_Zero_Code, ChartOfAccountsPartnerIdentType.OnlyZero_Code))
+                                                                  ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent))
 
     Dim MainGroup As LayoutGroup = AddLayoutGroup()
 

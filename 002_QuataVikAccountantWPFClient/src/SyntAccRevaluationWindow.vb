@@ -169,14 +169,14 @@ Public Class SyntAccRevaluationWindow
         Dim _Layout As LayoutGroup = AddLayoutGroup()
         DC_Date = AddDateControl(_Layout, Core.Resources.DateWord, True, , System.Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(_Layout, Core.Resources.DocNumber, True, Documents.CommonSettings.DocNumberEditMaxLength, , System.Windows.HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(_Layout, Core.Resources.DocNumber, True, 13, , System.Windows.HorizontalAlignment.Left)
 
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 
         Dim TabControl As DXTabControl = AddTabControl()
         Dim _LayoutI As LayoutGroup = AddTabedGroup(TabControl, Core.Resources.General)
-        DD_CurrCode = AddDropDownControl(_LayoutI, Core.Resources.Currency, True, New CurrencyDataView() With {.IncludeMainMenu = True, .IncludeFavorite = True}, , System.Windows.HorizontalAlignment.Stretch)
+        DD_CurrCode = AddDropDownControl(_LayoutI, Core.Resources.Currency, True, New CurrencyDataView(True, True), , System.Windows.HorizontalAlignment.Stretch)
         DD_SyntAcc = AddDropDownControl(_LayoutI, Core.Resources.Account, True, DataView, , System.Windows.HorizontalAlignment.Stretch)
 
         DD_PartnerCode = AddDropDownControl(_LayoutI, Core.Resources.Partner, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, System.Windows.HorizontalAlignment.Stretch)
@@ -187,11 +187,11 @@ Public Class SyntAccRevaluationWindow
         If IsAnalytic1Enabled Then
             ' Analytic fields start read-only. The account handler opens one only when the chosen
             ' account carries that group.
-            DD_Analytic1Code = AddDropDownControl(_LayoutI, AccResources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", chartOfAccountsNodeType:=ChartOfAccountsNodeType.All, IsMainMenu:=False), , System.Windows.HorizontalAlignment.Left)
+            DD_Analytic1Code = AddDropDownControl(_LayoutI, AccResources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", NodeType:=ChartOfAccountsNodeType.All, ShowAsTree:=False), , System.Windows.HorizontalAlignment.Left)
             DD_Analytic1Code.IsReadOnly = True
         End If
         If IsAnalytic2Enabled Then
-            DD_Analytic2Code = AddDropDownControl(_LayoutI, AccResources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", chartOfAccountsNodeType:=ChartOfAccountsNodeType.All, IsMainMenu:=False), , System.Windows.HorizontalAlignment.Left)
+            DD_Analytic2Code = AddDropDownControl(_LayoutI, AccResources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", NodeType:=ChartOfAccountsNodeType.All, ShowAsTree:=False), , System.Windows.HorizontalAlignment.Left)
             DD_Analytic2Code.IsReadOnly = True
         End If
         TE_ExchgRateComment = AddStringControl(_LayoutI, Core.Resources.ExchangeRate, False, 50, System.Windows.HorizontalAlignment.Stretch)
@@ -247,12 +247,12 @@ Public Class SyntAccRevaluationWindow
             DD_IncAccPartnerCode = AddDropDownControl(_LayoutII, Core.Resources.Partner, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, System.Windows.HorizontalAlignment.Stretch)
             DD_IncAccPartnerCode.IsReadOnly = True
             If IsAnalytic1Enabled Then
-                DD_IncAccAnalytic1Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", chartOfAccountsNodeType:=ChartOfAccountsNodeType.All, IsMainMenu:=False), , System.Windows.HorizontalAlignment.Left)
+                DD_IncAccAnalytic1Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", NodeType:=ChartOfAccountsNodeType.All, ShowAsTree:=False), , System.Windows.HorizontalAlignment.Left)
                 DD_IncAccAnalytic1Code.IsReadOnly = True
             End If
 
             If IsAnalytic2Enabled Then
-                DD_IncAccAnalytic2Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", chartOfAccountsNodeType:=ChartOfAccountsNodeType.All, IsMainMenu:=False), , System.Windows.HorizontalAlignment.Left)
+                DD_IncAccAnalytic2Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", NodeType:=ChartOfAccountsNodeType.All, ShowAsTree:=False), , System.Windows.HorizontalAlignment.Left)
                 DD_IncAccAnalytic2Code.IsReadOnly = True
             End If
 
@@ -260,12 +260,12 @@ Public Class SyntAccRevaluationWindow
             DD_ExpAccPartnerCode = AddDropDownControl(_LayoutII, Core.Resources.Partner, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, System.Windows.HorizontalAlignment.Stretch)
             DD_ExpAccPartnerCode.IsReadOnly = True
             If IsAnalytic1Enabled Then
-                DD_ExpAccAnalytic1Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", chartOfAccountsNodeType:=ChartOfAccountsNodeType.All, IsMainMenu:=False), , System.Windows.HorizontalAlignment.Left)
+                DD_ExpAccAnalytic1Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", NodeType:=ChartOfAccountsNodeType.All, ShowAsTree:=False), , System.Windows.HorizontalAlignment.Left)
                 DD_ExpAccAnalytic1Code.IsReadOnly = True
             End If
 
             If IsAnalytic2Enabled Then
-                DD_ExpAccAnalytic2Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", chartOfAccountsNodeType:=ChartOfAccountsNodeType.All, IsMainMenu:=False), , System.Windows.HorizontalAlignment.Left)
+                DD_ExpAccAnalytic2Code = AddDropDownControl(_LayoutII, AccResources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", NodeType:=ChartOfAccountsNodeType.All, ShowAsTree:=False), , System.Windows.HorizontalAlignment.Left)
                 DD_ExpAccAnalytic2Code.IsReadOnly = True
             End If
         End If
@@ -277,7 +277,7 @@ Public Class SyntAccRevaluationWindow
         ' Both document kinds use the AccRevaluation key, so they share saved window settings. The
         ' key must be set before RestoreSettings reads it.
         RegistryKey = DocumentType.SyntAccRevaluationDoc.ToString
-        RestoreSettings()
+        RestoreSettings(1055, 540)
 
 
     End Sub

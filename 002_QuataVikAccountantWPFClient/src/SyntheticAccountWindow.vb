@@ -66,7 +66,7 @@ Public Class SyntheticAccountWindow
 		AddHandler TE_Code.EditValueChanged, AddressOf TrimEditValueChanged
 		TE_Caption = AddStringControl(Nothing, Core.Resources.Name, True, 255, HorizontalAlignment.Stretch)
 
-		DD_Parent = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AccumulatorAcc, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.EXTERN, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.DontBe, "", "", False, True), False, HorizontalAlignment.Stretch)
+		DD_Parent = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AccumulatorAcc, False, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.InnerNode, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, HorizontalAlignment.Stretch)
 
 		DD_Type = AddDropDownControl(Nothing, Core.Resources.TypeWord, True, New DirectoriesInner.SyntheticAccountsTypesDataView, False, HorizontalAlignment.Stretch)
 
@@ -90,7 +90,7 @@ Public Class SyntheticAccountWindow
 			CheckBoxAnalytic2Info = AddInfoMessageControl(lgAcc, "", "warning_16.png", HorizontalAlignment.Left, VerticalAlignment.Center)
 		End If
 
-		Dim MDED As MetaData.DocumentExtensionDefinition = BOS.MetaDataInfo.GetDocumentExtensionDefinition("Account")
+		Dim MDED As Core.MetaData.DocumentExtensionDefinition = BOS.MetaDataInfo.GetDocumentExtensionDefinition("Account")
 		ConstructExtensionUI(MDED)
 
 		Dim lgCurrency As LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Orientation.Vertical, BusinessObjects.Resources.Resources.AvailCurrencies)

@@ -87,9 +87,9 @@ Public Class WG_AbsencesWindow
       ' only when it is 2. Every other use repeats these checks because the fields stay Nothing
       ' otherwise.
       If Doc.ParamAnalyticsCount <> 0 Then
-         DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.EachSchema, True))
+         DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, True))
          If Doc.ParamAnalyticsCount = 2 Then
-            DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.EachSchema, True))
+            DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True))
          End If
       End If
 
@@ -232,7 +232,7 @@ Public Class WG_AbsencesWindow
       ' An absence type is required before any row exists. Throwing aborts adding the row.
       If String.IsNullOrWhiteSpace(DD_AbsentType.Code) Then
          SetFocus(DD_AbsentType, True)
-         Throw New QuataVik.Core.ASException(Resources.ValidateEmptyAbsenceType)
+         Throw New QuataVik.Core.ASException(BusinessObjects.Resources.Resources.ValidateEmptyAbsenceType)
       End If
 
       Dim row As New WG_Absences.WGAbsencesSpecificationRow(Doc)
@@ -274,7 +274,7 @@ Public Class WG_AbsencesWindow
       Try
          If e.column Is EmplTabNumCol Then
             ' Only employees of the row's department are offered.
-            Dim empView As New EmployeesDataView(True, row.Department, True)
+            Dim empView As IDataView = New EmployeesDataView(True, row.Department, True)
             Dim br As New ModalBrowser(empView, False) With {
                                     .LookUpValue = e.value _
                                     , .Owner = e.Owner _
@@ -514,7 +514,7 @@ Public Class WG_AbsencesWindow
       Try
          If String.IsNullOrWhiteSpace(DD_AbsentType.Code) Then
             SetFocus(DD_AbsentType, True)
-            Throw New QuataVik.Core.ASException(Resources.ValidateEmptyAbsenceType)
+            Throw New QuataVik.Core.ASException(BusinessObjects.Resources.Resources.ValidateEmptyAbsenceType)
          End If
 
          ' Enabled only while the list is empty, so the loaded employees are never added on top

@@ -106,7 +106,7 @@ Public Class WG_AffirmWagesWindow
 
         ' Layout settings are kept under this document type's key; 800 by 400 is the size used
         ' when nothing was saved yet.
-        RegistryKey = DocumentType.dtWorkEmplList.ToString
+        RegistryKey = DocumentType.WG_AffirmWages.ToString
         RestoreSettings(800, 400)
 
     End Sub
@@ -198,7 +198,7 @@ Public Class WG_AffirmWagesWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.dtWorkEmplList, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, DocumentType.WG_AffirmWages, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Function BeforeStore(ByVal sr As Core.StoreRequest) As Boolean

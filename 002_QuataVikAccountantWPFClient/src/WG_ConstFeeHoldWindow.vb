@@ -310,7 +310,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
             If e.column Is EmplTabNumCol Then
                 ' Employee choice is filtered by fee hold, row department and document date.
                 ' An empty date fails here, and the catch handles it.
-                Dim browser = New EmployeeOrdersDataView("ALLEMPLOYEES", -1, DD_FeeHold.Code, row.Department, DC_Date.EditValue.Value)
+                Dim browser As IDataView = New EmployeeOrdersDataView("ALLEMPLOYEES", -1, DD_FeeHold.Code, row.Department, DC_Date.EditValue.Value)
                 Dim browserWindow = New ModalBrowser(browser, False)
                 browserWindow.LookUpValue = e.value
                 browserWindow.Owner = e.Owner

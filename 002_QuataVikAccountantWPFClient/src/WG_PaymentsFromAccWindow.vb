@@ -143,7 +143,7 @@ Public Class WG_PaymentsFromAccWindow
 
         ' Example: with a ValueMemberLength of 20, the mask accepts 1 to 20 digits and no other
         ' characters.
-        If SettingsHelper.Localization = Localizations.RussianFederacy Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             ' Mask formatting for id entering
             Dim ed As ButtonEdit = DD_PayerSettlAcc.InnerCodeEdit
             ed.MaskType = DevExpress.Xpf.Editors.MaskType.RegEx
@@ -152,8 +152,8 @@ Public Class WG_PaymentsFromAccWindow
         End If
 
         '' Проводки
-        Dim lg2 As LayoutGroup = AddTabedGroup(tc, Resources.Transactions, "")
-        DC_TransDate = AddDateControl(lg2, Resources.TransDate, False, False, HorizontalAlignment.Left)
+        Dim lg2 As LayoutGroup = AddTabedGroup(tc, BusinessObjects.Resources.Resources.Transactions, "")
+        DC_TransDate = AddDateControl(lg2, BusinessObjects.Resources.Resources.TransDate, False, False, HorizontalAlignment.Left)
         DD_CorrSyntAcc = AddDropDownControl(lg2, QuataVik.Core.Resources.CorrAcc, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, HorizontalAlignment.Left)
         DD_PrePaySyntAcc = AddDropDownControl(lg2, BusinessObjects.Resources.Resources.GivedPrePayment, False, New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, HorizontalAlignment.Left)
         DD_PrePaySyntAcc.IsReadOnly = True

@@ -91,7 +91,7 @@ Public Class WG_PaymentsWindow
       BarButtonJumpTo.IsEnabled = False
     End If
 
-    Dim mainGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Horizontal)
+    Dim mainGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal)
 
     DC_Date = AddDateControl(mainGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
     DC_Date.Margin = New Thickness(0, 0, 10, 0)
@@ -173,7 +173,7 @@ Public Class WG_PaymentsWindow
     MinWidth = SizeCalculator.Width(620)
     MinHeight = SizeCalculator.Height(250)
 
-    RegistryKey = CInt(DocumentType.Payments).ToString
+    RegistryKey = CInt(DocumentType.WG_PaymentDoc).ToString
     RestoreSettings(1090, 440)
   End Sub
 
@@ -441,7 +441,7 @@ Public Class WG_PaymentsWindow
 
       CMenu.ToolTip = Core.Resources.NewDocuments
       CMenu.PlacementTarget = Me
-      CMenu.Placement = Controls.Primitives.PlacementMode.Center
+      CMenu.Placement = Windows.Controls.Primitives.PlacementMode.Center
       CMenu.VerticalOffset = 0
       CMenu.HorizontalOffset = 0
       CMenu.IsOpen = True
@@ -475,7 +475,7 @@ Public Class WG_PaymentsWindow
 
 
   Private Sub BarButtonJumpTo_ItemClick(sender As System.Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-    modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.Payments, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+    modDocumentWindow.JumpToDocInJournal(Doc.ISN, DocumentType.WG_PaymentDoc, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
   End Sub
   Protected Overrides Sub FillDocument(ByVal sr As StoreRequest)
     With Doc

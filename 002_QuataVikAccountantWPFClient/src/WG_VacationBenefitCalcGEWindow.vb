@@ -108,7 +108,7 @@ Public Class WG_VacationBenefitCalcGEWindow
         WGDaySummGrid = AddGrid(TabMain, BusinessObjects.Resources.Resources.WgListEntryDay & "/" & Core.Resources.Summa, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, False)
         With WGDaySummGrid
             .IsRequired = True
-            .InnerButtonsPanel.Visibility = Windows.Visibility.Hidden
+            .ShowButtons = False
             ' With no deletes and hidden row buttons, the user cannot change the row count, which
             ' the four-step recalculation loops depend on.
             .AllowDelete = False
@@ -299,7 +299,7 @@ Public Class WG_VacationBenefitCalcGEWindow
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
-        JumpToDocInJournal(Doc.ISN, DocumentType.idxAcDEntry, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
+        JumpToDocInJournal(Doc.ISN, Doc.DocType, Doc.DocDate, Doc.DocDate, "ALLDOCUMENT")
     End Sub
 
     Protected Overrides Function BeforeStore(sr As Core.StoreRequest) As Boolean

@@ -112,7 +112,7 @@ Partial Public Class WagesAssistView
         ht.Margin = New System.Windows.Thickness(5)
         ht.FontSize = 12
         ht.FontWeight = FontWeights.Normal
-        If Not CheckAccess OrElse Main.BOS.UserAccess((Subsystems.Accountant), cmd.Command, True) Then
+        If Not CheckAccess OrElse Main.BOS.UserAccess((SubSystemTypes.AccountantSS), cmd.Command, True) Then
             AddHandler hl.RequestNavigate, AddressOf NavigateToCommand
         Else
             AddHandler hl.RequestNavigate, AddressOf AccessDenied
@@ -130,7 +130,7 @@ Partial Public Class WagesAssistView
         ' command.
         Dim cmd = CType(CType(sender, Documents.Hyperlink).Tag, NavigationBarCommands)
         If Not IsNothing(cmd) Then
-            Dim ncmd As New NavigationCommand With {.Command = cmd, .Subsystem = Subsystems.Accountant}
+            Dim ncmd As New NavigationCommand With {.Command = cmd, .Subsystem = SubSystemTypes.AccountantSS}
             UI.Settings.HostingEnvironment.NavigationBarsController.ExecuteCommand(ncmd)
         End If
         ' Marking the event handled stops any further handling of the link's URI.

@@ -98,7 +98,7 @@ Partial Public Class XtraReport2
         Dim report As XtraReport2 = New XtraReport2
         ' Eleven boxes take the registration number. Any characters after the eleventh are never
         ' shown.
-        Dim strRegNum As String = LeftAlign(BOS.Params.StateRegister, 11)
+        Dim strRegNum As String = BOS.Params.StateRegister.LeftAlign(11)
         DirectCast(report.RegNum1, XRFieldEmbeddableControl).Text = Mid(strRegNum, 1, 1)
         DirectCast(report.RegNum2, XRFieldEmbeddableControl).Text = Mid(strRegNum, 2, 1)
         DirectCast(report.RegNum3, XRFieldEmbeddableControl).Text = Mid(strRegNum, 3, 1)
@@ -125,7 +125,7 @@ Partial Public Class XtraReport2
 
 
         ' Eight boxes take the tax code. Any characters after the eighth are never shown.
-        Dim strHVHH As String = LeftAlign(BOS.Params.TaxCode, 8)
+        Dim strHVHH As String = BOS.Params.TaxCode.LeftAlign(8)
         DirectCast(report.HVHH1, XRFieldEmbeddableControl).Text = Mid(strHVHH, 1, 1)
         DirectCast(report.HVHH2, XRFieldEmbeddableControl).Text = Mid(strHVHH, 2, 1)
         DirectCast(report.HVHH3, XRFieldEmbeddableControl).Text = Mid(strHVHH, 3, 1)
