@@ -92,7 +92,7 @@ Public Class ReceivedServiceWindow
 
         Dim grdGeneral As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(_tabControl, QuataVik.Core.Resources.General)
 
-        DD_CurrCode = AddDropDownControl(grdGeneral, QuataVik.Core.Resources.Curr, True, New QuataVik.Core.UI.Directories.CurrencyDataView(, False))
+        DD_CurrCode = AddDropDownControl(grdGeneral, QuataVik.Core.Resources.Curr, True, New QuataVik.Core.UI.Directories.CurrencyDataView(True, False))
         DD_CurrExChngRate = AddExchangeRateControl(grdGeneral, QuataVik.Core.Resources.ExchangeRate, True)
         DD_PartnerCode = AddDropDownControl(grdGeneral, QuataVik.Core.Resources.Supplier, False, New QuataVik.Accountant.WPFClient.Directories.PartnersDataView(, True), True)
 

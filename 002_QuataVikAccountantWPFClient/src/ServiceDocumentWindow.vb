@@ -64,7 +64,7 @@ Public Class ServiceDocumentWindow
         lgPrices = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Vertical)
         CE_Price = AddNumericControl(lgPrices, QuataVik.Accountant.BusinessObjects.Resources.Resources.WholeSalePriceWithNCC, False, 18S, 4S, False, True)
         CE_RetailPrice = AddNumericControl(lgPrices, QuataVik.Accountant.BusinessObjects.Resources.Resources.RetailSalePriceWithNCC, False, 18S, 4S, False, True)
-        DD_CurrCode = AddDropDownControl(lgPrices, QuataVik.Core.Resources.Currency, False, New QuataVik.Core.UI.Directories.CurrencyDataView, False, HorizontalAlignment.Stretch)
+        DD_CurrCode = AddDropDownControl(lgPrices, QuataVik.Core.Resources.Currency, False, New QuataVik.Core.UI.Directories.CurrencyDataView(True), False, HorizontalAlignment.Stretch)
         CE_CurrPrice = AddNumericControl(lgPrices, QuataVik.Accountant.BusinessObjects.Resources.Resources.WholeSalePriceWithCurrency, False, 18S, 4S, False, True)
         TE_BarCode = AddStringControl(Nothing, QuataVik.Core.Resources.BarCode + " (F2)", False, 20S, HorizontalAlignment.Stretch)
         CEC_VAT = AddBooleanControl(Nothing, QuataVik.Core.Resources.OptionsVAT, HorizontalAlignment.Left, False)
@@ -74,7 +74,7 @@ Public Class ServiceDocumentWindow
         EnabledPrices(False)
         Dim serviceExtDef As QuataVik.Core.MetaData.DocumentExtensionDefinition = BOS.MetaDataInfo.GetDocumentExtensionDefinition("Service")
         ConstructExtensionUI(serviceExtDef)
-        ConstructExtensionTabedUI(serviceExtDef)
+        ConstructExtensionTabedUI(serviceExtDef, Nothing)
         RegistryKey = "Service"
         RestoreSettings(620, 350)
     End Sub
