@@ -109,6 +109,10 @@ Partial Public Class DataViewPanel
         ContextRibbon.AddSeparator(sGroup)
     End Sub
 
+    Public Sub AddContextMenuGroup(sGroup As String, sCaption As String, Optional ByVal sSmallImage As String = "")
+        ContextRibbon.AddGroup(sGroup, sCaption, sSmallImage)
+    End Sub
+
     Private Sub ExecuteUserFunction(sender As Object, e As ItemClickEventArgs)
         Dim bItem As BarButtonItem
         Dim Temp As DataViewPanel
