@@ -14,6 +14,11 @@ namespace QuataVik.Core.Exchange
     [DataContractAttribute(Namespace = "http://www.quatavik.am/Accountant/6.0")]
     public abstract class ExchangeBase
     {
+        /// <summary>
+        /// The namespace of the exchange file's root element, the one the data contracts use.
+        /// </summary>
+        public const string NamespaceURI = "http://www.quatavik.am/Accountant/6.0";
+
         protected ExchangeBase()
         {
         }
