@@ -103,7 +103,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.Synchronous
+                Return LoadIndication.None
             End Get
         End Property
 
@@ -114,11 +114,11 @@ Namespace Reports
         Protected Overrides Sub BeforeLoadData(dvp As DataViewPanel)
             With dvp
                 If Not .IsSorted Then
-                    .ColumnSortOrder("SyntAcc") = ColumnSortOrder.Ascending
-                    .ColumnSortOrder("PartCode") = ColumnSortOrder.Ascending
-                    If IsAnalytic2Enabled Then .ColumnSortOrder("Analytic1Code") = ColumnSortOrder.Ascending
-                    If IsAnalytic2Enabled Then .ColumnSortOrder("Analytic2Code") = ColumnSortOrder.Ascending
-                    .ColumnSortOrder("CurrCode") = ColumnSortOrder.Ascending
+                    .ColumnSortOrder("SyntAcc") = DevExpress.Data.ColumnSortOrder.Ascending
+                    .ColumnSortOrder("PartCode") = DevExpress.Data.ColumnSortOrder.Ascending
+                    If IsAnalytic2Enabled Then .ColumnSortOrder("Analytic1Code") = DevExpress.Data.ColumnSortOrder.Ascending
+                    If IsAnalytic2Enabled Then .ColumnSortOrder("Analytic2Code") = DevExpress.Data.ColumnSortOrder.Ascending
+                    .ColumnSortOrder("CurrCode") = DevExpress.Data.ColumnSortOrder.Ascending
                 End If
             End With
         End Sub

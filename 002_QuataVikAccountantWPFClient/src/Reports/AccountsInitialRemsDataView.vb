@@ -248,7 +248,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.Panel
+                Return LoadIndication.Allways
             End Get
         End Property
 
@@ -488,7 +488,7 @@ Namespace Reports
                     r = DirectCast(Main.CurrentViewPanel.FocusedRow, AccountsInitialRemsRow)
                 End If
 
-                DD_SyntheticAcc = AddDropDownControl("SyntheticAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(mByPartnerRem OrElse mByAnalytic1Rem OrElse mByAnalytic2Rem, ChartOfAccountsPartnerIdentType.Show, ChartOfAccountsPartnerIdentType.Hide), "", "", False, True), True, False, False, True, -1)
+                DD_SyntheticAcc = AddDropDownControl("SyntheticAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(mByPartnerRem OrElse mByAnalytic1Rem OrElse mByAnalytic2Rem, ChartOfAccountsPartnerIdentType.NotSyntAcc, ChartOfAccountsPartnerIdentType.SyntAcc), "", "", False, True), True, False, False, True, -1)
                 ' The account can be chosen only when adding in a view not bound to one account.
                 DD_SyntheticAcc.IsReadOnly = Mode <> DialogWindowMode.NewMode OrElse bForSpecifiedSyntheticAcc
                 DD_CurrCode = AddDropDownControl("CurrCode", Core.Resources.Curr, New CurrencyDataView(True, False, ""), True, False, False, True, -1)
@@ -836,9 +836,9 @@ Namespace Reports
                     ' The account list is narrowed to the chosen currency, and the current account
                     ' is revalidated against the new list.
                     If mByPartnerRem OrElse mByAnalytic1Rem OrElse mByAnalytic2Rem Then
-                        DD_SyntheticAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.Show, "", DD_CurrCode.Code, False, True)
+                        DD_SyntheticAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.NotSyntAcc, "", DD_CurrCode.Code, False, True)
                     Else
-                        DD_SyntheticAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.Hide, "", DD_CurrCode.Code, False, True)
+                        DD_SyntheticAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.SyntAcc, "", DD_CurrCode.Code, False, True)
                     End If
 
                     DD_SyntheticAcc.DoValidate()

@@ -199,7 +199,7 @@ Public Class AnalyticsRemainesDataView
 #End Region
 	Public Overrides ReadOnly Property LoadingIndication As LoadIndication
 		Get
-			Return LoadIndication.ApplicationLevel
+			Return LoadIndication.Allways
 		End Get
 	End Property
 
@@ -245,9 +245,9 @@ Public Class AnalyticsRemainesDataView
 			' The default order applies only while the user hasn't sorted. CurrCode joins it only
 			' when that column is visible.
 			If Not .IsSorted Then
-				.ColumnSortOrder("AnalyticCode") = ColumnSortOrder.Ascending
-				.ColumnSortOrder("SyntAcc") = ColumnSortOrder.Ascending
-				If bHideNativeCurr Then .ColumnSortOrder("CurrCode") = ColumnSortOrder.Ascending
+				.ColumnSortOrder("AnalyticCode") = DevExpress.Data.ColumnSortOrder.Ascending
+				.ColumnSortOrder("SyntAcc") = DevExpress.Data.ColumnSortOrder.Ascending
+				If bHideNativeCurr Then .ColumnSortOrder("CurrCode") = DevExpress.Data.ColumnSortOrder.Ascending
 			End If
 		End With
 	End Sub
@@ -277,12 +277,12 @@ Public Class AnalyticsRemainesDataView
 		ceDate.EditValue = If(UseParamValues, [Date], UI.Settings.HostingEnvironment.CurrentDate)
 		dwindow.AddSpecialDateButton(gr, ceDate)
 		If mAnalyticNumber = 1 Then
-			dwindow.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.UseData, True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, AnalyticCode, String.Empty)
+			dwindow.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.AnalyticGroup1, New AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.InnerNode, True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, AnalyticCode, String.Empty)
 		Else
-			dwindow.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.UseData, True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, AnalyticCode, String.Empty)
+			dwindow.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.InnerNode, True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, AnalyticCode, String.Empty)
 		End If
 		If Not bSelectedRows Then
-			dwindow.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.UseData, , , , , True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, SyntAcc, String.Empty)
+			dwindow.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.InnerNode, , , , , True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, SyntAcc, String.Empty)
 		End If
 		If Not bSelectedRows OrElse Not mRemRepCurr Then _
 			dwindow.AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), , , Not IsShowFromSyntAcc).Code = If(UseParamValues, CurrCode, String.Empty)

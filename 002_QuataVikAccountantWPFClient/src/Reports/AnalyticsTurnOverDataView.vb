@@ -226,7 +226,7 @@ Namespace Reports
 
 		Public Overrides ReadOnly Property LoadingIndication As LoadIndication
 			Get
-				Return LoadIndication.Dialog
+				Return LoadIndication.Allways
 			End Get
 		End Property
 
@@ -265,7 +265,7 @@ Namespace Reports
 				ci = dlg.AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup2, New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.InnerNode, True))
 			End If
 			ci.Code = If(UseParamValues, AnalyticCode, String.Empty)
-			ci = dlg.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode, ChartOfAccountsPartnerIdentType.AnalyticGroupsP1P2, "", "", False, True))
+			ci = dlg.AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.InnerNode, ChartOfAccountsPartnerIdentType.Analytics, "", "", False, True))
 			ci.Code = If(UseParamValues, SyntAcc, String.Empty)
 
 			ci = dlg.AddDropDownControl("CurrCode", Core.Resources.Curr, New CurrencyDataView(True, False, ""))
@@ -411,10 +411,10 @@ Namespace Reports
 				' user chose survives a reload. CurrCode joins the sort only while its column is
 				' visible.
 				If Not .IsSorted Then
-					.ColumnSortOrder("AnalyticCaption") = ColumnSortOrder.Ascending
-					.ColumnSortOrder("SyntAcc") = ColumnSortOrder.Ascending
+					.ColumnSortOrder("AnalyticCaption") = DevExpress.Data.ColumnSortOrder.Ascending
+					.ColumnSortOrder("SyntAcc") = DevExpress.Data.ColumnSortOrder.Ascending
 					If mOnlyAmd Then
-						.ColumnSortOrder("CurrCode") = ColumnSortOrder.Ascending
+						.ColumnSortOrder("CurrCode") = DevExpress.Data.ColumnSortOrder.Ascending
 					End If
 				End If
 			End With

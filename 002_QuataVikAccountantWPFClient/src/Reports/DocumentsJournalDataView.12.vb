@@ -269,7 +269,7 @@ Public Class QWAvailabilityListDataView
         With dvp
             ' MTCode is the default sort, used only when the user has not chosen one.
             If Not .IsSorted Then
-                .ColumnSortOrder("MTCode") = ColumnSortOrder.Ascending
+                .ColumnSortOrder("MTCode") = DevExpress.Data.ColumnSortOrder.Ascending
             End If
         End With
     End Sub

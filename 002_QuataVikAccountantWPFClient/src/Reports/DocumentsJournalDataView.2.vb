@@ -32,9 +32,9 @@ Namespace Reports
 		Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
 			Get
 				If IsReceivedTaxInvoices Then
-					Return LoadIndication.Synchronous
+					Return LoadIndication.None
 				Else
-					Return LoadIndication.Deferred
+					Return LoadIndication.Allways
 				End If
 			End Get
 		End Property
@@ -309,20 +309,20 @@ Namespace Reports
 							End If
 						End If
 					Else
-						ShowDocument(Guid.Empty, DocumentType.BuhSf, False, False, FolderId)
+						ShowDocument(Guid.Empty, DocumentType.MTInvoiceDoc, False, False, FolderId)
 					End If
 
 				ElseIf bTransportationDocuments Then
-					ShowDocument(Guid.Empty, DocumentType.BuhTransp, False, False, FolderId)
+					ShowDocument(Guid.Empty, DocumentType.MTMoveDoc, False, False, FolderId)
 
 				ElseIf IsECRCheckDocuments Then
-					ShowDocument(Guid.Empty, DocumentType.ECRCheck, False, False, FolderId)
+					ShowDocument(Guid.Empty, DocumentType.MTInvoiceRetailDoc, False, False, FolderId)
 
 				ElseIf IsSentInvoicesForPayment Then
-					ShowDocument(Guid.Empty, DocumentType.BuhSentInvForPay, False, False, FolderId)
+					ShowDocument(Guid.Empty, DocumentType.InvoiceForPayDoc, False, False, FolderId)
 
 				ElseIf IsReconciliationStatementDoc Then
-					ShowDocument(Guid.Empty, DocumentType.BuhPartictionar, False, False, FolderId)
+					ShowDocument(Guid.Empty, DocumentType.ReconciliationDoc, False, False, FolderId)
 
 				Else
 					Dim typesView As IDataView = mDocumentTypesDataView

@@ -37,10 +37,10 @@ Namespace Reports
                     ' Rows are sorted by kind so that rows of one kind sit together. This lets the
                     ' comment text below print each kind label once per run of rows.
                     Dim journalDocs As IOrderedEnumerable(Of DataRow) = CurrentViewPanel.GetSelectedRows(Of DataRow).OrderBy(Function(row As DataRow) row.fDocType)
-                    ' Any kind other than these two is rejected. A mix of RetOperRealization and
-                    ' EmployeeCameBack rows passes.
+                    ' Any kind other than these two is rejected. A mix of MTInvoiceDoc and
+                    ' MTInvoiceRetailDoc rows passes.
                     If (From row As DataRow In journalDocs
-                        Where row.fDocType <> DocumentType.RetOperRealization AndAlso row.fDocType <> DocumentType.EmployeeCameBack
+                        Where row.fDocType <> DocumentType.MTInvoiceDoc AndAlso row.fDocType <> DocumentType.MTInvoiceRetailDoc
                         Select row.fDocType).Distinct.Count > 0 Then
                         Throw New ASException(BusinessObjects.Resources.Resources.ErrDifferentDocTypeNotAllowedForCashIn)
                     End If
@@ -61,7 +61,7 @@ Namespace Reports
                             ' baseDoc is overwritten on every pass. The document passed on at the
                             ' end is therefore the last row in kind order.
                             baseDoc = BOS.CS.LoadDocument(doc.fDocType, doc.ISN)
-                            Dim strFA_Bank As String = If(doc.fDocType = DocumentType.RetOperRealization, BusinessObjects.Resources.Resources.MatOperRealization, Core.Resources.DocInvoiceRetailShort)
+                            Dim strFA_Bank As String = If(doc.fDocType = DocumentType.MTInvoiceDoc, BusinessObjects.Resources.Resources.MatOperRealization, Core.Resources.DocInvoiceRetailShort)
                             If String.IsNullOrWhiteSpace(FA_Bank_Comment) Then
                                 FA_Bank_Comment = " N " & baseDoc.DocNum.Trim
                                 FA_Bank_Comment = strFA_Bank & FA_Bank_Comment

@@ -92,7 +92,7 @@ Partial Public Class DocumentsJournalDataView
 
                 ' Only these four stock document types become menu items, even if the provider
                 ' returns more types.
-                If drRow.fType.Inlist(DocumentType.MTIncomeDoc, DocumentType.MTInvoiceDoc, DocumentType.MTSaleWithoutInvoiceDocument, DocumentType.MTExpenseDoc) Then
+                If drRow.fType.Inlist(DocumentType.MTIncomeDoc, DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc, DocumentType.MTExpenseDoc) Then
 
                     Dim MI As New MenuItem
                     MI.Header = drRow.fComment
@@ -140,7 +140,7 @@ Partial Public Class DocumentsJournalDataView
                 Exit Sub
             End If
 
-            If docTypeValue = DocumentType.MTSaleWithoutInvoiceDocument Then
+            If docTypeValue = DocumentType.MTInvoiceRetailDoc Then
                 modDocumentWindow.CreateNewMTInvoiceRetailDocCommon(DocTemp, True)
                 Exit Sub
             End If

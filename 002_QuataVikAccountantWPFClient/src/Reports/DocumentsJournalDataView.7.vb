@@ -280,7 +280,7 @@ Namespace Reports
                         If invoiceGe IsNot Nothing Then
                             doclist.Add(invoiceGe)
                         End If
-                    ElseIf .fDocType = DocumentType.TM Then
+                    ElseIf .fDocType = DocumentType.MTMoveDoc Then
                         moveGe = New MTMoveGE(Main.BOS, .ISN)
                         If moveGe IsNot Nothing Then
                             doclist.Add(moveGe)
@@ -295,7 +295,7 @@ Namespace Reports
                         If invoiceGe IsNot Nothing Then
                             doclist.Add(invoiceGe)
                         End If
-                    ElseIf selectedRow.fDocType = DocumentType.TM Then
+                    ElseIf selectedRow.fDocType = DocumentType.MTMoveDoc Then
                         moveGe = New MTMoveGE(Main.BOS, selectedRow.ISN)
                         If moveGe IsNot Nothing Then
                             doclist.Add(moveGe)

@@ -73,7 +73,7 @@ Namespace Reports
                             If GEInvoice IsNot Nothing Then
                                 DocList.Add(GEInvoice)
                             End If
-                        ElseIf .fDocType = DocumentType.MType Then
+                        ElseIf .fDocType = DocumentType.MTMoveDoc Then
                             geMTMove = New MTMoveGE(BOS, .ISN)
                             If geMTMove IsNot Nothing Then DocList.Add(geMTMove)
                         End If
@@ -88,7 +88,7 @@ Namespace Reports
                         If GEInvoice IsNot Nothing Then
                             DocList.Add(GEInvoice)
                         End If
-                    ElseIf [dataRow].fDocType = DocumentType.MType Then
+                    ElseIf [dataRow].fDocType = DocumentType.MTMoveDoc Then
                         geMTMove = New MTMoveGE(BOS, [dataRow].ISN)
                         If geMTMove IsNot Nothing Then DocList.Add(geMTMove)
                     End If
@@ -344,7 +344,7 @@ Namespace Reports
                             If GEInvoices IsNot Nothing Then
                                 TaxInvoices.Add(GEInvoices)
                             End If
-                        ElseIf .fDocType = DocumentType.MStP Then
+                        ElseIf .fDocType = DocumentType.MTInvoiceUnitGEDoc Then
                             GEUnitInvoices = New MTInvoiceUnitGE(BOS, .ISN)
                             If GEUnitInvoices IsNot Nothing Then
                                 InvUnit.Add(GEUnitInvoices)
@@ -360,7 +360,7 @@ Namespace Reports
                         If GEInvoices IsNot Nothing Then
                             TaxInvoices.Add(GEInvoices)
                         End If
-                    ElseIf [dataRow].fDocType = DocumentType.MStP Then
+                    ElseIf [dataRow].fDocType = DocumentType.MTInvoiceUnitGEDoc Then
                         GEUnitInvoices = New MTInvoiceUnitGE(BOS, [dataRow].ISN)
                         If GEUnitInvoices IsNot Nothing Then
                             InvUnit.Add(GEUnitInvoices)

@@ -149,7 +149,7 @@ Public Class FAAmortReportDataView
     End Property
     Public Overrides ReadOnly Property LoadingIndication As LoadIndication
         Get
-            Return LoadIndication.Text
+            Return LoadIndication.Allways
         End Get
     End Property
     Protected Overrides Function ShowDialog(UseParamValues As Boolean, IsRefreshMode As Boolean) As Boolean

@@ -173,7 +173,7 @@ Public Class FAByDepAndResPersReportDataView
     End Property
     Public Overrides ReadOnly Property LoadingIndication As LoadIndication
         Get
-            Return LoadIndication.Text
+            Return LoadIndication.Allways
         End Get
     End Property
     Protected Overrides Function ShowDialog(UseParamValues As Boolean, IsRefreshMode As Boolean) As Boolean

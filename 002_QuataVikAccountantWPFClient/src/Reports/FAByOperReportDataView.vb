@@ -220,7 +220,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As QuataVik.Core.UI.LoadIndication
             Get
-                Return QuataVik.Core.UI.LoadIndication.Splash
+                Return QuataVik.Core.UI.LoadIndication.Allways
             End Get
         End Property
 
@@ -284,9 +284,9 @@ Namespace Reports
                 ' The default order of card, inventory number and date is set only when the panel
                 ' is not already sorted, so a sort chosen by the user is kept.
                 If Not .IsSorted Then
-                    .ColumnSortOrder("Card") = ColumnSortOrder.Ascending
-                    .ColumnSortOrder("InvNumCode") = ColumnSortOrder.Ascending
-                    .ColumnSortOrder("Date") = ColumnSortOrder.Ascending
+                    .ColumnSortOrder("Card") = DevExpress.Data.ColumnSortOrder.Ascending
+                    .ColumnSortOrder("InvNumCode") = DevExpress.Data.ColumnSortOrder.Ascending
+                    .ColumnSortOrder("Date") = DevExpress.Data.ColumnSortOrder.Ascending
                 End If
             End With
 

@@ -159,7 +159,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
             Get
-                Return LoadIndication.LoadImmediatly
+                Return LoadIndication.Allways
             End Get
         End Property
 

@@ -305,7 +305,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.WaitDialog
+                Return LoadIndication.Allways
             End Get
         End Property
 

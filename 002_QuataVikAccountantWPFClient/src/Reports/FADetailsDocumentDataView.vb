@@ -30,7 +30,7 @@ Public Class FADetailsDocumentDataView
         IsAmortisationTypeOfDocument = DetailsDoc.DocType = DocumentType.FAAMT_AmortisationDoc
         IsMovementTypeOfDocument = BOS.CS.IsFixedAssetsMovementTypeOfDocument(DetailsDoc.DocType)
         IsStartDateTypeOfDocument = DetailsDoc.DocType = DocumentType.FASTR_StartDateDoc
-        IsMOV_OR_OFFTypeOfDocument = DetailsDoc.DocType.Inlist(DocumentType.FAMOV_OffBalance, DocumentType.FAMOV_MovementDoc)
+        IsMOV_OR_OFFTypeOfDocument = DetailsDoc.DocType.Inlist(DocumentType.FAOFF_WriteOffDoc, DocumentType.FAMOV_MovementDoc)
         IsAmortisationDocumentConverted = False
         ' Converted state is only checked for posted documents. A draft or deleted amortisation
         ' counts as not converted, which hides both useful-life columns.
@@ -54,7 +54,7 @@ Public Class FADetailsDocumentDataView
 
         If IsMovementTypeOfDocument Then
             Dim Movement As FAMOV_Movement = DetailsDoc
-            Dim IsOFFDoc = DetailsDoc.DocType = DocumentType.FAMOV_OffBalance
+            Dim IsOFFDoc = DetailsDoc.DocType = DocumentType.FAOFF_WriteOffDoc
             Dim FADepartment As FADepartmentsCacheRow = BOS.Cache.FADepartments.GetFADepartmentByCode(Movement.DepartmentOut, False, True)
             Dim Employee As EmployeesCacheRow = BOS.Cache.Employees.GetEmployeeByCode(Movement.ResponsePersonOutCode, True)
             ' The quotes in the literal stay in the text. Code 12 with caption Store shows as 12"
@@ -103,7 +103,7 @@ Public Class FADetailsDocumentDataView
 
     Public Overrides ReadOnly Property LoadingIndication As LoadIndication
         Get
-            Return LoadIndication.ColumnIndication
+            Return LoadIndication.Allways
         End Get
     End Property
 

@@ -133,7 +133,7 @@ Public Class FANewDepCalcDataView : Inherits DataView(Of FANewDepCalcRow, Busine
 
     Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
         Get
-            Return LoadIndication.Dialog
+            Return LoadIndication.Allways
         End Get
     End Property
 
@@ -229,7 +229,7 @@ Public Class FANewDepCalcDataView : Inherits DataView(Of FANewDepCalcRow, Busine
             .ColumnVisible("EndVAlue") = Not mDetails
             ' The default sort is applied only when the user has not sorted, so a user's own order
             ' is kept.
-            If Not .IsSorted Then .ColumnSortOrder("InvNum") = ColumnSortOrder.Ascending
+            If Not .IsSorted Then .ColumnSortOrder("InvNum") = DevExpress.Data.ColumnSortOrder.Ascending
         End With
     End Sub
 

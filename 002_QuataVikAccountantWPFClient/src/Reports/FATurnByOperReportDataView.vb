@@ -184,7 +184,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As Core.UI.LoadIndication
             Get
-                Return LoadIndication.WaitAnimation
+                Return LoadIndication.Allways
             End Get
         End Property
 

@@ -165,7 +165,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return Core.UI.LoadIndication.LoadIndication
+                Return Core.UI.LoadIndication.Allways
             End Get
         End Property
 
@@ -269,8 +269,8 @@ Namespace Reports
                 ' The default order of date, then personnel number, is applied only when the user
                 ' has not sorted the panel already, so a chosen order survives reloads.
                 If Not .IsSorted Then
-                    .ColumnSortOrder("Date") = ColumnSortOrder.Ascending
-                    .ColumnSortOrder("EmplCode") = ColumnSortOrder.Ascending
+                    .ColumnSortOrder("Date") = DevExpress.Data.ColumnSortOrder.Ascending
+                    .ColumnSortOrder("EmplCode") = DevExpress.Data.ColumnSortOrder.Ascending
                 End If
             End With
         End Sub
@@ -293,7 +293,7 @@ Namespace Reports
                     If Not IsNothing(.FocusedRow) Then
                         Dim Row As BusinessObjects.Reports.HROperationsJournalRow = .FocusedRow
                         If Row IsNot Nothing Then
-                            modDocumentWindow.ShowDocument(Row.Base, BusinessObjects.DocumentType.HRDocument, IsReadOnly,,
+                            modDocumentWindow.ShowDocument(Row.Base, 0, IsReadOnly,,
                                                            .Id)
                         End If
                     End If
@@ -308,7 +308,7 @@ Namespace Reports
                         Dim Row = CType(.FocusedRow, Accountant.BusinessObjects.Reports.HROperationsJournalRow)
                         If Row IsNot Nothing Then
                             Dim tmpBase = Row.Base
-                            If DeleteDocument(tmpBase, BusinessObjects.DocumentType.HRDocument,) Then
+                            If DeleteDocument(tmpBase, 0,) Then
                                 ' Only after a successful delete is the panel updated for the
                                 ' deleted document's base, so that its rows are refreshed.
                                 .Update(tmpBase, True)

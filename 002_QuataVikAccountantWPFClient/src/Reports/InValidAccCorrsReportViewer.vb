@@ -85,7 +85,7 @@ Namespace Reports
             If RowInfo IsNot Nothing Then
                 Dim lCurrentRecord As BusinessObjects.SyntAccountsCorrsChecker.InValidAccCorrsPairs = RowInfo
                 Dim lChartOfAccountsDV As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf,
-                                                                                     BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrencyPartnerIdent, "", "", False, True)
+                                                                                     BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, "", "", False, True)
                 Dim lSyntDialog As New UI.DialogWindow() With {.Caption = BusinessObjects.Resources.Resources.AccCorrs, .Mode = UI.DialogWindowMode.NewMode}
 
                 lSyntDialog.AddDropDownControl("SyntAcc", Core.Resources.Debit, lChartOfAccountsDV).IsRequired = True

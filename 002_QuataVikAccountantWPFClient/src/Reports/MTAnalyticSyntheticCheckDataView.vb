@@ -123,7 +123,7 @@ Namespace Reports
 		End Sub
 		Public Overrides ReadOnly Property LoadingIndication As QuataVik.Core.UI.LoadIndication
 			Get
-				Return QuataVik.Core.UI.LoadIndication.Complete
+				Return QuataVik.Core.UI.LoadIndication.Allways
 			End Get
 		End Property
 
@@ -166,7 +166,7 @@ Namespace Reports
 					' Partner-identified accounts are offered only when
 					' BOS.Params.ShowPartIdentAccounts is set.
 					lDialog.AddDropDownControl("MTAccountCode", Core.Resources.Account, New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf,
-					   If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrencyPartnerIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.MultiCurrency), "", "", False, True)).Code =
+					   If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)).Code =
 						If(UseParamValues, MTAccountCode, String.Empty)
 				End If
 			End With

@@ -58,7 +58,7 @@ Namespace Reports
             Dim RoundedRoundedMoneyFormat = GetCurrencyFormat(18, 4)
             Dim RoundedRoundedSquareFormat = GetCurrencyFormat(18, 4)
 
-            With MyBase.Columns()
+            With MyBase.Columns
                 If _isFromDatabasesDataView Then
                     .Add("DatabaseName", Core.Resources.Database).isSystem = True
                 End If
@@ -1410,7 +1410,7 @@ Namespace Reports
                 MTCodeControl.Code = If(useParamValues, _dataView.MaterialCode, String.Empty)
                 MyBase.AddLine(GeneralTabItem)
                 CE_ShowByDiffAcc = MyBase.AddBooleanControl(GeneralTabItem, "ShowByDifferentAcc", BusinessObjects.Resources.Resources.ByDiffAcc, Not isRevalMode)
-                DD_AccCode = MyBase.AddDropDownControl(GeneralTabItem, "AccountCode", Core.Resources.Account, New QuataVik.Accountant.WPFClient.Directories.ChartOfAccountsListDataView() With {.AllowedChartOfAccountsType = If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.PartnersAndItems, ChartOfAccountsPartnerIdentType.Without)})
+                DD_AccCode = MyBase.AddDropDownControl(GeneralTabItem, "AccountCode", Core.Resources.Account, New QuataVik.Accountant.WPFClient.Directories.ChartOfAccountsListDataView(StdCOAType:=If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent)))
                 DD_AccCode.Code = If(useParamValues, _dataView.AccountCode, String.Empty)
                 DD_AccCode.IsReadOnly = True
                 ' This must stay after DD_AccCode is created, because the checkbox's change

@@ -167,11 +167,11 @@ Public Class MTCostCalculationDataView
     Public Overrides Sub Edit()
         ' mBaseDoc is assigned only in AddColumns, so Edit and View depend on columns having been
         ' built for a receipt.
-        ShowDocument(mBaseDoc.ISN, BusinessObjects.DocumentType.Undefined, False, False, -1)
+        ShowDocument(mBaseDoc.ISN, 0, False, False, -1)
     End Sub
 
     Public Overrides Sub View()
-        ShowDocument(mBaseDoc.ISN, BusinessObjects.DocumentType.Undefined, True, False, -1)
+        ShowDocument(mBaseDoc.ISN, 0, True, False, -1)
     End Sub
 
 #Region "AddColumns"

@@ -437,7 +437,7 @@ Namespace Reports
                           New Directories.ChartOfAccountsListDataView(True,
                                  Nothing, IIf(BOS.Params.ShowPartIdentAccounts,
                                        ChartOfAccountsPartnerIdentType.PartnerIdent,
-                                       ChartOfAccountsPartnerIdentType.Partner_Object), "", "", False, True),
+                                       ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True),
                           False, False, Not useParamValues, True, -1).Code = If(useParamValues, mDataView.AccountCode, String.Empty)
 
                 AddDropDownControl("PartnerCode", Core.Resources.Partner,

@@ -111,7 +111,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.Text
+                Return LoadIndication.Allways
             End Get
         End Property
 

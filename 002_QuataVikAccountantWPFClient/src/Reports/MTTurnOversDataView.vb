@@ -613,7 +613,7 @@ Namespace Reports
     Public Overrides ReadOnly Property LoadingIndication As LoadIndication
       Get
         If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-          Return LoadIndication.Page
+          Return LoadIndication.Allways
         End If
         Return MyBase.LoadingIndication
       End Get

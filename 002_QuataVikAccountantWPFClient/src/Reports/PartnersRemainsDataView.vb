@@ -301,7 +301,7 @@ Namespace Reports
             Get
                 ' Without a schema extension, loading waits for confirmed parameters.
                 If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                    Return LoadIndication.OnParametersOK
+                    Return LoadIndication.Allways
                 Else
                     Return MyBase.LoadingIndication
                 End If
@@ -390,13 +390,13 @@ Namespace Reports
                 ' The default order is applied only when the grid has no sort yet. Currency is
                 ' added as a key only when its column can be visible.
                 If Not .IsSorted Then
-                    .ColumnSortOrder("PartCode") = ColumnSortOrder.Ascending
-                    .ColumnSortOrder("AccountCode") = ColumnSortOrder.Ascending
+                    .ColumnSortOrder("PartCode") = DevExpress.Data.ColumnSortOrder.Ascending
+                    .ColumnSortOrder("AccountCode") = DevExpress.Data.ColumnSortOrder.Ascending
                     If ShowExpByDate OrElse f Then
-                        .ColumnSortOrder("CurrCode") = ColumnSortOrder.Ascending
+                        .ColumnSortOrder("CurrCode") = DevExpress.Data.ColumnSortOrder.Ascending
                     End If
                     If ShowExpByDate Then
-                        .ColumnSortOrder("Date") = ColumnSortOrder.Ascending
+                        .ColumnSortOrder("Date") = DevExpress.Data.ColumnSortOrder.Ascending
                     End If
                 End If
             End With

@@ -319,7 +319,7 @@ Public Class PartnersTurnOverDataView
             ' The indeterminate indicator is used only when no extension is named. Otherwise the
             ' base class decides.
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return LoadIndication.UndeterminateProgress
+                Return LoadIndication.Allways
             Else
                 Return MyBase.LoadingIndication
             End If
@@ -386,7 +386,7 @@ Public Class PartnersTurnOverDataView
             AddDropDownControl(generalGroup, "PartnerGroup", Core.Resources.PartnersGroup, New PartnerGroupDataView("", True), False, False, True, True, -1).Code = If(useParamValues, _dataView.PartnerGroup, String.Empty)
             AddDropDownControl(generalGroup, "PartnerCode", Core.Resources.Partner, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), False, False, True, True, -1).Code = If(useParamValues, _dataView.PartnerCode, String.Empty)
             If Not _dataView._isSelectedRows Then
-                AddDropDownControl(generalGroup, "AccountCode", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.CodeCaption, "", "", False, True), False, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.AccountCode, String.Empty)
+                AddDropDownControl(generalGroup, "AccountCode", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, "", "", False, True), False, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.AccountCode, String.Empty)
             End If
             If Not _dataView._isSelectedRows OrElse Not _dataView._remRepCurr Then
                 AddDropDownControl(generalGroup, "CurrCode", Core.Resources.Curr, New CurrencyDataView(True, False, ""), False, False, Not _dataView.isShowFromSyntAcc, True, -1).Code = If(useParamValues, _dataView.CurrCode, String.Empty)
@@ -628,9 +628,9 @@ Public Class PartnersTurnOverDataView
             ' The default order applies only when no sort exists yet. CurrCode is sorted only
             ' while it is visible.
             If Not .IsSorted Then
-                .ColumnSortOrder("PartCode") = ColumnSortOrder.Ascending
-                .ColumnSortOrder("AccountCode") = ColumnSortOrder.Ascending
-                If isVisibleCurr Then .ColumnSortOrder("CurrCode") = ColumnSortOrder.Ascending
+                .ColumnSortOrder("PartCode") = DevExpress.Data.ColumnSortOrder.Ascending
+                .ColumnSortOrder("AccountCode") = DevExpress.Data.ColumnSortOrder.Ascending
+                If isVisibleCurr Then .ColumnSortOrder("CurrCode") = DevExpress.Data.ColumnSortOrder.Ascending
             End If
         End With
     End Sub

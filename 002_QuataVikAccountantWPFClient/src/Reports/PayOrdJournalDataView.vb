@@ -113,7 +113,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.WaitPanel
+                Return LoadIndication.Allways
             End Get
         End Property
 

@@ -111,7 +111,7 @@ Public Class PriceListDataView
     End Property
     Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
         Get
-            Return LoadIndication.LoadWithWait
+            Return LoadIndication.Allways
         End Get
     End Property
     Public Overrides ReadOnly Property DialogSupported() As Boolean

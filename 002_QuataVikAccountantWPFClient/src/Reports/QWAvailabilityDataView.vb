@@ -169,7 +169,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
             Get
-                Return LoadIndication.On
+                Return LoadIndication.Allways
             End Get
         End Property
 
@@ -366,7 +366,7 @@ Namespace Reports
                 menu.FontSize = Settings.GetFontSize
                 ' Only the transfer and write-off types are taken from the document type list.
                 Dim query = From row In BOS.Data.GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False).Execute()
-                            Where row.fType = DocumentType.qwCharge OrElse row.fType = DocumentType.QWMoveDoc
+                            Where row.fType = DocumentType.QWOffDoc OrElse row.fType = DocumentType.QWMoveDoc
                             Select row.fComment, row.fType
                 Dim mi As System.Windows.Controls.MenuItem
 
@@ -381,7 +381,7 @@ Namespace Reports
                                 AddHandler mi.Click, AddressOf CreateNewDocuments
                                 menu.Items.Add(mi)
                             End If
-                        Case DocumentType.qwCharge
+                        Case DocumentType.QWOffDoc
                             If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.ShortLifeItemsSS, 205, True) Then
                                 mi = New System.Windows.Controls.MenuItem
                                 mi.Header = row.fComment
@@ -424,7 +424,7 @@ Namespace Reports
                     Select Case CType(CType(sender, System.Windows.Controls.MenuItem).Tag, DocumentType)
                         Case DocumentType.QWMoveDoc
                             CreateNewQWMoveDoc(FillAvailQty)
-                        Case DocumentType.qwCharge
+                        Case DocumentType.QWOffDoc
                             CreateNewQWOffDoc(FillAvailQty)
                     End Select
                 End If

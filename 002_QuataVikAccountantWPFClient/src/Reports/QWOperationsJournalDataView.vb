@@ -219,7 +219,7 @@ Namespace Reports
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return UI.LoadIndication.Overlay
+                Return UI.LoadIndication.Allways
             End Get
         End Property
 
@@ -377,9 +377,9 @@ Namespace Reports
                 If IsNothing(.FocusedRow) Then Exit Sub
                 Dim dr As BusinessObjects.Reports.QWOperationsJournalRow = .FocusedRow
                 If dr Is Nothing Then Exit Sub
-                ' Each row opens the document in its Base as a material operations document,
+                ' Each row opens the document in its Base without naming its type,
                 ' whatever its operation type.
-                ShowDocument(dr.Base, BusinessObjects.DocumentType.MaterialOperations, IsReadOnly, False, .Id)
+                ShowDocument(dr.Base, 0, IsReadOnly, False, .Id)
             End With
         End Sub
 
@@ -392,7 +392,7 @@ Namespace Reports
                 Dim Base = dr.Base
                 ' The grid is updated only when deletion succeeds. Update refreshes the rows of
                 ' that Base.
-                If DeleteDocument(Base, BusinessObjects.DocumentType.MaterialOperations, False) Then
+                If DeleteDocument(Base, 0, False) Then
                     .Update(Base, True)
                 End If
             End With

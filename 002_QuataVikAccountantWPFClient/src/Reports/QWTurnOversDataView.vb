@@ -194,11 +194,11 @@ Namespace Reports
 
 
         ''' <summary>
-        ''' AllDataSync is returned here as the report's load indication.
+        ''' None is returned here as the report's load indication.
         ''' </summary>
         Public Overrides ReadOnly Property LoadingIndication() As QuataVik.Core.UI.LoadIndication
             Get
-                Return QuataVik.Core.UI.LoadIndication.AllDataSync
+                Return QuataVik.Core.UI.LoadIndication.None
             End Get
         End Property
 

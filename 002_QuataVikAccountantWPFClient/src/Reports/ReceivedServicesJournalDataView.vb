@@ -202,7 +202,7 @@ Namespace Reports
             Get
                 ' Without a data view extension name, the loading indicator is always shown.
                 If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                    Return LoadIndication.Always
+                    Return LoadIndication.Allways
                 End If
                 Return MyBase.LoadingIndication
             End Get
@@ -360,7 +360,7 @@ Namespace Reports
                 ' Numeric codes outside these two types also parse, so they are rejected in Case
                 ' Else.
                 Select Case DocType
-                    Case BusinessObjects.DocumentType.PurchasedMaterialsExpense
+                    Case BusinessObjects.DocumentType.MTIncomeDoc
                         DataView = New MaterialsDataView(False, True, False)
                     Case BusinessObjects.DocumentType.ReceivedServiceDoc
                         DataView = New ServicesDataView(True, False)
@@ -460,7 +460,7 @@ Namespace Reports
                     If Not IsNothing(.FocusedRow) Then
                         Dim Row As ReceivedServicesJournalDataProvider.DataRow = .FocusedRow
                         If Not IsNothing(Row) Then
-                            ShowDocument(Row.ISN, DocumentType.All, IsReadOnly, False, .Id)
+                            ShowDocument(Row.ISN, 0, IsReadOnly, False, .Id)
                         End If
                     End If
                 End With
@@ -474,7 +474,7 @@ Namespace Reports
                         Dim Row As ReceivedServicesJournalDataProvider.DataRow = .FocusedRow
                         If Not IsNothing(Row) Then
                             Dim DocISN As Guid = Row.ISN
-                            If DeleteDocument(DocISN, DocumentType.All, False) Then
+                            If DeleteDocument(DocISN, 0, False) Then
                                 ' The row is only refreshed after DeleteDocument reports success.
                                 .Update(DocISN, True)
                             End If

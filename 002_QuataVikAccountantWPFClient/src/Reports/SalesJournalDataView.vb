@@ -447,7 +447,7 @@ Public Class SalesJournalDataView
     Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
         Get
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return LoadIndication.LoadData
+                Return LoadIndication.Allways
             Else
                 Return MyBase.LoadingIndication
             End If
@@ -545,41 +545,41 @@ Public Class SalesJournalDataView
         With dvp
             ' MTCodeCaptionOption "1" shows separate code and name columns, and "2" shows the
             ' single combined column.
-            .set_ColumnVisible("ItemCodeCaption", MTCodeCaptionOption = "2")
-            .set_ColumnVisible("ItemCode", MTCodeCaptionOption = "1")
-            .set_ColumnVisible("ItemName", MTCodeCaptionOption = "1")
-            .set_ColumnVisible("CurrCode", ShowCurrencies)
-            .set_ColumnVisible("CostVATSumm", ShowVATSumma)
-            .set_ColumnVisible("CostVATPrice", ShowVATSumma)
-            .set_ColumnVisible("SaleVATSumm", ShowVATSumma)
-            .set_ColumnVisible("SaleVATPrice", ShowVATSumma)
-            .set_ColumnVisible("DiffVATSumm", ShowVATSumma)
-            .set_ColumnVisible("SalePriceCurr", ShowCurrencies)
-            .set_ColumnVisible("SaleSummCurr", ShowCurrencies)
+            .ColumnVisible("ItemCodeCaption") = MTCodeCaptionOption = "2"
+            .ColumnVisible("ItemCode") = MTCodeCaptionOption = "1"
+            .ColumnVisible("ItemName") = MTCodeCaptionOption = "1"
+            .ColumnVisible("CurrCode") = ShowCurrencies
+            .ColumnVisible("CostVATSumm") = ShowVATSumma
+            .ColumnVisible("CostVATPrice") = ShowVATSumma
+            .ColumnVisible("SaleVATSumm") = ShowVATSumma
+            .ColumnVisible("SaleVATPrice") = ShowVATSumma
+            .ColumnVisible("DiffVATSumm") = ShowVATSumma
+            .ColumnVisible("SalePriceCurr") = ShowCurrencies
+            .ColumnVisible("SaleSummCurr") = ShowCurrencies
 
             ' The party columns make sense only when sales are split by parties, so they follow
             ' ShowByDiffParties.
-            .set_ColumnVisible("IncomeDate", ShowByDiffParties)
-            .set_ColumnVisible("PartyPartCode", ShowByDiffParties)
-            .set_ColumnVisible("PartyPartCaption", ShowByDiffParties)
-            .set_ColumnVisible("PartyDocNum", ShowByDiffParties)
-            .set_ColumnVisible("DocType", ShowByDiffParties)
-            .set_ColumnVisible("PartyCost", ShowByDiffParties)
-            .set_ColumnVisible("PartyCostVAT", ShowByDiffParties)
+            .ColumnVisible("IncomeDate") = ShowByDiffParties
+            .ColumnVisible("PartyPartCode") = ShowByDiffParties
+            .ColumnVisible("PartyPartCaption") = ShowByDiffParties
+            .ColumnVisible("PartyDocNum") = ShowByDiffParties
+            .ColumnVisible("DocType") = ShowByDiffParties
+            .ColumnVisible("PartyCost") = ShowByDiffParties
+            .ColumnVisible("PartyCostVAT") = ShowByDiffParties
 
-            .set_ColumnVisible("GroupCaption", MTGroupCodeCaptionOption = "2")
-            .set_ColumnVisible("StorageCaption", StorageCodeCaptionOption = "2")
+            .ColumnVisible("GroupCaption") = MTGroupCodeCaptionOption = "2"
+            .ColumnVisible("StorageCaption") = StorageCodeCaptionOption = "2"
 
-            .set_ColumnVisible("CPACode", ShowMTAdditionalColumns)
-            .set_ColumnVisible("VAT", ShowMTAdditionalColumns)
-            .set_ColumnVisible("FullCaption", ShowMTAdditionalColumns)
+            .ColumnVisible("CPACode") = ShowMTAdditionalColumns
+            .ColumnVisible("VAT") = ShowMTAdditionalColumns
+            .ColumnVisible("FullCaption") = ShowMTAdditionalColumns
 
             ' The default order (Date, then DocNum, then Storage) is applied only when the panel
             ' has no sort yet, so an existing sort is kept.
             If Not .IsSorted Then
-                .set_ColumnSortOrder("Date", DevExpress.Data.ColumnSortOrder.Ascending)
-                .set_ColumnSortOrder("DocNum", DevExpress.Data.ColumnSortOrder.Ascending)
-                .set_ColumnSortOrder("Storage", DevExpress.Data.ColumnSortOrder.Ascending)
+                .ColumnSortOrder("Date") = DevExpress.Data.ColumnSortOrder.Ascending
+                .ColumnSortOrder("DocNum") = DevExpress.Data.ColumnSortOrder.Ascending
+                .ColumnSortOrder("Storage") = DevExpress.Data.ColumnSortOrder.Ascending
             End If
         End With
 

@@ -317,7 +317,7 @@ Namespace Reports
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
                 If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                    Return LoadIndication.No
+                    Return LoadIndication.None
                 End If
                 Return MyBase.LoadingIndication
             End Get

@@ -337,7 +337,7 @@ Namespace Reports
                 ' Without an extension the report loads at startup; with one, loading follows the
                 ' base class.
                 If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                    Return QuataVik.Core.UI.LoadIndication.AtStartup
+                    Return QuataVik.Core.UI.LoadIndication.Allways
                 Else
                     Return MyBase.LoadingIndication
                 End If

@@ -550,9 +550,9 @@ Public Class TransactionsJournalDataView
         Get
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
                 If mIsLoadWithIndication Then
-                    Return LoadIndication.WithIndication
+                    Return LoadIndication.Allways
                 Else
-                    Return LoadIndication.NoIndication
+                    Return LoadIndication.None
                 End If
             Else
                 Return MyBase.LoadingIndication

@@ -184,7 +184,7 @@ Public Class WEntriesDataView : Inherits DataView(Of WEntriesRow, BusinessObject
             ' Without a view extension name the loading indicator is always required. Otherwise
             ' the base decides.
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return LoadIndication.Necessary
+                Return LoadIndication.Allways
             End If
             Return MyBase.LoadingIndication
         End Get
@@ -312,10 +312,10 @@ Public Class WEntriesDataView : Inherits DataView(Of WEntriesRow, BusinessObject
         ' The default order applies only when the user has not sorted, so a user's sort survives
         ' reloads.
         If Not dvp.IsSorted Then
-            dvp.ColumnSortOrder("Year") = ColumnSortOrder.Ascending
-            dvp.ColumnSortOrder("Month") = ColumnSortOrder.Ascending
-            dvp.ColumnSortOrder("Department") = ColumnSortOrder.Ascending
-            dvp.ColumnSortOrder("EmployeeCode") = ColumnSortOrder.Ascending
+            dvp.ColumnSortOrder("Year") = DevExpress.Data.ColumnSortOrder.Ascending
+            dvp.ColumnSortOrder("Month") = DevExpress.Data.ColumnSortOrder.Ascending
+            dvp.ColumnSortOrder("Department") = DevExpress.Data.ColumnSortOrder.Ascending
+            dvp.ColumnSortOrder("EmployeeCode") = DevExpress.Data.ColumnSortOrder.Ascending
         End If
     End Sub
 

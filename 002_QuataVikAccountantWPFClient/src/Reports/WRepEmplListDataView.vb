@@ -174,7 +174,7 @@ Namespace Reports
                 ' The built-in report loads behind a dialog indicator. Extensions keep the base
                 ' behavior.
                 If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                    Return LoadIndication.Dialog
+                    Return LoadIndication.Allways
                 Else
                     Return MyBase.LoadingIndication
                 End If

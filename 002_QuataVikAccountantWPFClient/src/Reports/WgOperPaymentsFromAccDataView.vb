@@ -94,7 +94,7 @@ Namespace Reports
         End Function
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.Inline
+                Return LoadIndication.Allways
             End Get
         End Property
         Public Overrides ReadOnly Property DialogSupported As Boolean
