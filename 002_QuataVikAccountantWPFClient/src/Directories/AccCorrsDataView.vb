@@ -273,7 +273,7 @@ Namespace Directories
         End Property
 
         ''' <summary>
-        ''' Each row exports as one record: debit goes to Acc, credit to AccCorr, and the
+        ''' Each row exports as one record: debit goes to Acc, credit to avr, and the
         ''' description is copied as is.
         ''' </summary>
         Public Overrides Function PrepareToExport(row As AccCorrsRow) As Core.Exchange.ExchangeBase()
@@ -281,7 +281,7 @@ Namespace Directories
             r(0) = New Accountant.BusinessObjects.Exchange.AccCorr With
                     {
                         .Acc = row.SyntAcc,
-                        .AccCorr = row.CorrSyntAcc,
+                        .avr = row.CorrSyntAcc,
                         .Description = row.Description
                     }
 

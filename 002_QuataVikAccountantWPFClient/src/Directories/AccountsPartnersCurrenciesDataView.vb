@@ -101,7 +101,7 @@ Namespace Directories
         ''' </summary>
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.OnlyFirstLoad
+                Return LoadIndication.LoadOnly
             End Get
         End Property
 

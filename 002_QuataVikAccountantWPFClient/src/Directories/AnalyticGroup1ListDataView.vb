@@ -171,7 +171,7 @@ Public Class AnalyticGroup1ListDataView
                 .AddStringControl("Caption", Core.Resources.Name, BusinessObjects.Columns.CaptionLength, True).EditValue = AnalyticGroup1.Caption
                 .AddBooleanControl("Accumulative", BusinessObjects.Resources.Resources.AccumulativGroup).IsChecked = AnalyticGroup1.Accumulative
                 ' The current parent is preselected, trimmed so it matches drop-down values.
-                .AddDropDownControl("Parent", Core.Resources.Parent, New AnalyticGroup1ListDataView).EditValue = AnalyticGroup1.ParentCode.Trim
+                .AddDropDownControl("Parent", Core.Resources.Parent, New AnalyticGroup1ListDataView).Code = AnalyticGroup1.ParentCode.Trim
                 If .ShowDialog Then
                     With dw
                         Dim Caption = .Value("Caption"),

@@ -244,7 +244,7 @@ Namespace Directories
                     ' The next suggested code is derived from the code just added, with the same
                     ' 12-character limit as the code field. It is saved in the same transaction as
                     ' the add, so it only advances when the add commits.
-                    BOS.Params.NextAnalyticGroup2 = NextDocNum(code, 12)
+                    BOS.Params.NextAnalyticGroup2 = QuataVik.Core.StringExtension.NextDocNum(code, 12)
                     BOS.CommitTrans()
                     Main.CurrentViewPanel.Refresh(False)
                 End With
@@ -330,7 +330,7 @@ Namespace Directories
                         .Caption = Core.Resources.EditCodeOfDirectories & " - " & BusinessObjects.Resources.Resources.AnalyticGroup2
                     }
                 Dim oldCodeEditor = dlg.AddDropDownControl("OldCode", Core.Resources.OldCode,
-                                                                New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.Node, True), True, False, False, True, -1)
+                                                                New AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True), True, False, False, True, -1)
                 oldCodeEditor.IsReadOnly = True
                 Dim NewCodeControl As TextEditExt = dlg.AddStringControl("NewCode", Core.Resources.NewCode, 12, True, False)
 

@@ -169,7 +169,7 @@ Public Class AnalyticGroup2ListDataView
                 .AddStringControl("Caption", Core.Resources.Name, BusinessObjects.Columns.CaptionLength, True).EditValue = AnalyticGroup2.Caption
                 .AddBooleanControl("Accumulative", BusinessObjects.Resources.Resources.AccumulativGroup).IsChecked = AnalyticGroup2.Accumulative
                 ' The current parent is preselected, trimmed so it matches drop-down values.
-                .AddDropDownControl("Parent", Core.Resources.Parent, New AnalyticGroup2ListDataView).EditValue = AnalyticGroup2.ParentCode.Trim
+                .AddDropDownControl("Parent", Core.Resources.Parent, New AnalyticGroup2ListDataView).Code = AnalyticGroup2.ParentCode.Trim
                 If .ShowDialog Then
                     With dw
                         Dim Caption = .Value("Caption"),

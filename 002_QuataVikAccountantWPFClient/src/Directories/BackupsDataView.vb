@@ -83,7 +83,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
             Get
-                Return LoadIndication.No
+                Return LoadIndication.None
             End Get
         End Property
 
@@ -326,7 +326,7 @@ Namespace Directories
         Private Sub ExportToDropBox()
             If CurrentViewPanel IsNot Nothing Then
                 Dim FocusedRow As BackupsRow = CType(CurrentViewPanel.FocusedRow(), BackupsRow)
-                Dim Request As New QuataVik.Core.BackupRestore.Request()
+                Dim Request As New QuataVik.Core.BackupRestore.Request(QuataVik.Core.BackupRestore.RequestModes.ExportToDropBox)
                 Request.FileName = FocusedRow.FileName
                 Request.DBName = FocusedRow.DBName
                 Request.DBCaption = FocusedRow.Caption
@@ -349,7 +349,7 @@ Namespace Directories
                 mb.Owner = Settings.HostingEnvironment
                 mb.WindowStartupLocation = Windows.WindowStartupLocation.CenterOwner
                 If mb.Show() Then
-                    Dim Request As New QuataVik.Core.BackupRestore.Request(QuataVik.Core.BackupRestore.RequestModes.Import)
+                    Dim Request As New QuataVik.Core.BackupRestore.Request(QuataVik.Core.BackupRestore.RequestModes.ImportFromDropBox)
                     ' The chosen Dropbox entry supplies both the server file name and CompSize for
                     ' the transfer.
                     Dim Row As DropBoxFilesDataProvider.DataRow = DirectCast(mb.DataView.Data.Item(mb.SelectedRowIndex), DropBoxFilesDataProvider.DataRow)

@@ -608,7 +608,7 @@ Namespace Directories
                     ByVal xrep As XtraReportTemplate, ByVal SyntAcc As String)
 
             Try
-                ModPrint.DocumentPrint(xrep, PrintMode.ShowPreview, 0,
+                ModPrint.DocumentPrint(xrep, PrintMode.PrintPreview, 0,
                                       String.Format(Resources.Resources.SyntAccDescrTitle, SyntAcc.Trim), True, "")
 
             Catch ex As ComponentModel.Win32Exception

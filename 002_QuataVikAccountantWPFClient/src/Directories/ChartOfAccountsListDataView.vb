@@ -46,7 +46,7 @@ Public Class ChartOfAccountsListDataView
             End If
         End With
 
-        If applyDefaultDataViewDefinition Then ApplyDefaultDataViewDefinition()
+        If applyDefaultDataViewDefinition Then Me.ApplyDefaultDataViewDefinition()
     End Sub
 
     Public Overrides Function TreeViewAllowed(ByRef SetIsDefault As Boolean) As Boolean

@@ -49,7 +49,7 @@ Namespace Directories
 
     Public Overrides ReadOnly Property LoadingIndication As UI.LoadIndication
       Get
-        Return UI.LoadIndication.AfterLoad
+        Return UI.LoadIndication.Allways
       End Get
     End Property
 #End Region
@@ -75,12 +75,12 @@ Namespace Directories
         Dim r As BusinessObjects.Directories.ComplectsRow = Main.CurrentViewPanel.FocusedRow
         If Not r Is Nothing Then
           Dim dv As New MTComplectsPartsDataView(r.MTID)
-          ' Editing in the parts view needs access to both the parts submodule and its edit
-          ' submodule. If either is missing, AllowOperation is False.
-          dv.AllowOperation = Main.BOS.UserAccess(BusinessObjects.AccessModuleType.Directories,
-                                                  BusinessObjects.AccessSubModule.MTComplectsParts, False) AndAlso
-                              Main.BOS.UserAccess(BusinessObjects.AccessModuleType.Directories,
-                                                  BusinessObjects.AccessSubModule.MTComplectsPartsEdit, False)
+          ' Editing in the parts view needs both view and operation access to the parts command.
+          ' If either is missing, AllowOperation is False.
+          dv.AllowOperation = Main.BOS.UserAccess(SubSystemTypes.MaterialsSS,
+                                                  NavigationBarCommands.MTComplectsParts, True) AndAlso
+                              Main.BOS.UserAccess(SubSystemTypes.MaterialsSS,
+                                                  NavigationBarCommands.MTComplectsParts, False)
           dv.Show(False, True)
         End If
       End If

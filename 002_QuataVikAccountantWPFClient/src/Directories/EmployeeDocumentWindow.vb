@@ -227,7 +227,7 @@ Public Class EmployeeDocumentWindow
         CE_EmployerSocial = AddBooleanControl(LG_Legislative, BusinessObjects.Resources.Resources.EmployerSocialTax)
         ' Choosing an account decides whether a partner is required. See
         ' DD_SalaryAcc_EditValueChanged.
-        DD_SalaryAcc = AddDropDownControl(LG_Legislative, BusinessObjects.Resources.Resources.EmplSalaryFundAccount, False, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.NotDefined))
+        DD_SalaryAcc = AddDropDownControl(LG_Legislative, BusinessObjects.Resources.Resources.EmplSalaryFundAccount, False, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent))
         Dim PartnerDV As PartnersDataView = New PartnersDataView(ShowPartnersModeType.CodeCaption, True)
         DD_PartnerCode = AddDropDownControl(LG_Legislative, BusinessObjects.Resources.Resources.EmployeePartner, False, PartnerDV, True)
         AddLayoutGroup(LG_Legislative, 0, Orientation.Horizontal)
@@ -284,8 +284,8 @@ Public Class EmployeeDocumentWindow
 
         ' The combo box lists captions only. The employee therefore stores the marital status
         ' caption text, not a code.
-        Dim MaritalStatuses As List(Of CodeCaptionPairsRow) = Main.BOS.Data().GetMaritalStatusDataProviderInnerDir.Execute()
-        Dim MSCaptions As IEnumerable(Of String) = MaritalStatuses.Select(Function(row As CodeCaptionPairsRow) As String
+        Dim MaritalStatuses As List(Of Core.DirectoriesInner.CodeCaptionPairsRow) = Main.BOS.Data().GetMaritalStatusDataProviderInnerDir.Execute()
+        Dim MSCaptions As IEnumerable(Of String) = MaritalStatuses.Select(Function(row As Core.DirectoriesInner.CodeCaptionPairsRow) As String
                                                                               Return row.Caption
                                                                           End Function)
         CB_MaritalStatus = AddComboBoxControl(LG_OtherData, BusinessObjects.Resources.Resources.MaritalStatus, 200, False, MSCaptions)
@@ -564,16 +564,16 @@ Public Class EmployeeDocumentWindow
         Return Nothing
     End Function
     Protected Overrides Sub onPrintPreview(ByVal template As QuataVik.Core.Directories.PrintTemplate, ByVal mode As QuataVik.Core.UI.PrintMode)
-        PrintPreview(QuataVik.Accountant.BusinessObjects.ReportType.EmployeeParams, Me.Doc, template, mode)
+        PrintPreview(QuataVik.Accountant.BusinessObjects.ReportType.EmplPersonalPaper, Me.Doc, template, mode)
     End Sub
     Protected Overrides Function AllowPrint() As Boolean
         Return True
     End Function
     Protected Overrides Function PrintTemplates() As System.Collections.Generic.List(Of QuataVik.Core.Directories.PrintTemplate)
-        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(QuataVik.Accountant.BusinessObjects.ReportType.EmployeeParams)
+        Return Main.BOS.Cache.Templates("D").GetDocumentPrintTemplates(QuataVik.Accountant.BusinessObjects.ReportType.EmplPersonalPaper)
     End Function
     Protected Overrides Function DefaultPrintTemplate() As QuataVik.Core.Directories.PrintTemplate
-        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(QuataVik.Accountant.BusinessObjects.ReportType.EmployeeParams)
+        Return Main.BOS.Cache.Templates("D").GetDocumentDefaultPrintTemplate(QuataVik.Accountant.BusinessObjects.ReportType.EmplPersonalPaper)
     End Function
 
     Private Sub CE_RA1_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles CE_RA1.EditValueChanged
@@ -1084,11 +1084,10 @@ Public Class EmployeeDocumentWindow
 		If BE_TaxCode.DoValidate AndAlso Not String.IsNullOrWhiteSpace(BE_TaxCode.Text) Then
 			Dim Name As String = ""
 			Try
-				Using provider As New RSIdentityProvider(Me)
+				Dim provider As New RSIdentityProvider(Me)
                     Using serviceClient As New eWayBillsClient(eWayBillsClientBufferSize.Small, New RSIdentityCallback(AddressOf provider.GetRSIdentity))
                         Name = serviceClient.GetNameFromTIN(BE_TaxCode.Text)
                     End Using
-                End Using
 			Catch ex As Exception
 				Settings.ErrorHandler(ex)
 			End Try

@@ -165,7 +165,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.FormAndGrid
+                Return LoadIndication.Allways
             End Get
         End Property
 
@@ -258,10 +258,10 @@ Namespace Directories
                     dialog("OrderSumm") = currentRow.Summa
                     dialog("IsDefault") = currentRow.IsDefault
                     Dim FH_Row = Main.BOS.CS.GetFeeHoldProperties(currentRow.FeeHoldCode, False)
-                    ' The fixed flag is locked for fee/holds of type Constant and whenever the HR
+                    ' The fixed flag is locked for system fee/holds and whenever the HR
                     ' system is in use. A code that is not found returns a blank Code and leaves
                     ' the flag editable.
-                    CCE_IsDefault.IsReadOnly = ((Not String.IsNullOrWhiteSpace(FH_Row.Code)) AndAlso FH_Row.FeeHoldType = CStr(WFeesHoldsDataProvider.FeeHoldType.Constant)) OrElse bWgUseHRSystem
+                    CCE_IsDefault.IsReadOnly = ((Not String.IsNullOrWhiteSpace(FH_Row.Code)) AndAlso FH_Row.FeeHoldType = CStr(CommonConst.FeeHoldType.sSystemFeesHolds)) OrElse bWgUseHRSystem
                 End If
             End If
 
@@ -365,7 +365,7 @@ Namespace Directories
                 ' A blank Code means the fee/hold was not found, and the checkbox is then left
                 ' unchanged.
                 If Not String.IsNullOrWhiteSpace(FH_Row.Code) Then
-                    If FH_Row.FeeHoldType = CStr(WFeesHoldsDataProvider.FeeHoldType.Constant) Then
+                    If FH_Row.FeeHoldType = CStr(CommonConst.FeeHoldType.sSystemFeesHolds) Then
                         ' Для постоянного вида начисления не допускается ФИКСИРОВАННЫЙ
                         CCE_IsDefault.IsChecked = False
                         CCE_IsDefault.IsReadOnly = True

@@ -39,7 +39,7 @@ Public Class EmployeesDataView
         End With
 
         ' Runs last, after the column set for the chosen mode is complete. Pass False to skip it.
-        If applyDefaultDataViewDefinition Then ApplyDefaultDataViewDefinition()
+        If applyDefaultDataViewDefinition Then Me.ApplyDefaultDataViewDefinition()
     End Sub
 
 

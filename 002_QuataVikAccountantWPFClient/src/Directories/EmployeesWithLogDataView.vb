@@ -128,7 +128,7 @@ Namespace Directories
                     .Label = employee.Caption
                 }
 
-                Dim imgEmployeeImage As New ImageEdit With {.IsReadOnly = True, .ShowLoadDialogOnClickMode = ShowLoadDialogOnClickMode.Always, .EditMode = EditMode.InplaceInactive, .EditValue = employee.Image, .Width = 200, .Height = 200, .VerticalAlignment = VerticalAlignment.Stretch, .HorizontalAlignment = HorizontalAlignment.Stretch}
+                Dim imgEmployeeImage As New ImageEdit With {.IsReadOnly = True, .ShowLoadDialogOnClickMode = ShowLoadDialogOnClickMode.Always, .EditMode = EditMode.InplaceInactive, .EditValue = employee.Image, .Width = 200, .Height = 200, .VerticalAlignment = VerticalAlignment.Stretch, .HorizontalAlignment = System.Windows.HorizontalAlignment.Stretch}
                 LayoutItem.Content = imgEmployeeImage
 
                 Return New Controls.ToolTip With {.Content = LayoutItem}
@@ -362,7 +362,7 @@ Namespace Directories
             If IsNothing(focusedRow) Then Return
 
             Dim Dialog As New DialogWindow(Nothing) With {.Caption = Core.Resources.EditCodeOfDirectories & " - " & Core.Resources.Employee}
-            Dim CmbOldCode As DropDownSearchEdit = Dialog.AddDropDownControl("OldEmplCode", Core.Resources.OldCode, New EmployeesDataView(True, "", True), True, False, False, True, -1)
+            Dim CmbOldCode As DropDownControl = Dialog.AddDropDownControl("OldEmplCode", Core.Resources.OldCode, New EmployeesDataView(True, "", True), True, False, False, True, -1)
             ' The old code is shown for reference only. It is the key the validation handler uses
             ' to reload the employee.
             With CmbOldCode : .IsReadOnly = True : End With

@@ -164,7 +164,7 @@ Namespace Directories
             Dim uiCaption As TextEditExt = dw.AddStringControl("Caption", CoreRes.Name, 50, True, False)
             uiCaption.IsReadOnly = (mode = DialogWindowMode.ViewMode)
             dw.AddDropDownControl("EmplCode", AccRes.FAPersonInCharge, New EmployeesDataView(True, "", True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
-            dw.AddDropDownControl("ExpAcc", AccRes.ExpAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.NotIdentified), "", "", False, True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
+            dw.AddDropDownControl("ExpAcc", AccRes.ExpAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True), False, False, False, True, -1).IsReadOnly = (mode = DialogWindowMode.ViewMode)
 
             ' A copy takes every field from the focused row except Code. The dialog stays in Add
             ' mode, so the copy is saved as a new row under a newly entered code.
@@ -330,7 +330,7 @@ Namespace Directories
         Public Overrides Function PrepareToExport(row As FADepartmentsRow) As ExchangeBase()
             Dim e = New ExchangeBase() {Nothing}
             With e
-                .Item(0) = New FADepartment With {
+                e(0) = New FADepartment With {
                     .Code = row.Code.Trim,
                     .Name = row.Caption,
                     .EmployeeCode = row.EmplCode,

@@ -166,7 +166,7 @@ Namespace Directories
 
             ' Group codes are picked from FAGroupsDataView, which supplies Code as the value and
             ' Caption as the comment.
-            Dim faGroup As TextEditExt = dlgWindow.AddDropDownControl("Code", Core.Resources.Code, New FAGroupsDataView, True, False, False, True, -1)
+            Dim faGroup As DropDownControl = dlgWindow.AddDropDownControl("Code", Core.Resources.Code, New FAGroupsDataView, True, False, False, True, -1)
             ' Both Code and Year form the key, so both are editable only when adding.
             faGroup.IsReadOnly = mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode
 

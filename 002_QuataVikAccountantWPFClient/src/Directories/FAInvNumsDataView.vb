@@ -132,7 +132,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
 
     Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
         Get
-            Return LoadIndication.Execute
+            Return LoadIndication.Allways
         End Get
     End Property
 

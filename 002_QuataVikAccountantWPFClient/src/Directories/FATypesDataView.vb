@@ -145,7 +145,7 @@ Namespace Directories
             Dim row As FATypesRow = Nothing
             ' One account list backs both the BalAcc and DepAcc drop-downs. Partner-identified
             ' accounts of every type are offered only when ShowPartIdentAccounts is set.
-            Dim dvBalAcc As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.Basic), "", "", False, True)
+            Dim dvBalAcc As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
 
             Dim dialog As New DialogWindow(Nothing)
             With dialog

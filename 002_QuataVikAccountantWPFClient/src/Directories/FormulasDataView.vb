@@ -67,7 +67,7 @@ Public Class FormulasDataView
 
     Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
         Get
-            Return LoadIndication.Footer
+            Return LoadIndication.Allways
         End Get
     End Property
 
@@ -246,7 +246,7 @@ Public Class FormulasDataView
         With CType(oElement(0), Formula)
             .Code = row.Code
             .Name = row.Caption
-            .Formula = row.Expression
+            .avs = row.Expression
         End With
         Return oElement
     End Function
@@ -468,7 +468,7 @@ Public Class FormulasDataView
 
             ' The engine is set to the report period before any formula is calculated in the loop
             ' below.
-            BOS.SetFormulaEngine(New BusinessObjects.FormulaEngine(Main.BOS, DateBegin, DateEnd, 1, BusinessObjects.FormulaEngine.CalculationTypeKindEnum.CalculateSny))
+            BOS.SetFormulaEngine(New BusinessObjects.FormulaEngine(Main.BOS, DateBegin, DateEnd, 1, 2))
 
             With ReportPanel
                 .ClearAll()

@@ -118,7 +118,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
             Get
-                Return LoadIndication.Separately
+                Return LoadIndication.Allways
             End Get
         End Property
 

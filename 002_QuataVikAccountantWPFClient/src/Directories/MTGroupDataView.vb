@@ -157,7 +157,7 @@ Namespace Directories
 
             ' The nested view uses the defaults: no parent account, tree mode.
             mW.AddDropDownControl("Parent", QuataVik.Core.Resources.Parent, New MTGroupDataView, False,
-									  isReadOnly:=False, canAddNew:=False)
+									  AllowAdditionButtons:=False)
 
             ' A copy takes the caption and parent of the focused row but keeps the suggested code.
             If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
@@ -309,7 +309,7 @@ Namespace Directories
                         .Caption = QuataVik.Core.Resources.EditCodeOfDirectories & " - " & QuataVik.Accountant.BusinessObjects.Resources.Resources.MaterialGroup
                     }
                     Dim mDropDownControl = mW.AddDropDownControl("OldCode", QuataVik.Core.Resources.OldCode, New MTGroupDataView, True,
-                                             canAddNew:=False)
+                                             AllowAdditionButtons:=False)
                     mDropDownControl.IsReadOnly = True
                     Dim mTextEditExt As TextEditExt = mW.AddStringControl("NewCode", QuataVik.Core.Resources.NewCode, 5, True)
                     mW.Value("OldCode") = mFocusedRow.Code
@@ -448,7 +448,7 @@ Namespace Directories
                     CType(.AddStringControl("Code", QuataVik.Core.Resources.Code, 5, True), TextEditExt).EditValue = BOS.Params.NextMTGroup
                     .AddStringControl("Caption", QuataVik.Core.Resources.Name, 50, True)
                     .AddDropDownControl("Parent", QuataVik.Core.Resources.Parent, New MTGroupDataView, False,
-                                        isReadOnly:=False, canAddNew:=False).IsReadOnly = False
+                                        AllowAdditionButtons:=False).IsReadOnly = False
                 End With
 
 				If mW.ShowDialog Then
@@ -506,9 +506,9 @@ Namespace Directories
 					Dim mCommentTextEditExt As TextEditExt = .AddStringControl("Caption", QuataVik.Core.Resources.Name, 50, True)
 					mCommentTextEditExt.EditValue = mF.Caption
 
-					Dim mParentDropDownEditExt As DropDownEditExt _
+					Dim mParentDropDownEditExt As DropDownControl _
 							= .AddDropDownControl("Parent", QuataVik.Core.Resources.Parent, New MTGroupDataView, False,
-									  isReadOnly:=False, canAddNew:=False)
+									  AllowAdditionButtons:=False)
 					mParentDropDownEditExt.InnerCodeEdit.EditValue = mF.Parent.Trim
 				End With
 

@@ -48,7 +48,7 @@ Namespace Directories
 
             End With
             ' Applied only after all columns exist; passing False skips it.
-            If applyDefaultDataViewDefinition Then ApplyDefaultDataViewDefinition()
+            If applyDefaultDataViewDefinition Then Me.ApplyDefaultDataViewDefinition()
 
         End Sub
 
@@ -85,10 +85,10 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                ' Without an extension name loading is marked Instant; with one, the base class
+                ' Without an extension name loading is always indicated; with one, the base class
                 ' decides.
                 If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                    Return LoadIndication.Instant
+                    Return LoadIndication.Allways
                 Else
                     Return MyBase.LoadingIndication
 

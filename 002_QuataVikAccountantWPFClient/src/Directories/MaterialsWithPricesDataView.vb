@@ -198,7 +198,7 @@ Public Class MaterialsWithPricesDataView
             ' Only the plain catalogue loads asynchronously. Views with an extension name keep the
             ' base loading behaviour.
             If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                Return LoadIndication.Async
+                Return LoadIndication.Allways
             Else
                 Return MyBase.LoadingIndication
             End If
@@ -531,7 +531,7 @@ Public Class MaterialsWithPricesDataView
             If Not row Is Nothing Then
                 Dim dialog As New DialogWindow(Nothing) With {.Caption = Core.Resources.EditCodeOfDirectories & " - " & BusinessObjects.Resources.Resources.MaterialValue}
 
-                Dim oldMTCodeTextEdit As TextEditExt = dialog.AddDropDownControl("OldMTCode", Core.Resources.OldCode, New MaterialsDataView(False, True, False), True, False, False, True, -1)
+                Dim oldMTCodeTextEdit As DropDownControl = dialog.AddDropDownControl("OldMTCode", Core.Resources.OldCode, New MaterialsDataView(False, True, False), True, False, False, True, -1)
                 oldMTCodeTextEdit.IsReadOnly = True
                 ' The new code is limited to 20 characters, which matches ValueMemberLength.
                 Dim newMTCodeTextEdit As TextEditExt = dialog.AddStringControl("NewMTCode", Core.Resources.NewCode, 20, True, False)
@@ -666,10 +666,10 @@ Public Class MaterialsWithPricesDataView
 
         ' All four account pickers use the same chart type, chosen by the ShowPartIdentAccounts
         ' parameter.
-        Dim chartOfAccountsType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType = If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.StorageMovingAccount)
+        Dim chartOfAccountsType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType = If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.PartnerIdent, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent)
 
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "Group", Core.Resources.Group, New MTGroupDataView("", True), False, False, False, True, -1, Nothing, True)
-        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "CPACode", Core.Resources.ADGGAAClassification, New CPACodesDataView(CommonConstants.Classifiers.ASG), False, False, False, True, -1, Nothing, True)
+        DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "CPACode", Core.Resources.ADGGAAClassification, New CPACodesDataView(CommonConstants.Classifiers.CPA), False, False, False, True, -1, Nothing, True)
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "MTSaleIncomeAcc", BusinessObjects.Resources.Resources.SaleIncomeAcc, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)
         DialogChangeDemandControls.AddChangeDemandDropDownControl(dialog, "MTRetailSaleIncomeAcc", BusinessObjects.Resources.Resources.RetailSaleIncomeAcc, New ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, chartOfAccountsType, "", "", False, True), False, False, False, True, -1, Nothing, True)

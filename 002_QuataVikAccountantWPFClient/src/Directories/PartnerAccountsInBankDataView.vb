@@ -83,7 +83,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
             Get
-                Return LoadIndication.auto
+                Return LoadIndication.Allways
             End Get
         End Property
 
@@ -140,7 +140,7 @@ Namespace Directories
                     ' The log entry is written only after the commit, and it is recorded as an
                     ' Edit of the partner rather than as a deletion.
                     Call New Partner(BOS, par.PartID, True).WriteToDirLog(par.PartID, _
-                        QuataVik.Core.Resources.SettlementAccount & QuataVik.Core.Resources.CaptionDelete, DirectoriesLogOp.Edit)
+                        QuataVik.Core.Resources.SettlementAccount & QuataVik.Core.Resources.CaptionDelete, DirectoriesLogOp.Edited)
                     ' Only the row with this key is updated, so the rest of the list is not
                     ' reloaded.
                     Dim key As New PartnerAccountsInBankRow.PartnerAccountsInBankRowKey
@@ -359,7 +359,7 @@ Namespace Directories
                 BOS.CommitTrans()
 
                 ' The log entry is written only after a successful commit.
-                Call New Partner(BOS, intPartID, True).WriteToDirLog(intPartID, QuataVik.Core.Resources.SettlementAccount & QuataVik.Core.Resources.CaptionNew, DirectoriesLogOp.Edit)
+                Call New Partner(BOS, intPartID, True).WriteToDirLog(intPartID, QuataVik.Core.Resources.SettlementAccount & QuataVik.Core.Resources.CaptionNew, DirectoriesLogOp.Edited)
 
                 If CurrentViewPanel Is Nothing Then Exit Sub
                 ' A new default account can change the flag shown on the partner's other rows, so
@@ -396,7 +396,7 @@ Namespace Directories
                 provider.Edit(IntPartID, SettlAccount, OldSettlAccount, Caption, IsDefault, CType(Properties("TS"), Byte()))
                 BOS.CommitTrans()
 
-                Call New Partner(BOS, IntPartID, True).WriteToDirLog(IntPartID, QuataVik.Core.Resources.SettlementAccount & QuataVik.Core.Resources.CaptionEdit, DirectoriesLogOp.Edit)
+                Call New Partner(BOS, IntPartID, True).WriteToDirLog(IntPartID, QuataVik.Core.Resources.SettlementAccount & QuataVik.Core.Resources.CaptionEdit, DirectoriesLogOp.Edited)
 
                 If CurrentViewPanel Is Nothing Then Exit Sub
                 ' A default change reloads the whole list, as in AddValidation.

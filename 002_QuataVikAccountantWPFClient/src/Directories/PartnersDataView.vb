@@ -55,8 +55,8 @@ Namespace Directories
                         .Add("MainAIM", Core.Resources.PaymentMainAim)
                         .Add("Phone", Core.Resources.PhoneNumber)
                         .Add("Email", Core.Resources.EMailShort)
-                        ' The state register column appears only under Russian localization.
-                        If Core.SettingsHelper.Localization = Core.Localizations.Russian Then .Add("PartStateRegister", BusinessObjects.Resources.Resources.PartStateRegister)
+                        ' The state register column appears only under Armenian localization.
+                        If Core.SettingsHelper.Localization = Core.Localizations.Armenia Then .Add("PartStateRegister", BusinessObjects.Resources.Resources.PartStateRegister)
                         .Add("FullCaption", Core.Resources.FullCaption)
                         .Add("Contract", Core.Resources.Contract)
                         .Add("ContractDate", Core.Resources.ContractDate)
@@ -68,7 +68,7 @@ Namespace Directories
             End With
             ' Runs after every column is added. A caller that passes False gets the bare column
             ' set.
-            If applyDefaultDataViewDefinition Then ApplyDefaultDataViewDefinition()
+            If applyDefaultDataViewDefinition Then Me.ApplyDefaultDataViewDefinition()
 
         End Sub
 

@@ -121,7 +121,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
             Get
-                Return LoadIndication.Dialog
+                Return LoadIndication.Allways
             End Get
         End Property
 

@@ -538,7 +538,7 @@ Namespace Directories
                 DateEndControl.EditValue = Settings.HostingEnvironment.DateEnd
                 .AddSpecialDateButton(periodGroup, DateBeginControl, DateEndControl)
 
-                .AddDropDownControl("FromJournal", QuataVik.Core.GE.Resources.ImportFromJournal, New DirectoriesInner.ImportFromJournalDataView, True, False, False, True, -1).Code = 1
+                .AddDropDownControl("FromJournal", QuataVik.Core.GE.Resources.ImportFromJournal, New QuataVik.Core.UI.GE.DirectoriesInner.ImportFromJournalDataView, True, False, False, True, -1).Code = 1
 
                 AddHandler .WindowValidation, AddressOf ParametersDialogValidation
                 If .ShowDialog() Then

@@ -81,7 +81,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
             Get
-                Return LoadIndication.Panel
+                Return LoadIndication.Allways
             End Get
         End Property
 

@@ -302,7 +302,7 @@ Namespace Directories
         End Property
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.Full
+                Return LoadIndication.Allways
             End Get
         End Property
         Public Overrides ReadOnly Property AllowExport() As Boolean
@@ -446,10 +446,10 @@ Namespace Directories
                 Dim service As New Service(Main.BOS, row.ItemID)
                 ' A price change is logged as an Edit of the owning service or material, even when
                 ' the price itself is deleted.
-                service.WriteToDirLog(row.ItemID, logComment, DirectoriesLogOp.Edit)
+                service.WriteToDirLog(row.ItemID, logComment, DirectoriesLogOp.Edited)
             Else
                 Dim material As New Material(Main.BOS, row.ItemID)
-                material.WriteToDirLog(row.ItemID, logComment, DirectoriesLogOp.Edit)
+                material.WriteToDirLog(row.ItemID, logComment, DirectoriesLogOp.Edited)
             End If
         End Sub
         Private Class PriceListsEditDialog
@@ -648,10 +648,10 @@ Namespace Directories
                 Dim logComment = Core.Resources.Price & QuataVik.Core.Resources.CaptionNew
                 If IsServicePriceList Then
                     Dim service As New Service(Main.BOS, ServOrMTID, False, True)
-                    service.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edit)
+                    service.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edited)
                 Else
                     Dim material As New Material(Main.BOS, ServOrMTID, False, True)
-                    material.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edit)
+                    material.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edited)
                 End If
 
                 If Main.CurrentViewPanel IsNot Nothing Then
@@ -710,10 +710,10 @@ Namespace Directories
                 Dim logComment = Core.Resources.Price & Core.Resources.CaptionEdit
                 If IsServicePriceList Then
                     Dim service As New Service(Main.BOS, ServOrMTID, False, True)
-                    service.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edit)
+                    service.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edited)
                 Else
                     Dim material As New Material(Main.BOS, ServOrMTID, False, True)
-                    material.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edit)
+                    material.WriteToDirLog(ServOrMTID, logComment, DirectoriesLogOp.Edited)
                 End If
 
                 If Main.CurrentViewPanel IsNot Nothing Then

@@ -24,6 +24,7 @@ Namespace Directories
         Private mRSWayBillsClient As eWayBillsClient
 
         Public Sub New(ByVal RSWayBillsClient As eWayBillsClient, ByVal Provider As QntUnitsDataProvider)
+            MyBase.New(Nothing)
             mRSWayBillsClient = RSWayBillsClient
             mProvider = Provider
         End Sub
@@ -78,11 +79,11 @@ Namespace Directories
                             BOS.BeginTrans()
                             ' LeftAlign at 50 gives the caption and at 6 gives the brief, each
                             ' trimmed afterwards.
-                            mProvider.Add(lastCode, CType(LeftAlign(strNewName, 50), String).Trim, CType(LeftAlign(strNewName, 6), String).Trim, True, shUnitID)
+                            mProvider.Add(lastCode, CType(strNewName.LeftAlign(50), String).Trim, CType(strNewName.LeftAlign(6), String).Trim, True, shUnitID)
                             BOS.CommitTrans()
                             ' The new row goes into the local list so later records see it in the
                             ' UnitID check.
-                            lstBOLst.Add(New QntUnitsRow() With {.Code = lastCode, .Caption = CType(LeftAlign(strNewName, 50), String).Trim, .Brief = CType(LeftAlign(strNewName, 6), String).Trim, .Fraction = True, .UnitID = shUnitID})
+                            lstBOLst.Add(New QntUnitsRow() With {.Code = lastCode, .Caption = CType(strNewName.LeftAlign(50), String).Trim, .Brief = CType(strNewName.LeftAlign(6), String).Trim, .Fraction = True, .UnitID = shUnitID})
                             ImportedCount += 1
                         Catch ex As Exception
                             ' A failed row is rolled back and skipped. lastCode has already

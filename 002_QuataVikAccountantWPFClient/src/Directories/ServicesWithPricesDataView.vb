@@ -131,9 +131,9 @@ Namespace Directories
             Get
                 'для длительной загрузки данных в поля расширения 
                 If String.IsNullOrWhiteSpace(DataProvider.Schema.DataViewExtensionName) Then
-                    ' Without an extension name the status bar is enough. Otherwise the base class
+                    ' Without an extension name loading is always indicated. Otherwise the base class
                     ' decides.
-                    Return LoadIndication.StatusBar
+                    Return LoadIndication.Allways
                 Else
                     Return MyBase.LoadingIndication
                 End If

@@ -274,7 +274,7 @@ Namespace Directories
             With CurrentViewPanel
                 If Not IsNothing(.FocusedRow) Then
                     If AllowEdit Then
-                        .AddContextFunction(Resources.PopupMenu, "EditOnlyCode", Core.Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, , , True)
+                        .AddContextFunction("ContextFunctions", "EditOnlyCode", Core.Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, , , True)
                     End If
                 End If
             End With
@@ -292,7 +292,7 @@ Namespace Directories
             {.Caption = Core.Resources.EditCodeOfDirectories + " - " + Core.Resources.Storage}
 
             With Wnd
-                .AddDropDownControl("OldCode", Core.Resources.OldCode, New StoragesDataView(), True, isReadOnly:=True)
+                .AddDropDownControl("OldCode", Core.Resources.OldCode, New StoragesDataView(), True).IsReadOnly = True
                 ' The new code is limited to 3 characters, the same as ValueMemberLength.
                 Dim eNewCode As QuataVik.Core.UI.TextEditExt = .AddStringControl("NewCode", Core.Resources.NewCode, 3, True)
                 .Value("OldCode") = dr.Code

@@ -39,7 +39,7 @@ Namespace Directories
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
             Get
-                Return LoadIndication.Text
+                Return LoadIndication.Allways
             End Get
         End Property
         Protected Overrides Sub InitContextFunctions()
@@ -216,7 +216,8 @@ Namespace Directories
                 With Main.CurrentViewPanel
                     If Not IsNothing(.FocusedRow) Then
                         .AddContextFunction("ContextFunctions", "ShowUserAccess", Core.Resources.EditAccessMenuList, New ButtonClickFunction(AddressOf UserAccess))
-                        .AddContextFunction("ContextFunctions", "ShowDocOptions", QuataVik.Core.Resources.DocOptions, New ButtonClickFunction(AddressOf DocOptions), isBeginGroup:=True)
+                        .AddContextSeparator("ContextFunctions")
+                        .AddContextFunction("ContextFunctions", "ShowDocOptions", QuataVik.Core.Resources.DocOptions, New ButtonClickFunction(AddressOf DocOptions))
 
                     End If
                 End With

@@ -134,7 +134,7 @@ Public Class WFeesHoldsDataView
     End Property
     Public Overrides ReadOnly Property LoadingIndication() As LoadIndication
         Get
-            Return LoadIndication.CurrentView
+            Return LoadIndication.Allways
         End Get
     End Property
     Protected Overrides Sub BeforeLoadData(ByVal dvp As DataViewPanel)
@@ -200,7 +200,7 @@ Public Class WFeesHoldsDataView
         Dim row As WFeesHoldsRow = Nothing
         ' Only concrete accounts are offered. The partner-identification option depends on the
         ' ShowPartIdentAccounts parameter.
-        Dim accountList = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.No), "", "", False, True)
+        Dim accountList = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
         Dim dialog As New DialogWindow(Nothing)
         Dim sPos As String
         dialog.Caption = Accountant.BusinessObjects.Resources.Resources.Fee
@@ -312,7 +312,7 @@ Public Class WFeesHoldsDataView
             .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
-        With dialog.AddDropDownControl("AccCode", QuataVik.Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.No), "", "", False, True), False, False, False, True, -1)
+        With dialog.AddDropDownControl("AccCode", QuataVik.Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True), False, False, False, True, -1)
             .IsReadOnly = (mode = DialogWindowMode.ViewMode)
         End With
 
@@ -396,7 +396,7 @@ Public Class WFeesHoldsDataView
                 Case Else
                     accCaption = QuataVik.Core.Resources.Account
             End Select
-            With dialog.AddDropDownControl("AccCode", accCaption, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.No), "", "", False, True), False, False, False, True, -1)
+            With dialog.AddDropDownControl("AccCode", accCaption, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, If(BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True), False, False, False, True, -1)
                 .IsReadOnly = (mode = DialogWindowMode.ViewMode)
                 If mode = DialogWindowMode.EditMode OrElse mode = DialogWindowMode.ViewMode OrElse forCreateCopy Then
                     .Code = row.AccCode

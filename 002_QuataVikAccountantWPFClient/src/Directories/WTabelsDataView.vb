@@ -108,7 +108,7 @@ Public Class WTabelsDataView
 
     Public Overrides ReadOnly Property LoadingIndication() As UI.LoadIndication
         Get
-            Return UI.LoadIndication.Window
+            Return UI.LoadIndication.Allways
         End Get
     End Property
     ''' <summary>
@@ -206,7 +206,7 @@ Public Class WTabelsDataView
                     If Me.AllowEdit Then
                         ' The recode command is offered only for a focused row and only when
                         ' editing is allowed.
-                        .AddContextFunction(UI.DataViewPanel.ContextFunctions, "EditOnlyCode", Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, "")
+                        .AddContextFunction("ContextFunctions", "EditOnlyCode", Resources.EditCodeOfDirectories, AddressOf myFuncEditOnlyCode, "")
                     End If
                 End If
             End With

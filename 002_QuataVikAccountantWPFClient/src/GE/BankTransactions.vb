@@ -74,7 +74,7 @@ Namespace GE
                         }
                         curd.Show(False, True)
                     Else
-                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, ASExceptionCode.Information)
+                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, System.Windows.MessageBoxImage.Information)
                     End If
                 ElseIf (format = 2) Then
                     Dim accountStatement As BusinessObjects.GE.BankOfGeorgia.AccountStatement = BusinessObjects.GE.BankOfGeorgia.AccountStatement.Parse(doc)
@@ -99,7 +99,7 @@ Namespace GE
                         }
                         curd.Show(False, True)
                     Else
-                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, ASExceptionCode.Information)
+                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, System.Windows.MessageBoxImage.Information)
                     End If
                 ElseIf (format = 3) Then
                     Dim accountStatement As BusinessObjects.GE.ProCredit.AccountStatement = BusinessObjects.GE.ProCredit.AccountStatement.Parse(doc)
@@ -125,7 +125,7 @@ Namespace GE
                         }
                         curd.Show(False, True)
                     Else
-                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, ASExceptionCode.Information)
+                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, System.Windows.MessageBoxImage.Information)
                     End If
                 ElseIf (format = 4) Then
                     Dim accountStatement As BusinessObjects.GE.CartuBank.AccountStatement = BusinessObjects.GE.CartuBank.AccountStatement.Parse(doc)
@@ -148,11 +148,11 @@ Namespace GE
                         }
                         curd.Show(False, True)
                     Else
-                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, ASExceptionCode.Information)
+                        Throw New ASException(QuataVik.Core.Resources.IBTransactionsToImportNotFound, System.Windows.MessageBoxImage.Information)
                     End If
                 Else
                     ' Formats not matched by DefineXMLBankFormat, including 0, end here.
-                    Throw New ASException(BusinessObjects.Resources.Resources.UnknownXMLStatement, ASExceptionCode.Error)
+                    Throw New ASException(BusinessObjects.Resources.Resources.UnknownXMLStatement, System.Windows.MessageBoxImage.Error)
                 End If
                 System.Windows.Input.Mouse.OverrideCursor = Nothing
             End If

@@ -18,7 +18,7 @@ Namespace InternetBank
 			MyBase.New
 			' The provider comes from the shared server object. ApplyParametersToDataProvider
 			' casts it back to CorrespondentDocumentDataProvider.
-			DataProvider = Main.BOS().Data.GetCorrespondentDocumentDataProvider
+			DataProvider = Main.BOS.Data.GetCorrespondentDocumentDataProvider
 
 			AddParameter("DateBegin", Resources.DatePeriodBegin, UI.Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
 			AddParameter("DateEnd", Resources.DatePeriodEnd, UI.Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
@@ -103,7 +103,7 @@ Namespace InternetBank
 					Dim enumData As IDataView = DTD
 					Dim TypeC As String = ""
 					For i As Integer = 0 To arrTypeC.Count - 1
-						TypeC &= "," & CStr(Math.Min(Byte.MaxValue, CType(CType(enumData, IDirectoryDataProvider).GetRowByValue(arrTypeC(i)), QuataVik.Accountant.BusinessObjects.DirectoriesInner.DocumentTypesRow).fType))
+						TypeC &= "," & CStr(Math.Min(Byte.MaxValue, CType(CType(enumData, IDataView).GetRowByValue(arrTypeC(i)), QuataVik.Accountant.BusinessObjects.DirectoriesInner.DocumentTypesRow).fType))
 					Next
 					' Mid from position 2 drops the leading comma: ",3,255" becomes "3,255".
 					.DocType = Mid(TypeC, 2)
@@ -113,7 +113,7 @@ Namespace InternetBank
 				If String.IsNullOrWhiteSpace(PartnerCode) Then
 					.PartnerID = -1
 				Else
-					Dim Part As PartnersCacheRow = Main.BOS().Cache.Partners().GetPartnerByCode(PartnerCode)
+					Dim Part As PartnersCacheRow = Main.BOS.Cache.Partners().GetPartnerByCode(PartnerCode)
 					If Part IsNot Nothing Then
 						.PartnerID = Part.PartID
 					Else

@@ -16,7 +16,7 @@ Module Utils
 	''' </summary>
 	Public Function CheckConnection(ByVal info As BankInfo) As Boolean
 		Dim result As Integer = 0
-		If info.Connection.Status <> ConnectionStatus.Opened Then result += 1
+		If info.Connection.Status <> ConnectionStatus.LoggedIn Then result += 1
 		If result = 0 Then
 			Try
 				info.Connection.KeepConnected()

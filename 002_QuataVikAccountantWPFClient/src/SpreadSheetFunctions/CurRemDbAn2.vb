@@ -46,11 +46,11 @@ Namespace SpreadSheetFunctions
                             ars(i - 1) = parameters(i).TextValue
                         End If
                     Next
-                    ' The engine result must already be a ParameterValue; anything else throws and
+                    ' The engine's Double result converts to a ParameterValue; an engine failure throws and
                     ' ends in the Catch.
-                    Return DirectCast(fr.CurRemDbAn2(accountNumber, curName, ars), ParameterValue)
+                    Return CType(fr.CurRemDbAn2(accountNumber, curName, ars), ParameterValue)
                 Else
-                    Return DirectCast(fr.CurRemDbAn2(accountNumber, curName), ParameterValue)
+                    Return CType(fr.CurRemDbAn2(accountNumber, curName), ParameterValue)
                 End If
             Catch ex As Exception
                 ' Any failure inside the Try shows as an invalid-value error in the cell.
