@@ -167,7 +167,7 @@ Public Class SyntAccPartGroupRevaluationWindow
 
     ' The grid is read-only. Its rows come only from AccRvlList, and FillDocument copies that
     ' list back into RevaluationList.
-    AccRvlGrid = AddGrid(AccountsGroup, BusinessObjects.Resources.Resources.Accounts, True)
+    AccRvlGrid = AddGrid(AccountsGroup, BusinessObjects.Resources.Resources.Accounts, HorizontalAlignment.Stretch, VerticalAlignment.Stretch, True)
     AccRvlGrid.IsRequired = True
     AccRvlGrid.IsReadOnly = True
     AccRvlTableView = AccRvlGrid.View
