@@ -561,7 +561,7 @@ Public Class MTImportDeclarationWindow
                             ' An income document can be added only once. The exception goes to the
                             ' catch below, which hands it to Settings.ErrorHandler and leaves the
                             ' list unchanged.
-                            If MTImportDeclarationList.FindIndex(Function(x) x.BaseISN = isn) <> -1 Then
+                            If MTImportDeclarationList.ToList().FindIndex(Function(x) x.BaseISN = isn) <> -1 Then
                                 Throw New ASException(BusinessObjects.Resources.Resources.BaseISNAlreadyExists)
                             End If
                             Dim dic As MTIncomeGE = CType(BOS.CS.LoadDocument(isn, False), MTIncomeGE)
@@ -722,7 +722,7 @@ Public Class MTImportDeclarationWindow
         ' The line being deleted is still in the list here, so its RowID is passed to keep it out
         ' of the split. The question is asked only when other lines share the code and a summary
         ' row exists for it.
-        If MTImportDeclarationList.FindIndex(Function(x As MTImportDeclaration.MTImportDeclarationSpecificationRow) x.CNFEACode.Trim = row.CNFEACode.Trim AndAlso x.RowID <> row.RowID) <> -1 AndAlso (Doc.SummsList.Find(Function(x As MTImportDeclaration.MTImportDeclarationSummsRow) x.CNFEACode.Trim = row.CNFEACode.Trim) IsNot Nothing) Then
+        If MTImportDeclarationList.ToList().FindIndex(Function(x As MTImportDeclaration.MTImportDeclarationSpecificationRow) x.CNFEACode.Trim = row.CNFEACode.Trim AndAlso x.RowID <> row.RowID) <> -1 AndAlso (Doc.SummsList.Find(Function(x As MTImportDeclaration.MTImportDeclarationSummsRow) x.CNFEACode.Trim = row.CNFEACode.Trim) IsNot Nothing) Then
             If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.RedistributeAmountsForOneCNFEA, row.CNFEACode.Trim), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
                 RedistributeSumms(row.CNFEACode.Trim, row.RowID)
             End If
@@ -751,7 +751,7 @@ Public Class MTImportDeclarationWindow
             SummaCNFEARowNew = Doc.SummsList.Find(Function(x As MTImportDeclaration.MTImportDeclarationSummsRow) x.CNFEACode.Trim = NewText)
             ' The question is asked only when the old or the new code has a nonzero customs value
             ' and at least one other line sharing its amounts.
-            If (SummaCNFEARowOld IsNot Nothing AndAlso SummaCNFEARowOld.TotalCustomsValue <> 0 AndAlso MTImportDeclarationList.FindIndex(Function(x) x.CNFEACode.Trim = OldText AndAlso x.RowID <> textileDeclarationRow.RowID) <> -1) OrElse (SummaCNFEARowNew IsNot Nothing AndAlso SummaCNFEARowNew.TotalCustomsValue <> 0 AndAlso MTImportDeclarationList.FindIndex(Function(x) x.CNFEACode.Trim = NewText AndAlso x.RowID <> textileDeclarationRow.RowID) <> -1) Then
+            If (SummaCNFEARowOld IsNot Nothing AndAlso SummaCNFEARowOld.TotalCustomsValue <> 0 AndAlso MTImportDeclarationList.ToList().FindIndex(Function(x) x.CNFEACode.Trim = OldText AndAlso x.RowID <> textileDeclarationRow.RowID) <> -1) OrElse (SummaCNFEARowNew IsNot Nothing AndAlso SummaCNFEARowNew.TotalCustomsValue <> 0 AndAlso MTImportDeclarationList.ToList().FindIndex(Function(x) x.CNFEACode.Trim = NewText AndAlso x.RowID <> textileDeclarationRow.RowID) <> -1) Then
                 If MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.RedistributeAmountsForTwoCNFEA, OldText, NewText), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) = MessageBoxResult.Yes Then
                     ' The moved line is zeroed first. It no longer counts under the old code, and
                     ' if the new code has no totals to distribute, it must not carry the old

@@ -239,7 +239,7 @@ Public Class MTIncomeWindow
         DD_CurrExChngRate = AddExchangeRateControl(Tab_General, Core.Resources.ExchangeRate, True, HorizontalAlignment.Left)
 
         DD_PartnerCode = AddDropDownControl(Tab_General, Core.Resources.Supplier, False,
-                                            New Directories.PartnersDataView(ShowPartnersModeType.CodeCaption),
+                                            New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption),
                                             True, HorizontalAlignment.Left)
         DD_PartnerCode.ShowComment = False
         TE_PartnerName = AddStringControl(Tab_General, Core.Resources.Name, False, 50, HorizontalAlignment.Stretch)
@@ -350,7 +350,7 @@ Public Class MTIncomeWindow
 
         ' Default VAT type by localization. It is overwritten by the document's value when it is
         ' loaded.
-        If Localization = Localizations.Armenia Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             DD_VATType.Code = "1"
         Else
             DD_VATType.Code = "2"
@@ -372,7 +372,7 @@ Public Class MTIncomeWindow
                                              New DirectoriesInner.ETLStatesDataView())
         End If
 
-        Dim Tab_Transactions As LayoutGroup = AddTabedGroup(DocTab, Resources.Transactions, "Tab_Transactions")
+        Dim Tab_Transactions As LayoutGroup = AddTabedGroup(DocTab, BusinessObjects.Resources.Resources.Transactions, "Tab_Transactions")
         GLE_Entries = AddEntriesControl(Tab_Transactions, HorizontalAlignment.Stretch, VerticalAlignment.Stretch)
 
         DocParams = New PatternParams(Settings.HostingEnvironment.CurrentDate, Main.BOS.NCC)
@@ -960,7 +960,7 @@ Public Class MTIncomeWindow
             DD_VATType.IsReadOnly = False
 
             If String.IsNullOrWhiteSpace(DD_VATType.Code) Then
-                If Localization = QuataVik.Core.Localizations.Armenia Then
+                If SettingsHelper.Localization = QuataVik.Core.Localizations.Armenia Then
                     DD_VATType.Code = "1"
                 Else
                     DD_VATType.Code = "2"

@@ -177,7 +177,7 @@ Partial Public Class MTInvoiceGEWindow
 
 
 		' The VAT type is chosen by localization: code "1" for Russian and "2" for all others.
-		If SettingsHelper.Localization = Localizations.Russian Then
+		If SettingsHelper.Localization = Localizations.Armenia Then
 			DD_VATType.Code = "1"
 		Else
 			DD_VATType.Code = "2"
@@ -315,7 +315,7 @@ Partial Public Class MTInvoiceGEWindow
 
 		' Window settings are stored under this document type name, so every window of this
 		' type shares them. 1090 and 500 are passed as the default width and height.
-		RegistryKey = DocumentType.MTInvoice5.ToString()
+		RegistryKey = DocumentType.MTInvoiceDoc.ToString()
 		RestoreSettings(1090, 500)
 
 	End Sub

@@ -39,7 +39,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Dim DV_AccountsDirectory As New QuataVik.Accountant.WPFClient.Directories.ChartOfAccountsListDataView(
             True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
 
-        Dim g As LayoutGroup = Me.AddLayoutGroup(Me.CentralPanel, LayoutGroupView.Group, Orientation.Horizontal)
+        Dim g As LayoutGroup = Me.AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
         Me.DC_Date = Me.AddDateControl(g, QuataVik.Core.Resources.DateWord, True, , HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
         Me.BE_DocNum = Me.AddButtonEditControl(g, QuataVik.Core.Resources.DocNumber, True, 13, , HorizontalAlignment.Left)
@@ -225,7 +225,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Me.TE_BuyerChiefAccName = Me.AddStringControl(Tab_Customer, QuataVik.Core.Resources.ChAccFIO, , 50, HorizontalAlignment.Stretch)
         ' The state register field exists only under the Europe localization. Elsewhere
         ' TE_BuyerStateRegNum stays Nothing.
-        If Core.SettingsHelper.Localization = Localizations.Europe Then
+        If Core.SettingsHelper.Localization = Localizations.Georgia Then
             Me.TE_BuyerStateRegNum = Me.AddStringControl(Tab_Customer, Accountant.BusinessObjects.Resources.Resources.PartStateRegister, , 50, HorizontalAlignment.Stretch)
         End If
 

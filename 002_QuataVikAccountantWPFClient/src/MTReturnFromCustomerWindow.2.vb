@@ -59,7 +59,7 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_Contract = AddStringControl(tab1, Core.Resources.Contract)
         DC_ContractDate = AddDateControl(tab1, Core.Resources.ContractDate)
         DD_BuyerSyntAcc = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.BuyerAcc,,,,, coa)
-        DD_VATSyntAcc = AddDropDownControl(tab1, Resources.VATAcc,,,,, coa)
+        DD_VATSyntAcc = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.VATAcc,,,,, coa)
         ' A nonzero count adds group 1, and only a count of exactly 2 also adds group 2. Any other
         ' count leaves the missing DD_AnalyticGroup fields Nothing, so code using them must check
         ' for Nothing.
@@ -120,7 +120,7 @@ Partial Public Class MTReturnFromCustomerWindow
         CE_VATSumma.IsReadOnly = True
         CE_TotalSumma = AddNumericControl(tab2, Core.Resources.TotalSum,,, 2, True, Windows.HorizontalAlignment.Right)
         ' The default VAT type code is "1" for Russian localization and "2" for any other.
-        If SettingsHelper.Localization = Core.Localizations.Russian Then
+        If SettingsHelper.Localization = Core.Localizations.Armenia Then
             DD_VATType.Code = "1"
         Else
             DD_VATType.Code = "2"
@@ -194,7 +194,7 @@ Partial Public Class MTReturnFromCustomerWindow
         CB_BuyerChiefAccPost = AddComboBoxControl(tab4, Core.Resources.AccountantPost,,, accMLPs, HorizontalAlignment.Stretch)
         TE_BuyerChiefAccName = AddStringControl(tab4, Core.Resources.ChAccFIO)
         'Table5
-        Dim tab5 = AddTabedGroup(Tabs, Resources.Transactions, "Tab_Transactions")
+        Dim tab5 = AddTabedGroup(Tabs, BusinessObjects.Resources.Resources.Transactions, "Tab_Transactions")
         GLE_Entries = AddEntriesControl(tab5, Windows.HorizontalAlignment.Stretch, Windows.VerticalAlignment.Stretch)
         ' The pattern parameters take the hosting environment's current date at the moment the
         ' window is built, not the document date.

@@ -148,7 +148,7 @@ Partial Public Class MTReturnFromCustomerWindow
         With Doc
             ' The stored counter moves on only when this document used the number the counter
             ' currently holds. A number typed by hand leaves the counter where it is.
-            If Main.BOS().Params.MTReturnFromCustNumber.Trim = .DocNum.Trim Then Main.BOS().Params.MTReturnFromCustNumber = .DocNum.NextDocNum(13)
+            If Main.BOS.Params.MTReturnFromCustNumber.Trim = .DocNum.Trim Then Main.BOS.Params.MTReturnFromCustNumber = .DocNum.NextDocNum(13)
             ' These handlers are detached after a store, so later edits to the total, discount or
             ' storage no longer run them in this window.
             RemoveHandler CE_TotalSumma.EditValueChanging, AddressOf CE_TotalSumma_EditValueChanging
@@ -292,7 +292,7 @@ Partial Public Class MTReturnFromCustomerWindow
                         ' Once the base link is removed, goods rows get their cost account back
                         ' from the materials cache. A material missing from the cache leaves the
                         ' account empty, and non-goods rows are not touched.
-                        If row.ItemType = CStr(ItemType.Goods) Then
+                        If row.ItemType = GoodsItemType.Material Then
                             mat = Main.BOS.Cache.Materials.GetMaterialByID(row.MTID, True)
                             row.CostSyntAcc = If(mat Is Nothing, String.Empty, mat.SyntAcc)
                         End If

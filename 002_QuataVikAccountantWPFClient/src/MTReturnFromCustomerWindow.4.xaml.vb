@@ -21,7 +21,7 @@ Partial Public Class MTReturnFromCustomerWindow
 		TE_SupplierName.EditValue = Main.BOS.CoreParams.CompanyName
 		TE_SupplierLegalAddress.EditValue = Main.BOS.Params.CompanyAddress
 		TE_SupplierTaxCode.EditValue = Main.BOS.Params.TaxCode
-		If BaseDocument.DocType = DocumentType.MTInvoiceRetailDoc OrElse BaseDocument.DocType = DocumentType.MTInvoiceServices Then
+		If BaseDocument.DocType = DocumentType.MTInvoiceRetailDoc OrElse BaseDocument.DocType = DocumentType.MTInvoiceDoc Then
 			With CType(BaseDocument, MTInvoiceRetailGE)
 				DD_Buyer.Code = .BuyerCode
 				DD_CurrExChngRate.Rate = .CurrExChngRate

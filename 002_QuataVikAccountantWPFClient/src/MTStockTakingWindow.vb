@@ -510,7 +510,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
                                 ' throwing, and the catch below reports the error.
                                 If (MTStockTakingsList(I) IsNot Specification) AndAlso (MTCode = Specification.MTCode) Then
                                     MTStockTakingsList(I).MTCode = ""
-                                    Throw New ASException(String.Format(Resources.ValidateMtINcome, MTCode))
+                                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidateMtINcome, MTCode))
                                 End If
                             Next
 

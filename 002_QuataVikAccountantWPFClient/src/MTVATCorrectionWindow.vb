@@ -142,7 +142,7 @@ Public Class MTVATCorrectionWindow
         ' OnNew also checks for.
         MTVATCorrectionList = New BindingList(Of QuataVik.Accountant.BusinessObjects.MTVATCorrection.MTVATCorrectionSpecificationRow)
 
-        Dim EntriesGroup = MyBase.AddTabedGroup(tabControl, Resources.Transactions, "Tab_Transactions")
+        Dim EntriesGroup = MyBase.AddTabedGroup(tabControl, BusinessObjects.Resources.Resources.Transactions, "Tab_Transactions")
         GLE_Entries = MyBase.AddEntriesControl(EntriesGroup)
         DocParams = New PatternParams(QuataVik.Core.UI.Settings.HostingEnvironment().CurrentDate, BOS.NCC())
         GLE_Entries.DocParams = DocParams
