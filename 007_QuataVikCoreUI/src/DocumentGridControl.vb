@@ -188,7 +188,7 @@ Public Class DocumentGridControl
         Return col
     End Function
 
-    Public Function AddNumberColumn(ByVal name As String, ByVal caption As String, ByVal length As Short, Optional ByVal precision As Short = 0, Optional ByVal [readOnly] As Boolean = False, Optional ByVal allowNegative As Boolean = False, Optional ByVal rightAlign As Boolean = True, Optional ByVal addSpaces As Boolean = False) As DocumentGridColumn
+    Public Function AddNumberColumn(ByVal name As String, ByVal caption As String, Optional ByVal length As Short = 16, Optional ByVal precision As Short = 0, Optional ByVal [readOnly] As Boolean = False, Optional ByVal allowNegative As Boolean = False, Optional ByVal rightAlign As Boolean = True, Optional ByVal addSpaces As Boolean = False) As DocumentGridColumn
         Dim mask As String = If(addSpaces, "#,##0", "0") & If(precision > 0, "." & New String("0"c, precision), "")
         Dim es As New TextEditSettings With {.MaskType = MaskType.Numeric, .Mask = mask, .DisplayFormat = mask, .MaskUseAsDisplayFormat = True,
             .HorizontalContentAlignment = If(rightAlign, EditSettingsHorizontalAlignment.Right, EditSettingsHorizontalAlignment.Left)}

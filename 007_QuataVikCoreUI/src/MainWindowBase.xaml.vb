@@ -62,7 +62,7 @@ Partial Public MustInherit Class MainWindowBase
     ''
     '' Осъществява изход от системата
     ''
-    Public Sub LogOut(ByVal bSaveSettings As Boolean)
+    Public Sub LogOut(Optional ByVal bSaveSettings As Boolean = False)
         ' Calling this again after logout does nothing.
         If Not BOS().IsLoggedIn Then Exit Sub
 

@@ -730,7 +730,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 #Region "Create Controls"
 
 
-    Public Function AddStringControl(ByVal container As DevExpress.Xpf.LayoutControl.LayoutGroup, ByVal Caption As String, ByVal IsRequired As Boolean, ByVal length As Short, Optional ByVal HorizontalAlignment As Windows.HorizontalAlignment = Windows.HorizontalAlignment.Left) As TextEditExt Implements IDocumentWindow.AddStringControl
+    Public Function AddStringControl(ByVal container As DevExpress.Xpf.LayoutControl.LayoutGroup, ByVal Caption As String, Optional ByVal IsRequired As Boolean = False, Optional ByVal length As Short = 0, Optional ByVal HorizontalAlignment As Windows.HorizontalAlignment = Windows.HorizontalAlignment.Left) As TextEditExt Implements IDocumentWindow.AddStringControl
         Dim te As New TextEditExt
         Dim lw As LayoutItemWithRequired
 
@@ -748,7 +748,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         Return te
     End Function
 
-    Public Function AddButtonEditControl(ByVal container As DevExpress.Xpf.LayoutControl.LayoutGroup, ByVal Caption As String, ByVal IsRequired As Boolean, ByVal length As Short, Optional ByVal estimatedButtonsCount As Short = 1, Optional ByVal HorizontalAlignment As Windows.HorizontalAlignment = Windows.HorizontalAlignment.Left) As ButtonEditExt
+    Public Function AddButtonEditControl(ByVal container As DevExpress.Xpf.LayoutControl.LayoutGroup, ByVal Caption As String, Optional ByVal IsRequired As Boolean = False, Optional ByVal length As Short = 0, Optional ByVal estimatedButtonsCount As Short = 1, Optional ByVal HorizontalAlignment As Windows.HorizontalAlignment = Windows.HorizontalAlignment.Left) As ButtonEditExt
         Dim te As New ButtonEditExt
         Dim lw As LayoutItemWithRequired
 

@@ -45,7 +45,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
     End Function
 
-    Public Function AddDateControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, IsRequired As Boolean, Optional UseLongDate As Boolean = False, Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As DateEditControl
+    Public Function AddDateControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, Optional IsRequired As Boolean = False, Optional UseLongDate As Boolean = False, Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As DateEditControl
 
         Dim DateControl As New DateEditControl
         Dim li As LayoutItemWithRequired = AddLayoutItem(container, DateControl, HorizontalAlignment)
@@ -65,7 +65,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
     End Function
 
-    Public Function AddTimeControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, IsRequired As Boolean, Optional ShowSeconds As Boolean = False, Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As TimeEditControl
+    Public Function AddTimeControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Optional Caption As String = "", Optional IsRequired As Boolean = False, Optional ShowSeconds As Boolean = False, Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As TimeEditControl
 
         Dim TimeControl As New TimeEditControl
         Dim li As LayoutItemWithRequired = AddLayoutItem(container, TimeControl, HorizontalAlignment)
@@ -106,7 +106,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
     End Function
 
-    Public Function AddNumericControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, IsRequired As Boolean, length As Short, Optional precision As Short = 0, Optional AllowNegativeNumbers As Boolean = False, Optional UseCurrencyFormat As Boolean = True, Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As PopupCalcEditExt Implements IDocumentWindow.AddNumericControl
+    Public Function AddNumericControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, Optional IsRequired As Boolean = False, Optional length As Short = 16, Optional precision As Short = 0, Optional AllowNegativeNumbers As Boolean = False, Optional UseCurrencyFormat As Boolean = True, Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As PopupCalcEditExt Implements IDocumentWindow.AddNumericControl
 
         Dim NumericControl As New PopupCalcEditExt
         Dim li As LayoutItemWithRequired = AddLayoutItem(container, NumericControl, HorizontalAlignment)
@@ -154,8 +154,8 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
     End Function
 
-    Public Function AddDropDownControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, IsRequired As Boolean,
-                                       idv As IDataView, Optional AllowAdditionButtons As Boolean = False,
+    Public Function AddDropDownControl(Optional container As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing, Optional Caption As String = "", Optional IsRequired As Boolean = False,
+                                       Optional idv As IDataView = Nothing, Optional AllowAdditionButtons As Boolean = False,
                                        Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As DropDownControl Implements IDocumentWindow.AddDropDownControl
 
         Dim DropDownControl As New DropDownControl
@@ -526,8 +526,8 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
     ''' Here length comes before IsRequired, the reverse of AddMemoControl and
     ''' AddNumericControl.
     ''' </summary>
-    Public Function AddComboBoxControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, length As Short, IsRequired As Boolean,
-                                       ItemsSource As IEnumerable(Of String),
+    Public Function AddComboBoxControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, Optional length As Short = 0, Optional IsRequired As Boolean = False,
+                                       Optional ItemsSource As IEnumerable(Of String) = Nothing,
                                        Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left) As ComboBoxEditExt
 
 
@@ -584,7 +584,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
     ''' <param name="VerticalAlignment"></param>
     ''' <param name="IsSupportDialogMode"></param>
     ''' <returns></returns>
-    Public Function AddGrid(container As DevExpress.Xpf.LayoutControl.LayoutGroup, Caption As String, HorizontalAlignment As HorizontalAlignment, VerticalAlignment As VerticalAlignment, Optional IsSupportDialogMode As Boolean = False) As DocumentGridControl
+    Public Function AddGrid(Optional container As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing, Optional Caption As String = "", Optional HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Stretch, Optional VerticalAlignment As VerticalAlignment = VerticalAlignment.Stretch, Optional IsSupportDialogMode As Boolean = False) As DocumentGridControl
 
         ' The grid goes straight into the container, not into a LayoutItemWithRequired, so it
         ' has no label. Its caption lives in grid.Caption and the tooltip.
@@ -642,9 +642,9 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
     End Function
 
-    Public Function AddLayoutGroup(container As DevExpress.Xpf.LayoutControl.LayoutGroup,
-                                   view As DevExpress.Xpf.LayoutControl.LayoutGroupView,
-                                   orientation As Orientation,
+    Public Function AddLayoutGroup(Optional container As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing,
+                                   Optional view As DevExpress.Xpf.LayoutControl.LayoutGroupView = DevExpress.Xpf.LayoutControl.LayoutGroupView.Group,
+                                   Optional orientation As Orientation = Orientation.Horizontal,
                                    Optional header As String = "") As DevExpress.Xpf.LayoutControl.LayoutGroup Implements IDocumentWindow.AddLayoutGroup
 
         Dim group As New DevExpress.Xpf.LayoutControl.LayoutGroup()
@@ -663,7 +663,7 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
 
     End Function
 
-    Public Function AddTabControl(container As DevExpress.Xpf.LayoutControl.LayoutGroup) As DevExpress.Xpf.Core.DXTabControl
+    Public Function AddTabControl(Optional container As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing) As DevExpress.Xpf.Core.DXTabControl
 
         Dim tc As New DevExpress.Xpf.Core.DXTabControl
         ' Only the first tab control is kept as the general one.

@@ -297,7 +297,7 @@ Public Module Settings
     ''' <summary>
     ''' Does nothing unless the user participates in CEIP.
     ''' </summary>
-    Public Sub GibraltarLogInformation(ByVal Caption As String, ByVal Description As String, Optional Category As String = "System.Info")
+    Public Sub GibraltarLogInformation(ByVal Caption As String, Optional ByVal Description As String = "", Optional Category As String = "System.Info")
         If IsParamParticipateCEIP() Then
             Log.Information(Category, Caption, Description)
         End If
