@@ -297,7 +297,7 @@ Namespace Directories
                 End If
                 ' This first account list has no currency filter; DD_CurrCode_EditValueChanged
                 ' replaces it once a currency is set.
-                Me.DD_SyntAcc = AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), isSelect:=True))
+                Me.DD_SyntAcc = AddDropDownControl("SyntAcc", Core.Resources.Account, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), applyDefaultDataViewDefinition:=True))
                 Me.DD_SyntAcc.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
                 Dim _default As Core.UI.CheckEditExt = AddBooleanControl("IsDefault", Core.Resources.Fixed, False)
                 _default.IsReadOnly = MyBase.Mode = Core.UI.DialogWindowMode.ViewMode
@@ -388,7 +388,7 @@ Namespace Directories
                     If MyBase.Mode = Core.UI.DialogWindowMode.ViewMode Then Exit Sub
                     ' Accounts are narrowed to the chosen currency, and DoValidate checks the
                     ' current account again against the new list.
-                    Me.DD_SyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", Me.DD_CurrCode.Code, isSelect:=True)
+                    Me.DD_SyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params().ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", Me.DD_CurrCode.Code, applyDefaultDataViewDefinition:=True)
                     Me.DD_SyntAcc.DoValidate()
 
                 Catch ex As Exception

@@ -5,6 +5,12 @@ Namespace Directories
 Public Class ChartOfAccountsListDataView
     Inherits DataView(Of BusinessObjects.Directories.AccountsCacheRow, BusinessObjects.BusinessObjectsServer)
     Private mShowAsTree As Boolean
+    Private mNodeType As BusinessObjects.Directories.ChartOfAccountsNodeType
+    Private mStdCOAType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType
+    Private mParentAccount As String
+    Private mCurrency As String
+    Private mOnlyHasCurrencyAccounts As Boolean
+    Private mExcludePartGroups As Boolean
 
     ''' <summary>
     ''' StdCOAType, ParentAccount and Currency are passed straight to the provider and only narrow
@@ -18,6 +24,10 @@ Public Class ChartOfAccountsListDataView
                    Optional ShowAsTree As Boolean = False,
                    Optional applyDefaultDataViewDefinition As Boolean = True)
         mShowAsTree = ShowAsTree
+        mNodeType = NodeType
+        mStdCOAType = StdCOAType
+        mParentAccount = ParentAccount
+        mCurrency = Currency
         ' The provider receives the same tree flag that TreeViewAllowed reads later.
         DataProvider = New BusinessObjects.DropDownDataProviders.ChartOfAccountsDataProvider(BOS, NodeType, StdCOAType, ParentAccount, Currency, mShowAsTree)
         With Columns
@@ -48,6 +58,100 @@ Public Class ChartOfAccountsListDataView
 
         If applyDefaultDataViewDefinition Then Me.ApplyDefaultDataViewDefinition()
     End Sub
+
+#Region "Filters"
+    ' The provider takes its filters only in its constructor, so each filter set after the view is
+    ' built makes a new provider from all the current values.
+
+    Public Property PartIdent As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType
+        Get
+            Return mStdCOAType
+        End Get
+        Set(value As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType)
+            mStdCOAType = value
+            RebuildDataProvider()
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The parent account whose accounts are listed; empty lists all.
+    ''' </summary>
+    Public Property AccountFilterStr As String
+        Get
+            Return mParentAccount
+        End Get
+        Set(value As String)
+            mParentAccount = value
+            RebuildDataProvider()
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Only accounts kept in this currency are listed; empty lists all.
+    ''' </summary>
+    Public Property CurrencyFilterStr As String
+        Get
+            Return mCurrency
+        End Get
+        Set(value As String)
+            mCurrency = value
+            RebuildDataProvider()
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Only accounts kept in at least one currency are listed.
+    ''' </summary>
+    Public Property OnlyHasCurrencyAccounts As Boolean
+        Get
+            Return mOnlyHasCurrencyAccounts
+        End Get
+        Set(value As Boolean)
+            mOnlyHasCurrencyAccounts = value
+            RebuildDataProvider()
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Group accounts are left out, so only accounts that take entries are listed.
+    ''' </summary>
+    Public Property ExcludePartGroups As Boolean
+        Get
+            Return mExcludePartGroups
+        End Get
+        Set(value As Boolean)
+            mExcludePartGroups = value
+            RebuildDataProvider()
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Its callers set it to False: the list does not depend on remains at a date.
+    ''' </summary>
+    Public Property CheckRestForDate As Boolean
+
+    Private Sub RebuildDataProvider()
+        DataProvider = New AccountsDataProvider(BOS, If(mExcludePartGroups, BusinessObjects.Directories.ChartOfAccountsNodeType.Leaf, mNodeType), mStdCOAType, mParentAccount, mCurrency, mShowAsTree) With {.OnlyHasCurrencyAccounts = mOnlyHasCurrencyAccounts}
+    End Sub
+
+    ''' <summary>
+    ''' The cache's account list, less the accounts kept in no currency when OnlyHasCurrencyAccounts is set.
+    ''' </summary>
+    Private Class AccountsDataProvider
+        Inherits BusinessObjects.DropDownDataProviders.ChartOfAccountsDataProvider
+
+        Public OnlyHasCurrencyAccounts As Boolean
+
+        Sub New(ByVal BOS As BusinessObjects.BusinessObjectsServer, NodeType As BusinessObjects.Directories.ChartOfAccountsNodeType, StdCOAType As BusinessObjects.Directories.ChartOfAccountsPartnerIdentType, ParentAccount As String, CurrencyCode As String, ShowAsTree As Boolean)
+            MyBase.New(BOS, NodeType, StdCOAType, ParentAccount, CurrencyCode, ShowAsTree)
+        End Sub
+
+        Protected Overrides Sub AfterFillRows(callback As Core.RowProcessedCallback)
+            MyBase.AfterFillRows(callback)
+            If OnlyHasCurrencyAccounts Then SetRows(GetRows().Where(Function(row) row.CountCurr > 0).ToList())
+        End Sub
+    End Class
+#End Region
 
     Public Overrides Function TreeViewAllowed(ByRef SetIsDefault As Boolean) As Boolean
         ' SetIsDefault comes out False on both branches.

@@ -181,17 +181,17 @@ Namespace Directories
                 ' chosen sort survives reloads.
                 If Not .IsSorted Then
                     If mDirectoryType = "ALLEMPLOYEESEXTENDED" Then
-                        .ColumnSortOrder("Department") = ColumnSortOrder.Ascending
-                        .ColumnSortOrder("EmplCode") = ColumnSortOrder.Ascending
-                        .ColumnSortOrder("FeeHoldCode") = ColumnSortOrder.Ascending
+                        .ColumnSortOrder("Department") = DevExpress.Data.ColumnSortOrder.Ascending
+                        .ColumnSortOrder("EmplCode") = DevExpress.Data.ColumnSortOrder.Ascending
+                        .ColumnSortOrder("FeeHoldCode") = DevExpress.Data.ColumnSortOrder.Ascending
                     Else
                         .ColumnVisible("FeeHoldCode") = (Not mDirectoryType = "ALLEMPLOYEES")
                         .ColumnVisible("FeeHoldName") = (Not mDirectoryType = "ALLEMPLOYEES")
                         .ColumnVisible("IsDefault") = (Not mDirectoryType = "ALLEMPLOYEES")
-                        If mDirectoryType = "ALLEMPLOYEES" Then .ColumnSortOrder("EmplCode") = ColumnSortOrder.Ascending
-                        .ColumnSortOrder("FeeHoldCode") = ColumnSortOrder.Ascending
+                        If mDirectoryType = "ALLEMPLOYEES" Then .ColumnSortOrder("EmplCode") = DevExpress.Data.ColumnSortOrder.Ascending
+                        .ColumnSortOrder("FeeHoldCode") = DevExpress.Data.ColumnSortOrder.Ascending
                         If mDirectoryType = "ONEEMPLOYEE" Then
-                            .ColumnSortOrder("OrderDate") = ColumnSortOrder.Ascending
+                            .ColumnSortOrder("OrderDate") = DevExpress.Data.ColumnSortOrder.Ascending
                         End If
                     End If
                 End If

@@ -316,16 +316,16 @@ Namespace Directories
                 If Not .IsSorted Then
                     ' The default sort applies only when the user has not sorted. It follows date,
                     ' item code, type and currency, mirroring the row key.
-                    .ColumnSortOrder("Date") = ColumnSortOrder.Ascending
+                    .ColumnSortOrder("Date") = DevExpress.Data.ColumnSortOrder.Ascending
                     If bShowCodeColumn Then
                         If IsServicePriceList Then
-                            .ColumnSortOrder("ServCode") = ColumnSortOrder.Ascending
+                            .ColumnSortOrder("ServCode") = DevExpress.Data.ColumnSortOrder.Ascending
                         Else
-                            .ColumnSortOrder("MTCode") = ColumnSortOrder.Ascending
+                            .ColumnSortOrder("MTCode") = DevExpress.Data.ColumnSortOrder.Ascending
                         End If
                     End If
-                    .ColumnSortOrder("TypeCaption") = ColumnSortOrder.Ascending
-                    .ColumnSortOrder("CurrCode") = ColumnSortOrder.Ascending
+                    .ColumnSortOrder("TypeCaption") = DevExpress.Data.ColumnSortOrder.Ascending
+                    .ColumnSortOrder("CurrCode") = DevExpress.Data.ColumnSortOrder.Ascending
                 End If
             End With
         End Sub

@@ -38,7 +38,7 @@ Public Class ImportTransactionsDialog : Inherits DialogWindow
 		DC_DateEnd = AddDateControl(lg, "DateEnd", "")
 		DC_DateEnd.EditValue = UI.Settings.HostingEnvironment.DateEnd
 		MSDD_Accounts = AddMultiSelectDropDownControl("Accounts", Core.Resources.SettlementAccounts, New AccountInBanksDataView(), False)
-		DD_CurrCode = AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(), False)
+		DD_CurrCode = AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), False)
 
 	End Sub
 
