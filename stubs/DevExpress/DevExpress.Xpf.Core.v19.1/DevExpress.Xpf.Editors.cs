@@ -98,6 +98,8 @@ namespace DevExpress.Xpf.Editors
         public bool CausesValidation { get; set; } = true;
         public bool HasValidationError { get; private set; }
         public object ValidationError { get; private set; }
+        /// <summary>True while the editor holds the keyboard focus.</summary>
+        public bool IsEditorActive { get { return IsKeyboardFocusWithin; } }
         public HorizontalAlignment EditorHorizontalAlignment { get; set; }
         public VerticalAlignment EditorVerticalAlignment { get; set; }
 
@@ -141,6 +143,7 @@ namespace DevExpress.Xpf.Editors
         public TextWrapping TextWrapping { get; set; }
         public TextTrimming TextTrimming { get; set; }
         public bool AcceptsReturn { get; set; }
+        public bool AcceptsTab { get; set; }
         public ScrollBarVisibility VerticalScrollBarVisibility { get; set; }
         public ScrollBarVisibility HorizontalScrollBarVisibility { get; set; }
         public int CaretIndex { get; set; }
@@ -327,7 +330,22 @@ namespace DevExpress.Xpf.Editors
 
     public class SpinEdit : TextEdit
     {
-        public decimal Value { get { return EditValue == null ? 0m : Convert.ToDecimal(EditValue); } set { EditValue = value; } }
+        /// <summary>The edit value as a number, bindable; the two are kept in step.</summary>
+        public static readonly DependencyProperty ValueProperty = DependencyProperty.Register("Value", typeof(decimal), typeof(SpinEdit),
+            new FrameworkPropertyMetadata(0m, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => { var s = (SpinEdit)d; decimal v; if (!ToDecimal(s.EditValue, out v) || v != (decimal)e.NewValue) s.EditValue = e.NewValue; }));
+        public decimal Value { get { return (decimal)GetValue(ValueProperty); } set { SetValue(ValueProperty, value); } }
+        static bool ToDecimal(object value, out decimal result)
+        {
+            result = 0m;
+            if (value == null) return true;
+            try { result = Convert.ToDecimal(value); return true; } catch (FormatException) { return false; } catch (InvalidCastException) { return false; } catch (OverflowException) { return false; }
+        }
+        protected override void OnEditValueChanged(object oldValue, object newValue)
+        {
+            decimal v;
+            if (ToDecimal(newValue, out v) && Value != v) Value = v;
+            base.OnEditValueChanged(oldValue, newValue);
+        }
         public decimal? MinValue { get; set; }
         public decimal? MaxValue { get; set; }
         public decimal Increment { get; set; } = 1m;

@@ -727,6 +727,7 @@ namespace DevExpress.Xpf.Grid
             var pd = TypeDescriptor.GetProperties(row)[fieldName];
             if (pd != null && !pd.IsReadOnly) pd.SetValue(row, value);
         }
+        public void SetCellValue(int rowHandle, ColumnBase column, object value) { SetCellValue(rowHandle, column.FieldName, value); }
 
         internal static object ReadField(object row, string fieldName)
         {
