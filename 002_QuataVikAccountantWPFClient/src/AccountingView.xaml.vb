@@ -51,30 +51,30 @@ Partial Public Class AccountingView
         Dim items As New List(Of TileBarItem)
         If Not BOS.EmergencyMode Then
             If CurrentSystem <> SubSystemTypes.AccountantSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.AccountantSS) Then
-                items.Add(CreateSysItem(Resources.Resources.Accounting, NavigationMain.ShowAccountingViewCommand))
+                items.Add(CreateSysItem(BusinessObjects.Resources.Resources.Accounting, NavigationMain.ShowAccountingViewCommand))
             End If
             If CurrentSystem <> SubSystemTypes.MaterialsSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.MaterialsSS) Then
-                items.Add(CreateSysItem(Resources.Storage, NavigationMain.ShowMaterialsViewCommand))
+                items.Add(CreateSysItem(Core.Resources.Storage, NavigationMain.ShowMaterialsViewCommand))
             End If
             If CurrentSystem <> SubSystemTypes.ShortLifeItemsSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.ShortLifeItemsSS) Then
-                items.Add(CreateSysItem(Resources.Resources.ShortLifeItems, NavigationMain.ShowShortLifeItemsViewCommand))
+                items.Add(CreateSysItem(BusinessObjects.Resources.Resources.ShortLifeItems, NavigationMain.ShowShortLifeItemsViewCommand))
             End If
             If CurrentSystem <> SubSystemTypes.SalarySS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.SalarySS) Then
-                items.Add(CreateSysItem(Resources.Resources.Salary, NavigationMain.ShowWagesViewCommand))
+                items.Add(CreateSysItem(BusinessObjects.Resources.Resources.Salary, NavigationMain.ShowWagesViewCommand))
             End If
             If CurrentSystem <> SubSystemTypes.FixedAssetsSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.FixedAssetsSS) Then
-                items.Add(CreateSysItem(Resources.Resources.FixedAssets, NavigationMain.ShowFixedAssetsViewCommand))
+                items.Add(CreateSysItem(BusinessObjects.Resources.Resources.FixedAssets, NavigationMain.ShowFixedAssetsViewCommand))
             End If
 
             If CurrentSystem <> SubSystemTypes.BankSS AndAlso BOS.CS.CanAccessDB(SubSystemTypes.BankSS) Then
-                items.Add(CreateSysItem(Resources.Bank, NavigationMain.ShowBankViewCommand))
+                items.Add(CreateSysItem(Core.Resources.Bank, NavigationMain.ShowBankViewCommand))
             End If
         End If
 
         ' This check is outside the emergency block, so administrators keep this tile in emergency
         ' mode.
         If CurrentSystem <> SubSystemTypes.AdminTools AndAlso BOS.IsAdmin Then
-            items.Add(CreateSysItem(Resources.AdministrativeTools, NavigationMain.ShowAdminToolsViewCommand))
+            items.Add(CreateSysItem(Core.Resources.AdministrativeTools, NavigationMain.ShowAdminToolsViewCommand))
         End If
         Return items
     End Function

@@ -64,7 +64,7 @@ Public Class BankTransactionsDataView
     End Property
     Public Overrides ReadOnly Property LoadingIndication As LoadIndication
         Get
-            Return LoadIndication.FullScreen
+            Return LoadIndication.Allways
         End Get
     End Property
     Public Property DateBegin() As Date
@@ -127,7 +127,7 @@ Public Class BankTransactionsDataView
         Dim e2 = win.AddDateControl(g0, "DateEnd")
         e2.EditValue = If(UseParamValues, DateEnd, Settings.HostingEnvironment().DateEnd)
         win.AddMultiSelectDropDownControl("Account", Core.Resources.SettlementAccount, New AccountInBanksDataView("", "")).SelectedString = If(UseParamValues, Account, String.Empty)
-        win.AddDropDownControl("CurrCode", Core.Resources.Currency, New CurrencyDataView(True), actionsMode:=-1).Code = If(UseParamValues, Curr, String.Empty)
+        win.AddDropDownControl("CurrCode", Core.Resources.Currency, New CurrencyDataView(True), CodeLength:=-1).Code = If(UseParamValues, Curr, String.Empty)
         AddHandler win.WindowValidation, AddressOf ParametersDialogValidation
         If win.ShowDialog() Then
             DateBegin = win.Value("DateBegin")
@@ -231,7 +231,7 @@ Public Class BankTransactionsDataView
         Dim DialogWindow = New DialogWindow(Nothing)
         DialogWindow.Caption = Core.Resources.SpecifyCorrespondentDocumentAttributes
         Dim lg1 = DialogWindow.AddHorizontalLayoutGroup()
-        Dim e1 = DialogWindow.AddDateControl(lg1, "DateBegin", Label:=Core.Resources.DatePeriod)
+        Dim e1 = DialogWindow.AddDateControl(lg1, "DateBegin", Caption:=Core.Resources.DatePeriod)
         e1.EditValue = NewDocDateBegin
         Dim e2 = DialogWindow.AddDateControl(lg1, "DateEnd")
         e2.EditValue = NewDocDateEnd

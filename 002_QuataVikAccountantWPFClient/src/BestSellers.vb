@@ -301,7 +301,7 @@ Public Class BestSellers
 		With colSum
 			' Quantity and percentage show three decimals and money shows two. The chart values
 			' below use the same decimals.
-			If CompareMode = BusinessObjects.Reports.BestSellersCompareMode.ProfitPercent OrElse CompareMode = BusinessObjects.Reports.BestSellersCompareMode.Quantity Then
+			If CompareMode = BusinessObjects.Reports.BestSellersCompareMode.ProfitPercent OrElse CompareMode = BusinessObjects.Reports.BestSellersCompareMode.Qty Then
 				.CurrencyPrecision = 3
 			Else : .CurrencyPrecision = 2
 			End If
@@ -350,7 +350,7 @@ Public Class BestSellers
 					If CompareMode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.ProfitPercent Then
 						.Sum = CurrencyFormat(rw.Summ, 6, 3)
 					Else
-						If CompareMode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Quantity Then
+						If CompareMode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Qty Then
 							.Sum = CurrencyFormat(rw.Summ, 20, 3)
 						Else
 							.Sum = CurrencyFormat(rw.Summ, 20, 2)
@@ -387,9 +387,9 @@ Public Class BestSellers
 	Public Shared Function GetRepColName(ByVal Mode As QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode) As String
 		' Price is labelled Income. Any mode other than Quantity, Price or Profit falls through to
 		' the profit percentage label.
-		If Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Quantity Then
+		If Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Qty Then
 			Return Core.Resources.Quantity
-		ElseIf Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Price Then
+		ElseIf Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Income Then
 			Return Core.Resources.Income
 		ElseIf Mode = QuataVik.Accountant.BusinessObjects.Reports.BestSellersCompareMode.Profit Then
 			Return Core.Resources.ProfitWord

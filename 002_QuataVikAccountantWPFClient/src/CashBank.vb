@@ -78,7 +78,7 @@ Public Class CashBank
                 CaptionStr.Append(p.Caption)
                 CaptionStr.Append("  - ")
                 If p.Name = "CalcPeriod" Then
-                    CaptionStr.Append(Forms.BestSellers.GetPeriodName(CType(p.Value, ReportPeriod), True))
+                    CaptionStr.Append(BestSellers.GetPeriodName(CType(p.Value, ReportPeriod), True))
                 Else
                     If TypeOf p.Value Is String Then
                         If p.Value.ToString = "" Then
@@ -241,7 +241,7 @@ Public Class CashBank
             ' enum. The same holds for cmb2 and ReportPeriod.
             Me.cmb.SelectedIndex = ChartKind
             cmb2 = New Core.UI.ComboBoxExt
-            cmb2.ItemsSource = Forms.BestSellers.PeriodList
+            cmb2.ItemsSource = BestSellers.PeriodList
             .AddControl("PeriodType", Core.Resources.ChartsBy, cmb2, True)
             cmb2.IsEnabled = True
             cmb2.SelectedIndex = CalcPeriod
@@ -265,7 +265,7 @@ Public Class CashBank
         bWidth = 120
         sWidth = 120
 
-        Dim strPeriod As String = Forms.BestSellers.GetPeriodName(CalcPeriod, False)
+        Dim strPeriod As String = BestSellers.GetPeriodName(CalcPeriod, False)
         Dim c1 As New Core.UI.AsRepColumn(strPeriod, pWidth)
         c1.ValuesStyle = Core.UI.AsRepColStyle.TextStyle
         c1.CaptionAlignment = TextAlignment.Left

@@ -115,7 +115,7 @@ Public Class CashInWindow
 
         Dim LayoutCommonDetails As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.GroupBox, Windows.Controls.Orientation.Vertical, "")
         LayoutCommonDetails.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
-        DD_PartnerCode = AddDropDownControl(LayoutCommonDetails, Core.Resources.Partner, False, New Directories.PartnersDataView(ShowPartnersModeType.CodeCaption, True), True, Windows.HorizontalAlignment.Stretch)
+        DD_PartnerCode = AddDropDownControl(LayoutCommonDetails, Core.Resources.Partner, False, New Directories.PartnersDataView(Directories.ShowPartnersModeType.CodeCaption, True), True, Windows.HorizontalAlignment.Stretch)
 
         ' The payer, basis and enclosure boxes all offer the same STDCOMM caption list.
         Dim srcCB As IEnumerable(Of String) = (From row As CodeCaptionPairsRow In Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList Select row.Caption)
@@ -538,7 +538,7 @@ Public Class CashInWindow
                 LoadDataToControls()
                 IsChanged = False
                 UpdateDataViewPanel()
-            Catch de As DaisyException
+            Catch de As DaisyConnector.DaisyException
                 Settings.ErrorHandler(New ASException(de.Message, de))
                 If connected Then
                     ' The device was reached, so the in-memory document may hold changes that are

@@ -40,12 +40,12 @@ Public Class ChangeDayOrderWindow
         FirstButtonInfo.IsLeft = True
         CE_Value.Buttons.Add(FirstButtonInfo)
         LeftButtonInfo = New ButtonInfo
-        LeftButtonInfo.GlyphKind = GlyphKind.Prev
+        LeftButtonInfo.GlyphKind = GlyphKind.PrevPage
         LeftButtonInfo.ToolTip = Core.Resources.BringOneStepToDayBegin
         LeftButtonInfo.IsLeft = True
         CE_Value.Buttons.Add(LeftButtonInfo)
         RightButtonInfo = New ButtonInfo
-        RightButtonInfo.GlyphKind = GlyphKind.Next
+        RightButtonInfo.GlyphKind = GlyphKind.NextPage
         RightButtonInfo.ToolTip = Core.Resources.BringOneStepToDayEnd
         CE_Value.Buttons.Add(RightButtonInfo)
         LastButtonInfo = New ButtonInfo

@@ -1039,7 +1039,7 @@ Public Class CurrencyConversionWindow
 
         If dValueGen > 0 AndAlso dCountGen > 0 Then
 
-            If Left(strCourse, 3) = DD_DbCurrCode.Code Then
+            If Strings.Left(strCourse, 3) = DD_DbCurrCode.Code Then
                 If CDec(CE_CrSumma.EditValue) <> 0 Then
                     dValueGen = CDec(CE_DbSumma.EditValue) * dCountGen / CDec(CE_CrSumma.EditValue)
                 End If
@@ -1052,7 +1052,7 @@ Public Class CurrencyConversionWindow
             If Not String.IsNullOrWhiteSpace(CType(TE_GenExchgRateComment.EditValue, String)) Then
                 ' The first seven characters are the "XXX/YYY" label. Only the number part after
                 ' it is rebuilt, so this also relies on three-character codes.
-                TE_GenExchgRateComment.EditValue = Left(TE_GenExchgRateComment.Text, 7) + " = " + dValueGen.RoundAs(4).ToString + "/" + dCountGen.ToString
+                TE_GenExchgRateComment.EditValue = Strings.Left(TE_GenExchgRateComment.Text, 7) + " = " + dValueGen.RoundAs(4).ToString + "/" + dCountGen.ToString
                 TE_GenExchgRateComment.DoValidate()
             End If
 
@@ -1082,7 +1082,7 @@ Public Class CurrencyConversionWindow
                 ' value is in debit units per count of credit units, so credit = debit * count /
                 ' value. Example: label "A/B = 1.0833/1" and debit 1083.30 A give credit 1083.30 *
                 ' 1 / 1.0833 = 1000.00.
-                If Left(strCourse, 3) = DD_DbCurrCode.Code Then
+                If Strings.Left(strCourse, 3) = DD_DbCurrCode.Code Then
                     CE_CrSumma.EditValue = (CDec(CE_DbSumma.EditValue) * dCountGen / dValueGen).RoundAs(2)
                 Else
                     CE_CrSumma.EditValue = (CDec(CE_DbSumma.EditValue) * dValueGen / dCountGen).RoundAs(2)
@@ -1091,7 +1091,7 @@ Public Class CurrencyConversionWindow
             ElseIf CDec(CE_DbSumma.EditValue) = 0 Then
                 ' Mirror of the branch above. When the credit currency comes first, debit = credit
                 ' * count / value. Otherwise debit = credit * value / count.
-                If Left(strCourse, 3) = DD_CrCurrCode.Code Then
+                If Strings.Left(strCourse, 3) = DD_CrCurrCode.Code Then
                     CE_DbSumma.EditValue = (CDec(CE_CrSumma.EditValue) * dCountGen / dValueGen).RoundAs(2)
                 Else
                     CE_DbSumma.EditValue = (CDec(CE_CrSumma.EditValue) * dValueGen / dCountGen).RoundAs(2)
@@ -1101,14 +1101,14 @@ Public Class CurrencyConversionWindow
                 ' Both amounts are set, so the cross rate is rederived from them and typed amounts
                 ' take precedence over the looked-up rate. Example: label "A/B", count 1, debit
                 ' 1083.30, credit 1000 gives 1083.30 * 1 / 1000 = 1.0833.
-                If Left(strCourse, 3) = DD_DbCurrCode.Code Then
+                If Strings.Left(strCourse, 3) = DD_DbCurrCode.Code Then
                     dValueGen = CDec(CE_DbSumma.EditValue) * dCountGen / CDec(CE_CrSumma.EditValue)
                 Else
                     dValueGen = CDec(CE_CrSumma.EditValue) * dCountGen / CDec(CE_DbSumma.EditValue)
                 End If
 
                 If Not String.IsNullOrWhiteSpace(CType(TE_GenExchgRateComment.EditValue, String)) Then
-                    TE_GenExchgRateComment.EditValue = Left(TE_GenExchgRateComment.Text, 7) + " = " + dValueGen.RoundAs(4).ToString + "/" + dCountGen.ToString
+                    TE_GenExchgRateComment.EditValue = Strings.Left(TE_GenExchgRateComment.Text, 7) + " = " + dValueGen.RoundAs(4).ToString + "/" + dCountGen.ToString
                     TE_GenExchgRateComment.DoValidate()
                 End If
             End If

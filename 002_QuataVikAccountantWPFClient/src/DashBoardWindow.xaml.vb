@@ -268,7 +268,7 @@ Public Class DashBoardWindow
                         .ChartSumType = SalesSumType.SumNA
                         .TopCount = 5
                         .ChartKind = ChartType.Bars2d
-                        .ChartCompareMode = BestSellersCompareMode.Summ
+                        .ChartCompareMode = BestSellersCompareMode.Income
                     End With
                 End If
 
@@ -294,7 +294,7 @@ Public Class DashBoardWindow
 
         ' In both percent modes the list is bound to BestSalesPercRow copies, which carry only
         ' Caption, strCode and Summ. Other modes bind the rows as returned.
-        If BSParams.ChartCompareMode = BestSellersCompareMode.Percent OrElse BSParams.ChartCompareMode = BestSellersCompareMode.DetailedPercent Then
+        If BSParams.ChartCompareMode = BestSellersCompareMode.ProfitPercent OrElse BSParams.ChartCompareMode = BestSellersCompareMode.ProfitPercent Then
             Dim BestSellesListPerc As New List(Of BestSalesPercRow)
             For Each Bsr As BestSalesRow In BestSellesList
                 Dim Bspr As New BestSalesPercRow
@@ -390,7 +390,7 @@ Public Class DashBoardWindow
         End If
 
         CashBankPanel.Caption = QuataVik.Core.Resources.CashBankReport & " " & CBParams.repDate1.FormatDDMMYY & " - " & CBParams.repDate2.FormatDDMMYY
-        Dim tmp As Generic.Dictionary(Of String, Accountant.BusinessObjects.Reports.CashBank.RemByDbCr) = rep.InitData(CBParams.repDate1, CBParams.repDate2, CBParams.PeriodType)
+        Dim tmp As Generic.Dictionary(Of String, CashBank.RemByDbCr) = rep.InitData(CBParams.repDate1, CBParams.repDate2, CBParams.PeriodType)
         Dim Dt As BindingList(Of ChartRow) = New BindingList(Of ChartRow)
         ' Each period yields two rows, debit and credit, that share its date, and the record's
         ' captions become the series names. For example, 6 periods give 12 rows in two series.
@@ -497,7 +497,7 @@ Public Class DashBoardWindow
         ' The constructor gets the hosting period and False, but the object initializer runs
         ' after it and replaces the dates and options with the panel's current parameters.
         ' BSParams must already be set, which the first LoadBestSellers does.
-        Dim rep As New Accountant.BusinessObjects.Reports.BestSellers(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
+        Dim rep As New BestSellers(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
                 {.DateBegin = BSParams.repDate1, .DateEnd = BSParams.repDate2, .ChartKind = BSParams.ChartKind,
                 .CompareMode = BSParams.ChartCompareMode, .TopCount = BSParams.TopCount, .SumType = BSParams.ChartSumType}
         Return rep
@@ -506,7 +506,7 @@ Public Class DashBoardWindow
     Private Function InitCashBankReport() As CashBank
         ' As with best sellers, the initializer overrides the constructor's dates. CBParams
         ' must already be set by LoadCashBank.
-        Dim rep As New Accountant.BusinessObjects.Reports.CashBank(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
+        Dim rep As New CashBank(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
             {.DateBegin = CBParams.repDate1, .DateEnd = CBParams.repDate2, .ChartKind = CBParams.DiagramKind, .CalcPeriod = CBParams.PeriodType}
         Return rep
     End Function
@@ -514,7 +514,7 @@ Public Class DashBoardWindow
     Private Function InitDbCrReport() As DebitorsCreditors
         ' The initializer overrides the constructor's dates. DBParams must already be set by
         ' LoadDebtorsCreditors.
-        Dim rep As New Accountant.BusinessObjects.Reports.DebitorsCreditors(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
+        Dim rep As New DebitorsCreditors(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
            {.DateBegin = DBParams.repDate1, .DateEnd = DBParams.repDate2, .ChartKind = DBParams.DiagramKind, .CalcPeriod = DBParams.PeriodType}
         Return rep
     End Function
@@ -522,7 +522,7 @@ Public Class DashBoardWindow
     Private Function InitsalesReport() As SalesAnalysisReport1
         ' The initializer overrides the constructor's dates. SParams must already be set by
         ' LoadSales.
-        Dim rep As New Accountant.BusinessObjects.Reports.SalesAnalysisReport1(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
+        Dim rep As New SalesAnalysisReport1(Settings.HostingEnvironment.DateBegin, Settings.HostingEnvironment.DateEnd, False) With _
             {.DateBegin = SParams.repDate1, .DateEnd = SParams.repDate2, .SumType = SParams.SumType, .ChartKind = SParams.DiagramKind, .CalcPeriod = SParams.PeriodType}
         Return rep
     End Function

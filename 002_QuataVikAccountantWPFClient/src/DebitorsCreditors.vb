@@ -79,7 +79,7 @@ Public Class DebitorsCreditors
     End Property
 
     Public Overrides Function ReportTitle() As String
-        Dim Answer As New Text.StringBuilder
+        Dim Answer As New System.Text.StringBuilder
         Answer.Append(CaptionToolTip)
         Dim TempDictionary As Dictionary(Of String, String)
         For Each p In Parameters.Values

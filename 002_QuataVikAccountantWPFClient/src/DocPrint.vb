@@ -202,7 +202,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 Return id
             ' FAIM takes its display name from the FAPIO resource, not one named after FAIM.
             ' Like the other FA move operations it binds to FAMovePrint.
-            Case BusinessObjects.DocumentType.FAIM
+            Case BusinessObjects.DocumentType.FAPIO_PuttingIntoOperationDoc
                 DisplayName = BusinessObjects.Resources.Resources.FAPIO
                 Dim id As New DesignerBinding(Of BusinessObjects.FAMovePrint)(DisplayName)
                 Return id
@@ -652,7 +652,7 @@ Public Class DocPrint : Implements IDocumentPrint
             ' shape. This grouping mirrors the FAMovePrint bindings in
             ' InitDesignerByDocumentType; a type added to one place must be added to the
             ' other.
-            Case BusinessObjects.DocumentType.FAIM,
+            Case BusinessObjects.DocumentType.FAPIO_PuttingIntoOperationDoc,
                 BusinessObjects.DocumentType.FAMOV_MovementDoc,
                 BusinessObjects.DocumentType.FATMP_TemporaryDemountingDoc,
                 BusinessObjects.DocumentType.FARIO_ReturnInOperationDoc,

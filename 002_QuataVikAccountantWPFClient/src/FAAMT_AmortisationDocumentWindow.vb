@@ -127,7 +127,7 @@ Public Class FAAMT_AmortisationDocumentWindow
                 DD_AnalyticGroup2 = Me.AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New AnalyticGroup2ListDataView("", 0, True), False, Windows.HorizontalAlignment.Left)
             End If
         End If
-        Dim commentList = BOS.Cache.CodeCaptionCache(BusinessObjects.AccCaptionCache.CodeCaptionCacheTypes.STDCOMM).GetList()
+        Dim commentList = BOS.Cache.CodeCaptionCache("STDCOMM").GetList()
         CB_Comment = AddComboBoxControl(Nothing, Core.Resources.Comment, 255, False, commentList.Select(Function(row As CodeCaptionPairsRow) row.Caption), Windows.HorizontalAlignment.Stretch)
         Dim AccountTabControl As DXTabControl = AddTabControl(Nothing)
         Dim InvNumsGroup As LayoutGroup
@@ -413,7 +413,7 @@ Public Class FAAMT_AmortisationDocumentWindow
     End Sub
 
     Private Sub BarButtonFAOperReport_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonFAOperReport.ItemClick
-        ShowDocReportByISN(BusinessObjects.OperationType.CardAmortisation, FAAMT_AmortisationDoc, False)
+        ShowDocReportByISN(BusinessObjects.NavigationBarCommands.FAByOperReport, FAAMT_AmortisationDoc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

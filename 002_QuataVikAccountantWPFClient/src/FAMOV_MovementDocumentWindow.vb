@@ -42,7 +42,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
 
     Protected Overrides Sub ReLoadDocument(ByVal ReLoadedDoc As PersistableObject)
         ' Each document type is cast to its own class, and a reloaded object of another class
-        ' throws InvalidCastException. For Drv_PutIOForNewInvNum nothing is assigned, so the
+        ' throws InvalidCastException. For FAPPP_PurchasePuttingDoc nothing is assigned, so the
         ' previous document stays in place.
         Select Case mFAMOV_Movement.DocType
             Case DocumentType.FAPIO_PuttingIntoOperationDoc
@@ -60,7 +60,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             Case DocumentType.FAOFF_WriteOffDoc
                 'FAWriteOff
                 FAMOV_MovementDoc = DirectCast(ReLoadedDoc, FAOFF_WriteOff)
-            Case DocumentType.Drv_PutIOForNewInvNum
+            Case DocumentType.FAPPP_PurchasePuttingDoc
                 'FAPutIOForNewInvNum
         End Select
         ' Marks the inventory-number column for rebinding. The next OnEdit rebuilds its data
@@ -94,7 +94,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
                     'FAOFF_WriteOff
                     strHelpID = "FixedAssets_Documents_WriteOff"
                 Case Else
-                    ' Drv_PutIOForNewInvNum and any other type have no help topic.
+                    ' FAPPP_PurchasePuttingDoc and any other type have no help topic.
                     strHelpID = String.Empty
             End Select
             Return strHelpID
@@ -115,7 +115,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         End If
 
         'ОГО_с
-        Dim ChartOfAccountsDV As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.OpenCommon, If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.OpenSplittedCorrespondentType, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.OpenCorrespondentType), "", "", False, True)
+        Dim ChartOfAccountsDV As New Directories.ChartOfAccountsListDataView(True, BusinessObjects.Directories.ChartOfAccountsNodeType.All, If(BOS.Params.ShowPartIdentAccounts, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.All, BusinessObjects.Directories.ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), "", "", False, True)
         'Подразделения
         Dim FADepartmentList As New Directories.FADepartmentsListDataView(False)
         Dim EmployeeDV As New Directories.EmployeesDataView(True, "", True)
@@ -147,10 +147,10 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         ' OnView, LoadDataToControls and FillDocument use the same two tests because the
         ' controls are not created otherwise.
         If FAMOV_MovementDoc.ParamAnalyticsCount <> 0 Then
-            dv = New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.OpenCommon, True)
+            dv = New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True)
             DD_AnalyticGroup1 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup1, False, dv, False, HorizontalAlignment.Stretch)
             If FAMOV_MovementDoc.ParamAnalyticsCount = 2 Then
-                dv = New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.OpenCommon, True)
+                dv = New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.All, True)
                 DD_AnalyticGroup2 = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AnalyticGroup2, False, dv, False, HorizontalAlignment.Stretch)
             End If
         End If
@@ -275,7 +275,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
 
     Protected Overrides Sub OnNewAfterSave()
         ' The replacement document has the same class as the one just saved and is assigned
-        ' before the base call. For Drv_PutIOForNewInvNum no new object is created.
+        ' before the base call. For FAPPP_PurchasePuttingDoc no new object is created.
         Select Case mFAMOV_Movement.DocType
             Case DocumentType.FAPIO_PuttingIntoOperationDoc
                 'FAPuttingIntoOperation
@@ -292,7 +292,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             Case DocumentType.FAOFF_WriteOffDoc
                 'FAOFF_WriteOff
                 FAMOV_MovementDoc = New FAOFF_WriteOff(BOS)
-            Case DocumentType.Drv_PutIOForNewInvNum
+            Case DocumentType.FAPPP_PurchasePuttingDoc
                 'FAPutIOForNewInvNum
         End Select
 
@@ -422,7 +422,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
 
     Private Sub SetNextDocumentNumber()
         ' Proposes the next number from the per-type counter in BOS.Params, which AfterStore
-        ' advances. Drv_PutIOForNewInvNum leaves the field unchanged.
+        ' advances. FAPPP_PurchasePuttingDoc leaves the field unchanged.
         Select Case mFAMOV_Movement.DocType
             Case DocumentType.FAPIO_PuttingIntoOperationDoc
                 'FAPuttingIntoOperation
@@ -439,7 +439,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
             Case DocumentType.FAOFF_WriteOffDoc
                 'FAOFF_WriteOff
                 BE_DocNum.EditValue = BOS.Params.FAOFFNumber
-            Case DocumentType.Drv_PutIOForNewInvNum
+            Case DocumentType.FAPPP_PurchasePuttingDoc
                 'FAPutIOForNewInvNum
         End Select
     End Sub
@@ -828,7 +828,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
                     If BOS.Params.FAOFFNumber.Trim = .DocNum.Trim Then
                         BOS.Params.FAOFFNumber = StringExtension.NextDocNum(.DocNum, 13)
                     End If
-                Case DocumentType.Drv_PutIOForNewInvNum
+                Case DocumentType.FAPPP_PurchasePuttingDoc
                     'FAPutIOForNewInvNum
             End Select
             WriteInHistory()

@@ -782,7 +782,7 @@ Public Class FAREC_RVL_PRTDocumentWindow
     End Sub
 
     Private Sub BarButtonFAOperReport_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonFAOperReport.ItemClick
-        ShowDocReportByISN(OperationSubType.FARECReportByOper, REC_RVL_PRTDoc, False)
+        ShowDocReportByISN(NavigationBarCommands.FAByOperReport, REC_RVL_PRTDoc, False)
     End Sub
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         JumpToDocInJournal(REC_RVL_PRTDoc.ISN, REC_RVL_PRTDoc.DocType, REC_RVL_PRTDoc.DocDate, REC_RVL_PRTDoc.DocDate, "ALLDOCUMENT")

@@ -296,7 +296,7 @@ Public Class FAStockTakingWindow
                 ' order whatever order the report returns.
                 FACRDPDR.AddRange(From item In FAList Order By item.InvNumCode)
 
-                For Each item In FACRDPDR
+                For Each item As FACardReportDataProvider.DataRow In FACRDPDR
                     ' Each card becomes one row with book and actual quantity 1, and both
                     ' values equal to TotalBalCost. A fresh list therefore shows no difference
                     ' until actual quantity or value is edited. IncomeDate is stored as text

@@ -85,7 +85,7 @@ Public Class IBLoginWindow
                 End If
                 ' Setting DialogResult closes the dialog.
                 Me.DialogResult = True
-            ElseIf res.Status = LoginResponseStatus.RequiredVerifyChallenge Then
+            ElseIf res.Status = LoginResponseStatus.SecureAuthenticationRequired Then
                 ' The name and password fields are hidden but keep their values for the next Login
                 ' call.
                 LILogin.Visibility = Windows.Visibility.Collapsed
@@ -103,13 +103,13 @@ Public Class IBLoginWindow
 
                 Prompt.Text = res.Prompt
                 ChallengeValue.SelectAll()
-            ElseIf res.Status = LoginResponseStatus.VerifyChallengeInvalid Then
+            ElseIf res.Status = LoginResponseStatus.InvalidSecureAuthenticationCredentials Then
                 QuataVik.Core.UI.MessageBox.Show(AppResources.IBTokenResponseInvalid, AppResources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
-            ElseIf res.Status = LoginResponseStatus.InvalidUsernamePassword Then
+            ElseIf res.Status = LoginResponseStatus.InvalidUsernameOrPassword Then
                 QuataVik.Core.UI.MessageBox.Show(AppResources.IBLoginFailedInvalidUsernamePassword, AppResources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
             ElseIf res.Status = LoginResponseStatus.UnallowableIPAddress Then
                 QuataVik.Core.UI.MessageBox.Show(AppResources.IBLoginFailedUnallowableIPAddress, AppResources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
-            ElseIf res.Status = LoginResponseStatus.MustChangePassword Then
+            ElseIf res.Status = LoginResponseStatus.ChangePasswordRequired Then
                 QuataVik.Core.UI.MessageBox.Show(AppResources.IBLoginFailedMustChangePassword, AppResources.InternetBank, MessageBoxButton.OK, MessageBoxImage.Error)
             End If
         Catch ex As EndpointNotFoundException

@@ -262,7 +262,7 @@ Public Class InvNumDocumentWindow
 
         ' The supplier account list starts unfiltered. BindPartnerSyntAccDataView narrows it once
         ' a supplier code is set.
-        Dim ChartOfAccountsDirectoryView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Синтетический, ChartOfAccountsPartnerIdentType.ВсеСчета)
+        Dim ChartOfAccountsDirectoryView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All)
 
         Dim TabControlMain As DevExpress.Xpf.Core.DXTabControl = AddTabControl(Nothing)
 
@@ -313,7 +313,7 @@ Public Class InvNumDocumentWindow
 
         ' The three account lists share one view. It offers all accounts or only balance accounts
         ' depending on ShowPartIdentAccounts.
-        Dim ChartOfAccountsListDataView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Синтетический, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.ВсеСчета, ChartOfAccountsPartnerIdentType.БалансовыеСчета))
+        Dim ChartOfAccountsListDataView As New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, If(Main.BOS.Params.ShowPartIdentAccounts, ChartOfAccountsPartnerIdentType.All, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent))
 
         Dim LayoutGroupAccounts As LayoutGroup = AddTabedGroup(TabControlMain, BusinessObjects.Resources.Resources.Accounts)
 		Dim LayoutGroupAccountsFin As LayoutGroup = AddLayoutGroup(LayoutGroupAccounts, LayoutGroupView.GroupBox, Orientation.Vertical, BusinessObjects.Resources.Resources.FAFinancial)
@@ -337,7 +337,7 @@ Public Class InvNumDocumentWindow
 		' come from the check box at store time, and the save, draft, save-and-new and reload
 		' buttons are hidden.
 		If Not mGroupPurchase Then
-			Dim LayoutGroupEntries As LayoutGroup = AddTabedGroup(TabControlMain, Resources.Transactions)
+			Dim LayoutGroupEntries As LayoutGroup = AddTabedGroup(TabControlMain, BusinessObjects.Resources.Resources.Transactions)
 			GLE_Entries = AddEntriesControl(LayoutGroupEntries)
 
 			'Чтобы в листе проводок нельзя было открыть диалог создания документа на основании
@@ -697,9 +697,9 @@ Public Class InvNumDocumentWindow
     ''' </summary>
     Private Sub BindPartnerSyntAccDataView()
         If String.IsNullOrWhiteSpace(DD_PartnerCode.Code) Then
-            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Синтетический, ChartOfAccountsPartnerIdentType.ВсеСчета)
+            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All)
         Else
-            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Синтетический, ChartOfAccountsPartnerIdentType.Поставщик)
+            DD_PartnerSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.PartnerIdent)
         End If
 
         DD_PartnerSyntAcc.DoValidate()
@@ -1022,8 +1022,8 @@ Public Class InvNumDocumentWindow
 			.VATType = DD_VatType.Code
 
 			If IsPPPDoc Then
-				' A draft, or a store with StoreMode.Без, may leave the exploitation date empty.
-				If sr.MakeDraft OrElse sr.StoreMode = StoreMode.Без Then
+				' A draft, or a store with StoreMode.WithoutValidation, may leave the exploitation date empty.
+				If sr.MakeDraft OrElse sr.StoreMode = StoreMode.WithoutValidation Then
 					If DC_DateExplant.EditValue Is Nothing Then	
 						.ExpDate = Nothing
 					Else

@@ -71,14 +71,14 @@ Partial Public Class OptionsWindow
             ' Pages are hidden when the matching database cannot be accessed. The flags for
             ' materials and short-life items are read here but do not hide any menu item in this
             ' constructor.
-            isHasAccessMaterialsSS = Main.BOS.CS.CanAccessDB(CommonServices.DBKinds.Materials)
-            isHasAccessShortLifeItemsSS = Main.BOS.CS.CanAccessDB(CommonServices.DBKinds.ShortLifeItems)
-            isHasAccessSalarySS = Main.BOS.CS.CanAccessDB(CommonServices.DBKinds.Salary)
+            isHasAccessMaterialsSS = Main.BOS.CS.CanAccessDB(SubSystemTypes.MaterialsSS)
+            isHasAccessShortLifeItemsSS = Main.BOS.CS.CanAccessDB(SubSystemTypes.ShortLifeItemsSS)
+            isHasAccessSalarySS = Main.BOS.CS.CanAccessDB(SubSystemTypes.SalarySS)
             If Not isHasAccessSalarySS Then
                 MenuItemWages.Visibility = Visibility.Collapsed
             End If
 
-            isHasAccessFixedAssetsSS = Main.BOS.CS.CanAccessDB(CommonServices.DBKinds.FixedAssets)
+            isHasAccessFixedAssetsSS = Main.BOS.CS.CanAccessDB(SubSystemTypes.FixedAssetsSS)
             If Not isHasAccessFixedAssetsSS Then
                 MenuItemFixedAssets.Visibility = Visibility.Collapsed
             End If

@@ -362,19 +362,19 @@ Public Class PatternAccountCellEdit
         ' error selects the "?" option with no code.
         If ParseResult.ErrorText = "" Then
             Select Case vPatternType
-                Case AccountPatternType.QuestionMark
+                Case AccountPatternType.Question_Account
                     lstAcc.SelectedIndex = 0
                     Account = ParseResult.Account
                 Case AccountPatternType.Account
                     lstAcc.SelectedIndex = 1
                     Account = ParseResult.Account
-                Case AccountPatternType.RootAccount
+                Case AccountPatternType.Account_Question
                     lstAcc.SelectedIndex = 2
                     Account = ParseResult.RootAccount
-                Case AccountPatternType.CurrentAccountDB
+                Case AccountPatternType.DBRownum
                     lstAcc.SelectedIndex = 3
                     RowNum = ParseResult.Rownum
-                Case AccountPatternType.CurrentAccountCR
+                Case AccountPatternType.CrRowNum
                     lstAcc.SelectedIndex = 4
                     RowNum = ParseResult.Rownum
                 Case Else
@@ -394,7 +394,7 @@ Public Class PatternAccountCellEdit
 
         'Поле счета, если ? счет
         Dim lit0 As LayoutItemWithRequired = OptionsWindow.AddDropDown(BusinessObjects.Resources.Resources.EntPatternEditCGetAcc, Account, True, "Edit_QACC",
-                  New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.RootAccount, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, LayoutItemLabelPosition.Top, Me)
+                  New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True), False, LayoutItemLabelPosition.Top, Me)
         ' Edit_QACC lists root accounts and serves indices 0 and 2. ValidateAccountCellValue looks
         ' it up by this name to move focus.
         Dim QACCCtrl As DropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(lit0, "Edit_QACC"), DropDownControl)
@@ -569,18 +569,18 @@ Public Class PatternAccountCellEdit
         ' leave CurrCode as it was.
         If ParseResult.ErrorText = "" Then
             Select Case vPatternType
-                Case CurPatternType.QuestionMark
+                Case CurPatternType.Question_Cur
                     lstCurr.SelectedIndex = 0
                     CurrCode = ParseResult.CurCode
-                Case CurPatternType.Curr
+                Case CurPatternType.CurCode
                     lstCurr.SelectedIndex = 1
                     CurrCode = ParseResult.CurCode
-                Case CurPatternType.CurrCurrp
+                Case CurPatternType.ParamCur
                     lstCurr.SelectedIndex = 2
-                Case CurPatternType.CurrCurrpDB
+                Case CurPatternType.CURDBRownum
                     lstCurr.SelectedIndex = 3
                     RowNum = ParseResult.Rownum
-                Case CurPatternType.CurrCurrpCR
+                Case CurPatternType.CURCRRowNum
                     lstCurr.SelectedIndex = 4
                     RowNum = ParseResult.Rownum
                 Case Else
@@ -761,16 +761,16 @@ Public Class PatternAccountCellEdit
         Dim vPatternType As PartnerPatternType = PatternFormulaCalculator.ParsePartnerExpression(CurrentValue, -1, ParseResult)
         If ParseResult.ErrorText = "" Then
             Select Case vPatternType
-                Case PartnerPatternType.QuestionMark
+                Case PartnerPatternType.Question_Partner
                     lstPartner.SelectedIndex = 0
                     PartCode = ParseResult.Partner
                 Case PartnerPatternType.Partner
                     lstPartner.SelectedIndex = 1
                     PartCode = ParseResult.Partner
-                Case PartnerPatternType.CurrentPartnerDB
+                Case PartnerPatternType.PRDBRownum
                     lstPartner.SelectedIndex = 2
                     RowNum = ParseResult.Rownum
-                Case PartnerPatternType.CurrentPartnerCR
+                Case PartnerPatternType.PRCrRowNum
                     lstPartner.SelectedIndex = 3
                     RowNum = ParseResult.Rownum
                 ' An unmapped form, like a parse error below, selects "?" but keeps whatever
@@ -945,16 +945,16 @@ Public Class PatternAccountCellEdit
         Dim vPatternType As AnalyticPatternType = PatternFormulaCalculator.ParseAnalyticExpression(CurrentValue, -1, ParseResult)
         If ParseResult.ErrorText = "" Then
             Select Case vPatternType
-                Case AnalyticPatternType.QuestionMark
+                Case AnalyticPatternType.Question_Analitc
                     lstAnalytic1.SelectedIndex = 0
                     Analytic1Code = ParseResult.Analytic
                 Case AnalyticPatternType.Analytic
                     lstAnalytic1.SelectedIndex = 1
                     Analytic1Code = ParseResult.Analytic
-                Case AnalyticPatternType.CurrentAnalytic1DB
+                Case AnalyticPatternType.AN1DBRownum
                     lstAnalytic1.SelectedIndex = 2
                     RowNum = ParseResult.Rownum
-                Case AnalyticPatternType.CurrentAnalytic1CR
+                Case AnalyticPatternType.AN1CRRownum
                     lstAnalytic1.SelectedIndex = 3
                     RowNum = ParseResult.Rownum
                 Case Else
@@ -1121,16 +1121,16 @@ Public Class PatternAccountCellEdit
         Dim vPatternType As AnalyticPatternType = PatternFormulaCalculator.ParseAnalyticExpression(CurrentValue, -1, ParseResult)
         If ParseResult.ErrorText = "" Then
             Select Case vPatternType
-                Case AnalyticPatternType.QuestionMark
+                Case AnalyticPatternType.Question_Analitc
                     lstAnalytic2.SelectedIndex = 0
                     Analytic2Code = ParseResult.Analytic
                 Case AnalyticPatternType.Analytic
                     lstAnalytic2.SelectedIndex = 1
                     Analytic2Code = ParseResult.Analytic
-                Case AnalyticPatternType.CurrentAnalytic2DB
+                Case AnalyticPatternType.AN2DBRownum
                     lstAnalytic2.SelectedIndex = 2
                     RowNum = ParseResult.Rownum
-                Case AnalyticPatternType.CurrentAnalytic2CR
+                Case AnalyticPatternType.AN2CRRownum
                     lstAnalytic2.SelectedIndex = 3
                     RowNum = ParseResult.Rownum
                 Case Else

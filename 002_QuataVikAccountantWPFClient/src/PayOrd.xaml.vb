@@ -201,7 +201,7 @@ Public Class PayOrdWindow
         TE_ReceiverBankCaption = AddStringControl(LG_Credit, Core.Resources.Bank, False, 50)
         TE_ReceiverBankCaption.IsReadOnly = True
 
-        DD_CorrSyntAcc = AddDropDownControl(LG_Credit, Core.Resources.CorrAcc, , New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.IRS, , , , True))
+        DD_CorrSyntAcc = AddDropDownControl(LG_Credit, Core.Resources.CorrAcc, , New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, , , , True))
 
         Dim LG_Summa As LayoutGroup = AddLayoutGroup(, , , Core.Resources.Summa)
         LG_Summa.HorizontalAlignment = HorizontalAlignment.Stretch
@@ -220,7 +220,7 @@ Public Class PayOrdWindow
 
         ' Suggestions come from the STDCOMM captions; any text up to 255 characters is
         ' accepted.
-        CB_PaymentAim = AddComboBoxControl(LG_Additional, Core.Resources.PaymentAim, 255, True, (From row In Cache.CodeCaptionCache("STDCOMM").GetList() Select row.Caption))
+        CB_PaymentAim = AddComboBoxControl(LG_Additional, Core.Resources.PaymentAim, 255, True, (From row In BOS.Cache.CodeCaptionCache("STDCOMM").GetList() Select row.Caption))
 
         ' Analytic drop-downs exist only for these counts and are Nothing otherwise; every
         ' other access repeats the same guard.
@@ -574,7 +574,7 @@ Public Class PayOrdWindow
 
         If Not String.IsNullOrWhiteSpace(DD_PayerSettlAcc.Code) Then
 
-            Dim CashAccInBank = Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code, DD_CurrCode.Code)
+            Dim CashAccInBank = BOS.Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code, DD_CurrCode.Code)
             If CashAccInBank IsNot Nothing Then
                 With CashAccInBank
                     PayerSyntAccForPattern = .SyntAcc
@@ -582,7 +582,7 @@ Public Class PayOrdWindow
                         DD_CurrCode.Code = .Curr
                         ' Russian localization filters correspondent accounts by currency
                         ' here; International does it in the currency handler.
-                        DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.IRS, , DD_CurrCode.Code, , True)
+                        DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, , DD_CurrCode.Code, , True)
                         DD_CorrSyntAcc.DoValidate()
                     End If
 
@@ -615,7 +615,7 @@ Public Class PayOrdWindow
         ChangeBankCaption(DD_ReceiverSettlAcc, TE_ReceiverBankCaption)
         CurrCodeOfCreditSettlAcc = ""
         If Not String.IsNullOrWhiteSpace(DD_ReceiverSettlAcc.Code) AndAlso DD_ReceiverSettlAcc.DataView.Name = "AccountInBanks" Then
-            Dim AccountInBank = Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_ReceiverSettlAcc.Code, If(String.IsNullOrWhiteSpace(receiverSettlAccCurr), DD_CurrCode.Code, receiverSettlAccCurr))
+            Dim AccountInBank = BOS.Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_ReceiverSettlAcc.Code, If(String.IsNullOrWhiteSpace(receiverSettlAccCurr), DD_CurrCode.Code, receiverSettlAccCurr))
             If AccountInBank IsNot Nothing Then
                 With AccountInBank
 
@@ -658,9 +658,9 @@ Public Class PayOrdWindow
     ''' </summary>
     Private Sub ChangeCurrCode()
 
-        If Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code, DD_CurrCode.Code) Is Nothing Then
+        If BOS.Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code, DD_CurrCode.Code) Is Nothing Then
 
-            Dim AccountInBankList = Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code)
+            Dim AccountInBankList = BOS.Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code)
             If AccountInBankList IsNot Nothing AndAlso
                 AccountInBankList.Count > 0 AndAlso
                 Not AccountInBankList.Exists(Function(x) x.Curr = BOS.NCC) Then
@@ -693,7 +693,7 @@ Public Class PayOrdWindow
             CurrCodeUnitCaption = BusinessObjects.Resources.Resources.Dram
             CurrCodeCentCaption = BusinessObjects.Resources.Resources.Luma
         ElseIf Not String.IsNullOrWhiteSpace(DD_CurrCode.Code) AndAlso DD_CurrCode.DoValidate Then
-            Dim c = Cache.Currencies.GetCurrencyByCode(DD_CurrCode.Code, True)
+            Dim c = BOS.Cache.Currencies.GetCurrencyByCode(DD_CurrCode.Code, True)
 
             If c IsNot Nothing Then
                 With c
@@ -706,7 +706,7 @@ Public Class PayOrdWindow
         ' Correspondent accounts are refiltered by currency on every currency change in
         ' International localization.
         If SettingsHelper.Localization = Localizations.International Then
-            DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.IRS, , DD_CurrCode.Code, False, True)
+            DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, , DD_CurrCode.Code, False, True)
             DD_CorrSyntAcc.DoValidate()
         End If
 
@@ -795,7 +795,7 @@ Public Class PayOrdWindow
 
         'հաջորդ փաստաթղթի համարի ստացում:
         If Not String.IsNullOrWhiteSpace(DocNextNumberBySettlementAccount) Then
-            Dim NextCAB = Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code, DD_CurrCode.Code)
+            Dim NextCAB = BOS.Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_PayerSettlAcc.Code, DD_CurrCode.Code)
             If NextCAB IsNot Nothing Then
                 DocNextNumberBySettlementAccount = NextCAB.NextNum
             End If
@@ -870,7 +870,7 @@ Public Class PayOrdWindow
             Return False
         ElseIf Not sr.MakeDraft AndAlso
              ((Not String.IsNullOrWhiteSpace(CurrCodeOfCreditSettlAcc) AndAlso CurrCodeOfCreditSettlAcc.Trim <> DD_CurrCode.Code.Trim) _
-                OrElse (String.IsNullOrWhiteSpace(CurrCodeOfCreditSettlAcc) AndAlso Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_ReceiverSettlAcc.Code) IsNot Nothing)) Then
+                OrElse (String.IsNullOrWhiteSpace(CurrCodeOfCreditSettlAcc) AndAlso BOS.Cache.AccountInBanks.GetAccountInBankBySettlementAccount(DD_ReceiverSettlAcc.Code) IsNot Nothing)) Then
             SetFocusAfterInvalidSave = DD_ReceiverSettlAcc
             Throw New ASException(BusinessObjects.Resources.Resources.DebCrCurrInPayOrd)
         End If
