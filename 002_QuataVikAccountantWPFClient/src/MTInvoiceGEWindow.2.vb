@@ -404,14 +404,14 @@ Partial Public Class MTInvoiceGEWindow
         If e.Column Is StorageCol OrElse e.Column Is PartyCol OrElse e.Column Is ExpAccCol Then
             Dim CurrentRow As MTInvoiceRetail.MTInvoiceSpecificationRow = CType(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow)
             If CurrentRow.ItemType = "2" OrElse CurrentRow.ItemType = "3" Then
-                CType(e, ShowingEditorEventArgsBase).Cancel = True
+                e.Cancel = True
                 Exit Sub
             End If
         ElseIf e.Column Is UnitCol AndAlso DirectCast(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow).ItemType <> "3" Then
-            CType(e, ShowingEditorEventArgsBase).Cancel = True
+            e.Cancel = True
             Exit Sub
         ElseIf e.Column Is ItemNameCol AndAlso DirectCast(e.Row, MTInvoiceRetail.MTInvoiceSpecificationRow).ItemType = "1" Then
-            CType(e, ShowingEditorEventArgsBase).Cancel = True
+            e.Cancel = True
             Exit Sub
         End If
     End Sub

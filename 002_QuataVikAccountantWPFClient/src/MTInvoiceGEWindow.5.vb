@@ -299,7 +299,7 @@ Partial Public Class MTInvoiceGEWindow
                         Mouse.OverrideCursor = Cursors.Wait
                         Dim wayBill = wayBillsClient.LoadWayBillByNumber(Doc.WayBillN)
                         If wayBill Is Nothing Then Throw New Core.ASException(Core.GE.Resources.WayBillAbsentInRSGE)
-                        If wayBill.Status <> Core.GE.eWayBills.Common.WayBillStatuses.Active Then Throw New Core.ASException(Core.GE.Resources.WayBillIsNotActivatedState)
+                        If wayBill.Status <> 1 Then Throw New Core.ASException(Core.GE.Resources.WayBillIsNotActivatedState)
 
                         BOS.BeginTrans()
 

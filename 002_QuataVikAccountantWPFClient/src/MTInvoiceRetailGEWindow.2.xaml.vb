@@ -27,7 +27,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 ' The price is fetched again only if the row has none yet. A price the user
                 ' entered stays as it is.
                 If row.InitPrice = 0 Then
-                    row.InitPrice = BOS.CS.GetItemPriceByDate(DC_Date.EditValue.Value, BusinessObjects.FunctionType.MonetaryAssetControl, "2", BOS.NCC, MaterialDoc.MTID)
+                    row.InitPrice = BOS.CS.GetItemPriceByDate(DC_Date.EditValue.Value, GoodsItemType.Material, "2", BOS.NCC, MaterialDoc.MTID)
                 End If
                 ' This keeps the row's own discount, not the current discount field. For example,
                 ' InitPrice 25 with Discount 10 gives Price 22.5, and Quantity 3 then gives Summa
@@ -63,7 +63,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 .UnitBrief = MaterialDoc.UnitBrief,
                 .UnitFraction = MaterialDoc.UnitFraction,
                 .Quantity = 1,
-                .InitPrice = BOS.CS.GetItemPriceByDate(DC_Date.EditValue.Value, BusinessObjects.FunctionType.MonetaryAssetControl, "2", BOS.NCC, MaterialDoc.MTID),
+                .InitPrice = BOS.CS.GetItemPriceByDate(DC_Date.EditValue.Value, GoodsItemType.Material, "2", BOS.NCC, MaterialDoc.MTID),
                 .Discount = CE_DiscountPercent.Value
         }
         MTInvoiceSpecificationRow.Price = (MTInvoiceSpecificationRow.InitPrice - MTInvoiceSpecificationRow.InitPrice * MTInvoiceSpecificationRow.Discount / 100).RoundAs(4)

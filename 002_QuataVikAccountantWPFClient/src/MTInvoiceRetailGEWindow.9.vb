@@ -254,7 +254,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             IsChanged = False
             SetReadOnlyOnEditOnNewAfterSave(True)
             UpdateDataViewPanel()
-        Catch ex As DaisyException
+        Catch ex As DaisyConnector.DaisyException
             QuataVik.Core.UI.Settings.ErrorHandler(New QuataVik.Core.ASException(ex.Message, ex))
             ' The document is reloaded from the database only if the register was reached, because
             ' the in-window state may no longer match what is stored.

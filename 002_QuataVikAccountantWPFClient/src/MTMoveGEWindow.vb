@@ -707,7 +707,7 @@ Public Class MTMoveGEWindow
 
                     ' Documents that are stored and not drafts open the dialog with SelectParty,
                     ' while new documents and drafts use SelectQtyParty.
-                    Dim partySelectDlg As New MTSelectPartyWindow(Me.DD_StorageExpense.Code, Me.DC_Date.EditValue.Value, MTMoveRow.MTCode, MTMoveRow.ExpenseMethod, MTMoveRow.UnitBrief, MTMoveRow.Quantity, MTMoveRow.RowID, CShort(IIf(Me.Doc.StoredInDb AndAlso Not Me.Doc.IsDraftOrDeleted, BusinessObjects.SelectedOptions.SelectParty, BusinessObjects.SelectedOptions.SelectQtyParty)))
+                    Dim partySelectDlg As New MTSelectPartyWindow(Me.DD_StorageExpense.Code, Me.DC_Date.EditValue.Value, MTMoveRow.MTCode, MTMoveRow.ExpenseMethod, MTMoveRow.UnitBrief, MTMoveRow.Quantity, MTMoveRow.RowID, CShort(IIf(Me.Doc.StoredInDb AndAlso Not Me.Doc.IsDraftOrDeleted, 2, 1)))
                     ' The dialog works on the document's party list. Its result replaces that list
                     ' only when the dialog is confirmed.
                     partySelectDlg.MTExpDocSelectedPartiesList = CType(Doc, BusinessObjects.MTMove).MTExpDocSelectedPartiesList

@@ -82,7 +82,7 @@ Public Class MTOverheadExpWindow
         ' grid gets its own list further down.
         Dim ChartOfAccountsDataView As New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
         ' Construct Common Fields
-        Dim LayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Horizontal, "")
+        Dim LayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(LayoutGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
         BE_DocNum = AddButtonEditControl(LayoutGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
@@ -116,20 +116,20 @@ Public Class MTOverheadExpWindow
                 DD_AnalyticGroup2 = AddDropDownControl(GeneralTab, BusinessObjects.Resources.Resources.AnalyticGroup2, False, New Directories.AnalyticGroup2ListDataView("", ChartOfAccountsNodeType.All, True), False, HorizontalAlignment.Left)
             End If
         End If
-        LayoutGroup = AddLayoutGroup(GeneralTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Horizontal, "")
+        LayoutGroup = AddLayoutGroup(GeneralTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal, "")
         TE_InvoiceNumber = AddStringControl(LayoutGroup, BusinessObjects.Resources.Resources.InvoiceNumber, False, 20, HorizontalAlignment.Left)
         DC_InvoiceDate = AddDateControl(LayoutGroup, Core.Resources.DateShort, False, False, HorizontalAlignment.Left)
         Dim CommCodes = Main.BOS.Cache.CodeCaptionCache("STDCOMM").GetList()
         CB_Comment = AddComboBoxControl(GeneralTab, Core.Resources.Comment, 255, False,
                                        (From row In CommCodes
                                         Select row.Caption), HorizontalAlignment.Stretch)
-        Dim MTIncomeTypesDataView = New DirectoriesInner.MTIncomeTypesDataView(DirectoriesInner.ReceivedTypeCaption.OverheadExpType, False)
+        Dim MTIncomeTypesDataView = New DirectoriesInner.MTIncomeTypesDataView(ReceivedTypeCaption.OverheadExpType, False)
 
         ' Construct MTList Tab
         Dim SpecificationTab As DevExpress.Xpf.LayoutControl.LayoutGroup = AddTabedGroup(TabControl, BusinessObjects.Resources.Resources.MTLIST, "Tab_Materials_list")
-        LayoutGroup = AddLayoutGroup(SpecificationTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Horizontal, "")
-        Dim OverheadExpGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(LayoutGroup, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Vertical, "")
-        Dim OverheadDistGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(LayoutGroup, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Controls.Orientation.Vertical, "")
+        LayoutGroup = AddLayoutGroup(SpecificationTab, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal, "")
+        Dim OverheadExpGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(LayoutGroup, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Vertical, "")
+        Dim OverheadDistGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(LayoutGroup, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Vertical, "")
         OverheadDistGroup.HorizontalAlignment = HorizontalAlignment.Left
         DD_OverheadExpType = AddDropDownControl(OverheadExpGroup, Core.Resources.OverheadExpType, True, MTIncomeTypesDataView, False, HorizontalAlignment.Left)
         DD_OverheadExpType.MinWidth = 300
@@ -625,7 +625,7 @@ Public Class MTOverheadExpWindow
     ''' </summary>
     Private Sub CalcSummVAT()
         If DD_VATType.Code = "1" Then
-            CE_SummVAT.EditValue = Main.BOS.CS().CalcVATAmountByType(CE_Summ.Value, DD_VATType.Code, CalcMode.FullSumma)
+            CE_SummVAT.EditValue = Main.BOS.CS().CalcVATAmountByType(CE_Summ.Value, DD_VATType.Code, 2)
         Else
             CE_SummVAT.EditValue = 0D
         End If
@@ -769,7 +769,7 @@ Public Class MTOverheadExpWindow
                     For Each Row In MTOverheadExpsList
                         TotalDistributedSumma = TotalDistributedSumma + Row.DistributedSumma
                     Next
-                    CE_SummVAT.Value = Main.BOS.CS().CalcVATAmountByType(TotalDistributedSumma, DD_VATType.Code, CalcMode.FullSumma)
+                    CE_SummVAT.Value = Main.BOS.CS().CalcVATAmountByType(TotalDistributedSumma, DD_VATType.Code, 2)
                 Else
                     CE_SummVAT.Value = 0D
                 End If
@@ -1044,7 +1044,7 @@ Public Class MTOverheadExpWindow
             MenuDoc.ToolTip = Core.Resources.NewDocuments
 
             MenuDoc.PlacementTarget = Me
-            MenuDoc.Placement = Controls.Primitives.PlacementMode.Center
+            MenuDoc.Placement = Windows.Controls.Primitives.PlacementMode.Center
             MenuDoc.VerticalOffset = 0D
             MenuDoc.HorizontalOffset = 0D
             MenuDoc.IsOpen = True
@@ -1298,7 +1298,7 @@ Public Class MTOverheadExpWindow
                             ' carries VAT, the VAT share is removed first. Example without
                             ' VAT: Summa 50 at rate 400 / base 1 gives 20000.00.
                             If BaseMTIncomeDoc.VATType = "2" AndAlso Row.VAT Then      ' VAT
-                                .Summa = RoundAs((Row.Summa - Main.BOS.CS().CalcVATAmountByType(Row.Summa, "2", CalcMode.FullSumma)) * CurrExChngRate / CurrExChngBase, 2)
+                                .Summa = RoundAs((Row.Summa - Main.BOS.CS().CalcVATAmountByType(Row.Summa, "2", 2)) * CurrExChngRate / CurrExChngBase, 2)
                             Else                                                                ' No VAT
                                 .Summa = RoundAs(Row.Summa * CurrExChngRate / CurrExChngBase, 2)
                             End If

@@ -353,7 +353,7 @@ Public Class MTRetFromCustRowAddEditDialog
     End Sub
 
     Private Sub UpdateMaterialData()
-        Dim mt As Material = New Material(Main.BOS, DD_ItemCode.Code, isMT:=False)
+        Dim mt As Material = New Material(Main.BOS, DD_ItemCode.Code, False)
         If mt IsNot Nothing Then
 
             With mt
@@ -601,7 +601,7 @@ Public Class MTRetFromCustRowAddEditDialog
                 .ItemCode = DD_ItemCode.Code
 
                 If .ItemType = "1" Then
-                    Dim mtMaterial As Material = New Material(Main.BOS, DD_ItemCode.Code, isMT:=False)
+                    Dim mtMaterial As Material = New Material(Main.BOS, DD_ItemCode.Code, False)
                     .ItemID = .MTID
                     .MTID = mtMaterial.MTID
                     .MTCode = .ItemCode

@@ -202,7 +202,7 @@ Partial Public Class MTReturnFromCustomerWindow
 
         MTRetFromCustList.Add(
             New MTInvoiceRetail.MTInvoiceSpecificationRow(Doc) With {
-                .ItemType = BusinessObjects.Materials.MaterialsType.MAT_Materials,
+                .ItemType = GoodsItemType.Material,
                 .Storage = DD_Storage.Code,
                 .Discount = CE_DiscountPercent.Value,
                 .ExpenseSyntAcc = Main.BOS.Params.MTSaleExpenseAcc,
@@ -334,13 +334,13 @@ Partial Public Class MTReturnFromCustomerWindow
             ' card folders otherwise. The other lookup columns apply only to materials rows.
             If e.column Is ItemCodeCol Then
                 If Not Row Is Nothing Then
-                    If Row.ItemType = CStr(BusinessObjects.Materials.MaterialsType.MAT_Materials) Then
+                    If Row.ItemType = CStr(GoodsItemType.Material) Then
                         dataView = New Directories.MaterialsDataView(False, True, True)
                     Else
                         dataView = New Reports.FACardFoldersDataView("4", True)
                     End If
                 End If
-            ElseIf Row.ItemType = CStr(BusinessObjects.Materials.MaterialsType.MAT_Materials) Then
+            ElseIf Row.ItemType = CStr(GoodsItemType.Material) Then
                 If e.column Is StorageCol Then
                     dataView = New Directories.StoragesDataView
                 ElseIf e.column Is CostSyntAccCol OrElse e.column Is ExpAccCol Then

@@ -44,7 +44,7 @@ Partial Public Class MTReturnFromCustomerWindow
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         ' The base document can only be a sales invoice in draft or processed state. The text is
         ' not editable, so a value can only be picked from the list or cleared.
-        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Core.Resources.BaseDoc,, New DocumentsJournalDataView("ONLYINVOICES",, Common.CommonConst.TaxInvoiceTypes.WrittenOff) With {.DocState = Core.DocumentStates.DraftOrProcessed}, 50, HorizontalAlignment.Stretch)
+        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Core.Resources.BaseDoc,, New DocumentsJournalDataView("ONLYINVOICES",, Common.CommonConst.TaxInvoiceTypes.WrittenOff) With {.DocState = Core.DocumentStates.DraftOrProcessedState}, 50, HorizontalAlignment.Stretch)
         DDC_BaseDocument.ShowClearButton = True
         DDC_BaseDocument.ShowSearchButton = True
         DDC_BaseDocument.IsTextEditable = False
@@ -111,7 +111,7 @@ Partial Public Class MTReturnFromCustomerWindow
             VATSummaCol = .AddNumberColumn("VATSumma", BusinessObjects.Resources.Resources.CostVATSumm, , , , True)
             CostSyntAccCol = .AddDropDownColumn("CostSyntAcc", BusinessObjects.Resources.Resources.CostSyntAcc, 12)
             ExpAccCol = .AddDropDownColumn("ExpenseSyntAcc", BusinessObjects.Resources.Resources.ExpAcc, 12)
-            .AddDropDownColumn(DirectoriesInner.IncomeSyntAccName, BusinessObjects.Resources.Resources.EarnAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", True, True))
+            .AddDropDownColumn(IncomeSyntAccName, BusinessObjects.Resources.Resources.EarnAcc, New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", True, True))
         End With
         ' The list holds MTInvoiceRetail.MTInvoiceSpecificationRow rows, so return rows use the
         ' retail invoice row type.
@@ -147,7 +147,7 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_DriverPerson.IsReadOnly = True
         CB_CarNumber = AddComboBoxControl(contTab, Core.GE.Resources.CarNumber, 12)
         TE_ShippingTrailer = AddStringControl(contTab, Core.GE.Resources.ShippingTrailer, , 50,, HorizontalAlignment.Stretch)
-        DD_ShippingCostsType = AddDropDownControl(contTab, Core.GE.Resources.ShippingCostsType, , New ShippingCostsTypesDataView())
+        DD_ShippingCostsType = AddDropDownControl(contTab, Core.GE.Resources.ShippingCostsType, , New QuataVik.Core.UI.GE.DirectoriesInner.ShippingCostsTypesDataView())
         CE_ShippingCostsSumm = AddNumericControl(contTab, Core.GE.Resources.ShippingCostsSumm, False)
         Dim shipdate As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(contTab, Nothing, Windows.Controls.Orientation.Horizontal)
         DC_ShippingStartDate = AddDateControl(shipdate, Core.GE.Resources.ShippingStartDate)
@@ -200,8 +200,8 @@ Partial Public Class MTReturnFromCustomerWindow
         ' window is built, not the document date.
         DocParams = New PatternParams(Settings.HostingEnvironment().CurrentDate, Main.BOS.NCC())
         GLE_Entries.DocParams = DocParams
-        MinWidth = SizeCalculator.Width(Constants.MinWidthDocument)
-        MinHeight = SizeCalculator.Height(Constants.MinHeightDocument)
+        MinWidth = SizeCalculator.Width(620)
+        MinHeight = SizeCalculator.Height(250)
         ' The key is the document type name, for example "MTReturnFromCustomer". It is set before
         ' RestoreSettings is called.
         RegistryKey = Accountant.BusinessObjects.DocumentType.MTReturnFromCustomerDoc.ToString

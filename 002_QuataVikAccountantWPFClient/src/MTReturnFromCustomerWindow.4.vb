@@ -43,7 +43,7 @@ Partial Public Class MTReturnFromCustomerWindow
         If String.IsNullOrWhiteSpace(DocStatus) Then
             Dim DocLogComment As String = Core.Resources.CloseWayBill
             Try
-                Dim identityProvider As New RSIdentityProvider(Me)
+                Dim identityProvider As New Core.UI.GE.GE.RSIdentityProvider(Me)
                 Using wayBillService As New eWayBillsClient(eWayBillsClientBufferSize.Big, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
                     wayBillService.GetUserIdentity()
                     If wayBillService.CheckServiceUser() Then
@@ -111,7 +111,7 @@ Partial Public Class MTReturnFromCustomerWindow
     Private Sub TE_BuyerTaxCode_MagicClick() Handles TE_BuyerTaxCode.MagicClick
         If TE_BuyerTaxCode.DoValidate AndAlso Not String.IsNullOrWhiteSpace(TE_BuyerTaxCode.Text) Then
             Dim Name = String.Empty
-            Dim identityProvider As New RSIdentityProvider(Me)
+            Dim identityProvider As New Core.UI.GE.GE.RSIdentityProvider(Me)
             Try
                 ' A single name lookup uses the smaller 20KB buffer.
                 Using Client As New eWayBillsClient(eWayBillsClientBufferSize.Small, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
@@ -166,7 +166,7 @@ Partial Public Class MTReturnFromCustomerWindow
                 Dim _Invoice As eInvoicing.Invoce
                 Dim _WayBill As eWayBills.WayBill
                 Dim _NewInvoiceID As Integer
-                Dim identityProvider As New RSIdentityProvider(Me)
+                Dim identityProvider As New Core.UI.GE.GE.RSIdentityProvider(Me)
                 Dim InvoiceService As New eInvoicingClient(eWayBillsClientBufferSize.Big, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
                 Using InvoiceService
                     InvoiceService.GetUserIdentity()
@@ -254,7 +254,7 @@ Partial Public Class MTReturnFromCustomerWindow
         End If
         If String.IsNullOrWhiteSpace(DocStatus) Then
             Try
-                Dim identityProvider As New RSIdentityProvider(Me)
+                Dim identityProvider As New Core.UI.GE.GE.RSIdentityProvider(Me)
                 Using InvoiceService As New eInvoicingClient(eWayBillsClientBufferSize.Big, New RSIdentityCallback(AddressOf identityProvider.GetRSIdentity))
                     InvoiceService.GetUserIdentity()
                     If InvoiceService.CheckServiceUser Then

@@ -247,7 +247,7 @@ Partial Public Class MTReturnFromCustomerWindow
 					' transaction.
 					Doc.Store(New Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.Force})
 					Dim r As Core.GE.eWayBills.WayBillSaveResult = client.SaveWayBill(wayBill)
-					If r.Status = Core.GE.eWayBills.WayBillTransferStatuses.NoErrors Then
+					If r.Status = 0 Then
 						' The waybill is reloaded by its returned number, so the document
 						' picks up the values the service assigned.
 						wayBill = client.LoadWayBillByNumber(r.WayBillNumber)
@@ -322,7 +322,7 @@ Partial Public Class MTReturnFromCustomerWindow
 					BOS.BeginTrans()
 					Doc.Store(New Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.Force})
 					Dim w As Core.GE.eWayBills.WayBillSaveResult = client.SaveWayBill(wayBill)
-					If w.Status = Core.GE.eWayBills.WayBillTransferStatuses.NoErrors Then
+					If w.Status = 0 Then
 						Doc.Store(New Core.StoreRequest With {.DocLogComment = Core.GE.Resources.WayBillCorrectedinRSGELogComment})
 					Else
 						w.ThrowException()

@@ -229,7 +229,7 @@ Partial Public Class MTReturnFromCustomerWindow
         .FontFamily = New Media.FontFamily(Settings.GetFontFamily(False)),
         .FontSize = Settings.GetFontSize(False)}
             'Ենթածրագրերի էլեմենտի պատրաստումը
-            Dim dts_provider As DataProvider(Of BusinessObjects.DirectoriesInner.DocumentTypesRow, BusinessObjectsServer) = Main.BOS.Data().GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False)
+            Dim dts_provider As DataProviderBase(Of BusinessObjects.DirectoriesInner.DocumentTypesRow, BusinessObjectsServer) = Main.BOS.Data().GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False)
             Dim dts As List(Of BusinessObjects.DirectoriesInner.DocumentTypesRow) = dts_provider.Execute(Nothing)
             For Each dt As BusinessObjects.DirectoriesInner.DocumentTypesRow In dts
                 ' Only payment order and cash out types are offered.

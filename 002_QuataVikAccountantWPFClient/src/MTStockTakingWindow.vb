@@ -667,7 +667,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
 
             ' Only income, invoice, retail invoice and expense types are offered, and each menu
             ' item carries its type in Tag.
-            Dim docTypesList = Main.BOS.Data().GetDocumentTypesDataProviderInnerDir(forMenu:=False, type:="DOCUMENT", forNew:=False, showDescription:=False).Execute()
+            Dim docTypesList = Main.BOS.Data().GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False).Execute()
             For Each row In docTypesList
                 If CShort(row.fType).Inlist(DocumentType.MTIncomeDoc, DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc, DocumentType.MTExpenseDoc) Then
                     Dim NewMenuItem As Controls.MenuItem = New Controls.MenuItem()
@@ -683,7 +683,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
 
             contextMenu.ToolTip = Core.Resources.NewDocuments
             contextMenu.PlacementTarget = Me
-            contextMenu.Placement = Controls.Primitives.PlacementMode.Center
+            contextMenu.Placement = Windows.Controls.Primitives.PlacementMode.Center
             contextMenu.VerticalOffset = 0
             contextMenu.HorizontalOffset = 0
             contextMenu.IsOpen = True

@@ -410,7 +410,7 @@ Public Class MTVATCorrectionWindow
                 Return Me.MTVATCorrectionGrid
             ' Both the entries member name and the EntriesEngine name lead to the entries
             ' control.
-            Case NameOf(Me.Doc.Entries), NameOf(EntriesEngine)
+            Case NameOf(Entries), NameOf(EntriesEngine)
                 Return Me.GLE_Entries
             Case Else
                 Return Nothing
