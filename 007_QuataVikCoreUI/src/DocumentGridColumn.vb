@@ -45,4 +45,20 @@ Public Class DocumentGridColumn
         End Set
     End Property
 
+    ''' <summary>
+    ''' Sets the width and returns the column, so the call can follow the Add*Column that made it.
+    ''' </summary>
+    Public Function SetWidth(width As Double) As DocumentGridColumn
+        Me.Width = width
+        Return Me
+    End Function
+
+    ''' <summary>
+    ''' Sets whether the cells may be edited and returns the column, like SetWidth.
+    ''' </summary>
+    Public Function SetAllowEdit(allowEdit As Boolean) As DocumentGridColumn
+        Me.AllowEditing = allowEdit
+        Return Me
+    End Function
+
 End Class
