@@ -51,6 +51,8 @@ namespace eInvoicing
         public Int32 BSUserId { get; set; }
         public Int32 DeclarationStatus { get; set; }
         public List<Good> Goods { get; set; }
+        /// <summary>Errors reported for the invoice; null when there are none.</summary>
+        public List<string> Errors { get; set; }
 
         public Invoce()
         {
