@@ -761,7 +761,7 @@ Public Class AAHForm
         ' The eight single-character fields below read positions 0 to 7, so TaxCode must be at
         ' least eight characters long or Substring throws. Any characters after the eighth stay in
         ' TaxCode but get no box of their own.
-        TaxCode = LeftAlign(BOS.Params.TaxCode, 8)
+        TaxCode = BOS.Params.TaxCode.LeftAlign(8)
         TaxCode01 = TaxCode.Substring(0, 1)
         TaxCode02 = TaxCode.Substring(1, 1)
         TaxCode03 = TaxCode.Substring(2, 1)
@@ -791,7 +791,7 @@ Public Class AAHForm
             ' zero raises DivideByZeroException on the first non-zero amount rather than
             ' ASException. The decimal places come from E.Precision, not from the constructor
             ' argument.
-            Dim F As String = CType(fd / RoundRate, Decimal).CurrencyFormat(Padding.Left, E.Precision)
+            Dim F As String = CType(fd / RoundRate, Decimal).CurrencyFormat(16, E.Precision)
             ' Matching is by exact code. A "06/" row not listed below is still evaluated, but its
             ' result is dropped.
             Select Case Formula.Code

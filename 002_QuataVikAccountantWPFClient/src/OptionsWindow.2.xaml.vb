@@ -277,7 +277,7 @@ Partial Public Class OptionsWindow
             CompanyRekv.Children.Add(curentGroup)
 
             'Company Numbers
-            If SettingsHelper.Localization = Localizations.Russia Then
+            If SettingsHelper.Localization = Localizations.Georgia Then
                 curentGroup = CreateGroup(Orientation.Vertical, Core.Resources.Numbers, LayoutGroupView.GroupBox, HorizontalAlignment.Stretch)
                 curentGroup.UseLayoutRounding = True
                 With curentGroup.Children

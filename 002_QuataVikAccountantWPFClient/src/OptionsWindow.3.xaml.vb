@@ -79,7 +79,7 @@ Partial Public Class OptionsWindow
                     ' English build lists Armenian (0) and English (1). Every other build lists
                     ' Georgian (0), English (1) and Armenian (2), because the Armenian entry is
                     ' only appended after English when the localization is Ka.
-                    If SettingsHelper.Localization = Localizations.LocalizationEn Then
+                    If SettingsHelper.Localization = Localizations.Armenia Then
                         langs.Add(New LanguageItem() _
                                        With {.Caption = QuataVik.Core.Resources.Armenian, .Tag = "HY-AM", .ItemImage = Settings.GetImage("flag_armenia_16.png", False, "")})
                     Else
@@ -100,7 +100,7 @@ Partial Public Class OptionsWindow
                     ' build with the current culture "hy-AM", UCase gives "HY-AM", which selects
                     ' index 2 (Armenian). Any culture not listed falls back to index 1 (English)
                     ' in both builds.
-                    If SettingsHelper.Localization = Localizations.LocalizationEn Then
+                    If SettingsHelper.Localization = Localizations.Armenia Then
                             If UCase(Settings.GetCurrentCultureName(True)) = "HY-AM" Then
                                 langBox.SelectedIndex = 0
                             Else
@@ -146,7 +146,7 @@ Partial Public Class OptionsWindow
                     ' The included-VAT value is only loaded in the English build. The item is
                     ' still created in every build so that the "InVat" key exists, but it is only
                     ' placed on the form under the same condition further down.
-                    If SettingsHelper.Localization = Localizations.LocalizationEn Then
+                    If SettingsHelper.Localization = Localizations.Armenia Then
                         inVatEdit.Text = BOS.Params.VATIncluded()
                     End If
                     item.Content = inVatEdit
@@ -234,7 +234,7 @@ Partial Public Class OptionsWindow
             .Add(list("Vat"))
             ' Matches the condition under which the InVat value is loaded, so the field is shown
             ' only in the English build.
-            If SettingsHelper.Localization = Localizations.LocalizationEn Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 .Add(list("InVat"))
             End If
             .Add(list("AskCloseWindow"))

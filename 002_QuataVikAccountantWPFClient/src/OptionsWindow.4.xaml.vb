@@ -178,9 +178,9 @@ Partial Public Class OptionsWindow
 		Dim group As String = ""
 
 		' The first matching branch wins, so the order of these tests decides the group of a type
-		' that passes more than one of them. Telemarketing is kept out of the storage group even
+		' that passes more than one of them. InvoiceForPayDoc is kept out of the storage group even
 		' when it passes the MT test, and falls through to the later tests.
-		If (BOS.CS.IsMTDocument(docType) OrElse docType = BusinessObjects.DocumentType.AbstractDocument) AndAlso docType <> BusinessObjects.DocumentType.Telemarketing Then
+		If (BOS.CS.IsMTDocument(docType) OrElse docType = BusinessObjects.DocumentType.MTMoveDoc) AndAlso docType <> BusinessObjects.DocumentType.InvoiceForPayDoc Then
 			' An empty group means the user has no access to that area. FillPrintTemplates drops
 			' types with an empty group from the list.
 			If Not isHasAccessMaterialsSS Then
@@ -197,7 +197,7 @@ Partial Public Class OptionsWindow
 				Return group
 			End If
 			group = "04 " & QuataVik.Accountant.BusinessObjects.Resources.Resources.Salary
-		ElseIf BOS.CS.IsFixedAssetsDocument(docType) OrElse docType = BusinessObjects.DocumentType.UseFixedAssets Then
+		ElseIf BOS.CS.IsFixedAssetsDocument(docType) OrElse docType = BusinessObjects.DocumentType.FAPIO_PuttingIntoOperationDoc Then
 			If Not isHasAccessFixedAssetsSS Then
 				Return group
 			End If

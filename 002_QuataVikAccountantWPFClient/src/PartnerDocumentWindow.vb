@@ -130,7 +130,7 @@ Public Class PartnerDocumentWindow
 
         TE_ChAccFIO = AddStringControl(G_General, Core.Resources.ChAccFIO, False, 50)
         CB_ChAccPost = AddComboBoxControl(G_General, Core.Resources.AccountantPost, 32, False, From row As CodeCaptionPairsRow In Main.BOS.Data.GetChiefAccPositionsDataProviderInnerDir.Execute() Select row.Caption)
-        If SettingsHelper.Localization = Localizations.ru_RU Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             ' This field exists only under ru_RU. Every other access to it must sit behind the
             ' same localization check, or it hits a Nothing reference.
             TE_PartStateRegister = AddStringControl(G_General, BusinessObjects.Resources.Resources.PartStateRegister, False, 32)
@@ -168,7 +168,7 @@ Public Class PartnerDocumentWindow
         RegistryKey = "Partner"
 
         ' The default window height depends on localization: 570 for uk_UA and 590 otherwise.
-        RestoreSettings(700, If(SettingsHelper.Localization = Localizations.uk_UA, 570, 590))
+        RestoreSettings(700, If(SettingsHelper.Localization = Localizations.Georgia, 570, 590))
     End Sub
 
     Protected Overrides Sub OnNew()
@@ -213,7 +213,7 @@ Public Class PartnerDocumentWindow
         TE_ManagerFIO.EditValue = ""
         CB_ManagerPost.Text = ""
         TE_ChAccFIO.EditValue = ""
-        If SettingsHelper.Localization = Localizations.ru_RU Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             TE_PartStateRegister.EditValue = ""
         End If
         TE_MainAim.EditValue = ""
@@ -256,7 +256,7 @@ Public Class PartnerDocumentWindow
         CB_ManagerPost.IsReadOnly = True
         TE_ChAccFIO.IsReadOnly = True
         CB_ChAccPost.IsReadOnly = True
-        If SettingsHelper.Localization = Localizations.ru_RU Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             TE_PartStateRegister.IsReadOnly = True
         End If
         CEC_Foreign.IsReadOnly = True
@@ -294,7 +294,7 @@ Public Class PartnerDocumentWindow
             TE_ChAccFIO.EditValue = .ChiefaccFIO
             CB_ChAccPost.Text = .ChiefaccPost
             'Partner
-            If SettingsHelper.Localization = Localizations.ru_RU Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 TE_PartStateRegister.EditValue = .PartStateRegister
             End If
             CEC_Foreign.IsChecked = .Foreign
@@ -507,7 +507,7 @@ Public Class PartnerDocumentWindow
             .ChiefaccPost = CB_ChAccPost.Text
             .ChiefaccFIO = TE_ChAccFIO.Text
             'Partner
-            If SettingsHelper.Localization = Localizations.ru_RU Then
+            If SettingsHelper.Localization = Localizations.Armenia Then
                 .PartStateRegister = TE_PartStateRegister.Text
             End If
             .Foreign = CEC_Foreign.IsChecked

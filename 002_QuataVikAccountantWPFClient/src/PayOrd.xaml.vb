@@ -173,7 +173,7 @@ Public Class PayOrdWindow
         DD_CurrCode = AddDropDownControl(LG_Debet, Core.Resources.Curr, , New CurrencyDataView(True, False))
         ' Russian localization derives the currency from the payer account, so it is
         ' read-only; International requires the user to choose it.
-        If SettingsHelper.Localization = Localizations.Russian Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             DD_CurrCode.IsReadOnly = True
         Else
             DD_CurrCode.IsRequired = True
@@ -207,11 +207,11 @@ Public Class PayOrdWindow
         LG_Summa.HorizontalAlignment = HorizontalAlignment.Stretch
 
         CE_Summa = AddNumericControl(LG_Summa, BusinessObjects.Resources.Resources.WithCurr, True, 16, 2)
-        SummaValueSpellInfo = AddInfoMessageControl(LG_Summa, , "copy_16.png")
+        SummaValueSpellInfo = AddInfoMessageControl(LG_Summa, "", "copy_16.png")
         SummaValueSpellInfo.MessageTitle = Core.Resources.SummaInWords
 
         CE_SummaNCC = AddNumericControl(LG_Summa, BusinessObjects.Resources.Resources.NCOnly, True, 16, 2)
-        SummaNCCValueSpellInfo = AddInfoMessageControl(LG_Summa, , "copy_16.png")
+        SummaNCCValueSpellInfo = AddInfoMessageControl(LG_Summa, "", "copy_16.png")
         SummaNCCValueSpellInfo.MessageTitle = Core.Resources.SummaInWords
 
 
@@ -241,7 +241,7 @@ Public Class PayOrdWindow
         GLE_Entries.DocParams = DocParams
 
 
-        If SettingsHelper.Localization = Localizations.Russian Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
 
             With DD_PayerSettlAcc.InnerCodeEdit
                 .MaskType = DevExpress.Xpf.Editors.MaskType.RegEx
@@ -365,7 +365,7 @@ Public Class PayOrdWindow
         TE_PayerTaxCode.IsReadOnly = True
         DD_PayerSettlAcc.IsReadOnly = True
         ' Under Russian localization the currency is already read-only from ConstructUI.
-        If SettingsHelper.Localization = Localizations.International Then
+        If SettingsHelper.Localization = Localizations.Georgia Then
             DD_CurrCode.IsReadOnly = True
         End If
         CE_Summa.IsReadOnly = True
@@ -566,7 +566,7 @@ Public Class PayOrdWindow
         ChangeCurrCode()
         ' In Russian localization the currency is cleared and refilled from the matched bank
         ' account; with no match it stays empty.
-        If SettingsHelper.Localization = Localizations.Russian Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             DD_CurrCode.Code = ""
         End If
         DocNextNumberBySettlementAccount = ""
@@ -578,7 +578,7 @@ Public Class PayOrdWindow
             If CashAccInBank IsNot Nothing Then
                 With CashAccInBank
                     PayerSyntAccForPattern = .SyntAcc
-                    If SettingsHelper.Localization = Localizations.Russian Then
+                    If SettingsHelper.Localization = Localizations.Armenia Then
                         DD_CurrCode.Code = .Curr
                         ' Russian localization filters correspondent accounts by currency
                         ' here; International does it in the currency handler.
@@ -705,7 +705,7 @@ Public Class PayOrdWindow
 
         ' Correspondent accounts are refiltered by currency on every currency change in
         ' International localization.
-        If SettingsHelper.Localization = Localizations.International Then
+        If SettingsHelper.Localization = Localizations.Georgia Then
             DD_CorrSyntAcc.DataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, , DD_CurrCode.Code, False, True)
             DD_CorrSyntAcc.DoValidate()
         End If
