@@ -1205,7 +1205,7 @@ Public Class MTIncomeGEWindow
             '================GJK=========================================
             If GLE_Entries.EntriesState = EntriesStates.ManualEdited Then
                 Doc.SetNewEntryList()
-                For Each item In GLE_Entries.EntriesRows
+                For Each item As EntriesEngine.EntriesRow In GLE_Entries.EntriesRows
                     Doc.AddNewEntry(item)
                 Next
             Else

@@ -374,7 +374,7 @@ Partial Public Class MTInvoiceGEWindow
             cMenu.FontFamily = New FontFamily(Settings.GetFontFamily(False))
             cMenu.FontSize = Settings.GetFontSize(False)
             Dim insert_types = BOS.Data.GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT", False, False).Execute(Nothing)
-            For Each item In insert_types
+            For Each item As BusinessObjects.DirectoriesInner.DocumentTypesRow In insert_types
                 ' Only cash receipts and customer returns are offered as documents based on
                 ' this invoice.
                 If CShort(item.fType).Inlist(DocumentType.CashInDoc, DocumentType.MTReturnFromCustomerDoc) Then

@@ -28,7 +28,7 @@ Partial Public Class MTInvoiceGEWindow
 			MsgStr = QUATAVIK.Core.GE.Resources.DocumentMustBeSavedNotDraft
 		ElseIf String.IsNullOrWhiteSpace(Doc.ShippingType) Then
 			MsgStr = QUATAVIK.Core.GE.Resources.ShippingTypeIsEmpty
-		ElseIf Doc.ShippingType.Inlist(MTInvoiceRetail.ShippingTypeEnum.Place, MTInvoiceRetail.ShippingTypeEnum.Refund, MTInvoiceRetail.ShippingTypeEnum.Sell) Then
+		ElseIf Doc.ShippingType.Inlist(GEConst.ShippingTypes.InternalShipping, GEConst.ShippingTypes.Reversion, GEConst.ShippingTypes.Distribution) Then
 			MsgStr = QUATAVIK.Core.GE.Resources.ShippingTypeNotSupportForRS
 		ElseIf Not String.IsNullOrWhiteSpace(Doc.InvoiceID) Then
 			MsgStr = QUATAVIK.Core.GE.Resources.DocAlreadyCreateInvoice
@@ -187,7 +187,7 @@ Partial Public Class MTInvoiceGEWindow
 			MsgStr = QUATAVIK.Core.GE.Resources.DocumentMustBeSavedNotDraft
 		ElseIf String.IsNullOrWhiteSpace(Doc.ShippingType) Then
 			MsgStr = QUATAVIK.Core.GE.Resources.ShippingTypeIsEmpty
-		ElseIf Doc.ShippingType.Inlist(MTInvoiceRetail.ShippingTypeEnum.Place, MTInvoiceRetail.ShippingTypeEnum.Refund, MTInvoiceRetail.ShippingTypeEnum.Sell) Then
+		ElseIf Doc.ShippingType.Inlist(GEConst.ShippingTypes.InternalShipping, GEConst.ShippingTypes.Reversion, GEConst.ShippingTypes.Distribution) Then
 			MsgStr = QUATAVIK.Core.GE.Resources.ShippingTypeNotSupportForRS
 		ElseIf String.IsNullOrWhiteSpace(Doc.InvoiceID) Then
 			MsgStr = QUATAVIK.Core.GE.Resources.DocIsNotCreateInvoice

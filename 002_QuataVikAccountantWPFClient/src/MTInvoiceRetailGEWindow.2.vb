@@ -123,7 +123,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             Me.PriceCol = .AddNumberColumn("Price", QuataVik.Core.Resources.DiscountedPrice, 18)
             Me.SummaCol = .AddNumberColumn("Summa", QuataVik.Core.Resources.Summa, 16, 2, , True)
             .AddBooleanColumn("VAT", QuataVik.Core.Resources.OptionsVAT).Width = 45
-            Me.ExpAccCol = .AddDropDownColumn("ExpenseSyntAcc", Accountant.BusinessObjects.Resources.Resources.ExpAcc)
+            Me.ExpAccCol = .AddDropDownColumn("ExpenseSyntAcc", Accountant.BusinessObjects.Resources.Resources.ExpAcc, 12)
             ' The income column's field name comes from IncomeSyntAccName rather than a
             ' literal, so the binding follows that property.
             .AddDropDownColumn(Me.IncomeSyntAccName, Accountant.BusinessObjects.Resources.Resources.EarnAcc, DV_AccountsDirectory)
@@ -169,7 +169,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Me.DD_TransportType = Me.AddDropDownControl(Tab_Shipping, QuataVik.Core.GE.Resources.TransportType, , New QuataVik.Core.UI.GE.DirectoriesInner.TransportTypesDataView(True), , HorizontalAlignment.Stretch)
         Me.TE_TransportOtherCaption = Me.AddStringControl(Tab_Shipping, QuataVik.Core.GE.Resources.OtherTransportCaption, , 50, HorizontalAlignment.Left)
         Me.CEC_DriverForeign = Me.AddBooleanControl(Tab_Shipping, Accountant.BusinessObjects.Resources.Resources.ForeignPartner, ,)
-        Me.DDC_DriverID = Me.AddDropDownCommentControl(Tab_Shipping, QuataVik.Core.GE.Resources.DriverID, , New PartnersDataView(ShowPartnersModeType.TINCode, True), 50, HorizontalAlignment.Stretch)
+        Me.DDC_DriverID = Me.AddDropDownCommentControl(Tab_Shipping, QuataVik.Core.GE.Resources.DriverID, False, New PartnersDataView(ShowPartnersModeType.TINCode, True), 50, HorizontalAlignment.Stretch)
         ' This raises the limit to 100 after creation, overriding the 50 passed to the
         ' constructor call.
         Me.DDC_DriverID.MaxLength = 100
@@ -196,7 +196,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Me.TE_SupplyerLegalAddress.IsReadOnly = True
         ' The supplier business address is chosen from the storages directory, with free-text
         ' comment input alongside.
-        Me.DDC_SupplyerBusinessAddress = Me.AddDropDownCommentControl(Tab_Supplyer, QuataVik.Core.Resources.BusinessAddresses, , New StoragesDataView, 255, HorizontalAlignment.Stretch)
+        Me.DDC_SupplyerBusinessAddress = Me.AddDropDownCommentControl(Tab_Supplyer, QuataVik.Core.Resources.BusinessAddresses, False, New StoragesDataView, 255, HorizontalAlignment.Stretch)
         Me.DD_SupplyerSettlAcc = Me.AddDropDownControl(Tab_Supplyer, QuataVik.Core.Resources.SettlementAccount, , New AccountInBanksDataView("", ""), , HorizontalAlignment.Stretch)
         Me.DD_SupplyerSettlAcc.CheckValue = False
         Me.TE_SupplyerTaxCode = Me.AddStringControl(Tab_Supplyer, QuataVik.Core.Resources.OptionsTaxCode, , 20, HorizontalAlignment.Stretch)

@@ -186,7 +186,7 @@ Public Class MTMoveGEWindow
         TE_TransportOtherCaption = Me.AddStringControl(Tab_Shipping, Core.GE.Resources.OtherTransportCaption, , 50S, Windows.HorizontalAlignment.Left)        'gadagzavnis sxva saxes nimushi
 
         CEC_DriverForeign = Me.AddBooleanControl(Tab_Shipping, Accountant.BusinessObjects.Resources.Resources.ForeignPartner, Windows.HorizontalAlignment.Left)   'ekipirebis deviduri bmuli
-        DDC_DriverID = Me.AddDropDownCommentControl(Tab_Shipping, Core.GE.Resources.DriverID, , New Accountant.WPFClient.Directories.PartnersDataView(Accountant.WPFClient.Directories.ShowPartnersModeType.TINCode), 50S) 'ekipirebis piradi nomeri, TIN, an sidis nomeri muxlis shidali
+        DDC_DriverID = Me.AddDropDownCommentControl(Tab_Shipping, Core.GE.Resources.DriverID, False, New Accountant.WPFClient.Directories.PartnersDataView(Accountant.WPFClient.Directories.ShowPartnersModeType.TINCode), 50S) 'ekipirebis piradi nomeri, TIN, an sidis nomeri muxlis shidali
         DDC_DriverID.MaxLength = 100S
         TE_DriverPerson = Me.AddStringControl(Tab_Shipping, Core.GE.Resources.DriverPerson, , 50S) 'mzidvelis saxeli gvari
         TE_DriverPerson.IsReadOnly = True

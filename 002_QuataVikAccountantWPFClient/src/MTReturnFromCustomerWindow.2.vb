@@ -44,7 +44,7 @@ Partial Public Class MTReturnFromCustomerWindow
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         ' The base document can only be a sales invoice in draft or processed state. The text is
         ' not editable, so a value can only be picked from the list or cleared.
-        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Core.Resources.BaseDoc,, New DocumentsJournalDataView("ONLYINVOICES",, Common.CommonConst.TaxInvoiceTypes.WrittenOff) With {.DocState = Core.DocumentStates.DraftOrProcessedState}, 50, HorizontalAlignment.Stretch)
+        DDC_BaseDocument = AddDropDownCommentControl(Nothing, Core.Resources.BaseDoc, False, New DocumentsJournalDataView("ONLYINVOICES",, Common.CommonConst.TaxInvoiceTypes.WrittenOff) With {.DocState = Core.DocumentStates.DraftOrProcessedState}, 50, HorizontalAlignment.Stretch)
         DDC_BaseDocument.ShowClearButton = True
         DDC_BaseDocument.ShowSearchButton = True
         DDC_BaseDocument.IsTextEditable = False
@@ -54,19 +54,19 @@ Partial Public Class MTReturnFromCustomerWindow
         Tabs = AddTabControl()
         'Table1
         Dim tab1 = AddTabedGroup(Tabs, Core.Resources.General, "Tab_General")
-        DD_CurrCode = AddDropDownControl(tab1, Core.Resources.Curr, True, New CurrencyDataView())
-        DD_CurrExChngRate = AddExchangeRateControl(tab1, Core.Resources.ExchangeRate)
+        DD_CurrCode = AddDropDownControl(tab1, Core.Resources.Curr, True, New CurrencyDataView(True))
+        DD_CurrExChngRate = AddExchangeRateControl(tab1, Core.Resources.ExchangeRate, False)
         TE_Contract = AddStringControl(tab1, Core.Resources.Contract)
         DC_ContractDate = AddDateControl(tab1, Core.Resources.ContractDate)
-        DD_BuyerSyntAcc = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.BuyerAcc,,,,, coa)
-        DD_VATSyntAcc = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.VATAcc,,,,, coa)
+        DD_BuyerSyntAcc = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.BuyerAcc, , coa)
+        DD_VATSyntAcc = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.VATAcc, , coa)
         ' A nonzero count adds group 1, and only a count of exactly 2 also adds group 2. Any other
         ' count leaves the missing DD_AnalyticGroup fields Nothing, so code using them must check
         ' for Nothing.
         If (Doc.ParamAnalyticsCount <> 0) Then
-            DD_AnalyticGroup1 = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.AnalyticGroup1,, New AnalyticGroup1ListDataView(),,,)
+            DD_AnalyticGroup1 = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.AnalyticGroup1,, New AnalyticGroup1ListDataView())
             If (Doc.ParamAnalyticsCount = 2) Then
-                DD_AnalyticGroup2 = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.AnalyticGroup2,, New AnalyticGroup2ListDataView(),,,)
+                DD_AnalyticGroup2 = AddDropDownControl(tab1, BusinessObjects.Resources.Resources.AnalyticGroup2,, New AnalyticGroup2ListDataView())
             End If
         End If
         CB_Comment = AddComboBoxControl(tab1, Core.Resources.Comment, 255,,
@@ -95,11 +95,11 @@ Partial Public Class MTReturnFromCustomerWindow
             ItemTypeCol = .AddDropDownColumn("ItemType", Core.Resources.TypeWord, New InvoiceRowTypesDataView(Common.CommonConst.InvoiceTypes.ReturnFromCustomer))
             ItemTypeCol.Width = 55
             StorageCol = .AddDropDownColumn("Storage", Core.Resources.Storage, 3)
-            ItemCodeCol = .AddDropDownColumn("ItemCode", Core.Resources.Code, New MaterialsDataView(), ,,, True)
+            ItemCodeCol = .AddDropDownColumn("ItemCode", Core.Resources.Code, New MaterialsDataView(), True)
             ItemCodeCol.Width = 125
-            ItemNameCol = .AddStringColumn("ItemName", Core.Resources.Name, 255,, True)
+            ItemNameCol = .AddStringColumn("ItemName", Core.Resources.Name, 255, True)
             ItemNameCol.Width = 225
-            UnitCol = .AddStringColumn("UnitBrief", Core.Resources.Unit, 6,,,, True)
+            UnitCol = .AddStringColumn("UnitBrief", Core.Resources.Unit, 6, True)
             QuantityCol = .AddNumberColumn("Quantity", Core.Resources.Quantity, 14, 4)
             InitPriceCol = .AddNumberColumn("InitPrice", Core.Resources.Price)
             DiscountCol = .AddNumberColumn("Discount", Core.Resources.DiscountPercent, 6, 2, True)
@@ -127,9 +127,9 @@ Partial Public Class MTReturnFromCustomerWindow
         End If
         Dim contTab = AddTabedGroup(Tabs, Core.GE.Resources.Shipping)
         Dim contrRow1 = AddLayoutGroup(contTab, Nothing, Windows.Controls.Orientation.Horizontal)
-        TE_WayBillN = AddStringControl(contrRow1, Core.GE.Resources.WayBillN, False, , 13,)
+        TE_WayBillN = AddStringControl(contrRow1, Core.GE.Resources.WayBillN, False, 13)
         TE_WayBillN.IsReadOnly = True
-        TE_WayBillID = AddStringControl(contrRow1, Core.GE.Resources.WayBillID, False, , 10,)
+        TE_WayBillID = AddStringControl(contrRow1, Core.GE.Resources.WayBillID, False, 10)
         TE_WayBillID.IsReadOnly = True
         Dim contrRow2 = AddLayoutGroup(contTab)
         TE_InvoiceN = AddStringControl(contrRow2, Core.GE.Resources.InvoiceN)
@@ -137,30 +137,30 @@ Partial Public Class MTReturnFromCustomerWindow
         TE_InvoiceID = AddStringControl(contrRow2, Core.GE.Resources.InvoiceID)
         TE_InvoiceID.IsReadOnly = True
         CB_ShippingAddressStart = AddComboBoxControl(contTab, Core.GE.Resources.ShippingAddressStart, 255)
-        TE_ShippingAddressEnd = AddStringControl(contTab, Core.GE.Resources.ShippingAddressEnd, , 255,, HorizontalAlignment.Stretch)
+        TE_ShippingAddressEnd = AddStringControl(contTab, Core.GE.Resources.ShippingAddressEnd, , 255, HorizontalAlignment.Stretch)
         DD_TransportType = AddDropDownControl(contTab, Core.GE.Resources.TransportType, False, New QuataVik.Core.UI.GE.DirectoriesInner.TransportTypesDataView(False))
         TE_TransportOtherCaption = AddStringControl(contTab, Core.GE.Resources.OtherTransportCaption)
         CEC_DriverForeign = AddBooleanControl(contTab, BusinessObjects.Resources.Resources.ForeignPartner, , False)
-        DDC_DriverID = AddDropDownCommentControl(contTab, Core.GE.Resources.DriverID, , New PartnersDataView(ShowPartnersModeType.TINCode), 50, HorizontalAlignment.Stretch)
+        DDC_DriverID = AddDropDownCommentControl(contTab, Core.GE.Resources.DriverID, False, New PartnersDataView(ShowPartnersModeType.TINCode), 50, HorizontalAlignment.Stretch)
         DDC_DriverID.MaxLength = 100
         TE_DriverPerson = AddStringControl(contTab, Core.GE.Resources.DriverPerson, False)
         TE_DriverPerson.IsReadOnly = True
         CB_CarNumber = AddComboBoxControl(contTab, Core.GE.Resources.CarNumber, 12)
-        TE_ShippingTrailer = AddStringControl(contTab, Core.GE.Resources.ShippingTrailer, , 50,, HorizontalAlignment.Stretch)
+        TE_ShippingTrailer = AddStringControl(contTab, Core.GE.Resources.ShippingTrailer, , 50, HorizontalAlignment.Stretch)
         DD_ShippingCostsType = AddDropDownControl(contTab, Core.GE.Resources.ShippingCostsType, , New QuataVik.Core.UI.GE.DirectoriesInner.ShippingCostsTypesDataView())
         CE_ShippingCostsSumm = AddNumericControl(contTab, Core.GE.Resources.ShippingCostsSumm, False)
         Dim shipdate As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(contTab, Nothing, Windows.Controls.Orientation.Horizontal)
         DC_ShippingStartDate = AddDateControl(shipdate, Core.GE.Resources.ShippingStartDate)
         TM_ShippingStartTime = AddTimeControl(shipdate)
-        TE_SubmittPerson = AddStringControl(contTab, Core.GE.Resources.SubmittPerson, , 50,, HorizontalAlignment.Stretch)
-        TE_ReceiverPerson = AddStringControl(contTab, Core.GE.Resources.ReceiverPerson, , 50,, HorizontalAlignment.Stretch)
+        TE_SubmittPerson = AddStringControl(contTab, Core.GE.Resources.SubmittPerson, , 50, HorizontalAlignment.Stretch)
+        TE_ReceiverPerson = AddStringControl(contTab, Core.GE.Resources.ReceiverPerson, , 50, HorizontalAlignment.Stretch)
         'Table3
         Dim tab3 = AddTabedGroup(Tabs, Core.Resources.Supplier, "Tab_Supplier")
         TE_SupplierName = AddStringControl(tab3, Core.Resources.Name, False, , 100)
         TE_SupplierName.IsReadOnly = True
         TE_SupplierLegalAddress = AddStringControl(tab3, Core.Resources.LegalAddresses, False)
         TE_SupplierLegalAddress.IsReadOnly = True
-        DDC_SupplierBusinessAddress = AddDropDownCommentControl(tab3, Core.Resources.BusinessAddresses, , New StoragesDataView(),, HorizontalAlignment.Stretch)
+        DDC_SupplierBusinessAddress = AddDropDownCommentControl(tab3, Core.Resources.BusinessAddresses, False, New StoragesDataView(),, HorizontalAlignment.Stretch)
         DD_SupplierSettlAcc = AddDropDownControl(tab3, Core.Resources.SettlementAccount, , New AccountInBanksDataView("", ""))
         DD_SupplierSettlAcc.CheckValue = False
         TE_SupplierTaxCode = AddStringControl(tab3, Core.Resources.OptionsTaxCode, False,, 20)
