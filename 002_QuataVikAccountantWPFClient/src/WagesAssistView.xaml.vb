@@ -69,15 +69,15 @@ Partial Public Class WagesAssistView
         With Button42
             .Children.Add(CreateHeaderItem(BORes.PaymentType))
             .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn42Itm2, CInt(NavigationBarCommands.WG_Payments), Nothing, True, "")))
-            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn42Itm3, CInt(NavigationBarCommands.Bank), Nothing, True, "")))
+            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.WgAstBtn42Itm3, CInt(NavigationBarCommands.WGAssistant_ExportToInternetBank), Nothing, True, "")))
         End With
 
         'Step 52
         With Button52
             ' All three payment links skip the access check and open for every user.
-            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.CashOutDocGeneral, CInt(NavigationBarCommands.CashOutDocInMoneyGeneral), Nothing, True, ""), False))
-            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.CashOutDocsByEmpl, CInt(NavigationBarCommands.CashOutDocInMoneyByEmpl), Nothing, True, ""), False))
-            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.PaymentOrdersByEmpl, CInt(NavigationBarCommands.PayOrdersByEmpl), Nothing, True, ""), False))
+            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.CashOutDocGeneral, CInt(NavigationBarCommands.WGAssistant_CashOut), Nothing, True, ""), False))
+            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.CashOutDocsByEmpl, CInt(NavigationBarCommands.WGAssistant_CashOutDocsByEmployees), Nothing, True, ""), False))
+            .Children.Add(CreateNavItem(New NavigationBarCommand(BORes.PaymentOrdersByEmpl, CInt(NavigationBarCommands.WGAssistant_PayOrdersByEmployees), Nothing, True, ""), False))
         End With
 
         SetBackgroundBrush()
