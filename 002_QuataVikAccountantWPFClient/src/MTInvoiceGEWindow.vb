@@ -176,8 +176,8 @@ Partial Public Class MTInvoiceGEWindow
 		CE_TotalSumma = AddNumericControl(ItemListTabGroup, Core.Resources.TotalSum, False, 16, 2, False, True, HorizontalAlignment.Right)
 
 
-		' The VAT type is chosen by localization: code "1" for Russian and "2" for all others.
-		If SettingsHelper.Localization = Localizations.Armenia Then
+		' The VAT type is chosen by localization: code "1" for Georgia and "2" for all others.
+		If SettingsHelper.Localization = Localizations.Georgia Then
 			DD_VATType.Code = "1"
 		Else
 			DD_VATType.Code = "2"

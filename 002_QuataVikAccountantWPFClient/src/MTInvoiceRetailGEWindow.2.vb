@@ -223,7 +223,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Me.TE_BuyerMngName = Me.AddStringControl(Tab_Customer, QuataVik.Core.Resources.ManagerFIO, , 50, HorizontalAlignment.Stretch)
         Me.CB_BuyerChiefAccPost = Me.AddComboBoxControl(Tab_Customer, QuataVik.Core.Resources.AccountantPost, , , SrAcc, HorizontalAlignment.Stretch)
         Me.TE_BuyerChiefAccName = Me.AddStringControl(Tab_Customer, QuataVik.Core.Resources.ChAccFIO, , 50, HorizontalAlignment.Stretch)
-        ' The state register field exists only under the Europe localization. Elsewhere
+        ' The state register field exists only under the Georgia localization. Elsewhere
         ' TE_BuyerStateRegNum stays Nothing.
         If Core.SettingsHelper.Localization = Localizations.Georgia Then
             Me.TE_BuyerStateRegNum = Me.AddStringControl(Tab_Customer, Accountant.BusinessObjects.Resources.Resources.PartStateRegister, , 50, HorizontalAlignment.Stretch)

@@ -101,9 +101,9 @@ Partial Public Class MTReturnFromCustomerWindow
 
             With Buyer
 
-                ' Name and tax code are overwritten only under Russian localization or when the
+                ' Name and tax code are overwritten only under Georgia localization or when the
                 ' field is editable. Otherwise the current text is kept.
-                If SettingsHelper.Localization = Localizations.Armenia OrElse Not TE_BuyerName.IsReadOnly Then
+                If SettingsHelper.Localization = Localizations.Georgia OrElse Not TE_BuyerName.IsReadOnly Then
                     TE_BuyerName.Text = .Caption
                 End If
                 TE_BuyerLegalAddress.Text = .Address
@@ -122,7 +122,7 @@ Partial Public Class MTReturnFromCustomerWindow
 
                 DD_BuyerSettlAcc.Code = .DefaultSettlementAccount
                 DD_BuyerSettlAcc.DataView = New Directories.PartnerAccountsInBankDataView(.PartID)
-                If SettingsHelper.Localization = Localizations.Armenia OrElse Not TE_BuyerTaxCode.IsReadOnly Then
+                If SettingsHelper.Localization = Localizations.Georgia OrElse Not TE_BuyerTaxCode.IsReadOnly Then
                     TE_BuyerTaxCode.Text = .TaxCode
                 End If
 
@@ -145,7 +145,7 @@ Partial Public Class MTReturnFromCustomerWindow
         Else
             ' Contract, contract date, foreign flag and discount are not cleared here, so they
             ' keep the last buyer's values.
-            If SettingsHelper.Localization = Localizations.Armenia OrElse Not TE_BuyerName.IsReadOnly Then
+            If SettingsHelper.Localization = Localizations.Georgia OrElse Not TE_BuyerName.IsReadOnly Then
                 TE_BuyerName.Text = String.Empty
             End If
             TE_BuyerLegalAddress.Text = String.Empty
@@ -158,7 +158,7 @@ Partial Public Class MTReturnFromCustomerWindow
             End If
             CB_ShippingAddressStart.ItemsSource = Nothing
             DD_BuyerSettlAcc.Code = String.Empty
-            If SettingsHelper.Localization = Localizations.Armenia OrElse Not TE_BuyerTaxCode.IsReadOnly Then
+            If SettingsHelper.Localization = Localizations.Georgia OrElse Not TE_BuyerTaxCode.IsReadOnly Then
                 TE_BuyerTaxCode.Text = String.Empty
             End If
             CB_BuyerMngPost.EditValue = String.Empty

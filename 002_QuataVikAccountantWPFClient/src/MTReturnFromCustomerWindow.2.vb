@@ -119,8 +119,8 @@ Partial Public Class MTReturnFromCustomerWindow
         CE_VATSumma = AddNumericControl(tab2, Core.Resources.SummaVAT,,, 2, True, Windows.HorizontalAlignment.Right)
         CE_VATSumma.IsReadOnly = True
         CE_TotalSumma = AddNumericControl(tab2, Core.Resources.TotalSum,,, 2, True, Windows.HorizontalAlignment.Right)
-        ' The default VAT type code is "1" for Russian localization and "2" for any other.
-        If SettingsHelper.Localization = Core.Localizations.Armenia Then
+        ' The default VAT type code is "1" for Georgia localization and "2" for any other.
+        If SettingsHelper.Localization = Core.Localizations.Georgia Then
             DD_VATType.Code = "1"
         Else
             DD_VATType.Code = "2"
