@@ -307,12 +307,12 @@ Partial Public Class MTQWSelectPartyWindow
             layoutItem.Content = DD_ExpSyntAcc
         End If
 
-        If IsDocTypeInvoiceOrRetail OrElse mDocType.Inlist(DocumentType.MTIncomeDoc, DocumentType.MTComplectationDoc) Then
+        If IsDocTypeInvoiceOrRetail OrElse mDocType.Inlist(DocumentType.MTMoveDoc, DocumentType.MTComplectationDoc) Then
             DD_IncSyntAcc = New DropDownControl
             Dim IncSyntAccText = ""
             If IsDocTypeInvoiceOrRetail Then
                 IncSyntAccText = QuataVik.Accountant.BusinessObjects.Resources.Resources.EarnAcc
-            ElseIf mDocType = DocumentType.MTIncomeDoc Then
+            ElseIf mDocType = DocumentType.MTMoveDoc Then
                 IncSyntAccText = QuataVik.Accountant.BusinessObjects.Resources.Resources.InputAcc
             ElseIf mDocType = DocumentType.MTComplectationDoc Then
                 IncSyntAccText = QuataVik.Core.Resources.Account
@@ -422,7 +422,7 @@ Partial Public Class MTQWSelectPartyWindow
         Select Case mDocType
             Case DocumentType.MTInvoiceDoc, DocumentType.MTInvoiceRetailDoc ' Счет фактура операции
                 Result += If(IsDocTypeInvoice, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRowCaption, QuataVik.Accountant.BusinessObjects.Resources.Resources.MTInvoiceRetailRowCaption)
-            Case DocumentType.MTExpenseDoc, DocumentType.MTIncomeDoc, DocumentType.QWExploitDoc ' Расходъ материалов, Вводный остаток или Заявка
+            Case DocumentType.MTExpenseDoc, DocumentType.MTMoveDoc, DocumentType.QWExploitDoc ' Расходъ материалов, Вводный остаток или Заявка
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.MTExpRow
             Case DocumentType.MTComplectationDoc
                 Result += QuataVik.Accountant.BusinessObjects.Resources.Resources.MTExpenseRow
