@@ -27,6 +27,7 @@ namespace Microsoft.Office.Interop.Excel
         public Workbooks Workbooks { get; private set; }
         public COMAddIns COMAddIns { get; private set; }
         public Workbook ActiveWorkbook { get { return Workbooks.Active; } }
+        public Window ActiveWindow { get; } = new Window();
         public object StatusBar { get; set; } = false;
         public bool DisplayAlerts { get; set; } = true;
         public bool ScreenUpdating { get; set; } = true;
@@ -97,8 +98,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public IEnumerator GetEnumerator() { return items.GetEnumerator(); }
 
-        /// <summary>Opens a file that SaveAs wrote (a cell a line: address, a tab, then its formula or constant); it becomes the active workbook.</summary>
-        public Workbook Open(string Filename)
+        /// <summary>Opens a file that SaveAs wrote (a cell a line: address, a tab, then its formula or constant); it becomes the active workbook. ReadOnly changes nothing: only SaveAs writes.</summary>
+        public Workbook Open(string Filename, object ReadOnly = null)
         {
             var wb = new Workbook(application, System.IO.Path.GetFileName(Filename)) { FullName = Filename };
             var ws = (Worksheet)wb.Worksheets[1];
@@ -112,6 +113,12 @@ namespace Microsoft.Office.Interop.Excel
             Active = wb;
             return wb;
         }
+    }
+
+    /// <summary>The window the workbooks show in.</summary>
+    public class Window
+    {
+        public XlWindowState WindowState { get; set; } = XlWindowState.xlNormal;
     }
 
     public class AddIn

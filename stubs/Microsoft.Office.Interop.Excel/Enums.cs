@@ -34,6 +34,13 @@ namespace Microsoft.Office.Interop.Excel
         xlCut = 2
     }
 
+    public enum XlWindowState
+    {
+        xlMaximized = -4137,
+        xlMinimized = -4140,
+        xlNormal = -4143
+    }
+
     public enum XlCalculation
     {
         xlCalculationAutomatic = -4105,

@@ -132,6 +132,7 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public Font Font { get { return new Font(this); } }
+        public Interior Interior { get { return new Interior(this); } }
         public Borders Borders { get { return new Borders(this); } }
 
         /// <summary>
@@ -282,11 +283,12 @@ namespace Microsoft.Office.Interop.Excel
         internal bool Bold;
         internal string NumberFormat;
         internal object LineStyle;
+        internal object InteriorColor;
 
         /// <summary>A copy of the cell's content and formats placed at another row and column.</summary>
         internal Cell Clone(int row, int col)
         {
-            return new Cell(Sheet, row, col) { Value = Value, Formula = Formula, Locked = Locked, Bold = Bold, NumberFormat = NumberFormat, LineStyle = LineStyle };
+            return new Cell(Sheet, row, col) { Value = Value, Formula = Formula, Locked = Locked, Bold = Bold, NumberFormat = NumberFormat, LineStyle = LineStyle, InteriorColor = InteriorColor };
         }
 
         internal bool IsEmpty { get { return Formula == null && (Value == null || "".Equals(Value)); } }
@@ -348,6 +350,19 @@ namespace Microsoft.Office.Interop.Excel
         {
             get { Cell c = range.Sheet.CellAt(range.Row, range.Column, false); return c == null || c.LineStyle == null ? XlLineStyle.xlLineStyleNone : c.LineStyle; }
             set { foreach (Range cell in range) range.Sheet.CellAt(cell.Row, cell.Column, true).LineStyle = value; }
+        }
+    }
+
+    public class Interior
+    {
+        private readonly Range range;
+        internal Interior(Range range) { this.range = range; }
+
+        /// <summary>The fill colour (an OLE colour) of every cell in the range; null when none was set.</summary>
+        public object Color
+        {
+            get { Cell c = range.Sheet.CellAt(range.Row, range.Column, false); return c == null ? null : c.InteriorColor; }
+            set { foreach (Range cell in range) range.Sheet.CellAt(cell.Row, cell.Column, true).InteriorColor = value; }
         }
     }
 

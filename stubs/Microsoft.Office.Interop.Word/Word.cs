@@ -51,6 +51,13 @@ namespace Microsoft.Office.Interop.Word
         public int Count { get { return open.Count; } }
         /// <summary>Opens a .docx file for editing.</summary>
         public Document Open(object fileName) { var d = new Document(app, Convert.ToString(fileName)); open.Add(d); return d; }
+        /// <summary>A new document based on a template file: a copy of it in the temp folder, opened for editing.</summary>
+        public Document Add(object Template)
+        {
+            string copy = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Document" + Guid.NewGuid().ToString("N") + ".docx");
+            System.IO.File.Copy(Convert.ToString(Template), copy);
+            return Open(copy);
+        }
         internal void Closed(Document d) { open.Remove(d); }
         public IEnumerator<Document> GetEnumerator() { return open.ToList().GetEnumerator(); }
         System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return GetEnumerator(); }

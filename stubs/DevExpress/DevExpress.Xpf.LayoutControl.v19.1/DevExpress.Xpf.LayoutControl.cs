@@ -83,10 +83,18 @@ namespace DevExpress.Xpf.LayoutControl
 
     public class GroupBox : HeaderedContentControl { }
 
-    /// <summary>A panel of tiles.</summary>
-    public class TileLayoutControl : LayoutControl { }
+    public enum TileSize { Small, Large }
+
+    /// <summary>A panel of tiles; a tile with a group header begins a new group.</summary>
+    public class TileLayoutControl : LayoutControl
+    {
+        public static readonly DependencyProperty GroupHeaderProperty = DependencyProperty.RegisterAttached("GroupHeader", typeof(object), typeof(TileLayoutControl), new PropertyMetadata(null));
+        public static object GetGroupHeader(DependencyObject d) { return d.GetValue(GroupHeaderProperty); }
+        public static void SetGroupHeader(DependencyObject d, object value) { d.SetValue(GroupHeaderProperty, value); }
+    }
     public class Tile : HeaderedContentControl
     {
+        public TileSize Size { get; set; }
         public System.Windows.Input.ICommand Command { get; set; }
         public object CommandParameter { get; set; }
         public event RoutedEventHandler Click;

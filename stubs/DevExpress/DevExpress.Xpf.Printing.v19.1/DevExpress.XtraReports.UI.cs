@@ -299,6 +299,8 @@ namespace DevExpress.XtraReports.UI
         public void LoadLayout(Stream stream) { LayoutText = new StreamReader(stream).ReadToEnd(); }
         public void LoadLayoutFromXml(string fileName) { LoadLayout(fileName); }
         public void LoadLayoutFromXml(Stream stream) { LoadLayout(stream); }
+        /// <summary>The layout is kept as read, so a faulty one is never found here to throw on.</summary>
+        public void LoadLayoutFromXml(Stream stream, bool throwOnError) { LoadLayout(stream); }
         public void SaveLayout(string fileName) { File.WriteAllText(fileName, LayoutText ?? ""); }
         public void SaveLayoutToXml(string fileName) { SaveLayout(fileName); }
 
