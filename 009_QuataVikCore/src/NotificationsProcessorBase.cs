@@ -27,6 +27,19 @@ namespace QuataVik.Core
     public String B2BNotificationsUser { get; set; }
     public String B2BNotificationsPassword { get; set; }
 
+    /// <summary>
+    /// What TryImportExchangeRates returns: Err (-1) with the message set, None (0) when nothing was
+    /// imported, Completed (2) when national bank rates were inserted, NewRatesFound (3) when a b2b
+    /// rate was. 1, a stored rate that differs from its source, has no name of its own.
+    /// </summary>
+    public enum ImportExchangeRatesResults : short
+    {
+      Err = -1,
+      None = 0,
+      Completed = 2,
+      NewRatesFound = 3
+    }
+
     public Boolean IsCheckedServerDate { get; set; }
     public Boolean IsCheckedUpdateVersion { get; set; }
 
