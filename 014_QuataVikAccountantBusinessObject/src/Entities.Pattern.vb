@@ -404,6 +404,10 @@ Public Enum NavigationBarCommands As Short
     WGAssistant_CashOutDocsByEmployees = 2039
     WGAssistant_PayOrdersByEmployees = 2040
     WGAssistant_ExportToInternetBank = 2041
+    ''' <summary>
+    ''' The wages assistant's first step: the combined list of earnings and deductions.
+    ''' </summary>
+    WgAssistCost = 2042
 
     RSUsersManagment = 394
 
