@@ -433,7 +433,7 @@ Partial Public Class MainWindow
   End Function
 
   Public Overrides Function getDocumentDescription(ByVal ExceptionDocISN As Guid) As String
-    Return mBOS.CS.GetDocumentDescription(ExceptionDocISN)
+    Return mBOS.CS.GetDocumentDescription(ExceptionDocISN, DocumentDescriptionMode.TypeDateNum)
   End Function
 
   Public Overrides Function LoadDocument(ByVal docISN As Guid) As QuataVik.Core.PersistableObject
@@ -697,7 +697,7 @@ Partial Public Class MainWindow
       If SettingsHelper.Localization <> Localizations.Georgia Then
         ' The query text is URL-encoded: %3D is "=", %20 is a space and %26 is "&". The key serial
         ' is added only when a key is present.
-        Dim url = New Text.StringBuilder("https://secure.livechatinc.com/licence/LIVECHAT_LICENCE_ID/v2/open_chat.cgi?groups=0")
+        Dim url = New System.Text.StringBuilder("https://secure.livechatinc.com/licence/LIVECHAT_LICENCE_ID/v2/open_chat.cgi?groups=0")
         url.Append("&params=App%3DAccountant%20")
         url.Append(SettingsHelper.AppVesion)
         If AccKey IsNot Nothing Then

@@ -82,8 +82,8 @@ Public Class MaterialDocumentWindow
        
         With MyImageEdit
             .ShowMenu = True
-            .ShowMenuMode = ShowMenuMode.Always
-            .ShowLoadDialogOnClickMode = ShowLoadDialogOnClickMode.Never
+            .ShowMenuMode = DevExpress.Xpf.Editors.ShowMenuMode.Always
+            .ShowLoadDialogOnClickMode = DevExpress.Xpf.Editors.ShowLoadDialogOnClickMode.Never
             .IsTabStop = False
             .Height = 120
             .Width = 120
@@ -116,7 +116,7 @@ Public Class MaterialDocumentWindow
         TE_FullCaption = AddStringControl(LG_Left, Core.Resources.FullCaption, False, 255, HorizontalAlignment.Stretch)
         DD_Unit = AddDropDownControl(LG_Left, BusinessObjects.Resources.Resources.QntUnit, True, New Directories.QntUnitsDataView, True, HorizontalAlignment.Stretch)
         DD_Group = AddDropDownControl(LG_Left, Core.Resources.Group, False, New Directories.MTGroupDataView("", True), True, HorizontalAlignment.Stretch)
-        DD_CPACode = AddDropDownControl(LG_Left, Core.Resources.ADGGAAClassification, False, New Directories.CPACodesDataView(CommonConstants.Classifiers.MT), False, HorizontalAlignment.Stretch)
+        DD_CPACode = AddDropDownControl(LG_Left, Core.Resources.ADGGAAClassification, False, New Directories.CPACodesDataView(CommonConstants.Classifiers.CPA), False, HorizontalAlignment.Stretch)
         DD_SyntAcc = AddDropDownControl(Nothing, Core.Resources.Account, False, New Directories.ChartOfAccountsListDataView(True, , If(Main.BOS.Params().ShowPartIdentAccounts(), ChartOfAccountsPartnerIdentType.PartnerIdent, ChartOfAccountsPartnerIdentType.AllExceptPartnerIdent), , , False, True), False, HorizontalAlignment.Stretch)
 
         Dim DXTabControl = AddTabControl(Nothing)
@@ -153,11 +153,11 @@ Public Class MaterialDocumentWindow
 
         Dim DED = Main.BOS.MetaDataInfo.GetDocumentExtensionDefinition("Product")
         ConstructExtensionUI(DED)
-        ConstructExtensionTabedUI(DED)
+        ConstructExtensionTabedUI(DED, DXTabControl)
 
         RegistryKey = "Material"
-		' The second size argument is 650 under English localization and 610 under any other.
-		RestoreSettings(625, If(SettingsHelper.Localization() = Localizations.English, 650, 610))
+		' The second size argument is 650 under Georgia localization and 610 under any other.
+		RestoreSettings(625, If(SettingsHelper.Localization() = Localizations.Georgia, 650, 610))
 	End Sub
 
     Private MyImageEdit As New DevExpress.Xpf.Editors.ImageEdit()

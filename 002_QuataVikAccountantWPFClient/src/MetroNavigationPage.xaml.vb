@@ -201,7 +201,7 @@ Public Class MetroNavigationPage
 
             Dim btnPopupAddToFavorites As New BarButtonItem()
             btnPopupAddToFavorites.Content = nn.Header
-        btnPopupAddToFavorites.Tag = New QuataVik.Core.UI.Navigation.NavigationCommand() With {.Command = nn.Command, .Subsystem = SubSys, .CommandType = Core.MetaData.AWPCommandType.BusinessObject, .CommandTag = nn.Header}
+        btnPopupAddToFavorites.Tag = New QuataVik.Core.UI.Navigation.NavigationCommand() With {.Command = nn.Command, .Subsystem = SubSys, .CommandType = Core.MetaData.AWPCommandType.SystemCall, .CommandTag = nn.Header}
             btnPopupAddToFavorites.Name = Settings.HostingEnvironment().UserAccessManager().GetCommandName(nn.Command)
             btnPopupAddToFavorites.Glyph = nn.Image
 
@@ -232,7 +232,7 @@ Public Class MetroNavigationPage
         Private Sub btn_click(sender As Object, e As ItemClickEventArgs)
             Dim nn As Navigation.NavigationCommand = CType(CType(sender, DevExpress.Xpf.Bars.BarButtonItem).Tag, Navigation.NavigationCommand)
             ' Only business-object commands are executed from the menu item.
-            If nn.CommandType = Core.MetaData.AWPCommandType.BusinessObject Then
+            If nn.CommandType = Core.MetaData.AWPCommandType.SystemCall Then
                 Settings.HostingEnvironment().NavigationBarsController.ExecuteCommand(nn)
             End If
         End Sub
@@ -254,7 +254,7 @@ Public Class MetroNavigationPage
             Dim tmp1 As BarButtonItemLink = MainWindowBase.FindBarItemByNameInFavorites(fav.Name)
             If IsNothing(tmp1) Then
                 Dim cm As Navigation.NavigationCommand = CType(fav.Tag, Navigation.NavigationCommand)
-                If cm.CommandType = Core.MetaData.AWPCommandType.BusinessObject Then
+                If cm.CommandType = Core.MetaData.AWPCommandType.SystemCall Then
                     ' The host's add and remove buttons are shared. Their Tag is overwritten on
                     ' every opening, so they act on the command of the menu opened last.
                     Settings.HostingEnvironment().btnAddToFavorites.Tag = fav.Tag

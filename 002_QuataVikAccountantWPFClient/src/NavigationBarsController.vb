@@ -154,6 +154,8 @@ Public Class NavigationBarsController
                 ShowView(New GE.RSServiceSellerInvoicesDataView(New Core.UI.GE.GE.RSIdentityProvider(Settings.HostingEnvironment)), subSystem, command)
             Case NavigationBarCommands.ImportReceivedInvoices
                 ShowView(New GE.RSServiceBuyerInvoicesDataView(New Core.UI.GE.GE.RSIdentityProvider(Settings.HostingEnvironment)), subSystem, command)
+            Case NavigationBarCommands.ImportWayBills
+                ShowView(New Core.UI.GE.GE.RSServiceWayBillsBaseDataView(New Core.UI.GE.GE.RSIdentityProvider(Settings.HostingEnvironment)), subSystem, command)
             Case NavigationBarCommands.ImportReceivedWayBills
                 ShowView(New GE.RSServiceReceivedWayBillsDataView(New Core.UI.GE.GE.RSIdentityProvider(Settings.HostingEnvironment)), subSystem, command)
 
@@ -344,10 +346,10 @@ Public Class NavigationBarsController
 
             ' The wages assistant's steps.
             Case NavigationBarCommands.WgAssistCost : ShowView(New WFeesHoldsDataView("3"), subSystem, command)
-            Case NavigationBarCommands.Bank : ShowPayOrdersForCalcMonth()
-            Case NavigationBarCommands.CashOutDocInMoneyGeneral : CreateCashOutDocGeneral()
-            Case NavigationBarCommands.CashOutDocInMoneyByEmpl : CreateCashOutDocsByEmployees()
-            Case NavigationBarCommands.PayOrdersByEmpl : CreatePaymentOrdersByEmployees()
+            Case NavigationBarCommands.WGAssistant_ExportToInternetBank : ShowPayOrdersForCalcMonth()
+            Case NavigationBarCommands.WGAssistant_CashOut : CreateCashOutDocGeneral()
+            Case NavigationBarCommands.WGAssistant_CashOutDocsByEmployees : CreateCashOutDocsByEmployees()
+            Case NavigationBarCommands.WGAssistant_PayOrdersByEmployees : CreatePaymentOrdersByEmployees()
         End Select
     End Sub
 

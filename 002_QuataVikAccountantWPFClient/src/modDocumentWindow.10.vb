@@ -193,9 +193,9 @@ Partial Friend Module modDocumentWindow
                 Report.PartnerCodeDb = PartCode
                 Report.PartnerCodeCr = Report.PartnerCodeDb
                 Report.PartnerCodeSign = False
-                ' DocState takes the Active state as a string, limiting this journal to active
+                ' DocState takes the draft state as a string, limiting this journal to draft
                 ' documents.
-                Report.DocState = CStr(Documents.DocumentStates.Active)
+                Report.DocState = CStr(Core.DocumentStates.DraftState)
                 Report.Show(True, True)
         End Select
     End Sub

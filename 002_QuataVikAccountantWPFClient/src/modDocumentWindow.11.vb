@@ -256,7 +256,7 @@ Partial Module modDocumentWindow
                         }
                         Dim Message As String = Core.Resources.Partner & " " & PartnerDoc.PartCode & " - " & PartnerDoc.Caption & " [" & CStr(Now) & "]"
                         With PartnerNotification.HistoryItem
-                            .Type = HistoryItem.ItemCategory.Partner
+                            .Type = HistoryItemTypes.Partner
                             .Id = PartnerDoc.PartID.ToString()
                             .Description = Message
                             .Details = Message

@@ -87,25 +87,25 @@ Partial Module modDocumentWindow
                             ' Invoice statuses not listed leave the state and status as they
                             ' were.
                             Select Case RSInvoice.Status
-                                Case eInvoicing.InvoiceStatuses.rsiActive
+                                Case eInvoicing.InvoiceStatus.Draft
                                     .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
-                                Case eInvoicing.InvoiceStatuses.rsiConfirmed
+                                Case eInvoicing.InvoiceStatus.Confirmed
                                     .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatuses.rsiOrderPaid
+                                Case eInvoicing.InvoiceStatus.ConfirmedPlus
                                     .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatuses.rsiPartiallyPaid, eInvoicing.InvoiceStatuses.rsiOrderPartiallyPaid
+                                Case eInvoicing.InvoiceStatus.Forwarded, eInvoicing.InvoiceStatus.Sent
                                     .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatuses.rsiProform
+                                Case eInvoicing.InvoiceStatus.Proposed
                                     .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
-                                Case eInvoicing.InvoiceStatuses.rsiPrepayment
+                                Case eInvoicing.InvoiceStatus.Replaced
                                     .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatuses.rsiCancelled
+                                Case eInvoicing.InvoiceStatus.Canceled
                                     .RSInvoiceState = RSInvoiceStates.CanceledState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
                             End Select
@@ -130,7 +130,7 @@ Partial Module modDocumentWindow
                     ' Payer 0 leaves ShippingCostsType untouched. The supplier gives "1" and
                     ' any other payer gives "2".
                     If eWayBill.TransportCostPayer <> 0 Then
-                        .ShippingCostsType = If(eWayBill.TransportCostPayer = eWayBills.TransportCostPayers.tcpSupplier, CStr(1), CStr(2))
+                        .ShippingCostsType = If(eWayBill.TransportCostPayer = GEConst.TransportCostPayer.Suplier, CStr(1), CStr(2))
                     End If
                     .SubmittPerson = eWayBill.ReceptionInfo
                     .ReceiverPerson = eWayBill.ReceiverInfo
@@ -344,7 +344,7 @@ Partial Module modDocumentWindow
             QntUnitRow = Main.BOS.Cache.QntUnits().GetQntUnitByCode(MaterialCacheRow.Unit, True)
             mMTInvoiceRow.UnitFraction = QntUnitRow.Fraction
             ' The unit caption is chosen in this order: the waybill's own unit text, then the
-            ' list unit whose Rscode matches the waybill unit id, then the material's unit.
+            ' list unit whose UnitID matches the waybill unit id, then the material's unit.
             ' Unit id 99 or a non-positive id skips the list lookup.
             If mGoodRow.UnitText IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(mGoodRow.UnitText) Then
                 mMTInvoiceRow.UnitBrief = mGoodRow.UnitText.LeftAlign(6).Trim
@@ -352,7 +352,7 @@ Partial Module modDocumentWindow
                 If mGoodRow.UnitId > 0 AndAlso mGoodRow.UnitId <> 99 Then
                     Dim mUnitRowEnumerator As IEnumerable(Of QntUnitsRow) = _
                         From UnitRow In mQntUnitsRowList
-                        Where UnitRow.Rscode.Trim = mGoodRow.UnitId
+                        Where UnitRow.UnitID = mGoodRow.UnitId
                         Select UnitRow
                     If mUnitRowEnumerator.Count <> 0 Then
                         mMTInvoiceRow.UnitBrief = mUnitRowEnumerator(0).Brief

@@ -60,8 +60,8 @@ Partial Module modDocumentWindow
 
                 ' The filled Word file is a temporary copy, so substitution never writes into the
                 ' stored template.
-                Dim copyPath As String = GetTempFileName(template.FileExtension)
-                CopyToFile(copyPath, stream)
+                Dim copyPath As String = SettingsHelper.GetTempFileName(template.FileExtension)
+                SettingsHelper.CopyToFile(copyPath, stream)
 
                 p.SubstituteToDOCX(c, copyPath)
 
@@ -124,8 +124,8 @@ Partial Module modDocumentWindow
                 Dim c As PrintTemplateSubstition = t.GetPrintSubstitution(ds)
                 Dim p = New PrintTemplateProcessor()
 
-                Dim copyPath As String = GetTempFileName(template.FileExtension)
-                CopyToFile(copyPath, stream)
+                Dim copyPath As String = SettingsHelper.GetTempFileName(template.FileExtension)
+                SettingsHelper.CopyToFile(copyPath, stream)
 
                 p.SubstituteToDOCX(c, copyPath)
 

@@ -69,7 +69,7 @@ Partial Module modDocumentWindow
     ''' </summary>
     Friend Sub ShowSyntheticAccountsRemains(message As String)
         Dim arw = New Reports.SyntheticAccountsRemainsDataView
-        Core.UI.MessageBox.Show(message, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
+        Core.UI.MessageBox.Show(message, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, -1, HelpId:=arw.HelpID)
         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.SyntheticAccountsRemains) Then
             arw.ShowForReval = True
             arw.ReportCurrTypes = "3"
@@ -86,7 +86,7 @@ Partial Module modDocumentWindow
     ''' </summary>
     Friend Sub ShowPartnersRemains(message As String)
         Dim arw = New Reports.PartnersRemainsDataView(False)
-        Core.UI.MessageBox.Show(message, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
+        Core.UI.MessageBox.Show(message, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, -1, HelpId:=arw.HelpID)
         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains) Then
             arw.ShowForReval = True
             arw.ReportCurrTypes = "3"
@@ -104,7 +104,7 @@ Partial Module modDocumentWindow
         Dim stMessagetext = If(doctype = BusinessObjects.DocumentType.MTRevaluationDoc, BusinessObjects.Resources.Resources.RevMaterialFromRemains, BusinessObjects.Resources.Resources.MTVATCorrectionFromRemains)
 
         Dim arw = New Reports.MTAvailabilityDataView
-        Core.UI.MessageBox.Show(stMessagetext, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, HelpId:=arw.HelpID)
+        Core.UI.MessageBox.Show(stMessagetext, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information, MessageBoxResult.OK, Settings.HostingEnvironment, -1, HelpId:=arw.HelpID)
         If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTAvailability) Then
             arw.ShowForReval = True
             arw.ShowByDifferentParties = True

@@ -99,7 +99,7 @@ Partial Module modDocumentWindow
                     IsDeleted = True
                 End If
             End If
-        ElseIf d.DocType = DocumentType.CB_AbsenceForLongPeriod Then
+        ElseIf d.DocType = DocumentType.WG_AbsencesDoc Then
             doc3 = CType(d, QuataVik.Accountant.BusinessObjects.WG_Absences)
             Dim lst As List(Of WG_Absences.WGAbsencesSpecificationRow) = doc3.EmplList
             If lst.Count = 1 Then

@@ -260,7 +260,7 @@ Partial Module modDocumentWindow
                     ' This runs after the entries are built, because rows that matched the first
                     ' employee's account used it as their debit account.
                     If Not AllCorrSyntAccEquals Then .CorrSyntAcc = ""
-                Case DocumentType.dtInvNum, DocumentType.MTInvoiceDoc
+                Case DocumentType.FAPUR_PurchaseDoc, DocumentType.MTInvoiceDoc
                     Dim invNumDoc As InvNum = baseDocument
                     .Summ = invNumDoc.Summ
                     If invNumDoc.VATType = "1" Then

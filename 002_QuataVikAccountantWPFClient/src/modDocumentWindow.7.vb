@@ -101,7 +101,7 @@ Partial Module modDocumentWindow
                 CorrSyntAcc = doc.BuyerSyntAcc
                 InvoiceDate = doc.InvoiceDate
 
-            Case BusinessObjects.DocumentType.dcInvNum, BusinessObjects.DocumentType.dcInvAcc
+            Case BusinessObjects.DocumentType.FAPUR_PurchaseDoc, BusinessObjects.DocumentType.FAPPP_PurchasePuttingDoc
                 Dim doc As InvNum = DirectCast(baseDocument, InvNum)
                 PartnerCode = doc.PartnerCode
                 CurrCode = BOS.NCC

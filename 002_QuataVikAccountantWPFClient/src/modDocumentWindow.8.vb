@@ -320,7 +320,7 @@ Partial Module modDocumentWindow
             End If
 
             .AddDropDownControl("CorrAcc", QuataVik.Core.Resources.CorrAcc,
-                                New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.None, "", "", False, True),
+                                New Directories.ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.All, ChartOfAccountsPartnerIdentType.All, "", "", False, True),
                                 False, False, True, True, -1)
 
             .AddStringControl("AimPass", QuataVik.Accountant.BusinessObjects.Resources.Resources.AimPass, 50, False, True)

@@ -216,26 +216,26 @@ Friend Module modFinReports
                             .Range("Tbl1FrstRow").Rows.Copy()
                             .Range("Tbl1FrstRow").Rows.Insert()
                         End If
-                        .Cells(Tbl1FirstRow + i, .Range("Tbl1RowNum").Column) = CStr(i + 1)
-                        .Cells(Tbl1FirstRow + i, .Range("Tbl1PartName").Column) = InvList(i).FullCaption
+                        .Cells(Tbl1FirstRow + i, .Range("Tbl1RowNum").Column).Value = CStr(i + 1)
+                        .Cells(Tbl1FirstRow + i, .Range("Tbl1PartName").Column).Value = InvList(i).FullCaption
                         If String.IsNullOrWhiteSpace(InvList(i).FullCaption) Then
                             .Range(.Cells(Tbl1FirstRow + i, .Range("Tbl1PartName").Column), .Cells(Tbl1FirstRow + i, .Range("Tbl1PartName").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         End If
-                        .Cells(Tbl1FirstRow + i, .Range("Tbl1TaxCode").Column) = InvList(i).TaxCode
+                        .Cells(Tbl1FirstRow + i, .Range("Tbl1TaxCode").Column).Value = InvList(i).TaxCode
                         If String.IsNullOrWhiteSpace(InvList(i).TaxCode) Then
                             .Range(.Cells(Tbl1FirstRow + i, .Range("Tbl1TaxCode").Column), .Cells(Tbl1FirstRow + i, .Range("Tbl1TaxCode").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         End If
-                        .Cells(Tbl1FirstRow + i, .Range("Tbl1InvNum").Column) = InvList(i).InvNum
+                        .Cells(Tbl1FirstRow + i, .Range("Tbl1InvNum").Column).Value = InvList(i).InvNum
                         If String.IsNullOrWhiteSpace(InvList(i).InvNum) Then
                             .Range(.Cells(Tbl1FirstRow + i, .Range("Tbl1InvNum").Column), .Cells(Tbl1FirstRow + i, .Range("Tbl1InvNum").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         End If
                         If InvList(i).InvDate.HasValue Then
-                            .Cells(Tbl1FirstRow + i, .Range("Tbl1InvDate").Column) = InvList(i).InvDate
+                            .Cells(Tbl1FirstRow + i, .Range("Tbl1InvDate").Column).Value = InvList(i).InvDate
                         Else
                             .Range(.Cells(Tbl1FirstRow + i, .Range("Tbl1InvDate").Column), .Cells(Tbl1FirstRow + i, .Range("Tbl1InvDate").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         End If
-                        .Cells(Tbl1FirstRow + i, .Range("Tbl1Sum").Column) = InvList(i).Summ
-                        .Cells(Tbl1FirstRow + i, .Range("Tbl1SumVAT").Column) = InvList(i).SummVAT
+                        .Cells(Tbl1FirstRow + i, .Range("Tbl1Sum").Column).Value = InvList(i).Summ
+                        .Cells(Tbl1FirstRow + i, .Range("Tbl1SumVAT").Column).Value = InvList(i).SummVAT
                     Next
                 End With
 
@@ -386,23 +386,23 @@ Friend Module modFinReports
                             .Range("Tbl2FrstRow").Rows.Copy()
                             .Range("Tbl2FrstRow").Rows.Insert()
                         End If
-                        .Cells(Tbl2FirstRow + i, .Range("Tbl2RowNum").Column) = CStr(i + 1)
-                        .Cells(Tbl2FirstRow + i, .Range("Tbl2PartName").Column) = ReceivedInvList(i).FullCaption
+                        .Cells(Tbl2FirstRow + i, .Range("Tbl2RowNum").Column).Value = CStr(i + 1)
+                        .Cells(Tbl2FirstRow + i, .Range("Tbl2PartName").Column).Value = ReceivedInvList(i).FullCaption
                         If String.IsNullOrWhiteSpace(ReceivedInvList(i).FullCaption) Then
                             .Range(.Cells(Tbl2FirstRow + i, .Range("Tbl2PartName").Column), .Cells(Tbl2FirstRow + i, .Range("Tbl2PartName").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         End If
-                        .Cells(Tbl2FirstRow + i, .Range("Tbl2TaxCode").Column) = ReceivedInvList(i).TaxCode
+                        .Cells(Tbl2FirstRow + i, .Range("Tbl2TaxCode").Column).Value = ReceivedInvList(i).TaxCode
                         If String.IsNullOrWhiteSpace(ReceivedInvList(i).TaxCode) Then
                             .Range(.Cells(Tbl2FirstRow + i, .Range("Tbl2TaxCode").Column), .Cells(Tbl2FirstRow + i, .Range("Tbl2TaxCode").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         End If
-                        .Cells(Tbl2FirstRow + i, .Range("Tbl2InvNum").Column) = ReceivedInvList(i).InvNum
+                        .Cells(Tbl2FirstRow + i, .Range("Tbl2InvNum").Column).Value = ReceivedInvList(i).InvNum
                         If String.IsNullOrWhiteSpace(ReceivedInvList(i).InvNum) Then
                             .Range(.Cells(Tbl2FirstRow + i, .Range("Tbl2InvNum").Column), .Cells(Tbl2FirstRow + i, .Range("Tbl2InvNum").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         End If
                         If Not ReceivedInvList(i).InvDate.HasValue Then
                             .Range(.Cells(Tbl2FirstRow + i, .Range("Tbl2InvDate").Column), .Cells(Tbl2FirstRow + i, .Range("Tbl2InvDate").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
                         Else
-                            .Cells(Tbl2FirstRow + i, .Range("Tbl2InvDate").Column) = ReceivedInvList(i).InvDate.Value
+                            .Cells(Tbl2FirstRow + i, .Range("Tbl2InvDate").Column).Value = ReceivedInvList(i).InvDate.Value
                             ' A yellow fill marks a received invoice dated outside the report
                             ' period. Red fill marks a missing party name, tax code, invoice
                             ' number or invoice date.
@@ -410,8 +410,8 @@ Friend Module modFinReports
                                 .Range(.Cells(Tbl2FirstRow + i, .Range("Tbl2InvDate").Column), .Cells(Tbl2FirstRow + i, .Range("Tbl2InvDate").Column)).Interior.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Yellow)
                             End If
                         End If
-                        .Cells(Tbl2FirstRow + i, .Range("Tbl2Sum").Column) = ReceivedInvList(i).Summ
-                        .Cells(Tbl2FirstRow + i, .Range("Tbl2SumVAT").Column) = ReceivedInvList(i).SummVAT
+                        .Cells(Tbl2FirstRow + i, .Range("Tbl2Sum").Column).Value = ReceivedInvList(i).Summ
+                        .Cells(Tbl2FirstRow + i, .Range("Tbl2SumVAT").Column).Value = ReceivedInvList(i).SummVAT
                     Next
                 End With
 
