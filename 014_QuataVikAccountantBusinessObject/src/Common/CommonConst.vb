@@ -1025,6 +1025,35 @@ Namespace Common
             Public Const Goods As String = "2"
         End Structure
 
+        ''' <summary>
+        ''' Element names of the objects in an old Trade exchange file, as the client's import reads them.
+        ''' </summary>
+        Public Structure XMLImportObjects
+            Public Const MTInvoice As String = "MTInvoice"
+            Public Const MTInvoiceGE As String = "MTInvoiceGE"
+            Public Const MTInvoiceRetail As String = "MTInvoiceRetail"
+            Public Const MTBill As String = "MTBill"
+            Public Const MTBillGE As String = "MTBillGE"
+            Public Const CashIn As String = "CashIn"
+            Public Const CashOut As String = "CashOut"
+            Public Const MTExpense As String = "MTExpense"
+            Public Const MTMove As String = "MTMove"
+            Public Const MTMoveGE As String = "MTMoveGE"
+            Public Const MTIncome As String = "MTIncome"
+            Public Const MTIncomeRetail As String = "MTIncomeRetail"
+            Public Const MTIncomeGE As String = "MTIncomeGE"
+            Public Const MTIncomeRetailGE As String = "MTIncomeRetailGE"
+            Public Const MTOverheadExp As String = "MTOverheadExp"
+            Public Const MTReturnFromCustomer As String = "MTReturnFromCustomer"
+            Public Const MTComplectation As String = "MTComplectation"
+            Public Const MTGroup As String = "MTGroup"
+            Public Const MTomObjects As String = "MTomObjects"
+            Public Const MTomObjectGE As String = "MTomObjectGE"
+            Public Const MTComplectPart As String = "MTComplectPart"
+            Public Const PartnerType As String = "PartnerType"
+            Public Const Partner As String = "Partner"
+        End Structure
+
     End Class
 
 End Namespace
