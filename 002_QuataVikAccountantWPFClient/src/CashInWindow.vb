@@ -515,7 +515,7 @@ Public Class CashInWindow
                 ' The document is stored inside the transaction before the device is contacted,
                 ' without touching its entries. The receipt therefore matches stored document
                 ' data.
-                Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraftOrDeleted, .StoreMode = StoreMode.DoNotStoreEntries})
+                Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraftOrDeleted, .StoreMode = StoreMode.All})
                 ECR.Connect()
                 connected = True
                 ECR.OperatorLogin(ECROperator, ECROperatorPassword)

@@ -75,7 +75,7 @@ Partial Public Class MTInvoiceGEWindow
 						' The posted document is stored inside the transaction. Local changes
 						' are committed only after the service returns an invoice id.
 						Main.BOS.BeginTrans()
-						Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.Post})
+						Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
 						Dim id As Integer = client.CreateInvoiceFromWayBill(CInt(Doc.WayBillID))
 						If id > 0 Then
 							Doc.InvoiceID = id.ToString
@@ -122,7 +122,7 @@ Partial Public Class MTInvoiceGEWindow
 					Dim id As Integer
 					Dim invoice As eInvoicing.Invoce = Main.BOS.CS.SerializeOneInvoice(Doc, False, modDocumentWindow.IncludeServices(provider, Doc, Doc.WayBillID), 0)
 					Main.BOS.BeginTrans()
-					Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.Post}) 'Store prior to storing in webService.
+					Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All}) 'Store prior to storing in webService.
 					Dim sense As eInvoicing.InvoiceStoreStatus = client.StoreInvoice(invoice, True)
 					' Both the status and a Nothing Errors list are required. The id is read
 					' from the same invoice object that was passed to StoreInvoice.
@@ -205,7 +205,7 @@ Partial Public Class MTInvoiceGEWindow
 					Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
 					Dim msgStr2 As String = QuataVik.Core.Resources.RSSendInvoice
 					Main.BOS.BeginTrans()
-					Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.Post})
+					Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
 					' CInt throws on a non-numeric InvoiceID. The catch below handles it like
 					' any service error.
 					Dim id As Integer = CInt(Doc.InvoiceID)

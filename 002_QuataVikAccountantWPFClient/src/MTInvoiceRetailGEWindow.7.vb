@@ -126,7 +126,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                             ' is. The second Store, after the service accepts the waybill, carries
                             ' the log comment.
                             BOS.BeginTrans()
-                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.WithoutDocLog})
+                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                             Dim saveResult As WayBillSaveResult = client.SaveWayBill(wayBill)
                             ' Status 0 means the service accepted the waybill. Any other status
                             ' becomes an exception, which is handled by the Catch below.
@@ -223,7 +223,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                             BOS.CS().CorrectWayBill(wayBill, Doc, IsServiceQuestion)
                             wayBill.SellerUnId = client.UnId
                             BOS.BeginTrans()
-                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.WithoutDocLog})
+                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                             Dim saveResult As WayBillSaveResult = client.SaveWayBill(wayBill)
                             If saveResult.Status = 0 Then
                                 Doc.Store(New StoreRequest With {.DocLogComment = Core.GE.Resources.WayBillCorrectedinRSGELogComment})
@@ -280,7 +280,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                                 Throw New ASException(Core.GE.Resources.WayBillIsNotActivatedState)
                             End If
                             BOS.BeginTrans()
-                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.WithoutDocLog})
+                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                             ' A result of 1 means the waybill was closed. Any other value raises a
                             ' generic error and reaches the Catch.
                             If client.CloseWayBillByID(CInt(Doc.WayBillID)) = 1 Then

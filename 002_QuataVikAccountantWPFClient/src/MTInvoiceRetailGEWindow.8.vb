@@ -107,7 +107,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             ' which reloads the document from the database and drops unsaved in-memory changes
             ' such as InvoiceID.
             BOS.BeginTrans()
-            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.StoreOnly})
+            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
             ' A positive result is the new invoice id. Zero or a negative value is treated as an
             ' error and aborts the transaction path.
             InvoiceState = ws.CreateInvoiceFromWayBill(Doc.WayBillID)
@@ -166,7 +166,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             Invoice = BOS.CS().SerializeOneInvoice(CType(Doc, MTInvoiceRetail), IncludeServices(RSIP, Doc, Doc.WayBillID), True, 0)
 
             BOS.BeginTrans()
-            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.StoreOnly})
+            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
             Dim Res As eInvoicing.InvoiceStoreStatus = ws.StoreInvoice(Invoice, True)
             If Res = eInvoicing.InvoiceStoreStatus.Successed Then
               ' Invoice.Id is read only after StoreInvoice reports success, and it becomes the
@@ -264,7 +264,7 @@ Partial Public Class MTInvoiceRetailGEWindow
           Mouse.OverrideCursor = Cursors.Wait
           Dim InvoiceOperationName As String = Core.Resources.RSSendInvoice
           BOS.BeginTrans()
-          CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.StoreOnly})
+          CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
           ' CInt throws on non-numeric text. Zero or negative ids fall to the unknown-error
           ' branch.
           Dim IId As Integer = CInt(Doc.InvoiceID)

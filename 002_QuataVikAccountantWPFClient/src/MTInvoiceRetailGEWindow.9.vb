@@ -215,7 +215,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             ' CommitTrans is reached only after printing succeeds.
             BOS.BeginTrans()
 
-            Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraftOrDeleted, .StoreMode = StoreMode.Regular})
+            Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraftOrDeleted, .StoreMode = StoreMode.All})
 
             ECR.Connect()
             ECRConnected = True

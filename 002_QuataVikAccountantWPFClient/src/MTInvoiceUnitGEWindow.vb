@@ -440,7 +440,7 @@ Public Class MTInvoiceUnitGEWindow
 								Main.BOS.BeginTrans()
 								' The document is stored before the service is called.
 								' MakeDraft keeps its current draft state.
-								Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.Update})
+								Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
 
 								' Only in this case is the invoice first created from a
 								' waybill. Only the first waybill with an ID is used, and its
@@ -577,7 +577,7 @@ Public Class MTInvoiceUnitGEWindow
 							Mouse.OverrideCursor = Cursors.Wait
 							Dim _RSDialogCaption As String = QuataVik.Core.Resources.RSSendInvoice
 							Main.BOS.BeginTrans()
-							Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.Update})
+							Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
 							Dim _Invoice As eInvoicing.Invoce
 							' InvoiceID is known to be non-blank here, but CInt still throws
 							' if it is not numeric. A value of 0 or less ends in "UnKnown

@@ -1194,7 +1194,7 @@ Public Class MTMoveGEWindow
                                 Main.BOS.BeginTrans()
                                 ' MakeDraft keeps the draft flag as it is, and SaveAndKeepEdit
                                 ' leaves the window in edit mode.
-                                CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.SaveAndKeepEdit})
+                                CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                                 Dim SaveResult As WayBillSaveResult = GEWSClient.SaveWayBill(WayBill)
                                 If SaveResult.Status = 0 Then 'successful save
                                     WayBill = GEWSClient.LoadWayBillByNumber(SaveResult.WayBillNumber)
@@ -1263,7 +1263,7 @@ Public Class MTMoveGEWindow
                             WayBill.SellerUnId = GEWSClient.UnId
 
                             Main.BOS.BeginTrans()
-                            CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.SaveAndKeepEdit})
+                            CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                             Dim SaveResult As WayBillSaveResult = GEWSClient.SaveWayBill(WayBill)
                             ' On success, the document is stored a second time only to add the
                             ' correction log comment.
@@ -1323,7 +1323,7 @@ Public Class MTMoveGEWindow
                             If WayBill.Status <> 1 Then Throw New ASException(Core.GE.Resources.WayBillIsNotActivatedState)
 
                             Main.BOS.BeginTrans()
-                            CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.SaveAndKeepEdit})
+                            CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                             ' The close call must return 1. Any other result raises an error, and
                             ' the document is reloaded in the catch block.
                             If GEWSClient.CloseWayBillByID(CInt(Doc.WayBillID)) = 1 Then

@@ -62,7 +62,7 @@ Partial Public Class MTReturnFromCustomerWindow
                         ' The first store joins the transaction, so the final store and the
                         ' commit cover both writes. A store error stops before the service is
                         ' called.
-                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.InTransaction})
+                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                         Dim closeWayBillResult As Integer = wayBillService.CloseWayBillByID(CInt(CType(Doc, MTInvoiceRetailGE).WayBillID))
                         If closeWayBillResult = 1 Then
                             ' Reloaded after closing because the delivery and close dates are
@@ -182,7 +182,7 @@ Partial Public Class MTReturnFromCustomerWindow
                         ' any transaction is opened.
                         _Invoice = Main.BOS.CS.SerializeOneInvoice(CType(Doc, MTInvoiceRetail), False, True, 4)
                         Main.BOS.BeginTrans()
-                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.InTransaction}) 'Save Invoice before submiting One to catch any error before submit.
+                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All}) 'Save Invoice before submiting One to catch any error before submit.
                         ' The correction is made against the InvoiceID of the base invoice,
                         ' not this document's, which is still empty at this point.
                         Dim Res As eInvoicing.InvoiceStoreStatus = InvoiceService.CorrectInvoice(CInt(CType(tempInvoice, MTInvoiceRetailGE).InvoiceID), _Invoice)
@@ -261,7 +261,7 @@ Partial Public Class MTReturnFromCustomerWindow
                         Mouse.OverrideCursor = Cursors.Wait
                         Dim DocLogComment As String = Core.Resources.RSSendInvoice
                         Main.BOS.BeginTrans()
-                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.InTransaction})
+                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                         Dim _Invoice As eInvoicing.Invoce
                         ' InvoiceID is known to be non-empty here. A non-numeric value throws
                         ' and is handled by the catch below.

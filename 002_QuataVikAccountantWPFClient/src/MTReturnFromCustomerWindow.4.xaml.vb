@@ -245,7 +245,7 @@ Partial Public Class MTReturnFromCustomerWindow
 					BOS.BeginTrans()
 					' The document is stored before the waybill is sent, inside the same
 					' transaction.
-					Doc.Store(New Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.Force})
+					Doc.Store(New Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
 					Dim r As Core.GE.eWayBills.WayBillSaveResult = client.SaveWayBill(wayBill)
 					If r.Status = 0 Then
 						' The waybill is reloaded by its returned number, so the document
@@ -320,7 +320,7 @@ Partial Public Class MTReturnFromCustomerWindow
 					' to the loaded waybill.
 					wayBill.SellerUnId = client.UnId
 					BOS.BeginTrans()
-					Doc.Store(New Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.Force})
+					Doc.Store(New Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
 					Dim w As Core.GE.eWayBills.WayBillSaveResult = client.SaveWayBill(wayBill)
 					If w.Status = 0 Then
 						Doc.Store(New Core.StoreRequest With {.DocLogComment = Core.GE.Resources.WayBillCorrectedinRSGELogComment})

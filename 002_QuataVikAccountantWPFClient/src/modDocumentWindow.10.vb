@@ -251,72 +251,13 @@ Partial Friend Module modDocumentWindow
     End Sub
 
     ''' <summary>
-    ''' Maps a document type to its two-digit display code. The codes are strings with leading
-    ''' zeros and do not follow the order of the types. Each code appears once, so a new type
-    ''' needs a code not yet used. Unmapped types return an empty string.
+    ''' Maps a document type to the two-digit code that the journal's document types list
+    ''' (DocumentTypesDataProvider) gives it for the report type, the code the journal's DocType
+    ''' parameter holds. A type the list does not hold for the report type returns an empty string.
     ''' </summary>
-    Friend Function DocTypeToVisibleType(ByVal DocType As DocumentType) As String
-        Select Case DocType
-            Case CommonConst.DocumentTypes.AccountingDoc : Return "01"
-            Case CommonConst.DocumentTypes.BankCheck : Return "02"
-            Case CommonConst.DocumentTypes.CashIn : Return "03"
-            Case CommonConst.DocumentTypes.CashOut : Return "04"
-            Case CommonConst.DocumentTypes.MoneyMove : Return "05"
-            Case CommonConst.DocumentTypes.AccrCredits : Return "25"
-            Case CommonConst.DocumentTypes.CurrencyChange : Return "08"
-            Case CommonConst.DocumentTypes.CustomDoc : Return "06"
-            Case CommonConst.DocumentTypes.SaleDoc : Return "71"
-            Case CommonConst.DocumentTypes.SaleRetDoc : Return "77"
-            Case CommonConst.DocumentTypes.RetDoc : Return "72"
-            Case CommonConst.DocumentTypes.VATServDoc : Return "73"
-            Case CommonConst.DocumentTypes.VATRetToSuppDoc : Return "07"
-            Case CommonConst.DocumentTypes.PurchaseDoc : Return "09"
-            Case CommonConst.DocumentTypes.PurchaseRetDoc : Return "80"
-            Case CommonConst.DocumentTypes.InpDoc : Return "81"
-            Case CommonConst.DocumentTypes.ManufCostDoc : Return "10"
-            Case CommonConst.DocumentTypes.ProcessCostDoc : Return "11"
-            Case CommonConst.DocumentTypes.AmortDoc : Return "12"
-            Case CommonConst.DocumentTypes.InvInventoryDoc : Return "78"
-            Case CommonConst.DocumentTypes.FAInventoryDoc : Return "13"
-            Case CommonConst.DocumentTypes.FADeprDoc : Return "14"
-            Case CommonConst.DocumentTypes.FAMoveDoc : Return "15"
-            Case CommonConst.DocumentTypes.FAInventoryPersonDoc : Return "16"
-            Case CommonConst.DocumentTypes.FADisposalDoc : Return "26"
-            Case CommonConst.DocumentTypes.MaterialInvDoc : Return "17"
-            Case CommonConst.DocumentTypes.FAAssessDoc : Return "18"
-            Case CommonConst.DocumentTypes.ActivatedExp : Return "19"
-            Case CommonConst.DocumentTypes.ActivatedExpensesOper : Return "79"
-            Case CommonConst.DocumentTypes.CapRepair : Return "22"
-            Case CommonConst.DocumentTypes.InvReservation : Return "23"
-            Case CommonConst.DocumentTypes.InventoryDoc : Return "24"
-            Case CommonConst.DocumentTypes.WarrantyCardDoc : Return "31"
-            Case CommonConst.DocumentTypes.WEmployee : Return "32"
-            Case CommonConst.DocumentTypes.WPayments : Return "33"
-            Case CommonConst.DocumentTypes.OrdersInTaxi : Return "34"
-            Case CommonConst.DocumentTypes.OrdersInTaxiWork : Return "35"
-            Case CommonConst.DocumentTypes.SaleDocPos : Return "36"
-            Case CommonConst.DocumentTypes.SaleRetDocPos : Return "37"
-            Case CommonConst.DocumentTypes.WVacationDoc : Return "38"
-            Case CommonConst.DocumentTypes.WSickLeaveDoc : Return "39"
-            Case CommonConst.DocumentTypes.WBonusDoc : Return "40"
-            Case CommonConst.DocumentTypes.WDeductionDoc : Return "41"
-            Case CommonConst.DocumentTypes.WDismissalDoc : Return "42"
-            Case CommonConst.DocumentTypes.ServiceActDoc : Return "43"
-            Case CommonConst.DocumentTypes.HRHiringDoc : Return "51"
-            Case CommonConst.DocumentTypes.HRTransferDoc : Return "52"
-            Case CommonConst.DocumentTypes.HRDismissalDoc : Return "54"
-            Case CommonConst.DocumentTypes.HRVacationDoc : Return "56"
-            Case CommonConst.DocumentTypes.HRSickLeaveDoc : Return "57"
-            Case CommonConst.DocumentTypes.HRBusinessTripDoc : Return "59"
-            Case CommonConst.DocumentTypes.HRRewardDoc : Return "58"
-            Case CommonConst.DocumentTypes.ProductionOrderDoc : Return "90"
-            Case CommonConst.DocumentTypes.ProductionReleaseDoc : Return "92"
-            Case CommonConst.DocumentTypes.ProductionCostDoc : Return "91"
-            Case CommonConst.DocumentTypes.HRDoc : Return "50"
-            ' Select Case takes the first matching Case, so if two constants ever share a
-            ' value, the later line can never be reached.
-            Case Else : Return ""
-        End Select
+    Friend Function DocTypeToVisibleType(ByVal DocType As DocumentType, Optional ByVal ReportType As String = "ALLDOCUMENT") As String
+        Dim row = BOS.Data().GetDocumentTypesDataProviderInnerDir(False, ReportType).Execute(Nothing).FirstOrDefault(Function(r) r.fType = DocType)
+        Return If(row Is Nothing, "", row.fCode)
     End Function
 #End Region 'Reports
     ''' <summary>
@@ -344,11 +285,11 @@ Partial Friend Module modDocumentWindow
                 Using XmlReader = New StreamReader(FileName, Encoding.Default)
                     XmlDoc = XDocument.Load(XmlReader)
                     ' XDocument.Elements() yields only the root element, so this loop runs at
-                    ' most once. A file whose root is not named CommonConst.XMLExchange
+                    ' most once. A file whose root is not named CommonConstants.Exchange
                     ' imports nothing, still returns True, and adds only the file name to
                     ' RepHeadersFooters.
                     For Each element As XElement In XmlDoc.Elements()
-                        If element.Name.LocalName = CommonConst.XMLExchange Then
+                        If element.Name.LocalName = CommonConstants.Exchange Then
                             For Each item As XElement In element.Elements()
                                 ' Elements are imported in file order. Names not listed here
                                 ' are skipped without any report row.

@@ -282,7 +282,7 @@ Partial Module modDocumentWindow
                         End If
 
                         docAmT_AmortisationDoc.Store(New Core.StoreRequest() With {
-                            .StoreMode = StoreMode.MassChanges,
+                            .StoreMode = StoreMode.All,
                             .MakeDraft = docAmT_AmortisationDoc.IsDraft,
                             .DocLogComment = FADeletedOneRecordFromList,
                             .RegenerateEntries = isDocumentWithEntriesList AndAlso Not docAmT_AmortisationDoc.IsDraft,
@@ -336,7 +336,7 @@ Partial Module modDocumentWindow
                         End If
 
                         docSTR_StartDate.Store(New Core.StoreRequest() With {
-                            .StoreMode = StoreMode.MassChanges,
+                            .StoreMode = StoreMode.All,
                             .MakeDraft = docSTR_StartDate.IsDraft,
                             .DocLogComment = FADeletedOneRecordFromList,
                             .RegenerateEntries = isDocumentWithEntriesList AndAlso Not docSTR_StartDate.IsDraft,
@@ -392,7 +392,7 @@ Partial Module modDocumentWindow
                         End If
 
                         FAMove_MovementDoc.Store(New Core.StoreRequest() With {
-                            .StoreMode = StoreMode.MassChanges,
+                            .StoreMode = StoreMode.All,
                             .MakeDraft = FAMove_MovementDoc.IsDraft,
                             .RegenerateEntries = isDocumentWithEntriesList AndAlso Not FAMove_MovementDoc.IsDraft,
                             .DocLogComment = FADeletedOneRecordFromList,

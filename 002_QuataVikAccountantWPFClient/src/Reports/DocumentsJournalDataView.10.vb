@@ -78,7 +78,7 @@ Partial Public Class DocumentsJournalDataView
                                         ' between rolls both back and reports the exception text.
                                         TaxInvoice.Store(New StoreRequest With {
                                                          .MakeDraft = TaxInvoice.IsDraft,
-                                                         .StoreMode = StoreMode.Temp
+                                                         .StoreMode = StoreMode.All
                                                          })
                                         invoiceID = client.CreateInvoiceFromWayBill(CInt(TaxInvoice.WayBillID))
                                         If invoiceID > 0 Then
@@ -149,7 +149,7 @@ Partial Public Class DocumentsJournalDataView
                                                     BOS.BeginTrans()
                                                     TaxInvoice.Store(New StoreRequest With {
                                                                      .MakeDraft = TaxInvoice.IsDraft,
-                                                                     .StoreMode = StoreMode.Temp
+                                                                     .StoreMode = StoreMode.All
                                                                      })
                                                     ' Only PassedAndExported counts as success. The ID
                                                     ' is then read from the same invoice object that was
@@ -384,7 +384,7 @@ Partial Public Class DocumentsJournalDataView
                             BOS.BeginTrans()
                             taxInvoice.Store(New StoreRequest With {
                                              .MakeDraft = taxInvoice.IsDraft,
-                                             .StoreMode = StoreMode.Temp
+                                             .StoreMode = StoreMode.All
                                              })
                             ' A non-numeric InvoiceID makes CInt throw. The Catch rolls back and
                             ' reports the exception text.

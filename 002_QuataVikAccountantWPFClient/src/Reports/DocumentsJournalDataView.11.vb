@@ -81,7 +81,7 @@ Partial Class DocumentsJournalDataView
                                 Main.BOS.BeginTrans()
                                 ' The document is stored inside the transaction before any service
                                 ' call, keeping its draft flag.
-                                objDoc.Store(New StoreRequest() With {.MakeDraft = objDoc.IsDraft, .StoreMode = StoreMode.Update})
+                                objDoc.Store(New StoreRequest() With {.MakeDraft = objDoc.IsDraft, .StoreMode = StoreMode.All})
                                 ' Only the first waybill row with a non-empty WayBillID is used to
                                 ' create the invoice on the service (Exit For). If the waybill
                                 ' service user check fails, InvoiceId stays 0 and the invoice is
@@ -220,7 +220,7 @@ Partial Class DocumentsJournalDataView
                     Else
                         Try
                             Main.BOS.BeginTrans()
-                            objDoc.Store(New StoreRequest() With {.MakeDraft = objDoc.IsDraft, .StoreMode = StoreMode.Update})
+                            objDoc.Store(New StoreRequest() With {.MakeDraft = objDoc.IsDraft, .StoreMode = StoreMode.All})
                             ' Implicit string-to-Integer conversion. Non-numeric text throws, and
                             ' the Catch rolls back and reports the message.
                             InvoiceId = objDoc.InvoiceID
@@ -346,7 +346,7 @@ Partial Class DocumentsJournalDataView
             If Not Row Is Nothing Then
                 ' Ledger entries are only loaded for documents that have entries posted. Otherwise
                 ' the empty list is bound, which clears the grid.
-                If Row.EntryState <> EntryStates.None AndAlso Row.EntryState <> EntryStates.DraftReported Then
+                If Row.EntryState <> EntryStates.None AndAlso Row.EntryState <> EntryStates.SystemGenerated_Draft Then
                     If Not Main.BOS Is Nothing Then
                         DocumentTransactions = Main.BOS.CS.GetDocumentTransactions(Row.ISN)
                     End If

@@ -161,7 +161,7 @@ Public Class DocumentsJournalDataViewWithJumpTo
         DateEnd = EndDate
         ' DocType is set only when this report type has that parameter.
         If Parameters.ContainsKey("DocType") Then
-            Me.DocType = modDocumentWindow.DocTypeToVisibleType(DocType)
+            Me.DocType = modDocumentWindow.DocTypeToVisibleType(DocType, ReportType)
         End If
     End Sub
 

@@ -130,9 +130,9 @@ Partial Public Class DocumentsJournalDataView
         If IsDraftState AndAlso Not .IsDraft() OrElse Not IsDraftState AndAlso .IsDraftOrDeleted Then
           ' Each document is stored in its own transaction.
           Main.BOS.BeginTrans()
-          ' Entries whose state is neither CorrectSystem nor ErrorSystem are not regenerated. They
+          ' Entries that are not system generated (processed or draft) are not regenerated. They
           ' are cloned and put back as new entries so the store keeps them.
-          Dim IsRegenerateEntries As Boolean = Inlist(.EntryState, EntryStates.CorrectSystem, EntryStates.ErrorSystem)
+          Dim IsRegenerateEntries As Boolean = Inlist(.EntryState, EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
           ' A nonzero Count converts to True here.
           If IsRegenerateEntries = False AndAlso .GetStoredEntriesList.Count Then
             Dim EntriesListCopy As New List(Of EntriesRow)
@@ -154,7 +154,7 @@ Partial Public Class DocumentsJournalDataView
               Dim mAmortisationDoc As FAAMT_Amortisation = CType(mDoc, FAAMT_Amortisation)
               mAmortisationDoc.AllowDeleteOrMakeDraftFinalizeSystemDoc = True
               mAmortisationDoc.Store(New StoreRequest() With {.MakeDraft = IsDraftState, .IsDataChanged = False})
-              mAmortisationDoc.Store(New StoreRequest() With {.StoreMode = StoreMode.NewVersion, .MakeDraft = IsDraftState, .RegenerateEntries = IsRegenerateEntries, .IsDataChanged = False})
+              mAmortisationDoc.Store(New StoreRequest() With {.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries, .MakeDraft = IsDraftState, .RegenerateEntries = IsRegenerateEntries, .IsDataChanged = False})
             Else
               .Store(New StoreRequest() With {.MakeDraft = IsDraftState, .IsDataChanged = False})
               ' For these types the document is reloaded after the first store, so the second
@@ -162,7 +162,7 @@ Partial Public Class DocumentsJournalDataView
               If Main.BOS.CS.IsMTDocument(.DocType) Then
                 mDoc = Main.BOS.CS.LoadDocument(lDoc.ISN, False)
               End If
-              mDoc.Store(New StoreRequest() With {.StoreMode = StoreMode.NewVersion, .MakeDraft = IsDraftState, .RegenerateEntries = IsRegenerateEntries, .IsDataChanged = False})
+              mDoc.Store(New StoreRequest() With {.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries, .MakeDraft = IsDraftState, .RegenerateEntries = IsRegenerateEntries, .IsDataChanged = False})
             End If
           Else
             ' Making a deleted document draft turns regeneration off when the type does not allow
@@ -312,7 +312,7 @@ Partial Public Class DocumentsJournalDataView
             Main.BOS.BeginTrans()
             ' MakeDraft takes the document's current draft flag, so only its entries change, not
             ' its draft or processed state.
-            .Store(New StoreRequest() With {.StoreMode = StoreMode.NewVersion, .MakeDraft = mDocLoaded.IsDraft(), .RegenerateEntries = Not IsEntriesDelete, .DeleteEntries = IsEntriesDelete, .IsDataChanged = False})
+            .Store(New StoreRequest() With {.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries, .MakeDraft = mDocLoaded.IsDraft(), .RegenerateEntries = Not IsEntriesDelete, .DeleteEntries = IsEntriesDelete, .IsDataChanged = False})
             Main.BOS.CommitTrans()
           End If
         End If
@@ -330,7 +330,7 @@ Partial Public Class DocumentsJournalDataView
     ' Deletable when there are stored entries or the system entries are in error. The type must
     ' also allow an empty entry list or the document must be draft or deleted, and the document
     ' must allow entries at all.
-    Return (mDoc.GetStoredEntriesList.Count OrElse mDoc.EntryState() = EntryStates.ErrorSystem) AndAlso (Not Main.BOS.CS.IsDocumentCannotStoreWithEmptyEntriesList(mDoc.DocType) OrElse mDoc.IsDraftOrDeleted) AndAlso mDoc.AllowCreateAnyEntries
+    Return (mDoc.GetStoredEntriesList.Count OrElse mDoc.EntryState() = EntryStates.SystemGenerated_Draft) AndAlso (Not Main.BOS.CS.IsDocumentCannotStoreWithEmptyEntriesList(mDoc.DocType) OrElse mDoc.IsDraftOrDeleted) AndAlso mDoc.AllowCreateAnyEntries
   End Function
 
   Private Function IsPossibleGenerateSystemEntries(mDoc As Document) As Boolean

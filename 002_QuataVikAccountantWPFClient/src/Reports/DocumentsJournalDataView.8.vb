@@ -103,7 +103,7 @@ Namespace Reports
             ' then.
             Try
                 Main.BOS.BeginTrans()
-                DirectCast(Doc, MTInvoiceRetail).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.ContinuedDocument})
+                DirectCast(Doc, MTInvoiceRetail).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                 SaveResult = RSWayBillsClient.SaveWayBill(WayBill)
                 If SaveResult.Status = 0 Then
                     ' Status 0 means success. The waybill is reloaded by the number the service
@@ -155,7 +155,7 @@ Namespace Reports
             End If
             Try
                 Main.BOS.BeginTrans()
-                Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.ContinuedDocument})
+                Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                 SaveResult = RSWayBillsClient.SaveWayBill(WayBill)
                 If SaveResult.Status = 0 Then
                     WayBill = RSWayBillsClient.LoadWayBillByNumber(SaveResult.WayBillNumber)
@@ -370,7 +370,7 @@ Namespace Reports
                 ' loaded waybill.
                 wayBill.SellerUnId = RSWayBillsClient.UnId
                 Main.BOS.BeginTrans()
-                DirectCast(Doc, MTInvoiceRetail).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.ContinuedDocument})
+                DirectCast(Doc, MTInvoiceRetail).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                 Dim saveResult = RSWayBillsClient.SaveWayBill(wayBill)
                 If saveResult.Status = 0 Then
                     ' Unlike activation, the status is not changed and the waybill is not

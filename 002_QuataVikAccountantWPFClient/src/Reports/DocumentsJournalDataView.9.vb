@@ -32,7 +32,7 @@ Namespace Reports
                 BOS.BeginTrans()
                 ' MakeDraft keeps the document's current draft status while it is stored inside
                 ' the transaction.
-                Doc.Store(New QuataVik.Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = QuataVik.Core.StoreMode.Deferred})
+                Doc.Store(New QuataVik.Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = QuataVik.Core.StoreMode.All})
                 '! Проводим корректировку ТТН в RSGE.
                 Dim waybillSaveResult As WayBillSaveResult = RSWayBillsClient.SaveWayBill(wayBill)
                 ' A status of 0 means the service accepted the correction. Only then is the log
@@ -232,7 +232,7 @@ Namespace Reports
             Try
                 'Проводим Акт закрытие ТТН.
                 BOS.BeginTrans()
-                Doc.Store(New QuataVik.Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = QuataVik.Core.StoreMode.Deferred})
+                Doc.Store(New QuataVik.Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = QuataVik.Core.StoreMode.All})
 
                 'Проводим закрытие ТТН в RSGE.
                 Dim closeWaybillResult As Integer = RSWayBillsClient.CloseWayBillByID(CInt(Doc.WayBillID))
@@ -284,7 +284,7 @@ Namespace Reports
             Try
                 'Проводим Акт закрытие ТТН.
                 BOS.BeginTrans()
-                Doc.Store(New QuataVik.Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = QuataVik.Core.StoreMode.Deferred})
+                Doc.Store(New QuataVik.Core.StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = QuataVik.Core.StoreMode.All})
 
                 'Проводим закрытие ТТН в RSGE.
                 Dim closeWaybillResult As Integer = RSWayBillsClient.CloseWayBillByID(CInt(Doc.WayBillID))

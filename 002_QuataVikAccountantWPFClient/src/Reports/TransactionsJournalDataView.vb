@@ -1322,7 +1322,7 @@ Public Class TransactionsJournalDataView
                                 ' MakeDraft keeps a draft or deleted document in the draft state
                                 ' while its entries are dropped. A document that was deleted is
                                 ' then deleted again, so it keeps that state after Store.
-                                .Store(New Core.StoreRequest() With {.StoreMode = Core.StoreMode.Normal, .MakeDraft = CurrentDocument.IsDraftOrDeleted, .DeleteEntries = True, .IsDataChanged = False})
+                                .Store(New Core.StoreRequest() With {.StoreMode = Core.StoreMode.WithRegenerateSystemEntriesOrDeleteEntries, .MakeDraft = CurrentDocument.IsDraftOrDeleted, .DeleteEntries = True, .IsDataChanged = False})
                                 If IsDeleted Then .Delete()
                             End With
 
