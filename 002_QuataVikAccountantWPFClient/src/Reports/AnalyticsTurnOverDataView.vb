@@ -239,7 +239,7 @@ Namespace Reports
 		Protected Overrides Function ShowDialog(ByVal UseParamValues As Boolean, ByVal IsRefreshMode As Boolean) As Boolean
 
 			Dim dlg As New DialogWindow
-			Dim ci As ComboBoxInputElement
+			Dim ci As DropDownControl
 
 			If mAnalyticNumber = 1 Then
 				dlg.Caption = BusinessObjects.Resources.Resources.Analytic1TurnOvers

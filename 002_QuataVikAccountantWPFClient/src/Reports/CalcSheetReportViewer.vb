@@ -276,7 +276,7 @@ Namespace Reports
                                     .Borders.Add(BorderType.TopBorder)
                                     .FontWeight = FontWeights.Bold
                                     .Alignment = TextAlignment.Right
-                                    .ValueStyle = AsRepColStyle.ApplyAlignment
+                                    .ValueStyle = AsRepColStyle.CurrencyStyle
                                 End With
                                 HeaderRow.Add(RowCell)
                                 RowCell = New AsRepRowCell()
@@ -293,7 +293,7 @@ Namespace Reports
                                     .Borders.Add(BorderType.TopBorder)
                                     .FontWeight = FontWeights.Bold
                                     .Alignment = TextAlignment.Right
-                                    .ValueStyle = AsRepColStyle.ApplyAlignment
+                                    .ValueStyle = AsRepColStyle.CurrencyStyle
                                 End With
                                 HeaderRow.Add(RowCell)
                                 RowCell = New AsRepRowCell()
@@ -546,7 +546,7 @@ Namespace Reports
                     .Borders.Add(BorderType.TopBorder)
                     .FontWeight = FontWeights.Bold
                     .Alignment = TextAlignment.Right
-                    .ValueStyle = AsRepColStyle.ApplyAlignment
+                    .ValueStyle = AsRepColStyle.CurrencyStyle
                 End With
                 HeaderRow.Add(RowCel)
                 RowCel = New AsRepRowCell()
@@ -563,7 +563,7 @@ Namespace Reports
                     .Borders.Add(BorderType.TopBorder)
                     .FontWeight = FontWeights.Bold
                     .Alignment = TextAlignment.Right
-                    .ValueStyle = AsRepColStyle.ApplyAlignment
+                    .ValueStyle = AsRepColStyle.CurrencyStyle
                 End With
                 HeaderRow.Add(RowCel)
                 RowCel = New AsRepRowCell()
@@ -611,7 +611,7 @@ Namespace Reports
                         .sValue = ""
                     End If
 
-                    .ValueStyle = AsRepColStyle.ApplyAlignment
+                    .ValueStyle = AsRepColStyle.CurrencyStyle
                     .FontWeight = FontWeights.Bold
                 End With
                 HeaderRow.Add(RowCell)
@@ -627,7 +627,7 @@ Namespace Reports
                     Else
                         .sValue = Math.Abs(CashRemainOfLastMonth)
                     End If
-                    .ValueStyle = AsRepColStyle.ApplyAlignment
+                    .ValueStyle = AsRepColStyle.CurrencyStyle
                     .FontWeight = FontWeights.Bold
                 End With
                 HeaderRow.Add(RowCell)
@@ -705,7 +705,7 @@ Namespace Reports
         ''' appears only outside refresh mode.
         ''' </summary>
         Public Overrides Function ShowDialog(UseParamValues As Boolean, IsRefreshMode As Boolean) As Boolean
-            Dim dlgWindow = New UI.DialogWindow(Me.Caption) With {.Name = Me.Name, .HelpId = HelpId}
+            Dim dlgWindow = New UI.DialogWindow() With {.Caption = Me.Caption, .Name = Me.Name, .HelpId = HelpId}
             Dim layoutGroup = dlgWindow.AddHorizontalLayoutGroup()
             If Not IsRefreshMode Then dlgWindow.AddStoreValuesButton(layoutGroup)
             Dim dateInput = dlgWindow.AddMonthYearControl(layoutGroup, "RepDate", BusinessObjects.Resources.Resources.MonthYear, True, True)
@@ -775,14 +775,14 @@ Namespace Reports
             If ShowHours Then
                 Col = New AsRepColumn(BusinessObjects.Resources.Resources.WgListEntryHour, 50)
                 With Col
-                    .ValuesStyle = AsRepColStyle.ApplyAlignment
+                    .ValuesStyle = AsRepColStyle.NumericStyle
                     .CaptionAlignment = TextAlignment.Right
                 End With
                 lResult.Add(Col)
             End If
             Col = New AsRepColumn(BusinessObjects.Resources.Resources.Fees, 160)
             With Col
-                .ValuesStyle = AsRepColStyle.ApplyAlignment
+                .ValuesStyle = AsRepColStyle.CurrencyStyle
                 .CaptionAlignment = TextAlignment.Right
             End With
             lResult.Add(Col)
@@ -796,7 +796,7 @@ Namespace Reports
             lResult.Add(Col)
             Col = New AsRepColumn(BusinessObjects.Resources.Resources.Holds, 160)
             With Col
-                .ValuesStyle = AsRepColStyle.ApplyAlignment
+                .ValuesStyle = AsRepColStyle.CurrencyStyle
                 .CaptionAlignment = TextAlignment.Right
             End With
             lResult.Add(Col)

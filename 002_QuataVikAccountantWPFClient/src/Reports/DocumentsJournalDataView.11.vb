@@ -40,7 +40,7 @@ Partial Class DocumentsJournalDataView
         Dim CountSuccessExport = 0
         Dim RSIdentity As New RSIdentityProvider
 
-        Using eInvoiceClient As Core.GE.eInvoicingClient = New eInvoicingClient(Core.GE.eWayBillsClientBufferSize.MAX_RECEIVED_MESSAGE_SIZE, AddressOf RSIdentity.GetRSIdentity)
+        Using eInvoiceClient As Core.GE.eInvoicingClient = New eInvoicingClient(Core.GE.eWayBillsClientBufferSize.Big, AddressOf RSIdentity.GetRSIdentity)
             eInvoiceClient.GetUserIdentity()
             ' When the service user check fails, no document is processed, the result is False and
             ' CountExported is unchanged.
@@ -150,10 +150,10 @@ Partial Class DocumentsJournalDataView
                                     objDoc.InvoiceN = Invoice.Series.Trim()
                                     If Invoice.Number > 0 Then
                                         objDoc.InvoiceN += " " & Invoice.Number.ToString()
-                                        objDoc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.Sent
+                                        objDoc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
                                         DocLogComment = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
                                     Else
-                                        objDoc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.Created
+                                        objDoc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.CreatedState
                                         DocLogComment = Core.Resources.RSCreateInvoice
                                     End If
 
@@ -215,7 +215,7 @@ Partial Class DocumentsJournalDataView
                 For Each objDoc As MTInvoiceUnitGE In TaxInvoices
                     If String.IsNullOrWhiteSpace(objDoc.InvoiceID) Then
                         AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.DocIsNotCreateInvoice, objDoc)
-                    ElseIf objDoc.RSInvoiceState > Core.GE.Common.RSInvoiceStates.Created Then
+                    ElseIf objDoc.RSInvoiceState > Core.GE.Common.RSInvoiceStates.CreatedState Then
                         AddMessageToRepViewer(repViewer, DocLogComment, Core.GE.Resources.DocAlreadySendInvoice, objDoc)
                     Else
                         Try
@@ -245,7 +245,7 @@ Partial Class DocumentsJournalDataView
                                     ' exported.
                                     If Invoice.Number > 0 Then
                                         objDoc.InvoiceN += " " & Invoice.Number.ToString()
-                                        objDoc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.Sent
+                                        objDoc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
                                     End If
 
                                     objDoc.Store(New StoreRequest() With {
@@ -489,7 +489,7 @@ Partial Class DocumentsJournalDataView
 
             If Not mDataView.IsReceivedTaxInvoices AndAlso Not mDataView.IsDeletedDocJournal AndAlso Not mDataView.IsPurchaseOrderDocs AndAlso Not mDataView.IsSentInvoicesForPayment AndAlso
                 Not mDataView.IsReconciliationStatementDoc AndAlso Not mDataView.bWGPayments Then
-                Dim objDropDownControl As IDropDownControl = AddDropDownControl(TabPageB, "DocStates", Core.Resources.State, mDataView.mDocumentStatesTypesDataView, False, False,
+                Dim objDropDownControl As DropDownControl = AddDropDownControl(TabPageB, "DocStates", Core.Resources.State, mDataView.mDocumentStatesTypesDataView, False, False,
                                                                                 Not useParamValues)
                 ' Defaults to DraftOrProcessedState when no stored state exists.
                 objDropDownControl.Code = If(useParamValues AndAlso Not mDataView.DocState Is Nothing, mDataView.DocState, CStr(DocumentStates.DraftOrProcessedState))

@@ -16,7 +16,7 @@ Partial Public Class DocumentsJournalDataView
 #Region "Methods Override"
 
   Private Sub DocumentOrderNumberUp()
-    If Main.CurrentViewPanel() Is Nothing Then Return
+    If Main.CurrentViewPanel Is Nothing Then Return
     Try
       Dim row As DataRow = CType(Main.CurrentViewPanel.FocusedRow(), DataRow)
       If row Is Nothing Then Return
@@ -36,7 +36,7 @@ Partial Public Class DocumentsJournalDataView
 
 
   Private Sub DocumentOrderNumberDown()
-    If Main.CurrentViewPanel() Is Nothing Then Return
+    If Main.CurrentViewPanel Is Nothing Then Return
     Try
       Dim row As DataRow = CType(Main.CurrentViewPanel.FocusedRow(), DataRow)
       If row Is Nothing Then Return
@@ -64,7 +64,7 @@ Partial Public Class DocumentsJournalDataView
     Dim mDocsList As New List(Of Document)
     Dim mDoc As Document
 
-    If Main.CurrentViewPanel() Is Nothing = False Then
+    If Main.CurrentViewPanel Is Nothing = False Then
       If Main.CurrentViewPanel.GetSelectedAny Then
         ' No is the default answer, so Enter cancels.
         If MessageBox.Show(If(IsDraftState, QuataVik.Core.Resources.ConfSelDocDraft, QuataVik.Core.Resources.ConfProcSelDrDoc), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
@@ -132,7 +132,7 @@ Partial Public Class DocumentsJournalDataView
           Main.BOS.BeginTrans()
           ' Entries that are not system generated (processed or draft) are not regenerated. They
           ' are cloned and put back as new entries so the store keeps them.
-          Dim IsRegenerateEntries As Boolean = Inlist(.EntryState, EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
+          Dim IsRegenerateEntries As Boolean = SettingsHelper.Inlist(.EntryState, EntryStates.SystemGenerated_Processed, EntryStates.SystemGenerated_Draft)
           ' A nonzero Count converts to True here.
           If IsRegenerateEntries = False AndAlso .GetStoredEntriesList.Count Then
             Dim EntriesListCopy As New List(Of EntriesRow)
@@ -185,7 +185,7 @@ Partial Public Class DocumentsJournalDataView
       End With
     Next
 
-    If Main.CurrentViewPanel() Is Nothing = False Then
+    If Main.CurrentViewPanel Is Nothing = False Then
       For Each lDoc In mDocsList
         Main.CurrentViewPanel.Update(lDoc.ISN, True)
       Next
@@ -193,7 +193,7 @@ Partial Public Class DocumentsJournalDataView
   End Sub
 
   Private Sub ChangeETLState()
-    If Main.CurrentViewPanel() Is Nothing Then Return
+    If Main.CurrentViewPanel Is Nothing Then Return
     Dim mDocsList As New List(Of Document)
     Dim mDoc As Document
     Dim ETLState As String = ""
@@ -256,7 +256,7 @@ Partial Public Class DocumentsJournalDataView
     Dim mDocsList As New List(Of Document)
     Dim mDoc As Document
 
-    If Main.CurrentViewPanel() Is Nothing = False Then
+    If Main.CurrentViewPanel Is Nothing = False Then
       If Main.CurrentViewPanel.GetSelectedAny Then
         If MessageBox.Show(If(IsEntriesDelete = True, QuataVik.Accountant.BusinessObjects.Resources.Resources.ConfSelDocDeleteEntries, QuataVik.Accountant.BusinessObjects.Resources.Resources.ConfSelDocGenerateSystemEntries), CommonConst.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.No Then
           Exit Sub
@@ -319,7 +319,7 @@ Partial Public Class DocumentsJournalDataView
       End With
     Next
 
-    If Main.CurrentViewPanel() Is Nothing = False Then
+    If Main.CurrentViewPanel Is Nothing = False Then
       For Each lDoc In mDocsList
         Main.CurrentViewPanel.Update(lDoc.ISN, True)
       Next

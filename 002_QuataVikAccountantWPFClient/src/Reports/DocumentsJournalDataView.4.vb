@@ -116,7 +116,7 @@ Namespace Reports
                 menu.FontFamily = New FontFamily(Settings.GetFontFamily)
                 menu.FontSize = Settings.GetFontSize
 
-                Dim dtTypes As List(Of DocumentTypesRow) = BOS.Data.GetDocumentTypesDataProviderInnerDir(False, Dir.fIsDocument).Execute
+                Dim dtTypes As List(Of DocumentTypesRow) = BOS.Data.GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT").Execute
                 For Each dtTypeRow As DocumentTypesRow In dtTypes
                     ' Only the CashOut and PayOrd kinds from the document types directory become
                     ' menu items.
@@ -284,7 +284,7 @@ Namespace Reports
                 menu.FontFamily = New FontFamily(Settings.GetFontFamily)
                 menu.FontSize = Settings.GetFontSize
 
-                Dim dtTypes As List(Of DocumentTypesRow) = BOS.Data.GetDocumentTypesDataProviderInnerDir(False, Dir.fIsDocument).Execute
+                Dim dtTypes As List(Of DocumentTypesRow) = BOS.Data.GetDocumentTypesDataProviderInnerDir(False, "DOCUMENT").Execute
                 For Each dtTypeRow As DocumentTypesRow In dtTypes
                     ' Only the MTInvoice and OverheadExp kinds from the document types directory
                     ' are offered here.

@@ -88,19 +88,19 @@ Namespace Reports
             GetListOfRepColumns = New List(Of AsRepColumn)
 
             tmpRepColumn = New AsRepColumn(Core.Resources.Imported, 100) With
-            {.ValuesStyle = AsRepColStyle.Bold, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Center}
+            {.ValuesStyle = AsRepColStyle.TextStyle, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Center}
             GetListOfRepColumns.Add(tmpRepColumn)
 
             tmpRepColumn = New AsRepColumn(Core.Resources.TypeWord, 165) With
-            {.ValuesStyle = AsRepColStyle.Bold, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Left}
+            {.ValuesStyle = AsRepColStyle.TextStyle, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Left}
             GetListOfRepColumns.Add(tmpRepColumn)
 
             tmpRepColumn = New AsRepColumn(If(mDirectory, Core.Resources.Code, BusinessObjects.Resources.Resources.DocDateAndNum), 150) With
-            {.ValuesStyle = AsRepColStyle.Bold, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Left}
+            {.ValuesStyle = AsRepColStyle.TextStyle, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Left}
             GetListOfRepColumns.Add(tmpRepColumn)
 
             tmpRepColumn = New AsRepColumn(Core.Resources.Reason, 600) With
-            {.ValuesStyle = AsRepColStyle.Bold, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Left}
+            {.ValuesStyle = AsRepColStyle.TextStyle, .CaptionAlignment = Windows.TextAlignment.Center, .DataAlignment = Windows.TextAlignment.Left}
             GetListOfRepColumns.Add(tmpRepColumn)
         End Function
         ''' <summary>

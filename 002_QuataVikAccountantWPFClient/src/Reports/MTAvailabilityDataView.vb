@@ -128,7 +128,7 @@ Namespace Reports
                 .Add("DocType", Core.Resources.DocumentType).isSystem = True
                 .Add("DocNum", Core.Resources.DocNumber).isSystem = True
                 Dim imEx As DataViewColumn = .Add("ImageExists", Core.Resources.Image)
-                imEx.Converter = New Converters.BooleanToImageExists
+                imEx.Converter = New Core.UI.Converters.BooleanToImageExists
                 CType(imEx, DataColumn).Format = "Image"
                 ' This snapshots the columns added so far. A column added after this point is not
                 ' offered in PotentiallyColumns.
@@ -1399,7 +1399,7 @@ Namespace Reports
                 ' In by-databases mode no tab control is built and GeneralTabItem stays Nothing.
                 ' The Add* calls below then receive Nothing as their container.
                 If Not _dataView._isFromDatabasesDataView Then
-                    Tabs = MyBase.AddTabControl()
+                    Tabs = MyBase.AddTabControl(Nothing)
                     GeneralTabItem = MyBase.AddTabedGroup(Tabs, Core.Resources.General)
                 End If
                 Dim DD_StorageCode = MyBase.AddDropDownControl(GeneralTabItem, "Storage", Core.Resources.Storage, New QuataVik.Accountant.WPFClient.Directories.StoragesDataView())

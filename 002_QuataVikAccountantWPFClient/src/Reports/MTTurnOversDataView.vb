@@ -916,14 +916,14 @@ Namespace Reports
         With Me.AddDateControl(layout, "DateEnd", "")
           .EditValue = If(useParamValues, mDataView.DateEnd, Settings.HostingEnvironment.DateEnd)
         End With
-        Me.AddSpecialDateButton(layout, GetDateControlByName("DateBegin"), GetDateControlByName("DateEnd"))
+        Me.AddSpecialDateButton(layout, GetUIElement("DateBegin"), GetUIElement("DateEnd"))
 
         Dim tabControl As DevExpress.Xpf.Core.DXTabControl = Nothing
         Dim generalLayout As DevExpress.Xpf.LayoutControl.LayoutGroup = Nothing
         ' In by-databases mode there is no tab control, so generalLayout stays Nothing and is
         ' passed as Nothing to the Add calls below.
         If Not mDataView._isFromDatabasesDataView Then
-          tabControl = Me.AddTabControl()
+          tabControl = Me.AddTabControl(Nothing)
           generalLayout = Me.AddTabedGroup(tabControl, Core.Resources.General)
         End If
 
@@ -977,22 +977,22 @@ Namespace Reports
       Public Overrides Sub ApplyParams(ByVal useParamValues As Boolean, ByVal isRefreshMode As Boolean)
         MyBase.ApplyParams(useParamValues, isRefreshMode)
         With mDataView
-          .DateBegin = GetValue("DateBegin")
-          .DateEnd = GetValue("DateEnd")
-          .Storage = GetValue("Storage")
-          .MaterialGroup = GetValue("MaterialGroup")
-          .MaterialCode = GetValue("MaterialCode")
+          .DateBegin = Value("DateBegin")
+          .DateEnd = Value("DateEnd")
+          .Storage = Value("Storage")
+          .MaterialGroup = Value("MaterialGroup")
+          .MaterialCode = Value("MaterialCode")
 
-          .AccountCode = GetValue("AccountCode")
-          .ShowByDifferentParties = GetValue("ShowByDifferentParties")
-          .ShowByOperations = GetValue("ShowByOperations")
-          .ShowSaleSum = GetValue("ShowSaleSum")
-          .ShowVATSumma = GetValue("ShowVATSumma")
-          .SubTotalType = GetValue("SubTotalType")
+          .AccountCode = Value("AccountCode")
+          .ShowByDifferentParties = Value("ShowByDifferentParties")
+          .ShowByOperations = Value("ShowByOperations")
+          .ShowSaleSum = Value("ShowSaleSum")
+          .ShowVATSumma = Value("ShowVATSumma")
+          .SubTotalType = Value("SubTotalType")
 
-          .MTCodeCaptionOption = GetValue("MTCodeCaption")
-          .MTGroupCodeCaptionOption = GetValue("MTGroupCodeCaption")
-          .StorageCodeCaptionOption = GetValue("StorageCodeCaption")
+          .MTCodeCaptionOption = Value("MTCodeCaption")
+          .MTGroupCodeCaptionOption = Value("MTGroupCodeCaption")
+          .StorageCodeCaptionOption = Value("StorageCodeCaption")
         End With
       End Sub
 
@@ -1002,7 +1002,7 @@ Namespace Reports
       ''' </summary>
       Private Sub ParametersDialogValidation(ByVal dialog As QuataVik.Core.UI.DialogWindow, ByVal args As QuataVik.Core.UI.DialogWindowValidationArgs) Handles MyBase.WindowValidation
         With dialog
-          Settings.ValidateWrongPeriod(.GetValue("DateBegin"), .GetValue("DateEnd"))
+          Settings.ValidateWrongPeriod(.Value("DateBegin"), .Value("DateEnd"))
         End With
       End Sub
 

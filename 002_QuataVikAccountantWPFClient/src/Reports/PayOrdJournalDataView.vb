@@ -474,7 +474,7 @@ Namespace Reports
                                 ' still commits without them.
                                 If DateExported Then
                                     For Each DocPayOrd AS PayOrd In btch.Value
-                                        DocPayOrd.WriteToLog(DocumentLogOp.DLO_CHANGED)
+                                        DocPayOrd.WriteToLog(DocumentLogOp.ExportedToBank, "")
                                     Next
                                 End If
 
@@ -511,7 +511,7 @@ Namespace Reports
                             Dim DateExported AS Boolean = False
                             ExportToTBCService(docPayOrd, DateExported)
                             If DateExported Then
-                                docPayOrd.WriteToLog(DocumentLogOp.DLO_CHANGED)
+                                docPayOrd.WriteToLog(DocumentLogOp.ExportedToBank, "")
                             End If
 
                             Main.BOS.CommitTrans()

@@ -924,7 +924,7 @@ Public Class SalesJournalDataView
 
             AddSpecialDateButton(periodGroup, tb1, tb2)
 
-            Dim tabControl = AddTabControl()
+            Dim tabControl = AddTabControl(Nothing)
             'General
             Dim generalGroup = AddTabedGroup(tabControl, Core.Resources.General)
             With AddDropDownControl(generalGroup, "Storage", Core.Resources.Storage, New StoragesDataView)

@@ -434,7 +434,7 @@ Namespace Reports
                 ' In database mode Tabcontrol and DefineOptionsGroup stay Nothing, and the
                 ' controls below are added with a Nothing group.
                 If Not mDataView._isFromDatabasesDataView Then
-                    Tabcontrol = AddTabControl()
+                    Tabcontrol = AddTabControl(Nothing)
                     DefineOptionsGroup = Me.AddTabedGroup(Tabcontrol, Core.Resources.General)
                 End If
 

@@ -15,12 +15,9 @@ Namespace Reports
         Public Sub New()
             DataProvider = New WEmplListOperDataProvider(Main.BOS)
             ' "2" is the list of employees not dismissed, as of the wage calculation date.
-            With AddParameter("EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, "2")
-            End With
-            With AddParameter("EmplListDate", Core.Resources.DateWord, Main.BOS.Params.WgCalcDate, "dd/MM/yyyy")
-            End With
-            With AddParameter("ContractType", Resources.WagesContractType, "")
-            End With
+            AddParameter("EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, "2")
+            AddParameter("EmplListDate", Core.Resources.DateWord, Main.BOS.Params.WgCalcDate, "dd/MM/yyyy")
+            AddParameter("ContractType", BusinessObjects.Resources.Resources.WagesContractType, "")
 
             With Columns
                 .Add("EmplTabCode", BusinessObjects.Resources.Resources.TabelNum)
@@ -29,7 +26,7 @@ Namespace Reports
                 .Add("Department", Core.Resources.Name)
                 .Add("Position", Core.Resources.Position)
                 .Add("Profession", BusinessObjects.Resources.Resources.Profession)
-                .Add("ContractTypeCaption", Resources.WagesContractType)
+                .Add("ContractTypeCaption", BusinessObjects.Resources.Resources.WagesContractType)
                 With .Add("DateOn", BusinessObjects.Resources.Resources.EmplDateOn)
                     .Format = "dd/MM/yyyy"
                 End With

@@ -19,17 +19,13 @@ Namespace Reports
             DataProvider = New WRepEmplListDataProvider(Main.BOS)
             ' The default list type "1" is the full list, the same default the dialog uses when
             ' stored values are ignored.
-            With AddParameter("EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, "1")
-            End With
+            AddParameter("EmplListType", BusinessObjects.Resources.Resources.WgEmplListType, "1")
             ' No date by default. A date is only asked for by list types that the dialog unlocks.
-            With AddParameter("EmplListDate", Core.Resources.DateWord, Nothing, "dd/MM/yyyy")
-            End With
+            AddParameter("EmplListDate", Core.Resources.DateWord, Nothing, "dd/MM/yyyy")
             ' An empty contract type is the same value the dialog writes when stored values are
             ' ignored.
-            With AddParameter("ContractType", Resources.WagesContractType, "")
-            End With
-            With AddParameter("Extended", Core.Resources.Extended, False)
-            End With
+            AddParameter("ContractType", BusinessObjects.Resources.Resources.WagesContractType, "")
+            AddParameter("Extended", Core.Resources.Extended, False)
 
             'Колонки
             With Columns
@@ -42,7 +38,7 @@ Namespace Reports
                     .Format = "dd/MM/yyyy"
                 End With
                 .Add("SocCard", BusinessObjects.Resources.Resources.IDNumber)
-                .Add("ContractTypeCaption", Resources.WagesContractType)
+                .Add("ContractTypeCaption", BusinessObjects.Resources.Resources.WagesContractType)
                 With .Add("DateOn", BusinessObjects.Resources.Resources.EmplDateOn)
                     .Format = "dd/MM/yyyy"
                 End With
@@ -273,7 +269,7 @@ Namespace Reports
                     .AddContextFunction("ContextFunctions", "SendWgRepRListByEmail", BusinessObjects.Resources.Resources.SendWgRepRListByEmail,
                                         AddressOf SendWgRepRListByEmail, "send_mail_16.png")
                 End If
-                .AddContextSeparator()
+                .AddContextSeparator("ContextFunctions")
                 If Main.BOS.UserAccess(2, 273) Then
                     .AddContextFunction("ContextFunctions", "WGIncomeTaxReport", BusinessObjects.Resources.Resources.WgIncomeTaxReport, AddressOf myFuncShowWGIncomeTaxReport, "doc_export_excel_16.png")
                 End If
@@ -624,7 +620,7 @@ Namespace Reports
                     DC_EmplListDate.IsReadOnly = True
                     ' Without stored values the contract type and Extended are reset to empty and
                     ' False.
-                    .AddDropDownControl("ContractType", Resources.WagesContractType, mContracType).Code = If(useParamValues, mDataView.ContractType, String.Empty)
+                    .AddDropDownControl("ContractType", BusinessObjects.Resources.Resources.WagesContractType, mContracType).Code = If(useParamValues, mDataView.ContractType, String.Empty)
                     .AddBooleanControl("Extended", Core.Resources.Extended).IsChecked = If(useParamValues, mDataView.Extended, False)
 
                     ' The list type is set last on purpose. Setting Code raises EditValueChanged,

@@ -211,7 +211,7 @@ Namespace Reports
 
                 ' Codes beginning with "920", "921", "922" or "924" are cut to those three
                 ' characters, so longer codes display under the shorter form.
-                If Inlist(Mid(TotalRepRow.FeeHoldCode, 1, 3), "920", "921", "922", "924") Then TotalRepRow.FeeHoldCode = Mid(TotalRepRow.FeeHoldCode, 1, 3)
+                If SettingsHelper.Inlist(Mid(TotalRepRow.FeeHoldCode, 1, 3), "920", "921", "922", "924") Then TotalRepRow.FeeHoldCode = Mid(TotalRepRow.FeeHoldCode, 1, 3)
 
                 ' Rows must come sorted so that type "1" rows precede types "2"/"3", which precede
                 ' type "9". Each subtotal is written only when the next group's first row arrives.
@@ -511,10 +511,10 @@ Namespace Reports
 
 
             If Not IsForSelectedEmployees Then
-                Dim empEdit As Controls.Editors.DropDownEdit = DialogWin.AddDropDownControl(PARAM_EMPLOYEECODE, Core.Resources.Employee, New EmployeesDataView(True), False, False, Not UseParamValues, True)
+                Dim empEdit As DropDownControl = DialogWin.AddDropDownControl(PARAM_EMPLOYEECODE, Core.Resources.Employee, New EmployeesDataView(True), False, False, Not UseParamValues, True)
                 empEdit.Code = If(UseParamValues, EmployeeCode, String.Empty)
 
-                Dim departmanEdit As Controls.Editors.DropDownEdit = DialogWin.AddDropDownControl(PARAM_DEPARTMENT, BusinessObjects.Resources.Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), False, False, True, True)
+                Dim departmanEdit As DropDownControl = DialogWin.AddDropDownControl(PARAM_DEPARTMENT, BusinessObjects.Resources.Resources.Department, New CodeCaptionPairsDataView("DEPARTMENTS"), False, False, True, True)
                 departmanEdit.Code = If(UseParamValues, Department, String.Empty)
             End If
 

@@ -17,18 +17,18 @@ Public Class WWordReports
 
             dw.HelpId = "Salary_Reports_PersonalData"
             dw.AddDropDownControl("Employee", QuataVik.Core.Resources.Employee, New WPFClient.Directories.EmployeesDataView(True, "", True), True, False, True, True, -1)
-            Dim printTemplatedv = New WPFClient.DirectoriesInner.PrintTemplatesDataView(CByte(ReportType.EmployeePersonalPaper))
+            Dim printTemplatedv = New WPFClient.DirectoriesInner.PrintTemplatesDataView(CByte(ReportType.EmplPersonalPaper))
             ' Preselects the default personal data sheet template by name, so the dialog starts
             ' with it chosen unless the user picks another.
-            dw.AddDropDownControl("PrintTemplate", QuataVik.Core.Resources.PrintTemplate, printTemplatedv, True, False, True, True, -1).Code = Main.BOS.Cache.Templates("D").GetReportDefaultPrintTemplate(ReportType.EmployeePersonalPaper).Name
+            dw.AddDropDownControl("PrintTemplate", QuataVik.Core.Resources.PrintTemplate, printTemplatedv, True, False, True, True, -1).Code = Main.BOS.Cache.Templates("D").GetReportDefaultPrintTemplate(ReportType.EmplPersonalPaper).Name
             If dw.ShowDialog() Then
                 Dim obj As Employee = New Employee(Main.BOS, dw.Value("Employee"))
                 If obj IsNot Nothing Then
-                    Dim templates As List(Of PrintTemplate) = Main.BOS.Cache.Templates("D").GetReportPrintTemplates(ReportType.EmployeePersonalPaper, dw.Value("PrintTemplate"), "")
+                    Dim templates As List(Of PrintTemplate) = Main.BOS.Cache.Templates("D").GetReportPrintTemplates(ReportType.EmplPersonalPaper, dw.Value("PrintTemplate"), "")
                     If templates IsNot Nothing Then
                         ' Only the first matching template is printed. An empty list throws here
                         ' and is reported by the handler below.
-                        PrintPreview(ReportType.EmployeePersonalPaper, obj, templates(0), 1)
+                        PrintPreview(ReportType.EmplPersonalPaper, obj, templates(0), 1)
                     Else
                         ' This is caught below and shown through the shared error handler, not
                         ' passed to the caller.

@@ -132,12 +132,12 @@ Namespace Reports
                 md.AddStoreValuesButton(layoutGroup)
             End If
             ' Период
-            Dim cntr As DateEditControl = md.AddDateControl(layoutGroup, "DateBegin", Core.Resources.DatePeriod, publicvalidation:=IsRefreshMode)
+            Dim cntr As DateEditControl = md.AddDateControl(layoutGroup, "DateBegin", Core.Resources.DatePeriod)
             cntr.EditValue = If(UseParamValues, DateBegin, HostingEnvironment.DateBegin)
-            cntr = md.AddDateControl(layoutGroup, "DateEnd", publicvalidation:=IsRefreshMode)
+            cntr = md.AddDateControl(layoutGroup, "DateEnd")
             cntr.EditValue = If(UseParamValues, DateEnd, HostingEnvironment.DateEnd)
 
-            md.AddSpecialDateButton(layoutGroup, DirectCast(md.GetEditBox("DateBegin"), DateEditControl), DirectCast(md.GetEditBox("DateEnd"), DateEditControl))
+            md.AddSpecialDateButton(layoutGroup, DirectCast(md.GetUIElement("DateBegin"), DateEditControl), DirectCast(md.GetUIElement("DateEnd"), DateEditControl))
 
             ' Rejects a period whose dates are wrong before the dialog can close with OK.
             AddHandler md.WindowValidation, AddressOf ParametersDialogValidation
@@ -153,7 +153,7 @@ Namespace Reports
         End Function
 
         Private Sub ParametersDialogValidation(ByVal dialog As DialogWindow, ByVal args As DialogWindowValidationArgs)
-            HostingEnvironment.ValidateWrongPeriod(dialog.Value("DateBegin"), dialog.Value("DateEnd"))
+            Settings.ValidateWrongPeriod(dialog.Value("DateBegin"), dialog.Value("DateEnd"))
         End Sub
 #End Region
 
@@ -336,7 +336,7 @@ Namespace Reports
 
                     ' The export log entry is written only when the bank call returned without an
                     ' exception.
-                    If exported Then doc.WriteToLog(DocumentLogOp.Export)
+                    If exported Then doc.WriteToLog(DocumentLogOp.ExportedToBank, "")
                     Main.BOS.CommitTrans()
                     'Обновление записи в БД в журнале
                     Main.CurrentViewPanel.Update(doc.ISN, True)
