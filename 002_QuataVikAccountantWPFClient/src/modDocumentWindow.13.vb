@@ -90,22 +90,22 @@ Partial Module modDocumentWindow
                                 Case eInvoicing.InvoiceStatus.Draft
                                     .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
-                                Case eInvoicing.InvoiceStatus.Confirmed
+                                Case eInvoicing.InvoiceStatus.Forwarded
                                     .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatus.ConfirmedPlus
+                                Case eInvoicing.InvoiceStatus.Rejected
                                     .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatus.Forwarded, eInvoicing.InvoiceStatus.Sent
+                                Case eInvoicing.InvoiceStatus.Confirmed, eInvoicing.InvoiceStatus.Proposed
                                     .RSInvoiceState = RSInvoiceStates.ConfirmedPlusState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatus.Proposed
+                                Case eInvoicing.InvoiceStatus.Revoked
                                     .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
-                                Case eInvoicing.InvoiceStatus.Replaced
+                                Case eInvoicing.InvoiceStatus.ConfirmedPlus
                                     .RSInvoiceState = RSInvoiceStates.CreatedState
                                     .RSInvoiceStatus = RSInvoiceStatuses.ConfirmedStatus
-                                Case eInvoicing.InvoiceStatus.Canceled
+                                Case eInvoicing.InvoiceStatus.Deleted
                                     .RSInvoiceState = RSInvoiceStates.CanceledState
                                     .RSInvoiceStatus = RSInvoiceStatuses.None
                             End Select
