@@ -51,6 +51,12 @@ namespace Microsoft.Office.Interop.Excel
         public AddIns AddIns { get; } = new AddIns();
         public bool Visible { get; set; }
 
+        /// <summary>Runs a VBA macro of an open workbook. The stand-in holds no macros and has no VBA engine, so it refuses.</summary>
+        public object Run(object Macro, params object[] Args)
+        {
+            throw new NotSupportedException("The Excel stand-in runs no macros: " + Macro);
+        }
+
         /// <summary>What Select picked last.</summary>
         public object Selection { get; internal set; }
 
@@ -98,8 +104,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public IEnumerator GetEnumerator() { return items.GetEnumerator(); }
 
-        /// <summary>Opens a file that SaveAs wrote (a cell a line: address, a tab, then its formula or constant); it becomes the active workbook. ReadOnly changes nothing: only SaveAs writes.</summary>
-        public Workbook Open(string Filename, object ReadOnly = null)
+        /// <summary>Opens a file that SaveAs wrote (a cell a line: address, a tab, then its formula or constant); it becomes the active workbook. ReadOnly changes nothing: only SaveAs writes; no links are updated.</summary>
+        public Workbook Open(string Filename, object UpdateLinks = null, object ReadOnly = null)
         {
             var wb = new Workbook(application, System.IO.Path.GetFileName(Filename)) { FullName = Filename };
             var ws = (Worksheet)wb.Worksheets[1];
@@ -157,9 +163,10 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>
         /// Writes the first sheet's cells, a line each: the address, a tab, then the formula or constant. The format
-        /// number is taken as given; the file is always written this way.
+        /// number is taken as given; the file is always written this way. No password, backup or sharing is kept.
         /// </summary>
-        public void SaveAs(string Filename, object FileFormat = null)
+        public void SaveAs(string Filename, object FileFormat = null, object Password = null, object WriteResPassword = null,
+            object ReadOnlyRecommended = null, object CreateBackup = null, XlSaveAsAccessMode AccessMode = XlSaveAsAccessMode.xlNoChange)
         {
             var lines = new List<string>();
             foreach (Cell cell in ((Worksheet)Worksheets[1]).CellsInOrder().Select(c => c.Value))

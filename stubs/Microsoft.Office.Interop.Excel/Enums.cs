@@ -34,6 +34,13 @@ namespace Microsoft.Office.Interop.Excel
         xlCut = 2
     }
 
+    public enum XlSaveAsAccessMode
+    {
+        xlNoChange = 1,
+        xlShared = 2,
+        xlExclusive = 3
+    }
+
     public enum XlWindowState
     {
         xlMaximized = -4137,
