@@ -52,6 +52,21 @@ Partial Public Class DocumentsJournalDataView
     End Try
   End Sub
 
+  ''' <summary>
+  ''' Ctrl+Up and Ctrl+Down move the focused document to the previous or next free order number of
+  ''' its day, in the journals that show the order number.
+  ''' </summary>
+  Private Sub DocumentsJournalShowDialog_PreviewKeyDown(sender As Object, e As KeyEventArgs)
+    If Not IsVisibleOrderNumColumn OrElse Keyboard.Modifiers <> ModifierKeys.Control Then Return
+    If e.Key = Key.Up Then
+      DocumentOrderNumberUp()
+      e.Handled = True
+    ElseIf e.Key = Key.Down Then
+      DocumentOrderNumberDown()
+      e.Handled = True
+    End If
+  End Sub
+
   Private Sub SetDocDraftState()
     StoreDocuments(True)
   End Sub
@@ -330,7 +345,7 @@ Partial Public Class DocumentsJournalDataView
     ' Deletable when there are stored entries or the system entries are in error. The type must
     ' also allow an empty entry list or the document must be draft or deleted, and the document
     ' must allow entries at all.
-    Return (mDoc.GetStoredEntriesList.Count OrElse mDoc.EntryState() = EntryStates.SystemGenerated_Draft) AndAlso (Not Main.BOS.CS.IsDocumentCannotStoreWithEmptyEntriesList(mDoc.DocType) OrElse mDoc.IsDraftOrDeleted) AndAlso mDoc.AllowCreateAnyEntries
+    Return (mDoc.GetStoredEntriesList.Count OrElse mDoc.EntryState = EntryStates.SystemGenerated_Draft) AndAlso (Not Main.BOS.CS.IsDocumentCannotStoreWithEmptyEntriesList(mDoc.DocType) OrElse mDoc.IsDraftOrDeleted) AndAlso mDoc.AllowCreateAnyEntries
   End Function
 
   Private Function IsPossibleGenerateSystemEntries(mDoc As Document) As Boolean

@@ -102,7 +102,7 @@ Namespace Reports
             For cnt As Integer = 0 To TaxInvoices.Count - 1
                 With TaxInvoices(cnt)
 
-                    docDesc = Main.BOS.CS.GetDocumentDescription(TaxInvoices(cnt))
+                    docDesc = Main.BOS.CS.GetDocumentDescription(TaxInvoices(cnt), DocumentDescriptionMode.TypeDateNum)
 
                     ' A waybill number is required only when MTList holds materials or fixed
                     ' assets.

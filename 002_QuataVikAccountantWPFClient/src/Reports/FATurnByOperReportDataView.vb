@@ -316,7 +316,7 @@ Namespace Reports
                                     New Directories.FAInvNumsDataView(True)).Code = If(useParamValues, _ownerDataView.InvNumCode, String.Empty)
 
                 If Not isRefreshMode Then
-                    AddColumnsSelectionTab(parentLG, additionalParamsLG)
+                    AddColumnsSelectionTab(parentLG, additionalParamsLG, Nothing)
                 End If
             End Sub
 

@@ -1069,10 +1069,10 @@ Namespace Reports
                     End If
                     .MaxRowId = RowID
 
-                    ' Under the ru localization, VATIncluded is applied as a straight percentage
+                    ' Under the Georgia localization, VATIncluded is applied as a straight percentage
                     ' of the gross sum. The other branch extracts VAT from the rate, as in
                     ' CreateNewMTInvoiceDoc.
-                    If Localization = Localizations.ru Then
+                    If SettingsHelper.Localization = Localizations.Georgia Then
                         'ՌՈՒՍԱՍՏԱՆ
                         .SummVAT = RoundAs(.MTList.Sum(Function(row) row.Summa * BOS.Params.VATIncluded / 100), 2)
                     Else
@@ -1430,7 +1430,7 @@ Namespace Reports
                 DD_CurCode = MyBase.AddDropDownControl(GeneralTabItem, "CurrCode", Core.Resources.Currency, New QuataVik.Core.UI.Directories.CurrencyDataView(True), False, False)
                 DD_CurCode.Code = If(useParamValues, _dataView.CurrCode, String.Empty)
                 DD_CurCode.IsReadOnly = True
-                CType(MyBase.AddBooleanControl(GeneralTabItem, "ShowVATSumma", BusinessObjects.Resources.Resources.ShowVATSumma, Not isRevalMode), Editors.CheckEdit).IsChecked = If(useParamValues, _dataView.ShowVATSumma, False)
+                CType(MyBase.AddBooleanControl(GeneralTabItem, "ShowVATSumma", BusinessObjects.Resources.Resources.ShowVATSumma, Not isRevalMode), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(useParamValues, _dataView.ShowVATSumma, False)
                 ' This is set after the currency code is restored. When the value changes, the
                 ' handler makes DD_CurCode editable and required only if "3" is selected, and
                 ' clears it otherwise.
@@ -1456,7 +1456,7 @@ Namespace Reports
                 DD_MTGroupCodeCaptionOption.Code = If(useParamValues, _dataView.MTGroupCodeCaptionOption, "1")
                 Dim DD_StorageCodeCaptionOption = MyBase.AddDropDownControl(additionalGroup, "StorageCodeCaption", BusinessObjects.Resources.Resources.ShowStorageCodeCaption, New QuataVik.Accountant.WPFClient.DirectoriesInner.CodeAndCaptionReviewOptionDataView, True, False)
                 DD_StorageCodeCaptionOption.Code = If(useParamValues, _dataView.StorageCodeCaptionOption, "1")
-                CType(MyBase.AddBooleanControl(additionalGroup, "ShowAlsoBadRows", BusinessObjects.Resources.Resources.ShowAlsoBadRows, True), Editors.CheckEdit).IsChecked = If(useParamValues, _dataView.ShowAlsoBadRows, False)
+                CType(MyBase.AddBooleanControl(additionalGroup, "ShowAlsoBadRows", BusinessObjects.Resources.Resources.ShowAlsoBadRows, True), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(useParamValues, _dataView.ShowAlsoBadRows, False)
                 ' Tabs is Nothing in by-databases mode, so the databases check must stay on this
                 ' call.
                 If Not isRefreshMode AndAlso Not _dataView._isFromDatabasesDataView Then

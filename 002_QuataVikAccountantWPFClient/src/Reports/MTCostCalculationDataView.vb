@@ -116,7 +116,7 @@ Public Class MTCostCalculationDataView
             BasedocView.DateEnd = CType(Dialog.Value("DateEnd"), Date)
             BasedocView.PartnerCode = CType(Dialog.Value("PartnerCode"), String)
             ' Only registered documents are offered for selection.
-            BasedocView.DocState = CommonConst.DocStates.Registered
+            BasedocView.DocState = CStr(Core.DocumentStates.ProcessedState)
             ShowVATSumma = CType(Dialog.Value("ShowVATSumma"), Boolean)
 
             Dim Browser = New ModalBrowser(BasedocView, False)
@@ -227,14 +227,14 @@ Public Class MTCostCalculationDataView
                     ' becomes "Col_" followed by its 32 hex digits. The data field name is this ID
                     ' prefixed with "fDISTRSUMMA_".
                     ColumnID = "Col_" & IsnDoctype.Key.ToString().Replace("-", "")
-                    .AddDynamic(ColumnID, Descr, "fDISTRSUMMA_" & ColumnID, DataColumnType.Dynamic).FooterSum = True
+                    .AddDynamic(ColumnID, Descr, "fDISTRSUMMA_" & ColumnID, DataColumnType.Decimal).FooterSum = True
                 End If
 
                 If ShowVATSumma Then
                     ' Uses a separate "Col_VAT_" prefix so the VAT column never clashes with the
                     ' sum column for the same document.
                     ColumnID = "Col_VAT_" & IsnDoctype.Key.ToString().Replace("-", "")
-                    .AddDynamic(ColumnID, Descr & ", " & QuataVik.Core.Resources.SummaVAT, "fDISTRSUMMAVAT_" & ColumnID, DataColumnType.Dynamic).FooterSum = True
+                    .AddDynamic(ColumnID, Descr & ", " & QuataVik.Core.Resources.SummaVAT, "fDISTRSUMMAVAT_" & ColumnID, DataColumnType.Decimal).FooterSum = True
                 End If
 
             Next

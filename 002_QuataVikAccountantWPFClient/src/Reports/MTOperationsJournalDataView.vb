@@ -670,12 +670,12 @@ Namespace Reports
                     Dim EntryStateAssigned As Boolean = CShort(storedDoc.EntryState).Inlist(2, 3)
                     If Not EntryStateAssigned AndAlso storedDoc.GetStoredEntriesList.Count <> 0 Then
                         Dim entriesToClone As New List(Of Accountant.BusinessObjects.EntriesEngine.EntriesRow)
-                        For Each Entry In storedDoc.GetStoredEntriesList
+                        For Each Entry As Accountant.BusinessObjects.EntriesEngine.EntriesRow In storedDoc.GetStoredEntriesList
                             entriesToClone.Add(Entry.Clone(DocHeader))
                         Next
 
                         storedDoc.SetNewEntryList()
-                        For Each Entry In entriesToClone
+                        For Each Entry As Accountant.BusinessObjects.EntriesEngine.EntriesRow In entriesToClone
                             storedDoc.AddNewEntry(Entry)
                         Next
                     End If

@@ -298,7 +298,7 @@ Namespace Reports
 
         Public Overrides Sub DocumentHistory()
             If CurrentViewPanel Is Nothing Then Exit Sub
-            Dim CurrentRow As BusinessObjects.Reports.MTStockTakingListDataProvider.DataRow = Me.CurrentViewPanel.FocusedRow
+            Dim CurrentRow As BusinessObjects.Reports.MTStockTakingListDataProvider.DataRow = Main.CurrentViewPanel.FocusedRow
             If CurrentRow IsNot Nothing Then
                 ' Opens the change log for the focused document's ISN.
                 Call New Core.UI.Reports.DocumentLogDataView(CurrentRow.ISN).Show(False, True)

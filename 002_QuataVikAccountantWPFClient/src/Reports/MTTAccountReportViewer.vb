@@ -229,7 +229,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
                     ' followed by a blank line and a page break labelled with material code,
                     ' storage and caption.
                     If Not oList Is mSelectedRows(mSelectedRows.Count - 1) Then
-                        .AddString()
+                        .AddString("")
                         .AddPageBreak(oMaterial.MTCode & " / " & oList.Storage & " " & oMaterial.Caption)
                     End If
                 Next
@@ -597,7 +597,7 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             ' With no movements one empty line stands in for the list; the opening, turnover and
             ' closing rows are still written.
             If TAccStartTotal.MTTAccountRows Is Nothing OrElse TAccStartTotal.MTTAccountRows.Count = 0 Then
-                .AddString()
+                .AddString("")
             Else
 
                 If GroupByCorrObject Then

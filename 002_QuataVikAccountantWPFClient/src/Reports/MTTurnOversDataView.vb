@@ -412,7 +412,7 @@ Namespace Reports
         mPotentiallyColumns.AddRange(Me.Columns.ViewList)
         If Not _isFromDatabasesDataView Then
           For Each col In
-            BOS.Cache.Materials.GetDataViewColumns(BusinessObjects.Resources.Resources.MaterialValue)
+            BOS.Cache.Materials.GetDataViewColumns(BusinessObjects.Resources.Resources.MaterialValue, "", "")
             mPotentiallyColumns.Add(New DataViewColumn(col, True))
           Next
         End If

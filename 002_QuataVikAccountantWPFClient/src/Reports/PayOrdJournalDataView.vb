@@ -332,7 +332,7 @@ Namespace Reports
                 ' when the user is an admin or can access the bank database.
                 If row IsNot Nothing AndAlso AllowOperation Then
 
-                    If Main.BOS.IsAdmin OrElse Main.BOS.CS.CanAccessDB(DBType.DB_BANK) Then
+                    If Main.BOS.IsAdmin OrElse Main.BOS.CS.CanAccessDB(BusinessObjects.Common.SubSystemTypes.BankSS) Then
 
                         .AddContextFunction("ContextFunctions", "ExportToBank", QuataVik.Core.Resources.ExportToBank,
                                         AddressOf ExportToBank)

@@ -213,7 +213,7 @@ Public Class PriceListDataView
                     }
             Dim editor As DevExpress.Xpf.Editors.ImageEdit = New DevExpress.Xpf.Editors.ImageEdit With {
                 .IsReadOnly = True,
-                .ShowLoadDialogOnClickMode = ShowLoadDialogOnClickMode.Default,
+                .ShowLoadDialogOnClickMode = ShowLoadDialogOnClickMode.Auto,
                 .EditMode = EditMode.InplaceInactive,
                 .EditValue = row.Image,
                 .Width = 200,
@@ -244,8 +244,8 @@ Public Class PriceListDataView
             ' are visible is decided after each load.
             For Each row In Main.BOS.Data.GetPriceListTypesDataProviderInnerDir(False).Execute(Nothing)
                 'For dynamic columns: 1. Code;2.Caption; 3.Column; 4.Real ColumnType
-                .AddDynamic("PD_" & row.Code, QuataVik.Core.Resources.DateWord, "PD_" & row.Code, QuataVik.Core.DataColumnType.fdbColDate).isSystem = True
-                With .AddDynamic("PT_" & row.Code, row.Caption, "PT_" & row.Code, QuataVik.Core.DataColumnType.fdbColCurrency)
+                .AddDynamic("PD_" & row.Code, QuataVik.Core.Resources.DateWord, "PD_" & row.Code, QuataVik.Core.DataColumnType.Date).isSystem = True
+                With .AddDynamic("PT_" & row.Code, row.Caption, "PT_" & row.Code, QuataVik.Core.DataColumnType.Decimal)
                     .isSystem = True
                     .Format = formatString
                 End With

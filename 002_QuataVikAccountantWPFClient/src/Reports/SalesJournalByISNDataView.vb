@@ -72,7 +72,7 @@ Namespace Reports
 			Dialog.AddDropDownControl("SyntIncAccCode", QuataVik.Accountant.BusinessObjects.Resources.EarnAcc, COADataView, , , Not UseParamValues).Code = If(UseParamValues, SyntIncAccCode, String.Empty)
 			Dialog.AddDropDownControl("SyntExpAccCode", QuataVik.Accountant.BusinessObjects.Resources.ExpAcc, COADataView, , , Not UseParamValues).Code = If(UseParamValues, SyntExpAccCode, String.Empty)
 			CType(Dialog.AddBooleanControl("ShowByDiffParties", QuataVik.Core.Resources.ByDiffParties, True), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowByDiffParties, False)
-			Dialog.AddDropDownControl("CurrCode", QuataVik.Core.Resources.Currency, New QuataVik.Core.UI.Directories.CurrencyDataView()).Code = If(UseParamValues, CurrCode, String.Empty)
+			Dialog.AddDropDownControl("CurrCode", QuataVik.Core.Resources.Currency, New QuataVik.Core.UI.Directories.CurrencyDataView(True)).Code = If(UseParamValues, CurrCode, String.Empty)
 			Dialog.AddLine()
 			CType(Dialog.AddBooleanControl("ShowCurrencies", QuataVik.Accountant.BusinessObjects.Resources.ShowCurrencies, True), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowCurrencies, False)
 			CType(Dialog.AddBooleanControl("ShowVATSumma", QuataVik.Accountant.BusinessObjects.Resources.ShowVATSumma, True), DevExpress.Xpf.Editors.CheckEdit).IsChecked = If(UseParamValues, ShowVATSumma, False)

@@ -24,8 +24,8 @@ Public Class SalesJournalDataView
         ParamsAnalyticsCount = BOS.Params().AnalyticsCount
         DataProvider = New SalesJournalDataProvider(BOS)
 
-        AddParameter("DateBegin", DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy", True, Nothing)
-        AddParameter("DateEnd", DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy", True, Nothing)
+        AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment().DateBegin, "dd/MM/yy", True, Nothing)
+        AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment().DateEnd, "dd/MM/yy", True, Nothing)
         AddParameter("Storage", Core.Resources.Storage, "", "", True, Nothing)
         AddParameter("MaterialGroup", Core.Resources.Group, "", "", True, Nothing)
         AddParameter("MaterialCode", MaterialValue, "", "", True, Nothing)
@@ -36,7 +36,7 @@ Public Class SalesJournalDataView
         AddParameter("PartnerType", PartnerGroup, "", "", True, Nothing)
         AddParameter("PartnerCode", Core.Resources.Buyer, "", "", True, Nothing)
         ' Every access to OperationTypes elsewhere is guarded by this same localization check.
-        If SettingsHelper.Localization = Localizations.uz Then
+        If SettingsHelper.Localization = Localizations.Armenia Then
             AddParameter("OperationTypes", MatRepOperationType, "", "", True, Nothing)
         End If
         AddParameter("ShowByDiffParties", Core.Resources.ByDiffParties, False, "", True, Nothing)
@@ -526,7 +526,7 @@ Public Class SalesJournalDataView
             End If
             ' OperationTypes is registered as a parameter only under the uz localization, so it is
             ' read only behind the same check here, in the dialog and in ApplyParams.
-            If SettingsHelper.Localization = Localizations.uz Then .OperationTypes = OperationTypes
+            If SettingsHelper.Localization = Localizations.Armenia Then .OperationTypes = OperationTypes
             .CurrCode = CurrCode
             .ShowCurrencies = ShowCurrencies
             .ShowVATSumma = ShowVATSumma
@@ -689,7 +689,7 @@ Public Class SalesJournalDataView
                     ' Rows of operation type "V" cannot be a base for a return, and neither can a
                     ' service row in the single-row case.
                     If row.OpType = "V" Then Throw New ASException(BusinessObjects.Resources.Resources.ErrInvalidBaseDocTypeForMTReturn)
-                    If row.ItemType = CStr(ItemType.Service) Then Throw New ASException(BusinessObjects.Resources.Resources.ErrInvalidItemTypeForMTReturn)
+                    If row.ItemType = CStr(CommonConst.InvoiceRowType.Services) Then Throw New ASException(BusinessObjects.Resources.Resources.ErrInvalidItemTypeForMTReturn)
                     rows.Add(row)
                 End If
             Else
@@ -698,7 +698,7 @@ Public Class SalesJournalDataView
                 ' effective VAT type.
                 For Each row As SalesJournalDataProvider.DataRow In Main.CurrentViewPanel.GetSelectedRows(Of SalesJournalDataProvider.DataRow)()
                     If row.OpType = "V" Then Throw New ASException(BusinessObjects.Resources.Resources.ErrInvalidBaseDocTypeForMTReturn)
-                    If row.ItemType <> CStr(ItemType.Service) Then
+                    If row.ItemType <> CStr(CommonConst.InvoiceRowType.Services) Then
                         If Not String.IsNullOrWhiteSpace(currCode) AndAlso currCode <> row.CurrCode Then Throw New ASException(BusinessObjects.Resources.Resources.ErrDifferentCurrNotAllowedForMTReturn)
                         currCode = row.CurrCode
 
@@ -831,7 +831,7 @@ Public Class SalesJournalDataView
                             ' foreign amount is cost × UnitCoeff / CurrCoeff. For example, cost
                             ' 250 with UnitCoeff 1 and CurrCoeff 2 gives 125.0000, with prices at
                             ' 4 decimals and sums at 2.
-                            If Base = Guid.Empty AndAlso .ItemType = CStr(ItemType.Material) Then
+                            If Base = Guid.Empty AndAlso .ItemType = CStr(CommonConst.InvoiceRowType.Materials) Then
                                 If currCode = BOS.NCC() Then
                                     .CostPrice = row.Cost
                                     .CostSumma = row.CostSumm
@@ -958,9 +958,9 @@ Public Class SalesJournalDataView
             With AddDropDownControl(generalGroup, "SyntExpAccCode", ExpAcc, dvChartOfAccounts, False, False, Not useParamValues)
                 .Code = If(useParamValues, mDataView.SyntExpAccCode, String.Empty)
             End With
-            If SettingsHelper.Localization = Localizations.uz Then AddMultiSelectDropDownControl(generalGroup, "OperationTypes", MatRepOperationType, New MTOperationsDataView(True), False, True).SelectedString = If(useParamValues, mDataView.OperationTypes, String.Empty)
+            If SettingsHelper.Localization = Localizations.Armenia Then AddMultiSelectDropDownControl(generalGroup, "OperationTypes", MatRepOperationType, New MTOperationsDataView(True), False, True).SelectedString = If(useParamValues, mDataView.OperationTypes, String.Empty)
             AddBooleanControl(generalGroup, "ShowByDiffParties", Core.Resources.ByDiffParties, True, False).IsChecked = If(useParamValues, mDataView.ShowByDiffParties, False)
-            AddDropDownControl(generalGroup, "CurrCode", Core.Resources.Currency, New Core.UI.Directories.CurrencyDataView()).Code = If(useParamValues, mDataView.CurrCode, String.Empty)
+            AddDropDownControl(generalGroup, "CurrCode", Core.Resources.Currency, New Core.UI.Directories.CurrencyDataView(True)).Code = If(useParamValues, mDataView.CurrCode, String.Empty)
 
             AddLine(generalGroup)
             AddBooleanControl(generalGroup, "ShowCurrencies", BusinessObjects.Resources.Resources.ShowCurrencies, True, False).IsChecked = If(useParamValues, mDataView.ShowCurrencies, False)
@@ -1004,7 +1004,7 @@ Public Class SalesJournalDataView
                 .SyntExpAccCode = CType(Value("SyntExpAccCode"), String)
                 .PartnerType = CType(Value("PartnerType"), String)
                 .PartnerCode = CType(Value("PartnerCode"), String)
-                If SettingsHelper.Localization = Localizations.uz Then .OperationTypes = CType(Value("OperationTypes"), String)
+                If SettingsHelper.Localization = Localizations.Armenia Then .OperationTypes = CType(Value("OperationTypes"), String)
                 .ShowByDiffParties = CType(Value("ShowbyDiffParties"), Boolean)
                 .CurrCode = CType(Value("CurrCode"), String)
                 .ShowCurrencies = CType(Value("ShowCurrencies"), Boolean)

@@ -112,7 +112,7 @@ Namespace Reports
                 mPotentiallyColumns = New List(Of DataViewColumn)
                 mPotentiallyColumns.AddRange(.ViewList)
                 If Not _isFromDatabasesDataView Then
-                    For Each dc As Core.DataColumn In BOS.Cache.Partners.GetDataViewColumns(Core.Resources.Partner, , , False, False, True)
+                    For Each dc As Core.DataColumn In BOS.Cache.Partners.GetDataViewColumns(Core.Resources.Partner, "", "", False, False, True)
                         mPotentiallyColumns.Add(New DataViewColumn(dc, True))
                     Next
                 End If

@@ -50,10 +50,10 @@ Namespace Reports
 
                 DataProvider = New BusinessObjects.Reports.SyntheticAccountsTurnoversByDatabasesDataProvider(BOS, listOfDatabases)
             Else
-                ' AnalyticsCount.None enables neither analytic, Two enables both, and any other
+                ' An AnalyticsCount of 0 enables neither analytic, 2 enables both, and any other
                 ' value enables only the first.
-                IsAnalytic1Enabled = BOS.Params.AnalyticsCount <> BusinessObjects.AnalyticsCount.None
-                IsAnalytic2Enabled = BOS.Params.AnalyticsCount = BusinessObjects.AnalyticsCount.Two
+                IsAnalytic1Enabled = BOS.Params.AnalyticsCount <> 0
+                IsAnalytic2Enabled = BOS.Params.AnalyticsCount = 2
 
                 DataProvider = New BusinessObjects.Reports.SyntheticAccountsTurnoversDataProvider(BOS)
             End If

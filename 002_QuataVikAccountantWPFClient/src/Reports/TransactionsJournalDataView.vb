@@ -914,8 +914,8 @@ Public Class TransactionsJournalDataView
             If mDataView.mDraftEntries Then
                 With AddDropDownControl("DocState", Core.Resources.DocumentState, mDataView.mDocumentStatesTypesDataView, False, False, True, True, -1)
                     ' When parameter values are not used, or DocState is Nothing, the state
-                    ' defaults to DocumentState.Done as text.
-                    .Code = If(useParamValues AndAlso mDataView.DocState IsNot Nothing, mDataView.DocState, CStr(DocumentState.Done))
+                    ' defaults to DocumentState.Draft as text.
+                    .Code = If(useParamValues AndAlso mDataView.DocState IsNot Nothing, mDataView.DocState, CStr(DocumentState.Draft))
                 End With
             End If
             With AddBooleanControl("ShowCurrencies", BusinessObjects.Resources.Resources.ShowCurrencies, True)
@@ -1294,7 +1294,7 @@ Public Class TransactionsJournalDataView
                         With d
                             .Caption = CurrentDocument.Decode(True) &
                         " (" & If(IsDeleted, Core.Resources.DeletedState, If(CurrentDocument.IsDraft, Core.Resources.Draft, Core.Resources.Processed)) & " " & BusinessObjects.Resources.Resources.DeleteTransactions & ")"
-                            .Mode = DialogWindowMode.Dialog
+                            .Mode = DialogWindowMode.DeleteMode
                             Dim DateEdit As DateEditControl = .AddDateControl("DocDate", Core.Resources.DateWord, False, False, False)
                             DateEdit.IsReadOnly = True
                             DateEdit.EditValue = CurrentDocument.DocDate
@@ -1306,7 +1306,7 @@ Public Class TransactionsJournalDataView
                             EC.AllowPattern = False
                             EC.AllowMagic = False
                             Dim EntriesListToShow As New List(Of EntriesRow)
-                            For Each Entry In CurrentDocument.GetStoredEntriesList
+                            For Each Entry As EntriesRow In CurrentDocument.GetStoredEntriesList
                                 EntriesListToShow.Add(Entry.Clone(CurrentDocument))
                             Next
                             EC.EntriesRows = EntriesListToShow

@@ -48,12 +48,12 @@ Namespace Reports
                 .Add("SocCardNum", BusinessObjects.Resources.Resources.IDNumber)
                 ' The net-pay column OP951 is added before the accruals, so it comes right after
                 ' the identity columns.
-                .AddDynamic("OP" + "951".Trim(), BusinessObjects.Resources.Resources.WgInHand, "OP" + "951".Trim(), DataColumnType.Number).FooterSum = True
+                .AddDynamic("OP" + "951".Trim(), BusinessObjects.Resources.Resources.WgInHand, "OP" + "951".Trim(), DataColumnType.Decimal).FooterSum = True
 
                 ' Keys are trimmed so that the name matches the one AfterLoadData looks up. For
                 ' example, key "105 " gives "OP105".
                 For Each KVP As KeyValuePair(Of String, String) In DicFees
-                    .AddDynamic("OP" + KVP.Key.Trim(), KVP.Value, "OP" + KVP.Key.Trim(), DataColumnType.Number).FooterSum = True
+                    .AddDynamic("OP" + KVP.Key.Trim(), KVP.Value, "OP" + KVP.Key.Trim(), DataColumnType.Decimal).FooterSum = True
                 Next
 
                 .Add("TotalFees", BusinessObjects.Resources.Resources.WgTotalFees).FooterSum = True
@@ -62,9 +62,9 @@ Namespace Reports
                     ' Code 971 uses the PayedSalary caption instead of the one from the
                     ' dictionary.
                     If KVP.Key = "971" Then
-                        .AddDynamic("OP" + KVP.Key.Trim(), BusinessObjects.Resources.Resources.PayedSalary, "OP" + KVP.Key.Trim(), DataColumnType.Number).FooterSum = True
+                        .AddDynamic("OP" + KVP.Key.Trim(), BusinessObjects.Resources.Resources.PayedSalary, "OP" + KVP.Key.Trim(), DataColumnType.Decimal).FooterSum = True
                     Else
-                        .AddDynamic("OP" + KVP.Key.Trim(), KVP.Value, "OP" + KVP.Key.Trim(), DataColumnType.Number).FooterSum = True
+                        .AddDynamic("OP" + KVP.Key.Trim(), KVP.Value, "OP" + KVP.Key.Trim(), DataColumnType.Decimal).FooterSum = True
                     End If
                 Next
 
@@ -182,7 +182,7 @@ Namespace Reports
             ' The store-values button is only offered on the first run, not on refresh.
             If Not IsRefreshMode Then dlg.AddStoreValuesButton(lgTopGroup)
 
-            Dim edStartDate As DevExpress.Xpf.Editors.DateEdit = dlg.AddMonthYearControl(lgTopGroup, "StartDate", QuataVik.Core.Resources.DatePeriod)
+            Dim edStartDate As DevExpress.Xpf.Editors.DateEdit = dlg.AddMonthYearControl(lgTopGroup, "StartDate", QuataVik.Core.Resources.DatePeriod, True)
             ' Without saved parameters, both months default to the current calculation date.
             edStartDate.EditValue = IIf(UseParamValues, StartDate, BOS.Params.WgCalcDate)
 

@@ -15,12 +15,12 @@ Public Class WEditEntriesDataView
         Me.DataProvider = BOS.Data.GetWEditEntriesDataProvider(EmplID)
         MyEmplID = EmplID
         ' CalcDate is always the first day of the month of the payroll calculation date.
-        CalcDate = DateSerial(Year(BOS.Params.WgCalcDate.Value), Month(BOS.Params.WgCalcDate.Value), 1)
+        CalcDate = DateSerial(DateAndTime.Year(BOS.Params.WgCalcDate.Value), DateAndTime.Month(BOS.Params.WgCalcDate.Value), 1)
         With Columns
             .Add("FactDate", DateWord)
             .Add("Department", Resources.Department)
             .Add("EmployeeCode", Resources.TabelNum)
-            .Add("EmployeeName", Employee)
+            .Add("EmployeeName", Core.Resources.Employee)
             .Add("FeeHoldCode", Resources.FeeHoldCode)
             .Add("FeeHoldName", Resources.FeeHoldName)
             .Add("AccDb", Resources.ReportTAccTheAccountDb)
@@ -32,7 +32,7 @@ Public Class WEditEntriesDataView
         End With
     End Sub
     Public Overrides Function Caption() As String
-        Return Resources.EditEmployeeEntries & " " & CalcDate.MonthName(False, False) & " " & Year(CalcDate)
+        Return Resources.EditEmployeeEntries & " " & CalcDate.MonthName(False, False) & " " & DateAndTime.Year(CalcDate)
     End Function
     Public Overrides ReadOnly Property Name As String
         Get
@@ -88,7 +88,7 @@ Public Class WEditEntriesDataView
             If DataViewRow Is Nothing Then Exit Sub
             ' An employee with code 971 entries in the calculation month cannot have entries
             ' deleted. The edit dialog and document editing make the same check.
-            If BOS.CS.ExistsWEntriesRows(DataViewRow.EmplID, CalcDate, CalcDate, CreateListCondition("971", "fFEEHOLD", " ", True)) Then
+            If BOS.CS.ExistsWEntriesRows(DataViewRow.EmplID, CalcDate, CalcDate, StringExtension.CreateListCondition("971", "fFEEHOLD", " ", True)) Then
                 Throw New ASException(String.Format(Resources.WgExistPaymsCantDelete, DataViewRow.EmployeeCode))
             End If
             BOS.CS.CheckWorkingPeriod(DataViewRow.FactDate, True, Nothing)
@@ -140,18 +140,18 @@ Public Class WEditEntriesDataView
         Dim Row As WEditEntriesRow = Main.CurrentViewPanel.FocusedRow
         If Row Is Nothing Then Exit Sub
         BOS.CS.CheckEntriesSingle(Row.EmplID, False, Nothing)
-        If BOS.CS.ExistsWEntriesRows(Row.EmplID, CalcDate, CalcDate, CreateListCondition("971", "fFEEHOLD", " ", True)) Then
+        If BOS.CS.ExistsWEntriesRows(Row.EmplID, CalcDate, CalcDate, StringExtension.CreateListCondition("971", "fFEEHOLD", " ", True)) Then
             Throw New ASException(String.Format(Resources.WgExistPaymsCantEdit, Row.EmployeeCode))
         End If
         modDocumentWindow.ShowDocument(Row.OPISN, Nothing, False, False, -1)
     End Sub
     Protected Overrides Sub ApplyParametersToDataProvider()
         With DirectCast(DataProvider, WEditEntriesDataProvider)
-            .StartDate = DateSerial(Year(CalcDate), Month(CalcDate), 1)
+            .StartDate = DateSerial(DateAndTime.Year(CalcDate), DateAndTime.Month(CalcDate), 1)
             ' The last day of the month is the first day of the next month minus one day, for
             ' example 1 April − 1 = 31 March. For December, DateSerial rolls month 13 into January
             ' of the next year.
-            .EndDate = FormatDDMMYY(DateAdd("d", -1, DateSerial(Year(CalcDate), Month(CalcDate) + 1, 1)))
+            .EndDate = FormatDDMMYY(DateAdd("d", -1, DateSerial(DateAndTime.Year(CalcDate), DateAndTime.Month(CalcDate) + 1, 1)))
             .EmployeeID = MyEmplID
         End With
     End Sub
@@ -189,7 +189,7 @@ Public Class WEditEntriesDataView
             CurrentRow = DirectCast(Main.CurrentViewPanel.FocusedRow, WEditEntriesRow)
             If CurrentRow Is Nothing Then Exit Sub
             BOS.CS.CheckEntriesSingle(CurrentRow.EmplID, False, Nothing)
-            If BOS.CS.ExistsWEntriesRows(CurrentRow.EmplID, WEditEntriesDataView.CalcDate, WEditEntriesDataView.CalcDate, CreateListCondition("971", "fFEEHOLD", " ", True)) Then
+            If BOS.CS.ExistsWEntriesRows(CurrentRow.EmplID, WEditEntriesDataView.CalcDate, WEditEntriesDataView.CalcDate, StringExtension.CreateListCondition("971", "fFEEHOLD", " ", True)) Then
                 Throw New ASException(String.Format(BusinessObjects.Resources.Resources.WgExistPaymsCantEdit, CurrentRow.EmployeeCode))
             End If
             Caption = BusinessObjects.Resources.Resources.FeeHoldEdit
@@ -322,7 +322,7 @@ Public Class WEditEntriesDataView
                                     ' calculation month, index 1 is used, otherwise index 2. For
                                     ' example, a VacDate of 1 April with a March calculation month
                                     ' gives 31 March, which matches, so index 1 is used.
-                                    If Month(DateAdd("d", -1, CurrentRow.VacDate)) = Month(WEditEntriesDataView.CalcDate) Then
+                                    If DateAndTime.Month(DateAdd("d", -1, CurrentRow.VacDate)) = DateAndTime.Month(WEditEntriesDataView.CalcDate) Then
                                         .DaySummList(1).Day = dialog.Value("Days")
                                         .DaySummList(1).Summ = dialog.Value("SUMMR")
                                     Else

@@ -22,7 +22,7 @@ Public Class WWordReports
             ' with it chosen unless the user picks another.
             dw.AddDropDownControl("PrintTemplate", QuataVik.Core.Resources.PrintTemplate, printTemplatedv, True, False, True, True, -1).Code = Main.BOS.Cache.Templates("D").GetReportDefaultPrintTemplate(ReportType.EmplPersonalPaper).Name
             If dw.ShowDialog() Then
-                Dim obj As Employee = New Employee(Main.BOS, dw.Value("Employee"))
+                Dim obj As Employee = New Employee(Main.BOS, CStr(dw.Value("Employee")))
                 If obj IsNot Nothing Then
                     Dim templates As List(Of PrintTemplate) = Main.BOS.Cache.Templates("D").GetReportPrintTemplates(ReportType.EmplPersonalPaper, dw.Value("PrintTemplate"), "")
                     If templates IsNot Nothing Then
