@@ -157,7 +157,7 @@ Namespace Directories
 		Private Sub ShowEditDialog(ByVal mode As DialogWindowMode, Optional ByVal forCreateCopy As Boolean = False)
 			Dim row As AccCorrsRow = Nothing
 			' Both dropdowns share this one list, built for synthetic chart-of-accounts nodes.
-			Dim dvCh As ChartOfAccountsListDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.None, "", "", False, True)
+			Dim dvCh As ChartOfAccountsListDataView = New ChartOfAccountsListDataView(True, ChartOfAccountsNodeType.Leaf, ChartOfAccountsPartnerIdentType.All, "", "", False, True)
 			Dim dlg As DialogWindow = New DialogWindow(Nothing)
 			dlg.Caption = BusinessObjects.Resources.Resources.AccCorr
 			dlg.Mode = mode
