@@ -862,7 +862,7 @@ Public Class PayOrdWindow
         ' Drafts skip both checks. A receiver account that is neither all digits nor a valid
         ' IBAN needs confirmation; answering No cancels the save and focuses the field.
         If Not sr.MakeDraft _
-            AndAlso sr.StoreMode <> StoreMode.Delete _
+            AndAlso sr.StoreMode <> StoreMode.WithRegenerateSystemEntriesOrDeleteEntries _
             AndAlso Not IsNumeric(DD_ReceiverSettlAcc.Code) _
             AndAlso Not IBAN.Check(DD_ReceiverSettlAcc.Code) _
             AndAlso Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ValidateInvalidRecAccKey, Caption, MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.No Then
