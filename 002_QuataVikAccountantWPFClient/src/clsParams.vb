@@ -82,9 +82,9 @@ Public Class DocPrintTemplateRow
 
     Private Shared Sub ValidatePrintTemplate(ByVal row As DocPrintTemplateRow, ByVal info As DevExpress.XtraEditors.DXErrorProvider.ErrorInfo)
         If Not String.IsNullOrWhiteSpace(row.NewValue) Then
-            ' Templates are looked up by dealer code, document type and name. Zero matches means
+            ' Document templates ("D") are looked up by document type and name. Zero matches means
             ' the name is unknown for this document type.
-            If Main.BOS.CacheBase.Templates(BusinessObjects.DilerCode).GetDocumentPrintTemplates(row.ParCode, row.NewValue).Count = 0 Then
+            If Main.BOS.CacheBase.Templates("D").GetDocumentPrintTemplates(row.ParCode, row.NewValue).Count = 0 Then
                 ' An unknown name is marked Critical. A blank name skips the lookup and is not
                 ' flagged.
                 info.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical
