@@ -155,7 +155,7 @@ Namespace Reports
 					Dim lDateEnd = .AddDateControl(lCommandsGroup, "DateEnd", "")
 					lDateEnd.EditValue = If(UseParamValues, DateEnd, UI.Settings.HostingEnvironment().DateEnd)
 					.AddSpecialDateButton(lCommandsGroup, lDateBegin, lDateEnd)
-					.AddNumericControl("Precision", Core.Resources.Accuracy).EditValue = If(UseParamValues, Precision, 0D)
+					.AddNumericControl("Precision", Core.Resources.Accuracy, 16, 2).EditValue = If(UseParamValues, Precision, 0D)
 					' Period validation is attached only in period mode, because only that mode
 					' has both dates.
 					AddHandler lDialog.WindowValidation, AddressOf ParametersDialogValidation
