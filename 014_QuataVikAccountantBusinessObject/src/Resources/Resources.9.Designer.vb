@@ -123,6 +123,60 @@ Namespace Resources
         End Property
 
         '''<summary>
+        '''  Looks up a localized string similar to WgAstStep1.
+        '''</summary>
+        Public ReadOnly Property WgAstStep1() As String
+            Get
+                Return ResourceManager.GetString("WgAstStep1", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to WgAstStep2.
+        '''</summary>
+        Public ReadOnly Property WgAstStep2() As String
+            Get
+                Return ResourceManager.GetString("WgAstStep2", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to WgAstStep3.
+        '''</summary>
+        Public ReadOnly Property WgAstStep3() As String
+            Get
+                Return ResourceManager.GetString("WgAstStep3", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to WgAstStep4.
+        '''</summary>
+        Public ReadOnly Property WgAstStep4() As String
+            Get
+                Return ResourceManager.GetString("WgAstStep4", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to WgAstStep5.
+        '''</summary>
+        Public ReadOnly Property WgAstStep5() As String
+            Get
+                Return ResourceManager.GetString("WgAstStep5", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to WgAstStep6.
+        '''</summary>
+        Public ReadOnly Property WgAstStep6() As String
+            Get
+                Return ResourceManager.GetString("WgAstStep6", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
         '''  Looks up a localized string similar to {0} &quot;{1}&quot; не действительный.
         '''</summary>
         Public ReadOnly Property WgAstTitle() As String
