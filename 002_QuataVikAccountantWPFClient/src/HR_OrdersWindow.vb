@@ -141,6 +141,46 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
 
 #End Region
 
+#Region "Load and Fill"
+
+    Protected Overrides Sub LoadDataToControls()
+        With Doc
+            BE_DocNum.EditValue = .DocNum
+            DC_Date.EditValue = .DocDate
+            DD_Employee.Code = .EmplCode
+            ' Dismissal orders have no department, position or fee grid.
+            If DD_Department IsNot Nothing Then DD_Department.Code = .Department
+            If DD_Position IsNot Nothing Then DD_Position.Code = .Position
+            CB_Comment.EditValue = .Comment
+            If FeesHolds IsNot Nothing Then
+                FeesHolds.Clear()
+                For Each row As EmplFeeHold In .EmplFeesHolds
+                    FeesHolds.Add(row)
+                Next
+            End If
+        End With
+        MyBase.LoadDataToControls()
+    End Sub
+
+    Protected Overrides Sub FillDocument(ByVal sr As StoreRequest)
+        With Doc
+            .DocNum = BE_DocNum.Text
+            ' An empty date is stored as Date.MinValue.
+            If DC_Date.EditValue.HasValue Then .DocDate = DC_Date.EditValue.Value Else .DocDate = Date.MinValue
+            .EmplCode = DD_Employee.Code
+            If DD_Department IsNot Nothing Then .Department = DD_Department.Code
+            If DD_Position IsNot Nothing Then .Position = DD_Position.Code
+            .Comment = If(CB_Comment.EditValue Is Nothing, "", CB_Comment.EditValue.ToString)
+            If FeesHolds IsNot Nothing Then
+                .EmplFeesHolds.Clear()
+                .EmplFeesHolds.AddRange(FeesHolds)
+            End If
+        End With
+        MyBase.FillDocument(sr)
+    End Sub
+
+#End Region
+
 #Region "Handlers for Modes"
 
     Protected Overrides Sub OnNew()
