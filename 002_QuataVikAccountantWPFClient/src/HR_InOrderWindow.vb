@@ -35,4 +35,10 @@ Public Class HR_InOrderWindow
         MyBase.LoadDataToControls()
     End Sub
 
+    Protected Overrides Sub FillDocument(ByVal sr As StoreRequest)
+        ' An empty date control stores Date.MinValue, as the dismissal order does.
+        If DC_DateOn.EditValue.HasValue Then Doc.DateOn = DC_DateOn.EditValue.Value Else Doc.DateOn = Date.MinValue
+        MyBase.FillDocument(sr)
+    End Sub
+
 End Class
