@@ -336,9 +336,8 @@ Public Class NavigationBarsController
                     MessageBox.Show(Core.Resources.ImportExtensions, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
                 End If
             Case NavigationBarCommands.MakeAssemblyFromExtensions
-                If BOS.MetaDataInfo.CompileAndStoreExtensions() Then
-                    MessageBox.Show(Core.Resources.MakeAssemblyFromExtensions, CommonConst.ProgramName, MessageBoxButton.OK, MessageBoxImage.Information)
-                End If
+                Dim compileDialog As New Core.UI.CSharpCompileDialog()
+                compileDialog.Invoke()
             Case NavigationBarCommands.DataViewsExtensions : ShowView(New Core.UI.MetaData.DataViewsExtensionsDataView(), subSystem, command)
             Case NavigationBarCommands.DocumentsExtensions : ShowView(New Core.UI.MetaData.DocumentsExtensionsDataView(), subSystem, command)
             Case NavigationBarCommands.TreesDefinitions : ShowView(New Core.UI.MetaData.TreeDefinitionsDataView(), subSystem, command)

@@ -291,6 +291,7 @@ End Function
 Public Function UpdateDocETLState(ByVal sessionId As Guid, ByVal seqNumber As Integer, ByVal ISN As Guid) As Boolean Implements IAccountantService.UpdateDocETLState
     Using Context = SessionsManager.GetCallContext(sessionId, seqNumber)
         Context.BOS.CS().UpdateDocETLState(ISN, CStr(1), CStr(2))
+        Return True
     End Using
 End Function
 Public Function CreateCashOutDoc(ByVal sessionId As Guid, ByVal seqNumber As Integer, ByVal CashOutDocInfo As CashOutDocInfo) As Guid Implements IAccountantService.CreateCashOutDoc

@@ -274,7 +274,7 @@ L0:
         Else
             Connector.messagebox("Error calculating report!", vbCritical)
         End If
-        CalcMode = 0
+        Connector.CalcMode = 0
         Connector.EndSession()
     End Sub
 

@@ -95,6 +95,10 @@ Public Class DataViewsExtensionsDataView
                     End If
 
                 End If
+                If Not IsNothing(row) Then
+                    .AddContextFunction("ContextFunctions", "ViewToXML", QuataVik.Core.Resources.View, AddressOf ViewToXMLDataView, "", "", False, True)
+                    .AddContextFunction("ContextFunctions", "ExportToXML", QuataVik.Core.Resources.ExportToXML, AddressOf ExportToXMLDataView, "", "", False, True)
+                End If
             End With
         End If
     End Sub

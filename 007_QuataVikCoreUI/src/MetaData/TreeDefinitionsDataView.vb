@@ -96,6 +96,17 @@ Public Class TreeDefinitionsDataView
     End Sub
 
 
+    Protected Overrides Sub InitContextFunctions()
+        If Settings.HostingEnvironment.CurrentViewPanel IsNot Nothing Then
+            With Settings.HostingEnvironment.CurrentViewPanel
+                If Not IsNothing(.FocusedRow) Then
+                    .AddContextFunction("ContextFunctions", "ViewToXML", QuataVik.Core.Resources.View, AddressOf ViewToXMLTreeDef, "", "", False, True)
+                    .AddContextFunction("ContextFunctions", "ExportToXML", QuataVik.Core.Resources.ExportToXML, AddressOf ExportToXMLTreeDef, "", "", False, True)
+                End If
+            End With
+        End If
+    End Sub
+
     Private Sub ViewToXMLTreeDef()
         ExportOrViewToXML(False)
     End Sub

@@ -121,6 +121,16 @@ Namespace MetaData
 			End If
 		End Sub
 
+		Protected Overrides Sub InitContextFunctions()
+			If Settings.HostingEnvironment.CurrentViewPanel Is Nothing Then Return
+			With Settings.HostingEnvironment.CurrentViewPanel
+				If Not IsNothing(.FocusedRow) Then
+					.AddContextFunction("ContextFunctions", "ViewToXML", QuataVik.Core.Resources.View, AddressOf ViewToXMLAWP, "", "", False, True)
+					.AddContextFunction("ContextFunctions", "ExportToXML", QuataVik.Core.Resources.ExportToXML, AddressOf ExportToXMLAWP, "", "", False, True)
+				End If
+			End With
+		End Sub
+
 		Private Sub ViewToXMLAWP()
 			ExportOrViewToXML(False)
 		End Sub
@@ -241,6 +251,10 @@ Namespace MetaData
 					.AddContextFunction("ContextFunctions", "Calculate", Resources.CalculateReport,
 					  AddressOf CalculateUserReport, "", "", False, True)
 				End If
+				If Not IsNothing(.FocusedRow) Then
+					.AddContextFunction("ContextFunctions", "ViewToXML", QuataVik.Core.Resources.View, AddressOf ViewToXMLUserReport, "", "", False, True)
+					.AddContextFunction("ContextFunctions", "ExportToXML", QuataVik.Core.Resources.ExportToXML, AddressOf ExportToXMLUserReport, "", "", False, True)
+				End If
 			End With
 
 		End Sub
@@ -347,6 +361,16 @@ Namespace MetaData
 				CType(Me.DataProvider, DocumentsExtensionsDataProvider).Delete(definition.Name, definition.TS)
 				Settings.HostingEnvironment.CurrentViewPanel.Update(definition.Name, True)
 			End If
+		End Sub
+
+		Protected Overrides Sub InitContextFunctions()
+			If Settings.HostingEnvironment.CurrentViewPanel Is Nothing Then Return
+			With Settings.HostingEnvironment.CurrentViewPanel
+				If Not IsNothing(.FocusedRow) Then
+					.AddContextFunction("ContextFunctions", "ViewToXML", QuataVik.Core.Resources.View, AddressOf ViewToXMLDocExts, "", "", False, True)
+					.AddContextFunction("ContextFunctions", "ExportToXML", QuataVik.Core.Resources.ExportToXML, AddressOf ExportToXMLDocExts, "", "", False, True)
+				End If
+			End With
 		End Sub
 
 		Private Sub ViewToXMLDocExts()
