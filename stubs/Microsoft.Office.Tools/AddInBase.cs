@@ -1,6 +1,6 @@
 // Stand-in for the Visual Studio Tools for Office runtime's add-in base (Microsoft.Office.Tools.AddInBase): the entry
-// class of an add-in derives from it; Start is the runtime's side, which hands the add-in its host application,
-// raises Startup, publishes the add-in's automation object and hands the host the add-in's ribbon.
+// class of an add-in derives from it; Start is the runtime's side, which in the host's order hands the add-in its host
+// application, asks for its ribbon and publishes its automation object, then raises Startup.
 using System;
 using Microsoft.Office.Core;
 
@@ -22,13 +22,14 @@ namespace Microsoft.Office.Tools
         public IRibbonExtensibility Start(object application, COMAddIn entry)
         {
             Application = application;
-            Startup?.Invoke(this, EventArgs.Empty);
+            IRibbonExtensibility ribbon = CreateRibbonExtensibilityObject();
             if (entry != null)
             {
                 entry.Object = RequestComAddInAutomationService();
                 entry.Connect = true;
             }
-            return CreateRibbonExtensibilityObject();
+            Startup?.Invoke(this, EventArgs.Empty);
+            return ribbon;
         }
 
         /// <summary>The runtime's side when the host closes or unloads the add-in.</summary>
