@@ -1,7 +1,8 @@
 // Stand-in for the Word object model (Microsoft.Office.Interop.Word): Application, Documents, Document, Range,
 // Sections, Section, PageSetup and Font, as the client uses them to merge .docx files. There is no Word or COM
 // here: a Document is the .docx package, read and written with DocumentFormat.OpenXml. A section break is a
-// paragraph carrying the ending section's properties; FormattedText copies the body of another document.
+// paragraph carrying the ending section's properties; FormattedText copies the body of another document with
+// the image parts its pictures point at.
 // Nothing is shown or printed: Visible only keeps its value, and PrintOut records the document in
 // ApplicationClass.Printed.
 using System;
@@ -11,6 +12,7 @@ using System.Runtime.InteropServices;
 using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Packaging;
 using W = DocumentFormat.OpenXml.Wordprocessing;
+using A = DocumentFormat.OpenXml.Drawing;
 
 namespace Microsoft.Office.Interop.Word
 {
@@ -78,6 +80,7 @@ namespace Microsoft.Office.Interop.Word
         public string FullName { get; private set; }
         public bool Saved { get; set; }
         internal W.Body Body { get { return package.MainDocumentPart.Document.Body; } }
+        internal MainDocumentPart MainPart { get { return package.MainDocumentPart; } }
 
         /// <summary>The whole main text of the document.</summary>
         public Range Content { get { return new Range(this, 0, BodyBlocks.Count); } }
@@ -169,7 +172,13 @@ namespace Microsoft.Office.Interop.Word
             {
                 int at = End;
                 foreach (var block in value.doc.BodyBlocks.Skip(value.Start).Take(value.End - value.Start))
-                    doc.InsertBlock(at++, block.CloneNode(true));
+                {
+                    var copy = block.CloneNode(true);
+                    if (value.doc != doc)
+                        foreach (var blip in copy.Descendants<A.Blip>().Where(b => b.Embed != null))
+                            blip.Embed = doc.MainPart.GetIdOfPart(doc.MainPart.AddPart(value.doc.MainPart.GetPartById(blip.Embed)));
+                    doc.InsertBlock(at++, copy);
+                }
                 End = at;
             }
         }
