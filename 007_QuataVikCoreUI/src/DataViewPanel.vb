@@ -369,7 +369,7 @@ Partial Public Class DataViewPanel
         UnboundColumnData(e.Column.FieldName, Grid.GetListIndexByRowHandle(e.Node.RowHandle), e, Not e.Node.HasChildren)
     End Sub
 
-    Private Sub UnboundColumnData(ByVal fieldName As String, ByVal listIndex As Integer, ByVal e As GridColumnDataEventArgs, ByVal isLeaf As Boolean)
+    Private Sub UnboundColumnData(ByVal fieldName As String, ByVal listIndex As Integer, ByVal e As ColumnDataEventArgsBase, ByVal isLeaf As Boolean)
         If listIndex < 0 Then Exit Sub
         Select Case fieldName
             Case "Selected"

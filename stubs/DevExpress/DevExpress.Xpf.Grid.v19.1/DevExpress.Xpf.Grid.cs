@@ -378,23 +378,30 @@ namespace DevExpress.Xpf.Grid
         public RowData RowData { get; private set; }
     }
 
-    /// <summary>Asks for (IsGetData) or hands back (IsSetData) the value of an unbound column in one row.</summary>
-    public class GridColumnDataEventArgs : EventArgs
+    /// <summary>Asks for (IsGetData) or hands back (IsSetData) the value of an unbound column: what the grid's and the tree's events share.</summary>
+    public abstract class ColumnDataEventArgsBase : EventArgs
     {
-        public GridColumnDataEventArgs(ColumnBase column, int listSourceRowIndex, bool isGetData, object value)
-        { Column = column; ListSourceRowIndex = listSourceRowIndex; IsGetData = isGetData; Value = value; }
+        protected ColumnDataEventArgsBase(ColumnBase column, bool isGetData, object value) { Column = column; IsGetData = isGetData; Value = value; }
         public ColumnBase Column { get; private set; }
-        public int ListSourceRowIndex { get; private set; }
         public bool IsGetData { get; private set; }
         public bool IsSetData { get { return !IsGetData; } }
         public object Value { get; set; }
+    }
+
+    /// <summary>The unbound value of one row of the grid's list source.</summary>
+    public class GridColumnDataEventArgs : ColumnDataEventArgsBase
+    {
+        public GridColumnDataEventArgs(ColumnBase column, int listSourceRowIndex, bool isGetData, object value) : base(column, isGetData, value)
+        { ListSourceRowIndex = listSourceRowIndex; }
+        public int ListSourceRowIndex { get; private set; }
         public object Source { get; internal set; }
         public object GetListSourceFieldValue(string fieldName) { return ((DataControlBase)Source).GetListSourceFieldValue(ListSourceRowIndex, fieldName); }
     }
 
-    public class TreeListUnboundColumnDataEventArgs : GridColumnDataEventArgs
+    /// <summary>The unbound value of one node of the tree.</summary>
+    public class TreeListUnboundColumnDataEventArgs : ColumnDataEventArgsBase
     {
-        public TreeListUnboundColumnDataEventArgs(ColumnBase column, TreeListNode node, bool isGetData, object value) : base(column, node.RowHandle, isGetData, value) { Node = node; }
+        public TreeListUnboundColumnDataEventArgs(ColumnBase column, TreeListNode node, bool isGetData, object value) : base(column, isGetData, value) { Node = node; }
         public TreeListNode Node { get; private set; }
     }
 
@@ -1363,7 +1370,7 @@ namespace DevExpress.Xpf.Grid
         {
             if (CustomUnboundColumnData == null) return;
             var node = GetNodeByRowHandle(DataControl.GetRowHandleByListIndex(e.ListSourceRowIndex)) ?? new TreeListNode(DataControl.GetRowByListIndex(e.ListSourceRowIndex));
-            var te = new TreeListUnboundColumnDataEventArgs(e.Column, node, e.IsGetData, e.Value) { Source = DataControl };
+            var te = new TreeListUnboundColumnDataEventArgs(e.Column, node, e.IsGetData, e.Value);
             CustomUnboundColumnData(this, te);
             e.Value = te.Value;
         }
