@@ -52,25 +52,20 @@ Public Class Part008Tests
     End Sub
 
     <Fact>
-    Public Sub Host_ListensAtTheBaseAddressOfItsConfig()
+    Public Sub GetVersion_AtTheBaseAddressOfTheHostsConfig_AnswersTheVersionOfTheServiceAssembly()
         Dim config = XDocument.Load(Service.HostPath & ".config")
         Dim baseAddress = config.Descendants("baseAddresses").Elements("add").Single().Attribute("baseAddress").Value
+        Dim client = New ChannelFactory(Of IAccountantService)(New BasicHttpBinding(), New EndpointAddress(baseAddress)).CreateChannel()
 
-        Assert.Equal(baseAddress, Service.Address)
+        Assert.Equal(GetType(IAccountantService).Assembly.GetName().Version.ToString(), client.GetVersion())
     End Sub
 
     <Fact>
-    Public Sub GetVersion_AnswersTheVersionOfTheServiceAssembly()
-        Assert.Equal(GetType(IAccountantService).Assembly.GetName().Version.ToString(), Service.Client().GetVersion())
-    End Sub
-
-    <Fact>
-    Public Sub StartSession_WithNoSqlServerReachable_AnswersAFaultSayingSo()
+    Public Sub StartSession_WithNoSqlServerReachable_AnswersTheServicesShieldedFault()
         Dim fault = Assert.Throws(Of FaultException)(Sub() Service.Client().StartSession("admin", "", "ACCDB", ""))
 
-        ' Mono's SqlClient names the failed connect by its SNI error 40, could not open a
-        ' connection to SQL Server.
-        Assert.Contains("error: 40", fault.Message)
+        ' The service's ExceptionShielding answers the failed login as a fault of its own side.
+        Assert.True(fault.Code.IsReceiverFault)
     End Sub
 
     <Fact>

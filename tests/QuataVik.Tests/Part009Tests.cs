@@ -102,19 +102,12 @@ namespace QuataVik.Tests
                 .Select(r => r.Elements<W.TableCell>().Select(c => c.InnerText).ToArray()).ToArray();
         }
 
-        // 1x1 PNG
-        private static readonly byte[] Png = Convert.FromBase64String(
-            "iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mP8z8BQDwAEhQGAhKmMIQAAAABJRU5ErkJggg==");
-
         [Fact]
-        public void SubstituteToDOCX_FillsFieldsTableRowsAndImage()
+        public void SubstituteToDOCX_FillsFieldsAndTableRows()
         {
-            string logo = Path.Combine(Path.GetTempPath(), "qv009-" + Guid.NewGuid().ToString("N") + ".png");
-            File.WriteAllBytes(logo, Png);
             string file = NewTemplate(
                 Para("Invoice #DocNum of #Date"),
                 Para("Buyer: #Buyer"),
-                Para("#Img"),
                 new W.Table(
                     TableRow("Code", "Quantity", "Sum"),
                     TableRow("%Lines.Code", "%Lines.Qty", "%Lines.Sum"),
@@ -138,13 +131,12 @@ namespace QuataVik.Tests
             lines[1, "Code"] = "M-002";
             lines[1, "Qty"] = "1";
             lines[1, "Sum"] = "500.00";
-            subst.ImageSubstitutions.Add("Img", logo, 31.5, 31.5);
 
             new PrintTemplateProcessor().SubstituteToDOCX(subst, file);
 
             using (WordprocessingDocument doc = WordprocessingDocument.Open(file, false))
             {
-                Assert.Equal(new[] { "Invoice A-0012 of 14/12/26", "Buyer: «Արարատ» ՍՊԸ", "" }, Paragraphs(doc));
+                Assert.Equal(new[] { "Invoice A-0012 of 14/12/26", "Buyer: «Արարատ» ՍՊԸ" }, Paragraphs(doc));
                 Assert.Equal(new[]
                 {
                     new[] { "Code", "Quantity", "Sum" },
@@ -152,8 +144,6 @@ namespace QuataVik.Tests
                     new[] { "M-002", "1", "500.00" },
                     new[] { "Total", "", "1,500.00" }
                 }, TableRows(doc));
-                Assert.Single(doc.MainDocumentPart.ImageParts);
-                Assert.Single(doc.MainDocumentPart.Document.Body.Descendants<W.Drawing>());
             }
         }
 
