@@ -30,6 +30,8 @@ Public Class EntriesControl
     Private ReadOnly mDoc As Document
     Private mEntriesRows As IList(Of EntriesRow) = New BindingList(Of EntriesRow)
     Private mSettingRows As Boolean
+    Private WithEvents mDocParams As PatternParams
+    Private mCalculator As PatternFormulaCalculator
     Private ReadOnly PatternGroup As DockPanel
     Private ReadOnly MagicButton As Button
 
@@ -40,6 +42,14 @@ Public Class EntriesControl
     ''' The parameters a pattern's formulas read (sums, currency, rate, comment, analytics).
     ''' </summary>
     Public Property DocParams As PatternParams
+        Get
+            Return mDocParams
+        End Get
+        Set(ByVal value As PatternParams)
+            mDocParams = value
+            If mCalculator IsNot Nothing AndAlso value IsNot Nothing Then mCalculator.Params = value
+        End Set
+    End Property
     Public Property EntriesState As EntriesStates = EntriesStates.SystemGenerated
     Public Property Owner As Object
 
@@ -80,6 +90,9 @@ Public Class EntriesControl
         End With
         AddHandler GridControlTransactions.WriteToStatusBarForCurrentRow, AddressOf OnWriteToStatusBarForCurrentRow
         AddHandler GridControlTransactions.View.CellValueChanged, AddressOf OnRowsEdited
+        AddHandler GridControlTransactions.AddingRow, AddressOf OnAddingRow
+        AddHandler GridControlTransactions.DublicatingRow, AddressOf OnDublicatingRow
+        AddHandler GridControlTransactions.DeletedRow, Sub() MarkManualEdited()
         AddHandler MagicButton.Click, Sub() RaiseEvent AutoGenerateEntries(Me)
         root.Children.Add(GridControlTransactions)
         Content = root
@@ -95,7 +108,9 @@ Public Class EntriesControl
     End Property
 
     ''' <summary>
-    ''' Rows set here come from the program, so the state returns to SystemGenerated.
+    ''' Rows set here take their state from the first row, as the document does when it stores
+    ''' them: SystemGenerated when there is none or it is system-generated, else ManualEdited.
+    ''' They are no longer the rows of a chosen pattern.
     ''' </summary>
     Public Property EntriesRows As IList(Of EntriesRow)
         Get
@@ -106,7 +121,8 @@ Public Class EntriesControl
             mSettingRows = True
             GridControlTransactions.ItemsSource = mEntriesRows
             mSettingRows = False
-            EntriesState = EntriesStates.SystemGenerated
+            mCalculator = Nothing
+            EntriesState = If(mEntriesRows.Count > 0 AndAlso Not mEntriesRows(0).IsSystemGenerated, EntriesStates.ManualEdited, EntriesStates.SystemGenerated)
         End Set
     End Property
 
@@ -158,32 +174,103 @@ Public Class EntriesControl
     Public Sub SetFocusAndAddRow()
         If IsReadOnly Then Exit Sub
         GridControlTransactions.Focus()
+        GridControlTransactions.InnerAddRow(New DocumentGridAddingRowEventArgs(GridControlTransactions))
+    End Sub
+
+    ''' <summary>
+    ''' Ins / "+": appends an empty row numbered after the others.
+    ''' </summary>
+    Private Sub OnAddingRow(ByVal sender As Object, ByVal e As DocumentGridAddingRowEventArgs)
         Dim row As New EntriesRow(mDoc)
         row.Trans = CShort(mEntriesRows.Count + 1)
         mEntriesRows.Add(row)
-        If Not TypeOf mEntriesRows Is IBindingList Then GridControlTransactions.ItemsSource = mEntriesRows
+        e.rowNumber = mEntriesRows.Count - 1
+        MarkManualEdited()
+    End Sub
+
+    ''' <summary>
+    ''' F9: appends a copy of the focused row, numbered after the others.
+    ''' </summary>
+    Private Sub OnDublicatingRow(ByVal sender As Object, ByVal e As DocumentGridDublicatingRowEventArgs)
+        Dim row = TryCast(GridControlTransactions.Grid.GetRow(e.rowHandle), EntriesRow)
+        If row Is Nothing Then Exit Sub
+        Dim newRow = row.Clone(mDoc)
+        newRow.Trans = CShort(mEntriesRows.Count + 1)
+        mEntriesRows.Add(newRow)
+        e.newRowNumber = mEntriesRows.Count - 1
+        MarkManualEdited()
+    End Sub
+
+    ''' <summary>
+    ''' The rows are the user's now: none counts as system-generated any more, so the document
+    ''' stores them as they are and loads them back as ManualEdited.
+    ''' </summary>
+    Private Sub MarkManualEdited()
+        For Each row In mEntriesRows
+            row.IsSystemGenerated = False
+        Next
         EntriesState = EntriesStates.ManualEdited
     End Sub
 
     ''' <summary>
     ''' A chosen pattern replaces the rows with the ones its formulas give for DocParams; they are
-    ''' kept as the user's rows. An empty code leaves the rows alone.
+    ''' kept as the user's rows, and the calculator is kept to recalculate them. Formulas such as
+    ''' TurnDb(...) run over the host's period. An empty code leaves the rows alone.
     ''' </summary>
     Private Sub cmbPatterns_EditValueChanged(ByVal sender As Object, ByVal e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles cmbPatterns.EditValueChanged
         Try
             If mSettingRows OrElse String.IsNullOrWhiteSpace(cmbPatterns.Code) Then Exit Sub
             Dim calculator As New PatternFormulaCalculator(Main.BOS)
             If DocParams IsNot Nothing Then calculator.Params = DocParams
-            If Settings.HostingEnvironment IsNot Nothing Then calculator.CurrentDate = Settings.HostingEnvironment.CurrentDate
+            If Settings.HostingEnvironment IsNot Nothing Then
+                calculator.CurrentDate = Settings.HostingEnvironment.CurrentDate
+                calculator.DateBegin = Settings.HostingEnvironment.DateBegin
+                calculator.DateEnd = Settings.HostingEnvironment.DateEnd
+            End If
             EntriesRows = calculator.GenerateTransactions(mDoc, cmbPatterns.Code)
+            mCalculator = calculator
             EntriesState = EntriesStates.ManualEdited
         Catch ex As Exception
             Settings.ErrorHandler(ex)
         End Try
     End Sub
 
-    Private Sub OnRowsEdited(ByVal sender As Object, ByVal e As EventArgs)
-        If Not mSettingRows Then EntriesState = EntriesStates.ManualEdited
+    ''' <summary>
+    ''' A cell edit makes the rows the user's; pattern rows from the edited one on are
+    ''' recalculated, so rows that refer to it follow.
+    ''' </summary>
+    Private Sub OnRowsEdited(ByVal sender As Object, ByVal e As DevExpress.Xpf.Grid.CellValueChangedEventArgs)
+        If mSettingRows Then Exit Sub
+        MarkManualEdited()
+        RecalculatePatternRows(mEntriesRows.IndexOf(TryCast(e.Row, EntriesRow)), e.Column.FieldName, e.OldValue)
+    End Sub
+
+    ''' <summary>
+    ''' A change of the order's sum, currency, rate or date changes the amounts as an edit of the
+    ''' currency sum does; the other parameters change only the formulas that read them.
+    ''' </summary>
+    Private Sub mDocParams_PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Handles mDocParams.PropertyChanged
+        RecalculatePatternRows(0, If(e.PropertyName.Inlist("SummaChanged", "CurCodeChanged", "CourseChanged", "DateChanged"), "SummCurr", e.PropertyName), Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Recalculates the rows of the chosen pattern from startIndex on. The calculator names the
+    ''' grid's SummCurr, CurrCodeDb and CurrCodeCr as SummaCurr, CurrDb and CurrCr.
+    ''' </summary>
+    Private Sub RecalculatePatternRows(ByVal startIndex As Integer, ByVal fieldName As String, ByVal oldValue As Object)
+        If mCalculator Is Nothing OrElse startIndex < 0 Then Exit Sub
+        Try
+            Select Case fieldName
+                Case "SummCurr" : fieldName = "SummaCurr"
+                Case "CurrCodeDb" : fieldName = "CurrDb"
+                Case "CurrCodeCr" : fieldName = "CurrCr"
+            End Select
+            Dim rows = TryCast(mEntriesRows, BindingList(Of EntriesRow))
+            mCalculator.RecalculateRows(startIndex, If(rows, New BindingList(Of EntriesRow)(mEntriesRows)), fieldName, oldValue)
+            GridControlTransactions.Grid.RefreshData()
+        Catch ex As Exception
+            Settings.ErrorHandler(ex)
+        End Try
     End Sub
 
     Private Sub OnWriteToStatusBarForCurrentRow(ByVal sender As Object, ByVal msg As String)
