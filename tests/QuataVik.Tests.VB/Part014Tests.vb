@@ -298,4 +298,27 @@ Public Class Part014Tests
         Assert.Equal("AN3DB(1) Invalid pattern!", an.ErrorText)
     End Sub
 
+    ' A pattern row that reads an earlier row follows it: the entries grid recalculates its
+    ' pattern rows through the calculator when the order's sum changes (as an edit of SummaCurr).
+    <Fact>
+    Public Sub PatternRow_FollowsItsSourceRow_OnRecalculation()
+        Dim bos As New BusinessObjectsServer("127.0.0.1")
+        Dim calculator As New PatternFormulaCalculator(bos)
+        Dim pattern As New PatternDefinition(bos)
+        Dim rows As New System.ComponentModel.BindingList(Of EntriesEngine.EntriesRow) From {
+            New EntriesEngine.EntriesRow(pattern) With {.PatRowNum = 1, .SummCurrPat = "P(SUMMACUR)", .SummNCCPat = "P(SUMMANC)"},
+            New EntriesEngine.EntriesRow(pattern) With {.PatRowNum = 2, .SummCurrPat = "SUMMA(1)*0.18", .SummNCCPat = "SUMMANC(1)*0.18"}}
+        calculator.Params.ParamSumCUR = 100D
+        calculator.Params.ParamSumNDE = 100D
+        calculator.RecalculateRows(0, rows, "SummaCurr", Nothing)
+        Assert.Equal(18D, rows(1).SummCurr)
+
+        calculator.Params.ParamSumCUR = 250D
+        calculator.Params.ParamSumNDE = 500D
+        calculator.RecalculateRows(0, rows, "SummaCurr", Nothing)
+        Assert.Equal(250D, rows(0).SummCurr)
+        Assert.Equal(45D, rows(1).SummCurr)
+        Assert.Equal(90D, rows(1).SummNCC)
+    End Sub
+
 End Class
