@@ -42,10 +42,11 @@ Public Class Part010Tests
     End Sub
 
     <Fact>
-    Public Sub OperatorLogin_TakesTheSessionKey()
-        Dim response = Connected().OperatorLogin(3, "4321")
+    Public Sub OperatorLogin_OpensASessionThatLogoutCloses()
+        Dim ecr = Connected()
+        ecr.OperatorLogin(3, "4321")
 
-        Assert.Equal(24, response.GetKeyBytes().Length)
+        Assert.True(ecr.OperatorLogout())
     End Sub
 
     <Fact>
@@ -77,6 +78,39 @@ Public Class Part010Tests
 
         Assert.Equal(150, returned.total)
         Assert.Equal(sold.rseq + 1, returned.rseq)
+    End Sub
+
+    <Fact>
+    Public Sub PrintReceipt_RefusesAnUnderpaidReceipt()
+        Dim ecr = Connected()
+        ecr.OperatorLogin(3, "4321")
+
+        Dim ex = Assert.Throws(Of ECRException)(Sub() ecr.PrintReceipt(PrintMode.Product, New List(Of Item) From {NewItem(2, 150, "Bread")}, 100))
+        Assert.Equal(152, ex.ErrCode)
+    End Sub
+
+    <Fact>
+    Public Sub PrintPrePaymentReceipt_TotalIsThePaidAmount()
+        Dim ecr = Connected()
+        ecr.OperatorLogin(3, "4321")
+
+        Dim response = CType(ecr.PrintPrePaymentReceipt(5000), PrintReceiptResponse)
+
+        Assert.Equal(5000, response.total)
+        Assert.Equal(0, response.change)
+    End Sub
+
+    <Fact>
+    Public Sub GetReceipt_ReadsASoldReceiptByNumber_AndRefusesAnUnknownNumber()
+        Dim ecr = Connected()
+        ecr.OperatorLogin(3, "4321")
+        Dim sold = CType(ecr.PrintReceipt(PrintMode.Product, New List(Of Item) From {NewItem(2, 150, "Bread"), NewItem(1, 300, "Cheese")}, 600), PrintReceiptResponse)
+
+        Dim receipt = ecr.GetReceipt(CStr(sold.rseq), sold.crn)
+
+        Assert.Equal("600.00", receipt.ta)
+        Assert.Equal({"Bread", "Cheese"}, receipt.totals.Select(Function(t) t.gn))
+        Assert.Equal(174, Assert.Throws(Of ECRException)(Sub() ecr.GetReceipt(CStr(sold.rseq + 1), sold.crn)).ErrCode)
     End Sub
 
     <Fact>
