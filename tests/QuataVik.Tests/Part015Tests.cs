@@ -1,13 +1,9 @@
 using System;
-using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Security.Cryptography;
 using System.Text;
-using System.Threading.Tasks;
-using Newtonsoft.Json.Linq;
+using PaymentServers;
 using PaymentSystems.Exceptions;
 using PaymentSystems.IdramClient;
 using PaymentSystems.InecoPayClient;
@@ -18,15 +14,15 @@ using Xunit;
 namespace QuataVik.Tests
 {
     /// <summary>
-    /// Part 015: the payment clients, each against a stand-in of its service on 127.0.0.1:47015
-    /// (the test project's app.config points the clients' addresses there).
+    /// Part 015: the payment clients, each against the stand-in of its service (stubs/PaymentServers) on
+    /// 127.0.0.1:47015 (the test project's app.config points the clients' addresses there).
     /// </summary>
-    public class Part015Tests : IClassFixture<Part015Tests.PaymentServices>
+    public class Part015Tests : IClassFixture<Part015Tests.Services>
     {
         const string Key = "k3y";
-        readonly PaymentServices _services;
+        readonly Services _services;
 
-        public Part015Tests(PaymentServices services)
+        public Part015Tests(Services services)
         {
             _services = services;
         }
@@ -147,164 +143,11 @@ namespace QuataVik.Tests
         }
 
         /// <summary>
-        /// Stand-in for the Telcell, Idram, PayX and InecoPay services: every payment is unpaid until
-        /// a test pays it; a request signed with another key than the merchant's is refused.
+        /// The stand-in of the four services (stubs/PaymentServers) for the merchant whose key is Key.
         /// </summary>
-        public sealed class PaymentServices : IDisposable
+        public sealed class Services : PaymentServices
         {
-            readonly HttpListener _listener = new HttpListener();
-            readonly List<KeyValuePair<string, decimal>> _paid = new List<KeyValuePair<string, decimal>>();
-            readonly HashSet<string> _invoices = new HashSet<string>();
-            int _transfers;
-            public readonly List<Tuple<string, string>> TelcellCancels = new List<Tuple<string, string>>();
-            public readonly Dictionary<string, string> IdramPayments = new Dictionary<string, string>();
-
-            public PaymentServices()
-            {
-                _listener.Prefixes.Add("http://127.0.0.1:47015/");
-                _listener.Start();
-                Task.Run(async () =>
-                {
-                    while (_listener.IsListening)
-                    {
-                        var context = await _listener.GetContextAsync();
-                        string body;
-                        using (var reader = new StreamReader(context.Request.InputStream))
-                        {
-                            body = reader.ReadToEnd();
-                        }
-                        int status = 200;
-                        string answer;
-                        try
-                        {
-                            lock (_paid)
-                            {
-                                answer = Answer(context.Request, body, ref status);
-                            }
-                        }
-                        catch (Exception e)
-                        {
-                            status = 500;
-                            answer = e.Message;
-                        }
-                        context.Response.StatusCode = status;
-                        var bytes = Encoding.UTF8.GetBytes(answer);
-                        context.Response.OutputStream.Write(bytes, 0, bytes.Length);
-                        context.Response.Close();
-                    }
-                });
-            }
-
-            public void Pay(string id, decimal amount)
-            {
-                lock (_paid)
-                {
-                    _paid.Add(new KeyValuePair<string, decimal>(id, amount));
-                }
-            }
-
-            public void Dispose()
-            {
-                _listener.Close();
-            }
-
-            string Answer(HttpListenerRequest request, string body, ref int status)
-            {
-                var path = request.Url.AbsolutePath;
-                var form = request.ContentType?.StartsWith("application/x-www-form-urlencoded") != true ? new List<KeyValuePair<string, string>>() : body.Split('&').Select(f => f.Split('='))
-                    .Select(f => new KeyValuePair<string, string>(WebUtility.UrlDecode(f[0]), WebUtility.UrlDecode(f[1]))).ToList();
-                var bearer = request.Headers["Authorization"] == "Bearer bearer-1";
-                var transaction = path.StartsWith("/inecopay/api/transaction/") ? int.Parse(path.Split('/')[4]) : 0;
-                switch (path)
-                {
-                    case "/telcell/invoices":
-                        var values = string.Concat(form.Take(form.Count - 1).Select(f => f.Value));
-                        if (Md5(Key + values) != form.Last().Value)
-                        {
-                            return "E0001 wrong checksum";
-                        }
-                        var id = Encoding.UTF8.GetString(Convert.FromBase64String(form.Single(f => f.Key == "issuer_id").Value));
-                        switch (form[0].Key)
-                        {
-                            case "check_bill:issuer":
-                                return $"invoice={id}\nstatus={(_paid.Any(p => p.Key == id) ? "PAID" : "ACTIVE")}";
-                            case "clear_bill:issuer":
-                                TelcellCancels.Add(Tuple.Create(id, _invoices.Remove(id) ? "OK" : "E0007"));
-                                return TelcellCancels.Last().Item2;
-                            default:
-                                _invoices.Add(id);
-                                return $"invoice={id}";
-                        }
-                    case "/idram/History/SearchByOrder":
-                        if (request.Headers["_SessionId_"] != Key)
-                        {
-                            return "{\"OpCode\":3,\"OpDesc\":\"Session is not valid\"}";
-                        }
-                        var order = (string)JObject.Parse(body)["Detail"];
-                        var rows = _paid.Where(p => p.Key == order).Select(p =>
-                            $"{{\"TRANSACTION_ID\":\"{order}\",\"TR_DATE\":\"14/12/2026 10:05\",\"SRC_STATUS\":0,\"DEBIT\":{p.Value},\"CREDIT\":0}}");
-                        return $"{{\"OpCode\":0,\"OpDesc\":\"\",\"Result\":[{string.Join(",", rows)}]}}";
-                    case "/idram/api/Cashback/BLogin":
-                        return form.Single(f => f.Key == "Password").Value == Key
-                            ? "{\"succeeded\":true,\"value\":{\"access_token\":\"bearer-1\",\"expires_in\":\"3600\"}}"
-                            : "{\"succeeded\":false,\"message\":\"Wrong login or password\"}";
-                    case "/idram/api/Data/GetClientInfo" when bearer:
-                        return "{\"succeeded\":true,\"value\":[{\"id\":1,\"date\":\"2026-12-14T10:00:00\",\"memberNumber\":\"099000111\"}]}";
-                    case "/idram/api/Cashback/PayIdram" when bearer:
-                        var doc = "D" + (IdramPayments.Count + 1);
-                        IdramPayments[doc] = string.Join("|", form.Select(f => f.Value));
-                        return $"{{\"succeeded\":true,\"value\":\"{doc}\"}}";
-                    case "/idram/api/Cashback/CheckIdramPaymentStatus" when bearer:
-                        var docId = form.Single(f => f.Key == "docId").Value;
-                        return $"{{\"succeeded\":true,\"value\":\"{(_paid.Any(p => p.Key == docId) ? 8 : 1)}\"}}";
-                    case "/payx/generate_qr":
-                    case "/payx/get_qr":
-                    case "/payx/check_status":
-                        var json = JObject.Parse(body);
-                        if ((string)json["token"] != Key)
-                        {
-                            return "{\"success\":0,\"respmess\":\"Wrong token\"}";
-                        }
-                        var transfer = path == "/payx/generate_qr" ? "T" + ++_transfers : (string)json["transfer_id"];
-                        var url = $"http://127.0.0.1:47015/payx/qr/{transfer}.png";
-                        return path == "/payx/check_status"
-                            ? $"{{\"success\":1,\"content\":{{\"status\":{(_paid.Any(p => p.Key == transfer) ? 2 : 1)}}}}}"
-                            : $"{{\"success\":1,\"content\":{{\"url\":\"{url}\",\"qrUrl\":\"{url}\",\"transfer_id\":\"{transfer}\"}}}}";
-                    case "/inecopay/oauth/token":
-                        if (form.Single(f => f.Key == "password").Value != Key)
-                        {
-                            status = 400;
-                            return "{\"error\":\"invalid_grant\"}";
-                        }
-                        return "{\"access_token\":\"bearer-1\",\"token_type\":\"bearer\"}";
-                    case "/inecopay/api/transaction" when bearer:
-                        var query = request.QueryString;
-                        var list = _paid.Select((p, i) => new { p, i }).Where(t => t.p.Key == query["externalId"]
-                                && t.p.Value >= decimal.Parse(query["amountFrom"]) && t.p.Value <= decimal.Parse(query["amountTo"]))
-                            .Select(t => InecoPayTransaction(t.i));
-                        return $"{{\"list\":[{string.Join(",", list)}]}}";
-                    case var _ when transaction > 0 && bearer:
-                        return transaction <= _paid.Count
-                            ? $"{{\"entity\":{InecoPayTransaction(transaction - 1)}}}"
-                            : $"{{\"errorList\":[\"Transaction {transaction} not found\"]}}";
-                }
-                status = 401;
-                return "";
-            }
-
-            string InecoPayTransaction(int index)
-            {
-                var paid = _paid[index];
-                return $"{{\"id\":{index + 1},\"amount\":{paid.Value},\"state\":\"PAID\",\"externalId\":\"{paid.Key}\"}}";
-            }
-
-            static string Md5(string text)
-            {
-                using (var md5 = MD5.Create())
-                {
-                    return string.Concat(md5.ComputeHash(Encoding.UTF8.GetBytes(text)).Select(b => b.ToString("x2")));
-                }
-            }
+            public Services() : base(Key) { }
         }
     }
 }
