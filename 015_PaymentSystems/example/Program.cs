@@ -11,7 +11,7 @@ namespace PaymentSystemsExample
     /// Does a till's part for two of the payment clients, on the stand-in of the payment services
     /// (App.config points the clients' addresses at it): an order of several items is billed through
     /// Telcell (an invoice to the buyer's phone) and through Idram's dynamic QR; each QR image is written
-    /// to a file in the current folder and the payment's status is read.
+    /// to a file beside the program and the payment's status is read.
     /// Usage: PaymentSystemsExample [order number, default ORD-1]
     /// </summary>
     static class Program
@@ -46,7 +46,7 @@ namespace PaymentSystemsExample
 
         static string SaveQR(string file, string name)
         {
-            var target = Path.GetFullPath(name + ".png");
+            var target = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name + ".png");
             File.Copy(file, target, true);
             return target;
         }
