@@ -298,4 +298,16 @@ Public Class Part014Tests
         Assert.Equal("AN3DB(1) Invalid pattern!", an.ErrorText)
     End Sub
 
+    ' A new company database imports the reference files shipped in <appdir>\InitAcc (the upgrade to
+    ' 7016 one more, in InitAcc\InitPS): each is read through 014's exchange parser, under the names
+    ' ImportDirectories gives; a shipped file holds no rows, so nothing reaches the database.
+    <Fact>
+    Public Sub NewDatabase_ShippedReferenceFilesParse()
+        Dim importDirectories = GetType(ImportElement).GetMethod("ImportDirectories", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        importDirectories.Invoke(New ImportElement(Nothing), Nothing)
+
+        Dim initPS = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "InitAcc", "InitPS", "NewAcc7016.xml")
+        Assert.Empty(New Exchange.ExchangeProcessor().Parse(initPS))
+    End Sub
+
 End Class
