@@ -197,7 +197,8 @@ namespace DevExpress.Xpf.Editors
     /// <summary>A button of a ButtonEdit; Click runs the handlers and the command.</summary>
     public class ButtonInfo : ButtonInfoBase
     {
-        public GlyphKind GlyphKind { get; set; }
+        public static readonly DependencyProperty GlyphKindProperty = DependencyProperty.Register("GlyphKind", typeof(GlyphKind), typeof(ButtonInfo), new PropertyMetadata(GlyphKind.None));
+        public GlyphKind GlyphKind { get { return (GlyphKind)GetValue(GlyphKindProperty); } set { SetValue(GlyphKindProperty, value); } }
         public ImageSource Glyph { get; set; }
         public bool IsChecked { get; set; }
         public event RoutedEventHandler Click;

@@ -318,6 +318,8 @@ namespace DevExpress.Xpf.Grid
     }
 
     public class RowControl : Control { }
+    public class GroupRowControl : Control { }
+    public class LightweightCellEditor : Control { }
     public class GridColumnHeader : Control { }
 
     public class InverseBooleanConverter : IValueConverter
