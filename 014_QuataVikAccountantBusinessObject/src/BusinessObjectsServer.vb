@@ -35,7 +35,7 @@ Public Class BusinessObjectsServer
         If Not SettingsHelper.IsCoreInitialized Then
             ' Core settings are process-wide. Only the first server instance initializes them, and
             ' later instances reuse them unchanged.
-            SettingsHelper.InitCore(SystemTypes.Accountant, Localizations.Georgia, "AccMaster60", Global.QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName().Version)
+            SettingsHelper.InitCore(SystemTypes.Accountant, Localizations.Armenia, "AccMaster60", Global.QuataVik.Accountant.BusinessObjects.Resources.Resources.ResourceManager, GetType(BusinessObjectsServer).Assembly.GetName().Version)
         End If
         ' Only the first instance is handed to InitBOSExtension. Later instances do not replace
         ' it.
