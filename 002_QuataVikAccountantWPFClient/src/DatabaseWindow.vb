@@ -104,7 +104,7 @@ Public Class DatabaseWindow : Inherits DialogWindow
         End With
 
         ' Here the name is locked, but the comment and user access can still be edited.
-        If Mode = DialogWindowMode.ViewMode Then
+        If Mode = DialogWindowMode.EditMode Then
             TEName.IsReadOnly = True
             SetFocusOnActivation = TEComment
         ElseIf Mode = DialogWindowMode.ViewMode Then
