@@ -1491,6 +1491,7 @@ namespace QuataVik.Core
           // The exclusive flag and message are set before other sessions are killed.
           BOS.CoreParams().DBExclusiveMode = true;
           BOS.CoreParams().DBExclusiveModeMsg = Resources.DBIsBeingUpgraded;
+          BOS.ConnectionManager().ExclusiveMode = true;
 
           using (SqlCommand command = new SqlCommand())
           {
@@ -1540,6 +1541,7 @@ namespace QuataVik.Core
           // The message is cleared first and the flag turned off after it.
           BOS.CoreParams().DBExclusiveModeMsg = string.Empty;
           BOS.CoreParams().DBExclusiveMode = false;
+          BOS.ConnectionManager().ExclusiveMode = false;
       }
 
       /// <summary>

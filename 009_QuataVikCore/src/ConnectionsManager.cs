@@ -129,7 +129,8 @@ namespace QuataVik.Core.ConnectionManagment
         /// <summary>
         /// Checks the user and password against USERS, then collects the requested subsystems
         /// the user may open in dbName (all of them for an administrator). With checkSubSystems
-        /// a user who may open none of them is refused. The session connection is opened last.
+        /// a user who may open none of them is refused. The session connection is opened last,
+        /// through the server's Connection(), which turns its failure into emergency mode.
         /// </summary>
         public void Authenticate(string serverName, string userName, string dbName, string password, List<short> subSystems, bool checkSubSystems)
         {
@@ -168,7 +169,7 @@ namespace QuataVik.Core.ConnectionManagment
             UserName = userName;
             UserEnteredPassword = password;
             DbName = dbName;
-            SqlConnection session = Connection;
+            mBOS.Connection();
         }
 
         /// <summary>
@@ -227,6 +228,7 @@ namespace QuataVik.Core.ConnectionManagment
         {
             CloseConnection();
             mDbName = "";
+            EmergencyMode = false;
             UserId = 0;
             UserName = "";
             UserDescription = "";
