@@ -1,6 +1,6 @@
 // Stand-in for QuataVik.Cloud.Client.AS7X: the licence, token and update calls of the vendor's
 // cloud client. Every token, certificate and key registration request is refused (no licence token is held
-// for any key); no update is ever available.
+// for any key); the update check never answers, which its callers read as no update found.
 using System;
 
 namespace QuataVik.Cloud.Client.AS7X
@@ -15,10 +15,10 @@ namespace QuataVik.Cloud.Client.AS7X
             throw new RESTException(403, "The licence service refused the application token request.");
         }
 
-        /// <summary>No update is available, the installation is not in support, and no token comes with the answer.</summary>
+        /// <summary>No answer (null): the callers then report that no updates are found.</summary>
         public UpdateResponse CheckApplicationUpdate(UpdateRequest request)
         {
-            return new UpdateResponse { Message = string.Empty, RecommendVesion = string.Empty };
+            return null;
         }
 
         /// <summary>Always refused: no certificate is accepted.</summary>

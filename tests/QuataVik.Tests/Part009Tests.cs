@@ -222,5 +222,28 @@ namespace QuataVik.Tests
         }
 
         #endregion
+
+        #region Update check
+
+        private class UpdateCheckServices : CommonServicesBase
+        {
+            public UpdateCheckServices() : base(null) { }
+        }
+
+        [Fact]
+        public void GetApplicationUpdateResponse_NoUpdateComesBackAsNoAnswerWithoutMessage()
+        {
+            // The main window shows NoUpdatesAreFound for a null answer with an empty message.
+            var request = new Cloud.Client.AS7X.UpdateRequest
+            {
+                KeySerialNumber = "1",
+                SQLServer = new Cloud.Client.AS7X.SQLServerInfo { msdbId = Guid.NewGuid() }
+            };
+            string message;
+            Assert.Null(new UpdateCheckServices().GetApplicationUpdateResponse(request, out message));
+            Assert.Equal("", message);
+        }
+
+        #endregion
     }
 }
