@@ -11,15 +11,9 @@ namespace QuataVik.Cloud.Client
     {
         public CloudClient(string token, string baseAddress)
         {
-            Token = token;
-            BaseAddress = baseAddress;
             AS7X = new AS7X.AS7XClient();
             Directories = new Directories.DirectoriesClient(baseAddress);
         }
-
-        public string Token { get; }
-
-        public string BaseAddress { get; }
 
         public AS7X.AS7XClient AS7X { get; }
 
