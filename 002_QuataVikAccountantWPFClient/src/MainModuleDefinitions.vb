@@ -11,6 +11,7 @@ Public Class AdminToolsModel
     ''' constructed object.
     ''' </summary>
     Public Shared Property Instance() As AdminToolsModel
+    Public ReadOnly Property ShowMainPageCommand As Windows.Input.ICommand = NavigationMain.ShowMainPageCommand
 
     Public Sub New()
         Me.IsPersistentModule = True
@@ -21,6 +22,7 @@ End Class
 Public Class AccountingModel
     Inherits [Module]
     Public Shared Property Instance() As AccountingModel
+    Public ReadOnly Property ShowMainPageCommand As Windows.Input.ICommand = NavigationMain.ShowMainPageCommand
 
     Public Sub New()
         Me.IsPersistentModule = True
@@ -31,6 +33,7 @@ End Class
 Public Class BankModel
     Inherits [Module]
     Public Shared Property Instance() As BankModel
+    Public ReadOnly Property ShowMainPageCommand As Windows.Input.ICommand = NavigationMain.ShowMainPageCommand
 
     Public Sub New()
         Me.IsPersistentModule = True
@@ -41,6 +44,7 @@ End Class
 Public Class FixedAssetsModel
     Inherits [Module]
     Public Shared Property Instance() As FixedAssetsModel
+    Public ReadOnly Property ShowMainPageCommand As Windows.Input.ICommand = NavigationMain.ShowMainPageCommand
 
     Public Sub New()
         Me.IsPersistentModule = True
@@ -71,6 +75,7 @@ End Class
 Public Class WagesModel
     Inherits [Module]
     Public Shared Property Instance() As WagesModel
+    Public ReadOnly Property ShowMainPageCommand As Windows.Input.ICommand = NavigationMain.ShowMainPageCommand
 
     Public Sub New()
         Me.IsPersistentModule = True

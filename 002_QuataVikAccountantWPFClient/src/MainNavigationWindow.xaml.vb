@@ -40,7 +40,6 @@ Partial Public Class MainNavigationWindow
     ''' NavigateToCommandByKey ignores.
     ''' </summary>
     Public Function GetCurrentModuleCode() As String
-        ' If CurrentModule is Nothing, GetType throws NullReferenceException.
         Dim mType As Type = MvvmRoot.MainModule.CurrentModule.GetType()
         If mType Is GetType(NavigationMain) Then
             Return "Main"

@@ -4,7 +4,8 @@ Imports DevExpress.Xpf.Core.MvvmSample
 ''' <summary>
 ''' The main module of MainNavigationWindow (its MainView shows one tile per subsystem). The Show*
 ''' commands make the chosen subsystem's module the current one; the tiles, the subsystem bars
-''' and MainNavigationWindow.NavigateToCommandByKey run them.
+''' and MainNavigationWindow.NavigateToCommandByKey run them. ShowMainPageCommand, which the
+''' subsystem pages' back button binds, makes the main module itself current again.
 ''' </summary>
 Public Class NavigationMain
     Inherits [Module]
@@ -27,10 +28,12 @@ Public Class NavigationMain
     Public Shared ReadOnly Property ShowWagesViewCommand As ICommand = New ShowModuleCommand(GetType(WagesModel))
     Public Shared ReadOnly Property ShowShortLifeItemsViewCommand As ICommand = New ShowModuleCommand(GetType(ShortLifeItemsModel))
     Public Shared ReadOnly Property ShowAdminToolsViewCommand As ICommand = New ShowModuleCommand(GetType(AdminToolsModel))
+    Public Shared ReadOnly Property ShowMainPageCommand As ICommand = New ShowModuleCommand(GetType(NavigationMain))
 
     Public Sub New()
         Me.IsPersistentModule = True
         Instance = Me
+        Me.CurrentModule = Me
     End Sub
 
     ''' <summary>
