@@ -34,7 +34,7 @@ Module modDocs
                              DocumentType.MemOrderDoc,
                              DocumentType.MTIncomeRemDoc,
                              DocumentType.MTReturnFromCustomerDoc,
-                             DocumentType.ReceivedServiceDoc
+                             DocumentType.ReceivedServiceDoc, DocumentType.QWExploitDoc
                              )
     End Function
 

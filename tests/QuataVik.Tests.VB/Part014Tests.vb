@@ -298,4 +298,15 @@ Public Class Part014Tests
         Assert.Equal("AN3DB(1) Invalid pattern!", an.ErrorText)
     End Sub
 
+    ' The short-life exploit spends its materials through the materials engine (MTExpense.Store,
+    ' and DeleteDoc for its MT transactions), so the document is given that engine beside its own.
+    ' In convert mode the document is made without reading the database's parameters.
+    <Fact>
+    Public Sub QWExploit_HasTheMaterialsEngineItStoresThrough()
+        Dim doc As New QWExploit(New BusinessObjectsServer("127.0.0.1") With {.ConvertMode = True})
+        Dim engine = Function(name As String) GetType(Document).GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(doc)
+        Assert.NotNull(engine("MTEngine"))
+        Assert.NotNull(engine("QWEngine"))
+    End Sub
+
 End Class
