@@ -124,6 +124,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
             FeeHoldIsDefaultColumn = FeesHoldsGrid.AddBooleanColumn("IsDefault", QuataVik.Core.Resources.Fixed)
 
             FeesHolds = New BindingList(Of EmplFeeHold)
+            FeesHoldsGrid.ItemsSource = FeesHolds
             FeesHoldsGrid.IsReadOnly = False
             FeesHoldsGrid.AllowAdd = True
 
