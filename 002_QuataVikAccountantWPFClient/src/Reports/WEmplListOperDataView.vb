@@ -7,7 +7,8 @@ Namespace Reports
     ''' <summary>
     ''' The employees the wage operations work on: those not dismissed as of the wage calculation
     ''' date, with department, position and contract. From a row the employee card, the
-    ''' calculation sheet and the wage entries open.
+    ''' calculation sheet and the wage entries open, and the selected employees' salary or taxes
+    ''' by payments are calculated.
     ''' </summary>
     Public Class WEmplListOperDataView
         Inherits DataView(Of WEmplListOperRow, BusinessObjectsServer)
@@ -116,6 +117,12 @@ Namespace Reports
                 If Main.BOS.UserAccess(2, 144) Then
                     .AddContextFunction("ContextFunctions", "WgRepWGEntries", BusinessObjects.Resources.Resources.WgRepEntries, AddressOf myFuncShowEntries)
                 End If
+                If Main.BOS.UserAccess(2, 224) Then
+                    .AddContextFunction("ContextFunctions", "WgOperCalcSalary", BusinessObjects.Resources.Resources.WgOperCalcSalary, AddressOf myFuncCalcSalary)
+                End If
+                If Main.BOS.UserAccess(2, 330) Then
+                    .AddContextFunction("ContextFunctions", "WgOperCalcTaxesByPayments", BusinessObjects.Resources.Resources.WgOperCalcTaxesByPayments, AddressOf myFuncCalcTaxesByPayments)
+                End If
             End With
         End Sub
 
@@ -155,6 +162,31 @@ Namespace Reports
             Dim calcDate As Date = Main.BOS.Params.WgCalcDate.Value
             Dim entries As New WEntriesDataView(employees) With {.StartDate = calcDate, .EndDate = calcDate, .AllowOperation = Main.BOS.UserAccess(2, 144, False)}
             entries.Show(True)
+        End Sub
+
+        ''' <summary>
+        ''' The wage calculation (or the taxes by payments) of the selected employees runs in one
+        ''' transaction, rolled back whole when it fails.
+        ''' </summary>
+        Private Sub RunWageOperation(operation As Action(Of BusinessObjects.Engines.WGEngine, List(Of Integer)))
+            Dim employees = SelectedEmployees()
+            If employees.Count = 0 Then Exit Sub
+            Try
+                Main.BOS.BeginTrans()
+                operation(New BusinessObjects.Engines.WGEngine(Main.BOS), employees)
+                Main.BOS.CommitTrans()
+            Catch ex As Exception
+                Main.BOS.RollBackTrans()
+                Settings.ErrorHandler(ex)
+            End Try
+        End Sub
+
+        Private Sub myFuncCalcSalary()
+            RunWageOperation(Sub(engine, employees) engine.CalcSalary(employees))
+        End Sub
+
+        Private Sub myFuncCalcTaxesByPayments()
+            RunWageOperation(Sub(engine, employees) engine.CalcIncomeTaxByPayments(employees, Main.BOS.Params.WgCalcDate.Value))
         End Sub
 
     End Class
