@@ -38,7 +38,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Dim anyNotVAT As Boolean = False
         Dim mECROperator As String = ""
         Dim mECROperatorPassword As String = ""
-        Dim mASECRCheckItemNameMode As String = BOS.Params.ASECRCheckItemCode(BOS.UserId)
+        Dim mASECRCheckItemNameMode As String = BOS.Params.ASECRCheckItemName(BOS.UserId)
         Dim mASECRCheckItemCodeMode As String = BOS.Params.ASECRCheckItemCode(BOS.UserId)
         Dim BaseCode As String = ""
         Dim BaseName As String = ""
@@ -164,7 +164,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                     receiptItem.Qty = row.Quantity
                     receiptItem.Price = row.Price
                     receiptItem.Percent = row.Discount
-                    BaseName = GetItemNameAndAlsoCode(mASECRCheckItemCodeMode, mASECRCheckItemNameMode, row, BaseCode)
+                    BaseName = GetItemNameAndAlsoCode(mASECRCheckItemNameMode, mASECRCheckItemCodeMode, row, BaseCode)
                     receiptItem.productCode = BaseCode.Trim()
                     receiptItem.productName = BaseName.Trim()
 
