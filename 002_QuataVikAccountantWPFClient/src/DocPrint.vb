@@ -126,7 +126,7 @@ Public Class DocPrint : Implements IDocumentPrint
                 Return id
             ' Invoice binds to MTInvoiceUnitGEPrint, while MatOperRealization above binds to
             ' MTInvoiceGEPrint. The two cases do not share a print class.
-            Case BusinessObjects.DocumentType.MTInvoiceDoc
+            Case BusinessObjects.DocumentType.MTInvoiceUnitGEDoc
                 DisplayName = Core.Resources.Invoice
                 Dim id As New DesignerBinding(Of BusinessObjects.MTInvoiceUnitGEPrint)(DisplayName)
                 Return id
@@ -452,7 +452,7 @@ Public Class DocPrint : Implements IDocumentPrint
                     End If
                 End If
                 DataSource = l
-            Case BusinessObjects.DocumentType.MTInvoiceDoc
+            Case BusinessObjects.DocumentType.MTInvoiceUnitGEDoc
                 Dim l As New BindingList(Of BusinessObjects.MTInvoiceUnitGEPrint)
                 If Not IsNothing(source) AndAlso Not IsNothing(TryCast(source, BusinessObjects.MTInvoiceUnitGEPrint)) Then
                     Dim doc As BusinessObjects.MTInvoiceUnitGEPrint = CType(source, BusinessObjects.MTInvoiceUnitGEPrint)
