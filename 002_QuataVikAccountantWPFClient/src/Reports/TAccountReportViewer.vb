@@ -49,6 +49,7 @@ Public Class TAccountReportViewer : Inherits AsReport
         AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True)
         AddParameter("AccountCode", Core.Resources.Account, "", , True)
         AddParameter("PartnerCode", Core.Resources.Partner, "", , bByPartner)
+        AddParameter("AnalyticCode", If(bByAnalytic1, BusinessObjects.Resources.Resources.AnalyticGroup1, BusinessObjects.Resources.Resources.AnalyticGroup2), "", , bByAnalytic1 OrElse bByAnalytic2)
         AddParameter("CurrCode", Core.Resources.Curr, "", , True)
         AddParameter("ReportCurrTypes", Core.Resources.Curr, "3", , False)
         AddParameter("GroupByCorrObject", BusinessObjects.Resources.Resources.MTTAccDlgGroupByCorObj, False, , True)
@@ -94,6 +95,15 @@ Public Class TAccountReportViewer : Inherits AsReport
         End Get
         Set(value As String)
             Parameters("PartnerCode").Value = value
+        End Set
+    End Property
+
+    Public Property AnalyticCode As String
+        Get
+            Return Parameters("AnalyticCode").Value
+        End Get
+        Set(value As String)
+            Parameters("AnalyticCode").Value = value
         End Set
     End Property
 
@@ -163,6 +173,11 @@ Public Class TAccountReportViewer : Inherits AsReport
             If bByPartner Then
                 .AddDropDownControl("PartnerCode", Core.Resources.Partner, New Directories.PartnersDataView(), False, False, True, True, -1).Code = PartnerCode
             End If
+            If bByAnalytic1 Then
+                .AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup1, New Directories.AnalyticGroup1ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.InnerNode, True), True, False, True, True, -1).Code = AnalyticCode
+            ElseIf bByAnalytic2 Then
+                .AddDropDownControl("AnalyticCode", BusinessObjects.Resources.Resources.AnalyticGroup2, New Directories.AnalyticGroup2ListDataView("", BusinessObjects.Directories.ChartOfAccountsNodeType.InnerNode, True), True, False, True, True, -1).Code = AnalyticCode
+            End If
             .AddDropDownControl("CurrCode", Core.Resources.Curr, New Core.UI.Directories.CurrencyDataView(True), False, False, True, True, -1).Code = CurrCode
             .AddBooleanControl("GroupByCorrObject", BusinessObjects.Resources.Resources.MTTAccDlgGroupByCorObj, True).IsChecked = GroupByCorrObject
             If Not .ShowDialog() Then Return False
@@ -171,6 +186,7 @@ Public Class TAccountReportViewer : Inherits AsReport
             DateEnd = .Value("DateEnd")
             AccountCode = .Value("AccountCode")
             If bByPartner Then PartnerCode = .Value("PartnerCode")
+            If bByAnalytic1 OrElse bByAnalytic2 Then AnalyticCode = .Value("AnalyticCode")
             CurrCode = .Value("CurrCode")
             GroupByCorrObject = .Value("GroupByCorrObject")
         End With
@@ -211,13 +227,20 @@ Public Class TAccountReportViewer : Inherits AsReport
 
     ''' <summary>
     ''' One block: the title, the opening balance, one row per entry (or per corresponding object),
-    ''' the turnovers and the closing balance. A partner ID of 0 builds the account's T-account.
+    ''' the turnovers and the closing balance. A partner ID of 0 builds the account's T-account;
+    ''' the analytic variants build the T-account of their analytic.
     ''' </summary>
     Private Sub TAccountForOneItem(ByVal accCode As String, ByVal partID As Integer, ByVal curr As String)
-        Dim data As TAccountData = BOS.CS.GetTAccountData(DateBegin, DateEnd, If(accCode, "").Trim, partID, If(curr, ""), bByAnalytic1, bByAnalytic2, GroupByCorrObject, False, False)
+        Dim data As TAccountData
+        If bByAnalytic1 OrElse bByAnalytic2 Then
+            data = BOS.CS.GetTAccountDataByAnalytics(DateBegin, DateEnd, If(accCode, "").Trim, If(curr, ""), If(bByAnalytic1, AnalyticCode, ""), If(bByAnalytic2, AnalyticCode, ""), bByAnalytic1, bByAnalytic2, GroupByCorrObject, False, False)
+        Else
+            data = BOS.CS.GetTAccountData(DateBegin, DateEnd, If(accCode, "").Trim, partID, If(curr, ""), bByAnalytic1, bByAnalytic2, GroupByCorrObject, False, False)
+        End If
         With ReportPanel
             Dim title As String = data.AccountCode.Trim & " " & data.AccCaption
             If partID <> 0 Then title &= " / " & data.PartCode.Trim & " " & data.PartCaption
+            If bByAnalytic1 OrElse bByAnalytic2 Then title &= " / " & AnalyticCode.Trim & " " & If(bByAnalytic1, data.Analytic1Caption, data.Analytic2Caption)
             If Not String.IsNullOrWhiteSpace(curr) Then title &= " (" & curr.Trim & ")"
             .AddString(title, AsRepRowStyle.CaptionRow)
             .AddString(String.Format("{0} - {1}", DateBegin.ToShortDateString, DateEnd.ToShortDateString), AsRepRowStyle.SubCaptionRow)
