@@ -32,7 +32,8 @@ namespace QuataVik.Core.GE
 				result = client.GetCarNumbers();
 				// Sorting happens inside the using block, while the result is still the freshly
 				// fetched list.
-				result.Sort();
+				if (result != null)
+					result.Sort();
 			}
 
 			if (result != null)
