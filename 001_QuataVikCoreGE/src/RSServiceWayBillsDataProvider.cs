@@ -47,10 +47,10 @@ namespace QuataVik.Core.GE
 				List<WayBillsResponseRow> temp = null;
 				QuataVik.Core.GE.eWayBills.WayBillsRequest request = new QuataVik.Core.GE.eWayBills.WayBillsRequest();
 				// With a seven-day span the requests cover day offsets 0–3, 3–6 and 6 to the end
-				// date. A span under one day sends no request at all.
+				// date. A span under one day is sent as a single request.
 				double Days = (this.CreateDateEnd - this.CreateDateStart).TotalDays;
 				int d = 3;
-				for (int i = 0; i <= Days - 1; i = i + d)
+				for (int i = 0; i < Days; i = i + d)
 				{
 					request.CreateDateStart = CreateDateStart.AddDays(i);
 					// The last window is cut at CreateDateEnd so the range never goes past what
