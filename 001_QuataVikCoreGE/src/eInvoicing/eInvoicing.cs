@@ -410,11 +410,11 @@ namespace QuataVik.Core.GE
                 try
                 {
                     GetUserIdentity();
-                    // The result is cached even if it is not a valid id, and adding an id that is
-                    // already cached under another TIN throws, which reaches the handler.
+                    // The result is cached even if it is not a valid id, and an id that is
+                    // already cached under another TIN is mapped to this TIN instead.
                     int resId = InnerClient.get_un_id_from_tin(out Name, this.UserId, TIN, this.User, this.Password);
-                    UnId2Name.Add(resId, Name);
-                    UnId2tin.Add(resId, TIN);
+                    UnId2Name[resId] = Name;
+                    UnId2tin[resId] = TIN;
                     Tin2UnIid.Add(TIN, resId);
                     return resId;
                 }
