@@ -360,7 +360,7 @@ namespace QuataVik.Core.GE
 								else if (Field.Name == "SAKON_KODI")
 									excise.Code = Field.InnerText;
 								else if (Field.Name == "AKCIS_GANAKV")
-									excise.Rate = decimal.Parse(Field.InnerText);
+									excise.Rate = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 							}
 							res.Add(excise);
 						}
@@ -736,17 +736,16 @@ namespace QuataVik.Core.GE
 								else if (Field.Name == "DRIVER_NAME")
 									wb.DriverName = Field.InnerText;
 								else if (Field.Name == "TRANSPORT_COAST")
-									wb.TransportCost = decimal.Parse(Field.InnerText);
+									wb.TransportCost = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 								else if (Field.Name == "RECEPTION_INFO")
 									wb.ReceptionInfo = Field.InnerText;
 								else if (Field.Name == "RECEIVER_INFO")
 									wb.ReceiverInfo = Field.InnerText;
 								else if (Field.Name == "DELIVERY_DATE")
 								{
-									// ParseExact either returns a value or throws, so an empty
-									// DELIVERY_DATE or CLOSE_DATE in a list row throws instead of
-									// leaving the date null.
-									dt = DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
+									// An empty DELIVERY_DATE or CLOSE_DATE in a list row is not
+									// parsed, so the date is left null.
+									dt = string.IsNullOrWhiteSpace(Field.InnerText) ? (DateTime?)null : DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
 									if (dt.HasValue)
 										wb.DeliveryDate = dt;
 								}
@@ -767,14 +766,14 @@ namespace QuataVik.Core.GE
 										wb.InvoiceIDStr = wb.InvoiceId.ToString();
 								}
 								else if (Field.Name == "FULL_AMOUNT")
-									wb.FullAmount = decimal.Parse(Field.InnerText);
+									wb.FullAmount = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 								else if (Field.Name == "CAR_NUMBER")
 									wb.CarNumber = Field.InnerText;
 								else if (Field.Name == "WAYBILL_NUMBER")
 									wb.WayBillNumber = Field.InnerText;
 								else if (Field.Name == "CLOSE_DATE")
 								{
-									dt = DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
+									dt = string.IsNullOrWhiteSpace(Field.InnerText) ? (DateTime?)null : DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
 									if (dt.HasValue)
 										wb.CloseDate = dt;
 								}
@@ -884,11 +883,11 @@ namespace QuataVik.Core.GE
 									else if (Field.Name == "BUYER_NAME")
 										swb.BuyerName = Field.InnerText;
 									else if (Field.Name == "FULL_AMOUNT")
-										swb.FullAmount = decimal.Parse(Field.InnerText);
+										swb.FullAmount = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 									else if (Field.Name == "STATUS")
 										swb.Status = int.Parse(Field.InnerText);
 									else if ((Field.Name == "TOTAL_QUANTITY") && !string.IsNullOrWhiteSpace(Field.InnerText))
-										swb.TotalQTY = decimal.Parse(Field.InnerText);
+										swb.TotalQTY = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 								}
 								res.SubWayBills.Add(swb);
 							}
@@ -914,17 +913,17 @@ namespace QuataVik.Core.GE
 									else if (Field.Name == "UNIT_TXT")
 										good.UnitText = Field.InnerText;
 									else if (Field.Name == "QUANTITY")
-										good.Quantity = decimal.Parse(Field.InnerText);
+										good.Quantity = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 									else if (Field.Name == "PRICE")
-										good.Price = decimal.Parse(Field.InnerText);
+										good.Price = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 									else if (Field.Name == "STATUS")
 										good.Status = int.Parse(Field.InnerText);
 									else if (Field.Name == "AMOUNT")
-										good.Amount = decimal.Parse(Field.InnerText);
+										good.Amount = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 									else if (Field.Name == "BAR_CODE")
 										good.BarCode = Field.InnerText;
 									else if (Field.Name == "QUANTITY_EXT")
-										good.QuantityExt = decimal.Parse(Field.InnerText);
+										good.QuantityExt = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 									else if (Field.Name == "A_ID")
 									{
 										if (!string.IsNullOrWhiteSpace(Field.InnerText))
@@ -936,7 +935,7 @@ namespace QuataVik.Core.GE
 											good.VATType = int.Parse(Field.InnerText);
 									}
 									else if ((Field.Name == "QUANTITY_F") && !string.IsNullOrWhiteSpace(Field.InnerText))
-										good.QuantityF = decimal.Parse(Field.InnerText);
+										good.QuantityF = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 
 								}
 								res.Goods.Add(good);
@@ -987,7 +986,7 @@ namespace QuataVik.Core.GE
 					else if (Child.Name == "TRANSPORT_COAST")
 					{
 						if (!string.IsNullOrWhiteSpace(Child.InnerText))
-							res.TransportCost = decimal.Parse(Child.InnerText);
+							res.TransportCost = decimal.Parse(Child.InnerText, CultureInfo.InvariantCulture);
 					}
 					else if (Child.Name == "RECEPTION_INFO") res.ReceptionInfo = Child.InnerText;
 					else if (Child.Name == "RECEIVER_INFO") res.ReceiverInfo = Child.InnerText;
@@ -1009,7 +1008,7 @@ namespace QuataVik.Core.GE
 						if (!string.IsNullOrWhiteSpace(Child.InnerText))
 							res.InvoiceId = int.Parse(Child.InnerText);
 					}
-					else if (Child.Name == "FULL_AMOUNT") res.FullAmount = decimal.Parse(Child.InnerText);
+					else if (Child.Name == "FULL_AMOUNT") res.FullAmount = decimal.Parse(Child.InnerText, CultureInfo.InvariantCulture);
 					else if (Child.Name == "FULL_AMOUNT_TXT") res.FullAmountTxt = Child.InnerText;
 					else if (Child.Name == "CAR_NUMBER") res.CarNumber = Child.InnerText;
 					else if (Child.Name == "WAYBILL_NUMBER") res.WayBillNumber = Child.InnerText;
@@ -1066,7 +1065,7 @@ namespace QuataVik.Core.GE
 					else if (Child.Name == "TOTAL_QUANTITY")
 					{
 						if (!string.IsNullOrWhiteSpace(Child.InnerText))
-							res.TotalQTY = decimal.Parse(Child.InnerText);
+							res.TotalQTY = decimal.Parse(Child.InnerText, CultureInfo.InvariantCulture);
 					}
 					else if (Child.Name == "TRANSPORTER_TIN") res.TransporterTIN = Child.InnerText;
 					else if (Child.Name == "WOOD_LABELS") res.WoodLabels = Child.InnerText;
@@ -1124,17 +1123,17 @@ namespace QuataVik.Core.GE
 										else if (Field.Name == "UNIT_TXT")
 											good.UnitText = Field.InnerText;
 										else if (Field.Name == "QUANTITY")
-											good.Quantity = decimal.Parse(Field.InnerText);
+											good.Quantity = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 										else if (Field.Name == "PRICE")
-											good.Price = decimal.Parse(Field.InnerText);
+											good.Price = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 										else if (Field.Name == "STATUS")
 											good.Status = int.Parse(Field.InnerText);
 										else if (Field.Name == "AMOUNT")
-											good.Amount = decimal.Parse(Field.InnerText);
+											good.Amount = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 										else if (Field.Name == "BAR_CODE")
 											good.BarCode = Field.InnerText;
 										else if (Field.Name == "QUANTITY_EXT")
-											good.QuantityExt = decimal.Parse(Field.InnerText);
+											good.QuantityExt = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 										else if (Field.Name == "A_ID")
 										{
 											if (!string.IsNullOrWhiteSpace(Field.InnerText))
@@ -1146,7 +1145,7 @@ namespace QuataVik.Core.GE
 												good.VATType = int.Parse(Field.InnerText);
 										}
 										else if ((Field.Name == "QUANTITY_F") && !string.IsNullOrWhiteSpace(Field.InnerText))
-											good.QuantityF = decimal.Parse(Field.InnerText);
+											good.QuantityF = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 									}
 									res.Goods.Add(good);
 								}
@@ -1236,22 +1235,22 @@ namespace QuataVik.Core.GE
 					element.InnerText = good.UnitText;
 					Good.AppendChild(element);
 					element = Document.CreateElement("QUANTITY");
-					// Decimal and integer values use ToString without a culture, so under a
-					// culture with a comma decimal separator a quantity of 1.5 is written as
-					// "1,5".
-					element.InnerXml = good.Quantity.ToString();
+					// Decimal values use the invariant culture, so a quantity of 1.5 is written
+					// as "1.5" whatever the machine culture; integer values use ToString without
+					// a culture.
+					element.InnerXml = good.Quantity.ToString(CultureInfo.InvariantCulture);
 					Good.AppendChild(element);
 					element = Document.CreateElement("PRICE");
 					// A zero price is sent as 0.000001 rather than 0, so the service always
 					// receives a price above zero for every line.
-					if (good.Price != 0) element.InnerXml = good.Price.ToString();
+					if (good.Price != 0) element.InnerXml = good.Price.ToString(CultureInfo.InvariantCulture);
 					else element.InnerXml = "0.000001";
 					Good.AppendChild(element);
 					element = Document.CreateElement("STATUS");
 					element.InnerXml = good.Status.ToString();
 					Good.AppendChild(element);
 					element = Document.CreateElement("AMOUNT");
-					element.InnerXml = good.Amount.ToString();
+					element.InnerXml = good.Amount.ToString(CultureInfo.InvariantCulture);
 					Good.AppendChild(element);
 					element = Document.CreateElement("BAR_CODE");
 					element.InnerText = good.BarCode;
@@ -1263,7 +1262,7 @@ namespace QuataVik.Core.GE
 					element.InnerXml = good.VATType.ToString();
 					Good.AppendChild(element);
 					element = Document.CreateElement("QUANTITY_EXT");
-					element.InnerXml = good.QuantityExt.ToString();
+					element.InnerXml = good.QuantityExt.ToString(CultureInfo.InvariantCulture);
 					Good.AppendChild(element);
 					GoodsList.AppendChild(Good);
 				}
@@ -1299,7 +1298,7 @@ namespace QuataVik.Core.GE
 			Element.InnerXml = WayBill.CheckDriverTIN ? "1" : "0";
 			Document.DocumentElement.AppendChild(Element);
 			Element = Document.CreateElement("TRANSPORT_COAST");
-			Element.InnerXml = WayBill.TransportCost.ToString();
+			Element.InnerXml = WayBill.TransportCost.ToString(CultureInfo.InvariantCulture);
 			Document.DocumentElement.AppendChild(Element);
 			Element = Document.CreateElement("RECEPTION_INFO");
 			Element.InnerText = WayBill.ReceptionInfo;
@@ -1499,14 +1498,14 @@ namespace QuataVik.Core.GE
 								else if (Field.Name == "DRIVER_NAME")
 									wb.DriverName = Field.InnerText;
 								else if (Field.Name == "TRANSPORT_COAST")
-									wb.TransportCost = decimal.Parse(Field.InnerText);
+									wb.TransportCost = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 								else if (Field.Name == "RECEPTION_INFO")
 									wb.ReceptionInfo = Field.InnerText;
 								else if (Field.Name == "RECEIVER_INFO")
 									wb.ReceiverInfo = Field.InnerText;
 								else if (Field.Name == "DELIVERY_DATE")
 								{
-									dt = DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
+									dt = string.IsNullOrWhiteSpace(Field.InnerText) ? (DateTime?)null : DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
 									if (dt.HasValue)
 										wb.DeliveryDate = dt;
 								}
@@ -1527,14 +1526,14 @@ namespace QuataVik.Core.GE
 										wb.InvoiceIDStr = wb.InvoiceId.ToString();
 								}
 								else if (Field.Name == "FULL_AMOUNT")
-									wb.FullAmount = decimal.Parse(Field.InnerText);
+									wb.FullAmount = decimal.Parse(Field.InnerText, CultureInfo.InvariantCulture);
 								else if (Field.Name == "CAR_NUMBER")
 									wb.CarNumber = Field.InnerText;
 								else if (Field.Name == "WAYBILL_NUMBER")
 									wb.WayBillNumber = Field.InnerText;
 								else if (Field.Name == "CLOSE_DATE")
 								{
-									dt = DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
+									dt = string.IsNullOrWhiteSpace(Field.InnerText) ? (DateTime?)null : DateTime.ParseExact(Field.InnerText, "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture);
 									if (dt.HasValue)
 										wb.CloseDate = dt;
 								}

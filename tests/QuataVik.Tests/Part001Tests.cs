@@ -108,6 +108,20 @@ namespace QuataVik.Tests
             Assert.Equal("AA123BB", Text(root, "CAR_NUMBER"));
             Assert.Equal("2", Text(root, "TYPE"));
             Assert.Equal("9001", Text(root, "PAR_ID"));
+
+            // Under a culture whose decimal separator is a comma the amounts are still sent with a dot.
+            CultureInfo comma = (CultureInfo)CultureInfo.InvariantCulture.Clone();
+            comma.NumberFormat.NumberDecimalSeparator = ",";
+            CultureInfo saved = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = comma;
+            try
+            {
+                using (eWayBillsClient client = new eWayBillsClient())
+                    root = client.StoreWayBillToXML(wayBill);
+            }
+            finally { CultureInfo.CurrentCulture = saved; }
+            Assert.Equal("1.5", Text(root, "GOODS_LIST/GOODS/QUANTITY"));
+            Assert.Equal("45.5", Text(root, "TRANSPORT_COAST"));
         }
 
         [Fact]
