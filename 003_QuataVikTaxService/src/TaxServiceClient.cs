@@ -231,7 +231,7 @@ namespace QuataVik.TaxService
                 {
                     if (innerLoginServices[i] != null && innerLoginServices[i].State == CommunicationState.Opened)
                     {
-                        if (loginResponses != null)
+                        if (loginResponses[i] != null)
                         {
                             innerLoginServices[i].logout(new LogoutRequest
                             {
@@ -594,6 +594,9 @@ namespace QuataVik.TaxService
                     {
                         responseCount = 0;
                     }
+
+                    if (responseCount == 0)
+                        break;
 
                     start += responseCount;
                     transferred += responseCount;
@@ -1045,6 +1048,9 @@ namespace QuataVik.TaxService
                     {
                         responseCount = 0;
                     }
+
+                    if (responseCount == 0)
+                        break;
 
                     start += responseCount;
                     transferred += responseCount;
@@ -1722,6 +1728,9 @@ namespace QuataVik.TaxService
                         responseCount = 0;
                     }
 
+                    if (responseCount == 0)
+                        break;
+
                     start += responseCount;
                     transferred += responseCount;
 
@@ -1956,6 +1965,9 @@ namespace QuataVik.TaxService
                     {
                         responseCount = 0;
                     }
+
+                    if (responseCount == 0)
+                        break;
 
                     start += responseCount;
                     transferred += responseCount;
