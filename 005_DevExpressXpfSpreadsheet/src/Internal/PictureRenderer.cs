@@ -14,6 +14,7 @@ namespace DevExpress.Xpf.Spreadsheet.Internal {
 		#region Static
 		public static void Render(Picture picture, Rect bounds, VisualCollection container, bool renderEffects) {
 			ContainerVisual visual = CreateVisual(picture, bounds.Size, renderEffects);
+			visual.Offset = new Vector(bounds.X, bounds.Y);
 			container.Add(visual);
 		}
 		public static ContainerVisual CreateVisual(Picture picture, Size size, bool renderEffects) {
