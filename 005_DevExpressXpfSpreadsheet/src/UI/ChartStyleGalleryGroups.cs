@@ -131,8 +131,11 @@ namespace DevExpress.Xpf.Spreadsheet.UI {
             int width = canvasWidth - padWidth * 2;
             int height = canvasHeight - padWidth * 2;
             Int32Rect rect = new Int32Rect(x, y, width, height);
-            // Requires the strip to be a BitmapSource.
-            return new CroppedBitmap(this.chartStylesImage as BitmapSource, rect);
+            // With no strip bitmap (the chart gave no image) the item gets no thumbnail.
+            BitmapSource stylesBitmap = this.chartStylesImage as BitmapSource;
+            if (stylesBitmap == null)
+                return null;
+            return new CroppedBitmap(stylesBitmap, rect);
         }
         ImageSource GetChartStylesImage() {
             ChartStyleImageCreator imageCreator = new ChartStyleImageCreator(this.thumbnailDocumentModel);
