@@ -28,7 +28,7 @@ namespace DevExpress.Xpf.Spreadsheet.UI {
 				if (backColor == defaultBackColor)
 					fill.BackColor = documentModel.SkinBackColor;
 			}
-			DrawCore(documentModel, fill.BackColor, fillBounds, dc);
+			DrawCore(documentModel, fill.ShouldUseForeColor ? fill.ForeColor : fill.BackColor, fillBounds, dc);
 		}
 		void DrawCore(DocumentModel documentModel, System.Drawing.Color backColor, Rect fillBounds, DrawingContext dc) {
 			// A transparent or empty color leaves the area unpainted.

@@ -227,6 +227,7 @@ namespace DevExpress.XtraSpreadsheet.Model
     public class DisplayPatternFill
     {
         public bool ShouldUseForeColor { get; set; }
+        public Color ForeColor { get; set; }
         public Color BackColor { get; set; }
     }
     public class DisplayGradientFill { }
