@@ -477,6 +477,9 @@ namespace QuataVik.Core.Attachments
                             persistObjectRow.IsNew = false;
                     }
             }
+            mOldFileList = FileList.Select(r => r.Clone()).ToList();
+            mOldLinkList = LinkList.Select(r => r.Clone()).ToList();
+            mOldPersistObjectList = PersistObjectList.Select(r => r.Clone()).ToList();
         }
 
         private FileRow GetFileListRowByFileName(string FileName, List<FileRow> foundingFileList)
