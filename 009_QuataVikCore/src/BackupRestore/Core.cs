@@ -432,7 +432,7 @@ namespace QuataVik.Core.BackupRestore
                 // word is the number, which HandleInfoMessage reads.
                 cmd.CommandText = @"BACKUP DATABASE @DBName TO DISK = @BackupFileName WITH NOINIT, NOUNLOAD, NOSKIP, STATS = 1, NOFORMAT ";
                 cmd.Parameters.Add("@DBName", System.Data.SqlDbType.NVarChar, 20).Value = databaseName;
-                cmd.Parameters.Add("@BackupFileName", System.Data.SqlDbType.NVarChar, 100).Value = fileName + ".bak";
+                cmd.Parameters.Add("@BackupFileName", System.Data.SqlDbType.NVarChar, 4000).Value = fileName + ".bak";
 
 
 
@@ -453,6 +453,7 @@ namespace QuataVik.Core.BackupRestore
                     // removes the handler added above and keeps handlers from piling up on the
                     // shared connection.
                     cmd.Connection.InfoMessage -= new SqlInfoMessageEventHandler(HandleInfoMessage);
+                    cmd.Connection.FireInfoMessageEventOnUserErrors = false;
                 }
                 if (errorMessage != null)
                     throw new ASException(errorMessage);
@@ -518,6 +519,7 @@ namespace QuataVik.Core.BackupRestore
                 {
                     ProgressIndicator = null;
                     cmd.Connection.InfoMessage -= new SqlInfoMessageEventHandler(HandleInfoMessage);
+                    cmd.Connection.FireInfoMessageEventOnUserErrors = false;
                 }
                 if (errorMessage != null)
                     throw new ASException(errorMessage);
@@ -559,6 +561,7 @@ namespace QuataVik.Core.BackupRestore
             catch (Exception e)
             {
                 errorMessage = e.Message;
+                throw;
             }
             finally
             {
