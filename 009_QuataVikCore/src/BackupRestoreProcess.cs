@@ -16,6 +16,7 @@ public class BackupRestoreProcess
   private string DatabaseName;
   private string BackupPath;
   private bool IsSqlObjectsUpToDate;
+  private string infoMessageError;
 
   public event BackupRestoreProcess.BackupRestoreProgressEventHandler BackupRestoreProgress;
 
@@ -65,7 +66,7 @@ public class BackupRestoreProcess
       }
       // The .bak is written by SQL Server itself, so the path is on the server's disk. NOINIT
       // appends to an existing file instead of overwriting it.
-      this.CreateBackupFile(this.DatabaseName, fileName, true);
+      this.CreateBackupFile(this.DatabaseName, fileName1, true);
       if (SettingsHelper.IsLocalDatabase)
         this.CreateLocalBackupArchive(fileName1, comment);
       else
@@ -93,6 +94,7 @@ public class BackupRestoreProcess
     using (SqlCommand command = this.connection.CreateCommand())
     {
       command.CommandTimeout = 3600;
+      bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       if (handleInfoMessages)
       {
         command.Connection.InfoMessage += new SqlInfoMessageEventHandler(this.HandleInfoMessage);
@@ -100,15 +102,16 @@ public class BackupRestoreProcess
       }
       command.CommandText = "BACKUP DATABASE @DBName TO DISK = @BackupFileName WITH NOINIT, NOUNLOAD, NOSKIP, STATS = 1, NOFORMAT ";
       command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = (object) databaseName;
-      command.Parameters.Add("@BackupFileName", SqlDbType.NVarChar, 100).Value = (object) (fileName + ".bak");
+      command.Parameters.Add("@BackupFileName", SqlDbType.NVarChar, 4000).Value = (object) (fileName + ".bak");
       try
       {
-        command.ExecuteNonQuery();
+        this.ExecuteCheckingInfoMessages(command);
       }
       finally
       {
         if (handleInfoMessages)
           command.Connection.InfoMessage -= new SqlInfoMessageEventHandler(this.HandleInfoMessage);
+        command.Connection.FireInfoMessageEventOnUserErrors = fireOnUserErrors;
       }
     }
   }
@@ -159,6 +162,7 @@ public class BackupRestoreProcess
     {
       command.CommandTimeout = 3600;
       command.Connection.InfoMessage += new SqlInfoMessageEventHandler(this.HandleInfoMessage);
+      bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       command.Connection.FireInfoMessageEventOnUserErrors = true;
       // Older server procedures have no @Extension parameter, so it is added only when master
       // reports that the procedure declares it.
@@ -186,11 +190,12 @@ public class BackupRestoreProcess
         command.Parameters["@Comment"].Value = (object) StringConverter.ToGeorgianANSI(comment1);
       try
       {
-        command.ExecuteNonQuery();
+        this.ExecuteCheckingInfoMessages(command);
       }
       finally
       {
         command.Connection.InfoMessage -= new SqlInfoMessageEventHandler(this.HandleInfoMessage);
+        command.Connection.FireInfoMessageEventOnUserErrors = fireOnUserErrors;
       }
     }
   }
@@ -349,6 +354,7 @@ public class BackupRestoreProcess
     {
       command.CommandTimeout = 3600;
       command.Connection.InfoMessage += new SqlInfoMessageEventHandler(this.HandleInfoMessage);
+      bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       command.Connection.FireInfoMessageEventOnUserErrors = true;
       command.CommandType = CommandType.StoredProcedure;
       command.CommandText = "master.dbo.asp_Unzip";
@@ -358,11 +364,12 @@ public class BackupRestoreProcess
       command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Direction = ParameterDirection.Output;
       try
       {
-        command.ExecuteNonQuery();
+        this.ExecuteCheckingInfoMessages(command);
       }
       finally
       {
         command.Connection.InfoMessage -= new SqlInfoMessageEventHandler(this.HandleInfoMessage);
+        command.Connection.FireInfoMessageEventOnUserErrors = fireOnUserErrors;
       }
       return Convert.ToString(command.Parameters["@BackupFile"].Value);
     }
@@ -400,7 +407,7 @@ public class BackupRestoreProcess
       // RESTORE FILELISTONLY gives the logical names inside the backup. Type "D" is the data file
       // and "L" is the log file. The MOVE clauses need these names.
       command.CommandText = "RESTORE FILELISTONLY FROM DISK = @DiskName ";
-      command.Parameters.Add("@DiskName", SqlDbType.NVarChar, 255).Value = (object) fileName;
+      command.Parameters.Add("@DiskName", SqlDbType.NVarChar, 4000).Value = (object) fileName;
       using (SqlDataReader sqlDataReader = command.ExecuteReader())
       {
         ordinal1 = sqlDataReader.GetOrdinal("Type");
@@ -419,6 +426,7 @@ public class BackupRestoreProcess
       if (!this.newConnection)
         command.Connection.ChangeDatabase("master");
       command.CommandTimeout = 3600;
+      bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       command.Connection.InfoMessage += new SqlInfoMessageEventHandler(this.HandleInfoMessage);
       command.Connection.FireInfoMessageEventOnUserErrors = true;
       // REPLACE overwrites the existing database, and RECOVERY leaves it online as soon as the
@@ -435,16 +443,17 @@ public class BackupRestoreProcess
       command.Parameters.Add("@LogFile", SqlDbType.NVarChar, 255).Value = (object) databaseLogFileName;
       try
       {
-        command.ExecuteNonQuery();
+        this.ExecuteCheckingInfoMessages(command);
       }
       finally
       {
         command.Connection.InfoMessage -= new SqlInfoMessageEventHandler(this.HandleInfoMessage);
+        command.Connection.FireInfoMessageEventOnUserErrors = fireOnUserErrors;
+        // Puts the shared connection back on the application's own database, so later ALTER
+        // statements and callers see the expected context.
+        if (!this.newConnection)
+          command.Connection.ChangeDatabase(this.BOS.DatabaseName);
       }
-      // Puts the shared connection back on the application's own database, so later ALTER
-      // statements and callers see the expected context.
-      if (!this.newConnection)
-        command.Connection.ChangeDatabase(this.BOS.DatabaseName);
       // Renames the restored logical files to the database name, with "_log" for the log file.
       // This way a copy restored from another database doesn't keep the source's logical names.
       command.CommandText = "ALTER DATABASE [" + this.DatabaseName.Replace("]", "]]") + "] MODIFY FILE (NAME = N'" + backupDataLogicalName.Replace("'", "''") + "', NEWNAME = N'" + this.DatabaseName.Replace("'", "''") + "') ";
@@ -497,7 +506,7 @@ public class BackupRestoreProcess
     {
       // Severity 9 or lower is informational and is forwarded as progress text (for example STATS
       // percentages). Higher severities arrive here too, because FireInfoMessageEventOnUserErrors
-      // is set, so they are rethrown to stop the operation.
+      // is set, so the first one is recorded and thrown once the command returns.
       if (error.Class <= (byte) 9)
       {
         BackupRestoreProgeressEventArgs progeressEventArgs = new BackupRestoreProgeressEventArgs();
@@ -505,9 +514,17 @@ public class BackupRestoreProcess
         if (this.BackupRestoreProgress != null)
           this.BackupRestoreProgress(progeressEventArgs);
       }
-      else
-        throw new ASException(error.Message);
+      else if (this.infoMessageError == null)
+        this.infoMessageError = error.Message;
     }
+  }
+
+  private void ExecuteCheckingInfoMessages(SqlCommand command)
+  {
+    this.infoMessageError = null;
+    command.ExecuteNonQuery();
+    if (this.infoMessageError != null)
+      throw new ASException(this.infoMessageError);
   }
 
   public delegate void BackupRestoreProgressEventHandler(
