@@ -803,14 +803,14 @@ namespace QuataVik.Core
               using (SqlCommand command = new SqlCommand())
               {
                   command.Connection = connection;
-                  // Each version part is converted to char(1), so every part is one character
-                  // wide.
+                  // Each version part is converted to varchar(10), so parts of any width are
+                  // kept whole.
                   command.CommandText = "\n" +
                       " IF EXISTS (SELECT * FROM sys.assemblies WHERE [name] = 'Accountant.SqlObjects') " +
-                      "     SELECT CONVERT(char(1), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionMajor')) + '.' + " +
-                      "            CONVERT(char(1), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionMinor')) + '.' + " +
-                      "            CONVERT(char(1), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionBuild')) + '.' + " +
-                      "            CONVERT(char(1), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionRevision')) ";
+                      "     SELECT CONVERT(varchar(10), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionMajor')) + '.' + " +
+                      "            CONVERT(varchar(10), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionMinor')) + '.' + " +
+                      "            CONVERT(varchar(10), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionBuild')) + '.' + " +
+                      "            CONVERT(varchar(10), ASSEMBLYPROPERTY('Accountant.SqlObjects', 'VersionRevision')) ";
 
                   using (SqlDataReader reader = command.ExecuteReader())
                   {
