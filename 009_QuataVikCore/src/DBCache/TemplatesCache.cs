@@ -114,12 +114,12 @@ namespace QuataVik.Core.DBCache
 		}
 
 		/// <summary>
-		/// The extension argument is not passed on, so report templates are never filtered by
+		/// The extension argument is passed on, so report templates are filtered by
 		/// extension here.
 		/// </summary>
 		public List<PrintTemplate> GetReportPrintTemplates(byte TemplateReportType, string TemplateName = "", string sFileExtension = "")
 		{
-			return GetPrintTemplates(TemplateReportType, TemplateName);
+			return GetPrintTemplates(TemplateReportType, TemplateName, sFileExtension);
 		}
 
 		private List<PrintTemplate> GetPrintTemplates(byte docType, string TemplateName = "", string sFileExtension = "")
