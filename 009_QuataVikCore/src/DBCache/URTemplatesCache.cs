@@ -77,12 +77,11 @@ namespace QuataVik.Core.DBCache
 		}
 
 		/// <summary>
-		/// The extension argument is not passed on, so the filter in GetPrintTemplates never
-		/// applies from here.
+		/// The extension argument is passed on to the filter in GetPrintTemplates.
 		/// </summary>
 		public List<PrintTemplate> GetReportPrintTemplates(string TemplateName = "", string sFileExtension = "")
 		{
-			return GetPrintTemplates(TemplateName);
+			return GetPrintTemplates(TemplateName, sFileExtension);
 		}
 
 		/// <summary>
