@@ -115,8 +115,8 @@ namespace QuataVik.Core.DBManagement
 
         /// <summary>
         /// Each step raises Progeress before doing its work, so a handler that sets Cancel stops
-        /// the run before that step starts. Cancelling after single-user mode has been set returns
-        /// without calling Set_MULTI_USER; the finally block only closes the connection.
+        /// the run before that step starts. Cancelling after single-user mode has been set restores
+        /// multi-user mode in the finally block, which also closes the connection.
         /// </summary>
         public void Run()
         {
@@ -168,30 +168,36 @@ namespace QuataVik.Core.DBManagement
                     {
                         qry.CommandTimeout = 3600;
                         // Constraint checking is switched off on every table while text is
-                        // rewritten and switched back on afterwards. If this block throws or is
-                        // cancelled part way, the CHECK CONSTRAINT ALL statement is skipped.
+                        // rewritten and switched back on afterwards, even if this block throws or
+                        // is cancelled part way.
                         qry.CommandText = "EXEC [sys].[sp_MSforeachtable] 'ALTER TABLE ? NOCHECK CONSTRAINT ALL'";
                         qry.ExecuteNonQuery();
-                        foreach (TableColumPair tableColum in ListOfTableColumnPairs)
+                        try
                         {
-                            e.Step++;
-                            e.Message = String.Format(Resources.DeleteIncorrectSymbolsFromTable, tableColum.Table, tableColum.Column);
-                            if (Progeress != null) Progeress.Invoke(this, e);
-                            if (e.Cancel) return;
-                            string table = tableColum.Table.Replace("]", "]]");
-                            string column = tableColum.Column.Replace("]", "]]");
-                            // Tab becomes a space; carriage return, line feed and the other listed
-                            // control characters are removed. Every row of the table is updated,
-                            // whether or not it contains one of them.
-                            qry.CommandText =
-                                "UPDATE [" + table + "] SET [" + column + "] = " +
-                                "REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE([" + column + "] " +
-                                ",CHAR(9),' '),CHAR(13),''),CHAR(10),''),CHAR(2),''),CHAR(7),''),CHAR(20),'') " +
-                                ",CHAR(12),''),CHAR(5),''),CHAR(6),''),CHAR(25),'') ";
+                            foreach (TableColumPair tableColum in ListOfTableColumnPairs)
+                            {
+                                e.Step++;
+                                e.Message = String.Format(Resources.DeleteIncorrectSymbolsFromTable, tableColum.Table, tableColum.Column);
+                                if (Progeress != null) Progeress.Invoke(this, e);
+                                if (e.Cancel) return;
+                                string table = tableColum.Table.Replace("]", "]]");
+                                string column = tableColum.Column.Replace("]", "]]");
+                                // Tab becomes a space; carriage return, line feed and the other listed
+                                // control characters are removed. Every row of the table is updated,
+                                // whether or not it contains one of them.
+                                qry.CommandText =
+                                    "UPDATE [" + table + "] SET [" + column + "] = " +
+                                    "REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE([" + column + "] " +
+                                    ",CHAR(9),' '),CHAR(13),''),CHAR(10),''),CHAR(2),''),CHAR(7),''),CHAR(20),'') " +
+                                    ",CHAR(12),''),CHAR(5),''),CHAR(6),''),CHAR(25),'') ";
+                                qry.ExecuteNonQuery();
+                            }
+                        }
+                        finally
+                        {
+                            qry.CommandText = "EXEC [sys].[sp_MSforeachtable] 'ALTER TABLE ? CHECK CONSTRAINT ALL'";
                             qry.ExecuteNonQuery();
                         }
-                        qry.CommandText = "EXEC [sys].[sp_MSforeachtable] 'ALTER TABLE ? CHECK CONSTRAINT ALL'";
-                        qry.ExecuteNonQuery();
                     }
                 }
 
@@ -200,6 +206,7 @@ namespace QuataVik.Core.DBManagement
                 if (Progeress != null) Progeress.Invoke(this, e);
                 if (e.Cancel) return;
                 dbCreater.Set_MULTI_USER(DBName);
+                setMultiUserMode = false;
                 // The final message reuses the last step number, so a handler sees Step equal to
                 // TotalSteps twice.
                 e.Message = Resources.ReindexingSuccesfully;
@@ -214,6 +221,7 @@ namespace QuataVik.Core.DBManagement
             }
             finally
             {
+                if (setMultiUserMode && e.Cancel && e.Exception == null) dbCreater.Set_MULTI_USER(DBName);
                 if (newConnection) connection.Close();
             }
         }
