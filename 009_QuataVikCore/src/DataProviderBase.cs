@@ -181,55 +181,61 @@ namespace QuataVik.Core
                 this._cmd = MakeSQLCommand();
                 if (this._cmd == null)
                     throw new InvalidOperationException("For SQL based data providers MakeSQLCommand method must return SQL Command");
-                using (this._cmd)
+                try
                 {
-                    MakeLockReplacements(this._cmd);
-
-                    // The state changes are locked on the command so that CancelSQLExecution,
-                    // which can run on another thread, cancels only while the execute is in
-                    // flight.
-                    lock(_cmd)
+                    using (this._cmd)
                     {
-                        cmdExecState = 1;
-                    }
+                        MakeLockReplacements(this._cmd);
 
-                    using (SqlDataReader reader = this._cmd.ExecuteReader(CommandBehaviorFlag))
-                    {
-                        lock (_cmd)
+                        // The state changes are locked on the command so that CancelSQLExecution,
+                        // which can run on another thread, cancels only while the execute is in
+                        // flight.
+                        lock(_cmd)
                         {
-                            // If a cancel has set state 3 during ExecuteReader, the state stays 3
-                            // and no rows are read.
-                            if (cmdExecState == 1)
-                            {
-                               cmdExecState = 2;
-                            }
-
+                            cmdExecState = 1;
                         }
-                        if (cmdExecState == 2)
+
+                        using (SqlDataReader reader = this._cmd.ExecuteReader(CommandBehaviorFlag))
                         {
-                            BeforeFillRows(reader);
-                            
-                            while (reader.Read())
+                            lock (_cmd)
                             {
-                                ProcessDataReaderRow(reader);
-                                // The row count is raised only when a callback is given, and only
-                                // the callback can set Cancel.
-                                if (callback != null)
+                                // If a cancel has set state 3 during ExecuteReader, the state stays 3
+                                // and no rows are read.
+                                if (cmdExecState == 1)
                                 {
-                                    args.Count += 1;
-                                    callback(args);
-                                    if (args.Cancel)
-                                        break;
+                                   cmdExecState = 2;
+                                }
+
+                            }
+                            if (cmdExecState == 2)
+                            {
+                                BeforeFillRows(reader);
+                            
+                                while (reader.Read())
+                                {
+                                    ProcessDataReaderRow(reader);
+                                    // The row count is raised only when a callback is given, and only
+                                    // the callback can set Cancel.
+                                    if (callback != null)
+                                    {
+                                        args.Count += 1;
+                                        callback(args);
+                                        if (args.Cancel)
+                                            break;
+                                    }
                                 }
                             }
                         }
                     }
                 }
-                // This runs after the using block, so the command is already disposed and only its
-                // connection is closed here.
-                if (this.UsingSeperateConnection)
-                    this._cmd.Connection.Close();
-                this._cmd = null;
+                finally
+                {
+                    // This runs after the using block, so the command is already disposed and only its
+                    // connection is closed here.
+                    if (this.UsingSeperateConnection)
+                        this._cmd.Connection.Close();
+                    this._cmd = null;
+                }
             }
             else
             {
@@ -436,6 +442,8 @@ namespace QuataVik.Core
                 // ignored without error.
                 if ((value == null) && (!pType.IsValueType || Nullable.GetUnderlyingType(pType) != null))
                     pInfo.SetValue(this, value, null);
+                else if (value == null)
+                    return;
                 else if ((pType == value.GetType()) || (Nullable.GetUnderlyingType(pType) == value.GetType()))
                     pInfo.SetValue(this, value, null);
                 else if (pType == typeof(decimal))
