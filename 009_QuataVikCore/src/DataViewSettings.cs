@@ -321,7 +321,7 @@ namespace QuataVik.Core
       {
         cmd.Connection = bos.Connection();
         // Row 0, the default view, is left out of the list.
-        cmd.CommandText = @"select fDEFINITION, fID, fCAPTION from DATAVIEWSETTINGS " +
+        cmd.CommandText = @"select fDEFINITION, fID, fCAPTION, fGROUP from DATAVIEWSETTINGS " +
           @" where fNAME = @Name and fOWNERUSERID = @OwnerUserId and not fID = 0 ";
 
         if (!string.IsNullOrWhiteSpace(dataViewGroupName))
@@ -339,7 +339,7 @@ namespace QuataVik.Core
         pp = cmd.Parameters.Add("@OwnerUserId", SqlDbType.SmallInt);
         pp.Value = bos.UserId;
 
-        // Columns are read strictly in order 0, 1, 2 as SequentialAccess demands.
+        // Columns are read strictly in order 0, 1, 2, 3 as SequentialAccess demands.
         using (var reader = cmd.ExecuteReader(CommandBehavior.SequentialAccess))
         {
           while (reader.Read())
@@ -348,6 +348,7 @@ namespace QuataVik.Core
             string XML = SettingsHelper.ColumnToString(reader, 0);
             ViewSettings.Id = reader.GetInt16(1);
             ViewSettings.Caption = reader.GetString(2);
+            ViewSettings.mGroupName = reader.GetString(3);
 
             if (!string.IsNullOrWhiteSpace(XML))
               ViewSettings.Parse(XML);
