@@ -392,9 +392,9 @@ namespace QuataVik.Core.Directories
           do
           {
             bytesRead = src.Read(buffer, 0, 100000);
-            // The file is reopened for each chunk and written at the running offset. OpenOrCreate
-            // does not truncate, so a longer existing file keeps its old tail.
-            using (var fs = new FileStream(destFile, FileMode.OpenOrCreate, FileAccess.Write))
+            // The file is reopened for each chunk and written at the running offset. The first
+            // chunk truncates any existing file, so no old tail remains.
+            using (var fs = new FileStream(destFile, offset == 0 ? FileMode.Create : FileMode.OpenOrCreate, FileAccess.Write))
             {
               fs.Position = offset;
               fs.Write(buffer, 0, bytesRead);
