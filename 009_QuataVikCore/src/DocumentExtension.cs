@@ -360,7 +360,7 @@ namespace QuataVik.Core
                     // The field's Source names a method looked up on the inner handler's type. It
                     // is called with no arguments and its result is stored and then validated.
                     System.Reflection.MethodInfo method = t.GetMethod(di.Source);
-                    this[di.Name] = method.Invoke(Handler, null);
+                    this[di.Name] = method.Invoke(Handler.InnerHandler, null);
                     if (!di.Validate(this[di.Name], out msg))
                     {
                         throw new ASException(msg);
@@ -421,7 +421,7 @@ namespace QuataVik.Core
 
             Type t = Handler.InnerHandler.GetType();
             System.Reflection.MethodInfo method = t.GetMethod(readOnlySource);
-            return Convert.ToBoolean(method.Invoke(Handler, null));
+            return Convert.ToBoolean(method.Invoke(Handler.InnerHandler, null));
         }
 
         /// <summary>
