@@ -96,21 +96,24 @@ namespace QuataVik.Core
         {
             if (validators == null) throw new ArgumentNullException(nameof(validators), @"Property validators dictionary must not be null");
 
-            if (!Validators.ContainsKey(type))
+            lock (Validators)
             {
-                int count = 0;
-                Validators.Add(type, new ValidatorsDescription
+                if (!Validators.ContainsKey(type))
                 {
-                    CacheValidationResults = cacheValidationResults,
-                    Validators = validators.ToDictionary(
-                        v => v.Key,
-                        v => new ValidatorIndexPair
-                        {
-                            Index = count++,
-                            Action = v.Value
-                        }
-                    )
-                });
+                    int count = 0;
+                    Validators.Add(type, new ValidatorsDescription
+                    {
+                        CacheValidationResults = cacheValidationResults,
+                        Validators = validators.ToDictionary(
+                            v => v.Key,
+                            v => new ValidatorIndexPair
+                            {
+                                Index = count++,
+                                Action = v.Value
+                            }
+                        )
+                    });
+                }
             }
         }
 
