@@ -105,7 +105,7 @@ namespace QuataVik.Core
                 foreach (DataItem di in ext.DataItems.Values)
                     asubs.Add(di.Name, di.Print(ValuesOfCalculatedFields[di.Name]));
                 foreach (PrintSubstitution ps in ext.PrintSubstitutions.Values)
-                    asubs.Add(ps.Name, ValuesOfCalculatedFields[ps.Name].ToString());
+                    asubs.Add(ps.Name, Convert.ToString(ValuesOfCalculatedFields[ps.Name]));
             }
 
             return pts;
@@ -138,8 +138,8 @@ namespace QuataVik.Core
                 {
                     // The collection is wrapped by Cast, so its own generic argument (object for
                     // non-generic sources) is what the grid columns are read from below; a null
-                    // collection throws.
-                    IEnumerable ObjCollection = ((IEnumerable)pi.GetValue(sourceDoc, null)).Cast<object>();
+                    // collection is treated as empty.
+                    IEnumerable ObjCollection = ((IEnumerable)pi.GetValue(sourceDoc, null) ?? new List<object>()).Cast<object>();
                     int num = 0;
                     if (!string.IsNullOrEmpty(sTypePrephix))
                         sPrephix = sTypePrephix + "." + sPrephix;
@@ -169,7 +169,7 @@ namespace QuataVik.Core
                     if (pi.GetValue(sourceDoc, null) != null)
                         DoRecursive(pts, pi.PropertyType, pi.GetValue(sourceDoc, null), sPrephix, -1);
                     else
-                        AddAtomicSubstitution(pts, sPrephix, pi.GetValue(sourceDoc, null), sTypePrephix, RowNum, pi.PropertyType);
+                        AddAtomicSubstitution(pts, pi.Name, pi.GetValue(sourceDoc, null), sTypePrephix, RowNum, pi.PropertyType);
                 }
             }
         }
