@@ -136,6 +136,10 @@ namespace QuataVik.Core.Exchange
                                 throw new ASException(String.Format(Resources.FieldIsEmpty, p.Name));
                             }
                         }
+                        if (Value == null)
+                        {
+                            continue;
+                        }
                         // The trim is written back to the object, so the length limit applies to
                         // the trimmed value; for example "  AB  " under TrimMode.All is stored as
                         // "AB" and counts as 2.
