@@ -1,6 +1,7 @@
 using QuataVik.Core;
 using QuataVik.Core.MetaData;
 using System;
+using System.Collections;
 using System.Collections.Generic;
 
 public class ExtendableRowComparer : IComparer<ExtendableRow>
@@ -24,8 +25,9 @@ public class ExtendableRowComparer : IComparer<ExtendableRow>
     for (int index = 0; index <= this._sortColumns.Count - 1; ++index)
     {
       string name = this._sortColumns[index].Name;
-      // Each value must implement IComparable against the other row's value of the same column.
-      num1 = Convert.ToBoolean(this._sortColumns[index].Descending) ? ((IComparable) y[Convert.ToString((object) name)]).CompareTo(x[Convert.ToString((object) name)]) : ((IComparable) x[Convert.ToString((object) name)]).CompareTo(y[Convert.ToString((object) name)]);
+      // Each non-null value must implement IComparable against the other row's value of the same
+      // column; a null value sorts before any other.
+      num1 = Convert.ToBoolean(this._sortColumns[index].Descending) ? Comparer.Default.Compare(y[Convert.ToString((object) name)], x[Convert.ToString((object) name)]) : Comparer.Default.Compare(x[Convert.ToString((object) name)], y[Convert.ToString((object) name)]);
       if (num1 != 0)
         return num1;
     }
