@@ -430,9 +430,9 @@ namespace QuataVik.Core.MetaData
         else if (di is NumberDataItem)
         {
           var ndi = di as NumberDataItem;
-          // Numbers of up to 10 digits with no decimals become int, for example length 9 precision
-          // 0; length 11, or any precision above 0, becomes decimal.
-          if ((ndi.Length <= 10) && (ndi.Precision == 0))
+          // Numbers of up to 9 digits with no decimals become int, for example length 9 precision
+          // 0; length 10, or any precision above 0, becomes decimal.
+          if ((ndi.Length <= 9) && (ndi.Precision == 0))
           {
             cf.FieldType = typeof(int);
           }
