@@ -103,7 +103,7 @@ namespace QuataVik.Core.MetaData
             // Both patterns are compiled once for each Environment and reused for every parse
             // call.
             mConstRegex = new System.Text.RegularExpressions.Regex("@[A-Za-z_][A-Za-z_0-9]*", System.Text.RegularExpressions.RegexOptions.Compiled | System.Text.RegularExpressions.RegexOptions.IgnoreCase);
-            mIDRegex = new System.Text.RegularExpressions.Regex("[A-Za-z_][A-Za-z_0-9]*$", System.Text.RegularExpressions.RegexOptions.Compiled | System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            mIDRegex = new System.Text.RegularExpressions.Regex("^[A-Za-z_][A-Za-z_0-9]*$", System.Text.RegularExpressions.RegexOptions.Compiled | System.Text.RegularExpressions.RegexOptions.IgnoreCase);
             mConstants = new Dictionary<string, string>();
             mBOS = BOS;
             CurrentDirectory = "";
