@@ -629,7 +629,7 @@ namespace QuataVik.Core.MetaData
                         // removed, leaving e.g. "Foo(System.String)". That is the same shape as
                         // the caption built below, which is how help is matched to a member.
                         string name = memberNode.GetAttribute("name").Substring(2);
-                        if (name.StartsWith(type.FullName))
+                        if (name.StartsWith(type.FullName + "."))
                         {
                             string name2 = name.Substring(type.FullName.Length + 1);
                             // Add throws on a duplicate key. A member documented in both files, or
@@ -653,7 +653,7 @@ namespace QuataVik.Core.MetaData
                         foreach (XmlElement memberNode in node.ChildNodes)
                         {
                             string name = memberNode.GetAttribute("name").Substring(2);
-                            if (name.StartsWith(type2.FullName))
+                            if (name.StartsWith(type2.FullName + "."))
                             {
                                 string name2 = name.Substring(type2.FullName.Length + 1);
                                 helpItems.Add(name2, memberNode);
@@ -700,7 +700,7 @@ namespace QuataVik.Core.MetaData
                     caption += ")";
                 }
                 writer.WriteAttributeString("Caption", caption);
-                if (method.ReturnType == typeof(void))
+                if (method.ReturnType != typeof(void))
                     writer.WriteAttributeString("ReturnType", method.ReturnType.FullName);
                 if (parameters.Count() > 0)
                 {
