@@ -25,6 +25,8 @@ namespace QuataVik.Tests
             string stored = comment.ToArmenianANSI();
             Assert.True(stored.All(c => c < 256));
             Assert.Equal(comment, stored.ToArmenianUnicode());
+            // The emphasis and exclamation marks come back as themselves, not as each other.
+            Assert.Equal("Ո՛չ, այո՜", "Ո՛չ, այո՜".ToArmenianANSI().ToArmenianUnicode());
         }
 
         [Fact]

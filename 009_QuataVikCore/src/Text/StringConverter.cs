@@ -481,9 +481,9 @@ namespace QuataVik.Core.Text
 				case 1370:
 					return 39;
 				case 1371:
-					return 176;
-				case 1372:
 					return 175;
+				case 1372:
+					return 176;
 				case 1373:
 					return 170;
 				case 1374:
@@ -618,6 +618,10 @@ namespace QuataVik.Core.Text
 					return 230;
 				case 4347:
 					return 238;
+				case 1369:
+					return 167;
+				case 1370:
+					return 166;
 
 				case 171:
 					return 167;
