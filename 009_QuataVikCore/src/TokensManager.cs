@@ -52,7 +52,7 @@ public class TokensManager
     using (SqlCommand sqlCommand = new SqlCommand())
     {
       sqlCommand.Connection = this.Connection;
-      sqlCommand.CommandText = "UPDATE TOKENS SET fTOKEN = @TOKEN WHERE fAPP = @APP";
+      sqlCommand.CommandText = "UPDATE TOKENS SET fTOKEN = @TOKEN, fACCOUNTEMAIL = @ACCOUNTEMAIL WHERE fAPP = @APP";
       sqlCommand.Parameters.Add("@APP", SqlDbType.SmallInt).Value = (object) TokenType;
       sqlCommand.Parameters.Add("@TOKEN", SqlDbType.NVarChar).Value = (object) Token;
       sqlCommand.Parameters.Add("@ACCOUNTEMAIL", SqlDbType.NVarChar).Value = (object) AccountEmail;
