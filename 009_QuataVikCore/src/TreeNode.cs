@@ -526,6 +526,8 @@ namespace QuataVik.Core
             // The new TS is taken from the procedure's output, so the next save from this instance
             // passes the concurrency check.
             TS = storeTS;
+            ParentOld = Parent;
+            IsClosedOld = IsClosed;
             StoredInDb = true;
         }
 
