@@ -102,7 +102,9 @@ namespace QuataVik.Core
                             // it and applies Max and Min as strings.
                             PropertyInfo prop = mInnerProvider.RowType.GetProperty(srccol.Source);
                             ColumnType ct = ColumnType.String;
-                            if (prop.PropertyType == typeof(string))
+                            if (prop == null)
+                                ct = ColumnType.String;
+                            else if (prop.PropertyType == typeof(string))
                                 ct = ColumnType.String;
                             else if (prop.PropertyType == typeof(decimal))
                                 ct = ColumnType.Decimal;
@@ -203,7 +205,7 @@ namespace QuataVik.Core
             List<ExtendableRow> ldsDetails = mInnerProvider.Execute();
             List<ExtendableRow> lds = mUserRepDef.Handler.EditRows(ldsDetails, Schema);
 
-            if (mUserRepDef.GroupByColumns.Count == 0)
+            if (mUserRepDef.GroupByColumns == null || mUserRepDef.GroupByColumns.Count == 0)
             {
                 if (mUserRepDef.SortOrder != null)
                 {
@@ -219,8 +221,8 @@ namespace QuataVik.Core
                 return;
             }
             mUserRepDef.Handler.GroupMode = true;//Grouping done in here
-            // The key is an int hash of the group-by values, so rows fall into one group exactly
-            // when their key hashes are equal.
+            // The key is a tuple of the group-by values, so rows fall into one group exactly
+            // when their group-by values are equal.
             var result = lds.GroupBy(a => GetGroupObject(a)).Select(group => GetGroupRows(group));
             List<ExtendableRow> groupedrows = new List<ExtendableRow>();
             foreach (ExtendableRow item in result)
@@ -248,7 +250,7 @@ namespace QuataVik.Core
         {
             ExtendableRow Row = new ExtendableRow(Schema);
             // GroupId holds the key hash as text, for example "-1523478812".
-            Row["GroupId"] = Convert.ToString(r.Key);
+            Row["GroupId"] = Convert.ToString(r.Key.GetHashCode());
             foreach (string item in mUserRepDef.GroupByColumns.Keys)
             {
                 QuataVik.Core.MetaData.GroupByColumn itm = mUserRepDef.GroupByColumns[item];
@@ -353,7 +355,7 @@ namespace QuataVik.Core
                     value = Tuple.Create(value, Tuple.Create(a[itm.Name]));
                 }
             }
-            return value.GetHashCode();
+            return value;
         }
     }
 }
