@@ -271,6 +271,12 @@ namespace QuataVik.Core
           i++;
         }
       }
+      // The picture limit is checked only when the image changed; 1,000,000 bytes or more is
+      // rejected before the card itself is saved.
+      if (Image != OldImage && Image != null && Image.Length >= 1000000)
+      {
+        throw new ASException(String.Format(Resources.PictureSizeExceededMaximumQuota, 1000000));
+      }
       // Store
       try
       {
@@ -297,12 +303,6 @@ namespace QuataVik.Core
             {
               // With no picture, an 8-byte zero array is uploaded in its place.
               Image = new byte[8];
-            }
-            else if (Image.Length >= 1000000)
-            {
-              // Limit is checked only when the image changed; 1,000,000 bytes or more is rejected
-              // after the card itself was already saved.
-              throw new ASException(String.Format(Resources.PictureSizeExceededMaximumQuota, 1000000));
             }
             b2b.UploadProductImage(product.ActorId, Id, Image);
           }
