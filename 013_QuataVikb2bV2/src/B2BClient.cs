@@ -101,6 +101,8 @@ namespace QuataVik.b2b.V2
             {
                 // HandleError always throws, so the using block below never runs after a
                 // WebException with a response.
+                if (ex.Response == null)
+                    throw;
                 B2BClient.HandleError((HttpWebResponse)ex.Response);
             }
             using (response)
@@ -125,6 +127,8 @@ namespace QuataVik.b2b.V2
             }
             catch (WebException ex)
             {
+                if (ex.Response == null)
+                    throw;
                 B2BClient.HandleError((HttpWebResponse)ex.Response);
             }
             using (response)
