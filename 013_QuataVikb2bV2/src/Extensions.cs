@@ -51,7 +51,7 @@ namespace QuataVik.b2b.V2
                     }
                     continue;
                 }
-                if (type.IsPrimitive || type.IsEnum || type == typeof(string))
+                if (type.IsPrimitive || type.IsEnum || type == typeof(string) || type == typeof(DateTime))
                 {
                     results.Add(new KeyValuePair<string, object>(currentObjectName, propertyDictionary[key]));
                 }
