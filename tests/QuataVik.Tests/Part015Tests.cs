@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -40,6 +41,16 @@ namespace QuataVik.Tests
                 Assert.Equal(ZXing.BarcodeFormat.QR_CODE, result.BarcodeFormat);
                 Assert.Equal("Shop;M-100;1500;ORD-1", result.Text);
             }
+
+            // A fractional amount is written with a dot, whatever the machine's decimal separator.
+            CultureInfo comma = (CultureInfo)CultureInfo.InvariantCulture.Clone();
+            comma.NumberFormat.NumberDecimalSeparator = ",";
+            CultureInfo saved = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = comma;
+            try { file = new IdramClient("M-100", Key, 1500.5m, "ORD-2", "Shop").GetQRUri(); }
+            finally { CultureInfo.CurrentCulture = saved; }
+            using (var bitmap = new Bitmap(file))
+                Assert.Equal("Shop;M-100;1500.5;ORD-2", new ZXing.BarcodeReader().Decode(bitmap).Text);
         }
 
         [Fact]

@@ -8,6 +8,7 @@ using PaymentSystems.IdramClient.Responses;
 using System;
 using System.Collections.Generic;
 using System.Drawing.Imaging;
+using System.Globalization;
 using System.Linq;
 using System.Net.Http;
 using System.Net.Http.Headers;
@@ -35,8 +36,8 @@ namespace PaymentSystems.IdramClient
 
         #region StaticQR Fields
         /// <summary>
-        /// Shared by every instance, and its default Authorization header is replaced on each call,
-        /// so concurrent instances with different logins can send each other's token.
+        /// Shared by every instance; the Authorization header is set on each request message rather
+        /// than the client, so instances do not overwrite each other's token.
         /// </summary>
         private static readonly HttpClient _httpStaticQRClient;
         private readonly string _branchId;
@@ -102,8 +103,8 @@ namespace PaymentSystems.IdramClient
         public override string GetQRUri()
         {
             // Fields are joined with ';', so a merchant name containing ';' shifts the fields. The
-            // amount is formatted with the current culture, so 1500.5 may appear as "1500,5".
-            var qrData = $"{DynamicQRMerchantName};{_merchantId};{_amount};{PaymentId}";
+            // amount is formatted with the invariant culture, so 1500.5 appears as "1500.5".
+            var qrData = $"{DynamicQRMerchantName};{_merchantId};{_amount.ToString(CultureInfo.InvariantCulture)};{PaymentId}";
 
             var barCode = new BarCode
             {
@@ -230,10 +231,6 @@ namespace PaymentSystems.IdramClient
         private static async Task<ResponseType> GetRequestAsync<RequestType, ResponseType>(string authorizationToken, RequestType request, string requestPath)
             where ResponseType : ResponseBase
         {
-            // Sets the header on the shared client, so the token applies to every later request
-            // from any instance until replaced.
-            _httpStaticQRClient.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
-
             var uriBuilder = BuildStaticQRUri(requestPath);
 
             if (request != null)
@@ -243,9 +240,15 @@ namespace PaymentSystems.IdramClient
                 uriBuilder.Query = Helper.ParamSerialization(request, "");
             }
 
-            using (var response = await _httpStaticQRClient.GetAsync(uriBuilder.Uri))
+            using (var requestMessage = new HttpRequestMessage(HttpMethod.Get, uriBuilder.Uri))
             {
-                return await ReadResponse<ResponseType>(response);
+                // The token is set on this request only, not on the shared client.
+                requestMessage.Headers.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
+
+                using (var response = await _httpStaticQRClient.SendAsync(requestMessage))
+                {
+                    return await ReadResponse<ResponseType>(response);
+                }
             }
         }
 
@@ -333,16 +336,19 @@ namespace PaymentSystems.IdramClient
             where RequestType : IDictionary
             where ResponseType : ResponseBase
         {
-            _httpStaticQRClient.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
-
             var uriBuilder = BuildStaticQRUri(requestPath);
 
             // Sent as form fields, not JSON; the request type decides the field names.
             var httpContent = new FormUrlEncodedContent(request.ToDictionary());
 
-            using (var response = await _httpStaticQRClient.PostAsync(uriBuilder.Uri, httpContent))
+            using (var requestMessage = new HttpRequestMessage(HttpMethod.Post, uriBuilder.Uri) { Content = httpContent })
             {
-                return await ReadResponse<ResponseType>(response);
+                requestMessage.Headers.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
+
+                using (var response = await _httpStaticQRClient.SendAsync(requestMessage))
+                {
+                    return await ReadResponse<ResponseType>(response);
+                }
             }
         }
 
