@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Globalization;
 
 namespace PaymentSystems.IdramClient.Requests
 {
@@ -10,15 +11,15 @@ namespace PaymentSystems.IdramClient.Requests
         public string Cashier { get; set; }
 
         /// <summary>
-        /// Amount uses the current culture's ToString, so the decimal separator can be a comma on
-        /// some systems, for example "1500,5".
+        /// Amount uses the invariant culture's ToString, so the decimal separator is always a dot,
+        /// for example "1500.5".
         /// </summary>
         public Dictionary<string, string> ToDictionary()
         {
             return new Dictionary<string, string>
             {
                 {"MemberNumber", MemberNumber},
-                {"Amount", Amount.ToString()},
+                {"Amount", Amount.ToString(CultureInfo.InvariantCulture)},
                 {"ServiceMemberBranchId", ServiceMemberBranchId},
                 {"Cashier", Cashier}
             };
