@@ -18,8 +18,7 @@ namespace PaymentSystems.InecoPayClient
     public class InecoPayClient : PaymentSystemClient
     {
         /// <summary>
-        /// Shared by all instances; the bearer header set on it is shared too, so concurrent calls
-        /// with different tokens can overwrite each other.
+        /// Shared by all instances; the bearer header is set on each request, not on the client.
         /// </summary>
         private static readonly HttpClient _httpClient;
         private readonly string _userName, _password;
@@ -185,11 +184,12 @@ namespace PaymentSystems.InecoPayClient
 
         private static async Task<ResponseType> PostRequestAsync<RequestType, ResponseType>(string authorizationToken, RequestType request, string requestPath) where ResponseType : ResponseBase
 		{
-            // Written on the shared client's default headers before each call, not on the request.
-            _httpClient.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
+            // Written on the request itself, not on the shared client's default headers.
             var builder = BuildUri(requestPath);
             var content = new StringContent(JsonConvert.SerializeObject(request), Encoding.UTF8, "application/json");
-			using (var response = await _httpClient.PostAsync(builder.Uri, content))
+            var message = new HttpRequestMessage(HttpMethod.Post, builder.Uri) { Content = content };
+            message.Headers.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
+			using (var response = await _httpClient.SendAsync(message))
 			{
 				var result = await ReadResponse<ResponseType>(response);
 				return result;
@@ -198,14 +198,15 @@ namespace PaymentSystems.InecoPayClient
 
         private static async Task<ResponseType> GetRequestAsync<RequestType, ResponseType>(string authorizationToken, RequestType request, string requestPath) where ResponseType : ResponseBase
 		{
-            _httpClient.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
             var builder = BuildUri(requestPath);
             // Null requests send no query string at all.
             if (request != null)
             {
                 builder.Query = Helper.ParamSerialization(request);
             }
-			using (var response = await _httpClient.GetAsync(builder.Uri))
+            var message = new HttpRequestMessage(HttpMethod.Get, builder.Uri);
+            message.Headers.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
+			using (var response = await _httpClient.SendAsync(message))
 			{
 				var result = await ReadResponse<ResponseType>(response);
 				return result;
