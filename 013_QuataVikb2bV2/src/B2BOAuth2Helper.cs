@@ -66,6 +66,8 @@ namespace QuataVik.b2b.V2
             catch (WebException ex)
             {
                 // HandleError always throws here, including for HTTP error statuses.
+                if (ex.Response == null)
+                    throw;
                 B2BClient.HandleError((HttpWebResponse)ex.Response);
             }
             using (response)
