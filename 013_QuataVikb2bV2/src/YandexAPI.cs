@@ -82,6 +82,8 @@ namespace QuataVik.b2b.V2
             {
                 // HandleError deals with the error response; if it returns, response is still null
                 // when the using block runs.
+                if (ex.Response == null)
+                    throw;
                 B2BClient.HandleError((HttpWebResponse)ex.Response);
             }
             using (response)
