@@ -2,6 +2,7 @@ using Newtonsoft.Json;
 using PaymentSystems.ArcusClient;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -28,8 +29,8 @@ namespace PaymentSystems
         public static string RemoveTrailingZerosAfterPoint(decimal value)
         {
             // Keeps at most four decimals and drops trailing zeros, so 12.50 becomes "12.5" and
-            // 100.00 becomes "100". The decimal separator follows the current culture.
-            return value.ToString("0.####");
+            // 100.00 becomes "100". The decimal separator is always a dot.
+            return value.ToString("0.####", CultureInfo.InvariantCulture);
         }
 
         /// <summary>
@@ -124,7 +125,7 @@ namespace PaymentSystems
         /// Only properties carrying exactly one UriParamValue are written, and only string, int,
         /// double and decimal are handled. A zero number or a blank string is left out, so zero can
         /// never be sent. A key already in the query is overwritten. Numbers are formatted in the
-        /// current culture.
+        /// invariant culture.
         /// </summary>
         public static string ParamSerialization(this object obj, string query = "")
         {
@@ -154,7 +155,7 @@ namespace PaymentSystems
                         var value = (double)prop.GetValue(obj, null);
                         if (value != 0)
                         {
-                            strValue = value.ToString();
+                            strValue = value.ToString(CultureInfo.InvariantCulture);
                         }
                     }
                     else if (prop.PropertyType == typeof(decimal))
@@ -162,7 +163,7 @@ namespace PaymentSystems
                         var value = (decimal)prop.GetValue(obj, null);
                         if (value != 0)
                         {
-                            strValue = value.ToString();
+                            strValue = value.ToString(CultureInfo.InvariantCulture);
                         }
                     }
                     if (!string.IsNullOrWhiteSpace(strValue))
