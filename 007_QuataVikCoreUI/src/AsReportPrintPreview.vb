@@ -61,7 +61,7 @@ Public Class AsReportPrintPreview
         Dim cf As System.Drawing.Font
         Dim Style As System.Drawing.FontStyle = System.Drawing.FontStyle.Bold
         Dim PrintHeader As Boolean
-        Dim aa As String = Application.Current.MainWindow.FontFamily.Source
+        Dim fontFamilyName As String = Application.Current.MainWindow.FontFamily.Source
         Dim bb As Double = Application.Current.MainWindow.FontSize
         Dim TitleFontSize As Integer = 11
         Dim HeaderMode As String = pi.PrintHeader
@@ -82,9 +82,9 @@ Public Class AsReportPrintPreview
                 ' The first title line uses the larger title size. The second line gets extra top
                 ' padding to separate it from the first.
                 If n = 0 Then
-                    cf = New System.Drawing.Font(aa, TitleFontSize, Style)
+                    cf = New System.Drawing.Font(fontFamilyName, TitleFontSize, Style)
                 Else
-                    cf = New System.Drawing.Font(aa, 8, Style)
+                    cf = New System.Drawing.Font(fontFamilyName, 8, Style)
                 End If
                 If n = 1 Then
                     xtc.Padding = New PaddingInfo(3, 3, 5, 1)
@@ -243,7 +243,7 @@ Public Class AsReportPrintPreview
                             ' Export output never goes below 9 points.
                             If fsize < 9 Then fsize = 9
                         End If
-                        cf = New System.Drawing.Font(aa, CSng(fsize), Style)
+                        cf = New System.Drawing.Font(fontFamilyName, CSng(fsize), Style)
 
                         xtc.Font = cf
                         xtc.Padding = New PaddingInfo(3, 3, 1, 1)

@@ -467,8 +467,8 @@ Public Class UserReportDataView
             ' The date and the first four characters of the time text go before the extension, so
             ' Report.xlsx becomes Report_<date>_<time>.xlsx.
             If xt.AddTimeToOutputFile Then
-                Dim zzzz As String = IO.Path.GetFileNameWithoutExtension(fullTmpFilePath) + fns
-                fullTmpFilePath = Path.Combine(IO.Path.GetDirectoryName(fullTmpFilePath), zzzz + IO.Path.GetExtension(fullTmpFilePath))
+                Dim stampedFileName As String = IO.Path.GetFileNameWithoutExtension(fullTmpFilePath) + fns
+                fullTmpFilePath = Path.Combine(IO.Path.GetDirectoryName(fullTmpFilePath), stampedFileName + IO.Path.GetExtension(fullTmpFilePath))
             End If
 
 
@@ -860,8 +860,8 @@ Public Class UserReportDataView
             End If
 
             If xt.AddTimeToOutputFile Then
-                Dim zzzz As String = IO.Path.GetFileNameWithoutExtension(fullTmpFilePath) + fns
-                fullTmpFilePath = Path.Combine(IO.Path.GetDirectoryName(fullTmpFilePath), zzzz + IO.Path.GetExtension(fullTmpFilePath))
+                Dim stampedFileName As String = IO.Path.GetFileNameWithoutExtension(fullTmpFilePath) + fns
+                fullTmpFilePath = Path.Combine(IO.Path.GetDirectoryName(fullTmpFilePath), stampedFileName + IO.Path.GetExtension(fullTmpFilePath))
             End If
 
             ' --- 
