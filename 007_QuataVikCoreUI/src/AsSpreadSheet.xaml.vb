@@ -1088,15 +1088,15 @@ Public Class AsSpreadSheet
             rp.Caption = UIResources.Home
             For i As Integer = 0 To rp.Groups.Count - 1
                 Dim g As RibbonPageGroup = rp.Groups(i)
-                Select Case CType(g, RibbonPageGroup).Name
+                Select Case g.Name
                     Case "RibbonPageGroupPrint"
-                        CType(g, RibbonPageGroup).Caption = UIResources.Print
+                        g.Caption = UIResources.Print
                     Case "RibbonPageGroupDocument"
-                        CType(g, RibbonPageGroup).Caption = UIResources.Documents
+                        g.Caption = UIResources.Documents
                     Case "RibbonPageGroupRecords"
-                        CType(g, RibbonPageGroup).Caption = UIResources.Records
+                        g.Caption = UIResources.Records
                     Case "RibbonPageGroupDataView"
-                        CType(g, RibbonPageGroup).Caption = UIResources.DataView
+                        g.Caption = UIResources.DataView
                 End Select
             Next
 

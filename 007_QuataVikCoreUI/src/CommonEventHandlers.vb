@@ -156,7 +156,7 @@ Public Module CommonEventHandlers
             bmpSource.Frames.Add(BitmapFrame.Create(imageMediaValue))
             bmpSource.QualityLevel = qualityLevel
             Using ms As IO.MemoryStream = New IO.MemoryStream()
-                bmpSource.Frames.Add(BitmapFrame.Create(CType(imageMediaValue, BitmapSource)))
+                bmpSource.Frames.Add(BitmapFrame.Create(imageMediaValue))
                 bmpSource.Save(ms)
                 Dim jpegbin = ms.ToArray()
                 Return jpegbin
@@ -169,7 +169,7 @@ Public Module CommonEventHandlers
             bmpSource.Frames.Add(BitmapFrame.Create(imageInteropValue))
             bmpSource.QualityLevel = qualityLevel
             Using ms As IO.MemoryStream = New IO.MemoryStream()
-                bmpSource.Frames.Add(BitmapFrame.Create(CType(imageInteropValue, BitmapSource)))
+                bmpSource.Frames.Add(BitmapFrame.Create(imageInteropValue))
                 bmpSource.Save(ms)
                 Dim jpegbin = ms.ToArray()
                 Return jpegbin

@@ -351,9 +351,9 @@ Partial Public Class DataViewPanel
                 fieldName.SetValue(TextEdit.VerticalContentAlignmentProperty, VerticalAlignment.Top)
                 fieldName.SetValue(TextEdit.HorizontalAlignmentProperty, HorizontalAlignment.Stretch)
                 fieldName.SetValue(TextEditBase.IsPrintingModeProperty, True)
-                fieldName.SetValue(TextEdit.EditValueProperty, CType(xThisView.GetVisibleColumns(i).HeaderCaption, Object))
-                fieldName.SetValue(System.Windows.Controls.Grid.ColumnProperty, CInt(0))
-                fieldName.SetValue(System.Windows.Controls.Grid.RowProperty, CInt(i - 1))
+                fieldName.SetValue(TextEdit.EditValueProperty, xThisView.GetVisibleColumns(i).HeaderCaption)
+                fieldName.SetValue(System.Windows.Controls.Grid.ColumnProperty, 0)
+                fieldName.SetValue(System.Windows.Controls.Grid.RowProperty, i - 1)
                 fieldName.SetValue(TextEditBase.PrintTextWrappingProperty, TextWrapping.Wrap)
                 panelGrid.AppendChild(fieldName)
 
@@ -386,8 +386,8 @@ Partial Public Class DataViewPanel
                 fieldName.SetBinding(TextEdit.EditValueProperty, fieldValueBinding)
                 If DisplayFormat <> "" Then fieldName.SetValue(TextEdit.DisplayFormatStringProperty, DisplayFormat)
 
-                fieldName.SetValue(System.Windows.Controls.Grid.ColumnProperty, CInt(1))
-                fieldName.SetValue(System.Windows.Controls.Grid.RowProperty, CInt(i - 1))
+                fieldName.SetValue(System.Windows.Controls.Grid.ColumnProperty, 1)
+                fieldName.SetValue(System.Windows.Controls.Grid.RowProperty, i - 1)
                 fieldName.SetValue(TextEditBase.PrintTextWrappingProperty, TextWrapping.Wrap)
                 panelGrid.AppendChild(fieldName)
             End If

@@ -494,7 +494,7 @@ Partial Public Class DropDownControl
     Dim p As Point = CodeEdit.PointToScreen(New Point(0, 0))
     ' PointToScreen returns device pixels; TransformFromDevice converts them to WPF units, so at
     ' 150% scaling a screen X of 300 becomes 200.
-    Dim cp As Point = PresentationSource.FromVisual(CType(Me, System.Windows.Media.Visual)).CompositionTarget.TransformFromDevice.Transform(p)
+    Dim cp As Point = PresentationSource.FromVisual(Me).CompositionTarget.TransformFromDevice.Transform(p)
     ' The popup opens directly below the code editor, aligned to its left edge.
     Top = cp.Y + CodeEdit.ActualHeight
     Left = cp.X
