@@ -158,8 +158,7 @@ Public Module CommonEventHandlers
             Using ms As IO.MemoryStream = New IO.MemoryStream()
                 bmpSource.Frames.Add(BitmapFrame.Create(imageMediaValue))
                 bmpSource.Save(ms)
-                Dim jpegbin = ms.ToArray()
-                Return jpegbin
+                Return ms.ToArray()
             End Using
         End If
 
@@ -171,8 +170,7 @@ Public Module CommonEventHandlers
             Using ms As IO.MemoryStream = New IO.MemoryStream()
                 bmpSource.Frames.Add(BitmapFrame.Create(imageInteropValue))
                 bmpSource.Save(ms)
-                Dim jpegbin = ms.ToArray()
-                Return jpegbin
+                Return ms.ToArray()
             End Using
         End If
 

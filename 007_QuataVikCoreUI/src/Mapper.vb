@@ -18,74 +18,72 @@ Public Class Mapper
         }
 
 
-        Dim sourceColumn1 As DataViewColumn = sourceColumn
-        Dim dxColumn1 As GridColumn = column
         ' A converter takes priority: the column returns here, and the type-based editors and
         ' formats below are never applied. The binding path is the column's Name, not its Source.
-        If (sourceColumn1.Converter IsNot Nothing) Then
-            Dim b = New Binding(sourceColumn1.Name) With {
-                    .Converter = sourceColumn1.Converter,
+        If (sourceColumn.Converter IsNot Nothing) Then
+            Dim b = New Binding(sourceColumn.Name) With {
+                    .Converter = sourceColumn.Converter,
                     .Mode = BindingMode.TwoWay
                 }
-            dxColumn1.Binding = b
+            column.Binding = b
             ' Image cells only work on this converter path. Editing is turned off so the image
             ' cell cannot open a value editor.
-            If sourceColumn1.Format = "Image" Then
-                dxColumn1.CellTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(ModalBrowserWindow), "ColumnToImage"))
-                dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Object
-                dxColumn1.AllowEditing = DevExpress.Utils.DefaultBoolean.False
+            If sourceColumn.Format = "Image" Then
+                column.CellTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(ModalBrowserWindow), "ColumnToImage"))
+                column.UnboundType = DevExpress.Data.UnboundColumnType.Object
+                column.AllowEditing = DevExpress.Utils.DefaultBoolean.False
             End If
             Return column
         End If
-        Select Case getColumnType(sourceColumn1.Source)
+        Select Case getColumnType(sourceColumn.Source)
             Case QuataVik.Core.DataColumnType.Date
                 ' Dynamic columns are given an unbound type so the grid knows the value type of a
                 ' field it does not bind to directly.
-                If sourceColumn1.isDynamic Then
-                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.DateTime
+                If sourceColumn.isDynamic Then
+                    column.UnboundType = DevExpress.Data.UnboundColumnType.DateTime
                 End If
-                dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.DateEditSettings()
+                column.EditSettings = New DevExpress.Xpf.Editors.Settings.DateEditSettings()
                 ' Nothing also counts as empty here, but a whitespace-only format is passed on as
                 ' it is.
-                If sourceColumn1.Format = String.Empty Then
-                    dxColumn1.EditSettings.DisplayFormat = "dd/MM/yy"
+                If sourceColumn.Format = String.Empty Then
+                    column.EditSettings.DisplayFormat = "dd/MM/yy"
                 Else
-                    dxColumn1.EditSettings.DisplayFormat = sourceColumn1.Format
+                    column.EditSettings.DisplayFormat = sourceColumn.Format
                 End If
 
             Case QuataVik.Core.DataColumnType.Decimal
-                If sourceColumn1.isDynamic Then
-                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Decimal
+                If sourceColumn.isDynamic Then
+                    column.UnboundType = DevExpress.Data.UnboundColumnType.Decimal
                 End If
-                dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
-                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate"))
-                If sourceColumn1.Format = String.Empty Then
-                    dxColumn1.EditSettings.DisplayFormat = DecimalExtension.GetCurrencyFormat(16, 2)
+                column.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
+                column.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate"))
+                If sourceColumn.Format = String.Empty Then
+                    column.EditSettings.DisplayFormat = DecimalExtension.GetCurrencyFormat(16, 2)
                 Else
-                    dxColumn1.EditSettings.DisplayFormat = sourceColumn1.Format
+                    column.EditSettings.DisplayFormat = sourceColumn.Format
                 End If
 
             Case QuataVik.Core.DataColumnType.Integer
-                If sourceColumn1.isDynamic Then
-                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Integer
+                If sourceColumn.isDynamic Then
+                    column.UnboundType = DevExpress.Data.UnboundColumnType.Integer
                 End If
                 ' With a blank or whitespace format, the integer column keeps the grid's default
                 ' editor and has no display template.
-                If String.IsNullOrWhiteSpace(sourceColumn1.Format) Then
+                If String.IsNullOrWhiteSpace(sourceColumn.Format) Then
                     Return column
                 End If
-                dxColumn1.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
-                dxColumn1.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate"))
-                dxColumn1.EditSettings.DisplayFormat = sourceColumn1.Format
+                column.EditSettings = New DevExpress.Xpf.Editors.Settings.TextEditSettings()
+                column.DisplayTemplate = Settings.HostingEnvironment.FindResource(New ComponentResourceKey(GetType(PopupCalcEditExt), "ColumnDisplayTemplate"))
+                column.EditSettings.DisplayFormat = sourceColumn.Format
 
             Case QuataVik.Core.DataColumnType.String
-                If sourceColumn1.isDynamic Then
-                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.String
+                If sourceColumn.isDynamic Then
+                    column.UnboundType = DevExpress.Data.UnboundColumnType.String
                 End If
 
             Case QuataVik.Core.DataColumnType.Boolean
-                If sourceColumn1.isDynamic Then
-                    dxColumn1.UnboundType = DevExpress.Data.UnboundColumnType.Boolean
+                If sourceColumn.isDynamic Then
+                    column.UnboundType = DevExpress.Data.UnboundColumnType.Boolean
                 End If
         End Select
 
