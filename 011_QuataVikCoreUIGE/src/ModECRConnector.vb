@@ -275,8 +275,7 @@ Public Module modECRConnector
     ''' </summary>
     Public Sub CancelReceipt()
       If mECRType = "3" Then
-        Dim nAClas = mECRAClas
-        With nAClas
+        With mECRAClas
           .Connect()
           .CancleReceipt()
           .DisConnect()
