@@ -170,8 +170,8 @@ namespace QuataVik.TaxService
         {
             if (innerAccDocServices[i] == null || innerAccDocServices[i].State != CommunicationState.Opened)
             {
-                EndpointAddress invoiceServiceEndpoint = new EndpointAddress(serviceBaseAddress + "accDocService");
-                AccountingDocumentServicePortTypeClient service = new AccountingDocumentServicePortTypeClient(basicHttpBinding, invoiceServiceEndpoint);
+                EndpointAddress accDocServiceEndpoint = new EndpointAddress(serviceBaseAddress + "accDocService");
+                AccountingDocumentServicePortTypeClient service = new AccountingDocumentServicePortTypeClient(basicHttpBinding, accDocServiceEndpoint);
                 service.Open();
                 innerAccDocServices[i] = service;
             }
@@ -1360,8 +1360,8 @@ namespace QuataVik.TaxService
                 OpenAndGetLoginResponse(0);
                 if (innerAccDocServices[0] == null || innerAccDocServices[0].State != CommunicationState.Opened)
                 {
-                    EndpointAddress invoiceServiceEndpoint = new EndpointAddress(serviceBaseAddress + "accDocService");
-                    AccountingDocumentServicePortTypeClient service = new AccountingDocumentServicePortTypeClient(basicHttpBinding, invoiceServiceEndpoint);
+                    EndpointAddress accDocServiceEndpoint = new EndpointAddress(serviceBaseAddress + "accDocService");
+                    AccountingDocumentServicePortTypeClient service = new AccountingDocumentServicePortTypeClient(basicHttpBinding, accDocServiceEndpoint);
                     service.Open();
                     innerAccDocServices[0] = service;
                 }
