@@ -130,9 +130,9 @@ namespace QuataVik.TaxService
         private void DeterminateLanguage()
         {
             if (Thread.CurrentThread.CurrentUICulture.Name.ToUpper() == "HY-AM")
-                Language = 1;
+                Language = TaxServiceLanguage.hy;
             else
-                Language = 2;
+                Language = TaxServiceLanguage.en;
         }
 
         private LoginResponse OpenAndGetLoginResponse(int i)
