@@ -41,9 +41,9 @@ namespace QuataVik.b2b.V2
         {
             StringBuilder uriBuilder = new StringBuilder();
             uriBuilder.Append(this.BaseAddress).Append(url);
-            // Every route template carries "{version}", which is always replaced with "1" here;
-            // the version constant is not consulted.
-            uriBuilder.AddPathParameterValue("{version}", "1");
+            // Every route template carries "{version}", which is always replaced with the version
+            // constant ("1") here.
+            uriBuilder.AddPathParameterValue("{version}", version);
             return uriBuilder;
         }
 
