@@ -109,9 +109,9 @@ namespace PaymentSystems.InecoPayClient
         {
             // Each part is url-encoded before joining and Base64 encoding, so a colon inside an id
             // does not split the pair.
-            var base64Id = HttpUtility.UrlEncode(_merchantId);
-            var base64Secret = HttpUtility.UrlEncode(_token);
-            return Base64Encode(base64Id + ":" + base64Secret);
+            var urlEncodedId = HttpUtility.UrlEncode(_merchantId);
+            var urlEncodedSecret = HttpUtility.UrlEncode(_token);
+            return Base64Encode(urlEncodedId + ":" + urlEncodedSecret);
         }
 
         public GetTransactionsResponse GetTransactionsTyped(
