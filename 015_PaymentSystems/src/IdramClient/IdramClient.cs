@@ -320,13 +320,11 @@ namespace PaymentSystems.IdramClient
         {
             var authResult = Task.Run(async () => await Authentication()).GetAwaiter().GetResult();
 
-            var checkPaymentRequest = Task.Run(async () =>
+            return Task.Run(async () =>
                                                         await PostRequestStaticQRAsync<CheckIdramPaymentStatusRequest, CheckIdramPaymentStatusResponse>(
                                                             authResult.AccessToken,
                                                             new CheckIdramPaymentStatusRequest { PaymentDocumentId = paymentDocumentId },
                                                             "Cashback/CheckIdramPaymentStatus")).GetAwaiter().GetResult();
-
-            return checkPaymentRequest;
         }
 
         /// <summary>

@@ -191,8 +191,7 @@ namespace PaymentSystems.InecoPayClient
             message.Headers.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
 			using (var response = await _httpClient.SendAsync(message))
 			{
-				var result = await ReadResponse<ResponseType>(response);
-				return result;
+				return await ReadResponse<ResponseType>(response);
 			}
 		}
 
@@ -208,8 +207,7 @@ namespace PaymentSystems.InecoPayClient
             message.Headers.Authorization = new AuthenticationHeaderValue("Bearer", authorizationToken);
 			using (var response = await _httpClient.SendAsync(message))
 			{
-				var result = await ReadResponse<ResponseType>(response);
-				return result;
+				return await ReadResponse<ResponseType>(response);
 			}
 		}
 

@@ -58,10 +58,9 @@ namespace PaymentSystems.TelcellClient
         public override string CreateTransaction(string buyerId)
         {
             var cancelInvoiceForRepeatRequest = FormCancelInvoiceForRepeatRequest();
-            var canceledInvoiceForRepeatResponse = CancelInvoiceForRepeat(cancelInvoiceForRepeatRequest);
+            CancelInvoiceForRepeat(cancelInvoiceForRepeatRequest);
             var createNewInvoiceRequest = FormCreateNewInvoiceRequest(buyerId);
-            var createdNewInvoiceResponse = CreateNewInvoice(createNewInvoiceRequest);
-            return createdNewInvoiceResponse;
+            return CreateNewInvoice(createNewInvoiceRequest);
         }
 
         public override bool PaymentConfirmed()

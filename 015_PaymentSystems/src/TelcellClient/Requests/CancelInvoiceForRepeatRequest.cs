@@ -25,8 +25,7 @@ namespace PaymentSystems.TelcellClient.Requests
         {
             set
             {
-                var base64IssuerId = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(value));
-                _issuerId = base64IssuerId;
+                _issuerId = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(value));
             }
         }
 

@@ -27,8 +27,7 @@ namespace PaymentSystems.TelcellClient.Requests
         {
             set
             {
-                var base64IssuerId = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(value));
-                _issuerId = base64IssuerId;
+                _issuerId = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(value));
             }
         }
 
@@ -44,8 +43,7 @@ namespace PaymentSystems.TelcellClient.Requests
         {
             set
             {
-                var base64description = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(value));
-                _description = base64description;
+                _description = Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(value));
             }
         }
 
