@@ -19,9 +19,9 @@ namespace DevExpress.Xpf.Spreadsheet.UI {
 			// default background is replaced by SkinBackColor. This makes previews match the
 			// control's background, and the new value is written into fill itself.
 			if (!fill.ShouldUseForeColor) {
-				int defaultBackColorIndex = ColorModelInfo.GetColorIndex(documentModel.Cache.ColorModelInfoCache, fill.BackColor);
+				int backColorIndex = ColorModelInfo.GetColorIndex(documentModel.Cache.ColorModelInfoCache, fill.BackColor);
 				int defaultBackgroundColorIndex = ColorModelInfo.GetDefaultBackgroundColorIndex(documentModel.Cache.ColorModelInfoCache);
-				ColorModelInfo info = documentModel.Cache.ColorModelInfoCache[defaultBackColorIndex];
+				ColorModelInfo info = documentModel.Cache.ColorModelInfoCache[backColorIndex];
 				ColorModelInfo defaultBackgound = documentModel.Cache.ColorModelInfoCache[defaultBackgroundColorIndex];
 				System.Drawing.Color backColor = info.ToRgb(documentModel.StyleSheet.Palette, documentModel.OfficeTheme.Colors);
 				System.Drawing.Color defaultBackColor = defaultBackgound.ToRgb(documentModel.StyleSheet.Palette, documentModel.OfficeTheme.Colors);
