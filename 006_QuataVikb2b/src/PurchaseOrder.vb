@@ -59,7 +59,7 @@ Public Class PurchaseOrder
     Public ReadOnly Property CreationDateAsStringSpecified() As Boolean
         Get
             ' The creation date keeps the 1/1/1900 marker.
-            Return mCreationDate <> #1/1/1900#
+            Return mCreationDate <> EmptyDate
         End Get
     End Property
     <XmlElement(ElementName:="CreationDate")> _

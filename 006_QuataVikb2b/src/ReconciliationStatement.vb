@@ -34,7 +34,7 @@ Partial Public Class ReconciliationStatement
             ' XmlSerializer writes CreationDateAsString only when this returns True, so the
             ' 1/1/1900 value produces no element. ComVisible(False) keeps these helpers off the
             ' COM interface.
-            Return Me._CreationDate <> #1/1/1900#
+            Return Me._CreationDate <> EmptyDate
         End Get
     End Property
     ''' <summary>
@@ -90,7 +90,7 @@ Partial Public Class ReconciliationStatement
     <XmlIgnore()> _
         Public ReadOnly Property BeginDateAsStringSpecified() As Boolean
         Get
-            Return Me._BeginDate <> #1/1/1900#
+            Return Me._BeginDate <> EmptyDate
         End Get
     End Property
     <XmlElement(ElementName:="BeginDate")> _
@@ -117,7 +117,7 @@ Partial Public Class ReconciliationStatement
      <XmlIgnore()> _
     Public ReadOnly Property EndDateAsStringSpecified() As Boolean
         Get
-            Return Me._EndDate <> #1/1/1900#
+            Return Me._EndDate <> EmptyDate
         End Get
     End Property
     <XmlElement(ElementName:="EndDate")> _
@@ -191,8 +191,8 @@ Partial Public Class ReconciliationStatement
         Me.CreationDate = DateTime.Now
         Me.Sender = New WayBillActorInfo()
         Me.Receiver = New WayBillActorInfo()
-        Me.BeginDate = #1/1/1900#
-        Me.EndDate = #1/1/1900#
+        Me.BeginDate = EmptyDate
+        Me.EndDate = EmptyDate
         Me.CurrencyISO = ""
         Me.SenderView = New ReconciliationStatementView()
         Me.ReceiverView = New ReconciliationStatementView()
@@ -311,7 +311,7 @@ Public Class ReconciliationStatementLine
      <XmlIgnore()> _
     Public ReadOnly Property OPDateAsStringSpecified() As Boolean
         Get
-            Return Me._OPDate <> #1/1/1900#
+            Return Me._OPDate <> b2bDocument.EmptyDate
         End Get
     End Property
     <XmlElement(ElementName:="OPDate")> _
@@ -396,7 +396,7 @@ Public Class ReconciliationStatementLine
     End Property
 
     Public Sub New()
-        Me.OPDate = #1/1/1900#
+        Me.OPDate = b2bDocument.EmptyDate
         Me.BaseDocument = ""
         Me.Comment = ""
         Me.mDebit = 0

@@ -42,7 +42,7 @@ Public Class WayBill
         Get
             ' The value 1/1/1900 marks an unset delivery date. The constructor assigns it, and
             ' DeliveryDate is then left out of the XML.
-            Return mDeliveryDate <> #1/1/1900#
+            Return mDeliveryDate <> EmptyDate
         End Get
     End Property
     ''' <summary>
@@ -75,7 +75,7 @@ Public Class WayBill
         Get
             ' This uses the same 1/1/1900 marker as the delivery date. The constructor sets the
             ' current date, so a new waybill writes CreationDate unless it is changed.
-            Return mCreationDate <> #1/1/1900#
+            Return mCreationDate <> EmptyDate
         End Get
     End Property
     <XmlElement(ElementName:="CreationDate")> _
@@ -197,7 +197,7 @@ Public Class WayBill
         TaxServiceNumber = ""
         CreationDate = Date.Now
         ' This is the unset marker checked by DeliveryDateAsStringSpecified.
-        DeliveryDate = #1/1/1900#
+        DeliveryDate = EmptyDate
         Supplier = New WayBillActorInfo()
         Buyer = New WayBillActorInfo()
         Delivery = New WayBillDeliveryInfo()

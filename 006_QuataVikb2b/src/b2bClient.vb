@@ -179,8 +179,7 @@ Public Class b2bClient
             With .ReaderQuotas
                 .MaxDepth = 32
                 .MaxStringContentLength = 250000
-                ' Same figure as chunkSize, 200,000.
-                .MaxArrayLength = 200000
+                .MaxArrayLength = chunkSize
                 .MaxBytesPerRead = 4096
                 .MaxNameTableCharCount = 16384
             End With

@@ -214,7 +214,7 @@ Public Class InvoiceForPayment
       Get
          ' XmlSerializer reads this to decide whether to write the CreationDate element. A date of
          ' 1 January 1900 is treated as unset and the element is left out.
-         Return _CreationDate <> #1/1/1900#
+         Return _CreationDate <> EmptyDate
       End Get
    End Property
 
@@ -264,7 +264,7 @@ Public Class InvoiceForPayment
       Get
          ' The constructor sets AgreementDate to 1 January 1900, so AgreementDate is left out of
          ' the XML until a caller sets a real date.
-         Return _AgreementDate <> #1/1/1900#
+         Return _AgreementDate <> EmptyDate
       End Get
    End Property
 
@@ -385,7 +385,7 @@ Public Class InvoiceForPayment
       Me.Version = "1.0"
       Me.CreationDate = DateTime.Now()
       Me.Agreement = ""
-      Me.AgreementDate = #1/1/1900#
+      Me.AgreementDate = EmptyDate
 
       Me.Supplier = New WayBillActorInfo()
       Me.Buyer = New WayBillActorInfo()
