@@ -174,8 +174,8 @@ Public Class ECR
     End Function
 
     Public Sub ValidateItem(item As Item)
-        If item.productName.Length > 50 Then
-            Throw New ECRException(String.Format("{0} կոդով ապրանքի անվանումը գերազանցում է {1} նիշը", item.productCode, 50), 162)
+        If item.productName.Length > Utilities.Item.gLenName Then
+            Throw New ECRException(String.Format("{0} կոդով ապրանքի անվանումը գերազանցում է {1} նիշը", item.productCode, Utilities.Item.gLenName), 162)
         End If
     End Sub
 
@@ -336,7 +336,7 @@ Public Class ECR
     End Function
 
     Public Function CreatePrintReceiptRequest() As Object
-        Return New PrintReceiptRequest(2)
+        Return New PrintReceiptRequest(PrintReceiptRequest.PRINT_MODE_PRODUCT)
     End Function
 
     Public Function CreatePrintReceiptResponse() As Object

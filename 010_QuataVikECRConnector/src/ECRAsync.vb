@@ -64,7 +64,7 @@ Partial Public Class ECR
 
             Array.Reverse(headerBytes, 5, 2) 'Reverse status
             Dim status As Integer = BitConverter.ToInt16(headerBytes, 5)
-            If status <> 200 Then
+            If status <> SUCCESS Then
                 Throw New ECRException(status)
             End If
             Array.Reverse(headerBytes, 7, 2)
@@ -110,7 +110,7 @@ Partial Public Class ECR
 
     <ComVisible(False)>
     Public Async Function PrintPrePaymentReceiptAsync(paidAmount As Double, Optional paidAmountCard As Double = 0, Optional useExtPOS As Boolean = True, Optional partnerTin As String = "", Optional cancellationToken As CancellationToken = Nothing) As Task(Of Object)
-        Return Await PrintReceiptCOMAsync(3, paidAmount, 0, 0, paidAmountCard, useExtPOS, partnerTin, cancellationToken)
+        Return Await PrintReceiptCOMAsync(PrintReceiptRequest.PRINT_MODE_PREPAYMENT, paidAmount, 0, 0, paidAmountCard, useExtPOS, partnerTin, cancellationToken)
     End Function
 
     <ComVisible(False)>
