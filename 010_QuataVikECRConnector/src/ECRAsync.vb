@@ -150,9 +150,9 @@ Partial Public Class ECR
     <ComVisible(False)>
     Public Async Function PrintFiscalReportAsync(startDate As Date, endDate As Date, Optional deptId As Integer = 0, Optional cashierId As Integer = 0, Optional transactionId As Integer = 0, Optional reportType As Integer = 1, Optional cancellationToken As CancellationToken = Nothing) As Task
         Dim reference As New Date(1970, 1, 1)
-        Dim diffLong As TimeSpan = New TimeSpan(startDate.Ticks - reference.Ticks)
-        Dim diffShort As TimeSpan = New TimeSpan(endDate.Ticks - reference.Ticks)
-        Dim request As New PrintFiscalReportRequest() With {.seq = GetRequestSequenceNo(), .reportType = reportType, .startDate = CLng(diffLong.TotalMilliseconds), .endDate = CLng(diffShort.TotalMilliseconds), .deptId = deptId, .cashierId = cashierId, .transactionTypeId = transactionId}
+        Dim startSinceEpoch As TimeSpan = New TimeSpan(startDate.Ticks - reference.Ticks)
+        Dim endSinceEpoch As TimeSpan = New TimeSpan(endDate.Ticks - reference.Ticks)
+        Dim request As New PrintFiscalReportRequest() With {.seq = GetRequestSequenceNo(), .reportType = reportType, .startDate = CLng(startSinceEpoch.TotalMilliseconds), .endDate = CLng(endSinceEpoch.TotalMilliseconds), .deptId = deptId, .cashierId = cashierId, .transactionTypeId = transactionId}
         Dim requestbytes() As Byte = BuildRequest(OP_PRINT_FISCAL_REPORT, request, False)
         Await SendAndReceiveAsync(requestbytes, cancellationToken)
     End Function

@@ -107,13 +107,13 @@ Public Module Utilities
     ''' UNKNOWN_RESPONSE_CODE (-1) or 401, reach Case Else and get the unknown-error text.
     ''' </summary>
     Public Function GetErrorMessage(ErrCode As Integer, Optional ErrMsgLang As ErrMessageLanguage = ErrMessageLanguage.Armenian) As String
-        Dim SernType As String = "ՀԴՄ սխալ. "
+        Dim ErrPrefix As String = "ՀԴՄ սխալ. "
         ' Every branch assigns Errstr, Case Else included, so the concatenation at the end
         ' never meets an unassigned value.
         Dim Errstr As String
 
         If ErrMsgLang = ErrMessageLanguage.English Then
-            SernType = "ECR Error: "
+            ErrPrefix = "ECR Error: "
         End If
 
         Select Case ErrCode
@@ -560,7 +560,7 @@ Public Module Utilities
                 End If
         End Select
 
-        Return SernType & Errstr
+        Return ErrPrefix & Errstr
     End Function
 
     ''' <summary>
