@@ -27,8 +27,8 @@ Partial Public Class AccountantService
     Public Function LoadMTOverheadExpenseDoc(ByVal sessionId As Guid, ByVal seqNumber As Integer, ByVal ISN As Guid) As MTOverheadExpenseDocInfo Implements IAccountantService.LoadMTOverheadExpenseDoc
         ' The call context is disposed when the Using block ends, including on the early Return
         ' inside it.
-        Using tran1 = SessionsManager.GetCallContext(sessionId, seqNumber)
-            Dim ovrDoc = DirectCast(tran1.BOS.CS().LoadDocument(DocumentType.MTOverheadExpDoc, ISN, False), MTOverheadExp)
+        Using callContext = SessionsManager.GetCallContext(sessionId, seqNumber)
+            Dim ovrDoc = DirectCast(callContext.BOS.CS().LoadDocument(DocumentType.MTOverheadExpDoc, ISN, False), MTOverheadExp)
             If ovrDoc IsNot Nothing Then
                 Dim result As New MTOverheadExpenseDocInfo
                 With result
@@ -96,13 +96,13 @@ Partial Public Class AccountantService
     ''' rows.
     ''' </summary>
     Public Function CreateMTInvoiceDoc(ByVal sessionId As Guid, ByVal seqNumber As Integer, ByVal MTInvoiceDocInfo As MTInvoiceGEDocInfo) As Guid Implements IAccountantService.CreateMTInvoiceDoc
-        Using tran1 = SessionsManager.GetCallContext(sessionId, seqNumber)
+        Using callContext = SessionsManager.GetCallContext(sessionId, seqNumber)
             Dim MTInvoice = New Exchange.MTInvoiceGE
             MTInvoice.DocumentNumber = MTInvoiceDocInfo.DocumentNumber
             ' A blank number takes the next number held in settings, and the step after the import
             ' advances that counter.
             If String.IsNullOrWhiteSpace(MTInvoice.DocumentNumber) Then
-                MTInvoice.DocumentNumber = tran1.BOS.Params.MTInvoiceNumber
+                MTInvoice.DocumentNumber = callContext.BOS.Params.MTInvoiceNumber
             End If
             MTInvoice.DocumentDate = MTInvoiceDocInfo.DocumentDate
             MTInvoice.BuyerCode = MTInvoiceDocInfo.BuyerCode
@@ -114,15 +114,15 @@ Partial Public Class AccountantService
             ' A blank account in the request falls back to the company default for that account.
             MTInvoice.BuyerSyntAccount = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.BuyerSyntAccount),
-                tran1.BOS.Params.SaleDbAccount,
+                callContext.BOS.Params.SaleDbAccount,
                 MTInvoiceDocInfo.BuyerSyntAccount)
             MTInvoice.PrePaymentAccount = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.PrePaymentAccount),
-                tran1.BOS.Params.GetDepositAcc,
+                callContext.BOS.Params.GetDepositAcc,
                 MTInvoiceDocInfo.PrePaymentAccount)
             MTInvoice.VATSyntAccount = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.VATSyntAccount),
-                tran1.BOS.Params.CrVATAccount,
+                callContext.BOS.Params.CrVATAccount,
                 MTInvoiceDocInfo.VATSyntAccount)
             MTInvoice.AnalyticGroup1 = MTInvoiceDocInfo.AnalyticGroup1
             MTInvoice.AnalyticGroup2 = MTInvoiceDocInfo.AnalyticGroup2
@@ -132,37 +132,37 @@ Partial Public Class AccountantService
             MTInvoice.DiscountPercent = MTInvoiceDocInfo.DiscountPercent
             ' Supplier name, legal address and tax code always come from company settings; the
             ' request cannot override them.
-            MTInvoice.SupplierName = tran1.BOS.Params().CompanyName
-            MTInvoice.SupplierLegalAddress = tran1.BOS.Params().CompanyAddress
+            MTInvoice.SupplierName = callContext.BOS.Params().CompanyName
+            MTInvoice.SupplierLegalAddress = callContext.BOS.Params().CompanyAddress
             MTInvoice.SupplierBusinessAddress = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.SupplierBusinessAddress),
-                tran1.BOS.Params().CompanyBusAddr,
+                callContext.BOS.Params().CompanyBusAddr,
                 MTInvoiceDocInfo.SupplierBusinessAddress)
             MTInvoice.SupplierSettlementAccount = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.SupplierSettlementAccount),
-                tran1.BOS.CS().GetDefaultSettlementAccount(""),
+                callContext.BOS.CS().GetDefaultSettlementAccount(""),
                 MTInvoiceDocInfo.SupplierSettlementAccount)
-            MTInvoice.SupplierTaxCode = tran1.BOS.Params().TaxCode
+            MTInvoice.SupplierTaxCode = callContext.BOS.Params().TaxCode
             MTInvoice.SupplierManagerPost = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.SupplierManagerPost),
-                tran1.BOS.Params().ManagerPost,
+                callContext.BOS.Params().ManagerPost,
                 MTInvoiceDocInfo.SupplierManagerPost)
             MTInvoice.SupplierManagerName = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.SupplierManagerName),
-                tran1.BOS.Params().ManagerName,
+                callContext.BOS.Params().ManagerName,
                 MTInvoiceDocInfo.SupplierManagerName)
             MTInvoice.SupplierChiefAccountantPost = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.SupplierChiefAccountantPost),
-                tran1.BOS.Params().ChiefAccountantPost,
+                callContext.BOS.Params().ChiefAccountantPost,
                 MTInvoiceDocInfo.SupplierChiefAccountantPost)
             MTInvoice.SupplierChiefAccountantName = If(
                 String.IsNullOrWhiteSpace(MTInvoiceDocInfo.SupplierChiefAccountantName),
-                tran1.BOS.Params().ChiefAccountantName,
+                callContext.BOS.Params().ChiefAccountantName,
                 MTInvoiceDocInfo.SupplierChiefAccountantName)
             ' Buyer details are filled only when a buyer code is given. Without one, the buyer
             ' name, addresses and BuyerForeign stay unset.
             If Not String.IsNullOrWhiteSpace(MTInvoice.BuyerCode) Then
-                Dim buyerPartner = New Partner(tran1.BOS, MTInvoice.BuyerCode, True)
+                Dim buyerPartner = New Partner(callContext.BOS, MTInvoice.BuyerCode, True)
                 ' The request's contract number and date win; the partner record only fills them
                 ' when they are blank.
                 If String.IsNullOrWhiteSpace(MTInvoice.ContractNumber) Then
@@ -211,7 +211,7 @@ Partial Public Class AccountantService
             If Not String.IsNullOrWhiteSpace(MTInvoiceDocInfo.ShippingAddressStart) Then
                 MTInvoice.ShippingAddressStart = MTInvoiceDocInfo.ShippingAddressStart
             ElseIf Not String.IsNullOrWhiteSpace(MTInvoice.Storage) Then
-                Dim storageRow = tran1.BOS.Cache.Storages.GetStorageByCode(MTInvoice.Storage, True)
+                Dim storageRow = callContext.BOS.Cache.Storages.GetStorageByCode(MTInvoice.Storage, True)
                 If storageRow IsNot Nothing Then
                     MTInvoice.ShippingAddressStart = storageRow.Address
                 End If
@@ -227,7 +227,7 @@ Partial Public Class AccountantService
             If MTInvoice.DriverForeign AndAlso Not String.IsNullOrWhiteSpace(MTInvoiceDocInfo.DriverPerson) Then
                 MTInvoice.DriverPerson = MTInvoiceDocInfo.DriverPerson
             ElseIf Not String.IsNullOrWhiteSpace(MTInvoice.DriverID) Then
-                Dim driver = tran1.BOS.CS().GetPartnerByTaxCode(MTInvoice.DriverID)
+                Dim driver = callContext.BOS.CS().GetPartnerByTaxCode(MTInvoice.DriverID)
                 If driver IsNot Nothing Then
                     MTInvoice.DriverPerson = driver.Caption
                 End If
@@ -261,8 +261,8 @@ Partial Public Class AccountantService
             MTInvoice.Specification = New List(Of Exchange.MTInvoiceSpecificationRow)
             ' Default sale accounts are read once and used by every row that lacks its own
             ' account.
-            Dim expSyntAcc = tran1.BOS.Params.MTSaleExpenseAcc
-            Dim incSyntAcc = tran1.BOS.Params.MTSaleIncomeAcc
+            Dim expSyntAcc = callContext.BOS.Params.MTSaleExpenseAcc
+            Dim incSyntAcc = callContext.BOS.Params.MTSaleIncomeAcc
             For Each specRow In MTInvoiceDocInfo.Specification
                 ' Reset for each row so a non-material row never inherits the previous row's
                 ' material accounts.
@@ -291,7 +291,7 @@ Partial Public Class AccountantService
                 ' Only material rows get a storage and an expense account. The order of choice is
                 ' the row's value, then the material's account, then the company default.
                 If specRow.ItemType = InvoiceRowTypeEnum.Material Then
-                    matRow = tran1.BOS.Cache.Materials.GetMaterialByCode(specRow.ItemCode, True)
+                    matRow = callContext.BOS.Cache.Materials.GetMaterialByCode(specRow.ItemCode, True)
                     row.Storage = If(
                                        String.IsNullOrWhiteSpace(specRow.Storage),
                                        MTInvoice.Storage,
@@ -317,7 +317,7 @@ Partial Public Class AccountantService
                 ' only for VAT types "1" and "2". Other types leave AmountVAT at zero.
                 If specRow.VAT Then
                     If MTInvoice.VATType = "1" OrElse MTInvoice.VATType = "2" Then
-                        MTInvoice.AmountVAT += tran1.BOS.CS().CalcVATAmountByType(row.Amount, MTInvoice.VATType, 2)
+                        MTInvoice.AmountVAT += callContext.BOS.CS().CalcVATAmountByType(row.Amount, MTInvoice.VATType, 2)
                     End If
                 End If
                 MTInvoice.TotalAmount += row.Amount
@@ -329,14 +329,14 @@ Partial Public Class AccountantService
             End If
             ' The insert runs inside a business transaction. CommitTrans is reached only if Import
             ' returns without throwing.
-            tran1.BOS.BeginTrans()
-            MTInvoice.Import(tran1.BOS, Exchange.ImportMode.PreserveState)
-            tran1.BOS.CommitTrans()
+            callContext.BOS.BeginTrans()
+            MTInvoice.Import(callContext.BOS, Exchange.ImportMode.PreserveState)
+            callContext.BOS.CommitTrans()
             ' The counter advances only when the invoice used the settings number. A
             ' caller-supplied number leaves the counter alone. Both sides are trimmed before the
             ' comparison.
-            If tran1.BOS.Params.MTInvoiceNumber.Trim = MTInvoice.DocumentNumber.Trim Then
-                tran1.BOS.Params.MTInvoiceNumber = MTInvoice.DocumentNumber.NextDocNum(13)
+            If callContext.BOS.Params.MTInvoiceNumber.Trim = MTInvoice.DocumentNumber.Trim Then
+                callContext.BOS.Params.MTInvoiceNumber = MTInvoice.DocumentNumber.NextDocNum(13)
             End If
             ' Returns the key left in ISN after the import. Guid.Parse throws if that text is not
             ' a GUID.
