@@ -425,10 +425,8 @@ Partial Public Class AccountantExcelConnector
 
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
-        Dim tmpCurCode As String = CurrCode
-
         If InitFormulaEngine() Then
-            Return CDec(MyCalcEngine.CurRemCrAn1(tmpCurCode, Analytic1s, SyntAccount, RemDate))
+            Return CDec(MyCalcEngine.CurRemCrAn1(CurrCode, Analytic1s, SyntAccount, RemDate))
         Else
             Return 0
         End If
@@ -439,10 +437,8 @@ Partial Public Class AccountantExcelConnector
 
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
-        Dim tmpCurCode As String = CurrCode
-
         If InitFormulaEngine() Then
-            Return CDec(MyCalcEngine.CurRemCrAn2(tmpCurCode, Analytic2s, SyntAccount, RemDate))
+            Return CDec(MyCalcEngine.CurRemCrAn2(CurrCode, Analytic2s, SyntAccount, RemDate))
         Else
             Return 0
         End If
@@ -452,10 +448,8 @@ Partial Public Class AccountantExcelConnector
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
-        Dim tmpCurCode As String = CurrCode
-
         If InitFormulaEngine() Then
-            Return CDec(MyCalcEngine.CurRemDbAn1(tmpCurCode, Analytic1s, SyntAccount, RemDate))
+            Return CDec(MyCalcEngine.CurRemDbAn1(CurrCode, Analytic1s, SyntAccount, RemDate))
         Else
             Return 0
         End If
@@ -465,10 +459,8 @@ Partial Public Class AccountantExcelConnector
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
-        Dim tmpCurCode As String = CurrCode
-
         If InitFormulaEngine() Then
-            Return CDec(MyCalcEngine.CurRemDbAn2(tmpCurCode, Analytic2s, SyntAccount, RemDate))
+            Return CDec(MyCalcEngine.CurRemDbAn2(CurrCode, Analytic2s, SyntAccount, RemDate))
         Else
             Return 0
         End If
@@ -497,10 +489,8 @@ Partial Public Class AccountantExcelConnector
         ' An omitted date means the balance is taken as of gCurrentDate.
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
-        Dim tmpCurCode As String = CurrCode
-
         If InitFormulaEngine() Then
-            Return CDec(MyCalcEngine.RemCrAn1(Analytic1s, SyntAccounts, CurrDate, tmpCurCode))
+            Return CDec(MyCalcEngine.RemCrAn1(Analytic1s, SyntAccounts, CurrDate, CurrCode))
         Else
             Return 0
         End If
@@ -510,10 +500,8 @@ Partial Public Class AccountantExcelConnector
         If CalcMode <> 0 OrElse Not IsConnected() Then Return 0
         Dim CurrDate As Date = CDate(If(IsNothing(RemDate), gCurrentDate, RemDate))
 
-        Dim tmpCurCode As String = CurrCode
-
         If InitFormulaEngine() Then
-            Return CDec(MyCalcEngine.RemCrAn2(Analytic2s, SyntAccounts, CurrDate, tmpCurCode))
+            Return CDec(MyCalcEngine.RemCrAn2(Analytic2s, SyntAccounts, CurrDate, CurrCode))
         Else
             Return 0
         End If
