@@ -37,8 +37,8 @@ Partial Public Class AccountantExcelConnector
     Public Sub CloseConnection() Implements IAccountantExcelConnector.CloseConnection
         ' This does nothing unless a session is logged in. Clearing MyCalcEngine makes the next
         ' formula build a new engine for the next login.
-        If Not IsNothing(BOS) AndAlso DirectCast(BOS, BusinessObjectsServerBase).IsLoggedIn Then
-            DirectCast(BOS, BusinessObjectsServerBase).Logout()
+        If Not IsNothing(BOS) AndAlso BOS.IsLoggedIn Then
+            BOS.Logout()
             MyCalcEngine = Nothing
             If ExcelApplication IsNot Nothing Then ExcelApplication.StatusBar = ""
         End If
@@ -47,7 +47,7 @@ Partial Public Class AccountantExcelConnector
     Public Sub Connect() Implements IAccountantExcelConnector.Connect
         ' The culture reset and the server-name check run only when no session is logged in. With
         ' an empty server name the login form is never shown.
-        If IsNothing(BOS) OrElse Not DirectCast(BOS, BusinessObjectsServerBase).IsLoggedIn Then
+        If IsNothing(BOS) OrElse Not BOS.IsLoggedIn Then
             SetCultures()
             If gServername = "" Then MsgBox(QuataVik.Accountant.BusinessObjects.Resources.Resources.XlEmptyServerName) : Exit Sub
         End If
@@ -59,9 +59,9 @@ Partial Public Class AccountantExcelConnector
             Dim f As New LoginForm
             f.ShowDialog()
             ' Success is judged by the server's login state, not by the dialog result.
-            If DirectCast(BOS, BusinessObjectsServerBase).IsLoggedIn Then
-                gUserName = DirectCast(BOS, BusinessObjectsServerBase).UserName
-                gDbName = DirectCast(BOS, BusinessObjectsServerBase).DatabaseName
+            If BOS.IsLoggedIn Then
+                gUserName = BOS.UserName
+                gDbName = BOS.DatabaseName
                 isHR = BOS.Params.WgUseHRSystem
             Else
                 gUserName = "" : gDbName = ""
@@ -101,7 +101,7 @@ Partial Public Class AccountantExcelConnector
     ''' Connect or CloseConnection. Returns False when no engine could be made.
     ''' </summary>
     Private Function InitFormulaEngine() As Boolean
-        If IsNothing(MyCalcEngine) AndAlso DirectCast(BOS, BusinessObjectsServerBase).IsLoggedIn Then
+        If IsNothing(MyCalcEngine) AndAlso BOS.IsLoggedIn Then
             MyCalcEngine = New FormulaEngine(BOS, gDateBegin, gDateEnd, 1, 2)
         End If
         Return Not IsNothing(MyCalcEngine)
@@ -423,7 +423,7 @@ Partial Public Class AccountantExcelConnector
         Catch ex As Exception
             ' Lines already written stay in the file, because Using closes the writer before this
             ' point. The message is kept for LastErrorMessage.
-            DirectCast(BOS, BusinessObjectsServerBase).RollBackTrans()
+            BOS.RollBackTrans()
             mLastErrorMessage = ex.Message
             Return False
         End Try
