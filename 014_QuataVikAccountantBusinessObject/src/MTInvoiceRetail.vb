@@ -473,13 +473,11 @@ Public Class MTInvoiceRetail
                         Dim mtFullCaptionPos As Integer = .GetOrdinal("fMTFULLCAPTION")
                         Dim mtFractionPos As Integer = .GetOrdinal("fMTUNITFRACTION")
 
-                        '#51406
                         Dim serviceCodePos As Integer = .GetOrdinal("fSERVCODE")
                         Dim serviceCaptionPos As Integer = .GetOrdinal("fSERVCAPTION")
                         Dim serviceFullCaptionPos As Integer = .GetOrdinal("fSERVFULLCAPTION")
                         Dim serviceFractionPos As Integer = .GetOrdinal("fSERVUNITFRACTION")
 
-                        '#51406
                         Dim invNumCodePos As Integer = .GetOrdinal("fINVNUMCODE")
                         Dim invNumCaptionPos As Integer = .GetOrdinal("fINVNCAPTION")
                         Dim invNumFullCaptionPos As Integer = .GetOrdinal("fINVNFULLCAPTION")
@@ -638,7 +636,6 @@ Public Class MTInvoiceRetail
                 If Not tmpAcc.Leaf Then Throw New QuataVik.Core.ASException(String.Format(Accountant.BusinessObjects.Resources.Resources.ErrEntEnAccIsAccumulate, VATSyntAcc.Trim), "VATSyntAcc")
             End If
 
-            '#51724
             If SummPlCard > Summ Then
                 ' The card part may not exceed the document total. That keeps plasticCardMoney in
                 ' GenerateSystemEntries from going negative.
@@ -779,11 +776,9 @@ Public Class MTInvoiceRetail
             If Not IsDraftOrDeleted Then
                 If StoredInDb Then MTEngine.DeleteTrans(True)
             ElseIf Not IsDeleted Then
-                '#10330
                 modDocs.DeleteMTExpDraftList(BOS, ISN)
             End If
         ElseIf IsDraft Then
-            '#10330
             modDocs.DeleteMTExpDraftList(BOS, ISN)
         End If
 

@@ -704,7 +704,6 @@ Public Class MTOverheadExp
         ' adjustment applies to the compacted list.
         modDocs.CompactEntries(entries)
 
-        '#1209 04/08/2014
         If Me.DistrType = "2" Then 'Տեղակայում ըստ նյութական արժեքի
             Dim listSumm As Decimal = CalcMTListSumm()
             Me.Summ = (listSumm / Me.CurrExChngRate * Me.CurrExChngBase).RoundAs(2)
