@@ -238,7 +238,7 @@ Partial Public Class DBManager : Inherits DBManagerBase
                                 " INSERT INTO PARAMS(fPARID, fVALUE) values (@PARAMID, @PARAMVALUE) "
 
             With cmd
-                .Parameters.Add("@PARAMID", SqlDbType.SmallInt).Value = CShort(207)
+                .Parameters.Add("@PARAMID", SqlDbType.SmallInt).Value = ParamManager.WgInversCalcWithPensionID
                 ' The Boolean is sent as the NVarChar text "False". The INSERT runs only when
                 ' parameter 207 is missing, so an existing value is kept.
                 .Parameters.Add("@PARAMVALUE", SqlDbType.NVarChar, 255).Value = False

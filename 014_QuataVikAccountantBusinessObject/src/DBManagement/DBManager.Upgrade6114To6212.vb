@@ -184,25 +184,25 @@ Partial Public Class DBManager
 
                 ' The new IDs 10002 and up do not collide with any old ID renumbered here, so the
                 ' order of these updates does not matter.
-                .Parameters.Item("@NewValue").Value = CShort(10002)
+                .Parameters.Item("@NewValue").Value = ParamManager.NextAnalyticGroup2ID
                 .Parameters.Item("@oldValue").Value = 501
                 .ExecuteNonQuery()
 
-                .Parameters.Item("@NewValue").Value = CShort(10004)
+                .Parameters.Item("@NewValue").Value = ParamManager.EntriesWithBandID
                 .Parameters.Item("@oldValue").Value = 503
                 .ExecuteNonQuery()
 
                 ' Parameters 422 to 424 are renumbered only outside PS databases.
                 If Not mIsPSDatabase Then
-                    .Parameters.Item("@NewValue").Value = CShort(10010)
+                    .Parameters.Item("@NewValue").Value = ParamManager.MTReturnFromCustNumberID
                     .Parameters.Item("@oldValue").Value = 422
                     .ExecuteNonQuery()
 
-                    .Parameters.Item("@NewValue").Value = CShort(10011)
+                    .Parameters.Item("@NewValue").Value = ParamManager.MTReturnToSupNumberID
                     .Parameters.Item("@oldValue").Value = 423
                     .ExecuteNonQuery()
 
-                    .Parameters.Item("@NewValue").Value = CShort(10012)
+                    .Parameters.Item("@NewValue").Value = ParamManager.InvoiceForPayNumberID
                     .Parameters.Item("@oldValue").Value = 424
                     .ExecuteNonQuery()
                 End If

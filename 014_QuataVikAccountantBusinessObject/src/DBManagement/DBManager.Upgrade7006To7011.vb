@@ -209,7 +209,7 @@ Partial Public Class DBManager
                                 "                    VALUES (@UserId, @ParamId, 'True') "
                 .CommandText = sqlSelect
                 ' The parameters are added once, before the loop. Each pass only rebinds @UserId.
-                .Parameters.Add("@ParamId", SqlDbType.SmallInt).Value = CShort(10032)
+                .Parameters.Add("@ParamId", SqlDbType.SmallInt).Value = ParamManager.AllowEditCodeOfDirectoriesID
                 .Parameters.Add("@UserId", SqlDbType.SmallInt)
                 ' Only admin users in the cached user list are written. Non-admins get no row, and
                 ' if there are no admins, nothing is executed.
