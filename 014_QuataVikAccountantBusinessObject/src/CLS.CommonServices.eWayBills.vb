@@ -243,7 +243,7 @@ Partial Public Class CommonServices
                             newGoodRow.UnitId = tmpQntUnitRow.UnitID
                             newGoodRow.UnitText = tmpQntUnitRow.Caption
                         Else
-                            newGoodRow.UnitId = 99
+                            newGoodRow.UnitId = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                             newGoodRow.UnitText = MTInvoiceRow.UnitBrief
                         End If
                     End If
@@ -261,7 +261,7 @@ Partial Public Class CommonServices
                             newGoodRow.UnitId = tmpQntUnitRow.UnitID
                             newGoodRow.UnitText = tmpQntUnitRow.Caption
                         Else
-                            newGoodRow.UnitId = 99
+                            newGoodRow.UnitId = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                             newGoodRow.UnitText = MTInvoiceRow.UnitBrief
                         End If
                     End If
@@ -283,7 +283,7 @@ Partial Public Class CommonServices
                         newGoodRow.UnitId = tmpQntUnitRow.UnitID
                         newGoodRow.UnitText = tmpQntUnitRow.Caption
                     Else
-                        newGoodRow.UnitId = 99
+                        newGoodRow.UnitId = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                         newGoodRow.UnitText = MTInvoiceRow.UnitBrief
                     End If
                 End If
@@ -351,7 +351,7 @@ Partial Public Class CommonServices
                             newGoodRow.UnitId = tmpQntUnitRow.UnitID
                             newGoodRow.UnitText = tmpQntUnitRow.Caption
                         Else
-                            newGoodRow.UnitId = 99
+                            newGoodRow.UnitId = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                             newGoodRow.UnitText = MTInvoiceRetailRow.UnitBrief
                         End If
                     End If
@@ -369,7 +369,7 @@ Partial Public Class CommonServices
                             newGoodRow.UnitId = tmpQntUnitRow.UnitID
                             newGoodRow.UnitText = tmpQntUnitRow.Caption
                         Else
-                            newGoodRow.UnitId = 99
+                            newGoodRow.UnitId = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                             newGoodRow.UnitText = MTInvoiceRetailRow.UnitBrief
                         End If
                     End If
@@ -387,7 +387,7 @@ Partial Public Class CommonServices
                         newGoodRow.UnitId = tmpQntUnitRow.UnitID
                         newGoodRow.UnitText = tmpQntUnitRow.Caption
                     Else
-                        newGoodRow.UnitId = 99
+                        newGoodRow.UnitId = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                         newGoodRow.UnitText = MTInvoiceRetailRow.UnitBrief
                     End If
                 End If
@@ -449,7 +449,7 @@ Partial Public Class CommonServices
                     newGoodRow.UnitId = QntUnitRow.UnitID
                     newGoodRow.UnitText = QntUnitRow.Caption
                 Else
-                    newGoodRow.UnitId = 99
+                    newGoodRow.UnitId = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                     newGoodRow.UnitText = MTMoveRow.UnitBrief
                 End If
 

@@ -146,7 +146,7 @@ Public Class RSWayBillDoc
     ''' </summary>
     Public Overridable Function GetUnitBrief(ByVal unitId As Short, ByVal unitText As String) As String
         ' Unit id 99 skips the database and keeps the supplied text.
-        If unitId <> 99 Then
+        If unitId <> QuataVik.Core.GE.Common.GEConst.gOtherUnitID Then
             Using CM As New SqlCommand
                 ' This reuses the server object's shared connection, which must already be
                 ' open for ExecuteReader.

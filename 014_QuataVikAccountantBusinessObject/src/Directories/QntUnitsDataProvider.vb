@@ -90,7 +90,7 @@ Namespace Directories
 
                     ' For a Short, Nothing equals 0. Both an omitted UnitID and an explicit 0 are
                     ' therefore sent as 99, and 5 is sent as 5.
-                    If UnitID = Nothing Then UnitID = 99
+                    If UnitID = Nothing Then UnitID = QuataVik.Core.GE.Common.GEConst.gOtherUnitID
                     .Parameters.Add("@UnitID", SqlDbType.SmallInt).Value = UnitID
 
                     .Parameters.Add("@Status", SqlDbType.Int).Direction = ParameterDirection.Output
