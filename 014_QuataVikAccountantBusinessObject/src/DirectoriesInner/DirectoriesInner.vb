@@ -127,7 +127,7 @@ Namespace DirectoriesInner
                 ' Draft uses code "1" and state 1.
                 MyNewrow = New DocumentStatesRow
                 MyNewrow.fCode = "1"
-                MyNewrow.fState = 1
+                MyNewrow.fState = Core.DocumentStates.DraftState
                 MyNewrow.fComment = Core.Resources.Draft
                 MyBase.AddRow(MyNewrow)
             End If
@@ -136,7 +136,7 @@ Namespace DirectoriesInner
             If mIsIncludeProcessed Then
                 MyNewrow = New DocumentStatesRow
                 MyNewrow.fCode = "2"
-                MyNewrow.fState = 2
+                MyNewrow.fState = Core.DocumentStates.ProcessedState
                 MyNewrow.fComment = Core.Resources.Processed
                 MyBase.AddRow(MyNewrow)
             End If
@@ -147,7 +147,7 @@ Namespace DirectoriesInner
                 ' Here the code and the state differ: code "3" stands for state 99. Code the
                 ' lookups to read whichever column they need, not assume the two are equal.
                 MyNewrow.fCode = "3"
-                MyNewrow.fState = 99
+                MyNewrow.fState = Core.DocumentStates.DeletedState
                 MyNewrow.fComment = Core.Resources.DeletedState
                 MyBase.AddRow(MyNewrow)
             End If

@@ -532,7 +532,7 @@ Namespace Integrity
         With Item
           ' Documents of type 15 must carry a base ISN. That ISN must not be Guid.Empty and must
           ' load as a document.
-          If .DocType = 15 Then
+          If .DocType = DocumentType.MTOverheadExpDoc Then
             If Not .BaseISN.HasValue Then
               RaiseEvent IntegrityError(QuataVik.Core.Resources.CheCkDocsIntegrity, String.Format(Resources.MTOverheadExpBaseEmpty, .Date.FormatDDMMYY, .DocNum.Trim))
             Else
