@@ -24,46 +24,46 @@ Namespace GE.CartuBank
         ''' fields come from that node's first child, and any that are missing keep their defaults.
         ''' </summary>
         Public Shared Function Parse(doc As Xml.XmlDocument) As AccountStatement
-            Dim as0 As AccountStatement = Nothing
+            Dim result As AccountStatement = Nothing
 
 
             If doc.ChildNodes.Count >= 2 AndAlso doc.ChildNodes(1).Name = "AccountStatement" Then
                 Dim AccountStatementNode As XmlNode = doc.ChildNodes(1)
                 Dim BusinessObjectNode = AccountStatementNode.ChildNodes(0)
 
-                                    as0 = New AccountStatement
-for each on0 in BusinessObjectNode.ChildNodes
+                                    result = New AccountStatement
+for each node in BusinessObjectNode.ChildNodes
 ' Every child must be an element, because CType throws on a comment or text node.
-dim e1 as Xml.XmlElement = CType(on0, Xml.XmlElement)
+dim e1 as Xml.XmlElement = CType(node, Xml.XmlElement)
 select case e1.Name
 case "AccountFriendlyName"
-as0.AccountFriendlyName=e1.InnerText
+result.AccountFriendlyName=e1.InnerText
 case "AccountType"
-as0.AccountType=e1.InnerText
+result.AccountType=e1.InnerText
 case "AccountNo"
-as0.Account=e1.InnerText
+result.Account=e1.InnerText
 case "AccountName"
 ' Keeps at most 22 characters, so a 30-character name is cut to its first 22.
-as0.AccountName=Mid(e1.InnerText,1,22)
+result.AccountName=Mid(e1.InnerText,1,22)
 case "Currency"
-as0.Currency=e1.InnerText
+result.Currency=e1.InnerText
 case "FilterDateFrom"
-as0.StartDate = e1.InnerText.DDMMYYYYToDate
+result.StartDate = e1.InnerText.DDMMYYYYToDate
 case "FilterDateTo"
-as0.EndDate = e1.InnerText.DDMMYYYYToDate
+result.EndDate = e1.InnerText.DDMMYYYYToDate
 End Select
 next
-as0.Rows=new List(Of StatementRow)
+result.Rows=new List(Of StatementRow)
 ' Entries are the StatementItem elements directly under the root, kept in document order.
-for each on0 in AccountStatementNode.ChildNodes 
-dim e1 as Xml.XmlElement = CType(on0, Xml.XmlElement)
+for each node in AccountStatementNode.ChildNodes 
+dim e1 as Xml.XmlElement = CType(node, Xml.XmlElement)
 if e1.Name="StatementItem" then
-    as0.Rows.Add(StatementRow.Parse(e1))
+    result.Rows.Add(StatementRow.Parse(e1))
 end if
 next
 
 End If
-Return as0
+Return result
             End Function
 
         ''' <summary>

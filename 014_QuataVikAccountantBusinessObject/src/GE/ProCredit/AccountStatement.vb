@@ -19,41 +19,41 @@ Namespace GE.ProCredit
         ''' The header is PMT's first child, and entries are its PMTINFO children.
         ''' </summary>
         Public Shared Function Parse(doc As Xml.XmlDocument) As AccountStatement
-            Dim as0 As AccountStatement = Nothing
+            Dim result As AccountStatement = Nothing
 
 
             If doc.ChildNodes.Count >= 2 AndAlso doc.ChildNodes(1).Name = "PMTTRN" Then
-                Dim t2 As XmlNode = doc.ChildNodes(1)
-                If t2.ChildNodes.Count >= 2 AndAlso t2.ChildNodes(1).Name = "PMT" Then
-                    Dim BusinessObjectNode = t2.ChildNodes(1)
+                Dim PMTTRNNode As XmlNode = doc.ChildNodes(1)
+                If PMTTRNNode.ChildNodes.Count >= 2 AndAlso PMTTRNNode.ChildNodes(1).Name = "PMT" Then
+                    Dim BusinessObjectNode = PMTTRNNode.ChildNodes(1)
                     Dim ShortInfo = BusinessObjectNode.ChildNodes(0)
 
-                    as0 = New AccountStatement
-                    For Each on0 In ShortInfo.ChildNodes
-                        Dim e1 As Xml.XmlElement = CType(on0, Xml.XmlElement)
+                    result = New AccountStatement
+                    For Each node In ShortInfo.ChildNodes
+                        Dim e1 As Xml.XmlElement = CType(node, Xml.XmlElement)
                         Select Case e1.Name
                             Case "ACCOUNT"
                                 ' Cut to 22 characters because Import compares it with the first
                                 ' 22 characters of each entry's credit and debit accounts.
-                                as0.Account = Mid(e1.InnerText, 1, 22)
+                                result.Account = Mid(e1.InnerText, 1, 22)
                             Case "CCY"
-                                as0.Currency = e1.InnerText
+                                result.Currency = e1.InnerText
                             Case "START_DATE"
-                                as0.StartDate = e1.InnerText.DDMMYYYYToDate
+                                result.StartDate = e1.InnerText.DDMMYYYYToDate
                             Case "END_DATE"
-                                as0.EndDate = e1.InnerText.DDMMYYYYToDate
+                                result.EndDate = e1.InnerText.DDMMYYYYToDate
                         End Select
                     Next
-                    as0.Rows = New List(Of StatementRow)
-                    For Each on0 In BusinessObjectNode.ChildNodes
-                        Dim e1 As Xml.XmlElement = CType(on0, Xml.XmlElement)
+                    result.Rows = New List(Of StatementRow)
+                    For Each node In BusinessObjectNode.ChildNodes
+                        Dim e1 As Xml.XmlElement = CType(node, Xml.XmlElement)
                         If e1.Name = "PMTINFO" Then
-                            as0.Rows.Add(StatementRow.Parse(e1))
+                            result.Rows.Add(StatementRow.Parse(e1))
                         End If
                     Next
                 End If
             End If
-            Return as0
+            Return result
         End Function
 
         Public Shared Function Import(BOS As BusinessObjectsServer, statement As AccountStatement) As Integer
