@@ -416,8 +416,7 @@ Partial Public Class CommonServices
         ' before the 1st of the next month gives the month length, e.g. 29 for a February in a
         ' leap year.
         Dim TmpDate As Date = DateAdd("d", -1, DateSerial(Year(dDate), Month(dDate) + 1, 1))
-        Dim dayOfMonth As Integer = Day(TmpDate)
-        Return dayOfMonth
+        Return Day(TmpDate)
     End Function
 
     Public Sub FillFAAccounts(ByVal RepDate As Date, ByVal InvNumID As Integer, _

@@ -67,8 +67,7 @@ Public Class Connection
     mBinding.MaxReceivedMessageSize = 10000000
     Dim factory = New ChannelFactory(Of IImportService)(mBinding, endPointAddress)
     factory.Credentials.Windows.AllowedImpersonationLevel = System.Security.Principal.TokenImpersonationLevel.Anonymous
-    Dim ch = factory.CreateChannel()
-    Return ch
+    Return factory.CreateChannel()
   End Function
 
   Public ReadOnly Property Status As ConnectionStatus
