@@ -318,7 +318,7 @@ Partial Public Class CommonServices
                 If (ex - incometax - employeesocial).RoundAs(2) > i Then
                     ' Amounts are rounded to 2 places, so the midpoint can stop moving. The loop
                     ' then ends because the bounds cannot narrow any further.
-                    If ex = ((CDec(ex) + n) / 2).RoundAs(2) Then
+                    If ex = ((ex + n) / 2).RoundAs(2) Then
                         Exit For
                     Else
                         SummRAbd = ex

@@ -260,10 +260,10 @@ Public Class FAMovePrint
     If Doc.DocType = DocumentType.FAPUR_PurchaseDoc OrElse Doc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
       InvNum = DirectCast(Doc, InvNum)
       If Doc.DocType = DocumentType.FAPUR_PurchaseDoc Then
-        docFADate = DirectCast(InvNum, InvNum).DateIn
+        docFADate = InvNum.DateIn
       ElseIf Doc.DocType = DocumentType.FAPPP_PurchasePuttingDoc Then
-        If DirectCast(InvNum, InvNum).ExpDate IsNot Nothing Then
-          docFADate = DirectCast(InvNum, InvNum).ExpDate.Value
+        If InvNum.ExpDate IsNot Nothing Then
+          docFADate = InvNum.ExpDate.Value
         End If
       End If
       docFADepCode = DirectCast(Doc, InvNum).Department

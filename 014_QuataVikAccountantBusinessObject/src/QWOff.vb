@@ -371,8 +371,8 @@ Public Class QWOff
                         QWEngine.qwExpSelectedPartiesList = Me.QWExpDocSelectedPartiesList
                         QWEngine.CheckParamValues(Me.Department, "")
                         For Each row In QWList
-                            QWEngine.Expense(Me.Department, CInt(EmplID), CInt(row.MTID), row.MTCode, row.ExpenseMethod, row.Quantity,
-                                         CInt(row.RowID), "QWO", ExpensedPartiesList, row.PartyMethod = QuataVik.Core.Resources.AutoSelection, QW, "")
+                            QWEngine.Expense(Me.Department, EmplID, row.MTID, row.MTCode, row.ExpenseMethod, row.Quantity,
+                                         row.RowID, "QWO", ExpensedPartiesList, row.PartyMethod = QuataVik.Core.Resources.AutoSelection, QW, "")
                             row.Summa = QW
                         Next
                     End If
@@ -385,8 +385,8 @@ Public Class QWOff
                                 QWEngine.qwExpSelectedPartiesList = Me.QWExpDocSelectedPartiesList
                                 QWEngine.CheckParamValues(Me.Department, "")
                                 For Each row In Me.QWList
-                                    QWEngine.Expense(Me.Department, CInt(EmplID), CInt(row.MTID), row.MTCode, row.ExpenseMethod,
-                                                 row.Quantity, CInt(row.RowID), "QWO", ExpensedPartiesList, row.PartyMethod = QuataVik.Core.Resources.AutoSelection, QW, "")
+                                    QWEngine.Expense(Me.Department, EmplID, row.MTID, row.MTCode, row.ExpenseMethod,
+                                                 row.Quantity, row.RowID, "QWO", ExpensedPartiesList, row.PartyMethod = QuataVik.Core.Resources.AutoSelection, QW, "")
                                     row.Summa = QW
                                 Next
                             Else

@@ -529,7 +529,7 @@ Public Class SyntAccRevaluation
     End Function
 
     Protected Sub CopyDoc(ByVal clonedDoc As SyntAccRevaluation)
-        With DirectCast(clonedDoc, SyntAccRevaluation)
+        With clonedDoc
             .DocDate = Me.DocDate
             .CurrCode = Me.CurrCode
             .SyntAcc = Me.SyntAcc
@@ -577,7 +577,7 @@ Public Class SyntAccRevaluation
     End Function
 
     Protected Sub CopyDocForExport(ByVal DocSyntAccRevaluation As ExchAcc.SyntAccRevaluation)
-        With DirectCast(DocSyntAccRevaluation, ExchAcc.SyntAccRevaluation)
+        With DocSyntAccRevaluation
             .DocumentDate = Me.DocDate
             .DocumentNumber = Me.DocNum
 
