@@ -86,7 +86,7 @@ public class BackupRestoreProcess
         this.connection.Close();
     }
     // Reached only on success, because exceptions are rethrown above.
-    BOS.CSBase().UpdateDBLastBackupDate(this.DatabaseName, new DateTime?(date));
+    BOS.CSBase().UpdateDBLastBackupDate(this.DatabaseName, date);
   }
 
   private void CreateBackupFile(string databaseName, string fileName, bool handleInfoMessages = true)
@@ -101,8 +101,8 @@ public class BackupRestoreProcess
         command.Connection.FireInfoMessageEventOnUserErrors = true;
       }
       command.CommandText = "BACKUP DATABASE @DBName TO DISK = @BackupFileName WITH NOINIT, NOUNLOAD, NOSKIP, STATS = 1, NOFORMAT ";
-      command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = (object) databaseName;
-      command.Parameters.Add("@BackupFileName", SqlDbType.NVarChar, 4000).Value = (object) (fileName + ".bak");
+      command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = databaseName;
+      command.Parameters.Add("@BackupFileName", SqlDbType.NVarChar, 4000).Value = fileName + ".bak";
       try
       {
         this.ExecuteCheckingInfoMessages(command);
@@ -138,7 +138,7 @@ public class BackupRestoreProcess
       finally
       {
         if (zipFile != null)
-          ((IDisposable) zipFile).Dispose();
+          zipFile.Dispose();
       }
     }
     catch (FileNotFoundException ex)
@@ -173,7 +173,7 @@ public class BackupRestoreProcess
         {
           if (sqlDataReader.GetString(0) == "@Extension")
           {
-            command.Parameters.Add("@Extension", SqlDbType.NVarChar, 4000).Value = (object) CommonConstants.BackupsExtension();
+            command.Parameters.Add("@Extension", SqlDbType.NVarChar, 4000).Value = CommonConstants.BackupsExtension();
             break;
           }
         }
@@ -182,12 +182,12 @@ public class BackupRestoreProcess
       // connection can't run a second command while a reader is open.
       command.CommandType = CommandType.StoredProcedure;
       command.CommandText = "master.dbo.asp_Zip";
-      command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = (object) fileName;
+      command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = fileName;
       command.Parameters.Add("@Comment", SqlDbType.VarBinary, 8000);
       if (SettingsHelper.Localization == Localizations.Armenia)
-        command.Parameters["@Comment"].Value = (object) StringConverter.ToArmenianANSI(comment1);
+        command.Parameters["@Comment"].Value = StringConverter.ToArmenianANSI(comment1);
       else
-        command.Parameters["@Comment"].Value = (object) StringConverter.ToGeorgianANSI(comment1);
+        command.Parameters["@Comment"].Value = StringConverter.ToGeorgianANSI(comment1);
       try
       {
         this.ExecuteCheckingInfoMessages(command);
@@ -223,7 +223,7 @@ public class BackupRestoreProcess
     using (SqlCommand command = this.connection.CreateCommand())
     {
       command.CommandText = "SELECT master.dbo.asf_GetFileSize(@BackupFile)";
-      command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = (object) (file + ".bak");
+      command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = file + ".bak";
       using (SqlDataReader sqlDataReader = command.ExecuteReader())
       {
         if (sqlDataReader.Read())
@@ -358,8 +358,8 @@ public class BackupRestoreProcess
       command.Connection.FireInfoMessageEventOnUserErrors = true;
       command.CommandType = CommandType.StoredProcedure;
       command.CommandText = "master.dbo.asp_Unzip";
-      command.Parameters.Add("@BackupPath", SqlDbType.NVarChar, 4000).Value = (object) this.BackupPath;
-      command.Parameters.Add("@BackupArchive", SqlDbType.NVarChar, 4000).Value = (object) backupArchive;
+      command.Parameters.Add("@BackupPath", SqlDbType.NVarChar, 4000).Value = this.BackupPath;
+      command.Parameters.Add("@BackupArchive", SqlDbType.NVarChar, 4000).Value = backupArchive;
       // The procedure returns the extracted backup file name, relative to BackupPath.
       command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Direction = ParameterDirection.Output;
       try
@@ -379,7 +379,7 @@ public class BackupRestoreProcess
   {
     int ordinal1 = 0;
     int ordinal2 = 0;
-    string str1 = (string) null;
+    string str1 = null;
     string backupDataLogicalName = "";
     string backupLogLogicalName = "";
     string databaseDataFileName = "";
@@ -407,7 +407,7 @@ public class BackupRestoreProcess
       // RESTORE FILELISTONLY gives the logical names inside the backup. Type "D" is the data file
       // and "L" is the log file. The MOVE clauses need these names.
       command.CommandText = "RESTORE FILELISTONLY FROM DISK = @DiskName ";
-      command.Parameters.Add("@DiskName", SqlDbType.NVarChar, 4000).Value = (object) fileName;
+      command.Parameters.Add("@DiskName", SqlDbType.NVarChar, 4000).Value = fileName;
       using (SqlDataReader sqlDataReader = command.ExecuteReader())
       {
         ordinal1 = sqlDataReader.GetOrdinal("Type");
@@ -435,12 +435,12 @@ public class BackupRestoreProcess
       // Clears the @DiskName parameter left from the FILELISTONLY query before the restore
       // parameters are added.
       command.Parameters.Clear();
-      command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = (object) this.DatabaseName;
-      command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = (object) fileName;
-      command.Parameters.Add("@DBLogicalName", SqlDbType.NVarChar, 128).Value = (object) backupDataLogicalName;
-      command.Parameters.Add("@DBFile", SqlDbType.NVarChar, 255).Value = (object) databaseDataFileName;
-      command.Parameters.Add("@LogLogicalName", SqlDbType.NVarChar, 128).Value = (object) backupLogLogicalName;
-      command.Parameters.Add("@LogFile", SqlDbType.NVarChar, 255).Value = (object) databaseLogFileName;
+      command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = this.DatabaseName;
+      command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = fileName;
+      command.Parameters.Add("@DBLogicalName", SqlDbType.NVarChar, 128).Value = backupDataLogicalName;
+      command.Parameters.Add("@DBFile", SqlDbType.NVarChar, 255).Value = databaseDataFileName;
+      command.Parameters.Add("@LogLogicalName", SqlDbType.NVarChar, 128).Value = backupLogLogicalName;
+      command.Parameters.Add("@LogFile", SqlDbType.NVarChar, 255).Value = databaseLogFileName;
       try
       {
         this.ExecuteCheckingInfoMessages(command);
@@ -507,7 +507,7 @@ public class BackupRestoreProcess
       // Severity 9 or lower is informational and is forwarded as progress text (for example STATS
       // percentages). Higher severities arrive here too, because FireInfoMessageEventOnUserErrors
       // is set, so the first one is recorded and thrown once the command returns.
-      if (error.Class <= (byte) 9)
+      if (error.Class <= 9)
       {
         BackupRestoreProgeressEventArgs progeressEventArgs = new BackupRestoreProgeressEventArgs();
         progeressEventArgs.Message = error.Message;

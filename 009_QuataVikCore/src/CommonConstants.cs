@@ -367,7 +367,7 @@ namespace QuataVik.Core
         public const short LenPrice = 16;
         public const short LenPricePrecision = 2;
 
-        public const double ClickDropDownLenCoefficient = (double)9.50;
+        public const double ClickDropDownLenCoefficient = 9.50;
         /// <summary>
         /// The sum is evaluated at compile time to 11.0.
         /// </summary>

@@ -27,7 +27,7 @@ public class ExtendableRowComparer : IComparer<ExtendableRow>
       string name = this._sortColumns[index].Name;
       // Each non-null value must implement IComparable against the other row's value of the same
       // column; a null value sorts before any other.
-      num1 = Convert.ToBoolean(this._sortColumns[index].Descending) ? Comparer.Default.Compare(y[Convert.ToString((object) name)], x[Convert.ToString((object) name)]) : Comparer.Default.Compare(x[Convert.ToString((object) name)], y[Convert.ToString((object) name)]);
+      num1 = this._sortColumns[index].Descending ? Comparer.Default.Compare(y[Convert.ToString((object) name)], x[Convert.ToString((object) name)]) : Comparer.Default.Compare(x[Convert.ToString((object) name)], y[Convert.ToString((object) name)]);
       if (num1 != 0)
         return num1;
     }

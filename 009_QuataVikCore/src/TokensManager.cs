@@ -20,12 +20,12 @@ public class TokensManager
   /// </summary>
   public string Token(short TokenType, ref string AccountEmail)
   {
-    string str = (string) null;
+    string str = null;
     using (SqlCommand sqlCommand = new SqlCommand())
     {
       sqlCommand.Connection = this.Connection;
       sqlCommand.CommandText = "SELECT fTOKEN, fACCOUNTEMAIL FROM TOKENS WHERE fAPP = @APP";
-      sqlCommand.Parameters.Add("@APP", SqlDbType.SmallInt).Value = (object) TokenType;
+      sqlCommand.Parameters.Add("@APP", SqlDbType.SmallInt).Value = TokenType;
       using (SqlDataReader sqlDataReader = sqlCommand.ExecuteReader())
       {
         if (sqlDataReader.Read())
@@ -53,9 +53,9 @@ public class TokensManager
     {
       sqlCommand.Connection = this.Connection;
       sqlCommand.CommandText = "UPDATE TOKENS SET fTOKEN = @TOKEN, fACCOUNTEMAIL = @ACCOUNTEMAIL WHERE fAPP = @APP";
-      sqlCommand.Parameters.Add("@APP", SqlDbType.SmallInt).Value = (object) TokenType;
-      sqlCommand.Parameters.Add("@TOKEN", SqlDbType.NVarChar).Value = (object) Token;
-      sqlCommand.Parameters.Add("@ACCOUNTEMAIL", SqlDbType.NVarChar).Value = (object) AccountEmail;
+      sqlCommand.Parameters.Add("@APP", SqlDbType.SmallInt).Value = TokenType;
+      sqlCommand.Parameters.Add("@TOKEN", SqlDbType.NVarChar).Value = Token;
+      sqlCommand.Parameters.Add("@ACCOUNTEMAIL", SqlDbType.NVarChar).Value = AccountEmail;
       if (sqlCommand.ExecuteNonQuery() == 0)
       {
         sqlCommand.CommandText = "INSERT INTO TOKENS(fAPP, fTOKEN, fACCOUNTEMAIL) VALUES(@APP, @TOKEN, @ACCOUNTEMAIL)";
@@ -70,7 +70,7 @@ public class TokensManager
     {
       sqlCommand.Connection = this.Connection;
       sqlCommand.CommandText = "DELETE FROM TOKENS WHERE fAPP = @APP";
-      sqlCommand.Parameters.Add("@APP", SqlDbType.SmallInt).Value = (object) TokenType;
+      sqlCommand.Parameters.Add("@APP", SqlDbType.SmallInt).Value = TokenType;
       sqlCommand.ExecuteNonQuery();
     }
   }

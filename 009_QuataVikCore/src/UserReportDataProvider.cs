@@ -343,7 +343,7 @@ namespace QuataVik.Core
         {
             // The seed 1 keeps value non-null throughout. With GroupBy columns A then B the key is
             // ((1,(a)),(b)), so key order in the dictionary changes the hash.
-            object value = (int)1;
+            object value = 1;
             foreach (string item in mUserRepDef.GroupByColumns.Keys)
             {
                 QuataVik.Core.MetaData.GroupByColumn itm = mUserRepDef.GroupByColumns[item];

@@ -64,7 +64,7 @@ public abstract class UserReportHandler<T, B> : IUserReportHandler, IDataProvide
     {
       // Throws InvalidCastException if a detail row isn't of type T.
       this._row = (T) row;
-      this._groupRow = (ExtendableRow) null;
+      this._groupRow = null;
     }
   }
 
@@ -97,7 +97,7 @@ public abstract class UserReportHandler<T, B> : IUserReportHandler, IDataProvide
   {
     get
     {
-      return (IDataProviderExtentionHandler) this;
+      return this;
     }
   }
 
@@ -132,7 +132,7 @@ public abstract class UserReportHandler<T, B> : IUserReportHandler, IDataProvide
 
   public virtual List<AsFormatting> ConditionalFormatting()
   {
-    return (List<AsFormatting>) null;
+    return null;
   }
 
   public virtual void BeforeLoad(bool UpdateRows)
@@ -169,7 +169,7 @@ public abstract class UserReportHandler<T, B> : IUserReportHandler, IDataProvide
   {
     get
     {
-      return (object) this;
+      return this;
     }
   }
 
@@ -198,7 +198,7 @@ public abstract class UserReportHandler<T, B> : IUserReportHandler, IDataProvide
 
   public virtual string Caption()
   {
-    return (string) null;
+    return null;
   }
 
   /// <summary>

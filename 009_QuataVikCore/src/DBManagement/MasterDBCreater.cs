@@ -98,15 +98,15 @@ namespace QuataVik.Core.DBManagement
 				// it so a stale row version changes nothing and reports a row count of 0.
 				command.CommandText = "CREATE TABLE USERS ( fUSERID smallint               NOT NULL "
 									+ ", fNAME nvarchar(" + CommonConstants.LenMaxUsrName() + ") NOT NULL "
-									+ ", fCAPTION nvarchar(" + (short)CommonConstants.CaptionLen + ") NOT NULL "
+									+ ", fCAPTION nvarchar(" + CommonConstants.CaptionLen + ") NOT NULL "
 									+ ", fLOGIN bit                 NOT NULL "
 									+ ", fADMIN bit                 NOT NULL "
-									+ ", fPASSWORD varbinary(" + (short)CommonConstants.MD5_Size + ") NOT NULL ";
+									+ ", fPASSWORD varbinary(" + CommonConstants.MD5_Size + ") NOT NULL ";
 				// Only trade systems get fCARDNUMBER; the WithCardNumber procedures below write it
 				// and are created under the same condition.
 				if (SettingsHelper.SystemType == SystemTypes.Trade)
 				{
-					command.CommandText += ", fCARDNUMBER nvarchar(" + (short)CommonConstants.CaptionLen + ") NULL ";
+					command.CommandText += ", fCARDNUMBER nvarchar(" + CommonConstants.CaptionLen + ") NULL ";
 				}
 				command.CommandText += ", fTS timestamp                NOT NULL " + " ) ";
 				command.ExecuteNonQuery();
@@ -128,10 +128,10 @@ namespace QuataVik.Core.DBManagement
 				command.Connection = connection;
 
 				command.CommandText = "CREATE TABLE DATABASES ( "
-									+ "   fDBNAME nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") NOT NULL "
-									+ " , fCAPTION nvarchar(" + (short)CommonConstants.CaptionLen + ") NOT NULL "
+									+ "   fDBNAME nvarchar(" + CommonConstants.DBNameSystemLen + ") NOT NULL "
+									+ " , fCAPTION nvarchar(" + CommonConstants.CaptionLen + ") NOT NULL "
 									+ " , fLASTBACKUP smalldatetime                 NULL "
-									+ " , fSERVERNAME nvarchar(" + (short)CommonConstants.ServerNameLen + ") NULL ";
+									+ " , fSERVERNAME nvarchar(" + CommonConstants.ServerNameLen + ") NULL ";
 				// Accountant systems get fPSMODE and trade systems get fBACKOFFICEDBNAME;
 				// asp_addDatabaseWithPS and asp_EditOnlyBackOfficeDBName depend on these columns
 				// existing.
@@ -141,7 +141,7 @@ namespace QuataVik.Core.DBManagement
 				}
 				else if (SettingsHelper.SystemType == SystemTypes.Trade)
 				{
-					command.CommandText += ", fBACKOFFICEDBNAME nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") NULL ";
+					command.CommandText += ", fBACKOFFICEDBNAME nvarchar(" + CommonConstants.DBNameSystemLen + ") NULL ";
 				}
 				command.CommandText += " , fTS timestamp NOT NULL ) ";
 				command.ExecuteNonQuery();
@@ -152,7 +152,7 @@ namespace QuataVik.Core.DBManagement
 				// Registers the master database itself as the first row, captioned with its own
 				// name plus " Database".
 				command.CommandText = "INSERT INTO DATABASES(fDBNAME, fCAPTION)        VALUES(@DBName, @DBName + ' Database') ";
-				command.Parameters.Add("@DBName", System.Data.SqlDbType.NVarChar, (short)CommonConstants.DBNameSystemLen).Value = SettingsHelper.SQLMasterDB;
+				command.Parameters.Add("@DBName", System.Data.SqlDbType.NVarChar, CommonConstants.DBNameSystemLen).Value = SettingsHelper.SQLMasterDB;
 				command.ExecuteNonQuery();
 			}
 		}
@@ -165,7 +165,7 @@ namespace QuataVik.Core.DBManagement
 
 				command.CommandText = "CREATE TABLE USERDB ( "
 									+ "   fUSERID smallint             NOT NULL "
-									+ " , fDBNAME nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") NOT NULL "
+									+ " , fDBNAME nvarchar(" + CommonConstants.DBNameSystemLen + ") NOT NULL "
 									+ " , fSUBSYSTEM smallint         NOT NULL "    //default(1)
 									+ "       CONSTRAINT SubSys DEFAULT 1"
 									+ " , fTS timestamp            NOT NULL ) ";
@@ -225,7 +225,7 @@ namespace QuataVik.Core.DBManagement
 				command.CommandText = "create table DEVICES \r\n"
 					+ "( \r\n"
 					+ "  fDEVICEID uniqueidentifier not null \r\n"
-					+ ", fDBNAME nvarchar(" + ((short)CommonConstants.DBNameSystemLen).ToString() + ") not null \r\n"
+					+ ", fDBNAME nvarchar(" + CommonConstants.DBNameSystemLen.ToString() + ") not null \r\n"
 					+ ", fLASTUPLOADTIME datetime null \r\n"
 					+ ", fDOCLASTDOWNLOADTIME datetime null \r\n"
 					+ ", fLASTDOWNLOADTIME datetime null \r\n"
@@ -243,13 +243,13 @@ namespace QuataVik.Core.DBManagement
 			using (var command = connection.CreateCommand())
 			{
 				command.CommandText = "CREATE TABLE DBLOG ( "
-									+ "   fDBNAME nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") NOT NULL "
+									+ "   fDBNAME nvarchar(" + CommonConstants.DBNameSystemLen + ") NOT NULL "
 									+ " , fUSERID smallint             NOT NULL "
-									+ " , fMACHINENAME nvarchar(" + (short)CommonConstants.MachineNameLen + ") NOT NULL "
+									+ " , fMACHINENAME nvarchar(" + CommonConstants.MachineNameLen + ") NOT NULL "
 									+ " , fDATETIME smalldatetime         NOT NULL DEFAULT getdate() "
 									+ " , fPROCESSID int NOT NULL "
-									+ " , fKEY nvarchar (" + (short)CommonConstants.KeyLen + ") NOT NULL "
-									+ " , fDESCRIPTION nvarchar(" + (short)CommonConstants.DescriptionLen + ") NOT NULL ) ";
+									+ " , fKEY nvarchar (" + CommonConstants.KeyLen + ") NOT NULL "
+									+ " , fDESCRIPTION nvarchar(" + CommonConstants.DescriptionLen + ") NOT NULL ) ";
 				command.ExecuteNonQuery();
 
 				// DBLOG has no unique key; these plain indexes serve lookups by time, database and
@@ -283,8 +283,8 @@ namespace QuataVik.Core.DBManagement
 				// calls can compute the same id, and the unique index then makes one fail.
 				command.CommandText = "CREATE PROCEDURE asp_addUser "
 									+ "   @Name nvarchar(" + CommonConstants.LenMaxUsrName() + ") "
-									+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") "
-									+ " , @Password varbinary(" + (short)CommonConstants.MD5_Size + ") "
+									+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") "
+									+ " , @Password varbinary(" + CommonConstants.MD5_Size + ") "
 									+ " , @Login bit "
 									+ " , @Admin bit "
 									+ " , @Status int OUTPUT "
@@ -312,11 +312,11 @@ namespace QuataVik.Core.DBManagement
 
 					command.CommandText = "CREATE PROCEDURE asp_addUserWithCardNumber "
 										+ "   @Name nvarchar(" + CommonConstants.LenMaxUsrName() + ") "
-										+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") "
-										+ " , @Password varbinary(" + (short)CommonConstants.MD5_Size + ") "
+										+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") "
+										+ " , @Password varbinary(" + CommonConstants.MD5_Size + ") "
 										+ " , @Login bit "
 										+ " , @Admin bit "
-										+ " , @CardNumber nvarchar(" + (short)CommonConstants.CaptionLen + ") "
+										+ " , @CardNumber nvarchar(" + CommonConstants.CaptionLen + ") "
 										+ " , @Status int OUTPUT "
 										+ "   AS "
 										+ "     IF EXISTS (SELECT fNAME FROM USERS WHERE fNAME = @Name) "
@@ -343,12 +343,12 @@ namespace QuataVik.Core.DBManagement
 				// the id is unknown or @TS no longer matches the row.
 				command.CommandText = "CREATE PROCEDURE asp_editUser "
 									+ "   @UserID smallint "
-									+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") "
-									+ " , @Password varbinary(" + (short)CommonConstants.MD5_Size + ") "
+									+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") "
+									+ " , @Password varbinary(" + CommonConstants.MD5_Size + ") "
 									+ " , @ChangePassword bit "
 									+ " , @Login bit "
 									+ " , @Admin bit "
-									+ " , @TS varbinary(" + (short)CommonConstants.TSLen + ") "
+									+ " , @TS varbinary(" + CommonConstants.TSLen + ") "
 									+ " , @RowCount int OUTPUT "
 									+ "   AS "
 									+ "     IF @ChangePassword = 1 "
@@ -368,13 +368,13 @@ namespace QuataVik.Core.DBManagement
 
 					command.CommandText = "CREATE PROCEDURE asp_editUserWithCardNumber "
 										+ "   @UserID smallint "
-										+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") "
-										+ " , @Password varbinary(" + (short)CommonConstants.MD5_Size + ") "
+										+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") "
+										+ " , @Password varbinary(" + CommonConstants.MD5_Size + ") "
 										+ " , @ChangePassword bit "
 										+ " , @Login bit "
 										+ " , @Admin bit "
-										+ " , @CardNumber nvarchar(" + (short)CommonConstants.CaptionLen + ") "
-										+ " , @TS varbinary(" + (short)CommonConstants.TSLen + ") "
+										+ " , @CardNumber nvarchar(" + CommonConstants.CaptionLen + ") "
+										+ " , @TS varbinary(" + CommonConstants.TSLen + ") "
 										+ " , @RowCount int OUTPUT "
 										+ "   AS "
 										+ "     IF @ChangePassword = 1 "
@@ -393,7 +393,7 @@ namespace QuataVik.Core.DBManagement
 
 				command.CommandText = "CREATE PROCEDURE asp_deleteUser "
 									+ "   @UserID smallint "
-									+ " , @TS varbinary(" + (short)CommonConstants.TSLen + ") "
+									+ " , @TS varbinary(" + CommonConstants.TSLen + ") "
 									+ " , @RowCount int OUTPUT "
 									+ "   AS "
 									+ "     DELETE FROM USERS "
@@ -413,8 +413,8 @@ namespace QuataVik.Core.DBManagement
 				// Status 2: already registered in DATABASES; 3: a database with that name already
 				// exists on the server but is not registered; 1: inserted.
 				command.CommandText = "CREATE PROCEDURE asp_addDatabase "
-									+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-									+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") "
+									+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+									+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") "
 									+ " , @Status int OUTPUT "
 									+ "   AS "
 									+ "     IF EXISTS (SELECT fDBNAME FROM DATABASES WHERE fDBNAME = @DBName) "
@@ -435,8 +435,8 @@ namespace QuataVik.Core.DBManagement
 
 					command.Connection = connection;
 					command.CommandText = "CREATE PROCEDURE asp_addDatabaseWithPS "
-										+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-										+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") "
+										+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+										+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") "
 										+ " , @PSMode bit "
 										+ " , @Status int OUTPUT "
 										+ "   AS "
@@ -459,13 +459,13 @@ namespace QuataVik.Core.DBManagement
 				// Parameter list and INSERT both gain @PSMode only on accountant systems, so
 				// callers must pass a different parameter set per system type.
 				command.CommandText = "CREATE PROCEDURE asp_addDatabaseWithServerName "
-									+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-									+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") ";
+									+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+									+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") ";
 				if (SettingsHelper.SystemType == SystemTypes.Accountant)
 				{
 					command.CommandText += ", @PSMode bit ";
 				}
-				command.CommandText += ", @ServerName nvarchar(" + (short)CommonConstants.ServerNameLen + ") "
+				command.CommandText += ", @ServerName nvarchar(" + CommonConstants.ServerNameLen + ") "
 									+ " , @Status int OUTPUT "
 									+ "   AS "
 									+ "     IF EXISTS (SELECT fDBNAME FROM DATABASES WHERE fDBNAME = @DBName) "
@@ -491,9 +491,9 @@ namespace QuataVik.Core.DBManagement
 				DeleteSP("asp_editDatabase");
 
 				command.CommandText = "CREATE PROCEDURE asp_editDatabase "
-									+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-									+ " , @Caption nvarchar(" + (short)CommonConstants.CaptionLen + ") "
-									+ " , @TS varbinary(" + (short)CommonConstants.TSLen + ") "
+									+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+									+ " , @Caption nvarchar(" + CommonConstants.CaptionLen + ") "
+									+ " , @TS varbinary(" + CommonConstants.TSLen + ") "
 									+ " , @RowCount int OUTPUT "
 									+ "   AS "
 									+ "     UPDATE DATABASES "
@@ -505,9 +505,9 @@ namespace QuataVik.Core.DBManagement
 				DeleteSP("asp_EditOnlyDBServerName");
 
 				command.CommandText = "CREATE PROCEDURE asp_EditOnlyDBServerName "
-									+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-									+ " , @ServerName nvarchar(" + (short)CommonConstants.ServerNameLen + ") "
-									+ " , @TS varbinary(" + (short)CommonConstants.TSLen + ") "
+									+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+									+ " , @ServerName nvarchar(" + CommonConstants.ServerNameLen + ") "
+									+ " , @TS varbinary(" + CommonConstants.TSLen + ") "
 									+ " , @RowCount int OUTPUT "
 									+ "   AS "
 									+ "     UPDATE DATABASES "
@@ -521,9 +521,9 @@ namespace QuataVik.Core.DBManagement
 					DeleteSP("asp_EditOnlyBackOfficeDBName");
 
 					command.CommandText = "CREATE PROCEDURE asp_EditOnlyBackOfficeDBName "
-										+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-										+ " , @BackOfficeDBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-										+ " , @TS varbinary(" + (short)CommonConstants.TSLen + ") "
+										+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+										+ " , @BackOfficeDBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+										+ " , @TS varbinary(" + CommonConstants.TSLen + ") "
 										+ " , @RowCount int OUTPUT "
 										+ "   AS "
 										+ "     UPDATE DATABASES "
@@ -536,8 +536,8 @@ namespace QuataVik.Core.DBManagement
 				DeleteSP("asp_deleteDatabase");
 
 				command.CommandText = "CREATE PROCEDURE asp_deleteDatabase "
-									+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
-									+ " , @TS varbinary(" + (short)CommonConstants.TSLen + ") "
+									+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
+									+ " , @TS varbinary(" + CommonConstants.TSLen + ") "
 									+ " , @RowCount int OUTPUT "
 									+ "   AS "
 									+ "     DELETE FROM DATABASES "
@@ -556,7 +556,7 @@ namespace QuataVik.Core.DBManagement
 				command.Connection = connection;
 				command.CommandText = "CREATE PROCEDURE asp_addUserDB "
 									+ "   @UserID smallint, "
-									+ "@DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
+									+ "@DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
 									+ " , @Subsystem smallint "
 									+ "   AS "
 									+ "     INSERT INTO USERDB (fUSERID, fDBNAME, fSUBSYSTEM) "
@@ -568,7 +568,7 @@ namespace QuataVik.Core.DBManagement
 				// USERDB has no foreign key to USERS or DATABASES; these procedures let callers
 				// clear links when a user or database is removed.
 				command.CommandText = "CREATE PROCEDURE asp_deleteUserDBbyDatabase "
-									+ "   @DBName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
+									+ "   @DBName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
 									+ "   AS "
 									+ "     DELETE FROM USERDB "
 									+ "     WHERE fDBNAME = @DBName ";
@@ -592,12 +592,12 @@ namespace QuataVik.Core.DBManagement
 				DeleteSP("asp_addDbLog");
 
 				command.CommandText = "CREATE PROCEDURE asp_addDbLog "
-									+ "   @DbName nvarchar(" + (short)CommonConstants.DBNameSystemLen + ") "
+									+ "   @DbName nvarchar(" + CommonConstants.DBNameSystemLen + ") "
 									+ " , @UserId smallint "
-									+ " , @MachineName nvarchar(" + (short)CommonConstants.MachineNameLen + ") "
+									+ " , @MachineName nvarchar(" + CommonConstants.MachineNameLen + ") "
 									+ " , @ProcessId int "
-									+ " , @Key nvarchar (" + (short)CommonConstants.KeyLen + ") "
-									+ " , @Description nvarchar(" + (short)CommonConstants.DescriptionLen + ") "
+									+ " , @Key nvarchar (" + CommonConstants.KeyLen + ") "
+									+ " , @Description nvarchar(" + CommonConstants.DescriptionLen + ") "
 									+ "   AS "
 									+ "     INSERT INTO DBLOG(fDBNAME, fUSERID, fMACHINENAME, fPROCESSID, fKEY, fDESCRIPTION) "
 									+ "                VALUES(@DbName, @UserId, @MachineName, @ProcessId, @Key, @Description) ";

@@ -40,7 +40,7 @@ namespace QuataVik.Core.Directories
                 cmd.Connection = BOS.Connection();
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.CommandText = "asp_addBank";
-                cmd.Parameters.Add("@Code", SqlDbType.NChar, (int) CommonConstants.LenBank()).Value = Code;
+                cmd.Parameters.Add("@Code", SqlDbType.NChar, CommonConstants.LenBank()).Value = Code;
                 cmd.Parameters.Add("@Caption", SqlDbType.NVarChar, 255).Value = Caption;
                 cmd.Parameters.Add("@IBANCODE", SqlDbType.NChar, 2).Value = IBANCODE;
                 cmd.Parameters.Add("@SWIFTCODE", SqlDbType.NVarChar, 11).Value = SWIFTCODE;
@@ -60,7 +60,7 @@ namespace QuataVik.Core.Directories
                 cmd.Connection = BOS.Connection();
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.CommandText = "asp_editBank";
-                cmd.Parameters.Add("@Code", SqlDbType.NChar, (int)CommonConstants.LenBank()).Value = Code;
+                cmd.Parameters.Add("@Code", SqlDbType.NChar, CommonConstants.LenBank()).Value = Code;
                 cmd.Parameters.Add("@Caption", SqlDbType.NVarChar, 255).Value = Caption;
                 cmd.Parameters.Add("@IBANCODE", SqlDbType.NChar, 2).Value = IBANCODE;
                 cmd.Parameters.Add("@SWIFTCODE", SqlDbType.NVarChar, 11).Value = SWIFTCODE;
@@ -86,7 +86,7 @@ namespace QuataVik.Core.Directories
                 cmd.Connection = BOS.Connection();
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.CommandText = "asp_deleteBank";
-                cmd.Parameters.Add("@Code", SqlDbType.NChar, (int)CommonConstants.LenBank()).Value = Code;
+                cmd.Parameters.Add("@Code", SqlDbType.NChar, CommonConstants.LenBank()).Value = Code;
                 cmd.Parameters.Add("@TS", SqlDbType.VarBinary, 8).Value = TS;
                 cmd.Parameters.Add("@RowCount", SqlDbType.Int).Direction = ParameterDirection.Output;
                 cmd.ExecuteNonQuery();
@@ -106,8 +106,8 @@ namespace QuataVik.Core.Directories
                 cmd.Connection = BOS.Connection();
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.CommandText = "asp_EditOnlyBankCode";
-                cmd.Parameters.Add("@OldCode", SqlDbType.NChar, (int) CommonConstants.LenBank()).Value = OldCode;
-                cmd.Parameters.Add("@NewCode", SqlDbType.NChar, (int) CommonConstants.LenBank()).Value = NewCode;
+                cmd.Parameters.Add("@OldCode", SqlDbType.NChar, CommonConstants.LenBank()).Value = OldCode;
+                cmd.Parameters.Add("@NewCode", SqlDbType.NChar, CommonConstants.LenBank()).Value = NewCode;
                 cmd.Parameters.Add("@TS", SqlDbType.VarBinary, 8).Value = TS;
                 cmd.Parameters.Add("@Status", SqlDbType.Int).Direction = ParameterDirection.Output;
                 cmd.Parameters.Add("@RowCount", SqlDbType.Int).Direction = ParameterDirection.Output;

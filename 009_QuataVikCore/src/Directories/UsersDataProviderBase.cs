@@ -108,7 +108,7 @@ namespace QuataVik.Core.Directories
 
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.CommandText = "asp_addUser";
-                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, (int) CommonConstants.LenMaxUsrName()).Value = Name;
+                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenMaxUsrName()).Value = Name;
                 cmd.Parameters.Add("@Caption", SqlDbType.NVarChar, 50).Value = Caption;
                 cmd.Parameters.Add("@Password", SqlDbType.VarBinary, 16).Value = passwordBytes;
                 cmd.Parameters.Add("@Login", SqlDbType.Bit).Value = Login;
@@ -136,7 +136,7 @@ namespace QuataVik.Core.Directories
             {
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.CommandText = "asp_addUserWithCardNumber";
-                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, (int)CommonConstants.LenMaxUsrName()).Value = Name;
+                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenMaxUsrName()).Value = Name;
                 cmd.Parameters.Add("@Caption", SqlDbType.NVarChar, 50).Value = Caption;
                 cmd.Parameters.Add("@Password", SqlDbType.VarBinary, 16).Value = passwordBytes;
                 cmd.Parameters.Add("@CardNumber", SqlDbType.NVarChar, 50).Value = CardNumber;
@@ -230,7 +230,7 @@ namespace QuataVik.Core.Directories
             using (var cmd = conn.CreateCommand())
             {
                 cmd.CommandText = "SELECT TOP(1) fUSERID FROM USERS WHERE fNAME = @Name ";
-                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, (int) CommonConstants.LenMaxUsrName()).Value = Name;
+                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenMaxUsrName()).Value = Name;
                 using (var reader = cmd.ExecuteReader())
                 {
                     if (reader.Read())
