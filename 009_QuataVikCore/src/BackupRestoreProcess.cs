@@ -93,7 +93,7 @@ public class BackupRestoreProcess
   {
     using (SqlCommand command = this.connection.CreateCommand())
     {
-      command.CommandTimeout = 3600;
+      command.CommandTimeout = CommonConstants.LongQueryTimeout;
       bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       if (handleInfoMessages)
       {
@@ -101,7 +101,7 @@ public class BackupRestoreProcess
         command.Connection.FireInfoMessageEventOnUserErrors = true;
       }
       command.CommandText = "BACKUP DATABASE @DBName TO DISK = @BackupFileName WITH NOINIT, NOUNLOAD, NOSKIP, STATS = 1, NOFORMAT ";
-      command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = databaseName;
+      command.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = databaseName;
       command.Parameters.Add("@BackupFileName", SqlDbType.NVarChar, 4000).Value = fileName + ".bak";
       try
       {
@@ -160,7 +160,7 @@ public class BackupRestoreProcess
     string comment1 = this.GenerateZipComment(fileName, comment);
     using (SqlCommand command = this.connection.CreateCommand())
     {
-      command.CommandTimeout = 3600;
+      command.CommandTimeout = CommonConstants.LongQueryTimeout;
       command.Connection.InfoMessage += new SqlInfoMessageEventHandler(this.HandleInfoMessage);
       bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       command.Connection.FireInfoMessageEventOnUserErrors = true;
@@ -352,7 +352,7 @@ public class BackupRestoreProcess
   {
     using (SqlCommand command = this.connection.CreateCommand())
     {
-      command.CommandTimeout = 3600;
+      command.CommandTimeout = CommonConstants.LongQueryTimeout;
       command.Connection.InfoMessage += new SqlInfoMessageEventHandler(this.HandleInfoMessage);
       bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       command.Connection.FireInfoMessageEventOnUserErrors = true;
@@ -425,7 +425,7 @@ public class BackupRestoreProcess
       // switches to master first.
       if (!this.newConnection)
         command.Connection.ChangeDatabase("master");
-      command.CommandTimeout = 3600;
+      command.CommandTimeout = CommonConstants.LongQueryTimeout;
       bool fireOnUserErrors = command.Connection.FireInfoMessageEventOnUserErrors;
       command.Connection.InfoMessage += new SqlInfoMessageEventHandler(this.HandleInfoMessage);
       command.Connection.FireInfoMessageEventOnUserErrors = true;
@@ -435,7 +435,7 @@ public class BackupRestoreProcess
       // Clears the @DiskName parameter left from the FILELISTONLY query before the restore
       // parameters are added.
       command.Parameters.Clear();
-      command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = this.DatabaseName;
+      command.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = this.DatabaseName;
       command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = fileName;
       command.Parameters.Add("@DBLogicalName", SqlDbType.NVarChar, 128).Value = backupDataLogicalName;
       command.Parameters.Add("@DBFile", SqlDbType.NVarChar, 255).Value = databaseDataFileName;

@@ -719,7 +719,7 @@ namespace QuataVik.Core
                   cmd.CommandText = "UPDATE DATABASES " +
                       "SET fLASTBACKUP = @LastBackup WHERE fDBNAME = @DBName ";
 
-                  cmd.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = DBName;
+                  cmd.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = DBName;
 
                   // SmallDateTime is accurate to the minute, so the seconds in LastBackup are
                   // rounded when stored. A null value clears the date.
@@ -749,7 +749,7 @@ namespace QuataVik.Core
           {
               command.CommandText = "SELECT fLASTBACKUP FROM DATABASES WHERE fDBNAME = @DBName";
 
-              command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = DBName;
+              command.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = DBName;
 
             
               using (SqlDataReader reader = command.ExecuteReader())
@@ -783,7 +783,7 @@ namespace QuataVik.Core
               using (SqlCommand command = SQLMasterConnection.CreateCommand())
               {
                   command.CommandText = "SELECT fCAPTION FROM DATABASES WHERE fDBNAME = @DBName ";
-                  command.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = DBName;
+                  command.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = DBName;
 
                   using (SqlDataReader reader = command.ExecuteReader())
                   {
@@ -1563,7 +1563,7 @@ namespace QuataVik.Core
                       command.CommandType = CommandType.StoredProcedure;
                       command.CommandText = "asp_addDbLog";
 
-                      command.Parameters.Add("@DbName", SqlDbType.NVarChar, 20).Value = BOS.DatabaseName;
+                      command.Parameters.Add("@DbName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = BOS.DatabaseName;
                       command.Parameters.Add("@UserId", SqlDbType.SmallInt).Value = BOS.UserId;
                       command.Parameters.Add("@MachineName", SqlDbType.NVarChar, 32).Value = System.Environment.MachineName;
 

@@ -108,7 +108,7 @@ namespace QuataVik.Core
                     AWPNode dNode = awpTreeNode.treeNode;
                     // A folder id is 5000 plus the node's Id, so Id 12 gives 5012. The checked
                     // cast makes an Id over 27767 throw OverflowException instead of wrapping.
-                    AsNavigationTreeNode itemTreeNode = new AsNavigationTreeNode(checked((short)(5000 + dNode.Id)), dNode.Caption, dNode.Icon,
+                    AsNavigationTreeNode itemTreeNode = new AsNavigationTreeNode(checked((short)(CommonConstants.StartUserAWPNavigationId + dNode.Id)), dNode.Caption, dNode.Icon,
                         false, false, true, dNode.Tooltip, AWPCommandType.SystemCall, "", false);
                     navTreeNode.AddChild(itemTreeNode);
                     BuildUserAWPInner(awpTreeNode.AWPTreeNodes, itemTreeNode);

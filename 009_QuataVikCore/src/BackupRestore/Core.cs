@@ -53,7 +53,7 @@ namespace QuataVik.Core.BackupRestore
             using (var cmd = new SqlCommand())
             {
                 cmd.Connection = Connection;
-                cmd.CommandTimeout = 3600;
+                cmd.CommandTimeout = CommonConstants.LongQueryTimeout;
                 cmd.CommandText = "SELECT master.dbo.asf_FileStreamLength(@SourceFile)";
                 cmd.Parameters.Add("@SourceFile", SqlDbType.NVarChar, 4000).Value = sourceFile;
                 using (var reader = cmd.ExecuteReader())
@@ -118,7 +118,7 @@ namespace QuataVik.Core.BackupRestore
             using (var cmd = new SqlCommand()) //узнаем размер полного БЭК
             {
                 cmd.Connection = Connection;
-                cmd.CommandTimeout = 3600;
+                cmd.CommandTimeout = CommonConstants.LongQueryTimeout;
                 cmd.CommandText = "SELECT master.dbo.asf_FileStreamLength(@SourceFile)";
                 cmd.Parameters.Add("@SourceFile", SqlDbType.NVarChar, 4000).Value = sourceFile;
                 using (var reader = cmd.ExecuteReader())
@@ -348,7 +348,7 @@ namespace QuataVik.Core.BackupRestore
                 using (var cmd = new SqlCommand())
                 {
                     cmd.Connection = Connection;
-                    cmd.CommandTimeout = 3600;
+                    cmd.CommandTimeout = CommonConstants.LongQueryTimeout;
                     cmd.CommandType = CommandType.StoredProcedure;
                     cmd.CommandText = "master.dbo.asp_SendFile";
                     cmd.Parameters.Add("@DestFile", System.Data.SqlDbType.NVarChar, 4000).Value = BackupPath + "\\" + destFile;
@@ -420,7 +420,7 @@ namespace QuataVik.Core.BackupRestore
             using (var cmd = new SqlCommand())
             {
                 cmd.Connection = Connection;
-                cmd.CommandTimeout = 3600;
+                cmd.CommandTimeout = CommonConstants.LongQueryTimeout;
 
 
                 // With FireInfoMessageEventOnUserErrors set, errors from the server come through
@@ -431,7 +431,7 @@ namespace QuataVik.Core.BackupRestore
                 // STATS = 1 makes the server report each percent as an info message whose first
                 // word is the number, which HandleInfoMessage reads.
                 cmd.CommandText = @"BACKUP DATABASE @DBName TO DISK = @BackupFileName WITH NOINIT, NOUNLOAD, NOSKIP, STATS = 1, NOFORMAT ";
-                cmd.Parameters.Add("@DBName", System.Data.SqlDbType.NVarChar, 20).Value = databaseName;
+                cmd.Parameters.Add("@DBName", System.Data.SqlDbType.NVarChar, CommonConstants.LenDBName).Value = databaseName;
                 cmd.Parameters.Add("@BackupFileName", System.Data.SqlDbType.NVarChar, 4000).Value = fileName + ".bak";
 
 
@@ -472,7 +472,7 @@ namespace QuataVik.Core.BackupRestore
                 progress.Report(progessValue);
 
                 cmd.Connection = Connection;
-                cmd.CommandTimeout = 3600;
+                cmd.CommandTimeout = CommonConstants.LongQueryTimeout;
                 cmd.Connection.InfoMessage += new SqlInfoMessageEventHandler(HandleInfoMessage);
                 cmd.Connection.FireInfoMessageEventOnUserErrors = true;
                 // Older forms of asp_Zip have no @Extension parameter, so it is added only when

@@ -440,8 +440,8 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE LAYOUTVALUES "
 + " ("
 + "   fUSERID smallint NOT NULL "
-+ " , fNAME nvarchar(" + (short)50 + ") NOT NULL "
-+ " , fCAPTION nvarchar(" + (short)50 + ") NOT NULL "
++ " , fNAME nvarchar(" + CommonConstants.LenLayoutName + ") NOT NULL "
++ " , fCAPTION nvarchar(" + CommonConstants.LenLayoutCaption + ") NOT NULL "
 + " , fTYPE tinyint NOT NULL "
 + " , fBODY nvarchar(max) NOT NULL "
 + " ) ";
@@ -459,10 +459,10 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE CURR "
 + " ("
-+ "   fCUR nchar(" + (short)3 + ") NOT NULL "
++ "   fCUR nchar(" + CommonConstants.LenCurrency + ") NOT NULL "
 + " , fCAPTION nvarchar(" + (short)50 + ") NOT NULL "
-+ " , fUNITNAME nvarchar(" + (short)10 + ") NOT NULL "
-+ " , fCENTNAME nvarchar(" + (short)10 + ") NOT NULL "
++ " , fUNITNAME nvarchar(" + CommonConstants.LenCurrUnitCentName + ") NOT NULL "
++ " , fCENTNAME nvarchar(" + CommonConstants.LenCurrUnitCentName + ") NOT NULL "
 + " , fTS timestamp NOT NULL "
 + " ) ";
                 cmd.ExecuteNonQuery();
@@ -480,7 +480,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE CURREXCHG "
 + " ("
 + "   fDATE smalldatetime NOT NULL "
-+ " , fCUR nchar(" + (short)3 + ") NOT NULL "
++ " , fCUR nchar(" + CommonConstants.LenCurrency + ") NOT NULL "
 + "       CONSTRAINT FK_CURREXCHG_fCUR FOREIGN KEY "
 + "       REFERENCES CURR (fCUR) "
 + " , fRATE money NOT NULL "
@@ -576,8 +576,8 @@ namespace QuataVik.Core.DBManagement {
 + " ("
 + "   fCODE nchar(" + CommonConstants.LenBank() + ") NOT NULL "
 + " , fCAPTION nvarchar(" + (short)255 + ") NOT NULL "
-+ " , fIBANCODE nchar(" + (short)2 + ") NOT NULL "
-+ " , fSWIFTCODE nvarchar(" + (short)11 + ") NOT NULL "
++ " , fIBANCODE nchar(" + CommonConstants.LenIBANCODE + ") NOT NULL "
++ " , fSWIFTCODE nvarchar(" + CommonConstants.LenSWIFTCODE + ") NOT NULL "
 + " , fTS timestamp NOT NULL "
 + " ) ";
                 cmd.ExecuteNonQuery();
@@ -592,7 +592,7 @@ namespace QuataVik.Core.DBManagement {
 
             sb.Append("CREATE TABLE CPACODES \r\n");
             sb.Append("( \r\n");
-            sb.Append(string.Format("  fCODE nvarchar({0}) NOT NULL \r\n", (short)10));
+            sb.Append(string.Format("  fCODE nvarchar({0}) NOT NULL \r\n", CommonConstants.LenCPAClassifier));
             sb.Append(string.Format(", fCAPTION nvarchar({0}) NOT NULL \r\n", (short)255));
             sb.Append(",  fTYPE char(1) NOT NULL \r\n");
             sb.Append(",  fTS timestamp NOT NULL \r\n");
@@ -615,10 +615,10 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE TEMPLATES "
 + " ("
-+ "   fNAME nvarchar(" + (short)20 + ") NOT NULL "
-+ " , fCAPTION  nvarchar(" + (short)50 + ") NOT NULL "
++ "   fNAME nvarchar(" + CommonConstants.LenTemplateName + ") NOT NULL "
++ " , fCAPTION  nvarchar(" + CommonConstants.LenTemplateCaption + ") NOT NULL "
 + " , fTEMPLATE varbinary(max) NOT NULL "
-+ " , fFILE nvarchar(" + (short)512 + ") NOT NULL "
++ " , fFILE nvarchar(" + CommonConstants.LenTemplateFile + ") NOT NULL "
 + " , fDOCTYPE tinyint NOT NULL "
 + " , fENABLED bit NOT NULL "
 + " , fSYSTEM  bit NOT NULL "
@@ -647,7 +647,7 @@ namespace QuataVik.Core.DBManagement {
 + " , fSTATE tinyint NOT NULL "
 + " , fOP tinyint NOT NULL "
 + " , fCOMMENT nvarchar(" + (short)255 + ") "
-+ " , fCOMPNAME nvarchar(" + (short)32 + ") NOT NULL"
++ " , fCOMPNAME nvarchar(" + CommonConstants.LenCompName + ") NOT NULL"
 + ") ";
                 cmd.ExecuteNonQuery();
                 // fDATE defaults to getdate(), so two entries for the same document and operation
@@ -671,7 +671,7 @@ namespace QuataVik.Core.DBManagement {
 + " , fUSERID smallint NOT NULL "
 + " , fOP tinyint NOT NULL "
 + " , fCOMMENT nvarchar(" + (short)255 + ") "
-+ " , fCOMPNAME nvarchar(" + (short)32 + ") NOT NULL"
++ " , fCOMPNAME nvarchar(" + CommonConstants.LenCompName + ") NOT NULL"
 + ") ";
                 cmd.ExecuteNonQuery();
                 // The key includes fDATE with its getdate() default, so two identical operations
@@ -689,10 +689,10 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE STRINGRESOURCES "
 + " ("
-+ "   fNAME nvarchar(" + (short)50 + ") NOT NULL "
-+ " , fCULTURE nvarchar(" + (short)6 + ") NOT NULL "
++ "   fNAME nvarchar(" + CommonConstants.LenResourceName + ") NOT NULL "
++ " , fCULTURE nvarchar(" + CommonConstants.LenResourceCulture + ") NOT NULL "
 + " , fSYSTEM bit NOT NULL "
-+ " , fVALUE nvarchar(" + (short)500 + ") NOT NULL"
++ " , fVALUE nvarchar(" + CommonConstants.LenResourceValue + ") NOT NULL"
 + ")";
                 cmd.ExecuteNonQuery();
                 cmd.CommandText = "CREATE UNIQUE CLUSTERED INDEX PK_STRINGRESOURCES ON STRINGRESOURCES (fNAME,fCULTURE)";
@@ -708,7 +708,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE TREEDEF "
 + " ("
-+ "   fNAME nvarchar(" + (short)8 + ") NOT NULL "
++ "   fNAME nvarchar(" + CommonConstants.LenTreeName + ") NOT NULL "
 + " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL "
 + " , fNODECAPTIONID nvarchar(" + (short)50 + ") NOT NULL "
 + " , fCODECAPTIONID nvarchar(" + (short)50 + ") NOT NULL "
@@ -738,16 +738,16 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE TREES "
 + " ("
-+ "   fTREEID nvarchar(" + (short)8 + ") NOT NULL "
-+ " , fCODE nvarchar(" + (short)20 + ") NOT NULL "
-+ " , fCAPTION nvarchar(" + (short)150 + ") NOT NULL "
-+ " , fPATH nvarchar(" + (short)255 + ") NOT NULL "
-+ " , fPARENT nvarchar(" + (short)20 + ") NOT NULL "
++ "   fTREEID nvarchar(" + CommonConstants.LenTreeName + ") NOT NULL "
++ " , fCODE nvarchar(" + CommonConstants.LenTreeCode + ") NOT NULL "
++ " , fCAPTION nvarchar(" + CommonConstants.LenTreeCaption + ") NOT NULL "
++ " , fPATH nvarchar(" + CommonConstants.LenTreePath + ") NOT NULL "
++ " , fPARENT nvarchar(" + CommonConstants.LenTreeCode + ") NOT NULL "
 + " , fLEAF bit NOT NULL "
 + " , fCLOSED bit NOT NULL "
 + " , fISN uniqueidentifier NOT NULL "
 + " , fDOCBASEISN uniqueidentifier NULL "
-+ " , fBODY nvarchar(" + (short)3000 + ") NULL "
++ " , fBODY nvarchar(" + CommonConstants.LenTreeBody + ") NULL "
 + " , fTS timestamp NOT NULL "
 + " )";
                 cmd.ExecuteNonQuery();
@@ -775,13 +775,13 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE TREESLOG "
 + " ("
-+ "   fTREEID nvarchar(" + (short)8 + ") NOT NULL "
-+ " , fCODE nvarchar(" + (short)20 + ") NOT NULL "
++ "   fTREEID nvarchar(" + CommonConstants.LenTreeName + ") NOT NULL "
++ " , fCODE nvarchar(" + CommonConstants.LenTreeCode + ") NOT NULL "
 + " , fDATE datetime NOT NULL DEFAULT getdate() "
 + " , fUSERID smallint NOT NULL "
 + " , fOP tinyint NOT NULL "
 + " , fCOMMENT nvarchar(" + (short)255 + ") "
-+ " , fCOMPNAME nvarchar(" + (short)32 + ") NOT NULL"
++ " , fCOMPNAME nvarchar(" + CommonConstants.LenCompName + ") NOT NULL"
 + ") ";
                 cmd.ExecuteNonQuery();
                 // As with the other logs, the uniqueness depends on the fDATE tick.
@@ -798,9 +798,9 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE DATAVIEWDEF "
 + " ("
-+ "   fNAME nvarchar(" + (short)20 + ") NOT NULL "
++ "   fNAME nvarchar(" + CommonConstants.LenDataViewName + ") NOT NULL "
 + " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL  "
-+ " , fGROUP nvarchar(" + (short)20 + ") NOT NULL  "
++ " , fGROUP nvarchar(" + CommonConstants.LenDataViewGroup + ") NOT NULL  "
 + " , fENABLED bit NOT NULL  "
 + " , fSYSTEM bit NOT NULL  "
 + " , fDEFAULT bit NOT NULL  "
@@ -822,9 +822,9 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE USERREPORTS "
 + " ("
-+ "   fNAME nvarchar(" + (short)20 + ") NOT NULL "
++ "   fNAME nvarchar(" + CommonConstants.LenUserReportName + ") NOT NULL "
 + " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL"
-+ " , fDATAPROVIDER nvarchar(" + (short)50 + ") NOT NULL"
++ " , fDATAPROVIDER nvarchar(" + CommonConstants.LenDataProviderName + ") NOT NULL"
 + " , fSYSTEM bit NOT NULL "
 + " , fDEFINITION nvarchar(max) NULL "
 + " , fUPDATEDATE datetime NOT NULL "
@@ -846,7 +846,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE AWP "
 + " ("
-+ "   fNAME nvarchar(" + (short)20 + ") NOT NULL "
++ "   fNAME nvarchar(" + CommonConstants.LenAWPName + ") NOT NULL "
 + " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL"
 + " , fSYSTEM bit NOT NULL "
 + " , fDEFINITION nvarchar(max) NULL "
@@ -867,7 +867,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText =
                   "CREATE TABLE DOCUMENTEXTENSIONS " +
                     "( " +
-                      "fNAME       nvarchar(" + (short)32 + ") NOT NULL, " +
+                      "fNAME       nvarchar(" + CommonConstants.LenDocumentExtension + ") NOT NULL, " +
                       "fEXTENSION  nvarchar(max)  NULL, " +
                       "fTS         timestamp NOT NULL " +
                     ")";
@@ -889,13 +889,13 @@ namespace QuataVik.Core.DBManagement {
                                  + "  (" + Environment.NewLine
                                      + "fISN  uniqueidentifier NOT NULL, " + Environment.NewLine
 + "fTYPE tinyint NOT NULL, "
-+ "fLINK nvarchar(" + (short)256 + ") NOT NULL, "
++ "fLINK nvarchar(" + CommonConstants.LenAttachLink + ") NOT NULL, "
 + "fFILE varbinary(max) NULL, "
 + "fPERSISTOBJECTTYPE tinyint NOT NULL, "
-+ "fDESCR  nvarchar(" + (short)50 + ") NOT NULL, "
++ "fDESCR  nvarchar(" + CommonConstants.LenAttachDescription + ") NOT NULL, "
 + "fLASTMODIFYDATE  datetime NOT NULL DEFAULT getdate(), "
 + "fUSERID smallint NOT NULL, "
-+ "fCOMPNAME nvarchar(" + (short)32 + ") NOT NULL, "
++ "fCOMPNAME nvarchar(" + CommonConstants.LenCompName + ") NOT NULL, "
 + "fROWNUM smallint not null) " + Environment.NewLine;
                 cmd.ExecuteNonQuery();
                 cmd.CommandText = "CREATE UNIQUE CLUSTERED INDEX PK_ATTACHMENTS ON ATTACHMENTS(fISN, fTYPE, fLINK)";
@@ -910,7 +910,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE TABLE COMPILEDSCRIPTS "
-                                    + "  (fASSEMBLYNAME nvarchar(" + (short)50 + ") NOT NULL,"
+                                    + "  (fASSEMBLYNAME nvarchar(" + CommonConstants.LenAssemblyName + ") NOT NULL,"
                                     +   "fVERSION nvarchar(" + (short)20 + ") NOT NULL, "
                                     +   "fSCRIPT varbinary(max) NOT NULL) ";
                 cmd.ExecuteNonQuery();
@@ -927,8 +927,8 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "create table DATAVIEWSETTINGS "
                                 + "( fID smallint not null, "
-                                +   "fNAME nvarchar(" + (short)20 + ") not null, "
-                                +   "fGROUP nvarchar(" + (short)20 + ") not null, "
+                                +   "fNAME nvarchar(" + CommonConstants.LenDataViewName + ") not null, "
+                                +   "fGROUP nvarchar(" + CommonConstants.LenDataViewGroup + ") not null, "
                                 +   "fCAPTION nvarchar(" + (short)50 + ") not null, "
                                 +   "fOWNERUSERID smallint not null, "
                                 +   "fDEFINITION nvarchar(max) null )";
@@ -946,8 +946,8 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "create table USERSCRIPTS "
-                                + "( fNAME nvarchar(" + (short)32 + ") not null, "
-                                +   "fCAPTION nvarchar(" + (short)150 + ") not null, "
+                                + "( fNAME nvarchar(" + CommonConstants.LenUserScriptNameLength + ") not null, "
+                                +   "fCAPTION nvarchar(" + CommonConstants.LenUserScriptCaptionLength + ") not null, "
                                 +   "fDEFINITION nvarchar(max) null, "
                                 +   "fTS timestamp not null)";
                 cmd.ExecuteNonQuery();
@@ -982,10 +982,10 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_addCurr "
-            + "  @Cur nchar(" + (short)3 + ") "
+            + "  @Cur nchar(" + CommonConstants.LenCurrency + ") "
 + " , @Caption nvarchar(" + (short)50 + ") "
-+ " , @UnitName nvarchar(" + (short)10 + ") "
-+ " , @CentName nvarchar(" + (short)10 + ") "
++ " , @UnitName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
++ " , @CentName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
 + " , @Status int OUTPUT "
 + "   AS "
 + "     IF EXISTS( SELECT * FROM CURR WHERE fCUR = @Cur) "
@@ -1000,11 +1000,11 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_editCurr");
                 cmd.CommandText = "CREATE PROCEDURE asp_editCurr "
-            + "  @Cur nchar(" + (short)3 + ") "
+            + "  @Cur nchar(" + CommonConstants.LenCurrency + ") "
 + " , @Caption nvarchar(" + (short)50 + ") "
-+ " , @UnitName nvarchar(" + (short)10 + ") "
-+ " , @CentName nvarchar(" + (short)10 + ") "
-+ " , @TS varbinary(" + (short)8 + ") "
++ " , @UnitName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
++ " , @CentName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
++ " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
 + " , @RowCount int OUTPUT "
 + "   AS "
 + "     UPDATE CURR "
@@ -1017,8 +1017,8 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_deleteCurr");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteCurr "
-            + "  @Cur nchar(" + (short)3 + ") "
-                      + " , @TS varbinary(" + (short)8 + ") "
+            + "  @Cur nchar(" + CommonConstants.LenCurrency + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
                       + "     DELETE FROM CURR "
@@ -1028,9 +1028,9 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_EditOnlyCurrencyCode");
                 cmd.CommandText = "CREATE PROCEDURE asp_EditOnlyCurrencyCode "
-            + "  @OldCode nchar(" + (short)3 + ") "
-            + " , @NewCode nchar(" + (short)3 + ") "
-                      + " , @TS varbinary(" + (short)8 + ") "
+            + "  @OldCode nchar(" + CommonConstants.LenCurrency + ") "
+            + " , @NewCode nchar(" + CommonConstants.LenCurrency + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @Status int OUTPUT , @RowCount int OUTPUT "
                       + "   AS "
                       + "     IF EXISTS( SELECT * FROM CURR WHERE fCUR = @NewCode) "
@@ -1057,7 +1057,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE PROCEDURE asp_addCurrRate "
             + "  @Date smalldatetime "
-            + " , @Cur nchar(" + (short)3 + ") "
+            + " , @Cur nchar(" + CommonConstants.LenCurrency + ") "
 + " , @Rate money "
 + " , @Base money "
 + " , @Status int OUTPUT "
@@ -1075,10 +1075,10 @@ namespace QuataVik.Core.DBManagement {
                 DeleteSP("asp_editCurrRate");
                 cmd.CommandText = "CREATE PROCEDURE asp_editCurrRate "
             + "  @Date smalldatetime "
-            + " , @Cur nchar(" + (short)3 + ") "
+            + " , @Cur nchar(" + CommonConstants.LenCurrency + ") "
                       + " , @Rate money "
                       + " , @Base money "
-                      + " , @TS varbinary(" + (short)8 + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
                       + "     UPDATE CURREXCHG "
@@ -1091,8 +1091,8 @@ namespace QuataVik.Core.DBManagement {
                 DeleteSP("asp_deleteCurrRate");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteCurrRate "
             + "  @Date smalldatetime "
-            + " , @Cur nchar(" + (short)3 + ") "
-                      + " , @TS varbinary(" + (short)8 + ") "
+            + " , @Cur nchar(" + CommonConstants.LenCurrency + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
                       + "     DELETE FROM CURREXCHG "
@@ -1150,7 +1150,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 string query = "CREATE PROCEDURE asp_databaseSystemInfo "
-                    + "  @databaseName nvarchar(" + (short)20 + ") OUTPUT "
+                    + "  @databaseName nvarchar(" + CommonConstants.LenDBName + ") OUTPUT "
                     + ", @databaseSize nvarchar(18) OUTPUT "
                     + ", @unallocatedSpace nvarchar(18) OUTPUT "
                     + ", @serverName nvarchar(50) OUTPUT "
@@ -1244,8 +1244,8 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE PROCEDURE asp_addBank "
             + "  @Code nchar(" + CommonConstants.LenBank() + ") "
 + " , @Caption nvarchar(" + (short)255 + ") "
-+ " , @IBANCODE nchar(" + (short)2 + ") "
-+ " , @SWIFTCODE nvarchar(" + (short)11 + ") "
++ " , @IBANCODE nchar(" + CommonConstants.LenIBANCODE + ") "
++ " , @SWIFTCODE nvarchar(" + CommonConstants.LenSWIFTCODE + ") "
 + " , @Status int OUTPUT "
 + "   AS "
 + "     IF EXISTS( SELECT * FROM BANKAM WHERE fCODE = @Code) "
@@ -1262,9 +1262,9 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE PROCEDURE asp_editBank "
             + "  @Code nchar(" + CommonConstants.LenBank() + ") "
                       + " , @Caption nvarchar(" + (short)255 + ") "
-                      + " , @IBANCODE nchar(" + (short)2 + ") "
-                      + " , @SWIFTCODE nvarchar(" + (short)11 + ") "
-                      + " , @TS varbinary(" + (short)8 + ") "
+                      + " , @IBANCODE nchar(" + CommonConstants.LenIBANCODE + ") "
+                      + " , @SWIFTCODE nvarchar(" + CommonConstants.LenSWIFTCODE + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
                       + "     UPDATE BANKAM "
@@ -1278,7 +1278,7 @@ namespace QuataVik.Core.DBManagement {
                 DeleteSP("asp_deleteBank");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteBank "
             + "  @Code nchar(" + CommonConstants.LenBank() + ") "
-                      + " , @TS varbinary(" + (short)8 + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
                       + "     DELETE FROM BANKAM "
@@ -1290,7 +1290,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE PROCEDURE asp_EditOnlyBankCode "
             + "  @OldCode nchar(" + CommonConstants.LenBank() + ") "
             + " , @NewCode nchar(" + CommonConstants.LenBank() + ") "
-                      + " , @TS varbinary(" + (short)8 + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @Status int OUTPUT , @RowCount int OUTPUT "
                       + "   AS "
                       + "     IF EXISTS( SELECT * FROM BANKAM WHERE fCODE = @NewCode) "
@@ -1314,7 +1314,7 @@ namespace QuataVik.Core.DBManagement {
                 StringBuilder sb = new StringBuilder();
 
                 sb.Append("CREATE PROCEDURE asp_addCPACode \r\n");
-                sb.Append(string.Format("  @Code nvarchar({0}) \r\n", (short)10));
+                sb.Append(string.Format("  @Code nvarchar({0}) \r\n", CommonConstants.LenCPAClassifier));
                 sb.Append(string.Format(", @Caption nvarchar({0}) \r\n", (short)255));
                 sb.Append(",  @Type char(1) \r\n");
                 sb.Append(",  @Status int OUTPUT \r\n");
@@ -1337,10 +1337,10 @@ namespace QuataVik.Core.DBManagement {
                 sb.Clear();
 
                 sb.Append("CREATE PROCEDURE asp_editCPACode \r\n");
-                sb.Append(string.Format("  @Code nvarchar({0}) \r\n", (short)10));
+                sb.Append(string.Format("  @Code nvarchar({0}) \r\n", CommonConstants.LenCPAClassifier));
                 sb.Append(string.Format(", @Caption nvarchar({0}) \r\n", (short)255));
                 sb.Append(",  @Type char(1) \r\n");
-                sb.Append(string.Format(", @TS varbinary({0}) \r\n", (short)8));
+                sb.Append(string.Format(", @TS varbinary({0}) \r\n", CommonConstants.LenTimeStamp));
                 sb.Append(",  @RowCount int OUTPUT \r\n");
                 sb.Append("  AS \r\n");
                 sb.Append("    UPDATE CPACODES \r\n");
@@ -1356,8 +1356,8 @@ namespace QuataVik.Core.DBManagement {
                 sb.Clear();
 
                 sb.Append("CREATE PROCEDURE asp_deleteCPACode \r\n");
-                sb.Append(string.Format("  @Code nvarchar({0}) \r\n", (short)10));
-                sb.Append(string.Format(", @TS varbinary({0}) \r\n", (short)8));
+                sb.Append(string.Format("  @Code nvarchar({0}) \r\n", CommonConstants.LenCPAClassifier));
+                sb.Append(string.Format(", @TS varbinary({0}) \r\n", CommonConstants.LenTimeStamp));
                 sb.Append(",  @RowCount int OUTPUT \r\n");
                 sb.Append("  AS \r\n");
                 sb.Append("    DELETE FROM CPACODES \r\n");
@@ -1378,10 +1378,10 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddStringResource "
-            + "  @Name nvarchar(" + (short)50 + ") "
-            + " , @Culture nvarchar(" + (short)6+ ") "
+            + "  @Name nvarchar(" + CommonConstants.LenResourceName + ") "
+            + " , @Culture nvarchar(" + CommonConstants.LenResourceCulture+ ") "
             + " , @System bit "
-            + " , @Value nvarchar(" + (short)500 + ") "
+            + " , @Value nvarchar(" + CommonConstants.LenResourceValue + ") "
                       + "   AS "
                       + "     IF EXISTS( SELECT * FROM STRINGRESOURCES WHERE fNAME = @Name AND fCULTURE = @Culture) "
                       + "        UPDATE STRINGRESOURCES SET fSYSTEM = @System, fVALUE = @Value "
@@ -1401,7 +1401,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddTREEDEF "
-            + "  @Name nvarchar(" + (short)8 + ") "
+            + "  @Name nvarchar(" + CommonConstants.LenTreeName + ") "
             + " , @CaptionId nvarchar(" + (short)50 + ") "
             + " , @NodeCaptionId nvarchar(" + (short)50 + ") "
             + " , @CodeCaptionId nvarchar(" + (short)50 + ") "
@@ -1431,7 +1431,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.ExecuteNonQuery();
                 DeleteSP("asp_GetTreeDefTS");
                 cmd.CommandText = "CREATE PROCEDURE asp_GetTreeDefTS "
-                    + "  @Name nvarchar(" + (short)8 + "), @TS smallint OUTPUT"
+                    + "  @Name nvarchar(" + CommonConstants.LenTreeName + "), @TS smallint OUTPUT"
                     + "  AS "
                     + "     SELECT @TS = fTS FROM TREEDEF WHERE fNAME = @Name ";
                 cmd.ExecuteNonQuery();
@@ -1446,24 +1446,24 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_addTreeNode "
-            + "  @TreeID nvarchar(" + (short)8 + ") "
-            + " , @Code nvarchar(" + (short)20 + ") "
-            + " , @Caption nvarchar(" + (short)150 + ") "
-            + " , @Path nvarchar(" + (short)255 + ") "
-            + " , @Parent nvarchar(" + (short)20 + ") "
+            + "  @TreeID nvarchar(" + CommonConstants.LenTreeName + ") "
+            + " , @Code nvarchar(" + CommonConstants.LenTreeCode + ") "
+            + " , @Caption nvarchar(" + CommonConstants.LenTreeCaption + ") "
+            + " , @Path nvarchar(" + CommonConstants.LenTreePath + ") "
+            + " , @Parent nvarchar(" + CommonConstants.LenTreeCode + ") "
             + " , @Leaf bit "
             + " , @Closed bit "
             + " , @ISN uniqueidentifier "
             + " , @DocBaseISN uniqueidentifier"
-            + " , @BODY nvarchar(" + (short)3000 + ")"
-            + " , @TS varbinary(" + (short)8 + ") OUTPUT "
+            + " , @BODY nvarchar(" + CommonConstants.LenTreeBody + ")"
+            + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") OUTPUT "
                       + " , @Status int OUTPUT "
                       + "   AS "
                       + "     IF EXISTS( SELECT * FROM TREES WHERE fTREEID = @TreeID AND fCODE = @Code) "
                       + "       SET @Status = 2 "
                       + "     ELSE "
                       + "       BEGIN "
-                      + "         DECLARE @T table(fTS varbinary(" + (short)8 + "))"
+                      + "         DECLARE @T table(fTS varbinary(" + CommonConstants.LenTimeStamp + "))"
                       + "         INSERT INTO TREES(fTREEID, fCODE, fCAPTION, fPATH "
                       + "                         , fPARENT, fLEAF, fCLOSED, fISN, fDOCBASEISN, fBODY) "
                       + "                    OUTPUT inserted.fTS INTO @T "
@@ -1476,19 +1476,19 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_editTreeNode");
                 cmd.CommandText = "CREATE PROCEDURE asp_editTreeNode "
-            + "  @TreeID nvarchar(" + (short)8 + ") "
-            + " , @Code nvarchar(" + (short)20 + ") "
-                      + " , @Caption nvarchar(" + (short)150 + ") "
-                      + " , @Path nvarchar(" + (short)255 + ") "
-                      + " , @Parent nvarchar(" + (short)20 + ") "
+            + "  @TreeID nvarchar(" + CommonConstants.LenTreeName + ") "
+            + " , @Code nvarchar(" + CommonConstants.LenTreeCode + ") "
+                      + " , @Caption nvarchar(" + CommonConstants.LenTreeCaption + ") "
+                      + " , @Path nvarchar(" + CommonConstants.LenTreePath + ") "
+                      + " , @Parent nvarchar(" + CommonConstants.LenTreeCode + ") "
                       + " , @Closed bit "
                       + " , @DocBaseISN uniqueidentifier "
-                      + " , @BODY nvarchar(" + (short)3000 + ") "
-                      + " , @TSI varbinary(" + (short)8 + ") "
-                      + " , @TSO varbinary(" + (short)8 + ") OUTPUT "
+                      + " , @BODY nvarchar(" + CommonConstants.LenTreeBody + ") "
+                      + " , @TSI varbinary(" + CommonConstants.LenTimeStamp + ") "
+                      + " , @TSO varbinary(" + CommonConstants.LenTimeStamp + ") OUTPUT "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
-                      + "     DECLARE @T table(fTS varbinary(" + (short)8 + "))"
+                      + "     DECLARE @T table(fTS varbinary(" + CommonConstants.LenTimeStamp + "))"
                       + "     UPDATE TREES "
                       + "       SET fCODE = @Code "
                       + "         , fCAPTION = @Caption "
@@ -1505,10 +1505,10 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_editTreeNodeLeaf");
                 cmd.CommandText = "CREATE PROCEDURE asp_editTreeNodeLeaf "
-            + "  @TreeID nvarchar(" + (short)8 + ") "
-            + " , @Code nvarchar(" + (short)20 + ") "
+            + "  @TreeID nvarchar(" + CommonConstants.LenTreeName + ") "
+            + " , @Code nvarchar(" + CommonConstants.LenTreeCode + ") "
                       + " , @Leaf bit "
-                      + " , @TSI varbinary(" + (short)8 + ") "
+                      + " , @TSI varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
                       + "     UPDATE TREES "
@@ -1519,9 +1519,9 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_deleteTreeNode");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteTreeNode "
-                      + "  @TreeID nvarchar(" + (short)8 + ") "
-                      + " , @Code nvarchar(" + (short)20 + ") "
-                      + " , @TS varbinary(" + (short)8 + ") "
+                      + "  @TreeID nvarchar(" + CommonConstants.LenTreeName + ") "
+                      + " , @Code nvarchar(" + CommonConstants.LenTreeCode + ") "
+                      + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                       + " , @RowCount int OUTPUT "
                       + "   AS "
                       + "     DELETE FROM TREES "
@@ -1539,10 +1539,10 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_addTreesLog "
-            + "  @TreeID nvarchar(" + (short)8 + ") "
-            + " , @Code nvarchar(" + (short)20 + ") "
+            + "  @TreeID nvarchar(" + CommonConstants.LenTreeName + ") "
+            + " , @Code nvarchar(" + CommonConstants.LenTreeCode + ") "
             + " , @OP tinyint "
-            + " , @COMPNAME nvarchar(" + (short)32 + ") "
+            + " , @COMPNAME nvarchar(" + CommonConstants.LenCompName + ") "
                       + " , @COMMENT nvarchar(" + (short)255 + ") "
                       + " , @USERID smallint "
                       + "   AS "
@@ -1552,8 +1552,8 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_deleteTreesLog");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteTreesLog "
-                      + "  @TreeID nvarchar(" + (short)8 + ") "
-                      + " , @Code nvarchar(" + (short)20 + ") "
+                      + "  @TreeID nvarchar(" + CommonConstants.LenTreeName + ") "
+                      + " , @Code nvarchar(" + CommonConstants.LenTreeCode + ") "
                       + "   AS "
                       + "     DELETE FROM TREESLOG "
                       + "     WHERE fTREEID = @TreeID AND fCODE = @Code ";
@@ -1569,9 +1569,9 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddDATAVIEWDEF "
-            + "  @Name nvarchar(" + (short)20 + ") "
+            + "  @Name nvarchar(" + CommonConstants.LenDataViewName + ") "
             + " , @CaptionId nvarchar(" + (short)50 + ") "
-            + " , @Group nvarchar(" + (short)20 + ") "
+            + " , @Group nvarchar(" + CommonConstants.LenDataViewGroup + ") "
                                 + " , @System bit "
                                 + " , @Enabled bit "
                                 + " , @Definition nvarchar(max) "
@@ -1591,9 +1591,9 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_deleteDATAVIEWDEF");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteDATAVIEWDEF "
-                    + "  @Name nvarchar(" + (short)20 + ") "
-                    + " , @Group nvarchar(" + (short)20 + ") "
-                    + " , @TS varbinary(" + (short)8 + ") "
+                    + "  @Name nvarchar(" + CommonConstants.LenDataViewName + ") "
+                    + " , @Group nvarchar(" + CommonConstants.LenDataViewGroup + ") "
+                    + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                     + " , @RowCount int OUTPUT "
                     + "   AS "
                     + "     DELETE FROM DATAVIEWDEF "
@@ -1603,10 +1603,10 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_ChangeEnabledDATAVIEWDEF");
                 cmd.CommandText = "CREATE PROCEDURE asp_ChangeEnabledDATAVIEWDEF "
-                    + "  @Name nvarchar(" + (short)20 + ") "
-                    + " , @Group nvarchar(" + (short)20 + ") "
+                    + "  @Name nvarchar(" + CommonConstants.LenDataViewName + ") "
+                    + " , @Group nvarchar(" + CommonConstants.LenDataViewGroup + ") "
                     + " , @Enabled bit "
-                    + " , @TS varbinary(" + (short)8 + ") "
+                    + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                     + " , @RowCount int OUTPUT "
                     + "   AS "
                     + "     UPDATE DATAVIEWDEF SET fENABLED = @Enabled "
@@ -1616,8 +1616,8 @@ namespace QuataVik.Core.DBManagement {
                 
                 DeleteSP("asp_ChangeDefaultDATAVIEWDEF");
                 cmd.CommandText = "CREATE PROCEDURE asp_ChangeDefaultDATAVIEWDEF "
-                    + "  @Name nvarchar(" + (short)20 + ") "
-                    + " , @Group nvarchar(" + (short)20 + ") "
+                    + "  @Name nvarchar(" + CommonConstants.LenDataViewName + ") "
+                    + " , @Group nvarchar(" + CommonConstants.LenDataViewGroup + ") "
                     + " , @Default bit "
                     + "   AS "
                     + "     BEGIN "
@@ -1639,9 +1639,9 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddUserReport "
-            + "  @Name nvarchar(" + (short)20 + ") "
+            + "  @Name nvarchar(" + CommonConstants.LenUserReportName + ") "
             + " , @CaptionId nvarchar(" + (short)50 + ") "
-            + " , @DataProvider nvarchar(" + (short)50 + ") "
+            + " , @DataProvider nvarchar(" + CommonConstants.LenDataProviderName + ") "
                                 + " , @System bit "
                                 + " , @Definition nvarchar(max) "
                    + "   AS "
@@ -1662,8 +1662,8 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_deleteUserReport");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteUserReport "
-                          + "  @Name nvarchar(" + (short)20 + ") "
-                          + " , @TS varbinary(" + (short)8 + ") "
+                          + "  @Name nvarchar(" + CommonConstants.LenUserReportName + ") "
+                          + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                           + " , @RowCount int OUTPUT "
                           + "   AS "
                           + "     DELETE FROM USERREPORTS "
@@ -1673,7 +1673,7 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_updateLastExecDateUserReport");
                 cmd.CommandText = "CREATE PROCEDURE asp_updateLastExecDateUserReport "
-            + "  @Name nvarchar(" + (short)20 + ") "
+            + "  @Name nvarchar(" + CommonConstants.LenUserReportName + ") "
                       + "   AS "
                       + "     UPDATE USERREPORTS "
                       + "       SET fLASTEXEC = getdate() "
@@ -1692,7 +1692,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddAWP "
-            + "  @Name nvarchar(" + (short)20 + ") "
+            + "  @Name nvarchar(" + CommonConstants.LenAWPName + ") "
             + " , @CaptionId nvarchar(" + (short)50 + ") "
                                 + " , @System bit "
                                 + " , @Definition nvarchar(max) "
@@ -1710,8 +1710,8 @@ namespace QuataVik.Core.DBManagement {
 
                 DeleteSP("asp_deleteAWP");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteAWP "
-                    + "  @Name nvarchar(" + (short)20 + ") "
-                    + " , @TS varbinary(" + (short)8 + ") "
+                    + "  @Name nvarchar(" + CommonConstants.LenAWPName + ") "
+                    + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                     + " , @RowCount int OUTPUT "
                     + "   AS "
                     + "     DELETE FROM AWP "
@@ -1729,8 +1729,8 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = this.connection;
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddUserScript "
-                                      + "  @Name nvarchar(" + (short)32 + ") "
-                                      + " , @Caption nvarchar(" + (short)150 + ") "
+                                      + "  @Name nvarchar(" + CommonConstants.LenUserScriptNameLength + ") "
+                                      + " , @Caption nvarchar(" + CommonConstants.LenUserScriptCaptionLength + ") "
                                       + " , @Definition nvarchar(max) "
                                       + "   AS "
                                       + "     IF EXISTS( SELECT * FROM USERSCRIPTS WHERE fNAME = @Name) "
@@ -1745,8 +1745,8 @@ namespace QuataVik.Core.DBManagement {
 
                 this.DeleteSP("asp_deleteUserScript");
                 cmd.CommandText = "CREATE PROCEDURE asp_deleteUserScript "
-                    + "  @Name nvarchar(" + (short)32 + ") "
-                    + " , @TS varbinary(" + (short)8 + ") "
+                    + "  @Name nvarchar(" + CommonConstants.LenUserScriptNameLength + ") "
+                    + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
                     + " , @RowCount int OUTPUT "
                     + "   AS "
                     + "     DELETE FROM USERSCRIPTS "

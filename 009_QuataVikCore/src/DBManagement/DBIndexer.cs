@@ -148,7 +148,7 @@ namespace QuataVik.Core.DBManagement
                 {
                     // An index rebuild on a large table can take far longer than the default
                     // command timeout, so each command gets up to an hour.
-                    qry.CommandTimeout = 3600;
+                    qry.CommandTimeout = CommonConstants.LongQueryTimeout;
                     foreach (string s in Tables)
                     {
                         e.Step++;
@@ -166,7 +166,7 @@ namespace QuataVik.Core.DBManagement
                 {
                     using (var qry = connection.CreateCommand())
                     {
-                        qry.CommandTimeout = 3600;
+                        qry.CommandTimeout = CommonConstants.LongQueryTimeout;
                         // Constraint checking is switched off on every table while text is
                         // rewritten and switched back on afterwards, even if this block throws or
                         // is cancelled part way.

@@ -335,7 +335,7 @@ namespace QuataVik.Core.DBManagement
                     if (Convert.ToInt32(qry.ExecuteScalar()) != 40)
                     {
                         qry.CommandText =
-                            " ALTER TABLE DATABASES " + "   ALTER COLUMN fDBNAME nvarchar(" + (short)20 + ") NOT NULL ";
+                            " ALTER TABLE DATABASES " + "   ALTER COLUMN fDBNAME nvarchar(" + CommonConstants.DBNameSystemLen + ") NOT NULL ";
                         qry.ExecuteNonQuery();
                     }
 
@@ -343,7 +343,7 @@ namespace QuataVik.Core.DBManagement
                     if (Convert.ToInt32(qry.ExecuteScalar()) != 40)
                     {
                         qry.CommandText =
-                            " ALTER TABLE USERDB " + "   ALTER COLUMN fDBNAME nvarchar(" + (short)20 + ") NOT NULL ";
+                            " ALTER TABLE USERDB " + "   ALTER COLUMN fDBNAME nvarchar(" + CommonConstants.DBNameSystemLen + ") NOT NULL ";
                         qry.ExecuteNonQuery();
                     }
                 }
@@ -552,7 +552,7 @@ namespace QuataVik.Core.DBManagement
             {
                 using (SqlCommand qry = SQLMasterDBConnection.CreateCommand())
                 {
-                    qry.CommandText = " ALTER TABLE DATABASES " + "   ADD fSERVERNAME nvarchar(" + (short)32 +
+                    qry.CommandText = " ALTER TABLE DATABASES " + "   ADD fSERVERNAME nvarchar(" + CommonConstants.ServerNameLen +
                                       ") NULL ";
                     qry.ExecuteNonQuery();
                 }
@@ -573,7 +573,7 @@ namespace QuataVik.Core.DBManagement
             {
                 using (SqlCommand qry = SQLMasterDBConnection.CreateCommand())
                 {
-                    qry.CommandText = " ALTER TABLE USERS " + "   ADD fCARDNUMBER nvarchar(" + (short)50 + ") NULL ";
+                    qry.CommandText = " ALTER TABLE USERS " + "   ADD fCARDNUMBER nvarchar(" + CommonConstants.LenUserCardNumber + ") NULL ";
                     qry.ExecuteNonQuery();
                 }
             }
@@ -582,7 +582,7 @@ namespace QuataVik.Core.DBManagement
             {
                 using (SqlCommand qry = SQLMasterDBConnection.CreateCommand())
                 {
-                    qry.CommandText = " ALTER TABLE DATABASES " + "   ADD fBACKOFFICEDBNAME nvarchar(" + (short)20 +
+                    qry.CommandText = " ALTER TABLE DATABASES " + "   ADD fBACKOFFICEDBNAME nvarchar(" + CommonConstants.DBNameSystemLen +
                                       ") NULL ";
                     qry.ExecuteNonQuery();
                 }

@@ -187,7 +187,7 @@ namespace QuataVik.Core.DBManagement
 				command.CommandText = "CREATE TABLE TOKENS ( "
 									+ "   fAPP smallint NOT NULL "
 									+ " , fTOKEN nvarchar(2000) "
-									+ " , fACCOUNTEMAIL nvarchar( " + (short)129 + ") ) ";
+									+ " , fACCOUNTEMAIL nvarchar( " + CommonConstants.LenEmail + ") ) ";
 
 				command.ExecuteNonQuery();
 

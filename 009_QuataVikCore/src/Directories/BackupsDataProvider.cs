@@ -376,7 +376,7 @@ namespace QuataVik.Core.Directories
                     {
 
                         // One hour per call, which covers each chunk and the size query.
-                        SqlComm.CommandTimeout = 3600;
+                        SqlComm.CommandTimeout = CommonConstants.LongQueryTimeout;
                         SqlComm.CommandText = "SELECT dbo.asf_FileStreamLength(@SourceFile)";
                         SqlComm.Parameters.Add("@SourceFile", System.Data.SqlDbType.NVarChar, 4000).Value = mBackupPath + "\\" + SourceFile;
                         using (SqlDataReader Rdr = SqlComm.ExecuteReader())
@@ -466,7 +466,7 @@ namespace QuataVik.Core.Directories
                         using (SqlCommand SqlComm = Connection.CreateCommand())
                         {
 
-                            SqlComm.CommandTimeout = 3600;
+                            SqlComm.CommandTimeout = CommonConstants.LongQueryTimeout;
 
                             SqlComm.CommandType = System.Data.CommandType.StoredProcedure;
                             SqlComm.CommandText = "dbo.asp_SendFile";

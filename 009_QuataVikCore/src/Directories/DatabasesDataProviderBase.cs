@@ -151,7 +151,7 @@ namespace QuataVik.Core.Directories
         }
 
 
-        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = name;
+        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = name;
         sqlCommand.Parameters.Add("@Caption", SqlDbType.NVarChar, 50).Value = caption;
         sqlCommand.Parameters.Add("@Status", SqlDbType.Int).Direction = ParameterDirection.Output;
 
@@ -183,7 +183,7 @@ namespace QuataVik.Core.Directories
         sqlCommand.CommandType = CommandType.StoredProcedure;
         sqlCommand.CommandText = "asp_addDatabaseWithServerName";
 
-        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = name;
+        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = name;
         sqlCommand.Parameters.Add("@Caption", SqlDbType.NVarChar, 50).Value = caption;
         
         if (SettingsHelper.SystemType == SystemTypes.Accountant)
@@ -220,7 +220,7 @@ namespace QuataVik.Core.Directories
         sqlCommand.CommandType = CommandType.StoredProcedure;
         sqlCommand.CommandText = "asp_editDatabase";
 
-        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = name;
+        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = name;
         sqlCommand.Parameters.Add("@Caption", SqlDbType.NVarChar, 50).Value = caption;
         sqlCommand.Parameters.Add("@TS", SqlDbType.VarBinary, 8).Value = TS;
         sqlCommand.Parameters.Add("@RowCount", SqlDbType.Int).Direction = ParameterDirection.Output;
@@ -242,7 +242,7 @@ namespace QuataVik.Core.Directories
         sqlCommand.CommandType = CommandType.StoredProcedure;
         sqlCommand.CommandText = "asp_EditOnlyDBServerName";
 
-        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = databaseName;
+        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = databaseName;
         // A blank name is stored as NULL, and the listing then shows that row under the master
         // server.
         sqlCommand.Parameters.Add("@ServerName", SqlDbType.NVarChar, 32).Value = !string.IsNullOrWhiteSpace(serverName) ? serverName.Trim().ToUpper() : (object)DBNull.Value;
@@ -283,7 +283,7 @@ namespace QuataVik.Core.Directories
         sqlCommand.CommandType = CommandType.StoredProcedure;
         sqlCommand.CommandText = "asp_deleteDatabase";
 
-        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = databaseName;
+        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = databaseName;
         sqlCommand.Parameters.Add("@TS", SqlDbType.VarBinary, 8).Value = TS;
         sqlCommand.Parameters.Add("@RowCount", SqlDbType.Int).Direction = ParameterDirection.Output;
 
@@ -307,7 +307,7 @@ namespace QuataVik.Core.Directories
           sqlCommand.CommandText = "asp_addUserDB";
 
           sqlCommand.Parameters.Add("@UserID", SqlDbType.SmallInt).Value = userId;
-          sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = databaseName;
+          sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = databaseName;
           sqlCommand.Parameters.Add("@Subsystem", SqlDbType.SmallInt).Value = subsystem;
           sqlCommand.ExecuteNonQuery();
         }
@@ -323,7 +323,7 @@ namespace QuataVik.Core.Directories
         sqlCommand.CommandType = CommandType.StoredProcedure;
         sqlCommand.CommandText = "asp_deleteUserDBbyDatabase";
 
-        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, 20).Value = databaseName;
+        sqlCommand.Parameters.Add("@DBName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = databaseName;
         sqlCommand.ExecuteNonQuery();
       }
 
@@ -410,7 +410,7 @@ namespace QuataVik.Core.Directories
           using (var send = conn.CreateCommand())
           {
             // One hour per chunk call.
-            send.CommandTimeout = 3600;
+            send.CommandTimeout = CommonConstants.LongQueryTimeout;
             send.CommandType = CommandType.StoredProcedure;
             send.CommandText = "master.dbo.asp_SendFile";
             send.Parameters.Add("@DestFile", SqlDbType.NVarChar, 4000).Value = destFile;

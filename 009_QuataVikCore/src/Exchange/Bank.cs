@@ -32,8 +32,8 @@ namespace QuataVik.Core.Exchange
             DoAttributeValidations(false);
             // The Armenian localization adds a stricter 5-character limit on top of the 8 allowed
             // by the attribute.
-            if (SettingsHelper.Localization == Localizations.Armenia && this.Code.Length > 5)
-                throw new ASException(string.Format(Resources.FieldLengthExceeded, "Code", Code.Trim(), (short)5));
+            if (SettingsHelper.Localization == Localizations.Armenia && this.Code.Length > CommonConstants.LenBankAM)
+                throw new ASException(string.Format(Resources.FieldLengthExceeded, "Code", Code.Trim(), CommonConstants.LenBankAM));
             BanksDataProviderBase DataProvider = new BanksDataProviderBase(BOS);
             DataProvider.Add(this.Code, this.Name, this.IBANCODE, this.SWIFTCODE);
         }

@@ -149,7 +149,7 @@ namespace QuataVik.Core.MetaData
 			if (!Environment.IsIdentifier(Name)) { throw new ASException(String.Format(Resources.InvalidIdentifier, Name)); }
 			// The 20-character limit matches the NVarChar(20) size used for @Name in every query,
 			// so a longer name would be truncated in the database.
-			if (Name.Length > 20) { throw new ASException(String.Format(Resources.FieldLengthExceeded, "View - Name", Name, ((short)20))); }
+			if (Name.Length > CommonConstants.LenDataViewName) { throw new ASException(String.Format(Resources.FieldLengthExceeded, "View - Name", Name, CommonConstants.LenDataViewName)); }
 			if (!Environment.IsIdentifier(CaptionId)) { throw new ASException(String.Format(Resources.InvalidIdentifier, CaptionId)); }
 			// Caption is resolved only after CaptionId passes the identifier check, so
 			// GetStringResource never sees an invalid id.

@@ -146,8 +146,8 @@ namespace QuataVik.Core.MetaData
 			// IsIdentifier. The length limit of 20 matches the NVarChar(20) @Name parameter used
 			// by the database calls.
 			if (!Environment.IsIdentifier(Name)) throw new ASException(string.Format(Resources.InvalidIdentifier, Name));
-			if (Name.Length > 20) throw new ASException(string.Format(Resources.FieldLengthExceeded,
-				String.Format("{0} - {1}","UserReport", "Name"), Name, (short)20));
+			if (Name.Length > CommonConstants.LenUserReportName) throw new ASException(string.Format(Resources.FieldLengthExceeded,
+				String.Format("{0} - {1}","UserReport", "Name"), Name, CommonConstants.LenUserReportName));
 			if (!Environment.IsIdentifier(CaptionId)) throw new ASException(string.Format(Resources.InvalidIdentifier, CaptionId));
 			// Caption is always resolved from CaptionId and is never read from the XML.
 			Caption = Environment.GetStringResource(CaptionId);

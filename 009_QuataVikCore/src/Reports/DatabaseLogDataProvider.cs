@@ -58,7 +58,7 @@ namespace QuataVik.Core.Reports
             if (!string.IsNullOrWhiteSpace(DBName))
             {
                 cmd.CommandText += " AND fDBNAME = @DbName ";
-                cmd.Parameters.Add("@DbName", SqlDbType.NVarChar, 20).Value = DBName;
+                cmd.Parameters.Add("@DbName", SqlDbType.NVarChar, CommonConstants.LenDBName).Value = DBName;
             }
 
             // -1 is the sentinel for "any user"; every other value, including 0, filters on that
