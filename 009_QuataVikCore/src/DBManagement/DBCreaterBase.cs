@@ -460,7 +460,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE CURR "
 + " ("
 + "   fCUR nchar(" + CommonConstants.LenCurrency + ") NOT NULL "
-+ " , fCAPTION nvarchar(" + (short)50 + ") NOT NULL "
++ " , fCAPTION nvarchar(" + 50 + ") NOT NULL "
 + " , fUNITNAME nvarchar(" + CommonConstants.LenCurrUnitCentName + ") NOT NULL "
 + " , fCENTNAME nvarchar(" + CommonConstants.LenCurrUnitCentName + ") NOT NULL "
 + " , fTS timestamp NOT NULL "
@@ -504,7 +504,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE PARAMS "
 + " ("
 + "   fPARID smallint NOT NULL "
-+ " , fVALUE nvarchar(" + (short)255 + ") NOT NULL "
++ " , fVALUE nvarchar(" + 255 + ") NOT NULL "
 + " ) ";
                 cmd.ExecuteNonQuery();
                 cmd.CommandText = "CREATE UNIQUE CLUSTERED INDEX PK_PARAMS ON PARAMS (fPARID)";
@@ -522,7 +522,7 @@ namespace QuataVik.Core.DBManagement {
 + " ("
 + "   fUSERID smallint NOT NULL "
 + " , fPARAMID smallint NOT NULL "
-+ " , fVALUE nvarchar(" + (short)255 + ") NOT NULL "
++ " , fVALUE nvarchar(" + 255 + ") NOT NULL "
 + " ) ";
                 cmd.ExecuteNonQuery();
                 cmd.CommandText = "CREATE UNIQUE CLUSTERED INDEX PK_USERPARAMS ON USERPARAMS (fUSERID, fPARAMID)";
@@ -575,7 +575,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE BANKAM "
 + " ("
 + "   fCODE nchar(" + CommonConstants.LenBank() + ") NOT NULL "
-+ " , fCAPTION nvarchar(" + (short)255 + ") NOT NULL "
++ " , fCAPTION nvarchar(" + 255 + ") NOT NULL "
 + " , fIBANCODE nchar(" + CommonConstants.LenIBANCODE + ") NOT NULL "
 + " , fSWIFTCODE nvarchar(" + CommonConstants.LenSWIFTCODE + ") NOT NULL "
 + " , fTS timestamp NOT NULL "
@@ -593,7 +593,7 @@ namespace QuataVik.Core.DBManagement {
             sb.Append("CREATE TABLE CPACODES \r\n");
             sb.Append("( \r\n");
             sb.Append(string.Format("  fCODE nvarchar({0}) NOT NULL \r\n", CommonConstants.LenCPAClassifier));
-            sb.Append(string.Format(", fCAPTION nvarchar({0}) NOT NULL \r\n", (short)255));
+            sb.Append(string.Format(", fCAPTION nvarchar({0}) NOT NULL \r\n", 255));
             sb.Append(",  fTYPE char(1) NOT NULL \r\n");
             sb.Append(",  fTS timestamp NOT NULL \r\n");
             sb.Append(") \r\n");
@@ -646,7 +646,7 @@ namespace QuataVik.Core.DBManagement {
 + " , fUSERID smallint NOT NULL "
 + " , fSTATE tinyint NOT NULL "
 + " , fOP tinyint NOT NULL "
-+ " , fCOMMENT nvarchar(" + (short)255 + ") "
++ " , fCOMMENT nvarchar(" + 255 + ") "
 + " , fCOMPNAME nvarchar(" + CommonConstants.LenCompName + ") NOT NULL"
 + ") ";
                 cmd.ExecuteNonQuery();
@@ -670,7 +670,7 @@ namespace QuataVik.Core.DBManagement {
 + " , fDATE datetime NOT NULL DEFAULT getdate() "
 + " , fUSERID smallint NOT NULL "
 + " , fOP tinyint NOT NULL "
-+ " , fCOMMENT nvarchar(" + (short)255 + ") "
++ " , fCOMMENT nvarchar(" + 255 + ") "
 + " , fCOMPNAME nvarchar(" + CommonConstants.LenCompName + ") NOT NULL"
 + ") ";
                 cmd.ExecuteNonQuery();
@@ -709,9 +709,9 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE TREEDEF "
 + " ("
 + "   fNAME nvarchar(" + CommonConstants.LenTreeName + ") NOT NULL "
-+ " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL "
-+ " , fNODECAPTIONID nvarchar(" + (short)50 + ") NOT NULL "
-+ " , fCODECAPTIONID nvarchar(" + (short)50 + ") NOT NULL "
++ " , fCAPTIONID nvarchar(" + 50 + ") NOT NULL "
++ " , fNODECAPTIONID nvarchar(" + 50 + ") NOT NULL "
++ " , fCODECAPTIONID nvarchar(" + 50 + ") NOT NULL "
 + " , fCODELEN smallint NOT NULL "
 + " , fCAPTIONLEN smallint NOT NULL "
 + " , fMULTILEVEL bit NOT NULL "
@@ -780,7 +780,7 @@ namespace QuataVik.Core.DBManagement {
 + " , fDATE datetime NOT NULL DEFAULT getdate() "
 + " , fUSERID smallint NOT NULL "
 + " , fOP tinyint NOT NULL "
-+ " , fCOMMENT nvarchar(" + (short)255 + ") "
++ " , fCOMMENT nvarchar(" + 255 + ") "
 + " , fCOMPNAME nvarchar(" + CommonConstants.LenCompName + ") NOT NULL"
 + ") ";
                 cmd.ExecuteNonQuery();
@@ -799,7 +799,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE DATAVIEWDEF "
 + " ("
 + "   fNAME nvarchar(" + CommonConstants.LenDataViewName + ") NOT NULL "
-+ " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL  "
++ " , fCAPTIONID nvarchar(" + 50 + ") NOT NULL  "
 + " , fGROUP nvarchar(" + CommonConstants.LenDataViewGroup + ") NOT NULL  "
 + " , fENABLED bit NOT NULL  "
 + " , fSYSTEM bit NOT NULL  "
@@ -823,7 +823,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE USERREPORTS "
 + " ("
 + "   fNAME nvarchar(" + CommonConstants.LenUserReportName + ") NOT NULL "
-+ " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL"
++ " , fCAPTIONID nvarchar(" + 50 + ") NOT NULL"
 + " , fDATAPROVIDER nvarchar(" + CommonConstants.LenDataProviderName + ") NOT NULL"
 + " , fSYSTEM bit NOT NULL "
 + " , fDEFINITION nvarchar(max) NULL "
@@ -847,7 +847,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE TABLE AWP "
 + " ("
 + "   fNAME nvarchar(" + CommonConstants.LenAWPName + ") NOT NULL "
-+ " , fCAPTIONID nvarchar(" + (short)50 + ") NOT NULL"
++ " , fCAPTIONID nvarchar(" + 50 + ") NOT NULL"
 + " , fSYSTEM bit NOT NULL "
 + " , fDEFINITION nvarchar(max) NULL "
 + " , fTS timestamp NOT NULL "
@@ -911,7 +911,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE TABLE COMPILEDSCRIPTS "
                                     + "  (fASSEMBLYNAME nvarchar(" + CommonConstants.LenAssemblyName + ") NOT NULL,"
-                                    +   "fVERSION nvarchar(" + (short)20 + ") NOT NULL, "
+                                    +   "fVERSION nvarchar(" + 20 + ") NOT NULL, "
                                     +   "fSCRIPT varbinary(max) NOT NULL) ";
                 cmd.ExecuteNonQuery();
                 cmd.CommandText = "CREATE UNIQUE CLUSTERED INDEX PK_COMPILEDSCRIPTS ON COMPILEDSCRIPTS(fASSEMBLYNAME, fVERSION)";
@@ -929,7 +929,7 @@ namespace QuataVik.Core.DBManagement {
                                 + "( fID smallint not null, "
                                 +   "fNAME nvarchar(" + CommonConstants.LenDataViewName + ") not null, "
                                 +   "fGROUP nvarchar(" + CommonConstants.LenDataViewGroup + ") not null, "
-                                +   "fCAPTION nvarchar(" + (short)50 + ") not null, "
+                                +   "fCAPTION nvarchar(" + 50 + ") not null, "
                                 +   "fOWNERUSERID smallint not null, "
                                 +   "fDEFINITION nvarchar(max) null )";
                 cmd.ExecuteNonQuery();
@@ -966,7 +966,7 @@ namespace QuataVik.Core.DBManagement {
             cmd.Connection = connection;
 
             cmd.CommandText = "CREATE PROCEDURE asp_AppLock "
-      + "  @Resource nvarchar(" + (short)255 + ") "
+      + "  @Resource nvarchar(" + 255 + ") "
 + " , @Result int OUTPUT "
 + "   AS "
 + "     EXEC @Result = sp_getapplock @Resource, 'Exclusive', 'Transaction', 0 ";
@@ -983,7 +983,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE PROCEDURE asp_addCurr "
             + "  @Cur nchar(" + CommonConstants.LenCurrency + ") "
-+ " , @Caption nvarchar(" + (short)50 + ") "
++ " , @Caption nvarchar(" + 50 + ") "
 + " , @UnitName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
 + " , @CentName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
 + " , @Status int OUTPUT "
@@ -1001,7 +1001,7 @@ namespace QuataVik.Core.DBManagement {
                 DeleteSP("asp_editCurr");
                 cmd.CommandText = "CREATE PROCEDURE asp_editCurr "
             + "  @Cur nchar(" + CommonConstants.LenCurrency + ") "
-+ " , @Caption nvarchar(" + (short)50 + ") "
++ " , @Caption nvarchar(" + 50 + ") "
 + " , @UnitName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
 + " , @CentName nvarchar(" + CommonConstants.LenCurrUnitCentName + ") "
 + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
@@ -1112,7 +1112,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.CommandText = "CREATE PROCEDURE asp_addUserParam "
             + "  @UserId smallint "
             + " , @ParamId smallint "
-                  + " , @Value nvarchar(" + (short)255 + ") "
+                  + " , @Value nvarchar(" + 255 + ") "
                   + "   AS "
                   + "     IF EXISTS( SELECT fVALUE FROM USERPARAMS "
                   + "                WHERE fUSERID = @UserId AND fPARAMID = @ParamId) "
@@ -1243,7 +1243,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE PROCEDURE asp_addBank "
             + "  @Code nchar(" + CommonConstants.LenBank() + ") "
-+ " , @Caption nvarchar(" + (short)255 + ") "
++ " , @Caption nvarchar(" + 255 + ") "
 + " , @IBANCODE nchar(" + CommonConstants.LenIBANCODE + ") "
 + " , @SWIFTCODE nvarchar(" + CommonConstants.LenSWIFTCODE + ") "
 + " , @Status int OUTPUT "
@@ -1261,7 +1261,7 @@ namespace QuataVik.Core.DBManagement {
                 DeleteSP("asp_editBank");
                 cmd.CommandText = "CREATE PROCEDURE asp_editBank "
             + "  @Code nchar(" + CommonConstants.LenBank() + ") "
-                      + " , @Caption nvarchar(" + (short)255 + ") "
+                      + " , @Caption nvarchar(" + 255 + ") "
                       + " , @IBANCODE nchar(" + CommonConstants.LenIBANCODE + ") "
                       + " , @SWIFTCODE nvarchar(" + CommonConstants.LenSWIFTCODE + ") "
                       + " , @TS varbinary(" + CommonConstants.LenTimeStamp + ") "
@@ -1315,7 +1315,7 @@ namespace QuataVik.Core.DBManagement {
 
                 sb.Append("CREATE PROCEDURE asp_addCPACode \r\n");
                 sb.Append(string.Format("  @Code nvarchar({0}) \r\n", CommonConstants.LenCPAClassifier));
-                sb.Append(string.Format(", @Caption nvarchar({0}) \r\n", (short)255));
+                sb.Append(string.Format(", @Caption nvarchar({0}) \r\n", 255));
                 sb.Append(",  @Type char(1) \r\n");
                 sb.Append(",  @Status int OUTPUT \r\n");
                 sb.Append("  AS \r\n");
@@ -1338,7 +1338,7 @@ namespace QuataVik.Core.DBManagement {
 
                 sb.Append("CREATE PROCEDURE asp_editCPACode \r\n");
                 sb.Append(string.Format("  @Code nvarchar({0}) \r\n", CommonConstants.LenCPAClassifier));
-                sb.Append(string.Format(", @Caption nvarchar({0}) \r\n", (short)255));
+                sb.Append(string.Format(", @Caption nvarchar({0}) \r\n", 255));
                 sb.Append(",  @Type char(1) \r\n");
                 sb.Append(string.Format(", @TS varbinary({0}) \r\n", CommonConstants.LenTimeStamp));
                 sb.Append(",  @RowCount int OUTPUT \r\n");
@@ -1402,9 +1402,9 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddTREEDEF "
             + "  @Name nvarchar(" + CommonConstants.LenTreeName + ") "
-            + " , @CaptionId nvarchar(" + (short)50 + ") "
-            + " , @NodeCaptionId nvarchar(" + (short)50 + ") "
-            + " , @CodeCaptionId nvarchar(" + (short)50 + ") "
+            + " , @CaptionId nvarchar(" + 50 + ") "
+            + " , @NodeCaptionId nvarchar(" + 50 + ") "
+            + " , @CodeCaptionId nvarchar(" + 50 + ") "
             + " , @CodeLen smallint "
             + " , @CaptionLen smallint "
             + " , @System bit "
@@ -1543,7 +1543,7 @@ namespace QuataVik.Core.DBManagement {
             + " , @Code nvarchar(" + CommonConstants.LenTreeCode + ") "
             + " , @OP tinyint "
             + " , @COMPNAME nvarchar(" + CommonConstants.LenCompName + ") "
-                      + " , @COMMENT nvarchar(" + (short)255 + ") "
+                      + " , @COMMENT nvarchar(" + 255 + ") "
                       + " , @USERID smallint "
                       + "   AS "
                       + "     INSERT INTO TREESLOG(fTREEID, fCODE, fUSERID, fOP, fCOMMENT, fCOMPNAME) "
@@ -1570,7 +1570,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddDATAVIEWDEF "
             + "  @Name nvarchar(" + CommonConstants.LenDataViewName + ") "
-            + " , @CaptionId nvarchar(" + (short)50 + ") "
+            + " , @CaptionId nvarchar(" + 50 + ") "
             + " , @Group nvarchar(" + CommonConstants.LenDataViewGroup + ") "
                                 + " , @System bit "
                                 + " , @Enabled bit "
@@ -1640,7 +1640,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddUserReport "
             + "  @Name nvarchar(" + CommonConstants.LenUserReportName + ") "
-            + " , @CaptionId nvarchar(" + (short)50 + ") "
+            + " , @CaptionId nvarchar(" + 50 + ") "
             + " , @DataProvider nvarchar(" + CommonConstants.LenDataProviderName + ") "
                                 + " , @System bit "
                                 + " , @Definition nvarchar(max) "
@@ -1693,7 +1693,7 @@ namespace QuataVik.Core.DBManagement {
 
                 cmd.CommandText = "CREATE PROCEDURE asp_AddAWP "
             + "  @Name nvarchar(" + CommonConstants.LenAWPName + ") "
-            + " , @CaptionId nvarchar(" + (short)50 + ") "
+            + " , @CaptionId nvarchar(" + 50 + ") "
                                 + " , @System bit "
                                 + " , @Definition nvarchar(max) "
                     + "   AS "
