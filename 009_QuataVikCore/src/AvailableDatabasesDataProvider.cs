@@ -18,8 +18,8 @@ public class AvailableDatabasesDataProvider : DataProviderBase<AvailableDatabase
 
   protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
   {
-    foreach (AvailableDatabase cachedList in this.CachedList)
-      this.AddRow(cachedList);
+    foreach (AvailableDatabase database in this.CachedList)
+      this.AddRow(database);
   }
 
   public override bool IsSSQLBased

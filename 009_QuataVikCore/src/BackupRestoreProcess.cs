@@ -48,7 +48,7 @@ public class BackupRestoreProcess
 
   public void BackupProcess(string fileName, string comment, DateTime date)
   {
-    string fileName1 = this.BackupPath + "\\" + fileName;
+    string backupFileName = this.BackupPath + "\\" + fileName;
     try
     {
       if (SettingsHelper.SystemType != SystemTypes.Accountant && SettingsHelper.SystemType != SystemTypes.MarketPlace)
@@ -66,15 +66,15 @@ public class BackupRestoreProcess
       }
       // The .bak is written by SQL Server itself, so the path is on the server's disk. NOINIT
       // appends to an existing file instead of overwriting it.
-      this.CreateBackupFile(this.DatabaseName, fileName1, true);
+      this.CreateBackupFile(this.DatabaseName, backupFileName, true);
       if (SettingsHelper.IsLocalDatabase)
-        this.CreateLocalBackupArchive(fileName1, comment);
+        this.CreateLocalBackupArchive(backupFileName, comment);
       else
-        this.CreateBackupArchive(fileName1, comment);
+        this.CreateBackupArchive(backupFileName, comment);
       // The intermediate .bak is removed only where it can be reached: on a local database, or
       // when server objects are current.
       if (SettingsHelper.IsLocalDatabase || this.IsSqlObjectsUpToDate)
-        BOS.CSBase().DeleteBackupFile(this.connection, fileName1 + ".bak");
+        BOS.CSBase().DeleteBackupFile(this.connection, backupFileName + ".bak");
     }
     catch
     {
@@ -130,9 +130,9 @@ public class BackupRestoreProcess
         // The "" directory path stores the .bak at the archive root, which the single-entry check
         // on restore relies on.
         zipFile.AddFile(fileName + ".bak", "");
-        string comment1 = this.GenerateZipComment(fileName, comment);
+        string zipComment = this.GenerateZipComment(fileName, comment);
         // The comment is stored as bytes in a localized ANSI code page, Armenian or Georgian.
-        zipFile.Comment = SettingsHelper.Localization != Localizations.Armenia ? StringExtension.ToGeorgianANSI(comment1) : StringExtension.ToArmenianANSI(comment1);
+        zipFile.Comment = SettingsHelper.Localization != Localizations.Armenia ? StringExtension.ToGeorgianANSI(zipComment) : StringExtension.ToArmenianANSI(zipComment);
         zipFile.Save();
       }
       finally
@@ -157,7 +157,7 @@ public class BackupRestoreProcess
 
   private void CreateBackupArchive(string fileName, string comment)
   {
-    string comment1 = this.GenerateZipComment(fileName, comment);
+    string zipComment = this.GenerateZipComment(fileName, comment);
     using (SqlCommand command = this.connection.CreateCommand())
     {
       command.CommandTimeout = CommonConstants.LongQueryTimeout;
@@ -185,9 +185,9 @@ public class BackupRestoreProcess
       command.Parameters.Add("@BackupFile", SqlDbType.NVarChar, 4000).Value = fileName;
       command.Parameters.Add("@Comment", SqlDbType.VarBinary, 8000);
       if (SettingsHelper.Localization == Localizations.Armenia)
-        command.Parameters["@Comment"].Value = StringConverter.ToArmenianANSI(comment1);
+        command.Parameters["@Comment"].Value = StringConverter.ToArmenianANSI(zipComment);
       else
-        command.Parameters["@Comment"].Value = StringConverter.ToGeorgianANSI(comment1);
+        command.Parameters["@Comment"].Value = StringConverter.ToGeorgianANSI(zipComment);
       try
       {
         this.ExecuteCheckingInfoMessages(command);
@@ -247,17 +247,17 @@ public class BackupRestoreProcess
 
   public void RestoreProcess(string backupArchive)
   {
-    string str = "";
+    string backupFile = "";
     try
     {
       if (!this.BOS.EmergencyMode)
         this.SetSingleUser();
       // Cuts the archive extension off after the dot and appends "bak". For example, "db1.xyz"
       // with a four-character extension ".xyz" becomes "db1.bak".
-      str = this.BackupPath + "\\" + backupArchive.Remove(checked (backupArchive.Length - CommonConstants.BackupsExtension().Length + 1)) + "bak";
+      backupFile = this.BackupPath + "\\" + backupArchive.Remove(checked (backupArchive.Length - CommonConstants.BackupsExtension().Length + 1)) + "bak";
       // If an extracted .bak from an earlier attempt is still on the server, it is used directly
       // and progress jumps to 100.
-      if (this.BOS.CSBase().FileExists(this.connection, str))
+      if (this.BOS.CSBase().FileExists(this.connection, backupFile))
       {
         BackupRestoreProgeressEventArgs progeressEventArgs = new BackupRestoreProgeressEventArgs();
         progeressEventArgs.Message = "100";
@@ -265,12 +265,12 @@ public class BackupRestoreProcess
           this.BackupRestoreProgress(progeressEventArgs);
       }
       else
-        str = this.BackupPath + "\\" + (SettingsHelper.IsLocalDatabase ? this.UnzipLocalBackupArchive(backupArchive) : this.UnzipBackupArchive(backupArchive));
+        backupFile = this.BackupPath + "\\" + (SettingsHelper.IsLocalDatabase ? this.UnzipLocalBackupArchive(backupArchive) : this.UnzipBackupArchive(backupArchive));
       // Only a .bak path is restored. An empty unzip result leaves only the folder prefix, and
       // that case passes silently.
-      if (StringExtension.Right(str.Trim(), 4) == ".bak")
-        this.RestoreDatabaseFromBackup(str);
-      else if (!(str.Trim() == this.BackupPath + "\\"))
+      if (StringExtension.Right(backupFile.Trim(), 4) == ".bak")
+        this.RestoreDatabaseFromBackup(backupFile);
+      else if (!(backupFile.Trim() == this.BackupPath + "\\"))
         throw new ASException(Resources.ErrRestoring2011Backup);
     }
     catch (Exception ex)
@@ -286,7 +286,7 @@ public class BackupRestoreProcess
       // Runs even after a failure. It removes the extracted .bak and always returns the database
       // to MULTI_USER.
       if (SettingsHelper.IsLocalDatabase || this.IsSqlObjectsUpToDate)
-        this.BOS.CSBase().DeleteBackupFile(this.connection, str);
+        this.BOS.CSBase().DeleteBackupFile(this.connection, backupFile);
       this.SetMultiUser();
       if (this.newConnection)
         this.connection.Close();
@@ -377,9 +377,9 @@ public class BackupRestoreProcess
 
   private void RestoreDatabaseFromBackup(string fileName)
   {
-    int ordinal1 = 0;
-    int ordinal2 = 0;
-    string str1 = null;
+    int typeOrdinal = 0;
+    int logicalNameOrdinal = 0;
+    string fileType = null;
     string backupDataLogicalName = "";
     string backupLogLogicalName = "";
     string databaseDataFileName = "";
@@ -410,15 +410,15 @@ public class BackupRestoreProcess
       command.Parameters.Add("@DiskName", SqlDbType.NVarChar, 4000).Value = fileName;
       using (SqlDataReader sqlDataReader = command.ExecuteReader())
       {
-        ordinal1 = sqlDataReader.GetOrdinal("Type");
-        ordinal2 = sqlDataReader.GetOrdinal("LogicalName");
+        typeOrdinal = sqlDataReader.GetOrdinal("Type");
+        logicalNameOrdinal = sqlDataReader.GetOrdinal("LogicalName");
         while (sqlDataReader.Read())
         {
-          str1 = sqlDataReader.GetString(ordinal1);
-          if (str1 == "D")
-            backupDataLogicalName = sqlDataReader.GetString(ordinal2);
-          else if (str1 == "L")
-            backupLogLogicalName = sqlDataReader.GetString(ordinal2);
+          fileType = sqlDataReader.GetString(typeOrdinal);
+          if (fileType == "D")
+            backupDataLogicalName = sqlDataReader.GetString(logicalNameOrdinal);
+          else if (fileType == "L")
+            backupLogLogicalName = sqlDataReader.GetString(logicalNameOrdinal);
         }
       }
       // A database can't be restored while this connection is using it, so a shared connection

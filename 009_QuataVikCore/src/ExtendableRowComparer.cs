@@ -19,7 +19,7 @@ public class ExtendableRowComparer : IComparer<ExtendableRow>
   /// </summary>
   public int Compare(ExtendableRow x, ExtendableRow y)
   {
-    int num1 = 1;
+    int result = 1;
     if (this._sortColumns == null)
       return 1;
     for (int index = 0; index <= this._sortColumns.Count - 1; ++index)
@@ -27,10 +27,10 @@ public class ExtendableRowComparer : IComparer<ExtendableRow>
       string name = this._sortColumns[index].Name;
       // Each non-null value must implement IComparable against the other row's value of the same
       // column; a null value sorts before any other.
-      num1 = this._sortColumns[index].Descending ? Comparer.Default.Compare(y[Convert.ToString((object) name)], x[Convert.ToString((object) name)]) : Comparer.Default.Compare(x[Convert.ToString((object) name)], y[Convert.ToString((object) name)]);
-      if (num1 != 0)
-        return num1;
+      result = this._sortColumns[index].Descending ? Comparer.Default.Compare(y[Convert.ToString((object) name)], x[Convert.ToString((object) name)]) : Comparer.Default.Compare(x[Convert.ToString((object) name)], y[Convert.ToString((object) name)]);
+      if (result != 0)
+        return result;
     }
-    return num1;
+    return result;
   }
 }

@@ -20,7 +20,7 @@ public class TokensManager
   /// </summary>
   public string Token(short TokenType, ref string AccountEmail)
   {
-    string str = null;
+    string token = null;
     using (SqlCommand sqlCommand = new SqlCommand())
     {
       sqlCommand.Connection = this.Connection;
@@ -30,17 +30,17 @@ public class TokensManager
       {
         if (sqlDataReader.Read())
         {
-          str = sqlDataReader.GetString(sqlDataReader.GetOrdinal("fTOKEN"));
+          token = sqlDataReader.GetString(sqlDataReader.GetOrdinal("fTOKEN"));
           AccountEmail = sqlDataReader.GetString(sqlDataReader.GetOrdinal("fACCOUNTEMAIL"));
         }
         else
         {
-          str = "";
+          token = "";
           AccountEmail = "";
         }
       }
     }
-    return str;
+    return token;
   }
 
   /// <summary>

@@ -78,14 +78,14 @@ public abstract class UserReportHandler<T, B> : IUserReportHandler, IDataProvide
     this._bos = (B) bos;
   }
 
-  private void SetBOS1(BusinessObjectsServerBase bos)
+  private void InnerSetBOS(BusinessObjectsServerBase bos)
   {
     this._bos = (B) bos;
   }
 
   void IUserReportHandler.SetBOS(BusinessObjectsServerBase bos)
   {
-    this.SetBOS1(bos);
+    this.InnerSetBOS(bos);
   }
 
   void IDataProviderExtentionHandler.SetParameters(Dictionary<string, object> Parameters)

@@ -112,15 +112,15 @@ namespace QuataVik.Core.MetaData
             Caption = Environment.GetStringResource(CaptionId);
           
              
-            // j numbers every child in document order; s1 counts only AWPNode entries and is
+            // j numbers every child in document order; nodeId counts only AWPNode entries and is
             // passed by ref to the parser.
             int j = 0;
-            short s1 = 0;
+            short nodeId = 0;
             AWPNodes = new List<AWPTreeNode>();
             // A synthetic root sits at index 0 as the parent of the top-level nodes; the store
             // methods start from its children.
-            AWPTreeNode f = new AWPTreeNode();
-            AWPNodes.Add(f);
+            AWPTreeNode rootNode = new AWPTreeNode();
+            AWPNodes.Add(rootNode);
 
             foreach (object n in Node.ChildNodes)
             {
@@ -134,12 +134,12 @@ namespace QuataVik.Core.MetaData
                             // checked makes an overflowing counter throw instead of wrapping; the
                             // short counter overflows after 32767 nodes.
                             j = checked(j + 1);
-                            s1 = checked((short)(s1+1));
-                            AWPNode.Parse(e, Environment, AWPNodes, f, j, false, ref s1);
+                            nodeId = checked((short)(nodeId+1));
+                            AWPNode.Parse(e, Environment, AWPNodes, rootNode, j, false, ref nodeId);
                             break;
                         case "AWPLeaf":
                             j = checked(j + 1);
-                            AWPNode.Parse(e, Environment, AWPNodes, f, j, true, ref s1);
+                            AWPNode.Parse(e, Environment, AWPNodes, rootNode, j, true, ref nodeId);
                             break;
                         default:
                             break;
