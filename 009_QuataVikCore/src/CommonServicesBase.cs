@@ -682,7 +682,7 @@ namespace QuataVik.Core
           if (SettingsHelper.IsLocalDatabase)
           {
               // ջնջում է լոկալ ֆայլը
-              try // Catch Issue #5671. Critical Classified is occurred when deleting backup files by the product on the Windows Server 2008 R2 Hyper-V operating system.
+              try // Deleting backup files can be refused on Windows Server 2008 R2 Hyper-V; that error is caught below.
               {
                   System.IO.File.Delete(file);
              }
