@@ -18,24 +18,22 @@ public class RSParamManager : ParamManagerBase
     {
         get
         {
-            // 500 is the same number as RSLoginID; -1 is the default user id, also used by
-            // get_RSUser.
-            return GetStringParam(500, -1);
+            // -1 is the default user id, also used by get_RSUser.
+            return GetStringParam(RSLoginID, -1);
         }
         set
         {
-            SetStringParam(500, value, -1, true);
+            SetStringParam(RSLoginID, value, -1, true);
         }
     }
 
     public String get_RSUser(short UserID = -1)
     {
-        // 502 is the same number as RSUserID.
-        return GetStringParam(502, UserID);
+        return GetStringParam(RSUserID, UserID);
     }
 
     public void set_RSUser(String value, short UserID = -1)
     {
-        SetStringParam(502, value, UserID, true);
+        SetStringParam(RSUserID, value, UserID, true);
     }
 }

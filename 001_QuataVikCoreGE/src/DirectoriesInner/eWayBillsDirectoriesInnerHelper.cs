@@ -3,6 +3,7 @@ using System.Resources;
 using System.Text;
 using System.Globalization;
 using QuataVik.Core.DirectoriesInner;
+using QuataVik.Core.GE.Common;
 
 
 namespace QuataVik.Core.GE.DirectoriesInner
@@ -32,7 +33,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             if (mIsExtented)
             {
                 row = new CodeCaptionPairsRow();
-                row.Code = Convert.ToString((short)1);
+                row.Code = Convert.ToString((short)GEConst.ShippingTypes.InternalShipping);
                 if (mIsGetLocalizationCulture)
                 {
                     row.Caption = Resources.ResourceManager.GetString("InternalShipping", culture);
@@ -44,7 +45,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
                 AddRow(row);
             }
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)2);
+            row.Code = Convert.ToString((short)GEConst.ShippingTypes.SupplyWithShipping);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("SupplyWithShipping", culture);
@@ -55,7 +56,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             }
             AddRow(row);
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)3);
+            row.Code = Convert.ToString((short)GEConst.ShippingTypes.SupplyWithOutShipping);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("SupplyWithOutShipping", culture);
@@ -68,7 +69,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             if (mIsExtented)
             {
                 row = new CodeCaptionPairsRow();
-                row.Code = Convert.ToString((short)4);
+                row.Code = Convert.ToString((short)GEConst.ShippingTypes.Distribution);
                 if (mIsGetLocalizationCulture)
                 {
                     row.Caption = Resources.ResourceManager.GetString("Distribution", culture);
@@ -79,7 +80,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
                 }
                 AddRow(row);
                 row = new CodeCaptionPairsRow();
-                row.Code = Convert.ToString((short)5);
+                row.Code = Convert.ToString((short)GEConst.ShippingTypes.Reversion);
                 if (mIsGetLocalizationCulture)
                 {
                     row.Caption = Resources.ResourceManager.GetString("Reversion", culture);
@@ -90,7 +91,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
                 }
                 AddRow(row);
                 row = new CodeCaptionPairsRow();
-                row.Code = Convert.ToString((short)6);
+                row.Code = Convert.ToString((short)GEConst.ShippingTypes.SubWayBill);
                 if (mIsGetLocalizationCulture)
                 {
                     row.Caption = Resources.ResourceManager.GetString("SubWayBill", culture);
@@ -120,7 +121,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
         {
             CultureInfo culture = new CultureInfo("ka-GE");
             CodeCaptionPairsRow row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)1);
+            row.Code = Convert.ToString((short)GEConst.ShippingCostsTypes.ShippingCostsSuplier);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("ShippingCostsSuplier", culture);
@@ -131,7 +132,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             }
             AddRow(row);
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)2);
+            row.Code = Convert.ToString((short)GEConst.ShippingCostsTypes.ShippingCostsBuyer);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("ShippingCostsBuyer", culture);
@@ -163,7 +164,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
         {
             CultureInfo culture = new CultureInfo("ka-GE");
             CodeCaptionPairsRow row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)1);
+            row.Code = Convert.ToString((short)GEConst.TransportTypes.Cars);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("TransportCars", culture);
@@ -174,7 +175,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             }
             AddRow(row);
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)2);
+            row.Code = Convert.ToString((short)GEConst.TransportTypes.Train);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("TransportTrain", culture);
@@ -185,7 +186,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             }
             AddRow(row);
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)3);
+            row.Code = Convert.ToString((short)GEConst.TransportTypes.Plane);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("TransportPlane", culture);
@@ -196,7 +197,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             }
             AddRow(row);
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)4);
+            row.Code = Convert.ToString((short)GEConst.TransportTypes.Other);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("TransportOther", culture);
@@ -207,7 +208,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             }
             AddRow(row);
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)6);
+            row.Code = Convert.ToString((short)GEConst.TransportTypes.CarsForeign);
             if (mIsGetLocalizationCulture)
             {
                 row.Caption = Resources.ResourceManager.GetString("TransportCarsForeign", culture);
@@ -220,7 +221,7 @@ namespace QuataVik.Core.GE.DirectoriesInner
             if (mIncludeCarsCarrier)
             {
                 row = new CodeCaptionPairsRow();
-                row.Code = Convert.ToString((short)7);
+                row.Code = Convert.ToString((short)GEConst.TransportTypes.CarsCarrier);
                 if (mIsGetLocalizationCulture)
                 {
                     row.Caption = Resources.ResourceManager.GetString("TransportCarsCarrier", culture);
@@ -247,11 +248,11 @@ namespace QuataVik.Core.GE.DirectoriesInner
         protected override void FillData(RowProcessedCallback callback, ref byte[] TS)
         {
             CodeCaptionPairsRow row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)1);
+            row.Code = Convert.ToString((short)GEConst.ImportFromJournalTypes.IssuedWayBills);
             row.Caption = Resources.IssuedWayBills;
             AddRow(row);
             row = new CodeCaptionPairsRow();
-            row.Code = Convert.ToString((short)2);
+            row.Code = Convert.ToString((short)GEConst.ImportFromJournalTypes.IssuedInvoices);
             row.Caption = Resources.IssuedInvoices;
             AddRow(row);
         }

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
 using System.Text;
+using QuataVik.Core.GE.Common;
 
 namespace QuataVik.Core.GE.eWayBills
 {
@@ -214,7 +215,7 @@ namespace QuataVik.Core.GE.eWayBills
         /// </summary>
         public virtual string GetUnitBrief(Int16 unitId, string unitText)
         {
-            if (unitId != (short)99){
+            if (unitId != GEConst.gOtherUnitID){
                 using (var sql_brief = new SqlCommand())
                 {
                     sql_brief.Connection = BOSBase.Connection();
