@@ -24,13 +24,13 @@ public sealed class IBAN
             int icnt;
             for (icnt = 0; icnt <= invIban.Length - 1; icnt++)
             {
-                char str = invIban[icnt];
-                if (str != ' ')
+                char ch = invIban[icnt];
+                if (ch != ' ')
                 {
-                    if ((str >= 'a') && (str <= 'z'))
-                        iban += char.ToUpper(str).ToString();
+                    if ((ch >= 'a') && (ch <= 'z'))
+                        iban += char.ToUpper(ch).ToString();
                     else
-                        iban += str.ToString();
+                        iban += ch.ToString();
                 }
             }
 
