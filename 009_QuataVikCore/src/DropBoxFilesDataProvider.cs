@@ -31,7 +31,7 @@ public class DropBoxFilesDataProvider : DataProviderBase<DropBoxFilesDataProvide
     {
       // Lists the root folder of the token's account. The final true argument includes
       // non-downloadable files.
-      Task<ListFolderResult> folderAsync = dropboxClient.Files.ListFolderAsync("", false, false, false, false, true, new uint?(), (SharedLink) null, (Dropbox.Api.FileProperties.TemplateFilterBase) null);
+      Task<ListFolderResult> folderAsync = dropboxClient.Files.ListFolderAsync("", false, false, false, false, true, null, null, null);
       folderAsync.Wait();
       foreach (Metadata entry in folderAsync.Result.Entries)
       {
