@@ -78,15 +78,15 @@ Public Class BarcodeFromb2bCloudDialogWindow
         AddControl(TextGroup, "Text", "", DescriptionLabel)
         '-----------------------
         Dim ImageGroup = AddHorizontalLayoutGroup()
-        Dim ScаnBarcodeImage As New DevExpress.Xpf.Editors.ImageEdit()
-        ScаnBarcodeImage.Source = GetImage("ScanBarcode.png")
-        ScаnBarcodeImage.Stretch = System.Windows.Media.Stretch.Fill
-        ScаnBarcodeImage.IsEnabled = False
-        ScаnBarcodeImage.ShowBorder = False
-        ScаnBarcodeImage.Margin = New System.Windows.Thickness(290, 0, 0, 0)
-        ScаnBarcodeImage.Height = 179
-        ScаnBarcodeImage.Width = 459
-        AddControl(ImageGroup, "ScаnBarcode", "", ScаnBarcodeImage)
+        Dim ScanBarcodeImage As New DevExpress.Xpf.Editors.ImageEdit()
+        ScanBarcodeImage.Source = GetImage("ScanBarcode.png")
+        ScanBarcodeImage.Stretch = System.Windows.Media.Stretch.Fill
+        ScanBarcodeImage.IsEnabled = False
+        ScanBarcodeImage.ShowBorder = False
+        ScanBarcodeImage.Margin = New System.Windows.Thickness(290, 0, 0, 0)
+        ScanBarcodeImage.Height = 179
+        ScanBarcodeImage.Width = 459
+        AddControl(ImageGroup, "ScаnBarcode", "", ScanBarcodeImage)
         '-----------------------
         Dim FillBarcodeGroup = AddHorizontalLayoutGroup()
         Dim BarCodeLabel = New Windows.Controls.Label

@@ -53,8 +53,8 @@ Partial Public MustInherit Class MainWindowBase
     ''' <summary>
     ''' Returns the first button item with that name, or Nothing; other item kinds are skipped.
     ''' </summary>
-    Public Shared Function FindBarItemByName(BarMаnаger As BarManager, ItmName As String) As BarButtonItem
-        For Each item As BarItem In BarMаnаger.Items
+    Public Shared Function FindBarItemByName(BarManager As BarManager, ItmName As String) As BarButtonItem
+        For Each item As BarItem In BarManager.Items
             If Not IsNothing(TryCast(item, BarButtonItem)) AndAlso item.Name = ItmName Then
                 Return TryCast(item, BarButtonItem)
             End If
@@ -65,8 +65,8 @@ Partial Public MustInherit Class MainWindowBase
     ''' <summary>
     ''' Compares the text of each button's Content, not its name.
     ''' </summary>
-    Public Shared Function FindBarItemByContent(BarMаnаger As BarManager, ItmName As String) As BarButtonItem
-        For Each item As BarItem In BarMаnаger.Items
+    Public Shared Function FindBarItemByContent(BarManager As BarManager, ItmName As String) As BarButtonItem
+        For Each item As BarItem In BarManager.Items
             If Not IsNothing(TryCast(item, BarButtonItem)) AndAlso item.Content.ToString() = ItmName Then
                 Return TryCast(item, BarButtonItem)
             End If

@@ -569,12 +569,12 @@ Partial Public Class CommonServices
                 End If
             End If
 
-            Dim пgroup As Directories.PartnerGroupRow = Nothing
+            Dim pgroup As Directories.PartnerGroupRow = Nothing
             ' The partner group is looked up only when no partner is given, so a partner
             ' filter overrides the group.
             If partGroupPartID = -1 AndAlso Not String.IsNullOrWhiteSpace(partnerGroup) Then
-                пgroup = myBOS.Cache.PartnerGroup.GetPartnerGroupByCode(partnerGroup)
-                If пgroup Is Nothing Then
+                pgroup = myBOS.Cache.PartnerGroup.GetPartnerGroupByCode(partnerGroup)
+                If pgroup Is Nothing Then
                     .CommandText = noRecordCmdTxt
                     Return cmd
                 End If
@@ -644,14 +644,14 @@ Partial Public Class CommonServices
             If partGroupPartID <> -1 Then
                 cmdText.AppendLine("WHERE R.fPARTID = @PartId")
 
-            ElseIf пgroup IsNot Nothing Then
+            ElseIf pgroup IsNot Nothing Then
                 ' Matches the group itself by code or any group below it by path. fPARTID -1
                 ' rows, which have no partner, are excluded.
                 cmdText.AppendLine("INNER JOIN PARTTYPE AS GR WITH(#Lock#)").AppendLine( _
                     "       ON PART.fTYPE = GR.fCODE").AppendLine( _
                     "WHERE R.fPARTID <> -1 AND (GR.fCODE = @PartGroup OR GR.fPATH LIKE @Path)")
                 .Parameters.Add("@PartGroup", SqlDbType.NChar, 5).Value = partnerGroup
-                .Parameters.Add("@Path", SqlDbType.NVarChar, 50).Value = пgroup.Path.Trim + "!%"
+                .Parameters.Add("@Path", SqlDbType.NVarChar, 50).Value = pgroup.Path.Trim + "!%"
 
             Else
                 ' Without a partner or group filter, only rows with a partner are kept.

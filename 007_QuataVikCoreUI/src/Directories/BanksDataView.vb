@@ -198,11 +198,11 @@ Namespace Directories
         With dialog
           Dim Code As String = .Value("Code")
 
-          Dim BankСode As String = ""
+          Dim BankCode As String = ""
           Dim SwiftCode As String = ""
 
           If SettingsHelper.Localization = Localizations.Armenia Then
-            BankСode = .Value("IBANCODE")
+            BankCode = .Value("IBANCODE")
           End If
 
           If SettingsHelper.Localization = Localizations.Georgia Then
@@ -210,7 +210,7 @@ Namespace Directories
           End If
 
           Settings.HostingEnvironment().BOS().BeginTrans()
-          ProviderBase.Add(Code, .Value("Caption"), BankСode, SwiftCode)
+          ProviderBase.Add(Code, .Value("Caption"), BankCode, SwiftCode)
           Settings.HostingEnvironment().BOS().CommitTrans()
 
           ' The grid is updated for the new code only after the commit succeeds.
@@ -236,11 +236,11 @@ Namespace Directories
         With dialog
           Dim Code As String = .Value("Code")
 
-          Dim BankСode As String = ""
+          Dim BankCode As String = ""
           Dim SwiftCode As String = ""
 
           If SettingsHelper.Localization = Localizations.Armenia Then
-            BankСode = .Value("IBANCODE")
+            BankCode = .Value("IBANCODE")
           End If
 
           If SettingsHelper.Localization = Localizations.Georgia Then
@@ -248,7 +248,7 @@ Namespace Directories
           End If
 
           Settings.HostingEnvironment().BOS().BeginTrans()
-          ProviderBase.Edit(Code, .Value("Caption"), BankСode, SwiftCode, CType(.Properties("TS"), Byte()))
+          ProviderBase.Edit(Code, .Value("Caption"), BankCode, SwiftCode, CType(.Properties("TS"), Byte()))
           Settings.HostingEnvironment().BOS().CommitTrans()
 
           If Not (Settings.HostingEnvironment().CurrentViewPanel Is Nothing) Then
