@@ -178,7 +178,7 @@ Partial Public Class MTReturnFromCustomerWindow
                                     .InvNumID = -1
                                     .ExpenseMethod = Item.ExpenseMethod
                                     .VAT = Item.VAT
-                                    .InitPrice = Main.BOS.CS.GetItemPriceByDate(Me.DC_Date.EditValue, GoodsItemType.Material, invoiceType, DD_CurrCode.Code, .MTID) 'BUG 30507
+                                    .InitPrice = Main.BOS.CS.GetItemPriceByDate(Me.DC_Date.EditValue, GoodsItemType.Material, invoiceType, DD_CurrCode.Code, .MTID)
                                     ' Price is kept to 4 decimals and sum to 2. For example,
                                     ' initial price 200 with discount 15 gives 170.0000, and
                                     ' quantity 3 gives 510.00.
@@ -256,12 +256,12 @@ Partial Public Class MTReturnFromCustomerWindow
                     If .InitPrice = 0 Then
                         ' With no initial price, it is rebuilt from the price and the current
                         ' discount. For example, price 85 at 15% gives 85 * 100 / 85 = 100.0000.
-                        .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4) 'BUG 30759
+                        .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4)
                     Else
                         ' Otherwise the discount follows from the entered price. For example,
                         ' initial price 100 and price 85 give 15.00, and a price above the initial
                         ' price gives a negative discount.
-                        .Discount = ((100 * (.InitPrice - .Price) / .InitPrice).RoundAs(2)) 'BUG 30759
+                        .Discount = ((100 * (.InitPrice - .Price) / .InitPrice).RoundAs(2))
                     End If
                     .Summa = ((.Price * .Quantity).RoundAs(2))
                 ElseIf e.Column Is SummaCol Then
@@ -272,9 +272,9 @@ Partial Public Class MTReturnFromCustomerWindow
                         .Price = (.Summa / .Quantity).RoundAs(4)
                         If UseDiscount Then
                             If .InitPrice = 0 Then
-                                .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4) 'BUG 30759
+                                .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4)
                             Else
-                                .Discount = ((100 * (.InitPrice - .Price) / .InitPrice).RoundAs(2)) 'BUG 30759
+                                .Discount = ((100 * (.InitPrice - .Price) / .InitPrice).RoundAs(2))
                             End If
                         Else
                             .InitPrice = .Price

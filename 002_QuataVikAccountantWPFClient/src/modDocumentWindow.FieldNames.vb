@@ -133,7 +133,7 @@ Partial Module modDocumentWindow
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.NPassport
             Case "SumInWordsCur".ToUpper
                 GetFieldName = Core.Resources.SummaInWordsCur
-            Case "SumInWordsCur_En".ToUpper      'ADS#35227
+            Case "SumInWordsCur_En".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.SummaInWordsCurEng
             Case "CurrencyName".ToUpper
                 GetFieldName = Core.Resources.CurrencyName
@@ -246,7 +246,7 @@ Partial Module modDocumentWindow
             Case "SupBookNPageNRowN".ToUpper
                 GetFieldName = Core.Resources.SupBookNPageNRowN
             Case "PartnerAcc".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MatakararAccount 'ADS#28393
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.MatakararAccount
             Case "Allower".ToUpper
                 GetFieldName = Core.Resources.Allower
             Case "Mediator".ToUpper
@@ -562,55 +562,54 @@ Partial Module modDocumentWindow
                 GetFieldName = Core.Resources.FullNameFromDirectory
             Case "ItemList".ToUpper
                 GetFieldName = Resources.ItemList
-                '#520,
             Case "BenefitSumm".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.BenefitSumm
             Case "VacComensationSumm".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.VacComensationSumm '#561, 
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.VacComensationSumm
             Case "Month_AtEmpl_AtNatBudget".ToUpper
                 ' Combines five captions as "Month/Year Employer/Budget". There is one space
                 ' between the two pairs and a "/" inside each pair.
-                GetFieldName = Core.Resources.Month & "/" & Core.Resources.Year & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtEmployer & "/" & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtNationBudget '#679,
+                GetFieldName = Core.Resources.Month & "/" & Core.Resources.Year & " " & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtEmployer & "/" & QuataVik.Accountant.BusinessObjects.Resources.Resources.AtNationBudget
             Case "Groove".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Groove '#558, '#700, 
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Groove
             Case "EmplList".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgRepEmployList '#578,
-            Case "SocCard".ToUpper '#580,
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgRepEmployList
+            Case "SocCard".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.SocCardNumforPayList
-            Case "InOrderNum".ToUpper '#630,
+            Case "InOrderNum".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.InOrderNumber
-            Case "InOrderDate".ToUpper '#630,
+            Case "InOrderDate".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.EmplDateOn
-            Case "GiveDate".ToUpper '#630,
+            Case "GiveDate".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.GiveDate
-            Case "GivenBy".ToUpper '#630,
+            Case "GivenBy".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.GiveBy
-            Case "RegistrationPlace".ToUpper '#630,
+            Case "RegistrationPlace".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.RegistrationPlace
-            Case "StayPlace".ToUpper '#630,
+            Case "StayPlace".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.StayPlace
 
             Case "AccountInBank".ToUpper
-                GetFieldName = Core.Resources.HeaderAccountInBank 'ADS#904  #791  #782,   #644,
+                GetFieldName = Core.Resources.HeaderAccountInBank
             ' This label has no .ToUpper call, but it is already all capitals, so "fio", "Fio" and
             ' "FIO" still match. A new label written without .ToUpper must also be all capitals,
             ' or it will never match.
             Case "FIO"
-                GetFieldName = Core.Resources.FIO '#719,
+                GetFieldName = Core.Resources.FIO
             Case "InHand".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgInHand '#613,
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgInHand
             Case "Cashier".ToUpper
-                GetFieldName = Core.Resources.Cashier '#613,
+                GetFieldName = Core.Resources.Cashier
             Case "CalculatedBy".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgCalculatedBy '#669, 
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgCalculatedBy
             Case "CalculatedSalary".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.CalculatedSalary '#562, 
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.CalculatedSalary
             Case "PayableSalary".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.PayableSalary '#562, 
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.PayableSalary
             Case "Salary".ToUpper
-                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Salary '#562, 
+                GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.Salary
             Case "Respons".ToUpper
-                GetFieldName = Core.Resources.Respons '#1028, '#1084,
+                GetFieldName = Core.Resources.Respons
                 'GE
                 'Մատ.կարարի տեղեկատու 
             Case "MTListWithSalePrice".ToUpper 'E U V W
@@ -660,11 +659,10 @@ Partial Module modDocumentWindow
             Case "SuppDate".ToUpper
                 GetFieldName = Resources.DeliveryDate '"Delivery date"
 
-            Case "Day".ToUpper 'ADS#29226
+            Case "Day".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgListEntryDay
-            Case "BusinessAddresses".ToUpper 'ADS#31251
-                GetFieldName = Core.Resources.BusinessAddresses 'ADS#31251
-                ''#531,
+            Case "BusinessAddresses".ToUpper
+                GetFieldName = Core.Resources.BusinessAddresses
             Case "TotalVATSumm".ToUpper
                 ' The VAT caption is placed in parentheses directly after the total caption, with
                 ' no space, for example "Total(VAT)".
@@ -684,7 +682,7 @@ Partial Module modDocumentWindow
                 GetFieldName = Core.Resources.Summa & "(" & Core.Resources.OptionsVAT & ")"
             Case "SumWithVAT".ToUpper 'E U V W
                 GetFieldName = Core.Resources.Summa & "(" & Core.Resources.CostWithVAT & ")"
-            Case "RowCount".ToUpper ''#553,
+            Case "RowCount".ToUpper
                 GetFieldName = Core.Resources.RowCount
             Case "OldSum".ToUpper
                 GetFieldName = QuataVik.Accountant.BusinessObjects.Resources.Resources.OldSum
@@ -754,7 +752,7 @@ Partial Module modDocumentWindow
             Case "Name_TaxPayerID".ToUpper
                 ' Two captions are joined by "/" with no spaces, for example "Name/Tax code".
                 GetFieldName = String.Format("{0}/{1}", Resources.Name, Resources.OptionsTaxCode)
-            Case "WayBillList".ToUpper '#459,
+            Case "WayBillList".ToUpper
                 GetFieldName = QuataVik.Core.GE.Resources.WayBillList
             Case "InvoiceID".ToUpper
                 GetFieldName = QuataVik.Core.GE.Resources.InvoiceID

@@ -161,7 +161,7 @@ Partial Class DocumentsJournalDataView
                                         .DocLogComment = DocLogComment
                                     })
 
-                                    ' #48050: Set this data to all connected with selling Waybills
+                                    ' Set this data to all connected with selling Waybills
                                     For Each objWayBillRow In objDoc.WayBillList
                                         Dim objWaybill As MTInvoiceGE = Main.BOS.CS.LoadDocument(objWayBillRow.WayBillDocISN)
                                         objWaybill.InvoiceID = InvoiceId.ToString()
@@ -252,7 +252,7 @@ Partial Class DocumentsJournalDataView
                                         .DocLogComment = DocLogComment
                                     })
 
-                                    ' #48050: Set this data to all connected with selling Waybills
+                                    ' Set this data to all connected with selling Waybills
                                     For Each objWayBillRow In objDoc.WayBillList
                                         Dim objWaybill As MTInvoiceGE = Main.BOS.CS.LoadDocument(objWayBillRow.WayBillDocISN)
                                         objWaybill.InvoiceID = InvoiceId.ToString()
