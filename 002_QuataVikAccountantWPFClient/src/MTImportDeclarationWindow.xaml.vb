@@ -992,7 +992,7 @@ Public Class MTImportDeclarationWindow
 
     Protected Overrides Sub FillDocument(ByVal sr As StoreRequest)
         With Doc
-            .DocNum = CStr(BE_DocNum.Text)
+            .DocNum = BE_DocNum.Text
             If DC_Date.EditValue IsNot Nothing Then
                 .DocDate = CDate(DC_Date.EditValue)
             Else
@@ -1014,8 +1014,8 @@ Public Class MTImportDeclarationWindow
                 End If
             End If
 
-            .DeclarationNumber = CType(TE_DeclarationNumber.Text, String)
-            .Comment = CStr(CB_Comment.Text)
+            .DeclarationNumber = TE_DeclarationNumber.Text
+            .Comment = CB_Comment.Text
             .DistrSumBy = DD_DistrSumBy.Code
 
             .IncludeVATInCost = CType(CEC_IncludeVATInCost.IsChecked, Boolean)

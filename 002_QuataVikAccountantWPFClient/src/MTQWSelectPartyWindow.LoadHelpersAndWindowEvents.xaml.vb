@@ -280,8 +280,8 @@ Partial Public Class MTQWSelectPartyWindow
                 ' Size is saved only in the normal state, so a maximized window keeps the last
                 ' normal size.
                 If WindowState = System.Windows.WindowState.Normal Then
-                    RegistryKeys.SetValue("Width", CStr(Me.Width.ToString))
-                    RegistryKeys.SetValue("Height", CStr(Me.Height.ToString))
+                    RegistryKeys.SetValue("Width", Me.Width.ToString)
+                    RegistryKeys.SetValue("Height", Me.Height.ToString)
                     RegistryKeys.SetValue("State", "1")
                 ElseIf WindowState = System.Windows.WindowState.Maximized Then
                     RegistryKeys.SetValue("State", "0")

@@ -25,8 +25,7 @@ Namespace Converters
                 ElseIf img.Length > 100000 Then
                     Dim ms As New MemoryStream(img)
                     ms.Seek(0, SeekOrigin.Begin)
-                    Dim res = QuataVik.Core.UI.Settings.HostingEnvironment.CompressImage(ms)
-                    Return res
+                    Return QuataVik.Core.UI.Settings.HostingEnvironment.CompressImage(ms)
 
                 Else
                     Return img

@@ -456,14 +456,12 @@ Public Class TaxInvoiceTypesDataView
     End Sub
 
     Public Overrides Function Caption() As String
-        Dim sName = Core.Resources.TaxAccType
-        Return sName
+        Return Core.Resources.TaxAccType
     End Function
 
     Public Overrides ReadOnly Property Name() As String
         Get
-            Dim sName = If(MybAccDoc, "AccDocTypes", "TaxInvoiceTypes")
-            Return sName
+            Return If(MybAccDoc, "AccDocTypes", "TaxInvoiceTypes")
         End Get
     End Property
 End Class

@@ -105,8 +105,7 @@ Namespace Reports
         End Property
 
         Public Overrides Function Caption() As String
-            Dim CaptionCommon As String = BusinessObjects.Resources.Resources.MTStockTakingRep & " " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY
-            Return CaptionCommon
+            Return BusinessObjects.Resources.Resources.MTStockTakingRep & " " & DateBegin.FormatDDMMYY & " - " & DateEnd.FormatDDMMYY
         End Function
 
         Public Overrides ReadOnly Property LoadingIndication As LoadIndication
