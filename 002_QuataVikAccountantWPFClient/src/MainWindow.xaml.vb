@@ -1083,14 +1083,14 @@ Partial Public Class MainWindow
       ' Databases older than version 7016 are backed up first. They are then upgraded in exclusive
       ' mode through the progress window. A failed upgrade logs the user out before access rights
       ' or navigation are set up.
-      If crnt_version < 7016 Then
+      If crnt_version < DBManagement.DBManager.DBVersion Then
         Dim Backup As New BackupRestoreProcess(BOS, BOS.SqlServer, BOS.DatabaseName, BOS.CSBase.GetBackupDirectory(BOS.SqlServer))
         Dim now = Date.Now
         ' The backup name is the database name followed by date and time stamps, so backups from
         ' repeated upgrades get different names.
         Dim backupName = BOS.DatabaseName + " " + now.FormatYYYYMMDD + " " + now.FormatHHMMSS
         Mouse.OverrideCursor = Cursors.Wait
-        Backup.BackupProcess(backupName, String.Format(BusinessObjects.Resources.Resources.VersionChangeToX, 7016), now)
+        Backup.BackupProcess(backupName, String.Format(BusinessObjects.Resources.Resources.VersionChangeToX, DBManagement.DBManager.DBVersion), now)
         Mouse.OverrideCursor = Nothing
 
         mBOS.CSBase.SetDatabaseExclusiveModeOn()
@@ -1115,9 +1115,9 @@ Partial Public Class MainWindow
           If docsCount > 0 Then UI.Settings.GibraltarLogWarning($"Problematic FA documents count (Database - {BOS.DatabaseName}, TIN - {taxCode})", $"Documents count - {docsCount.ToString}, Database - {BOS.DatabaseName}, TIN - {taxCode}")
         End If
         blnCheckDocumentsData = True
-      ElseIf crnt_version > 7016 Then
+      ElseIf crnt_version > DBManagement.DBManager.DBVersion Then
         LogOut()
-        Throw New ASException(String.Format(Core.Resources.ExeVersOlderThenDBVers, 7016, crnt_version))
+        Throw New ASException(String.Format(Core.Resources.ExeVersOlderThenDBVers, DBManagement.DBManager.DBVersion, crnt_version))
       End If
     End If
     ' Access rights are rebuilt at every login. The access dictionary is filled only for users who

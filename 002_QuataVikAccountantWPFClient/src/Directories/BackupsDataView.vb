@@ -309,11 +309,11 @@ Namespace Directories
                         ' lower or a higher version shows its own message, and then the user is
                         ' logged out with LogOut(False).
                         Dim CurDBVersion As Integer = BOS.CoreParams.DBVersion
-                        If CurDBVersion < 7016 Then
-                            MessageBox.Show(String.Format(Core.Resources.DBVersOlderThenExeVers, CurDBVersion, 7016) & vbCr & Core.Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
+                        If CurDBVersion < DBManagement.DBManager.DBVersion Then
+                            MessageBox.Show(String.Format(Core.Resources.DBVersOlderThenExeVers, CurDBVersion, DBManagement.DBManager.DBVersion) & vbCr & Core.Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
-                        ElseIf CurDBVersion > 7016 Then
-                            MessageBox.Show(String.Format(Core.Resources.ExeVersOlderThenDBVers, 7016, CurDBVersion),
+                        ElseIf CurDBVersion > DBManagement.DBManager.DBVersion Then
+                            MessageBox.Show(String.Format(Core.Resources.ExeVersOlderThenDBVers, DBManagement.DBManager.DBVersion, CurDBVersion),
                                    CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
 

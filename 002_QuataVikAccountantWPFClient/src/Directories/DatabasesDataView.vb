@@ -275,11 +275,11 @@ Namespace Directories
                     ' out, whichever side is newer.
                     If drow.Name = BOS.DatabaseName Then
                         Dim dbVersion As Integer = BOS.CoreParams.DBVersion
-                        If dbVersion < 7016 Then
-                            MessageBox.Show(String.Format(Core.Resources.DBVersOlderThenExeVers, dbVersion, 7016) + vbCr + Core.Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
+                        If dbVersion < DBManagement.DBManager.DBVersion Then
+                            MessageBox.Show(String.Format(Core.Resources.DBVersOlderThenExeVers, dbVersion, DBManagement.DBManager.DBVersion) + vbCr + Core.Resources.LoginAgain, CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
-                        ElseIf dbVersion > 7016 Then
-                            MessageBox.Show(String.Format(Core.Resources.ExeVersOlderThenDBVers, 7016, dbVersion), CommonConst.ProgramName(), MessageBoxButton.OK)
+                        ElseIf dbVersion > DBManagement.DBManager.DBVersion Then
+                            MessageBox.Show(String.Format(Core.Resources.ExeVersOlderThenDBVers, DBManagement.DBManager.DBVersion, dbVersion), CommonConst.ProgramName(), MessageBoxButton.OK)
                             Settings.HostingEnvironment.LogOut(False)
                         End If
                     End If
@@ -381,8 +381,8 @@ Namespace Directories
             Dim databaseVersion As Integer = BOS.CSBase.GetDBVersionByDBName(drow.ServerName, DatabaseName)
             ' Reindexing requires the database version to be exactly 7016. Both older and newer
             ' databases are refused.
-            If Not databaseVersion = 7016 Then
-                Throw New ASException(String.Format(Core.Resources.DifferentProgramAndDBVersions, DatabaseName, databaseVersion, 7016))
+            If Not databaseVersion = DBManagement.DBManager.DBVersion Then
+                Throw New ASException(String.Format(Core.Resources.DifferentProgramAndDBVersions, DatabaseName, databaseVersion, DBManagement.DBManager.DBVersion))
             End If
 
             ' Defaults to False, and the prompt's default button is No.
