@@ -280,22 +280,22 @@ Partial Public Class OptionsWindow
     Private Sub StoreSalaryOptions()
         ' The calculation date is stored for every user. The other payroll settings are stored
         ' for admins only.
-        StoreParambyName(74, "WgCalcDate", WagesPanel)
+        StoreParambyName(BusinessObjects.ParamManager.WgCalcDateID, "WgCalcDate", WagesPanel)
         If Main.BOS.IsAdmin Then
-            StoreParambyName(10036, "TransitAccForVacCalc", WagesPanel)
-            StoreParambyName(78, "WgRoundDegree", WagesPanel)
-            StoreParambyName(90, "WgCalcAtOnce", WagesPanel)
-            StoreParambyName(208, "WgIncomeTaxPercent", WagesPanel)
-            StoreParambyName(10048, "WgEmployeeSocialTaxPercent", WagesPanel)
-            StoreParambyName(10049, "WgEmployerSocialTaxPercent", WagesPanel)
-            StoreParambyName(10050, "EmployerSocialTaxExpenseAcc", WagesPanel)
+            StoreParambyName(BusinessObjects.ParamManager.TransitAccForVacCalcID, "TransitAccForVacCalc", WagesPanel)
+            StoreParambyName(BusinessObjects.ParamManager.WgRoundDegreeID, "WgRoundDegree", WagesPanel)
+            StoreParambyName(BusinessObjects.ParamManager.WgCalcSalaryAtOnceID, "WgCalcAtOnce", WagesPanel)
+            StoreParambyName(BusinessObjects.ParamManager.WgIncomeTaxPercentID, "WgIncomeTaxPercent", WagesPanel)
+            StoreParambyName(BusinessObjects.ParamManager.WgEmployeeSocialTaxPercentID, "WgEmployeeSocialTaxPercent", WagesPanel)
+            StoreParambyName(BusinessObjects.ParamManager.WgEmployerSocialTaxPercentID, "WgEmployerSocialTaxPercent", WagesPanel)
+            StoreParambyName(BusinessObjects.ParamManager.WgEmployerSocialTaxExpenseAccID, "EmployerSocialTaxExpenseAcc", WagesPanel)
             ' Turning the HR system on creates HR documents first and then stores the flag. If
             ' creation throws, the flag stays off. Unticking the box is not written here.
             If CE_UseHRSystem.IsChecked.Value Then
                 If Not Main.BOS.Params.WgUseHRSystem Then
                     Mouse.OverrideCursor = Cursors.Wait
                     Main.BOS.CS.CreateHRDocsFromEmployees()
-                    StoreParambyName(10026, "UseHRSystem", WagesPanel)
+                    StoreParambyName(BusinessObjects.ParamManager.WgUseHRSystemID, "UseHRSystem", WagesPanel)
                     UseHRSystemChangedToChecked = True
                     Mouse.OverrideCursor = Nothing
                 End If
