@@ -32,18 +32,18 @@ namespace QuataVik.Tests
             return node.SelectSingleNode(path).InnerText;
         }
 
-        static T InvariantCulture<T>(Func<T> action)
+        static T InCulture<T>(CultureInfo culture, Func<T> action)
         {
             CultureInfo saved = CultureInfo.CurrentCulture;
-            CultureInfo.CurrentCulture = CultureInfo.InvariantCulture;
+            CultureInfo.CurrentCulture = culture;
             try { return action(); }
             finally { CultureInfo.CurrentCulture = saved; }
         }
 
-        static XmlElement Store(WayBill wayBill)
+        static XmlElement Store(WayBill wayBill, CultureInfo culture = null)
         {
             using (eWayBillsClient client = new eWayBillsClient())
-                return InvariantCulture(() => client.StoreWayBillToXML(wayBill));
+                return InCulture(culture ?? CultureInfo.InvariantCulture, () => client.StoreWayBillToXML(wayBill));
         }
 
         [Fact]
@@ -112,14 +112,7 @@ namespace QuataVik.Tests
             // Under a culture whose decimal separator is a comma the amounts are still sent with a dot.
             CultureInfo comma = (CultureInfo)CultureInfo.InvariantCulture.Clone();
             comma.NumberFormat.NumberDecimalSeparator = ",";
-            CultureInfo saved = CultureInfo.CurrentCulture;
-            CultureInfo.CurrentCulture = comma;
-            try
-            {
-                using (eWayBillsClient client = new eWayBillsClient())
-                    root = client.StoreWayBillToXML(wayBill);
-            }
-            finally { CultureInfo.CurrentCulture = saved; }
+            root = Store(wayBill, comma);
             Assert.Equal("1.5", Text(root, "GOODS_LIST/GOODS/QUANTITY"));
             Assert.Equal("45.5", Text(root, "TRANSPORT_COAST"));
         }
