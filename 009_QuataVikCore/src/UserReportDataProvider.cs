@@ -102,9 +102,7 @@ namespace QuataVik.Core
                             // it and applies Max and Min as strings.
                             PropertyInfo prop = mInnerProvider.RowType.GetProperty(srccol.Source);
                             ColumnType ct = ColumnType.String;
-                            if (prop == null)
-                                ct = ColumnType.String;
-                            else if (prop.PropertyType == typeof(string))
+                            if (prop == null || prop.PropertyType == typeof(string))
                                 ct = ColumnType.String;
                             else if (prop.PropertyType == typeof(decimal))
                                 ct = ColumnType.Decimal;
