@@ -182,7 +182,7 @@ namespace QuataVik.Core.Directories
             // SELECT below, plus two bytes. The two extra bytes stay zero and end up as '\0'
             // characters at the end of Comment.
             DataArray = new byte[Convert.ToInt32(reader.GetBytes(0, 0, null, 0, 0)) + 2];
-            reader.GetBytes(fCommentOrdinal, 0, DataArray, 0, 128);
+            reader.GetBytes(fCommentOrdinal, 0, DataArray, 0, DataArray.Length - 2);
             DocumentBodyReader DocBodyReader = null;
             var Comment = "";
             // Each byte becomes the char with the same code, one to one, before the
@@ -349,7 +349,7 @@ namespace QuataVik.Core.Directories
                 using (FileStream SourceFileStream = new FileStream(mBackupPath + "\\" + SourceFile, FileMode.Open, FileAccess.Read))
                 {
                     FileSize = SourceFileStream.Length;
-                    using (FileStream DestinationFileStream = new FileStream(DestFile, FileMode.OpenOrCreate, FileAccess.Write))
+                    using (FileStream DestinationFileStream = new FileStream(DestFile, FileMode.Create, FileAccess.Write))
                     {
                         // The loop ends only after a read returns 0 bytes. That last pass writes
                         // nothing and reports progress once more. Progress is offset/FileSize*100:
@@ -399,7 +399,7 @@ namespace QuataVik.Core.Directories
                         SqlComm.Parameters["@Buffer"].Size = BufferSize;
 
 
-                        using (FileStream DestinationFileStream = new FileStream(DestFile, FileMode.OpenOrCreate, FileAccess.Write))
+                        using (FileStream DestinationFileStream = new FileStream(DestFile, FileMode.Create, FileAccess.Write))
                         {
                             do
                             {
@@ -447,7 +447,7 @@ namespace QuataVik.Core.Directories
                     do
                     {
                         BytesRead = SourceFileStream.Read(Buffer, 0, BufferSize);
-                        using (FileStream DestinationFileStream = new FileStream(mBackupPath + "\\" + DestFile, FileMode.OpenOrCreate, FileAccess.Write))
+                        using (FileStream DestinationFileStream = new FileStream(mBackupPath + "\\" + DestFile, offset == 0 ? FileMode.Create : FileMode.OpenOrCreate, FileAccess.Write))
                         {
                             DestinationFileStream.Position = offset;
                             DestinationFileStream.Write(Buffer, 0, BytesRead);
