@@ -473,8 +473,7 @@ Public Class CashInWindow
                 ECR.GetDateAndTime(strDate, strTime)
                 Dim ECRDate As Date
                 Dim ECRTime As DateTimeOffset
-                DateTimeOffset.TryParse(strDate, ECRTime)
-                If Not IsNothing(ECRTime) Then
+                If DateTimeOffset.TryParse(strDate, ECRTime) Then
                     ECRDate = DateSerial(ECRTime.Year, ECRTime.Month, ECRTime.Day)
                     If ECRDate <> DC_Date.EditValue.Value Then
                         MessageBox.Show(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.DocDateDifferECRDate, ECRDate.FormatDDMMYY), Core.Resources.PrintECRCheck, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
