@@ -344,12 +344,12 @@ Public Class CurrencyConversionWindow
 
         DD_DbSyntAcc.IsReadOnly = OnEdit
         DD_DbCurrCode.IsReadOnly = OnEdit
-        DD_DbPartnerCode.IsReadOnly = OnEdit
+        DD_DbPartnerCode.IsReadOnly = OnEdit OrElse Not DD_DbPartnerCode.IsRequired
         CE_DbSumma.IsReadOnly = OnEdit
 
         DD_CrSyntAcc.IsReadOnly = OnEdit
         DD_CrCurrCode.IsReadOnly = OnEdit
-        DD_CrPartnerCode.IsReadOnly = OnEdit
+        DD_CrPartnerCode.IsReadOnly = OnEdit OrElse Not DD_CrPartnerCode.IsRequired
         CE_CrSumma.IsReadOnly = OnEdit
 
         DD_TransitSyntAcc.IsReadOnly = OnEdit
@@ -360,27 +360,27 @@ Public Class CurrencyConversionWindow
         CEC_PrevDayRate.IsReadOnly = OnEdit
 
         If Doc.ParamAnalyticsCount <> 0 Then
-            DD_DbAnalytic1Code.IsReadOnly = OnEdit
-            DD_CrAnalytic1Code.IsReadOnly = OnEdit
+            DD_DbAnalytic1Code.IsReadOnly = OnEdit OrElse Not DD_DbAnalytic1Code.IsRequired
+            DD_CrAnalytic1Code.IsReadOnly = OnEdit OrElse Not DD_CrAnalytic1Code.IsRequired
 
-            DD_TransitPartnerCode.IsReadOnly = OnEdit
-            DD_TransitAnalytic1Code.IsReadOnly = OnEdit
+            DD_TransitPartnerCode.IsReadOnly = OnEdit OrElse Not DD_TransitPartnerCode.IsRequired
+            DD_TransitAnalytic1Code.IsReadOnly = OnEdit OrElse Not DD_TransitAnalytic1Code.IsRequired
 
-            DD_IncPartnerCode.IsReadOnly = OnEdit
-            DD_IncAnalytic1Code.IsReadOnly = OnEdit
+            DD_IncPartnerCode.IsReadOnly = OnEdit OrElse Not DD_IncPartnerCode.IsRequired
+            DD_IncAnalytic1Code.IsReadOnly = OnEdit OrElse Not DD_IncAnalytic1Code.IsRequired
 
-            DD_ExpPartnerCode.IsReadOnly = OnEdit
-            DD_ExpAnalytic1Code.IsReadOnly = OnEdit
+            DD_ExpPartnerCode.IsReadOnly = OnEdit OrElse Not DD_ExpPartnerCode.IsRequired
+            DD_ExpAnalytic1Code.IsReadOnly = OnEdit OrElse Not DD_ExpAnalytic1Code.IsRequired
 
             If Doc.ParamAnalyticsCount = 2 Then
-                DD_DbAnalytic2Code.IsReadOnly = OnEdit
-                DD_CrAnalytic2Code.IsReadOnly = OnEdit
+                DD_DbAnalytic2Code.IsReadOnly = OnEdit OrElse Not DD_DbAnalytic2Code.IsRequired
+                DD_CrAnalytic2Code.IsReadOnly = OnEdit OrElse Not DD_CrAnalytic2Code.IsRequired
 
-                DD_TransitAnalytic2Code.IsReadOnly = OnEdit
+                DD_TransitAnalytic2Code.IsReadOnly = OnEdit OrElse Not DD_TransitAnalytic2Code.IsRequired
 
-                DD_IncAnalytic2Code.IsReadOnly = OnEdit
+                DD_IncAnalytic2Code.IsReadOnly = OnEdit OrElse Not DD_IncAnalytic2Code.IsRequired
 
-                DD_ExpAnalytic2Code.IsReadOnly = OnEdit
+                DD_ExpAnalytic2Code.IsReadOnly = OnEdit OrElse Not DD_ExpAnalytic2Code.IsRequired
             End If
         End If
 
@@ -785,6 +785,8 @@ Public Class CurrencyConversionWindow
                     ' LoadDataToControls.
                     BOS.CS.GetExchangeRates(DD_DbCurrCode.Code, DC_Date.EditValue.Value.AddDays(If(CEC_PrevDayRate.IsChecked.GetValueOrDefault, -1, 0)), dValueDb, dCountDb)
                 Catch ex As Exception
+                    dValueDb = 0
+                    dCountDb = 0
                     If Not IsProcessingLoadDataToControls Then
                         Settings.ErrorHandler(ex)
                     End If
@@ -909,6 +911,8 @@ Public Class CurrencyConversionWindow
                 Try
                     BOS.CS.GetExchangeRates(DD_CrCurrCode.Code, DC_Date.EditValue.Value.AddDays(If(CEC_PrevDayRate.IsChecked.GetValueOrDefault, -1, 0)), dValueCr, dCountCr)
                 Catch ex As Exception
+                    dValueCr = 0
+                    dCountCr = 0
                     If Not IsProcessingLoadDataToControls Then
                         Settings.ErrorHandler(ex)
                     End If
