@@ -211,10 +211,10 @@ Partial Public Class DatabaseArchivationWindow
         ' The loop keeps going after a failure, but every failure sets the same error text, so the
         ' result does not depend on which character failed.
         For i = 0 To Bytes.Count - 1 Step 2
-            ' Each pair of UTF-16 little-endian bytes is rebuilt into one Short value, low byte
+            ' Each pair of UTF-16 little-endian bytes is rebuilt into one Integer value, low byte
             ' first. Example: "A" gives bytes 65,0, value 65, which passes; "é" gives bytes 233,0,
             ' value 233, which is above 127 and fails.
-            Dim Code As Short = ((CShort(Bytes(i + 1)) << 8) Or Bytes(i))
+            Dim Code As Integer = ((CInt(Bytes(i + 1)) << 8) Or Bytes(i))
             If Code > 127 Then
                 e.IsValid = False
                 e.ErrorContent = Core.Resources.InvalidDBName
@@ -238,7 +238,7 @@ Partial Public Class DatabaseArchivationWindow
         Val = Val.Trim
         Dim Bytes() As Byte = System.Text.Encoding.Unicode.GetBytes(Val)
         For i = 0 To Bytes.Count - 1 Step 2
-            Dim Code As Short = ((CShort(Bytes(i + 1)) << 8) Or Bytes(i))
+            Dim Code As Integer = ((CInt(Bytes(i + 1)) << 8) Or Bytes(i))
             If Code > 127 Then
                 e.IsValid = False
                 e.ErrorContent = Core.Resources.InvalidDBName
