@@ -156,7 +156,7 @@ Public Class DatabaseWindow : Inherits DialogWindow
             ' the pair and tested against 127. Example: "é" encodes as E9 00 and gives 233, which
             ' is rejected.
             For i = 0 To bytes.Count - 1 Step 2
-                Dim ch = (CShort(bytes(i + 1)) << 8) Or bytes(i)
+                Dim ch = (CInt(bytes(i + 1)) << 8) Or bytes(i)
                 If ch > 127 Then
                     Throw New ASException(Core.Resources.InvalidDBName)
                 End If
