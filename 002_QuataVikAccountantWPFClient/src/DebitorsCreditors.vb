@@ -62,8 +62,8 @@ Public Class DebitorsCreditors
 
         ' These parameter names are the keys the properties, ReportTitle and the dialog values
         ' look up. Renaming one here breaks those reads.
-        AddParameter("DateBegin", QuataVik.Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-        AddParameter("DateEnd", QuataVik.Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+        AddParameter("DateBegin", QuataVik.Core.Resources.DatePeriodBegin, DateStart, "dd/MM/yy", True, Nothing)
+        AddParameter("DateEnd", QuataVik.Core.Resources.DatePeriodEnd, DateEnd, "dd/MM/yy", True, Nothing)
         AddParameter("ChartKind", QuataVik.Core.Resources.DiagramKind, CType(0, QuataVik.Core.UI.ChartType), "", True, Nothing)
         AddParameter("CalcPeriod", QuataVik.Core.Resources.ChartsBy, ReportPeriod.Month, "", True, Nothing)
     End Sub
