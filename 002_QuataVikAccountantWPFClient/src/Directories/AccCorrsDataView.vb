@@ -139,14 +139,21 @@ Namespace Directories
 			Mouse.OverrideCursor = Cursors.Wait
 
 			Dim rows = Main.CurrentViewPanel.GetSelectedRows(Of AccCorrsRow)
-			For Each row In rows
-				BOS.BeginTrans()
-				d.Delete(row.SyntAcc, row.CorrSyntAcc, row.TS)
-				BOS.CommitTrans()
-			Next
-
-			Main.CurrentViewPanel.Refresh(False)
-			Mouse.OverrideCursor = Nothing
+			Try
+				For Each row In rows
+					BOS.BeginTrans()
+					Try
+						d.Delete(row.SyntAcc, row.CorrSyntAcc, row.TS)
+						BOS.CommitTrans()
+					Catch
+						BOS.RollBackTrans()
+						Throw
+					End Try
+				Next
+			Finally
+				Main.CurrentViewPanel.Refresh(False)
+				Mouse.OverrideCursor = Nothing
+			End Try
 		End Sub
 
 		''' <summary>
