@@ -154,6 +154,7 @@ Namespace Directories
                     ' TS is stored only in Edit mode, and EditValidation reads it back for the
                     ' provider's Edit call.
                     dlg.Properties.Add("TS", row.TS)
+                    dlg.Properties.Add("Type", row.Type)
                 End If
                 AddHandler dlg.WindowValidation, AddressOf EditValidation
                 ' The code field is read-only in Edit mode, so focus starts on the name.
@@ -186,7 +187,7 @@ Namespace Directories
                 Dim CpaDp As CPACodesDataProvider = CType(DataProvider, CPACodesDataProvider)
                 Dim Code As String = CStr(dialog.Value("Code"))
                 BOS.BeginTrans()
-                CpaDp.Edit(Code, CStr(dialog.Value("Caption")), "1", CType(dialog.Properties("TS"), Byte()))
+                CpaDp.Edit(Code, CStr(dialog.Value("Caption")), CStr(dialog.Properties("Type")), CType(dialog.Properties("TS"), Byte()))
                 BOS.CommitTrans()
                 If CurrentViewPanel IsNot Nothing Then
                     CurrentViewPanel.Update(Code, True)
