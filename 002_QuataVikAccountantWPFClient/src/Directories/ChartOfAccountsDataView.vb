@@ -497,7 +497,7 @@ Namespace Directories
                                     AnalyticObject = BOS.Cache.AnalyticGroup2.GetAnalyticGroup2ByCode(AnalyticCode, True)
                                 End If
                                 If AnalyticObject Is Nothing Then
-                                    Throw New ASException(String.Format(If(IsAnalytic1, Resources.Resources.Analytic1CodeIsNotExist, Resources.Resources.Analytic2CodeIsNotExist)), AnalyticCode)
+                                    Throw New ASException(String.Format(If(IsAnalytic1, Resources.Resources.Analytic1CodeIsNotExist, Resources.Resources.Analytic2CodeIsNotExist), AnalyticCode))
                                 End If
                                 System.Windows.Input.Mouse.OverrideCursor = System.Windows.Input.Cursors.Wait
                                 ' The code is passed, not the cache object; the lookup above only
