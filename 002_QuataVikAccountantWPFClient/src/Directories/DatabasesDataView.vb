@@ -509,7 +509,7 @@ Namespace Directories
                     Mouse.OverrideCursor = Cursors.Wait
                     ' The check connects to the "master" database of the entered server, so it
                     ' does not depend on any company database existing there.
-                    BOS.ConnectionManager.CreateConnection("master", TE_ServerName.Text, False)
+                    BOS.ConnectionManager.CreateConnection("master", TE_ServerName.Text, False).Dispose()
                     Mouse.OverrideCursor = Nothing
                     MessageBox.Show(String.Format(Core.Resources.ConnectionEstablished, TE_ServerName.Text), BusinessObjects.Resources.Resources.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Information)
                 Catch
