@@ -48,7 +48,7 @@ Namespace Directories
 
             State = ProgressState.Finished
             Dim PartCode As String = BOS.Params.NextPartner
-            Dim Groups = mWayBills.GroupBy(Function(Row) New With {.BuyerTIN = Row.BuyerTIN, .BuyerName = Row.BuyerName}, Function(e, f) New With {e.BuyerTIN, e.BuyerName, .GroupRow = f})
+            Dim Groups = mWayBills.GroupBy(Function(Row) New With {Key .BuyerTIN = Row.BuyerTIN, Key .BuyerName = Row.BuyerName}, Function(e, f) New With {e.BuyerTIN, e.BuyerName, .GroupRow = f})
             Dim GroupsCount As Integer = Groups.Count
             Dim step1 As Integer = 1
             If GroupsCount <> 0 Then
@@ -109,8 +109,11 @@ Namespace Directories
                     End If
 
                     Partner.VATPayer = RSGEClient.IsVATPayer(Partner.TaxCode)
-                    ' A partner is stored only if the current code is free. Otherwise nothing is
-                    ' stored, but the transaction is still committed.
+                    ' Codes already taken are passed over first, so the partner is stored under a
+                    ' free code. The transaction is committed either way.
+                    Do While BOS.CS.PartnerExists(Partner.PartCode)
+                        Partner.PartCode = Partner.PartCode.NextDocNum(12)
+                    Loop
                     If Not BOS.CS.PartnerExists(Partner.PartCode) Then
                         ' A non-empty tax code already in the directory skips the buyer. Empty tax
                         ' codes are never treated as duplicates.
@@ -216,6 +219,9 @@ ON_ERROR_NEXT_ROW:
                     End If
 
                     Partner.VATPayer = RSGEClient.IsVATPayer(Partner.TaxCode)
+                    Do While BOS.CS.PartnerExists(Partner.PartCode)
+                        Partner.PartCode = Partner.PartCode.NextDocNum(12)
+                    Loop
                     If Not BOS.CS.PartnerExists(Partner.PartCode) Then
                         ' Invoices are not grouped by buyer, so repeat buyers are caught only here
                         ' by a non-empty tax code.
