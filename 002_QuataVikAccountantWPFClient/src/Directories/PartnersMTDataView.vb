@@ -851,9 +851,14 @@ Namespace Directories
                         ' ID -1, so imported mappings have no internal material until one is
                         ' assigned. InsertCount adds up the UpdateCount value after each call, and
                         ' this total is what the import summary reports per waybill.
-                        InnerDataProvider.Add(CurrentPartner.PartID, "1", CurrentGood.BarCode, CurrentGood.Name, CurrentItemUnitCode, -1, "", 1, -1, UpdateCount, False)
-                        InsertCount += UpdateCount
-                        BOS.CommitTrans()
+                        Try
+                            InnerDataProvider.Add(CurrentPartner.PartID, "1", CurrentGood.BarCode, CurrentGood.Name, CurrentItemUnitCode, -1, "", 1, -1, UpdateCount, False)
+                            InsertCount += UpdateCount
+                            BOS.CommitTrans()
+                        Catch
+                            BOS.RollBackTrans()
+                            Throw
+                        End Try
                         Dim rowKey As New PartnerMTRow.PartnerMTRowKey With {.PartID = CurrentPartner.PartID, .PartItemCode = CurrentGood.BarCode, .PartItemUnitCode = CurrentItemUnitCode}
                         Main.CurrentViewPanel.Update(rowKey)
                     End If
