@@ -89,6 +89,7 @@ Namespace Directories
                             ' A failed row is rolled back and skipped. lastCode has already
                             ' advanced, so its code is left unused.
                             BOS.RollBackTrans()
+                            FailedCount += 1
                             Continue For
                         End Try
 
@@ -116,6 +117,7 @@ Namespace Directories
 
         Private ItemIndex As Integer = -1
         Public ImportedCount As Integer = 0
+        Public FailedCount As Integer = 0
 
     End Class
 

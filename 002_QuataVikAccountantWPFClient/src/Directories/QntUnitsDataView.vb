@@ -312,11 +312,10 @@ Namespace Directories
           Dim dialog As New ProgressImportWayBillUnits(client, provider)
           dialog.ShowDialog()
           Dim importedCount As Integer = dialog.ImportedCount
-          ' The panel is refreshed only when at least one unit was imported. The second format
-          ' argument is always 0.
+          ' The panel is refreshed only when at least one unit was imported.
           If Not importedCount = 0 Then
             If Not Main.CurrentViewPanel Is Nothing Then Main.CurrentViewPanel.Refresh()
-            UI.MessageBox.Show(String.Format(Core.Resources.ImportCompletedWithErrors, importedCount, 0),
+            UI.MessageBox.Show(String.Format(Core.Resources.ImportCompletedWithErrors, importedCount, dialog.FailedCount),
                                Core.Resources.ImportSuccessfullyCompleted)
           Else
             UI.MessageBox.Show(Core.GE.Resources.NoDataForImport, Core.GE.Resources.Import_eWayBillUnits)
