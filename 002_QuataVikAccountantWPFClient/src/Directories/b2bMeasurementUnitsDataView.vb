@@ -20,7 +20,7 @@ Namespace Directories
             With dvp
                 ' The default sort applies only when the user has not chosen one.
                 If Not .IsSorted Then
-                    .ColumnSortOrder("Brief") = DevExpress.Data.ColumnSortOrder.Descending
+                    .ColumnSortOrder("Brief") = DevExpress.Data.ColumnSortOrder.Ascending
                 End If
             End With
         End Sub
