@@ -179,7 +179,9 @@ Namespace ExportData
         ''' with ShowDialog. During an export the Closing handler cancels the close.
         ''' </summary>
         Private Sub CancelPressed()
-            InnerState = ExportDataRowState.Canceled
+            If InnerState <> ExportDataRowState.Checking Then
+                InnerState = ExportDataRowState.Canceled
+            End If
             DialogResult = False
         End Sub
 
@@ -335,20 +337,31 @@ Namespace ExportData
             ' success, errors or cancellation.
             InnerState = ExportDataRowState.FinishedOk
             CancelButton.IsEnabled = True
+            StartButton.IsEnabled = True
 
             ' The writer is ended, flushed and closed before the stream, so its buffered output
             ' reaches the file first.
-            If XmlWriter IsNot Nothing Then
-                XmlWriter.WriteEndElement()
-                XmlWriter.WriteEndDocument()
-                XmlWriter.Flush()
-                XmlWriter.Close()
-                If FS IsNot Nothing Then
-                    FS.Flush()
-                    FS.Close()
+            Try
+                If XmlWriter IsNot Nothing Then
+                    Try
+                        XmlWriter.WriteEndElement()
+                        XmlWriter.WriteEndDocument()
+                        XmlWriter.Flush()
+                    Catch ex As Exception
+                        Settings.ErrorHandler(ex)
+                    Finally
+                        Try
+                            XmlWriter.Close()
+                        Finally
+                            If FS IsNot Nothing Then
+                                FS.Close()
+                            End If
+                        End Try
+                    End Try
                 End If
-            End If
-            Mouse.OverrideCursor = Nothing
+            Finally
+                Mouse.OverrideCursor = Nothing
+            End Try
         End Sub
 
         ''' <summary>
