@@ -462,7 +462,7 @@ Public Class FAREC_RVL_PRTDocumentWindow
 
     Private Sub DD_FAInvNum_EditValueChanged(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles DD_FAInvNum.EditValueChanged
         ' The recalculation runs only when the value's text actually changes.
-        If e.NewValue.ToString() <> e.OldValue.ToString() Then
+        If Convert.ToString(e.NewValue) <> Convert.ToString(e.OldValue) Then
             DC_DateValueChanged()
         End If
     End Sub
