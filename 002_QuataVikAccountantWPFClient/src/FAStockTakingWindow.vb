@@ -354,7 +354,9 @@ Public Class FAStockTakingWindow
                     ' The card's responsible person comes from the department record, not from
                     ' DD_ResponsePerson on this form.
                     Dim FADept As BusinessObjects.Directories.FADepartmentsCacheRow = Main.BOS.Cache.FADepartments.GetFADepartmentByCode(DD_FADepartment.Code, False, True)
-                    .ResponsePersonCode = FADept.EmplCode
+                    If FADept IsNot Nothing Then
+                        .ResponsePersonCode = FADept.EmplCode
+                    End If
                 End If
                 .FinBalSum = SR.ActualValue
                 .TaxBalSum = SR.ActualValue
@@ -402,7 +404,7 @@ Public Class FAStockTakingWindow
         ' Codes are compared after TrimEnd, so a value that differs only by trailing spaces
         ' does not overwrite the responsible person. A real department change always replaces
         ' the person with the department's EmplCode when the department is found.
-        If e.NewValue.ToString.TrimEnd <> e.OldValue.ToString.TrimEnd Then
+        If Convert.ToString(e.NewValue).TrimEnd <> Convert.ToString(e.OldValue).TrimEnd Then
             Dim FADept As BusinessObjects.Directories.FADepartmentsCacheRow = Main.BOS.Cache.FADepartments.GetFADepartmentByCode(DD_FADepartment.Code, False, True)
             If FADept IsNot Nothing Then
                 DD_ResponsePerson.Code = FADept.EmplCode
