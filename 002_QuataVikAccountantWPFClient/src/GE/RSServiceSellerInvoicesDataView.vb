@@ -116,12 +116,18 @@ Public Class RSServiceSellerInvoicesDataView
                 If InvoceData.Goods.First.WayBillId > 0 Then
 
                     WayBillsList = New List(Of QuataVik.Core.GE.eWayBills.WayBill)()
-                    Using eWayBillsService = New eWayBillsClient(2, AddressOf RSIdentityProvider.GetRSIdentity)
-                        For Each GoodRow In InvoceData.Goods
-                            WayBill = eWayBillsService.LoadWayBillByID(InvoceData.Goods.First.WayBillId)
-                            If Not WayBill Is Nothing Then WayBillsList.Add(WayBill)
-                        Next GoodRow
-                    End Using
+                    Try
+                        Using eWayBillsService = New eWayBillsClient(2, AddressOf RSIdentityProvider.GetRSIdentity)
+                            For Each WayBillId In InvoceData.Goods.Where(Function(g) g.WayBillId > 0).Select(Function(g) g.WayBillId).Distinct()
+                                WayBill = eWayBillsService.LoadWayBillByID(WayBillId)
+                                If Not WayBill Is Nothing Then WayBillsList.Add(WayBill)
+                            Next WayBillId
+                        End Using
+                    Catch ex As Exception
+                        CountErrors += 1
+                        AddMessageToRepViewer(errorsRepViewer, InvoceData, ex.Message)
+                        Continue For
+                    End Try
 
                     ' Each invoice gets its own transaction. Any waybill failure throws, so no
                     ' waybill of that invoice is kept and the invoice counts as one error.
