@@ -208,6 +208,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
     Protected Overrides Sub OnEdit()
         MyBase.OnEdit()
         LoadDataToControls()
+        SetReadOnlyOnEditOnNewAfterSave(Not Doc.IsDraftOrDeleted, False)
         ' On edit, focus starts on the order number.
         SetFocusOnActivation = BE_DocNum
         WriteDocItemInHistory(Doc)
