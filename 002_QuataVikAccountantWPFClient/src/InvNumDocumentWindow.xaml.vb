@@ -649,7 +649,7 @@ Public Class InvNumDocumentWindow
 
     Private Sub TE_Caption_EditValueChanging(ByVal sender As Object, ByVal e As DevExpress.Xpf.Editors.EditValueChangingEventArgs) Handles TE_Caption.EditValueChanging
         If String.IsNullOrWhiteSpace(CType(TE_FullCaption.EditValue, String)) Then
-            TE_FullCaption.EditValue = TE_Caption.EditValue
+            TE_FullCaption.EditValue = e.NewValue
         End If
     End Sub
 
@@ -709,7 +709,7 @@ Public Class InvNumDocumentWindow
 		' Only a real change counts, so values differing just by trailing spaces are ignored. The
 		' department's employee always replaces the responsible person. Its expense account is
 		' used only while that field is empty.
-		If e.NewValue.ToString.TrimEnd <> e.OldValue.ToString.TrimEnd Then
+		If Convert.ToString(e.NewValue).TrimEnd <> Convert.ToString(e.OldValue).TrimEnd Then
             Dim Department As FADepartmentsCacheRow = Main.BOS.Cache.FADepartments.GetFADepartmentByCode(DD_FADepartment.Code, False)
 			If Department Is Nothing Then Exit Sub
 			With Department
@@ -727,7 +727,7 @@ Public Class InvNumDocumentWindow
         ' On a real type change, use life and the balance and depreciation accounts are filled
         ' from the type only when they are editable and still zero or empty, so user entries
         ' survive. Use life becomes required only when the type defines one.
-        If e.NewValue.ToString.TrimEnd <> e.OldValue.ToString.TrimEnd Then
+        If Convert.ToString(e.NewValue).TrimEnd <> Convert.ToString(e.OldValue).TrimEnd Then
             Dim FAType As FATypesCacheRow = Main.BOS.Cache.FATypes.GetFATypeByCode(DD_FAType.Code)
             If FAType IsNot Nothing Then
                 With FAType
@@ -1092,10 +1092,14 @@ Public Class InvNumDocumentWindow
 	Protected Overrides Sub AfterStore(sr As StoreRequest, ByVal isNewDocument As Boolean)
         With PPP_Or_PUR_InvNumDoc
             If isNewDocument Then
-                ' The next inventory number is advanced only for new documents, and only from this
-                ' document's own code. Until a save, the number shown by SetNextFAInvNumNumber is
-                ' just a proposal.
-                Main.BOS.Params.NextInvNum = .InvNumCode.NextDocNum(12)
+                ' The next inventory number is advanced only for new documents, from the last code
+                ' of the group range or else from this document's own code. Until a save, the
+                ' number shown by SetNextFAInvNumNumber is just a proposal.
+                If mListOfInvNumCodes.Count > 0 Then
+                    Main.BOS.Params.NextInvNum = mListOfInvNumCodes(mListOfInvNumCodes.Count - 1).NextDocNum(12)
+                Else
+                    Main.BOS.Params.NextInvNum = .InvNumCode.NextDocNum(12)
+                End If
             End If
             ' The document number was proposed from the counter of the kind the window opened
             ' with, so after a swap the counter of the old kind is checked as well. A counter
