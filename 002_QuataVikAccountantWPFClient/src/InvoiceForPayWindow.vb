@@ -885,15 +885,17 @@ Public Class InvoiceForPayWindow
     End Sub
 
     ''' <summary>
-    ''' Works only when every list row is visible, because the row handle is used directly as
-    ''' the list index. Example: moving up from handle 3 moves the row from index 3 to index 2.
+    ''' Works only when every list row is visible. The row is moved by the list indexes of the row
+    ''' and its displayed neighbour, because a sorted grid's row handle is not the list index.
     ''' </summary>
     Private Sub InvoiceGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles InvoiceGrid.MovingRowUp
         If Me.InvoiceTableView.Grid.VisibleRowCount = Me.InvoicesList.Count Then
             Dim Row As MTInvoiceRetail.MTInvoiceSpecificationRow = DirectCast(Me.InvoiceGrid.Grid.GetRow(e.rowHandle), MTInvoiceRetail.MTInvoiceSpecificationRow)
             If Row IsNot Nothing Then
-                Me.InvoicesList.RemoveAt(e.rowHandle)
-                Me.InvoicesList.Insert(e.rowHandle - 1, Row)
+                Dim listIndex As Integer = Me.InvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = Me.InvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                Me.InvoicesList.RemoveAt(listIndex)
+                Me.InvoicesList.Insert(targetIndex, Row)
             End If
         End If
     End Sub
@@ -902,8 +904,10 @@ Public Class InvoiceForPayWindow
         If Me.InvoiceTableView.Grid.VisibleRowCount = Me.InvoicesList.Count Then
             Dim Row As MTInvoiceRetail.MTInvoiceSpecificationRow = DirectCast(Me.InvoiceGrid.Grid.GetRow(e.rowHandle), MTInvoiceRetail.MTInvoiceSpecificationRow)
             If Row IsNot Nothing Then
-                Me.InvoicesList.RemoveAt(e.rowHandle)
-                Me.InvoicesList.Insert(e.rowHandle + 1, Row)
+                Dim listIndex As Integer = Me.InvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = Me.InvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                Me.InvoicesList.RemoveAt(listIndex)
+                Me.InvoicesList.Insert(targetIndex, Row)
             End If
         End If
     End Sub
@@ -1147,6 +1151,10 @@ Public Class InvoiceForPayWindow
                     ' A failed lookup is not reported. The row's item details are cleared,
                     ' including the quantity.
                     With row
+                        .MTID = -1
+                        .ServID = -1
+                        .MTCode = ""
+                        .ServCode = ""
                         .ItemName = ""
                         .ItemID = -1
                         .UnitBrief = ""
@@ -1204,7 +1212,7 @@ Public Class InvoiceForPayWindow
                 Else
                     row.Discount = ((100 * (row.InitPrice - row.Price)) / row.InitPrice).RoundAs(2)
                 End If
-                row.Summa = row.Quantity * row.Price
+                row.Summa = (row.Quantity * row.Price).RoundAs(2)
             ElseIf e.Column Is Me.SummaCol Then
                 ' The price is derived from the sum only when the quantity is positive;
                 ' otherwise the price is kept. Example: 45 / 3 = 15, and with discount 10 the
