@@ -903,13 +903,15 @@ Public Class MTComplectationWindow
     End Sub
 
     Private Sub MTComplectPartsGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTComplectPartsGrid.MovingRowUp
-        ' Rows are moved in the list only when every row is visible, so the row handle can be
-        ' used as a list index.
+        ' Rows are moved in the list only when every row is visible, by the list indexes of the row
+        ' and its displayed neighbour, because a sorted grid's row handle is not the list index.
         If Me.MTComplectTableView.Grid.VisibleRowCount = MTComplectPartsList.Count Then
             Dim currentRow As MTComplectation.MTComplectationSpecificationRow = DirectCast(Me.MTComplectPartsGrid.Grid.GetRow(e.rowHandle), MTComplectation.MTComplectationSpecificationRow)
             If currentRow IsNot Nothing Then
-                MTComplectPartsList.RemoveAt(e.rowHandle)
-                MTComplectPartsList.Insert(e.rowHandle - 1, currentRow)
+                Dim listIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                MTComplectPartsList.RemoveAt(listIndex)
+                MTComplectPartsList.Insert(targetIndex, currentRow)
             End If
         End If
     End Sub
@@ -918,8 +920,10 @@ Public Class MTComplectationWindow
         If Me.MTComplectTableView.Grid.VisibleRowCount = MTComplectPartsList.Count Then
             Dim currentRow As MTComplectation.MTComplectationSpecificationRow = DirectCast(Me.MTComplectPartsGrid.Grid.GetRow(e.rowHandle), MTComplectation.MTComplectationSpecificationRow)
             If currentRow IsNot Nothing Then
-                MTComplectPartsList.RemoveAt(e.rowHandle)
-                MTComplectPartsList.Insert(e.rowHandle + 1, currentRow)
+                Dim listIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                MTComplectPartsList.RemoveAt(listIndex)
+                MTComplectPartsList.Insert(targetIndex, currentRow)
             End If
         End If
     End Sub
@@ -927,7 +931,7 @@ Public Class MTComplectationWindow
     Private Sub DD_Complect_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles DD_Complect.EditValueChanged
         ' On a real kit change, the kit's material card sets the document MTID and the
         ' quantity format. It also fills the kit account with the material's account.
-        If e.OldValue.ToString.Trim <> e.NewValue.ToString.Trim Then
+        If Trim(CStr(e.OldValue)) <> Trim(CStr(e.NewValue)) Then
             With Doc
 
                 .MTComplectCode = DD_Complect.Code
