@@ -383,6 +383,7 @@ Public Class MTExpenseWindow
             ' The copy gets its own RowId and automatic lot selection, so it shares no selected
             ' lots with its source.
             dr.PartyMethod = Core.Resources.AutoSelection
+            dr.Summa = 0
             dr.RowId = maxRowId
             MTExpensesList.Add(dr)
             maxRowId += 1
@@ -553,11 +554,19 @@ Public Class MTExpenseWindow
                     End If
                     Dim CodeStr As String = e.Value.ToString
                     ' On a duplicate code, the user is asked once. Yes keeps the duplicate. No
-                    ' clears this row's code and stops without loading the material.
+                    ' clears this row's code, lots and material fields and stops without loading the material.
                     For Each MTR In MTExpensesList
                         If RowObject IsNot MTR AndAlso CodeStr = MTR.MTCode Then
                             If Core.UI.MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, CodeStr), BusinessObjects.Common.CommonConst.ProgramName, Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question, Windows.MessageBoxResult.Yes) = Windows.MessageBoxResult.No Then
                                 RowObject.MTCode = ""
+                                Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf MTRFP.FindGridRowInList)
+                                RowObject.MTID = -1
+                                RowObject.MTName = ""
+                                RowObject.UnitBrief = ""
+                                RowObject.UnitFraction = False
+                                RowObject.ExpenseMethod = ""
+                                RowObject.Summa = 0
+                                RowObject.PartyMethod = Core.Resources.AutoSelection
                                 MTExpenseGrid.Grid.RefreshData()
                                 Exit Sub
                             Else
@@ -614,13 +623,15 @@ Public Class MTExpenseWindow
     End Sub
 
     Private Sub MTExpenseGrid_MovingRowUp(sender As Object, args As Core.UI.DocumentGridMovingRowUpOrDownEventArgs) Handles MTExpenseGrid.MovingRowUp
-        ' Rows are moved in the list by row handle, which matches the list index only while every
-        ' list row is visible. With a filter active, nothing is moved here.
+        ' Rows are moved in the list by the list indexes of the row and its displayed neighbour,
+        ' which is done only while every list row is visible. With a filter active, nothing is moved here.
         If MTExpenseTableView.Grid.VisibleRowCount = MTExpensesList.Count Then
             Dim dr As BusinessObjects.MTExpense.MTExpenseSpecificationRow = CType(MTExpenseGrid.Grid.GetRow(args.rowHandle), BusinessObjects.MTExpense.MTExpenseSpecificationRow)
             If dr IsNot Nothing Then
-                MTExpensesList.RemoveAt(args.rowHandle)
-                MTExpensesList.Insert(args.rowHandle - 1, dr)
+                Dim listIndex As Integer = MTExpenseGrid.Grid.GetListIndexByRowHandle(args.rowHandle)
+                Dim targetIndex As Integer = MTExpenseGrid.Grid.GetListIndexByRowHandle(args.rowHandle - 1)
+                MTExpensesList.RemoveAt(listIndex)
+                MTExpensesList.Insert(targetIndex, dr)
             End If
         End If
     End Sub
@@ -629,8 +640,10 @@ Public Class MTExpenseWindow
         If MTExpenseTableView.Grid.VisibleRowCount = MTExpensesList.Count Then
             Dim dr As BusinessObjects.MTExpense.MTExpenseSpecificationRow = CType(MTExpenseGrid.Grid.GetRow(args.rowHandle), BusinessObjects.MTExpense.MTExpenseSpecificationRow)
             If dr IsNot Nothing Then
-                MTExpensesList.RemoveAt(args.rowHandle)
-                MTExpensesList.Insert(args.rowHandle + 1, dr)
+                Dim listIndex As Integer = MTExpenseGrid.Grid.GetListIndexByRowHandle(args.rowHandle)
+                Dim targetIndex As Integer = MTExpenseGrid.Grid.GetListIndexByRowHandle(args.rowHandle + 1)
+                MTExpensesList.RemoveAt(listIndex)
+                MTExpensesList.Insert(targetIndex, dr)
             End If
         End If
     End Sub
