@@ -244,6 +244,7 @@ Public Class MTImportDeclarationWindow
         SetNextDocumentNumber()
 
         MTImportDeclarationList.Clear()
+        ChangeCNFEACaption()
         ' Row IDs restart at 0 for the new document.
         maxRowId = 0
 
@@ -411,9 +412,9 @@ Public Class MTImportDeclarationWindow
         For Each Column As GridColumn In MTImportDeclarationGrid.Grid.Columns
             Column.ReadOnly = OnEdit
         Next
-        MTImportDeclarationGrid.AllowAdd = Not OnEdit
+        MTImportDeclarationGrid.AllowAdd = False
         MTImportDeclarationGrid.AllowDelete = Not OnEdit
-        MTImportDeclarationGrid.AllowDublicate = Not OnEdit
+        MTImportDeclarationGrid.AllowDublicate = False
         ' The income document column stays enabled even when everything else is locked, so its
         ' button can still open the source document. Typing into it stays off.
         IncomeDocCol.ReadOnly = False
