@@ -776,7 +776,7 @@ Public Class MTIncomeGEWindow
         ' rows to reprice. If the old header discount was nonzero, or any row already has a
         ' price different from its discounted price, the user must confirm before every row is
         ' overwritten.
-        If e.NewValue IsNot Nothing AndAlso CDec(e.NewValue.ToString) <> CDec(e.OldValue.ToString) AndAlso MTIncomesList.Count > 0 Then
+        If e.NewValue IsNot Nothing AndAlso CDec(e.NewValue.ToString) <> CDec(If(e.OldValue, 0D).ToString) AndAlso MTIncomesList.Count > 0 Then
             If CDec(e.OldValue) <> 0 OrElse DiscountUsedInList() Then
                 If Core.UI.MessageBox.Show(String.Format(Core.Resources.ComfirmDiscountChange), BusinessObjects.Resources.Resources.ProgramName, MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No) = MessageBoxResult.Yes Then
                     CalculateDiscount(CDec(e.NewValue))
@@ -895,13 +895,15 @@ Public Class MTIncomeGEWindow
         CalcSummVAT()
     End Sub
     Private Sub MTIncomeGrid_MovingRowUp(ByVal sender As Object, ByVal e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTIncomeGrid.MovingRowUp
-        ' The row handle is used as a list index, which only matches while every list row is
-        ' visible. With filtering or grouping the move is not applied to the list.
+        ' The row handle is turned into list indexes, and the move is applied only while every
+        ' list row is visible. With filtering or grouping the move is not applied to the list.
         If MTIncomeTableView.Grid.VisibleRowCount = MTIncomesList.Count Then
             Dim f As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
             If Not f Is Nothing Then
-                MTIncomesList.RemoveAt(e.rowHandle)
-                MTIncomesList.Insert(e.rowHandle - 1, f)
+                Dim listIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                MTIncomesList.RemoveAt(listIndex)
+                MTIncomesList.Insert(targetIndex, f)
             End If
         End If
     End Sub
@@ -909,8 +911,10 @@ Public Class MTIncomeGEWindow
         If MTIncomeTableView.Grid.VisibleRowCount = MTIncomesList.Count Then
             Dim f As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
             If Not f Is Nothing Then
-                MTIncomesList.RemoveAt(e.rowHandle)
-                MTIncomesList.Insert(e.rowHandle + 1, f)
+                Dim listIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                MTIncomesList.RemoveAt(listIndex)
+                MTIncomesList.Insert(targetIndex, f)
             End If
         End If
     End Sub
