@@ -1012,7 +1012,7 @@ Public Class MTIncomeWindow
 
     Private Sub CE_DiscountPercent_EditValueChanged(sender As Object, e As EditValueChangedEventArgs)
         ' Reacts only to a real change of value, and only when there are rows to recalculate.
-        If e.NewValue IsNot Nothing AndAlso CDec(e.NewValue.ToString()) <> CDec(e.OldValue.ToString()) AndAlso MTIncomesList.Count > 0 Then
+        If e.NewValue IsNot Nothing AndAlso CDec(e.NewValue.ToString()) <> CDec(If(e.OldValue, 0D).ToString()) AndAlso MTIncomesList.Count > 0 Then
 
             ' Confirmation is asked only when a discount was already in effect, either in the
             ' header or on a row. A first discount on undiscounted rows is applied silently.
@@ -1194,14 +1194,16 @@ Public Class MTIncomeWindow
     Private Sub MTIncomeGrid_MovingRowUp(ByVal sender As Object, ByVal e As DocumentGridMovingRowUpOrDownEventArgs) Handles _
         MTIncomeGrid.MovingRowUp
 
-        ' Moving is done only when every row is visible (no filter or grouping). Only then does
-        ' the grid row handle equal the index in MTIncomesList.
+        ' Moving is done only when every row is visible (no filter or grouping). The row handles
+        ' are turned into indexes in MTIncomesList, which differ from them when the grid is sorted.
         If MTIncomeTableView.Grid.VisibleRowCount = MTIncomesList.Count Then
             Dim currentIncomesRow As MTIncome.MTIncomeSpecificationRow =
                     CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncome.MTIncomeSpecificationRow)
             If currentIncomesRow IsNot Nothing Then
-                MTIncomesList.RemoveAt(e.rowHandle)
-                MTIncomesList.Insert(e.rowHandle - 1, currentIncomesRow)
+                Dim listIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                MTIncomesList.RemoveAt(listIndex)
+                MTIncomesList.Insert(targetIndex, currentIncomesRow)
             End If
         End If
     End Sub
@@ -1213,8 +1215,10 @@ Public Class MTIncomeWindow
             Dim currentIncomesRow As MTIncome.MTIncomeSpecificationRow =
                     CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncome.MTIncomeSpecificationRow)
             If currentIncomesRow IsNot Nothing Then
-                MTIncomesList.RemoveAt(e.rowHandle)
-                MTIncomesList.Insert(e.rowHandle + 1, currentIncomesRow)
+                Dim listIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                MTIncomesList.RemoveAt(listIndex)
+                MTIncomesList.Insert(targetIndex, currentIncomesRow)
             End If
         End If
     End Sub
