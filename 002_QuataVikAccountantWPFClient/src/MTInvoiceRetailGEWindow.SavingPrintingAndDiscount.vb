@@ -268,7 +268,7 @@ Partial Class MTInvoiceRetailGEWindow
     Private Sub CE_DiscountPercent_EditValueChanged(ByVal sender As Object, ByVal e As DevExpress.Xpf.Editors.EditValueChangedEventArgs)
         ' The handler reacts only to a real change of value on a non-empty row list. An empty
         ' grid never triggers recalculation.
-        If e.NewValue IsNot Nothing AndAlso CDec(e.NewValue.ToString()) <> CDec(e.OldValue.ToString) AndAlso MTInvoicesRetailList.Count > 0 Then
+        If e.NewValue IsNot Nothing AndAlso (e.OldValue Is Nothing OrElse CDec(e.NewValue.ToString()) <> CDec(e.OldValue.ToString)) AndAlso MTInvoicesRetailList.Count > 0 Then
             ' Confirmation is asked only when a discount was already set or some row price
             ' already differs from its initial price. A first discount on untouched prices is
             ' applied silently.
