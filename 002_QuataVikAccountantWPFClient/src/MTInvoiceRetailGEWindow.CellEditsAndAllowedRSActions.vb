@@ -205,6 +205,10 @@ Partial Public Class MTInvoiceRetailGEWindow
                     End Select
                 End If
             Catch ex As Exception
+                row.MTID = -1
+                row.ServID = -1
+                row.MTCode = ""
+                row.ServCode = ""
                 row.ItemName = ""
                 row.ItemID = -1
                 row.UnitBrief = ""
@@ -262,7 +266,10 @@ Partial Public Class MTInvoiceRetailGEWindow
             ' With no InitPrice, it is rebuilt from the discount, so Price 90 with Discount 10
             ' gives InitPrice 100. Otherwise the discount is derived instead, so InitPrice 50
             ' with Price 45 gives Discount 10.
-            If row.InitPrice = 0 Then
+            If row.InitPrice = 0 AndAlso row.Discount = 100 Then
+                row.InitPrice = row.Price
+                row.Discount = 0
+            ElseIf row.InitPrice = 0 Then
                 row.InitPrice = ((row.Price * 100) / (100 - row.Discount)).RoundAs(4)
             Else
                 row.Discount = ((100 * (row.InitPrice - row.Price)) / row.InitPrice).RoundAs(2)
@@ -278,7 +285,10 @@ Partial Public Class MTInvoiceRetailGEWindow
             If row.Quantity > 0 Then
                 row.Price = (row.Summa / row.Quantity).RoundAs(4)
                 If mUseDiscount Then
-                    If row.InitPrice = 0 Then
+                    If row.InitPrice = 0 AndAlso row.Discount = 100 Then
+                        row.InitPrice = row.Price
+                        row.Discount = 0
+                    ElseIf row.InitPrice = 0 Then
                         row.InitPrice = ((row.Price * 100) / (100 - row.Discount)).RoundAs(4)
                     Else
                         row.Discount = ((100 * (row.InitPrice - row.Price)) / row.InitPrice).RoundAs(2)
