@@ -468,6 +468,7 @@ Public Class MTInvoiceUnitGEWindow
 								' the document, plus services from those waybills for which
 								' IncludeServices returns True.
 								If _InvoiceID <= 0 Then
+									_NewWayBillNumber = -1
 									Dim _InvoiceGE As MTInvoiceGE
 									Dim _GoodsList As New List(Of eInvoicing.Good)
 									For Each _WayBillRow As MTInvoiceUnitGE.WayBillRow In Doc.WayBillList
