@@ -539,26 +539,30 @@ Public Class MTMoveGEWindow
     End Sub
 
     Private Sub MTMoveGrid_MovingRowUp(sender As Object, e As Core.UI.DocumentGridMovingRowUpOrDownEventArgs) Handles MTMoveGrid.MovingRowUp
-        ' The row handle is used as the list index here. That holds only while the grid shows
-        ' every row, so nothing is reordered when filtering or grouping hides rows. For example,
-        ' moving handle 2 up removes index 2 and inserts the row at index 1.
+        ' The row handles are turned into list indexes here, and nothing is reordered when
+        ' filtering or grouping hides rows. For example, unsorted, moving handle 2 up removes
+        ' index 2 and inserts the row at index 1.
         If Me.MTMoveTableView.Grid.VisibleRowCount = Me.MTMoveList.Count Then
             Dim MTMoveRow As MTMove.MTMoveSpecificationRow = CType(MTMoveGrid.Grid.GetRow(e.rowHandle), MTMove.MTMoveSpecificationRow)
             If Not MTMoveRow Is Nothing Then
-                Me.MTMoveList.RemoveAt(e.rowHandle)
-                Me.MTMoveList.Insert(e.rowHandle - 1, MTMoveRow)
+                Dim listIndex As Integer = MTMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                Me.MTMoveList.RemoveAt(listIndex)
+                Me.MTMoveList.Insert(targetIndex, MTMoveRow)
             End If
         End If
     End Sub
 
     Private Sub MTMoveGrid_MovingRowDown(sender As Object, e As Core.UI.DocumentGridMovingRowUpOrDownEventArgs) Handles MTMoveGrid.MovingRowDown
-        ' Same rule as moving up: the list is reordered only when every row is visible. Handle 2
-        ' moved down is inserted at index 3.
+        ' Same rule as moving up: the list is reordered only when every row is visible. Unsorted,
+        ' handle 2 moved down is inserted at index 3.
         If Me.MTMoveTableView.Grid.VisibleRowCount = Me.MTMoveList.Count Then
             Dim MTMoveRow As MTMove.MTMoveSpecificationRow = CType(MTMoveGrid.Grid.GetRow(e.rowHandle), MTMove.MTMoveSpecificationRow)
             If Not MTMoveRow Is Nothing Then
-                Me.MTMoveList.RemoveAt(e.rowHandle)
-                Me.MTMoveList.Insert(e.rowHandle + 1, MTMoveRow)
+                Dim listIndex As Integer = MTMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                Me.MTMoveList.RemoveAt(listIndex)
+                Me.MTMoveList.Insert(targetIndex, MTMoveRow)
             End If
         End If
     End Sub
@@ -763,6 +767,7 @@ Public Class MTMoveGEWindow
                         CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
                         MTMoveRow.MTID = -1
                         MTMoveRow.MTCode = ""
+                        MTMoveRow.MTName = ""
 
                         MTMoveRow.UnitBrief = ""
                         MTMoveRow.UnitFraction = False
@@ -781,11 +786,19 @@ Public Class MTMoveGEWindow
                         For Each mtRow As MTMove.MTMoveSpecificationRow In MTMoveList
                             If Not (MTMoveRow Is mtRow) AndAlso MTCode = mtRow.MTCode Then
                                 ' Any answer other than No keeps the repeated code. No blanks the
-                                ' code and leaves without loading the material.
+                                ' code, lots and material fields and leaves without loading the material.
                                 If (Core.UI.MessageBox.Show(String.Format(Accountant.BusinessObjects.Resources.Resources.MTCodeRepeatedInList, MTCode), Accountant.BusinessObjects.Common.CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) <> MessageBoxResult.No) Then
                                     Exit For
                                 Else
                                     MTMoveRow.MTCode = ""
+                                    CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
+                                    MTMoveRow.MTID = -1
+                                    MTMoveRow.MTName = ""
+                                    MTMoveRow.UnitBrief = ""
+                                    MTMoveRow.UnitFraction = False
+                                    MTMoveRow.ExpenseMethod = ""
+                                    MTMoveRow.Summa = 0D
+                                    MTMoveRow.PartyMethod = Core.Resources.AutoSelection
                                     Me.MTMoveGrid.Grid.RefreshData()
                                     Return
                                 End If
