@@ -376,6 +376,7 @@ Partial Public Class MTQWSelectPartyWindow
                 If IsDocTypeMtRetToSup Then
                     DD_Storage.IsReadOnly = False
                     DD_Storage.IsRequired = True
+                    If mIsEnableVAT Then CHK_VAT.IsChecked = True
                 End If
 
                 ' New rows of the other types start with automatic lot selection.
