@@ -258,6 +258,7 @@ Partial Public Class MTQWSelectPartyWindow
                 Else
                     WindowState = System.Windows.WindowState.Normal
                 End If
+                RegistryKeys.Close()
             End If
         Catch ex As Exception
             ' Any failure reading the settings falls back to the default size.
@@ -286,6 +287,7 @@ Partial Public Class MTQWSelectPartyWindow
                 ElseIf WindowState = System.Windows.WindowState.Maximized Then
                     RegistryKeys.SetValue("State", "0")
                 End If
+                RegistryKeys.Close()
             End If
         Catch ex As Exception
         End Try
