@@ -30,7 +30,9 @@ Partial Class MTQWSelectPartyWindow
 
         If CE_InitPrice.Value = 0 Then
             ' With no initial price, it is back-computed from the discounted price. For
-            ' example, 90 at 10 percent gives 90 * 100 / 90 = 100.0000.
+            ' example, 90 at 10 percent gives 90 * 100 / 90 = 100.0000. At 100 percent the
+            ' percent is reset to 0 instead, so both prices are equal.
+            If CE_DiscountPercent.Value = 100 Then CE_DiscountPercent.EditValue = 0D
             CE_InitPrice.EditValue = (CDec(e.NewValue) * 100 / (100 - CE_DiscountPercent.Value)).RoundAs(4)
             CE_InitPrice.DoValidate()
         Else
@@ -53,7 +55,7 @@ Partial Class MTQWSelectPartyWindow
         End If
         ' The total is the discounted price times the quantity, rounded to 2 places. For
         ' example, 12.3456 * 3 = 37.0368 gives 37.04.
-        CE_Summa.EditValue = (CDec(e.NewValue) * CE_Quantity.Value).RoundAs(2)
+        CE_Summa.EditValue = (CE_DiscountPrice.Value * CE_Quantity.Value).RoundAs(2)
         CE_Summa.DoValidate()
         IsEditableMode = True
     End Sub
@@ -75,6 +77,7 @@ Partial Class MTQWSelectPartyWindow
             CE_DiscountPrice.DoValidate()
 
             If CE_InitPrice.Value = 0 Then
+                If CE_DiscountPercent.Value = 100 Then CE_DiscountPercent.EditValue = 0D
                 CE_InitPrice.EditValue = CDec(CE_DiscountPrice.Value * 100 / (100 - CE_DiscountPercent.Value)).RoundAs(4)
                 CE_InitPrice.DoValidate()
             Else
