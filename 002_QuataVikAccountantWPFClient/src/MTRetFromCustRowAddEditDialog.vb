@@ -465,6 +465,7 @@ Public Class MTRetFromCustRowAddEditDialog
             ' With no list price, it is derived back from the discount. For example, 90 at 10
             ' percent gives 90 * 100 / 90 = 100.
             If CE_InitPrice.Value = 0 Then
+                If CE_DiscountPercent.Value = 100 Then CE_DiscountPercent.EditValue = 0D
                 CE_InitPrice.EditValue = (CDec(e.NewValue) * 100 / (100 - CE_DiscountPercent.Value)).RoundAs(4)
                 CE_InitPrice.DoValidate()
             Else
@@ -484,7 +485,7 @@ Public Class MTRetFromCustRowAddEditDialog
 
                 CE_DiscountPercent.DoValidate()
             End If
-            CE_Summa.EditValue = (CDec(e.NewValue) * CE_Quantity.Value).RoundAs(2)
+            CE_Summa.EditValue = (CE_DiscountPrice.Value * CE_Quantity.Value).RoundAs(2)
             CE_Summa.DoValidate()
             _editableMode = True
         End If
@@ -506,6 +507,7 @@ Public Class MTRetFromCustRowAddEditDialog
                 ' With no list price yet, the list price is rebuilt from the discount.
                 ' Otherwise the list price is kept and the percent is recomputed.
                 If CE_InitPrice.Value = 0 Then
+                    If CE_DiscountPercent.Value = 100 Then CE_DiscountPercent.EditValue = 0D
                     CE_InitPrice.EditValue = (CE_DiscountPrice.Value * 100 /
                                               (100 - CE_DiscountPercent.Value)).RoundAs(4)
                     CE_InitPrice.DoValidate()
@@ -584,10 +586,9 @@ Public Class MTRetFromCustRowAddEditDialog
 
             Dim mtReturnFromCustomerRow As MTInvoiceSpecificationRow
             If Mode = DialogWindowMode.NewMode Then
-                ' In Add mode the new row is appended to the list before its fields are
+                ' In Add mode the new row is appended to the list only after its fields are
                 ' filled, so it is the last item of the list below.
                 mtReturnFromCustomerRow = New MTInvoiceSpecificationRow(_doc)
-                _mtRetFromCustList.Add(mtReturnFromCustomerRow)
             Else
                 mtReturnFromCustomerRow = _sourceRow
             End If
@@ -602,16 +603,16 @@ Public Class MTRetFromCustRowAddEditDialog
 
                 If .ItemType = "1" Then
                     Dim mtMaterial As Material = New Material(Main.BOS, DD_ItemCode.Code, False)
-                    .ItemID = .MTID
                     .MTID = mtMaterial.MTID
+                    .ItemID = .MTID
                     .MTCode = .ItemCode
                     .UnitFraction = mtMaterial.UnitFraction
                 Else
                     Dim inv =
                            New InvNum(Main.BOS,
                                       DD_ItemCode.Code)
-                    .ItemID = .InvNumID
                     .InvNumID = inv.InvNumID
+                    .ItemID = .InvNumID
                     .InvNumCode = .ItemCode
                     .UnitFraction = False
                 End If
@@ -649,6 +650,7 @@ Public Class MTRetFromCustRowAddEditDialog
                     ' Counts every row saved in this dialog, including rows added through
                     ' Next.
                     AddedRows += 1
+                    _mtRetFromCustList.Add(mtReturnFromCustomerRow)
                     ' The row just appended sits at the last index of the list.
                     addRowParams.rowNumber = _mtRetFromCustList.Count - 1
                     _mtRetFromCustGrid.InnerAddRow(addRowParams)
