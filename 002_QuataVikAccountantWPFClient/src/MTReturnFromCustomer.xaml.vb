@@ -382,9 +382,9 @@ Partial Public Class MTReturnFromCustomerWindow
     End Sub
 
     Private Sub MTRetFromCustGrid_MovingRow(ByVal e As DocumentGridMovingRowUpOrDownEventArgs, ByVal index As Integer)
-        ' Row handles are used directly as list positions, so rows are moved only when nothing is
-        ' hidden (every list row is visible). With a filter or grouping active, the move is
-        ' silently skipped.
+        ' The row's list position is looked up from the row itself, and rows are moved only when
+        ' nothing is hidden (every list row is visible). With a filter or grouping active, the
+        ' move is silently skipped.
         If MTRetFromCustTableView.Grid.VisibleRowCount = MTRetFromCustList.Count Then
             Dim listRow As MTInvoiceRetail.MTInvoiceSpecificationRow = MTRetFromCustGrid.Grid.GetRow(e.rowHandle)
 
@@ -392,8 +392,11 @@ Partial Public Class MTReturnFromCustomerWindow
                 ' The row is removed before it is reinserted, so the target index counts from the
                 ' shortened list. Moving A down in A,B,C gives B,C, then inserting at 1 gives
                 ' B,A,C.
-                MTRetFromCustList.RemoveAt(e.rowHandle)
-                MTRetFromCustList.Insert(e.rowHandle + index, listRow)
+                Dim listIndex As Integer = MTRetFromCustList.IndexOf(listRow)
+                If listIndex + index >= 0 AndAlso listIndex + index < MTRetFromCustList.Count Then
+                    MTRetFromCustList.RemoveAt(listIndex)
+                    MTRetFromCustList.Insert(listIndex + index, listRow)
+                End If
             End If
         End If
     End Sub
