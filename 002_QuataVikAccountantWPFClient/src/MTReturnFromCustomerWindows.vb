@@ -82,8 +82,8 @@ Partial Public Class MTReturnFromCustomerWindow
         fromInvoiceItem.Discount = CE_DiscountPercent.Value
         fromInvoiceItem.Price = (fromInvoiceItem.InitPrice -
                   (fromInvoiceItem.InitPrice * fromInvoiceItem.Discount) / 100).RoundAs(4)
-        ' Quantity is 1 here, so Summa equals Price.
-        fromInvoiceItem.Summa = fromInvoiceItem.Price
+        ' Quantity is 1 here, so Summa equals Price rounded to 2 places.
+        fromInvoiceItem.Summa = (fromInvoiceItem.Price * fromInvoiceItem.Quantity).RoundAs(2)
         fromInvoiceItem.VAT = MaterialDoc.VAT
         fromInvoiceItem.MTVAT = MaterialDoc.VAT
         ' The row takes the current maxRowId and the counter is raised afterwards, so each row
