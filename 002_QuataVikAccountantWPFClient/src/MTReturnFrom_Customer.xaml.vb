@@ -124,7 +124,7 @@ Partial Public Class MTReturnFromCustomerWindow
                             .Storage = DD_Storage.Code
                         End If
 
-                        ChangeItemCodeColumnAdditonalView(e.Value.ToString)
+                        ChangeItemCodeColumnAdditonalView(.ItemType)
                     End If
                 ElseIf e.Column Is ItemCodeCol Then
                     Try
@@ -215,6 +215,12 @@ Partial Public Class MTReturnFromCustomerWindow
                     Catch ex As Exception
                         .ItemName = String.Empty
                         .ItemID = -1
+                        .MTID = -1
+                        .MTCode = String.Empty
+                        .InvNumID = -1
+                        .InvNumCode = String.Empty
+                        .ServID = -1
+                        .ServCode = String.Empty
                         .UnitBrief = String.Empty
                         .UnitFraction = False
                         .Quantity = 0
@@ -307,7 +313,7 @@ Partial Public Class MTReturnFromCustomerWindow
     Private Sub CE_DiscountPercent_EditValueChanged(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs)
         If e.NewValue Is Nothing Then Return
         ' Re-entering the same value, a null value or an empty list must not touch the rows.
-        If CDec(e.NewValue.ToString) = CDec(e.OldValue.ToString) Then Exit Sub
+        If e.OldValue IsNot Nothing AndAlso CDec(e.NewValue.ToString) = CDec(e.OldValue.ToString) Then Exit Sub
         If MTRetFromCustList.Count = 0 Then Exit Sub
 
         ' Confirmation is asked, defaulting to No, when a discount was already set or any row's
