@@ -976,6 +976,7 @@ Public Class MTReturnToSupplierGEWindow
                 ' Lines are replaced from the base receipt at the receipt's storage, and RowIDs
                 ' restart at 0.
                 MTRetToSupList.Clear()
+                Doc.MTExpDocSelectedPartiesList.Clear()
                 maxRowID = 0
                 LoadMTList(.MTList, .Storage)
 
@@ -997,6 +998,7 @@ Public Class MTReturnToSupplierGEWindow
                         With SelectedPartyRow
                             .Base = BaseMTIncomeDoc.ISN
                             .Row = MTRowInBase.RowID
+                            .GridRow = MTRowToSelect.RowID
                             .IncomeDate = BaseMTIncomeDoc.DocDate
                             .MTID = mMTID
                             .Qty = MTRowInBase.Quantity
@@ -1533,33 +1535,33 @@ Public Class MTReturnToSupplierGEWindow
     End Sub
 
     ''' <summary>
-    ''' Moving a row edits MTRetToSupList directly and uses the row handle as a list index. That
-    ''' works only while every row is visible. With a filter or grouping active the handle no longer
-    ''' matches the list position, so the move is skipped.
+    ''' Moving a row edits MTRetToSupList directly at the row's own list index, because a sorted
+    ''' grid's row handle is not that index. With a filter or grouping active the move is skipped.
     ''' </summary>
     Private Sub MTRetToSupGrid_MovingRowUp(ByVal sender As Object, ByVal e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTRetToSupGrid.MovingRowUp
         If DirectCast(MTRetToSupTableView.Grid, DataControlBase).VisibleRowCount <> MTRetToSupList.Count Then
             Return
         End If
         Dim MTRetToSupSpec As MTReturnToSupplierGE.MTRetToSupSpecificationRow = DirectCast(DirectCast(MTRetToSupGrid.Grid, DataControlBase).GetRow(e.rowHandle), MTReturnToSupplierGE.MTRetToSupSpecificationRow)
-        If MTRetToSupSpec IsNot Nothing Then
-            MTRetToSupList.RemoveAt(e.rowHandle)
-            MTRetToSupList.Insert(e.rowHandle - 1, MTRetToSupSpec)
+        Dim idx As Integer = MTRetToSupList.IndexOf(MTRetToSupSpec)
+        If idx > 0 Then
+            MTRetToSupList.RemoveAt(idx)
+            MTRetToSupList.Insert(idx - 1, MTRetToSupSpec)
         End If
     End Sub
 
     ''' <summary>
-    ''' Same rule as moving up: the row handle is used as the list index, so nothing moves unless
-    ''' the grid shows every row of MTRetToSupList.
+    ''' Same rule as moving up: nothing moves unless the grid shows every row of MTRetToSupList.
     ''' </summary>
     Private Sub MTRetToSupGrid_MovingRowDown(ByVal sender As Object, ByVal e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTRetToSupGrid.MovingRowDown
         If DirectCast(MTRetToSupTableView.Grid, DataControlBase).VisibleRowCount <> MTRetToSupList.Count Then
             Return
         End If
         Dim MTRetToSupSpec As MTReturnToSupplierGE.MTRetToSupSpecificationRow = DirectCast(DirectCast(MTRetToSupGrid.Grid, DataControlBase).GetRow(e.rowHandle), MTReturnToSupplierGE.MTRetToSupSpecificationRow)
-        If MTRetToSupSpec IsNot Nothing Then
-            MTRetToSupList.RemoveAt(e.rowHandle)
-            MTRetToSupList.Insert(e.rowHandle + 1, MTRetToSupSpec)
+        Dim idx As Integer = MTRetToSupList.IndexOf(MTRetToSupSpec)
+        If idx >= 0 AndAlso idx < MTRetToSupList.Count - 1 Then
+            MTRetToSupList.RemoveAt(idx)
+            MTRetToSupList.Insert(idx + 1, MTRetToSupSpec)
         End If
     End Sub
 
@@ -1604,6 +1606,7 @@ Public Class MTReturnToSupplierGEWindow
                             .PartyMethod = ""
                             .ExpenseMethod = ""
                         Else
+                            Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf usedParty.FindGridRowInList)
                             Dim m As New Material(BOS, e.Value.ToString, False, True)
                             .MTID = m.MTID
                             .MTName = m.Caption
