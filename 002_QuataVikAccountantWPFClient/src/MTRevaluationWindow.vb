@@ -251,16 +251,19 @@ Public Class MTRevaluationWindow
     End Function
 
     Private Sub MTRvlGrid_MovingRowUp(ByVal sender As Object, ByVal e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTRvlGrid.MovingRowUp
-        ' The row handle is used directly as an index into MTRvlList. That only holds while no
-        ' filter or grouping hides rows, so the move is skipped when the visible count differs
-        ' from the list count.
+        ' The row is moved at its own index in MTRvlList, because a sorted grid's row handle is
+        ' not that index. The move is skipped while a filter or grouping hides rows, when the
+        ' visible count differs from the list count.
         If Me.MTRvlTableView.Grid.VisibleRowCount = MTRvlList.Count Then
             Dim obj As MTRevaluation.MTRevaluationSpecificationRow = CType(MTRvlGrid.Grid.GetRow(e.rowHandle), MTRevaluation.MTRevaluationSpecificationRow)
             If obj IsNot Nothing Then
                 ' The row is removed and then reinserted one position up. Row order is kept
                 ' because FillDocument copies MTRvlList into Doc.MTList in this order.
-                MTRvlList.RemoveAt(e.rowHandle)
-                MTRvlList.Insert(e.rowHandle - 1, obj)
+                Dim idx As Integer = MTRvlList.IndexOf(obj)
+                If idx > 0 Then
+                    MTRvlList.RemoveAt(idx)
+                    MTRvlList.Insert(idx - 1, obj)
+                End If
             End If
         End If
     End Sub
@@ -269,8 +272,11 @@ Public Class MTRevaluationWindow
         If Me.MTRvlTableView.Grid.VisibleRowCount = MTRvlList.Count Then
             Dim obj As MTRevaluation.MTRevaluationSpecificationRow = CType(MTRvlGrid.Grid.GetRow(e.rowHandle), MTRevaluation.MTRevaluationSpecificationRow)
             If obj IsNot Nothing Then
-                MTRvlList.RemoveAt(e.rowHandle)
-                MTRvlList.Insert(e.rowHandle + 1, obj)
+                Dim idx As Integer = MTRvlList.IndexOf(obj)
+                If idx >= 0 AndAlso idx < MTRvlList.Count - 1 Then
+                    MTRvlList.RemoveAt(idx)
+                    MTRvlList.Insert(idx + 1, obj)
+                End If
             End If
         End If
     End Sub
@@ -495,9 +501,9 @@ Public Class MTRevaluationWindow
             If w_sumFilled <> w_total Then
                 Dim w_lastRow As MTRevaluation.MTRevaluationSpecificationRow = MTRvlList(MTRvlList.Count - 1)
                 If w_lastRow.Quantity <> 0 Then
-                    ' The residue is added as its absolute value and spread over the last row's
+                    ' The residue is added with its sign and spread over the last row's
                     ' quantity. The result is rounded to 2 decimals, like the other rows.
-                    w_lastRow.NewCost = (((w_lastRow.NewCost * w_lastRow.Quantity) + Math.Abs(w_total - w_sumFilled)) / w_lastRow.Quantity).RoundAs(2)
+                    w_lastRow.NewCost = (((w_lastRow.NewCost * w_lastRow.Quantity) + (w_total - w_sumFilled)) / w_lastRow.Quantity).RoundAs(2)
                 End If
             End If
             MTRvlGrid.Grid.RefreshData()
