@@ -402,18 +402,19 @@ Public Class MTSelectPartyWindow
     Protected Sub RestoreSettings()
         Dim RestoreFailed As Boolean = False
         Try
-            Dim OpenedKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(SettingsHelper.RegistryKey + "\" + RegistryKey, False)
-            If OpenedKey Is Nothing Then
-                RestoreFailed = True
-            Else
-                Settings.RestoreWindowSize(Me, OpenedKey, DefaultWidth, DefaultHeight)
-                ' "0" means maximized, matching StoreSettings. A missing value counts as normal.
-                If OpenedKey.GetValue("State", "1").ToString = "0" Then
-                    WindowState = Windows.WindowState.Maximized
+            Using OpenedKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(SettingsHelper.RegistryKey + "\" + RegistryKey, False)
+                If OpenedKey Is Nothing Then
+                    RestoreFailed = True
                 Else
-                    WindowState = Windows.WindowState.Normal
+                    Settings.RestoreWindowSize(Me, OpenedKey, DefaultWidth, DefaultHeight)
+                    ' "0" means maximized, matching StoreSettings. A missing value counts as normal.
+                    If OpenedKey.GetValue("State", "1").ToString = "0" Then
+                        WindowState = Windows.WindowState.Maximized
+                    Else
+                        WindowState = Windows.WindowState.Normal
+                    End If
                 End If
-            End If
+            End Using
         Catch ex As Exception
             RestoreFailed = True
         End Try
@@ -426,18 +427,19 @@ Public Class MTSelectPartyWindow
     End Sub
     Protected Sub StoreSettings()
         Try
-            Dim OpenedKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SettingsHelper.RegistryKey + "\" + RegistryKey)
-            If OpenedKey IsNot Nothing Then
-                ' Size is stored only in the normal state, so a maximized window keeps its last
-                ' normal size. A minimized state stores nothing.
-                If WindowState = WindowState.Normal Then
-                    OpenedKey.SetValue("Width", Me.Width.ToString)
-                    OpenedKey.SetValue("Height", Me.Height.ToString)
-                    OpenedKey.SetValue("State", "1")
-                ElseIf WindowState = WindowState.Maximized Then
-                    OpenedKey.SetValue("State", "0")
+            Using OpenedKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(SettingsHelper.RegistryKey + "\" + RegistryKey)
+                If OpenedKey IsNot Nothing Then
+                    ' Size is stored only in the normal state, so a maximized window keeps its last
+                    ' normal size. A minimized state stores nothing.
+                    If WindowState = WindowState.Normal Then
+                        OpenedKey.SetValue("Width", Me.Width.ToString)
+                        OpenedKey.SetValue("Height", Me.Height.ToString)
+                        OpenedKey.SetValue("State", "1")
+                    ElseIf WindowState = WindowState.Maximized Then
+                        OpenedKey.SetValue("State", "0")
+                    End If
                 End If
-            End If
+            End Using
         Catch ex As Exception
         End Try
     End Sub
