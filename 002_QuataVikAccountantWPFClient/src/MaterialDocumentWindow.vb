@@ -383,7 +383,7 @@ Public Class MaterialDocumentWindow
     Private Sub TE_Caption_EditValueChanging(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangingEventArgs) Handles TE_Caption.EditValueChanging
         ' The caption is copied into the full caption only while the full caption is blank. Once
         ' it holds text it is never overwritten here.
-        If String.IsNullOrWhiteSpace(TE_FullCaption.EditValue) Then TE_FullCaption.EditValue = TE_Caption.EditValue
+        If String.IsNullOrWhiteSpace(TE_FullCaption.EditValue) Then TE_FullCaption.EditValue = e.NewValue
     End Sub
 
     Protected Overrides Function AllowExportToXml() As Boolean
