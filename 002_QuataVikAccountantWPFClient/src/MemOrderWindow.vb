@@ -454,7 +454,7 @@ Public Class MemOrderWindow
     End Sub
 
     Private Sub CB_Comment_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles CB_Comment.EditValueChanged
-        DocParams.ParamComment = CB_Comment.EditValue.ToString()
+        DocParams.ParamComment = If(CB_Comment.EditValue Is Nothing, String.Empty, CB_Comment.EditValue.ToString())
     End Sub
 
     Private Sub DD_AnalyticGroup1_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles DD_AnalyticGroup1.EditValueChanged
