@@ -85,7 +85,7 @@ Public Class MetroNavigationPage
                     nn.Image = Settings.GetImage(n.Image, False, "")
                     arr.Add(nn)
                 Else
-                    FillSubGroups(n, arr)
+                    FillSubGroupsWithoutAccessCheck(n, arr)
                 End If
             Next
         End Sub
