@@ -93,17 +93,17 @@ Partial Public Class OptionsWindow
         End If
     End Sub
     ''' <summary>
-    ''' StoreOptions reports its own exceptions, so none reach this catch and the function always
-    ''' ends by setting DialogResult to True and returning True.
+    ''' StoreOptions passes its exceptions on, so a failed store is reported here and the function
+    ''' returns False and leaves the window open. Otherwise it sets DialogResult to True and returns True.
     ''' </summary>
     Private Function Save() As Boolean
         Try
             StoreOptions()
         Catch ex As Exception
-            Me.DialogResult = False
             Settings.ErrorHandler(ex)
+            Return False
         End Try
-        ' This runs after a failed store as well, refreshing the status bar from the current
+        ' This runs only after a successful store, refreshing the status bar from the current
         ' company name.
         Settings.HostingEnvironment.StatusBarDBName = Main.BOS.CoreParams.CompanyName
         Me.DialogResult = True
@@ -153,7 +153,7 @@ Partial Public Class OptionsWindow
                 StoreSalaryOptions()
             End If
         Catch ex As Exception
-            Settings.ErrorHandler(ex)
+            Throw
         End Try
     End Sub
     Private Sub ValidateOptions()
@@ -169,14 +169,14 @@ Partial Public Class OptionsWindow
                 ErrCount += 1
                 errStr &= vbCrLf & (ErrCount.ToString & ".").LeftAlign(3) _
                                           & QuataVik.Core.Resources.InvalidDate()
-                Exit Sub
+                Throw New QuataVik.Core.ASException(errStr.Trim)
             End If
 
             If Not DateEnd.DoValidate Then
                 ErrCount += 1
                 errStr &= vbCrLf & (ErrCount.ToString & ".").LeftAlign(3) _
                                           & QuataVik.Core.Resources.InvalidDate()
-                Exit Sub
+                Throw New QuataVik.Core.ASException(errStr.Trim)
             End If
             Dim d1 = DateBegin.EditValue
             Dim d2 = DateEnd.EditValue
@@ -253,7 +253,6 @@ Partial Public Class OptionsWindow
             If Not calcDate.DoValidate Then
                 ErrCount += 1
                 errStr &= vbCrLf & ((ErrCount.ToString & ".").LeftAlign(3)) & BusinessObjects.Resources.Resources.CalcDate & " - " & Core.Resources.InvalidDate
-                Exit Sub
             End If
         End If
         If bAccountsPanelLoaded Then
@@ -280,8 +279,8 @@ Partial Public Class OptionsWindow
                 errStr &= vbCrLf & Core.Resources.PrintTemplates & " - " & ex.Message
             End Try
         End If
-        ' All collected problems are thrown as one exception, which StoreOptions catches and shows
-        ' through Settings.ErrorHandler.
+        ' All collected problems are thrown as one exception, which StoreOptions passes on and Save
+        ' shows through Settings.ErrorHandler.
         If errStr <> "" Then
             Throw New QuataVik.Core.ASException(errStr.Trim)
         End If
