@@ -12,6 +12,7 @@ Public Class PanelStateConverter
     Implements IMultiValueConverter
 
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IMultiValueConverter.Convert
+        If values(0) Is System.Windows.DependencyProperty.UnsetValue OrElse values(1) Is System.Windows.DependencyProperty.UnsetValue Then Return System.Windows.DependencyProperty.UnsetValue
         Dim show As Boolean = CBool(values(0))
         Dim state As Integer = CInt(values(1))
         Dim param As String = CStr(parameter)
