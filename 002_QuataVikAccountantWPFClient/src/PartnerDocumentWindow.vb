@@ -222,6 +222,8 @@ Public Class PartnerDocumentWindow
         TE_Contract.EditValue = ""
         DC_ContractDate.EditValue = Nothing
         CE_SaleDiscountPercent.EditValue = 0D
+        CEC_VATPayer.IsChecked = Doc.VATPayer
+        CEC_Foreign.IsChecked = Doc.Foreign
         SettlementAccounts.Clear()
         BusinessAddresses.Clear()
 
@@ -374,7 +376,7 @@ Public Class PartnerDocumentWindow
     Private Sub TE_Caption_EditValueChanging(ByVal sender As Object, ByVal e As EditValueChangingEventArgs) Handles TE_Caption.EditValueChanging
         ' The full caption is filled from the caption only while it is blank. A full caption that
         ' already has text is never overwritten here.
-        If String.IsNullOrWhiteSpace(TE_FullCaption.EditValue) Then TE_FullCaption.EditValue = TE_Caption.EditValue
+        If String.IsNullOrWhiteSpace(TE_FullCaption.EditValue) Then TE_FullCaption.EditValue = e.NewValue
     End Sub
 
 #End Region
