@@ -244,7 +244,22 @@ Public Class PatternAccountCellEdit
                 ValidateAnalytic1CellValue()
             Case PatternCellType.Analytic2
                 ValidateAnalytic2CellValue()
+            Case PatternCellType.Summa, PatternCellType.SummaNC
+                ValidateSummaCellValue()
         End Select
+    End Sub
+
+    Private Sub ValidateSummaCellValue()
+        If lstSumma.SelectedIndex = 3 Then
+            Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
+            If Not IsNothing(SpRowNum) Then
+                Dim vRowNum As Integer = CType(SpRowNum.DisplayText, Integer)
+                If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
+                    ActiveControl = SpRowNum
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
+                End If
+            End If
+        End If
     End Sub
 
     Private Sub ValidateAccountCellValue()
@@ -283,14 +298,14 @@ Public Class PatternAccountCellEdit
 
             ' Row reference. The spin editor's text is read because the editor may be left with a
             ' value outside its range. Non-numeric text makes CType throw, and ValidateOnClose
-            ' reports that like any other failure. Only numbers above ActiveRowNum are rejected
-            ' here.
+            ' reports that like any other failure. Only numbers from 1 to ActiveRowNum - 1 are
+            ' accepted here.
             Case 3, 4 'Текущая проводка
                 Dim vRowNum As Integer = RowNum
                 Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
                 If Not IsNothing(SpRowNum) Then
                     vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum > ActiveRowNum Then
+                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
                         ActiveControl = SpRowNum
                         Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
                     End If
@@ -492,7 +507,7 @@ Public Class PatternAccountCellEdit
             ' A code is required only for index 1; index 0 may be empty. This check relies on the
             ' drop-down having already set its own validation error on its inner code editor.
             Case 0, 1
-                If CurrCode.Trim = "" AndAlso lstCurr.SelectedIndex <> 0 Then
+                If String.IsNullOrWhiteSpace(CurrCode) AndAlso lstCurr.SelectedIndex <> 0 Then
                     Throw New ASException(String.Format(Core.Resources.CodeEmpty, CurrCode))
                 End If
                 Dim vDropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "Edit_Curr"), DropDownControl)
@@ -508,7 +523,7 @@ Public Class PatternAccountCellEdit
                 Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
                 If Not IsNothing(SpRowNum) Then
                     vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum > ActiveRowNum Then
+                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
                         ActiveControl = SpRowNum
                         Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
                     End If
@@ -709,7 +724,7 @@ Public Class PatternAccountCellEdit
         Select Case lstPartner.SelectedIndex
             Case 0, 1
                 ' An empty code is allowed only for the "?" form.
-                If PartCode.Trim = "" AndAlso lstPartner.SelectedIndex <> 0 Then
+                If String.IsNullOrWhiteSpace(PartCode) AndAlso lstPartner.SelectedIndex <> 0 Then
                     Throw New ASException(String.Format(Core.Resources.CodeEmpty, PartCode))
                 End If
                 Dim vDropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "Edit_Partner"), DropDownControl)
@@ -724,7 +739,7 @@ Public Class PatternAccountCellEdit
                 Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
                 If Not IsNothing(SpRowNum) Then
                     vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum > ActiveRowNum Then
+                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
                         ActiveControl = SpRowNum
                         Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
                     End If
@@ -888,7 +903,7 @@ Public Class PatternAccountCellEdit
         Select Case lstAnalytic1.SelectedIndex
             Case 0, 1
                 ' An empty code is allowed only for the "?" form.
-                If Analytic1Code.Trim = "" AndAlso lstAnalytic1.SelectedIndex <> 0 Then
+                If String.IsNullOrWhiteSpace(Analytic1Code) AndAlso lstAnalytic1.SelectedIndex <> 0 Then
                     Throw New ASException(String.Format(Core.Resources.CodeEmpty, Analytic1Code))
                 End If
                 Dim vDropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "Edit_Analytic1"), DropDownControl)
@@ -903,7 +918,7 @@ Public Class PatternAccountCellEdit
                 Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
                 If Not IsNothing(SpRowNum) Then
                     vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum > ActiveRowNum Then
+                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
                         ActiveControl = SpRowNum
                         Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
                     End If
@@ -1068,7 +1083,7 @@ Public Class PatternAccountCellEdit
         Select Case lstAnalytic2.SelectedIndex
             Case 0, 1
                 ' An empty code is allowed only for the "?" form.
-                If Analytic2Code.Trim = "" AndAlso lstAnalytic2.SelectedIndex <> 0 Then
+                If String.IsNullOrWhiteSpace(Analytic2Code) AndAlso lstAnalytic2.SelectedIndex <> 0 Then
                     Throw New ASException(String.Format(Core.Resources.CodeEmpty, Analytic2Code))
                 End If
                 Dim vDropDownControl = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "Edit_Analytic2"), DropDownControl)
@@ -1083,7 +1098,7 @@ Public Class PatternAccountCellEdit
                 Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
                 If Not IsNothing(SpRowNum) Then
                     vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum > ActiveRowNum Then
+                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
                         ActiveControl = SpRowNum
                         Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
                     End If
@@ -1494,8 +1509,8 @@ Public Class PatternAccountCellEdit
     End Sub
 
     Private Sub CancelButton_Click(sender As Object, e As RoutedEventArgs) Handles CancelButton.Click
-        DialogResult = False
         AllowClose = True
+        DialogResult = False
     End Sub
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
