@@ -507,8 +507,8 @@ Public Class PatternDefinitionWindow
                 End If
         End Select
         If isMatch Then
-            ' Only the first number in the text is read. The patterns above allow exactly one.
-            Dim i As Integer = CInt(System.Text.RegularExpressions.Regex.Matches(str, "[0-9]+")(0).Value)
+            ' Only the number inside the parentheses is read as the row number.
+            Dim i As Integer = CInt(System.Text.RegularExpressions.Regex.Match(str, "\(([0-9]+)\)").Groups(1).Value)
             ' A reference to the deleted row cannot survive, so it is cleared. With row 2 deleted,
             ' "DB(2)" becomes "" and "CR(5)" becomes "CR(4)". "DB(1)" is left as it was.
             If i = CurrentIndex AndAlso Direction = "Delete" Then
@@ -516,8 +516,8 @@ Public Class PatternDefinitionWindow
             ElseIf i > CurrentIndex Then
                 ' The value returned here has its spaces removed. Unchanged values keep their
                 ' original text.
-                If Direction = "Delete" Then Return Replace(str, i.ToString, (i - 1).ToString)
-                Return Replace(str, i.ToString, (i + 1).ToString)
+                If Direction = "Delete" Then Return Replace(str, "(" & i.ToString & ")", "(" & (i - 1).ToString & ")")
+                Return Replace(str, "(" & i.ToString & ")", "(" & (i + 1).ToString & ")")
             End If
         End If
         Return p1
@@ -558,7 +558,7 @@ Public Class PatternDefinitionWindow
                     ' Each pass handles one row number and works on the previous pass's output. In
                     ' delete mode the passes go upward, so a reference already lowered to i-1 is
                     ' never matched again.
-                    For i As Integer = CurrentIndex To RowCount - 1
+                    For i As Integer = CurrentIndex To RowCount - If(Mode = "Delete", 0, 1)
                         If out <> "" Then
                             str = out
                             out = ""
