@@ -297,7 +297,7 @@ Public Class PayOrdWindow
             If Doc.TransDate Is Nothing OrElse Doc.DocDate = Doc.TransDate Then
                 DC_TransDate.EditValue = DC_Date.EditValue
             Else
-                DC_TransDate.EditValue = Nothing
+                DC_TransDate.EditValue = Doc.TransDate
             End If
         End If
 
