@@ -626,9 +626,9 @@ Public Class QWMoveWindow
                         .ExpenseMethod = ""
                         .PartyMethod = Core.Resources.AutoSelection
                     Else
-                        ' The old selections are dropped only when a non-blank code is
-                        ' replaced by a different one. Entering a code in an empty cell, or
-                        ' retyping the same code with different padding, keeps them.
+                        ' The old selections are dropped here when a non-blank code is
+                        ' replaced by a different one. Any that remain are dropped below,
+                        ' once the row is reset to automatic selection.
                         If e.OldValue IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(e.OldValue.ToString) AndAlso e.OldValue.ToString.Trim <> e.Value.ToString.Trim Then
                             Doc.QWExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
                             .Summa = 0
@@ -657,6 +657,7 @@ Public Class QWMoveWindow
                         .UnitBrief = mt.UnitBrief
                         .UnitFraction = mt.UnitFraction
                         .ExpenseMethod = mt.ExpenseMethod
+                        Doc.QWExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
                         .Summa = 0
                         .PartyMethod = Core.Resources.AutoSelection
                     End If
@@ -707,13 +708,15 @@ Public Class QWMoveWindow
     End Sub
 
     Private Sub QWMoveGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles QWMoveGrid.MovingRowUp
-        ' The row handle is used directly as the list index. When rows are hidden, the counts
+        ' The row handles are turned into list indexes. When rows are hidden, the counts
         ' differ and the move is skipped so the wrong list item is not moved.
         If QWMoveTableView.Grid.VisibleRowCount = QWMoveList.Count Then
             Dim row As QWMoveSpecificationRow = QWMoveGrid.Grid.GetRow(e.rowHandle)
             If row IsNot Nothing Then
-                QWMoveList.RemoveAt(e.rowHandle)
-                QWMoveList.Insert(e.rowHandle - 1, row)
+                Dim listIndex As Integer = QWMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = QWMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                QWMoveList.RemoveAt(listIndex)
+                QWMoveList.Insert(targetIndex, row)
             End If
         End If
     End Sub
@@ -722,8 +725,10 @@ Public Class QWMoveWindow
         If QWMoveTableView.Grid.VisibleRowCount = QWMoveList.Count Then
             Dim row As QWMoveSpecificationRow = QWMoveGrid.Grid.GetRow(e.rowHandle)
             If row IsNot Nothing Then
-                QWMoveList.RemoveAt(e.rowHandle)
-                QWMoveList.Insert(e.rowHandle + 1, row)
+                Dim listIndex As Integer = QWMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = QWMoveGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                QWMoveList.RemoveAt(listIndex)
+                QWMoveList.Insert(targetIndex, row)
             End If
         End If
     End Sub
