@@ -463,22 +463,23 @@ Public Class QWSelectPartyWindow
         Dim ResetSize As Boolean = False
 
         Try
-            Dim ApplicationRegistryKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey(SettingsHelper.RegistryKey & "\" & RegistryKey, False)
-            If ApplicationRegistryKey Is Nothing Then
-                ResetSize = True
-            Else
-
-                RestoreWindowSize(Me, ApplicationRegistryKey, DefaultWidth, DefaultHeight)
-
-                ' State "0" means maximized and "1" means normal. A missing value counts as
-                ' normal.
-                If ApplicationRegistryKey.GetValue("State", "1").ToString = "0" Then
-                    WindowState = WindowState.Maximized
+            Using ApplicationRegistryKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey(SettingsHelper.RegistryKey & "\" & RegistryKey, False)
+                If ApplicationRegistryKey Is Nothing Then
+                    ResetSize = True
                 Else
-                    WindowState = WindowState.Normal
-                End If
 
-            End If
+                    RestoreWindowSize(Me, ApplicationRegistryKey, DefaultWidth, DefaultHeight)
+
+                    ' State "0" means maximized and "1" means normal. A missing value counts as
+                    ' normal.
+                    If ApplicationRegistryKey.GetValue("State", "1").ToString = "0" Then
+                        WindowState = WindowState.Maximized
+                    Else
+                        WindowState = WindowState.Normal
+                    End If
+
+                End If
+            End Using
 
 
         Catch ex As Exception
@@ -494,18 +495,19 @@ Public Class QWSelectPartyWindow
 
     Protected Sub StoreSettings()
         Try
-            Dim ApplicationRegistryKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsHelper.RegistryKey & "\" & RegistryKey)
-            If Not ApplicationRegistryKey Is Nothing Then
-                ' Size is written only in the normal state, so a maximized session keeps the last
-                ' normal size. A minimized window writes nothing.
-                If WindowState = Windows.WindowState.Normal Then
-                    ApplicationRegistryKey.SetValue("Width", Width.ToString)
-                    ApplicationRegistryKey.SetValue("Height", Height.ToString)
-                    ApplicationRegistryKey.SetValue("State", "1")
-                ElseIf WindowState = Windows.WindowState.Maximized Then
-                    ApplicationRegistryKey.SetValue("State", "0")
+            Using ApplicationRegistryKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsHelper.RegistryKey & "\" & RegistryKey)
+                If Not ApplicationRegistryKey Is Nothing Then
+                    ' Size is written only in the normal state, so a maximized session keeps the last
+                    ' normal size. A minimized window writes nothing.
+                    If WindowState = Windows.WindowState.Normal Then
+                        ApplicationRegistryKey.SetValue("Width", Width.ToString)
+                        ApplicationRegistryKey.SetValue("Height", Height.ToString)
+                        ApplicationRegistryKey.SetValue("State", "1")
+                    ElseIf WindowState = Windows.WindowState.Maximized Then
+                        ApplicationRegistryKey.SetValue("State", "0")
+                    End If
                 End If
-            End If
+            End Using
         Catch ex As Exception
         End Try
     End Sub
