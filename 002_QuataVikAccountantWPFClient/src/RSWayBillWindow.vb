@@ -569,7 +569,7 @@ Public Class RSWayBillWindow
             .AddDropDownControl("MTGroup", QuataVik.Accountant.BusinessObjects.Resources.Resources.MTGroupShort, New Directories.MTGroupDataView("", True), False, False, False, True, -1)
             If .ShowDialog() Then
                 For rIndex As Integer = 0 To GoodsList.Count - 1
-                    Dim CurrentRow As RSWayBillGoodsRow = GoodsWayBillGrid.Grid.GetRow(rIndex)
+                    Dim CurrentRow As RSWayBillGoodsRow = GoodsList(rIndex)
                     If String.IsNullOrWhiteSpace(CurrentRow.InternalItemCode) Then
                         ' Errors are caught per row inside AddNewMTOrFindMTForOneRow, so one
                         ' failing row does not stop the others.
@@ -677,10 +677,12 @@ Public Class RSWayBillWindow
                 .ShippingEndTime = Strings.Right(Strings.Format(Doc.DeliveryDate, "yyyy-MM-ddTHH:mm"), 5)
                 ' DocDate is the waybill's creation date with the time dropped. The time goes
                 ' separately into CreatedTime.
-                .DocDate = DateSerial(Doc.CreateDate.Value.Year,
-                                      Doc.CreateDate.Value.Month,
-                                      Doc.CreateDate.Value.Day)
-                .CreatedTime = Strings.Right(Strings.Format(Doc.CreateDate, "yyyy-MM-ddTHH:mm"), 5)
+                If Doc.CreateDate.HasValue Then
+                    .DocDate = DateSerial(Doc.CreateDate.Value.Year,
+                                          Doc.CreateDate.Value.Month,
+                                          Doc.CreateDate.Value.Day)
+                    .CreatedTime = Strings.Right(Strings.Format(Doc.CreateDate, "yyyy-MM-ddTHH:mm"), 5)
+                End If
             Else
                 If Doc.CreateDate.HasValue Then
                     .DocDate = DateSerial(Doc.CreateDate.Value.Year,
