@@ -524,16 +524,18 @@ Public Class ReceivedServiceWindow
     End Sub
 
     Private Sub ReceivedServiceGrid_MovingRowUp(sender As Object, e As QuataVik.Core.UI.DocumentGridMovingRowUpOrDownEventArgs) Handles ReceivedServiceGrid.MovingRowUp
-        ' Row handles double as list indexes only while the grid shows every row. With a filter or
-        ' grouping active, the counts differ and the move is skipped rather than reordering the
-        ' wrong items.
+        ' Row handles are turned into list indexes, and the move is made only while the grid shows
+        ' every row. With a filter or grouping active, the counts differ and the move is skipped
+        ' rather than reordering the wrong items.
         If ReceivedServiceTableView.Grid.VisibleRowCount = ReceivedServicesList.Count Then
             Dim item = CType(ReceivedServiceGrid.Grid.GetRow(e.rowHandle), QuataVik.Accountant.BusinessObjects.ReceivedService.ReceivedServiceSpecificationRow)
             If item IsNot Nothing Then
                 ' Remove, then insert at the neighbouring index, so the item ends up one place up
                 ' while the other rows keep their order.
-                ReceivedServicesList.RemoveAt(e.rowHandle)
-                ReceivedServicesList.Insert(e.rowHandle - 1, item)
+                Dim listIndex As Integer = ReceivedServiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = ReceivedServiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                ReceivedServicesList.RemoveAt(listIndex)
+                ReceivedServicesList.Insert(targetIndex, item)
             End If
         End If
     End Sub
@@ -542,8 +544,10 @@ Public Class ReceivedServiceWindow
         If ReceivedServiceTableView.Grid.VisibleRowCount = ReceivedServicesList.Count Then
             Dim item = CType(ReceivedServiceGrid.Grid.GetRow(e.rowHandle), QuataVik.Accountant.BusinessObjects.ReceivedService.ReceivedServiceSpecificationRow)
             If item IsNot Nothing Then
-                ReceivedServicesList.RemoveAt(e.rowHandle)
-                ReceivedServicesList.Insert(e.rowHandle + 1, item)
+                Dim listIndex As Integer = ReceivedServiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = ReceivedServiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                ReceivedServicesList.RemoveAt(listIndex)
+                ReceivedServicesList.Insert(targetIndex, item)
             End If
         End If
     End Sub
@@ -585,6 +589,7 @@ Public Class ReceivedServiceWindow
                 drr.Price = 0
                 QuataVik.Core.UI.Settings.ErrorHandler(ex)
             End Try
+            CalcSummVAT()
 
         ElseIf e.Column Is QuantityCol Then
             ' The new value comes from the event, not the row. For example, 3 × 12.3456 gives a
