@@ -383,7 +383,7 @@ Namespace Reports
 				.ColumnFooterSum("EndRemCrCurr") = mShowFooterSum
 
 				' Group summaries are added only when a subtotal type is chosen. "1" groups by
-				' AnalyticCaption and "2" by AccountCode. Any other non-empty value adds the
+				' AnalyticCaption and "2" by SyntAcc. Any other non-empty value adds the
 				' summaries without grouping.
 				If Not String.IsNullOrWhiteSpace(SubTotalType) Then
 					.ColumnGroupSummary("StartRemDbCurr") = SummaryItemType.Sum
@@ -403,7 +403,7 @@ Namespace Reports
 						Case "1"
 							.GroupByColumns("AnalyticCaption")
 						Case "2"
-							.GroupByColumns("AccountCode")
+							.GroupByColumns("SyntAcc")
 					End Select
 				End If
 
