@@ -392,7 +392,7 @@ Namespace Reports
                                 ' the end.
                                 CurRow(3 + Add) = Row.SummaR
                                 CurRow(4 + Add) = "*"
-                                If Row.FeeHoldCode = "943" OrElse Row.FeeHoldCode = "948" Then
+                                If Row.FeeHoldCode = "942" OrElse Row.FeeHoldCode = "943" OrElse Row.FeeHoldCode = "948" Then
                                     CurRow.Add(Row.IncomeTaxSumm) 'gumarayin ev masnakan tvyal@
                                     CurRow.Add("*")
                                     If Row.SummMandPens <> 0 Then
@@ -418,6 +418,8 @@ Namespace Reports
                                         StampFee.Add("*")
                                     End If
                                 ElseIf Row.FeeHoldCode = "900" Then
+                                    CurRow.Add("")
+                                    CurRow.Add("")
                                     If Row.SummMandPens <> 0 Then
                                         MandPens = New List(Of Object)
                                         MandPens.Add("")
@@ -426,6 +428,8 @@ Namespace Reports
                                         If ShowHours Then MandPens.Add("")
                                         MandPens.Add(Row.SummMandPens)
                                         MandPens.Add("*")
+                                        MandPens.Add("")
+                                        MandPens.Add("")
                                     End If
                                 Else
                                     CurRow.Add("")
@@ -464,7 +468,7 @@ Namespace Reports
                             ReportPanel.AddTableRow(sTitle2, CurRow)
                         ElseIf Row.FeeHoldCode = "989" Then
                             ' 989 and 987 both append to the same TaxFreeHours list, which is
-                            ' printed as a single table row.
+                            ' printed as one table row per code.
                             TaxFreeHours.Add(Row.FeeHoldCode)
                             TaxFreeHours.Add(Row.FeeHoldCaption)
                             TaxFreeHours.Add(IIf(Row.Days <> 0, FormatNumber(Row.Days, 0, TriState.True, TriState.UseDefault, TriState.UseDefault), ""))
@@ -647,7 +651,9 @@ Namespace Reports
                 End If
                 If TaxFreeHours.Count > 0 Then
                     ReportPanel.AddString("")
-                    ReportPanel.AddTableRow(sTitle2, TaxFreeHours)
+                    For i As Integer = 0 To TaxFreeHours.Count - 1 Step 7 + Add
+                        ReportPanel.AddTableRow(sTitle2, TaxFreeHours.GetRange(i, 7 + Add))
+                    Next
                 End If
 
                 If Extended Then
