@@ -58,12 +58,12 @@ Partial Public Class DocumentsJournalDataView
                         AddMessageToRepViewer(repViewer, operatioName, Core.GE.Resources.EmptyBuyerTIN, TaxInvoice)
                     Else
                         ' In this branch the invoice is created at the service from the waybill.
-                        ' The waybill is looked up by WayBillN, but creation uses WayBillID.
+                        ' The waybill is looked up by WayBillID, which creation also uses.
                         If invoiceHasServices AndAlso Not hasServices Then
                             If String.IsNullOrWhiteSpace(TaxInvoice.WayBillID) Then
                                 AddMessageToRepViewer(repViewer, operatioName, Core.GE.Resources.WayBillDocumentAbsentInRSGE, TaxInvoice)
                             Else
-                                wayBill = client.LoadWayBillByNumber(TaxInvoice.WayBillN)
+                                wayBill = GetWayBill(IDProvider, TaxInvoice.WayBillID)
                                 ' An InvoiceId above zero means the waybill already has an
                                 ' invoice. Status -2 is reported as cancelled.
                                 If wayBill.InvoiceId > 0 Then
