@@ -109,6 +109,7 @@ Partial Class DocumentsJournalDataView
                                 ' This also runs when there are no waybills at all, with an empty
                                 ' Goods list.
                                 If InvoiceId <= 0 Then
+                                    jWayBillID = -1
                                     Dim Goods As New List(Of Good)
                                     For Each objWayBillRow In objDoc.WayBillList
                                         Dim objWaybill As MTInvoiceGE = Main.BOS.CS.LoadDocument(objWayBillRow.WayBillDocISN)
