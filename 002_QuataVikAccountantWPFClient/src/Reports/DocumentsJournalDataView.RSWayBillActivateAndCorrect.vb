@@ -88,8 +88,13 @@ Namespace Reports
                         ' Hour and minute come from the first and last two characters, converted
                         ' implicitly to integers. Example: "09:30" gives 9 h 30 min, with seconds
                         ' 0.
-                        ShippingStartDate = New Date(ShippingStartDate.Year, ShippingStartDate.Month, ShippingStartDate.Day, Left(DirectCast(Doc, MTInvoiceRetailGE).ShippingStartTime, 2),
-                                                     Right(DirectCast(Doc, MTInvoiceRetailGE).ShippingStartTime, 2), 0)
+                        Try
+                            ShippingStartDate = New Date(ShippingStartDate.Year, ShippingStartDate.Month, ShippingStartDate.Day, Left(DirectCast(Doc, MTInvoiceRetailGE).ShippingStartTime, 2),
+                                                         Right(DirectCast(Doc, MTInvoiceRetailGE).ShippingStartTime, 2), 0)
+                        Catch ex As Exception
+                            AddMessageToRepViewer(repViewer, ActionName, ex.Message, Doc)
+                            Exit Sub
+                        End Try
                     End If
                     ' BeginDate is only overwritten when the start is not before the document
                     ' date; otherwise the value from SerializeOneWayBill is kept. Since DocDate
@@ -148,8 +153,13 @@ Namespace Reports
                 If String.IsNullOrWhiteSpace(Doc.ShippingStartTime) OrElse Doc.ShippingStartTime = "  :  " Then
                     ShippingStartDate = New Date(ShippingStartDate.Year, ShippingStartDate.Month, ShippingStartDate.Day, Now.Hour, Now.Minute, 0)
                 Else
-                    ShippingStartDate = New Date(ShippingStartDate.Year, ShippingStartDate.Month, ShippingStartDate.Day, Left(Doc.ShippingStartTime, 2),
-                                                 Right(Doc.ShippingStartTime, 2), 0)
+                    Try
+                        ShippingStartDate = New Date(ShippingStartDate.Year, ShippingStartDate.Month, ShippingStartDate.Day, Left(Doc.ShippingStartTime, 2),
+                                                     Right(Doc.ShippingStartTime, 2), 0)
+                    Catch ex As Exception
+                        AddMessageToRepViewer(repViewer, ActionName, ex.Message, Doc)
+                        Exit Sub
+                    End Try
                 End If
                 If ShippingStartDate >= Doc.DocDate Then WayBill.BeginDate = ShippingStartDate
             End If
