@@ -414,11 +414,16 @@ Public Class FANewDepCalcDataView : Inherits DataView(Of FANewDepCalcRow, Busine
         End Function
 
         ''' <summary>
-        ''' Runs when the user confirms. Two checks in order: opening values must exist for the
-        ''' start date's year, then for the year of the FANewDepCalcDate parameter. Either exception
+        ''' Runs when the user confirms. Checks in order: the end date must not be before the
+        ''' FANewDepCalcDate parameter, opening values must exist for the
+        ''' start date's year, then for the year of the FANewDepCalcDate parameter. Any exception
         ''' blocks the dialog from closing, and the flag remembers the failure for MyShowDialog.
         ''' </summary>
         Private Sub StartRemExistValidatetion(ByVal dialog As DialogWindow, ByVal args As DialogWindowValidationArgs)
+
+            If DEnd.EditValue < dNewDepCalcDate Then
+                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ValidFANewDepCalcDate, dNewDepCalcDate.FormatDDMMYY))
+            End If
 
             'Ստուգվում է նախորդ տարվա միջինացված տարեսկզբի փաստագրի գոյությունը
             bExistFAInitValues = BOS.CS.ExistFAGroupInitValueByYear(CShort(DStart.EditValue.Value.Year))
