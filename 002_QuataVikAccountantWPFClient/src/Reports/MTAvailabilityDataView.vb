@@ -1120,12 +1120,12 @@ Namespace Reports
                         If Avail IsNot Nothing Then
                             If ShowByDifferentParties Then
                                 PartyRow = GetCurrentPartiesListRow(Avail, FillAvailQty, RowID)
-                                movingSumm = PartyRow.Summa
+                                movingSumm = PartyRow.ExpSumma
                                 .MTExpDocSelectedPartiesList.Add(PartyRow)
                             End If
                             MTMoveSpecRow = GetCurrentMTMoveListRow(Doc, Avail, FillAvailQty, RowID)
-                            ' With lots, the move row's Summa is the lot's full CostSumma
-                            ' (PartyRow.Summa) whatever the quantity; without lots it stays 0.
+                            ' With lots, the move row's Summa is PartyRow.ExpSumma, which follows
+                            ' FillAvailQty: the full lot sum or one unit's cost; without lots it stays 0.
                             MTMoveSpecRow.Summa = movingSumm
                             .MTList.Add(MTMoveSpecRow)
                             .StorageExpense = Avail.Storage
@@ -1141,7 +1141,7 @@ Namespace Reports
                         For Each Avail As MTAvailabilityDataProvider.DataRow In ls
                             If ShowByDifferentParties Then
                                 PartyRow = GetCurrentPartiesListRow(Avail, FillAvailQty, RowID)
-                                movingSumm = PartyRow.Summa
+                                movingSumm = PartyRow.ExpSumma
                                 .MTExpDocSelectedPartiesList.Add(PartyRow)
                             End If
                             MTMoveSpecRow = GetCurrentMTMoveListRow(Doc, Avail, FillAvailQty, RowID)
