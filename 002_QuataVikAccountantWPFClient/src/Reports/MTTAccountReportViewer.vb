@@ -480,9 +480,9 @@ Public Class MTTAccountReportViewer : Inherits AsReport
             ' The filler takes the columns the header cells leave. In the plain layout with 13
             ' columns, 5 + 2 + 2 + 2 = 11 are used, so the filler spans 2.
             If ListOfRepColumnForUnitFraction.Count -
-             (iColumnChar - If(GroupByCorrObject, 4, 2) + 4 + If(GroupByCorrObject, 0, 2) + If(ShowVATSumma, 2, 0)) > 0 Then
+             (iColumnChar - If(GroupByCorrObject, 4, 2) + 4 + If(GroupByCorrObject, 0, 2)) > 0 Then
                 cell = New AsRepRowCell With {
-                    .ColumnSpan = ListOfRepColumnForUnitFraction.Count - (iColumnChar - If(GroupByCorrObject, 4, 2) + 4 + If(GroupByCorrObject, 0, 2) + If(ShowVATSumma, 2, 0)),
+                    .ColumnSpan = ListOfRepColumnForUnitFraction.Count - (iColumnChar - If(GroupByCorrObject, 4, 2) + 4 + If(GroupByCorrObject, 0, 2)),
                     .sValue = ""
                 }
 
