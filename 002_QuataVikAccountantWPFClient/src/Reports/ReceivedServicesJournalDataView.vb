@@ -420,9 +420,9 @@ Namespace Reports
                 If String.IsNullOrWhiteSpace(ItemCode) Then
                     .ServiceID = -1
                 Else
-                    ' A document type that converts to 6 is looked up among materials; every other
-                    ' type is looked up among services. Both "6" and "06" convert to 6.
-                    If CByte(DocType) = 6 Then
+                    ' An empty document type or one that converts to 6 is looked up among materials;
+                    ' every other type is looked up among services. Both "6" and "06" convert to 6.
+                    If String.IsNullOrWhiteSpace(DocType) OrElse CByte(DocType) = 6 Then
                         Dim MaterialsCacheRow As MaterialsCacheRow = Main.BOS.Cache.Materials.GetMaterialByCode(ItemCode, True)
                         If Not IsNothing(MaterialsCacheRow) Then
                             .ServiceID = MaterialsCacheRow.MTID
