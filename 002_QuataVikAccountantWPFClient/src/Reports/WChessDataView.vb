@@ -61,7 +61,7 @@ Namespace Reports
                 For Each KVP As KeyValuePair(Of String, String) In DicHolds
                     ' Code 971 uses the PayedSalary caption instead of the one from the
                     ' dictionary.
-                    If KVP.Key = "971" Then
+                    If KVP.Key.Trim() = "971" Then
                         .AddDynamic("OP" + KVP.Key.Trim(), BusinessObjects.Resources.Resources.PayedSalary, "OP" + KVP.Key.Trim(), DataColumnType.Decimal).FooterSum = True
                     Else
                         .AddDynamic("OP" + KVP.Key.Trim(), KVP.Value, "OP" + KVP.Key.Trim(), DataColumnType.Decimal).FooterSum = True
