@@ -229,10 +229,10 @@ Public Class ServiceDocumentWindow
 
     Private Sub TE_Caption_EditValueChanging(sender As Object, e As EditValueChangingEventArgs) _
         Handles TE_Caption.EditValueChanging
-        ' The full caption is copied from the caption only while it is blank, so a full
-        ' caption the user typed is never overwritten.
-        If String.IsNullOrWhiteSpace(TE_FullCaption.EditValue) Then
-            TE_FullCaption.EditValue = TE_Caption.EditValue
+        ' The full caption follows the caption only while it is blank or still equal to the
+        ' caption, so a different full caption the user typed is never overwritten.
+        If String.IsNullOrWhiteSpace(TE_FullCaption.EditValue) OrElse Object.Equals(TE_FullCaption.EditValue, e.OldValue) Then
+            TE_FullCaption.EditValue = e.NewValue
         End If
     End Sub
 
