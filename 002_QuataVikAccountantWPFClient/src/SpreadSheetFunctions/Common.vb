@@ -24,10 +24,10 @@ Public Class CurTurnCr
             Dim sAC As String
 
             ' A cell holding a number arrives as a Double, so the account is turned back into
-            ' text. 60 becomes "60". Double.ToString uses the current culture, so 60.1 may become
-            ' "60,1", and a code typed with leading zeros is already a bare number in the cell.
+            ' text. 60 becomes "60". The invariant culture is used, so 60.1 becomes "60.1" in
+            ' every locale, and a code typed with leading zeros is already a bare number in the cell.
             If parameters(0).IsNumeric Then
-                sAC = parameters(0).NumericValue.ToString
+                sAC = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sAC = parameters(0).TextValue
             End If
@@ -148,7 +148,7 @@ Public Class TurnDbCr
             Dim sAC As String
 
             If parameters(0).IsNumeric Then
-                sAC = parameters(0).NumericValue.ToString
+                sAC = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sAC = parameters(0).TextValue
             End If
@@ -372,7 +372,7 @@ Public Class RemDbAn1
             Dim sAC As String
 
             If parameters(0).IsNumeric Then
-                sAC = parameters(0).NumericValue.ToString
+                sAC = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sAC = parameters(0).TextValue
             End If
@@ -460,7 +460,7 @@ Public Class RemDbAn2
             Dim sAC As String
 
             If parameters(0).IsNumeric Then
-                sAC = parameters(0).NumericValue.ToString
+                sAC = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sAC = parameters(0).TextValue
             End If
@@ -537,7 +537,7 @@ Public Class RemCrAn1
             Dim sAC As String
 
             If parameters(0).IsNumeric Then
-                sAC = parameters(0).NumericValue.ToString
+                sAC = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sAC = parameters(0).TextValue
             End If
@@ -616,7 +616,7 @@ Public Class RemCrAn2
             Dim sAC As String
 
             If parameters(0).IsNumeric Then
-                sAC = parameters(0).NumericValue.ToString
+                sAC = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sAC = parameters(0).TextValue
             End If
@@ -695,7 +695,7 @@ Public Class CurRemDbAn1
             Dim sAC As String
 
             If parameters(0).IsNumeric Then
-                sAC = parameters(0).NumericValue.ToString
+                sAC = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sAC = parameters(0).TextValue
             End If
