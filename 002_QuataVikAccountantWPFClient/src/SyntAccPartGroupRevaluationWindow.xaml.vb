@@ -137,6 +137,7 @@ Public Class SyntAccPartGroupRevaluationWindow
     DD_ExpenseSyntAcc = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.ExpenseAccount, False, ChartOfAccountsDataView)
     If IsAnalytic1Enabled Then
       DD_ExpAccPartnerCode = AddDropDownControl(GeneralGroup, Core.Resources.Partner, False, New PartnersDataView(ShowPartnersModeType.CodeCaption, True), True)
+      DD_ExpAccPartnerCode.IsReadOnly = True
       DD_ExpAccAnalytic1Code = AddDropDownControl(GeneralGroup, BusinessObjects.Resources.Resources.AnalyticGroup1, False, New AnalyticGroup1ListDataView("", ChartOfAccountsNodeType.All, False))
 
       DD_ExpAccAnalytic1Code.IsReadOnly = True
