@@ -460,13 +460,13 @@ Public Class SyntAccRevaluationWindow
             DD_PartnerCode.IsReadOnly = OnEdit
         End If
         If SyntOrPartRevaluationDoc.ParamAnalyticsCount <> 0 Then
-            DD_IncAccPartnerCode.IsReadOnly = OnEdit
-            DD_IncAccAnalytic1Code.IsReadOnly = OnEdit
-            DD_ExpAccPartnerCode.IsReadOnly = OnEdit
-            DD_ExpAccAnalytic1Code.IsReadOnly = OnEdit
+            DD_IncAccPartnerCode.IsReadOnly = OnEdit OrElse Not DD_IncAccPartnerCode.IsRequired
+            DD_IncAccAnalytic1Code.IsReadOnly = OnEdit OrElse Not DD_IncAccAnalytic1Code.IsRequired
+            DD_ExpAccPartnerCode.IsReadOnly = OnEdit OrElse Not DD_ExpAccPartnerCode.IsRequired
+            DD_ExpAccAnalytic1Code.IsReadOnly = OnEdit OrElse Not DD_ExpAccAnalytic1Code.IsRequired
             If SyntOrPartRevaluationDoc.ParamAnalyticsCount = 2 Then
-                DD_IncAccAnalytic2Code.IsReadOnly = True
-                DD_ExpAccAnalytic2Code.IsReadOnly = True
+                DD_IncAccAnalytic2Code.IsReadOnly = OnEdit OrElse Not DD_IncAccAnalytic2Code.IsRequired
+                DD_ExpAccAnalytic2Code.IsReadOnly = OnEdit OrElse Not DD_ExpAccAnalytic2Code.IsRequired
             End If
 
         End If
