@@ -400,9 +400,11 @@ Public Class SyntheticAccountWindow
 			CHK_Ident.IsChecked = .Ident
 			If ParamsAnalyticsCount <> 0 Then
 				CHK_Analytic1.IsChecked = .Analytic1
+				CheckBoxAnalytic1Info.Message = ""
 			End If
 			If ParamsAnalyticsCount = 2 Then
 				CHK_Analytic2.IsChecked = .Analytic2
+				CheckBoxAnalytic2Info.Message = ""
 			End If
 
 			CheckBoxIdentInfo.Message = ""
