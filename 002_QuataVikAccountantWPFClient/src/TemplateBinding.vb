@@ -24,7 +24,9 @@ Public Class TemplateBinding
       If aProperty.PropertyType.IsSealed Then
         AddAtomicSubstitution(sPrephix, aProperty.GetValue(sourceDoc, Nothing), sTypePrephix, RowNum, aProperty.PropertyType)
       ElseIf GetType(System.Collections.IEnumerable).IsAssignableFrom(aProperty.PropertyType) Then
-        Dim list As IEnumerable = CType(aProperty.GetValue(sourceDoc, Nothing), IEnumerable).Cast(Of Object)()
+        Dim listValue As Object = aProperty.GetValue(sourceDoc, Nothing)
+        If listValue Is Nothing Then Continue For
+        Dim list As IEnumerable = CType(listValue, IEnumerable).Cast(Of Object)()
         Dim i As Integer = 0
         If sTypePrephix <> "" Then
           sPrephix = sTypePrephix & "." & sPrephix
@@ -49,7 +51,10 @@ Public Class TemplateBinding
         If sTypePrephix <> "" Then
           sPrephix = sTypePrephix & "." & sPrephix
         End If
-        DoRecursive(aProperty.PropertyType, aProperty.GetValue(sourceDoc, Nothing), sPrephix, -1)
+        Dim nested As Object = aProperty.GetValue(sourceDoc, Nothing)
+        If nested IsNot Nothing Then
+          DoRecursive(aProperty.PropertyType, nested, sPrephix, -1)
+        End If
       End If
     Next
   End Sub
@@ -60,10 +65,11 @@ Public Class TemplateBinding
       fName = GetStringValue(p2, tType, sPrephix)
       Dim h As Double
       Try
-        Dim img = System.Drawing.Image.FromFile(fName)
-        ' The image width is fixed at 31.5 and the height keeps the aspect ratio. For an 800x600
-        ' file, h = 31.5*600/800 = 23.625. If the file cannot be loaded, the image is square.
-        h = 31.5 * img.Height / img.Width
+        Using img = System.Drawing.Image.FromFile(fName)
+          ' The image width is fixed at 31.5 and the height keeps the aspect ratio. For an 800x600
+          ' file, h = 31.5*600/800 = 23.625. If the file cannot be loaded, the image is square.
+          h = 31.5 * img.Height / img.Width
+        End Using
       Catch ex As Exception
         h = 31.5
       End Try
@@ -106,7 +112,7 @@ Public Class TemplateBinding
     End If
     Select Case tType
       Case GetType(String)
-        Return p2.ToString
+        Return If(p2 Is Nothing, "", p2.ToString)
       Case GetType(Date)
         Return CType(p2, Date).FormatDDMMYY
       Case GetType(Date?)
@@ -129,7 +135,7 @@ Public Class TemplateBinding
           Return CType(p2, Decimal).CurrencyFormat(16, 0)
         End If
       Case Else
-        Return p2.ToString
+        Return If(p2 Is Nothing, "", p2.ToString)
     End Select
   End Function
 
