@@ -198,7 +198,7 @@ Public Class WG_AbsencesWindow
 
    Private Sub SetReadOnlyOnEditOnNewAfterSave(ByVal onEdit As Boolean)
       DC_Date.IsReadOnly = onEdit
-      DD_AbsentType.IsReadOnly = onEdit
+      DD_AbsentType.IsReadOnly = onEdit OrElse WGAbsencesList.Count > 0
 
       If Doc.ParamAnalyticsCount <> 0 Then
          DD_AnalyticGroup1.IsReadOnly = onEdit
@@ -451,7 +451,11 @@ Public Class WG_AbsencesWindow
          ' existing document skips it.
          If Not .StoredInDb Then
             If _useHRSystem Then
-               notValidateDateOnStoredInDb = Main.BOS.CS.CheckEmplIsWork(DC_Date.EditValue.Value, .EmplList)
+               If DC_Date.EditValue.HasValue Then
+                  notValidateDateOnStoredInDb = Main.BOS.CS.CheckEmplIsWork(DC_Date.EditValue.Value, .EmplList)
+               Else
+                  notValidateDateOnStoredInDb = .EmplList
+               End If
             Else
                notValidateDateOnStoredInDb = Main.BOS.CS.CheckDateOnDateOff(.EmplList)
             End If
