@@ -452,32 +452,35 @@ Public Class MTDecomplectationWindow
                                                 ByVal e As DocumentGridMovingRowUpOrDownEventArgs) _
         Handles MTComplectPartsGrid.MovingRowUp
 
-        ' Row handles are used as list indices, which only holds while every list row is visible
-        ' in the grid. With a filter or grouping hiding rows, the list is not reordered.
+        ' The row is moved by the list indices of the row and its displayed neighbour, because a sorted
+        ' grid's row handle is not the list index. With a filter or grouping hiding rows, the list is not reordered.
         If MTComplectTableView.Grid.VisibleRowCount = MTComplectPartsList.Count Then
             Dim row As MTDecomplectation.MTDecomplectationSpecificationRow =
                     DirectCast(MTComplectPartsGrid.Grid.GetRow(e.rowHandle),  _
                 MTDecomplectation.MTDecomplectationSpecificationRow)
             If row Is Nothing Then Exit Sub
 
-            MTComplectPartsList.RemoveAt(e.rowHandle)
-            MTComplectPartsList.Insert(e.rowHandle - 1, row)
+            Dim listIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+            Dim targetIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+            MTComplectPartsList.RemoveAt(listIndex)
+            MTComplectPartsList.Insert(targetIndex, row)
         End If
     End Sub
 
     Private Sub MTComplectPartsGrid_MovingRowDown(ByVal sender As Object,
                                                   ByVal e As DocumentGridMovingRowUpOrDownEventArgs) _
         Handles MTComplectPartsGrid.MovingRowDown
-        ' Same rule as for moving up: the list is only reordered while grid row handles match list
-        ' indices.
+        ' Same rule as for moving up: the list is only reordered while every list row is visible.
         If MTComplectTableView.Grid.VisibleRowCount = MTComplectPartsList.Count Then
             Dim row As MTDecomplectation.MTDecomplectationSpecificationRow =
                     DirectCast(MTComplectPartsGrid.Grid.GetRow(e.rowHandle),  _
                 MTDecomplectation.MTDecomplectationSpecificationRow)
             If row Is Nothing Then Exit Sub
 
-            MTComplectPartsList.RemoveAt(e.rowHandle)
-            MTComplectPartsList.Insert(e.rowHandle + 1, row)
+            Dim listIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+            Dim targetIndex As Integer = MTComplectPartsGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+            MTComplectPartsList.RemoveAt(listIndex)
+            MTComplectPartsList.Insert(targetIndex, row)
         End If
     End Sub
 

@@ -299,13 +299,15 @@ Public Class MTIncomeRemWindow
     End Sub
 
     Private Sub MTIncomeRemGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTIncomeRemGrid.MovingRowUp
-        ' The row handle is used directly as an index into MTIncomeRemList, so rows are moved
-        ' only when the grid shows every row of the list.
+        ' The row is moved by the MTIncomeRemList indexes of the row and its displayed neighbour,
+        ' and only when the grid shows every row of the list.
         If MTIncomeRemTableView.Grid.VisibleRowCount = MTIncomeRemList.Count Then
             Dim Row As MTIncomeRem.MTIncomeRemSpecificationRow = MTIncomeRemGrid.Grid.GetRow(e.rowHandle)
             If Row IsNot Nothing Then
-                MTIncomeRemList.RemoveAt(e.rowHandle)
-                MTIncomeRemList.Insert(e.rowHandle - 1, Row)
+                Dim listIndex As Integer = MTIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                MTIncomeRemList.RemoveAt(listIndex)
+                MTIncomeRemList.Insert(targetIndex, Row)
             End If
         End If
     End Sub
@@ -314,8 +316,10 @@ Public Class MTIncomeRemWindow
         If MTIncomeRemTableView.Grid.VisibleRowCount = MTIncomeRemList.Count Then
             Dim Row As MTIncomeRem.MTIncomeRemSpecificationRow = MTIncomeRemGrid.Grid.GetRow(e.rowHandle)
             If Row IsNot Nothing Then
-                MTIncomeRemList.RemoveAt(e.rowHandle)
-                MTIncomeRemList.Insert(e.rowHandle + 1, Row)
+                Dim listIndex As Integer = MTIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                MTIncomeRemList.RemoveAt(listIndex)
+                MTIncomeRemList.Insert(targetIndex, Row)
             End If
         End If
     End Sub

@@ -250,27 +250,30 @@ Partial Public Class MTInvoiceGEWindow
     End Sub
 
     Private Sub MTInvoiceGrid_MovingRowUp(ByVal sender As Object, ByVal e As QuataVik.Core.UI.DocumentGridMovingRowUpOrDownEventArgs) Handles MTInvoiceGrid.MovingRowUp
-        ' Moving works on MTInvoicesList by row handle, so it runs only when every list item
-        ' is visible as a grid row; with a filter hiding rows it does nothing.
+        ' Moving works on MTInvoicesList by the list indexes of the row and its displayed neighbour,
+        ' and runs only when every list item is visible as a grid row; with a filter hiding rows it does nothing.
         If MTInvoiceTableView.Grid.VisibleRowCount = MTInvoicesList.Count Then
             Dim Record As MTInvoiceSpecificationRow
             Record = MTInvoiceGrid.Grid.GetRow(e.rowHandle)
             If Record IsNot Nothing Then
-                MTInvoicesList.RemoveAt(e.rowHandle)
-                MTInvoicesList.Insert(e.rowHandle - 1, Record)
+                Dim listIndex As Integer = MTInvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTInvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                MTInvoicesList.RemoveAt(listIndex)
+                MTInvoicesList.Insert(targetIndex, Record)
             End If
         End If
     End Sub
 
     Private Sub MTInvoiceGrid_MovingRowDown(ByVal sender As Object, ByVal e As QuataVik.Core.UI.DocumentGridMovingRowUpOrDownEventArgs) Handles MTInvoiceGrid.MovingRowDown
-        ' Same guard as moving up: the row handle is used as an index into MTInvoicesList only
-        ' when no rows are hidden.
+        ' Same guard as moving up: the row is moved in MTInvoicesList only when no rows are hidden.
         If MTInvoiceTableView.Grid.VisibleRowCount = MTInvoicesList.Count Then
             Dim Record As MTInvoiceSpecificationRow
             Record = MTInvoiceGrid.Grid.GetRow(e.rowHandle)
             If Record IsNot Nothing Then
-                MTInvoicesList.RemoveAt(e.rowHandle)
-                MTInvoicesList.Insert(e.rowHandle + 1, Record)
+                Dim listIndex As Integer = MTInvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTInvoiceGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                MTInvoicesList.RemoveAt(listIndex)
+                MTInvoicesList.Insert(targetIndex, Record)
             End If
         End If
     End Sub

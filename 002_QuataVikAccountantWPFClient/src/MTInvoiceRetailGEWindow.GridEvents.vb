@@ -155,25 +155,27 @@ Partial Public Class MTInvoiceRetailGEWindow
     End Sub
 
     Private Sub MTInvoiceRetailGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTInvoiceRetailGrid.MovingRowUp
-        ' Row handles match list positions only while the grid shows every list row. If any
-        ' are hidden, the move is skipped so the wrong item is not shifted.
+        ' The row is moved by the list positions of the row and its displayed neighbour, because
+        ' a sorted grid's row handles are not list positions. If any rows are hidden, the move is skipped.
         If MTInvoiceRetailTableView.Grid.VisibleRowCount <> MTInvoicesRetailList.Count Then Exit Sub
         Dim CurrentRow As MTInvoiceSpecificationRow = MTInvoiceRetailGrid.Grid.GetRow(e.rowHandle)
         If CurrentRow Is Nothing Then Exit Sub
-        ' Remove, then reinsert one place higher. For example, the row at handle 3 ends up at
-        ' index 2.
-        MTInvoicesRetailList.RemoveAt(e.rowHandle)
-        MTInvoicesRetailList.Insert(e.rowHandle - 1, CurrentRow)
+        ' Remove, then reinsert at the list position of the row displayed above.
+        Dim listIndex As Integer = MTInvoiceRetailGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+        Dim targetIndex As Integer = MTInvoiceRetailGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+        MTInvoicesRetailList.RemoveAt(listIndex)
+        MTInvoicesRetailList.Insert(targetIndex, CurrentRow)
     End Sub
 
     Private Sub MTInvoiceRetailGrid_MovingRowDown(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTInvoiceRetailGrid.MovingRowDown
         If MTInvoiceRetailTableView.Grid.VisibleRowCount <> MTInvoicesRetailList.Count Then Exit Sub
         Dim CurrentRow As MTInvoiceSpecificationRow = MTInvoiceRetailGrid.Grid.GetRow(e.rowHandle)
         If CurrentRow Is Nothing Then Exit Sub
-        ' Remove, then reinsert one place lower. For example, the row at handle 3 ends up at
-        ' index 4.
-        MTInvoicesRetailList.RemoveAt(e.rowHandle)
-        MTInvoicesRetailList.Insert(e.rowHandle + 1, CurrentRow)
+        ' Remove, then reinsert at the list position of the row displayed below.
+        Dim listIndex As Integer = MTInvoiceRetailGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+        Dim targetIndex As Integer = MTInvoiceRetailGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+        MTInvoicesRetailList.RemoveAt(listIndex)
+        MTInvoicesRetailList.Insert(targetIndex, CurrentRow)
     End Sub
 
     ''' <summary>

@@ -468,13 +468,15 @@ Inherits PODocumentWindow(Of MTStockTaking)
 
     Private Sub MTStockTakingGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTStockTakingGrid.MovingRowUp
 
-        ' Moving is mirrored in the list only when no rows are hidden. Only then does the row
-        ' handle equal the list index.
+        ' Moving is mirrored in the list only when no rows are hidden. The row handles are turned
+        ' into list indexes, which differ from them when the grid is sorted.
         If MTStockTakingTableView.Grid.VisibleRowCount = MTStockTakingsList.Count Then
             Dim row As MTStockTaking.MTStockTakingSpecificationRow = MTStockTakingGrid.Grid.GetRow(e.rowHandle)
             If row IsNot Nothing Then
-                MTStockTakingsList.RemoveAt(e.rowHandle)
-                MTStockTakingsList.Insert(e.rowHandle - 1, row)
+                Dim listIndex As Integer = MTStockTakingGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTStockTakingGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                MTStockTakingsList.RemoveAt(listIndex)
+                MTStockTakingsList.Insert(targetIndex, row)
             End If
         End If
 
@@ -484,8 +486,10 @@ Inherits PODocumentWindow(Of MTStockTaking)
         If MTStockTakingTableView.Grid.VisibleRowCount = MTStockTakingsList.Count Then
             Dim row As MTStockTaking.MTStockTakingSpecificationRow = MTStockTakingGrid.Grid.GetRow(e.rowHandle)
             If row IsNot Nothing Then
-                MTStockTakingsList.RemoveAt(e.rowHandle)
-                MTStockTakingsList.Insert(e.rowHandle + 1, row)
+                Dim listIndex As Integer = MTStockTakingGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTStockTakingGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                MTStockTakingsList.RemoveAt(listIndex)
+                MTStockTakingsList.Insert(targetIndex, row)
             End If
         End If
 

@@ -274,14 +274,16 @@ Public Class MTVATCorrectionWindow
     End Sub
 
     Private Sub MTVATCorrectionGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTVATCorrectionGrid.MovingRowUp
-        ' The grid row handle is used directly as an index into MTVATCorrectionList. The move
+        ' The grid row handles are turned into indexes in MTVATCorrectionList. The move
         ' only runs when the grid shows exactly as many rows as the list holds, so that no row
         ' is hidden.
         If Me.MTVATCorrectionTableView.Grid.VisibleRowCount = Me.MTVATCorrectionList.Count Then
             Dim movedDealerListRow As MTVATCorrection.MTVATCorrectionSpecificationRow = DirectCast(MTVATCorrectionGrid.Grid.GetRow(e.rowHandle), MTVATCorrection.MTVATCorrectionSpecificationRow)
             If Not movedDealerListRow Is Nothing Then
-                MTVATCorrectionList.RemoveAt(e.rowHandle)
-                MTVATCorrectionList.Insert(e.rowHandle - 1, movedDealerListRow)
+                Dim listIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+                MTVATCorrectionList.RemoveAt(listIndex)
+                MTVATCorrectionList.Insert(targetIndex, movedDealerListRow)
             End If
         End If
     End Sub
@@ -290,8 +292,10 @@ Public Class MTVATCorrectionWindow
         If Me.MTVATCorrectionTableView.Grid.VisibleRowCount = Me.MTVATCorrectionList.Count Then
             Dim movedDealerListRow As MTVATCorrection.MTVATCorrectionSpecificationRow = DirectCast(MTVATCorrectionGrid.Grid.GetRow(e.rowHandle), MTVATCorrection.MTVATCorrectionSpecificationRow)
             If Not movedDealerListRow Is Nothing Then
-                MTVATCorrectionList.RemoveAt(e.rowHandle)
-                MTVATCorrectionList.Insert(e.rowHandle + 1, movedDealerListRow)
+                Dim listIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+                Dim targetIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+                MTVATCorrectionList.RemoveAt(listIndex)
+                MTVATCorrectionList.Insert(targetIndex, movedDealerListRow)
             End If
         End If
     End Sub

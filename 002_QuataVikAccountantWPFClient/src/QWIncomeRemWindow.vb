@@ -254,23 +254,27 @@ Public Class QWIncomeRemWindow
         e.newRowNumber = QWIncomeRemList.Count() - 1
     End Sub
     Private Sub QWIncomeRemGrid_MovingRowUp(ByVal sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles QWIncomeRemGrid.MovingRowUp
-        ' The row handle is used as the list index, which only lines up when every list row is
-        ' visible in the grid; if the counts differ, the list is left unchanged.
+        ' The row handles are turned into list indexes, and the move is made only when every list
+        ' row is visible in the grid; if the counts differ, the list is left unchanged.
         If QWIncomeRemTableView.Grid.VisibleRowCount = QWIncomeRemList.Count Then
             Dim oldRow As QWIncomeRem.QWIncomeRemSpecificationRow = CType(QWIncomeRemGrid.Grid.GetRow(e.rowHandle), QWIncomeRem.QWIncomeRemSpecificationRow)
             If oldRow Is Nothing Then Exit Sub
             ' RemoveAt comes before Insert, so the target index is worked out on the list
             ' after the row has been taken out.
-            QWIncomeRemList.RemoveAt(e.rowHandle)
-            QWIncomeRemList.Insert(e.rowHandle - 1, oldRow)
+            Dim listIndex As Integer = QWIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+            Dim targetIndex As Integer = QWIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+            QWIncomeRemList.RemoveAt(listIndex)
+            QWIncomeRemList.Insert(targetIndex, oldRow)
         End If
     End Sub
     Private Sub QWIncomeRemGrid_MovingRowDown(ByVal sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles QWIncomeRemGrid.MovingRowDown
         If QWIncomeRemTableView.Grid.VisibleRowCount = QWIncomeRemList.Count Then
             Dim oldRow As QWIncomeRem.QWIncomeRemSpecificationRow = CType(QWIncomeRemGrid.Grid.GetRow(e.rowHandle), QWIncomeRem.QWIncomeRemSpecificationRow)
             If oldRow Is Nothing Then Exit Sub
-            QWIncomeRemList.RemoveAt(e.rowHandle)
-            QWIncomeRemList.Insert(e.rowHandle + 1, oldRow)
+            Dim listIndex As Integer = QWIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+            Dim targetIndex As Integer = QWIncomeRemGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+            QWIncomeRemList.RemoveAt(listIndex)
+            QWIncomeRemList.Insert(targetIndex, oldRow)
         End If
     End Sub
 

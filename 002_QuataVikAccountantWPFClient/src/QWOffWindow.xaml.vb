@@ -410,21 +410,23 @@ Public Class QWOffWindow
     End Sub
 
     Private Sub QWOffGrid_MovingRowUp(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles QWOffGrid.MovingRowUp
-        ' The move uses e.rowHandle as a list index. That only holds when the grid shows exactly
-        ' the rows of QWOffList. When the visible count differs, the handle cannot be mapped, so
-        ' the move is skipped.
+        ' The move turns e.rowHandle and its neighbour into list indexes, and is made only when
+        ' the grid shows exactly the rows of QWOffList. When the visible count differs, the move
+        ' is skipped.
         If QWOffTableView.Grid.VisibleRowCount <> QWOffList.Count Then
             Exit Sub
         End If
         Dim _row As QWOff.QWOffSpecificationRow = CType(QWOffGrid.Grid.GetRow(e.rowHandle), QWOff.QWOffSpecificationRow)
         If _row IsNot Nothing Then
-            QWOffList.RemoveAt(e.rowHandle)
-            QWOffList.Insert(e.rowHandle - 1, _row)
+            Dim listIndex As Integer = QWOffGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+            Dim targetIndex As Integer = QWOffGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
+            QWOffList.RemoveAt(listIndex)
+            QWOffList.Insert(targetIndex, _row)
         End If
     End Sub
 
     ''' <summary>
-    ''' Same rule as moving up. The row handle is treated as the position in QWOffList.
+    ''' Same rule as moving up. The row handles are turned into positions in QWOffList.
     ''' </summary>
     Private Sub QWOffGrid_MovingRowDown(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles QWOffGrid.MovingRowDown
         If QWOffTableView.Grid.VisibleRowCount <> QWOffList.Count Then
@@ -432,8 +434,10 @@ Public Class QWOffWindow
         End If
         Dim _row As QWOff.QWOffSpecificationRow = CType(QWOffGrid.Grid.GetRow(e.rowHandle), QWOff.QWOffSpecificationRow)
         If _row IsNot Nothing Then
-            QWOffList.RemoveAt(e.rowHandle)
-            QWOffList.Insert(e.rowHandle + 1, _row)
+            Dim listIndex As Integer = QWOffGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
+            Dim targetIndex As Integer = QWOffGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
+            QWOffList.RemoveAt(listIndex)
+            QWOffList.Insert(targetIndex, _row)
         End If
     End Sub
 
