@@ -573,8 +573,8 @@ Public Class QWOffWindow
                         .PartyMethod = QuataVik.Core.Resources.AutoSelection
                     Else
                         ' Replacing one nonempty code with a different one drops the parties
-                        ' picked for the old material. Setting the first code on a row has nothing
-                        ' to drop.
+                        ' picked for the old material here. Any that remain, as when the same code
+                        ' is retyped, are dropped below with the reset to automatic selection.
                         If e.OldValue IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(e.OldValue.ToString) AndAlso e.OldValue.ToString.Trim <> e.Value.ToString.Trim Then
                             Doc.QWExpDocSelectedPartiesList.RemoveAll(AddressOf _mtpredicate.FindGridRowInList)
                             .Summa = 0.0D
@@ -601,6 +601,7 @@ Public Class QWOffWindow
                         .UnitBrief = mtr.UnitBrief
                         .UnitFraction = mtr.UnitFraction
                         .ExpenseMethod = mtr.ExpenseMethod
+                        Doc.QWExpDocSelectedPartiesList.RemoveAll(AddressOf _mtpredicate.FindGridRowInList)
                         .Summa = 0.0D
                         .PartyMethod = QuataVik.Core.Resources.AutoSelection
                     End If
