@@ -18,7 +18,7 @@ Namespace SpreadSheetFunctions
             Try
                 Dim AccountCode As String
                 If parameters(0).IsNumeric Then
-                    AccountCode = parameters(0).NumericValue.ToString()
+                    AccountCode = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     AccountCode = parameters(0).TextValue
                 End If

@@ -18,14 +18,14 @@ Namespace SpreadSheetFunctions
             Try
                 Dim AccountCode As String
                 If parameters(0).IsNumeric Then
-                    AccountCode = parameters(0).NumericValue.ToString()
+                    AccountCode = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     AccountCode = parameters(0).TextValue
                 End If
                 Dim CurrencyCode As String
                 If parameters(1).IsNumeric Then
-                    ' The currency code is converted like the account code, so a numeric 840
-                    ' becomes "840" under the current culture.
+                    ' The currency code is converted with the current culture, so a numeric 840
+                    ' becomes "840".
                     CurrencyCode = parameters(1).NumericValue.ToString()
                 Else
                     CurrencyCode = parameters(1).TextValue

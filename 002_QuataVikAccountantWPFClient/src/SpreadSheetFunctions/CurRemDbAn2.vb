@@ -17,7 +17,7 @@ Namespace SpreadSheetFunctions
                 ' A numeric cell gives a Double, so 6110 becomes "6110" and an account typed as a
                 ' number loses any leading zeros.
                 If parameters(0).IsNumeric Then
-                    accountNumber = parameters(0).NumericValue.ToString
+                    accountNumber = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     accountNumber = parameters(0).TextValue
                 End If

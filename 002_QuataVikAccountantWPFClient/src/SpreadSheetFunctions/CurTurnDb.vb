@@ -18,15 +18,15 @@ Namespace SpreadSheetFunctions
             Try
                 Dim AccountCode As String
                 If parameters(0).IsNumeric Then
-                    ' A numeric account code is formatted with the current culture, so 52 becomes
-                    ' "52".
-                    AccountCode = parameters(0).NumericValue.ToString()
+                    ' A numeric account code is formatted with the invariant culture, so 52 becomes
+                    ' "52" and 52.1 becomes "52.1" in every locale.
+                    AccountCode = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     AccountCode = parameters(0).TextValue
                 End If
                 Dim CurrencyCode As String
                 If parameters(1).IsNumeric Then
-                    ' The currency code is converted the same way, so 840 becomes "840".
+                    ' The currency code is converted with the current culture, so 840 becomes "840".
                     CurrencyCode = parameters(1).NumericValue.ToString()
                 Else
                     CurrencyCode = parameters(1).TextValue

@@ -18,9 +18,9 @@ Namespace SpreadSheetFunctions
             Try
                 Dim AccountCode As String
                 If parameters(0).IsNumeric Then
-                    ' A numeric code is formatted with the current culture. 60 becomes "60", and a
-                    ' fractional code would carry that culture's decimal separator.
-                    AccountCode = parameters(0).NumericValue.ToString()
+                    ' A numeric code is formatted with the invariant culture. 60 becomes "60", and a
+                    ' fractional code keeps its decimal point in every locale.
+                    AccountCode = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     AccountCode = parameters(0).TextValue
                 End If

@@ -18,8 +18,8 @@ Namespace SpreadSheetFunctions
             Try
                 Dim AccountCode As String
                 If parameters(0).IsNumeric Then
-                    ' A numeric code is formatted with the current culture, so 60 becomes "60".
-                    AccountCode = parameters(0).NumericValue.ToString()
+                    ' A numeric code is formatted with the invariant culture, so 60.1 becomes "60.1".
+                    AccountCode = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     AccountCode = parameters(0).TextValue
                 End If

@@ -31,9 +31,9 @@ Namespace SpreadSheetFunctions
             Try
                 Dim Arg0 As String
                 ' The first argument is always passed as text. A numeric cell 1410 becomes "1410".
-                ' Fractions use the current culture's decimal separator.
+                ' Fractions keep the decimal point in every locale.
                 If parameters(0).IsNumeric Then
-                    Arg0 = parameters(0).NumericValue.ToString()
+                    Arg0 = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     Arg0 = parameters(0).TextValue
                 End If
@@ -118,7 +118,7 @@ Namespace SpreadSheetFunctions
             Try
                 Dim Arg0 As String
                 If parameters(0).IsNumeric Then
-                    Arg0 = parameters(0).NumericValue.ToString()
+                    Arg0 = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     Arg0 = parameters(0).TextValue
                 End If

@@ -18,9 +18,9 @@ Namespace SpreadSheetFunctions
             Try
                 Dim AccountCode As String
                 If parameters(0).IsNumeric Then
-                    ' A numeric account code is formatted with the current culture, so 60 becomes
-                    ' "60".
-                    AccountCode = parameters(0).NumericValue.ToString()
+                    ' A numeric account code is formatted with the invariant culture, so 60 becomes
+                    ' "60" and 60.1 becomes "60.1" in every locale.
+                    AccountCode = parameters(0).NumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     AccountCode = parameters(0).TextValue
                 End If
