@@ -235,6 +235,10 @@ Partial Public Class MTInvoiceGEWindow
                 End If
             Catch exc As Exception
                 With CurrentRow
+                    .MTID = -1
+                    .ServID = -1
+                    .MTCode = ""
+                    .ServCode = ""
                     .ItemName = ""
                     .ItemID = -1
                     .UnitBrief = ""
