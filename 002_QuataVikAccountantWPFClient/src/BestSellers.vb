@@ -81,8 +81,8 @@ Public Class BestSellers
 		BringDialog = ShowDialogOnNew
 		HelpId = "Accounting_Reports_AnalyticalReportsBestSellers"
 
-		AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-		AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+		AddParameter("DateBegin", Core.Resources.DatePeriodBegin, DateStart, "dd/MM/yy", True, Nothing)
+		AddParameter("DateEnd", Core.Resources.DatePeriodEnd, DateEnd, "dd/MM/yy", True, Nothing)
 		' Zero selects the first member of each enum, which matches index 0 in its combo.
 		AddParameter("ChartKind", Core.Resources.DiagramKind, CType(0, QuataVik.Core.UI.ChartType), "", True, Nothing)
 		AddParameter("SumType", Core.Resources.TypeWord, CType(0, QuataVik.Accountant.BusinessObjects.Reports.SalesSumType), "", True, Nothing)

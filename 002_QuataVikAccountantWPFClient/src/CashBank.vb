@@ -47,8 +47,8 @@ Public Class CashBank
 
         Me.HelpId = "Accounting_Reports_AnalyticalReportsCashBank"
 
-        Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Core.UI.Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
-        Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Core.UI.Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
+        Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, DateStart, "dd/MM/yy", True, Nothing)
+        Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, DateEnd, "dd/MM/yy", True, Nothing)
         Me.AddParameter("ChartKind", Core.Resources.DiagramKind, Core.UI.ChartType.Bars2d, "", True, Nothing)
         Me.AddParameter("CalcPeriod", Core.Resources.ChartsBy, ReportPeriod.Month, "", True, Nothing)
     End Sub

@@ -64,10 +64,10 @@ Public Class SalesAnalysisReport1
 
         HelpId = "Accounting_Reports_AnalyticalReportsSales"
 
-        ' Default dates come from the hosting environment, and the title shows them as
+        ' Default dates come from the constructor's arguments, and the title shows them as
         ' dd/MM/yy.
-        Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, Settings.HostingEnvironment.DateBegin, "dd/MM/yy")
-        Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, Settings.HostingEnvironment.DateEnd, "dd/MM/yy")
+        Me.AddParameter("DateBegin", Core.Resources.DatePeriodBegin, DateStart, "dd/MM/yy")
+        Me.AddParameter("DateEnd", Core.Resources.DatePeriodEnd, DateEnd, "dd/MM/yy")
         Me.AddParameter("ChartKind", Core.Resources.DiagramKind, ChartType.Pie2D)
         Me.AddParameter("SumType", Core.Resources.TypeWord, SalesSumType.SumNA)
         Me.AddParameter("CalcPeriod", Core.Resources.ChartsBy, ReportPeriod.Month)
