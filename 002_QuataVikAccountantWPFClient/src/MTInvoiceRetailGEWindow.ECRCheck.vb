@@ -126,8 +126,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             Dim VatCodeB As String = If(defaultCode, "B", " ")
             Dim Ddate As Date
             Dim DateTimeOffs As DateTimeOffset
-            DateTimeOffset.TryParse(mDocNum, DateTimeOffs)
-            If Not (IsNothing(DateTimeOffs)) Then
+            If DateTimeOffset.TryParse(mDocNum, DateTimeOffs) Then
                 Ddate = DateSerial(DateTimeOffs.Year, DateTimeOffs.Month, DateTimeOffs.Day)
                 ' Only the date part is compared, so the register's time of day does not matter.
                 If Ddate <> CDate(DC_Date.EditValue) Then
