@@ -355,6 +355,7 @@ Public Class ImportWindow
                 End If
 
                 Ribbon.ToolbarShowMode = If(RibbonToolbarMode, DevExpress.Xpf.Ribbon.RibbonQuickAccessToolbarShowMode.ShowAbove, DevExpress.Xpf.Ribbon.RibbonQuickAccessToolbarShowMode.ShowBelow)
+                key.Close()
             End If
         Catch ex As Exception
             failed = True
@@ -397,6 +398,7 @@ Public Class ImportWindow
                 'store toolbar and ribbon minimized state
                 key.SetValue("RibbonMinimized", If(Ribbon.IsMinimized, "1", "0"))
                 key.SetValue("RibbonToolbarMode", If(Ribbon.ToolbarShowMode = DevExpress.Xpf.Ribbon.RibbonQuickAccessToolbarShowMode.ShowAbove, "1", "0"))
+                key.Close()
             End If
         Catch ex As Exception
         End Try
