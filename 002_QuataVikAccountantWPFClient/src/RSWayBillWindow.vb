@@ -675,21 +675,14 @@ Public Class RSWayBillWindow
             If Doc.DeliveryDate.HasValue Then
                 .ShippingEndDate = Doc.DeliveryDate
                 .ShippingEndTime = Strings.Right(Strings.Format(Doc.DeliveryDate, "yyyy-MM-ddTHH:mm"), 5)
-                ' DocDate is the waybill's creation date with the time dropped. The time goes
-                ' separately into CreatedTime.
-                If Doc.CreateDate.HasValue Then
-                    .DocDate = DateSerial(Doc.CreateDate.Value.Year,
-                                          Doc.CreateDate.Value.Month,
-                                          Doc.CreateDate.Value.Day)
-                    .CreatedTime = Strings.Right(Strings.Format(Doc.CreateDate, "yyyy-MM-ddTHH:mm"), 5)
-                End If
-            Else
-                If Doc.CreateDate.HasValue Then
-                    .DocDate = DateSerial(Doc.CreateDate.Value.Year,
-                                          Doc.CreateDate.Value.Month,
-                                          Doc.CreateDate.Value.Day)
-                    .CreatedTime = Strings.Right(Strings.Format(Doc.CreateDate, "yyyy-MM-ddTHH:mm"), 5)
-                End If
+            End If
+            ' DocDate is the waybill's creation date with the time dropped. The time goes
+            ' separately into CreatedTime.
+            If Doc.CreateDate.HasValue Then
+                .DocDate = DateSerial(Doc.CreateDate.Value.Year,
+                                      Doc.CreateDate.Value.Month,
+                                      Doc.CreateDate.Value.Day)
+                .CreatedTime = Strings.Right(Strings.Format(Doc.CreateDate, "yyyy-MM-ddTHH:mm"), 5)
             End If
 
             If Doc.BeginDate.HasValue Then
