@@ -536,14 +536,7 @@ Public Class MTExpenseWindow
                 ' Clearing the code drops the row's lots and empties the material fields. MTID -1
                 ' is the value used here for a row with no material.
                 If e.Value Is Nothing OrElse String.IsNullOrWhiteSpace(e.Value.ToString) Then
-                    Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf MTRFP.FindGridRowInList)
-                    RowObject.MTID = -1
-                    RowObject.MTName = ""
-                    RowObject.UnitBrief = ""
-                    RowObject.UnitFraction = False
-                    RowObject.ExpenseMethod = ""
-                    RowObject.Summa = 0
-                    RowObject.PartyMethod = Core.Resources.AutoSelection
+                    ClearMaterial(RowObject, MTRFP)
                 Else
                     ' Lots are dropped only when a non-empty code is replaced by a different one.
                     ' Typing a code into an empty row has no lots to drop.
@@ -559,14 +552,7 @@ Public Class MTExpenseWindow
                         If RowObject IsNot MTR AndAlso CodeStr = MTR.MTCode Then
                             If Core.UI.MessageBox.Show(String.Format(BusinessObjects.Resources.Resources.MTCodeRepeatedInList, CodeStr), BusinessObjects.Common.CommonConst.ProgramName, Windows.MessageBoxButton.YesNo, Windows.MessageBoxImage.Question, Windows.MessageBoxResult.Yes) = Windows.MessageBoxResult.No Then
                                 RowObject.MTCode = ""
-                                Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf MTRFP.FindGridRowInList)
-                                RowObject.MTID = -1
-                                RowObject.MTName = ""
-                                RowObject.UnitBrief = ""
-                                RowObject.UnitFraction = False
-                                RowObject.ExpenseMethod = ""
-                                RowObject.Summa = 0
-                                RowObject.PartyMethod = Core.Resources.AutoSelection
+                                ClearMaterial(RowObject, MTRFP)
                                 MTExpenseGrid.Grid.RefreshData()
                                 Exit Sub
                             Else
@@ -610,6 +596,21 @@ Public Class MTExpenseWindow
                 RowObject.Summa = 0
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Drops the row's lots and empties its material fields: for a cleared code, and for a repeated
+    ''' code the user refuses.
+    ''' </summary>
+    Private Sub ClearMaterial(RowObject As BusinessObjects.MTExpense.MTExpenseSpecificationRow, MTRFP As BusinessObjects.Engines.MTRowFindPredicate)
+        Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf MTRFP.FindGridRowInList)
+        RowObject.MTID = -1
+        RowObject.MTName = ""
+        RowObject.UnitBrief = ""
+        RowObject.UnitFraction = False
+        RowObject.ExpenseMethod = ""
+        RowObject.Summa = 0
+        RowObject.PartyMethod = Core.Resources.AutoSelection
     End Sub
 
     Private Sub MTExpenseGrid_DeletingRow(sender As Object, args As Core.UI.DocumentGridDeletingRowEventArgs) Handles MTExpenseGrid.DeletingRow

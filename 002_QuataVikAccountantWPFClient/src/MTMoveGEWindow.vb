@@ -764,16 +764,7 @@ Public Class MTMoveGEWindow
                 Try
                     Dim rowFindPredicate As New MTRowFindPredicate(MTMoveRow.RowID)
                     If e.Value Is Nothing OrElse String.IsNullOrWhiteSpace(e.Value.ToString()) Then
-                        CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
-                        MTMoveRow.MTID = -1
-                        MTMoveRow.MTCode = ""
-                        MTMoveRow.MTName = ""
-
-                        MTMoveRow.UnitBrief = ""
-                        MTMoveRow.UnitFraction = False
-                        MTMoveRow.ExpenseMethod = ""
-                        MTMoveRow.Summa = 0D
-                        MTMoveRow.PartyMethod = Core.Resources.AutoSelection
+                        ClearMaterial(MTMoveRow, rowFindPredicate)
                     Else
                         ' A blank old value means the row had no code yet, so there is no
                         ' selection to discard.
@@ -790,15 +781,7 @@ Public Class MTMoveGEWindow
                                 If (Core.UI.MessageBox.Show(String.Format(Accountant.BusinessObjects.Resources.Resources.MTCodeRepeatedInList, MTCode), Accountant.BusinessObjects.Common.CommonConst.ProgramName(), MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes) <> MessageBoxResult.No) Then
                                     Exit For
                                 Else
-                                    MTMoveRow.MTCode = ""
-                                    CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
-                                    MTMoveRow.MTID = -1
-                                    MTMoveRow.MTName = ""
-                                    MTMoveRow.UnitBrief = ""
-                                    MTMoveRow.UnitFraction = False
-                                    MTMoveRow.ExpenseMethod = ""
-                                    MTMoveRow.Summa = 0D
-                                    MTMoveRow.PartyMethod = Core.Resources.AutoSelection
+                                    ClearMaterial(MTMoveRow, rowFindPredicate)
                                     Me.MTMoveGrid.Grid.RefreshData()
                                     Return
                                 End If
@@ -837,6 +820,22 @@ Public Class MTMoveGEWindow
                 End If
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Drops the row's lots, blanks its code and empties its material fields: for a cleared code,
+    ''' and for a repeated code the user refuses.
+    ''' </summary>
+    Private Sub ClearMaterial(MTMoveRow As MTMove.MTMoveSpecificationRow, rowFindPredicate As MTRowFindPredicate)
+        CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
+        MTMoveRow.MTID = -1
+        MTMoveRow.MTCode = ""
+        MTMoveRow.MTName = ""
+        MTMoveRow.UnitBrief = ""
+        MTMoveRow.UnitFraction = False
+        MTMoveRow.ExpenseMethod = ""
+        MTMoveRow.Summa = 0D
+        MTMoveRow.PartyMethod = Core.Resources.AutoSelection
     End Sub
 
     Private Sub ValidateEmptyDate()
