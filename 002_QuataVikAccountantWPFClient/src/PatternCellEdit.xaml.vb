@@ -245,19 +245,23 @@ Public Class PatternAccountCellEdit
             Case PatternCellType.Analytic2
                 ValidateAnalytic2CellValue()
             Case PatternCellType.Summa, PatternCellType.SummaNC
-                ValidateSummaCellValue()
+                ' Index 3 is the row reference.
+                If lstSumma.SelectedIndex = 3 Then ValidateRowNumberCellValue()
         End Select
     End Sub
 
-    Private Sub ValidateSummaCellValue()
-        If lstSumma.SelectedIndex = 3 Then
-            Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
-            If Not IsNothing(SpRowNum) Then
-                Dim vRowNum As Integer = CType(SpRowNum.DisplayText, Integer)
-                If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
-                    ActiveControl = SpRowNum
-                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
-                End If
+    ''' <summary>
+    ''' Row reference. The spin editor's text is read because the editor may be left with a value
+    ''' outside its range. Non-numeric text makes CType throw, and ValidateOnClose reports that like
+    ''' any other failure. Only numbers from 1 to ActiveRowNum - 1 are accepted.
+    ''' </summary>
+    Private Sub ValidateRowNumberCellValue()
+        Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
+        If Not IsNothing(SpRowNum) Then
+            Dim vRowNum As Integer = CType(SpRowNum.DisplayText, Integer)
+            If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
+                ActiveControl = SpRowNum
+                Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
             End If
         End If
     End Sub
@@ -296,20 +300,9 @@ Public Class PatternAccountCellEdit
                     Throw New ASException(errorInfo.ErrorText)
                 End If
 
-            ' Row reference. The spin editor's text is read because the editor may be left with a
-            ' value outside its range. Non-numeric text makes CType throw, and ValidateOnClose
-            ' reports that like any other failure. Only numbers from 1 to ActiveRowNum - 1 are
-            ' accepted here.
+            ' Row reference.
             Case 3, 4 'Текущая проводка
-                Dim vRowNum As Integer = RowNum
-                Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
-                If Not IsNothing(SpRowNum) Then
-                    vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
-                        ActiveControl = SpRowNum
-                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
-                    End If
-                End If
+                ValidateRowNumberCellValue()
             ' Covers index -1, when nothing is selected, which needs no check.
             Case Else
                 Return
@@ -519,15 +512,7 @@ Public Class PatternAccountCellEdit
                 End If
             ' Index 2, P(CUR), falls to Case Else because it has no value to check.
             Case 3, 4
-                Dim vRowNum As Integer = RowNum
-                Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
-                If Not IsNothing(SpRowNum) Then
-                    vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
-                        ActiveControl = SpRowNum
-                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
-                    End If
-                End If
+                ValidateRowNumberCellValue()
             Case Else
                 Return
         End Select
@@ -735,15 +720,7 @@ Public Class PatternAccountCellEdit
                     End If
                 End If
             Case 2, 3 'Текущий контрагент
-                Dim vRowNum As Integer = RowNum
-                Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
-                If Not IsNothing(SpRowNum) Then
-                    vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
-                        ActiveControl = SpRowNum
-                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
-                    End If
-                End If
+                ValidateRowNumberCellValue()
             Case Else
                 Return
         End Select
@@ -914,15 +891,7 @@ Public Class PatternAccountCellEdit
                     End If
                 End If
             Case 2, 3 'Текущий Аналитик1
-                Dim vRowNum As Integer = RowNum
-                Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
-                If Not IsNothing(SpRowNum) Then
-                    vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
-                        ActiveControl = SpRowNum
-                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
-                    End If
-                End If
+                ValidateRowNumberCellValue()
             Case Else
                 Return
         End Select
@@ -1094,15 +1063,7 @@ Public Class PatternAccountCellEdit
                     End If
                 End If
             Case 2, 3 'Текущий Аналитик2
-                Dim vRowNum As Integer = RowNum
-                Dim SpRowNum As SpinEdit = TryCast(LogicalTreeHelper.FindLogicalNode(PanelEditPatternCell, "SpRowNum"), SpinEdit)
-                If Not IsNothing(SpRowNum) Then
-                    vRowNum = CType(SpRowNum.DisplayText, Integer)
-                    If vRowNum < 1 OrElse vRowNum >= ActiveRowNum Then
-                        ActiveControl = SpRowNum
-                        Throw New ASException(String.Format(BusinessObjects.Resources.Resources.ErrInvalidRowNumber, vRowNum))
-                    End If
-                End If
+                ValidateRowNumberCellValue()
             Case Else
                 Return
         End Select
