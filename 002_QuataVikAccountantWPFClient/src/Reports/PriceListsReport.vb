@@ -37,12 +37,12 @@ Namespace Reports
             Me.DialogSupported = True
             Me.ReportPanel.IsSPreadSheetMode = True
 
-            ' The selected price-type codes are captured here and again before each build.
-            PriceListTypes = DataView.PriceType.SplitSelected()
             PriceTypeCaptionByCode = Main.BOS.Data().GetPriceListTypesDataProviderInnerDir(False).Execute(Nothing).ToDictionary(Of String, String)(Function(priceType) priceType.Code, Function(priceType) priceType.Caption)
         End Sub
 
         Public Overrides Function BeforeShowReport() As Boolean
+            ' The selected price-type codes are captured before each build, so a refresh follows
+            ' the choice made in the reopened dialog.
             PriceListTypes = DataView.PriceType.SplitSelected()
             With DirectCast(DataView.DataProvider, PriceListDataProvider)
                 .Date = DataView.Date
