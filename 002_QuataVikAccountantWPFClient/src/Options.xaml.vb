@@ -110,51 +110,47 @@ Partial Public Class OptionsWindow
         Return True
     End Function
     Private Sub StoreOptions()
-        Try
-            Dim bMaterialsAnalsChanged As Boolean
+        Dim bMaterialsAnalsChanged As Boolean
 
-            ' Validation runs before any store step, so one failed check stops every panel from
-            ' being saved.
-            ValidateOptions()
-            ' Each store step runs only when its loaded flag is set, so options on panels not
-            ' marked as loaded keep their stored values.
-            If bFontsPanelLoaded Then
-                StoreThemesAndFonts()
-            End If
-            If bCompanyParamsLoaded Then
-                StoreCompanyParams(bMaterialsAnalsChanged)
-            End If
+        ' Validation runs before any store step, so one failed check stops every panel from
+        ' being saved.
+        ValidateOptions()
+        ' Each store step runs only when its loaded flag is set, so options on panels not
+        ' marked as loaded keep their stored values.
+        If bFontsPanelLoaded Then
+            StoreThemesAndFonts()
+        End If
+        If bCompanyParamsLoaded Then
+            StoreCompanyParams(bMaterialsAnalsChanged)
+        End If
 
-            If bGeneralParamsLoaded Then
-                StoreGeneralParams()
-            End If
-            If bDocNumPanelLoaded Then
-                StoreDocNums()
-            End If
-            If bAccountsPanelLoaded Then
-                StoreAccs()
-            End If
+        If bGeneralParamsLoaded Then
+            StoreGeneralParams()
+        End If
+        If bDocNumPanelLoaded Then
+            StoreDocNums()
+        End If
+        If bAccountsPanelLoaded Then
+            StoreAccs()
+        End If
 
-            If bSystemParamsLoaded Then
-                StoreSystemParams()
-            End If
+        If bSystemParamsLoaded Then
+            StoreSystemParams()
+        End If
 
-            If bPageSetupLoaded Then
-                StorePrintOptions()
-            End If
-            If bPrintTemplatesLoaded Then
-                StoreDocumentPrintTemplates()
-            End If
+        If bPageSetupLoaded Then
+            StorePrintOptions()
+        End If
+        If bPrintTemplatesLoaded Then
+            StoreDocumentPrintTemplates()
+        End If
 
-            If bFAParamsLoaded Then
-                StoreFAOptions()
-            End If
-            If bSalaryParamsLoaded Then
-                StoreSalaryOptions()
-            End If
-        Catch ex As Exception
-            Throw
-        End Try
+        If bFAParamsLoaded Then
+            StoreFAOptions()
+        End If
+        If bSalaryParamsLoaded Then
+            StoreSalaryOptions()
+        End If
     End Sub
     Private Sub ValidateOptions()
         errStr = ""
