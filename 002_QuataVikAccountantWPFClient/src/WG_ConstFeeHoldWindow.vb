@@ -167,9 +167,8 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
             WGConstFHList.Clear()
             If (.EmplList.Count > 0) Then
                 For Each row As WG_ConstFeeHold.WGConstFeeHoldSpecificationRow In .EmplList
-                    ' Only rows with a positive SummaR are shown. Zero and negative rows are
-                    ' left out of the grid.
-                    If (row.SummaR > 0) Then WGConstFHList.Add(row)
+                    ' Every stored row is shown, whatever its SummaR.
+                    WGConstFHList.Add(row)
                 Next
             End If
             WGConstFHGrid.ItemsSource = WGConstFHList
@@ -341,7 +340,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
         Dim TabName As String
         ' tmp is worked out before the column is checked so the Hours branch can use it. When
         ' no employee is set, tmp stays 0 and that branch yields 0.
-        If row.EmplID > 0 Then
+        If row.EmplID > 0 AndAlso DC_Date.EditValue.HasValue Then
             tmp = Main.BOS.CS.GetEmployeeFHSumma(DD_FeeHold.Code, row.EmplID, DC_Date.EditValue.Value, False).RoundAs(Main.BOS.Params.WgRoundDegree)
 
             If (FeeHoldRow.VarRs OrElse (FeeHoldRow.Coeff <> 0 AndAlso FeeHoldRow.Coeff <> 1)) Then
@@ -588,8 +587,8 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
                 End If
             End If
 
-            ' EmplList is rebuilt from the grid on every save. Rows that LoadDataToControls
-            ' left out because SummaR was not above 0 are therefore not written back.
+            ' EmplList is rebuilt from the grid on every save. Rows removed from the grid
+            ' are therefore not written back.
             .EmplList.Clear()
             For Each row As WG_ConstFeeHold.WGConstFeeHoldSpecificationRow In WGConstFHList
                 .EmplList.Add(row)
