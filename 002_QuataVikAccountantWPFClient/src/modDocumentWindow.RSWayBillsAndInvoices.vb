@@ -202,6 +202,7 @@ Partial Module modDocumentWindow
         ' A blank waybill id gives True without contacting the service.
         If Not String.IsNullOrWhiteSpace(WayBillID) Then
             Dim WayBill As eWayBills.WayBill = GetWayBill(RSIdentityProvider, WayBillID)
+            If WayBill Is Nothing Then Return True
             ' Returns True only when no service line (ItemType "2") has a ServCode equal to the
             ' barcode of a waybill good. Duplicate barcodes do not change the result, since only a
             ' zero count matters.
