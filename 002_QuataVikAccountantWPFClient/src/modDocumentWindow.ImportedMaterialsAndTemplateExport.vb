@@ -198,7 +198,7 @@ Partial Friend Module modDocumentWindow
                                     ' The same code with a different unit falls back to a search
                                     ' by name and unit. Only when that fails is a fresh code
                                     ' issued.
-                                    idMat = Main.BOS.CS().GetMaterialIDByUnitCode_Caption(mGoodRow.Name.Trim, sUnitCode.Trim, mGoodRow.UnitText.Trim)
+                                    idMat = Main.BOS.CS().GetMaterialIDByUnitCode_Caption(mGoodRow.Name.Trim, sUnitCode.Trim, If(mGoodRow.UnitText, "").Trim)
                                 End If
                                 If idMat <> -1 Then
                                     mMTExists = New Material(Main.BOS, idMat, False, True)
