@@ -80,16 +80,17 @@ Partial Module modDocumentWindow
                             ' Documents.Add opens a new document based on the filled file, which
                             ' is printed and then Word is closed.
                             Dim application = word.Documents.Add(copyPath)
-                            application.PrintOut()
-                            word.Quit()
+                            application.PrintOut(Background:=False)
+                            word.Quit(SaveChanges:=Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
                         End If
 
                     Catch ex As Exception
                         ' Word is also quit after a failure, so no instance opened here is left
                         ' running.
                         If word IsNot Nothing Then
-                            word.Quit()
+                            word.Quit(SaveChanges:=Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
                         End If
+                        Throw
                     End Try
                 End If
             End If
@@ -140,14 +141,15 @@ Partial Module modDocumentWindow
                             Process.Start(copyPath)
                         Else
                             Dim application = word.Documents.Add(copyPath)
-                            application.PrintOut()
-                            word.Quit()
+                            application.PrintOut(Background:=False)
+                            word.Quit(SaveChanges:=Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
                         End If
 
                     Catch ex As Exception
                         If word IsNot Nothing Then
-                            word.Quit()
+                            word.Quit(SaveChanges:=Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
                         End If
+                        Throw
                     End Try
                 End If
             End If

@@ -20,8 +20,9 @@ namespace Microsoft.Office.Interop.Word
     public enum WdBreakType { wdPageBreak = 7, wdSectionBreakNextPage = 2, wdSectionBreakContinuous = 3 }
     public enum WdOrientation { wdOrientPortrait = 0, wdOrientLandscape = 1 }
     public enum WdPaperSize { wdPaperLetter = 2, wdPaperA3 = 6, wdPaperA4 = 7, wdPaperCustom = 41 }
+    public enum WdSaveOptions { wdDoNotSaveChanges = 0, wdSaveChanges = -1, wdPromptToSaveChanges = -2 }
 
-    public interface _Application { void Quit(); }
+    public interface _Application { void Quit(); void Quit(object SaveChanges); }
     public interface _Document { void Close(); void PrintOut(); }
 
     /// <summary>Word itself; "New Application()" makes an ApplicationClass, as with the COM class it stands for.</summary>
@@ -43,6 +44,12 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>The files of the documents sent to the printer.</summary>
         public static IList<string> Printed { get { return printed; } }
         public void Quit() { foreach (var d in Documents.ToList()) d.Close(); }
+        /// <summary>wdSaveChanges saves each open document before closing it; there is no one to prompt, so the other options close without saving.</summary>
+        public void Quit(object SaveChanges)
+        {
+            if (Convert.ToInt32(SaveChanges) == (int)WdSaveOptions.wdSaveChanges) foreach (var d in Documents.ToList()) d.Save();
+            Quit();
+        }
     }
 
     public class Documents : IEnumerable<Document>
@@ -126,6 +133,8 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public void PrintOut() { ApplicationClass.Printed.Add(FullName); }
+        /// <summary>Printing here is always done before the call returns, in the background or not.</summary>
+        public void PrintOut(object Background) { PrintOut(); }
     }
 
     /// <summary>A stretch of body blocks, from Start up to End (block indexes).</summary>
