@@ -89,7 +89,7 @@ Partial Module modDocumentWindow
                     ' provider are skipped.
                     If DpAnalytic1RemRow.Analytic1 Then
                         With DpAnalytic1RemRow
-                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, -1, "", .Analytic1Code, "", .RemDbCurr.Value, .RemDbNCC, .RemCrCurr.Value, .RemCrNCC, TotalRemNCC)
+                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, -1, "", .Analytic1Code, "", .RemDbCurr.GetValueOrDefault(), .RemDbNCC, .RemCrCurr.GetValueOrDefault(), .RemCrNCC, TotalRemNCC)
                         End With
                     End If
                 Next
@@ -99,7 +99,7 @@ Partial Module modDocumentWindow
                 For Each DpAnalytic2RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpAnalytic2RemTabel
                     If DpAnalytic2RemRow.Analytic2 Then
                         With DpAnalytic2RemRow
-                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, -1, "", "", .Analytic2Code, .RemDbCurr.Value, .RemDbNCC, .RemCrCurr.Value, .RemCrNCC, TotalRemNCC)
+                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, -1, "", "", .Analytic2Code, .RemDbCurr.GetValueOrDefault(), .RemDbNCC, .RemCrCurr.GetValueOrDefault(), .RemCrNCC, TotalRemNCC)
                         End With
                     End If
                 Next
@@ -109,7 +109,7 @@ Partial Module modDocumentWindow
                 For Each DpPAnalytic1RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpPAnalytic1RemTabel
                     If DpPAnalytic1RemRow.Analytic1 Then
                         With DpPAnalytic1RemRow
-                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, .PartID, .PartCode, .Analytic1Code, "", .RemDbCurr.Value, .RemDbNCC, .RemCrCurr.Value, .RemCrNCC, TotalRemNCC)
+                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, .PartID, .PartCode, .Analytic1Code, "", .RemDbCurr.GetValueOrDefault(), .RemDbNCC, .RemCrCurr.GetValueOrDefault(), .RemCrNCC, TotalRemNCC)
                         End With
                     End If
                 Next
@@ -119,7 +119,7 @@ Partial Module modDocumentWindow
                 For Each DpPAnalytic2RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpPAnalytic2RemTabel
                     If DpPAnalytic2RemRow.Analytic2 Then
                         With DpPAnalytic2RemRow
-                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, .PartID, .PartCode, "", .Analytic2Code, .RemDbCurr.Value, .RemDbNCC, .RemCrCurr.Value, .RemCrNCC, TotalRemNCC)
+                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, .PartID, .PartCode, "", .Analytic2Code, .RemDbCurr.GetValueOrDefault(), .RemDbNCC, .RemCrCurr.GetValueOrDefault(), .RemCrNCC, TotalRemNCC)
                         End With
 
                     End If
@@ -132,7 +132,7 @@ Partial Module modDocumentWindow
                     ' one of them are skipped.
                     If DpA1A2RemRow.Analytic1 AndAlso DpA1A2RemRow.Analytic2 Then
                         With DpA1A2RemRow
-                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, -1, "", .Analytic1Code, .Analytic2Code, .RemDbCurr.Value, .RemDbNCC, .RemCrCurr.Value, .RemCrNCC, TotalRemNCC)
+                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, -1, "", .Analytic1Code, .Analytic2Code, .RemDbCurr.GetValueOrDefault(), .RemDbNCC, .RemCrCurr.GetValueOrDefault(), .RemCrNCC, TotalRemNCC)
                         End With
 
                     End If
@@ -143,7 +143,7 @@ Partial Module modDocumentWindow
                 For Each DpPA1A2RemRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow In DpPA1A2RemTabel
                     If DpPA1A2RemRow.Analytic1 AndAlso DpPA1A2RemRow.Analytic2 Then
                         With DpPA1A2RemRow
-                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, .PartID, .PartCode, .Analytic1Code, .Analytic2Code, .RemDbCurr.Value, .RemDbNCC, .RemCrCurr.Value, .RemCrNCC, TotalRemNCC)
+                            CalculateRemainsAndAddEntryRowForAccountsNetting(MemOrder, SyntAcc1Type, SyntAccount1, SyntAccount2, .CurrCode, .PartID, .PartCode, .Analytic1Code, .Analytic2Code, .RemDbCurr.GetValueOrDefault(), .RemDbNCC, .RemCrCurr.GetValueOrDefault(), .RemCrNCC, TotalRemNCC)
                         End With
                     End If
                 Next
