@@ -305,9 +305,9 @@ Partial Module modDocumentWindow
                                     ' and retail uses RetailPrice.
                                     .InitPrice = If(isRetail, mtRow.RetailPrice, mtRow.Price)
                                     .ExpenseSyntAcc = If(String.IsNullOrWhiteSpace(mtRow.MTSaleExpenseAcc), mtExpense, mtRow.MTSaleExpenseAcc)
-                                    ' When the material's MTSaleIncomeAcc is not blank, retail
-                                    ' takes the material's MTRetailSaleIncomeAcc instead.
-                                    .IncomeSyntAcc = If(String.IsNullOrWhiteSpace(mtRow.MTSaleIncomeAcc), mtIncome, If(isRetail, mtRow.MTRetailSaleIncomeAcc, mtRow.MTSaleIncomeAcc))
+                                    ' Retail takes the material's MTRetailSaleIncomeAcc, wholesale
+                                    ' its MTSaleIncomeAcc, and a blank one falls back to the parameter.
+                                    .IncomeSyntAcc = If(String.IsNullOrWhiteSpace(If(isRetail, mtRow.MTRetailSaleIncomeAcc, mtRow.MTSaleIncomeAcc)), mtIncome, If(isRetail, mtRow.MTRetailSaleIncomeAcc, mtRow.MTSaleIncomeAcc))
                                     .ExpenseMethod = mtRow.ExpenseMethod
                                 End If
                                 .Price = .InitPrice
