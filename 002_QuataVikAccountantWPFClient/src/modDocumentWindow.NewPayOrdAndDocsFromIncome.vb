@@ -134,8 +134,9 @@ Partial Module modDocumentWindow
             .Summ = SummCurr
             If SummNCC = 0 Then
                 ' This compares the order's own currency, which is set only when a payer account
-                ' exists for that currency. It does not compare the local CurrCode.
-                If .CurrCode = BOS.NCC Then
+                ' exists for that currency. It does not compare the local CurrCode. With no exchange
+                ' base the amount is taken as already in national currency.
+                If .CurrCode = BOS.NCC OrElse CurrExChngBase = 0 Then
                     SummNCC = .Summ
 
                 Else
