@@ -38,8 +38,9 @@ Friend Module modFinReports
         dialog.AddBooleanControl("ShowInvoiceWithoutVAT", Resources.ShowInvoiceWithoutVAT, True)
         AddHandler dialog.WindowValidation, AddressOf ParametersDialogValidation
         If dialog.ShowDialog() Then
+            Dim ExcelApp As Excel.Application = Nothing
             Try
-                Dim ExcelApp As New Excel.Application()
+                ExcelApp = New Excel.Application()
                 Dim xlsSheet As Excel.Worksheet
                 Dim Tbl1FirstRow, Tbl2FirstRow As Integer
                 Dim FinRep As New FinReports(BOS)
@@ -425,6 +426,11 @@ Friend Module modFinReports
                 ' The wait cursor is set only inside the Try, so it is cleared on both the success
                 ' path and the error path.
                 Mouse.OverrideCursor = Nothing
+                If ExcelApp IsNot Nothing Then
+                    ExcelApp.DisplayAlerts = False
+                    ExcelApp.Workbooks.Close()
+                    ExcelApp.Quit()
+                End If
                 QuataVik.Core.UI.Settings.ErrorHandler(ex)
             End Try
         End If

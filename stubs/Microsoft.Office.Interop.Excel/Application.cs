@@ -51,6 +51,9 @@ namespace Microsoft.Office.Interop.Excel
         public AddIns AddIns { get; } = new AddIns();
         public bool Visible { get; set; }
 
+        /// <summary>Ends this Excel: its workbooks are closed unsaved, with no prompt.</summary>
+        public void Quit() { Workbooks.Close(); }
+
         /// <summary>Runs a VBA macro of an open workbook. The stand-in holds no macros and has no VBA engine, so it refuses.</summary>
         public object Run(object Macro, params object[] Args)
         {
@@ -103,6 +106,9 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public IEnumerator GetEnumerator() { return items.GetEnumerator(); }
+
+        /// <summary>Closes every open workbook, unsaved; only SaveAs writes a file.</summary>
+        public void Close() { items.Clear(); Active = null; }
 
         /// <summary>Opens a file that SaveAs wrote (a cell a line: address, a tab, then its formula or constant); it becomes the active workbook. ReadOnly changes nothing: only SaveAs writes; no links are updated.</summary>
         public Workbook Open(string Filename, object UpdateLinks = null, object ReadOnly = null)
