@@ -406,7 +406,12 @@ Partial Public Class SetupWindow
         AddToEventLog(InstallationMode.ToString & " ApplyComplete")
         FinalResult = e.Status
 
-        State = InstallState.Completed
+        If e.Status < 0 AndAlso State <> InstallState.Cancelled Then
+            ErrorText = "Setup failed with error 0x" & Hex(e.Status)
+            State = InstallState.ErrorOccurs
+        Else
+            State = InstallState.Completed
+        End If
 
     End Sub
 
@@ -477,9 +482,9 @@ Partial Public Class SetupWindow
 
     Private Sub BA_ExecutePackageComplete(sender As Object, e As ExecutePackageCompleteEventArgs) Handles BA.ExecutePackageComplete
         AddToEventLog("ExecutePackageComplete " & e.PackageId & " " & e.Status.ToString)
-        ' Only a Cancel result counts as failure. The package status is logged but does not decide
-        ' whether the row is marked Present or Failed.
-        EndExecuteStatus(If(e.Result = Result.Cancel, False, True))
+        ' A Cancel result or a failed package status counts as failure, and the row is then
+        ' marked Failed.
+        EndExecuteStatus(e.Result <> Result.Cancel AndAlso e.Status >= 0)
 
     End Sub
 
@@ -642,6 +647,7 @@ Partial Public Class SetupWindow
                 txtProgress.Foreground = Brushes.Red
                 txtProgress.Text = ErrorText
                 ActivityProgressBar.Visibility = Visibility.Collapsed
+                Mouse.OverrideCursor = Nothing
                 CancelButtonFinal.Content = "Finish"
 
             End If
@@ -658,7 +664,7 @@ Partial Public Class SetupWindow
     Private Sub AddToEventLog(Message As String)
         ' Appends one line per call, e.g. "14:05:09 State=Detected". A failed write throws to the
         ' caller, and in Refresh that closes the window.
-        IO.File.AppendAllText("C:\setupLog.txt", Format(Now, "HH:mm:ss ") & Message & vbCrLf)
+        IO.File.AppendAllText(IO.Path.Combine(IO.Path.GetTempPath(), "setupLog.txt"), Format(Now, "HH:mm:ss ") & Message & vbCrLf)
     End Sub
 
     Private Sub SetupWindow_Closing(sender As Object, e As EventArgs) Handles Me.Closing
@@ -770,6 +776,7 @@ Partial Public Class SetupWindow
         Dim clientRow As New LstRowType
 
         clientRow.ComponentName = "Accountant.msi"
+        clientRow.ComponentId = "Accountant.msi"
         clientRow.ComponentState = ItemState.Absent
         clientRow.IsLoading = False
 
@@ -781,6 +788,7 @@ Partial Public Class SetupWindow
 
         End If
 
+        lstComponents.ItemsSource = MyComponents
         PlanAction(LaunchAction.Uninstall)
         State = InstallState.Applying
 
