@@ -86,6 +86,7 @@ Public Class Address
     End Function
     
     Public Overloads Function ToString(includeCommune As Boolean) As String
+        If Not includeCommune Then Return FullPathWithoutCommune
         Return FullPath
     End Function
     
