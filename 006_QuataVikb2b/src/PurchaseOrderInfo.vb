@@ -47,8 +47,8 @@ Public Class PurchaseOrderInfo
         Me.State = DecodeAppState(order.State)
         Me.StateChangeComment = order.StateChangeComment
         Me.ModifiedDate = order.ModifiedDate
-        ' This throws InvalidOperationException when HasAttachment has no value.
-        Me.ExistAttachment = order.HasAttachment.Value
+        ' When HasAttachment has no value, ExistAttachment is False.
+        Me.ExistAttachment = order.HasAttachment.GetValueOrDefault()
         Me.TotalAmount = order.TotalAmount
     End Sub
 
