@@ -849,11 +849,11 @@ Public Class PayOrderMT103
                     Case ChrW(8220) : AsciiChar = """"
                     Case "„"c : AsciiChar = """"
 
-                    ' Any other character whose Asc code is 128 or more becomes a space, so
+                    ' Any other character whose Unicode code is 128 or more becomes a space, so
                     ' unlisted non-ASCII letters stay as blanks inside the 35-character lines.
                     Case Else
                         'in case we didn't handle it
-                        If Asc(ch) >= 128 Then
+                        If AscW(ch) >= 128 Then
                             ' If it's a character beyond ASCII- 128, replace it with a space
                             AsciiChar = " "
                         Else
