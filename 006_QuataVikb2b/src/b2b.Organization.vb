@@ -151,7 +151,7 @@ Public Class Organization
 	End Sub
 	''' <summary>
 	''' Maps the legal-status number to its short label. Some statuses share a label: AO and LLC
-	''' both give ՍՊԸ, and CJSC and OJSC both give ՓԲԸ. A value with no matching case leaves
+	''' both give ՍՊԸ, and JSC and OJSC both give ԲԲԸ. A value with no matching case leaves
 	''' LegalStatusShort unchanged.
 	''' </summary>
 	Private Sub DecodeLegalStatus(ByVal LegalStatus As Integer)
@@ -165,7 +165,7 @@ Public Class Organization
 			Case OrganizationLegalStatus.CJSC
 				LegalStatusShort = "ՓԲԸ"
 			Case OrganizationLegalStatus.OJSC
-				LegalStatusShort = "ՓԲԸ"
+				LegalStatusShort = "ԲԲԸ"
 			Case OrganizationLegalStatus.CMY
 				LegalStatusShort = "ԼՊԸ"
 			Case OrganizationLegalStatus.Private
