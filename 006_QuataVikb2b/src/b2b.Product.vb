@@ -106,11 +106,11 @@ Public Class Product
 		Me.Id = p.Id
 		Me.Guid = p.Guid
 		Me.ActorId = p.ActorId
-		Me.CPA = p.CPA.TrimEnd("")
-		Me.Code = p.Code.TrimEnd("")
-		Me.Name = p.Name.TrimEnd("")
-		Me.FullName = p.FullName.TrimEnd("")
-		Me.Category = p.Category.TrimEnd("")
+		Me.CPA = p.CPA.TrimEnd(" "c)
+		Me.Code = p.Code.TrimEnd(" "c)
+		Me.Name = p.Name.TrimEnd(" "c)
+		Me.FullName = p.FullName.TrimEnd(" "c)
+		Me.Category = p.Category.TrimEnd(" "c)
 		Me.IsService = p.IsService
 		Me.WebAccess = p.WebAccess
 		Me.HasImage = p.HasImage
@@ -140,11 +140,11 @@ Public Class Product
 		Me.Id = p.Id
 		Me.Guid = p.Guid
 		Me.ActorId = p.ActorId
-		Me.CPA = p.CPA.TrimEnd("")
-		Me.Code = p.Code.TrimEnd("")
-		Me.Name = p.Name.TrimEnd("")
-		Me.FullName = p.FullName.TrimEnd("")
-		Me.Category = p.Category.TrimEnd("")
+		Me.CPA = p.CPA.TrimEnd(" "c)
+		Me.Code = p.Code.TrimEnd(" "c)
+		Me.Name = p.Name.TrimEnd(" "c)
+		Me.FullName = p.FullName.TrimEnd(" "c)
+		Me.Category = p.Category.TrimEnd(" "c)
 		Me.IsService = p.IsService
 		Me.WebAccess = p.WebAccess
 		Me.HasImage = p.HasImage
@@ -236,7 +236,7 @@ Public Class ProductUnit
 	''' </summary>
 	Friend Sub New(ByVal u As b2b.ProductUnit)
 		Me.UnitId = u.UnitId
-		Me.Name = u.Name.TrimEnd("")
+		Me.Name = u.Name.TrimEnd(" "c)
 		Me.isDefault = u.IsDefault
 		Me.HasFraction = u.HasFraction
 		' Nothing and an empty list stay distinct. Nothing stays Nothing, and an empty list
@@ -259,7 +259,7 @@ Public Class ProductUnit
 	''' </summary>
 	Friend Sub New(ByVal u As b2bSubscriber.ProductUnit)
 		Me.UnitId = u.UnitId
-		Me.Name = u.Name.TrimEnd("")
+		Me.Name = u.Name.TrimEnd(" "c)
 		Me.isDefault = u.IsDefault
 		Me.HasFraction = u.HasFraction
 		If u.BarCodes Is Nothing Then
