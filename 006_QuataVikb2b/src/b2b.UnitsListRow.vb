@@ -17,9 +17,9 @@ Public Class UnitsListRow
 	Friend Sub New(ByVal u As QuataVik.b2b.b2b.Unit)
 		Id = u.Id
 		Name = u.Name
-		' isSystem is True exactly when the source unit's ActorId is non-zero, and False when
-		' it is zero.
-		isSystem = u.ActorId <> 0
+		' isSystem is True exactly when the source unit's ActorId is zero, and False when
+		' it is non-zero.
+		isSystem = u.ActorId = 0
 	End Sub
 
 	Public Sub New()
