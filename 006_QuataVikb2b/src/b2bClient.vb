@@ -192,6 +192,7 @@ Public Class b2bClient
         Dim ejEndpoint As New EndpointAddress(serviceBaseAddress & If(IsPublic, "PublicService.svc", "SubscriberService.svc"))
 
         If IsPublic Then
+            If Not InnerPublicServiceClient Is Nothing Then InnerPublicServiceClient.Abort()
             InnerPublicServiceClient = New b2b.PublicServiceClient(ejBinding, ejEndpoint)
             InnerPublicServiceClient.Open()
         Else
@@ -574,9 +575,11 @@ Public Class b2bClient
         Using ejScope As OperationContextScope = CheckPublicServiceClient()
             Dim chunk As ChunkedResultExtOfProduct
             chunk = InnerPublicServiceClient.GetProducts(actorId, name, barcode, category, showUnits, showClosed)
-            For Each rec In chunk.Rows
-                list.Add(New Product(rec))
-            Next
+            If Not chunk.Rows Is Nothing Then
+                For Each rec In chunk.Rows
+                    list.Add(New Product(rec))
+                Next
+            End If
             ' Keeps asking for the next chunk until the rows received reach Total, or until a
             ' chunk arrives with no Rows. With Total 250 and chunks of 100, the sums 0+100 and
             ' 100+100 differ from 250 and 200+50 equals it, so there are three calls in all. Only
@@ -584,9 +587,11 @@ Public Class b2bClient
             ' call.
             Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
                 chunk = InnerPublicServiceClient.GetProductsNextChunk(chunk.Id)
-                For Each rec In chunk.Rows
-                    list.Add(New Product(rec))
-                Next
+                If Not chunk.Rows Is Nothing Then
+                    For Each rec In chunk.Rows
+                        list.Add(New Product(rec))
+                    Next
+                End If
             Loop
         End Using
         Return list.ToArray()
@@ -952,6 +957,7 @@ Public Class b2bClient
     ''' no ApiToken header goes with this call.
     ''' </summary>
     Public Function Authenticate(UserName As String, Password As String, Key As String, ByRef msg As String) As Int32
+        Dim sessionClient = InnerSubscriberServiceClient
         Try
             InitClient(False)
             Using InnerSubscriberServiceClient
@@ -979,6 +985,8 @@ Public Class b2bClient
         Catch ex As Exception
             msg = ex.Message
             Return -1
+        Finally
+            InnerSubscriberServiceClient = sessionClient
         End Try
         Return 1
     End Function
@@ -1037,17 +1045,21 @@ Public Class b2bClient
             Dim chunk = InnerSubscriberServiceClient.GetSalesPoints(SessionId, SeqNum, TaxCode, Name, Spheres, showClosed, Region, City, District, Street, showAddresses)
             SeqNum += stepSeqNum
             Dim list As New List(Of SalesPoint)
-            For Each rec In chunk.Rows
-                list.Add(New SalesPoint(rec))
-            Next
+            If Not chunk.Rows Is Nothing Then
+                For Each rec In chunk.Rows
+                    list.Add(New SalesPoint(rec))
+                Next
+            End If
             ' The subscriber follow-up calls carry only the session and counter. The filters are
             ' given once, on the first call.
             Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
                 chunk = InnerSubscriberServiceClient.GetSalesPointsNextChunk(SessionId, SeqNum)
                 SeqNum += stepSeqNum
-                For Each rec In chunk.Rows
-                    list.Add(New SalesPoint(rec))
-                Next
+                If Not chunk.Rows Is Nothing Then
+                    For Each rec In chunk.Rows
+                        list.Add(New SalesPoint(rec))
+                    Next
+                End If
             Loop
             Return list.ToArray()
         End Using
@@ -1133,15 +1145,19 @@ Public Class b2bClient
             Dim chunk = InnerSubscriberServiceClient.GetProducts(SessionId, SeqNum, actorId, name, code, showClosed)
             SeqNum += stepSeqNum
             Dim list As New List(Of Product)
-            For Each rec In chunk.Rows
-                list.Add(New Product(rec))
-            Next
-            Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
-                chunk = InnerSubscriberServiceClient.GetProductsNextChunk(SessionId, SeqNum)
-                SeqNum += stepSeqNum
+            If Not chunk.Rows Is Nothing Then
                 For Each rec In chunk.Rows
                     list.Add(New Product(rec))
                 Next
+            End If
+            Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
+                chunk = InnerSubscriberServiceClient.GetProductsNextChunk(SessionId, SeqNum)
+                SeqNum += stepSeqNum
+                If Not chunk.Rows Is Nothing Then
+                    For Each rec In chunk.Rows
+                        list.Add(New Product(rec))
+                    Next
+                End If
             Loop
             Return list.ToArray()
         End Using
@@ -1266,15 +1282,19 @@ Public Class b2bClient
         Using ejScope As OperationContextScope = CheckSubscriberServiceClient()
             Dim chunk = InnerSubscriberServiceClient.GetOrganizations(SessionId, SeqNum, tc)
             SeqNum += stepSeqNum
-            For Each rec In chunk.Rows
-                result.Add(New Organization(rec))
-            Next
-            Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
-                chunk = InnerSubscriberServiceClient.GetOrganizationsNextChunk(SessionId, SeqNum)
-                SeqNum += stepSeqNum
+            If Not chunk.Rows Is Nothing Then
                 For Each rec In chunk.Rows
                     result.Add(New Organization(rec))
                 Next
+            End If
+            Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
+                chunk = InnerSubscriberServiceClient.GetOrganizationsNextChunk(SessionId, SeqNum)
+                SeqNum += stepSeqNum
+                If Not chunk.Rows Is Nothing Then
+                    For Each rec In chunk.Rows
+                        result.Add(New Organization(rec))
+                    Next
+                End If
             Loop
             Return result.ToArray()
         End Using
@@ -1542,15 +1562,19 @@ Public Class b2bClient
             Else
                 Dim chunk = InnerSubscriberServiceClient.GetOutgoingOrders(SessionId, SeqNum, actorId, dateFrom, dateTo)
                 SeqNum += stepSeqNum
-                For Each Doc In chunk.Rows
-                    result.Add(New PurchaseOrderInfo(Doc))
-                Next
-                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
-                    chunk = InnerSubscriberServiceClient.GetOutgoingOrdersNextChunk(SessionId, SeqNum)
-                    SeqNum += stepSeqNum
+                If Not chunk.Rows Is Nothing Then
                     For Each Doc In chunk.Rows
                         result.Add(New PurchaseOrderInfo(Doc))
                     Next
+                End If
+                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
+                    chunk = InnerSubscriberServiceClient.GetOutgoingOrdersNextChunk(SessionId, SeqNum)
+                    SeqNum += stepSeqNum
+                    If Not chunk.Rows Is Nothing Then
+                        For Each Doc In chunk.Rows
+                            result.Add(New PurchaseOrderInfo(Doc))
+                        Next
+                    End If
                 Loop
             End If
 
@@ -1576,15 +1600,19 @@ Public Class b2bClient
             Else
                 Dim chunk = InnerSubscriberServiceClient.GetIncomingOrders(SessionId, SeqNum, actorId, dateFrom, dateTo)
                 SeqNum += stepSeqNum
-                For Each Doc In chunk.Rows
-                    result.Add(New PurchaseOrderInfo(Doc))
-                Next
-                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
-                    chunk = InnerSubscriberServiceClient.GetIncomingOrdersNextChunk(SessionId, SeqNum)
-                    SeqNum += stepSeqNum
+                If Not chunk.Rows Is Nothing Then
                     For Each Doc In chunk.Rows
                         result.Add(New PurchaseOrderInfo(Doc))
                     Next
+                End If
+                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
+                    chunk = InnerSubscriberServiceClient.GetIncomingOrdersNextChunk(SessionId, SeqNum)
+                    SeqNum += stepSeqNum
+                    If Not chunk.Rows Is Nothing Then
+                        For Each Doc In chunk.Rows
+                            result.Add(New PurchaseOrderInfo(Doc))
+                        Next
+                    End If
                 Loop
             End If
             Return result
@@ -1598,15 +1626,19 @@ Public Class b2bClient
             Dim chunk = InnerSubscriberServiceClient.GetIncomingPendingOrders(SessionId, SeqNum, actorId)
             SeqNum += stepSeqNum
             Dim result As New List(Of PurchaseOrderInfo)
-            For Each rec In chunk.Rows
-                result.Add(New PurchaseOrderInfo(rec))
-            Next
-            Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
-                chunk = InnerSubscriberServiceClient.GetIncomingPendingOrdersNextChunk(SessionId, SeqNum)
-                SeqNum += stepSeqNum
+            If Not chunk.Rows Is Nothing Then
                 For Each rec In chunk.Rows
                     result.Add(New PurchaseOrderInfo(rec))
                 Next
+            End If
+            Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
+                chunk = InnerSubscriberServiceClient.GetIncomingPendingOrdersNextChunk(SessionId, SeqNum)
+                SeqNum += stepSeqNum
+                If Not chunk.Rows Is Nothing Then
+                    For Each rec In chunk.Rows
+                        result.Add(New PurchaseOrderInfo(rec))
+                    Next
+                End If
             Loop
             Return result
         End Using
@@ -1792,15 +1824,19 @@ Public Class b2bClient
                 ' numbers given by the caller reach the service unchanged.
                 Dim chunk = InnerSubscriberServiceClient.GetOutgoingDocuments(SessionId, SeqNum, actorId, CType(docTypeFlag, b2bSubscriber.DocumentType), dateFrom, dateTo, CType(statesFlag, b2bSubscriber.AppStateEnum))
                 SeqNum += stepSeqNum
-                For Each Doc In chunk.Rows
-                    result.Add(New DocumentInfo(Doc))
-                Next
-                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
-                    chunk = InnerSubscriberServiceClient.GetOutgoingDocumentsNextChunk(SessionId, SeqNum)
-                    SeqNum += stepSeqNum
+                If Not chunk.Rows Is Nothing Then
                     For Each Doc In chunk.Rows
                         result.Add(New DocumentInfo(Doc))
                     Next
+                End If
+                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
+                    chunk = InnerSubscriberServiceClient.GetOutgoingDocumentsNextChunk(SessionId, SeqNum)
+                    SeqNum += stepSeqNum
+                    If Not chunk.Rows Is Nothing Then
+                        For Each Doc In chunk.Rows
+                            result.Add(New DocumentInfo(Doc))
+                        Next
+                    End If
                 Loop
             End If
 
@@ -1827,15 +1863,19 @@ Public Class b2bClient
             Else
                 Dim chunk = InnerSubscriberServiceClient.GetIncomingDocuments(SessionId, SeqNum, actorId, CType(docTypeFlag, b2bSubscriber.DocumentType), dateFrom, dateTo, CType(statesFlag, b2bSubscriber.AppStateEnum))
                 SeqNum += stepSeqNum
-                For Each Doc In chunk.Rows
-                    result.Add(New DocumentInfo(Doc))
-                Next
-                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
-                    chunk = InnerSubscriberServiceClient.GetIncomingDocumentsNextChunk(SessionId, SeqNum)
-                    SeqNum += stepSeqNum
+                If Not chunk.Rows Is Nothing Then
                     For Each Doc In chunk.Rows
                         result.Add(New DocumentInfo(Doc))
                     Next
+                End If
+                Do While Not chunk.Rows Is Nothing AndAlso chunk.Offset + chunk.Rows.Count <> chunk.Total
+                    chunk = InnerSubscriberServiceClient.GetIncomingDocumentsNextChunk(SessionId, SeqNum)
+                    SeqNum += stepSeqNum
+                    If Not chunk.Rows Is Nothing Then
+                        For Each Doc In chunk.Rows
+                            result.Add(New DocumentInfo(Doc))
+                        Next
+                    End If
                 Loop
             End If
 
