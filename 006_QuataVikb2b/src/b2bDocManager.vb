@@ -104,7 +104,7 @@ Public Class b2bDocManager
 
     If fileMode Then
 
-      Using fs As New FileStream(source, System.IO.FileMode.Open)
+      Using fs As New FileStream(source, System.IO.FileMode.Open, FileAccess.Read)
         deserializedObject = ser.Deserialize(fs)
       End Using
 
