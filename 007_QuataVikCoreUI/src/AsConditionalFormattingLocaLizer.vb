@@ -322,7 +322,7 @@ Class AsConditionalFormattingLocaLizer
         MyBase.AddString(CType(99, DevExpress.Xpf.Core.ConditionalFormatting.ConditionalFormattingStringId), "Մեծագույն արժեքները")
         ' The percent sign and the trailing mark are part of the caption text.
         MyBase.AddString(CType(138, DevExpress.Xpf.Core.ConditionalFormatting.ConditionalFormattingStringId), "%, ձևաչափ`")
-        MyBase.AddString(CType(116, DevExpress.Xpf.Core.ConditionalFormatting.ConditionalFormattingStringId), "Ձևաչափել մեծագույն արժեքներ ունեցող բջիջները")
+        MyBase.AddString(CType(116, DevExpress.Xpf.Core.ConditionalFormatting.ConditionalFormattingStringId), "Ձևաչափել մեծագույն արժեքները %")
         ' This is the last entry. Any id missing from the list shows the base wording, so a new
         ' caption only needs one more AddString call with its id here.
         MyBase.AddString(CType(101, DevExpress.Xpf.Core.ConditionalFormatting.ConditionalFormattingStringId), "Մեծագույն արժեքները %")
