@@ -264,7 +264,7 @@ Friend Class AsConditionalFormattingLocaLizerGE
         MyBase.AddString(CType(61, ConditionalFormattingStringId), "Solid Fill")
         ' Ids 25 to 34 name the preset cell appearances offered next to the highlight rules.
         MyBase.AddString(CType(32, ConditionalFormattingStringId), "Bold Text")
-        MyBase.AddString(CType(27, ConditionalFormattingStringId), " Fill with Dark Green Text")
+        MyBase.AddString(CType(27, ConditionalFormattingStringId), "Green Fill with Dark Green Text")
         MyBase.AddString(CType(31, ConditionalFormattingStringId), "Green Text")
         MyBase.AddString(CType(33, ConditionalFormattingStringId), "Italic Text")
         MyBase.AddString(CType(29, ConditionalFormattingStringId), "Light Green Fill")
