@@ -226,7 +226,7 @@ Friend Class AsEditorsLocaLizer
         AddString(EditorStringId.FilteringUINextWeek, "Հաջորդ շաբաթ") 'UINextWeek
         AddString(EditorStringId.FilteringUIIsNotNull, "Դատարկ չէ")
         AddString(EditorStringId.FilteringUIIsNull, "Դատարկ է")
-        AddString(EditorStringId.FilteringUIThisYearOnly, "Մինչև այս տարի")
+        AddString(EditorStringId.FilteringUIThisYearOnly, "Այս տարի")
         AddString(EditorStringId.FilteringUIToday, "Այսօր")
         AddString(EditorStringId.FilteringUITomorrow, "Վաղը")
         AddString(EditorStringId.FilteringUIYesterday, "Երեկ")
