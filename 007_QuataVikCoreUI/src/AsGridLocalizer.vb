@@ -32,7 +32,7 @@ Friend Class AsGridLocaLizer
         MyBase.AddString(CType(7, GridControlStringId), "{1}-ի Մին. {0}")
         MyBase.AddString(CType(10, GridControlStringId), "{1}-ի Գում. {0:#.##}")
         MyBase.AddString(CType(19, GridControlStringId), "{1}-ի Միջ. {0:#.##}")
-        MyBase.AddString(CType(16, GridControlStringId), "Քանակ {0})")
+        MyBase.AddString(CType(16, GridControlStringId), "Քանակ {0}")
         MyBase.AddString(CType(18, GridControlStringId), "{1}-ի Մաքս. {0}")
         MyBase.AddString(CType(17, GridControlStringId), "{1}-ի Մին. {0}")
         MyBase.AddString(CType(20, GridControlStringId), "{1}-ի Գում. {0:#.##}")
