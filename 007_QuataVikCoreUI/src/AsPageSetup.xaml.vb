@@ -99,7 +99,7 @@ Public Class AsPageSetup
         PrintFilter.IsChecked = pi.PrintFilterCondition
         ' These three checks are independent. If PrintHeader matches none of the three strings, no
         ' header option is checked.
-        If pph = "Always" Then
+        If pph = "Always" AndAlso Not isAsSpreadSheet Then
             PrintTitleAlways.IsChecked = True
         Else
             PrintTitleAlways.IsChecked = False
