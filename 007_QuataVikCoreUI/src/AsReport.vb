@@ -478,6 +478,11 @@ Public MustInherit Class AsReport
             bar.IsEnabled = IsEnabled 'Returns True; can be changed, when implementing conditional (in)operability of menu-item
             bar.Content = ItemCaption.ToString
             If Not IsNothing(ImgSource) Then bar.Glyph = ImgSource
+            If IsRibbonFunction Then
+                bar.Tag = "SYS"
+            Else
+                bar.Tag = ""
+            End If
             If Not IsNothing(Func) Then
                 ' Keys are captions. Adding two functions with the same caption makes
                 ' Dictionary.Add throw.
@@ -485,11 +490,6 @@ Public MustInherit Class AsReport
                 bar.Tag = "UserFunction"
                 ReportPanel.BarManager.Items.Add(bar)
                 AddHandler bar.ItemClick, AddressOf ExecuteUserFunction
-            End If
-            If IsRibbonFunction Then
-                bar.Tag = "SYS"
-            Else
-                bar.Tag = ""
             End If
             .ItemLinks.Add(bar.CreateLink)
         End With
