@@ -553,9 +553,9 @@ Public Class AsReportPrintPreview
                     Case 1
                         sTmp = "#,##0.0_);[Red](#,##0.0)"
                     Case 3
-                        sTmp = "#,##0.00_);[Red](#,##0.000)"
+                        sTmp = "#,##0.000_);[Red](#,##0.000)"
                     Case 4
-                        sTmp = "#,##0.00_);[Red](#,##0.000)"
+                        sTmp = "#,##0.0000_);[Red](#,##0.0000)"
                     Case Else
                         sTmp = "#,##0.00_);[Red](#,##0.00)"
                 End Select
@@ -566,9 +566,9 @@ Public Class AsReportPrintPreview
                     Case 1
                         sTmp = "###0.0_);[Red](###0.0)"
                     Case 3
-                        sTmp = "###0.00_);[Red](###0.000)"
+                        sTmp = "###0.000_);[Red](###0.000)"
                     Case 4
-                        sTmp = "###0.00_);[Red](###0.000)"
+                        sTmp = "###0.0000_);[Red](###0.0000)"
                     Case Else
                         sTmp = "###0.00_);[Red](###0.00)"
                 End Select
