@@ -459,6 +459,10 @@ Partial Public Class AsReportViewer
             End If
             If IsNothing(row) Then Return
             Dim doc = MyReport.CreatePreview(row)
+            If IsNothing(doc) Then
+                MessageBox.Show(My.Resources.PrintTemplateNotFound)
+                Return
+            End If
             ' A preview that is not a report is started by its string form through the shell,
             ' whatever the mode.
             If Not TypeOf (doc) Is XtraReportTemplate Then
@@ -555,7 +559,7 @@ Partial Public Class AsReportViewer
         Pattern = Replace(Pattern, ".", "\.")
         Dim currindex As Integer = ActiveRow.ActiveRow
         ' A negative active index, meaning no active row, starts the search at row 0.
-        If currindex < 0 Then currindex = 0
+        If currindex < 0 Then currindex = -1
         Dim res As Integer = -1
         Select Case SearchInfo.SearchDirection
             Case FindDirection.Back
