@@ -562,7 +562,7 @@ Partial Public Class AsReportViewer
                     ' Page break keys were recorded against the full row list, so they are
                     ' shifted down by the number of removed header rows. For example, with 2
                     ' header rows, a break after row 10 becomes a break after body row 8.
-                    If UnmovableHeaderLinesCount > 0 AndAlso PageBreaks.Keys(i) > UnmovableHeaderLinesCount Then
+                    If UnmovableHeaderLinesCount > 0 AndAlso PageBreaks.Keys(i) >= UnmovableHeaderLinesCount Then
                         PageBreaks2.Add(PageBreaks.Keys(i) - UnmovableHeaderLinesCount, PageBreaks.Values(i))
                     Else
                         PageBreaks2.Add(PageBreaks.Keys(i), PageBreaks.Values(i))
