@@ -249,7 +249,7 @@ Partial Public Class AsReportViewer
             LastColor = CType(Tcell.Background, SolidColorBrush)
             Tcell.Background = New SolidColorBrush(gUserColor.Color)
             If IsNothing(ColoredCells) Then ColoredCells = New ObservableCollection(Of String)
-            ColoredCells.Add("R" & rwNum & "C" & cellNum)
+            If Not ColoredCells.Contains("R" & rwNum & "C" & cellNum) Then ColoredCells.Add("R" & rwNum & "C" & cellNum)
 
             If Not IsNothing(LastColor) Then CellColor = Color.FromArgb(LastColor.Color.A, LastColor.Color.R, LastColor.Color.G, LastColor.Color.B)
 
@@ -259,7 +259,7 @@ Partial Public Class AsReportViewer
                 RepRows(rwNum).RowCells(cellNum).UserBackGround = gUserColor.Color
             End If
             '----- Показване на обобщен ред
-            Dim ParaValue As String = CType(CType(Tcell.Blocks(0), Paragraph).Inlines(0), Run).Text
+            Dim ParaValue As String = If(TypeOf Tcell.Blocks(0) Is Paragraph, CType(CType(Tcell.Blocks(0), Paragraph).Inlines(0), Run).Text, "")
             Dim nm As Decimal
             ' Only text that parses as a decimal under the current culture counts toward totals.
             ' Other cells are still colored.
@@ -353,7 +353,7 @@ Partial Public Class AsReportViewer
                 tc.Background = New SolidColorBrush(RepRows(ActiveRow.ActiveRow).RowCells(ActiveRow.ActiveCell).BackGround)
                 RepRows(ActiveRow.ActiveRow).RowCells(ActiveRow.ActiveCell).UserBackGround = Nothing
                 ColoredCells.Remove("R" & ActiveRow.ActiveRow & "C" & ActiveRow.ActiveCell)
-                Dim ParaValue As String = CType(CType(tc.Blocks(0), Paragraph).Inlines(0), Run).Text
+                Dim ParaValue As String = If(TypeOf tc.Blocks(0) Is Paragraph, CType(CType(tc.Blocks(0), Paragraph).Inlines(0), Run).Text, "")
                 Dim nm As Decimal
                 If Decimal.TryParse(ParaValue, nm) Then
                     ' Without any totals there is nothing to subtract; the cell color is already
