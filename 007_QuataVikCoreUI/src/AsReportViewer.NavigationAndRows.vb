@@ -18,7 +18,7 @@ Partial Public Class AsReportViewer
         End If
         scV.UpdateLayout()
         ' The new top row is one above the previous first visible row, but never below 0.
-        If firstVisibleRowNumber < 0 Then firstVisibleRowNumber = 0 Else firstVisibleRowNumber -= 1
+        If firstVisibleRowNumber <= 0 Then firstVisibleRowNumber = 0 Else firstVisibleRowNumber -= 1
         NavigateToRow(firstVisibleRowNumber)
         scb.Value = firstVisibleRowNumber
     End Sub
