@@ -15,7 +15,6 @@ Partial Public Class AsReportViewer
             ' Each call starts with empty totals and binds the grid to the new list.
             TotalsDct = New Dictionary(Of Color, Integer)
             CellsTotals = New List(Of TotalDetails)
-            .View.NavigationStyle = DevExpress.Xpf.Grid.GridViewNavigationStyle.Row
             .ItemsSource = CellsTotals
             .Columns.Clear()
             Dim col As DevExpress.Xpf.Grid.GridColumn
@@ -69,6 +68,7 @@ Partial Public Class AsReportViewer
             Dim tv As New DevExpress.Xpf.Grid.TableView
             tv.SearchPanelPosition = DevExpress.Xpf.Grid.SearchPanelPosition.Bottom
             tv.ShowGroupPanel = False
+            tv.NavigationStyle = DevExpress.Xpf.Grid.GridViewNavigationStyle.Row
             .View = tv
             ' The totals grid starts hidden.
             .Visibility = Visibility.Collapsed
