@@ -99,7 +99,7 @@ Public Class AsRibbon
 
     Public Function IsEmpty() As Boolean
         ' Extra empty groups make this False until DeleteEmptyGroups removes them.
-        Return Groups.Count = 1 And Groups(0).ItemLinks.Count = 0
+        Return Groups.Count = 0 OrElse (Groups.Count = 1 AndAlso Groups(0).ItemLinks.Count = 0)
     End Function
 
 End Class
