@@ -170,86 +170,89 @@ Public Class AsSpreadSheet
         MergedRanges.Clear()
         MyDocument.ActiveWorksheet.HorizontalPageBreaks.Clear()
         ' Both early exits above come before this call, so BeginUpdate is paired with the
-        ' EndUpdate at the end of the method.
+        ' EndUpdate in the Finally below, which runs even when the fill fails.
         MyDocument.Document.BeginUpdate()
-        MyDocument.FontFamily = New Windows.Media.FontFamily(GetFontFamily(False))
-        ' Every cell is unlocked first, and CreateCell locks only the cells it writes. ShowSPSMenu
-        ' reads the lock on the selected cell to decide whether to cut the built-in menu down to
-        ' Copy.
-        MyDocument.ActiveWorksheet.Range("$A:$XFD").Protection.Locked = False
-        Dim ReportSettings() As String = Split(rep.ReportTitle, vbCrLf)
-        ParamsRowCount = 0
-        Dim ShowDetailedParams As Boolean = chkReportDetail.IsChecked
-        For i As Integer = 0 To UBound(ReportSettings)
-            Dim cell As Cell = ActiveSheet.Cells(i, 0)
-            cell.Value = ReportSettings(i)
-            cell.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Left
-            cell.Alignment.WrapText = False
-            cell.Font.Name = GetFontFamily(False)
-            ' Title lines are drawn at 80% of the report font size.
-            cell.Font.Size = GetFontSize(False) * 0.8
-            ' Column A is set to 5 characters wide. With wrapping off, long title lines run on
-            ' into the empty columns beside them.
-            cell.ColumnWidthInCharacters = 5
-            If Not ShowDetailedParams Then
-                ActiveSheet.Rows.Hide(cell.RowIndex, cell.RowIndex)
+        Try
+            MyDocument.FontFamily = New Windows.Media.FontFamily(GetFontFamily(False))
+            ' Every cell is unlocked first, and CreateCell locks only the cells it writes. ShowSPSMenu
+            ' reads the lock on the selected cell to decide whether to cut the built-in menu down to
+            ' Copy.
+            MyDocument.ActiveWorksheet.Range("$A:$XFD").Protection.Locked = False
+            Dim ReportSettings() As String = Split(rep.ReportTitle, vbCrLf)
+            ParamsRowCount = 0
+            Dim ShowDetailedParams As Boolean = chkReportDetail.IsChecked
+            For i As Integer = 0 To UBound(ReportSettings)
+                Dim cell As Cell = ActiveSheet.Cells(i, 0)
+                cell.Value = ReportSettings(i)
+                cell.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Left
+                cell.Alignment.WrapText = False
+                cell.Font.Name = GetFontFamily(False)
+                ' Title lines are drawn at 80% of the report font size.
+                cell.Font.Size = GetFontSize(False) * 0.8
+                ' Column A is set to 5 characters wide. With wrapping off, long title lines run on
+                ' into the empty columns beside them.
+                cell.ColumnWidthInCharacters = 5
+                If Not ShowDetailedParams Then
+                    ActiveSheet.Rows.Hide(cell.RowIndex, cell.RowIndex)
+                End If
+            Next
+
+            If ReportSettings.Count > 0 Then
+                ' This is one row more than the title lines, because a spacer row sits between the
+                ' parameters and the first report row. Example: a 2-line title fills rows 0 and 1 and
+                ' leaves row 2 empty, so report rows start at row 3.
+                ParamsRowCount = ReportSettings.Count + 1
             End If
-        Next
+            Dim CaptionRowNum As Integer = -1
+            For reps As Integer = 0 To rep.RepRows.Count - 1
+                If rep.RepRows(reps).IsTableCaption AndAlso CaptionRowNum = -1 Then
+                    CaptionRowNum = reps
+                End If
+                AddRepRow(rep.RepRows(reps), MyrepRowCounter + ParamsRowCount, reps)
+                MyrepRowCounter = MyrepRowCounter + 1
+            Next
+            ' The filter runs from the first caption row down to the last report row. Its width is the
+            ' sum of the caption cells' spans. Example: spans 1, 2 and 1 give 4 columns, A to D. Any
+            ' failure leaves the report without a filter.
+            If CaptionRowNum <> -1 Then
+                Try
+                    Dim ColsNum As Integer = 0
+                    For i As Integer = 0 To rep.RepRows(CaptionRowNum).RowCells.Count - 1
+                        ColsNum += rep.RepRows(CaptionRowNum).RowCells(i).ColumnSpan
+                    Next
+                    CaptionRowNum = CaptionRowNum + ParamsRowCount
+                    Dim r As Range = MyDocument.ActiveWorksheet.Range.FromLTRB(0, CaptionRowNum, ColsNum - 1, rep.RepRows.Count + ParamsRowCount - 1)
+                    MyDocument.ActiveWorksheet.AutoFilter.Apply(r)
+                Catch ex As Exception
 
-        If ReportSettings.Count > 0 Then
-            ' This is one row more than the title lines, because a spacer row sits between the
-            ' parameters and the first report row. Example: a 2-line title fills rows 0 and 1 and
-            ' leaves row 2 empty, so report rows start at row 3.
-            ParamsRowCount = ReportSettings.Count + 1
-        End If
-        Dim CaptionRowNum As Integer = -1
-        For reps As Integer = 0 To rep.RepRows.Count - 1
-            If rep.RepRows(reps).IsTableCaption AndAlso CaptionRowNum = -1 Then
-                CaptionRowNum = reps
+                End Try
+
             End If
-            AddRepRow(rep.RepRows(reps), MyrepRowCounter + ParamsRowCount, reps)
-            MyrepRowCounter = MyrepRowCounter + 1
-        Next
-        ' The filter runs from the first caption row down to the last report row. Its width is the
-        ' sum of the caption cells' spans. Example: spans 1, 2 and 1 give 4 columns, A to D. Any
-        ' failure leaves the report without a filter.
-        If CaptionRowNum <> -1 Then
-            Try
-                Dim ColsNum As Integer = 0
-                For i As Integer = 0 To rep.RepRows(CaptionRowNum).RowCells.Count - 1
-                    ColsNum += rep.RepRows(CaptionRowNum).RowCells(i).ColumnSpan
-                Next
-                CaptionRowNum = CaptionRowNum + ParamsRowCount
-                Dim r As Range = MyDocument.ActiveWorksheet.Range.FromLTRB(0, CaptionRowNum, ColsNum - 1, rep.RepRows.Count + ParamsRowCount - 1)
-                MyDocument.ActiveWorksheet.AutoFilter.Apply(r)
-            Catch ex As Exception
-
-            End Try
-
-        End If
-        MyDocument.Document.DocumentSettings.Calculation.Mode = CalculationMode.Manual
-        MyDocument.ActiveWorksheet.PrintOptions.AutoPageBreaks = False
-        ' The range ends one row past the last title line, so the spacer row is hidden too.
-        ' Example: 2 lines hide rows 0 to 2.
-        If ReportSettings.Count > 0 AndAlso Not ShowDetailedParams Then
-            ActiveSheet.Rows.Hide(0, UBound(ReportSettings) + 1)
-        End If
-        If MyReport.UnmovableHeaderLinesCount > 0 OrElse ParamsRowCount > 0 Then
-            ' Example: 1 fixed header line and ParamsRowCount 3 give 1 - 1 + 3 = 3. The title
-            ' rows, the spacer and the header line then stay in place.
-            MyDocument.ActiveWorksheet.FreezeRows(MyReport.UnmovableHeaderLinesCount - 1 + ParamsRowCount)
-        End If
-        SetBarStates()
-        MyDocument.ActiveWorksheet.ActiveView.ShowGridlines = False
-        ' Protection uses an empty password so the next FillReport can lift it with Unprotect("").
-        ' The context menu, double-click, Enter and ExecMenuFunction all act only while the sheet
-        ' is protected, so this call is what turns row actions on.
-        MyDocument.ActiveWorksheet.Protect("", CType(2079, WorksheetProtectionPermissions))
-        SetCaption()
-        ' The active sheet's index is passed so the report branch in SetPrintSettings applies to
-        ' the sheet just filled.
-        SetPrintSettings(ActiveSheet.Index)
-        MyDocument.Document.EndUpdate()
+            MyDocument.Document.DocumentSettings.Calculation.Mode = CalculationMode.Manual
+            MyDocument.ActiveWorksheet.PrintOptions.AutoPageBreaks = False
+            ' The range ends one row past the last title line, so the spacer row is hidden too.
+            ' Example: 2 lines hide rows 0 to 2.
+            If ReportSettings.Count > 0 AndAlso Not ShowDetailedParams Then
+                ActiveSheet.Rows.Hide(0, UBound(ReportSettings) + 1)
+            End If
+            If MyReport.UnmovableHeaderLinesCount > 0 OrElse ParamsRowCount > 0 Then
+                ' Example: 1 fixed header line and ParamsRowCount 3 give 1 - 1 + 3 = 3. The title
+                ' rows, the spacer and the header line then stay in place.
+                MyDocument.ActiveWorksheet.FreezeRows(MyReport.UnmovableHeaderLinesCount - 1 + ParamsRowCount)
+            End If
+            SetBarStates()
+            MyDocument.ActiveWorksheet.ActiveView.ShowGridlines = False
+            ' Protection uses an empty password so the next FillReport can lift it with Unprotect("").
+            ' The context menu, double-click, Enter and ExecMenuFunction all act only while the sheet
+            ' is protected, so this call is what turns row actions on.
+            MyDocument.ActiveWorksheet.Protect("", CType(2079, WorksheetProtectionPermissions))
+            SetCaption()
+            ' The active sheet's index is passed so the report branch in SetPrintSettings applies to
+            ' the sheet just filled.
+            SetPrintSettings(ActiveSheet.Index)
+        Finally
+            MyDocument.Document.EndUpdate()
+        End Try
     End Sub
     ''' <summary>
     ''' Each chosen file opens in a new panel. Cancelling the dialog does nothing.
@@ -270,9 +273,8 @@ Public Class AsSpreadSheet
     Public Sub LoadFile(ByVal FilePath As String)
         Dim oFile As FileInfo = New FileInfo(FilePath)
         Dim format As DevExpress.Spreadsheet.DocumentFormat
-        ' The match is case-sensitive. Any other extension, upper-case ones included, is read as
-        ' Xls.
-        Select Case oFile.Extension
+        ' The match ignores case. Any other extension is read as Xls.
+        Select Case oFile.Extension.ToLowerInvariant()
             Case ".xlsx"
                 format = DevExpress.Spreadsheet.DocumentFormat.Xlsx
             Case ".xlsm"
@@ -383,7 +385,9 @@ Public Class AsSpreadSheet
             ActiveSheet().ClearPrintRange()
             For Each selRange As Range In selectedRanges
                 Dim printRange As Range = usedRange.Intersect(selRange)
-                ActiveSheet().AddPrintRange(printRange)
+                If Not IsNothing(printRange) Then
+                    ActiveSheet().AddPrintRange(printRange)
+                End If
             Next selRange
         Else
             If IsRepViewerBased AndAlso ActiveSheet.IsProtected Then
@@ -866,10 +870,10 @@ Public Class AsSpreadSheet
     Private Sub ShowSPSMenu(sender As Object, e As DevExpress.Xpf.Spreadsheet.Menu.PopupMenuShowingEventArgs)
         If IsRepViewerBased AndAlso ActiveSheet.IsProtected AndAlso e.MenuType = DevExpress.Xpf.Spreadsheet.SpreadsheetMenuType.Cell Then
             ' Sheet rows are report rows shifted down by ParamsRowCount. Example: 2 title lines
-            ' give ParamsRowCount 3, so sheet row 5 is RepRows(2). A row past the last report row
-            ' leaves the built-in menu untouched.
+            ' give ParamsRowCount 3, so sheet row 5 is RepRows(2). A title or spacer row above the
+            ' report rows, or a row past the last one, leaves the built-in menu untouched.
             Dim RepLineIndex As Integer = MyDocument.Document.Worksheets.ActiveWorksheet.SelectedCell.TopRowIndex - ParamsRowCount
-            If RepLineIndex > MyReport.RepRows.Count - 1 Then Exit Sub
+            If RepLineIndex < 0 OrElse RepLineIndex > MyReport.RepRows.Count - 1 Then Exit Sub
             Dim IsReadOnly As Boolean = False
             If MyDocument.ActiveWorksheet.SelectedCell.Formatting.Protection.Locked Then
                 IsReadOnly = True
@@ -905,6 +909,10 @@ Public Class AsSpreadSheet
 
                 End Try
             Next f
+            For Each oldItem As BarItem In BarManager.Items.Where(Function(it) it.CategoryName = "AS Items").ToList()
+                RemoveHandler oldItem.ItemClick, AddressOf ExecMenuFunction
+                BarManager.Items.Remove(oldItem)
+            Next
             If Not IsNothing(MyReport.RepRows(RepLineIndex).HiddenData) Then
                 For Each a As BarItemLinkBase In repcm.ItemLinks
                     Dim bb As BarButtonItem = TryCast(CType(a, BarItemLink).Item, BarButtonItem)
