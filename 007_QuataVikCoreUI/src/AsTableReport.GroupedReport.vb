@@ -352,7 +352,7 @@ Public Class AsTableReport
         RepWidth = 0
         Dim DelimerVert As Integer
         ' With group summaries the first column is at least 70 wide.
-        If InnerGrid.GroupSummary.Count > 0 And RepColumns(0).WidthF < 70 Then
+        If InnerGrid.GroupSummary.Count > 0 AndAlso RepColumns.Count > 0 AndAlso RepColumns(0).WidthF < 70 Then
             RepColumns(0).WidthF = 70
         End If
         ' Sizes columns in strips of one page width. When a strip still has room but the next
@@ -442,13 +442,12 @@ Public Class AsTableReport
         ' about 157.
         If RepWidth > PageWidth And printparam.FitToPage AndAlso IsPreview = True Then
             FitToPageExist = True
-            RepWidth = PageWidth
         Else
             FitToPageExist = False
         End If
 
-        RepTableContainer.WidthF = RepWidth
-        RepTable.WidthF = RepWidth
+        RepTableContainer.WidthF = If(FitToPageExist, PageWidth, RepWidth)
+        RepTable.WidthF = If(FitToPageExist, PageWidth, RepWidth)
         ContainerDataTable = CreateDataTable(RepColumns, dVPanel)
         For k = 0 To RepColumns.Count - 1
             RepCell = New XRTableCell
@@ -584,6 +583,7 @@ Public Class AsTableReport
                                     RepCell.Text = String.Format(RepColumns(k).DisplayFormat, EText)
                                 Else
                                     If RepColumns(k).BooleanBased Then
+                                        RepCell.Text = EText.ToString
                                         AddHandler RepCell.BeforePrint, AddressOf BooleantoString
                                     Else
                                         RepCell.Text = EText.ToString
@@ -894,9 +894,6 @@ Public Class AsTableReport
                             If Not IsNothing(cs) Then
                                 If Not IsNothing(TotSumm.Column.EditSettings) AndAlso Not TotSumm.Column.EditSettings.DisplayFormat = "" Then
                                     RepCell.Text = RepCell.Text & String.Format(TotSumm.Column.EditSettings.DisplayFormat, cs)
-                                    Dim binding As New XRBinding("Text", TotSumm, "Value")
-                                    binding.FormatString = TotSumm.Column.EditSettings.DisplayFormat
-                                    RepCell.DataBindings.Add(binding)
                                 Else
                                     RepCell.Text = RepCell.Text & cs.ToString
                                 End If
@@ -954,9 +951,6 @@ Public Class AsTableReport
                             If Not IsNothing(cs) Then
                                 If Not IsNothing(TotSumm.Column.EditSettings) AndAlso Not TotSumm.Column.EditSettings.DisplayFormat = "" Then
                                     RepCell.Text = RepCell.Text & String.Format(TotSumm.Column.EditSettings.DisplayFormat, cs)
-                                    Dim binding As New XRBinding("Text", TotSumm, "Value")
-                                    binding.FormatString = TotSumm.Column.EditSettings.DisplayFormat
-                                    RepCell.DataBindings.Add(binding)
                                 Else
                                     RepCell.Text = RepCell.Text & cs.ToString
                                 End If
@@ -1016,8 +1010,6 @@ Public Class AsTableReport
                                 ' Count totals always use the integer currency format and
                                 ' ignore the column's display format.
                                 RepCell.Text = RepCell.Text & String.Format("{0:" & DecimalExtension.GetCurrencyFormat(16, 0) & "}", cs)
-                                Dim binding As New XRBinding("Text", TotSumm, "Value")
-                                RepCell.DataBindings.Add(binding)
                                 RepCell.TextAlignment = RepColumns(k).ContentAlignment
 
                             End If
@@ -1073,9 +1065,6 @@ Public Class AsTableReport
                             If Not IsNothing(cs) Then
                                 If Not IsNothing(TotSumm.Column.EditSettings) AndAlso Not TotSumm.Column.EditSettings.DisplayFormat = "" Then
                                     RepCell.Text = RepCell.Text & String.Format(TotSumm.Column.EditSettings.DisplayFormat, cs)
-                                    Dim binding As New XRBinding("Text", TotSumm, "Value")
-                                    binding.FormatString = TotSumm.Column.EditSettings.DisplayFormat
-                                    RepCell.DataBindings.Add(binding)
                                 Else
                                     RepCell.Text = RepCell.Text & cs.ToString
                                 End If
@@ -1134,9 +1123,6 @@ Public Class AsTableReport
                             If Not IsNothing(cs) Then
                                 If Not IsNothing(TotSumm.Column.EditSettings) AndAlso Not TotSumm.Column.EditSettings.DisplayFormat = "" Then
                                     RepCell.Text = RepCell.Text & String.Format(TotSumm.Column.EditSettings.DisplayFormat, cs)
-                                    Dim binding As New XRBinding("Text", TotSumm, "Value")
-                                    binding.FormatString = TotSumm.Column.EditSettings.DisplayFormat
-                                    RepCell.DataBindings.Add(binding)
                                 Else
                                     RepCell.Text = RepCell.Text & cs.ToString
                                 End If
@@ -1194,9 +1180,6 @@ Public Class AsTableReport
                             If Not IsNothing(cs) Then
                                 If Not IsNothing(TotSumm.Column.EditSettings) AndAlso Not TotSumm.Column.EditSettings.DisplayFormat = "" Then
                                     RepCell.Text = RepCell.Text & String.Format(TotSumm.Column.EditSettings.DisplayFormat, cs)
-                                    Dim binding As New XRBinding("Text", TotSumm, "Value")
-                                    binding.FormatString = TotSumm.Column.EditSettings.DisplayFormat
-                                    RepCell.DataBindings.Add(binding)
                                 Else
                                     RepCell.Text = RepCell.Text & cs.ToString
                                 End If
