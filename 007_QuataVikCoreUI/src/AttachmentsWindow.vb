@@ -570,10 +570,11 @@ Public Class AttachmentsWindow
                         .LastModifyDate = Now
                         .IsNew = True
                     End With
-                    If d.OpenFile.CanRead Then
-                        aRow.Size = (CDec(d.OpenFile.Length) / 1024).RoundAs(1)
-                        d.OpenFile.Close()
-                    End If
+                    Using fs As Stream = d.OpenFile
+                        If fs.CanRead Then
+                            aRow.Size = (CDec(fs.Length) / 1024).RoundAs(1)
+                        End If
+                    End Using
                     mFilesList.Add(aRow)
                     newRowHandle = mFilesList.Count - 1
 
@@ -1121,7 +1122,7 @@ Public Class AttachmentsWindow
             If mAttachType = AttachType.Link OrElse mAttachType = AttachType.Doc Then
                 Dim baseRow As AttachmentsManager.BaseRow = DirectCast(mGrid.GetRow(e.RowHandle), AttachmentsManager.BaseRow)
                 If baseRow IsNot Nothing Then
-                    If e.Column.Name = "link" OrElse e.Column.Name = "baseISN" Then
+                    If e.Column.Name = "Link" OrElse e.Column.Name = "baseISN" Then
                         If e.Value IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(e.Value.ToString()) AndAlso e.OldValue IsNot Nothing AndAlso e.OldValue.ToString().Trim() = e.Value.ToString().Trim() Then
                         Else
                             baseRow.IsNew = True
