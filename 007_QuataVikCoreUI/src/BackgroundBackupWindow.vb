@@ -273,7 +273,7 @@ Public Class BackgroundBackupWindow
         Catch ex As Exception
             ' The error icon and ex.Message in the details mark this as a failure. The remaining
             ' databases in the list are skipped.
-            ShowNotification(DBName, Core.Resources.Backup, String.Format(Core.Resources.BackUpCompleted, DBName), ex)
+            ShowNotification(DBName, Core.Resources.Backup, String.Format("{0}: {1}", DBName, ex.Message), ex)
         End Try
         Me.timer.Stop()
         Me.state = ProgressState.Finished
