@@ -224,7 +224,7 @@ Public Class ButtonEditExt
         Set(value As Boolean)
             ' Ignored when there is no button or the editor is read-only.
             If MagicButton IsNot Nothing AndAlso Not IsReadOnly Then
-                MagicButton.IsEnabled = value
+                MagicButton.SetCurrentValue(ContentElement.IsEnabledProperty, value)
             End If
         End Set
     End Property
