@@ -87,7 +87,7 @@ Public Class CSharpCompileDialog
                 RC.Show(False, True)
             End If
 
-            Dim RC1 As New CompileResultsReport(compileResult, CE_LoadToMemory.IsChecked.Value, CE_LoadToDB.IsChecked.Value)
+            Dim RC1 As New CompileResultsReport(compileResult, CE_LoadToMemory.IsChecked.Value, CE_LoadToDB.IsChecked.Value AndAlso CE_LoadToMemory.IsChecked.Value)
             RC1.Show(False, True)
             Mouse.OverrideCursor = Nothing
         End If
