@@ -188,6 +188,9 @@ Public Class CheckOnlineServicesWindow
         IsSuccessStatusCode = If(HttpResponseMessage IsNot Nothing AndAlso HttpResponseMessage.IsSuccessStatusCode, True, False)
         image.Source = If(IsSuccessStatusCode, imageChecked, imageFailed)
 
+        If HttpResponseMessage IsNot Nothing Then HttpResponseMessage.Dispose()
+        HttpClient.Dispose()
+
         Return IsSuccessStatusCode
 
     End Function
