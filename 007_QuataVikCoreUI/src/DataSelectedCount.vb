@@ -24,7 +24,7 @@ Public Class DataSelectedCount
 		End Get
 		Set(value As Integer)
 			RowCount = value
-			RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("RowCountChanged"))
+			RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Count"))
 		End Set
 	End Property
 
