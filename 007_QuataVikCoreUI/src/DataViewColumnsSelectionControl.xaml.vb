@@ -318,7 +318,7 @@ Public Class DataViewColumnsSelectionControl
     End Sub
 
     Private Sub btReset_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btReset.Click
-        DVS.Clear()
+        If DVS IsNot Nothing Then DVS.Clear()
         ' Configure rebuilds both lists from the cleared settings.
         Configure()
         RaiseEvent ResetClick()
@@ -342,7 +342,7 @@ Public Class DataViewColumnsSelectionControl
     Private Sub btMoveDown_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btMoveDown.Click
 
         Dim ind As Integer = SelectedColumns.SelectedIndex
-        If ind < SelectedColumns.Items.Count - 1 Then
+        If ind >= 0 AndAlso ind < SelectedColumns.Items.Count - 1 Then
             Dim lvi As LVColumn = DirectCast(SelectedColumns.SelectedItem, LVColumn)
             SelectedColumns.Items.Remove(lvi)
             SelectedColumns.Items.Insert(ind + 1, lvi)
