@@ -87,8 +87,11 @@ Public Class DataViewLoadProgressWindow
 
             ' Only a query that is still executing is cancelled directly. Once rows are being
             ' processed, RowProcessedInner picks up the Aborting state.
-            Dim CurrentState As loadingState = state
-            state = loadingState.Aborting
+            Dim CurrentState As loadingState
+            SyncLock Me
+                CurrentState = state
+                state = loadingState.Aborting
+            End SyncLock
 
             If CurrentState = loadingState.SQLStarted Then
                 idv.CancelSQLExecution()
@@ -155,20 +158,25 @@ Public Class DataViewLoadProgressWindow
         rowTotal = args.TotalCount
         rowProcessingPhase = args.ProcessingPhase
 
-        If state = loadingState.SQLStarted Then
-            state = loadingState.RowProcessing
-        ElseIf state = loadingState.Aborting Then
-            args.Cancel = True
-        End If
+        SyncLock Me
+            If state = loadingState.SQLStarted Then
+                state = loadingState.RowProcessing
+            ElseIf state = loadingState.Aborting Then
+                args.Cancel = True
+            End If
+        End SyncLock
     End Sub
 
     Private Sub DrawRows(ByVal rows As Object)
         ' The data update is bracketed so the control refreshes once after FillData rather than on
         ' every change.
         Panel_BeginDataUpdate()
-        idv.FillData(rows)
-        Panel_ClearSelection()
-        Panel_EndDataUpdate()
+        Try
+            idv.FillData(rows)
+            Panel_ClearSelection()
+        Finally
+            Panel_EndDataUpdate()
+        End Try
 
         If Not FitColumnsCalled Then
             Panel_FitColumns()
