@@ -131,7 +131,7 @@ Public Class DataViewManage
 
     Private Sub btMoveDown_Click(sender As Object, e As Windows.RoutedEventArgs) Handles btMoveDown.Click
         Dim idx As Integer = ViewNames.SelectedIndex
-        If idx < ViewNames.Items.Count - 1 Then
+        If idx >= 0 AndAlso idx < ViewNames.Items.Count - 1 Then
             Dim li As LVSetting = ViewNames.SelectedItem
             ViewNames.Items.Remove(li)
             ViewNames.Items.Insert(idx + 1, li)
