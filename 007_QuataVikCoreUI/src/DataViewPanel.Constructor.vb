@@ -74,8 +74,11 @@ Partial Public Class DataViewPanel
         RibbonControl.ToolbarItemLinks.Add(bGridLayout.CreateLink())
 
         ' A class handler fires for every ListBox in the application, not only those inside
-        ' this panel, and each new panel registers one more handler.
-        EventManager.RegisterClassHandler(GetType(ListBox), GotFocusEvent, New RoutedEventHandler(AddressOf OnListGotFocus))
+        ' this panel, so only the first panel registers it.
+        If Not IsListFocusHandlerRegistered Then
+            EventManager.RegisterClassHandler(GetType(ListBox), GotFocusEvent, New RoutedEventHandler(AddressOf OnListGotFocus))
+            IsListFocusHandlerRegistered = True
+        End If
 
         ' MergeItems lets these toolbar links merge into the host ribbon instead of being
         ' added twice.
@@ -407,5 +410,7 @@ Partial Public Class DataViewPanel
         End If
         Return baseValue
     End Function
+
+    Private Shared IsListFocusHandlerRegistered As Boolean
 
 End Class
