@@ -342,6 +342,7 @@ Partial Public Class DataViewPanel
                         End If
 
                     Catch ex As Exception
+                        Grid.EndSelection()
                         DXMessageBox.Show("Invalid conditions! Break in rows")
                         SelectByKeyboard = False
                         System.Windows.Input.Mouse.OverrideCursor = Nothing
@@ -546,6 +547,7 @@ Partial Public Class DataViewPanel
                 Dim index = FindLayoutByKey(LayoutCaption)
                 If (index > -1) Then
                     arrLayouts(index).sLayout = sLayout
+                    arrLayouts(index).Type = vtype
                 Else
                     arrLayouts.Add(New GridLayoutItem With {.Caption = LayoutCaption, .Tag = LayoutCaption, .Type = vtype,
                                                              .sLayout = sLayout})
