@@ -279,9 +279,9 @@ Partial Public Class DataViewPanel
                         Dim f = New GridSummaryItem()
                         TreeListSummarySettings.SetIsRecursive(f, True)
                         f.FieldName = xc.FieldName
-                        ' A FooterSum or money column needs EditSettings from the string, date or
-                        ' money branches above, because its display format is copied from them.
-                        f.DisplayFormat = xc.EditSettings.DisplayFormat
+                        ' The display format is copied from the EditSettings set by the string,
+                        ' date or money branches above, when the column has them.
+                        f.DisplayFormat = xc.EditSettings?.DisplayFormat
                         f.Tag = "SelectedSum"
                         f.SummaryType = DevExpress.Data.SummaryItemType.Custom
                         f.Visible = dc.FooterSum
@@ -290,7 +290,7 @@ Partial Public Class DataViewPanel
                     If dc.FooterSum And FindTotalSummary(xc.FieldName, False) = False Then
                         Dim f = New GridSummaryItem()
                         f.FieldName = xc.FieldName
-                        f.DisplayFormat = xc.EditSettings.DisplayFormat
+                        f.DisplayFormat = xc.EditSettings?.DisplayFormat
                         f.SummaryType = DevExpress.Data.SummaryItemType.Sum
                         ' The group sum shows in this column's own cell of the group row.
                         f.ShowInColumn = xc.Name
@@ -300,12 +300,12 @@ Partial Public Class DataViewPanel
                         ' custom item rolls up child levels.
                         TreeListSummarySettings.SetIsRecursive(f1, False)
                         f1.FieldName = xc.FieldName
-                        f1.DisplayFormat = xc.EditSettings.DisplayFormat
+                        f1.DisplayFormat = xc.EditSettings?.DisplayFormat
                         f1.SummaryType = DevExpress.Data.SummaryItemType.Sum
                         Grid.TotalSummary.Add(f1)
                         Dim b2 = New Binding("Visible")
                         b2.Source = f1
-                        SetBinding(SummaryItemBase.VisibleProperty, b2)
+                        BindingOperations.SetBinding(f, SummaryItemBase.VisibleProperty, b2)
                     End If
                 End If
             End With
@@ -446,10 +446,10 @@ Partial Public Class DataViewPanel
         ' The flag stays set for the whole update, so handlers can tell when rows are being
         ' reloaded.
         inUpdate = True
-        ' LoadUpdatedRows returns a list index. Only a positive index moves focus; other values
+        ' LoadUpdatedRows returns a list index. Only a non-negative index moves focus; other values
         ' leave focus unchanged.
         Dim p = idv.LoadUpdatedRows(key, Me)
-        If p > 0 Then
+        If p >= 0 Then
             Try
                 Dim r = Grid.GetRowHandleByListIndex(p)
                 Grid.View.FocusedRowHandle = r
