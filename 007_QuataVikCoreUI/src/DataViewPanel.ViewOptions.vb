@@ -525,8 +525,8 @@ Partial Public Class DataViewPanel
                         Grid.SelectItem(iRowHandle)
                     End If
                 Next
+                Grid.EndSelection()
             End If
-            Grid.EndSelection()
             If Grid.View Is xView Then
                 Try
                     Grid.UpdateLayout()
