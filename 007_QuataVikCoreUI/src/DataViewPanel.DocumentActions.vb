@@ -98,9 +98,8 @@ Partial Public Class DataViewPanel
                     For i As Integer = 0 To rows.Count - 1
                         Try
                             Dim added = idv.Preview(rows(i), template)
-                            ' The merge base is the result for row 0, not the first row that
-                            ' succeeds.
-                            If i = 0 Then
+                            ' The merge base is the result of the first row that succeeds.
+                            If mergedDocx Is Nothing Then
                                 mergedDocx = added
                             Else
                                 addedDocx = added
@@ -119,13 +118,15 @@ Partial Public Class DataViewPanel
                         End Try
                     Next
 
-                    DOCXfileName = GetTempFileName(template.FileExtension, "")
-                    mergedDocx.Save(DOCXfileName)
+                    If Not mergedDocx Is Nothing Then
+                        DOCXfileName = GetTempFileName(template.FileExtension, "")
+                        mergedDocx.Save(DOCXfileName)
+                    End If
 
                     ' The cursor is reset before the external application starts, so the wait
                     ' cursor does not linger.
                     Windows.Input.Mouse.OverrideCursor = Nothing
-                    Process.Start(DOCXfileName)
+                    If Not mergedDocx Is Nothing Then Process.Start(DOCXfileName)
 
                 Else
                     Dim rows As List(Of Integer) = GetSelectedRows()
@@ -181,6 +182,10 @@ Partial Public Class DataViewPanel
                     DocPreview = idv.Preview(-1, template)
                 End If
 
+                If DocPreview Is Nothing Then
+                    Windows.Input.Mouse.OverrideCursor = Nothing
+                    Exit Sub
+                End If
                 ' A result that is not a report is treated as a file name and opened with its
                 ' associated application.
                 If Not TypeOf DocPreview Is XtraReportTemplate Then
@@ -236,7 +241,9 @@ Partial Public Class DataViewPanel
                     Dim rows As List(Of Integer) = GetSelectedRows()
                     DocPreview = idv.Preview(rows(0), Nothing)
                 End If
-                If Not TypeOf DocPreview Is XtraReportTemplate Then
+                If DocPreview Is Nothing Then
+                    ErrorsReportViewer.AddError(My.Resources.PrintTemplateNotFound, Nothing)
+                ElseIf Not TypeOf DocPreview Is XtraReportTemplate Then
                     Windows.Input.Mouse.OverrideCursor = Nothing
                     Process.Start(DocPreview.ToString())
                     Exit Sub
@@ -318,8 +325,8 @@ Partial Public Class DataViewPanel
     ''' <summary>
     ''' Appends each file to the main document as a new section and saves the main file in place.
     ''' When MainFileName is empty, the first file in the list becomes the main document and is
-    ''' removed from the caller's list. Errors are swallowed; on failure only the hidden Word
-    ''' instance is quit.
+    ''' removed from the caller's list. On failure the hidden Word instance is quit and the error
+    ''' is passed to the error handler.
     ''' </summary>
     Public Shared Sub MergeDocxFiles(MainFileName As String, DocxFilesList As List(Of String), Optional Show As Boolean = True, Optional PrintOut As Boolean = False)
         If Not DocxFilesList Is Nothing AndAlso DocxFilesList.Count <> 0 Then
@@ -380,6 +387,7 @@ Partial Public Class DataViewPanel
                 End If
             Catch ex As Exception
                 If Not wordApplication Is Nothing Then CType(wordApplication.Application, Microsoft.Office.Interop.Word._Application).Quit()
+                Settings.HostingEnvironment.ErrorHandler(ex)
             End Try
         End If
     End Sub
