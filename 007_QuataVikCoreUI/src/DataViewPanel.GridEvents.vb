@@ -181,7 +181,7 @@ Partial Public Class DataViewPanel
             ' group. Its handle is saved so Grid_FilterChanged resyncs only those rows instead
             ' of every row.
             bRowSelectedChanged = True
-            SelectedRowHandle = xView.FocusedRowHandle
+            SelectedRowHandle = info.RowHandle
         End If
         bInFilterPanel = info.InFilterPanel AndAlso Not String.IsNullOrWhiteSpace(Grid.FilterString)
     End Sub
