@@ -420,7 +420,7 @@ Partial Public Class DataViewPanel
         Dim sValue As String = CurrentCellValue.ToString.Replace("'", "''")
         ' An empty filter is replaced; otherwise the condition is appended. For example, "[Status]
         ' ='Open'" plus a Name cell "X" gives "[Status] ='Open' And [Name] ='X'".
-        If Grid.FilterString = "" AndAlso Grid.IsFilterEnabled Then
+        If Grid.FilterString = "" Then
             Grid.FilterString = "[" & CurrentColumnName & "] ='" & sValue & "'"
         Else
             Grid.FilterString = Grid.FilterString & " And [" & CurrentColumnName & "] ='" & sValue & "'"
