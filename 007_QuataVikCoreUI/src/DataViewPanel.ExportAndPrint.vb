@@ -106,7 +106,7 @@ Partial Public Class DataViewPanel
         If GetSelectedAny() Then
             Dim sClause As String = oldFilter
             If sClause <> "" Then
-                sClause += " and [Selected]=True "
+                sClause = "(" & sClause & ") and [Selected]=True "
             Else
                 sClause = "[Selected]=True"
             End If
@@ -176,7 +176,11 @@ Partial Public Class DataViewPanel
             Else
                 IO.File.Delete(sFilename + ".xlsx")
             End If
-            Process.Start(sFilename)
+            Try
+                Process.Start(sFilename)
+            Catch ex As Exception
+                MessageBox.Show(My.Resources.ExportOk & " " & sFilename, My.Resources.FileExport)
+            End Try
 
         Catch ex As IO.IOException
             If ex.Message Like "The process cannot access the file * because it is being used by another process." Then
@@ -187,7 +191,6 @@ Partial Public Class DataViewPanel
             End If
 
         Catch ex As Exception
-            MessageBox.Show(My.Resources.ExportOk & " " & sFilename, My.Resources.FileExport)
             Settings.HostingEnvironment.ErrorHandler(ex)
         Finally
             ' This restore runs whether the export succeeds or fails. It must stay in Finally, or
@@ -473,14 +476,14 @@ Partial Public Class DataViewPanel
         img.Source = mySource
 
         img.Stretch = System.Windows.Media.Stretch.None
-        Dim fs = New FileStream("c:\\Large" & FileName & ".png", FileMode.OpenOrCreate, FileAccess.Write)
-        ' The source must be a BitmapImage; any other ImageSource makes this cast throw.
-        Dim myInCache As BitmapImage = CType(mySource, BitmapImage)
-        Dim encoder = New PngBitmapEncoder()
-        Dim frame As BitmapFrame = BitmapFrame.Create(CType(myInCache, BitmapSource))
-        encoder.Frames.Add(frame)
-        encoder.Save(fs)
-        fs.Close()
+        Using fs = New FileStream("c:\\Large" & FileName & ".png", FileMode.Create, FileAccess.Write)
+            ' The source must be a BitmapImage; any other ImageSource makes this cast throw.
+            Dim myInCache As BitmapImage = CType(mySource, BitmapImage)
+            Dim encoder = New PngBitmapEncoder()
+            Dim frame As BitmapFrame = BitmapFrame.Create(CType(myInCache, BitmapSource))
+            encoder.Frames.Add(frame)
+            encoder.Save(fs)
+        End Using
     End Sub
 
 
