@@ -161,6 +161,8 @@ Partial Public Class DataViewPanel
         End If
     End Sub
 
+    Private ReadOnly headerMenuBarItems As New System.Collections.Generic.List(Of BarItem)
+
     Private Sub ShowTotalGridMenu(sender As Object, e As GridMenuEventArgs) Handles xView.ShowGridMenu, xTreeView.ShowGridMenu
         bInGrid = False
         ' A right-click on a cell focuses that row in both views and records the cell. Menu
@@ -207,6 +209,10 @@ Partial Public Class DataViewPanel
             End With
 
             Dim btnIT As BarButtonItem
+            For Each oldItem As BarItem In headerMenuBarItems
+                Me.BarManager.Items.Remove(oldItem)
+            Next
+            headerMenuBarItems.Clear()
             With e.Customizations
                 .Add(New DevExpress.Xpf.Bars.BarItemLinkSeparator())
 
@@ -223,6 +229,7 @@ Partial Public Class DataViewPanel
                 .Add(btnIT)
                 ' Each added item is also registered with the panel's BarManager.
                 Me.BarManager.Items.Add(btnIT)
+                headerMenuBarItems.Add(btnIT)
 
                 btnIT = New BarButtonItem()
                 btnIT.Content = Core.Resources.AutoWidthColumns
@@ -235,6 +242,7 @@ Partial Public Class DataViewPanel
                 AddHandler btnIT.ItemClick, AddressOf AutoWidthColumns
                 .Add(btnIT)
                 Me.BarManager.Items.Add(btnIT)
+                headerMenuBarItems.Add(btnIT)
             End With
             Return
         End If
