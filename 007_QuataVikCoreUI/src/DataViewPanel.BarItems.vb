@@ -206,6 +206,7 @@ Partial Public Class DataViewPanel
                 End If
 
                 'Fix bug 5170
+                RemoveHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf AdjustLevelInBarItem1
                 AddHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf AdjustLevelInBarItem1
 
                 Dim bindingSort As New Binding("SortInfo.Count")
