@@ -45,8 +45,8 @@ Partial Public Class DataViewPanel
 
     Public Property SelectedFilter As Boolean
         Set(ByVal value As Boolean)
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("SelectedFilter"))
             SetValue(SelectedFilterProperty, value)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("SelectedFilter"))
         End Set
         Get
             If IsNothing(CBool(GetValue(SelectedFilterProperty))) Then
