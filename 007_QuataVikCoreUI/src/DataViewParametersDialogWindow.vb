@@ -705,6 +705,7 @@ Public MustInherit Class DataViewParametersDialogWindow
                 ' is stored.
                 ColumnsSelectionControl.Fill(CurrentDVS)
                 CurrentDVS = CurrentDVS.Clone
+                ColumnsSelectionControl.DVS = CurrentDVS
                 CurrentDVS.Id = -1
                 CurrentDVS.Caption = LayoutCaption
                 CurrentDVS.StoreInDB(HostingEnvironment.BOS)
