@@ -72,8 +72,8 @@ Public Class DateEditControl : Inherits System.Windows.Controls.UserControl
         End Get
         Set(ByVal value As Boolean)
             SetValue(IsReadOnlyProperty, value)
-            ' Only this setter copies the flag to CodeEdit. The notifier set up in New only
-            ' updates the colours.
+            ' This setter copies the flag to CodeEdit. The notifier set up in New also copies it
+            ' and updates the colours.
             CodeEdit.IsReadOnly = value
         End Set
     End Property
@@ -96,6 +96,11 @@ Public Class DateEditControl : Inherits System.Windows.Controls.UserControl
             ' mask. For example, "05/03/24" becomes "05/03/2024".
             Dim OldDate = EditValue
             CodeEdit.Mask = If(value, LongDateMask, ShortDateMask)
+            If OldDate.HasValue Then
+                Dim d As Date = OldDate.Value
+                CheckMinMaxDate(d)
+                OldDate = d
+            End If
             EditValue = OldDate
         End Set
     End Property
@@ -448,6 +453,7 @@ Public Class DateEditControl : Inherits System.Windows.Controls.UserControl
     End Sub
 
     Private Sub IsRequiredChanged(ByVal sender As Object, ByVal e As EventArgs)
+        CodeEdit.IsReadOnly = IsReadOnly
         If IsRequired AndAlso Not IsReadOnly Then
             CodeEdit.Background = RequiredBush
         Else
