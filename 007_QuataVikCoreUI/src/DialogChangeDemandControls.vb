@@ -638,7 +638,7 @@ Public Module DialogChangeDemandControls
                         DateControl.EditValue = Settings.HostingEnvironment.CurrentDate
                     End If
                 End If
-                If mIsControlRequired AndAlso TimeControl.EditValue Is "  :  " Then
+                If mIsControlRequired AndAlso Convert.ToString(TimeControl.EditValue).Trim(" "c, ":"c).Length = 0 Then
                     ' The current local time is written in 24-hour form, matching the editor's
                     ' seconds setting. For example, 2:05:09 pm becomes "14:05:09" with seconds or
                     ' "14:05" without.
