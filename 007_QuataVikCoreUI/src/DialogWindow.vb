@@ -303,6 +303,7 @@ Public Class DialogWindow
             Me.CancelButton.Content = "OK"
         Else
             Me.OkButton.Content = If(mMode = DialogWindowMode.DeleteMode, QuataVik.Core.Resources.Delete, QuataVik.Core.Resources.Ok)
+            Me.OkButton.Visibility = System.Windows.Visibility.Visible
             Me.CancelButton.Content = QuataVik.Core.Resources.Cancel
             Me.NextButton.Content = QuataVik.Core.Resources.NextWord
             If mMode = DialogWindowMode.NewModeWithNext Then
@@ -398,7 +399,7 @@ Public Class DialogWindow
         Dim xControl As New Button
         Dim li As LayoutItemWithRequired = AddLayoutItem(container, labelCaption)
         li.HorizontalAlignment = horizontalAlignment
-        xControl.Name = name
+        xControl.Name = name.ToUpper()
         If Not String.IsNullOrWhiteSpace(tooltip) Then xControl.ToolTip = tooltip
         xControl.IsTabStop = isTabStop
         If String.IsNullOrWhiteSpace(imageURI) Then
@@ -441,7 +442,7 @@ Public Class DialogWindow
         CheckControlExistence(name)
         Dim xControl As New DevExpress.Xpf.Core.SplitButton With {
             .IsTabStop = isTabStop,
-            .Name = name
+            .Name = name.ToUpper()
         }
         xControl.ArrowPadding = New Thickness(2.0, 0.0, 2.0, 0.0)
         If Not String.IsNullOrWhiteSpace(tooltip) Then xControl.ToolTip = tooltip
@@ -495,7 +496,7 @@ Public Class DialogWindow
         CheckControlExistence(name)
         Dim xControl As New DevExpress.Xpf.Core.DropDownButton With {
             .IsTabStop = isTabStop,
-            .Name = name
+            .Name = name.ToUpper()
         }
         xControl.ArrowPadding = New Thickness(2.0, 0.0, 2.0, 0.0)
         If Not String.IsNullOrWhiteSpace(tooltip) Then xControl.ToolTip = tooltip
