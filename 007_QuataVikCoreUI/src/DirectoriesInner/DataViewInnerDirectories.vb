@@ -226,8 +226,8 @@ Namespace DirectoriesInner
             DataProvider = New b2bAttachmentsDataProvider(HostingEnvironment.BOS(), AttachmentsList)
 
             With Columns
-                .Add("Description", Resources.Description)
-                .Add("FileName", Resources.File)
+                piValueMember = GetPropertyInfo(.Add("Description", Resources.Description).Source)
+                piCommentMember = GetPropertyInfo(.Add("FileName", Resources.File).Source)
             End With
         End Sub
 
