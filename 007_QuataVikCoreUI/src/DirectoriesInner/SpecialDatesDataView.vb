@@ -125,14 +125,17 @@ Namespace DirectoriesInner
             Dim DescriptionsDictionary As New Dictionary(Of String, String) 'словарь <код, описание>
             Me.mName = Name
             Me.mCaption = Caption
-            ' The width floor is 10. The width grows to the longest description, even though
-            ' ValueMember returns the Code. For example, descriptions of 4 and 17 characters give
-            ' 17, and all under 10 give 10.
+            ' The width floor is 10. The width grows to the longest code or description, since
+            ' ValueMember returns the Code. For example, codes and descriptions of 4 and 17
+            ' characters give 17, and all under 10 give 10.
             Me.mCaptionLen = 10
             For Each obj As Generic.KeyValuePair(Of String, String) In data
                 DescriptionsDictionary.Add(obj.Key, obj.Value)
                 If obj.Value.Length > mCaptionLen Then
                     mCaptionLen = obj.Value.Length
+                End If
+                If obj.Key.Length > mCaptionLen Then
+                    mCaptionLen = obj.Key.Length
                 End If
 
             Next
