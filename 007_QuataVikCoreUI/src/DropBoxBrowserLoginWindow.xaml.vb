@@ -10,6 +10,7 @@ Partial Public Class DropBoxBrowserLoginWindow
     ''' </summary>
     Private oauth2State As String
     Private cts As CancellationTokenSource
+    Private isClosed As Boolean
 
     Public ReadOnly Property AccessToken() As String
         Get
@@ -52,6 +53,12 @@ Partial Public Class DropBoxBrowserLoginWindow
         ' This only signals the token; the polling loop stops within about a second, and Start
         ' then sets DialogResult to False.
         Me.cts.Cancel()
+    End Sub
+
+    Protected Overrides Sub OnClosed(e As EventArgs)
+        isClosed = True
+        Me.cts.Cancel()
+        MyBase.OnClosed(e)
     End Sub
 
     ''' <summary>
@@ -130,7 +137,7 @@ Partial Public Class DropBoxBrowserLoginWindow
                     redirectUri = B2B.DropBox.GetRedirectUri(oauth2State)
                 Catch ex As Exception
                 End Try
-                CnT -= 1
+                If redirectUri Is Nothing Then CnT -= 1
                 Await Task.Delay(TimeSpan.FromMilliseconds(1000))
             End While
         End Using
@@ -138,7 +145,7 @@ Partial Public Class DropBoxBrowserLoginWindow
         ' Cancel, timeout, no redirect, or an error in the redirect all close the window with
         ' False.
         If CT.IsCancellationRequested OrElse redirectUri Is Nothing OrElse CnT <= 0 OrElse redirectUri.ToString.Contains("&error=") Then
-            DialogResult = False
+            If Not isClosed Then DialogResult = False
             Exit Sub
         End If
 
@@ -160,7 +167,7 @@ Partial Public Class DropBoxBrowserLoginWindow
             End Try
         End Using
 
-        Me.DialogResult = True
+        If Not isClosed Then Me.DialogResult = True
     End Sub
 
 End Class
