@@ -232,7 +232,7 @@ Partial Public Class DropDownCommentControl
             End If
 
             RaiseEvent BrowseBegin(Me)
-            If f.Show(UpClick) Then
+            If f.Show(cea.UpClick) Then
                 RaiseEvent BrowseEnd(Me)
 
                 SuppressValidation = True
@@ -312,6 +312,8 @@ Partial Public Class DropDownCommentControl
         Else
             System.ComponentModel.DependencyPropertyDescriptor.FromProperty(ButtonEdit.ForegroundProperty, GetType(PopupBaseEdit)).ResetValue(Me.CodeEdit)
         End If
+        Me.CodeEdit.IsReadOnly = IsReadOnly OrElse Not IsTextEditable
+        Me.DropDown.IsEnabled = Not IsReadOnly
     End Sub
 
     Public Function DoValidateWithoutRequired() As Boolean
