@@ -546,9 +546,9 @@ Partial Public Class DropDownControl
       Return CodeEdit
     End Get
   End Property
-  Public ReadOnly Property InnerCommentEdit As ButtonEdit
+  Public ReadOnly Property InnerCommentEdit As TextEdit
     Get
-      Return CodeEdit
+      Return CommentEdit
     End Get
   End Property
 End Class
