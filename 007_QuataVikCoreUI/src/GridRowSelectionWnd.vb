@@ -277,7 +277,7 @@ Public Class GridRowSelectionWnd
                 If FormattedValue = "EMPTY" Then
                     Return "Nothing"
                 Else
-                    Return CDec(FormattedValue)
+                    Return CDec(FormattedValue).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 End If
             Case Is = DataColumnType.Date
                 If FormattedValue = "EMPTY" Then
@@ -459,7 +459,11 @@ Public Class GridRowSelectionWnd
                     End If
                 Case Else
 
-                    Value1 = ExpressionValue(Value1.Trim(), CurrCol, row.ColumnType)
+                    If Op = SelectCompareOperations.LikeMask Or Op = SelectCompareOperations.NotLikeMask Then
+                        Value1 = ExpressionValue(Value1.Trim(), CurrCol, QuataVik.Core.DataColumnType.String)
+                    Else
+                        Value1 = ExpressionValue(Value1.Trim(), CurrCol, row.ColumnType)
+                    End If
                     If row.ColumnType = QuataVik.Core.DataColumnType.String Then
                         strCurr = "(Trim([" & CurrCol & "]) " & strOP & " " & Value1 & ")"
                     Else
