@@ -18,6 +18,7 @@ Public Class GroupByDataView
 
     Dim Rows As List(Of ExtendableRow)
     Dim DetailsRows As Dictionary(Of Integer, List(Of Integer))
+    Dim GroupKeys As New Dictionary(Of Object, Integer)
 
     Public Sub New(SourceDVP As DataViewPanel, bos As BusinessObjectsServerBase, ColGroupingInfo As ComponentModel.BindingList(Of GroupingColumn), ShowQty As Boolean)
         Dvp = SourceDVP
@@ -221,9 +222,9 @@ Public Class GroupByDataView
     End Function
 
     ''' <summary>
-    ''' The key is the hash of nested tuples of the GroupBy cell values in GroupingInfo order. With
-    ''' GroupBy columns A and B it is Tuple.Create(Tuple.Create(1, a), b).GetHashCode, so rows with
-    ''' equal values get the same key.
+    ''' The key is a number assigned to each distinct nested tuple of the GroupBy cell values in
+    ''' GroupingInfo order. With GroupBy columns A and B the tuple is Tuple.Create(Tuple.Create(1, a), b),
+    ''' so rows with equal values get the same key.
     ''' </summary>
     Private Function CalculateDetailsId(rowhandle As Integer) As Integer
         Dim res As Object = 1
@@ -234,7 +235,12 @@ Public Class GroupByDataView
                 res = Tuple.Create(res, Dvp.Grid.GetCellValue(rowhandle, tmpCol.Name))
             End If
         Next
-        Return res.GetHashCode
+        Dim id As Integer
+        If Not GroupKeys.TryGetValue(res, id) Then
+            id = GroupKeys.Count + 1
+            GroupKeys.Add(res, id)
+        End If
+        Return id
     End Function
 
     Public Overrides Function Caption() As String
