@@ -185,7 +185,7 @@ Partial Public MustInherit Class MainWindowBase
             ' are refused, and only form commands become favourites.
             If e.Data.GetDataPresent("MyTreeViewItem") Then
                 Dim o As NavigationBarCommand = TryCast(e.Data.GetData("MyTreeViewItem"), NavigationBarCommand)
-                If o.HasItems Then
+                If o IsNot Nothing AndAlso o.HasItems Then
                     e.Handled = True
                     Exit Sub
                 End If
