@@ -54,28 +54,28 @@ Partial Public MustInherit Class MainWindowBase
             Return CBool(GetValue(RibbonEditModeProperty))
         End Get
         Set
-            ' The event fires before SetValue, so a handler that reads RibbonEditMode still gets
-            ' the previous value. Setting RibbonEditModeProperty directly raises no
+            ' The event fires after SetValue, so a handler that reads RibbonEditMode gets
+            ' the new value. Setting RibbonEditModeProperty directly raises no
             ' PropertyChanged.
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("RibbonEditMode"))
             SetValue(RibbonEditModeProperty, Value)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("RibbonEditMode"))
         End Set
     End Property
 
     ''' <summary>
-    ''' Only assigning through this property updates both the field and CurrentDateProperty. A value
-    ''' that reaches the dependency property by binding or SetValue is not returned by this getter.
+    ''' Only assigning through this property updates both the field and CurrentDateProperty. The getter
+    ''' reads CurrentDateProperty, so a value that arrives by binding or SetValue is returned as well.
     ''' </summary>
     Public Property CurrentDate As Date
         Get
-            Return mCurrentDate
+            Return CDate(GetValue(CurrentDateProperty))
         End Get
         Set(value As Date)
             mCurrentDate = value
-            ' Listeners are notified before SetValue runs. During the event the field already
-            ' holds the new date, but CurrentDateProperty still holds the old one.
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CurrentDate"))
+            ' Listeners are notified after SetValue runs. During the event both the field and
+            ' CurrentDateProperty hold the new date.
             SetValue(CurrentDateProperty, value)
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CurrentDate"))
         End Set
     End Property
 #End Region
