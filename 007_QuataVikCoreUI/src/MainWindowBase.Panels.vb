@@ -67,7 +67,7 @@ Partial Public MustInherit Class MainWindowBase
     ''' </summary>
     Public Shared Function FindBarItemByContent(BarManager As BarManager, ItmName As String) As BarButtonItem
         For Each item As BarItem In BarManager.Items
-            If Not IsNothing(TryCast(item, BarButtonItem)) AndAlso item.Content.ToString() = ItmName Then
+            If Not IsNothing(TryCast(item, BarButtonItem)) AndAlso item.Content IsNot Nothing AndAlso item.Content.ToString() = ItmName Then
                 Return TryCast(item, BarButtonItem)
             End If
         Next
