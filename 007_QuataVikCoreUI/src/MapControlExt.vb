@@ -91,7 +91,7 @@ Public Class MapControlExt
         w.Mode = DialogWindowMode.ViewMode
 
         ' Information takes precedence over Text as the name shown.
-        If (pp.Information IsNot Nothing OrElse String.IsNullOrWhiteSpace(pp.Text)) Then
+        If (pp.Information IsNot Nothing OrElse Not String.IsNullOrWhiteSpace(pp.Text)) Then
             Dim NameControl = w.AddStringControl("Name", QuataVik.Core.Resources.Name, 100, False, False)
             NameControl.IsReadOnly = True
             NameControl.Text = If(pp.Information IsNot Nothing, pp.Information.ToString(), pp.Text)
