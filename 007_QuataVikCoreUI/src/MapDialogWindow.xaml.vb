@@ -39,7 +39,7 @@ Public Class MapDialogWindow
     End Sub
 
     Private Sub OkButton_Click(sender As Object, e As RoutedEventArgs) Handles OkButton.Click
-        If Not IsNothing(DialogResult) Then
+        If IsNothing(DialogResult) Then
             DialogResult = True
         Else
             Close()
