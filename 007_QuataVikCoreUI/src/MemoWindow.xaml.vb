@@ -72,7 +72,7 @@ Public Class MemoWindow
         If (e.KeyboardDevice.Modifiers = ModifierKeys.Alt AndAlso e.SystemKey = Key.Return) OrElse (e.KeyboardDevice.Modifiers = ModifierKeys.Shift AndAlso e.Key = Key.Return) Then
             Dim index As Integer = Me.TE.CaretIndex
             Me.TE.Text = Me.TE.Text.Insert(index, Environment.NewLine)
-            Me.TE.CaretIndex = index + 1
+            Me.TE.CaretIndex = index + Environment.NewLine.Length
             e.Handled = True
             Return
         End If
