@@ -198,10 +198,6 @@ Public Class MessageBoxWindow
     End Sub
 
     Private Sub MessageBoxWindow_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles Me.Closing
-        If Timer IsNot Nothing AndAlso Timer.IsEnabled Then
-            Timer.Stop()
-        End If
-
         ' Yes/No dialogs refuse to close until a button has set result, so the title-bar close
         ' button and Ctrl+F4 have no effect on them.
         If messageButton = MessageBoxButton.YesNo OrElse messageButton = MessageBoxButton.YesNoCancel Then
@@ -211,8 +207,12 @@ Public Class MessageBoxWindow
         Else
             If result = MessageBoxResult.None Then
                 result = defaultResult
-                result = MessageBoxResult.No
             End If
+        End If
+
+        ' A dialog that stays open keeps counting down.
+        If Not e.Cancel AndAlso Timer IsNot Nothing AndAlso Timer.IsEnabled Then
+            Timer.Stop()
         End If
     End Sub
 
