@@ -222,6 +222,7 @@ Public Module ModDialogTest
             ' 12 integer and 4 fractional digits inside a 17,4 field.
             With .AddNumericControl(lnmm, "n24", "Գումար դրական Req. Ro", 17, 4, True, False, True)
                 .EditValue = -999999999999.9999D
+                .IsReadOnly = True
             End With
 
 
