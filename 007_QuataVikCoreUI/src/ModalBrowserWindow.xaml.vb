@@ -376,7 +376,7 @@ Public Class ModalBrowserWindow
                 If Me.mb.IdvIsLeafFieldName = "" Then
                     e.Value = Not e.Node.HasChildren
                 Else
-                    e.Value = CType(Grid.GetCellValue(e.Node.RowHandle, Me.mb.IdvIsLeafFieldName), Boolean)
+                    e.Value = CType(DirectCast(mb.DataView.Data.Item(ListSourceRowIndex), IDynamicValue).GetDynamicValue(Me.mb.IdvIsLeafFieldName), Boolean)
                 End If
             End If
 
@@ -397,9 +397,8 @@ Public Class ModalBrowserWindow
     End Sub
 
     Protected Sub DXWindow_Activated(sender As Object, e As EventArgs) Handles Me.Activated
-        If firstActivateCall Then
-            firstActivateCall = False
-        End If
+        Dim isFirstActivation As Boolean = firstActivateCall
+        firstActivateCall = False
 
         ' Runs on every activation, not only the first. LoadRegistrySettings turns it off once a
         ' saved column width is restored, so later activations do not best-fit over it.
@@ -411,7 +410,7 @@ Public Class ModalBrowserWindow
             End If
         End If
 
-        If MultiSelect Then
+        If isFirstActivation AndAlso MultiSelect Then
             ' SelectedRowsIndexes must be set before a multi-select window is activated, because
             ' it is enumerated here without a Nothing check.
             For Each rowIndex As Integer In Me.SelectedRowsIndexes
@@ -426,9 +425,9 @@ Public Class ModalBrowserWindow
         ' Focuses the row whose value best matches LookUpValue, so the picker opens on the
         ' caller's current value.
         Dim lookUpIndex As Integer = GetLookUpIndex()
-        If lookUpIndex >= 0 Then
+        If isFirstActivation AndAlso lookUpIndex >= 0 Then
             Dim rowhandle As Integer = Grid.GetRowHandleByListIndex(lookUpIndex)
-            Grid.View.TopRowIndex = lookUpIndex
+            Grid.View.TopRowIndex = Grid.GetRowVisibleIndexByHandle(rowhandle)
             Grid.View.FocusedRowHandle = rowhandle
         End If
 
