@@ -371,6 +371,8 @@ Public Class PrintInfo
             End If
         End If
 
+        If key IsNot Nothing Then key.Close()
+        If keyDefault IsNot Nothing Then keyDefault.Close()
     End Sub
     Public Sub StoreSettings()
 
