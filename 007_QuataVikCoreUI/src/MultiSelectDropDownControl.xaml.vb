@@ -155,6 +155,12 @@ DependencyProperty.Register("IsReadOnly", GetType(Boolean), GetType(MultiSelectD
             e.ErrorContent = QuataVik.Core.Resources.ValueDoesNotExistInTheList
             Exit Sub
         End If
+        If lst.Count = 0 AndAlso IsRequired AndAlso ConsiderRequired Then
+            CommentEdit.Text = ""
+            e.IsValid = False
+            e.ErrorContent = QuataVik.Core.Resources.FieldIsEmptyWithoutName
+            Exit Sub
+        End If
 
         ' Indexes are sorted, so codes come out in data-view order, not typed order. With values
         ' B,A,C, typing "C, B" gives indexes 2,0, sorted to 0,2, shown as "B,C".
@@ -215,7 +221,7 @@ DependencyProperty.Register("IsReadOnly", GetType(Boolean), GetType(MultiSelectD
             ' previous text as the search string.
             If e.UpClick Then mb.SearchString = PreviousValidationValue
             RaiseEvent BrowseBegin(Me)
-            If mb.Show(UpClick) Then
+            If mb.Show(e.UpClick) Then
                 RaiseEvent BrowseEnd(Me)
                 ' The browser's rows are already valid, so validation is suppressed while writing
                 ' them back.
@@ -347,6 +353,8 @@ DependencyProperty.Register("IsReadOnly", GetType(Boolean), GetType(MultiSelectD
             DependencyPropertyDescriptor.FromProperty(Control.BackgroundProperty, GetType(PopupBaseEdit)).ResetValue(CodeEdit)
         End If
 
+        CodeEdit.IsReadOnly = IsReadOnly
+        DropDown.IsEnabled = Not IsReadOnly
         If IsReadOnly Then
             CodeEdit.Foreground = Settings.ReadOnlyBush
         Else
