@@ -149,6 +149,7 @@ Namespace Navigation
             Dim visibleGroupCount As Integer
             Dim ActiveGroupName As String = ""
             Dim ActiveGroup As NavBarGroup = Nothing
+            Settings.HostingEnvironment.NavigationBarsController().Fill(navBar, Settings.HostingEnvironment.UserAccessManager())
             If rk Is Nothing Then
                 'restore defaults
                 navBarItemSize = 0
@@ -178,7 +179,6 @@ Namespace Navigation
             navBar.BorderBrush = Brushes.Transparent
             If navBarItemSize = 0 Then navBarItemSize = 300
             ItemWidth = New GridLength(navBarItemSize)
-            Settings.HostingEnvironment.NavigationBarsController().Fill(navBar, Settings.HostingEnvironment.UserAccessManager())
             navPanelView.MaxVisibleGroupCount = visibleGroupCount
             For Each b As NavBarGroup In navBar.Groups
                 If b.Name = ActiveGroupName Then ActiveGroup = b : Exit For
