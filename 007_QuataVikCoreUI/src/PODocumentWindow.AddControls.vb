@@ -149,6 +149,8 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
         CheckControl.IsThreeState = isThreeState
 
         AddHandler CheckControl.Checked, AddressOf CheckEditChanged
+        AddHandler CheckControl.Unchecked, AddressOf CheckEditChanged
+        AddHandler CheckControl.Indeterminate, AddressOf CheckEditChanged
 
         Return CheckControl
 

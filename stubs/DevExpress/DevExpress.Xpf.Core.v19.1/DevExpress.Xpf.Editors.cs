@@ -372,10 +372,12 @@ namespace DevExpress.Xpf.Editors
         public object Content { get; set; }
         public event RoutedEventHandler Checked;
         public event RoutedEventHandler Unchecked;
+        public event RoutedEventHandler Indeterminate;
         protected override void OnEditValueChanged(object oldValue, object newValue)
         {
             base.OnEditValueChanged(oldValue, newValue);
             if (newValue is bool && (bool)newValue) Checked?.Invoke(this, new RoutedEventArgs());
+            else if (newValue == null && IsThreeState) Indeterminate?.Invoke(this, new RoutedEventArgs());
             else Unchecked?.Invoke(this, new RoutedEventArgs());
         }
     }
