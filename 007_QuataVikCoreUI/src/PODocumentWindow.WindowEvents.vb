@@ -267,9 +267,12 @@ Partial Public MustInherit Class PODocumentWindow(Of T As PersistableObject)
             Dim Parent = LogicalTreeHelper.GetParent(FocusableControl)
             Dim NewSelectCont As DXTabItem = Nothing
             While Not IsNothing(Parent)
-                ' The walk goes up to the root and keeps the last match, so the outermost
-                ' DXTabItem is selected. Inner nested tabs are left as they are.
-                If TypeOf (Parent) Is DXTabItem Then NewSelectCont = CType(Parent, DXTabItem)
+                ' The walk goes up to the root and selects every DXTabItem it meets, so nested
+                ' tabs are selected from the innermost to the outermost.
+                If TypeOf (Parent) Is DXTabItem Then
+                    NewSelectCont = CType(Parent, DXTabItem)
+                    CType(NewSelectCont.Owner, DXTabControl).SelectedContainer = NewSelectCont
+                End If
                 Parent = LogicalTreeHelper.GetParent(Parent)
             End While
             If Not IsNothing(NewSelectCont) Then
