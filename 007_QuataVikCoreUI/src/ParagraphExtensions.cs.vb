@@ -84,6 +84,7 @@ Public Class ParagraphExtensions
                 ' Restore hidden inlines before removing the button, or the content would stay in
                 ' storage and off the paragraph.
                 If (btn.IsChecked.GetValueOrDefault()) Then SetCollapsedState(False, sendingParagraph)
+                btn.IsChecked = False
                 sendingParagraph.Inlines.Remove(buttonContainer)
             End If
         End If
