@@ -98,7 +98,11 @@ Partial Public Class ReportLoadProgressWindow
             Else
                 Settings.HostingEnvironment.Dispatcher.Invoke(Sub()
                                                                   rep.IsCanceled = False
-                                                                  rep.ReportPanel.ShowUpdated()
+                                                                  If ex IsNot Nothing Then
+                                                                      rep.ReportPanel.Show(ex, False)
+                                                                  Else
+                                                                      rep.ReportPanel.ShowUpdated()
+                                                                  End If
                                                               End Sub)
             End If
             Me.Close()
