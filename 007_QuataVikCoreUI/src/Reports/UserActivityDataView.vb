@@ -125,7 +125,7 @@ Namespace Reports
                 DateBegin = CType(dialog("DateBegin"), System.Nullable(Of Date))
                 DateEnd = CType(dialog("DateEnd"), System.Nullable(Of Date))
                 UserName = CType(dialog("UserName"), String)
-                OpType = CType(dialog("OpType"), DataStatus)
+                OpType = If(String.IsNullOrEmpty(CStr(dialog("OpType"))), DataStatus.All, CType([Enum].Parse(GetType(DataStatus), CStr(dialog("OpType"))), DataStatus))
                 Return True
             Else
                 Return False
