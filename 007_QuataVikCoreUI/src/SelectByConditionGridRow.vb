@@ -71,13 +71,12 @@ Public Class SelectByConditionGridRow
 				Return
 			End If
 		End If
-		' For any other operation a leftover second value is cleared and validation returns here,
-		' so the checks below do not run on that pass.
-		If (mOperation <> SelectCompareOperations.Between AndAlso mOperation <> SelectCompareOperations.NotBetween) AndAlso ColValue2 <> "" Then
-			ColValue2 = ""
-			Return
-		ElseIf mOperation = SelectCompareOperations.ValueIsNotNullAndNotEmpty Or mOperation = SelectCompareOperations.ValueIsNullOrEmpty Then
+		' For any other operation a leftover second value is cleared,
+		' and the checks below still run on that pass.
+		If mOperation = SelectCompareOperations.ValueIsNotNullAndNotEmpty Or mOperation = SelectCompareOperations.ValueIsNullOrEmpty Then
 			ColValue1 = ""
+			ColValue2 = ""
+		ElseIf (mOperation <> SelectCompareOperations.Between AndAlso mOperation <> SelectCompareOperations.NotBetween) AndAlso ColValue2 <> "" Then
 			ColValue2 = ""
 		ElseIf (mOperation <> SelectCompareOperations.Between AndAlso mOperation <> SelectCompareOperations.NotBetween) AndAlso (ColValue2 <> "" Or ColValue1 = "") Then
 			ColValue2 = ""
