@@ -248,15 +248,17 @@ Public Module Settings
         Dim view As Microsoft.Win32.RegistryView
         view = If(Environment.Is64BitOperatingSystem, Microsoft.Win32.RegistryView.Registry64, Microsoft.Win32.RegistryView.Registry32)
 
-        Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, view).OpenSubKey(location)
+        Using baseKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, view)
+            Using regKey As Microsoft.Win32.RegistryKey = baseKey.OpenSubKey(location)
 
-        If regKey IsNot Nothing Then
-            Dim Value As Object = regKey.GetValue(name)
-            If Value IsNot Nothing Then
-                Return New Guid(Value.ToString())
-            End If
-        End If
+                If regKey IsNot Nothing Then
+                    Dim Value As Object = regKey.GetValue(name)
+                    If Value IsNot Nothing Then
+                        Return New Guid(Value.ToString())
+                    End If
+                End If
+            End Using
+        End Using
 
         Return Guid.Empty
     End Function
