@@ -51,7 +51,7 @@ Public Class TabValidationHelper
         ' check for validation error in tabItem
         Dim errorChecker As New ValidationErrorsChecker()
         errorChecker.tabItem = tabItem
-        errorChecker.CheckValidationErrors()
+        SetTabHasValidationError(tabItem, errorChecker.CheckValidationErrors())
     End Sub
 
     ''' <summary>
