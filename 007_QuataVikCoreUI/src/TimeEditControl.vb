@@ -92,9 +92,12 @@ Public Class TimeEditControl
         End Get
         Set(ByVal value As Boolean)
             Dim EditValue = Me.EditValue
+            Dim Text As String = TryCast(EditValue, String)
+            Dim CanConvert As Boolean = EditValue Is Nothing OrElse (Text IsNot Nothing AndAlso isAcceptable(Text))
+            Dim Converted As Nullable(Of TimeSpan) = If(CanConvert, StringToTimeSpan(Text), Nothing)
             Me.Mask = If(value, LongTimeMask, ShortTimeMask)
             'Setting value of the control according to the Mask
-            Me.EditValue = EditValue
+            Me.EditValue = If(CanConvert, TimeSpanToString(Converted), EditValue)
         End Set
     End Property
 
