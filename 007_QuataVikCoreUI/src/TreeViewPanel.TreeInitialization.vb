@@ -302,10 +302,9 @@ Partial Public Class TreeViewPanel
             Dim summ As New DevExpress.Xpf.Grid.TreeListSummaryItem
             With summ
                 .FieldName = tcolumn.FieldName
-                ' The column's EditSettings must be set for any column reaching this line.
-                ' Converter, Button, Image and fallback columns get none above, so they must not
-                ' have FooterSum set.
-                .DisplayFormat = tcolumn.EditSettings.DisplayFormat
+                ' Converter, Button, Image and fallback columns get no EditSettings above, so
+                ' their summary has no display format.
+                .DisplayFormat = tcolumn.EditSettings?.DisplayFormat
                 .Tag = "SelectedSum"
                 .SummaryType = DevExpress.Data.SummaryItemType.Custom
                 .Visible = dvColumn.FooterSum
@@ -319,15 +318,15 @@ Partial Public Class TreeViewPanel
                 Dim summ2 As New DevExpress.Xpf.Grid.TreeListSummaryItem
                 With summ2
                     .FieldName = tcolumn.FieldName
-                    .DisplayFormat = tcolumn.EditSettings.DisplayFormat
+                    .DisplayFormat = tcolumn.EditSettings?.DisplayFormat
                     .SummaryType = DevExpress.Data.SummaryItemType.Sum
                     .ShowInColumn = tcolumn.Name
                 End With
 
                 Tree.TotalSummary.Add(summ2)
                 Dim bnd As New Binding("Visible")
-                bnd.Source = summ2
-                Me.SetBinding(DevExpress.Xpf.Grid.SummaryItemBase.VisibleProperty, bnd)
+                bnd.Source = summ
+                BindingOperations.SetBinding(summ2, DevExpress.Xpf.Grid.SummaryItemBase.VisibleProperty, bnd)
             End If
         End If
 
