@@ -43,10 +43,12 @@ Partial Public Class TreeViewPanel
                 oPreview = itv.Preview(rowhandles.Item(0), Nothing)
             End If
             ' A result that is not a report template is opened by its string form through the
-            ' shell. The cursor is reset first because the method returns here, and the error
-            ' dialog is never shown on this path.
+            ' shell; no result at all is reported as a missing template. The cursor is reset
+            ' first because the method returns here, and the error dialog is never shown on this
+            ' path.
             If Not TypeOf (oPreview) Is XtraReportTemplate Then
                 Mouse.OverrideCursor = Nothing
+                If IsNothing(oPreview) Then Throw New DocumentPreviewException(Core.Resources.PrintTemplateNotFound)
                 Process.Start(oPreview.ToString())
                 Exit Sub
             End If
