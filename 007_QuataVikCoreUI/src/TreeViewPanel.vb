@@ -37,7 +37,9 @@ Partial Public Class TreeViewPanel
   'Проверяем, является ли узел корневым
   If curNode.ParentNode Is Nothing Then
    For Each sibl As TreeListNode In Tree.View.Nodes
-    result.Add(GetRow(sibl.RowHandle))
+    If includeFilteredRows OrElse Not sibl.IsFiltered Then
+     result.Add(GetRow(sibl.RowHandle))
+    End If
    Next
   Else
    For Each sibl As TreeListNode In curNode.ParentNode.Nodes
