@@ -406,7 +406,8 @@ Public Class UserReportDataView
             For Each dvdc As Core.MetaData.UserReportColumn In UserRepDef.UserReportColumns
                 ' Visibility is reapplied from the definition after the grid has built its
                 ' columns.
-                dvp.Grid.Columns(dvdc.Name).Visible = dvdc.Visible
+                Dim gcol As DevExpress.Xpf.Grid.GridColumn = dvp.Grid.Columns(dvdc.Name)
+                If gcol IsNot Nothing Then gcol.Visible = dvdc.Visible
             Next
 
         Catch ex As Exception
@@ -616,6 +617,7 @@ Public Class UserReportDataView
 
                     'to prevent reshape
                     x1.Visible = True
+                    Mouse.OverrideCursor = Nothing
                     Exit Sub
                 End If
 
