@@ -166,8 +166,16 @@ Public Class OrganizationData
             With ActorCombined
                 ' Only the first phone and e-mail entries are overwritten; any further entries are
                 ' sent back unchanged.
-                .PhoneNumbers(0) = TE_Phone.Text
-                .MailAddresses(0) = TE_eMail.Text
+                If .PhoneNumbers.Count <> 0 Then
+                    .PhoneNumbers(0) = TE_Phone.Text
+                ElseIf Not String.IsNullOrEmpty(TE_Phone.Text) Then
+                    .PhoneNumbers = {TE_Phone.Text}
+                End If
+                If .MailAddresses.Count <> 0 Then
+                    .MailAddresses(0) = TE_eMail.Text
+                ElseIf Not String.IsNullOrEmpty(TE_eMail.Text) Then
+                    .MailAddresses = {TE_eMail.Text}
+                End If
                 .Website = TE_WebSite.Text
                 .Description = TE_Description.Text
 
