@@ -161,6 +161,7 @@ Public Class b2bProductWindow
         DD_Category.Code = ""
         UnitsList.Clear()
         chk_IsService.IsChecked = False
+        chk_IsWebAccess.IsChecked = Doc.IsWebAccess
         TE_Id.EditValue = Doc.Id.ToString
         mIsClosed.IsChecked = False
         ' Closing stays blocked for the new record, as in OnNew.
@@ -311,6 +312,7 @@ Public Class b2bProductWindow
                     If e.Value Is Nothing OrElse String.IsNullOrWhiteSpace(e.Value.ToString) Then
                         line.Id = 0
                         line.Name = ""
+                        line.BarCodesString = ""
                         line.BarCodesList = New List(Of String)
                         line.HasFraction = False
                         line.IsDefault = False
@@ -342,9 +344,9 @@ Public Class b2bProductWindow
     End Sub
 
     Private Sub TE_Name_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles TE_Name.EditValueChanged
-        ' Full name is filled from the name only while it is still blank. It never overwrites
-        ' text the user typed.
-        If String.IsNullOrWhiteSpace(TE_FullName.Text) Then
+        ' Full name follows the name while it is blank or still equal to the previous name. It
+        ' never overwrites text the user typed.
+        If String.IsNullOrWhiteSpace(TE_FullName.Text) OrElse TE_FullName.Text = Convert.ToString(e.OldValue) Then
             TE_FullName.EditValue = TE_Name.Text
         End If
     End Sub
