@@ -155,8 +155,8 @@ Partial Public Class AccountantService
 
                         ' Rebuilds the pre-discount amount from the discounted sum, rounded to
                         ' 2 places. For example, Summa 90 with Discount 10 gives 90*100/90 =
-                        ' 100.00.
-                        newspecrow.Amount = (oldspecrow.Summa * 100 / (100 - oldspecrow.Discount)).RoundAs(2)
+                        ' 100.00. With a full discount it is the initial price times the quantity.
+                        newspecrow.Amount = If(oldspecrow.Discount = 100, (oldspecrow.InitPrice * oldspecrow.Quantity).RoundAs(2), (oldspecrow.Summa * 100 / (100 - oldspecrow.Discount)).RoundAs(2))
 
                         newspecrow.DiscountedAmount = oldspecrow.Summa
                         newspecrow.CostAmount = oldspecrow.CostSumma
@@ -212,7 +212,7 @@ Partial Public Class AccountantService
             ' Only a price list type whose text contains "3" needs a currency. For any other
             ' type, CurrCode is cleared, so a currency sent by the client never reaches the
             ' provider.
-            If PriceListType.Contains("3") Then
+            If PriceListType IsNot Nothing AndAlso PriceListType.Contains("3") Then
                 If String.IsNullOrWhiteSpace(CurrCode) Then
                     Throw New FaultException(String.Format(Core.Resources.FieldIsEmpty, Core.Resources.Currency))
                 End If
