@@ -204,7 +204,8 @@ Public Function LoadMTMoveDoc(ByVal sessionId As Guid, ByVal seqNumber As Intege
                     MTMoveSpecionToExport.Quantity = MTMoveSpecion.Quantity
                     ' The unit is not stored on the document row and is taken from the material
                     ' cache.
-                    MTMoveSpecionToExport.UnitCode = Context.BOS.Cache.Materials().GetMaterialByCode(MTMoveSpecion.MTCode, True).Unit
+                    Dim MaterialRow = Context.BOS.Cache.Materials().GetMaterialByCode(MTMoveSpecion.MTCode, True)
+                    If MaterialRow IsNot Nothing Then MTMoveSpecionToExport.UnitCode = MaterialRow.Unit
                     MTMoveSpecionToExport.Amount = MTMoveSpecion.Summa
                     MTMoveSpecionToExport.ExpenseMethod = MTMoveSpecion.ExpenseMethod
                     MTMoveSpecionToExport.IncomeSyntAcc = MTMoveSpecion.IncomeSyntAcc
