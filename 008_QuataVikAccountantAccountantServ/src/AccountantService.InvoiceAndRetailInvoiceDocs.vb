@@ -124,14 +124,15 @@ Partial Public Class AccountantService
                     For Each sourceRow In DBDoc.MTList
                         ' Amount rebuilds the undiscounted row amount from the stored discounted
                         ' sum and the row discount percent, rounded to 2 places. For example,
-                        ' Summa 90 with Discount 10 gives 90 * 100 / 90 = 100.00.
+                        ' Summa 90 with Discount 10 gives 90 * 100 / 90 = 100.00. With a 100 percent
+                        ' discount it is the initial price times the quantity.
                         resultRow = New InvoiceSpecificationRow With
                         {.ItemType = CType(sourceRow.ItemType, InvoiceRowTypeEnum),
                          .Storage = sourceRow.Storage,
                          .ItemCode = sourceRow.ItemCode,
                          .ItemName = sourceRow.ItemName,
                          .Quantity = sourceRow.Quantity,
-                         .Amount = ((sourceRow.Summa * 100) / (100 - sourceRow.Discount)).RoundAs(2),
+                         .Amount = If(sourceRow.Discount = 100, (sourceRow.InitPrice * sourceRow.Quantity).RoundAs(2), ((sourceRow.Summa * 100) / (100 - sourceRow.Discount)).RoundAs(2)),
                          .DiscountedAmount = sourceRow.Summa,
                          .VAT = sourceRow.VAT,
                          .ExpenseSyntAccount = sourceRow.ExpenseSyntAcc,
