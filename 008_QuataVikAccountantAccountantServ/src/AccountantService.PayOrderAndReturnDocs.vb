@@ -326,18 +326,17 @@ Partial Public Class AccountantService
                                                        item.IncomeSyntAccount)
                 mt.Specification.Add(row)
 
-                ' VAT is computed per row from item.Amount and summed, only for rows flagged
+                ' VAT is computed per row from row.Amount and summed, only for rows flagged
                 ' VAT and only under types "1" or "2". Other types keep AmountVAT at 0.
                 If item.VAT AndAlso (mt.VATType = "1" OrElse mt.VATType = "2") Then
-                    mt.AmountVAT += CallContext.BOS.CS.CalcVATAmountByType(item.Amount, mt.VATType, 2)
+                    mt.AmountVAT += CallContext.BOS.CS.CalcVATAmountByType(row.Amount, mt.VATType, 2)
                 End If
-                ' TotalAmount sums item.Amount, while row.Amount above stores the discounted
-                ' amount.
-                mt.TotalAmount += item.Amount
+                ' TotalAmount sums row.Amount, the discounted amount stored above.
+                mt.TotalAmount += row.Amount
             Next
 
             ' Only VAT type "1" adds the accumulated VAT into TotalAmount. Type "2" still
-            ' accumulates AmountVAT but leaves the total as the sum of item amounts.
+            ' accumulates AmountVAT but leaves the total as the sum of row amounts.
             If mt.VATType = "1" Then
                 mt.TotalAmount += mt.AmountVAT.RoundAs(2)
             End If
