@@ -214,7 +214,10 @@ Partial Public Class AccountantService
                     For Each MTISpecRec In MTI.MTList
                         MTIExportSpec = New MTIncomeSpecificationRow
                         MTIExportSpec.MTCode = MTISpecRec.MTCode
-                        MTIExportSpec.UnitCode = DirectCast(callContext.BOS.Cache.Materials().GetMaterialByCode(MTISpecRec.MTCode, True), MaterialsCacheRow).Unit
+                        Dim mtCache = callContext.BOS.Cache.Materials().GetMaterialByCode(MTISpecRec.MTCode, True)
+                        If mtCache IsNot Nothing Then
+                            MTIExportSpec.UnitCode = DirectCast(mtCache, MaterialsCacheRow).Unit
+                        End If
                         MTIExportSpec.Quantity = MTISpecRec.Quantity
                         MTIExportSpec.Amount = MTISpecRec.Summa
                         MTIExportSpec.Account = MTISpecRec.SyntAcc
