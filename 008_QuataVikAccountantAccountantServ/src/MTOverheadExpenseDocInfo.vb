@@ -57,7 +57,7 @@ Public Class MTOverheadExpenseDocInfo
     Public Property VATType As VATShortTypeEnum
     <DataMember(IsRequired:=False, Order:=17)>
     Public Property Storage As String
-    <DataMember(IsRequired:=False, Order:=18)>
+    <DataMember(IsRequired:=False, EmitDefaultValue:=False, Order:=18)>
     Public Property DistributionType As MTOverheadExpDistrTypeEnum
     <DataMember(IsRequired:=False, Order:=19)>
     Public Property DistributeAmountBy As MTOverheadDistrSumByTypeEnum
