@@ -52,9 +52,9 @@ Public Class ECR
 
     Sub DisConnect()
         Try
-            If TcpClient IsNot Nothing AndAlso TcpClient.Connected Then
+            If TcpClient IsNot Nothing Then
                 TcpClient.Close()
-                TcpStream.Close()
+                If TcpStream IsNot Nothing Then TcpStream.Close()
             End If
         Catch ex As Exception
             Throw New ECRException(ex.Message)
@@ -97,7 +97,7 @@ Public Class ECR
     Private Sub WriteJsonToFile(data As Byte(), operation As Byte)
         Dim filePath As String = Path.Combine(GetLogDirectory(), "ECRRequests.txt")
         ResetFileInEvery30Days(filePath)
-        Dim jsonText As String = Text.Encoding.Default.GetString(data) & Environment.NewLine
+        Dim jsonText As String = Text.Encoding.UTF8.GetString(data) & Environment.NewLine
         jsonText = Regex.Replace(jsonText, """(password|pin)""\s*:\s*""(?:[^""\\]|\\.)*""", """$1"":""***""")
         File.AppendAllText(filePath, AddFooter(AddHeader(jsonText, operation), operation))
     End Sub
@@ -290,9 +290,9 @@ Public Class ECR
 
     Private Function BuildRequest(operation As Byte, request As Object, usePasswordKey As Boolean) As Byte()
         Dim cipheredRequest() As Byte = GetCipheredRequest(usePasswordKey, request, operation)
-        Dim length() As Byte = BitConverter.GetBytes(CShort(cipheredRequest.Length))
+        Dim length() As Byte = BitConverter.GetBytes(CUShort(cipheredRequest.Length))
         If BitConverter.IsLittleEndian Then Array.Reverse(length)
-        Dim outBytes((REQUEST_HEADER_LENGTH + CShort(cipheredRequest.Length)) - 1) As Byte
+        Dim outBytes((REQUEST_HEADER_LENGTH + cipheredRequest.Length) - 1) As Byte
 
         Using mStream As New MemoryStream()
             Dim bw As New BinaryWriter(mStream)
