@@ -58,9 +58,13 @@ Partial Public Class ECR
             Dim headerBytes(10) As Byte
 
             If (Not TcpStream.CanRead) Then Throw New ECRException("Can't read from NetworkStream")
-            Await TaskExtensions.HandleCancellation(
-                Task(Of Integer).Factory.FromAsync(AddressOf TcpStream.BeginRead, AddressOf TcpStream.EndRead, headerBytes, 0, headerBytes.Length, Nothing),
-                cancellationToken)
+            Dim headerRead As Integer = 0
+            While headerRead < headerBytes.Length
+                Dim headerTask As Task(Of Integer) = Task(Of Integer).Factory.FromAsync(AddressOf TcpStream.BeginRead, AddressOf TcpStream.EndRead, headerBytes, headerRead, headerBytes.Length - headerRead, Nothing)
+                Await TaskExtensions.HandleCancellation(headerTask, cancellationToken)
+                If headerTask.Result = 0 Then Throw New ECRException("Connection closed while reading response")
+                headerRead += headerTask.Result
+            End While
 
             Array.Reverse(headerBytes, 5, 2) 'Reverse status
             Dim status As Integer = BitConverter.ToInt16(headerBytes, 5)
@@ -74,9 +78,13 @@ Partial Public Class ECR
                 ' Read the response
                 ReDim responseBytes(payloadlen - 1)
                 If Not TcpStream.CanRead Then Throw New ECRException("Can't read from NetworkStream")
-                Await TaskExtensions.HandleCancellation(
-                    Task(Of Integer).Factory.FromAsync(AddressOf TcpStream.BeginRead, AddressOf TcpStream.EndRead, responseBytes, 0, responseBytes.Length, Nothing),
-                    cancellationToken)
+                Dim payloadRead As Integer = 0
+                While payloadRead < responseBytes.Length
+                    Dim payloadTask As Task(Of Integer) = Task(Of Integer).Factory.FromAsync(AddressOf TcpStream.BeginRead, AddressOf TcpStream.EndRead, responseBytes, payloadRead, responseBytes.Length - payloadRead, Nothing)
+                    Await TaskExtensions.HandleCancellation(payloadTask, cancellationToken)
+                    If payloadTask.Result = 0 Then Throw New ECRException("Connection closed while reading response")
+                    payloadRead += payloadTask.Result
+                End While
             End If
             Return responseBytes
         Catch ex As OperationCanceledException
