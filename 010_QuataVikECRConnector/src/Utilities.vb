@@ -145,6 +145,13 @@ Public Module Utilities
                     Errstr = "Incorrect operation code"
                 End If
 
+            Case SIMPLE_RECEIPT_NOT_ALLOWED
+                If ErrMsgLang = ErrMessageLanguage.Armenian Then
+                    Errstr = "Պարզ կտրոնը թույլատրված չէ"
+                Else
+                    Errstr = "Simple receipt not allowed"
+                End If
+
             Case LOGIN_ERROR_WRONG_PASS
                 If ErrMsgLang = ErrMessageLanguage.Armenian Then
                     Errstr = "Գաղտնաբառով կոդավորման սխալ"
