@@ -577,7 +577,7 @@ Partial Public Class CommonServices
                 If Account IsNot Nothing Then
                     If Account.Leaf Then
                         .CommandText = .CommandText & " AND REM.fACC = @Account "
-                        .Parameters.Add("@Account", SqlDbType.NVarChar, 12).Value = SyntheticAcc
+                        .Parameters.Add("@Account", SqlDbType.NVarChar, 12).Value = SyntheticAcc.Trim
                     Else
 
                         If ShowLastLevel Then
@@ -586,7 +586,7 @@ Partial Public Class CommonServices
                         Else
                             .CommandText = .CommandText _
                             & " AND (REM.fPATH LIKE @AccPath OR REM.fACC = @Account) "
-                            .Parameters.Add("@Account", SqlDbType.NVarChar, 12).Value = SyntheticAcc
+                            .Parameters.Add("@Account", SqlDbType.NVarChar, 12).Value = SyntheticAcc.Trim
                         End If
                         ' A non-leaf account matches its descendants by its path followed by
                         ' '!'. Example: path "10" gives "10!%", which matches "10!101" but not
