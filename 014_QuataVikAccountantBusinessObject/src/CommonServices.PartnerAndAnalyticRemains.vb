@@ -172,7 +172,7 @@ Partial Public Class CommonServices
 
         ' No CommandTimeout is set, so this query gets the SqlCommand default of 30 seconds,
         ' not ReportQueryTimeout.
-        Dim com As New SqlClient.SqlCommand
+        Using com As New SqlClient.SqlCommand
 
         com.Connection = myBOS.Connection()
         com.CommandText = " WITH MAXLOG AS " & _
@@ -305,7 +305,7 @@ Partial Public Class CommonServices
             End With
         End Using
 
-        com = Nothing
+        End Using
 
         Return List
     End Function
