@@ -107,6 +107,7 @@ Partial Public Class CommonServices
             sql.AppendLine("          ON (COA.fIDENT = 1 AND E.fACC = COA.fACC)")
             sql.AppendLine("  WHERE E.fDATE BETWEEN @DateBegin AND @DateEnd")
             If partId <> -1 Then sql.AppendLine("    AND E.fPARTID = @PartId")
+            If Not String.IsNullOrWhiteSpace(currCode) Then sql.AppendLine("    AND E.fCUR = @CurrCode")
             sql.Append("       GROUP BY E.fPARTID, E.fACC, fDBCR")
             sql.AppendLine(If(reportCurrType = "1", "", ", E.fCUR"))
             sql.AppendLine("), REST AS (")
