@@ -330,6 +330,8 @@ Partial Public Class CommonServices
         Dim offDate As DateTime
         Dim transferOrderDate As Date?
         Dim transferOrderPosition As String = ""
+        Dim firstInOrderISN As Object = Nothing
+        Dim firstPositionISN As Object = Nothing
         Dim feesHold As Employee.EmplFeeHold
         ' Every generated order gets the same value, "1" or "0", from the user's ETL export
         ' setting.
@@ -389,6 +391,8 @@ Partial Public Class CommonServices
                                     transferOrderDate = da.GetDateTime(TransferOrderDateOrdinal)
                                 End If
                                 transferOrderPosition = .GetString(PositionOrdinal)
+                                firstInOrderISN = .GetValue(inOrderISNOrdinal)
+                                firstPositionISN = .GetValue(TransferOrderISNOrdinal)
 
                                 employee = New HR_InOrder(myBOS, ETLDefaultValue) With {.CheckDates = False _
                                                                                    , .DocDate = inOrderDate _
@@ -447,10 +451,13 @@ Partial Public Class CommonServices
                                 End If
                             End If
 
-                            ' Fee-hold columns are read on every row, not only the first, and
-                            ' attach to the current employee's in-order.
+                            ' Fee-hold columns are taken from the rows of the employee's first
+                            ' department and position rows only, and attach to the current
+                            ' employee's in-order.
                             feeHold = .GetString(feeHoldOrdinal)
-                            If Not String.IsNullOrWhiteSpace(feeHold) Then
+                            If Not String.IsNullOrWhiteSpace(feeHold) _
+                                AndAlso Object.Equals(.GetValue(inOrderISNOrdinal), firstInOrderISN) _
+                                AndAlso Object.Equals(.GetValue(TransferOrderISNOrdinal), firstPositionISN) Then
                                 feesHold = New Employee.EmplFeeHold(employee)
                                 feesHold.Code = feeHold
                                 feesHold.Caption = .GetString(feeHoldNameOrdinal)
