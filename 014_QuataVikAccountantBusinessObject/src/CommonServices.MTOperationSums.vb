@@ -47,10 +47,9 @@ Partial Public Class CommonServices
                         part.ExpSumma = .GetDecimal(summa)
                         ' Unit cost is derived from the stored sum and quantity rather than read
                         ' from the table. For example, a sum of 100 over a quantity of 3 gives
-                        ' 33.3333... before RoundAs(4) is applied. A zero fQUANTITY raises
-                        ' DivideByZeroException in the middle of the loop, so no list is returned
-                        ' at all.
-                        part.Cost = (part.ExpSumma / part.ExpQty).RoundAs(4)
+                        ' 33.3333... before RoundAs(4) is applied. A zero fQUANTITY skips the
+                        ' division and leaves Cost at its default, so the row is still returned.
+                        If part.ExpQty <> 0 Then part.Cost = (part.ExpSumma / part.ExpQty).RoundAs(4)
                         part.SyntAcc = .GetString(synt)
                         resultList.Add(part)
                     Loop
@@ -88,7 +87,7 @@ Partial Public Class CommonServices
                         part.Row = .GetInt32(row)
                         part.ExpQty = .GetDecimal(qty)
                         part.ExpSumma = .GetDecimal(summa)
-                        part.Cost = (part.ExpSumma / part.ExpQty).RoundAs(4)
+                        If part.ExpQty <> 0 Then part.Cost = (part.ExpSumma / part.ExpQty).RoundAs(4)
                         resultList.Add(part)
                     Loop
                 End With
