@@ -83,6 +83,10 @@ Partial Public Class CommonServices
 
             myEmplDB = myBOS.Cache.Employees.GetEmployeeByID(myRow.EmplID, True)
 
+            If myEmplDB Is Nothing Then
+                Throw New ASException(String.Format(Resources.Resources.EmployeeIDNotExist, myRow.EmplID))
+            End If
+
             ' A termination dated on DocDate itself already excludes the row. An employee without
             ' DateOff is always kept.
             If myEmplDB.DateOff.HasValue Then
