@@ -503,7 +503,7 @@ Partial Public Class CommonServices
         ' Cause is 1 when no row was found. Otherwise it reflects the last row read: 0 for a
         ' nonzero sum and -1 for a zero sum. Rows come in descending fFEEHOLD order, so that
         ' last row has the lowest code.
-        If Cause <> 3 Then iResult = 1
+        If Cause <> 1 Then iResult = 1
         Return iResult
     End Function
 
