@@ -80,7 +80,7 @@ Partial Public Class CommonServices
                                 Exit For
                             End If
                         Next
-                        If curPrevFeeHoldSumm <> 0 Then
+                        If sPrevFeeHoldCode = "900" AndAlso curPrevFeeHoldSumm <> 0 Then
                             For i As Integer = 0 To WTotalRep.WTotalReportRows.Count - 1
                                 If WTotalRep.WTotalReportRows(i).FeeHoldCode = "901" Then
                                     IndexOfPrevWgRow = i
