@@ -145,7 +145,7 @@ Partial Public Class CommonServices
                     " WHERE fEMPLID = @EmplID AND fDEFAULT = 1 AND fDATE <= @Date " & _
                     " ORDER BY fDATE DESC "
                 .Parameters.Add("@EmplID", SqlDbType.Int).Value = EmplID
-                .Parameters.Add("@Date ", SqlDbType.SmallDateTime).Value = OrderDate
+                .Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = OrderDate
                 Dim r As Object = .ExecuteScalar
                 If r IsNot Nothing Then
                     Return CStr(r)
