@@ -247,15 +247,15 @@ Partial Public Class CommonServices
             Dim ComplPart As MTComplectPart
 
             Dim QntUnit As Directories.QntUnitsRow
-            ' Kept across parts and never reset. If a part's Unit is missing or unknown, the
-            ' previous part's flag applies. For the first part it starts as False, which
-            ' demands whole numbers.
+            ' Reset for each part. If a part's Unit is missing or unknown, it stays False,
+            ' which demands whole numbers.
             Dim FractionQnt As Boolean
 
             MTCompl.ComplectParts = New List(Of MTComplectPart)()
             For Each Rezult In Complect.Elements
                 For Each Part In Rezult.Elements
                     ComplPart = New MTComplectPart()
+                    FractionQnt = False
                     With ComplPart
                         .Type = "1"
                         For Each Item In Part.Elements
