@@ -153,13 +153,13 @@ Partial Public Class CommonServices
                 ' transaction only covers the store.
                 myBOS.BeginTrans()
                 .Store(New StoreRequest With {.IsImported = True, .DocLogComment = Resources.Resources.ImportedFromASTradeNewLogComment})
+                myBOS.CommitTrans()
                 RepRows.Add(New ImportFromOldTradeRepRow With {
                 .Imported = Core.Resources.Yes,
                 .Type = Resources.Resources.DocMTComplectation,
                 .DocNumOrCode = String.Format("{0}, {1}", Core.DateExtension.FormatDDMMYY(MTComplectationForImport.DocDate), MTComplectationForImport.DocNum),
                 .Reason = String.Empty})
                 SuccImpCount += 1
-                myBOS.CommitTrans()
             End With
         Catch ex As Exception
             ' The report row uses whatever DocDate and DocNum were read before the failure. These
