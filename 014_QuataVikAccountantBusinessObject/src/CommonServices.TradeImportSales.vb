@@ -24,7 +24,7 @@ Partial Public Class CommonServices
                 Case "MTInvoice", "MTInvoiceGE"
                     Invoice = New MTInvoiceGE(myBOS)
                 Case "MTInvoiceRetail"
-                    Invoice = New MTInvoiceRetail(myBOS)
+                    Invoice = New MTInvoiceRetailGE(myBOS)
                 Case "MTBill", "MTBillGE"
                     Invoice = New MTInvoiceRetailGE(myBOS)
                     cashin = New CashIn(myBOS)
@@ -92,8 +92,10 @@ Partial Public Class CommonServices
                                     Throw New Core.ASException(String.Format(Resources.Resources.InvalidCashCode, el.Value.Trim))
                                 Else
                                     .Cash = Ocash.Code
-                                    cashin.CashDesk = Ocash.Code
-                                    cashin.CurrCode = Ocash.Curr
+                                    If cashin IsNot Nothing Then
+                                        cashin.CashDesk = Ocash.Code
+                                        cashin.CurrCode = Ocash.Curr
+                                    End If
                                 End If
                             End If
 
@@ -575,21 +577,23 @@ Partial Public Class CommonServices
                         End If
 
                         .Store(New StoreRequest With {.IsImported = True, .DocLogComment = Resources.Resources.ImportedFromASTradeNewLogComment, .MakeDraft = True})
-
-                        RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = Core.Resources.DocCashInShort,
-                                   .DocNumOrCode = cashin.DocDate.FormatDDMMYY & ", " & cashin.DocNum, .Reason = ""})
-
-                        SuccImpCount += 1
                     End With
 
+                End If
+
+                myBOS.CommitTrans()
+
+                If cashin IsNot Nothing AndAlso CashInSumm > 0 Then
+                    RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = Core.Resources.DocCashInShort,
+                               .DocNumOrCode = cashin.DocDate.FormatDDMMYY & ", " & cashin.DocNum, .Reason = ""})
+
+                    SuccImpCount += 1
                 End If
 
                 RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = If(Invoice.DocType = DocumentType.MTInvoiceDoc, Core.Resources.DocInvoiceShort, Core.Resources.DocInvoiceRetailShort),
                            .DocNumOrCode = Invoice.DocDate.FormatDDMMYY & ", " & Invoice.DocNum, .Reason = ""})
 
                 SuccImpCount += 1
-
-                myBOS.CommitTrans()
             End With
 
         Catch ex As Exception
