@@ -177,10 +177,10 @@ Partial Public Class CommonServices
                 ' Imported documents are always stored as drafts and flagged as imported.
                 DirectCast(mt, MTMove).Store(New StoreRequest() With {.IsImported = True, .DocLogComment = Accountant.BusinessObjects.Resources.Resources.ImportedFromASTradeNewLogComment,
                        .MakeDraft = True})
+                myBOS.CommitTrans()
                 RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = ASResources.Yes, .Type = Accountant.BusinessObjects.Resources.Resources.DocMTMoveShort,
                                                                .DocNumOrCode = String.Concat(mt.DocDate.FormatDDMMYY, ", ", mt.DocNum), .Reason = ""})
                 SuccImpCount += 1
-                myBOS.CommitTrans()
             End With
         Catch ex As Exception
             myBOS.RollBackTrans()
