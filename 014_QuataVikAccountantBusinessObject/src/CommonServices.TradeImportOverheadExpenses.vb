@@ -134,13 +134,14 @@ Partial Public Class CommonServices
                 ' The VAT account is taken as is, with no currency check.
                 .VATSyntAcc = myBOS.Params.DbVATAccount
 
-                ' The store, the success row and the counter run inside one transaction.
+                ' Only the store runs inside the transaction. The success row and the counter
+                ' follow the commit.
                 myBOS.BeginTrans()
                 ' The document is saved as a draft and marked as imported.
                 myImpDoc.Store(New StoreRequest() With {.IsImported = True, .DocLogComment = Resources.ImportedFromASTradeNewLogComment, .MakeDraft = True})
+                myBOS.CommitTrans()
                 RepRows.Add(New ImportFromOldTradeRepRow() With {.Imported = QuataVik.Core.Resources.Yes, .Type = QuataVik.Core.Resources.DocMTOverheadExpShort, .DocNumOrCode = myImpDoc.DocDate.FormatDDMMYY + ", " + myImpDoc.DocNum, .Reason = ""})
                 SuccImpCount += 1
-                myBOS.CommitTrans()
             End With
         Catch ex As Exception
             myBOS.RollBackTrans()
