@@ -140,7 +140,7 @@ Partial Public Class CommonServices
             Case BestSellersCompareMode.Profit
                 OrderFields = " order by SUM((S.fSUMM - S.fCOSTSUMM) * (CASE S.fDBCR WHEN 0 then -1 ELSE 1 END)) desc"
             Case BestSellersCompareMode.ProfitPercent
-                OrderFields = " order by SUM((S.fSUMM - S.fCOSTSUMM) * (CASE S.fDBCR WHEN 0 then -1 ELSE 1 END)) / case sum(S.fCOSTSUMM) when 0 then 1 else sum(S.fCOSTSUMM) * 100 end desc"
+                OrderFields = " order by SUM((S.fSUMM - S.fCOSTSUMM) * (CASE S.fDBCR WHEN 0 then -1 ELSE 1 END)) / case SUM(S.fCOSTSUMM * (CASE S.fDBCR WHEN 0 then -1 ELSE 1 END)) when 0 then 1 else SUM(S.fCOSTSUMM * (CASE S.fDBCR WHEN 0 then -1 ELSE 1 END)) * 100 end desc"
         End Select
 
         AnalyticJoin = ""
@@ -376,8 +376,8 @@ Partial Public Class CommonServices
 
     ''' <summary>
     ''' Checks for use in this order, returning True at the first hit: child analytic groups, posted
-    ''' entries, draft entries on either side, then balance rows. An AnalyticNum of 1 selects set 1;
-    ''' any other value selects set 2.
+    ''' entries, draft entries on either side, then balance rows with a nonzero remainder. An
+    ''' AnalyticNum of 1 selects set 1; any other value selects set 2.
     ''' </summary>
     Public Function GetAnalyticCodeUsage(ByVal AnalyticCode As String, ByVal AnalyticNum As Short) As Boolean
         Using cmd As New SqlCommand
@@ -442,8 +442,8 @@ Partial Public Class CommonServices
                         Dim ordInitRem As Integer = .GetOrdinal("fINITREM")
                         Dim ordInitCurRem As Integer = .GetOrdinal("fINITCURREM")
 
-                        If .HasRows Then
-                            Return True
+                        If Not .HasRows Then
+                            Return False
                         End If
 
                         Do While .Read()
@@ -542,6 +542,7 @@ Partial Public Class CommonServices
             If BOS.ActiveTrans Then
                 BOS.RollBackTrans()
             End If
+            Throw
         End Try
     End Sub
 
