@@ -465,9 +465,7 @@ Partial Public Class CommonServices
                         If boAnalytic1 Then
                             iAnalyticCorOrd = .GetOrdinal("fANALYTIC1CORCODE")
                             iAnalyticCaptCorOrd = .GetOrdinal("fANALYTIC1CORCAPTION")
-                        End If
-
-                        If boAnalytic2 Then
+                        ElseIf boAnalytic2 Then
                             iAnalyticCorOrd = .GetOrdinal("fANALYTIC2CORCODE")
                             iAnalyticCaptCorOrd = .GetOrdinal("fANALYTIC2CORCAPTION")
                         End If
