@@ -271,6 +271,7 @@ Partial Public Class CommonServices
                 ' An active account with a negative balance stops with ASException before any
                 ' splitting.
                 If dRemNCC < 0 OrElse dRemCurr < 0 Then
+                    dr.Close()
                     Throw New QuataVik.Core.ASException("AccType = Active, but dRemNCC < 0 OrElse dRemCurr < 0 ")
                 End If
                 ' The opening remainder is taken off the debit turnover before the dated rows.
@@ -298,6 +299,7 @@ Partial Public Class CommonServices
                 ' A passive account with a positive balance stops with ASException before any
                 ' splitting.
                 If dRemNCC > 0 OrElse dRemCurr > 0 Then
+                    dr.Close()
                     Throw New QuataVik.Core.ASException("AccType = Passive, but dRemNCC > 0 OrElse dRemCurr > 0 ")
                 End If
                 ' Magnitudes are subtracted here, so the opening remainder reduces the credit
