@@ -222,9 +222,9 @@ Partial Public Class CommonServices
 
         myBOS.BeginTrans()
         .Store(New StoreRequest With {.IsImported = True, .DocLogComment = Resources.Resources.ImportedFromASTradeNewLogComment})
+        myBOS.CommitTrans()
         RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = Core.Resources.Yes, .Type = Core.Resources.DocMTIncomeShort, .DocNumOrCode = myDoc.DocDate.FormatDDMMYY() & ", " & myDoc.DocNum, .Reason = ""})
         SuccImpCount += 1
-        myBOS.CommitTrans()
       End With
     Catch ex As Exception
       myBOS.RollBackTrans()
