@@ -149,7 +149,7 @@ Namespace DBCache
 				Dim isApproved As Boolean = True
 
 				If Not String.IsNullOrWhiteSpace(parentAccount) Then
-					isApproved = row.Path.StartsWith(parentPathForFilter)
+					isApproved = row.Path.Trim = parentPathForFilter OrElse row.Path.Trim.StartsWith(parentPathForFilter.TrimEnd("!"c) & "!")
 				End If
 
 				If isApproved AndAlso Not String.IsNullOrWhiteSpace(currencyCode) Then
