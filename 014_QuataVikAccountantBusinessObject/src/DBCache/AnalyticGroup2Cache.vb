@@ -63,6 +63,7 @@ Namespace DBCache
                         DisplayName = Space(2 * UBound(Split(Path.Trim(), "!", , CompareMethod.Binary))) &
                             Code
                         Dim TS(7) As Byte
+                        dr.GetBytes(colStamp, 0, TS, 0, 8)
 
                         Dim New_AnalyticGroup2Row As New AnalyticGroup2CacheRow(Code, Caption, DisplayName, Accumulative, Path,
                                                                              Parent, ParentCaption, TS)
