@@ -188,15 +188,15 @@ Namespace DBCache
 		Public Overloads Function GetList(Optional ByVal Group As String = "", Optional ByVal LikeName As String = "") As ReadOnlyCollection(Of MaterialsCacheRow)
 			MyBase.ReloadIfNecessary()
 
-			' An empty group returns the whole list, and LikeName is not applied.
-			If String.IsNullOrWhiteSpace(Group) Then
+			' An empty group and an empty LikeName return the whole list.
+			If String.IsNullOrWhiteSpace(Group) AndAlso String.IsNullOrWhiteSpace(LikeName) Then
 				Return MaterialsList.AsReadOnly
 			End If
 
 			Dim FilteredList As List(Of MaterialsCacheRow) = New List(Of MaterialsCacheRow)
 
 			Dim addIn As Boolean
-			Dim GroupArray As List(Of String) = Group.SplitSelected
+			Dim GroupArray As List(Of String) = If(String.IsNullOrWhiteSpace(Group), New List(Of String), Group.SplitSelected)
 
 			Dim GrpPath As String = ""
 
