@@ -34,7 +34,7 @@ Namespace DBManagement
 
 #Region "LogFile"
 		Friend FileName As String
-		Private SW As StreamWriter
+		Friend SW As StreamWriter
         Private ErrorMessageCount As Integer
 #End Region
 
@@ -1002,10 +1002,10 @@ DELETE FROM USERDB WHERE fDBNAME = @DestinationDBName; ]]></String>.Value
                            ELSE ''
                       END 
                     , ']]></String>.Value & initalDefaultSaleAccExpense & "', 0, fROWNUM " _
-                & ", fQUANTITY, fINITPRICE, ROUND((fINITPRICE - fPRICE) * 100 / fINITPRICE, 2), fPRICE, fSUMMA, fSUMMA1, 0, 0, fVAT, fACCINCOME " _
+                & ", fQUANTITY, fINITPRICE, CASE WHEN fINITPRICE = 0 THEN 0 ELSE ROUND((fINITPRICE - fPRICE) * 100 / fINITPRICE, 2) END, fPRICE, fSUMMA, fSUMMA1, 0, 0, fVAT, fACCINCOME " _
                 & <String><![CDATA[ FROM ]]></String>.Value & "[" & SourceDBName & "]..MTINVOICELIST"
                 ' fDISCOUNT is the percentage taken off fINITPRICE, so 200 and 150 give 25.00. A
-                ' row with fINITPRICE 0 raises a divide-by-zero error and fails the whole INSERT.
+                ' row with fINITPRICE 0 gets fDISCOUNT 0.
                 ' fROWID takes the value of fROWNUM.
                 CMD.ExecuteNonQuery()
             End Using

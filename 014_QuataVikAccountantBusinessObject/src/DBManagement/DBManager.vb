@@ -176,6 +176,8 @@ Partial Public Class DBManager
                                & " StackTrace --- " & ex.StackTrace & vbCrLf _
                                & " TargetSite --- " & ex.TargetSite.ToString)
             Finally
+                ' The converter's log is closed here, once the catch above has written to it.
+                If xBKDBConverter IsNot Nothing Then xBKDBConverter.SW.Dispose()
                 xBKDBConverter = Nothing
                 .ConvertMode = False
                 ' This logs out only the temporary server created for the import.
