@@ -320,8 +320,8 @@ Namespace DBManagement
                         " RETURNS nvarchar(" & 255 & ") " & _
                         " BEGIN " & _
                         " DECLARE @VALUE nvarchar(" & 255 & ") " & _
-                        " DECLARE @STARTINDEX smallint " & _
-                        " DECLARE @ENDINDEX smallint  " & _
+                        " DECLARE @STARTINDEX bigint " & _
+                        " DECLARE @ENDINDEX bigint  " & _
                         "  SET @REKVNAME =  CHAR(10) + @REKVNAME + ':'  " & _
                         "  SET @STARTINDEX = CHARINDEX (@REKVNAME,@BODY)   " & _
                         "   IF @STARTINDEX = 0    " & _
@@ -329,6 +329,7 @@ Namespace DBManagement
                         "   ELSE    " & _
                         "    BEGIN     " & _
                         "     SET @ENDINDEX=CHARINDEX (CHAR(13)+CHAR(10),@BODY,@STARTINDEX)     " & _
+                        "     IF @ENDINDEX = 0 SET @ENDINDEX = DATALENGTH(@BODY) / 2 + 1     " & _
                         "     SET @STARTINDEX = @STARTINDEX + Len(@REKVNAME)     " & _
                         "     SET @VALUE = SUBSTRING(@BODY, @STARTINDEX , @ENDINDEX-@STARTINDEX)    " & _
                         "    END  " & _
