@@ -524,10 +524,9 @@ Namespace DBManagement
                                 xWGDocsListRow.ISN = .GetGuid(xISNOrd)
                                 xWGDocsListRow.Department = .GetString(xNameOrd)
                                 xWGDocsListRow.EmplID = .GetInt32(xEmplOrd)
-                                ' Convert.ToInt32 rounds halves to even, so 2.5 days becomes 2 and
-                                ' 3.5 becomes 4. The Get methods throw on NULL, so these columns
-                                ' must hold values.
-                                xWGDocsListRow.Days = Convert.ToInt32(.GetDecimal(xDaysOrd))
+                                ' Days keep their fractional part, so 2.5 days stays 2.5. The Get
+                                ' methods throw on NULL, so these columns must hold values.
+                                xWGDocsListRow.Days = .GetDecimal(xDaysOrd)
                                 xWGDocsListRow.Hours = .GetDecimal(xHoursOrd)
                                 xWGDocsListRow.Summa = .GetDecimal(xSummOrd)
                                 xWGDocsListRow.SummaR = .GetDecimal(xSummROrd)
