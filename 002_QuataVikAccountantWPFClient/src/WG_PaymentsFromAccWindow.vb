@@ -244,12 +244,12 @@ Public Class WG_PaymentsFromAccWindow
         End If
         CB_Comment.EditValue = Doc.Comment
 
-        ' Only rows with a positive pay sum reach the grid. FillDocument rebuilds EmplList from
-        ' the grid, so saving again drops stored rows whose SummaR is zero or less.
+        ' Every stored row reaches the grid, whatever its pay sum, because FillDocument rebuilds
+        ' EmplList from the grid.
         WGPaymentsList.Clear()
         If dc.EmplList.Count > 0 Then
             For Each row In dc.EmplList
-                If row.SummaR > 0 Then WGPaymentsList.Add(row)
+                WGPaymentsList.Add(row)
             Next
             ' Department and the load button stay locked while the grid has rows.
             ' WGPaymentsGrid_DeletedRow unlocks them once the grid is empty.
