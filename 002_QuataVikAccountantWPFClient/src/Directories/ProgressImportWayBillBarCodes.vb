@@ -77,7 +77,7 @@ Namespace Directories
                                 Else
                                     Dim newMTID As Integer = -1
                                     If item.Name IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(item.Name) Then
-                                        newMTID = BOS.CS.GetMaterialIDByUnitCode_Caption(item.Name.Trim(), strNewQntUnitCode.Trim(), item.UnitText.Trim())
+                                        newMTID = BOS.CS.GetMaterialIDByUnitCode_Caption(item.Name.Trim(), strNewQntUnitCode.Trim(), If(item.UnitText, "").Trim())
                                     End If
                                     If newMTID = -1 Then
                                         m = Nothing
