@@ -1411,7 +1411,7 @@ Public Class b2bClient
                         org = InnerPublicServiceClient.GetOrganizationByActorId(x.SellerId)
                         result.Supplier = New WayBillActorInfo(x.SellerId, org)
                     End Using
-                    result.ExistAttachment = x.HasAttachment.Value
+                    result.ExistAttachment = x.HasAttachment.GetValueOrDefault()
                     If x.OrderDetails.Count > 0 Then
                         For Each detail In x.OrderDetails
                             Dim rec As New POLine
@@ -1436,7 +1436,7 @@ Public Class b2bClient
                     ' read from the stored text.
                     result = PurchaseOrder.Parse(x.Description)
                     result.ModifiedDate = x.ModifiedDate ' Костыль - на случай, если внутренний документ сохранен в старом формате и 
-                    result.ExistAttachment = x.HasAttachment.Value
+                    result.ExistAttachment = x.HasAttachment.GetValueOrDefault()
                 End If
                 Return result
             End If
