@@ -97,7 +97,7 @@ Public Class MTIncomeDocInfo
     ''' <summary>
     ''' An absent VATType deserializes as the enum's zero value.
     ''' </summary>
-    <DataMember(IsRequired:=False, Order:=23)>
+    <DataMember(IsRequired:=False, EmitDefaultValue:=False, Order:=23)>
 Public Property VATType As VATTypeEnum
 
 <DataMember(IsRequired:=False, Order:=24)>
