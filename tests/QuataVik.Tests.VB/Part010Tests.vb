@@ -1,3 +1,4 @@
+Imports System.IO
 Imports QuataVik.ECRConnector
 Imports QuataVik.ECRConnector.Utilities
 Imports Xunit
@@ -130,5 +131,25 @@ Public Class Part010Tests
 
         Dim ex = Assert.Throws(Of ECRException)(Sub() ecr.PrintReceipt(PrintMode.Product, Nothing, 100))
         Assert.Equal(PRINT_RECEIPT_ERROR_EMPTY_NAME, ex.ErrCode)
+    End Sub
+
+    ' An image of ordinary size: its ciphered request is over 32767 bytes, within the two-byte length field.
+    <Fact>
+    Public Sub SetupHeaderLogo_OfAThirtyKilobyteImage_IsPrintedOnTheNextReceipt()
+        Dim image = Path.Combine(Path.GetTempPath(), "Part010-" & Guid.NewGuid().ToString() & ".png")
+        File.WriteAllBytes(image, New Byte(29999) {})
+        Try
+            Dim paper As New StringWriter()
+            Register.Paper = paper
+            Dim ecr = Connected()
+            ecr.OperatorLogin(3, "4321")
+
+            ecr.setupHeaderLogo(image)
+            ecr.PrintPrePaymentReceipt(100)
+
+            Assert.Contains("[logo, 30000 bytes]", paper.ToString())
+        Finally
+            File.Delete(image)
+        End Try
     End Sub
 End Class
