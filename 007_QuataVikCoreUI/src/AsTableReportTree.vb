@@ -555,11 +555,6 @@ Public Class AsTableReportTree
                             If Not IsNothing(val) Then
                                 If Not IsNothing(cs.Column.EditSettings) AndAlso cs.Column.EditSettings.DisplayFormat <> "" Then
                                     xrCell.Text += String.Format(cs.Column.EditSettings.DisplayFormat, val)
-                                    ' Besides the text formatted here, the cell is bound to the
-                                    ' summary data's Value with the same format string.
-                                    Dim xBinding As New DevExpress.XtraReports.UI.XRBinding("Text", col.TotalSummaries.Item(ci), "Value")
-                                    xBinding.FormatString = cs.Column.EditSettings.DisplayFormat
-                                    xrCell.DataBindings.Add(xBinding)
                                 Else
                                     xrCell.Text += val.ToString
                                 End If
@@ -621,9 +616,6 @@ Public Class AsTableReportTree
                             If Not IsNothing(val) Then
                                 If Not IsNothing(cs.Column.EditSettings) AndAlso cs.Column.EditSettings.DisplayFormat <> "" Then
                                     xrCell.Text += String.Format(cs.Column.EditSettings.DisplayFormat, val)
-                                    Dim xBinding As New DevExpress.XtraReports.UI.XRBinding("Text", col.TotalSummaries.Item(ci), "Value")
-                                    xBinding.FormatString = cs.Column.EditSettings.DisplayFormat
-                                    xrCell.DataBindings.Add(xBinding)
                                 Else
                                     xrCell.Text += val.ToString
                                 End If
@@ -681,11 +673,8 @@ Public Class AsTableReportTree
                             Dim val As Object = cs.Value
                             If Not IsNothing(val) Then
                                 ' Count totals ignore the column's display format and always use
-                                ' DecimalExtension.GetCurrencyFormat(16, 0). The binding added
-                                ' here has no format string.
+                                ' DecimalExtension.GetCurrencyFormat(16, 0).
                                 xrCell.Text += String.Format("{0:" & DecimalExtension.GetCurrencyFormat(16, 0) & "}", val)
-                                Dim xBinding As New DevExpress.XtraReports.UI.XRBinding("Text", col.TotalSummaries.Item(ci), "Value")
-                                xrCell.DataBindings.Add(xBinding)
                                 xrCell.TextAlignment = RepColumns(i).ContentAlignment
                             End If
                         End If
@@ -741,9 +730,6 @@ Public Class AsTableReportTree
                             If Not IsNothing(val) Then
                                 If Not IsNothing(cs.Column.EditSettings) AndAlso cs.Column.EditSettings.DisplayFormat <> "" Then
                                     xrCell.Text += String.Format(cs.Column.EditSettings.DisplayFormat, val)
-                                    Dim xBinding As New DevExpress.XtraReports.UI.XRBinding("Text", col.TotalSummaries.Item(ci), "Value")
-                                    xBinding.FormatString = cs.Column.EditSettings.DisplayFormat
-                                    xrCell.DataBindings.Add(xBinding)
                                 Else
                                     xrCell.Text += val.ToString
                                 End If
@@ -802,9 +788,6 @@ Public Class AsTableReportTree
                             If Not IsNothing(val) Then
                                 If Not IsNothing(cs.Column.EditSettings) AndAlso cs.Column.EditSettings.DisplayFormat <> "" Then
                                     xrCell.Text += String.Format(cs.Column.EditSettings.DisplayFormat, val)
-                                    Dim xBinding As New DevExpress.XtraReports.UI.XRBinding("Text", col.TotalSummaries.Item(ci), "Value")
-                                    xBinding.FormatString = cs.Column.EditSettings.DisplayFormat
-                                    xrCell.DataBindings.Add(xBinding)
                                 Else
                                     xrCell.Text += val.ToString
                                 End If
@@ -864,9 +847,6 @@ Public Class AsTableReportTree
                             If Not IsNothing(val) Then
                                 If Not IsNothing(cs.Column.EditSettings) AndAlso cs.Column.EditSettings.DisplayFormat <> "" Then
                                     xrCell.Text += String.Format(cs.Column.EditSettings.DisplayFormat, val)
-                                    Dim xBinding As New DevExpress.XtraReports.UI.XRBinding("Text", col.TotalSummaries.Item(ci), "Value")
-                                    xBinding.FormatString = cs.Column.EditSettings.DisplayFormat
-                                    xrCell.DataBindings.Add(xBinding)
                                 Else
                                     xrCell.Text += val.ToString
                                 End If
