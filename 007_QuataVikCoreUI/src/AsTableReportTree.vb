@@ -393,6 +393,7 @@ Public Class AsTableReportTree
                     ElseIf (RepColumns(j).DisplayFormat <> "") Then
                         xrCell.Text = String.Format(RepColumns(j).DisplayFormat, value)
                     ElseIf RepColumns(j).BooleanBased Then
+                        xrCell.Text = value.ToString
                         AddHandler xrCell.BeforePrint, New PrintEventHandler(AddressOf BooleantoString)
                     Else
                         xrCell.Text = value.ToString
