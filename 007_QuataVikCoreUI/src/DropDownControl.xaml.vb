@@ -62,6 +62,8 @@ Partial Public Class DropDownControl
   ''' enabled.
   ''' </summary>
   Private Sub IsRequiredChanged(sender As Object, e As EventArgs)
+    CodeEdit.IsReadOnly = IsReadOnly
+    DropDown.IsEnabled = Not IsReadOnly
     If IsRequired AndAlso Not IsReadOnly Then
       CodeEdit.Background = Settings.RequiredBush
     Else

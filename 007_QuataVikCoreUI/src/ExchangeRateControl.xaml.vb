@@ -42,9 +42,9 @@ Public Class ExchangeRateControl
         End Get
 
         Set(value As Boolean)
-            ' Bindings and styles call SetValue directly and skip this setter. The editors'
-            ' read-only state and the label colour then stay as they were; only the notifier
-            ' handler still runs.
+            ' Bindings and styles call SetValue directly and skip this setter. The label colour
+            ' then stays as it was; the notifier handler still copies the editors' read-only
+            ' state.
             MyBase.SetValue(IsReadOnlyProperty, value)
             PopupCalcRate.IsReadOnly = value
             PopupCalcBase.IsReadOnly = value
@@ -207,6 +207,8 @@ Public Class ExchangeRateControl
     End Sub
 
     Private Sub IsRequiredChanged(ByVal sender As Object, ByVal e As EventArgs)
+        PopupCalcRate.IsReadOnly = IsReadOnly
+        PopupCalcBase.IsReadOnly = IsReadOnly
         ' The required background is shown only while editable. Otherwise the local value is
         ' cleared so the style or theme background applies again.
         If IsRequired AndAlso Not IsReadOnly Then
