@@ -419,11 +419,11 @@ Partial Public Class DataViewPanel
         ' Single quotes are doubled for the criteria literal, so A'B becomes 'A''B'.
         Dim sValue As String = CurrentCellValue.ToString.Replace("'", "''")
         ' An empty filter is replaced; otherwise the condition is appended. For example, "[Status]
-        ' ='Open'" plus a Name cell "X" gives "[Status] ='Open' And [Name] ='X'".
+        ' ='Open'" plus a Name cell "X" gives "([Status] ='Open') And [Name] ='X'".
         If Grid.FilterString = "" Then
             Grid.FilterString = "[" & CurrentColumnName & "] ='" & sValue & "'"
         Else
-            Grid.FilterString = Grid.FilterString & " And [" & CurrentColumnName & "] ='" & sValue & "'"
+            Grid.FilterString = "(" & Grid.FilterString & ") And [" & CurrentColumnName & "] ='" & sValue & "'"
         End If
     End Sub
 
