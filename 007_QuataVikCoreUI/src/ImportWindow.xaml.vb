@@ -355,6 +355,7 @@ Public Class ImportWindow
                 End If
 
                 Ribbon.ToolbarShowMode = If(RibbonToolbarMode, DevExpress.Xpf.Ribbon.RibbonQuickAccessToolbarShowMode.ShowAbove, DevExpress.Xpf.Ribbon.RibbonQuickAccessToolbarShowMode.ShowBelow)
+                Ribbon.IsMinimized = key.GetValue("RibbonMinimized", "1").ToString = "1"
                 key.Close()
             End If
         Catch ex As Exception
