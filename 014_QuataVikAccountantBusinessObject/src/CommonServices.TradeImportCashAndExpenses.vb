@@ -75,14 +75,12 @@ Partial Public Class CommonServices
                 myBOS.BeginTrans()
                 .Store(New Core.StoreRequest() With {.IsImported = True,
                     .DocLogComment = Resources.Resources.ImportedFromASTradeNewLogComment})
+                myBOS.CommitTrans()
                 RepRows.Add(New ImportFromOldTradeRepRow() With {.Imported = Core.Resources.Yes,
                     .Type = Core.Resources.DocCashInShort,
                   .DocNumOrCode = cashin.DocDate.FormatDDMMYY + ", " + cashin.DocNum,
                   .Reason = ""})
                 SuccImpCount += 1
-                ' The success row and SuccImpCount are already updated by the time the commit
-                ' runs.
-                myBOS.CommitTrans()
             End With
         Catch ex As Exception
             ' The failure row shows the date and number read before the error. If the error
@@ -150,12 +148,12 @@ Partial Public Class CommonServices
                 myBOS.BeginTrans()
                 .Store(New Core.StoreRequest() With {.IsImported = True,
                     .DocLogComment = Resources.Resources.ImportedFromASTradeNewLogComment})
+                myBOS.CommitTrans()
                 RepRows.Add(New ImportFromOldTradeRepRow() With {.Imported = Core.Resources.Yes,
                     .Type = Core.Resources.DocCashOutShort,
                   .DocNumOrCode = cashout.DocDate.FormatDDMMYY + ", " + cashout.DocNum,
                   .Reason = ""})
                 SuccImpCount += 1
-                myBOS.CommitTrans()
             End With
         Catch ex As Exception
             myBOS.RollBackTrans()
@@ -273,12 +271,12 @@ Partial Public Class CommonServices
                 .Store(New Core.StoreRequest() With {.IsImported = True,
                     .DocLogComment = Resources.Resources.ImportedFromASTradeNewLogComment,
                     .MakeDraft = True})
+                myBOS.CommitTrans()
                 RepRows.Add(New ImportFromOldTradeRepRow() With {.Imported = Core.Resources.Yes,
                     .Type = Core.Resources.DocMTExpenseShort,
                   .DocNumOrCode = mtexp.DocDate.FormatDDMMYY + ", " + mtexp.DocNum,
                   .Reason = ""})
                 SuccImpCount += 1
-                myBOS.CommitTrans()
             End With
         Catch ex As Exception
             myBOS.RollBackTrans()

@@ -245,17 +245,17 @@ Partial Public Class CommonServices
                 .VATSyntAcc = myBOS.Params.CrVATAccount
                 ' The buyer account is set only when a partner code was given.
                 If Not String.IsNullOrWhiteSpace(.BuyerCode) Then .BuyerSyntAcc = myBOS.Params.SaleDbAccount
-                ' All parsing and validation finish before the transaction opens. Only Store,
-                ' the report row and the counter run inside it.
+                ' All parsing and validation finish before the transaction opens. Only Store
+                ' runs inside it.
                 myBOS.BeginTrans()
                 .Store(New StoreRequest With {.IsImported = True, .DocLogComment = Resources.Resources.ImportedFromASTradeNewLogComment})
+                myBOS.CommitTrans()
 
                 RepRows.Add(New ImportFromOldTradeRepRow With {.Imported = QuataVik.Core.Resources.Yes,
                             .Type = Resources.Resources.DocMTReturnFromCustomer,
                             .DocNumOrCode = String.Concat(MTReturnFromCustomer.DocDate.FormatDDMMYY, ", ", MTReturnFromCustomer.DocNum),
                             .Reason = ""})
                 SuccImpCount += 1
-                myBOS.CommitTrans()
             End With
         Catch ex As Exception
             myBOS.RollBackTrans()
