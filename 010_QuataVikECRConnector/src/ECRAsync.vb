@@ -58,13 +58,7 @@ Partial Public Class ECR
             Dim headerBytes(10) As Byte
 
             If (Not TcpStream.CanRead) Then Throw New ECRException("Can't read from NetworkStream")
-            Dim headerRead As Integer = 0
-            While headerRead < headerBytes.Length
-                Dim headerTask As Task(Of Integer) = Task(Of Integer).Factory.FromAsync(AddressOf TcpStream.BeginRead, AddressOf TcpStream.EndRead, headerBytes, headerRead, headerBytes.Length - headerRead, Nothing)
-                Await TaskExtensions.HandleCancellation(headerTask, cancellationToken)
-                If headerTask.Result = 0 Then Throw New ECRException("Connection closed while reading response")
-                headerRead += headerTask.Result
-            End While
+            Await ReadFullyAsync(headerBytes, cancellationToken)
 
             Array.Reverse(headerBytes, 5, 2) 'Reverse status
             Dim status As Integer = BitConverter.ToInt16(headerBytes, 5)
@@ -78,13 +72,7 @@ Partial Public Class ECR
                 ' Read the response
                 ReDim responseBytes(payloadlen - 1)
                 If Not TcpStream.CanRead Then Throw New ECRException("Can't read from NetworkStream")
-                Dim payloadRead As Integer = 0
-                While payloadRead < responseBytes.Length
-                    Dim payloadTask As Task(Of Integer) = Task(Of Integer).Factory.FromAsync(AddressOf TcpStream.BeginRead, AddressOf TcpStream.EndRead, responseBytes, payloadRead, responseBytes.Length - payloadRead, Nothing)
-                    Await TaskExtensions.HandleCancellation(payloadTask, cancellationToken)
-                    If payloadTask.Result = 0 Then Throw New ECRException("Connection closed while reading response")
-                    payloadRead += payloadTask.Result
-                End While
+                Await ReadFullyAsync(responseBytes, cancellationToken)
             End If
             Return responseBytes
         Catch ex As OperationCanceledException
@@ -94,6 +82,20 @@ Partial Public Class ECR
         Catch ex As Exception
             Throw New ECRException(ex.Message)
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Reads until the buffer is full, since one read may return fewer bytes than asked for.
+    ''' </summary>
+    <ComVisible(False)>
+    Private Async Function ReadFullyAsync(buffer() As Byte, cancellationToken As CancellationToken) As Task
+        Dim read As Integer = 0
+        While read < buffer.Length
+            Dim readTask As Task(Of Integer) = Task(Of Integer).Factory.FromAsync(AddressOf TcpStream.BeginRead, AddressOf TcpStream.EndRead, buffer, read, buffer.Length - read, Nothing)
+            Await TaskExtensions.HandleCancellation(readTask, cancellationToken)
+            If readTask.Result = 0 Then Throw New ECRException("Connection closed while reading response")
+            read += readTask.Result
+        End While
     End Function
 
     <ComVisible(False)>
