@@ -307,7 +307,8 @@ Partial Module modDocumentWindow
                                     .ExpenseSyntAcc = If(String.IsNullOrWhiteSpace(mtRow.MTSaleExpenseAcc), mtExpense, mtRow.MTSaleExpenseAcc)
                                     ' Retail takes the material's MTRetailSaleIncomeAcc, wholesale
                                     ' its MTSaleIncomeAcc, and a blank one falls back to the parameter.
-                                    .IncomeSyntAcc = If(String.IsNullOrWhiteSpace(If(isRetail, mtRow.MTRetailSaleIncomeAcc, mtRow.MTSaleIncomeAcc)), mtIncome, If(isRetail, mtRow.MTRetailSaleIncomeAcc, mtRow.MTSaleIncomeAcc))
+                                    Dim mtIncomeAcc As String = If(isRetail, mtRow.MTRetailSaleIncomeAcc, mtRow.MTSaleIncomeAcc)
+                                    .IncomeSyntAcc = If(String.IsNullOrWhiteSpace(mtIncomeAcc), mtIncome, mtIncomeAcc)
                                     .ExpenseMethod = mtRow.ExpenseMethod
                                 End If
                                 .Price = .InitPrice
