@@ -163,11 +163,15 @@ Partial Public Class DBManager
                 xBKDBConverter.Convert(SourceDBName, DestinationDBName, Caption, xDBVersion)
                 xBKDBConverter.Set_MULTI_USER(SourceDBName)
             Catch ex As Exception
-                xBKDBConverter.Set_MULTI_USER(SourceDBName)
+                If xBKDBConverter IsNot Nothing Then
+                    xBKDBConverter.Set_MULTI_USER(SourceDBName)
+                End If
                 .ListenException(ex, "DBManagement.CriticalError")
                 ' An empty tag is raised with the converter's file name, which lets listeners mark
                 ' the failure.
-                RaiseEvent ConvertProgress(xBKDBConverter.FileName, "")
+                If xBKDBConverter IsNot Nothing Then
+                    RaiseEvent ConvertProgress(xBKDBConverter.FileName, "")
+                End If
                 ' The original exception is rethrown as an ASException. Its details are flattened
                 ' into the message text.
                 Throw New ASException(" Message    --- " & ex.Message & vbCrLf _
@@ -238,8 +242,8 @@ Partial Public Class DBManager
                 Dim xUserID As Short = UDS.GetUserIDbyName("ADMIN", xConn)
                 Try
                     ' The registration and ADMIN's access to all six modules are written in one
-                    ' transaction, so a failure leaves neither. The exception is not rethrown, and
-                    ' execution continues to CreateNewDB.
+                    ' transaction, so a failure leaves neither. The exception is rethrown after the
+                    ' rollback, so CreateNewDB does not run.
                     mBOS.BeginTrans(xConn)
                     DPS.Add(DBName, Caption, xConn)
                     DPS.AddUserDB(xUserID, DBName, Common.SubSystemTypes.AccountantSS, True, xConn)
@@ -251,6 +255,7 @@ Partial Public Class DBManager
                     mBOS.CommitTrans(xConn)
                 Catch ex As Exception
                     mBOS.RollBackTrans(xConn)
+                    Throw
                 End Try
             End If
         End Using
