@@ -449,8 +449,8 @@ Namespace DBManagement
                     .CommandTimeout = 3600
                     .CommandText = " DELETE L " & _
                                    " FROM MTINVOICELIST AS L   " & _
-                                   " INNER JOIN DOCUMENTS AS D " & _
-                                   "           ON (L.fISN = D.fISN AND D.fDOCTYPE = " & CByte(DocumentType.MTInvoiceDoc) & ") " & _
+                                   " LEFT JOIN DOCUMENTS AS D " & _
+                                   "           ON (L.fISN = D.fISN) " & _
                                    " WHERE D.fISN IS NULL "
                     .ExecuteNonQuery()
                 End With
