@@ -32,13 +32,16 @@ Partial Public Class DBManager
                 .ExecuteNonQuery()
                 ' Columns are chosen by type name, so varchar, char and text columns are left as
                 ' they are. Doubling ] keeps a database name that contains ] inside its brackets.
-                .CommandText = "SELECT T.name AS fTABLENAME, C.name AS fCOLUMNNAME " & _
+                .CommandText = "SELECT QUOTENAME(S.name) + N'.' + QUOTENAME(T.name) AS fTABLENAME, C.name AS fCOLUMNNAME " & _
                                     "FROM [" & Replace(mBOS.DatabaseName, "]", "]]") & "].sys.objects AS T " & _
                                     "INNER JOIN [" & Replace(mBOS.DatabaseName, "]", "]]") & "].sys.columns AS C " & _
                                     "  ON T.object_id = C.object_id " & _
                                     "INNER JOIN [" & Replace(mBOS.DatabaseName, "]", "]]") & "].sys.types AS P " & _
                                     "  ON C.system_type_id = P.system_type_id " & _
+                                    "INNER JOIN [" & Replace(mBOS.DatabaseName, "]", "]]") & "].sys.schemas AS S " & _
+                                    "  ON T.schema_id = S.schema_id " & _
                                     "WHERE T.type = 'U' " & _
+                                    "AND C.is_computed = 0 " & _
                                     "AND P.name IN ('nchar', 'nvarchar') " & _
                                     "ORDER BY T.name "
                 ' The reader is drained into _ColumnList before any UPDATE runs, because the same
@@ -53,28 +56,31 @@ Partial Public Class DBManager
                         End While
                     End With
                 End Using
-                For Each _TableColum As QuataVik.Core.DBManagement.TableColumPair In _ColumnList
-                    ' Unqualified table names resolve through the caller's default schema. Every
-                    ' row of the column is written, even rows where nothing matches. All three
-                    ' replacements yield NCHAR(34), so their nesting order does not change the
-                    ' result.
-                    .CommandText = "UPDATE [" & Replace(_TableColum.Table, "]", "]]") & "] SET [" & Replace(_TableColum.Column, "]", "]]") & "] = " & _
-                            "REPLACE(REPLACE(REPLACE(" & _
-                                        "[" & Replace(_TableColum.Column, "]", "]]") & "], " & _
-                                        "NCHAR(1369), " & _
-                                        "NCHAR(34)), " & _
-                                "NCHAR(1370), " & _
-                                "NCHAR(34)), " & _
-                        "NCHAR(8220), " & _
-                        "NCHAR(34)) "
+                Try
+                    For Each _TableColum As QuataVik.Core.DBManagement.TableColumPair In _ColumnList
+                        ' Table names arrive schema-qualified and quoted from the query above. Every
+                        ' row of the column is written, even rows where nothing matches. All three
+                        ' replacements yield NCHAR(34), so their nesting order does not change the
+                        ' result.
+                        .CommandText = "UPDATE " & _TableColum.Table & " SET [" & Replace(_TableColum.Column, "]", "]]") & "] = " & _
+                                "REPLACE(REPLACE(REPLACE(" & _
+                                            "[" & Replace(_TableColum.Column, "]", "]]") & "], " & _
+                                            "NCHAR(1369), " & _
+                                            "NCHAR(34)), " & _
+                                    "NCHAR(1370), " & _
+                                    "NCHAR(34)), " & _
+                            "NCHAR(8220), " & _
+                            "NCHAR(34)) "
+                        .ExecuteNonQuery()
+                    Next
+                Finally
+                    ' ON ΄Ó CONSTRAINT-»πΩ ÷ÕËØ·Ø√ÌáÛØ·
+                    .CommandText = "EXEC [sys].[sp_MSforeachtable] 'ALTER TABLE ? CHECK CONSTRAINT ALL'"
+                    ' CHECK CONSTRAINT ALL without WITH CHECK turns the checks back on without
+                    ' re-validating rows already stored. This line runs in Finally, so it is reached
+                    ' even when an UPDATE above fails.
                     .ExecuteNonQuery()
-                Next
-                ' ON ΄Ó CONSTRAINT-»πΩ ÷ÕËØ·Ø√ÌáÛØ·
-                .CommandText = "EXEC [sys].[sp_MSforeachtable] 'ALTER TABLE ? CHECK CONSTRAINT ALL'"
-                ' CHECK CONSTRAINT ALL without WITH CHECK turns the checks back on without
-                ' re-validating rows already stored. This line is reached only when every UPDATE
-                ' above succeeded.
-                .ExecuteNonQuery()
+                End Try
             End With
         End Using
 
@@ -365,7 +371,7 @@ Partial Public Class DBManager
                 ' Pass 3 aligns each dt_RegInvoiceFromCustomer or dt_SaleOrder document with its
                 ' header. SUMMVAT × CUREXCHNG / COURSECOUNT from fBODY, rounded to 2 places, is
                 ' compared with the absolute sum of the document's fVATSUMM. The difference is
-                ' added to the rows with the highest fROWID, and for dt_SaleOrder the target is
+                ' added to the highest-fTRANS row of the highest fROWID, and for dt_SaleOrder the target is
                 ' negative. SUMMVAT 10, CUREXCHNG 480 and COURSECOUNT 1 give a target of 4800.
                 .CommandText = " WITH LIST AS ( " & _
                                 "     SELECT fISN, fROWID FROM MTINVOICELIST WHERE fVAT = 1 " & _
@@ -399,7 +405,9 @@ Partial Public Class DBManager
                                 " SET SALES.fVATSUMM = SALES.fVATSUMM + S_VAR.fVATVARIANCE " & _
                                 " FROM SALES " & _
                                 " INNER JOIN S_VAR " & _
-                                "         ON (SALES.fBASE = S_VAR.fBASE AND SALES.fROWID = S_VAR.fMAXROWID) "
+                                "         ON (SALES.fBASE = S_VAR.fBASE AND SALES.fROWID = S_VAR.fMAXROWID " & _
+                                "             AND SALES.fTRANS = (SELECT MAX(X.fTRANS) FROM SALES AS X " & _
+                                "                                 WHERE X.fBASE = S_VAR.fBASE AND X.fROWID = S_VAR.fMAXROWID)) "
 
                 ' This pass uses no parameters.
                 .Parameters.Clear()
