@@ -12,22 +12,25 @@ Friend Class MasterDBConverter
     Public Sub ConvertBookKeeper()
 
         MyBase.Set_SINGLE_USER("AccMaster60")
-        MyBase.Create()
+        Try
+            MyBase.Create()
 
-        Using _cmd As New SqlCommand
-            With _cmd
-                .Connection = connection
-                ' Copies every BKMaster60 user row with no filter, passwords included exactly as
-                ' stored.
-                .CommandText = "INSERT INTO   USERS(fUSERID, fNAME, fCAPTION, fLOGIN, fADMIN, fPASSWORD) " & _
-                               " SELECT fUSERID, fNAME, fCAPTION, fLOGIN, fADMIN, fPASSWORD " & _
-                               " FROM BKMaster60..USERS"
-                ' If this insert throws, the Set_MULTI_USER call below is skipped.
-                .ExecuteNonQuery()
-            End With
-        End Using
+            Using _cmd As New SqlCommand
+                With _cmd
+                    .Connection = connection
+                    ' Copies every BKMaster60 user row with no filter, passwords included exactly as
+                    ' stored.
+                    .CommandText = "INSERT INTO   USERS(fUSERID, fNAME, fCAPTION, fLOGIN, fADMIN, fPASSWORD) " & _
+                                   " SELECT fUSERID, fNAME, fCAPTION, fLOGIN, fADMIN, fPASSWORD " & _
+                                   " FROM BKMaster60..USERS"
+                    ' If this insert throws, the Set_MULTI_USER call below still runs.
+                    .ExecuteNonQuery()
+                End With
+            End Using
 
-        MyBase.Set_MULTI_USER("AccMaster60")
+        Finally
+            MyBase.Set_MULTI_USER("AccMaster60")
+        End Try
 
     End Sub
 
