@@ -212,103 +212,109 @@ Public Class DatabaseArchivationProcessor
 
 		End Using
 
+		BOSSecondDB = Nothing
 		BOSFirstDB = New BusinessObjectsServer(mBOS.SqlServer)
 		BOSFirstDB.Authenticate(mBOS.SqlServer, mBOS.ConnectionManager().UserName, mFirstDBName, mBOS.ConnectionManager().UserEnteredPassword, False)
-		' The balances are read through mBOS, not BOSFirstDB, so rows deleted from the copies
-		' never affect them. The same list feeds both copies: its first half is written to the
-		' first copy and its second half to the second.
-		Dim ListOfRemainsForArchivation As List(Of AccRestRow) = GetAccRemains(mBOS)
-		ArchiveAccounts(ListOfRemainsForArchivation)
+		Try
+			' The balances are read through mBOS, not BOSFirstDB, so rows deleted from the copies
+			' never affect them. The same list feeds both copies: its first half is written to the
+			' first copy and its second half to the second.
+			Dim ListOfRemainsForArchivation As List(Of AccRestRow) = GetAccRemains(mBOS)
+			ArchiveAccounts(ListOfRemainsForArchivation)
 
-		DeleteFromMTHIAndSales()
+			DeleteFromMTHIAndSales()
 
-		' This must follow DeleteFromMTHIAndSales: the expiry update sums only the MTHI
-		' movements left in the first copy, which are those up to the archivation date.
-		DeletePartiesForFirstDB()
+			' This must follow DeleteFromMTHIAndSales: the expiry update sums only the MTHI
+			' movements left in the first copy, which are those up to the archivation date.
+			DeletePartiesForFirstDB()
 
-		DeleteFromQWHI()
+			DeleteFromQWHI()
 
-		DeleteFromQWPartiesForFirstDB()
+			DeleteFromQWPartiesForFirstDB()
 
-		' This must come before DeleteFromWEntries, because the cash order deletion finds its
-		' documents through WENTRIES.fOPISN.
-		DeleteSalaryDocuments()
+			' This must come before DeleteFromWEntries, because the cash order deletion finds its
+			' documents through WENTRIES.fOPISN.
+			DeleteSalaryDocuments()
 
-		DeleteFromWEntries()
+			DeleteFromWEntries()
 
-		DeleteDocuments()
+			DeleteDocuments()
 
-		ResetDocumentsEntryState()
+			ResetDocumentsEntryState()
 
-		' Only the second copy runs in archivation mode, which is where the remainder
-		' documents are stored.
-		BOSSecondDB = New BusinessObjectsServer(mBOS.SqlServer)
-		BOSSecondDB.Authenticate(mBOS.SqlServer, mBOS.ConnectionManager().UserName, mSecondDBName, mBOS.ConnectionManager().UserEnteredPassword, False)
-		BOSSecondDB.ArchivationMode = True
+			' Only the second copy runs in archivation mode, which is where the remainder
+			' documents are stored.
+			BOSSecondDB = New BusinessObjectsServer(mBOS.SqlServer)
+			BOSSecondDB.Authenticate(mBOS.SqlServer, mBOS.ConnectionManager().UserName, mSecondDBName, mBOS.ConnectionManager().UserEnteredPassword, False)
+			BOSSecondDB.ArchivationMode = True
 
-		ArchiveAccounts(ListOfRemainsForArchivation, False)
+			ArchiveAccounts(ListOfRemainsForArchivation, False)
 
-		' This must run before DeleteFromMTHIAndSales(False), because it sums the second
-		' copy's MTHI movements up to the archivation date, and that call deletes them.
-		Dim ListOfMTAvailabilityRows As List(Of Reports.MTAvailabilityDataProvider.DataRow) = GetMTAvailability()
+			' This must run before DeleteFromMTHIAndSales(False), because it sums the second
+			' copy's MTHI movements up to the archivation date, and that call deletes them.
+			Dim ListOfMTAvailabilityRows As List(Of Reports.MTAvailabilityDataProvider.DataRow) = GetMTAvailability()
 
-		DeleteFromMTHIAndSales(False)
+			DeleteFromMTHIAndSales(False)
 
-		' This must run before DeleteFromQWHI(False) for the same reason: it sums QWHI
-		' movements that the call removes.
-		Dim ListOfQWAvailabilityRows As List(Of Reports.QWAvailabilityRow) = GetQWAvailability()
+			' This must run before DeleteFromQWHI(False) for the same reason: it sums QWHI
+			' movements that the call removes.
+			Dim ListOfQWAvailabilityRows As List(Of Reports.QWAvailabilityRow) = GetQWAvailability()
 
-		DeleteFromQWHI(False)
+			DeleteFromQWHI(False)
 
-		' This must run while the base invoices dated on or before the archivation date still
-		' exist, and before fBASEISN is cleared. The correction finds the returns through that
-		' link.
-		MTRetFromCustomerDocumentsCorrection()
+			' This must run while the base invoices dated on or before the archivation date still
+			' exist, and before fBASEISN is cleared. The correction finds the returns through that
+			' link.
+			MTRetFromCustomerDocumentsCorrection()
 
-		' This runs before DeleteDocuments(False) removes the base documents, so later
-		' documents keep no link to a deleted one.
-		EmptyBaseISNForDocsBasedBeforeClosingDate()
+			' This runs before DeleteDocuments(False) removes the base documents, so later
+			' documents keep no link to a deleted one.
+			EmptyBaseISNForDocsBasedBeforeClosingDate()
 
-		DeleteDocuments(False)
+			DeleteDocuments(False)
 
-		' While the remainder documents are stored under their original income dates, the
-		' operational date is set to minOPDate; it is put back once both closing steps are
-		' done. A user who has their own value gets that value changed. Otherwise the shared
-		' entry under key -1 is changed.
-		Dim OperDate As Date? = BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId)
-		Dim FirstCase As Boolean = OperDate.HasValue
-		If FirstCase Then
-			BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId) = CommonConstants.minOPDate
-		Else
-			OperDate = BOSSecondDB.Params().DateBegin(-1)
-			BOSSecondDB.Params().DateBegin(-1) = CommonConstants.minOPDate
-		End If
+			' While the remainder documents are stored under their original income dates, the
+			' operational date is set to minOPDate; it is put back once both closing steps are
+			' done. A user who has their own value gets that value changed. Otherwise the shared
+			' entry under key -1 is changed.
+			Dim OperDate As Date? = BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId)
+			Dim FirstCase As Boolean = OperDate.HasValue
+			If FirstCase Then
+				BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId) = CommonConstants.minOPDate
+			Else
+				OperDate = BOSSecondDB.Params().DateBegin(-1)
+				BOSSecondDB.Params().DateBegin(-1) = CommonConstants.minOPDate
+			End If
 
-		' The remainder documents are stored before the parties are pruned. The pruning checks
-		' MTHI as it stands after these documents exist.
-		ClosingOfMaterialsForSecondDB(ListOfMTAvailabilityRows)
+			' The remainder documents are stored before the parties are pruned. The pruning checks
+			' MTHI as it stands after these documents exist.
+			ClosingOfMaterialsForSecondDB(ListOfMTAvailabilityRows)
 
-		DeleteFromPartiesForSecondDB()
+			DeleteFromPartiesForSecondDB()
 
-		ClosingOfShortLifeItemsForSecondDB(ListOfQWAvailabilityRows)
+			ClosingOfShortLifeItemsForSecondDB(ListOfQWAvailabilityRows)
 
-		DeleteFromQWPartiesForSecondDB()
+			DeleteFromQWPartiesForSecondDB()
 
-		If FirstCase Then
-			BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId) = OperDate
-		Else
-			BOSSecondDB.Params().DateBegin(-1) = OperDate
-		End If
+			If FirstCase Then
+				BOSSecondDB.Params().DateBegin(BOSSecondDB.UserId) = OperDate
+			Else
+				BOSSecondDB.Params().DateBegin(-1) = OperDate
+			End If
 
-		' This runs after the remainder documents are stored, so they are reset as well when
-		' they have no ENTRIES or DRAFTENTRIES rows.
-		ResetDocumentsEntryState(False)
+			' This runs after the remainder documents are stored, so they are reset as well when
+			' they have no ENTRIES or DRAFTENTRIES rows.
+			ResetDocumentsEntryState(False)
 
-		' Indexes are rebuilt last, after all bulk deletes and inserts in the second copy.
-		ReIndexSecondDatabase()
+			' Indexes are rebuilt last, after all bulk deletes and inserts in the second copy.
+			ReIndexSecondDatabase()
 
-		BOSFirstDB.Logout()
-		BOSSecondDB.Logout()
+		Finally
+			BOSFirstDB.Logout()
+			If BOSSecondDB IsNot Nothing Then
+				BOSSecondDB.Logout()
+			End If
+		End Try
 	End Sub
 
 
@@ -826,6 +832,7 @@ Public Class DatabaseArchivationProcessor
 				.CommandText = "DELETE LIST FROM WAYBILLINVOICEIDS AS LIST " & _
 					"INNER JOIN DOCUMENTS AS D " & _
 					"  ON (LIST.fISN = D.fISN) " & Condition
+				.ExecuteNonQuery()
 
 				' This list starts with "-", whereas DeleteSalaryDocuments uses "+". The
 				' salary, cash order and timesheet types named here are the ones that method
