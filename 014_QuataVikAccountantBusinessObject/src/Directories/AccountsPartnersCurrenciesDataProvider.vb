@@ -153,13 +153,13 @@ Namespace Directories
                     ' condition.
                     Select Case mContent
                         Case EntriesDropDownContent.Acc
-                            .CommandText += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " a.fACC = @Acc "
+                            .CommandText += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " a.fACC = @Acc " & " GROUP BY a.fACC, a.fCAPTION "
                             .Parameters.Add("@Acc", SqlDbType.NVarChar, 12).Value = CType(Key, String)
                         Case EntriesDropDownContent.Currency
-                            .CommandText += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " c.fCUR = @Cur "
+                            .CommandText += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " c.fCUR = @Cur " & " GROUP BY c.fCUR, c.fCAPTION, c.fUNITNAME, c.fCENTNAME "
                             .Parameters.Add("@Cur", SqlDbType.NChar, 3).Value = CType(Key, String)
                         Case EntriesDropDownContent.Partner
-                            .CommandText += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " p.fPARTCODE = @Part "
+                            .CommandText += If(String.IsNullOrWhiteSpace(selectedWhere), " WHERE ", " AND ") & " p.fPARTCODE = @Part " & " GROUP BY p.fPARTCODE, p.fCAPTION, p.fTAXCODE "
                             .Parameters.Add("@Part", SqlDbType.NVarChar, 12).Value = CType(Key, String)
                         Case Else
                     End Select
