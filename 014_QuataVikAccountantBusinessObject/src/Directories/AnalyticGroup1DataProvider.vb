@@ -224,6 +224,7 @@ Namespace Directories
                     For Each D As AnalyticGroup1Row In SubTreeList
                         .Parameters("@Code").Value = D.Code
                         .Parameters("@Caption").Value = D.Caption
+                        .Parameters("@Accumulative").Value = D.Accumulative
                         .Parameters("@Path").Value = D.Path
                         .Parameters("@Parent").Value = D.Parent
                         .Parameters("@TS").Value = D.TS
