@@ -46,8 +46,8 @@ Namespace Directories
         End Function
 
         ''' <summary>
-        ''' TS is assigned by reference, so the clone shares the original's byte array. Body is not
-        ''' copied and stays Nothing.
+        ''' TS is assigned by reference, so the clone shares the original's byte array. Body is
+        ''' copied along with the other fields.
         ''' </summary>
         Public Function Clone() As ChartOfAccountsRow
             Return New ChartOfAccountsRow(Schema) With {
@@ -66,6 +66,7 @@ Namespace Directories
                 .Analytic1 = Analytic1,
                 .Analytic2 = Analytic2,
                 .DescrExists = DescrExists,
+                .Body = Body,
                 .TS = TS
             }
         End Function
