@@ -46,13 +46,15 @@ Public Class DatabasesDataProvider
 
         ' The imports run against the new database's server object, not the one this provider was
         ' built with.
-        Dim il As New ImportElement(newBos)
-        il.ImportLocalParams()
-        il.ImportDirectories()
-        il.ImportTemplates()
-
-        ' The logout only happens when all imports succeed.
-        newBos.Logout()
+        Try
+            Dim il As New ImportElement(newBos)
+            il.ImportLocalParams()
+            il.ImportDirectories()
+            il.ImportTemplates()
+        Finally
+            ' The logout happens whether or not the imports succeed.
+            newBos.Logout()
+        End Try
 
     End Sub
 
