@@ -45,6 +45,7 @@ Namespace Directories
             EmployeeID = EmplID
             FeeHoldCode = FHCode
             Department = DepCode
+            EmplListDate = mDate
         End Sub
 
         Protected Overrides Function MakeSQLCommand() As System.Data.SqlClient.SqlCommand
