@@ -929,7 +929,7 @@ Namespace Directories
 
         ''' <summary>
         ''' Copies the row field by field into a new instance built on the same schema object.
-        ''' Properties that are not listed here keep the defaults a new row starts with, so House1
+        ''' Properties that are not listed here keep the defaults a new row starts with, so a string
         ''' comes back as "" and PartnerID as -1 unless it is listed. Add any property that must
         ''' survive a copy to this initializer.
         ''' </summary>
@@ -972,6 +972,10 @@ Namespace Directories
 			.PartnerID = Me.PartnerID,
 			.PartnerName = Me.PartnerName,
 			.SocCardNum = Me.SocCardNum,
+			.TradeUnionPerc = Me.TradeUnionPerc,
+			.Participation = Me.Participation,
+			.EmployerPerc = Me.EmployerPerc,
+			.EmployerSumm = Me.EmployerSumm,
 			.InOrderNum = Me.InOrderNum,
 			.OffOrderNum = Me.OffOrderNum,
 			.OtherDocNum = Me.OtherDocNum,
@@ -980,14 +984,21 @@ Namespace Directories
 			.Commune1 = Me.Commune1,
 			.City1 = Me.City1,
 			.Street1 = Me.Street1,
+			.House1 = Me.House1,
+			.Apartment1 = Me.Apartment1,
 			.RegSameStay = Me.RegSameStay,
 			.StayPlace = Me.StayPlace,
 			.Country2 = Me.Country2,
 			.Region2 = Me.Region2,
 			.Commune2 = Me.Commune2,
 			.City2 = Me.City2,
+			.Locality = Me.Locality,
 			.Street2 = Me.Street2,
+			.House2 = Me.House2,
+			.Apartment2 = Me.Apartment2,
 			.AddressLine1 = Me.AddressLine1,
+			.AddressLine2 = Me.AddressLine2,
+			.AddressLine3 = Me.AddressLine3,
             .PostalNumber = Me.PostalNumber,
             .EmployeeLanguages = Me.EmployeeLanguages,
             .Education = Me.Education,
@@ -1006,6 +1017,8 @@ Namespace Directories
             .FamilyMemberFullName3 = Me.FamilyMemberFullName3,
             .FamilyMember4 = Me.FamilyMember4,
             .FamilyMemberFullName4 = Me.FamilyMemberFullName4,
+            .UserName = Me.UserName,
+            .ChangeDate = Me.ChangeDate,
 			.Body = Me.Body,
 			.Image = Me.Image,
 			.ImageExists = Me.ImageExists}
