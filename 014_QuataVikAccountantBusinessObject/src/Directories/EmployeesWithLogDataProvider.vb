@@ -185,7 +185,8 @@ Namespace Directories
                            & "  LEFT OUTER JOIN MAXLOG " _
                            & "                ON E.fEMPLID = MAXLOG.fITEMID  " _
                            & "  LEFT OUTER JOIN DIRSLOG AS L " _
-                           & "                ON L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE "
+                           & "                ON L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE " _
+                           & "                AND L.fID = " & CByte(DirectoriesLogID.Employee) & " "
                 ' @EmplID appears in both the CTE and this filter. A single parameter serves both,
                 ' so it is added only once below.
                 If Key IsNot Nothing Then .CommandText &= " WHERE E.fEMPLID = @EmplID "
@@ -379,14 +380,21 @@ Namespace Directories
                 .Commune1 = reader.GetString(fCommune1Ordinal)
                 .City1 = reader.GetString(fCity1Ordinal)
                 .Street1 = reader.GetString(fStreet1Ordinal)
+                .House1 = reader.GetString(fHouse1Ordinal)
+                .Apartment1 = reader.GetString(fApartment1Ordinal)
                 .RegPlace = reader.GetBoolean(fRegPlaceOrdinal)
                 .RegSameStay = reader.GetBoolean(fRegSameStayOrdinal)
                 .Country2 = reader.GetString(fCountry2Ordinal)
                 .Region2 = reader.GetString(fRegion2Ordinal)
                 .Commune2 = reader.GetString(fCommune2Ordinal)
                 .City2 = reader.GetString(fCity2Ordinal)
+                .Locality = reader.GetString(fLocalityOrdinal)
                 .Street2 = reader.GetString(fStreet2Ordinal)
+                .House2 = reader.GetString(fHouse2Ordinal)
+                .Apartment2 = reader.GetString(fApartment2Ordinal)
                 .AddressLine1 = reader.GetString(fAddressLine1Ordinal)
+                .AddressLine2 = reader.GetString(fAddressLine2Ordinal)
+                .AddressLine3 = reader.GetString(fAddressLine3Ordinal)
                 .PostalNumber = reader.GetString(fPostalNumberOrdinal)
                 .EmployeeLanguages = reader.GetString(fEmployeeLanguagesOrdinal)
                 .Education = reader.GetString(fEducationOrdinal)
