@@ -152,6 +152,21 @@ Namespace Directories
         End Sub
 
         Public Sub Edit(ByVal Code As String, ByVal Caption As String, ByVal intEmplID As Integer, ByVal ExpAcc As String, ByVal TS As Byte())
+            Caption = SettingsHelper.RemoveIllegalChars(Caption)
+            ExpAcc = SettingsHelper.RemoveIllegalChars(ExpAcc)
+
+            If Not String.IsNullOrWhiteSpace(ExpAcc) Then
+
+                Dim lAccountsCacheRow As AccountsCacheRow = BOS.Cache.Accounts.GetAccountByCode(ExpAcc, True)
+
+                If lAccountsCacheRow Is Nothing Then
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.FADepAccNotExist, Code.Trim(), ExpAcc.Trim()), "ExpAcc")
+                End If
+
+                If Not lAccountsCacheRow.Leaf Then
+                    Throw New ASException(String.Format(BusinessObjects.Resources.Resources.IncorrectAccInFADep, Code.Trim(), ExpAcc.Trim()), "ExpAcc")
+                End If
+            End If
             Using command As New SqlClient.SqlCommand()
                 With command
                     .Connection = BOS.Connection
