@@ -75,6 +75,7 @@ Namespace Directories
         End Sub
 
         Public Sub Edit(ByVal Code As String, ByVal Caption As String, ByVal DepPercent As Decimal, ByVal TS As Byte())
+            Caption = SettingsHelper.RemoveIllegalChars(Caption)
             Using command As New SqlClient.SqlCommand()
                 With command
                     .Connection = BOS.Connection
