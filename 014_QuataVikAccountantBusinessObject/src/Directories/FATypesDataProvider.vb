@@ -228,7 +228,7 @@ Namespace Directories
 
                         ' Every child path is checked before anything is written, so one overlong
                         ' path rejects the whole edit.
-                        If Len(row.Path) > 48 Then Throw New ASException(Resources.Resources.ValidateDepthLevIsLimit, "Parent")
+                        If Len(row.Path) > 32 Then Throw New ASException(Resources.Resources.ValidateDepthLevIsLimit, "Parent")
                     Next
                 End If
             End If
@@ -255,11 +255,15 @@ Namespace Directories
                     ' changed or removed since it was read.
                     If CType(.Parameters("@RowCount").Value, Integer) = 0 Then Throw New ASException(Core.Resources.RowChangedWhenEdited)
 
-                    ' The same command is reused for each child. Only code, caption, path, parent
-                    ' and TS are reset per child; the other parameters keep the values set above.
+                    ' The same command is reused for each child. Every parameter is reset per
+                    ' child from that child's own values.
                     For Each row As FATypesRow In childrenRows
                         .Parameters("@Code").Value = row.Code
                         .Parameters("@Caption").Value = row.Caption
+                        .Parameters("@BalAcc").Value = row.BalAcc
+                        .Parameters("@DepAcc").Value = row.DepAcc
+                        .Parameters("@Uslife").Value = row.UsLife
+                        .Parameters("@FAGroup").Value = row.FAGroup
                         .Parameters("@Path").Value = row.Path
                         .Parameters("@Parent").Value = row.Parent
                         .Parameters("@TS").Value = row.TS
