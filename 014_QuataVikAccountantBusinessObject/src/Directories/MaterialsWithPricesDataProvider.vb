@@ -27,6 +27,8 @@ Public Class MaterialsWithPricesDataProvider
     Private fExportedB2BOrdinal As Integer
     Private fCoeffOrdinal As Integer
     Private fMinQty As Integer
+    Private fMaxQtyOrdinal As Integer
+    Private fEcoFeeRateOrdinal As Integer
     Private fBodyOrdinal As Integer
     Private fImageLenOrdinal As Integer
     Private fMTSaleIncomeAccOrdinal As Integer
@@ -105,7 +107,8 @@ Public Class MaterialsWithPricesDataProvider
                 .CommandText &= "   LEFT OUTER JOIN MAXLOG " &
                                 "                ON (M.fMTID = MAXLOG.fITEMID)  " &
                                 "  LEFT OUTER JOIN DIRSLOG AS L " &
-                                "                ON (L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE) "
+                                "                ON (L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE " &
+                                "                AND L.fID = " & CStr(CByte(DirectoriesLogID.Material)) & ") "
 
             End If
 
@@ -156,6 +159,8 @@ Public Class MaterialsWithPricesDataProvider
             fCoeffOrdinal = .GetOrdinal("fCOEFF")
             ' Despite its name, fMinQty holds the column ordinal, not a quantity.
             fMinQty = .GetOrdinal("fMINQTY")
+            fMaxQtyOrdinal = .GetOrdinal("fMAXQTY")
+            fEcoFeeRateOrdinal = .GetOrdinal("fECOFEERATE")
             fBodyOrdinal = .GetOrdinal("fBODY")
             fImageLenOrdinal = .GetOrdinal("fIMAGELEN")
             fMTSaleExpenseAccOrdinal = .GetOrdinal("fEXPENSEACC")
@@ -208,6 +213,8 @@ Public Class MaterialsWithPricesDataProvider
             .IsB2BPublished = reader.GetBoolean(fExportedB2BOrdinal)
             .Coeff = reader.GetDecimal(fCoeffOrdinal)
             .MinQty = reader.GetDecimal(fMinQty)
+            .MaxQty = reader.GetDecimal(fMaxQtyOrdinal)
+            .EcoFeeRate = reader.GetDecimal(fEcoFeeRateOrdinal)
             .MTSaleExpenseAcc = reader.GetString(fMTSaleExpenseAccOrdinal)
             .MTSaleIncomeAcc = reader.GetString(fMTSaleIncomeAccOrdinal)
             .MTRetailSaleIncomeAcc = reader.GetString(fMTRetailSaleIncomeAccOrdinal)
