@@ -99,7 +99,7 @@ Namespace Directories
         ' If several log rows share an item and its latest date, each one produces a row. DISTINCT
         ' removes only rows that are identical in every selected column.
         .CommandText = .CommandText & "   LEFT OUTER JOIN DIRSLOG AS L "
-        .CommandText = .CommandText & "                ON L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE "
+        .CommandText = .CommandText & "                ON L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE AND L.fID = " & CByte(1) & " "
         If Key IsNot Nothing Then
           .CommandText = .CommandText & " WHERE fPARTID = @PartID "
           .Parameters.Add("@PartID", SqlDbType.Int).Value = CType(Key, Integer)
