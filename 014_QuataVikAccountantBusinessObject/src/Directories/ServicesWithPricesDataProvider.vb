@@ -119,7 +119,7 @@ Namespace Directories
           .CommandText = .CommandText & "   LEFT OUTER JOIN MAXLOG "
           .CommandText = .CommandText & "                ON (S.fSERVID = MAXLOG.fITEMID) "
           .CommandText = .CommandText & "   LEFT OUTER JOIN DIRSLOG AS L "
-          .CommandText = .CommandText & "                ON (L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE) "
+          .CommandText = .CommandText & "                ON (L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE AND L.fID = " & CByte(2) & ") "
         End If
         .Parameters.Add("@Whole", SqlDbType.Char, 1).Value = "1"
         .Parameters.Add("@Retail", SqlDbType.Char, 1).Value = "2"
