@@ -134,7 +134,8 @@ Public Class DocumentTypesDataProvider
                         End If
                     ElseIf mReportType <> "PURCHASEORDERS" AndAlso _
                     mReportType <> "SENTINVOICESFORPAYMENT" AndAlso _
-                    mReportType <> "RECONCILIATIONSTATEMENTS" Then
+                    mReportType <> "RECONCILIATIONSTATEMENTS" AndAlso _
+                    mReportType <> "RECEIVEDTAXINVOICES" Then
                         ' 06 and 71 share one right, so they are always added or left out
                         ' together.
                         If bos.UserAccess(1, 200) OrElse bos.UserAccess(4, 200) Then 'MTXXX06
