@@ -389,6 +389,10 @@ Namespace DirectoriesInner
             MyBase.AddRow(MyRow)
 
             MyRow = New Core.DirectoriesInner.fCodefCaptionPairsRow
+            MyRow.fCode = "4800"
+            MyBase.AddRow(MyRow)
+
+            MyRow = New Core.DirectoriesInner.fCodefCaptionPairsRow
             MyRow.fCode = "9600"
             MyBase.AddRow(MyRow)
 
