@@ -91,7 +91,7 @@ Public MustInherit Class Document
     Private MustStoreGLEntries As Boolean
 
     ''' <summary>
-    ''' Set by Load. EditDoc and Store compare it with DocDate to decide on a new order number
+    ''' Set by Load and after each successful Store. EditDoc and Store compare it with DocDate to decide on a new order number
     ''' and on the DateChange log row.
     ''' </summary>
     Public Property OldDocDate As Date
@@ -947,6 +947,7 @@ Public MustInherit Class Document
         ' Reached only after the row write succeeded, so a failed save leaves the previous
         ' state.
         ChangeState(If(sr.MakeDraft, DocumentState.Draft, DocumentState.Saved))
+        OldDocDate = DocDate
     End Sub
 
 
