@@ -748,7 +748,7 @@ Namespace Engines
                 Else
                     If (modDocs.ExistsExpensesWithPartyAtLaterDate(BOS, mBaseDocument.DocDate, PartyBase, PartyRow, expDocISN)) Then
                         Dim doc As Guid = GetPartyDocument(BOS, PartyBase, PartyRow)
-                        Throw New ASException(String.Format(Resources.Resources.ExistsOpAtLaterDateWithParty, BOS.CS.GetDocumentDescription(PartyBase, DocumentDescriptionMode.TypeDateNum), BOS.CS().GetDocumentDescription(expDocISN, DocumentDescriptionMode.TypeDateNum)))
+                        Throw New ASException(String.Format(Resources.Resources.ExistsOpAtLaterDateWithParty, BOS.CS.GetDocumentDescription(doc, DocumentDescriptionMode.TypeDateNum), BOS.CS().GetDocumentDescription(expDocISN, DocumentDescriptionMode.TypeDateNum)))
                     End If
                 End If
                 Dim CorrDate As Date
