@@ -950,6 +950,7 @@ Public Class QWEngine
                                 .Parameters("@MTID").Value = row.MTID
                                 .Parameters("@Department").Value = row.Department
                                 .Parameters("@EmplID").Value = row.EmplID
+                                SummQTY = 0
                                 Using reader As SqlDataReader = .ExecuteReader
                                     Dim fDateOrdinal, RemOrdinal, fMTCodeOrdinal As Integer
                                     With reader
@@ -957,10 +958,10 @@ Public Class QWEngine
                                         RemOrdinal = .GetOrdinal("REM")
                                         fMTCodeOrdinal = .GetOrdinal("fMTCODE")
                                         While .Read
-                                            SummQTY = .GetDecimal(RemOrdinal)
+                                            SummQTY += .GetDecimal(RemOrdinal)
                                             Dim Code As String = .GetString(fMTCodeOrdinal)
                                             Dim IncomeDate As Date = .GetDateTime(fDateOrdinal)
-                                            If RemQTY + SummQTY < 0 Then Throw New ASException(String.Format(Resources.Resources.QWEngineInvalidNegativeQTY, row.Department, row.EmplCode, RemQTY + SummQTY, Code, IncomeDate.FormatDDMMYY))
+                                            If RemQTY + SummQTY < 0 Then Throw New ASException(String.Format(Resources.Resources.QWEngineInvalidNegativeQTY, RemQTY + SummQTY, String.Format("{0},  {1}", row.Department, row.EmplCode), Code, IncomeDate.FormatDDMMYY))
                                         End While
                                     End With
                                 End Using
