@@ -908,9 +908,7 @@ Public Class WGEngine
         curIncTaxBase = curTaxableSumm
 
         EmployeeSocialSumm = 0
-        EmployeeSocialBaseSumm = 0
         EmployerSocialSumm = 0
-        EmployerSocialBaseSumm = 0
 
         ' Social contributions apply only from WgSocTaxBeginDate onward. Before that date, both
         ' social amounts stay 0 and the income tax base is not reduced.
@@ -1177,6 +1175,8 @@ Public Class WGEngine
                                 EntriesRow.FHIncomeTax = .GetBoolean(iIncomeTax)
                                 EntriesRow.FHVarrs = .GetBoolean(iVarrs)
                                 EntriesRow.FHCalcDue = .GetBoolean(iCalcDue)
+                                EntriesRow.FHTradeunionDues = .GetBoolean(iTradeUnionDues)
+                                EntriesRow.FHMandPens = .GetBoolean(iMandatoryPension)
                                 EntriesRow.FHEmployeeSocial = .GetBoolean(iEmployeeSocial)
                                 EntriesRow.FHEmployerSocial = .GetBoolean(iEmployerSocial)
                                 EntriesRow.FHAverageWages = .GetString(iAverageWages)
@@ -1710,7 +1710,7 @@ Public Class WGEngine
                 .CommandText = "asp_updateWEmplDepHIByEmpl"
                 .Parameters.Add("@EmplID", SqlDbType.Int).Value = EmplID
                 .Parameters.Add("@ORDERDATE", SqlDbType.SmallDateTime).Value = DateOn
-                .Parameters.Add("@ORDERNUM", SqlDbType.NVarChar, 13).Value = OrderNum
+                .Parameters.Add("@ORDERNUM", SqlDbType.NVarChar, 16).Value = OrderNum
                 .Parameters.Add("@DEPARTMENT", SqlDbType.NChar, 3).Value = Department
                 .Parameters.Add("@RowCount", SqlDbType.Int).Direction = ParameterDirection.Output
                 .ExecuteNonQuery()
