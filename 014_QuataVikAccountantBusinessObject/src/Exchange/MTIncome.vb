@@ -250,8 +250,8 @@ Public Class MTIncome
                 Next
 
                 ' The next free row id is one past the highest id in the list. For example, ids 0,
-                ' 1 and 5 give 6. This is only set when a specification list was sent.
-                .MaxRowId = .MTList.Max(Function(x) x.RowID) + 1
+                ' 1 and 5 give 6. This is only set when a specification list with rows was sent.
+                If .MTList.Any() Then .MaxRowId = .MTList.Max(Function(x) x.RowID) + 1
 
             End If
 
