@@ -653,9 +653,10 @@ Namespace Exchange
                 .RSInvoiceStatus = SetRSInvoiceStatus(Me.RSInvoiceStatus)
 
                 Dim i As Integer = 0
-                ' With no Specification the document is stored without rows, and MaxRowId is left
-                ' as the business object set it.
-                If Me.Specification IsNot Nothing Then
+                ' With no Specification or an empty one the document is stored without rows, and
+                ' MaxRowId is left as the business object set it.
+                If Me.Specification IsNot Nothing AndAlso Me.Specification.Count > 0 Then
+                    Dim usedRowIds As New HashSet(Of Integer)(Me.Specification.Where(Function(r) r.RowID <> -1).Select(Function(r) CInt(r.RowID)))
                     For Each row As MTIncomeSpecificationRow In Me.Specification
                         ' Each row is created with the document as its owner before it is added to
                         ' MTList.
@@ -668,7 +669,7 @@ Namespace Exchange
                              .VAT = row.VAT,
                              .Summa = row.Amount,
                              .SyntAcc = row.Account,
-                             .RowID = If(row.RowID = -1, i, row.RowID)
+                             .RowID = If(row.RowID = -1, NextFreeRowId(usedRowIds, i), row.RowID)
                             })
                         i = i + 1
                     Next
@@ -693,6 +694,15 @@ Namespace Exchange
                 End If
             End With
         End Sub
+
+        Private Shared Function NextFreeRowId(used As HashSet(Of Integer), start As Integer) As Integer
+            Dim id As Integer = start
+            While used.Contains(id)
+                id += 1
+            End While
+            used.Add(id)
+            Return id
+        End Function
 
         ''' <summary>
         ''' Creates Specification on first use and appends an empty row. The caller fills in the
