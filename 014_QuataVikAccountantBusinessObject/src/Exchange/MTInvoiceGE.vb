@@ -48,10 +48,10 @@ Namespace Exchange
                 Return ContractDate.HasValue
             End Get
             Set(value As Boolean)
-                ' Setting this to True always replaces any existing contract date with today's
-                ' date, even if a date was already set. Setting it to False clears the date.
+                ' Setting this to True keeps any existing contract date, or sets today's date
+                ' when none is set. Setting it to False clears the date.
                 If value Then
-                    ContractDate = Date.Today
+                    If Not ContractDate.HasValue Then ContractDate = Date.Today
                 Else
                     ContractDate = Nothing
                 End If
