@@ -243,6 +243,7 @@ Namespace Exchange
                 .SupplierLegalAddress = SupplierLegalAddress
                 .SupplierBusinessAddress = SupplierBusinessAddress
                 .SupplierSettlAcc = SupplierSettlementAccount
+                .SupplierTaxCode = SupplierTaxCode
                 .SupplierMngPost = SupplierManagerPost
                 .SupplierMngName = SupplierManagerName
                 .SupplierChiefAccPost = SupplierChiefAccountantPost
