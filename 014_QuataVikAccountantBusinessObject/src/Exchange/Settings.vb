@@ -617,10 +617,9 @@ Namespace Exchange
         .Comment = Me.Comment
         .Position = Me.Position
         .Department = Me.Department
-        ' DateOn is read with .Value, so any order arriving without DateOn fails here with
-        ' InvalidOperationException. This also holds for the derived off and transfer orders,
-        ' which call this method.
-        .DateOn = Me.DateOn.Value
+        ' DateOn is copied only when the order carries it; otherwise the document keeps its own
+        ' value. This also holds for the derived off and transfer orders, which call this method.
+        If Me.DateOn.HasValue Then .DateOn = Me.DateOn.Value
         .EmplCode = Me.EmployeeCode
 
         If Me.Specification IsNot Nothing Then
@@ -683,8 +682,7 @@ Namespace Exchange
 
       InitializeDocument(bos, doc)
       ' This must follow InitializeDocument, which sets DateOn from the imported value. Here that
-      ' value is replaced by the document date, so the imported DateOn is still required but not
-      ' kept.
+      ' value is replaced by the document date, so the imported DateOn is not kept.
       doc.DateOn = doc.DocDate
 
       StoreDocument(bos, doc, storeRequest, False)
