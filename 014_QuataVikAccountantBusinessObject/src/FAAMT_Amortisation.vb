@@ -569,8 +569,8 @@ Public Class FAAMT_Amortisation
                                             faInvNumLastState.FinUslLifeRem, FinDepSum, _
                                             TaxCalcLastDate, faInvNumLastState.TaxBalRem, _
                                             IsTaxIsDepreciate, faInvNumLastState.TaxLiqRem, _
-                                            faInvNumLastState.TaxUslLifeRem, TaxDepSum, If(tempDate = Date.MinValue, faInvNumLastState.DefIncCalcLastDate, tempDate), faInvNumLastState.DefIncBalRem, IsDefIncIsDepreciate, faInvNumLastState.DefIncUslLifeRem, _
-                                            DefIncDepSum, FinMoveLastDate, faInvNumLastState.FinFullDepRem, faInvNumLastState.TaxFullDepRem, faInvNumLastState.DefIncFullDepRem)
+                                            faInvNumLastState.TaxUslLifeRem, TaxDepSum, If(tempDate = Date.MinValue, faInvNumLastState.DefIncCalcLastDate, tempDate), faInvNumLastState.DefIncBalRem, faInvNumLastState.DefIncIsDepreciate, faInvNumLastState.DefIncUslLifeRem, _
+                                            faInvNumLastState.DefIncDepRem, FinMoveLastDate, faInvNumLastState.FinFullDepRem, faInvNumLastState.TaxFullDepRem, faInvNumLastState.DefIncFullDepRem)
 
             End If
         Next kvp
