@@ -523,7 +523,7 @@ Public Class FAMOV_Movement
                 End With
             Next
         End If
-        FACalcList = fACalcList
+        Me.FACalcList = fACalcList
     End Sub
 
     ''' <summary>
@@ -550,7 +550,7 @@ Public Class FAMOV_Movement
                     fAAMTList.Add(fAAMTRow)
                 End With
             Next
-            FAAMTList = fAAMTList
+            Me.FAAMTList = fAAMTList
         Else
             Dim faAMTDic As New Dictionary(Of Integer, FAAMTRow)
             For Each faRow As FAAMTRow In FAAMTList
