@@ -939,11 +939,12 @@ Public Class FAREC_RVL_PRTInner
             Dim mFAInvNumState1 As FAInvNumState = BOS.CS().GetCalcSummsUpToByOpID(InvNumID, New FAInvNumState(), FinCalcDocOpID, True)
             Dim mFAInvNumState2 As FAInvNumState = BOS.CS().GetCalcSummsUpToByOpID(InvNumID, New FAInvNumState(), TaxCalcDocOpID, True)
 
-            Dim mFAInvNumStateLast As New FAInvNumState
+            Dim mFAInvNumStateLast As FAInvNumState = mFAInvNumLastState
             Dim AMTLastDocDate As Date
             BOS.CS().GetFALastAMTDocument(.InvNumID, InvNumCode, Nothing, AMTLastDocDate, Nothing)
             BOS.CS().GetFinDepreciationSummsUptoOpID(.InvNumID, FinCalcDocOpID, finRestLifeDep)
             BOS.CS().GetTaxDepreciationSummsUptoOpID(.InvNumID, TaxCalcDocOpID, taxRestLifeDep)
+            defIncRestLifeDep = .DefIncDepRem
 
             FAEngine.UpdateFARestNew(.InvNumID, .MoveLastDate, .State, .Department, .EmplIDResp, .BalSyntAccount, .DepSyntAccount, .ExpSyntAccount,
                                            .DefIncBalSyntAccount, .DefIncDepSyntAccount, .DefIncExpSyntAccount, finCalcLastDate, .FinBalRem, IsFinCalcDocWithoutPostSumsNCC, .FinLiqRem, mFAInvNumState1.FinUslLifeRem, finRestLifeDep, TaxCalcLastDate, .TaxBalRem, IsTaxCalcDocWithoutPostSumsNCC, .TaxLiqRem, mFAInvNumState2.TaxUslLifeRem, taxRestLifeDep, If(DefIncCalcLastDate = Nothing, .DefIncCalcLastDate, DefIncCalcLastDate), .DefIncBalRem, IsDefIncCalcDocWithoutPostSumsNCC, mFAInvNumStateLast.DefIncUslLifeRem, defIncRestLifeDep, AMTLastDocDate, .FinFullDepRem, .TaxFullDepRem, .DefIncFullDepRem)
