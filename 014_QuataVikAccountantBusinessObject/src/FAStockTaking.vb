@@ -404,7 +404,8 @@ Public Class FAStockTaking
     End Sub
 
     ''' <summary>
-    ''' Each stock-taking row is copied through the row's own Clone into a new row object.
+    ''' Each stock-taking and surplus row is copied through the row's own Clone into a new row
+    ''' object.
     ''' </summary>
     Friend Overrides Function Clone() As Document
         Dim mClone As New FAStockTaking(BOS)
@@ -421,7 +422,11 @@ Public Class FAStockTaking
                 FaStockTakingUnit.Clone(CloneFaStockTakingListUnit)
                 mClone.FAStockTakingList.Add(CloneFaStockTakingListUnit)
             Next
-            .FASurplusList = FASurplusList
+            For Each FaSurplusUnit As FASurplusSpecificationRow In FASurplusList
+                Dim CloneFaSurplusListUnit As New FASurplusSpecificationRow()
+                FaSurplusUnit.Clone(CloneFaSurplusListUnit)
+                mClone.FASurplusList.Add(CloneFaSurplusListUnit)
+            Next
         End With
         Return mClone
     End Function
