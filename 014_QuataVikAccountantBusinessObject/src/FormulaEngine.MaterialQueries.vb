@@ -88,7 +88,7 @@ Partial Public Class FormulaEngine
         Dim ListStorages As New List(Of String)
         If Not String.IsNullOrWhiteSpace(Storages) Then
             For Each Sklad In Split(Storages.Trim, ",")
-                ListStorages.Add(Sklad)
+                ListStorages.Add(Sklad.Trim)
             Next
         End If
         For Each MT In Split(Materials.Trim, ",")
@@ -377,8 +377,8 @@ Partial Public Class FormulaEngine
 
 
     Private Function GetMTTurnSaleSum(bGetQty As Boolean, SummaType As CommonConst.SummaTypes, MT As String, StartDate As Date, EndDate As Date) As Decimal
-        ' bGetQty is passed to the query, but it is not part of this key.
-        Dim sKey As String = "MTTurnSaleSum" & ColKeyDelimiter & SummaType & ColKeyDelimiter & MT & ColKeyDelimiter & StartDate & ColKeyDelimiter & EndDate
+        ' bGetQty is passed to the query and is also part of this key.
+        Dim sKey As String = "MTTurnSaleSum" & ColKeyDelimiter & bGetQty & ColKeyDelimiter & SummaType & ColKeyDelimiter & MT & ColKeyDelimiter & StartDate & ColKeyDelimiter & EndDate
 
         If Not DictForPreventDoubleCalcMTRemTurn.ContainsKey(sKey) Then
             Dim MaterialRow = BOS.Cache.Materials.GetMaterialByCode(MT, True)
@@ -393,7 +393,7 @@ Partial Public Class FormulaEngine
     End Function
 
     Private Function GetMTTurnSaleSumByStorage(bGetQty As Boolean, SummaType As CommonConst.SummaTypes, MT As String, StartDate As Date, EndDate As Date, Storage As String) As Decimal
-        Dim sKey As String = "MTTurnSaleSumByStorage" & ColKeyDelimiter & SummaType & ColKeyDelimiter & MT & ColKeyDelimiter & StartDate & ColKeyDelimiter & EndDate & ColKeyDelimiter & Storage
+        Dim sKey As String = "MTTurnSaleSumByStorage" & ColKeyDelimiter & bGetQty & ColKeyDelimiter & SummaType & ColKeyDelimiter & MT & ColKeyDelimiter & StartDate & ColKeyDelimiter & EndDate & ColKeyDelimiter & Storage
         If Not DictForPreventDoubleCalcMTRemTurn.ContainsKey(sKey) Then
             Dim MaterialRow = BOS.Cache.Materials.GetMaterialByCode(MT, True)
             ' Both the material and the storage must be known. Otherwise 0 is returned and nothing
@@ -411,7 +411,7 @@ Partial Public Class FormulaEngine
     End Function
     Private Function GetMTTurnSaleSumByPartner(bGetQty As Boolean, SummaType As CommonConst.SummaTypes, MT As String, StartDate As Date, EndDate As Date, Partner As String) As Decimal
         ' The partner code is stored in the key, while the query receives the partner's PartID.
-        Dim sKey As String = "MTTurnSaleSumByPartner" & ColKeyDelimiter & SummaType & ColKeyDelimiter & MT & ColKeyDelimiter & StartDate & ColKeyDelimiter & EndDate & ColKeyDelimiter & Partner
+        Dim sKey As String = "MTTurnSaleSumByPartner" & ColKeyDelimiter & bGetQty & ColKeyDelimiter & SummaType & ColKeyDelimiter & MT & ColKeyDelimiter & StartDate & ColKeyDelimiter & EndDate & ColKeyDelimiter & Partner
         If Not DictForPreventDoubleCalcMTRemTurn.ContainsKey(sKey) Then
             Dim MaterialRow = BOS.Cache.Materials.GetMaterialByCode(MT, True)
             If MaterialRow IsNot Nothing Then
