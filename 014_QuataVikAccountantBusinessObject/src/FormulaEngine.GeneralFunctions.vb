@@ -125,7 +125,7 @@ Partial Public Class FormulaEngine
     End Function
 
     Public Function GetReceivedServSumByCode(ByVal servCode As String, Optional ByVal dateBegin As Date = Nothing, Optional ByVal dateEnd As Date = Nothing) As Decimal
-        Return BOS.CS().GetReceivedServSumByCode(servCode, GetStartDate(dateBegin), GetLastDate(dateEnd))
+        Return BOS.CS().GetReceivedServSumByCode(servCode, If(dateBegin = Date.MinValue, DateFirst, dateBegin), If(dateEnd = Date.MinValue, DateLast, dateEnd))
     End Function
 
     Public Function GetCompanyName() As String
