@@ -339,9 +339,8 @@ ByVal StartDate As Date, ByVal EndDate As Date, ByVal SyntAccountDb As String, B
         ' the same arguments share one server call and one cached entry.
         Dim key As String = "PartTurnDbCr" & ColKeyDelimiter & PartnerDb & ColKeyDelimiter & PartnerCr & ColKeyDelimiter & StartDate & ColKeyDelimiter & EndDate & ColKeyDelimiter & SyntAccountDb & ColKeyDelimiter & SyntAccountCr & ColKeyDelimiter & CurrCodeDb & ColKeyDelimiter & CurrCodeCr
         If Not DictForPreventDoubleCalcAccountTurnDbCr.ContainsKey(key) Then
-            ' A value of -1 means no partner filter on that side. An unknown or blank code also
-            ' leaves -1, so an unknown debit partner paired with a known credit partner becomes a
-            ' credit-only filter rather than a zero result.
+            ' A value of -1 means no partner filter on that side. A blank code also leaves -1, and
+            ' an unknown partner code on either side returns a zero result.
             Dim PartID As Integer = -1
             Dim PartIDCr As Integer = -1
             ' Part is reused for the credit lookup. After that, only PartID and PartIDCr carry the
@@ -351,16 +350,20 @@ ByVal StartDate As Date, ByVal EndDate As Date, ByVal SyntAccountDb As String, B
                 Part = BOS.Cache.Partners.GetPartnerByCode(PartnerDb, True)
                 If Not Part Is Nothing Then
                     PartID = Part.PartID
+                Else
+                    Return 0D
                 End If
             End If
             If Not String.IsNullOrWhiteSpace(PartnerCr) Then
                 Part = BOS.Cache.Partners.GetPartnerByCode(PartnerCr, True)
                 If Not Part Is Nothing Then
                     PartIDCr = Part.PartID
+                Else
+                    Return 0D
                 End If
             End If
 
-            ' When neither partner resolves, this returns zero without calling the server and
+            ' When both partner codes are blank, this returns zero without calling the server and
             ' without caching the result.
             If PartID = -1 AndAlso PartIDCr = -1 Then
                 Return 0D
