@@ -15,8 +15,8 @@ Partial Public Class FormulaEngine
                                                   AnalyticGroup2 As String, CurrCode As String,
                                                   StartDate As Date, EndDate As Date) As TurnOversCurrAndNCC
         Dim GroupKey As String
-        ' IsNullOrWhiteSpace treats Nothing, "" and spaces alike, so a blank group is left out
-        ' of the key and all three forms share one cache entry.
+        ' IsNullOrWhiteSpace treats Nothing, "" and spaces alike, so a blank group adds no text
+        ' to the key and all three forms share one cache entry.
         If String.IsNullOrWhiteSpace(AnalyticGroup1) AndAlso String.IsNullOrWhiteSpace(AnalyticGroup2) Then
             ' "Turn" plus the delimiter equals the "Turn||" literal in the leaf function, so
             ' both functions build the same key from the same inputs and share one dictionary.
@@ -29,7 +29,7 @@ Partial Public Class FormulaEngine
         ElseIf Not String.IsNullOrWhiteSpace(AnalyticGroup1) Then
             GroupKey = "Turn" + ColKeyDelimiter + SyntAccount + ColKeyDelimiter + AnalyticGroup1 + ColKeyDelimiter + StartDate + ColKeyDelimiter + EndDate + ColKeyDelimiter + CurrCode
         Else
-            GroupKey = "Turn" + ColKeyDelimiter + SyntAccount + ColKeyDelimiter + AnalyticGroup2 + ColKeyDelimiter + StartDate + ColKeyDelimiter + EndDate + ColKeyDelimiter + CurrCode
+            GroupKey = "Turn" + ColKeyDelimiter + SyntAccount + ColKeyDelimiter + ColKeyDelimiter + AnalyticGroup2 + ColKeyDelimiter + StartDate + ColKeyDelimiter + EndDate + ColKeyDelimiter + CurrCode
         End If
 
         ' Dictionary.Add throws on a duplicate key, so this check must test the same key that
@@ -123,7 +123,7 @@ Partial Public Class FormulaEngine
         ElseIf Not String.IsNullOrWhiteSpace(AnalyticGroup1) Then
             GroupKey = "Turn||" + SyntAccount + ColKeyDelimiter + AnalyticGroup1 + ColKeyDelimiter + StartDate + ColKeyDelimiter + EndDate + ColKeyDelimiter + CurrCode
         Else
-            GroupKey = "Turn||" + SyntAccount + ColKeyDelimiter + AnalyticGroup2 + ColKeyDelimiter + StartDate + ColKeyDelimiter + EndDate + ColKeyDelimiter + CurrCode
+            GroupKey = "Turn||" + SyntAccount + ColKeyDelimiter + ColKeyDelimiter + AnalyticGroup2 + ColKeyDelimiter + StartDate + ColKeyDelimiter + EndDate + ColKeyDelimiter + CurrCode
         End If
 
         If Not DictForPreventDoubleCalcAccountTurn.ContainsKey(GroupKey) Then
