@@ -40,13 +40,13 @@ Namespace GE.TBC
                     Case "gemini:AdditionalInformation"
                         rowInfo.AdditionalInformation = node.InnerText
                     Case "gemini:PaidIn"
-                        ' If TryParse rejects the text, the amount stays at 0 and no error is
-                        ' raised. Parsing uses the current culture's number format.
-                        Decimal.TryParse(node.InnerText, rowInfo.PaidIn)
+                        ' Empty text leaves the amount at 0; other text that is not a number in
+                        ' the current culture's format raises a FormatException.
+                        rowInfo.PaidIn = ParseAmount(node.InnerText)
                     Case "gemini:PaidOut"
-                        Decimal.TryParse(node.InnerText, rowInfo.PaidOut)
+                        rowInfo.PaidOut = ParseAmount(node.InnerText)
                     Case "gemini:Balance"
-                        Decimal.TryParse(node.InnerText, rowInfo.Balance)
+                        rowInfo.Balance = ParseAmount(node.InnerText)
                     Case "gemini:TransactionType"
                         rowInfo.TransactionType = node.InnerText
                     Case "gemini:DocumentDate"
@@ -72,6 +72,11 @@ Namespace GE.TBC
                 End Select
             Next
             Return rowInfo
+        End Function
+
+        Private Shared Function ParseAmount(ByVal text As String) As Decimal
+            If String.IsNullOrWhiteSpace(text) Then Return 0D
+            Return Decimal.Parse(text)
         End Function
 
     End Class
