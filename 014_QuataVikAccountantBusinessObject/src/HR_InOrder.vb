@@ -55,6 +55,16 @@ Public Class HR_InOrder
         End Set
     End Property
 
+    ''' <summary>
+    ''' The date the order's rows are written with. DateOn is kept in the body only for hiring
+    ''' orders, so other order types date their rows with DocDate.
+    ''' </summary>
+    Private ReadOnly Property OrderDate() As Date
+        Get
+            Return If(DocType = DocumentType.HR_InOrderDoc, DateOn, DocDate)
+        End Get
+    End Property
+
     Public Sub New(ByVal BOS As BusinessObjectsServer, Optional ByVal ETLExportState As String = "")
         Me.New(BOS, Guid.Empty, ETLExportState)
         mEmplFeesHolds = New List(Of Employee.EmplFeeHold)
@@ -219,7 +229,7 @@ Public Class HR_InOrder
             'inserts the EmplFeesHolds tables
             If mEmplFeesHolds.Count > 0 Then
                 For Each FeesHold As Employee.EmplFeeHold In mEmplFeesHolds
-                    WGEngine.HRAddOrderSumms(ISN, EmplIDRespIn, DateOn, FeesHold.Code, FeesHold.Summa, FeesHold.IsDefault)
+                    WGEngine.HRAddOrderSumms(ISN, EmplIDRespIn, OrderDate, FeesHold.Code, FeesHold.Summa, FeesHold.IsDefault)
                 Next
             End If
 
@@ -233,17 +243,17 @@ Public Class HR_InOrder
                 ' An empty department or position means no change, so no change order is recorded
                 ' for it.
                 If Not String.IsNullOrWhiteSpace(Department) Then
-                    WGEngine.HRAddDepChangeOrder(ISN, EmplIDRespIn, DateOn, DocNum, Department)
+                    WGEngine.HRAddDepChangeOrder(ISN, EmplIDRespIn, OrderDate, DocNum, Department)
                 End If
 
                 If Not String.IsNullOrWhiteSpace(Position) Then
-                    WGEngine.HRAddPositionChangeOrder(ISN, EmplIDRespIn, DateOn, DocNum, Position)
+                    WGEngine.HRAddPositionChangeOrder(ISN, EmplIDRespIn, OrderDate, DocNum, Position)
                 End If
 
                 'insert the EmplFeesHolds tables
                 If mEmplFeesHolds.Count > 0 Then
                     For Each FeesHold As Employee.EmplFeeHold In mEmplFeesHolds
-                        WGEngine.HRAddOrderSumms(ISN, EmplIDRespIn, DateOn, FeesHold.Code, FeesHold.Summa, FeesHold.IsDefault)
+                        WGEngine.HRAddOrderSumms(ISN, EmplIDRespIn, OrderDate, FeesHold.Code, FeesHold.Summa, FeesHold.IsDefault)
                     Next
                 End If
 
@@ -278,9 +288,9 @@ Public Class HR_InOrder
                     .CommandText = "asp_updateWEmplPositionHI"
                     .Parameters.Add("@ISN", SqlDbType.UniqueIdentifier).Value = ISN
                     .Parameters.Add("@EmplID", SqlDbType.Int).Value = EmplIDRespIn
-                    ' SmallDateTime parameter, so DateOn must lie within the SQL Server
+                    ' SmallDateTime parameter, so the order date must lie within the SQL Server
                     ' smalldatetime range.
-                    .Parameters.Add("@ORDERDATE", SqlDbType.SmallDateTime).Value = DateOn
+                    .Parameters.Add("@ORDERDATE", SqlDbType.SmallDateTime).Value = OrderDate
                     .Parameters.Add("@ORDERNUM", SqlDbType.NVarChar, 16).Value = DocNum
                     ' Position and department codes go as fixed 3-character values, and DocNum as
                     ' up to 16 characters.
@@ -299,7 +309,7 @@ Public Class HR_InOrder
                     .Parameters.Clear()
                     .CommandText = "asp_updateWEmplDepHI"
                     .Parameters.Add("@ISN", SqlDbType.UniqueIdentifier).Value = ISN
-                    .Parameters.Add("@ORDERDATE", SqlDbType.SmallDateTime).Value = DateOn
+                    .Parameters.Add("@ORDERDATE", SqlDbType.SmallDateTime).Value = OrderDate
                     .Parameters.Add("@ORDERNUM", SqlDbType.NVarChar, 16).Value = DocNum
                     .Parameters.Add("@EmplID", SqlDbType.Int).Value = EmplIDRespIn
                     .Parameters.Add("@DEPARTMENT", SqlDbType.NChar, 3).Value = Department
