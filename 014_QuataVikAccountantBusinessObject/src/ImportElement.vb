@@ -176,9 +176,8 @@ Public Class ImportElement
         params.MinimumWage = CDec(7142857) / 1000000
         ' 7638889 / 1000000 = 7.638889, computed in Decimal.
         params.MinimumWageWithPension = CDec(7638889) / 1000000
-        ' 738255 / 1000000 = 0.738255. This has one digit fewer than the two values above, so it
-        ' is not on the same scale.
-        params.NewMinimumWageWithPension = CDec(738255) / 1000000
+        ' 738255 / 100000 = 7.38255, on the same scale as the two values above.
+        params.NewMinimumWageWithPension = CDec(738255) / 100000
         params.WgAvgCoeffForWorkersCompensation = CDec(21)
         params.WgAvgCoeffForMaternityBenefit = CDec(30.4)
         params.WgNewBenefitAvgCaclDate = DateSerial(2015, 1, 1)
