@@ -73,9 +73,9 @@ Namespace Integrity
 
       Dim MTGroupDict = BOS.Cache.MTGroup.GetDictionary()
 
-      ' Only leaf accounts are loaded. A material account not found here is reported as not
-      ' existing, even if it exists as a parent.
-      Dim listCOA = BOS.Cache.Accounts.GetList(Directories.ChartOfAccountsNodeType.Leaf, Directories.ChartOfAccountsPartnerIdentType.All, "")
+      ' All accounts are loaded, so a parent account is reported as incorrect rather than as not
+      ' existing.
+      Dim listCOA = BOS.Cache.Accounts.GetList(Directories.ChartOfAccountsNodeType.All, Directories.ChartOfAccountsPartnerIdentType.All, "")
 
       Dim dictCOA = New Dictionary(Of String, Boolean)
 
