@@ -106,8 +106,9 @@ Namespace InternetBank
     End Sub
 
     ''' <summary>
-    ''' Only fPARTCODE is coalesced to an empty string in the query. The other columns are read
-    ''' without NULL checks, and fDOCTYPE and fDOCSTATE are read as bytes.
+    ''' Only fPARTCODE is coalesced to an empty string in the query, and a NULL fPARTNAME is read as
+    ''' an empty string. The other columns are read without NULL checks, and fDOCTYPE and fDOCSTATE
+    ''' are read as bytes.
     ''' </summary>
     Protected Overrides Sub ProcessDataReaderRow(ByVal reader As System.Data.SqlClient.SqlDataReader)
       Dim row = New CorrespondentDocumentRow
@@ -123,7 +124,7 @@ Namespace InternetBank
       row.Comment = reader.GetString(fCommentOrdinal)
       row.PartID = reader.GetInt32(fPartIDOrdinal)
       row.PartCode = reader.GetString(fPartCodeOrdinal)
-      row.PartName = reader.GetString(fPartNameOrdinal)
+      row.PartName = If(reader.IsDBNull(fPartNameOrdinal), "", reader.GetString(fPartNameOrdinal))
       MyBase.AddRow(row)
     End Sub
   End Class
