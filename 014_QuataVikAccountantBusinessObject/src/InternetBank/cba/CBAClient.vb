@@ -149,7 +149,11 @@ Namespace InternetBank.cba
                             list.Add(row)
                         End If
                     End If
-                    nextAvailableDate = rates.NextAvailableDate
+                    If rates Is Nothing Then
+                        nextAvailableDate = Nothing
+                    Else
+                        nextAvailableDate = rates.NextAvailableDate
+                    End If
                 Loop
             Next
             Return list
