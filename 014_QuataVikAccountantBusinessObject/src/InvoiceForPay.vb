@@ -135,7 +135,7 @@ Public Class InvoiceForPay
                 MTL_Row.QuantityUnit = mtRow.UnitBrief
                 MTL_Row.InitialPrice = mtRow.InitPrice
                 MTL_Row.Discount = mtRow.Discount
-                MTL_Row.Price = mtRow.InitPrice
+                MTL_Row.Price = mtRow.Price
                 MTL_Row.Amount = mtRow.Summa
                 MTL_Row.ExpenseSyntAccount = mtRow.ExpenseSyntAcc
                 MTL_Row.IncomeSyntAccount = mtRow.IncomeSyntAcc
