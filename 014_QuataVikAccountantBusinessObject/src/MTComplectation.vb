@@ -484,10 +484,17 @@ Public Class MTComplectation
 
     Private Sub ValidationComplectParts(ByVal sr As Core.StoreRequest)
         ' Drafts may have no rows and no expense storage. A posted document needs rows, and needs
-        ' an expense storage as soon as any material row exists.
+        ' an expense storage as soon as any material row exists. Outside convert mode, posting a
+        ' new, draft or deleted document also needs a nonzero Quantity, as StoreDataToTable
+        ' divides by it.
         If Not sr.MakeDraft Then
             If ComplectPartsList.Count = 0 Then
                 Throw New ASException(String.Format(Core.Resources.NamedListIsEpmty, Core.Resources.ItemList), "ComplectPartsList")
+            End If
+            If Not BOS.ConvertMode AndAlso StateNewOrDraftOrDeleted AndAlso Quantity = 0 Then
+                Dim quantityInfo As New DevExpress.XtraEditors.DXErrorProvider.ErrorInfo()
+                PropertyValidators.PositiveValidate(Quantity, quantityInfo, Core.Resources.Quantity)
+                Throw New ASException(quantityInfo.ErrorText, "Quantity")
             End If
             If String.IsNullOrWhiteSpace(StorageExpense) Then
                 For Each row In ComplectPartsList
