@@ -272,7 +272,7 @@ Public Class MTExpense
                                 Else
                                     newMTSpecRow.ExpenseMethod = .GetString(expMethodOrd)
                                 End If
-                                If IsDraft AndAlso newMTSpecRow.PartyMethod = QuataVik.Core.Resources.PartySelected Then
+                                If IsDraft AndAlso .GetBoolean(partyMethodOrd) Then
                                     Dim mtPredicate As New MTRowFindPredicate(newMTSpecRow.RowId)
                                     Dim ts As List(Of PartyRow) = MTExpDocSelectedPartiesList.FindAll(AddressOf mtPredicate.FindGridRowInList)
                                     For Each tpartyrow As PartyRow In ts
