@@ -106,7 +106,7 @@ Public Class MTExpensePrint
                             .ExpenseAcc = Reader.GetString(IndAcc)
                             .IncomeAcc = Reader.GetString(IndOtherCorObject)
                             .Name = Reader.GetString(IndName)
-                            .FullName = Reader.GetString(IndFullName)
+                            .FullName = If(String.IsNullOrWhiteSpace(Reader.GetString(IndFullName)), .Name, Reader.GetString(IndFullName))
                             .Code = Reader.GetString(IndCode)
                             .Summ = Reader.GetDecimal(IndSumm).RoundAs(2)
                             ' The unit's fraction flag decides whether quantity keeps 4
