@@ -432,6 +432,12 @@ Public Class MTImportDeclaration
         ' the data is imported. A draft saved again as a draft keeps its rows as edited.
         If (IsDraft AndAlso Not sr.MakeDraft) OrElse sr.IsImported Then
             RefreshMTList()
+            If Me.StateNewOrDraftOrDeleted Then
+                Summ = CustomsFee
+                For Each row As MTImportDeclarationSpecificationRow In MTList
+                    Summ += row.CustomsDuty + row.VATSumma
+                Next
+            End If
         End If
         If Me.StateNewOrDraftOrDeleted Then
             DocumentGridRow.ValidateList(MTList, Nothing, False)
@@ -825,7 +831,9 @@ Public Class MTImportDeclaration
                 row.Clone(newRow)
                 .MTList.Add(newRow)
             Next
-            .SummsList = SummsList
+            For Each summRow As MTImportDeclarationSummsRow In SummsList
+                .SummsList.Add(New MTImportDeclarationSummsRow() With {.CNFEACode = summRow.CNFEACode, .TotalCustomsValue = summRow.TotalCustomsValue, .TotalCustomsDutyPercent = summRow.TotalCustomsDutyPercent, .TotalVATPercent = summRow.TotalVATPercent})
+            Next
             .DistrSumBy = DistrSumBy
             .MaxRowId = MaxRowId
             If BOS.Params().CopyDocumentEntries Then
