@@ -528,13 +528,13 @@ Public Class MTIncome
                             Cost = row.Cost
                             row.CostVAT = Cost
                             Summa = row.Summa
-                            ' Here the VAT adjustment is applied to every row, without
-                            ' checking row.VAT, and no separate VAT amount is passed on.
-                            If IncludeVATInCost AndAlso VATType = "1" Then
+                            ' Here the VAT adjustment is applied only to rows flagged with
+                            ' VAT, and no separate VAT amount is passed on.
+                            If IncludeVATInCost AndAlso VATType = "1" AndAlso row.VAT Then
                                 Summa += BOS.CS.CalcVATAmountByType(row.Summa, VATType, 2)
                                 Cost = (Summa / row.Quantity).RoundAs(4)
                                 row.CostVAT = Cost
-                            ElseIf Not IncludeVATInCost AndAlso VATType = "2" Then
+                            ElseIf Not IncludeVATInCost AndAlso VATType = "2" AndAlso row.VAT Then
                                 Summa -= BOS.CS.CalcVATAmountByType(row.Summa, VATType, 2)
                                 row.CostVAT = (Summa / row.Quantity).RoundAs(4)
                             End If
@@ -663,11 +663,11 @@ Public Class MTIncome
                             Cost = row.Cost
                             row.CostVAT = Cost
                             Summa = row.Summa
-                            If IncludeVATInCost AndAlso VATType = "1" Then
+                            If IncludeVATInCost AndAlso VATType = "1" AndAlso row.VAT Then
                                 Summa += BOS.CS.CalcVATAmountByType(row.Summa, VATType, 2)
                                 Cost = (Summa / row.Quantity).RoundAs(4)
                                 row.CostVAT = Cost
-                            ElseIf Not IncludeVATInCost AndAlso VATType = "2" Then
+                            ElseIf Not IncludeVATInCost AndAlso VATType = "2" AndAlso row.VAT Then
                                 Summa -= BOS.CS.CalcVATAmountByType(row.Summa, VATType, 2)
                                 row.CostVAT = (Summa / row.Quantity).RoundAs(4)
                             End If
@@ -1043,7 +1043,7 @@ Public Class MTIncome
                              .Analytic2CodeDb = analytic2CodeDb,
                              .CurrCodeDb = BOS.NCC,
                              .SyntAccountCodeCr = PartnerSyntAcc.Trim,
-                             .PartCodeCr = PartnerCode.Trim,
+                             .PartCodeCr = partCodeCr,
                              .Analytic1CodeCr = analytic1CodeCr,
                              .Analytic2CodeCr = analytic2CodeCr,
                              .CurrCodeCr = CurrCode,
@@ -1071,7 +1071,7 @@ Public Class MTIncome
                                          .Analytic2CodeDb = analytic2CodeDbVAT,
                                          .CurrCodeDb = BOS.NCC,
                                          .SyntAccountCodeCr = PartnerSyntAcc.Trim,
-                                         .PartCodeCr = PartnerCode.Trim,
+                                         .PartCodeCr = partCodeCr,
                                          .Analytic1CodeCr = analytic1CodeCr,
                                          .Analytic2CodeCr = analytic2CodeCr,
                                          .CurrCodeCr = CurrCode,
@@ -1108,7 +1108,7 @@ Public Class MTIncome
             ' document's ISN; a new or draft document uses the plain remainder lookup. Either
             ' way, cost is then read as the prepayment remainder.
             If StoredInDb AndAlso Not IsDraftOrDeleted Then
-                If part.Ident AndAlso Not String.IsNullOrWhiteSpace(PartnerCode) Then
+                If Not part Is Nothing AndAlso part.Ident AndAlso Not String.IsNullOrWhiteSpace(PartnerCode) Then
                     ' Получаем PartID партнера из документа
                     Dim tmpPart As PartnersCacheRow = BOS.Cache.Partners.GetPartnerByCode(PartnerCode, True)
                     If Not tmpPart Is Nothing Then
@@ -1124,7 +1124,7 @@ Public Class MTIncome
                 End If
 
             Else
-                If part.Ident AndAlso Not String.IsNullOrWhiteSpace(PartnerCode) Then
+                If Not part Is Nothing AndAlso part.Ident AndAlso Not String.IsNullOrWhiteSpace(PartnerCode) Then
                     ' Получаем PartID партнера из документа
                     Dim tmpPart As PartnersCacheRow = BOS.Cache.Partners.GetPartnerByCode(PartnerCode, True)
                     If Not tmpPart Is Nothing Then
@@ -1152,7 +1152,7 @@ Public Class MTIncome
                                 {.SyntAccountCodeDb = PartnerSyntAcc.Trim,
                                  .Analytic1CodeDb = analytic1CodeCr,
                                  .Analytic2CodeDb = analytic2CodeCr,
-                                 .PartCodeDb = If(part.Ident, PartnerCode.Trim, ""),
+                                 .PartCodeDb = partCodeCr,
                                  .CurrCodeDb = CurrCode,
                                  .SyntAccountCodeCr = PrePaymentSyntAcc.Trim,
                                  .PartCodeCr = partCodePrePay,
