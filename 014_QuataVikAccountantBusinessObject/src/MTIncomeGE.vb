@@ -150,6 +150,8 @@ Public Class MTIncomeGE
         MyBase.GettingCodesFromIdentifiers()
         RSWayBillStatus = SetRSWayBillStatus(Left(SpecField, 1))
         ShippingType = Mid(SpecField, 2, 1)
+        RSInvoiceState = CType(CInt(Val(Mid(SpecField, 3, 1))), RSInvoiceStates)
+        RSInvoiceStatus = CType(CInt(Val(Mid(SpecField, 4, 1))), RSInvoiceStatuses)
         ' Positions 3 and 4 hold the invoice state and status. Numbers and ids start at 5 and
         ' are right-padded, so they are trimmed here.
         WayBillN = Mid(SpecField, 5, 13).TrimEnd()
