@@ -437,6 +437,7 @@ Public Class MTIncomeRem
                     If Not StoredInDb Then
                         If BOS.ArchivationMode Then
                             row.RowID = ARowID
+                            MIRowID = row.RowID
                             ARowID += 1
                         End If
 
