@@ -519,7 +519,7 @@ Public Class MTInvoiceGEPrint
         ' VAT type "3" has a single-line label, so no VAT line is appended.
         If Not VATType = "3" Then
             TotalSumm &= ControlChars.Cr & CurrencyFormat((Doc.SummVAT * CurrExchngRate / CurrExchngBase).RoundAs(2), 16, 2)
-            WayBillTotalSumm &= ControlChars.Cr & CurrencyFormat((WayBillTotalVATSumm * CurrExchngRate / CurrExchngBase).RoundAs(2), 16, 2)
+            WayBillTotalSumm &= ControlChars.Cr & CurrencyFormat(WayBillTotalVATSumm, 16, 2)
 
         End If
 
