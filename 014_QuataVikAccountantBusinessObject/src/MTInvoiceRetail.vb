@@ -717,7 +717,7 @@ Public Class MTInvoiceRetail
                             Dim qu As QntUnitsRow = BOS.Cache.QntUnits.GetQntUnitByCode(serv.Unit, False)
                             If qu IsNot Nothing Then line.UnitFraction = qu.Fraction
                         End If
-                        If sr.IsImported Then
+                        If sr.IsImported AndAlso serv IsNot Nothing Then
                             If String.IsNullOrWhiteSpace(line.ItemName) Then
                                 line.ItemName = If(String.IsNullOrWhiteSpace(serv.FullCaption), serv.Caption, serv.FullCaption)
                             End If
@@ -735,7 +735,7 @@ Public Class MTInvoiceRetail
                     End If
                     'ИД55317
                     If sr.IsImported Then
-                        If String.IsNullOrWhiteSpace(line.ItemName) Then
+                        If String.IsNullOrWhiteSpace(line.ItemName) AndAlso invNumItem IsNot Nothing Then
                             line.ItemName = If(String.IsNullOrWhiteSpace(invNumItem.FullCaption), invNumItem.Caption, invNumItem.FullCaption)
                         End If
                         If String.IsNullOrWhiteSpace(line.UnitBrief) Then
