@@ -190,7 +190,7 @@ Public Class MTInvoiceRetailPrint
         TotalSumm = mTotalSumma.CurrencyFormat
         ' The VAT amount goes after vbCr so it lines up with the second line of
         ' DocumentsTotalLabel, which also uses vbCr.
-        If Doc.VATType = "1" OrElse (Doc.DocType = DocumentType.InvoiceForPayDoc AndAlso Doc.VATType = "2") Then
+        If Doc.VATType.Trim = "1" OrElse (Doc.DocType = DocumentType.InvoiceForPayDoc AndAlso Doc.VATType.Trim = "2") Then
             TotalSumm &= vbCr & Doc.SummVAT.RoundAs(2).CurrencyFormat
         End If
     End Sub
