@@ -106,7 +106,7 @@ Public Class MTInvoiceUnitGEPrint
 			Next
 
 			' Only the first waybill's shipping start date feeds the month and year fields.
-			If .WayBillList(0).ShippingStartDate IsNot Nothing Then
+			If .WayBillList.Count > 0 AndAlso .WayBillList(0).ShippingStartDate IsNot Nothing Then
 				With .WayBillList(0).ShippingStartDate
 					ShippingStartDateMonthInWords = CType(.Value, Date).MonthName(False, True)
 					ShippingStartDateYear = DateAndTime.Year(CType(.Value, Date))
