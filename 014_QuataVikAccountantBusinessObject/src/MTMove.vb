@@ -404,7 +404,7 @@ Public Class MTMove
 								mtNewDocLine.ExpenseMethod = .GetString(f7)
 							End If
 
-							If Me.IsDraft AndAlso mtNewDocLine.PartyMethod = Core.Resources.PartySelected Then
+							If Me.IsDraft AndAlso .GetBoolean(f14) Then
 								Dim rowPredicate = New MTRowFindPredicate(mtNewDocLine.RowID)
 								Dim predicateList = MTExpDocSelectedPartiesList.FindAll(AddressOf rowPredicate.FindGridRowInList)
 
