@@ -841,7 +841,7 @@ Public Class MTOverheadExp
             ' as the prepayment balance. A stored, posted document uses the netting variant,
             ' which also receives this document's ISN.
             If StoredInDb AndAlso Not IsDraftOrDeleted Then
-                If partTj.Ident AndAlso Not String.IsNullOrWhiteSpace(Me.SupplierCode) Then
+                If partTj IsNot Nothing AndAlso partTj.Ident AndAlso Not String.IsNullOrWhiteSpace(Me.SupplierCode) Then
                     Dim psCache = Me.BOS.Cache.Partners.GetPartnerByCode(Me.SupplierCode, True)
                     If psCache IsNot Nothing Then
                         BOS.CS.GetRemByPartAndAnalyticsForAccNetting(Me.PrePaymentSyntAcc, psCache.PartID, accAnalytic1Code, accAnalytic2Code, CurrCode, Me.DocDate, Me.ISN, curRowAmountCurr, curRowAmount)
@@ -854,7 +854,7 @@ Public Class MTOverheadExp
                     BOS.CS.GetRemByPartAndAnalyticsForAccNetting(Me.PrePaymentSyntAcc, -1, accAnalytic1Code, accAnalytic2Code, CurrCode, Me.DocDate, Me.ISN, curRowAmountCurr, curRowAmount)
                 End If
             Else
-                If partTj.Ident AndAlso Not String.IsNullOrWhiteSpace(Me.SupplierCode) Then
+                If partTj IsNot Nothing AndAlso partTj.Ident AndAlso Not String.IsNullOrWhiteSpace(Me.SupplierCode) Then
                     Dim psCache = Me.BOS.Cache.Partners.GetPartnerByCode(Me.SupplierCode, True)
                     If psCache IsNot Nothing Then
                         BOS.CS.GetRemByPartAndAnalytics(Me.PrePaymentSyntAcc, psCache.PartID, accAnalytic1Code, accAnalytic2Code, CurrCode, Me.DocDate, curRowAmountCurr, curRowAmount)
@@ -873,7 +873,7 @@ Public Class MTOverheadExp
                 entries.Add(New EntriesEngine.EntriesRow(Me) With
                 {
                     .SyntAccountCodeDb = Me.SupplierSyntAcc,
-                    .PartCodeDb = If(partTj.Ident, Me.SupplierCode.Trim, ""),
+                    .PartCodeDb = If(partTj IsNot Nothing AndAlso partTj.Ident, Me.SupplierCode.Trim, ""),
                     .CurrCodeDb = Me.CurrCode,
                     .Analytic1CodeDb = SupplierAccAn1,
                     .Analytic2CodeDb = SupplierAccAn2,
