@@ -123,7 +123,7 @@ Public Class MTOverheadExpPrint
                         With il
                             .Code = rs.GetString(iexMTCode)
                             .Name = rs.GetString(iexMTName)
-                            .FullName = rs.GetString(iexFullName)
+                            .FullName = If(String.IsNullOrWhiteSpace(rs.GetString(iexFullName)), rs.GetString(iexMTName), rs.GetString(iexFullName))
                             .UnitBrief = rs.GetString(iexUnitBrief)
                             ' Quantities keep 4 decimals and amounts keep 2, the same as the
                             ' header total.
