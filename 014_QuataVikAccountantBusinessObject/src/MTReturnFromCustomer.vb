@@ -635,18 +635,18 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                 Next
             End If
         Else
-            ' The refresh stops at the first row whose party belongs to another document, so
-            ' then nothing is updated. Parties get the customer only when there is no base
-            ' document.
+            ' The refresh stops at the first material row whose party belongs to another
+            ' document, so then nothing is updated. Parties get the customer only when there is
+            ' no base document.
             If StoredInDb Then
                 For Each Row As MTInvoiceRetail.MTInvoiceSpecificationRow In MTList
-                    If Row.PartyBase <> ISN Then Exit Sub
+                    If Row.ItemType = CStr(InvoiceRowType.Materials) AndAlso Row.PartyBase <> ISN Then Exit Sub
                 Next
 
                 MTEngine.UpdateMTHIRows(CustomerID, "")
                 If BaseISN = Guid.Empty Then
                     For Each Row As MTInvoiceRetail.MTInvoiceSpecificationRow In MTList
-                        MTEngine.UpdateParty(CustomerID, Row.RowID)
+                        If Row.ItemType = CStr(InvoiceRowType.Materials) Then MTEngine.UpdateParty(CustomerID, Row.RowID)
                     Next
                 End If
             End If
@@ -686,8 +686,8 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
             For Each MTParty As CommonServices.MTExpDocSpecListRow In MTPartiesList
                 If MTParty.Qty <= QtyMayBeReturned Then
                     QtyMayBeReturned -= MTParty.Qty
+                    counter += 1
                     If QtyMayBeReturned = 0D Then
-                        MTPartiesList.Remove(MTParty)
                         Exit For
                     End If
                 Else
@@ -697,6 +697,7 @@ Public Class MTReturnFromCustomer : Inherits MTInvoiceGE
                     Exit For
                 End If
             Next
+            MTPartiesList.RemoveRange(0, counter)
 
             ' The running total for this material includes this row, so the next row with the
             ' same material starts after it.
