@@ -376,6 +376,8 @@ Public Class MTReturnToSupplierGE
         ' single-character status fields.
         RSWayBillStatus = QuataVik.Core.GE.Common.GECommon.SetRSWayBillStatus(Left(SpecField, 1))
         ShippingType = Mid(SpecField, 2, 1)
+        RSInvoiceState = CType(CInt(Val(Mid(SpecField, 3, 1))), QuataVik.Core.GE.Common.RSInvoiceStates)
+        RSInvoiceStatus = CType(CInt(Val(Mid(SpecField, 4, 1))), QuataVik.Core.GE.Common.RSInvoiceStatuses)
         'Շեղանակային դ/դ համարը
         WayBillN = Mid(SpecField, 5, 13).TrimEnd()
         'Շեղանակային դ/դ անիկատորը
@@ -1003,6 +1005,8 @@ Public Class MTReturnToSupplierGE
 
                     ' Analytics on the party account are filled only when that account exists in
                     ' the cache.
+                    rowAnalytic1 = ""
+                    rowAnalytic2 = ""
                     currentAcc = BOS.Cache.Accounts().GetAccountByCode(src_row.SyntAcc.Trim(), False)
                     If currentAcc IsNot Nothing Then
                         If currentAcc.Analytic1 Then
