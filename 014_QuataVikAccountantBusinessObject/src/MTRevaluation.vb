@@ -373,7 +373,7 @@ Public Class MTRevaluation
                             ' A negative quantity or a non-positive new price aborts the store
                             ' with an exception while rows are being written.
                             If row.Quantity < 0 Then Throw New ASException(String.Format(Resources.Resources.QuantityIsPositiveForMT, row.MTCode))
-                            If row.Quantity > row.Quantity.RoundAs(0) AndAlso Not row.UnitFraction Then
+                            If row.Quantity <> Fix(row.Quantity) AndAlso Not row.UnitFraction Then
                                 Throw New ASException(String.Format(Resources.Resources.MTQntUnitHavntFractionalPart, row.MTCode))
                             End If
                             If row.NewCost <= 0 Then Throw New ASException(String.Format(Resources.Resources.PriceIsPositiveForMT, row.MTCode))
