@@ -132,6 +132,13 @@ Public Class NotificationsProcessor
         Catch ex As Exception
             returnValue = -1
             message = ex.Message
+        Finally
+            If NBRatesClient IsNot Nothing Then
+                Try
+                    NBRatesClient.Close()
+                Catch
+                End Try
+            End If
         End Try
 
         Return returnValue
