@@ -663,6 +663,7 @@ Public Class Partner
       .Caption = Caption
       .FullCaption = FullCaption
       .Type = Type
+      .Foreign = Foreign
       .TaxCode = TaxCode
       .VATPayer = VATPayer
       .Address = Address
