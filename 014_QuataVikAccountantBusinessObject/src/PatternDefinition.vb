@@ -167,8 +167,8 @@ Public Class PatternDefinition
                     End If
             End Select
         Next
-        ' A body with no complex ROW entry leaves Rows as Nothing rather than an empty list.
-        mRows = lstTransRows
+        ' A body with no complex ROW entry leaves Rows as an empty list.
+        mRows = If(lstTransRows, New List(Of EntriesEngine.PatternRow))
     End Sub
 
 #Region " Storage "
@@ -304,7 +304,7 @@ Public Class PatternDefinition
         pd.Caption = Caption
 
         For Each row As EntriesEngine.PatternRow In mRows
-            pd.Rows.Add(row)
+            pd.Rows.Add(row.Clone())
         Next
 
         Return pd
