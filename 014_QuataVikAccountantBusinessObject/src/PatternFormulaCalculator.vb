@@ -181,11 +181,13 @@ Public Class PatternFormulaCalculator
             With ptrnrow
                 row.PatRowNum = ind
                 row.SyntAccountCodeDbPat = .SyntAccountCodeDb
+                AccRoot = ""
                 row.SyntAccountCodeDb = evalAccountExpression(.SyntAccountCodeDb, bReadOnly, ind, "DBACC", AccRoot)
                 row.SyntAccountCodeDbIsReadOnly = bReadOnly
                 row.SyntAccountCodeDbRoot = AccRoot
 
                 row.SyntAccountCodeCrPat = .SyntAccountCodeCr
+                AccRoot = ""
                 row.SyntAccountCodeCr = evalAccountExpression(.SyntAccountCodeCr, bReadOnly, ind, "CRACC", AccRoot)
                 row.SyntAccountCodeCrIsReadOnly = bReadOnly
                 row.SyntAccountCodeCrRoot = AccRoot
