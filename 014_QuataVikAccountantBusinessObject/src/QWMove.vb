@@ -225,6 +225,7 @@ Public Class QWMove
                                        ' A draft takes the material's current expense method; a
                                        ' posted document keeps the method stored with the row.
                                        If Me.IsDraft Then .ExpenseMethod = Rdr.GetString(MTExpMethodIdx) Else .ExpenseMethod = Rdr.GetString(ExpMethodIdx)
+                                       .PartyMethod = If(Rdr.GetBoolean(PartyMethod), QuataVik.Core.Resources.PartySelected, QuataVik.Core.Resources.AutoSelection)
                                        If Me.IsDraft AndAlso .PartyMethod = QuataVik.Core.Resources.PartySelected Then
                                            Dim pred = New MTRowFindPredicate(.RowID)
                                            Dim prList = QWExpDocSelectedPartiesList.FindAll(AddressOf pred.FindGridRowInList)
@@ -236,7 +237,6 @@ Public Class QWMove
                                        End If
                                        .MTCode = Rdr.GetString(MTCodeIdx)
                                        .UnitFraction = Rdr.GetBoolean(UnitFractionIdx)
-                                       .PartyMethod = If(Rdr.GetBoolean(PartyMethod), QuataVik.Core.Resources.PartySelected, QuataVik.Core.Resources.AutoSelection)
                                        ' A deleted document has no restored parties, so every row
                                        ' is shown as auto selection.
                                        If Me.IsDeleted Then .PartyMethod = QuataVik.Core.Resources.AutoSelection
@@ -302,7 +302,8 @@ Public Class QWMove
            End If
 
 
-           If sr.RegenerateEntries AndAlso ValidateOnRegenerateSystemEntries(sr) Then
+           Dim regenerate As Boolean = sr.RegenerateEntries AndAlso ValidateOnRegenerateSystemEntries(sr)
+           If regenerate Then
 
                Dim entries = GenerateSystemEntries()
                SetNewEntryList()
@@ -424,6 +425,14 @@ Public Class QWMove
 
                    End If
 
+               End If
+
+               ' Entries are built again once the expense pass has set the row sums.
+               If regenerate AndAlso sr.MakeDraft = False Then
+                   SetNewEntryList()
+                   For Each en In GenerateSystemEntries()
+                       AddNewEntry(en)
+                   Next en
                End If
 
                If Me.StateNewOrDraftOrDeleted Then
