@@ -131,7 +131,7 @@ Public Class QWMovePrint
                                 .MTID = Reader.GetInt32(OrdMTID)
                                 .RowID = Reader.GetInt32(OrdRowID)
                                 .Name = Reader.GetString(OrdCaption)
-                                .FullName = Reader.GetString(OrdFullCaption)
+                                .FullName = If(String.IsNullOrWhiteSpace(Reader.GetString(OrdFullCaption)), .Name, Reader.GetString(OrdFullCaption))
                                 .Code = Reader.GetString(OrdCode)
                                 .Summ = Reader.GetDecimal(OrdSumm).RoundAs(2)
                                 ' Fractional units keep 4 decimals of quantity, and all other
