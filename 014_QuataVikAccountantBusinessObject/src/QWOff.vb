@@ -239,6 +239,7 @@ Public Class QWOff
         Dim SelectedPartiesList As List(Of PartyRow)
         Dim ExpensedPartiesList As New List(Of PartyRow)
         Dim QW As Decimal
+        Dim entriesRegenerated As Boolean = False
 
         RemoveIllegalChars()
         QWEngine.Initialize()
@@ -290,6 +291,7 @@ Public Class QWOff
         End If
 
         If sr.RegenerateEntries AndAlso Me.ValidateOnRegenerateSystemEntries(sr) Then
+            entriesRegenerated = True
             Dim di As List(Of EntriesEngine.EntriesRow) = GenerateSystemEntries()
             Me.SetNewEntryList()
             For Each d In di
@@ -435,6 +437,13 @@ Public Class QWOff
                 ' The total is recalculated after expensing and before MyBase.Store, so the base
                 ' store sees it. Convert mode keeps the imported total.
                 Me.Summ = CalcQWListSumm()
+                ' Regenerated entries are rebuilt from the line amounts set by expensing.
+                If entriesRegenerated Then
+                    Me.SetNewEntryList()
+                    For Each d In GenerateSystemEntries()
+                        AddNewEntry(d)
+                    Next
+                End If
             End If
             MyBase.Store(sr)
         End If
