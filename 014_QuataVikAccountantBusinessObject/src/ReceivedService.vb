@@ -728,7 +728,7 @@ Public Class ReceivedService
 						BOS.CS().GetRemByPartAndAnalyticsForAccNetting(PrePaymentSyntAcc, -1, mCrAnalytic1, mCrAnalytic2, CurrCode, DocDate, ISN, mSummCurr, mSummNCC)
 					End If
 				Else
-					If partAccount IsNot Nothing AndAlso partAccount.Ident AndAlso
+					If prePayAccount IsNot Nothing AndAlso prePayAccount.Ident AndAlso
 					   Not String.IsNullOrWhiteSpace(PartnerCode) Then
 						Dim part As PartnersCacheRow = BOS.Cache.Partners.GetPartnerByCode(PartnerCode, False)
 						If part IsNot Nothing Then
