@@ -100,9 +100,9 @@ Partial Public Class Reconciliation
     Public Overrides Sub Load(mISN As Guid)
         MyBase.Load(mISN)
 
-        ' Lines are read only while OurCalcsList is empty, so calling Load on an instance that
-        ' already holds calc rows does not append them a second time.
-        If OurCalcsList.Count = 0 Then
+        ' Lines are read only while both lists are empty, so calling Load on an instance that
+        ' already holds rows does not append them a second time.
+        If OurCalcsList.Count = 0 AndAlso ReconcilationAccountsList.Count = 0 Then
             Dim obj As ReconcilationSpecificationRow
             Dim obj2 As ReconcilationAccountSpecificationRow
             Dim col1, col2, col3, col4, col5, col6, col7, col8, col9, col10, col11 As Integer
