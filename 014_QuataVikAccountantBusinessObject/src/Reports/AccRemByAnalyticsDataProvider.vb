@@ -59,7 +59,7 @@ Namespace Reports
                 ' The partner columns are wrapped in isnull because of the LEFT JOIN, so GetString
                 ' gets "" instead of DBNull.
                 SelectSQL = " SELECT  " & _
-                            " ACCREST.fACC, fCUR, fCURREM AS CURREM, fREM AS REM" & _
+                            " ACCREST.fACC, fCUR, SUM(fCURREM) AS CURREM, SUM(fREM) AS REM" & _
                             " , CHARTOFACC.fIDENT, " & _
                             " CHARTOFACC.fANALYTIC1," & _
                             " CHARTOFACC.fANALYTIC2 ," & _
@@ -94,10 +94,18 @@ Namespace Reports
                     "           ON (ANALYTIC2.fCODE = ACCREST.fANALYTIC2) "
                 End If
                 ' No filter is applied: every ACCREST row with a matching CHARTOFACC entry is
-                ' returned.
+                ' counted.
                 WhereSQL = " WHERE 1 = 1 "
 
                 .CommandText = SelectSQL & FromSQL & WhereSQL
+                .CommandText &= " GROUP BY ACCREST.fACC, fCUR, CHARTOFACC.fIDENT, CHARTOFACC.fANALYTIC1, CHARTOFACC.fANALYTIC2, " & _
+                                " CHARTOFACC.fTYPE, CHARTOFACC.fCAPTION, ACCREST.fPARTID, fPARTCODE, PART.fCAPTION, PART.fTYPE "
+                If mByAnalytic1Rem Then
+                    .CommandText &= ", ACCREST.fANALYTIC1, ANALYTIC1.fCAPTION "
+                End If
+                If mByAnalytic2Rem Then
+                    .CommandText &= ", ACCREST.fANALYTIC2, ANALYTIC2.fCAPTION "
+                End If
                 ' The sort keys follow the grouping, so the analytic codes join the order only
                 ' when they are selected.
                 .CommandText &= " ORDER BY ACCREST.fACC, fPARTCODE "
