@@ -72,7 +72,7 @@ Public Class AccountsInitialRemsDataProvider
         With result
             .Connection = Me.BOS.Connection()
             .CommandTimeout = Me.BOS.ReportQueryTimeout
-            strSelectFields = " SELECT   ACCREST.fACC, fCUR, fINITCURREM AS INITCURREM, fINITREM AS INITREM" & " , CHARTOFACC.fIDENT,  CHARTOFACC.fANALYTIC1, CHARTOFACC.fANALYTIC2 " & _
+            strSelectFields = " SELECT   ACCREST.fACC, fCUR, SUM(fINITCURREM) AS INITCURREM, SUM(fINITREM) AS INITREM" & " , CHARTOFACC.fIDENT,  CHARTOFACC.fANALYTIC1, CHARTOFACC.fANALYTIC2 " & _
                 ", CHARTOFACC.fTYPE" & ", CHARTOFACC.fCAPTION AS fACCCAPTION "
             strSelectFrom = " FROM ACCREST WITH(#Lock#) INNER JOIN CHARTOFACC WITH(#Lock#) " & _
                 "           ON (ACCREST.fACC = CHARTOFACC.fACC) "
@@ -132,14 +132,18 @@ Public Class AccountsInitialRemsDataProvider
                 ' The key must be an AccountsInitialRemsRowKey, or CType throws.
                 Dim K As AccountsInitialRemsRow.AccountsInitialRemsRowKey = CType(Key, AccountsInitialRemsRow.AccountsInitialRemsRowKey)
 
-                ' The analytic codes from the key filter the row only when the partner breakdown
-                ' is on. With only analytic flags set, the key matches on account and currency
-                ' alone.
+                ' The partner and each analytic code from the key filter the row only when the
+                ' matching breakdown flag is on. Otherwise the list sums over them.
                 If Me.mByPartnerRem Then
-                    strWhere = strWhere & _
-                        " AND (ACCREST.fPARTID = @PartID AND ACCREST.fANALYTIC1 = @Analytic1Code AND ACCREST.fANALYTIC2 = @Analytic2Code) "
+                    strWhere = strWhere & " AND ACCREST.fPARTID = @PartID "
                     .Parameters.Add("@PartID", SqlDbType.Int).Value = K.PartID
+                End If
+                If Me.mByAnalytic1Rem Then
+                    strWhere = strWhere & " AND ACCREST.fANALYTIC1 = @Analytic1Code "
                     .Parameters.Add("@Analytic1Code", SqlDbType.NVarChar, 12).Value = K.Analytic1
+                End If
+                If Me.mByAnalytic2Rem Then
+                    strWhere = strWhere & " AND ACCREST.fANALYTIC2 = @Analytic2Code "
                     .Parameters.Add("@Analytic2Code", SqlDbType.NVarChar, 12).Value = K.Analytic2
                 End If
                 strWhere = strWhere & _
@@ -158,6 +162,16 @@ Public Class AccountsInitialRemsDataProvider
                 " ORDER BY ACCREST.fACC, fCUR "
             Else
                 .CommandText = strSelectFields & strSelectFrom & strWhere
+                .CommandText = .CommandText & " GROUP BY ACCREST.fACC, fCUR, CHARTOFACC.fIDENT, CHARTOFACC.fANALYTIC1, CHARTOFACC.fANALYTIC2, CHARTOFACC.fTYPE, CHARTOFACC.fCAPTION "
+                If Me.mByPartnerRem Then
+                    .CommandText = .CommandText & ", ACCREST.fPARTID, fPARTCODE, PART.fCAPTION, PART.fTYPE, PART.fTAXCODE "
+                End If
+                If Me.mByAnalytic1Rem Then
+                    .CommandText = .CommandText & ", ACCREST.fANALYTIC1, ANALYTIC1.fCAPTION "
+                End If
+                If Me.mByAnalytic2Rem Then
+                    .CommandText = .CommandText & ", ACCREST.fANALYTIC2, ANALYTIC2.fCAPTION "
+                End If
                 .CommandText = .CommandText & " ORDER BY "
                 ' Each optional sort column ends in a comma, so the list stays valid only because
                 ' account and currency are always appended last. For example, with partner and
@@ -281,9 +295,9 @@ Public Class AccountsInitialRemsDataProvider
             Throw New Core.ASException(String.Format(Resources.Resources.AccNotExist, SyntheticAcc))
         End If
 
-        ' This is a case-sensitive substring test against the account's currency list. An empty
-        ' CurrCode gets 1 from InStr and passes.
-        If InStr(1, Account.CurrString, CurrCode, CompareMethod.Binary) <= 0 Then
+        ' This is a case-sensitive substring test against the account's currency list. A blank
+        ' CurrCode is rejected before the test, because InStr finds an empty string anywhere.
+        If String.IsNullOrWhiteSpace(CurrCode) OrElse InStr(1, Account.CurrString, CurrCode, CompareMethod.Binary) <= 0 Then
             Throw New Core.ASException(String.Format(Resources.Resources.ValidateCurrnotAvail, SyntheticAcc, CurrCode))
         End If
 
