@@ -38,51 +38,54 @@ Namespace Reports
         Protected Overrides Sub FillData(ByVal callback As RowProcessedCallback, ByRef ts As Byte())
             For Each databaseItem In _databasesList
                 Dim bos = New BusinessObjectsServer(databaseItem.ServerName)
-                ' The database name must be set before the inner provider is created on this
-                ' connection.
-                bos.ConnectionManager.DbName = databaseItem.Name
+                Try
+                    ' The database name must be set before the inner provider is created on this
+                    ' connection.
+                    bos.ConnectionManager.DbName = databaseItem.Name
 
-                ' -1 is the value GetPartID returns when no partner is found. It stays when no
-                ' code is given for that side, or when that side's code is not resolved.
-                Dim resultPartDbId As Integer = -1
-                Dim resultPartCrId As Integer = -1
-                ' Set to False when the partner filter cannot match anything in this database, so
-                ' that database adds no rows at all.
-                Dim createProvider = True
-                GetPartnersIDs(bos, resultPartDbId, resultPartCrId, createProvider)
+                    ' -1 is the value GetPartID returns when no partner is found. It stays when no
+                    ' code is given for that side, or when that side's code is not resolved.
+                    Dim resultPartDbId As Integer = -1
+                    Dim resultPartCrId As Integer = -1
+                    ' Set to False when the partner filter cannot match anything in this database, so
+                    ' that database adds no rows at all.
+                    Dim createProvider = True
+                    GetPartnersIDs(bos, resultPartDbId, resultPartCrId, createProvider)
 
-                If createProvider Then
-                    Dim provider As New TransactionsJournalDataProvider(bos, _byPartner, _draftEntries) With {.DateBegin = Me.DateBegin,
-                                                                                                              .DateEnd = Me.DateEnd,
-                                                                                                              .PartnerGroupDb = Me.PartnerGroupDb,
-                                                                                                              .PartnerGroupCr = Me.PartnerGroupCr,
-                                                                                                              .PartnerGroupSign = Me.PartnerGroupSign,
-                                                                                                              .ShowPartners = Me.ShowPartners,
-                                                                                                              .ShowAnalytics1 = Me.ShowAnalytics1,
-                                                                                                              .Analytic1CodeDb = Me.Analytic1CodeDb,
-                                                                                                              .Analytic1CodeCr = Me.Analytic1CodeCr,
-                                                                                                              .Analytic1CodeSign = Me.Analytic1CodeSign,
-                                                                                                              .ShowAnalytics2 = Me.ShowAnalytics2,
-                                                                                                              .Analytic2CodeDb = Me.Analytic2CodeDb,
-                                                                                                              .Analytic2CodeCr = Me.Analytic2CodeCr,
-                                                                                                              .Analytic2CodeSign = Me.Analytic2CodeSign,
-                                                                                                              .AccountCodeDb = Me.AccountCodeDb,
-                                                                                                              .AccountCodeCr = Me.AccountCodeCr,
-                                                                                                              .AccountCodeSign = Me.AccountCodeSign,
-                                                                                                              .PartnerDbID = resultPartDbId,
-                                                                                                              .PartnerCrID = resultPartCrId,
-                                                                                                              .PartnerCodeSign = Me.PartnerCodeSign,
-                                                                                                              .CurrCodeDb = Me.CurrCodeDb,
-                                                                                                              .CurrCodeCr = Me.CurrCodeCr,
-                                                                                                              .CurrCodeSign = Me.CurrCodeSign,
-                                                                                                              .DocType = Me.DocType,
-                                                                                                              .DocState = Me.DocState}
-                    provider.Execute() _
-                        .ForEach(Sub(row) Me.AddRow(row))
-                End If
+                    If createProvider Then
+                        Dim provider As New TransactionsJournalDataProvider(bos, _byPartner, _draftEntries) With {.DateBegin = Me.DateBegin,
+                                                                                                                  .DateEnd = Me.DateEnd,
+                                                                                                                  .PartnerGroupDb = Me.PartnerGroupDb,
+                                                                                                                  .PartnerGroupCr = Me.PartnerGroupCr,
+                                                                                                                  .PartnerGroupSign = Me.PartnerGroupSign,
+                                                                                                                  .ShowPartners = Me.ShowPartners,
+                                                                                                                  .ShowAnalytics1 = Me.ShowAnalytics1,
+                                                                                                                  .Analytic1CodeDb = Me.Analytic1CodeDb,
+                                                                                                                  .Analytic1CodeCr = Me.Analytic1CodeCr,
+                                                                                                                  .Analytic1CodeSign = Me.Analytic1CodeSign,
+                                                                                                                  .ShowAnalytics2 = Me.ShowAnalytics2,
+                                                                                                                  .Analytic2CodeDb = Me.Analytic2CodeDb,
+                                                                                                                  .Analytic2CodeCr = Me.Analytic2CodeCr,
+                                                                                                                  .Analytic2CodeSign = Me.Analytic2CodeSign,
+                                                                                                                  .AccountCodeDb = Me.AccountCodeDb,
+                                                                                                                  .AccountCodeCr = Me.AccountCodeCr,
+                                                                                                                  .AccountCodeSign = Me.AccountCodeSign,
+                                                                                                                  .PartnerDbID = resultPartDbId,
+                                                                                                                  .PartnerCrID = resultPartCrId,
+                                                                                                                  .PartnerCodeSign = Me.PartnerCodeSign,
+                                                                                                                  .CurrCodeDb = Me.CurrCodeDb,
+                                                                                                                  .CurrCodeCr = Me.CurrCodeCr,
+                                                                                                                  .CurrCodeSign = Me.CurrCodeSign,
+                                                                                                                  .DocType = Me.DocType,
+                                                                                                                  .DocState = Me.DocState}
+                        provider.Execute() _
+                            .ForEach(Sub(row) Me.AddRow(row))
+                    End If
 
-                ' Logs out once per database, whether or not a provider was run.
-                bos.Logout()
+                Finally
+                    ' Logs out once per database, whether or not a provider was run.
+                    bos.Logout()
+                End Try
             Next
         End Sub
 
