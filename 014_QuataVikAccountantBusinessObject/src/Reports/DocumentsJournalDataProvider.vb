@@ -141,7 +141,7 @@ Public Class DocumentsJournalDataProvider
 
             ' DISTINCT is added whenever a filter joins a list table that can hold several rows
             ' per document, so each document is returned once.
-            .CommandText = " SELECT " & If((bUseAccFilter OrElse
+            .CommandText = " SELECT " & If((bUseAccFilter OrElse bUseInvNumFilter OrElse
                                            ((IsWGDocuments OrElse IsWGPayments OrElse IsHRDocuments) AndAlso needFilterByEmpl) OrElse
                                             needFilterByPartne OrElse
                                            ((IsMTDocuments OrElse IsQWDocuments) AndAlso bUseMTFilter)), "DISTINCT ", "") & "  D.fISN, D.fDATE, D.fORDERNUM, D.fDOCNUM, D.fDOCTYPE , D.fCUR, D.fSUMM, D.fDOCSTATE, D.fCOMMENT, D.fENTRYSTATE, D.fETLSTATE "
