@@ -274,9 +274,9 @@ Namespace Reports
             Dim command As New SqlClient.SqlCommand()
 
             With command
-                ' Only -1 turns off the single-asset filter. Any other value, including 0, filters
-                ' on that ID and skips the type filter.
-                If InvNumID <> -1 Then
+                ' Any ID of 0 or below, including -1, turns off the single-asset filter. A positive
+                ' value filters on that ID and skips the type filter.
+                If InvNumID > 0 Then
                     fromWhereStr += " AND AMT.fINVNUMID = @InvNumID "
 
                     .Parameters.Add("@InvNumID", SqlDbType.Int).Value = InvNumID
