@@ -478,6 +478,10 @@ Namespace Reports
                     ' the ORDER BY that groups rows by item.
                     If row.InvNumID <> prevInvNumID Then
                         prevInvNumID = row.InvNumID
+                        prevFinRemS = 0
+                        prevFinRemDepS = 0
+                        prevTaxRemS = 0
+                        prevTaxRemDepS = 0
                         With cmd_rem_s
                             .Parameters("@StartDate").Value = row.Date
                             .Parameters("@OpID").Value = row.OpID
@@ -488,27 +492,22 @@ Namespace Reports
                                     ' lines, the sums come back NULL. The opening is then zero for
                                     ' both cost and depreciation. Only the financial column is
                                     ' tested, for tax rows as well.
-                                    If reader.IsDBNull(reader.GetOrdinal("fFINBALSUM")) Then
-                                        row.CostRemS = 0
-                                        row.DeprRemS = 0
-                                    ElseIf row.Calc = "1" Then
-                                        row.CostRemS = reader.GetDecimal(reader.GetOrdinal("fFINBALSUM"))
-                                        row.DeprRemS = reader.GetDecimal(reader.GetOrdinal("fFINDEPSUM"))
-                                    ElseIf row.Calc = "2" Then
-                                        row.CostRemS = reader.GetDecimal(reader.GetOrdinal("fTAXBALSUM"))
-                                        row.DeprRemS = reader.GetDecimal(reader.GetOrdinal("fTAXDEPSUM"))
+                                    If Not reader.IsDBNull(reader.GetOrdinal("fFINBALSUM")) Then
+                                        prevFinRemS = reader.GetDecimal(reader.GetOrdinal("fFINBALSUM"))
+                                        prevFinRemDepS = reader.GetDecimal(reader.GetOrdinal("fFINDEPSUM"))
+                                        prevTaxRemS = reader.GetDecimal(reader.GetOrdinal("fTAXBALSUM"))
+                                        prevTaxRemDepS = reader.GetDecimal(reader.GetOrdinal("fTAXDEPSUM"))
                                     End If
                                 End If
                             End Using
                         End With
-                    Else
-                        If row.Calc = "1" Then
-                            row.CostRemS = prevFinRemS
-                            row.DeprRemS = prevFinRemDepS
-                        ElseIf row.Calc = "2" Then
-                            row.CostRemS = prevTaxRemS
-                            row.DeprRemS = prevTaxRemDepS
-                        End If
+                    End If
+                    If row.Calc = "1" Then
+                        row.CostRemS = prevFinRemS
+                        row.DeprRemS = prevFinRemDepS
+                    ElseIf row.Calc = "2" Then
+                        row.CostRemS = prevTaxRemS
+                        row.DeprRemS = prevTaxRemDepS
                     End If
                     ' Closing values are kept separately for each calculation, so that financial
                     ' and tax rows of the same item do not feed each other's openings.
