@@ -118,7 +118,7 @@ Public Class FACardReportDataProvider
                                           "              ) AS AMT " &
                                        "           ON (CALC.fINVNUMID = AMT.fINVNUMID) " &
                                        "   INNER JOIN FACALCLIST AS CALC2 " &
-                                       "           ON (CALC2.fOPID = AMT.fMINOPID) " &
+                                       "           ON (CALC2.fOPID = AMT.fMINOPID AND CALC2.fINVNUMID = AMT.fINVNUMID) " &
                                           "WHERE CALC.fOPID <= AMT.fMAXOPID " & If(InvNumID = -1, "", " AND CALC.fINVNUMID = @InvNumID ") &
                                           " GROUP BY CALC.fINVNUMID "
 
@@ -142,7 +142,7 @@ Public Class FACardReportDataProvider
                                             "              ) AS AMT " &
                                          "           ON (CALC.fINVNUMID = AMT.fINVNUMID) " &
                                          "   INNER JOIN FACALCLIST AS CALC2 " &
-                                         "           ON (CALC2.fOPID = AMT.fMINOPID) " &
+                                         "           ON (CALC2.fOPID = AMT.fMINOPID AND CALC2.fINVNUMID = AMT.fINVNUMID) " &
                                             "WHERE CALC.fOPID <= AMT.fMAXOPID " & If(InvNumID = -1, "", " AND CALC.fINVNUMID = @InvNumID ") &
                                             " GROUP BY CALC.fINVNUMID "
 
@@ -617,7 +617,7 @@ Public Class FACardReportDataProvider
         cmd.CommandText &= ") AS SUMMS " &
                            "  ON (INV.fINVNUMID = SUMMS.fINVNUMID) "
 
-        If EmplID <= 0 AndAlso Not String.IsNullOrWhiteSpace(Type) Then
+        If Not String.IsNullOrWhiteSpace(Type) Then
             cmd.CommandText &= "  INNER JOIN FATYPES AS FT WITH(#Lock#) " &
                                "           ON (FT.fCODE = INV.fTYPE) "
         End If
@@ -631,8 +631,8 @@ Public Class FACardReportDataProvider
             If EmplID <> -1 Then
                 cmd.CommandText &= " AND OPER.fEMPLIDRESPIN = @EmplID "
                 .Parameters.Add("@EmplID", SqlDbType.Int).Value = EmplID
-            Else
-                If Not String.IsNullOrWhiteSpace(Type) Then
+            End If
+            If Not String.IsNullOrWhiteSpace(Type) Then
                     Dim FATypeRow As FATypesCacheRow = BOS.Cache.FATypes.GetFATypeByCode(Type, True)
                     If FATypeRow Is Nothing Then
                         Throw New ASException(String.Format(QuataVik.Accountant.BusinessObjects.Resources.Resources.FATypeCodeNotExist, Type.Trim()))
@@ -640,7 +640,6 @@ Public Class FACardReportDataProvider
                     cmd.CommandText &= " AND (FT.fCODE = @FAType OR FT.fPATH LIKE @Path) "
                     .Parameters.Add("@FAType", SqlDbType.NChar, 3).Value = Type
                     .Parameters.Add("@Path", SqlDbType.NVarChar, 34).Value = FATypeRow.Path.Trim() & "!%"
-                End If
             End If
 
             ' Department is taken from OPER, the latest amortization operation, not from OPER2.
