@@ -155,7 +155,7 @@ Namespace Reports
                 ' Every GetOrdinal here must match a column that InnerMakeUpdatedSQLCommand
                 ' selects under the same flags, or GetOrdinal throws IndexOutOfRangeException.
                 ' Keep the two methods in step when adding columns.
-                If IsStartDateTypeOfDocument OrElse IsAmortisationDocumentConverted Then
+                If IsStartDateTypeOfDocument OrElse (Not mDocIsDraft AndAlso IsAmortisationDocumentConverted) Then
                     fFinUslLifeOrdinal = .GetOrdinal("fFINUSEFULLIFE")
                     fTaxUslLifeOrdinal = .GetOrdinal("fTAXUSEFULLIFE")
                 End If
@@ -195,7 +195,7 @@ Namespace Reports
                         .TaxDepSum = reader.GetDecimal(fTaxDepSumOrdinal)
                     End If
                 End If
-                If IsStartDateTypeOfDocument OrElse IsAmortisationDocumentConverted Then
+                If IsStartDateTypeOfDocument OrElse (Not mDocIsDraft AndAlso IsAmortisationDocumentConverted) Then
                     ' The stored useful life is negated on the row, so a column value of 60
                     ' becomes -60 here. GetInt16 requires a smallint column, and a NULL value
                     ' throws.
