@@ -93,7 +93,7 @@ Public Class FANewDepCalcReportDataProvider
 
             If Key IsNot Nothing Then
                 ' A key narrows the result to the single group it names.
-                strWhere = strWhere & " AND fGROUP = @FAGroup "
+                strWhere = strWhere & If(strWhere = "", " WHERE ", " AND ") & "fGROUP = @FAGroup "
                 Dim pdKey As FANewDepCalcRow.FANewDepCalcRowKey = Key
                 cmd.Parameters.Add("@FAGroup", SqlDbType.NChar, 2).Value = pdKey.FAGroup
             End If
