@@ -95,7 +95,7 @@ Namespace Reports
             ' Reloaded before reading so that GetFATypeByCode in ProcessDataReaderRow sees current
             ' types.
             BOS.Cache.FATypes.ReloadIfNecessary()
-            Using sqlcmd As SqlClient.SqlCommand = BOS.CS.MakeBaseSQL(Calc, Type, InvNumID)
+            Dim sqlcmd As SqlClient.SqlCommand = BOS.CS.MakeBaseSQL(Calc, Type, InvNumID)
                 With sqlcmd
                     ' Appended to the base query, so that query must leave a WITH clause open with
                     ' a CTE named F. OPIDS keeps, per inventory number, the highest fOPID among
@@ -119,7 +119,6 @@ Namespace Reports
                     .Parameters.Add("@EndDate", SqlDbType.SmallDateTime).Value = EndDate
                 End With
                 Return sqlcmd
-            End Using
         End Function
 
         Protected Overrides Sub BeforeFillRows(ByVal reader As SqlClient.SqlDataReader)
