@@ -61,8 +61,11 @@ Namespace Reports
                     .ShowAlsoBadRows = ShowAlsoBadRows
                 }
                 ' Rows are appended in the order of the databases list.
-                mtProvider.Execute(Nothing).ForEach(Sub(row) MyBase.AddRow(row))
-                Bos.Logout()
+                Try
+                    mtProvider.Execute(Nothing).ForEach(Sub(row) MyBase.AddRow(row))
+                Finally
+                    Bos.Logout()
+                End Try
             Next
         End Sub
 
