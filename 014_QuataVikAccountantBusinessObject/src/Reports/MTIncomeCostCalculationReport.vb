@@ -1,4 +1,5 @@
 Imports System.Collections.Generic
+Imports System.Linq
 
 Namespace Reports
     ''' <summary>
@@ -102,7 +103,7 @@ Namespace Reports
             End If
 
             Dim e = New Core.RowProcessedCallbackArgs
-            e.TotalCount = Me.Rows.Count
+            e.TotalCount = tmpResultset.Select(Function(r) r.RowID).Distinct().Count()
             e.Count = 0
             e.Rows = Me.Rows
 
@@ -142,7 +143,7 @@ Namespace Reports
                     While i < tmpResultset.Count
                         If .RowID <> tmpResultset(i).RowID Then Exit While
 
-                        If .OpType <> "F" Then
+                        If tmpResultset(i).OpType <> "F" Then
                             ' The key embeds the source document's ISN without dashes, matching
                             ' the keys returned by GetOverheadsDescriptions. DynamicValue stores
                             ' it lowercased.
