@@ -35,58 +35,60 @@ Namespace Reports
         Protected Overrides Sub FillData(callback As QuataVik.Core.RowProcessedCallback, ByRef ts() As Byte)
             For Each dtRow In _databasesList
                 Dim bos As BusinessObjectsServer = New BusinessObjectsServer(dtRow.ServerName)
-                bos.ConnectionManager().DbName = dtRow.Name
-                Dim MTID = -1
-                Dim PartID = -1
-                ' Codes that are blank or whitespace count as empty, so no lookup happens and both
-                ' ids stay -1 when they are passed on.
-                Dim MaterialCodeIsEmpty = String.IsNullOrWhiteSpace(Me.MaterialCode)
-                Dim PartnerCodeIsEmpty = String.IsNullOrWhiteSpace(Me.PartnerCode)
-                If Not MaterialCodeIsEmpty OrElse Not PartnerCodeIsEmpty Then
-                    If Not MaterialCodeIsEmpty Then
-                        Dim mt = bos.Cache.Materials().GetMaterialByCode(Me.MaterialCode, True)
-                        If mt IsNot Nothing Then
-                            MTID = mt.MTID
+                Try
+                    bos.ConnectionManager().DbName = dtRow.Name
+                    Dim MTID = -1
+                    Dim PartID = -1
+                    ' Codes that are blank or whitespace count as empty, so no lookup happens and both
+                    ' ids stay -1 when they are passed on.
+                    Dim MaterialCodeIsEmpty = String.IsNullOrWhiteSpace(Me.MaterialCode)
+                    Dim PartnerCodeIsEmpty = String.IsNullOrWhiteSpace(Me.PartnerCode)
+                    If Not MaterialCodeIsEmpty OrElse Not PartnerCodeIsEmpty Then
+                        If Not MaterialCodeIsEmpty Then
+                            Dim mt = bos.Cache.Materials().GetMaterialByCode(Me.MaterialCode, True)
+                            If mt IsNot Nothing Then
+                                MTID = mt.MTID
+                            End If
+                        End If
+                        If Not PartnerCodeIsEmpty Then
+                            Dim prt = bos.Cache.Partners().GetPartnerByCode(Me.PartnerCode, True)
+                            If prt IsNot Nothing Then
+                                PartID = prt.PartID
+                            End If
                         End If
                     End If
-                    If Not PartnerCodeIsEmpty Then
-                        Dim prt = bos.Cache.Partners().GetPartnerByCode(Me.PartnerCode, True)
-                        If prt IsNot Nothing Then
-                            PartID = prt.PartID
-                        End If
+                    ' Skip a database when a code was given but not found there. When both codes are
+                    ' given, both must be found. Example: the material is found but the given partner
+                    ' is missing, so the database is skipped.
+                    If (Not MaterialCodeIsEmpty OrElse Not PartnerCodeIsEmpty) AndAlso (MTID = -1 AndAlso PartID = -1) _
+                            OrElse (Not MaterialCodeIsEmpty AndAlso Not PartnerCodeIsEmpty) AndAlso (MTID = -1 OrElse PartID = -1) Then
+                        Continue For
                     End If
-                End If
-                ' Skip a database when a code was given but not found there. When both codes are
-                ' given, both must be found. Example: the material is found but the given partner
-                ' is missing, so the database is skipped.
-                If (Not MaterialCodeIsEmpty OrElse Not PartnerCodeIsEmpty) AndAlso (MTID = -1 AndAlso PartID = -1) _
-                        OrElse (Not MaterialCodeIsEmpty AndAlso Not PartnerCodeIsEmpty) AndAlso (MTID = -1 OrElse PartID = -1) Then
+                    ' All filters other than material and partner are copied unchanged from this
+                    ' report.
+                    Dim dp = New MTOperationsJournalDataProvider(bos, _onlyForTAccount) With {
+                        .DateBegin = Me.DateBegin,
+                        .DateEnd = Me.DateEnd,
+                        .Storage = Me.Storage,
+                        .MaterialGroup = Me.MaterialGroup,
+                        .MTID = MTID,
+                        .AccountCode = Me.AccountCode,
+                        .PartnerID = PartID,
+                        .OperationTypes = Me.OperationTypes,
+                        .CurrCode = Me.CurrCode,
+                        .ShowCurrencies = Me.ShowCurrencies,
+                        .ShowSalePrice = Me.ShowSalePrice,
+                        .ShowVATSumma = Me.ShowVATSumma,
+                        .ShowParties = Me.ShowParties,
+                        .MTCodeCaptionOption = Me.MTCodeCaptionOption,
+                        .MTGroupCodeCaptionOption = Me.MTGroupCodeCaptionOption,
+                        .StorageCodeCaptionOption = Me.StorageCodeCaptionOption,
+                        .ShowMTAdditionalColumns = Me.ShowMTAdditionalColumns
+                        }
+                    dp.Execute(Nothing).ForEach(Sub(row) AddRow(row))
+                Finally
                     bos.Logout()
-                    Continue For
-                End If
-                ' All filters other than material and partner are copied unchanged from this
-                ' report.
-                Dim dp = New MTOperationsJournalDataProvider(bos, _onlyForTAccount) With {
-                    .DateBegin = Me.DateBegin,
-                    .DateEnd = Me.DateEnd,
-                    .Storage = Me.Storage,
-                    .MaterialGroup = Me.MaterialGroup,
-                    .MTID = MTID,
-                    .AccountCode = Me.AccountCode,
-                    .PartnerID = PartID,
-                    .OperationTypes = Me.OperationTypes,
-                    .CurrCode = Me.CurrCode,
-                    .ShowCurrencies = Me.ShowCurrencies,
-                    .ShowSalePrice = Me.ShowSalePrice,
-                    .ShowVATSumma = Me.ShowVATSumma,
-                    .ShowParties = Me.ShowParties,
-                    .MTCodeCaptionOption = Me.MTCodeCaptionOption,
-                    .MTGroupCodeCaptionOption = Me.MTGroupCodeCaptionOption,
-                    .StorageCodeCaptionOption = Me.StorageCodeCaptionOption,
-                    .ShowMTAdditionalColumns = Me.ShowMTAdditionalColumns
-                    }
-                dp.Execute(Nothing).ForEach(Sub(row) AddRow(row))
-                bos.Logout()
+                End Try
             Next
 
         End Sub
