@@ -350,6 +350,7 @@ Namespace Reports
 								.Quantity += LRow.Quantity
 								If LRow.OpType = "R" OrElse LRow.OpType = "T" Then
 									.SaleSumm += LRow.SaleSumm
+									.SaleVATSumm += LRow.SaleVATSumm
 									If LRow.Quantity Then
 										' The sale price is recomputed from the combined sums.
 										' Example: 30 for 2 units plus 15 for 1 unit gives 45 / 3
