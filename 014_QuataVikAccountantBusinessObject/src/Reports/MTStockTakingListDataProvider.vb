@@ -68,7 +68,6 @@ Namespace Reports
 		''' </summary>
 		Private Function InnerMakeUpdatedSQLCommand(Optional ByVal Key As Object = Nothing) As SqlCommand
 			Dim SQLCommand As New SqlCommand()
-			Using SQLCommand
 			With SQLCommand
 				.Connection = Me.BOS.Connection()
                 ' Inner joins drop documents that have no list lines, and lines whose material or
@@ -126,7 +125,6 @@ Namespace Reports
                     .Parameters.Add("@ISN", SqlDbType.UniqueIdentifier).Value = DirectCast(Key, Guid)
                 End If
 			End With
-			End Using
 			Return SQLCommand
 		End Function
 
