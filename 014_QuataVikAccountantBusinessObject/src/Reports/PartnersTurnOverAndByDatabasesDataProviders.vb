@@ -683,25 +683,29 @@ Namespace Reports
             Dim bos As BusinessObjectsServer
             For Each dbRow As Core.Directories.DatabasesRow In _databasesList
                 bos = New BusinessObjectsServer(dbRow.ServerName)
-                bos.ConnectionManager.DbName = dbRow.Name
-                ' Each child is built from the remRepCurr and selectedRows values given to this
-                ' constructor, plus the parameters copied below.
-                Dim rows As List(Of PartnersTurnOverDataProvider.DataRow) = New PartnersTurnOverDataProvider(bos, _remRepCurr, _selectedRows) With {
-                    .DateBegin = Me.DateBegin,
-                    .DateEnd = Me.DateEnd,
-                    .PartnerGroup = Me.PartnerGroup,
-                    .PartnerCode = Me.PartnerCode,
-                    .AccountCode = Me.AccountCode,
-                    .CurrCode = Me.CurrCode,
-                    .ReportCurrTypes = Me.ReportCurrTypes,
-                    .SyntAccBalanceTypes = Me.SyntAccBalanceTypes,
-                    .ShowNullRows = Me.ShowNullRows
-                        }.Execute(Nothing)
+                Try
+                    bos.ConnectionManager.DbName = dbRow.Name
+                    ' Each child is built from the remRepCurr and selectedRows values given to this
+                    ' constructor, plus the parameters copied below.
+                    Dim rows As List(Of PartnersTurnOverDataProvider.DataRow) = New PartnersTurnOverDataProvider(bos, _remRepCurr, _selectedRows) With {
+                        .DateBegin = Me.DateBegin,
+                        .DateEnd = Me.DateEnd,
+                        .PartnerGroup = Me.PartnerGroup,
+                        .PartnerCode = Me.PartnerCode,
+                        .AccountCode = Me.AccountCode,
+                        .CurrCode = Me.CurrCode,
+                        .ReportCurrTypes = Me.ReportCurrTypes,
+                        .SyntAccBalanceTypes = Me.SyntAccBalanceTypes,
+                        .ShowNullRows = Me.ShowNullRows,
+                        .OldVersion = Me.OldVersion
+                            }.Execute(Nothing)
 
-                ' Rows keep the DatabaseName of the database they came from.
-                rows.ForEach(Sub(row) Me.AddRow(row))
+                    ' Rows keep the DatabaseName of the database they came from.
+                    rows.ForEach(Sub(row) Me.AddRow(row))
 
-                bos.Logout()
+                Finally
+                    bos.Logout()
+                End Try
             Next
 
 
@@ -754,25 +758,27 @@ Namespace Reports
             Dim bos As BusinessObjectsServer
             For Each dbRow As Core.Directories.DatabasesRow In _databasesList
                 bos = New BusinessObjectsServer(dbRow.ServerName)
-                bos.ConnectionManager.DbName = dbRow.Name
-                ' Unlike the turnover version, OldVersion and ShowExpByDate are passed through to
-                ' each child.
-                Dim rows As List(Of PartnersRemainsDataProvider.DataRow) = New PartnersRemainsDataProvider(bos, _remRepCurr, _selectedRows) With {
-                .Date = Me.Date,
-                .AccountCode = Me.AccountCode,
-                .CurrCode = Me.CurrCode,
-                .PartnerGroup = Me.PartnerGroup,
-                .PartnerCode = Me.PartnerCode,
-                .ReportCurrTypes = Me.ReportCurrTypes,
-                .SyntAccBalanceTypes = Me.SyntAccBalanceTypes,
-                .ShowNullRows = Me.ShowNullRows,
-                .ShowExpByDate = Me.ShowExpByDate,
-                .OldVersion = Me.OldVersion
-                       }.Execute(Nothing)
+                Try
+                    bos.ConnectionManager.DbName = dbRow.Name
+                    ' OldVersion and ShowExpByDate are passed through to each child.
+                    Dim rows As List(Of PartnersRemainsDataProvider.DataRow) = New PartnersRemainsDataProvider(bos, _remRepCurr, _selectedRows) With {
+                    .Date = Me.Date,
+                    .AccountCode = Me.AccountCode,
+                    .CurrCode = Me.CurrCode,
+                    .PartnerGroup = Me.PartnerGroup,
+                    .PartnerCode = Me.PartnerCode,
+                    .ReportCurrTypes = Me.ReportCurrTypes,
+                    .SyntAccBalanceTypes = Me.SyntAccBalanceTypes,
+                    .ShowNullRows = Me.ShowNullRows,
+                    .ShowExpByDate = Me.ShowExpByDate,
+                    .OldVersion = Me.OldVersion
+                           }.Execute(Nothing)
 
-                rows.ForEach(Sub(row) Me.AddRow(row))
+                    rows.ForEach(Sub(row) Me.AddRow(row))
 
-                bos.Logout()
+                Finally
+                    bos.Logout()
+                End Try
             Next
 
 
