@@ -221,7 +221,8 @@ Namespace Reports
                                     .PartCode = curRow.PartCode,
                                     .PartCaption = curRow.PartCaption,
                                     .AccType = curRow.AccType,
-                                    .OffBalance = curRow.OffBalance
+                                    .OffBalance = curRow.OffBalance,
+                                    .DatabaseName = curRow.DatabaseName
                                 }
                                 With item
                                     ' Entries whose four amounts sum to zero are skipped,
@@ -263,6 +264,8 @@ Namespace Reports
                             With curRow
                                 Dim [Rem] As Decimal
                                 Dim ReportCurrRem As Decimal
+                                ' GetRemByPartner gives the currency balance first, so here [Rem] holds
+                                ' the currency balance and ReportCurrRem the national-currency one.
                                 BOS.CS.GetRemByPartner(.AccountCode, .PartID, .CurrCode, [Date], [Rem], ReportCurrRem)
 
                                 ' isElseCurr is reused here to mean "zero balance and ShowNullRows
