@@ -68,6 +68,7 @@ Namespace Reports
                         "     GROUP BY fMTID, fTYPE) AS P_Inner " & vbCrLf &
                         "        ON P.fMTID = P_Inner.fMTID AND P.fTYPE = P_Inner.fTYPE  " & vbCrLf &
                         " 	        AND P.fDATE = P_Inner.MAXDATE " & vbCrLf &
+                        "           AND (P.fTYPE <> 3 OR P.fCUR = @CurrCode) " & vbCrLf &
                         " ) "
 
                     ' A blank currency falls back to BOS.NCC.
