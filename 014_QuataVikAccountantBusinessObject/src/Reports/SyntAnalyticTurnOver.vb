@@ -96,12 +96,18 @@ Namespace Reports
 							' matches "A!B!C". A non-accumulative group matches only its exact
 							' path.
 							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = analytic.Path.Trim() & If(analytic.Accumulative, "!%", "")
+						Else
+							WhereClause = " WHERE ACCREST.fANALYTIC1 = @Analytic "
+							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = AnalyticCode.Trim()
 						End If
 					Else
 						Dim analytic As AnalyticGroup2CacheRow = BOS.Cache.AnalyticGroup2().GetAnalyticGroup2ByCode(AnalyticCode.Trim(), True)
 						If analytic IsNot Nothing Then
 							WhereClause = " WHERE (ACCREST.fANALYTIC2 = @Analytic OR ANALYTIC2.fPATH LIKE @Analytic) "
 							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = analytic.Path.Trim() & If(analytic.Accumulative, "!%", "")
+						Else
+							WhereClause = " WHERE ACCREST.fANALYTIC2 = @Analytic "
+							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = AnalyticCode.Trim()
 						End If
 					End If
 				Else
