@@ -31,26 +31,29 @@ Namespace Reports
             For Each db As QuataVik.Core.Directories.DatabasesRow In _databasesList
 
                 Dim server As New BusinessObjectsServer(db.ServerName)
-                server.ConnectionManager().DbName = db.Name
+                Try
+                    server.ConnectionManager().DbName = db.Name
 
-                ' Every report option is copied from this provider so each database is queried
-                ' with the same settings.
-                Dim dp As New SyntheticAccountsRemainsDataProvider(server)
-                dp.Date = MyBase.Date
-                dp.AccountCode = MyBase.AccountCode
-                dp.CurrCode = MyBase.CurrCode
-                dp.ReportCurrTypes = MyBase.ReportCurrTypes
-                dp.SyntAccBalanceTypes = MyBase.SyntAccBalanceTypes
-                dp.ShowLastLevel = MyBase.ShowLastLevel
-                dp.ShowPartners = MyBase.ShowPartners
-                dp.ShowAnalytics1 = MyBase.ShowAnalytics1
-                dp.ShowAnalytics2 = MyBase.ShowAnalytics2
-                dp.ShowNullRows = MyBase.ShowNullRows
-                dp.ShowAsTree = MyBase.ShowAsTree
+                    ' Every report option is copied from this provider so each database is queried
+                    ' with the same settings.
+                    Dim dp As New SyntheticAccountsRemainsDataProvider(server)
+                    dp.Date = MyBase.Date
+                    dp.AccountCode = MyBase.AccountCode
+                    dp.CurrCode = MyBase.CurrCode
+                    dp.ReportCurrTypes = MyBase.ReportCurrTypes
+                    dp.SyntAccBalanceTypes = MyBase.SyntAccBalanceTypes
+                    dp.ShowLastLevel = MyBase.ShowLastLevel
+                    dp.ShowPartners = MyBase.ShowPartners
+                    dp.ShowAnalytics1 = MyBase.ShowAnalytics1
+                    dp.ShowAnalytics2 = MyBase.ShowAnalytics2
+                    dp.ShowNullRows = MyBase.ShowNullRows
+                    dp.ShowAsTree = MyBase.ShowAsTree
 
-                dp.Execute(Nothing).ForEach(Sub(r) AddRow(r))
+                    dp.Execute(Nothing).ForEach(Sub(r) AddRow(r))
 
-                server.Logout()
+                Finally
+                    server.Logout()
+                End Try
             Next
         End Sub
 
