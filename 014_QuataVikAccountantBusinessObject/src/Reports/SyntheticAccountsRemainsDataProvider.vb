@@ -452,9 +452,9 @@ Namespace Reports
                             PointAR(Level - 1).SummCRCurr = PointAR(Level - 1).SummCRCurr + Row.RemCrCurr.Value
                         End If
                     Else
-                        ' In tree mode, rows carrying a partner or analytic-1 code are left out of
-                        ' the parent sums. Only rows with neither code feed them.
-                        If Level <> 0 AndAlso String.IsNullOrWhiteSpace(Row.PartCode) AndAlso String.IsNullOrWhiteSpace(Row.Analytic1Code) Then
+                        ' In tree mode, rows carrying a partner, analytic-1 or analytic-2 code are
+                        ' left out of the parent sums. Only rows with none of these codes feed them.
+                        If Level <> 0 AndAlso String.IsNullOrWhiteSpace(Row.PartCode) AndAlso String.IsNullOrWhiteSpace(Row.Analytic1Code) AndAlso String.IsNullOrWhiteSpace(Row.Analytic2Code) Then
                             AddNotSkipList(Level).Skip = AddNotSkipList(Level).Skip OrElse Not Row.Skip
                             PointAR(Level - 1).SummDBNCC = PointAR(Level - 1).SummDBNCC + Row.RemDbNCC
                             PointAR(Level - 1).SummDBCurr = PointAR(Level - 1).SummDBCurr + Row.RemDbCurr.Value
@@ -677,7 +677,7 @@ Namespace Reports
                                         End If
                                         If Not String.IsNullOrWhiteSpace(.PartCode) Then
                                             .AccCodeForTree += "!" & .PartCode
-                                            .Parent = .PartCode & "!"
+                                            .Parent += .PartCode & "!"
                                         End If
 
                                         .AccCodeForTree += "!" & GroupCode
