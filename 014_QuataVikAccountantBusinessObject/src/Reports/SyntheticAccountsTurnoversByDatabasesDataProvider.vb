@@ -43,11 +43,13 @@ Public Class SyntheticAccountsTurnoversByDatabasesDataProvider
             }
 
             ' Rows are appended in list order. An empty list yields no rows.
-            p.Execute(Nothing).ForEach(Sub(row1 As DataRow)
-                                           MyBase.AddRow(row1)
-                                       End Sub)
-
-            bos.Logout()
+            Try
+                p.Execute(Nothing).ForEach(Sub(row1 As DataRow)
+                                               MyBase.AddRow(row1)
+                                           End Sub)
+            Finally
+                bos.Logout()
+            End Try
         Next
     End Sub
 
