@@ -302,6 +302,7 @@ Namespace Reports
                             ' Currency amounts come back in locals; national-currency amounts are
                             ' written straight into the row.
                             BOS.CS.GetTurnFullByAccount(.AccCode, DateBegin, DateEnd, .CurrCode, StartRemCurr, TurnOverDbCurr, TurnOverCrCurr, EndRemCurr, .StartRemNCC, .TurnOverDbNCC, .TurnOverCrNCC, .EndRemNCC)
+                            .StartRemCurr = StartRemCurr
                             .TurnOverDbCurr = TurnOverDbCurr
                             .TurnOverCrCurr = TurnOverCrCurr
                             BOS.CS.SplitRem(.StartRemNCC, .StartRemDbNCC, .StartRemCrNCC, .AccType)
@@ -348,6 +349,7 @@ Namespace Reports
                                     .Analytic2 = sw.Analytic2
 
                                     BOS.CS.GetTurnFullByAccount(.AccCode, DateBegin, DateEnd, .CurrCode, StartRemCurr, TurnOverDbCurr, TurnOverCrCurr, EndRemCurr, .StartRemNCC, .TurnOverDbNCC, .TurnOverCrNCC, .EndRemNCC)
+                                    .StartRemCurr = StartRemCurr
                                     .TurnOverDbCurr = TurnOverDbCurr
                                     .TurnOverCrCurr = TurnOverCrCurr
                                     BOS.CS.SplitRem(.StartRemNCC, .StartRemDbNCC, .StartRemCrNCC, .AccType)
