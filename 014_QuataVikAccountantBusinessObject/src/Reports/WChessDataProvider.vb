@@ -33,7 +33,7 @@ Namespace Reports
 
 
         Protected Overrides Function MakeSQLCommand() As SqlClient.SqlCommand
-            Using SQLComm As New SqlClient.SqlCommand()
+            Dim SQLComm As New SqlClient.SqlCommand()
 
                 With SQLComm
                     .CommandTimeout = BOS.ReportQueryTimeout
@@ -74,7 +74,6 @@ Namespace Reports
 
                 Return SQLComm
 
-            End Using
 
         End Function
 
