@@ -333,13 +333,14 @@ Namespace Reports
             With Row
                 .EntryDate = reader.GetDateTime(fEntryDateOrdinal)
                 .Year = Year(.EntryDate)
-                ' This takes characters 4–5 of the date as text in the current culture. It yields
-                ' the month only when that format puts a two-digit day and one separator first.
-                .Month = Mid(.EntryDate, 4, 2)
+                ' This takes the two-digit month of the date, whatever the current culture.
+                .Month = .EntryDate.ToString("MM")
                 .FactDate = reader.GetDateTime(fFactDateOrdinal)
 
                 .EmplID = reader.GetInt32(fEmplIdOrdinal)
-                .EmployeeCode = reader.GetString(fEmployeeCodeOrdinal)
+                If Not reader.IsDBNull(fEmployeeCodeOrdinal) Then
+                    .EmployeeCode = reader.GetString(fEmployeeCodeOrdinal)
+                End If
                 If Not reader.IsDBNull(fEmployeeNameOrdinal) Then
                     .EmployeeName = reader.GetString(fEmployeeNameOrdinal)
                 End If
@@ -424,7 +425,9 @@ Namespace Reports
                     Dim UpdateSQLCommand As String = "UPDATE WENTRIES" _
                                & " SET fSUMMR = @Summa" _
                                & " WHERE  fDATE = @Date AND fEMPLID = @EmplID AND fFEEHOLD = @FeeHold "
-                    Dim SelectSQLCommand As String = "SELECT fSUMMR FROM WENTRIES " _
+                    ' The caller runs Edit inside BOS.BeginTrans, so the locks the SELECT takes
+                    ' hold the pair until it commits.
+                    Dim SelectSQLCommand As String = "SELECT fSUMMR FROM WENTRIES WITH(UPDLOCK, HOLDLOCK) " _
                               & "WHERE fDATE = @Date AND fEMPLID = @EmplID AND fFEEHOLD = @FeeHold"
                     .Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = EntryKey.EntryDate
                     .Parameters.Add("@EmplID", SqlDbType.Int).Value = EntryKey.EmplID
