@@ -403,7 +403,7 @@ Namespace Reports
                                                 If (.GetBoolean(IncomeTaxFieldOrdinal) = True) AndAlso (.GetBoolean(EmplIncomeTaxFieldOrdinal) = True) Then
                                                     WMonthRow.SalaryBaseIncomeWithTax += .GetDecimal(SummFieldOrdinal)
                                                 End If
-                                                If (.GetBoolean(SumSocFeeFieldOrdinal) = True) AndAlso (.GetBoolean(EmplEmployerSocialFieldOrdinal) = True) Then
+                                                If (.GetBoolean(SumSocFeeFieldOrdinal) AndAlso .GetBoolean(EmplEmployeeSocialFieldOrdinal)) OrElse (.GetBoolean(SocAddedFieldOrdinal) AndAlso .GetBoolean(EmplEmployerSocialFieldOrdinal)) Then
                                                     WMonthRow.SalaryBaseIncomeWithSocTax += .GetDecimal(SummFieldOrdinal)
                                                 End If
 
@@ -412,7 +412,7 @@ Namespace Reports
                                                 If (.GetBoolean(IncomeTaxFieldOrdinal) = True) AndAlso (.GetBoolean(EmplIncomeTaxFieldOrdinal) = True) Then
                                                     WMonthRow.CivilContractIncomeWithTax += .GetDecimal(SummFieldOrdinal)
                                                 End If
-                                                If (.GetBoolean(SumSocFeeFieldOrdinal) = True) AndAlso (.GetBoolean(EmplEmployerSocialFieldOrdinal) = True) Then
+                                                If (.GetBoolean(SumSocFeeFieldOrdinal) AndAlso .GetBoolean(EmplEmployeeSocialFieldOrdinal)) OrElse (.GetBoolean(SocAddedFieldOrdinal) AndAlso .GetBoolean(EmplEmployerSocialFieldOrdinal)) Then
                                                     WMonthRow.CivilContractIncomeWithSocTax += .GetDecimal(SummFieldOrdinal)
                                                 End If
 
@@ -422,7 +422,7 @@ Namespace Reports
                                                 If (.GetBoolean(IncomeTaxFieldOrdinal) = True) AndAlso (.GetBoolean(EmplIncomeTaxFieldOrdinal) = True) Then
                                                     WMonthRow.OtherIncomeWithTax += .GetDecimal(SummFieldOrdinal)
                                                 End If
-                                                If (.GetBoolean(SumSocFeeFieldOrdinal) = True) AndAlso (.GetBoolean(EmplEmployerSocialFieldOrdinal) = True) Then
+                                                If (.GetBoolean(SumSocFeeFieldOrdinal) AndAlso .GetBoolean(EmplEmployeeSocialFieldOrdinal)) OrElse (.GetBoolean(SocAddedFieldOrdinal) AndAlso .GetBoolean(EmplEmployerSocialFieldOrdinal)) Then
                                                     WMonthRow.OtherIncomeWithSocTax += .GetDecimal(SummFieldOrdinal)
                                                 End If
                                         End Select
@@ -631,7 +631,6 @@ Namespace Reports
                                            (.GetBoolean(EmplEmployerSocialFieldOrdinal) AndAlso .GetBoolean(SocAddedFieldOrdinal)) Then
                                             EmplTaxTableRow.IncomeTotal += .GetDecimal(SummFieldOrdinal)
                                         End If
-                                        IncludeSumm += .GetDecimal(SummFieldOrdinal)   'не вычитаем для проверки
                                     End If
                                 End If
                             End While
@@ -882,7 +881,8 @@ Namespace Reports
                                    "PER.fSTARTDATE, PER.fENDDATE " &
                                    "FROM BEN " &
                                    "  INNER JOIN WGFACTPERIOD AS PER " &
-                                   "          ON (PER.fISN = BEN.fOPISN) "
+                                   "          ON (PER.fISN = BEN.fOPISN) " &
+                                   "ORDER BY BEN.fOPISN, BEN.fFEEHOLD "
 
                     .Parameters.Add("@DateBegin", SqlDbType.SmallDateTime).Value = DateBegin
                     .Parameters.Add("@DateEnd", SqlDbType.SmallDateTime).Value = DateEnd
@@ -1109,8 +1109,6 @@ Namespace Reports
 
                             If .HasRows Then
                                 WPayListRow = New WPayListRow
-                                N += 1
-                                WPayListRow.RowNumber = N
 
                                 SumDebet = 0
                                 SumCredit = 0
@@ -1179,6 +1177,8 @@ Namespace Reports
                                         WPayListRow.Asterisk = True
                                     End If
 
+                                    N += 1
+                                    WPayListRow.RowNumber = N
                                     WEmplPaymentsList.Add(WPayListRow)
                                 End If
                             End If
