@@ -131,7 +131,7 @@ Namespace Reports
             ' refreshed before the rows are read.
             BOS.Cache.Employees.ReloadIfNecessary()
             mWGCountries = BOS.Cache.CodeCaptionCache("COUNTRIES").GetDictionary
-            Using cm As New SqlClient.SqlCommand
+            Dim cm As New SqlClient.SqlCommand
                 With cm
                     Dim TableName As String
                     Dim SQL As String
@@ -299,7 +299,6 @@ Namespace Reports
                     .CommandText &= " ORDER BY E.fDEPARTMENT, E.fEMPLCODE "
                 End With
                 Return cm
-            End Using
         End Function
 
         ''' <summary>
