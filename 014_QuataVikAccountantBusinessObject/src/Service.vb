@@ -183,7 +183,7 @@ Public Class Service
                 End If
             End With
         End Using
-        Me.StoredInDb = True
+        If bRes Then Me.StoredInDb = True
         Return bRes
     End Function
 
@@ -535,6 +535,9 @@ Public Class Service
                     Throw New ASException(QuataVik.Core.Resources.RowChangedWhenEdited)
                 End If
             End With
+            sc.CommandType = CommandType.Text
+            sc.CommandText = "SELECT fTS FROM SERVICES WHERE fSERVID = @ServID"
+            Me.TS = CType(sc.ExecuteScalar(), Byte())
         End Using
         ' The log line reads the old ServCode, so it must run before the assignment below
         ' overwrites it. Example: old A1, new B2 gives "<OldCode> - A1, <NewCode> - B2".
