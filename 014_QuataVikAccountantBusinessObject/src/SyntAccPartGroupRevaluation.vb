@@ -401,7 +401,7 @@ Public Class SyntAccPartGroupRevaluation
                         .Analytic1CodeDb = revalRow.Analytic1Code,
                         .Analytic2CodeDb = revalRow.Analytic2Code,
                         .SyntAccountCodeCr = IncomeSyntAcc,
-                        .PartCodeCr = IncAccPartnerCode,
+                        .PartCodeCr = incPartCode,
                         .Analytic1CodeCr = incAnalytic1,
                         .Analytic2CodeCr = incAnalytic2,
                         .CurrCodeCr = BOS.NCC,
