@@ -22,6 +22,7 @@ Public Class PartnerRevaluation
     End Sub
 
     Public Overrides Sub Store(ByVal sr As StoreRequest)
+        CanRegenerateEntries = True
         If Not BOS.ConvertMode Then
             ' Only this subclass demands a partner. The base document allows an empty one and
             ' then revalues the whole account.
@@ -185,6 +186,7 @@ Public Class SyntAccRevaluation
     Public Overrides Sub Store(ByVal sr As StoreRequest)
         ' Illegal characters are removed first, so every check below sees the cleaned values.
         RemoveIllegalChars()
+        If DocType = DocumentType.SyntAccRevaluationDoc Then CanRegenerateEntries = True
         If Not BOS.ConvertMode Then
             With BOS
                 ' The date must fall in an open working period before any other check runs.
@@ -408,9 +410,10 @@ Public Class SyntAccRevaluation
 
             If CalculatedRevValue <> Decimal.Zero Then
                 ' These locals hide the properties of the same name, so the stored values are
-                ' read through Me. The locals stay empty unless the target account carries
-                ' that analytic, or when analytics are off. That keeps the entry from getting
-                ' codes the account does not use.
+                ' read through Me. The analytic locals stay empty unless the target account
+                ' carries that analytic, or when analytics are off; the expense partner follows
+                ' only the account's partner flag. That keeps the entry from getting codes the
+                ' account does not use.
                 Dim IncAccAnalyticGroup1 As String = ""
                 Dim IncAccAnalyticGroup2 As String = ""
                 Dim ExpAccAnalyticGroup1 As String = "" 'Ծախսերի Վերլուծաանի խումբ 1
@@ -473,6 +476,9 @@ Public Class SyntAccRevaluation
                             ExpenseSyntAcc = BOS.Params.ExpensesAccount
                         End If
                     End If
+
+                    Dim ExpSyntAccRow As AccountsCacheRow = If(String.IsNullOrWhiteSpace(ExpenseSyntAcc), Nothing, BOS.Cache.Accounts.GetAccountByCode(ExpenseSyntAcc, True))
+                    If ExpSyntAccRow IsNot Nothing AndAlso ExpSyntAccRow.Ident Then ExpAccPartnerCode = Me.ExpAccPartnerCode
 
                     If ParamAnalyticsCount <> 0 Then
                         If Not String.IsNullOrWhiteSpace(ExpenseSyntAcc) Then
