@@ -246,6 +246,7 @@ Partial Public Class WG_AffirmWages
             .Comment = Comment
             .Department = Department
             .FeeHold = FeeHold
+            .SetDefault = SetDefault
             For Each row As WGAffirmWagesSpecificationRow In EmplList
                 ' New rows are owned by the clone, so validation on them uses the clone's state.
                 Dim cloneRow As New WGAffirmWagesSpecificationRow(clonedDoc)
