@@ -2292,8 +2292,8 @@ Module modDocs
                 If Not String.IsNullOrWhiteSpace(Value(i).SyntAccountCodeDb) AndAlso
                    Value(i).SyntAccountCodeCr.Trim = Value(i).SyntAccountCodeDb.Trim AndAlso
                    Value(i).PartCodeDb.Trim = Value(i).PartCodeCr.Trim AndAlso
-                   Value(i).Analytic1CodeDb.Trim = Value(i).Analytic1CodeCr AndAlso
-                   Value(i).Analytic2CodeDb.Trim = Value(i).Analytic2CodeCr AndAlso
+                   Value(i).Analytic1CodeDb.Trim = Value(i).Analytic1CodeCr.Trim AndAlso
+                   Value(i).Analytic2CodeDb.Trim = Value(i).Analytic2CodeCr.Trim AndAlso
                    Value(i).CurrCodeDb.Trim = Value(i).CurrCodeCr.Trim Then
                     Value.Remove(Value(i))
                 End If
