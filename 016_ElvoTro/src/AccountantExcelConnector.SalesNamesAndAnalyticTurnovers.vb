@@ -641,7 +641,7 @@ Partial Public Class AccountantExcelConnector
         Dim MyCurrCode As String = CurrCode
 
         If InitFormulaEngine() Then
-            Return MyCalcEngine.PartTurnDbByAn2(MyPartner, MyAnalytic2, MyAnalytic1, MySyntAccount, MyDateBegin, MyDateEnd, MyCurrCode)
+            Return MyCalcEngine.PartTurnDbByAn2(MyPartner, MyAnalytic1, MyAnalytic2, MySyntAccount, MyDateBegin, MyDateEnd, MyCurrCode)
         Else
             Return 0
         End If
