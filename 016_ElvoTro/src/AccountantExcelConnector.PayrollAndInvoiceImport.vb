@@ -522,11 +522,14 @@ Partial Public Class AccountantExcelConnector
                 .AmountVAT = 0
                 .TotalAmount = 0
                 Dim StorDefined As Boolean = False
+                Dim DocStorage As String = String.Empty
                 For Each Spec In .Specification
                     ' Only item type "1" keeps a storage; other lines lose their storage and
                     ' expense account.
                     If Spec.ItemType <> CStr(1) Then
                         Spec.ExpenseSyntAccount = String.Empty
+                    ElseIf Not StorDefined Then
+                        DocStorage = Spec.Storage
                         StorDefined = True
                     End If
                     If Spec.VAT Then
@@ -540,9 +543,9 @@ Partial Public Class AccountantExcelConnector
                     .TotalAmount += Spec.Amount
                     Spec.Storage = If(Spec.ItemType = CStr(1), Spec.Storage, String.Empty)
                 Next
-                ' StorDefined is set inside the loop, so index 0 exists whenever it is True. The
-                ' value is read after the loop, when non-type-1 storages are already cleared.
-                .Storage = If(StorDefined, .Specification(0).Storage, String.Empty)
+                ' StorDefined is set inside the loop at the first type-1 line, whose storage is
+                ' kept in DocStorage before any line is cleared.
+                .Storage = If(StorDefined, DocStorage, String.Empty)
                 ' For VAT type "1" the VAT, rounded to two decimals, is added on top; for type "2"
                 ' it is only reported in AmountVAT. For example, lines of 100 and 50 with VAT of
                 ' 30 give 180 for type "1" and 150 for type "2".
