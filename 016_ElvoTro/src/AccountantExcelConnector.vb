@@ -75,7 +75,7 @@ Partial Public Class AccountantExcelConnector
         End Try
         ' Reached only after a successful login. The default period runs from the 1st of the
         ' current month to today: on the 17th, begin is the 1st and end is the 17th.
-        ExcelApplication.StatusBar = gDbName & " " & gUserName
+        If ExcelApplication IsNot Nothing Then ExcelApplication.StatusBar = gDbName & " " & gUserName
         gCurrentDate = Date.Today
         gDateBegin = DateSerial(Year(gCurrentDate), Month(gCurrentDate), 1)
         gDateEnd = Date.Today
