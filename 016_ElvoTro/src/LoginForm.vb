@@ -102,7 +102,7 @@ Public Class LoginForm
                     Select rowServerName = row.ServerName
             ' A database without its own server name falls back to the master SQL server.
             If availableServerNames.Count > 0 Then
-                ServerName = availableServerNames(0)
+                ServerName = DBSourcreList(DBList.SelectedIndex).ServerName
             End If
             If String.IsNullOrWhiteSpace(ServerName) Then
                 ServerName = BOS.MasterSQLServer
