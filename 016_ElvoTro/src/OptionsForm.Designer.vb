@@ -124,7 +124,7 @@ Partial Class OptionsForm
         '
         'ButtonOk
         '
-        Me.ButtonOk.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.ButtonOk.DialogResult = System.Windows.Forms.DialogResult.None
         Me.ButtonOk.Font = New System.Drawing.Font("Tahoma", 9.75!)
         Me.ButtonOk.Location = New System.Drawing.Point(86, 177)
         Me.ButtonOk.Name = "ButtonOk"
