@@ -79,15 +79,15 @@ Public Class OptionsForm
     Public Sub StoreOptions()
 
         Try
+            ' A reversed period raises the localized message, which the Catch shows, and
+            ' DialogResult is not set to OK.
+            If DTPPeriodBegin.Value > DTPPeriodEnd.Value Then
+                Throw New Exception(QuataVik.Core.Resources.ValidateWrongPeriod)
+            End If
+
             gDateBegin = DTPPeriodBegin.Value
             gDateEnd = DTPPeriodEnd.Value
             gCurrentDate = DTPCurrentDate.Value
-
-            ' A reversed period raises the localized message, which the Catch shows, and
-            ' DialogResult is not set to OK.
-            If gDateBegin > gDateEnd Then
-                Throw New Exception(QuataVik.Core.Resources.ValidateWrongPeriod)
-            End If
 
             Dim oldLang As Integer = gLang
             ' Index 0 stores 3 and index 1 stores 2. On load, 2 selects index 1 and any other
