@@ -230,8 +230,8 @@ Public Class Material
         ' New and the function returns False.
         If bLoaded Then
             Img = BOS.CS.LoadMTImage(MTID)
+            StoredInDb = True
         End If
-        StoredInDb = True
         Return bLoaded
     End Function
 
