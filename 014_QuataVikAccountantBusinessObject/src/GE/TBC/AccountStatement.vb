@@ -51,11 +51,10 @@ Namespace GE.TBC
                     Case "gemini:FilterDateTo"
                         result.FilterDateTo = fld.InnerText.DDMMYYYYToDate()
                     Case "gemini:StartingBalance"
-                        ' If parsing fails, TryParse leaves the balance at 0 and raises no error.
-                        ' It parses with the current culture.
-                        Decimal.TryParse(fld.InnerText, result.StartingBalance)
+                        ' Parsed as the rows' amounts are: empty text leaves the balance at 0.
+                        result.StartingBalance = StatementRow.ParseAmount(fld.InnerText)
                     Case "gemini:ClosingBalance"
-                        Decimal.TryParse(fld.InnerText, result.ClosingBalance)
+                        result.ClosingBalance = StatementRow.ParseAmount(fld.InnerText)
                 End Select
             Next
 

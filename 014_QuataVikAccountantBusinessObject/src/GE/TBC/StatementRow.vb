@@ -74,7 +74,7 @@ Namespace GE.TBC
             Return rowInfo
         End Function
 
-        Private Shared Function ParseAmount(ByVal text As String) As Decimal
+        Friend Shared Function ParseAmount(ByVal text As String) As Decimal
             If String.IsNullOrWhiteSpace(text) Then Return 0D
             Return Decimal.Parse(text)
         End Function
