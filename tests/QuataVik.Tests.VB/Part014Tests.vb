@@ -344,4 +344,11 @@ Public Class Part014Tests
         Assert.NotNull(engine("QWEngine"))
     End Sub
 
+    ' TBC: an amount that is not a number fails the parse instead of being read as 0.
+    <Fact>
+    Public Sub TBC_StatementAmountThatIsNotANumber_FailsTheParse()
+        Dim xml = TBCSample.Replace("<gemini:PaidIn>250.50</gemini:PaidIn>", "<gemini:PaidIn>250.50 GEL</gemini:PaidIn>")
+        Assert.Throws(Of FormatException)(Function() GE.TBC.AccountStatement.Parse(LoadStatement(xml)))
+    End Sub
+
 End Class
