@@ -350,7 +350,7 @@ Public Class MTMovePrint
                                     .MTID = dr.GetInt32(fMTID)
                                     .ExpenseAcc = dr.GetString(fACC)
                                     .Name = dr.GetString(fCAPTION)
-                                    .FullName = dr.GetString(fFULLCAPTION)
+                                    .FullName = If(String.IsNullOrWhiteSpace(dr.GetString(fFULLCAPTION)), .Name, dr.GetString(fFULLCAPTION))
                                     .Code = dr.GetString(fMTCODE)
                                     .Summ = dr.GetDecimal(fCOSTSUMM).RoundAs(2)
                                     ' Fractional units keep 4 decimal places. Whole units are
@@ -373,7 +373,7 @@ Public Class MTMovePrint
                                     .MTID = dr.GetInt32(fMTID)
                                     .ExpenseAcc = dr.GetString(fACC)
                                     .Name = dr.GetString(fCAPTION)
-                                    .FullName = dr.GetString(fFULLCAPTION)
+                                    .FullName = If(String.IsNullOrWhiteSpace(dr.GetString(fFULLCAPTION)), .Name, dr.GetString(fFULLCAPTION))
                                     .Code = dr.GetString(fMTCODE)
                                     .Summ = dr.GetDecimal(fCOSTSUMM).RoundAs(2)
                                     If dr.GetBoolean(fFRACTION) Then

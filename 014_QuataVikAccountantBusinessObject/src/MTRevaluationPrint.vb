@@ -79,7 +79,7 @@ Public Class MTRevaluationPrint
                                    r.Storage = .GetString(iStorage)
                                    r.Code = .GetString(iMTcode)
                                    r.Name = .GetString(iName)
-                                   r.FullName = .GetString(iFullName)
+                                   r.FullName = If(String.IsNullOrWhiteSpace(.GetString(iFullName)), r.Name, .GetString(iFullName))
                                    r.UnitBrief = .GetString(iUnitBrief)
                                    r.Quantity = .GetDecimal(iQty).RoundAs(4)
                                    r.OldCost = .GetDecimal(iCost).RoundAs(4)

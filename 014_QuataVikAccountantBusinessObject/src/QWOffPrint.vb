@@ -151,7 +151,7 @@ Public Class QWOffPrint
                                 .MTID = DataReader.GetInt32(OrdinalfMTID)
                                 .RowID = DataReader.GetInt32(OrdinalfROWID)
                                 .Name = DataReader.GetString(OrdinalfCAPTION)
-                                .FullName = DataReader.GetString(OrdinalfFULLCAPTION)
+                                .FullName = If(String.IsNullOrWhiteSpace(DataReader.GetString(OrdinalfFULLCAPTION)), .Name, DataReader.GetString(OrdinalfFULLCAPTION))
                                 .Code = DataReader.GetString(OrdinalfMTCODE)
                                 ' The sum is rounded to 2 places. Quantity keeps 4 places only for
                                 ' fractional units and is rounded to whole units otherwise. The
