@@ -336,6 +336,7 @@ Public Class QWIncomeRem
 							' list order. Row 349 stores the renumbered value.
 							If BOS.ArchivationMode Then
 								Row.RowID = _RowID
+								mMTID = Row.RowID
 								_RowID += 1
 							End If
 
