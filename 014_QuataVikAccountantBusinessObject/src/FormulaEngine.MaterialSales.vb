@@ -126,11 +126,10 @@ Partial Public Class FormulaEngine
         Dim tmpArr() As String
         Dim lstStorages As New List(Of String)
         If Not String.IsNullOrWhiteSpace(Storages) Then
-            ' Only the whole string is trimmed. Each code after a comma keeps any spaces next
-            ' to it and is looked up exactly as written.
+            ' Each code after a comma is trimmed too, so "01, 02" looks up "01" and "02".
             tmpArr = Split(Storages.Trim, ",")
             For Each strStorages In tmpArr
-                lstStorages.Add(strStorages)
+                lstStorages.Add(strStorages.Trim)
             Next
         End If
         ' Materials must not be Nothing, because Trim is called on it. An empty string splits
@@ -200,7 +199,7 @@ Partial Public Class FormulaEngine
         If Not String.IsNullOrWhiteSpace(Storages) Then
             tmpArr = Split(Storages.Trim, ",")
             For Each strStorages In tmpArr
-                lstStorages.Add(strStorages)
+                lstStorages.Add(strStorages.Trim)
             Next
         End If
         tmpArr = Split(Materials.Trim, ",")
@@ -266,7 +265,7 @@ Partial Public Class FormulaEngine
         If Not String.IsNullOrWhiteSpace(Storages) Then
             tmpArr = Split(Storages.Trim, ",")
             For Each strStorages In tmpArr
-                lstStorages.Add(strStorages)
+                lstStorages.Add(strStorages.Trim)
             Next
         End If
 
@@ -346,7 +345,7 @@ Partial Public Class FormulaEngine
         If Not String.IsNullOrWhiteSpace(Storages) Then
             tmpArr = Split(Storages.Trim, ",")
             For Each strStorages In tmpArr
-                lstStorages.Add(strStorages)
+                lstStorages.Add(strStorages.Trim)
             Next
         End If
 
@@ -413,7 +412,7 @@ Partial Public Class FormulaEngine
         If Not String.IsNullOrWhiteSpace(Storages) Then
             tmpArr = Split(Storages.Trim, ",")
             For Each strStorages In tmpArr
-                lstStorages.Add(strStorages)
+                lstStorages.Add(strStorages.Trim)
             Next
         End If
         tmpArr = Split(Materials.Trim, ",")
