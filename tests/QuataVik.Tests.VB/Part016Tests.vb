@@ -86,4 +86,36 @@ Public Class Part016Tests
         Assert.Equal("", ModMain.gUserName)
         Assert.Equal("", ExcelApp.StatusBar)
     End Sub
+
+    ''' <summary>OK on a reversed period reports it and leaves the options open, with the add-in's period unchanged.</summary>
+    <Fact>
+    Public Sub Options_WithAReversedPeriod_StayOpenAndKeepThePeriod()
+        ModMain.gCurrentDate = #3/17/2026#
+        ModMain.gDateBegin = #3/1/2026#
+        ModMain.gDateEnd = #3/17/2026#
+        Dim frm As New OptionsForm
+        Dim stage As Integer = 0, errors As Integer = 0, openAfterError As Boolean = False
+        Using timer As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                           If f IsNot frm AndAlso f.Modal AndAlso f.DialogResult = DialogResult.None Then errors += 1 : f.DialogResult = DialogResult.OK : stage = 2 : Return
+                                       Next
+                                       If stage = 0 AndAlso frm.Visible Then
+                                           stage = 1
+                                           CType(frm.Controls("DTPPeriodBegin"), DateControl).Value = #3/20/2026#
+                                           frm.BeginInvoke(Sub() CType(frm.Controls("ButtonOk"), Button).PerformClick())
+                                       ElseIf stage = 2 Then
+                                           openAfterError = frm.Visible
+                                           frm.DialogResult = DialogResult.Cancel
+                                       End If
+                                   End Sub
+            timer.Start()
+            frm.ShowDialog()
+        End Using
+
+        Assert.Equal(1, errors)
+        Assert.True(openAfterError)
+        Assert.Equal(#3/1/2026#, ModMain.gDateBegin)
+        Assert.Equal(#3/17/2026#, ModMain.gDateEnd)
+    End Sub
 End Class
