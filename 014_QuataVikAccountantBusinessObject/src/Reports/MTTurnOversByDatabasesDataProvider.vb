@@ -52,10 +52,13 @@ Namespace Reports
 					.MTGroupCodeCaptionOption = Me.MTGroupCodeCaptionOption, .StorageCodeCaptionOption = Me.StorageCodeCaptionOption
 				}
 				' Rows are appended database by database, in the order of the list.
-				provider.Execute(Nothing).ForEach(Sub(row)
-													  MyBase.AddRow(row)
-												  End Sub)
-				server.Logout()
+				Try
+					provider.Execute(Nothing).ForEach(Sub(row)
+														  MyBase.AddRow(row)
+													  End Sub)
+				Finally
+					server.Logout()
+				End Try
 			Next
 		End Sub
 
