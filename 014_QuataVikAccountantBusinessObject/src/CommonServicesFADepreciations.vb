@@ -520,7 +520,7 @@ Partial Public Class CommonServices
         Dim SqlSelect As String = " SELECT INV.* "
         Dim strUnion As String = String.Empty
 
-        Using comm As New SqlCommand
+        Dim comm As New SqlCommand
             With comm
                 FAType = FAType.Trim
                 ' InvNumID -1 means "no asset filter". An asset ID takes precedence over FAType,
@@ -582,7 +582,6 @@ Partial Public Class CommonServices
             End With
 
             Return comm
-        End Using
     End Function
 
     Friend Function MakeBaseSQLForNewDepCalc(ByVal Calc As String, ByVal FAType As String, ByVal FAGroup As String, ByVal InvNumID As Integer) As SqlCommand

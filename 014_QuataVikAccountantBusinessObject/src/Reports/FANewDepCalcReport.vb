@@ -67,7 +67,7 @@ Public Class FANewDepCalcReportDataProvider
         ' FAGroup must be set before the command is built, because Trim is called on it directly.
         FAGroup = FAGroup.Trim()
 
-        Using cmd As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
             Dim faGroups As String
             If Not String.IsNullOrWhiteSpace(FAGroup) Then
                 faGroups = ""
@@ -132,7 +132,6 @@ Public Class FANewDepCalcReportDataProvider
             cmd.Parameters.Add("@EndDate", SqlDbType.SmallDateTime).Value = EndDate
 
             Return cmd
-        End Using
     End Function
 #End Region
 

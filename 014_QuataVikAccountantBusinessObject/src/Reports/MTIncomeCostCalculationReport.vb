@@ -32,7 +32,7 @@ Namespace Reports
         End Sub
 
         Protected Overrides Function MakeSQLCommand() As SqlClient.SqlCommand
-            Using cm = New SqlClient.SqlCommand
+            Dim cm = New SqlClient.SqlCommand
                 With cm
                     .Connection = BOS.Connection()
                     .CommandTimeout = BOS.ReportQueryTimeout
@@ -89,7 +89,6 @@ Namespace Reports
                     .Parameters.Add("@ImpDeclOp", SqlDbType.Char, 1).Value = "B"
                 End With
                 Return cm
-            End Using
         End Function
 
         Protected Overrides Sub AfterFillRows(ByVal callback As Core.RowProcessedCallback)

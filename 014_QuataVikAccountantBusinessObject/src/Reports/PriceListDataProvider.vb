@@ -45,8 +45,6 @@ Namespace Reports
 
             Dim SQLCommand As New SqlClient.SqlCommand
 
-            Using SQLCommand
-
                 With SQLCommand
 
                     .Connection = BOS.Connection
@@ -153,7 +151,6 @@ Namespace Reports
                     .CommandText +=
                         " ORDER BY M.fMTCODE "
                 End With
-            End Using
 
             Return SQLCommand
         End Function

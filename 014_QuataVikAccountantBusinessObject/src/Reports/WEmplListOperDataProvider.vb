@@ -42,7 +42,7 @@ Namespace Reports
             ' cache must be current before rows are read.
             BOS.Cache.Employees().ReloadIfNecessary()
 
-            Using SQLComm As New SqlClient.SqlCommand()
+            Dim SQLComm As New SqlClient.SqlCommand()
 
                 With SQLComm
 
@@ -179,7 +179,6 @@ Namespace Reports
 " ORDER BY E.fDEPARTMENT, E.fEMPLCODE "
                 End With
                 Return SQLComm
-            End Using
 
         End Function
 
