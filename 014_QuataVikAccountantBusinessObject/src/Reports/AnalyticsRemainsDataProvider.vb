@@ -113,12 +113,18 @@ Namespace Reports
 							' path beneath it. Otherwise the value has no wildcard and LIKE
 							' compares the path exactly.
 							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = Analytic.Path.Trim & If(Analytic.Accumulative, "!%", "")
+						Else
+							WherePart = " WHERE ACCREST.fANALYTIC1 = @Analytic "
+							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = AnalyticCode.Trim()
 						End If
 					Else
 						Dim Analytic As AnalyticGroup2CacheRow = BOS.Cache.AnalyticGroup2.GetAnalyticGroup2ByCode(AnalyticCode.Trim(), True)
 						If Analytic IsNot Nothing Then
 							WherePart = " WHERE (ACCREST.fANALYTIC2 = @Analytic OR ANALYTIC2.fPATH LIKE @Analytic) "
 							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = Analytic.Path.Trim & If(Analytic.Accumulative, "!%", "")
+						Else
+							WherePart = " WHERE ACCREST.fANALYTIC2 = @Analytic "
+							.Parameters.Add("@Analytic", SqlDbType.NVarChar, 106).Value = AnalyticCode.Trim()
 						End If
 					End If
 				Else
