@@ -1681,9 +1681,9 @@ Namespace Engines
                             .Parameters.Add("@MTID", SqlDbType.Int)
                             .Parameters.Add("@Acc", SqlDbType.NVarChar, 12)
 
-                            ' For each incoming row, the remainder from GetMTRemByStorageAndAcc is
-                            ' added to each later day's net movement by other documents. A
-                            ' negative result stops the delete with that day's date.
+                            ' For each incoming row, the remainder from GetMTRemByStorageAndAcc
+                            ' takes each later day's net movement by other documents in turn. A
+                            ' negative running result stops the delete with that day's date.
                             For Each MTRow In MTAverageList
                                 If MTRow.DbCr Then
                                     BOS.CS().GetMTRemByStorageAndAcc(MTRow.Storage, MTRow.MTID, MTRow.SyntAcc, mBaseDocument.DocDate, Summ, ExpenseQTY)
@@ -1708,8 +1708,9 @@ Namespace Engines
                                                 PartiesListRowOriginal.Qty = .GetDecimal(QTYIndex)
                                                 PartiesListRowOriginal.SyntAcc = .GetString(AccIndex)
 
-                                                If ExpenseQTY + PartiesListRowOriginal.Qty < 0 Then
-                                                    Throw New ASException(String.Format(Resources.Resources.MTEgineInavidNegativeQTYByAcc, ExpenseQTY + PartiesListRowOriginal.Qty, CurStorage, CurMTCode, PartiesListRowOriginal.DocDate.FormatDDMMYY, MTRow.SyntAcc))
+                                                ExpenseQTY += PartiesListRowOriginal.Qty
+                                                If ExpenseQTY < 0 Then
+                                                    Throw New ASException(String.Format(Resources.Resources.MTEgineInavidNegativeQTYByAcc, ExpenseQTY, CurStorage, CurMTCode, PartiesListRowOriginal.DocDate.FormatDDMMYY, MTRow.SyntAcc))
                                                 End If
 
                                             End While
@@ -2136,8 +2137,9 @@ Namespace Engines
                                             PartiesListRowOriginal.Qty = .GetDecimal(QTYIndex)
                                             PartiesListRowOriginal.SyntAcc = MTRow.SyntAcc
 
-                                            If ExpenseQTY + PartiesListRowOriginal.Qty < 0 Then
-                                                Throw New ASException(String.Format(Resources.Resources.MTEgineInavidNegativeQTYByAcc, ExpenseQTY + PartiesListRowOriginal.Qty, MTRow.Storage, CurMTCode, PartiesListRowOriginal.DocDate.FormatDDMMYY, MTRow.SyntAcc))
+                                            ExpenseQTY += PartiesListRowOriginal.Qty
+                                            If ExpenseQTY < 0 Then
+                                                Throw New ASException(String.Format(Resources.Resources.MTEgineInavidNegativeQTYByAcc, ExpenseQTY, MTRow.Storage, CurMTCode, PartiesListRowOriginal.DocDate.FormatDDMMYY, MTRow.SyntAcc))
                                             End If
 
                                         End While
