@@ -226,6 +226,7 @@ Public Class MTIncome
             'SPECIFICATION
             If Not Me.Specification Is Nothing Then
                 Dim seq As Integer = 0
+                Dim usedRowIds As New HashSet(Of Integer)(Specification.Where(Function(r) r.RowID <> -1).Select(Function(r) r.RowID))
                 For Each _Row In Specification
                     Dim row = New BusinessObjects.MTIncome.MTIncomeSpecificationRow(doc)
 
@@ -240,9 +241,10 @@ Public Class MTIncome
                     row.Summa = _Row.Amount
                     row.SyntAcc = _Row.Account
                     ' A RowID of -1 means no id was sent, so the row takes its 0-based position in
-                    ' the list instead. The position counter advances for every row, including
-                    ' rows that carry their own id.
-                    row.RowID = If(_Row.RowID = -1, seq, _Row.RowID)
+                    ' the list instead, or the next free id when another row holds that one. The
+                    ' position counter advances for every row, including rows that carry their own
+                    ' id.
+                    row.RowID = If(_Row.RowID = -1, MTIncomeGE.NextFreeRowId(usedRowIds, seq), _Row.RowID)
 
                     .MTList.Add(row)
 

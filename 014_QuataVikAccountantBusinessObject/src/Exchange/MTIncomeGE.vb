@@ -695,7 +695,7 @@ Namespace Exchange
             End With
         End Sub
 
-        Private Shared Function NextFreeRowId(used As HashSet(Of Integer), start As Integer) As Integer
+        Friend Shared Function NextFreeRowId(used As HashSet(Of Integer), start As Integer) As Integer
             Dim id As Integer = start
             While used.Contains(id)
                 id += 1
