@@ -854,6 +854,7 @@ Public Class MTReturnToSupplierGE
             .SupplierLegalAddress = SupplierLegalAddress
             .SupplierBusinessAddress = SupplierBusinessAddress
             .SupplierSettlementAccount = SupplierSettlAcc
+            .SupplierTaxCode = SupplierTaxCode
             .SupplierManagerPost = SupplierMngPost
             .SupplierManagerName = SupplierMngName
             .SupplierChiefAccountantPost = SupplierChiefAccPost
