@@ -924,7 +924,7 @@ Public Class FAREC_RVL_PRTInner
 
             'Начиная с Version 3.5.2.0
             Dim IsFullDeprecated As Boolean = False
-            Dim IsDefIncCalcDocWithoutPostSumsNCC As Boolean
+            Dim IsDefIncCalcDocWithoutPostSumsNCC As Boolean = .DefIncIsDepreciate
             Dim DefIncCalcDocGuid As Guid
             Dim DefIncCalcLastDate As Date = Nothing
 
