@@ -800,38 +800,33 @@ Public Class SyntheticAccount
     ''' </summary>
     Public Overrides Sub Delete(Optional ByVal isFullDelete As Boolean = False)
         BOS.BeginTrans()
-        Try
-            Dim bExistZeroRemains As Boolean
-            ValidateDelete(bExistZeroRemains)
-            Using delCmd As New SqlClient.SqlCommand
-                With delCmd
-                    .Connection = BOS.Connection
-                    .Parameters.Add("@Acc", SqlDbType.NVarChar, 12).Value = AccountCode
-                    ' Rows holding only zero amounts are removed in the same transaction, before
-                    ' the account row is deleted.
-                    If bExistZeroRemains Then
-                        .CommandText = "DELETE FROM ACCREST WHERE fACC = @Acc "
-                        .ExecuteNonQuery()
-                    End If
-
-                    ' The same command switches from text to a stored procedure and keeps the @Acc
-                    ' parameter.
-                    .CommandType = CommandType.StoredProcedure
-                    .CommandText = "asp_deleteAcc"
-                    .Parameters.Add("@TS", SqlDbType.VarBinary, 8).Value = TS
-                    .Parameters.Add("@RowCount", SqlDbType.Int).Direction = ParameterDirection.Output
+        Dim bExistZeroRemains As Boolean
+        ValidateDelete(bExistZeroRemains)
+        Using delCmd As New SqlClient.SqlCommand
+            With delCmd
+                .Connection = BOS.Connection
+                .Parameters.Add("@Acc", SqlDbType.NVarChar, 12).Value = AccountCode
+                ' Rows holding only zero amounts are removed in the same transaction, before
+                ' the account row is deleted.
+                If bExistZeroRemains Then
+                    .CommandText = "DELETE FROM ACCREST WHERE fACC = @Acc "
                     .ExecuteNonQuery()
-                    ' A row count of 0 means the row was changed or deleted after it was loaded.
-                    If CType(.Parameters("@RowCount").Value, Integer) = 0 Then Throw New ASException(Core.Resources.RowChangedWhenDeleted)
-                End With
-            End Using
-            MyBase.Delete(True)
-            BOS.Cache().Accounts.UpdateTS()
-            BOS.CommitTrans()
-        Catch
-            BOS.RollbackTrans()
-            Throw
-        End Try
+                End If
+
+                ' The same command switches from text to a stored procedure and keeps the @Acc
+                ' parameter.
+                .CommandType = CommandType.StoredProcedure
+                .CommandText = "asp_deleteAcc"
+                .Parameters.Add("@TS", SqlDbType.VarBinary, 8).Value = TS
+                .Parameters.Add("@RowCount", SqlDbType.Int).Direction = ParameterDirection.Output
+                .ExecuteNonQuery()
+                ' A row count of 0 means the row was changed or deleted after it was loaded.
+                If CType(.Parameters("@RowCount").Value, Integer) = 0 Then Throw New ASException(Core.Resources.RowChangedWhenDeleted)
+            End With
+        End Using
+        MyBase.Delete(True)
+        BOS.Cache().Accounts.UpdateTS()
+        BOS.CommitTrans()
     End Sub
 
     ''' <summary>

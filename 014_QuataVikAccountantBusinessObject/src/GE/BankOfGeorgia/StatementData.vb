@@ -82,70 +82,65 @@ Namespace GE.BankOfGeorgia
             ' The delete and all inserts sit inside one transaction and are committed together, so
             ' the period is replaced as a whole.
             BOS.BeginTrans()
-            Try
 
-                ' Every existing entry for this account, currency and date range is removed first,
-                ' even when the statement has no rows, so re-importing the same statement does not
-                ' duplicate entries.
-                BankTransactions.BankTransaction.Delete(BOS,
-                                                        statment.SettlementAccount,
-                                                        statment.Currency,
-                                                        statment.FilterDateFrom,
-                                                        statment.FilterDateTo,
-                                                        False)
+            ' Every existing entry for this account, currency and date range is removed first,
+            ' even when the statement has no rows, so re-importing the same statement does not
+            ' duplicate entries.
+            BankTransactions.BankTransaction.Delete(BOS,
+                                                    statment.SettlementAccount,
+                                                    statment.Currency,
+                                                    statment.FilterDateFrom,
+                                                    statment.FilterDateTo,
+                                                    False)
 
-                If statment.Rows IsNot Nothing Then
-                    For Each row In statment.Rows
-                        Dim newTransaction As New BankTransactions.BankTransaction
+            If statment.Rows IsNot Nothing Then
+                For Each row In statment.Rows
+                    Dim newTransaction As New BankTransactions.BankTransaction
 
-                        With newTransaction
-                            .Date = row.EntryDate
-                            .Account = statment.SettlementAccount
-                            ' The row holds the bank's debit amount in PaidIn and credit amount in
-                            ' PaidOut, so they are crossed here: a debit becomes a payment out and a
-                            ' credit a payment in.
-                            .PaidIn = row.PaidOut
-                            .PaidOut = row.PaidIn
-                            .Curr = statment.Currency
-                            .Comment = row.Description
-                            .AdditionalInfo = row.AdditionalInformation
+                    With newTransaction
+                        .Date = row.EntryDate
+                        .Account = statment.SettlementAccount
+                        ' The row holds the bank's debit amount in PaidIn and credit amount in
+                        ' PaidOut, so they are crossed here: a debit becomes a payment out and a
+                        ' credit a payment in.
+                        .PaidIn = row.PaidOut
+                        .PaidOut = row.PaidIn
+                        .Curr = statment.Currency
+                        .Comment = row.Description
+                        .AdditionalInfo = row.AdditionalInformation
 
-                            ' A credit (row.PaidOut) is money received, so the counterparty is the
-                            ' sender; otherwise a debit names the receiver. When both amounts are
-                            ' zero, the correspondent fields stay unset.
-                            If row.PaidOut <> 0 Then
-                                .CorrespondentAccount = row.SenderAccount
-                                .CorrespondentName = row.SenderName
-                                .CorrespondentTaxCode = row.SenderTaxCode
-                                .CorrespondentBank = row.SenderBankCode
-                            ElseIf row.PaidIn <> 0 Then
-                                .CorrespondentAccount = row.ReceiverAccount
-                                .CorrespondentName = row.ReceiverName
-                                .CorrespondentTaxCode = row.ReceiverTaxCode
-                                .CorrespondentBank = row.ReceiverBankCode
-                            End If
+                        ' A credit (row.PaidOut) is money received, so the counterparty is the
+                        ' sender; otherwise a debit names the receiver. When both amounts are
+                        ' zero, the correspondent fields stay unset.
+                        If row.PaidOut <> 0 Then
+                            .CorrespondentAccount = row.SenderAccount
+                            .CorrespondentName = row.SenderName
+                            .CorrespondentTaxCode = row.SenderTaxCode
+                            .CorrespondentBank = row.SenderBankCode
+                        ElseIf row.PaidIn <> 0 Then
+                            .CorrespondentAccount = row.ReceiverAccount
+                            .CorrespondentName = row.ReceiverName
+                            .CorrespondentTaxCode = row.ReceiverTaxCode
+                            .CorrespondentBank = row.ReceiverBankCode
+                        End If
 
 
-                            ' Falls back to the entry date when the row had no DocActualDate element.
-                            If IsNothing(row.DocumentDate) Then
-                                .DocumentDate = row.EntryDate
-                            Else
-                                .DocumentDate = row.DocumentDate.Value
-                            End If
+                        ' Falls back to the entry date when the row had no DocActualDate element.
+                        If IsNothing(row.DocumentDate) Then
+                            .DocumentDate = row.EntryDate
+                        Else
+                            .DocumentDate = row.DocumentDate.Value
+                        End If
 
-                            .OpCode = row.OperationCode
-                            .DocumentNumber = row.DocumentNumber
-                        End With
+                        .OpCode = row.OperationCode
+                        .DocumentNumber = row.DocumentNumber
+                    End With
 
-                        BankTransactions.BankTransaction.Insert(BOS, newTransaction)
-                    Next
-                End If
+                    BankTransactions.BankTransaction.Insert(BOS, newTransaction)
+                Next
+            End If
 
-                BOS.CommitTrans()
-            Catch
-                BOS.RollbackTrans()
-                Throw
-            End Try
+            BOS.CommitTrans()
 
             ' Counts the parsed rows. An empty or missing row list returns 0 after the period has
             ' still been cleared.

@@ -73,48 +73,43 @@ Return result
         Public Shared Function Import(BOS As BusinessObjectsServer, statment As AccountStatement) As Integer
 
             BOS.BeginTrans()
-            Try
-                ' The delete runs inside the transaction, so it commits together with the inserts.
-                BusinessObjects.BankTransactions.BankTransaction.Delete(BOS, statment.Account, statment.Currency, statment.StartDate, statment.EndDate, False)
-                If Not statment.Rows Is Nothing Then
+            ' The delete runs inside the transaction, so it commits together with the inserts.
+            BusinessObjects.BankTransactions.BankTransaction.Delete(BOS, statment.Account, statment.Currency, statment.StartDate, statment.EndDate, False)
+            If Not statment.Rows Is Nothing Then
 
-                    For Each one In statment.Rows
-                        Dim t As New BankTransactions.BankTransaction
-                        With t
-                            .Date = one.EntryDate
-                            .Account = statment.Account
-                            .PaidIn = one.PaidIn
-                            .PaidOut = one.PaidOut
-                            .Curr = statment.Currency
-                            .Comment = one.Description
-                            .AdditionalInfo = one.AdditionalInformation
-                            ' Rows in this format carry no correspondent details, so these fields are
-                            ' set empty for either direction.
-                            If one.PaidOut <> 0 Then
-                                .CorrespondentAccount = ""
-                                .CorrespondentName = ""
-                                .CorrespondentTaxCode = ""
-                                .CorrespondentBank = ""
-                            ElseIf one.PaidIn <> 0 Then
-                                .CorrespondentAccount = ""
-                                .CorrespondentName = ""
-                                .CorrespondentTaxCode = ""
-                                .CorrespondentBank = ""
-                            End If
+                For Each one In statment.Rows
+                    Dim t As New BankTransactions.BankTransaction
+                    With t
+                        .Date = one.EntryDate
+                        .Account = statment.Account
+                        .PaidIn = one.PaidIn
+                        .PaidOut = one.PaidOut
+                        .Curr = statment.Currency
+                        .Comment = one.Description
+                        .AdditionalInfo = one.AdditionalInformation
+                        ' Rows in this format carry no correspondent details, so these fields are
+                        ' set empty for either direction.
+                        If one.PaidOut <> 0 Then
+                            .CorrespondentAccount = ""
+                            .CorrespondentName = ""
+                            .CorrespondentTaxCode = ""
+                            .CorrespondentBank = ""
+                        ElseIf one.PaidIn <> 0 Then
+                            .CorrespondentAccount = ""
+                            .CorrespondentName = ""
+                            .CorrespondentTaxCode = ""
+                            .CorrespondentBank = ""
+                        End If
 
-                            .DocumentDate = one.EntryDate
-                            .OpCode = ""
-                            .DocumentNumber = ""
-                        End With
-                        BusinessObjects.BankTransactions.BankTransaction.Insert(BOS, t)
-                    Next
-                End If
+                        .DocumentDate = one.EntryDate
+                        .OpCode = ""
+                        .DocumentNumber = ""
+                    End With
+                    BusinessObjects.BankTransactions.BankTransaction.Insert(BOS, t)
+                Next
+            End If
 
-                BOS.CommitTrans()
-            Catch
-                BOS.RollbackTrans()
-                Throw
-            End Try
+            BOS.CommitTrans()
             If statment.Rows IsNot Nothing Then
                 Return statment.Rows.Count
             Else

@@ -62,68 +62,63 @@ Namespace GE.ProCredit
             ' matched-document links onto the new rows.
             Dim oldRows = BusinessObjects.BankTransactions.BankTransaction.LoadList(BOS, statement.Account, statement.Currency, statement.StartDate, statement.EndDate)
             BOS.BeginTrans()
-            Try
-                BusinessObjects.BankTransactions.BankTransaction.Delete(BOS, statement.Account, statement.Currency, statement.StartDate, statement.EndDate, False)
-                If Not statement.Rows Is Nothing Then
-                    For Each one In statement.Rows
-                        Dim t As New BankTransactions.BankTransaction
-                        With t
-                            .TransactionID = one.ID.Trim
-                            .Date = one.DocDate
-                            .Account = statement.Account
-                            ' A row is paid in when its credit side is this account and currency. That
-                            ' test runs first, so a row matching both sides counts as paid in. If
-                            ' neither side matches, both amounts stay 0 and no correspondent is set.
-                            If Left(one.Credit, 22) = statement.Account AndAlso one.CreditCurrency = statement.Currency Then
-                                .PaidIn = one.Amount
-                                .CorrespondentAccount = Left(one.SenderAccount, 22)
-                                .CorrespondentName = one.SenderAccountName
-                                .CorrespondentTaxCode = one.SenderTaxCode
-                                .CorrespondentBank = one.SenderBankCode
-                            ElseIf Left(one.Debit, 22) = statement.Account AndAlso one.DebitCurrency = statement.Currency Then
-                                ' Stored as a positive amount whatever its sign in the file.
-                                .PaidOut = Math.Abs(one.Amount)
-                                .CorrespondentAccount = Left(one.ReceiverAccount, 22)
-                                .CorrespondentName = one.ReceiverAccountName
-                                .CorrespondentTaxCode = one.ReceiverTaxCode
-                                .CorrespondentBank = one.ReceiverBankCode
-                            End If
+            BusinessObjects.BankTransactions.BankTransaction.Delete(BOS, statement.Account, statement.Currency, statement.StartDate, statement.EndDate, False)
+            If Not statement.Rows Is Nothing Then
+                For Each one In statement.Rows
+                    Dim t As New BankTransactions.BankTransaction
+                    With t
+                        .TransactionID = one.ID.Trim
+                        .Date = one.DocDate
+                        .Account = statement.Account
+                        ' A row is paid in when its credit side is this account and currency. That
+                        ' test runs first, so a row matching both sides counts as paid in. If
+                        ' neither side matches, both amounts stay 0 and no correspondent is set.
+                        If Left(one.Credit, 22) = statement.Account AndAlso one.CreditCurrency = statement.Currency Then
+                            .PaidIn = one.Amount
+                            .CorrespondentAccount = Left(one.SenderAccount, 22)
+                            .CorrespondentName = one.SenderAccountName
+                            .CorrespondentTaxCode = one.SenderTaxCode
+                            .CorrespondentBank = one.SenderBankCode
+                        ElseIf Left(one.Debit, 22) = statement.Account AndAlso one.DebitCurrency = statement.Currency Then
+                            ' Stored as a positive amount whatever its sign in the file.
+                            .PaidOut = Math.Abs(one.Amount)
+                            .CorrespondentAccount = Left(one.ReceiverAccount, 22)
+                            .CorrespondentName = one.ReceiverAccountName
+                            .CorrespondentTaxCode = one.ReceiverTaxCode
+                            .CorrespondentBank = one.ReceiverBankCode
+                        End If
 
-                            .Curr = one.Currency
-                            ' Limited to 140 characters, and the full text goes to AdditionalInfo.
-                            .Comment = Left(one.Description, 140)
-                            .AdditionalInfo = one.Description
+                        .Curr = one.Currency
+                        ' Limited to 140 characters, and the full text goes to AdditionalInfo.
+                        .Comment = Left(one.Description, 140)
+                        .AdditionalInfo = one.Description
 
-                            If IsNothing(one.DocDateInDoc) Then
-                                .DocumentDate = one.DocDate
-                            Else
-                                .DocumentDate = one.DocDateInDoc
-                            End If
+                        If IsNothing(one.DocDateInDoc) Then
+                            .DocumentDate = one.DocDate
+                        Else
+                            .DocumentDate = one.DocDateInDoc
+                        End If
 
-                            .OpCode = one.OpCode
-                            .DocumentNumber = one.DocNum
+                        .OpCode = one.OpCode
+                        .DocumentNumber = one.DocNum
 
 
-                            ' Runs after every field is set because it compares them. An old row
-                            ' passes on its link only if it has one and its ID, date, comment, amounts
-                            ' and correspondent account all equal the new row's. The first such row
-                            ' wins.
-                            For Each o In oldRows
-                                If o.MatchedDocument.HasValue Then
-                                    If o.TransactionID = .TransactionID AndAlso o.Date = .Date AndAlso o.Comment = .Comment AndAlso o.PaidIn = .PaidIn AndAlso o.PaidOut = .PaidOut AndAlso o.CorrespondentAccount = .CorrespondentAccount Then
-                                        .MatchedDocument = o.MatchedDocument
-                                        Exit For
-                                    End If
+                        ' Runs after every field is set because it compares them. An old row
+                        ' passes on its link only if it has one and its ID, date, comment, amounts
+                        ' and correspondent account all equal the new row's. The first such row
+                        ' wins.
+                        For Each o In oldRows
+                            If o.MatchedDocument.HasValue Then
+                                If o.TransactionID = .TransactionID AndAlso o.Date = .Date AndAlso o.Comment = .Comment AndAlso o.PaidIn = .PaidIn AndAlso o.PaidOut = .PaidOut AndAlso o.CorrespondentAccount = .CorrespondentAccount Then
+                                    .MatchedDocument = o.MatchedDocument
+                                    Exit For
                                 End If
-                            Next
-                        End With
-                        BusinessObjects.BankTransactions.BankTransaction.Insert(BOS, t)
-                    Next
-                End If
-            Catch
-                BOS.RollbackTrans()
-                Throw
-            End Try
+                            End If
+                        Next
+                    End With
+                    BusinessObjects.BankTransactions.BankTransaction.Insert(BOS, t)
+                Next
+            End If
 
             BOS.CommitTrans()
             If statement.Rows IsNot Nothing Then

@@ -72,43 +72,38 @@ Namespace GE.TBC
 
         Public Shared Function Import(BOS As BusinessObjectsServer, statment As AccountStatement) As Integer
             BOS.BeginTrans()
-            Try
-                ' Existing transactions for this account, currency and period are deleted first,
-                ' inside the same transaction as the inserts. Re-importing a statement therefore
-                ' replaces its lines instead of duplicating them.
-                QuataVik.Accountant.BusinessObjects.BankTransactions.BankTransaction.Delete(BOS, statment.Account, statment.Currency,
-                                                                                    statment.FilterDateFrom, statment.FilterDateTo, False)
-                If statment.Rows IsNot Nothing Then
-                    For Each row As StatementRow In statment.Rows
-                        ' Revaluation and rounding lines are never stored. A Description of Nothing
-                        ' compares unequal to both and is inserted.
-                        If row.Description <> "Reevaluation" AndAlso row.Description <> "Rounding" Then
-                            Dim tran As New QuataVik.Accountant.BusinessObjects.BankTransactions.BankTransaction
-                            tran.Date = row.Date
-                            tran.Account = statment.Account
-                            tran.PaidIn = row.PaidIn
-                            tran.PaidOut = row.PaidOut
-                            tran.Curr = statment.Currency
-                            tran.Comment = row.Description
-                            tran.AdditionalInfo = row.AdditionalInformation
-                            tran.CorrespondentAccount = row.PartnerAccountNumber
-                            tran.CorrespondentName = row.PartnerName
-                            tran.CorrespondentTaxCode = row.PartnerTaxCode
-                            tran.CorrespondentBank = row.PartnerBankCode
-                            tran.DocumentDate = row.DocumentDate
-                            tran.OpCode = row.OperationCode
-                            tran.DocumentNumber = row.DocumentNumber
+            ' Existing transactions for this account, currency and period are deleted first,
+            ' inside the same transaction as the inserts. Re-importing a statement therefore
+            ' replaces its lines instead of duplicating them.
+            QuataVik.Accountant.BusinessObjects.BankTransactions.BankTransaction.Delete(BOS, statment.Account, statment.Currency,
+                                                                                statment.FilterDateFrom, statment.FilterDateTo, False)
+            If statment.Rows IsNot Nothing Then
+                For Each row As StatementRow In statment.Rows
+                    ' Revaluation and rounding lines are never stored. A Description of Nothing
+                    ' compares unequal to both and is inserted.
+                    If row.Description <> "Reevaluation" AndAlso row.Description <> "Rounding" Then
+                        Dim tran As New QuataVik.Accountant.BusinessObjects.BankTransactions.BankTransaction
+                        tran.Date = row.Date
+                        tran.Account = statment.Account
+                        tran.PaidIn = row.PaidIn
+                        tran.PaidOut = row.PaidOut
+                        tran.Curr = statment.Currency
+                        tran.Comment = row.Description
+                        tran.AdditionalInfo = row.AdditionalInformation
+                        tran.CorrespondentAccount = row.PartnerAccountNumber
+                        tran.CorrespondentName = row.PartnerName
+                        tran.CorrespondentTaxCode = row.PartnerTaxCode
+                        tran.CorrespondentBank = row.PartnerBankCode
+                        tran.DocumentDate = row.DocumentDate
+                        tran.OpCode = row.OperationCode
+                        tran.DocumentNumber = row.DocumentNumber
 
-                            QuataVik.Accountant.BusinessObjects.BankTransactions.BankTransaction.Insert(BOS, tran)
+                        QuataVik.Accountant.BusinessObjects.BankTransactions.BankTransaction.Insert(BOS, tran)
 
-                        End If
-                    Next
-                End If
-                BOS.CommitTrans()
-            Catch
-                BOS.RollbackTrans()
-                Throw
-            End Try
+                    End If
+                Next
+            End If
+            BOS.CommitTrans()
 
             ' The count includes the skipped revaluation and rounding rows, so it can exceed the
             ' number of rows inserted.
