@@ -411,9 +411,6 @@ Public Class MTImportDeclaration
             BOS.Cache.Materials().ReloadIfNecessary()
             Dim obj As MaterialsCacheRow = Nothing
             Dim qntUnit As QntUnitsRow
-            ' The document total is the fee plus every row's duty and VAT, whether or not VAT
-            ' goes into cost. Example: a fee of 50 plus rows of 100/20 and 200/40 gives 410.
-            Summ = CustomsFee
             For Each row As MTImportDeclarationSpecificationRow In MTList
                 ' Material IDs and the fraction flag of the unit are resolved again from
                 ' codes, so rows imported or edited by code get current values before
@@ -425,21 +422,21 @@ Public Class MTImportDeclaration
                         row.UnitFraction = qntUnit.Fraction
                     End If
                 End If
-                Summ += row.CustomsDuty + row.VATSumma
             Next
         End If
         ' Rows are refreshed from their base documents only when a draft is being posted or
         ' the data is imported. A draft saved again as a draft keeps its rows as edited.
         If (IsDraft AndAlso Not sr.MakeDraft) OrElse sr.IsImported Then
             RefreshMTList()
-            If Me.StateNewOrDraftOrDeleted Then
-                Summ = CustomsFee
-                For Each row As MTImportDeclarationSpecificationRow In MTList
-                    Summ += row.CustomsDuty + row.VATSumma
-                Next
-            End If
         End If
         If Me.StateNewOrDraftOrDeleted Then
+            ' The document total is the fee plus every row's duty and VAT, whether or not VAT
+            ' goes into cost, summed after any refresh. Example: a fee of 50 plus rows of
+            ' 100/20 and 200/40 gives 410.
+            Summ = CustomsFee
+            For Each row As MTImportDeclarationSpecificationRow In MTList
+                Summ += row.CustomsDuty + row.VATSumma
+            Next
             DocumentGridRow.ValidateList(MTList, Nothing, False)
         End If
         If sr.RegenerateEntries AndAlso ValidateOnRegenerateSystemEntries(sr) Then
