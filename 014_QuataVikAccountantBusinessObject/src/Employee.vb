@@ -1309,7 +1309,6 @@ Public Class Employee
   End Sub
 
 
-  'Begin TFS20408 19.1  , 2 
   Public Sub EditOnlyEmplCode(ByVal NewEmplCode As String)
     ' Renames the employee code in place, guarded by TS. Status 2 means the new code is taken;
     ' RowCount 0 means the row changed since loading. Status is checked first.
@@ -1342,10 +1341,9 @@ Public Class Employee
     EmployeeCode = NewEmplCode
 
   End Sub
-  'End TFS20408 19.1  , 2 
 
-  Public Overrides Function AttachmentsTypes() As AttachType    'TFS10748
-    Return AttachType.All   'TFS10748
+  Public Overrides Function AttachmentsTypes() As AttachType
+    Return AttachType.All
   End Function
 
   ''' <summary>
