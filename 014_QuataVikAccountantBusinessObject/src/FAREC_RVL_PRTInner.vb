@@ -939,7 +939,6 @@ Public Class FAREC_RVL_PRTInner
             Dim mFAInvNumState1 As FAInvNumState = BOS.CS().GetCalcSummsUpToByOpID(InvNumID, New FAInvNumState(), FinCalcDocOpID, True)
             Dim mFAInvNumState2 As FAInvNumState = BOS.CS().GetCalcSummsUpToByOpID(InvNumID, New FAInvNumState(), TaxCalcDocOpID, True)
 
-            Dim mFAInvNumStateLast As FAInvNumState = mFAInvNumLastState
             Dim AMTLastDocDate As Date
             BOS.CS().GetFALastAMTDocument(.InvNumID, InvNumCode, Nothing, AMTLastDocDate, Nothing)
             BOS.CS().GetFinDepreciationSummsUptoOpID(.InvNumID, FinCalcDocOpID, finRestLifeDep)
@@ -947,7 +946,7 @@ Public Class FAREC_RVL_PRTInner
             defIncRestLifeDep = .DefIncDepRem
 
             FAEngine.UpdateFARestNew(.InvNumID, .MoveLastDate, .State, .Department, .EmplIDResp, .BalSyntAccount, .DepSyntAccount, .ExpSyntAccount,
-                                           .DefIncBalSyntAccount, .DefIncDepSyntAccount, .DefIncExpSyntAccount, finCalcLastDate, .FinBalRem, IsFinCalcDocWithoutPostSumsNCC, .FinLiqRem, mFAInvNumState1.FinUslLifeRem, finRestLifeDep, TaxCalcLastDate, .TaxBalRem, IsTaxCalcDocWithoutPostSumsNCC, .TaxLiqRem, mFAInvNumState2.TaxUslLifeRem, taxRestLifeDep, If(DefIncCalcLastDate = Nothing, .DefIncCalcLastDate, DefIncCalcLastDate), .DefIncBalRem, IsDefIncCalcDocWithoutPostSumsNCC, mFAInvNumStateLast.DefIncUslLifeRem, defIncRestLifeDep, AMTLastDocDate, .FinFullDepRem, .TaxFullDepRem, .DefIncFullDepRem)
+                                           .DefIncBalSyntAccount, .DefIncDepSyntAccount, .DefIncExpSyntAccount, finCalcLastDate, .FinBalRem, IsFinCalcDocWithoutPostSumsNCC, .FinLiqRem, mFAInvNumState1.FinUslLifeRem, finRestLifeDep, TaxCalcLastDate, .TaxBalRem, IsTaxCalcDocWithoutPostSumsNCC, .TaxLiqRem, mFAInvNumState2.TaxUslLifeRem, taxRestLifeDep, If(DefIncCalcLastDate = Nothing, .DefIncCalcLastDate, DefIncCalcLastDate), .DefIncBalRem, IsDefIncCalcDocWithoutPostSumsNCC, .DefIncUslLifeRem, defIncRestLifeDep, AMTLastDocDate, .FinFullDepRem, .TaxFullDepRem, .DefIncFullDepRem)
         End With
 
         If IsDeleteDocument AndAlso Not IsFullDelete Then
