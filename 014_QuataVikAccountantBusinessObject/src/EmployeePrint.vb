@@ -240,9 +240,9 @@ Public Class EmployeePrint
         If b.Length > 0 Then
             Img = QuataVik.Core.SettingsHelper.GetTempFileName(".bmp", "")
             Dim ic As System.Drawing.ImageConverter = New System.Drawing.ImageConverter()
-            Using i As System.Drawing.Image = CType(ic.ConvertFrom(b), System.Drawing.Image)
+            Using storedImage As System.Drawing.Image = CType(ic.ConvertFrom(b), System.Drawing.Image)
                 ' The image is re-encoded as BMP whatever format the stored bytes were in.
-                Using btm = New System.Drawing.Bitmap(i)
+                Using btm = New System.Drawing.Bitmap(storedImage)
                     btm.Save(Img, System.Drawing.Imaging.ImageFormat.Bmp)
                 End Using
             End Using

@@ -337,8 +337,8 @@ Public Class MTMove
 
 	Public Overrides Sub Load(ByVal isn As Guid)
 		Dim mtNewDocLine As MTMoveSpecificationRow
-		Dim f As Int32, f2 As Int32, f3 As Int32, f4 As Int32, f5 As Int32, f6 As Int32, f7 As Int32, f8 As Int32, f9 As Int32, f10 As Int32
-		Dim f11 As Int32, f12 As Int32, f13 As Int32, f14 As Int32
+		Dim MTIDOrd As Int32, nameOrd As Int32, fullNameOrd As Int32, unitBriefOrd As Int32, quantityOrd As Int32, summaOrd As Int32, expMethodOrd As Int32, MTExpMethodOrd As Int32, accIncExpOrd As Int32, rowIdOrd As Int32
+		Dim rowNumOrd As Int32, mtCodeOrd As Int32, unitFractionOrd As Int32, partyMethodOrd As Int32
 
 		MyBase.Load(isn)
 
@@ -371,40 +371,40 @@ Public Class MTMove
 
 				Using dr As SqlDataReader = sp.ExecuteReader()
 					With dr
-						f = .GetOrdinal("fMTID")
-						f2 = .GetOrdinal("fMTNAME")
-						f3 = .GetOrdinal("fFULLCAPTION")
-						f4 = .GetOrdinal("fUNITBRIEF")
-						f5 = .GetOrdinal("fQUANTITY")
-						f6 = .GetOrdinal("fSUMMA")
-						f7 = .GetOrdinal("fEXPMETHOD")
-						f8 = .GetOrdinal("MTEXPMETHOD")
-						f9 = .GetOrdinal("fACCINCEXP")
-						f10 = .GetOrdinal("fROWID")
-						f11 = .GetOrdinal("fROWNUM")
-						f12 = .GetOrdinal("fMTCODE")
-						f13 = .GetOrdinal("fUNITFRACTION")
-						f14 = .GetOrdinal("fPARTYMETHOD")
+						MTIDOrd = .GetOrdinal("fMTID")
+						nameOrd = .GetOrdinal("fMTNAME")
+						fullNameOrd = .GetOrdinal("fFULLCAPTION")
+						unitBriefOrd = .GetOrdinal("fUNITBRIEF")
+						quantityOrd = .GetOrdinal("fQUANTITY")
+						summaOrd = .GetOrdinal("fSUMMA")
+						expMethodOrd = .GetOrdinal("fEXPMETHOD")
+						MTExpMethodOrd = .GetOrdinal("MTEXPMETHOD")
+						accIncExpOrd = .GetOrdinal("fACCINCEXP")
+						rowIdOrd = .GetOrdinal("fROWID")
+						rowNumOrd = .GetOrdinal("fROWNUM")
+						mtCodeOrd = .GetOrdinal("fMTCODE")
+						unitFractionOrd = .GetOrdinal("fUNITFRACTION")
+						partyMethodOrd = .GetOrdinal("fPARTYMETHOD")
 						While .Read()
 							mtNewDocLine = New MTMoveSpecificationRow(Me)
-							mtNewDocLine.MTID = .GetInt32(f)
-							mtNewDocLine.RowNum = .GetInt16(f11)
-							mtNewDocLine.MTName = .GetString(f2)
-							mtNewDocLine.FullName = .GetString(f3)
-							mtNewDocLine.UnitBrief = .GetString(f4)
-							mtNewDocLine.Quantity = .GetDecimal(f5)
-							mtNewDocLine.RowID = .GetInt32(f10)
+							mtNewDocLine.MTID = .GetInt32(MTIDOrd)
+							mtNewDocLine.RowNum = .GetInt16(rowNumOrd)
+							mtNewDocLine.MTName = .GetString(nameOrd)
+							mtNewDocLine.FullName = .GetString(fullNameOrd)
+							mtNewDocLine.UnitBrief = .GetString(unitBriefOrd)
+							mtNewDocLine.Quantity = .GetDecimal(quantityOrd)
+							mtNewDocLine.RowID = .GetInt32(rowIdOrd)
 
 
 							' Drafts read the expense method from the MTEXPMETHOD column; all
 							' other documents read it from fEXPMETHOD.
 							If Me.IsDraft Then
-								mtNewDocLine.ExpenseMethod = .GetString(f8)
+								mtNewDocLine.ExpenseMethod = .GetString(MTExpMethodOrd)
 							Else
-								mtNewDocLine.ExpenseMethod = .GetString(f7)
+								mtNewDocLine.ExpenseMethod = .GetString(expMethodOrd)
 							End If
 
-							If Me.IsDraft AndAlso .GetBoolean(f14) Then
+							If Me.IsDraft AndAlso .GetBoolean(partyMethodOrd) Then
 								Dim rowPredicate = New MTRowFindPredicate(mtNewDocLine.RowID)
 								Dim predicateList = MTExpDocSelectedPartiesList.FindAll(AddressOf rowPredicate.FindGridRowInList)
 
@@ -412,14 +412,14 @@ Public Class MTMove
 									mtNewDocLine.Summa += (mdp.ExpQty * mdp.Cost).RoundAs(2)
 								Next
 							Else
-								mtNewDocLine.Summa = .GetDecimal(f6)
+								mtNewDocLine.Summa = .GetDecimal(summaOrd)
 							End If
 
 
-							mtNewDocLine.IncomeSyntAcc = .GetString(f9)
-							mtNewDocLine.MTCode = .GetString(f12)
-							mtNewDocLine.UnitFraction = .GetBoolean(f13)
-							mtNewDocLine.PartyMethod = If(.GetBoolean(f14), Core.Resources.PartySelected, Core.Resources.AutoSelection)
+							mtNewDocLine.IncomeSyntAcc = .GetString(accIncExpOrd)
+							mtNewDocLine.MTCode = .GetString(mtCodeOrd)
+							mtNewDocLine.UnitFraction = .GetBoolean(unitFractionOrd)
+							mtNewDocLine.PartyMethod = If(.GetBoolean(partyMethodOrd), Core.Resources.PartySelected, Core.Resources.AutoSelection)
 
 							' Batch selection is never kept on a deleted document; every row falls
 							' back to auto selection.
