@@ -488,7 +488,7 @@ Public Class ImportElement
         ' this same provider.
         provider2.Execute(Nothing)
         ' docType is a Byte, so every document type code used here must stay within 0–255.
-        Dim docType As Byte = 1
+        Dim docType As Byte = DocumentType.MemOrderDoc
         ' The type's own code is the key of the main template. Additional templates of the same
         ' type use the suffixes ".1", ".2" and so on, and each suffix must be unique within that
         ' type.
@@ -498,48 +498,48 @@ Public Class ImportElement
         ' text in brackets, so this variant differs from the main template's default name.
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MemOrdInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 2
+        docType = DocumentType.PayOrdDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "PayOrd.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "PayOrd.docx")
 
-        docType = 3
+        docType = DocumentType.CashInDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "CashIn.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "CashIn.docx")
 
-        docType = 4
+        docType = DocumentType.CashOutDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "CashOut.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "CashOut.docx")
 
-        docType = 19
+        docType = DocumentType.ReceivedServiceDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "RecServ.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "RecServInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 9
+        docType = DocumentType.CurrencyConversionDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "CurrConv.repx")
 
-        docType = 23
+        docType = DocumentType.SyntAccRevaluationDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "AccRvl.repx")
 
-        docType = 24
+        docType = DocumentType.PartnerRevaluationDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "PartRvl.repx")
 
-        docType = 25
+        docType = DocumentType.SyntAccPartGroupRevaluationDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "AccPartGroupRvl.repx")
 
-        docType = 79
+        docType = DocumentType.ReconciliationDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "Reconciliation.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "ReconciliationCompressed.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 5 'invoice
+        docType = DocumentType.MTInvoiceDoc 'invoice
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTInv.repx")
         ' Templates under one type may mix .repx and .docx files. Each one still needs its own
@@ -550,32 +550,32 @@ Public Class ImportElement
 
         ImportTemplate(tempProvider, templCode & ".4", docType, filePath & "Invoice.repx", QuataVik.Core.GE.Resources.InvoicePrintTempName)
 
-        docType = 71 'invoice group mode
+        docType = DocumentType.MTInvoiceUnitGEDoc 'invoice group mode
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "InvoiceG.repx")
 
-        docType = 72 'return from customer
+        docType = DocumentType.MTReturnFromCustomerDoc 'return from customer
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTReturn.repx", Accountant.BusinessObjects.Resources.Resources.MatOperReturn)
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "WaybillMTReturn.repx", QuataVik.Core.Resources.WayBill)
         ImportTemplate(tempProvider, templCode & ".2", docType, filePath & "MTReturn.docx", Accountant.BusinessObjects.Resources.Resources.MatOperReturn)
         ImportTemplate(tempProvider, templCode & ".3", docType, filePath & "WaybillMTReturn.docx", QuataVik.Core.Resources.WayBill)
 
-        docType = 73 'return to supplier
+        docType = DocumentType.MTReturnToSupplierDoc 'return to supplier
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "RetToSupp.repx", Accountant.BusinessObjects.Resources.Resources.DocMTReturnToSupplier)
 
-        docType = 77 'invoice for payment
+        docType = DocumentType.InvoiceForPayDoc 'invoice for payment
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "InvForPay.repx")
 
-        docType = 20 'retail sale
+        docType = DocumentType.MTInvoiceRetailDoc 'retail sale
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTInvRtl.repx")
 
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MTCheck.repx", QuataVik.Core.Resources.MTCheck)
 
-        docType = 8 'move
+        docType = DocumentType.MTMoveDoc 'move
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTMov.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MTMovInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
@@ -587,56 +587,56 @@ Public Class ImportElement
 
         ImportTemplate(tempProvider, templCode & ".5", docType, filePath & "MTMoveGroupedByParties.repx", Accountant.BusinessObjects.Resources.Resources.MTMoveGroupedTemplate)
 
-        docType = 6 'income
+        docType = DocumentType.MTIncomeDoc 'income
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTInc.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MTIncInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 7 'expense
+        docType = DocumentType.MTExpenseDoc 'expense
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTExp.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MTExpInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 17 'complectation
+        docType = DocumentType.MTComplectationDoc 'complectation
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTCompl.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MTComplectationWithoutParty.repx", Accountant.BusinessObjects.Resources.Resources.MTComplectationWithoutParty)
-        docType = 78 'decomplectation
+        docType = DocumentType.MTDeComplectationDoc 'decomplectation
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTDeCompl.repx")
 
-        docType = 15 'overhead expense
+        docType = DocumentType.MTOverheadExpDoc 'overhead expense
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTOvrHdExp.repx")
 
-        docType = 14 'revaluation
+        docType = DocumentType.MTRevaluationDoc 'revaluation
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTRvl.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MTRvlExt.repx", String.Format("{0}({1})", DecodeDocType(docType, False), QuataVik.Core.Resources.Extended.ToLower))
-        docType = 16 'stock taking
+        docType = DocumentType.MTStockTakingDoc 'stock taking
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "MTStTakLst.repx", Accountant.BusinessObjects.Resources.Resources.MTStockTakingListShort)
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "MTColSt.repx", Accountant.BusinessObjects.Resources.Resources.MTCollationStatementShort)
         ImportTemplate(tempProvider, templCode & ".2", docType, filePath & "MTColStInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 10
+        docType = DocumentType.QWIncomeDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "QWInc.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "QWIncInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 11
+        docType = DocumentType.QWExploitDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "QWExp.repx")
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "QWExpInner.repx", String.Format("{0}({1})", DecodeDocType(docType, False), lower))
 
-        docType = 12
+        docType = DocumentType.QWMoveDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "QWMov.repx")
-        docType = 13
+        docType = DocumentType.QWOffDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "QWOff.repx")
 
-        docType = 54 'benefit
+        docType = DocumentType.WG_SocBenefitCalcDoc 'benefit
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "BenCalc.repx")
 
@@ -646,76 +646,76 @@ Public Class ImportElement
         ImportTemplate(tempProvider, templCode, docType, filePath & "WTimesheet.xls", Accountant.BusinessObjects.Resources.Resources.ShowTemplatesCaption5)
 
         'Виплати з рахунків довіреної особи
-        docType = 58
+        docType = DocumentType.WG_PaymentsFromAccDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "WG_PaymentsFromAccountPrint.repx", Accountant.BusinessObjects.Resources.Resources.WgOperPaymentsFromAcc)
 
         'Друк Суплантативного утримання
-        docType = 52
+        docType = DocumentType.WG_AutoFeeHoldDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "WG_AutoFeeHoldPrint.repx", Accountant.BusinessObjects.Resources.Resources.WgOperAutoFees)
 
 
-        docType = 57
+        docType = DocumentType.WG_PaymentDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "PayList.repx", Accountant.BusinessObjects.Resources.Resources.PayList)
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "PayListIDNumber.docx", String.Format("{0}({1})", Accountant.BusinessObjects.Resources.Resources.PayList, Accountant.BusinessObjects.Resources.Resources.SocCardShort.ToLower))
 
         'наказ про зарахування
-        docType = 90
+        docType = DocumentType.HR_InOrderDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "InOrder.repx", Accountant.BusinessObjects.Resources.Resources.HRInOrder)
 
         'наказ про вивільнення
-        docType = 92
+        docType = DocumentType.HR_OffOrderDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "OffOrder.repx", Accountant.BusinessObjects.Resources.Resources.HROffOrder)
 
-        docType = 33 'output
+        docType = DocumentType.FAPIO_PuttingIntoOperationDoc 'output
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAPIO.repx")
 
-        docType = 18 'stock taking
+        docType = DocumentType.FAStockTakingDoc 'stock taking
         ' The code is kept in innTemplCode, so templCode still holds the previous type's code.
         ' Only the ".1" template of this type uses the suffix.
         innTemplCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, innTemplCode, docType, filePath & "FAStTakLst.repx", Accountant.BusinessObjects.Resources.Resources.FAStockTakingListShort)
         ImportTemplate(tempProvider, innTemplCode & ".1", docType, filePath & "FAColSt.repx", Accountant.BusinessObjects.Resources.Resources.FACollationStatementShort)
 
-        docType = 36 'transport
+        docType = DocumentType.FATMP_TemporaryDemountingDoc 'transport
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "FATMP.repx")
 
-        docType = 35 'move
+        docType = DocumentType.FAMOV_MovementDoc 'move
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAMOV.repx")
 
-        docType = 38  'enlisting
+        docType = DocumentType.FAREC_ReconstructionDoc  'enlisting
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAREC.repx")
 
-        docType = 31
+        docType = DocumentType.FAPUR_PurchaseDoc
         templCode = provider2.GetTemplateTypeCode(docType)
         ' The same file, FAPUR.repx, is imported again for type 32. Each import gets its own code
         ' and record, so the copies are independent.
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAPUR.repx")
 
-        docType = 32 'purchase
+        docType = DocumentType.FAPPP_PurchasePuttingDoc 'purchase
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAPUR.repx", Accountant.BusinessObjects.Resources.Resources.FAPUROp)
         ' Reuses FAPIO.repx, which is also imported for type 33, as the second template of type
         ' 32.
         ImportTemplate(tempProvider, templCode & ".1", docType, filePath & "FAPIO.repx", Accountant.BusinessObjects.Resources.Resources.FAPIOOp)
 
-        docType = 37 'internal move
+        docType = DocumentType.FARIO_ReturnInOperationDoc 'internal move
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAMOV.repx")
 
-        docType = 42  'write-off
+        docType = DocumentType.FAOFF_WriteOffDoc  'write-off
         templCode = provider2.GetTemplateTypeCode(docType)
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAOFF.repx")
 
-        docType = 40  'unfit
+        docType = DocumentType.FAPRT_PartialLiquidationDoc  'unfit
         templCode = provider2.GetTemplateTypeCode(docType)
         ' Types 42 and 40 load the same FAOFF.repx under different codes.
         ImportTemplate(tempProvider, templCode, docType, filePath & "FAOFF.repx")
