@@ -311,7 +311,7 @@ Public Class QWMove
                    AddNewEntry(en)
                Next en
 
-           ElseIf sr.IsImported AndAlso sr.StoreMode = 3 Then
+           ElseIf sr.IsImported AndAlso sr.StoreMode = StoreMode.WithRegenerateSystemEntriesOrDeleteEntries Then
                SetNewEntryList()
            End If
 
