@@ -348,7 +348,7 @@ Partial Public Class CommonServices
                 .CommandType = System.Data.CommandType.StoredProcedure
                 ' ItemType 1 selects the material procedure; any other value selects the service
                 ' one.
-                If ItemType = 1 Then
+                If ItemType = InvoiceRowType.Materials Then
                     .CommandText = "asp_getMTPriceByDate"
                     .Parameters.Add("@MTID", SqlDbType.Int).Value = ItemID
                 Else

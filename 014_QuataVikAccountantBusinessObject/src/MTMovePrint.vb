@@ -469,7 +469,7 @@ Public Class MTMovePrint
                     ' The price is looked up only when the material changes from the previous
                     ' row. Consecutive rows of the same material share one lookup.
                     If saveValue <> .MTID Then
-                        SalePrice = BOS.CS.GetItemPriceByDate(Doc.DocDate, 1, Doc.PrintWithSellingPrice, BOS.NCC, .MTID)
+                        SalePrice = BOS.CS.GetItemPriceByDate(Doc.DocDate, InvoiceRowType.Materials, Doc.PrintWithSellingPrice, BOS.NCC, .MTID)
                     End If
                     .Price = SalePrice.RoundAs(4)
                     .Summ = (.Price * .Quantity).RoundAs(2)
@@ -509,7 +509,7 @@ Public Class MTMovePrint
             With UnCompressedListWithSalePrice(i)
                 If Not String.IsNullOrWhiteSpace(_PrintWithSellingPrice) Then
                     If saveValue <> .MTID Then
-                        SalePrice = BOS.CS.GetItemPriceByDate(Doc.DocDate, 1, Doc.PrintWithSellingPrice, BOS.NCC, .MTID)
+                        SalePrice = BOS.CS.GetItemPriceByDate(Doc.DocDate, InvoiceRowType.Materials, Doc.PrintWithSellingPrice, BOS.NCC, .MTID)
                     End If
                     .SalePrice = SalePrice.RoundAs(4)
                     .SaleSum = (.SalePrice * .Quantity).RoundAs(2)
