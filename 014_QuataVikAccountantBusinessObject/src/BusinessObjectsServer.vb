@@ -198,15 +198,15 @@ Public Class BusinessObjectsServer
     End Sub
 
     Private Sub AddDictionaryItem(Subsystem As Short, AccessId As Short)
-        Dim tmp As UserAccessRow.UserAccessRowKey = New UserAccessRow.UserAccessRowKey
+        Dim mUserAccessRowKey As UserAccessRow.UserAccessRowKey = New UserAccessRow.UserAccessRowKey
         Dim mUserAccessRow As New UserAccessRow
-        tmp.SubSystem = Subsystem
-        tmp.AccessID = AccessId
+        mUserAccessRowKey.SubSystem = Subsystem
+        mUserAccessRowKey.AccessID = AccessId
         mUserAccessRow.Operation = CS.AllowOperationOrView(Subsystem, AccessId, False)
         mUserAccessRow.View = CS.AllowOperationOrView(Subsystem, AccessId, True)
         ' Dictionary.Add throws ArgumentException if the same subsystem and command pair appears
         ' twice in the access tree, which aborts the whole fill.
-        UserAccessDictionary.Add(tmp, mUserAccessRow)
+        UserAccessDictionary.Add(mUserAccessRowKey, mUserAccessRow)
     End Sub
 
     Public Function UserAccess(SubSystem As Short, AccessId As Short, Optional View As Boolean = False) As Boolean

@@ -498,7 +498,7 @@ Partial Public Class CommonServices
     ''' <param name="OtherPartCode"> Nra kody vore HVHH-i het gluxov </param>
     ''' <returns> True - ej klini False- ce </returns>
     Public Function TaxCodeExists(PartCode As String, TaxCode As String, ByRef OtherPartCode As String) As Boolean
-        Dim Flag As Boolean = False
+        Dim Found As Boolean = False
         If Not String.IsNullOrWhiteSpace(TaxCode) Then
             Using cmd As New SqlClient.SqlCommand()
                 cmd.Connection = myBOS.Connection()
@@ -514,22 +514,22 @@ Partial Public Class CommonServices
                                 ' OtherPartCode is written only when a match is found.
                                 ' Otherwise it keeps the caller's value.
                                 OtherPartCode = .GetString(.GetOrdinal("fPARTCODE"))
-                                Flag = True
+                                Found = True
                             Else
-                                Flag = False
+                                Found = False
                             End If
                         End With
                     End Using
                 End With
             End Using
         End If
-        Return Flag
+        Return Found
     End Function
 
     ''' <param name="TaxCode">Grancvac vorosheli HVHH-n</param>
     ''' <returns>True - ej klini False- ce</returns>
     Public Function TaxCodeExists(TaxCode As String) As Boolean
-        Dim Flag As Boolean = False
+        Dim Found As Boolean = False
         If Not String.IsNullOrWhiteSpace(TaxCode) Then
             Using cmd As New SqlClient.SqlCommand()
                 cmd.Connection = myBOS.Connection()
@@ -539,11 +539,11 @@ Partial Public Class CommonServices
                 cmd.Parameters.Add("@TaxCode", SqlDbType.NVarChar, 20).Value = TaxCode
                 Using dr As SqlClient.SqlDataReader = cmd.ExecuteReader()
                     ' A blank tax code returns False without querying.
-                    Flag = dr.HasRows
+                    Found = dr.HasRows
                 End Using
             End Using
         End If
-        Return Flag
+        Return Found
     End Function
 
 

@@ -189,8 +189,8 @@ Public Class SyntheticAccount
 
             If StoredInDb Then ' Խմբագրում 
                 ' Reloads the stored row to see whether the parent is being changed.
-                Dim tmp As New SyntheticAccount(BOS, AccountCode)
-                If tmp.ParentAcc <> ParentAcc Then ' Փոխվել է հաշվի հայրը, պետք է հսկվի որ մասնակի հաշվի կոդը լինի մայր հաշվի կոդը պարունակող 
+                Dim storedAccount As New SyntheticAccount(BOS, AccountCode)
+                If storedAccount.ParentAcc <> ParentAcc Then ' Փոխվել է հաշվի հայրը, պետք է հսկվի որ մասնակի հաշվի կոդը լինի մայր հաշվի կոդը պարունակող 
                     ' The code must start with the parent code. Example: parent "12" accepts
                     ' "121" and rejects "131". When editing, this is checked only if the
                     ' parent changed, so an account whose code already breaks the rule can
