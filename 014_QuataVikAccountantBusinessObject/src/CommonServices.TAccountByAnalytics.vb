@@ -161,8 +161,8 @@ Partial Public Class CommonServices
         With myReturnTAcc
             ' Each balance is passed as a single signed net, debit minus credit as in the
             ' closing calculation, together with the account type.
-            SplitRem(dbcurrRem, .StartRemDbCurr, .StartRemCrCurr, CType(.AccType, String))
-            SplitRem(dbRem, .StartRemDbNCC, .StartRemCrNCC, CType(.AccType, String))
+            SplitRem(dbcurrRem, .StartRemDbCurr, .StartRemCrCurr, .AccType)
+            SplitRem(dbRem, .StartRemDbNCC, .StartRemCrNCC, .AccType)
         End With
 
         ' -- вывод проводок по корреспондирующим счетам --
@@ -581,10 +581,10 @@ Partial Public Class CommonServices
             ' example, 100 + 50 - 30 = 120, which SplitRem then divides by account type.
             dbcurrRem += .TurnOverDbCurr - .TurnOverCrCurr
 
-            SplitRem(dbcurrRem, .EndRemDbCurr, .EndRemCrCurr, CType(.AccType, String))
+            SplitRem(dbcurrRem, .EndRemDbCurr, .EndRemCrCurr, .AccType)
 
             dbRem += .TurnOverDbNCC - .TurnOverCrNCC
-            SplitRem(dbRem, .EndRemDbNCC, .EndRemCrNCC, CType(.AccType, String))
+            SplitRem(dbRem, .EndRemDbNCC, .EndRemCrNCC, .AccType)
 
         End With
 

@@ -103,7 +103,7 @@ Public Class FASTR_StartDate
         ' A draft may be empty, but posting needs at least one asset row.
         If Not sr.MakeDraft AndAlso FASTRList.Count = 0 Then
             Throw New ASException(String.Format(QuataVik.Core.Resources.NamedListIsEpmty,
-                                    CType(Resources.Resources.FAInvNumsUnion, String)), "FASTRList")
+                                    Resources.Resources.FAInvNumsUnion), "FASTRList")
         End If
         ' Grid validation runs only if the document was new, a draft or deleted when it was
         ' constructed.
@@ -146,9 +146,9 @@ Public Class FASTR_StartDate
                         tmpFASTRRow.FAInvNumLastState = BOS.CS.GetFAInvNumLastState(.InvNumID)
 
                         If tmpFASTRRow.FAInvNumLastState.State = "4" Then
-                            Throw New ASException(String.Format(CStr(Resources.Resources.FAInvNumAlreadyIsOFF), tmpFASTRRow.InvNumCode))
+                            Throw New ASException(String.Format(Resources.Resources.FAInvNumAlreadyIsOFF, tmpFASTRRow.InvNumCode))
                         ElseIf tmpFASTRRow.FAInvNumLastState.AMTLastDate > DocDate Then
-                            Throw New ASException(String.Format(CStr(Resources.Resources.FAOpDateOpLastDate), tmpFASTRRow.InvNumCode, tmpFASTRRow.FAInvNumLastState.AMTLastDate.FormatDDMMYY), "Date")
+                            Throw New ASException(String.Format(Resources.Resources.FAOpDateOpLastDate, tmpFASTRRow.InvNumCode, tmpFASTRRow.FAInvNumLastState.AMTLastDate.FormatDDMMYY), "Date")
                         ElseIf tmpFASTRRow.FAInvNumLastState.AMTLastDate = DocDate Then
                             IsOpEquals = True
                         End If
@@ -246,7 +246,7 @@ Public Class FASTR_StartDate
                         ' the financial nor the tax data always throws. Every stored row
                         ' therefore changes at least one book.
                         If Not .FinIsDataChanged AndAlso Not .TaxIsDataChanged Then
-                            If IsOpFinEquals Then Throw New ASException(String.Format(CStr(Resources.Resources.FAOpSTREquels), .InvNumCode), "FASTRList")
+                            If IsOpFinEquals Then Throw New ASException(String.Format(Resources.Resources.FAOpSTREquels, .InvNumCode), "FASTRList")
                         End If
 
                         tmpFASTRRow.FinIsDataChanged = .FinIsDataChanged
@@ -272,12 +272,12 @@ Public Class FASTR_StartDate
                         ' 1000 - 600 - 100 - 300 = 0 passes, but a liquidation value of 350
                         ' gives -50 and throws.
                         If tmpFASTRRow.FAInvNumLastState.FinBalRem - tmpFASTRRow.FAInvNumLastState.FinFullDepRem - FinDepSum - tmpFASTRRow.FAInvNumLastState.FinLiqRem - newFACalcRow.FinLiqSum < 0 Then
-                            Throw New ASException(String.Format(CStr(Resources.Resources.InvalidLiqSum),
+                            Throw New ASException(String.Format(Resources.Resources.InvalidLiqSum,
                                     tmpFASTRRow.InvNumCode,
                                     Resources.Resources.FAFinLiquidationValue))
                         End If
                         If tmpFASTRRow.FAInvNumLastState.TaxBalRem - tmpFASTRRow.FAInvNumLastState.TaxFullDepRem - TaxDepSum - tmpFASTRRow.FAInvNumLastState.TaxLiqRem - newFACalcRow.TaxLiqSum < 0 Then
-                            Throw New ASException(String.Format(CStr(Resources.Resources.InvalidLiqSum),
+                            Throw New ASException(String.Format(Resources.Resources.InvalidLiqSum,
                                     tmpFASTRRow.InvNumCode,
                                     Resources.Resources.FATaxLiquidationValue))
                         End If
@@ -522,7 +522,7 @@ Public Class FASTR_StartDate
                 ' otherwise deletion stops.
                 If FinRegPlanLastCalcDocGuid = Guid.Empty OrElse
                         (TaxRegPlanLastCalcDocGuid = Guid.Empty OrElse (IsDefIncBalanceDepreciate AndAlso FinABFARegPlanCalcDocGuid = Guid.Empty)) Then
-                    Throw New ASException(String.Format(CStr(Resources.Resources.FAInvNumNotExist),
+                    Throw New ASException(String.Format(Resources.Resources.FAInvNumNotExist,
                             tmpFAInvNumState.InvNumCode.Trim))
                 End If
                 Dim FinMaxOpID As Int64 = BOS.CS.GetMaxOpIDByDocGuid(FinRegPlanLastCalcDocGuid)

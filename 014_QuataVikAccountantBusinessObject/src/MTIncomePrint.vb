@@ -56,7 +56,7 @@ Public Class MTIncomePrint
 			End If
 
 			DocNum = .DocNum.Trim
-			Comment = CType(.Comment, String).Trim
+			Comment = .Comment.Trim
 
 			AnalyticGroup1Code = .AnalyticGroup1
 			AnalyticGroup2Code = .AnalyticGroup2
@@ -83,7 +83,7 @@ Public Class MTIncomePrint
 			Supplier.Name = .PartnerName
 			Supplier.SyntAcc = .PartnerSyntAcc
 
-			InvoiceNumber = CType(.InvoiceNumber, String).Trim
+			InvoiceNumber = .InvoiceNumber.Trim
 
 			StorageIncome.Code = .Storage.Trim
 			Dim storageRow As Directories.StoragesRow = BOS.Cache.Storages.GetStorageByCode(StorageIncome.Code, True)
