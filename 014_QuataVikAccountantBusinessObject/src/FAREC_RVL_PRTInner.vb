@@ -924,7 +924,6 @@ Public Class FAREC_RVL_PRTInner
 
             'Начиная с Version 3.5.2.0
             Dim IsFullDeprecated As Boolean = False
-            Dim IsDefIncCalcDocWithoutPostSumsNCC As Boolean = .DefIncIsDepreciate
             Dim DefIncCalcDocGuid As Guid
             Dim DefIncCalcLastDate As Date = Nothing
 
@@ -946,7 +945,7 @@ Public Class FAREC_RVL_PRTInner
             defIncRestLifeDep = .DefIncDepRem
 
             FAEngine.UpdateFARestNew(.InvNumID, .MoveLastDate, .State, .Department, .EmplIDResp, .BalSyntAccount, .DepSyntAccount, .ExpSyntAccount,
-                                           .DefIncBalSyntAccount, .DefIncDepSyntAccount, .DefIncExpSyntAccount, finCalcLastDate, .FinBalRem, IsFinCalcDocWithoutPostSumsNCC, .FinLiqRem, mFAInvNumState1.FinUslLifeRem, finRestLifeDep, TaxCalcLastDate, .TaxBalRem, IsTaxCalcDocWithoutPostSumsNCC, .TaxLiqRem, mFAInvNumState2.TaxUslLifeRem, taxRestLifeDep, If(DefIncCalcLastDate = Nothing, .DefIncCalcLastDate, DefIncCalcLastDate), .DefIncBalRem, IsDefIncCalcDocWithoutPostSumsNCC, .DefIncUslLifeRem, defIncRestLifeDep, AMTLastDocDate, .FinFullDepRem, .TaxFullDepRem, .DefIncFullDepRem)
+                                           .DefIncBalSyntAccount, .DefIncDepSyntAccount, .DefIncExpSyntAccount, finCalcLastDate, .FinBalRem, IsFinCalcDocWithoutPostSumsNCC, .FinLiqRem, mFAInvNumState1.FinUslLifeRem, finRestLifeDep, TaxCalcLastDate, .TaxBalRem, IsTaxCalcDocWithoutPostSumsNCC, .TaxLiqRem, mFAInvNumState2.TaxUslLifeRem, taxRestLifeDep, If(DefIncCalcLastDate = Nothing, .DefIncCalcLastDate, DefIncCalcLastDate), .DefIncBalRem, .DefIncIsDepreciate, .DefIncUslLifeRem, defIncRestLifeDep, AMTLastDocDate, .FinFullDepRem, .TaxFullDepRem, .DefIncFullDepRem)
         End With
 
         If IsDeleteDocument AndAlso Not IsFullDelete Then
