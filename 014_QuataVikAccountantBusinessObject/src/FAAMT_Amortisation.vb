@@ -521,10 +521,10 @@ Public Class FAAMT_Amortisation
         End If
 
 
-        Dim IsFinIsDepreciate, IsTaxIsDepreciate, IsDefIncIsDepreciate As Boolean
-        Dim FinDepSum, TaxDepSum, DefIncDepSum As Decimal
+        Dim IsFinIsDepreciate, IsTaxIsDepreciate As Boolean
+        Dim FinDepSum, TaxDepSum As Decimal
         Dim FinCalcLastDate, TaxCalcLastDate As Date
-        FinDepSum = 0 : TaxDepSum = 0 : DefIncDepSum = 0
+        FinDepSum = 0 : TaxDepSum = 0
         Dim FinMoveLastDate As Date
         Dim tempFinDocOrder As Guid
         Dim tempTaxDocOrder As Guid
