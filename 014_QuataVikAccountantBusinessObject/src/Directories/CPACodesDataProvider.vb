@@ -38,7 +38,7 @@ Namespace Directories
                                     "              INNER JOIN DOCUMENTS AS D " & _
                                     "                      ON (LIST.fISN = D.fISN) " & _
                                     " WHERE LIST.fCPACODE = @Code " & _
-                                    "   AND NOT D.fDOCSTATE = " & CByte(99) & ") " & _
+                                    "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & ") " & _
                                     " SELECT 1 ELSE SELECT 0 "
                     If CShort(.ExecuteScalar) > 0 Then
                         Throw New ASException(String.Format(Resources.Resources.ExistDocWithCPACode, Resources.Resources.DocMTImportDeclaration))
@@ -48,7 +48,7 @@ Namespace Directories
                                     "              INNER JOIN DOCUMENTS AS D " & _
                                     "                      ON (LIST.fISN = D.fISN) " & _
                                     " WHERE LIST.fCPACODE = @Code " & _
-                                    "   AND NOT D.fDOCSTATE = " & CByte(99) & ") " & _
+                                    "   AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & ") " & _
                                     " SELECT 1 ELSE SELECT 0 "
                     If CShort(.ExecuteScalar) > 0 Then
                         Throw New ASException(String.Format(Resources.Resources.ExistDocWithCPACode, Resources.Resources.DocMTImportDeclaration))

@@ -79,7 +79,7 @@ Namespace Directories
         .CommandText = .CommandText & "    FROM DIRSLOG "
         ' fID 1 selects the DIRSLOG entries read here; the services provider uses 2. Filtering by
         ' key inside the CTE keeps the grouping to one item.
-        .CommandText = .CommandText & "    WHERE fID = " & CByte(1) & If(Key IsNot Nothing, " AND fITEMID = @PartID ", "")
+        .CommandText = .CommandText & "    WHERE fID = " & CByte(DirectoriesLogID.Partner) & If(Key IsNot Nothing, " AND fITEMID = @PartID ", "")
         .CommandText = .CommandText & "    GROUP BY fITEMID "
         .CommandText = .CommandText & "    ) "
         .CommandText = .CommandText & " SELECT DISTINCT  "
@@ -99,7 +99,7 @@ Namespace Directories
         ' If several log rows share an item and its latest date, each one produces a row. DISTINCT
         ' removes only rows that are identical in every selected column.
         .CommandText = .CommandText & "   LEFT OUTER JOIN DIRSLOG AS L "
-        .CommandText = .CommandText & "                ON L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE AND L.fID = " & CByte(1) & " "
+        .CommandText = .CommandText & "                ON L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE AND L.fID = " & CByte(DirectoriesLogID.Partner) & " "
         If Key IsNot Nothing Then
           .CommandText = .CommandText & " WHERE fPARTID = @PartID "
           .Parameters.Add("@PartID", SqlDbType.Int).Value = CType(Key, Integer)

@@ -84,7 +84,7 @@ Namespace Directories
           .CommandText = .CommandText & "    ( "
           .CommandText = .CommandText & "    SELECT MAX(fDATE) AS fMAXDATE, fITEMID "
           .CommandText = .CommandText & "    FROM DIRSLOG "
-          .CommandText = .CommandText & "    WHERE fID = " & CByte(2) & If(Key IsNot Nothing, " AND fITEMID = @ServID ", "")
+          .CommandText = .CommandText & "    WHERE fID = " & CByte(DirectoriesLogID.Service) & If(Key IsNot Nothing, " AND fITEMID = @ServID ", "")
           .CommandText = .CommandText & "    GROUP BY fITEMID "
           .CommandText = .CommandText & "    ) "
         End If
@@ -119,7 +119,7 @@ Namespace Directories
           .CommandText = .CommandText & "   LEFT OUTER JOIN MAXLOG "
           .CommandText = .CommandText & "                ON (S.fSERVID = MAXLOG.fITEMID) "
           .CommandText = .CommandText & "   LEFT OUTER JOIN DIRSLOG AS L "
-          .CommandText = .CommandText & "                ON (L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE AND L.fID = " & CByte(2) & ") "
+          .CommandText = .CommandText & "                ON (L.fITEMID = MAXLOG.fITEMID AND L.fDATE = MAXLOG.fMAXDATE AND L.fID = " & CByte(DirectoriesLogID.Service) & ") "
         End If
         .Parameters.Add("@Whole", SqlDbType.Char, 1).Value = "1"
         .Parameters.Add("@Retail", SqlDbType.Char, 1).Value = "2"

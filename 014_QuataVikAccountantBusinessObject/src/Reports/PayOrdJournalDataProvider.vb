@@ -48,14 +48,14 @@ Namespace Reports
                 .CommandText = " SELECT fISN, fDATE, fORDERNUM, fDOCNUM , fCUR, fSUMM, fDOCSTATE, fCOMMENT, D.fUSERID , D.fPARTID, " & _
                                 "IsNull(PART.fPARTCODE, '') AS fPARTCODE, fPARTNAME , IsNull(PART.fTAXCODE, '') AS fTAXCODE , D.fCHANGEDATE, D.fTS , fENTRYSTATE , " & _
                                 "CASE WHEN EXISTS(SELECT * FROM DOCUMENTSLOG AS L  WITH(#Lock#)  " & _
-                                                "   WHERE D.fISN = L.fISN AND L.fOP = " & CByte(3) & ")  " & _
+                                                "   WHERE D.fISN = L.fISN AND L.fOP = " & CByte(DocumentLogOp.ExportedToBank) & ")  " & _
                                 "   THEN 1 ELSE 0 END AS fEXPORTEDTOBANK, D.fBODY " & _
                                 " FROM DOCUMENTS AS D WITH(#Lock#)  " & _
                                 "  LEFT OUTER JOIN PARTNERS AS PART WITH(#Lock#)               " & _
                                 "   ON (PART.fPARTID = D.fPARTID) " & _
                                 " WHERE fDATE BETWEEN @DateBegin AND @DateEnd  " & _
-                                "  AND fDOCTYPE = " & CByte(2) & _
-                                "  AND NOT D.fDOCSTATE = " & CByte(99) & " "
+                                "  AND fDOCTYPE = " & CByte(DocumentType.PayOrdDoc) & _
+                                "  AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & " "
                 ' BETWEEN includes both ends. SmallDateTime keeps minute precision and a narrower
                 ' range than DateTime, so values outside it fail when the command runs.
                 .Parameters.Add("@DateBegin", SqlDbType.SmallDateTime).Value = DateBegin

@@ -70,15 +70,15 @@ Namespace Reports
                       " , D.fCHANGEDATE, D.fUSERID, D.fTS" & _
                       " , fENTRYSTATE" & _
                       " , CASE WHEN EXISTS(SELECT * FROM DOCUMENTSLOG AS L  WITH(#Lock#) " & _
-                      "                    WHERE D.fISN = L.fISN AND L.fOP = " & 3 & ") " & _
+                      "                    WHERE D.fISN = L.fISN AND L.fOP = " & CByte(DocumentLogOp.ExportedToBank) & ") " & _
                       "   THEN 1 ELSE 0 END AS fEXPORTEDTOBANK" & _
                       ", D.fBODY " & _
                       " FROM DOCUMENTS AS D WITH(#Lock#) " & _
                       "   LEFT OUTER JOIN EMPLOYEES AS EMPL WITH(#Lock#) " & _
                       "                ON (EMPL.fEMPLID = D.fEMPLIDRESPIN) " & _
                       " WHERE fDATE BETWEEN @DateBegin AND @DateEnd " & _
-                      "   AND fDOCTYPE = " & 58 & _
-                      "    AND NOT D.fDOCSTATE = " & 99 & " "
+                      "   AND fDOCTYPE = " & CByte(DocumentType.WG_PaymentsFromAccDoc) & _
+                      "    AND NOT D.fDOCSTATE = " & CByte(DocumentState.Deleted) & " "
 
                 ' SmallDateTime only covers 1900-01-01 to 2079-06-06 at minute precision, so dates
                 ' outside that range fail when the command runs. BETWEEN includes both bounds.
