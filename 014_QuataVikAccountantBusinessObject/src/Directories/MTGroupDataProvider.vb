@@ -158,7 +158,7 @@ Namespace Directories
                         NewPath = Left(Path, Index - 1)
 
                     End If
-                    OldPath = CType(MTGroupCodePathInDB.Path, String).TrimEnd
+                    OldPath = MTGroupCodePathInDB.Path.TrimEnd
 
                     ' OldPath is the prefix being replaced. For old path "X!C" it becomes "X!". A
                     ' former root "C" gives "C!", and NewPath then takes the whole new path plus
@@ -167,17 +167,17 @@ Namespace Directories
                         Index = InStrRev(OldPath, Code.Trim)
                         OldPath = Left(OldPath, Index - 1)
                     Else
-                        OldPath = CType(OldPath + "!", String)
-                        NewPath = CType(Path + "!", String)
+                        OldPath = OldPath + "!"
+                        NewPath = Path + "!"
 
                     End If
 
                     For Each mtget As MTGroupRow In MTGroupOldList
 
-                        mtget.Path = CType(mtget.Path, String).TrimEnd
+                        mtget.Path = mtget.Path.TrimEnd
                         ' This swaps the prefix. With OldPath "X!" and NewPath "A!B!", "X!C!D"
                         ' becomes "A!B!C!D".
-                        mtget.Path = CType(NewPath & Microsoft.VisualBasic.Right(mtget.Path, mtget.Path.Length - OldPath.Length), String)
+                        mtget.Path = NewPath & Microsoft.VisualBasic.Right(mtget.Path, mtget.Path.Length - OldPath.Length)
 
                         ' Every rebased path is checked before anything is written, so an overlong
                         ' descendant stops the move before any database change.
@@ -249,7 +249,7 @@ Namespace Directories
             Dim dRow As MTGroupRow = BOS.Cache.MTGroup.GetMTGroupByCode(ParentCode, True)
             If dRow Is Nothing Then Throw New ASException(String.Format(Resources.Resources.MaterialGroupNotExist, Code.Trim(), ParentCode.Trim()))
 
-            Dim Path As String = (CType(dRow.Path, String).Trim() & CType("!" + Code.Trim(), String))
+            Dim Path As String = (dRow.Path.Trim() & "!" + Code.Trim())
 
             If Len(Path) > 48 Then Throw New ASException(Resources.Resources.ValidateDepthLevIsLimit, "Parent")
             If ParentCode.Trim() = Code.Trim() Then Throw New ASException(Resources.Resources.ErrChildasParent, "Parent")

@@ -656,7 +656,7 @@ Namespace Exchange
                 ' With no Specification or an empty one the document is stored without rows, and
                 ' MaxRowId is left as the business object set it.
                 If Me.Specification IsNot Nothing AndAlso Me.Specification.Count > 0 Then
-                    Dim usedRowIds As New HashSet(Of Integer)(Me.Specification.Where(Function(r) r.RowID <> -1).Select(Function(r) CInt(r.RowID)))
+                    Dim usedRowIds As New HashSet(Of Integer)(Me.Specification.Where(Function(r) r.RowID <> -1).Select(Function(r) r.RowID))
                     For Each row As MTIncomeSpecificationRow In Me.Specification
                         ' Each row is created with the document as its owner before it is added to
                         ' MTList.
