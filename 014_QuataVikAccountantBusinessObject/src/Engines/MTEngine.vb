@@ -2455,7 +2455,7 @@ Namespace Engines
             ''' mutable state with the original.
             ''' </summary>
             Public Function Clone() As PartyRow
-                Dim obj As New PartyRow With {
+                Return New PartyRow With {
                     .Base = Me.Base,
                     .Row = Me.Row,
                     .Qty = Me.Qty,
@@ -2476,8 +2476,6 @@ Namespace Engines
                     .SaleCurrSumm = Me.SaleCurrSumm,
                     .ExpiredDate = Me.ExpiredDate
                 }
-
-                Return obj
             End Function
         End Class
 
