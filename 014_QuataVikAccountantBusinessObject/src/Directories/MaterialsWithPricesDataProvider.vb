@@ -26,7 +26,7 @@ Public Class MaterialsWithPricesDataProvider
     Private fVATOrdinal As Integer
     Private fExportedB2BOrdinal As Integer
     Private fCoeffOrdinal As Integer
-    Private fMinQty As Integer
+    Private fMinQtyOrdinal As Integer
     Private fMaxQtyOrdinal As Integer
     Private fEcoFeeRateOrdinal As Integer
     Private fBodyOrdinal As Integer
@@ -157,8 +157,7 @@ Public Class MaterialsWithPricesDataProvider
             fVATOrdinal = .GetOrdinal("fVAT")
             fExportedB2BOrdinal = .GetOrdinal("fEXPORTEDB2B")
             fCoeffOrdinal = .GetOrdinal("fCOEFF")
-            ' Despite its name, fMinQty holds the column ordinal, not a quantity.
-            fMinQty = .GetOrdinal("fMINQTY")
+            fMinQtyOrdinal = .GetOrdinal("fMINQTY")
             fMaxQtyOrdinal = .GetOrdinal("fMAXQTY")
             fEcoFeeRateOrdinal = .GetOrdinal("fECOFEERATE")
             fBodyOrdinal = .GetOrdinal("fBODY")
@@ -212,7 +211,7 @@ Public Class MaterialsWithPricesDataProvider
             .VAT = reader.GetBoolean(fVATOrdinal)
             .IsB2BPublished = reader.GetBoolean(fExportedB2BOrdinal)
             .Coeff = reader.GetDecimal(fCoeffOrdinal)
-            .MinQty = reader.GetDecimal(fMinQty)
+            .MinQty = reader.GetDecimal(fMinQtyOrdinal)
             .MaxQty = reader.GetDecimal(fMaxQtyOrdinal)
             .EcoFeeRate = reader.GetDecimal(fEcoFeeRateOrdinal)
             .MTSaleExpenseAcc = reader.GetString(fMTSaleExpenseAccOrdinal)

@@ -108,22 +108,21 @@ Namespace Reports
 
         Protected Overrides Sub ProcessDataReaderRow(ByVal Reader As SqlClient.SqlDataReader)
 
-            ' The employee filter runs on the rows as they are read, not in the query. flag True
-            ' means the row is skipped. Each row scans the list, so the cost grows with the list
-            ' size.
-            Dim flag As Boolean = False
+            ' The employee filter runs on the rows as they are read, not in the query. Each row
+            ' scans the list, so the cost grows with the list size.
+            Dim RowIsSkipped As Boolean = False
             If IsForSelectedEmployees Then
                 Dim tmpEmplID = Reader.GetInt32(fEmplIDOrdinal)
-                flag = True
+                RowIsSkipped = True
                 For Each ii In ListOfSelectedEmployeesID
                     If (ii = tmpEmplID) Then
-                        flag = False
+                        RowIsSkipped = False
                         Exit For
                     End If
                 Next
             End If
 
-            If (flag) Then
+            If (RowIsSkipped) Then
                 Return
             End If
 

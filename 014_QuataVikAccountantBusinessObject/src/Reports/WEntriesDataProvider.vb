@@ -282,23 +282,22 @@ Namespace Reports
             For i = Rows.Count - 1 To 0 Step -1
                 Dim row As WEntriesRow = Rows(i)
 
-                Dim RowIsAccepted As Boolean = False
+                Dim RowIsDropped As Boolean = False
 
-                ' The name is used inverted: RowIsAccepted = True means the row is dropped. With a
-                ' selection list, only rows whose EmplID is in the list are kept, and an empty
+                ' With a selection list, only rows whose EmplID is in the list are kept, and an empty
                 ' list drops every row. Without a list (Nothing), every row is kept.
                 If Me.IsForSelectedEmployees Then
-                    RowIsAccepted = True
+                    RowIsDropped = True
                     For Each EmplID As Integer In Me.ListOfSelectedEmployeesID
                         If EmplID = row.EmplID Then
-                            RowIsAccepted = False
+                            RowIsDropped = False
                             Exit For
                         End If
                     Next
                 End If
 
                 ' Rows that are kept also get their Entries from row.Base, whatever the mode.
-                If RowIsAccepted Then
+                If RowIsDropped Then
                     Rows.Remove(row)
                 Else
                     ' PartnerID and PartnerIDCor are read only in extended mode. In other modes
