@@ -269,16 +269,16 @@ Namespace Reports
 					' balance are zero.
 					Skip = (Not ShowNullRows) AndAlso CurRem = 0 AndAlso NccRem = 0
 					If Not Skip Then
-						Dim r1 As Decimal
-						Dim r2 As Decimal
+						Dim RemDb As Decimal
+						Dim RemCr As Decimal
 						' AccType decides how each signed balance is split into the debit and
 						' credit properties.
-						BOS.CS.SplitRem(CurRem, r1, r2, AccRestRow.AccType)
-						AccRestRow.RemDbCurr = r1
-						AccRestRow.RemCrCurr = r2
-						BOS.CS.SplitRem(NccRem, r1, r2, AccRestRow.AccType)
-						AccRestRow.RemDbNCC = r1
-						AccRestRow.RemCrNCC = r2
+						BOS.CS.SplitRem(CurRem, RemDb, RemCr, AccRestRow.AccType)
+						AccRestRow.RemDbCurr = RemDb
+						AccRestRow.RemCrCurr = RemCr
+						BOS.CS.SplitRem(NccRem, RemDb, RemCr, AccRestRow.AccType)
+						AccRestRow.RemDbNCC = RemDb
+						AccRestRow.RemCrNCC = RemCr
 						AddRow(AccRestRow)
 					End If
 				End If

@@ -264,9 +264,7 @@ Namespace Reports
                             With curRow
                                 Dim [Rem] As Decimal
                                 Dim ReportCurrRem As Decimal
-                                ' GetRemByPartner gives the currency balance first, so here [Rem] holds
-                                ' the currency balance and ReportCurrRem the national-currency one.
-                                BOS.CS.GetRemByPartner(.AccountCode, .PartID, .CurrCode, [Date], [Rem], ReportCurrRem)
+                                BOS.CS.GetRemByPartner(.AccountCode, .PartID, .CurrCode, [Date], ReportCurrRem, [Rem])
 
                                 ' isElseCurr is reused here to mean "zero balance and ShowNullRows
                                 ' off". With ShowNullRows on, rows with both balances zero are
@@ -274,19 +272,18 @@ Namespace Reports
                                 isElseCurr = (Not ShowNullRows AndAlso [Rem] = 0 AndAlso ReportCurrRem = 0)
 
                                 If Not isElseCurr Then
-                                    Dim converted As Decimal
-                                    Dim convertedCurr As Decimal
+                                    Dim RemDb As Decimal
+                                    Dim RemCr As Decimal
 
-                                    ' converted and convertedCurr are overwritten by the second
-                                    ' SplitRem call. Each pair must be stored before that call
-                                    ' runs.
-                                    BOS.CS.SplitRem([Rem], converted, convertedCurr, .AccType)
-                                    .RemDbCurr = converted
-                                    .RemCrCurr = convertedCurr
+                                    ' RemDb and RemCr are overwritten by the second SplitRem call.
+                                    ' Each pair must be stored before that call runs.
+                                    BOS.CS.SplitRem(ReportCurrRem, RemDb, RemCr, .AccType)
+                                    .RemDbCurr = RemDb
+                                    .RemCrCurr = RemCr
 
-                                    BOS.CS.SplitRem(ReportCurrRem, converted, convertedCurr, .AccType)
-                                    .RemDbNCC = converted
-                                    .RemCrNCC = convertedCurr
+                                    BOS.CS.SplitRem([Rem], RemDb, RemCr, .AccType)
+                                    .RemDbNCC = RemDb
+                                    .RemCrNCC = RemCr
                                     AddRow(curRow)
                                 End If
                             End With
