@@ -521,7 +521,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                     .ExecuteNonQuery()
 
                     'CURREXCHG
-                    '                    2780|7091               Alter the scripts for updating the database for the version 6.83.1000
+                    ' Alter the scripts for updating the database for the version 6.83.1000
                     .CommandText = " IF EXISTS (SELECT * FROM CURREXCHG WHERE fCUR = @NewCurr ) " _
                                   & "      DELETE FROM CURREXCHG WHERE fCUR = @OldCurr" _
                                   & "                   AND fDATE IN (SELECT fDATE FROM CURREXCHG WHERE fCUR = @NewCurr)" _
