@@ -198,33 +198,33 @@ Namespace Directories
 
                     If fatype Is Nothing Then Throw New ASException(String.Format(Resources.Resources.FATypeCodeNotExist, Code.Trim))
 
-                    ' strTemp becomes the new prefix before the code and strTemp2 the old one. For
+                    ' newPath becomes the new prefix before the code and oldPath the old one. For
                     ' example, moving 05 from under 01 to under 02 gives old prefix "01!" and new
                     ' prefix "02!", so child "01!05!07" becomes "02!05!07".
-                    Dim strTemp As String = ""
+                    Dim newPath As String = ""
                     Dim num As Integer
                     If Not String.IsNullOrWhiteSpace(Parent) Then
                         num = InStrRev(path, Code.Trim)
-                        strTemp = Left(path, num - 1)
+                        newPath = Left(path, num - 1)
                     End If
 
-                    Dim strTemp2 As String = fatype.Path.TrimEnd
+                    Dim oldPath As String = fatype.Path.TrimEnd
                     If Not String.IsNullOrWhiteSpace(ParentOld) Then
-                        num = InStrRev(strTemp2, Code.Trim)
-                        strTemp2 = Left(strTemp2, num - 1)
+                        num = InStrRev(oldPath, Code.Trim)
+                        oldPath = Left(oldPath, num - 1)
                     Else
                         ' The type was a root, so its whole old path plus "!" is the old prefix.
                         ' For example, "05!07" with new path "02!05" becomes "02!05!" & "07". If
-                        ' the new parent is blank, strTemp stays "", so "01!05!07" becomes
+                        ' the new parent is blank, newPath stays "", so "01!05!07" becomes
                         ' "05!07".
-                        strTemp2 = strTemp2 & "!"
-                        strTemp = path & "!"
+                        oldPath = oldPath & "!"
+                        newPath = path & "!"
                     End If
 
                     For Each row As FATypesRow In childrenRows
                         row.Path = row.Path.TrimEnd
-                        row.Path = strTemp & _
-                                   Right(row.Path, row.Path.Length - strTemp2.Length)
+                        row.Path = newPath & _
+                                   Right(row.Path, row.Path.Length - oldPath.Length)
 
                         ' Every child path is checked before anything is written, so one overlong
                         ' path rejects the whole edit.

@@ -100,7 +100,7 @@ Public Class FACardReportDataProvider
                 ' that single per-asset value through the GROUP BY. Assets with no such operation
                 ' drop out through the inner join. @InvNumID is added below under the same
                 ' InvNumID test.
-                Dim tm As String = " SELECT CALC.fINVNUMID, '1' AS fCALC " &
+                Dim bookSums As String = " SELECT CALC.fINVNUMID, '1' AS fCALC " &
                                           ", SUM(CALC.fFINBALSUM) AS fTOTALBALCOST, MAX(AMT.fDEPSUM) AS fAMORTSUMM " &
                                           ", MAX(CALC2.fFINUSEFULLIFE) AS fUSEFULLIFE, SUM(CALC.fFINUSEFULLIFE) AS fUSEFULLIFEREM " &
                                           ", MAX(AMT.fMAXDATE) AS fLASTOPERDATE, SUM(CALC.fFINLIQSUM) AS fTOTALLIQSUMM " &
@@ -122,9 +122,9 @@ Public Class FACardReportDataProvider
                                           "WHERE CALC.fOPID <= AMT.fMAXOPID " & If(InvNumID = -1, "", " AND CALC.fINVNUMID = @InvNumID ") &
                                           " GROUP BY CALC.fINVNUMID "
 
-                ' This mirrors tm using the fTAX* columns. Keep the column list and order
+                ' This mirrors bookSums using the fTAX* columns. Keep the column list and order
                 ' identical so the UNION lines up.
-                Dim pm As String = " SELECT CALC.fINVNUMID, '2' AS fCALC " &
+                Dim taxSums As String = " SELECT CALC.fINVNUMID, '2' AS fCALC " &
                                             ", SUM(CALC.fTAXBALSUM) AS fTOTALBALCOST, MAX(AMT.fDEPSUM) AS fAMORTSUMM " &
                                             ", MAX(CALC2.fTAXUSEFULLIFE) AS fUSEFULLIFE, SUM(CALC.fTAXUSEFULLIFE) AS fUSEFULLIFEREM " &
                                             ", MAX(AMT.fMAXDATE) AS fLASTOPERDATE, SUM(CALC.fTAXLIQSUM) AS fTOTALLIQSUMM " &
@@ -172,13 +172,13 @@ Public Class FACardReportDataProvider
                 ' SUMMS rows and so two report rows. UNION cannot merge them because fCALC
                 ' differs.
                 If Calc.Contains("1") Then
-                    sums = tm
+                    sums = bookSums
                 End If
                 If Calc.Contains("2") Then
                     If Not String.IsNullOrWhiteSpace(sums) Then
-                        sums = sums & "UNION " & pm
+                        sums = sums & "UNION " & taxSums
                     Else
-                        sums = pm
+                        sums = taxSums
                     End If
                 End If
 

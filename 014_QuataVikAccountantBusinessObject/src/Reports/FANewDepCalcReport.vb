@@ -321,18 +321,18 @@ Public Class FANewDepCalcReportDataProvider
 
                 ' Math.Abs makes the result independent of the sign stored on disposal sums. For
                 ' example, 10000 + 2000 + 0 - 500 - 3000 - 0 - 1000 = 7500.
-                Dim tmp As Decimal = .InitValue + .FAGroupIncomeSumm + .FAGroupRecSumm - Math.Abs(.FAGroupOffSumm) - Math.Abs(.FAGroupOffSumm1) - Math.Abs(.FAGroupPrtLIQSumm) - Math.Abs(TotalFAInitValue)
+                Dim depBase As Decimal = .InitValue + .FAGroupIncomeSumm + .FAGroupRecSumm - Math.Abs(.FAGroupOffSumm) - Math.Abs(.FAGroupOffSumm1) - Math.Abs(.FAGroupPrtLIQSumm) - Math.Abs(TotalFAInitValue)
                 ' At or below the minimum sum, the whole remainder is depreciated and the closing
-                ' value is 0. For example, with minSum 500 and tmp 400, depreciation is 400. With
-                ' tmp 7500 and 20 percent, depreciation is 1500.00 and the closing value is
+                ' value is 0. For example, with minSum 500 and depBase 400, depreciation is 400. With
+                ' depBase 7500 and 20 percent, depreciation is 1500.00 and the closing value is
                 ' 6000.00.
-                If tmp <= minSum Then
-                    .FAGroupDepSumm = tmp
+                If depBase <= minSum Then
+                    .FAGroupDepSumm = depBase
                 Else
-                    .FAGroupDepSumm = ((tmp * .DepPercent) / 100).RoundAs(2)
+                    .FAGroupDepSumm = ((depBase * .DepPercent) / 100).RoundAs(2)
                 End If
 
-                .EndVAlue = tmp - .FAGroupDepSumm
+                .EndVAlue = depBase - .FAGroupDepSumm
             End With
         Next
 
@@ -357,14 +357,14 @@ Public Class FANewDepCalcReportDataProvider
 
                         ' A fresh row has all operation sums at zero, so this equals the opening
                         ' value.
-                        Dim tmp As Decimal = .InitValue + .FAGroupIncomeSumm + .FAGroupRecSumm - Math.Abs(.FAGroupOffSumm) - Math.Abs(.FAGroupOffSumm1) - Math.Abs(.FAGroupPrtLIQSumm) - Math.Abs(.FAGroupPrtLIQSumm1)
-                        If tmp <= minSum Then
-                            .FAGroupDepSumm = tmp
+                        Dim depBase As Decimal = .InitValue + .FAGroupIncomeSumm + .FAGroupRecSumm - Math.Abs(.FAGroupOffSumm) - Math.Abs(.FAGroupOffSumm1) - Math.Abs(.FAGroupPrtLIQSumm) - Math.Abs(.FAGroupPrtLIQSumm1)
+                        If depBase <= minSum Then
+                            .FAGroupDepSumm = depBase
                         Else
-                            .FAGroupDepSumm = ((tmp * .DepPercent) / 100).RoundAs(2)
+                            .FAGroupDepSumm = ((depBase * .DepPercent) / 100).RoundAs(2)
                         End If
 
-                        .EndVAlue = tmp - .FAGroupDepSumm
+                        .EndVAlue = depBase - .FAGroupDepSumm
                     End With
                     ' Groups with neither an opening value nor a quantity are left out of the
                     ' report.
