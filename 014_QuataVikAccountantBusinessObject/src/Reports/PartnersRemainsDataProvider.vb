@@ -180,13 +180,12 @@ Namespace Reports
                 For cnt = 0 To InnerListRows.Count - 1
                     Dim curRow = InnerListRows(cnt)
 
-                    Dim isElseCurr As Boolean = False
+                    Dim RowIsDropped As Boolean = False
 
-                    ' isElseCurr = True means the row is dropped. With a selection, a row survives
-                    ' only if some entry matches. An empty selection list therefore drops every
-                    ' row.
+                    ' With a selection, a row survives only if some entry matches. An empty
+                    ' selection list therefore drops every row.
                     If _isSelectedRows Then
-                        isElseCurr = True
+                        RowIsDropped = True
                         For Each rows As ListOfSelectedSyntheticAccAndAnalyticAndCurrCode In _selectedRows
                             ' A currency match is needed only when remRepCurr is set and the row
                             ' has a currency. Otherwise the account code alone decides. Both sides
@@ -195,18 +194,18 @@ Namespace Reports
                                 If (rows.AccCode.Trim <> curRow.AccountCode.Trim OrElse rows.CurrCode.Trim <> curRow.CurrCode.Trim) Then
                                     Continue For
                                 End If
-                                isElseCurr = False
+                                RowIsDropped = False
                                 Exit For
                             Else
                                 If (rows.AccCode.Trim = curRow.AccountCode.Trim) Then
-                                    isElseCurr = False
+                                    RowIsDropped = False
                                     Exit For
                                 End If
                             End If
                         Next
                     End If
 
-                    If Not isElseCurr Then
+                    If Not RowIsDropped Then
                         If ShowExpByDate Then
                             Dim PartnerRem = BOS.CS.GetPartnerRemByDate(curRow.AccountCode, curRow.PartID, curRow.Analytic1Code, curRow.Analytic2Code, curRow.CurrCode, [Date], curRow.AccType)
                             For Each item In PartnerRem
@@ -266,12 +265,12 @@ Namespace Reports
                                 Dim ReportCurrRem As Decimal
                                 BOS.CS.GetRemByPartner(.AccountCode, .PartID, .CurrCode, [Date], ReportCurrRem, [Rem])
 
-                                ' isElseCurr is reused here to mean "zero balance and ShowNullRows
-                                ' off". With ShowNullRows on, rows with both balances zero are
+                                ' Here a row is also dropped for a zero balance with ShowNullRows
+                                ' off. With ShowNullRows on, rows with both balances zero are
                                 ' still added.
-                                isElseCurr = (Not ShowNullRows AndAlso [Rem] = 0 AndAlso ReportCurrRem = 0)
+                                RowIsDropped = (Not ShowNullRows AndAlso [Rem] = 0 AndAlso ReportCurrRem = 0)
 
-                                If Not isElseCurr Then
+                                If Not RowIsDropped Then
                                     Dim RemDb As Decimal
                                     Dim RemCr As Decimal
 
