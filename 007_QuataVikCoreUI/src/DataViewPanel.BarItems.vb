@@ -205,7 +205,6 @@ Partial Public Class DataViewPanel
                     cmdClearGroup.SetBinding(IsEnabledProperty, bindingGroupedCount)
                 End If
 
-                'Fix bug 5170
                 RemoveHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf AdjustLevelInBarItem1
                 AddHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf AdjustLevelInBarItem1
 
