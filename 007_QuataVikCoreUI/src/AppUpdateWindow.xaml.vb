@@ -337,16 +337,16 @@ Public Class AppUpdateWindow
         Try
             Select Case BytesCaller
                 Case Is >= 1099511627776
-                    FormatBytes = FormatNumber(CDbl(BytesCaller / 1024 ^ 4), 2) & " TB"
+                    FormatBytes = FormatNumber(BytesCaller / 1024 ^ 4, 2) & " TB"
                     'TB
                 Case 1073741824 To 1099511627775
-                    FormatBytes = FormatNumber(CDbl(BytesCaller / 1024 ^ 3), 2) & " GB"
+                    FormatBytes = FormatNumber(BytesCaller / 1024 ^ 3, 2) & " GB"
                     'GB
                 Case 1048576 To 1073741823
-                    FormatBytes = FormatNumber(CDbl(BytesCaller / 1024 ^ 2), 2) & " MB"
+                    FormatBytes = FormatNumber(BytesCaller / 1024 ^ 2, 2) & " MB"
                     'MB
                 Case 1024 To 1048575
-                    FormatBytes = FormatNumber(CDbl(BytesCaller / 1024), 2) & " KB"
+                    FormatBytes = FormatNumber(BytesCaller / 1024, 2) & " KB"
                     'KB
                 Case 0 To 1023
                     FormatBytes = FormatNumber(CDbl(BytesCaller), 2) & " bytes"

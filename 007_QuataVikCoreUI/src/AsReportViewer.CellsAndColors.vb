@@ -277,7 +277,7 @@ Partial Public Class AsReportViewer
                         .Sum += CDec(ParaValue)
                         .Cnt += 1
                         ' Average kept to four places, e.g. Sum 10 and Cnt 3 give 3.3333.
-                        .Avg = CDec((.Sum / .Cnt).RoundAs(4))
+                        .Avg = (.Sum / .Cnt).RoundAs(4)
                     End With
                     TotalsGrid.RefreshData()
                 Else
@@ -316,7 +316,7 @@ Partial Public Class AsReportViewer
                                 End If
                             Next
                         Else
-                            .Avg = CDec((.Sum / .Cnt).RoundAs(4))
+                            .Avg = (.Sum / .Cnt).RoundAs(4)
                         End If
                     End With
                     TotalsGrid.RefreshData()
@@ -377,7 +377,7 @@ Partial Public Class AsReportViewer
                                     End If
                                 Next
                             Else
-                                .Avg = CDec((.Sum / .Cnt).RoundAs(4))
+                                .Avg = (.Sum / .Cnt).RoundAs(4)
                             End If
                         End With
                         TotalsGrid.RefreshData()

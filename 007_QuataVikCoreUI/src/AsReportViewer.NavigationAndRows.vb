@@ -575,8 +575,8 @@ Partial Public Class AsReportViewer
     Private Sub TableRow_ContextMenuOpening(sender As Object, e As System.Windows.Controls.ContextMenuEventArgs)
         Dim hid As Object = Nothing
         If Not IsNothing(scV.Selection) Then
-            Dim th1 As TextPointer = CType(scV.Selection.Start, TextPointer)
-            Dim th2 As TextPointer = CType(scV.Selection.End, TextPointer)
+            Dim th1 As TextPointer = scV.Selection.Start
+            Dim th2 As TextPointer = scV.Selection.End
             Dim r = New TextRange(th1, th2)
             ' When text is selected, the DevExpress menu is detached and the event is left
             ' unhandled, so the normal text menu opens instead.

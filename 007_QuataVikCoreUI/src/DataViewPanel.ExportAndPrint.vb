@@ -480,7 +480,7 @@ Partial Public Class DataViewPanel
             ' The source must be a BitmapImage; any other ImageSource makes this cast throw.
             Dim myInCache As BitmapImage = CType(mySource, BitmapImage)
             Dim encoder = New PngBitmapEncoder()
-            Dim frame As BitmapFrame = BitmapFrame.Create(CType(myInCache, BitmapSource))
+            Dim frame As BitmapFrame = BitmapFrame.Create(myInCache)
             encoder.Frames.Add(frame)
             encoder.Save(fs)
         End Using

@@ -676,7 +676,7 @@ Partial Public Class DataViewPanel
             ' Keyed by Tag, so Add throws if two rows share a Tag.
             Dim Captions As New Dictionary(Of String, String)
             With grd.Grid
-                For i = 0 To CInt(.VisibleRowCount) - 1
+                For i = 0 To .VisibleRowCount - 1
                     Dim rowHandle As Integer = .GetRowHandleByVisibleIndex(i)
                     Dim Caption As String = CStr(.GetCellValue(rowHandle, .Columns("Caption"))).Trim()
                     Dim Tag As String = CStr(.GetCellValue(rowHandle, .Columns("Tag"))).Trim()

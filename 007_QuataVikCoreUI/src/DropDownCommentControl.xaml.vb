@@ -238,12 +238,12 @@ Partial Public Class DropDownCommentControl
                 SuppressValidation = True
 
                 If idv.KeyMemberSupported Then
-                    KeyValue = idv.KeyMember(CInt(f.SelectedRowIndex))
+                    KeyValue = idv.KeyMember(f.SelectedRowIndex)
                 Else
                     ' The text is set before KeyValue, so EditKeyValueChanged listeners already
                     ' see the comment of the picked row.
-                    CodeEdit.Text = idv.CommentMember(CInt(f.SelectedRowIndex))
-                    KeyValue = idv.ValueMember(CInt(f.SelectedRowIndex))
+                    CodeEdit.Text = idv.CommentMember(f.SelectedRowIndex)
+                    KeyValue = idv.ValueMember(f.SelectedRowIndex)
                 End If
                 SuppressValidation = False
 

@@ -298,7 +298,7 @@ Partial Public MustInherit Class MainWindowBase
                         FocusManager.SetFocusedElement(Me, objTreeViewPanel.InnerTree)
                     End If
                 Else
-                    Dim report As AsReportViewer = TryCast(TryCast(Me.DocGroupPanels, DocumentGroup).SelectedItem, AsReportViewer)
+                    Dim report As AsReportViewer = TryCast(Me.DocGroupPanels.SelectedItem, AsReportViewer)
                     If Not IsNothing(report) Then
                         StatusBarSelectedRowsInner.Content = report.StatusBarSelectedRowsContent()
                         StatusBarCurrentRowInner.Content = report.StatusBarCurrentRowContent()
@@ -452,7 +452,7 @@ Partial Public MustInherit Class MainWindowBase
         eps.Param(0) = epQuality
         Using bmpSource As Bitmap = New Bitmap(OriginalSource)
             ' Height over width, so a portrait source comes out taller than 200 pixels.
-            Dim coef As Double = CDbl(bmpSource.Height / bmpSource.Width)
+            Dim coef As Double = bmpSource.Height / bmpSource.Width
             Using bmpCompressed As Bitmap = New Bitmap(bmpSource, 200, CInt(200 * coef))
                 Using cms As MemoryStream = New MemoryStream()
                     bmpCompressed.Save(cms, encoder, eps)

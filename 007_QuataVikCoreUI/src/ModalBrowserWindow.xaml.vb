@@ -158,7 +158,7 @@ Public Class ModalBrowserWindow
         SelectedRowsIndexes = Nothing
 
         If ModeSearchPanel Then
-            Me.View.SearchString = CStr(mb.SearchString)
+            Me.View.SearchString = mb.SearchString
             Me.View.ShowSearchPanel(True)
         End If
 

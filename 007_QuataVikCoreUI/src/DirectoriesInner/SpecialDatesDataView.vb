@@ -58,10 +58,10 @@ Namespace DirectoriesInner
                 ' The count in the label and the count passed to LAST_X_DAY_INTERVAL_BEGIN must
                 ' match, or the label will not describe the range. The labels differ only by this
                 ' number, so each count must also be unique.
-                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, CType(7S, Short)), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(7).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
-                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, CType(30S, Short)), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(30).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
-                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, CType(90S, Short)), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(90).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
-                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, CType(365S, Short)), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(365).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
+                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, 7S), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(7).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
+                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, 30S), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(30).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
+                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, 90S), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(90).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
+                DescriptionsDictionary.Add(String.Format(Resources.LastXDays, 365S), SpecialDates.LAST_X_DAY_INTERVAL_BEGIN(365).FormatDDMMYY & " - " & System.DateTime.Today.FormatDDMMYY)
             End If
             DataProvider = New DynamicColumnsProvider(DescriptionsDictionary)
             With Columns
