@@ -505,12 +505,12 @@ Partial Public Class AsReportViewer
 
         If FirstRowNum > -1 Then StartPos = FirstRowNum Else FindFirstVisibleRow(Nothing, StartPos, Nothing)
 
-        If flag = False Then CalculatePageWidth()
+        If FirstFillDone = False Then CalculatePageWidth()
         bSkipCalculation = True
         ' On the first fill only, header rows are drawn into myHeader while they still sit at
         ' indexes 0..UnmovableHeaderLinesCount-1, and then moved out of RepRows into
         ' HeaderRows. From then on, RepRows and every row index refer to body rows only.
-        If flag = False AndAlso UnmovableHeaderLinesCount > 0 Then
+        If FirstFillDone = False AndAlso UnmovableHeaderLinesCount > 0 Then
             myHeader.Blocks.Clear()
             For i = 0 To UnmovableHeaderLinesCount - 1
                 AddRepRow(RepRows(i), i, True, myHeader)
@@ -527,7 +527,7 @@ Partial Public Class AsReportViewer
             scVHeader.Height = 0
         End If
 
-        If flag = False AndAlso UnmovableFooterLinesCount > 0 Then
+        If FirstFillDone = False AndAlso UnmovableFooterLinesCount > 0 Then
             myFooter.Blocks.Clear()
             FooterRows = New List(Of AsRepRow)
             ' Footer rows are drawn while their indexes still point at the end of RepRows.
@@ -555,7 +555,7 @@ Partial Public Class AsReportViewer
             Return
         End If
 
-        If flag = False Then
+        If FirstFillDone = False Then
             If PageBreaks IsNot Nothing AndAlso PageBreaks.Count > 0 Then
                 Dim PageBreaks2 As New Dictionary(Of Integer, String)
                 For i = 0 To PageBreaks.Count - 1
@@ -577,7 +577,7 @@ Partial Public Class AsReportViewer
         End If
         ' From here on, the page width, header, footer and page break setup is skipped. Later
         ' calls only redraw the body window.
-        flag = True
+        FirstFillDone = True
 
         FindFillableArea(StartPos, EndPos)
         If StartPos > RepRows.Count - 1 Then StartPos = RepRows.Count - 1

@@ -25,7 +25,7 @@ Partial Public Class AsReportViewer
         ' Add any initialization after the InitializeComponent() call.
         Me.FloatOnDoubleClick = False
         Me.AllowDrag = True
-        flag = False
+        FirstFillDone = False
         MyReport = rep
         RibbonPageHome.Caption = Core.Resources.Home
         RibbonPageData.Caption = Core.Resources.DataView
@@ -438,7 +438,7 @@ Partial Public Class AsReportViewer
         UnmovableFooterLinesCount = 0
         ActiveRow.ActiveRow = -1
         TablesDefs = New Dictionary(Of String, AsRepTableDef)
-        flag = False
+        FirstFillDone = False
     End Sub
     ''' <summary>
     ''' The page is refilled starting from the first visible row, then the view navigates back

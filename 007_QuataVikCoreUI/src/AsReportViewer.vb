@@ -96,7 +96,7 @@ Partial Public Class AsReportViewer
     Private AllSelected As Boolean
     Public Property UnmovableHeaderLinesCount As Integer
     Public Property UnmovableFooterLinesCount As Integer
-    Private flag As Boolean
+    Private FirstFillDone As Boolean
     Private bSkipCalculation As Boolean
     Private scrl As System.Windows.Controls.ScrollViewer
     Private SelectedRange As TextSelection

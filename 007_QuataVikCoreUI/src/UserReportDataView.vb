@@ -418,13 +418,13 @@ Public Class UserReportDataView
         Dim dvp As DataViewPanel = Settings.HostingEnvironment.CurrentViewPanel
         Dim fullTmpFilePath As String = ""
 
-        Dim x1 As Microsoft.Office.Interop.Excel.Application
+        Dim excelApp As Microsoft.Office.Interop.Excel.Application
 
-        x1 = New Microsoft.Office.Interop.Excel.Application()
+        excelApp = New Microsoft.Office.Interop.Excel.Application()
         Mouse.OverrideCursor = Cursors.Wait
         ' An Excel instance started through automation does not load installed add-ins. Switching
         ' Installed off and back on forces each one to load.
-        For Each vAddin As Microsoft.Office.Interop.Excel.AddIn In x1.AddIns
+        For Each vAddin As Microsoft.Office.Interop.Excel.AddIn In excelApp.AddIns
             If vAddin.Installed = True Then
                 vAddin.Installed = False
                 vAddin.Installed = True
@@ -432,10 +432,10 @@ Public Class UserReportDataView
         Next
 
         ' Keeps SaveAs over an existing file from stopping on a prompt in the hidden instance.
-        x1.DisplayAlerts = False
-        x1.CutCopyMode = False
+        excelApp.DisplayAlerts = False
+        excelApp.CutCopyMode = False
 
-        x1.Visible = False
+        excelApp.Visible = False
 
         Settings.CreateTempPath()
 
@@ -476,11 +476,11 @@ Public Class UserReportDataView
             ' File mode opens OutputFile and saves back to it, unless a time suffix changes the
             ' name.
             If xt.Mode = Core.MetaData.UserRepExcelShowMode.FillFile Then
-                s = x1.Workbooks.Open(xt.OutputFile)
+                s = excelApp.Workbooks.Open(xt.OutputFile)
             ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CreateNew Then
-                s = x1.Workbooks.Add
+                s = excelApp.Workbooks.Add
             ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CopyFile Then
-                s = x1.Workbooks.Open(xt.CopyFile)
+                s = excelApp.Workbooks.Open(xt.CopyFile)
             ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FillTemplate Then
 
                 Dim ct As String = ""
@@ -492,12 +492,12 @@ Public Class UserReportDataView
                     ' earlier copy, and the workbook is opened from that file.
                     If IO.File.Exists(ct) Then IO.File.Delete(ct)
                     SettingsHelper.CopyToFile(ct, fst)
-                    s = x1.Workbooks.Open(ct)
+                    s = excelApp.Workbooks.Open(ct)
                 Else
-                    s = x1.Workbooks.Add
+                    s = excelApp.Workbooks.Add
                 End If
             Else
-                s = x1.Workbooks.Add
+                s = excelApp.Workbooks.Add
             End If
 
             If Not IsNothing(xt.Worksheet) AndAlso xt.Worksheet <> "" Then
@@ -616,7 +616,7 @@ Public Class UserReportDataView
                     End If
 
                     'to prevent reshape
-                    x1.Visible = True
+                    excelApp.Visible = True
                     Mouse.OverrideCursor = Nothing
                     Exit Sub
                 End If
@@ -629,15 +629,15 @@ Public Class UserReportDataView
                     ' Inserting while the clipboard holds a copied row inserts copied cells rather
                     ' than blank ones. That is why the source row is copied before each Insert.
                     sr.Rows(rstart).Select()
-                    x1.Selection.Copy()
+                    excelApp.Selection.Copy()
                     For itr As Integer = 1 To objCT - 1
                         sr.Rows(rstart).Select()
-                        x1.Application.Selection.Copy()
+                        excelApp.Application.Selection.Copy()
                         sr.Rows(itr + rstart).Select()
-                        x1.Application.Selection.Insert(Shift:=Microsoft.Office.Interop.Excel.XlDirection.xlDown)
+                        excelApp.Application.Selection.Insert(Shift:=Microsoft.Office.Interop.Excel.XlDirection.xlDown)
                     Next
                     ' Clears Excel's copy mode left behind by the insert loop.
-                    x1.Application.CutCopyMode = False
+                    excelApp.Application.CutCopyMode = False
                 End If
 
                 Dim cIndex As Integer = 0
@@ -694,7 +694,7 @@ Public Class UserReportDataView
                 ' the last data row.
                 rIndex = rIndex - 1
 
-                x1.Visible = True
+                excelApp.Visible = True
 
                 ' ---- Add Footer
                 Dim FirstFlag As Boolean = True
@@ -760,11 +760,11 @@ Public Class UserReportDataView
                     End If
                 End If
 
-                x1.Visible = True
+                excelApp.Visible = True
             End With
         Catch ex As Exception
             ' Makes the Excel instance visible after a failure instead of leaving it hidden.
-            If Not IsNothing(x1) Then x1.Visible = True
+            If Not IsNothing(excelApp) Then excelApp.Visible = True
             Settings.HostingEnvironment.ErrorHandler(ex)
         End Try
 
@@ -830,9 +830,9 @@ Public Class UserReportDataView
         Dim dvp As DataViewPanel = Settings.HostingEnvironment.CurrentViewPanel
         Dim fullTmpFilePath As String = ""
 
-        Dim x1 As AsSpreadSheet
-        x1 = New AsSpreadSheet
-        Dim xl As DevExpress.Spreadsheet.IWorkbook = x1.GetSpreadSheetControl.Document
+        Dim spreadSheet As AsSpreadSheet
+        spreadSheet = New AsSpreadSheet
+        Dim xl As DevExpress.Spreadsheet.IWorkbook = spreadSheet.GetSpreadSheetControl.Document
 
         Mouse.OverrideCursor = Cursors.Wait
 
@@ -870,9 +870,9 @@ Public Class UserReportDataView
             xl.DocumentSettings.Calculation.Mode = DevExpress.Spreadsheet.CalculationMode.Manual
 
             If xt.Mode = Core.MetaData.UserRepExcelShowMode.FillFile Then
-                x1.LoadFile(xt.OutputFile)
+                spreadSheet.LoadFile(xt.OutputFile)
             ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.CopyFile Then
-                x1.LoadFile(xt.CopyFile)
+                spreadSheet.LoadFile(xt.CopyFile)
             ElseIf xt.Mode = Core.MetaData.UserRepExcelShowMode.FillTemplate Then
                 Dim ct As String = ""
                 Dim fst As System.IO.MemoryStream = MyBos.CSBase().LoadUserReportTemplate(xt.TemplateCode, ct)
