@@ -205,8 +205,8 @@ Partial Public Class DataViewPanel
                     cmdClearGroup.SetBinding(IsEnabledProperty, bindingGroupedCount)
                 End If
 
-                RemoveHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf AdjustLevelInBarItem1
-                AddHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf AdjustLevelInBarItem1
+                RemoveHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf cmdExpandGroupLevel_IsEnabledChanged
+                AddHandler cmdExpandGroupLevel.IsEnabledChanged, AddressOf cmdExpandGroupLevel_IsEnabledChanged
 
                 Dim bindingSort As New Binding("SortInfo.Count")
                 bindingSort.Source = Grid

@@ -291,7 +291,7 @@ Partial Public Class DataViewPanel
     ''' Runs on a dependency-property change and rebuilds the menu only while the command is
     ''' enabled.
     ''' </summary>
-    Private Sub AdjustLevelInBarItem1(ByVal sender As Object, ByVal e As DependencyPropertyChangedEventArgs)
+    Private Sub cmdExpandGroupLevel_IsEnabledChanged(ByVal sender As Object, ByVal e As DependencyPropertyChangedEventArgs)
         If cmdExpandGroupLevel.IsEnabled Then AdjustLevelInBarItem()
     End Sub
 

@@ -43,14 +43,14 @@ Public Class HistoryPanel
                 With check
                     .Glyph = Settings.GetImage(cat.Icon, False, "")
                     .Content = cat.Caption
-                    ' The Tag's string form becomes the filter value in FilterGrid1, so it has to
+                    ' The Tag's string form becomes the filter value in FilterGrid, so it has to
                     ' match how the Category column renders the ID.
                     .Tag = cat.ID
                 End With
 
                 CategoriesToolbar.Items.Add(check)
                 _Categories.Add(cat.ID, cat)
-                AddHandler check.CheckedChanged, AddressOf FilterGrid1
+                AddHandler check.CheckedChanged, AddressOf FilterGrid
             Next
 
             ' Replaces the XAML column settings so the icon is read-only and drawn through the
@@ -77,7 +77,7 @@ Public Class HistoryPanel
     Public Sub ClearList(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
         _Controller.Clear()
     End Sub
-    Private Sub FilterGrid1(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
+    Private Sub FilterGrid(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
         ' Checked IDs A and B give "[Category] in ('A' ,'B')". With nothing checked the string
         ' stays empty, which removes the filter and shows all rows.
         Dim CaTsFilter As String = ""
