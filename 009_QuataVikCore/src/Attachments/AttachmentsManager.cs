@@ -551,7 +551,7 @@ namespace QuataVik.Core.Attachments
                 lSqlCommand.CommandText = " UPDATE ATTACHMENTS SET fFILE .WRITE(@Data, @Offset, " + WriteChunkSize + ") " +
                                           " WHERE fTYPE = @Type AND fLINK = @Link AND fISN = @ISN ";
 
-                lSqlCommand.Parameters.Add("@Data", SqlDbType.VarBinary, (int)WriteChunkSize);
+                lSqlCommand.Parameters.Add("@Data", SqlDbType.VarBinary, WriteChunkSize);
                 lSqlCommand.Parameters.Add("@Offset", SqlDbType.Int);
                 lSqlCommand.Parameters.Add("@Type", SqlDbType.TinyInt).Value = (int)AttachType.File;
                 lSqlCommand.Parameters.Add("@Link", SqlDbType.NVarChar, 256).Value = fileName;
@@ -561,13 +561,13 @@ namespace QuataVik.Core.Attachments
                 using (System.IO.BinaryReader lBinaryReader = new System.IO.BinaryReader(lFileStream))
                     while (true)
                     {
-                        byte[] lBuffer = lBinaryReader.ReadBytes((int)WriteChunkSize);
+                        byte[] lBuffer = lBinaryReader.ReadBytes(WriteChunkSize);
                         if (lBuffer == null || lBuffer.Length == 0)
                             break;
                         lSqlCommand.Parameters["@Offset"].Value = I_Offset;
                         lSqlCommand.Parameters["@Data"].Value = lBuffer;
                         lSqlCommand.ExecuteNonQuery();
-                        I_Offset += (int)WriteChunkSize;
+                        I_Offset += WriteChunkSize;
                     }
             }
         }
@@ -600,7 +600,7 @@ namespace QuataVik.Core.Attachments
                         break;
 
                     lBinaryWriter.Write(lDataBuffer);
-                    I_Offset += (int)ReadChunkSize;
+                    I_Offset += ReadChunkSize;
                 }
             }
         }
