@@ -348,8 +348,7 @@ namespace QuataVik.Core.MetaData
       if (!string.IsNullOrWhiteSpace(docDef))
       {
         var Env = BOS.CreateEnvironment();
-        DocumentExtensionDefinition newDoc = new DocumentExtensionDefinition(docDef, Env);
-        return newDoc;
+        return new DocumentExtensionDefinition(docDef, Env);
       }
       else
         return null;

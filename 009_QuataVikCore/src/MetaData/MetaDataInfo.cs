@@ -273,8 +273,7 @@ namespace QuataVik.Core.MetaData
             }
             if (type == null)
                 return null;
-            var result = (IDataViewSettingsHandler)Activator.CreateInstance(type);
-            return result;
+            return (IDataViewSettingsHandler)Activator.CreateInstance(type);
         }
 
         /// <summary>
@@ -351,8 +350,7 @@ namespace QuataVik.Core.MetaData
             if (assembly == null)
                 return null;
             string key = RootNamespace() + "." + name;
-            Type type = assembly.GetType(key, throwOnError);
-            return type;
+            return assembly.GetType(key, throwOnError);
         }
 
         /// <summary>
