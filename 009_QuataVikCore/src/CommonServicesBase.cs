@@ -343,7 +343,7 @@ namespace QuataVik.Core
       /// <returns>bank name.</returns>
       public string GetBankCaptionBySettlementAccount(string SettlementAccount, out string BankCode)
       {
-          String b = "";
+          String caption = "";
 
           BankCode = "";
           // Trims first, so an input of only spaces returns no caption and an empty BankCode.
@@ -373,12 +373,12 @@ namespace QuataVik.Core
 
               if (item != null)
               {
-                  b = item.Caption;
+                  caption = item.Caption;
                   BankCode = item.Code;
               }  
           }
 
-          return b;
+          return caption;
       }
 
         

@@ -223,11 +223,11 @@ namespace QuataVik.Core
           p.Value = GroupName;
         }
 
-        object obj = cmd.ExecuteScalar();
+        object maxId = cmd.ExecuteScalar();
         // Example: max fID 7 gives 8; max 32767 makes the checked sum 32768, which Convert.ToInt16
         // rejects with an OverflowException.
-        if (obj != DBNull.Value)
-          Id = Convert.ToInt16(checked(Convert.ToInt32(obj) + 1));
+        if (maxId != DBNull.Value)
+          Id = Convert.ToInt16(checked(Convert.ToInt32(maxId) + 1));
       }
 
       return Id;

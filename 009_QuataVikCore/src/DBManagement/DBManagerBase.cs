@@ -298,8 +298,8 @@ namespace QuataVik.Core.DBManagement
                     qry.CommandText =
                         " SELECT [value] FROM sys.extended_properties WHERE [name] = N'" + VersionName + "' ";
 
-                    Object y = qry.ExecuteScalar();
-                    if (y != null) return (SQLMasterDBVersions) Convert.ToInt32(y);
+                    Object storedVersion = qry.ExecuteScalar();
+                    if (storedVersion != null) return (SQLMasterDBVersions) Convert.ToInt32(storedVersion);
                 }
 
                 return SQLMasterDBVersions.DBV_None;
@@ -428,8 +428,8 @@ namespace QuataVik.Core.DBManagement
                         // IsEnabled and IsDefault from it through reflection, so these property
                         // names must stay the same in both places. A duplicate fNAME makes Add
                         // throw.
-                        var b = new { IsEnabled = reader.GetBoolean(colIsEnabled), IsDefault = reader.GetBoolean(colIsDefault) };
-                        properties.Add(reader.GetString(colName), b);
+                        var flags = new { IsEnabled = reader.GetBoolean(colIsEnabled), IsDefault = reader.GetBoolean(colIsDefault) };
+                        properties.Add(reader.GetString(colName), flags);
                     }
                 }
             }

@@ -109,29 +109,29 @@ namespace QuataVik.Core.PrintTemplatesSubstitution
 		/// </summary>
 		public void AddRow()
 		{
-			string[] array = new string[this.mLastIndex + 1];
+			string[] values = new string[this.mLastIndex + 1];
 			for (int i = 0; i <= this.mLastIndex; i++)
 			{
-				array[i] = string.Empty;
+				values[i] = string.Empty;
 			}
 			if (this.mValues == null)
 			{
 				this.mValues = new List<string[]>();
 			}
-			this.mValues.Add(array);
+			this.mValues.Add(values);
 		}
 
 		internal List<PrintTemplateSubstitionGrid.GridColumn> GetSortedByLengthColumns()
 		{
-			List<PrintTemplateSubstitionGrid.GridColumn> list = new List<PrintTemplateSubstitionGrid.GridColumn>();
+			List<PrintTemplateSubstitionGrid.GridColumn> columnsList = new List<PrintTemplateSubstitionGrid.GridColumn>();
 			if (this.mColumns.Count > 0)
 			{
-				PrintTemplateSubstitionGrid.GridColumn[] array = new PrintTemplateSubstitionGrid.GridColumn[this.mColumns.Count];
-				this.mColumns.Values.CopyTo(array, 0);
-				Array.Sort<PrintTemplateSubstitionGrid.GridColumn>(array, new Comparison<PrintTemplateSubstitionGrid.GridColumn>(PrintTemplateSubstitionGrid.GridColumn.CompareByNameLength));
-				list.AddRange(array);
+				PrintTemplateSubstitionGrid.GridColumn[] columnsArray = new PrintTemplateSubstitionGrid.GridColumn[this.mColumns.Count];
+				this.mColumns.Values.CopyTo(columnsArray, 0);
+				Array.Sort<PrintTemplateSubstitionGrid.GridColumn>(columnsArray, new Comparison<PrintTemplateSubstitionGrid.GridColumn>(PrintTemplateSubstitionGrid.GridColumn.CompareByNameLength));
+				columnsList.AddRange(columnsArray);
 			}
-			return list;
+			return columnsList;
 		}
 
 		internal void ConvertToArmenianUnicode()
@@ -145,11 +145,11 @@ namespace QuataVik.Core.PrintTemplatesSubstitution
 			}
 			if (this.mValues != null)
 			{
-				foreach (string[] array in this.mValues)
+				foreach (string[] values in this.mValues)
 				{
 					for (int i = 0; i <= this.mLastIndex; i++)
 					{
-						array[i] = array[i].ToArmenianUnicode();
+						values[i] = values[i].ToArmenianUnicode();
 					}
 				}
 			}
@@ -198,10 +198,10 @@ namespace QuataVik.Core.PrintTemplatesSubstitution
 						{
 							return -1;
 						}
-						int num = 0 - x.Name.Length.CompareTo(y.Name.Length);
-						if (num != 0)
+						int result = 0 - x.Name.Length.CompareTo(y.Name.Length);
+						if (result != 0)
 						{
-							return num;
+							return result;
 						}
 						return x.Name.CompareTo(y.Name);
 					}

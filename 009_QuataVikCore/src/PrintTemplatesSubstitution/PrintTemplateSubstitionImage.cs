@@ -64,10 +64,10 @@ namespace QuataVik.Core.PrintTemplatesSubstitution
 					{
 						return -1;
 					}
-					int num = 0 - x.Name.Length.CompareTo(y.Name.Length);
-					if (num != 0)
+					int result = 0 - x.Name.Length.CompareTo(y.Name.Length);
+					if (result != 0)
 					{
-						return num;
+						return result;
 					}
 					return x.Name.CompareTo(y.Name);
 				}
