@@ -49,16 +49,16 @@ namespace QuataVik.Core.GE
 				// With a seven-day span the requests cover day offsets 0–3, 3–6 and 6 to the end
 				// date. A span under one day is sent as a single request.
 				double Days = (this.CreateDateEnd - this.CreateDateStart).TotalDays;
-				int d = 3;
-				for (int i = 0; i < Days; i = i + d)
+				int WindowDays = 3;
+				for (int i = 0; i < Days; i = i + WindowDays)
 				{
 					request.CreateDateStart = CreateDateStart.AddDays(i);
 					// The last window is cut at CreateDateEnd so the range never goes past what
 					// was asked for.
-					if (i + d >= Days)
+					if (i + WindowDays >= Days)
 						request.CreateDateEnd = this.CreateDateEnd;
 					else
-						request.CreateDateEnd = CreateDateStart.AddDays(i + d);
+						request.CreateDateEnd = CreateDateStart.AddDays(i + WindowDays);
 					temp = client.GetWaybills(request);
 					// Results are appended in window order. Deleted waybills are filtered out
 					// afterwards, not by the service.

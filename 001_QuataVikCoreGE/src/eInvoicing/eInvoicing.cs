@@ -525,15 +525,15 @@ namespace QuataVik.Core.GE
             {
                 GetUserIdentity();
 
-                string f_name;
+                string f_series;
                 Int32 f_number, SellerUnId, BuyerUnId, BSUserId, Status, ReceiverUnId, CorrectionType, sDeclStatus, CorrectionID;
                 DateTime dfBegin, RegDate, OverheadDate;
                 String OverheadNo, seq_num_s, seq_num_b;
 
-                if (InnerClient.get_invoice(out f_name, out f_number, out dfBegin, out RegDate, out SellerUnId, out BuyerUnId, out OverheadNo, out OverheadDate, out Status, out seq_num_s, out seq_num_b, out CorrectionID, out ReceiverUnId, out CorrectionType, out BSUserId, out sDeclStatus, this.UserId, InvoiceId, User, Password))
+                if (InnerClient.get_invoice(out f_series, out f_number, out dfBegin, out RegDate, out SellerUnId, out BuyerUnId, out OverheadNo, out OverheadDate, out Status, out seq_num_s, out seq_num_b, out CorrectionID, out ReceiverUnId, out CorrectionType, out BSUserId, out sDeclStatus, this.UserId, InvoiceId, User, Password))
                 {
                     Invoce Result = new Invoce();
-                    Result.Series = f_name;
+                    Result.Series = f_series;
                     Result.Number = f_number;
                     Result.OperationDate = dfBegin;
                     Result.RegistrationDate = RegDate;
