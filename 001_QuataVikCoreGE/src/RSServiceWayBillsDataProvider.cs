@@ -44,7 +44,6 @@ namespace QuataVik.Core.GE
 			List<WayBillsResponseRow> result = new List<WayBillsResponseRow>();
 			using (eWayBillsClient client = new eWayBillsClient(eWayBillsClientBufferSize.Big, this.IdentityCallback))
 			{
-				List<WayBillsResponseRow> temp = null;
 				QuataVik.Core.GE.eWayBills.WayBillsRequest request = new QuataVik.Core.GE.eWayBills.WayBillsRequest();
 				// With a seven-day span the requests cover day offsets 0–3, 3–6 and 6 to the end
 				// date. A span under one day is sent as a single request.
@@ -59,10 +58,9 @@ namespace QuataVik.Core.GE
 						request.CreateDateEnd = this.CreateDateEnd;
 					else
 						request.CreateDateEnd = CreateDateStart.AddDays(i + WindowDays);
-					temp = client.GetWaybills(request);
 					// Results are appended in window order. Deleted waybills are filtered out
 					// afterwards, not by the service.
-					result.AddRange(temp);
+					result.AddRange(client.GetWaybills(request));
 				}
 			}
 			if (result != null)
