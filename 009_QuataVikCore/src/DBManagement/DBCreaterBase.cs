@@ -1764,7 +1764,7 @@ namespace QuataVik.Core.DBManagement {
                 cmd.Connection = this.connection;
                 // One-hour timeout, because altering and reindexing a large TEMPLATES table can
                 // take a long time.
-                cmd.CommandTimeout = 60 * 60;
+                cmd.CommandTimeout = CommonConstants.LongQueryTimeout;
                 if (!this.ExistsColumnInTable("TEMPLATES", "fTYPE"))
                 {
 	                // NOT NULL needs a default to fill existing rows. They get 'D', and the
