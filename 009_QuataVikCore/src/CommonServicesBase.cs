@@ -600,9 +600,9 @@ namespace QuataVik.Core
           else
           {
               //using master connection to view backup folder
-              using (SqlConnection connection1 = BOS.ConnectionManager().CreateConnection("master", serverName, false))
+              using (SqlConnection connection = BOS.ConnectionManager().CreateConnection("master", serverName, false))
               {
-                  return FileExistsInner(connection1, backupFile);
+                  return FileExistsInner(connection, backupFile);
               }
           }
       }
@@ -831,18 +831,18 @@ namespace QuataVik.Core
       /// <returns>Database version.</returns>
       public int GetDBVersionByDBName(string serverName, string databaseName)
       {
-          using (SqlConnection connection1 = BOS.ConnectionManager().CreateConnection(databaseName, serverName, false))
+          using (SqlConnection connection = BOS.ConnectionManager().CreateConnection(databaseName, serverName, false))
           {
-              using (SqlCommand dbSqlCommand = connection1.CreateCommand())
+              using (SqlCommand dbSqlCommand = connection.CreateCommand())
               {
                   // fPARID = 2 holds the database version as text. It is trimmed and parsed, so a
                   // non-numeric value throws. No row gives 0.
                   dbSqlCommand.CommandText = "SELECT fVALUE FROM PARAMS WHERE fPARID = 2";
 
-                  using (SqlDataReader reader1 = dbSqlCommand.ExecuteReader())
+                  using (SqlDataReader reader = dbSqlCommand.ExecuteReader())
                   {
-                      if (reader1.Read())
-                          return Convert.ToInt32(reader1.GetString(reader1.GetOrdinal("fVALUE")).Trim());
+                      if (reader.Read())
+                          return Convert.ToInt32(reader.GetString(reader.GetOrdinal("fVALUE")).Trim());
                   }
               }
           }

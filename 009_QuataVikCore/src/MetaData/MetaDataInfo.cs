@@ -629,17 +629,17 @@ namespace QuataVik.Core.MetaData
                         string name = memberNode.GetAttribute("name").Substring(2);
                         if (name.StartsWith(type.FullName + "."))
                         {
-                            string name2 = name.Substring(type.FullName.Length + 1);
+                            string memberName = name.Substring(type.FullName.Length + 1);
                             // Add throws on a duplicate key. A member documented in both files, or
                             // a name that repeats after stripping, breaks the export.
-                            helpItems.Add(name2, memberNode);
+                            helpItems.Add(memberName, memberNode);
                         }
                     }
                 }
             }
 
-            Type type2 = typeof(ScriptProxyBase);
-            location = type2.Assembly.Location;
+            Type proxyBaseType = typeof(ScriptProxyBase);
+            location = proxyBaseType.Assembly.Location;
             documentation = location.Replace(".dll", ".xml");
             if (System.IO.File.Exists(documentation))
             {
@@ -651,10 +651,10 @@ namespace QuataVik.Core.MetaData
                         foreach (XmlElement memberNode in node.ChildNodes)
                         {
                             string name = memberNode.GetAttribute("name").Substring(2);
-                            if (name.StartsWith(type2.FullName + "."))
+                            if (name.StartsWith(proxyBaseType.FullName + "."))
                             {
-                                string name2 = name.Substring(type2.FullName.Length + 1);
-                                helpItems.Add(name2, memberNode);
+                                string memberName = name.Substring(proxyBaseType.FullName.Length + 1);
+                                helpItems.Add(memberName, memberNode);
                             }
                         }
                     }

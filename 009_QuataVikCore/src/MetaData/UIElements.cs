@@ -56,19 +56,19 @@ namespace QuataVik.Core.MetaData
         XmlElement Elem = n as XmlElement;
         if (Elem != null)
         {
-          UIElement newElem2 = null;
+          UIElement childElem = null;
           switch (Elem.Name)
           {
             case "UIField":
-              newElem2 = UIField.Parse(Elem, Environment, DataItems);
+              childElem = UIField.Parse(Elem, Environment, DataItems);
               break;
             case "UIGroup":
-              newElem2 = UIGroup.Parse(Elem, Environment, DataItems);
+              childElem = UIGroup.Parse(Elem, Environment, DataItems);
               break;
           }
-          if (newElem2 != null)
+          if (childElem != null)
           {
-            newElem.Elements.Add(newElem2);
+            newElem.Elements.Add(childElem);
           }
         }
       }
