@@ -145,7 +145,7 @@ namespace QuataVik.Core.GE.eWayBills
             {
                 // The payer code is swapped on the way in: service value 2 becomes "1", and any
                 // other non-zero value becomes "2".
-                TransportCostPayer = wayBill.TransportCostPayer == 2 ? Convert.ToString(1) : Convert.ToString(2);
+                TransportCostPayer = wayBill.TransportCostPayer == (int)GEConst.TransportCostPayer.Suplier ? Convert.ToString(1) : Convert.ToString(2);
             }
             if (wayBill.TransportType != 0)
             {
