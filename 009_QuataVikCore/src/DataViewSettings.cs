@@ -127,10 +127,10 @@ namespace QuataVik.Core
         cmd.CommandText = @"update DATAVIEWSETTINGS set fDEFINITION = @Definition, fCAPTION = @Caption where fID = @Id and fOWNERUSERID = @OwnerUserId " +
           "  and fNAME = @Name and fGROUP = @Group ";
 
-        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 20);
+        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenDataViewName);
         p.Value = ViewName;
 
-        p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, 20);
+        p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, CommonConstants.LenDataViewGroup);
         p.Value = GroupName;
 
         p = cmd.Parameters.Add("@Caption", SqlDbType.NVarChar, 50);
@@ -179,10 +179,10 @@ namespace QuataVik.Core
         cmd.CommandText = @"delete from DATAVIEWSETTINGS where fID = @Id and fOWNERUSERID = @OwnerUserId " +
           "  and fNAME = @Name and fGROUP = @Group ";
 
-        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 20);
+        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenDataViewName);
         p.Value = ViewName;
 
-        p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, 20);
+        p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, CommonConstants.LenDataViewGroup);
         p.Value = GroupName;
 
         p = cmd.Parameters.Add("@Id", SqlDbType.SmallInt);
@@ -207,7 +207,7 @@ namespace QuataVik.Core
         cmd.Connection = bos.Connection();
         cmd.CommandText = "select max(fID) from DATAVIEWSETTINGS where fOWNERUSERID = @OwnerUserId and fNAME = @Name ";
 
-        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 20);
+        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenDataViewName);
         p.Value = ViewName;
 
         p = cmd.Parameters.Add("@OwnerUserId", SqlDbType.SmallInt);
@@ -219,7 +219,7 @@ namespace QuataVik.Core
           // over every group of this view name.
           cmd.CommandText += " and fGROUP = @Group ";
 
-          p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, 20);
+          p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, CommonConstants.LenDataViewGroup);
           p.Value = GroupName;
         }
 
@@ -247,10 +247,10 @@ namespace QuataVik.Core
         cmd.CommandText = " select fDEFINITION from DATAVIEWSETTINGS " +
           " where fNAME = @Name and fGROUP = @Group and fID = @Id and fOWNERUSERID = @OwnerUserId ";
 
-        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 20);
+        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenDataViewName);
         p.Value = ViewName;
 
-        p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, 20);
+        p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, CommonConstants.LenDataViewGroup);
         p.Value = GroupName;
 
         p = cmd.Parameters.Add("@Id", SqlDbType.SmallInt);
@@ -285,7 +285,7 @@ namespace QuataVik.Core
           @" where fOWNERUSERID = @OwnerUserId " + 
           @"             and fNAME = @Name and fCAPTION = @Caption";
 
-        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 20);
+        var p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenDataViewName);
         p.Value = ViewName;
 
         p = cmd.Parameters.Add("@OwnerUserId", SqlDbType.SmallInt);
@@ -298,7 +298,7 @@ namespace QuataVik.Core
         {
           cmd.CommandText += " and fGROUP = @Group ";
 
-          p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, 20);
+          p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, CommonConstants.LenDataViewGroup);
           p.Value = GroupName;
         }
 
@@ -327,13 +327,13 @@ namespace QuataVik.Core
         if (!string.IsNullOrWhiteSpace(dataViewGroupName))
         {
           cmd.CommandText += " and fGROUP = @Group ";
-          var p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, 20);
+          var p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, CommonConstants.LenDataViewGroup);
           p.Value = dataViewGroupName;
         }
 
         cmd.CommandText += " order by fID ";
 
-        var pp = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 20);
+        var pp = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenDataViewName);
         pp.Value = dataViewName;
 
         pp = cmd.Parameters.Add("@OwnerUserId", SqlDbType.SmallInt);
@@ -383,14 +383,14 @@ namespace QuataVik.Core
         var p = cmd.Parameters.Add("@OwnerUserId", SqlDbType.SmallInt);
         p.Value = bos.UserId;
 
-        p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 20);
+        p = cmd.Parameters.Add("@Name", SqlDbType.NVarChar, CommonConstants.LenDataViewName);
         p.Value = dataViewName;
 
         if (!string.IsNullOrWhiteSpace(dataViewGroupName))
         {
           cmd.CommandText += " and fGROUP = @Group ";
 
-          p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, 20);
+          p = cmd.Parameters.Add("@Group", SqlDbType.NVarChar, CommonConstants.LenDataViewGroup);
           p.Value = dataViewGroupName;
         }
 
