@@ -47,7 +47,7 @@ namespace PaymentSystems.IdramClient
         /// Holds the last payment request result; the parameterless status check reads its document
         /// id and throws if no payment was requested yet.
         /// </summary>
-        private PaymentResponse _paymentRequest;
+        private PaymentResponse _paymentResponse;
         #endregion
 
         #region DynamicQR Properties
@@ -281,11 +281,11 @@ namespace PaymentSystems.IdramClient
         {
             // Cleared first so that a failed request leaves no stale document id for the
             // parameterless status check.
-            _paymentRequest = null;
+            _paymentResponse = null;
 
             var authResult = Task.Run(async () => await Authentication()).GetAwaiter().GetResult();
 
-            var paymentRequest = Task.Run(async () =>
+            var paymentResponse = Task.Run(async () =>
                                                await PostRequestStaticQRAsync<PaymentRequest, PaymentResponse>(
                                                    authResult.AccessToken,
                                                    new PaymentRequest
@@ -297,11 +297,11 @@ namespace PaymentSystems.IdramClient
                                                    },
                                                    "Cashback/PayIdram")).GetAwaiter().GetResult();
 
-            _paymentRequest = paymentRequest;
+            _paymentResponse = paymentResponse;
             // PaymentId is set to the document id for later checks; it becomes empty when there is
             // no response.
-            PaymentId = _paymentRequest?.PaymentDocumentId ?? string.Empty;
-            return paymentRequest;
+            PaymentId = _paymentResponse?.PaymentDocumentId ?? string.Empty;
+            return paymentResponse;
         }
 
         /// <summary>
@@ -310,7 +310,7 @@ namespace PaymentSystems.IdramClient
         public CheckIdramPaymentStatusResponse CheckIdramPaymentStatusRequest()
         {
             // Throws NullReferenceException if PaymentRequest was never called or failed.
-            return CheckIdramPaymentStatusRequest(_paymentRequest.PaymentDocumentId);
+            return CheckIdramPaymentStatusRequest(_paymentResponse.PaymentDocumentId);
         }
 
         /// <summary>
