@@ -34,11 +34,11 @@ namespace QuataVik.b2b.V2
                 // When no position is present, latitude and longitude stay at 0.
                 if (!string.IsNullOrWhiteSpace(pos))
                 {
-                    string[] tempArray = pos.Split(' ');
+                    string[] coordinates = pos.Split(' ');
                     // Invariant culture keeps the dot decimal separator whatever the machine's
                     // locale is.
-                    geoLocationInfo.Longitude = double.Parse(tempArray[0], CultureInfo.InvariantCulture);
-                    geoLocationInfo.Latitude = double.Parse(tempArray[1], CultureInfo.InvariantCulture);
+                    geoLocationInfo.Longitude = double.Parse(coordinates[0], CultureInfo.InvariantCulture);
+                    geoLocationInfo.Latitude = double.Parse(coordinates[1], CultureInfo.InvariantCulture);
                 }
 
                 // Bounds are optional; without them the corner coordinates stay at 0.
@@ -48,13 +48,13 @@ namespace QuataVik.b2b.V2
                     Envelope envelope = item.GeoObject.BoundedBy.Envelope;
 
                     // Corners use the same longitude-then-latitude order as the position.
-                    string[] tempArray = envelope.UpperCorner.Split(' ');
-                    geoLocationInfo.UpperCornerLongitude = double.Parse(tempArray[0], CultureInfo.InvariantCulture);
-                    geoLocationInfo.UpperCornerLatitude = double.Parse(tempArray[1], CultureInfo.InvariantCulture);
+                    string[] coordinates = envelope.UpperCorner.Split(' ');
+                    geoLocationInfo.UpperCornerLongitude = double.Parse(coordinates[0], CultureInfo.InvariantCulture);
+                    geoLocationInfo.UpperCornerLatitude = double.Parse(coordinates[1], CultureInfo.InvariantCulture);
 
-                    tempArray = envelope.LowerCorner.Split(' ');
-                    geoLocationInfo.LowerCornerLongitude = double.Parse(tempArray[0], CultureInfo.InvariantCulture);
-                    geoLocationInfo.LowerCornerLatitude = double.Parse(tempArray[1], CultureInfo.InvariantCulture);
+                    coordinates = envelope.LowerCorner.Split(' ');
+                    geoLocationInfo.LowerCornerLongitude = double.Parse(coordinates[0], CultureInfo.InvariantCulture);
+                    geoLocationInfo.LowerCornerLatitude = double.Parse(coordinates[1], CultureInfo.InvariantCulture);
                 }
 
                 result.Add(geoLocationInfo);
