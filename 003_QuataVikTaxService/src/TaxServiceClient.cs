@@ -469,10 +469,10 @@ namespace QuataVik.TaxService
                 for (int i = 0; i < ThreadCount - 1; i++)
                 {
                     int index = i;
-                    int start_start = index * count;
+                    int start = index * count;
                     last_check_point += count;
 
-                    tasks[i] = GetReceivedInvoicesAsync(invoiceFilter[index], index, start_start, count);
+                    tasks[i] = GetReceivedInvoicesAsync(invoiceFilter[index], index, start, count);
                     tasks[i].ContinueWith(t =>
                     {
                         if (t.IsFaulted)
@@ -924,10 +924,10 @@ namespace QuataVik.TaxService
                 for (int i = 0; i < ThreadCount - 1; i++)
                 {
                     int index = i;
-                    int start_start = index * count;
+                    int start = index * count;
                     last_check_point += count;
 
-                    tasks[i] = GetSubmittedInvoicesAsync(invoiceFilter[index], index, start_start, count);
+                    tasks[i] = GetSubmittedInvoicesAsync(invoiceFilter[index], index, start, count);
                     tasks[i].ContinueWith(t =>
                     {
                         if (t.IsFaulted)
@@ -1604,10 +1604,10 @@ namespace QuataVik.TaxService
                 for (int i = 0; i < ThreadCount - 1; i++)
                 {
                     int index = i;
-                    int start_start = index * count;
+                    int start = index * count;
                     last_check_point += count;
 
-                    tasks[i] = GetReceivedAccDocsAsync(accDocFilter[index], index, start_start, count);
+                    tasks[i] = GetReceivedAccDocsAsync(accDocFilter[index], index, start, count);
                     tasks[i].ContinueWith(t =>
                     {
                         if (t.IsFaulted)
@@ -1841,10 +1841,10 @@ namespace QuataVik.TaxService
                 for (int i = 0; i < ThreadCount - 1; i++)
                 {
                     int index = i;
-                    int start_start = index * count;
+                    int start = index * count;
                     last_check_point += count;
 
-                    tasks[i] = GetSubmittedAccDocsAsync(accDocFilter[index], index, start_start, count);
+                    tasks[i] = GetSubmittedAccDocsAsync(accDocFilter[index], index, start, count);
                     tasks[i].ContinueWith(t =>
                     {
                         if (t.IsFaulted)
