@@ -69,8 +69,7 @@ namespace DevExpress.Xpf.Spreadsheet.Internal {
 			DocumentModelUnitToLayoutUnitConverter converter = drawing.DrawingObject.DocumentModel.ToDocumentLayoutUnitConverter;
 			float widthModelUnits = converter.ToModelUnits((float)Bounds.Width);
 			float heightModelUnits = converter.ToModelUnits((float)Bounds.Height);
-			ModelShapeCustomGeometry calculatedGeometry = calculate(widthModelUnits, heightModelUnits);
-			return calculatedGeometry;
+			return calculate(widthModelUnits, heightModelUnits);
 		}
 		/// <summary>
 		/// In black-and-white mode, a present fill is replaced by the given brush and a present

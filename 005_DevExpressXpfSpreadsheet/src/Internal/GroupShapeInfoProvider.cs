@@ -172,8 +172,7 @@ namespace DevExpress.Xpf.Spreadsheet.Internal {
 			double w = converter.ToLayoutUnits(transformed.Width);
 			double h = converter.ToLayoutUnits(transformed.Height);
 			// Negative width or height is clamped to zero because Rect rejects negative sizes.
-			Rect result = new Rect(new Point(x, y), new Size(Math.Max(0.0, w), Math.Max(0.0, h)));
-			return result;
+			return new Rect(new Point(x, y), new Size(Math.Max(0.0, w), Math.Max(0.0, h)));
 		}
 	}
 }
