@@ -86,8 +86,7 @@ Public Class ECR
                 Dim arrLength As Integer = CInt(mStream.Length)
                 Dim arr(arrLength - 1) As Byte
                 mStream.Read(arr, 0, arrLength)
-                Dim encrypted() As Byte = TripleDES.CreateEncryptor.TransformFinalBlock(arr, 0, arr.Length)
-                Return encrypted
+                Return TripleDES.CreateEncryptor.TransformFinalBlock(arr, 0, arr.Length)
             End Using
         Catch ex As Exception
             Throw New ECRException(ex.Message)
@@ -140,8 +139,7 @@ Public Class ECR
             TripleDES.Key = Key
             TripleDES.Mode = CipherMode.ECB
             TripleDES.Padding = PaddingMode.PKCS7
-            Dim decrypted() As Byte = TripleDES.CreateDecryptor.TransformFinalBlock(responseBytes, 0, responseBytes.Length)
-            Return decrypted
+            Return TripleDES.CreateDecryptor.TransformFinalBlock(responseBytes, 0, responseBytes.Length)
         Catch ex As Exception
             Throw New ECRException(ex.Message)
         End Try

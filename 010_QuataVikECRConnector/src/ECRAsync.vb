@@ -114,8 +114,7 @@ Partial Public Class ECR
         req.seq = GetRequestSequenceNo()
         Dim responseBytes() As Byte = Await SendRequestAndGetResponseAsync(OP_PRINT_RECEIPT, req, False, cancellationToken)
 
-        Dim response As PrintReceiptResponse = CType(DeserializeObject(responseBytes, GetType(PrintReceiptResponse)), PrintReceiptResponse)
-        Return response
+        Return CType(DeserializeObject(responseBytes, GetType(PrintReceiptResponse)), PrintReceiptResponse)
     End Function
 
     <ComVisible(False)>
@@ -133,8 +132,7 @@ Partial Public Class ECR
             Next
         End If
         Dim responseBytes() As Byte = Await SendRequestAndGetResponseAsync(OP_PRINT_RECEIPT, request, False, cancellationToken)
-        Dim response As PrintReceiptResponse = CType(DeserializeObject(responseBytes, GetType(PrintReceiptResponse)), PrintReceiptResponse)
-        Return response
+        Return CType(DeserializeObject(responseBytes, GetType(PrintReceiptResponse)), PrintReceiptResponse)
     End Function
 
 
@@ -153,8 +151,7 @@ Partial Public Class ECR
         Dim req As PrintReturnReceiptRequest = CType(request, PrintReturnReceiptRequest)
         req.seq = GetRequestSequenceNo()
         Dim responseBytes() As Byte = Await SendRequestAndGetResponseAsync(OP_PRINT_RETURN_RECEIPT, req, False, cancellationToken)
-        Dim response As PrintReceiptResponse = CType(DeserializeObject(responseBytes, GetType(PrintReceiptResponse)), PrintReceiptResponse)
-        Return response
+        Return CType(DeserializeObject(responseBytes, GetType(PrintReceiptResponse)), PrintReceiptResponse)
     End Function
 
     <ComVisible(False)>
