@@ -216,7 +216,7 @@ Partial Public Class AccountantService
                         MTIExportSpec.MTCode = MTISpecRec.MTCode
                         Dim mtCache = callContext.BOS.Cache.Materials().GetMaterialByCode(MTISpecRec.MTCode, True)
                         If mtCache IsNot Nothing Then
-                            MTIExportSpec.UnitCode = DirectCast(mtCache, MaterialsCacheRow).Unit
+                            MTIExportSpec.UnitCode = mtCache.Unit
                         End If
                         MTIExportSpec.Quantity = MTISpecRec.Quantity
                         MTIExportSpec.Amount = MTISpecRec.Summa
