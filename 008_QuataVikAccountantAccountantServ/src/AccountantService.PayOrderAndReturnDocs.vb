@@ -72,7 +72,7 @@ Partial Public Class AccountantService
                 ' document of another type.
                 Dim pt As BusinessObjects.PayOrd = doc
 
-                Dim info = New PayOrderDocInfo With {
+                Return New PayOrderDocInfo With {
                         .DocumentDate = pt.DocDate,
                         .DocumentNumber = pt.DocNum,
                         .CorrSyntAcc = pt.CorrSyntAcc,
@@ -94,7 +94,6 @@ Partial Public Class AccountantService
                         .IsDeleted = pt.IsDeleted,
                         .IsDraft = pt.IsDraft
                     }
-                Return info
             End If
             Return Nothing
         End Using
