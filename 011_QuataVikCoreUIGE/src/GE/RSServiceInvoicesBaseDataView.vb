@@ -111,24 +111,24 @@ Public MustInherit Class RSServiceInvoicesBaseDataView
             .Caption = If(mReceivedInvoices, QuataVik.Core.GE.Resources.RSServiceReceivedInvoicesJournal, QuataVik.Core.GE.Resources.RSServiceSentInvoicesJournal)
             .Name = Name
             .HelpId = HelpID
-            Dim x = .AddHorizontalLayoutGroup(Nothing)
+            Dim RegPeriodGroup = .AddHorizontalLayoutGroup(Nothing)
             If Not IsRefreshMode Then
-                .AddStoreValuesButton(x)
+                .AddStoreValuesButton(RegPeriodGroup)
             End If
-            Dim RegBegin = .AddDateControl(x, "RegDateBegin", QuataVik.Core.GE.Resources.RegistrationPeriod)
+            Dim RegBegin = .AddDateControl(RegPeriodGroup, "RegDateBegin", QuataVik.Core.GE.Resources.RegistrationPeriod)
             ' When stored values are not used, the registration period resets to the host's
             ' default period and the operation period resets to empty.
             RegBegin.EditValue = If(UseParamValues, RegDateBegin, Settings.HostingEnvironment.DateBegin)
-            Dim RegEnd = .AddDateControl(x, "RegDateEnd")
+            Dim RegEnd = .AddDateControl(RegPeriodGroup, "RegDateEnd")
             RegEnd.EditValue = If(UseParamValues, RegDateEnd, Settings.HostingEnvironment.DateEnd)
-            .AddSpecialDateButton(x, RegBegin, RegEnd)
+            .AddSpecialDateButton(RegPeriodGroup, RegBegin, RegEnd)
 
-            Dim x1 = .AddHorizontalLayoutGroup
-            Dim OpBegin = .AddDateControl(x1, "OpDateBegin", QuataVik.Core.GE.Resources.OperationPeriod, , False, True)
+            Dim OpPeriodGroup = .AddHorizontalLayoutGroup
+            Dim OpBegin = .AddDateControl(OpPeriodGroup, "OpDateBegin", QuataVik.Core.GE.Resources.OperationPeriod, , False, True)
             OpBegin.EditValue = If(UseParamValues, OpDateBegin, Nothing)
-            Dim OpEnd = .AddDateControl(x1, "OpDateEnd", , , False, True)
+            Dim OpEnd = .AddDateControl(OpPeriodGroup, "OpDateEnd", , , False, True)
             OpEnd.EditValue = If(UseParamValues, OpDateEnd, Nothing)
-            .AddSpecialDateButton(x1, OpBegin, OpEnd)
+            .AddSpecialDateButton(OpPeriodGroup, OpBegin, OpEnd)
 
             AddHandler .WindowValidation, AddressOf ParametersDialogValidation
             If DlgWin.ShowDialog Then

@@ -67,10 +67,10 @@ Public Class RSServiceUsersManagmentDataView
             .AddPasswordControl("Password", QuataVik.Core.Resources.Password, , True)
             .AddPasswordControl("ConfirmPassword", QuataVik.Core.Resources.ConfirmPassword, , True)
 
-            Dim x = DlgWin.AddHorizontalLayoutGroup
-            TE_IP = .AddStringControl(x, "IP", QuataVik.Core.GE.Resources.IPAddress, , False)
+            Dim IPGroup = DlgWin.AddHorizontalLayoutGroup
+            TE_IP = .AddStringControl(IPGroup, "IP", QuataVik.Core.GE.Resources.IPAddress, , False)
             TE_IP.EditValue = RSLogin.IP
-            BE_CopyCompIP = .AddButton(x, "CopyIP", "fill_left_16.png", "", "", QuataVik.Core.GE.Resources.Fill)
+            BE_CopyCompIP = .AddButton(IPGroup, "CopyIP", "fill_left_16.png", "", "", QuataVik.Core.GE.Resources.Fill)
 
             TE_CompIP = .AddStringControl("ComputerIPForRS", QuataVik.Core.GE.Resources.CompterIPForRS, , False)
             TE_CompIP.IsReadOnly = True
@@ -90,7 +90,7 @@ Public Class RSServiceUsersManagmentDataView
                 Dim Name As String = .Value("NAME")
                 Dim Password As String = .Value("Password")
                 Dim UserName As String = .Value("UserName")
-                Dim User As String = .Value("IP").Trim
+                Dim IP As String = .Value("IP").Trim
                 Dim Result As Boolean = False
                 ' A password mismatch throws before the service is called. The catch below then
                 ' marks the dialog invalid so it stays open.
@@ -98,7 +98,7 @@ Public Class RSServiceUsersManagmentDataView
                 Using WCFService As New QuataVik.Core.GE.eWayBillsClient(QuataVik.Core.GE.eWayBillsClientBufferSize.Big)
                     ' The update authenticates with the credentials held by the provider, not with
                     ' the sub-user's new password.
-                    Result = WCFService.UpdateServiceUser(Provider.Login, Provider.Password, User, Name, UserName, Password)
+                    Result = WCFService.UpdateServiceUser(Provider.Login, Provider.Password, IP, Name, UserName, Password)
                 End Using
 
                 If Result Then
