@@ -288,7 +288,7 @@ Public Module modECRConnector
         Case "1"
           ' 1 prints an X report and any other value prints a Z report; type "2" passes the
           ' value to the device unchanged.
-          If reportType = 1 Then
+          If reportType = modECRConnector.ReportType.X Then
             mECRDaisy.XReport(True)
           Else
             mECRDaisy.ZReport(True)
@@ -296,7 +296,7 @@ Public Module modECRConnector
         Case "2"
           mECRDatecs.PrintReport(reportType)
         Case "3"
-          If reportType = 1 Then
+          If reportType = modECRConnector.ReportType.X Then
             mECRAClas.XReport()
           Else
             mECRAClas.ZReport()
