@@ -119,24 +119,24 @@ Partial Public Class AccountantExcelConnector
     Public Sub MessageBox(Text As String, Optional icon As Integer = 0, Optional Caption As String = "") Implements IAccountantExcelConnector.MessageBox
         ' icon - параметры MSGBOX от 0 до 64 = можно передать число или импорт константы из AccConst
 
-        Dim icon1 As Windows.Forms.MessageBoxIcon
+        Dim boxIcon As Windows.Forms.MessageBoxIcon
         ' Only the exact MsgBox style values 16, 48 and 64 get an icon. Any other value, including
         ' combined flags such as 16 + 1, shows no icon.
         Select Case icon
             Case 16
-                icon1 = Windows.Forms.MessageBoxIcon.Error
+                boxIcon = Windows.Forms.MessageBoxIcon.Error
             Case 48
-                icon1 = Windows.Forms.MessageBoxIcon.Warning
+                boxIcon = Windows.Forms.MessageBoxIcon.Warning
             Case 64
-                icon1 = Windows.Forms.MessageBoxIcon.Information
+                boxIcon = Windows.Forms.MessageBoxIcon.Information
             Case Else
-                icon1 = Windows.Forms.MessageBoxIcon.None
+                boxIcon = Windows.Forms.MessageBoxIcon.None
         End Select
 
         ' An empty caption is replaced with the program name.
         If Caption = "" Then Caption = CommonConst.ProgramName
 
-        Windows.Forms.MessageBox.Show(Text, Caption, Windows.Forms.MessageBoxButtons.OK, icon1)
+        Windows.Forms.MessageBox.Show(Text, Caption, Windows.Forms.MessageBoxButtons.OK, boxIcon)
 
     End Sub
 
@@ -162,11 +162,11 @@ Partial Public Class AccountantExcelConnector
 
             Dim frm As New OptionsForm
             frm.CalculationMode = False
-            Dim res1 = frm.ShowDialog()
+            Dim optionsResult = frm.ShowDialog()
 
             ' True only when the options form is confirmed with OK. Any exception is shown to the
             ' user and treated as a cancel.
-            Return res1 = Windows.Forms.DialogResult.OK
+            Return optionsResult = Windows.Forms.DialogResult.OK
 
         Catch ex As Exception
             MsgBox(ex.Message)
