@@ -123,11 +123,11 @@ Partial Public Class AccountantExcelConnector
         ' Only the exact MsgBox style values 16, 48 and 64 get an icon. Any other value, including
         ' combined flags such as 16 + 1, shows no icon.
         Select Case icon
-            Case 16
+            Case MsgBoxStyle.Critical
                 boxIcon = Windows.Forms.MessageBoxIcon.Error
-            Case 48
+            Case MsgBoxStyle.Exclamation
                 boxIcon = Windows.Forms.MessageBoxIcon.Warning
-            Case 64
+            Case MsgBoxStyle.Information
                 boxIcon = Windows.Forms.MessageBoxIcon.Information
             Case Else
                 boxIcon = Windows.Forms.MessageBoxIcon.None
