@@ -129,8 +129,7 @@ Partial Public Class MainWindow
         ' showing the previous database's size.
         DBSize.Label = ""
         If Not String.IsNullOrWhiteSpace(DataBaseName) Then
-            Dim Size As String = DBManager.GetOldDatabaseSize(DataBaseName)
-            DBSize.Label = Size
+            DBSize.Label = DBManager.GetOldDatabaseSize(DataBaseName)
         End If
     End Sub
 
