@@ -92,7 +92,7 @@ Public Class AddinRibbon
         Dim vAddr As Object
         Dim vRng As Object
         Dim NotDone As Boolean
-        Dim coll As New ObservableCollection(Of String)
+        Dim failedCells As New ObservableCollection(Of String)
         Dim Caption As String = ""
 
         Caption = If(parModeEncode, Resources.EncodeTitle, Resources.DecodeTitle)
@@ -119,15 +119,15 @@ Public Class AddinRibbon
             For iSh = 1 To .Worksheets.Count
                 .Worksheets(iSh).Activate()
 
-                Dim cell = .Worksheets(iSh).UsedRange
+                Dim usedRange = .Worksheets(iSh).UsedRange
                 'treat sheet
 
                 If parModeEncode Then
                     ' Encoded cells hold text rather than formulas, which is why decoding searches
                     ' values and encoding searches formulas.
-                    vRng = cell.Find("=", LookIn:=XlFindLookIn.xlFormulas)
+                    vRng = usedRange.Find("=", LookIn:=XlFindLookIn.xlFormulas)
                 Else
-                    vRng = cell.Find(Chr(7) & "=", LookIn:=XlFindLookIn.xlValues)
+                    vRng = usedRange.Find(Chr(7) & "=", LookIn:=XlFindLookIn.xlValues)
                 End If
 
 
@@ -155,11 +155,11 @@ Public Class AddinRibbon
                             ' Each failing cell is recorded once, keyed by sheet index and
                             ' address. If the same cell fails a second time the loop ends, so a
                             ' search that keeps returning it cannot run forever.
-                            Dim sh As String = "Sh " & iSh & " " & Replace(vRng.address, "$", "")
-                            If coll.Contains(sh) Then
+                            Dim cellKey As String = "Sh " & iSh & " " & Replace(vRng.address, "$", "")
+                            If failedCells.Contains(cellKey) Then
                                 NotDone = False
                             Else
-                                coll.Add(sh)
+                                failedCells.Add(cellKey)
                             End If
                         End Try
 
@@ -167,7 +167,7 @@ Public Class AddinRibbon
                         If NotDone Then
                             ' Find wraps around. Reaching the first address again, or finding no
                             ' match, ends the sheet.
-                            vRng = cell.FindNext(vRng)
+                            vRng = usedRange.FindNext(vRng)
                             If vRng Is Nothing Then
                                 NotDone = False
                             Else
@@ -178,14 +178,14 @@ Public Class AddinRibbon
 
                 End If
 
-                cell = Nothing
+                usedRange = Nothing
 
             Next iSh
 
         End With
 
         ' Any recorded failure shows the decoding error message, in encode mode as well.
-        If coll.Count > 0 Then
+        If failedCells.Count > 0 Then
             MessageBox.Show(Resources.DecodingError, Caption)
         Else
             If parModeEncode Then
