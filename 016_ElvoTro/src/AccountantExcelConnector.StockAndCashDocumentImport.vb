@@ -128,9 +128,9 @@ Partial Public Class AccountantExcelConnector
                 .AmountVAT = 0
                 If Not String.IsNullOrWhiteSpace(.PartnerCode) Then
                     ' An unknown partner code leaves PartnerName as supplied rather than failing.
-                    Dim partnerRoq = BOS.Cache.Partners().GetPartnerByCode(.PartnerCode)
-                    If partnerRoq IsNot Nothing Then
-                        .PartnerName = partnerRoq.Caption
+                    Dim partnerRow = BOS.Cache.Partners().GetPartnerByCode(.PartnerCode)
+                    If partnerRow IsNot Nothing Then
+                        .PartnerName = partnerRow.Caption
                     End If
                 End If
                 For Each xSpec As MTIncomeSpecificationRow In .Specification
@@ -198,9 +198,9 @@ Partial Public Class AccountantExcelConnector
                 .PrePaymentAccount = BOS.Params.DepositMTAcc
                 .AmountVAT = 0
                 If Not String.IsNullOrWhiteSpace(.PartnerCode) Then
-                    Dim partnerRoq = BOS.Cache.Partners().GetPartnerByCode(.PartnerCode)
-                    If partnerRoq IsNot Nothing Then
-                        .PartnerName = partnerRoq.Caption
+                    Dim partnerRow = BOS.Cache.Partners().GetPartnerByCode(.PartnerCode)
+                    If partnerRow IsNot Nothing Then
+                        .PartnerName = partnerRow.Caption
                     End If
                 End If
                 For Each xSpec As MTIncomeSpecificationRow In .Specification
