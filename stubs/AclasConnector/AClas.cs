@@ -55,7 +55,7 @@ namespace AclasConnector
         /// <summary>The printer's clock: date as dd-MM-yy, hour as HH:mm:ss.</summary>
         public void GetDateAndTime(ref string date, ref string hour)
         {
-            var memory = Printer;
+            _ = Printer;
             var now = DateTime.Now;
             date = now.ToString("dd-MM-yy");
             hour = now.ToString("HH:mm:ss");
@@ -63,7 +63,7 @@ namespace AclasConnector
 
         public void OperatorLogin(int operatorID, string operatorPassword)
         {
-            var memory = Printer;
+            _ = Printer;
             if (operatorID <= 0) throw new InvalidOperationException("Wrong operator number " + operatorID + ".");
             loggedOperator = operatorID;
         }
@@ -96,7 +96,7 @@ namespace AclasConnector
         /// <summary>Cancels the open receipt; with none open there is nothing to cancel.</summary>
         public void CancleReceipt()
         {
-            var memory = Printer;
+            _ = Printer;
         }
 
         /// <summary>X report: the day's total, left as it is.</summary>

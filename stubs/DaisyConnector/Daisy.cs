@@ -62,7 +62,7 @@ namespace DaisyConnector
         /// <summary>The printer's clock: date as dd-MM-yy, hour as HH:mm:ss.</summary>
         public void GetDateAndTime(ref string date, ref string hour)
         {
-            var memory = Printer;
+            _ = Printer;
             var now = DateTime.Now;
             date = now.ToString("dd-MM-yy");
             hour = now.ToString("HH:mm:ss");
