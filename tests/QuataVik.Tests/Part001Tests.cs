@@ -4,6 +4,7 @@ using System.Globalization;
 using System.Linq;
 using System.Xml;
 using QuataVik.Core.GE;
+using QuataVik.Core.GE.Common;
 using QuataVik.Core.GE.eWayBills;
 using Xunit;
 
@@ -73,7 +74,7 @@ namespace QuataVik.Tests
                 Goods = new List<Good>
                 {
                     new Good { Id = 1, Name = "Cement", UnitId = 2, UnitText = "kg", Quantity = 1.5m, Price = 10m, Amount = 15m, BarCode = "4860001", VATType = 0 },
-                    new Good { Id = 2, Name = "Nails", UnitId = 99, UnitText = "box", Quantity = 4m, Price = 2.25m, Amount = 9m, BarCode = "4860002", ExciseId = 12, VATType = 1 }
+                    new Good { Id = 2, Name = "Nails", UnitId = GEConst.gOtherUnitID, UnitText = "box", Quantity = 4m, Price = 2.25m, Amount = 9m, BarCode = "4860002", ExciseId = 12, VATType = 1 }
                 }
             };
 
