@@ -347,7 +347,7 @@ Partial Public Class MTInvoiceGEWindow
 
 		' Once a waybill number or an invoice ID exists, the shipping type, date and time are
 		' locked regardless of OnEdit.
-		Dim IsWayBillOrInvoice As Boolean = Not String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceGE).WayBillN) OrElse Not String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceGE).InvoiceID)
+		Dim IsWayBillOrInvoice As Boolean = Not String.IsNullOrWhiteSpace(Doc.WayBillN) OrElse Not String.IsNullOrWhiteSpace(Doc.InvoiceID)
 		DD_ShippingType.IsReadOnly = IsWayBillOrInvoice
 		DC_ShippingStartDate.IsReadOnly = IsWayBillOrInvoice
 		TM_ShippingStartTime.IsReadOnly = IsWayBillOrInvoice

@@ -243,7 +243,7 @@ Partial Public Class MTInvoiceRetailGEWindow
     ElseIf Doc.BaseISN <> Nothing AndAlso
          Not Doc.BaseISN = Guid.Empty Then
       ErrorStr = String.Format(Accountant.BusinessObjects.Resources.ExistDocumentByBaseISN, Core.Resources.Invoice)
-    ElseIf CType(Me.Doc, MTInvoiceRetailGE).RSInvoiceState > Core.GE.Common.RSInvoiceStates.CreatedState Then
+    ElseIf Me.Doc.RSInvoiceState > Core.GE.Common.RSInvoiceStates.CreatedState Then
       ErrorStr = Core.GE.Resources.DocAlreadySendInvoice
     End If
 

@@ -1194,7 +1194,7 @@ Public Class MTReturnToSupplierGEWindow
 
         With Doc
 
-            DirectCast(Doc, MTReturnToSupplierGE).BaseISN = BaseISN
+            .BaseISN = BaseISN
             .DocNum = BE_DocNum.Text
             If DC_Date.EditValue.HasValue Then
                 .DocDate = DC_Date.EditValue.Value
@@ -1202,12 +1202,12 @@ Public Class MTReturnToSupplierGEWindow
                 .DocDate = Date.MinValue
             End If
             .CurrCode = DD_CurrCode.Code
-            DirectCast(Doc, MTReturnToSupplierGE).CurrExChngRate = DD_CurrExChngRate.Rate
-            DirectCast(Doc, MTReturnToSupplierGE).CurrExChngBase = DD_CurrExChngRate.Base
-            DirectCast(Doc, MTReturnToSupplierGE).PartnerCode = DD_PartnerCode.Code
+            .CurrExChngRate = DD_CurrExChngRate.Rate
+            .CurrExChngBase = DD_CurrExChngRate.Base
+            .PartnerCode = DD_PartnerCode.Code
             .PartnerName = TE_SupplierName.Text
-            DirectCast(Doc, MTReturnToSupplierGE).PartnerSyntAcc = DD_PartnerSyntAcc.Code
-            DirectCast(Doc, MTReturnToSupplierGE).TransitSyntAcc = DD_TransitAcc.Code
+            .PartnerSyntAcc = DD_PartnerSyntAcc.Code
+            .TransitSyntAcc = DD_TransitAcc.Code
             If .ParamAnalyticsCount <> 0 Then
                 .AnalyticGroup1 = DD_AnalyticGroup1.Code
                 If .ParamAnalyticsCount = 2 Then
@@ -1216,37 +1216,37 @@ Public Class MTReturnToSupplierGEWindow
             End If
 
             .VATType = DD_VATType.Code
-            DirectCast(Doc, MTReturnToSupplierGE).VATIncludedInCost = CEC_VATIncludedInCost.IsChecked.Value
-            DirectCast(Doc, MTReturnToSupplierGE).SummVAT = CE_VATSumma.Value
+            .VATIncludedInCost = CEC_VATIncludedInCost.IsChecked.Value
+            .SummVAT = CE_VATSumma.Value
             .Summ = CE_TotalSumma.Value
             .Comment = CB_Comment.Text
-            DirectCast(Doc, MTReturnToSupplierGE).MaxRowID = maxRowID
+            .MaxRowID = maxRowID
 
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerName = TE_BuyerName.Text
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerLegalAddress = TE_BuyerLegalAddress.Text
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerBusinessAddress = DDC_BuyerBusinessAddress.Text
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerSettlAcc = DD_BuyerSettlAcc.Code
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerTaxCode = TE_BuyerTaxCode.Text
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerMngPost = CType(CB_BuyerMngPost.EditValue, String)
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerMngName = TE_BuyerMngName.Text
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerChiefAccPost = CType(CB_BuyerChiefAccPost.EditValue, String)
-            DirectCast(Doc, MTReturnToSupplierGE).BuyerChiefAccName = TE_BuyerChiefAccName.Text
+            .BuyerName = TE_BuyerName.Text
+            .BuyerLegalAddress = TE_BuyerLegalAddress.Text
+            .BuyerBusinessAddress = DDC_BuyerBusinessAddress.Text
+            .BuyerSettlAcc = DD_BuyerSettlAcc.Code
+            .BuyerTaxCode = TE_BuyerTaxCode.Text
+            .BuyerMngPost = CType(CB_BuyerMngPost.EditValue, String)
+            .BuyerMngName = TE_BuyerMngName.Text
+            .BuyerChiefAccPost = CType(CB_BuyerChiefAccPost.EditValue, String)
+            .BuyerChiefAccName = TE_BuyerChiefAccName.Text
 
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierName = TE_SupplierName.Text
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierLegalAddress = TE_SupplierLegalAddress.Text
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierBusinessAddress = CB_SupplierBusinessAddress.Text
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierSettlAcc = DD_SupplierSettlAcc.Code
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierTaxCode = TE_SupplierTaxCode.Text
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierMngPost = CType(CB_SupplierMngPost.EditValue, String)
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierMngName = TE_SupplierMngName.Text
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierChiefAccPost = CType(CB_SupplierChiefAccPost.EditValue, String)
-            DirectCast(Doc, MTReturnToSupplierGE).SupplierChiefAccName = TE_SupplierChiefAccName.Text
+            .SupplierName = TE_SupplierName.Text
+            .SupplierLegalAddress = TE_SupplierLegalAddress.Text
+            .SupplierBusinessAddress = CB_SupplierBusinessAddress.Text
+            .SupplierSettlAcc = DD_SupplierSettlAcc.Code
+            .SupplierTaxCode = TE_SupplierTaxCode.Text
+            .SupplierMngPost = CType(CB_SupplierMngPost.EditValue, String)
+            .SupplierMngName = TE_SupplierMngName.Text
+            .SupplierChiefAccPost = CType(CB_SupplierChiefAccPost.EditValue, String)
+            .SupplierChiefAccName = TE_SupplierChiefAccName.Text
 
             ' update MT List
-            DirectCast(Doc, MTReturnToSupplierGE).MTList.Clear()
+            .MTList.Clear()
 
             For Each MTRetroRow As MTReturnToSupplierGE.MTRetToSupSpecificationRow In MTRetToSupList
-                DirectCast(Doc, MTReturnToSupplierGE).MTList.Add(MTRetroRow)
+                .MTList.Add(MTRetroRow)
             Next
 
             ' Hand-edited entries are stored as they are; otherwise the store request regenerates
