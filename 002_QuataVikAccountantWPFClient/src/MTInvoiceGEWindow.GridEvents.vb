@@ -245,7 +245,7 @@ Partial Public Class MTInvoiceGEWindow
             Dim rowToRemove As MTRowFindPredicate = New MTRowFindPredicate(Record.RowID)
             ' Party selections tied to this RowID are removed before the row goes, so none
             ' outlive it.
-            TryCast(Doc, MTInvoiceRetail).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowToRemove.FindGridRowInList)
+            Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowToRemove.FindGridRowInList)
         End If
     End Sub
 

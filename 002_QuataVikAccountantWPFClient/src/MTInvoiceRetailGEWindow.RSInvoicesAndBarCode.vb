@@ -47,13 +47,13 @@ Partial Public Class MTInvoiceRetailGEWindow
     Else
       ' WayBill picks the service path below. NotSendWayBill is only meaningful if this call
       ' sets it, otherwise it stays False.
-      WayBill = BOS.CS().IsExistsMaterial(CType(Doc, MTInvoiceRetail).MTList, NotSendWayBill)
+      WayBill = BOS.CS().IsExistsMaterial(Doc.MTList, NotSendWayBill)
       ' With materials a waybill id must already exist. Without materials the buyer tax code is
       ' required instead.
       If WayBill AndAlso String.IsNullOrWhiteSpace(Doc.WayBillID) Then
         ErrorStr = Core.GE.Resources.WayBillDocumentAbsentInRSGE
       ElseIf Not WayBill AndAlso
-             String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetail).BuyerTaxCode) Then
+             String.IsNullOrWhiteSpace(Doc.BuyerTaxCode) Then
         ErrorStr = Core.GE.Resources.EmptyBuyerTIN
       End If
 
@@ -107,7 +107,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             ' which reloads the document from the database and drops unsaved in-memory changes
             ' such as InvoiceID.
             BOS.BeginTrans()
-            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
+            Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
             ' A positive result is the new invoice id. Zero or a negative value is treated as an
             ' error and aborts the transaction path.
             InvoiceState = ws.CreateInvoiceFromWayBill(Doc.WayBillID)
@@ -128,7 +128,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.CreatedState
                 InvoiceOperationName = Core.Resources.RSCreateInvoice
               End If
-              CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
+              Doc.Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
             Else
               Throw New ASException("UnKnown Error.")
             End If
@@ -166,7 +166,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             Invoice = BOS.CS().SerializeOneInvoice(CType(Doc, MTInvoiceRetail), IncludeServices(RSIP, Doc, Doc.WayBillID), True, 0)
 
             BOS.BeginTrans()
-            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
+            Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
             Dim Res As eInvoicing.InvoiceStoreStatus = ws.StoreInvoice(Invoice, True)
             If Res = eInvoicing.InvoiceStoreStatus.Successed Then
               ' Invoice.Id is read only after StoreInvoice reports success, and it becomes the
@@ -195,7 +195,7 @@ Partial Public Class MTInvoiceRetailGEWindow
                 Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.CreatedState
                 InvoiceOperationName = Core.Resources.RSCreateInvoice
               End If
-              CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
+              Doc.Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
 
             ElseIf Res = eInvoicing.InvoiceStoreStatus.GoodsFailed Then
               Throw New ASException("Goods failed Error")
@@ -264,7 +264,7 @@ Partial Public Class MTInvoiceRetailGEWindow
           Mouse.OverrideCursor = Cursors.Wait
           Dim InvoiceOperationName As String = Core.Resources.RSSendInvoice
           BOS.BeginTrans()
-          CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
+          Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = Core.StoreMode.All})
           ' CInt throws on non-numeric text. Zero or negative ids fall to the unknown-error
           ' branch.
           Dim IId As Integer = CInt(Doc.InvoiceID)
@@ -288,7 +288,7 @@ Partial Public Class MTInvoiceRetailGEWindow
               Doc.InvoiceN = Doc.InvoiceN & " " & Invoice.Number.ToString()
               Doc.RSInvoiceState = Core.GE.Common.RSInvoiceStates.SendedToBuyerState
             End If
-            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
+            Doc.Store(New StoreRequest() With {.DocLogComment = InvoiceOperationName})
 
           Else
             Throw New ASException("UnKnown Error.")

@@ -534,7 +534,7 @@ Public Class MTMoveGEWindow
         Dim MTMoveRow As MTMove.MTMoveSpecificationRow = CType(MTMoveGrid.Grid.GetRow(e.rowHandle), MTMove.MTMoveSpecificationRow)
         If Not MTMoveRow Is Nothing Then
             Dim rowFindPredicate As New MTRowFindPredicate(MTMoveRow.RowID)
-            CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
+            Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
         End If
     End Sub
 
@@ -714,13 +714,13 @@ Public Class MTMoveGEWindow
                     Dim partySelectDlg As New MTSelectPartyWindow(Me.DD_StorageExpense.Code, Me.DC_Date.EditValue.Value, MTMoveRow.MTCode, MTMoveRow.ExpenseMethod, MTMoveRow.UnitBrief, MTMoveRow.Quantity, MTMoveRow.RowID, CShort(IIf(Me.Doc.StoredInDb AndAlso Not Me.Doc.IsDraftOrDeleted, 2, 1)))
                     ' The dialog works on the document's party list. Its result replaces that list
                     ' only when the dialog is confirmed.
-                    partySelectDlg.MTExpDocSelectedPartiesList = CType(Doc, BusinessObjects.MTMove).MTExpDocSelectedPartiesList
+                    partySelectDlg.MTExpDocSelectedPartiesList = Doc.MTExpDocSelectedPartiesList
 
                     partySelectDlg.load()
                     partySelectDlg.Owner = Me
 
                     If partySelectDlg.ShowDialog Then
-                        CType(Doc, BusinessObjects.MTMove).MTExpDocSelectedPartiesList = partySelectDlg.MTExpDocSelectedPartiesList
+                        Doc.MTExpDocSelectedPartiesList = partySelectDlg.MTExpDocSelectedPartiesList
 
                         ' An empty PartyMethod means nothing was chosen, and the row is left as it
                         ' was. Otherwise the material fields are refreshed from the material card
@@ -769,7 +769,7 @@ Public Class MTMoveGEWindow
                         ' A blank old value means the row had no code yet, so there is no
                         ' selection to discard.
                         If Not (e.OldValue Is Nothing OrElse String.IsNullOrWhiteSpace(e.OldValue.ToString())) AndAlso e.OldValue.ToString().Trim() <> e.Value.ToString().Trim() Then
-                            CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
+                            Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
                             MTMoveRow.Summa = 0D
                             MTMoveRow.PartyMethod = Core.Resources.AutoSelection
                         End If
@@ -814,7 +814,7 @@ Public Class MTMoveGEWindow
                 If CDec(e.OldValue) <> CDec(e.Value) AndAlso CDec(e.OldValue) <> 0D AndAlso MTMoveRow.PartyMethod = Core.Resources.PartySelected Then
                     Core.UI.MessageBox.Show(Accountant.BusinessObjects.Resources.Resources.ForRowSelectedParties, Accountant.BusinessObjects.Common.CommonConst.ProgramName(), MessageBoxButton.OK, MessageBoxImage.Information)
                     Dim rowFindPredicate As New MTRowFindPredicate(MTMoveRow.RowID)
-                    CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
+                    Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
                     MTMoveRow.PartyMethod = Core.Resources.AutoSelection
                     MTMoveRow.Summa = 0D
                 End If
@@ -827,7 +827,7 @@ Public Class MTMoveGEWindow
     ''' and for a repeated code the user refuses.
     ''' </summary>
     Private Sub ClearMaterial(MTMoveRow As MTMove.MTMoveSpecificationRow, rowFindPredicate As MTRowFindPredicate)
-        CType(Doc, MTMove).MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
+        Doc.MTExpDocSelectedPartiesList.RemoveAll(AddressOf rowFindPredicate.FindGridRowInList)
         MTMoveRow.MTID = -1
         MTMoveRow.MTCode = ""
         MTMoveRow.MTName = ""
@@ -878,7 +878,7 @@ Public Class MTMoveGEWindow
                 Dim rowHandle As Integer = Me.MTMoveGrid.Grid.GetRowHandleByListIndex(index)
                 Me.MTMoveGrid.Grid.RefreshRow(rowHandle)
             Next
-            CType(Doc, MTMove).MTExpDocSelectedPartiesList.Clear()
+            Doc.MTExpDocSelectedPartiesList.Clear()
         End If
     End Sub
 
@@ -1206,13 +1206,13 @@ Public Class MTMoveGEWindow
                                 Main.BOS.BeginTrans()
                                 ' MakeDraft keeps the draft flag as it is, and SaveAndKeepEdit
                                 ' leaves the window in edit mode.
-                                CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
+                                Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                                 Dim SaveResult As WayBillSaveResult = GEWSClient.SaveWayBill(WayBill)
                                 If SaveResult.Status = 0 Then 'successful save
                                     WayBill = GEWSClient.LoadWayBillByNumber(SaveResult.WayBillNumber)
                                     modDocumentWindow.InheritFromRSWayBillToMTMove(WayBill, Doc, IsAlsoClose)
                                     Doc.RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
-                                    CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.DocLogComment = ExportComment})
+                                    Doc.Store(New StoreRequest With {.DocLogComment = ExportComment})
                                 Else 'unsuccessful save
                                     SaveResult.ThrowException()
                                 End If
@@ -1275,12 +1275,12 @@ Public Class MTMoveGEWindow
                             WayBill.SellerUnId = GEWSClient.UnId
 
                             Main.BOS.BeginTrans()
-                            CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
+                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                             Dim SaveResult As WayBillSaveResult = GEWSClient.SaveWayBill(WayBill)
                             ' On success, the document is stored a second time only to add the
                             ' correction log comment.
                             If SaveResult.Status = 0 Then 'successful save
-                                CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.DocLogComment = Core.GE.Resources.WayBillCorrectedinRSGELogComment})
+                                Doc.Store(New StoreRequest With {.DocLogComment = Core.GE.Resources.WayBillCorrectedinRSGELogComment})
                             Else 'unsuccessful save
                                 SaveResult.ThrowException()
                             End If
@@ -1335,7 +1335,7 @@ Public Class MTMoveGEWindow
                             If WayBill.Status <> 1 Then Throw New ASException(Core.GE.Resources.WayBillIsNotActivatedState)
 
                             Main.BOS.BeginTrans()
-                            CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
+                            Doc.Store(New StoreRequest With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                             ' The close call must return 1. Any other result raises an error, and
                             ' the document is reloaded in the catch block.
                             If GEWSClient.CloseWayBillByID(CInt(Doc.WayBillID)) = 1 Then
@@ -1352,7 +1352,7 @@ Public Class MTMoveGEWindow
                                 Doc.ClosedDate = WayBill.CloseDate
                                 Doc.ClosedTime = Right(Format(WayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
                                 Doc.RSWayBillState = Core.GE.Common.RSWayBillStates.ClosedState
-                                CType(Doc, BusinessObjects.MTMove).Store(New StoreRequest With {.DocLogComment = ParamCaption})
+                                Doc.Store(New StoreRequest With {.DocLogComment = ParamCaption})
                             Else
                                 Throw New ASException("UnKnown Error.")
                             End If

@@ -201,17 +201,17 @@ Partial Public Class MTReturnFromCustomerWindow
 			subGroup = AddLayoutGroup(group, , Orientation.Horizontal, String.Empty)
 			' The default shipping date is the stored shipping start date, or the document
 			' date if there is none.
-			.AddDateControl(subGroup, "ShippingDate", Core.GE.Resources.ShippingStartDate, False, True, False).EditValue = If(DirectCast(Doc, MTInvoiceRetailGE).ShippingStartDate, Doc.DocDate)
+			.AddDateControl(subGroup, "ShippingDate", Core.GE.Resources.ShippingStartDate, False, True, False).EditValue = If(Doc.ShippingStartDate, Doc.DocDate)
 			.Name = "ActivateWayBill"
 			.Caption = Core.Resources.ActivateWayBill
 			With .AddTimeControl(subGroup, "ShippingTime", String.Empty, False, False, False)
 				' A value of "  :  " is treated the same as a blank time.
-				If String.IsNullOrWhiteSpace(DirectCast(Doc, MTInvoiceRetailGE).ShippingStartTime) OrElse DirectCast(Doc, MTInvoiceRetailGE).ShippingStartTime = "  :  " Then
+				If String.IsNullOrWhiteSpace(Doc.ShippingStartTime) OrElse Doc.ShippingStartTime = "  :  " Then
 					' Right(..., 5) keeps the "HH:mm" part of the formatted current time, for
 					' example "14:05".
 					.EditValue = Right(Format(Now, "yyyy-MM-ddTHH:mm"), 5)
 				Else
-					.EditValue = DirectCast(Doc, MTInvoiceRetailGE).ShippingStartTime
+					.EditValue = Doc.ShippingStartTime
 				End If
 			End With
 			.AddBooleanControl("IsAlsoClose", Core.GE.Resources.IsAlsoCloseWayBill, False).EditValue = False
@@ -238,7 +238,7 @@ Partial Public Class MTReturnFromCustomerWindow
 					Mouse.OverrideCursor = Cursors.Wait
 					' The driver's name is fetched by TIN only when the driver is not foreign
 					' and the buyer is.
-					If Not DirectCast(Doc, MTInvoiceRetailGE).DriverForeign AndAlso DirectCast(Doc, MTInvoiceRetailGE).BuyerForeign Then DirectCast(Doc, MTInvoiceRetailGE).DriverPerson = client.GetNameFromTIN(DirectCast(Doc, MTInvoiceRetailGE).DriverID)
+					If Not Doc.DriverForeign AndAlso Doc.BuyerForeign Then Doc.DriverPerson = client.GetNameFromTIN(Doc.DriverID)
 					Dim wayBill As Core.GE.eWayBills.WayBill = BOS.CS.SerializeOneWayBill(Doc, close, False)
 					wayBill.SellerUnId = client.UnId
 					If shippingDate <> Date.MinValue Then wayBill.BeginDate = shippingDate
@@ -252,7 +252,7 @@ Partial Public Class MTReturnFromCustomerWindow
 						' picks up the values the service assigned.
 						wayBill = client.LoadWayBillByNumber(r.WayBillNumber)
 						InheritFromRSWayBillToInvoice(wayBill, Doc, close)
-						DirectCast(Doc, MTInvoiceRetailGE).RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
+						Doc.RSWayBillStatus = Core.GE.Common.RSWayBillStatuses.OnTheWay
 						Doc.Store(New Core.StoreRequest With {.DocLogComment = msg})
 					Else
 						' ThrowException jumps to the catch block, so CommitTrans is never
@@ -312,7 +312,7 @@ Partial Public Class MTReturnFromCustomerWindow
 					Dim wayBill As Core.GE.eWayBills.WayBill = client.LoadWayBillByNumber(Doc.WayBillN)
 					' The correction needs the waybill to still exist on the service.
 					If wayBill Is Nothing Then Throw New Core.ASException(Core.GE.Resources.WayBillAbsentInRSGE)
-					If Not DirectCast(Doc, MTInvoiceRetailGE).DriverForeign AndAlso DirectCast(Doc, MTInvoiceRetailGE).BuyerForeign Then DirectCast(Doc, MTInvoiceRetailGE).DriverPerson = client.GetNameFromTIN(DirectCast(Doc, MTInvoiceRetailGE).DriverID)
+					If Not Doc.DriverForeign AndAlso Doc.BuyerForeign Then Doc.DriverPerson = client.GetNameFromTIN(Doc.DriverID)
 					' 㴡Ӹӈ í 
 					BOS.CS.CorrectWayBill(wayBill, Doc, False)
 

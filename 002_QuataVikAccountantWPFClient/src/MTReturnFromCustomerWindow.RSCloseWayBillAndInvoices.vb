@@ -35,9 +35,9 @@ Partial Public Class MTReturnFromCustomerWindow
         End If
         If Doc.IsDraftOrDeleted Then
             DocStatus = Core.GE.Resources.DocumentMustBeSavedNotDraft
-        ElseIf String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetailGE).WayBillN) Then
+        ElseIf String.IsNullOrWhiteSpace(Doc.WayBillN) Then
             DocStatus = Core.GE.Resources.WayBillMustBeActivate
-        ElseIf CType(Doc, MTInvoiceRetailGE).RSWayBillState <> RSWayBillStates.ActiveState Then
+        ElseIf Doc.RSWayBillState <> RSWayBillStates.ActiveState Then
             DocStatus = Core.GE.Resources.WayBillIsNotActivatedState
         End If
         If String.IsNullOrWhiteSpace(DocStatus) Then
@@ -48,7 +48,7 @@ Partial Public Class MTReturnFromCustomerWindow
                     wayBillService.GetUserIdentity()
                     If wayBillService.CheckServiceUser() Then
                         Mouse.OverrideCursor = Cursors.Wait
-                        Dim convertedWayBill As eWayBills.WayBill = wayBillService.LoadWayBillByNumber(CType(Doc, MTInvoiceRetailGE).WayBillN)
+                        Dim convertedWayBill As eWayBills.WayBill = wayBillService.LoadWayBillByNumber(Doc.WayBillN)
                         If convertedWayBill Is Nothing Then
                             Throw New ASException(Core.GE.Resources.WayBillAbsentInRSGE)
                         Else
@@ -62,22 +62,22 @@ Partial Public Class MTReturnFromCustomerWindow
                         ' The first store joins the transaction, so the final store and the
                         ' commit cover both writes. A store error stops before the service is
                         ' called.
-                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
-                        Dim closeWayBillResult As Integer = wayBillService.CloseWayBillByID(CInt(CType(Doc, MTInvoiceRetailGE).WayBillID))
+                        Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
+                        Dim closeWayBillResult As Integer = wayBillService.CloseWayBillByID(CInt(Doc.WayBillID))
                         If closeWayBillResult = 1 Then
                             ' Reloaded after closing because the delivery and close dates are
                             ' set by the service.
-                            convertedWayBill = wayBillService.LoadWayBillByNumber(CType(Doc, MTInvoiceRetailGE).WayBillN)
+                            convertedWayBill = wayBillService.LoadWayBillByNumber(Doc.WayBillN)
                             If convertedWayBill.DeliveryDate.HasValue Then
-                                CType(Doc, MTInvoiceRetailGE).ShippingEndDate = convertedWayBill.DeliveryDate
+                                Doc.ShippingEndDate = convertedWayBill.DeliveryDate
                                 ' Keeps the last five characters of the formatted value, the
                                 ' HH:mm part, so 14:05 is stored as "14:05".
-                                CType(Doc, MTInvoiceRetailGE).ShippingEndTime = Right(Format(convertedWayBill.DeliveryDate.Value, "yyyy-MM-ddTHH:mm"), 5)
+                                Doc.ShippingEndTime = Right(Format(convertedWayBill.DeliveryDate.Value, "yyyy-MM-ddTHH:mm"), 5)
                             End If
-                            CType(Doc, MTInvoiceRetailGE).ClosedDate = convertedWayBill.CloseDate
-                            CType(Doc, MTInvoiceRetailGE).ClosedTime = Right(Format(convertedWayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
-                            CType(Doc, MTInvoiceRetailGE).RSWayBillState = RSWayBillStates.ClosedState
-                            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = DocLogComment})
+                            Doc.ClosedDate = convertedWayBill.CloseDate
+                            Doc.ClosedTime = Right(Format(convertedWayBill.CloseDate.Value, "yyyy-MM-ddTHH:mm"), 5)
+                            Doc.RSWayBillState = RSWayBillStates.ClosedState
+                            Doc.Store(New StoreRequest() With {.DocLogComment = DocLogComment})
                         Else
                             Throw New ASException("UnKnown Error.")
                         End If
@@ -143,13 +143,13 @@ Partial Public Class MTReturnFromCustomerWindow
         End If
         If Doc.IsDraftOrDeleted Then
             DocStatus = Core.GE.Resources.DocumentMustBeSavedNotDraft
-        ElseIf Not String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetailGE).InvoiceID) Then
+        ElseIf Not String.IsNullOrWhiteSpace(Doc.InvoiceID) Then
             DocStatus = Core.GE.Resources.DocAlreadyCorrectedInvoice
         ElseIf (Doc.BaseISN = Nothing) OrElse (Doc.BaseISN = Guid.Empty) Then
             DocStatus = Core.GE.Resources.CorrectionNotAllowedWithoutBaseDoc
         ElseIf Doc.VATType = "1" Then
             DocStatus = Core.GE.Resources.InvalidVATType
-        ElseIf String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetailGE).WayBillID) Then
+        ElseIf String.IsNullOrWhiteSpace(Doc.WayBillID) Then
             DocStatus = Core.GE.Resources.WayBillDocumentAbsentInRSGE
         End If
         If String.IsNullOrWhiteSpace(DocStatus) Then
@@ -172,7 +172,7 @@ Partial Public Class MTReturnFromCustomerWindow
                     InvoiceService.GetUserIdentity()
                     If InvoiceService.CheckServiceUser Then
                         Dim tempInvoice = CType(Main.BOS.CS.LoadDocument(DocumentType.MTInvoiceDoc, BaseISN, False), MTInvoiceGE)
-                        _WayBill = GetWayBill(identityProvider, CType(Doc, MTInvoiceRetailGE).WayBillID)
+                        _WayBill = GetWayBill(identityProvider, Doc.WayBillID)
                         ' A waybill already tied to an invoice counts as already corrected,
                         ' even when this document's own InvoiceID is empty.
                         If _WayBill.InvoiceId > 0 Then Throw New ASException(Core.GE.Resources.DocAlreadyCorrectedInvoice)
@@ -182,7 +182,7 @@ Partial Public Class MTReturnFromCustomerWindow
                         ' any transaction is opened.
                         _Invoice = Main.BOS.CS.SerializeOneInvoice(CType(Doc, MTInvoiceRetail), False, True, 4)
                         Main.BOS.BeginTrans()
-                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All}) 'Save Invoice before submiting One to catch any error before submit.
+                        Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All}) 'Save Invoice before submiting One to catch any error before submit.
                         ' The correction is made against the InvoiceID of the base invoice,
                         ' not this document's, which is still empty at this point.
                         Dim Res As eInvoicing.InvoiceStoreStatus = InvoiceService.CorrectInvoice(CInt(CType(tempInvoice, MTInvoiceRetailGE).InvoiceID), _Invoice)
@@ -191,9 +191,9 @@ Partial Public Class MTReturnFromCustomerWindow
                             ' once the call returns NoError. It becomes this document's
                             ' InvoiceID, which later blocks a second correction.
                             _NewInvoiceID = _Invoice.CorrectionID
-                            CType(Doc, MTInvoiceRetailGE).InvoiceID = _NewInvoiceID.ToString
-                            If Not String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetailGE).WayBillID) Then
-                                ReferWayBillToInvoice(identityProvider, CInt(CType(Doc, MTInvoiceRetailGE).WayBillID), _NewInvoiceID)
+                            Doc.InvoiceID = _NewInvoiceID.ToString
+                            If Not String.IsNullOrWhiteSpace(Doc.WayBillID) Then
+                                ReferWayBillToInvoice(identityProvider, CInt(Doc.WayBillID), _NewInvoiceID)
                             End If
                             ' Accepted status is what delivers the correction to the buyer.
                             ' Without it the invoice stays Created and can be sent later.
@@ -205,16 +205,16 @@ Partial Public Class MTReturnFromCustomerWindow
                             ' With no number, InvoiceN is the series alone and the state stays
                             ' Created.
                             _Invoice = InvoiceService.GetInvoice(_NewInvoiceID, False, False)
-                            CType(Doc, MTInvoiceRetailGE).InvoiceN = _Invoice.Series.Trim
+                            Doc.InvoiceN = _Invoice.Series.Trim
                             If _Invoice.Number > 0 Then
-                                CType(Doc, MTInvoiceRetailGE).InvoiceN &= " " & _Invoice.Number.ToString
-                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.SendedToBuyerState
+                                Doc.InvoiceN &= " " & _Invoice.Number.ToString
+                                Doc.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
                                 DocLogComment = Core.GE.Resources.RSCreateInvoiceAndSendBuyer
                             Else
-                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.CreatedState
+                                Doc.RSInvoiceState = RSInvoiceStates.CreatedState
                                 DocLogComment = Core.Resources.RSCreateInvoice
                             End If
-                            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = DocLogComment})
+                            Doc.Store(New StoreRequest() With {.DocLogComment = DocLogComment})
                         Else
                             Throw New ASException("UnKnown Error.")
                         End If
@@ -247,9 +247,9 @@ Partial Public Class MTReturnFromCustomerWindow
         End If
         If Doc.IsDraftOrDeleted Then
             DocStatus = Core.GE.Resources.DocumentMustBeSavedNotDraft
-        ElseIf String.IsNullOrWhiteSpace(CType(Doc, MTInvoiceRetailGE).InvoiceID) Then
+        ElseIf String.IsNullOrWhiteSpace(Doc.InvoiceID) Then
             DocStatus = Core.GE.Resources.DocIsNotCorrectedInvoice
-        ElseIf CType(Doc, MTInvoiceRetailGE).RSInvoiceState > RSInvoiceStates.CreatedState Then
+        ElseIf Doc.RSInvoiceState > RSInvoiceStates.CreatedState Then
             DocStatus = Core.GE.Resources.DocAlreadySendInvoice
         End If
         If String.IsNullOrWhiteSpace(DocStatus) Then
@@ -261,11 +261,11 @@ Partial Public Class MTReturnFromCustomerWindow
                         Mouse.OverrideCursor = Cursors.Wait
                         Dim DocLogComment As String = Core.Resources.RSSendInvoice
                         Main.BOS.BeginTrans()
-                        CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
+                        Doc.Store(New StoreRequest() With {.MakeDraft = Doc.IsDraft, .StoreMode = StoreMode.All})
                         Dim _Invoice As eInvoicing.Invoce
                         ' InvoiceID is known to be non-empty here. A non-numeric value throws
                         ' and is handled by the catch below.
-                        Dim _ID As Integer = CType(CType(Doc, MTInvoiceRetailGE).InvoiceID, Integer)
+                        Dim _ID As Integer = CType(Doc.InvoiceID, Integer)
                         ' A zero or negative ID never reaches the service.
                         If _ID > 0 Then
                             _Invoice = InvoiceService.GetInvoice(_ID, False, False)
@@ -280,14 +280,14 @@ Partial Public Class MTReturnFromCustomerWindow
                             End If
                             InvoiceService.ChangeInvoiceStatus(_ID, eInvoicing.InvoiceStatus.Forwarded)
                             _Invoice = InvoiceService.GetInvoice(_ID, False, False)
-                            CType(Doc, MTInvoiceRetailGE).InvoiceN = _Invoice.Series.Trim
+                            Doc.InvoiceN = _Invoice.Series.Trim
                             ' The state becomes Sent only when the service has assigned a
                             ' number.
                             If _Invoice.Number > 0 Then
-                                CType(Doc, MTInvoiceRetailGE).InvoiceN &= " " & _Invoice.Number.ToString
-                                CType(Doc, MTInvoiceRetailGE).RSInvoiceState = RSInvoiceStates.SendedToBuyerState
+                                Doc.InvoiceN &= " " & _Invoice.Number.ToString
+                                Doc.RSInvoiceState = RSInvoiceStates.SendedToBuyerState
                             End If
-                            CType(Doc, MTInvoiceRetail).Store(New StoreRequest() With {.DocLogComment = DocLogComment})
+                            Doc.Store(New StoreRequest() With {.DocLogComment = DocLogComment})
                         Else
                             Throw New ASException("UnKnown Error.")
                         End If
