@@ -832,10 +832,10 @@ Public Class MTIncomeGEWindow
     End Sub
 
     Private Sub MTIncomeGrid_DublicatingRow(ByVal sender As Object, ByVal e As DocumentGridDublicatingRowEventArgs) Handles MTIncomeGrid.DublicatingRow
-        Dim f As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
-        If Not f Is Nothing Then
+        Dim row As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
+        If Not row Is Nothing Then
             Dim new_item As New MTIncomeSpecificationRow(Doc)
-            f.Clone(new_item)
+            row.Clone(new_item)
             ' The id is set after Clone so the copy always gets a fresh RowID, whatever Clone
             ' copied.
             new_item.RowID = maxRowId
@@ -898,23 +898,23 @@ Public Class MTIncomeGEWindow
         ' The row handle is turned into list indexes, and the move is applied only while every
         ' list row is visible. With filtering or grouping the move is not applied to the list.
         If MTIncomeTableView.Grid.VisibleRowCount = MTIncomesList.Count Then
-            Dim f As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
-            If Not f Is Nothing Then
+            Dim row As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
+            If Not row Is Nothing Then
                 Dim listIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
                 Dim targetIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
                 MTIncomesList.RemoveAt(listIndex)
-                MTIncomesList.Insert(targetIndex, f)
+                MTIncomesList.Insert(targetIndex, row)
             End If
         End If
     End Sub
     Private Sub MTIncomeGrid_MovingRowDown(ByVal sender As Object, ByVal e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTIncomeGrid.MovingRowDown
         If MTIncomeTableView.Grid.VisibleRowCount = MTIncomesList.Count Then
-            Dim f As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
-            If Not f Is Nothing Then
+            Dim row As MTIncomeSpecificationRow = CType(MTIncomeGrid.Grid.GetRow(e.rowHandle), MTIncomeSpecificationRow)
+            If Not row Is Nothing Then
                 Dim listIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
                 Dim targetIndex As Integer = MTIncomeGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
                 MTIncomesList.RemoveAt(listIndex)
-                MTIncomesList.Insert(targetIndex, f)
+                MTIncomesList.Insert(targetIndex, row)
             End If
         End If
     End Sub

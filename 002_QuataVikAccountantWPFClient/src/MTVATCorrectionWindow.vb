@@ -278,24 +278,24 @@ Public Class MTVATCorrectionWindow
         ' only runs when the grid shows exactly as many rows as the list holds, so that no row
         ' is hidden.
         If Me.MTVATCorrectionTableView.Grid.VisibleRowCount = Me.MTVATCorrectionList.Count Then
-            Dim movedDealerListRow As MTVATCorrection.MTVATCorrectionSpecificationRow = DirectCast(MTVATCorrectionGrid.Grid.GetRow(e.rowHandle), MTVATCorrection.MTVATCorrectionSpecificationRow)
-            If Not movedDealerListRow Is Nothing Then
+            Dim movedRow As MTVATCorrection.MTVATCorrectionSpecificationRow = DirectCast(MTVATCorrectionGrid.Grid.GetRow(e.rowHandle), MTVATCorrection.MTVATCorrectionSpecificationRow)
+            If Not movedRow Is Nothing Then
                 Dim listIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
                 Dim targetIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle - 1)
                 MTVATCorrectionList.RemoveAt(listIndex)
-                MTVATCorrectionList.Insert(targetIndex, movedDealerListRow)
+                MTVATCorrectionList.Insert(targetIndex, movedRow)
             End If
         End If
     End Sub
 
     Private Sub MTVATCorrectionGrid_MovingRowDown(sender As Object, e As DocumentGridMovingRowUpOrDownEventArgs) Handles MTVATCorrectionGrid.MovingRowDown
         If Me.MTVATCorrectionTableView.Grid.VisibleRowCount = Me.MTVATCorrectionList.Count Then
-            Dim movedDealerListRow As MTVATCorrection.MTVATCorrectionSpecificationRow = DirectCast(MTVATCorrectionGrid.Grid.GetRow(e.rowHandle), MTVATCorrection.MTVATCorrectionSpecificationRow)
-            If Not movedDealerListRow Is Nothing Then
+            Dim movedRow As MTVATCorrection.MTVATCorrectionSpecificationRow = DirectCast(MTVATCorrectionGrid.Grid.GetRow(e.rowHandle), MTVATCorrection.MTVATCorrectionSpecificationRow)
+            If Not movedRow Is Nothing Then
                 Dim listIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle)
                 Dim targetIndex As Integer = MTVATCorrectionGrid.Grid.GetListIndexByRowHandle(e.rowHandle + 1)
                 MTVATCorrectionList.RemoveAt(listIndex)
-                MTVATCorrectionList.Insert(targetIndex, movedDealerListRow)
+                MTVATCorrectionList.Insert(targetIndex, movedRow)
             End If
         End If
     End Sub
