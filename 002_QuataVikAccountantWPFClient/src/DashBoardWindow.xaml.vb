@@ -390,11 +390,11 @@ Public Class DashBoardWindow
         End If
 
         CashBankPanel.Caption = QuataVik.Core.Resources.CashBankReport & " " & CBParams.repDate1.FormatDDMMYY & " - " & CBParams.repDate2.FormatDDMMYY
-        Dim tmp As Generic.Dictionary(Of String, CashBank.RemByDbCr) = rep.InitData(CBParams.repDate1, CBParams.repDate2, CBParams.PeriodType)
+        Dim rems As Generic.Dictionary(Of String, CashBank.RemByDbCr) = rep.InitData(CBParams.repDate1, CBParams.repDate2, CBParams.PeriodType)
         Dim Dt As BindingList(Of ChartRow) = New BindingList(Of ChartRow)
         ' Each period yields two rows, debit and credit, that share its date, and the record's
         ' captions become the series names. For example, 6 periods give 12 rows in two series.
-        For Each r As CashBank.RemByDbCr In tmp.Values
+        For Each r As CashBank.RemByDbCr In rems.Values
 
             Dim row As New ChartRow
             row.ChartDate = r.sDate
@@ -460,12 +460,12 @@ Public Class DashBoardWindow
 
         End If
 
-        Dim tmp As List(Of DebitorsCreditors.RemByDbCr) = rep.InitData(DBParams.repDate1, DBParams.repDate2, DBParams.PeriodType)
+        Dim rems As List(Of DebitorsCreditors.RemByDbCr) = rep.InitData(DBParams.repDate1, DBParams.repDate2, DBParams.PeriodType)
 
         DebtorsPanel.Caption = QuataVik.Core.Resources.DbCrRems & " " & DBParams.repDate1.FormatDDMMYY & " - " & DBParams.repDate2.FormatDDMMYY
         Dim Dt As BindingList(Of ChartRow) = New BindingList(Of ChartRow)
         ' Same layout as cash/bank: one debit row and one credit row per period.
-        For Each r As DebitorsCreditors.RemByDbCr In tmp
+        For Each r As DebitorsCreditors.RemByDbCr In rems
             Dim row As New ChartRow
             row.ChartDate = r.sDate
             row.Sum = r.DbRem

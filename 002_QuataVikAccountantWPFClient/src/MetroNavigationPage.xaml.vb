@@ -106,8 +106,8 @@ Public Class MetroNavigationPage
 
             ' Groups are ordered by their command value, not by header.
             For Each n As AsNavigationTreeNode In T.ChildrenList.OrderBy(Function(x) x.Command)
-                Dim sptmp As StackPanel = New StackPanel()
-                sptmp.Orientation = Orientation.Vertical
+                Dim commandsPanel As StackPanel = New StackPanel()
+                commandsPanel.Orientation = Orientation.Vertical
 
                 Dim subcommands As New List(Of NavigationNode)
                 ' Admins, and users whose access has not been modified, get every command of the
@@ -120,7 +120,7 @@ Public Class MetroNavigationPage
                 ' A group with no visible commands gets no expander at all.
                 If subcommands.Count > 0 Then
                     For Each sc As NavigationNode In subcommands
-                        Dim subtmp1 As New Documents.Hyperlink()
+                        Dim commandLink As New Documents.Hyperlink()
                         Dim text1 As New TextBlock
                         Dim Subimg1 As New Image
                         Subimg1.Width = 16
@@ -134,35 +134,35 @@ Public Class MetroNavigationPage
 
 
                         Dim run1 As Run = New Run(sc.Header)
-                        subtmp1.TextDecorations = Nothing
-                        subtmp1.Inlines.Add(run1)
+                        commandLink.TextDecorations = Nothing
+                        commandLink.Inlines.Add(run1)
                         text1.Inlines.Add(Subimg1)
-                        text1.Inlines.Add(subtmp1)
+                        text1.Inlines.Add(commandLink)
 
 
                         If SettingsHelper.Localization = Localizations.Armenia Then
                             ' Hyperlink raises RequestNavigate only when NavigateUri is set.
                             ' NavigateToCommand marks the event handled and runs the command
                             ' instead.
-                            subtmp1.NavigateUri = New Uri("http://www.vendor-ge.example")
+                            commandLink.NavigateUri = New Uri("http://www.vendor-ge.example")
                         Else
-                            subtmp1.NavigateUri = New Uri("http://www.vendor.example")
+                            commandLink.NavigateUri = New Uri("http://www.vendor.example")
                         End If
                         ' NavigateToCommand reads the command back from this Tag.
-                        subtmp1.Tag = sc.Command
+                        commandLink.Tag = sc.Command
                     ' CommandContextMenuOpening reads the node back from this Tag.
                     text1.Tag = sc
                     Dim brush As SolidColorBrush = (New BrushConverter()).ConvertFrom("#3C3C3C")
                     If (Not IsNothing(brush)) Then
-                        subtmp1.Foreground = brush
+                        commandLink.Foreground = brush
                     End If
-                    subtmp1.FontSize() = Settings.GetFontSize(False)
+                    commandLink.FontSize() = Settings.GetFontSize(False)
                     AddHandler text1.ContextMenuOpening, AddressOf CommandContextMenuOpening
 
-                    AddHandler subtmp1.RequestNavigate, AddressOf NavigateToCommand
+                    AddHandler commandLink.RequestNavigate, AddressOf NavigateToCommand
                         text1.Margin = New Thickness(5)
 
-                        sptmp.Children.Add(text1)
+                        commandsPanel.Children.Add(text1)
                     Next
 
                     Dim ex1 As New System.Windows.Controls.Expander()
@@ -171,7 +171,7 @@ Public Class MetroNavigationPage
                     ex1.ExpandDirection = ExpandDirection.Down
                     ex1.IsExpanded = True
                     ex1.Margin = New Thickness(0, 0, 0, 5)
-                    ex1.Content = sptmp
+                    ex1.Content = commandsPanel
 
                     With ex1
                         .FontSize += 2
@@ -251,8 +251,8 @@ Public Class MetroNavigationPage
             ' If the command is not yet a favorite, adding is offered, and only for
             ' business-object commands. Otherwise removing is offered, with the found favorites
             ' link as its Tag.
-            Dim tmp1 As BarButtonItemLink = MainWindowBase.FindBarItemByNameInFavorites(fav.Name)
-            If IsNothing(tmp1) Then
+            Dim favoriteLink As BarButtonItemLink = MainWindowBase.FindBarItemByNameInFavorites(fav.Name)
+            If IsNothing(favoriteLink) Then
                 Dim cm As Navigation.NavigationCommand = CType(fav.Tag, Navigation.NavigationCommand)
                 If cm.CommandType = Core.MetaData.AWPCommandType.SystemCall Then
                     ' The host's add and remove buttons are shared. Their Tag is overwritten on
@@ -261,7 +261,7 @@ Public Class MetroNavigationPage
                     popup.ItemLinks.Add(Settings.HostingEnvironment().btnAddToFavorites.CreateLink())
                 End If
             Else
-                Settings.HostingEnvironment().btnRemoveFromFavorites.Tag = tmp1
+                Settings.HostingEnvironment().btnRemoveFromFavorites.Tag = favoriteLink
                 popup.ItemLinks.Add(Settings.HostingEnvironment().btnRemoveFromFavorites.CreateLink())
             End If
 
