@@ -639,7 +639,7 @@ Public Class CashInWindow
             ' one, so a manually typed number does not use up the sequence. The width 13 matches
             ' the maximum length of the number field.
             If Not String.IsNullOrWhiteSpace(DocNextNumberByCashDesk) AndAlso .DocNum.Trim = DocNextNumberByCashDesk.Trim Then
-                DocNextNumberByCashDesk = DocNextNumberByCashDesk.NextDocNum(13)
+                DocNextNumberByCashDesk = DocNextNumberByCashDesk.NextDocNum(CommonConst.gLenDocNum)
                 Main.BOS.CS.UpdateNextNumberForCashIn(.CashDesk, DocNextNumberByCashDesk)
             End If
             WriteInHistory()

@@ -574,7 +574,7 @@ Public Class CashOutWindow
             ' DocNextNumberByCashDesk, and the next document after save shows it as its number.
             If Not String.IsNullOrWhiteSpace(DocNextNumberByCashDesk) AndAlso .DocNum.Trim = DocNextNumberByCashDesk.Trim Then
                 ' The argument 13 is the same length limit that BE_DocNum gets when it is created.
-                DocNextNumberByCashDesk = DocNextNumberByCashDesk.NextDocNum(13)
+                DocNextNumberByCashDesk = DocNextNumberByCashDesk.NextDocNum(CommonConst.gLenDocNum)
                 BOS.CS.UpdateNextNumberForCashOut(.CashDesk, DocNextNumberByCashDesk)
             End If
 

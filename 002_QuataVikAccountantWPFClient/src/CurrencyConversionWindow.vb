@@ -1327,7 +1327,7 @@ Public Class CurrencyConversionWindow
             ' ignoring surrounding spaces, so a hand-typed number leaves it unchanged. 13 is the
             ' same value passed when BE_DocNum was created.
             If Not String.IsNullOrWhiteSpace(.DocNum) AndAlso BOS.Params.ConversNumber.Trim = .DocNum.Trim Then
-                BOS.Params.ConversNumber = .DocNum.NextDocNum(13)
+                BOS.Params.ConversNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             WriteInHistory()
 

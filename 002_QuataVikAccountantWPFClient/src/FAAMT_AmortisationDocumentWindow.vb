@@ -464,7 +464,7 @@ Public Class FAAMT_AmortisationDocumentWindow
             ' The counter advances only when the saved number is the suggested one. A typed-in
             ' number leaves it alone. Length 13 matches the number editor's limit.
             If BOS.Params.FAAMTNumber.Trim = .DocNum.Trim Then
-                BOS.Params.FAAMTNumber = StringExtension.NextDocNum(.DocNum, 13)
+                BOS.Params.FAAMTNumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
 
             WriteInHistory()

@@ -806,27 +806,27 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
                 Case DocumentType.FAPIO_PuttingIntoOperationDoc
                     'FAPuttingIntoOperation
                     If BOS.Params.FAPIONumber.Trim = .DocNum.Trim Then
-                        BOS.Params.FAPIONumber = StringExtension.NextDocNum(.DocNum, 13)
+                        BOS.Params.FAPIONumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
                     End If
                 Case DocumentType.FAMOV_MovementDoc
                     'FAMOV_Movement
                     If BOS.Params.FAMOVNumber.Trim = .DocNum.Trim Then
-                        BOS.Params.FAMOVNumber = StringExtension.NextDocNum(.DocNum, 13)
+                        BOS.Params.FAMOVNumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
                     End If
                 Case DocumentType.FATMP_TemporaryDemountingDoc
                     'FATMP_TemporaryDemounting
                     If BOS.Params.FATMPNumber.Trim = .DocNum.Trim Then
-                        BOS.Params.FATMPNumber = StringExtension.NextDocNum(.DocNum, 13)
+                        BOS.Params.FATMPNumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
                     End If
                 Case DocumentType.FARIO_ReturnInOperationDoc
                     'FARIO_ReturnInOperation
                     If BOS.Params.FARIONumber.Trim = .DocNum.Trim Then
-                        BOS.Params.FARIONumber = StringExtension.NextDocNum(.DocNum, 13)
+                        BOS.Params.FARIONumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
                     End If
                 Case DocumentType.FAOFF_WriteOffDoc
                     'FAOFF_WriteOff
                     If BOS.Params.FAOFFNumber.Trim = .DocNum.Trim Then
-                        BOS.Params.FAOFFNumber = StringExtension.NextDocNum(.DocNum, 13)
+                        BOS.Params.FAOFFNumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
                     End If
                 Case DocumentType.FAPPP_PurchasePuttingDoc
                     'FAPutIOForNewInvNum

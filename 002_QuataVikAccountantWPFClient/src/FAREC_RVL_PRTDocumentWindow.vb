@@ -867,15 +867,15 @@ Public Class FAREC_RVL_PRTDocumentWindow
                     ' suggested, ignoring surrounding spaces. A number typed by the user leaves
                     ' the counter unchanged.
                     If BOS.Params().FARECNumber.Trim() = .DocNum.Trim() Then
-                        BOS.Params().FARECNumber = .DocNum.NextDocNum(13)
+                        BOS.Params().FARECNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                     End If
                 Case DocumentType.FARVL_RevaluationDoc
                     If BOS.Params().FARVLNumber.Trim() = .DocNum.Trim() Then
-                        BOS.Params().FARVLNumber = .DocNum.NextDocNum(13)
+                        BOS.Params().FARVLNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                     End If
                 Case DocumentType.FAPRT_PartialLiquidationDoc
                     If BOS.Params().FAPRTNumber.Trim() = .DocNum.Trim() Then
-                        BOS.Params().FAPRTNumber = .DocNum.NextDocNum(13)
+                        BOS.Params().FAPRTNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                     End If
             End Select
 

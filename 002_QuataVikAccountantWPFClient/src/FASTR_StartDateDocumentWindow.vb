@@ -654,7 +654,7 @@ Public Class FASTR_StartDateDocumentWindow
             ' a number typed by hand does not consume it. The width of 13 matches the document
             ' number field.
             If Main.BOS.Params.FASTRNumber.Trim = .DocNum.Trim Then
-                Main.BOS.Params.FASTRNumber = .DocNum.NextDocNum(13)
+                Main.BOS.Params.FASTRNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             WriteInHistory()
 

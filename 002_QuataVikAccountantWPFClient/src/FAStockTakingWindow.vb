@@ -553,7 +553,7 @@ Public Class FAStockTakingWindow
             ' counter after trimming. A number typed by hand leaves the counter alone. The
             ' width of 13 matches the 13-character limit of BE_DocNum.
             If Main.BOS.Params.FAStockTakingNumber.Trim = .DocNum.Trim Then
-                Main.BOS.Params.FAStockTakingNumber = QuataVik.Core.StringExtension.NextDocNum(.DocNum, 13)
+                Main.BOS.Params.FAStockTakingNumber = QuataVik.Core.StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
             WriteDocItemInHistory(Doc)
             ' The journal panel that opened this window, if still open, is refreshed to show

@@ -303,7 +303,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         ' hand-typed number leaves the sequence alone. Trim makes padding differences irrelevant.
         If NextDocNum.Trim = Doc.DocNum.Trim Then
             ' 13 matches the length given to the number field.
-            NextDocNum = StringExtension.NextDocNum(Doc.DocNum, 13)
+            NextDocNum = StringExtension.NextDocNum(Doc.DocNum, CommonConst.gLenDocNum)
         End If
         WriteDocItemInHistory(Doc)
         ' If the list panel that opened this window is still open, refreshes its row for this

@@ -1107,12 +1107,12 @@ Public Class InvNumDocumentWindow
             ' A number typed by hand leaves both counters alone.
             If IsPPPDoc OrElse (isNewDocument AndAlso IsChangePPP_To_PUR) Then
                 If Main.BOS.Params.FAPPPNumber.Trim = .DocNum.Trim Then
-                    Main.BOS.Params.FAPPPNumber = .DocNum.NextDocNum(13)
+                    Main.BOS.Params.FAPPPNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                 End If
             End If
             If Not IsPPPDoc OrElse (isNewDocument AndAlso IsChangePUR_To_PPP) Then
                 If Main.BOS.Params.FAPURNumber.Trim = .DocNum.Trim Then
-                    Main.BOS.Params.FAPURNumber = .DocNum.NextDocNum(13)
+                    Main.BOS.Params.FAPURNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                 End If
             End If
 

@@ -1753,7 +1753,7 @@ Public Class InvoiceForPayWindow
     Protected Overrides Sub AfterStore(sr As Core.StoreRequest, isNewDocument As Boolean)
         With Me.doc
             If BOS.Params.InvoiceForPayNumber.Trim() = .DocNum.Trim() Then
-                BOS.Params.InvoiceForPayNumber = .DocNum.NextDocNum(13)
+                BOS.Params.InvoiceForPayNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             RemoveHandler CE_TotalSumma.EditValueChanging, AddressOf CE_TotalSumma_EditValueChanging

@@ -1068,7 +1068,7 @@ Public Class MTComplectationWindow
             ' The shared counter moves on only when the saved number is the one it suggested.
             ' The 13 matches the 13-character number field built in ConstructUI.
             If BOS.Params.ComplectNumber.Trim = .DocNum.Trim Then
-                BOS.Params.ComplectNumber = .DocNum.NextDocNum(13)
+                BOS.Params.ComplectNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             WriteInHistory()

@@ -871,7 +871,7 @@ Public Class MTDecomplectationWindow
             ' manually typed number leaves it unchanged. The width 13 matches the number field's
             ' length.
             If BOS.Params.DeComplectNumber.Trim = .DocNum.Trim Then
-                BOS.Params.DeComplectNumber = StringExtension.NextDocNum(.DocNum, 13)
+                BOS.Params.DeComplectNumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
             WriteInHistory()
 

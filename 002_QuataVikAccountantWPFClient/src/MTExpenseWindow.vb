@@ -774,7 +774,7 @@ Public Class MTExpenseWindow
             ' a hand-typed number leaves it unchanged. The width 13 matches the length limit of
             ' BE_DocNum.
             If Main.BOS.Params.MTExpenseNumber.Trim = .DocNum.Trim Then
-                Main.BOS.Params.MTExpenseNumber = Core.StringExtension.NextDocNum(.DocNum, 13)
+                Main.BOS.Params.MTExpenseNumber = Core.StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
             WriteInHistory()
             Dim dvp As Core.UI.DataViewPanel = Core.UI.Settings.HostingEnvironment.FindDataViewPanel(dvpID)

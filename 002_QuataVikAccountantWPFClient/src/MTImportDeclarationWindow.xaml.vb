@@ -1043,7 +1043,7 @@ Public Class MTImportDeclarationWindow
         With Doc
             ' The next-number parameter advances only when the saved number is the one that was
             ' suggested, so a typed number does not move it.
-            If BOS.Params.MTImportDeclarationNumber.Trim = .DocNum.Trim Then BOS.Params.MTImportDeclarationNumber = .DocNum.NextDocNum(13)
+            If BOS.Params.MTImportDeclarationNumber.Trim = .DocNum.Trim Then BOS.Params.MTImportDeclarationNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
 
             ' Detached after saving, so the base can no longer trigger a redistribution in this
             ' window.

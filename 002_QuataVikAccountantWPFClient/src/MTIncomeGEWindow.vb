@@ -1226,7 +1226,7 @@ Public Class MTIncomeGEWindow
             ' The shared number counter advances only when this document used the suggested
             ' next number. The width 13 matches the number field length.
             If BOS.Params.MTIncomeNumber.Trim() = .DocNum.Trim() Then
-                BOS.Params.MTIncomeNumber = StringExtension.NextDocNum(.DocNum, 13)
+                BOS.Params.MTIncomeNumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
             RemoveHandler CE_DiscountPercent.EditValueChanged, AddressOf CE_DiscountPercent_EditValueChanged
             WriteInHistory()

@@ -476,7 +476,7 @@ Public Class MTIncomeRemWindow
             ' The stored counter advances only when the saved number equals the suggested one.
             ' A number typed by hand leaves the counter as it is.
             If BOS.Params.MTIncomeRemNumber.Trim() = .DocNum.Trim() Then
-                BOS.Params.MTIncomeRemNumber = .DocNum.NextDocNum(13)
+                BOS.Params.MTIncomeRemNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             WriteDocItemInHistory(Doc)
             ' Refreshes an open journal panel so it shows the saved document.

@@ -1732,13 +1732,13 @@ Public Class MTIncomeWindow
             ' suggested. A number typed by hand leaves the counter alone. Width 13 matches the
             ' document number field's length.
             If Main.BOS.Params.MTIncomeNumber.Trim = currentDoc.DocNum.Trim Then
-                Main.BOS.Params.MTIncomeNumber = currentDoc.DocNum.NextDocNum(13)
+                Main.BOS.Params.MTIncomeNumber = currentDoc.DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             ' The handler is detached after storing. OnNewAfterSave attaches it again for the next
             ' document.
             RemoveHandler CE_DiscountPercent.EditValueChanged, AddressOf CE_DiscountPercent_EditValueChanged
         ElseIf Main.BOS.Params.QWIncomeNumber.Trim = currentDoc.DocNum.Trim Then
-            Main.BOS.Params.QWIncomeNumber = currentDoc.DocNum.NextDocNum(13)
+            Main.BOS.Params.QWIncomeNumber = currentDoc.DocNum.NextDocNum(CommonConst.gLenDocNum)
         End If
 
         WriteInHistory()

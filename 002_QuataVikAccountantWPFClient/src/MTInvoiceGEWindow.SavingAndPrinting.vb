@@ -142,7 +142,7 @@ Partial Public Class MTInvoiceGEWindow
 
             'Լրացվում է փաստաթղթի համարը
             If BOS.Params().MTInvoiceNumber.Trim = .DocNum.Trim Then
-                BOS.Params().MTInvoiceNumber = .DocNum.NextDocNum(13)
+                BOS.Params().MTInvoiceNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             ' After the store, these handlers are detached, so later changes to total, discount or

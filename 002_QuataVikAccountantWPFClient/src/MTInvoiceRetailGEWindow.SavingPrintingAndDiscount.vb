@@ -162,7 +162,7 @@ Partial Class MTInvoiceRetailGEWindow
 
             'Համարները զրոյացման, ամսաթվով կախումից զատելու դեպքում թվառաջացնները լրացնելու համար
             If Main.BOS.Params.MTInvoiceRetailNumber.Trim = .DocNum.Trim() Then
-                Main.BOS.Params.MTInvoiceRetailNumber = .DocNum.NextDocNum(13)
+                Main.BOS.Params.MTInvoiceRetailNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             ' After a store, discount and storage edits in this window no longer run their

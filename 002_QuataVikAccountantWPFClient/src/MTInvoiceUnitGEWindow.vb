@@ -333,7 +333,7 @@ Public Class MTInvoiceUnitGEWindow
 			' The counter moves on only when the saved number equals the proposed one,
 			' compared after trimming. A number typed by hand leaves the counter unchanged.
 			If Main.BOS.Params.MTInvoiceUnitNumber.Trim = .DocNum.Trim Then
-				Main.BOS.Params.MTInvoiceUnitNumber = .DocNum.NextDocNum(13)
+				Main.BOS.Params.MTInvoiceUnitNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
 			End If
 			WriteDocItemInHistory(Doc)
 			UpdateDataViewPanel()

@@ -1068,7 +1068,7 @@ Public Class MTMoveGEWindow
             ' The suggested number advances only when this document used it, so a number typed by
             ' hand leaves the counter alone. The 13 matches the width of the number field.
             If Main.BOS.Params.MTMoveNumber.Trim = .DocNum.Trim Then
-                Main.BOS.Params.MTMoveNumber = .DocNum.NextDocNum(13)
+                Main.BOS.Params.MTMoveNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             WriteInHistory()
             UpdateDataViewPanel()

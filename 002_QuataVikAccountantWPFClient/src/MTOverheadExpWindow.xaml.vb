@@ -1130,7 +1130,7 @@ Public Class MTOverheadExpWindow
             ' number typed by hand leaves it alone. 13 matches the number field width set in
             ' ConstructUI.
             If Main.BOS.Params.MTOvExpNumber.Trim = .DocNum.Trim Then
-                Main.BOS.Params.MTOvExpNumber = .DocNum.NextDocNum(13)
+                Main.BOS.Params.MTOvExpNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             WriteInHistory()

@@ -148,7 +148,7 @@ Partial Public Class MTReturnFromCustomerWindow
         With Doc
             ' The stored counter moves on only when this document used the number the counter
             ' currently holds. A number typed by hand leaves the counter where it is.
-            If Main.BOS.Params.MTReturnFromCustNumber.Trim = .DocNum.Trim Then Main.BOS.Params.MTReturnFromCustNumber = .DocNum.NextDocNum(13)
+            If Main.BOS.Params.MTReturnFromCustNumber.Trim = .DocNum.Trim Then Main.BOS.Params.MTReturnFromCustNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             ' These handlers are detached after a store, so later edits to the total, discount or
             ' storage no longer run them in this window.
             RemoveHandler CE_TotalSumma.EditValueChanging, AddressOf CE_TotalSumma_EditValueChanging

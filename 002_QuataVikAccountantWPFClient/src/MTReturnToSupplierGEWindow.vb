@@ -1273,7 +1273,7 @@ Public Class MTReturnToSupplierGEWindow
         With Doc
 
             If BOS.Params().MTReturnToSupNumber.Trim = .DocNum.Trim() Then
-                BOS.Params().MTReturnToSupNumber = Core.StringExtension.NextDocNum(.DocNum, 13)
+                BOS.Params().MTReturnToSupNumber = Core.StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
 
             ' Detached after every save; OnNewAfterSave and OnEdit attach it again.

@@ -675,7 +675,7 @@ Public Class MTRevaluationWindow
             ' number, compared after trimming. A number typed by hand leaves the sequence alone.
             ' The 13 matches the length limit of BE_DocNum.
             If Main.BOS.Params().MTRevaluationNumber.Trim = .DocNum.Trim Then
-                Main.BOS.Params().MTRevaluationNumber = .DocNum.NextDocNum(13)
+                Main.BOS.Params().MTRevaluationNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             WriteInHistory()
             QuataVik.Core.UI.Settings.HostingEnvironment.FindDataViewPanel(dvpID)?.Update(.ISN, True)

@@ -776,7 +776,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
             ' The stored next number moves forward only when this document used the suggested
             ' number. A number typed by hand leaves the sequence as it was.
             If BOS.Params().MTInventoryNum.Trim() = .DocNum.Trim() Then
-                BOS.Params().MTInventoryNum = Core.StringExtension.NextDocNum(.DocNum, 13)
+                BOS.Params().MTInventoryNum = Core.StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
 
             WriteDocItemInHistory(Doc)

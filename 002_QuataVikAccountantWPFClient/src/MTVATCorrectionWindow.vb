@@ -373,7 +373,7 @@ Public Class MTVATCorrectionWindow
         ' The stored next number moves on only when the saved number matches it, ignoring
         ' surrounding spaces. A number typed by hand leaves the counter unchanged. The width
         ' of 13 matches the number box.
-        If BOS.Params().MTVATCorrectionNumber.Trim = doc.DocNum.Trim Then BOS.Params().MTVATCorrectionNumber = doc.DocNum.NextDocNum(13)
+        If BOS.Params().MTVATCorrectionNumber.Trim = doc.DocNum.Trim Then BOS.Params().MTVATCorrectionNumber = doc.DocNum.NextDocNum(CommonConst.gLenDocNum)
         Me.WriteInHistory()
 
         Dim dataViewPanel = QuataVik.Core.UI.Settings.HostingEnvironment().FindDataViewPanel(Me.dvpID)

@@ -374,7 +374,7 @@ Public Class MemOrderWindow
             ' ignoring spaces. A number typed by hand leaves the counter as it is. The length
             ' 13 is the same value passed when the number field is built.
             If BOS.Params.MemOrderNumber.Trim = .DocNum.Trim Then
-                BOS.Params.MemOrderNumber = .DocNum.NextDocNum(13)
+                BOS.Params.MemOrderNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             WriteInHistory()

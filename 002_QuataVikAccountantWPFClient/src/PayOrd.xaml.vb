@@ -924,10 +924,10 @@ Public Class PayOrdWindow
             ' hand-typed number matching neither advances nothing. 13 is the same length given
             ' to BE_DocNum.
             If Not String.IsNullOrWhiteSpace(DocNextNumberBySettlementAccount) AndAlso Not String.IsNullOrWhiteSpace(.PayerSettlAcc) AndAlso .DocNum.Trim = DocNextNumberBySettlementAccount.Trim Then
-                DocNextNumberBySettlementAccount = DocNextNumberBySettlementAccount.NextDocNum(13)
+                DocNextNumberBySettlementAccount = DocNextNumberBySettlementAccount.NextDocNum(CommonConst.gLenDocNum)
                 BOS.CS.UpdateNextNumberForSettlAccount(.PayerSettlAcc, .CurrCode, DocNextNumberBySettlementAccount)
             ElseIf BOS.Params.PayOrdNumber.Trim = .DocNum.Trim Then
-                BOS.Params.PayOrdNumber = .DocNum.NextDocNum(13)
+                BOS.Params.PayOrdNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             WriteInHistory()

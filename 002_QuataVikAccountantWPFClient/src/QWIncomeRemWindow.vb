@@ -401,7 +401,7 @@ Public Class QWIncomeRemWindow
             'Если БД был задан номер таблицы, то увеличиваем его на единицу. Тогда если открыть документ заново,
             'то он будет с новым номером.
             If BOS.Params.QWIncomeRemNumber.Trim() = .DocNum.Trim() Then
-                BOS.Params.QWIncomeRemNumber = .DocNum.NextDocNum(13)
+                BOS.Params.QWIncomeRemNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             'Запись документа в историю
             WriteDocItemInHistory(Doc)

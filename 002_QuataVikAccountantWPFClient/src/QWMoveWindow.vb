@@ -952,7 +952,7 @@ Public Class QWMoveWindow
             ' number typed by hand leaves the sequence unchanged. The width of 13 matches the
             ' document number field's length limit.
             If BOS.Params.QWMoveNumber.Trim = .DocNum.Trim Then
-                BOS.Params.QWMoveNumber = .DocNum.NextDocNum(13)
+                BOS.Params.QWMoveNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
 
             WriteInHistory()

@@ -794,7 +794,7 @@ Public Class ReceivedServiceWindow
             ' The series counter advances only when the saved number equals the current next
             ' number. Width 13 matches the length allowed in BE_DocNum.
             If Main.BOS.Params.ReceivedSerNum.Trim = .DocNum.Trim Then
-                Main.BOS.Params.ReceivedSerNum = QuataVik.Core.StringExtension.NextDocNum(.DocNum, 13)
+                Main.BOS.Params.ReceivedSerNum = QuataVik.Core.StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
 
             WriteInHistory()

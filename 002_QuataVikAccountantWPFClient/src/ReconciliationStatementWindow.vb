@@ -763,7 +763,7 @@ Public Class ReconciliationStatementWindow
             ' The counter advances only when the saved number equals the suggested one,
             ' ignoring surrounding spaces. A number typed by hand leaves the counter as it is.
             ' 13 is the same value passed when the number field is created.
-            If BOS.Params.ReconcilationStatementNumber.Trim = .DocNum.Trim Then BOS.Params.ReconcilationStatementNumber = .DocNum.NextDocNum(13)
+            If BOS.Params.ReconcilationStatementNumber.Trim = .DocNum.Trim Then BOS.Params.ReconcilationStatementNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
 
             WriteDocItemInHistory(Doc)
 

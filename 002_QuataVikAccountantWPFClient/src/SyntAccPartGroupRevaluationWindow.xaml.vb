@@ -424,7 +424,7 @@ Public Class SyntAccPartGroupRevaluationWindow
       ' both. A number typed by the user leaves the counter as it is.
       If Not String.IsNullOrWhiteSpace(.DocNum) Then
         If BOS.Params.SyntAccPartGroupRevaluationNumber.Trim() = .DocNum.Trim Then
-          BOS.Params.SyntAccPartGroupRevaluationNumber = .DocNum.NextDocNum(13)
+          BOS.Params.SyntAccPartGroupRevaluationNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
         End If
       End If
       WriteInHistory()

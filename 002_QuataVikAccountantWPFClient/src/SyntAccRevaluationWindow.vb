@@ -660,9 +660,9 @@ Public Class SyntAccRevaluationWindow
                 ' value, ignoring surrounding spaces. A number typed by hand leaves the counter
                 ' untouched.
                 If IsPartnerRevaluationDoc AndAlso BOS.[Params].PartnerRevaluationNumber.Trim = .DocNum.Trim Then
-                    BOS.[Params].PartnerRevaluationNumber = .DocNum.NextDocNum(13)
+                    BOS.[Params].PartnerRevaluationNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                 ElseIf Not IsPartnerRevaluationDoc AndAlso BOS.[Params].SyntAccRevaluationNumber.Trim = .DocNum.Trim Then
-                    BOS.[Params].SyntAccRevaluationNumber = .DocNum.NextDocNum(13)
+                    BOS.[Params].SyntAccRevaluationNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                 End If
             End If
 

@@ -468,7 +468,7 @@ Public Class WG_SyntEntriesWindow
 			' so a number typed by hand does not move it. 13 matches the length given to the
 			' number box when it is created.
 			If Main.BOS.Params.WGSyntEntriesNumber.Trim() = .DocNum.Trim Then
-				Main.BOS.Params.WGSyntEntriesNumber = .DocNum.NextDocNum(13)
+				Main.BOS.Params.WGSyntEntriesNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
 			End If
 			WriteInHistory()
 			Dim DVP As DataViewPanel = _

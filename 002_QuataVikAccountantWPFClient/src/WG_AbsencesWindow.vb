@@ -483,7 +483,7 @@ Public Class WG_AbsencesWindow
          ' saving as "20" leaves it at "15". The width 13 matches the length of the number
          ' field.
          If Main.BOS.Params.AbsencesNumber.Trim = .DocNum.Trim Then
-            Main.BOS.Params.AbsencesNumber = QuataVik.Core.StringExtension.NextDocNum(.DocNum, 13)
+            Main.BOS.Params.AbsencesNumber = QuataVik.Core.StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
          End If
 
          WriteDocItemInHistory(Doc)

@@ -226,7 +226,7 @@ Public Class WG_AffirmWagesWindow
     Protected Overrides Sub AfterStore(ByVal sr As Core.StoreRequest, ByVal isNewDocument As Boolean)
         With Doc
             ' The 13 here matches the width passed when the number editor was created.
-            If BOS.Params.WGAffirmWagesDocNumber.Trim = .DocNum.Trim Then BOS.Params.WGAffirmWagesDocNumber = .DocNum.NextDocNum(13)
+            If BOS.Params.WGAffirmWagesDocNumber.Trim = .DocNum.Trim Then BOS.Params.WGAffirmWagesDocNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
         End With
         WriteDocItemInHistory(Doc)
         Dim dvp = Core.UI.Settings.HostingEnvironment.FindDataViewPanel(Me.dvpID)

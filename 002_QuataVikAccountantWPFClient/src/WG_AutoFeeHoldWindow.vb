@@ -685,7 +685,7 @@ Public Class WG_AutoFeeHoldWindow
             ' The stored next number advances only when the saved document used the suggested
             ' number. The width of 13 matches the length of the number field.
             If BOS.Params.AutoFeeHoldNumber.Trim = .DocNum.Trim Then
-                BOS.Params.AutoFeeHoldNumber = StringExtension.NextDocNum(.DocNum, 13)
+                BOS.Params.AutoFeeHoldNumber = StringExtension.NextDocNum(.DocNum, CommonConst.gLenDocNum)
             End If
 
             ' Запись в историю 

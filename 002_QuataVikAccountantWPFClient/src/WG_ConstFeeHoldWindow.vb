@@ -630,7 +630,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
             ' typed number does not advance it. The length 13 matches the document number
             ' field's limit.
             If Main.BOS.Params.FeeHoldNumber.Trim = .DocNum.Trim Then
-                Main.BOS.Params.FeeHoldNumber = .DocNum.NextDocNum(13)
+                Main.BOS.Params.FeeHoldNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
             WriteDocItemInHistory(Doc)
             ' Refreshes the open document list, if there is one, so it shows the stored row.

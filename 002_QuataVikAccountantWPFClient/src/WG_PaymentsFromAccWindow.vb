@@ -477,7 +477,7 @@ Public Class WG_PaymentsFromAccWindow
         ' trimming, so a number typed by hand leaves it unchanged. The width 13 matches the
         ' document number field.
         If Main.BOS.Params.PaymentFromAccountNumber.Trim() = dc.DocNum.Trim() Then
-            Main.BOS.Params.PaymentFromAccountNumber = dc.DocNum.NextDocNum(13)
+            Main.BOS.Params.PaymentFromAccountNumber = dc.DocNum.NextDocNum(CommonConst.gLenDocNum)
         End If
 
         WriteInHistory()

@@ -570,7 +570,7 @@ Public Class WG_PaymentsWindow
       ' The next suggested number advances only when the saved number equals the suggested one,
       ' so a hand-typed number leaves the counter alone. The 13 matches the width of the number
       ' field.
-      If BOS.Params.PaymentNumber.Trim = .DocNum.Trim Then BOS.Params.PaymentNumber = .DocNum.NextDocNum(13)
+      If BOS.Params.PaymentNumber.Trim = .DocNum.Trim Then BOS.Params.PaymentNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
       WriteInHistory()
 
       ' An open journal panel for this window is refreshed with the saved document.

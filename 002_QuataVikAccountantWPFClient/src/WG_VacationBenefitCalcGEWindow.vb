@@ -348,7 +348,7 @@ Public Class WG_VacationBenefitCalcGEWindow
             ' a hand-typed number leaves the sequence alone. Width 13 matches the 13-character
             ' number field.
             If BOS.Params.SocBenefitCalcNumber.Trim = .DocNum.Trim Then
-                BOS.Params.SocBenefitCalcNumber = .DocNum.NextDocNum(13)
+                BOS.Params.SocBenefitCalcNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
             End If
         End With
 

@@ -399,7 +399,7 @@ Partial Module modDocumentWindow
                         ' current next number. An empty DocNum, when the desk is not found, leaves
                         ' the counter unchanged.
                         If Not String.IsNullOrWhiteSpace(CO.DocNum) AndAlso CO.DocNum.Trim() = nextNumOut.Trim() Then
-                            nextNumOut = nextNumOut.NextDocNum(13)
+                            nextNumOut = nextNumOut.NextDocNum(CommonConst.gLenDocNum)
                             BOS.CS().UpdateNextNumberForCashOut(CO.CashDesk, nextNumOut)
                         End If
 

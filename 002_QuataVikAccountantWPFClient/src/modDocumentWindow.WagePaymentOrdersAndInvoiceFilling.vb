@@ -122,12 +122,12 @@ Partial Module modDocumentWindow
                                 ' differences don't count as a change.
                                 If Not String.IsNullOrWhiteSpace(newDocNum) AndAlso
                             po.DocNum.Trim = newDocNum.Trim Then
-                                    newDocNum = newDocNum.NextDocNum(13)
+                                    newDocNum = newDocNum.NextDocNum(CommonConst.gLenDocNum)
                                     BOS.CS().UpdateNextNumberForSettlAccount(po.PayerSettlAcc, po.CurrCode, newDocNum)
                                 ElseIf BOS.Params().PayOrdNumber.Trim = po.DocNum.Trim Then
                                     ' Advanced in place, so the next employee row in this loop
                                     ' reads the new number.
-                                    BOS.Params().PayOrdNumber = po.DocNum.NextDocNum(13)
+                                    BOS.Params().PayOrdNumber = po.DocNum.NextDocNum(CommonConst.gLenDocNum)
                                 End If
                                 po = Nothing
                             Next

@@ -236,7 +236,7 @@ Namespace Reports
                     Main.BOS.CommitTrans()
                     ' The stored unit number is advanced only after the commit, so a failed
                     ' attempt does not use up a number.
-                    Main.BOS.Params.MTInvoiceUnitNumber = .DocNum.NextDocNum(13)
+                    Main.BOS.Params.MTInvoiceUnitNumber = .DocNum.NextDocNum(CommonConst.gLenDocNum)
                 Catch ex As Exception
                     ' The wait cursor is cleared before the error handler runs, so any error
                     ' dialog appears with the normal cursor.
