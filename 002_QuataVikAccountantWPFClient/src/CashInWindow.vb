@@ -76,7 +76,7 @@ Public Class CashInWindow
         Dim DocLayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(DocLayoutGroup, Core.Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(DocLayoutGroup, Core.Resources.DocNumber, True, 13, 1, Windows.HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(DocLayoutGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

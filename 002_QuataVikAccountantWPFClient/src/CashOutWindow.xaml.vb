@@ -76,7 +76,7 @@ Public Class CashOutWindow
         Dim group1 As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
         DC_Date = AddDateControl(group1, CoreResources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(group1, CoreResources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(group1, CoreResources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = CoreResources.DocNextNumbers
 

@@ -116,7 +116,7 @@ Public Class CurrencyConversionWindow
         DC_Date = AddDateControl(lg, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-        BE_DocNum = AddButtonEditControl(lg, Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(lg, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

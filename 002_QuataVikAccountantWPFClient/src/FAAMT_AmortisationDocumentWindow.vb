@@ -115,7 +115,7 @@ Public Class FAAMT_AmortisationDocumentWindow
         Dim MainGroup As LayoutGroup = Me.AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
         DC_Date = Me.AddDateControl(MainGroup, Core.Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = Me.AddButtonEditControl(MainGroup, Core.Resources.DocNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
+        BE_DocNum = Me.AddButtonEditControl(MainGroup, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         ' The analytic dropdowns exist only when ParamAnalyticsCount is non-zero, and the second

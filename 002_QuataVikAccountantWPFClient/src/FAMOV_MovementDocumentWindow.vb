@@ -126,7 +126,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         Dim gr As LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, LayoutControl.LayoutGroupView.Group, Orientation.Horizontal, "")
         DC_Date = AddDateControl(gr, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New System.Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(gr, Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(gr, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         '''Доп параметры 

@@ -155,7 +155,7 @@ Public Class FAREC_RVL_PRTDocumentWindow
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
         ' The maximum length 13 matches the width passed to NextDocNum in AfterStore.
-        BE_DocNum = AddButtonEditControl(LightGrp, QuataVik.Core.Resources.DocNumber, False, 13)
+        BE_DocNum = AddButtonEditControl(LightGrp, QuataVik.Core.Resources.DocNumber, False, CommonConst.gLenDocNum)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
 

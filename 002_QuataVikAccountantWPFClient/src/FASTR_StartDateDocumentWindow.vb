@@ -98,7 +98,7 @@ Public Class FASTR_StartDateDocumentWindow
 
         DC_Date = AddDateControl(DescriptiveGroup, QuataVik.Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(DescriptiveGroup, QuataVik.Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(DescriptiveGroup, QuataVik.Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
 

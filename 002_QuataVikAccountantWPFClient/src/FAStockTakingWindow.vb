@@ -71,7 +71,7 @@ Public Class FAStockTakingWindow
         DC_Date = AddDateControl(RC, QuataVik.Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-        BE_DocNum = AddButtonEditControl(RC, QuataVik.Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(RC, QuataVik.Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
 

@@ -77,11 +77,11 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
 
         Select Case DocType
             Case DocumentType.HR_InOrderDoc
-                BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.InOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
+                BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.InOrderNumber, False, CommonConst.gLenDocNum, 1, Windows.HorizontalAlignment.Left)
             Case DocumentType.HR_TransferOrderDoc
-                BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HRTransferOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
+                BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HRTransferOrderNumber, False, CommonConst.gLenDocNum, 1, Windows.HorizontalAlignment.Left)
             Case DocumentType.HR_OffOrderDoc
-                BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HROffOrderNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
+                BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.HROffOrderNumber, False, CommonConst.gLenDocNum, 1, Windows.HorizontalAlignment.Left)
         End Select
 
         BE_DocNum.AllowMagicButton = True

@@ -269,7 +269,7 @@ Public Class InvNumDocumentWindow
         Dim LayoutGroupGeneral As LayoutGroup = AddTabedGroup(TabControlMain, Core.Resources.General)
 
         TE_FAInvNumCard = AddStringControl(LayoutGroupGeneral, BusinessObjects.Resources.Resources.FACard, False, 8)
-        BE_DocNum = AddButtonEditControl(LayoutGroupGeneral, Core.Resources.DocNumber, False, 13)
+        BE_DocNum = AddButtonEditControl(LayoutGroupGeneral, Core.Resources.DocNumber, False, CommonConst.gLenDocNum)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         DD_PartnerCode = AddDropDownControl(LayoutGroupGeneral, Core.Resources.Supplier, False, New PartnersDataView(ShowPartnersModeType.CodeCaption), True)

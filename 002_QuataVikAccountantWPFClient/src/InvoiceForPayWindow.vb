@@ -127,7 +127,7 @@ Public Class InvoiceForPayWindow
         Dim HeaderGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
         Me.DC_Date = AddDateControl(HeaderGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         Me.DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        Me.BE_DocNum = AddButtonEditControl(HeaderGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        Me.BE_DocNum = AddButtonEditControl(HeaderGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         Me.BE_DocNum.AllowMagicButton = True
         Me.BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

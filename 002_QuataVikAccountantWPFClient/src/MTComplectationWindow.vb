@@ -86,7 +86,7 @@ Public Class MTComplectationWindow
         Dim docMainGroup As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(docMainGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New System.Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(docMainGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(docMainGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         DD_StorageExpense = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.OutStorage, False, storageDataView, False, HorizontalAlignment.Stretch)

@@ -83,7 +83,7 @@ Public Class MTDecomplectationWindow
         Dim grpMain As LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Orientation.Horizontal)
         DC_Date = MyBase.AddDateControl(grpMain, Core.Resources.DateWord, True)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = MyBase.AddButtonEditControl(grpMain, Core.Resources.DocNumber, True, 13)
+        BE_DocNum = MyBase.AddButtonEditControl(grpMain, Core.Resources.DocNumber, True, CommonConst.gLenDocNum)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

@@ -74,7 +74,7 @@ Public Class MTExpenseWindow
         DC_Date = AddDateControl(L0, Core.Resources.DateWord)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
 
-        BE_DocNum = AddButtonEditControl(L0, Core.Resources.DocNumber, , 13)
+        BE_DocNum = AddButtonEditControl(L0, Core.Resources.DocNumber, , CommonConst.gLenDocNum)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

@@ -98,7 +98,7 @@ Public Class MTImportDeclarationWindow
         Dim gr As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
         DC_Date = AddDateControl(gr, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(gr, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(gr, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

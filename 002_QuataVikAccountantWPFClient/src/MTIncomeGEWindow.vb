@@ -130,7 +130,7 @@ Public Class MTIncomeGEWindow
         layoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
         DC_Date = AddDateControl(layoutGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(layoutGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(layoutGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         DD_Storage = AddDropDownControl(Nothing, Core.Resources.Storage, True, New StoragesDataView(), False, HorizontalAlignment.Stretch)

@@ -61,7 +61,7 @@ Partial Public Class MTInvoiceGEWindow
 
 		DC_Date = AddDateControl(DateAndNumGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
 		DC_Date.Margin = New Thickness(0, 0, 10, 0)
-		BE_DocNum = AddButtonEditControl(DateAndNumGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+		BE_DocNum = AddButtonEditControl(DateAndNumGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
 		BE_DocNum.AllowMagicButton = True
 		BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

@@ -42,7 +42,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Dim g As LayoutGroup = Me.AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
         Me.DC_Date = Me.AddDateControl(g, QuataVik.Core.Resources.DateWord, True, , HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        Me.BE_DocNum = Me.AddButtonEditControl(g, QuataVik.Core.Resources.DocNumber, True, 13, , HorizontalAlignment.Left)
+        Me.BE_DocNum = Me.AddButtonEditControl(g, QuataVik.Core.Resources.DocNumber, True, CommonConst.gLenDocNum, , HorizontalAlignment.Left)
         ' The magic button on the number field offers the next document numbers.
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers

@@ -91,9 +91,9 @@ Public Class MTInvoiceUnitGEWindow
 		DC_Date = AddDateControl(_MainGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
 		DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-		' The length of 13 matches NextDocNum(13) in AfterStore, so the generated next number
+		' The length is the gLenDocNum that NextDocNum gets in AfterStore, so the generated next number
 		' fits the field.
-		BE_DocNum = AddButtonEditControl(_MainGroup, Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+		BE_DocNum = AddButtonEditControl(_MainGroup, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
 		BE_DocNum.AllowMagicButton = True
 		BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

@@ -113,7 +113,7 @@ Public Class MTMoveGEWindow
         Dim HorLayoutGroup1 As LayoutGroup = Me.AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal)
 
         DC_Date = Me.AddDateControl(HorLayoutGroup1, Core.Resources.DateWord, True, , Windows.HorizontalAlignment.Left)
-        BE_DocNum = Me.AddButtonEditControl(HorLayoutGroup1, Core.Resources.DocNumber, True, 13S, 1S, Windows.HorizontalAlignment.Left)
+        BE_DocNum = Me.AddButtonEditControl(HorLayoutGroup1, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1S, Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         DD_StorageExpense = Me.AddDropDownControl(Nothing, Accountant.BusinessObjects.Resources.Resources.OutStorage, True, StoragesDV, , Windows.HorizontalAlignment.Stretch)

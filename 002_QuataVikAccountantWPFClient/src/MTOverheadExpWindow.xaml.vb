@@ -85,7 +85,7 @@ Public Class MTOverheadExpWindow
         Dim LayoutGroup As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(LayoutGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(LayoutGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(LayoutGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         Dim BaseDocsDataView As New Reports.DocumentsJournalDataView("MTBASEDOCS", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)

@@ -175,7 +175,7 @@ Public Class MTReturnToSupplierGEWindow
         DC_Date = AddDateControl(MainGroupGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-        BE_DocNum = AddButtonEditControl(MainGroupGroup, Core.Resources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(MainGroupGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

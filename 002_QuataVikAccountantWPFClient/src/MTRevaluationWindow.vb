@@ -71,7 +71,7 @@ Public Class MTRevaluationWindow
 
         lgDateDocNum = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(lgDateDocNum, QuataVik.Core.Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
-        BE_DocNum = AddButtonEditControl(lgDateDocNum, QuataVik.Core.Resources.DocNumber, False, 13, 1, Windows.HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(lgDateDocNum, QuataVik.Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
 

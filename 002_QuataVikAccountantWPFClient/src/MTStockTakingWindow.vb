@@ -65,7 +65,7 @@ Inherits PODocumentWindow(Of MTStockTaking)
         'Header
         DC_Date = AddDateControl(layoutGroup, QuataVik.Core.Resources.DateWord, True, False, Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(layoutGroup, QuataVik.Core.Resources.DocNumber, True, 13, 1, Windows.HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(layoutGroup, QuataVik.Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1, Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
         DD_Storage = AddDropDownControl(Nothing, QuataVik.Core.Resources.Storage, True, New Directories.StoragesDataView(), False)

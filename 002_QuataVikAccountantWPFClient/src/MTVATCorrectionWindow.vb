@@ -70,7 +70,7 @@ Public Class MTVATCorrectionWindow
         Dim mainGroup = MyBase.AddLayoutGroup()
         DC_Date = MyBase.AddDateControl(mainGroup, QuataVik.Core.Resources.DateWord, True)
         DC_Date.IsReadOnly = True
-        BE_DocNum = MyBase.AddButtonEditControl(mainGroup, QuataVik.Core.Resources.DocNumber, False, 13, 1)
+        BE_DocNum = MyBase.AddButtonEditControl(mainGroup, QuataVik.Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
         Dim tabControl = MyBase.AddTabControl()

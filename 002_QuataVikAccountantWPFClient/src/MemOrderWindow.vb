@@ -81,7 +81,7 @@ Public Class MemOrderWindow
         Dim headerGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, Orientation.Horizontal, "")
         DC_Date = AddDateControl(headerGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(headerGroup, Core.Resources.DocNumber, False, 13S, 1S, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(headerGroup, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1S, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

@@ -140,7 +140,7 @@ Public Class PayOrdWindow
 
         DC_Date = AddDateControl(LG_Date, Core.Resources.DateWord)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(LG_Date, Core.Resources.DocNumber, , 13, 1)
+        BE_DocNum = AddButtonEditControl(LG_Date, Core.Resources.DocNumber, , CommonConst.gLenDocNum, 1)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         DC_TransDate = AddDateControl(LG_Date, BusinessObjects.Resources.Resources.TransDate, False, , HorizontalAlignment.Right)

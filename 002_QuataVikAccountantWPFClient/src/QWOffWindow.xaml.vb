@@ -101,7 +101,7 @@ Public Class QWOffWindow
         DC_Date = AddDateControl(MainLayOut, CoreResources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-        BE_DocNum = AddButtonEditControl(MainLayOut, CoreResources.DocNumber, True, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(MainLayOut, CoreResources.DocNumber, True, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = CoreResources.DocNextNumbers
 

@@ -85,7 +85,7 @@ Public Class ReceivedServiceWindow
         DC_Date = AddDateControl(grd, QuataVik.Core.Resources.DateWord, True)
         DC_Date.Margin = New System.Windows.Thickness(0.0, 0.0, 10.0, 0.0)
         ' The length of 13 here must match the width passed to NextDocNum in AfterStore.
-        BE_DocNum = AddButtonEditControl(grd, QuataVik.Core.Resources.DocNumber, True, 13, 1)
+        BE_DocNum = AddButtonEditControl(grd, QuataVik.Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
         Dim _tabControl As DevExpress.Xpf.Core.DXTabControl = AddTabControl()

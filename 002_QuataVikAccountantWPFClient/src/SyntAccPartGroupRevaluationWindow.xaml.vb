@@ -113,7 +113,7 @@ Public Class SyntAccPartGroupRevaluationWindow
 
     DC_Date = AddDateControl(MainGroup, Core.Resources.DateWord, True, False)
     DC_Date.Margin = New Thickness(0, 0, 10, 0)
-    BE_DocNum = AddButtonEditControl(MainGroup, Core.Resources.DocNumber, True, 13, 1)
+    BE_DocNum = AddButtonEditControl(MainGroup, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, 1)
     BE_DocNum.AllowMagicButton = True
     BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
     Dim TabControl As DXTabControl = AddTabControl()

@@ -169,7 +169,7 @@ Public Class SyntAccRevaluationWindow
         Dim _Layout As LayoutGroup = AddLayoutGroup()
         DC_Date = AddDateControl(_Layout, Core.Resources.DateWord, True, , System.Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(_Layout, Core.Resources.DocNumber, True, 13, , System.Windows.HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(_Layout, Core.Resources.DocNumber, True, CommonConst.gLenDocNum, , System.Windows.HorizontalAlignment.Left)
 
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers

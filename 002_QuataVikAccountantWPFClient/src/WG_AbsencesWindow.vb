@@ -78,7 +78,7 @@ Public Class WG_AbsencesWindow
       Dim lg As DevExpress.Xpf.LayoutControl.LayoutGroup = AddLayoutGroup(Nothing, DevExpress.Xpf.LayoutControl.LayoutGroupView.Group, Orientation.Horizontal, "")
       DC_Date = AddDateControl(lg, QuataVik.Core.Resources.DateWord, True)
       DC_Date.Margin = New Thickness(0, 0, 10, 0)
-      BE_DocNum = AddButtonEditControl(lg, QuataVik.Core.Resources.DocNumber, False, 13, 1)
+      BE_DocNum = AddButtonEditControl(lg, QuataVik.Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1)
       BE_DocNum.AllowMagicButton = True
       BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
       DD_AbsentType = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.AbsenceType, True, New AbsenceTypesDataView)

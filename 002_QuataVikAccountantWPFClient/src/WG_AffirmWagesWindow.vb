@@ -74,7 +74,7 @@ Public Class WG_AffirmWagesWindow
 
         DC_Date = AddDateControl(Nothing, QuataVik.Core.Resources.DateWord)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Core.Resources.DocNumber, , 13)
+        BE_DocNum = AddButtonEditControl(Nothing, QuataVik.Core.Resources.DocNumber, , CommonConst.gLenDocNum)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
         DD_Department = AddDropDownControl(Nothing, QuataVik.Accountant.BusinessObjects.Resources.Resources.Department, , New Directories.CodeCaptionPairsDataView("DEPARTMENTS"))

@@ -104,7 +104,7 @@ Public Class WG_AutoFeeHoldWindow
         DC_Date = AddDateControl(layoutGroupInner, ResourcesCommon.DateWord, , , HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-        BE_DocNum = AddButtonEditControl(layoutGroupInner, ResourcesCommon.DocNumber, , 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(layoutGroupInner, ResourcesCommon.DocNumber, , CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = ResourcesCommon.DocNextNumbers
 

@@ -73,7 +73,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
                                                System.Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(lGroupHorisontal, Core.Resources.DateWord, True, False, System.Windows.HorizontalAlignment.Left)
         DC_Date.Margin = New System.Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(lGroupHorisontal, Core.Resources.DocNumber, False, 13, 1, System.Windows.HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(lGroupHorisontal, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, System.Windows.HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

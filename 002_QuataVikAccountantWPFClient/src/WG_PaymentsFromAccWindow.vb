@@ -91,7 +91,7 @@ Public Class WG_PaymentsFromAccWindow
         Dim lg As LayoutGroup = AddLayoutGroup(Nothing, LayoutGroupView.Group, System.Windows.Controls.Orientation.Horizontal, "")
         DC_Date = AddDateControl(lg, QuataVik.Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New System.Windows.Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(lg, QuataVik.Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(lg, QuataVik.Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = QuataVik.Core.Resources.DocNextNumbers
         DC_CalcDate = AddDateControl(lg, BusinessObjects.Resources.Resources.CalcDate, True, False, HorizontalAlignment.Left)

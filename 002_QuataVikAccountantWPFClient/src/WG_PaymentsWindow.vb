@@ -96,7 +96,7 @@ Public Class WG_PaymentsWindow
     DC_Date = AddDateControl(mainGroup, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
     DC_Date.Margin = New Thickness(0, 0, 10, 0)
 
-    BE_DocNum = AddButtonEditControl(mainGroup, Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+    BE_DocNum = AddButtonEditControl(mainGroup, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
     BE_DocNum.AllowMagicButton = True
     BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
 

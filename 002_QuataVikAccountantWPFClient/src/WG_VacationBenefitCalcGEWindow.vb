@@ -86,7 +86,7 @@ Public Class WG_VacationBenefitCalcGEWindow
 
         DC_Date = AddDateControl(g, Core.Resources.DateWord, True, False, HorizontalAlignment.Left)
         DC_Date.Margin = New Thickness(0, 0, 10, 0)
-        BE_DocNum = AddButtonEditControl(g, Core.Resources.DocNumber, False, 13, 1, HorizontalAlignment.Left)
+        BE_DocNum = AddButtonEditControl(g, Core.Resources.DocNumber, False, CommonConst.gLenDocNum, 1, HorizontalAlignment.Left)
         BE_DocNum.AllowMagicButton = True
         BE_DocNum.MagicToolTip = Core.Resources.DocNextNumbers
         DD_BenefitType = AddDropDownControl(Nothing, BusinessObjects.Resources.Resources.WgInsBenefit, True, New BenefitTypesDataView(), False, HorizontalAlignment.Stretch)

@@ -1298,7 +1298,7 @@ Public Class TransactionsJournalDataView
                             Dim DateEdit As DateEditControl = .AddDateControl("DocDate", Core.Resources.DateWord, False, False, False)
                             DateEdit.IsReadOnly = True
                             DateEdit.EditValue = CurrentDocument.DocDate
-                            Dim CodeAndNameEdit As TextEditExt = .AddStringControl("DocNum", Core.Resources.DocNumber, 13, False, False)
+                            Dim CodeAndNameEdit As TextEditExt = .AddStringControl("DocNum", Core.Resources.DocNumber, CommonConst.gLenDocNum, False, False)
                             CodeAndNameEdit.IsReadOnly = True
                             CodeAndNameEdit.EditValue = CurrentDocument.DocNum
                             Dim EC As EntriesControl = .AddEntriesControl(Nothing, "Entries", System.Windows.HorizontalAlignment.Stretch, System.Windows.VerticalAlignment.Stretch)

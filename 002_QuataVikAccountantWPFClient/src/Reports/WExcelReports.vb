@@ -793,7 +793,7 @@ Namespace Reports
                 WOverTimeReport.Caption = Resources.WgRepPayList
                 WOverTimeReport.Name = "WGPaymentsList"
                 CType(WOverTimeReport.AddMonthYearControl("ReportDate", Resources.MonthYear, True, True, True), DevExpress.Xpf.Editors.BaseEdit).EditValue = BOS.Params.WgCalcDate
-                CType(WOverTimeReport.AddStringControl("DocNum", QuataVik.Core.Resources.DocNumber, 13, True, True), DevExpress.Xpf.Editors.BaseEdit).EditValue = ""
+                CType(WOverTimeReport.AddStringControl("DocNum", QuataVik.Core.Resources.DocNumber, CommonConst.gLenDocNum, True, True), DevExpress.Xpf.Editors.BaseEdit).EditValue = ""
                 WOverTimeReport.AddDropDownControl("SettlAcc", QuataVik.Core.Resources.SettlementAccount, New AccountInBanksDataView("", ""), True, False, True, True, -1).Code = GetDefaultSettlementAccount("")
 
                 WOverTimeReport.AddDropDownControl("Comment", QuataVik.Core.Resources.Comment, New CodeCaptionPairsDataView("STDCOMM"), False, False, True, True, -1)
