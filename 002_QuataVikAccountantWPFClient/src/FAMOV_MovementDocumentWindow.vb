@@ -729,7 +729,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
     End Sub
 
     Private Sub BarButtonFAOperReport_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonFAOperReport.ItemClick
-        ShowDocReportByISN(147, FAMOV_MovementDoc, False)
+        ShowDocReportByISN(NavigationBarCommands.FAByOperReport, FAMOV_MovementDoc, False)
     End Sub
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
         ' The journal is searched over a one-day range, from DocDate to DocDate.

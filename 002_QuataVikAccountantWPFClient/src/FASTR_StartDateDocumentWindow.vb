@@ -604,7 +604,7 @@ Public Class FASTR_StartDateDocumentWindow
     End Sub
 
     Private Sub BarButtonFAOperReport_ItemClick(sender As Object, e As Bars.ItemClickEventArgs) Handles BarButtonFAOperReport.ItemClick
-        ShowDocReportByISN(147, FASTR_StartDateDoc, False)
+        ShowDocReportByISN(NavigationBarCommands.FAByOperReport, FASTR_StartDateDoc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

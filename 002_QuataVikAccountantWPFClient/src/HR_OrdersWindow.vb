@@ -291,7 +291,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
     End Sub
 
     Private Sub BarButtonHROperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonHROperJournal.ItemClick
-        ShowDocReportByISN(435, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.HR_OperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

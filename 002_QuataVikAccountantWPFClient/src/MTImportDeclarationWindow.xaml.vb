@@ -967,7 +967,7 @@ Public Class MTImportDeclarationWindow
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        modDocumentWindow.ShowDocReportByISN(128, CType(Doc, Document), False)
+        modDocumentWindow.ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, CType(Doc, Document), False)
     End Sub
 
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick

@@ -1110,7 +1110,7 @@ Public Class MTIncomeGEWindow
 
     Private Sub BarButtonOperJournal_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonOperJournal.ItemClick
         'Mtacov 
-        ShowDocReportByISN(128, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick

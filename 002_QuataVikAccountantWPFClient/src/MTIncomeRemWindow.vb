@@ -431,7 +431,7 @@ Public Class MTIncomeRemWindow
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(128, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

@@ -1465,9 +1465,9 @@ Public Class MTIncomeWindow
     Private Sub BarButtonOperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles _
         BarButtonOperJournal.ItemClick
         If IsMTIncomeDoc Then
-            ShowDocReportByISN(128, MTIncomeDoc)
+            ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, MTIncomeDoc)
         Else
-            ShowDocReportByISN(134, QWIncomeDoc)
+            ShowDocReportByISN(NavigationBarCommands.QWOperationsJournal, QWIncomeDoc)
         End If
     End Sub
 

@@ -198,11 +198,11 @@ Partial Public Class MTInvoiceRetailGEWindow
     End Sub
 
     Private Sub BarButtonSalesJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonSalesJournal.ItemClick
-        ShowDocReportByISN(310, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.SalesJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(128, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonPrintECRCheck_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonPrintECRCheck.ItemClick

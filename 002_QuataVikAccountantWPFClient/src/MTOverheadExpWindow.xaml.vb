@@ -1013,7 +1013,7 @@ Public Class MTOverheadExpWindow
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(128, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick

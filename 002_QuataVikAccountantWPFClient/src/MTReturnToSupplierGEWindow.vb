@@ -1180,7 +1180,7 @@ Public Class MTReturnToSupplierGEWindow
     ''' Uses the same report code as the permission check in AddItemsToRibbon.
     ''' </summary>
     Private Sub BarButtonMTOperJournal_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(128, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

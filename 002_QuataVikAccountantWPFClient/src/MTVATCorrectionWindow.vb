@@ -476,7 +476,7 @@ Public Class MTVATCorrectionWindow
     End Sub
 
     Private Sub BarButtonMTOperJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonMTOperJournal.ItemClick
-        ShowDocReportByISN(128, Me.Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.MTOperationsJournal, Me.Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

@@ -780,7 +780,7 @@ Public Class QWOffWindow
     End Sub
 
     Private Sub BarButtonQWOperJournal_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonQWOperJournal.ItemClick
-        modDocumentWindow.ShowDocReportByISN(134, Doc, False)
+        modDocumentWindow.ShowDocReportByISN(NavigationBarCommands.QWOperationsJournal, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

@@ -528,7 +528,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
     End Sub
 
     Private Sub BarButtonWgRepEntries_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonWgRepEntries.ItemClick
-        ShowDocReportByISN(144, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.WGEntries, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick

@@ -372,7 +372,7 @@ Public Class WG_PaymentsFromAccWindow
     End Sub
 
     Private Sub BarButtonWgRepEntries_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonWgRepEntries.ItemClick
-        modDocumentWindow.ShowDocReportByISN(144, Doc, False)
+        modDocumentWindow.ShowDocReportByISN(NavigationBarCommands.WGEntries, Doc, False)
     End Sub
 
     Private Sub BarButtonCreateBasedOnDoc_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonCreateBasedOnDoc.ItemClick

@@ -295,7 +295,7 @@ Public Class WG_VacationBenefitCalcGEWindow
     End Sub
 
     Private Sub BarButtonWgRepEntries_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonWgRepEntries.ItemClick
-        ShowDocReportByISN(144, Doc, False)
+        ShowDocReportByISN(NavigationBarCommands.WGEntries, Doc, False)
     End Sub
 
     Private Sub BarButtonJumpTo_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonJumpTo.ItemClick
