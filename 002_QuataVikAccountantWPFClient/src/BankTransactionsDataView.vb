@@ -603,7 +603,7 @@ Public Class BankTransactionsDataView
         Dim CurRow As BankTransactionReportRow = Main.CurrentViewPanel.FocusedRow
         If CurRow IsNot Nothing Then
             If CurRow.MatchedDocument.HasValue Then
-                If Main.BOS.UserAccess(1, 311, False) Then
+                If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False) Then
                     Dim CorrsepondentDocument As Document = Main.BOS.CS.LoadDocument(CurRow.MatchedDocument.Value)
                     Select Case CorrsepondentDocument.DocType
                         Case DocumentType.MemOrderDoc

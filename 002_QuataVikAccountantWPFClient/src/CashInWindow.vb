@@ -582,7 +582,7 @@ Public Class CashInWindow
         ' elsewhere never reach Nothing. It is added to the ribbon only when the permission check
         ' passes.
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

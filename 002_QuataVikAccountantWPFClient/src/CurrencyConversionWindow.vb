@@ -1222,7 +1222,7 @@ Public Class CurrencyConversionWindow
         ' is simply never added to the ribbon.
         BarButtonJumpTo = New Bars.BarButtonItem
 
-        If Not BOS.CSBase.AllowOperationOrView(1, 311, True) Then Return
+        If Not BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then Return
 
         AddRibbonPageGroupActions()
 

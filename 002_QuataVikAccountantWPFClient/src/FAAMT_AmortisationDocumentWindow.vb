@@ -374,7 +374,7 @@ Public Class FAAMT_AmortisationDocumentWindow
         ' OnNewAfterSave and AfterStore set IsEnabled on it.
         BarButtonFAOperReport = New DevExpress.Xpf.Bars.BarButtonItem()
         ' Without this permission the button is never linked, so it stays invisible.
-        If BOS.CSBase.AllowOperationOrView(3S, 147, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAByOperReport, True) Then
             With BarButtonFAOperReport
                 .Content = BusinessObjects.Resources.Resources.FAReportByOper
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -395,7 +395,7 @@ Public Class FAAMT_AmortisationDocumentWindow
 
         ' The button is created unconditionally for the same reason as the report button.
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

@@ -682,7 +682,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
 
         ' Checks the same number, 147, that BarButtonFAOperReport_ItemClick passes to
         ' ShowDocReportByISN.
-        If BOS.CSBase.AllowOperationOrView(3, 147, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAByOperReport, True) Then
             With BarButtonFAOperReport
                 .Content = BusinessObjects.Resources.Resources.FAReportByOper
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -698,7 +698,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
         AddRibbonPageGroupActions()
 
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")
@@ -710,7 +710,7 @@ Public Class FAMOV_MovementDocumentWindow : Inherits EntriesDocumentWindow
 
         BarButtonCreateBasedOnDoc = New BarButtonItem
         ' Create-based-on is offered only for write-off documents, and only with permission.
-        If BOS.CSBase.AllowOperationOrView(3, 215, False) AndAlso Me.Doc.DocType = DocumentType.FAOFF_WriteOffDoc Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAOFF_WriteOff, False) AndAlso Me.Doc.DocType = DocumentType.FAOFF_WriteOffDoc Then
             With BarButtonCreateBasedOnDoc
                 .Content = Core.Resources.CreateBasedOnDoc
                 .KeyGesture = New System.Windows.Input.KeyGesture(System.Windows.Input.Key.Y, System.Windows.Input.ModifierKeys.Control Or System.Windows.Input.ModifierKeys.Shift)

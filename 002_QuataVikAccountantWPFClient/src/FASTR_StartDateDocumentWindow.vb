@@ -573,7 +573,7 @@ Public Class FASTR_StartDateDocumentWindow
         BarButtonFAOperReport = New Bars.BarButtonItem
         With BarButtonFAOperReport
             ' The report number 147 is the same one passed to ShowDocReportByISN.
-            If Main.BOS.CSBase.AllowOperationOrView(3, 147, True) Then
+            If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAByOperReport, True) Then
                 .Content = BusinessObjects.Resources.Resources.FAReportByOper
                 .Glyph = Settings.GetImage("report_16.png", False, "")
                 .LargeGlyph = Settings.GetImage("report_32.png", False, "")
@@ -588,7 +588,7 @@ Public Class FASTR_StartDateDocumentWindow
 
         BarButtonJumpTo = New Bars.BarButtonItem
         With BarButtonJumpTo
-            If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+            If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
                 AddRibbonPageGroupActions()
                 .Content = QuataVik.Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")

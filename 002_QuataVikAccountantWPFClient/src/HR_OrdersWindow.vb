@@ -261,7 +261,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         ' Both buttons are created even without permission so the IsEnabled calls in ConstructUI
         ' and AfterStore never hit Nothing. Only their links depend on the permission check.
         BarButtonHROperJournal = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(2, 435, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.HR_OperationsJournal, True) Then
             With BarButtonHROperJournal
                 .Content = QuataVik.Accountant.BusinessObjects.Resources.Resources.HROperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -275,7 +275,7 @@ Public Class HR_OrdersWindow(Of T As HR_InOrder)
         End If
 
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo

@@ -1623,7 +1623,7 @@ Public Class InvoiceForPayWindow
     Private Sub AddItemsToRibbon()
         AddRibbonPageGroupActions()
 
-        If BOS.CSBase.AllowOperationOrView(1, 200, True) OrElse BOS.CSBase.AllowOperationOrView(4, 200, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.Invoice, True) OrElse BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.Invoice, True) Then
             Me.BarButtonCreateBasedOnDoc = New BarButtonItem With {
                 .Content = Core.Resources.CreateBasedOnDoc,
                 .KeyGesture = New Input.KeyGesture(Key.Y, ModifierKeys.Control Or ModifierKeys.Shift),
@@ -1637,7 +1637,7 @@ Public Class InvoiceForPayWindow
 
         End If
         Me.BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With Me.BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")

@@ -975,7 +975,7 @@ Public Class MTComplectationWindow
         ' The button is always created, so the IsEnabled calls elsewhere have an object to
         ' set. It is linked into the ribbon only when the access check passes.
         BarButtonMTOperJournal = New BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(4, 128, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = QuataVik.Core.UI.Settings.GetImage("report_16.png", False, "")
@@ -989,7 +989,7 @@ Public Class MTComplectationWindow
 
         ' Same as above: always created, shown only when permitted.
         BarButtonJumpTo = New BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

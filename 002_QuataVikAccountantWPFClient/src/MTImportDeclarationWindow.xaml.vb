@@ -924,7 +924,7 @@ Public Class MTImportDeclarationWindow
         ' assignments elsewhere always have an object. Without permission they are never placed on
         ' the ribbon.
         BarButtonMTOperJournal = New DevExpress.Xpf.Bars.BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(4, 128, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -937,7 +937,7 @@ Public Class MTImportDeclarationWindow
             BarSubItemJournals.ItemLinks.Add(bl)
         End If
 
-        If BOS.CSBase.AllowOperationOrView(1, 193, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder, True) Then
             BarButtonCreateBasedOnDoc = New DevExpress.Xpf.Bars.BarButtonItem
             With BarButtonCreateBasedOnDoc
                 .Content = Core.Resources.CreateBasedOnDoc
@@ -951,7 +951,7 @@ Public Class MTImportDeclarationWindow
         End If
 
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")

@@ -136,7 +136,7 @@ Public Class MTIncomeGEWindow
         DD_Storage = AddDropDownControl(Nothing, Core.Resources.Storage, True, New StoragesDataView(), False, HorizontalAlignment.Stretch)
         ' The cost calculation button exists only with this permission; otherwise B_OverHeads
         ' stays Nothing and its handler never runs.
-        If BOS.CSBase.AllowOperationOrView(4, 324, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTCostCalculation, True) Then
             B_OverHeads = AddButton(layoutGroup, "", BusinessObjects.Resources.Resources.MTCostCalculation, "", "", False, HorizontalAlignment.Left)
         End If
         ConstructExtensionUI(Doc.ExtensionDefinition)
@@ -1029,7 +1029,7 @@ Public Class MTIncomeGEWindow
     Private Sub B_OverHeads_Click() Handles B_OverHeads.Click
         ' The report reads stored data, so it is offered only for a saved, non-draft document.
         If Doc.StoredInDb AndAlso Not Doc.IsDraftOrDeleted Then
-            Dim report As New MTCostCalculationDataView(Doc.ISN) With {.AllowOperation = BOS.UserAccess(4, 324, False)}
+            Dim report As New MTCostCalculationDataView(Doc.ISN) With {.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTCostCalculation, False)}
             report.Show(False, True)
         Else
             Core.UI.MessageBox.Show(BusinessObjects.Resources.Resources.ForReportMustSaveDoc)
@@ -1064,7 +1064,7 @@ Public Class MTIncomeGEWindow
         ' The journal button is always created, because other methods set IsEnabled on it. It
         ' is linked into the ribbon only with permission.
         BarButtonOperJournal = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(4, 128, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -1078,11 +1078,11 @@ Public Class MTIncomeGEWindow
 
         ' Created only if the user may create at least one of the follow-up document kinds;
         ' otherwise it stays Nothing.
-        If BOS.CSBase.AllowOperationOrView(1, 193, True) _
-              OrElse BOS.CSBase.AllowOperationOrView(4, 198, True) _
-                      OrElse BOS.CSBase.AllowOperationOrView(4, 346, True) _
-                      OrElse BOS.CSBase.AllowOperationOrView(4, 201, True) _
-                      OrElse BOS.CSBase.AllowOperationOrView(1, 195, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder, True) _
+              OrElse BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOverheadExp, True) _
+                      OrElse BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTReturnToSupplier, True) _
+                      OrElse BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTMove, True) _
+                      OrElse BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.CashOutputOrder, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem
             With BarButtonCreateBasedOnDoc
                 .Content = Core.Resources.CreateBasedOnDoc
@@ -1095,7 +1095,7 @@ Public Class MTIncomeGEWindow
             End With
         End If
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")

@@ -397,7 +397,7 @@ Public Class MTIncomeRemWindow
         ' The button is created even without permission, so the IsEnabled assignments and the
         ' handler never meet Nothing.
         BarButtonMTOperJournal = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(4, 128, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -414,7 +414,7 @@ Public Class MTIncomeRemWindow
 
         ' Created regardless of permission for the same reason as BarButtonMTOperJournal.
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

@@ -218,7 +218,7 @@ Public Class MTIncomeWindow
         If IsMTIncomeDoc Then
             DD_Storage = AddDropDownControl(Nothing, Core.Resources.Storage, True,
                                             New Directories.StoragesDataView(), False)
-            If Main.BOS.CSBase.AllowOperationOrView(4, 324) Then
+            If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTCostCalculation) Then
                 B_OverHeads = AddButton(Layout, String.Empty, BusinessObjects.Resources.Resources.MTCostCalculation)
             End If
         Else
@@ -1360,7 +1360,7 @@ Public Class MTIncomeWindow
         If mMTIncome.StoredInDb AndAlso Not mMTIncome.IsDraftOrDeleted Then
 
             With New MTCostCalculationDataView(mMTIncome.ISN)
-                .AllowOperation = Main.BOS.UserAccess(4, 324, False)
+                .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTCostCalculation, False)
                 .Show(False, True)
             End With
         Else
@@ -1395,8 +1395,8 @@ Public Class MTIncomeWindow
         }
 
         Dim AllowJournalOperations As Boolean =
-                If(IsMTIncomeDoc, Main.BOS.CSBase.AllowOperationOrView(4, 128),
-                   Main.BOS.CSBase.AllowOperationOrView(5, 134))
+                If(IsMTIncomeDoc, Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal),
+                   Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.ShortLifeItemsSS, NavigationBarCommands.QWOperationsJournal))
 
         ' This button is always created, even without permission, because its IsEnabled is set
         ' unconditionally elsewhere. Only the ribbon links depend on the permission.
@@ -1420,14 +1420,14 @@ Public Class MTIncomeWindow
         Dim AllowCreateBasedOnDoc As Boolean
         If IsMTIncomeDoc Then
             AllowCreateBasedOnDoc =
-                Main.BOS.CSBase.AllowOperationOrView(1, 193) OrElse
-                Main.BOS.CSBase.AllowOperationOrView(4, 198) OrElse
-                Main.BOS.CSBase.AllowOperationOrView(4, 346) OrElse
-                Main.BOS.CSBase.AllowOperationOrView(4, 201) OrElse
-                Main.BOS.CSBase.AllowOperationOrView(1, 195)
+                Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder) OrElse
+                Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOverheadExp) OrElse
+                Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTReturnToSupplier) OrElse
+                Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTMove) OrElse
+                Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.CashOutputOrder)
         Else
             AllowCreateBasedOnDoc =
-                Main.BOS.CSBase.AllowOperationOrView(1, 193)
+                Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder)
         End If
         ' Without this permission the button is never created, and its click handler is never
         ' raised.
@@ -1448,7 +1448,7 @@ Public Class MTIncomeWindow
         ' As with the journal button, this is always created so that setting IsEnabled never meets
         ' Nothing.
         BarButtonJumpTo = New BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(1, 311) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png")

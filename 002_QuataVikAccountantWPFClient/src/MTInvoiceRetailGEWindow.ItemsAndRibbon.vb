@@ -126,7 +126,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         Dim JournalLink As BarItemLink
         ' The journal buttons are always created, but they are placed on the ribbon only when the
         ' user has the right for the same report code that their click opens.
-        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 310, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.SalesJournal, True) Then
             With BarButtonSalesJournal
                 .Content = QuataVik.Core.Resources.Sales
                 .Glyph = Settings.GetImage("report_16.png")
@@ -138,7 +138,7 @@ Partial Public Class MTInvoiceRetailGEWindow
             BarSubItemJournals.ItemLinks.Add(JournalLink)
         End If
         BarButtonMTOperJournal = New BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 128, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
 
 
             With BarButtonMTOperJournal
@@ -151,8 +151,8 @@ Partial Public Class MTInvoiceRetailGEWindow
             JournalLink.MergeType = BarItemMergeType.MergeItems
             BarSubItemJournals.ItemLinks.Add(JournalLink)
         End If
-        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 194, True) OrElse
-        BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 345, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.CashInputOrder, True) OrElse
+        BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTReturnFromCustomer, True) Then
             ' The button is created only when one of the two rights is granted, so without either
             ' right the Ctrl+Shift+Y gesture is not registered.
             BarButtonCreateBasedOnDoc = New BarButtonItem()
@@ -169,7 +169,7 @@ Partial Public Class MTInvoiceRetailGEWindow
         End If
 
         BarButtonJumpTo = New BarButtonItem()
-        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
 
             With BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo

@@ -303,7 +303,7 @@ Public Class MTInvoiceUnitGEWindow
 		' AfterStore set IsEnabled on it unconditionally.
 		BarButtonJumpTo = New BarButtonItem
 
-		If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311, True) Then
+		If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
 			AddRibbonPageGroupActions()
 			With BarButtonJumpTo
 				.Content = Core.Resources.JumpTo

@@ -953,7 +953,7 @@ Public Class MTMoveGEWindow
 
 
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311S) Then
+        If Main.BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal) Then
             Me.AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

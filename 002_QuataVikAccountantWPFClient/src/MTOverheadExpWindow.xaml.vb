@@ -959,7 +959,7 @@ Public Class MTOverheadExpWindow
 
         'MTOperJournal
         BarButtonMTOperJournal = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(4, 128, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -975,7 +975,7 @@ Public Class MTOverheadExpWindow
 
         '==============Add Items to Ribbon.PageCategories.Item("PageCategoryDocument").Pages("PageDocument").Groups("RibbonPageGroupActions")
         'Create Based On Doc
-        If Main.BOS.CSBase.AllowOperationOrView(1, 193, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem
             With BarButtonCreateBasedOnDoc
                 .Content = Core.Resources.CreateBasedOnDoc
@@ -993,7 +993,7 @@ Public Class MTOverheadExpWindow
 
         'Jump To
         BarButtonJumpTo = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")

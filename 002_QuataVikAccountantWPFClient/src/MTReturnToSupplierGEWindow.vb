@@ -1139,7 +1139,7 @@ Public Class MTReturnToSupplierGEWindow
         End With
 
         BarButtonMTOperJournal = New BarButtonItem()
-        If BOS.CSBase().AllowOperationOrView(4, 128, True) Then
+        If BOS.CSBase().AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
 
             With BarButtonMTOperJournal
                 .Content = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTOperations
@@ -1156,7 +1156,7 @@ Public Class MTReturnToSupplierGEWindow
         End If
 
         BarButtonJumpTo = New BarButtonItem()
-        If BOS.CSBase().AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase().AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
 
 
             AddRibbonPageGroupActions()

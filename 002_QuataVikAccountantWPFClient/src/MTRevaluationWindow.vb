@@ -547,7 +547,7 @@ Public Class MTRevaluationWindow
         ' Both buttons are created even without permission. ConstructUI and AfterStore set
         ' IsEnabled on them unconditionally, so they must never be Nothing.
         BarButtonMTOperJournal = New DevExpress.Xpf.Bars.BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(4, 128, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonMTOperJournal
                 .Content = QuataVik.Accountant.BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = QuataVik.Core.UI.Settings.GetImage("report_16.png", False, "")
@@ -562,7 +562,7 @@ Public Class MTRevaluationWindow
         End If
 
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             MyBase.AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo

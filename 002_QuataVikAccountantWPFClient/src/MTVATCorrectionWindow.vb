@@ -440,7 +440,7 @@ Public Class MTVATCorrectionWindow
         ' Both buttons are always created, even without permission, so the IsEnabled changes
         ' in ConstructUI and AfterStore never meet Nothing. Permission only decides whether
         ' the buttons are placed on the ribbon.
-        If BOS.CSBase().AllowOperationOrView(4, 128) Then
+        If BOS.CSBase().AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal) Then
             With Me.BarButtonMTOperJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = QuataVik.Core.UI.Settings.GetImage("report_16.png")
@@ -456,7 +456,7 @@ Public Class MTVATCorrectionWindow
         End If
 
         Me.BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase().AllowOperationOrView(1, 311) Then
+        If BOS.CSBase().AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal) Then
             MyBase.AddRibbonPageGroupActions()
             With Me.BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo

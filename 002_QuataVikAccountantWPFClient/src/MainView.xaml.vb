@@ -260,11 +260,11 @@ Public Class MainView
             Settings.CheckConnectionState()
             Main.BOS.CheckActiveTrans()
             ' Either the ledger or the bank right 156 opens the window.
-            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 156) OrElse Main.BOS.UserAccess(ASDB.Банка, 156) Then
+            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.AccountInBanks) OrElse Main.BOS.UserAccess(ASDB.Банка, NavigationBarCommands.AccountInBanks) Then
                 Dim watch As New AccountInBanksDataView("", "")
                 ' Only the ledger right, asked again with False, decides AllowOperation. A user
                 ' who passes only through the bank right gets whatever that ledger answer gives.
-                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 156, False))
+                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.AccountInBanks, False))
                 watch.Show(False, True)
             Else
                 MessageBox.Show(AccountantResources.AccessDenied, CommonConst.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation, Windows.MessageBoxResult.OK)
@@ -279,9 +279,9 @@ Public Class MainView
         Try
             Settings.CheckConnectionState()
             Main.BOS.CheckActiveTrans()
-            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 150) Then
+            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.ChartOfAccounts) Then
                 Dim watch As New ChartOfAccountsDataView(False, False)
-                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 150, False))
+                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.ChartOfAccounts, False))
                 watch.Show(False, True)
             Else
                 MessageBox.Show(AccountantResources.AccessDenied, CommonConst.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation, Windows.MessageBoxResult.OK)
@@ -296,9 +296,9 @@ Public Class MainView
         Try
             Settings.CheckConnectionState()
             Main.BOS.CheckActiveTrans()
-            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 115) Then
+            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.SyntheticAccountsInitialRems) Then
                 Dim watch As New AccountsInitialRemsDataView(False, False, False, "", 0)
-                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 115, False))
+                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.SyntheticAccountsInitialRems, False))
                 watch.Show(False, True)
             Else
                 MessageBox.Show(AccountantResources.AccessDenied, CommonConst.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation, Windows.MessageBoxResult.OK)
@@ -313,9 +313,9 @@ Public Class MainView
         Try
             Settings.CheckConnectionState()
             Main.BOS.CheckActiveTrans()
-            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 151) Then
+            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.Partners) Then
                 Dim watch As New PartnersWithLogDataView(False)
-                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 151, False))
+                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.Partners, False))
                 watch.Show(False, True)
             Else
                 MessageBox.Show(AccountantResources.AccessDenied, CommonConst.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation, Windows.MessageBoxResult.OK)
@@ -330,11 +330,11 @@ Public Class MainView
         Try
             Settings.CheckConnectionState()
             Main.BOS.CheckActiveTrans()
-            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 116) Then
+            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.AnalyticsInitialRems) Then
                 ' This is the same view as the account balances tile. It differs only in the first
                 ' argument and in being gated by right 116 instead of 115.
                 Dim watch As New AccountsInitialRemsDataView(True, False, False, "", 0)
-                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 116, False))
+                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.AnalyticsInitialRems, False))
                 watch.Show(False, True)
             Else
                 MessageBox.Show(AccountantResources.AccessDenied, CommonConst.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation, Windows.MessageBoxResult.OK)
@@ -349,9 +349,9 @@ Public Class MainView
         Try
             Settings.CheckConnectionState()
             Main.BOS.CheckActiveTrans()
-            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 153) Then
+            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.Services) Then
                 Dim watch As New ServicesWithPricesDataView(True)
-                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 153, False))
+                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.Services, False))
                 watch.Show(False, True)
             Else
                 MessageBox.Show(AccountantResources.AccessDenied, CommonConst.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation, Windows.MessageBoxResult.OK)
@@ -366,9 +366,9 @@ Public Class MainView
         Try
             Settings.CheckConnectionState()
             Main.BOS.CheckActiveTrans()
-            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 152) Then
+            If Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.Materials) Then
                 Dim watch As New MaterialsWithPricesDataView(True, True)
-                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, 152, False))
+                watch.AllowOperation = (Main.BOS.UserAccess(ASDB.ЛВ_ХАЗ, NavigationBarCommands.Materials, False))
                 watch.Show(False, True)
             Else
                 MessageBox.Show(AccountantResources.AccessDenied, CommonConst.ProgramName, Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation, Windows.MessageBoxResult.OK)

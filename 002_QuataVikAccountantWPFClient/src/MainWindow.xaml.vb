@@ -332,7 +332,7 @@ Partial Public Class MainWindow
   End Function
 
   Public Overrides Function CheckOperationAccess() As Boolean
-    Return mBOS.UserAccess(1, 311, False)
+    Return mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False)
   End Function
 
   Public Overrides ReadOnly Property AllowHomePanel As Boolean
@@ -874,7 +874,7 @@ Partial Public Class MainWindow
     Try
       UI.Settings.CheckConnectionState()
       BOS.CheckActiveTrans()
-      If mBOS.UserAccess(4, 259) Then
+      If mBOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.InvoiceRetail) Then
         SyncVar = True
         Dim dvpId As Integer = -1
         Dim PanelList As New List(Of BaseLayoutItem)
@@ -906,7 +906,7 @@ Partial Public Class MainWindow
       Try
         UI.Settings.CheckConnectionState()
         BOS.CheckActiveTrans()
-        If mBOS.UserAccess(1, 100) Then
+        If mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.MemorialOrder) Then
           SyncVar = True
           ShowDocument(Guid.Empty, 1)
           SyncVar = False
@@ -923,10 +923,10 @@ Partial Public Class MainWindow
       Try
         UI.Settings.CheckConnectionState()
         BOS.CheckActiveTrans()
-        If mBOS.UserAccess(1, 105) Then
+        If mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.TAccount) Then
           SyncVar = True
           Dim tAccountViewer As Reports.TAccountReportViewer = New Reports.TAccountReportViewer()
-          tAccountViewer.AllowOperation = mBOS.UserAccess(1, 105, False)
+          tAccountViewer.AllowOperation = mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.TAccount, False)
           tAccountViewer.Show(, True)
           SyncVar = False
         End If
@@ -942,10 +942,10 @@ Partial Public Class MainWindow
       Try
         UI.Settings.CheckConnectionState()
         BOS.CheckActiveTrans()
-        If mBOS.UserAccess(1, 109) Then
+        If mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.Like4_1DocumentsJournal) Then
           SyncVar = True
           Dim view = New Reports.DocumentsJournalDataView("DOCUMENT")
-          view.AllowOperation = mBOS.UserAccess(1, 109, False)
+          view.AllowOperation = mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.Like4_1DocumentsJournal, False)
           view.Show()
           SyncVar = False
         End If
@@ -961,10 +961,10 @@ Partial Public Class MainWindow
       Try
         UI.Settings.CheckConnectionState()
         BOS.CheckActiveTrans()
-        If mBOS.UserAccess(1, 117) Then
+        If mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount) Then
           SyncVar = True
           Dim tAccountViewer As Reports.TAccountReportViewer = New Reports.TAccountReportViewer(True)
-          tAccountViewer.AllowOperation = mBOS.UserAccess(1, 117, False)
+          tAccountViewer.AllowOperation = mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, False)
           tAccountViewer.Show(, True)
           SyncVar = False
         End If
@@ -981,10 +981,10 @@ Partial Public Class MainWindow
       Try
         UI.Settings.CheckConnectionState()
         BOS.CheckActiveTrans()
-        If mBOS.UserAccess(1, 151) Then
+        If mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.Partners) Then
           SyncVar = True
           Dim view = New WPFClient.Directories.PartnersWithLogDataView(False)
-          view.AllowOperation = mBOS.UserAccess(1, 151, False)
+          view.AllowOperation = mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.Partners, False)
           view.Show(, True)
           SyncVar = False
         End If
@@ -1000,10 +1000,10 @@ Partial Public Class MainWindow
       Try
         UI.Settings.CheckConnectionState()
         BOS.CheckActiveTrans()
-        If mBOS.UserAccess(4, 129) Then
+        If mBOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount) Then
           SyncVar = True
           Dim MTAccountViewer As Reports.MTTAccountReportViewer = New Reports.MTTAccountReportViewer(False)
-          MTAccountViewer.AllowOperation = mBOS.UserAccess(4, 129, False)
+          MTAccountViewer.AllowOperation = mBOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
           MTAccountViewer.Show(, True)
           SyncVar = False
         End If
@@ -1020,10 +1020,10 @@ Partial Public Class MainWindow
       Try
         UI.Settings.CheckConnectionState()
         BOS.CheckActiveTrans()
-        If mBOS.UserAccess(4, 152) Then
+        If mBOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials) Then
           SyncVar = True
           Dim view = New WPFClient.Directories.MaterialsWithPricesDataView(True, True)
-          view.AllowOperation = mBOS.UserAccess(4, 152, False)
+          view.AllowOperation = mBOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials, False)
           view.Show(, True)
           SyncVar = False
         End If
@@ -1039,7 +1039,7 @@ Partial Public Class MainWindow
     Try
       UI.Settings.CheckConnectionState()
       BOS.CheckActiveTrans()
-      If mBOS.UserAccess(2, 322) Then
+      If mBOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_CalcDate) Then
         SyncVar = True
         Dim WGCalcDate = New WGCalcDate
         WGCalcDate.ShowWGCalcDate()
@@ -1504,7 +1504,7 @@ Partial Public Class MainWindow
       ElseIf itm.Category = UI.HistoryItem.ItemCategory.service Then
         Select Case itm.Type
           Case UI.HistoryItemTypes.DailyExchangeRates
-            Dim dv As New WPFClient.Directories.RatesOfExchangeDataView(True) With {.AllowOperation = mBOS.UserAccess(1, 154, False) OrElse mBOS.UserAccess(6, 154, False)}
+            Dim dv As New WPFClient.Directories.RatesOfExchangeDataView(True) With {.AllowOperation = mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.ExchangeRates, False) OrElse mBOS.UserAccess(SubSystemTypes.BankSS, NavigationBarCommands.ExchangeRates, False)}
             dv.Show()
           Case UI.HistoryItemTypes.OutdateSystem
             TryUpdateSystemWithOldMethodSupport()

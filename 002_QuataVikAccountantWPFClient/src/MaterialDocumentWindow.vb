@@ -570,7 +570,7 @@ Public Class MaterialDocumentWindow
         BarButtonMTDocumentsJournal = New BarButtonItem()
         ' Each permission id here is checked again with False in the matching click handler, so
         ' the two must stay in sync.
-        If Main.BOS.CSBase.AllowOperationOrView(4, 232, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTDocumentsJournal, True) Then
             With BarButtonMTDocumentsJournal
                 .Content = Core.Resources.Documents
                 .Glyph = Settings.GetImage("journal_16.png", False, "")
@@ -586,7 +586,7 @@ Public Class MaterialDocumentWindow
         End If
 
         BarButtonAvailability = New BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(4, 131, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTAvailability, True) Then
             With BarButtonAvailability
                 .Content = BusinessObjects.Resources.Resources.MatRepAvail
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -601,7 +601,7 @@ Public Class MaterialDocumentWindow
 
 
         BarButtonTurnOvers = New BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(4, 130, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTurnOvers, True) Then
             With BarButtonTurnOvers
                 .Content = BusinessObjects.Resources.Resources.MTTurnOver
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -615,7 +615,7 @@ Public Class MaterialDocumentWindow
         End If
 
         BarButtonTAccount = New BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(4, 129, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, True) Then
             With BarButtonTAccount
                 .Content = BusinessObjects.Resources.Resources.MaterialTAccount
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -629,7 +629,7 @@ Public Class MaterialDocumentWindow
         End If
 
         BarButtonOpJournal = New BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(4, 128, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then
             With BarButtonOpJournal
                 .Content = BusinessObjects.Resources.Resources.MTOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -643,7 +643,7 @@ Public Class MaterialDocumentWindow
         End If
 
         BarButtonSalesJournal = New BarButtonItem()
-        If Main.BOS.CSBase.AllowOperationOrView(4, 310, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.SalesJournal, True) Then
             With BarButtonSalesJournal
                 .Content = Core.Resources.Sales
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -666,42 +666,42 @@ Public Class MaterialDocumentWindow
         ' Every report below filters by the code text in the control, not Doc.MTCode. Edit and
         ' view lock the code, so the two match there.
         Dim DV_ARDocumentsJournal As New Reports.DocumentsJournalDataView("MTDOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False)
-        DV_ARDocumentsJournal.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(4, 232, False)
+        DV_ARDocumentsJournal.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTDocumentsJournal, False)
         DV_ARDocumentsJournal.MTCode = BE_Code.Text
         DV_ARDocumentsJournal.Show(True, False)
     End Sub
 
     Private Sub BarButtonMTAvailability_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonAvailability.ItemClick
         Dim DV_MTAvailability As New Reports.MTAvailabilityDataView(Nothing)
-        DV_MTAvailability.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(4, 131, False)
+        DV_MTAvailability.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTAvailability, False)
         DV_MTAvailability.MaterialCode = BE_Code.Text
         DV_MTAvailability.Show(True, False)
     End Sub
 
     Private Sub BarButtonMTTurnOvers_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonTurnOvers.ItemClick
         Dim DV_MTTurnOvers As New Reports.MTTurnOversDataView(Nothing)
-        DV_MTTurnOvers.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(4, 130, False)
+        DV_MTTurnOvers.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTurnOvers, False)
         DV_MTTurnOvers.MaterialCode = BE_Code.Text
         DV_MTTurnOvers.SubTotalType = ""
         DV_MTTurnOvers.Show(True, False)
     End Sub
     Private Sub BarButtonMTTAccount_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonTAccount.ItemClick
         Dim Report As New Reports.MTTAccountReportViewer(False, False, Nothing)
-        Report.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(4, 129, False)
+        Report.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
         Report.MaterialCode = BE_Code.Text
         Report.Show(True, False)
     End Sub
 
     Private Sub BarButtonMTOperationsJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonOpJournal.ItemClick
         Dim DV_MTOperationTurnOvers As New Reports.MTOperationsJournalDataView(Nothing)
-        DV_MTOperationTurnOvers.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(4, 128, False)
+        DV_MTOperationTurnOvers.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, False)
         DV_MTOperationTurnOvers.MaterialCode = BE_Code.Text
         DV_MTOperationTurnOvers.Show(True, False)
     End Sub
 
     Private Sub BarButtonSalesJournal_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarButtonSalesJournal.ItemClick
         Dim DV_SalesJournal As New Reports.SalesJournalDataView()
-        DV_SalesJournal.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(4, 310, False)
+        DV_SalesJournal.AllowOperation = Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.SalesJournal, False)
         DV_SalesJournal.MaterialCode = BE_Code.Text
         DV_SalesJournal.Show(True, False)
     End Sub

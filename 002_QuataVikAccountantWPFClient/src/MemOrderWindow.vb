@@ -311,7 +311,7 @@ Public Class MemOrderWindow
     Private Sub AddItemsToRibbon()
         BarButtonJumpTo = New BarButtonItem
 
-        If Main.BOS.CSBase.AllowOperationOrView(1S, 311S, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
 
             With BarButtonJumpTo

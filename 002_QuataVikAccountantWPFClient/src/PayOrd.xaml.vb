@@ -836,7 +836,7 @@ Public Class PayOrdWindow
 
         ' The button object always exists, since IsEnabled is set elsewhere, but it reaches
         ' the ribbon only when this right is granted.
-        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311S, True) Then
+        If BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
 
             With BarButtonJumpTo

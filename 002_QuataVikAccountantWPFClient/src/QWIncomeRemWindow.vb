@@ -350,7 +350,7 @@ Public Class QWIncomeRemWindow
         ' IsEnabled is set elsewhere. Without permission it is simply not added to the ribbon.
         BarButtonJumpTo = New BarButtonItem()
 
-        If Not BOS.CSBase().AllowOperationOrView(1, 311, True) Then
+        If Not BOS.CSBase().AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             Return
         End If
 

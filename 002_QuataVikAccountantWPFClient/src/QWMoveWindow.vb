@@ -849,7 +849,7 @@ Public Class QWMoveWindow
         ' OnNewAfterSave and AfterStore set IsEnabled on them unconditionally. Permission only
         ' decides whether they are shown.
         BarButtonQWOperJournal = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(5, BusinessObjects.NavigationBarCommands.QWOperationsJournal) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.ShortLifeItemsSS, BusinessObjects.NavigationBarCommands.QWOperationsJournal) Then
             With BarButtonQWOperJournal
                 .Content = BusinessObjects.Resources.Resources.QWOperations
                 .Glyph = Settings.GetImage("report_16.png")
@@ -864,7 +864,7 @@ Public Class QWMoveWindow
         End If
 
         BarButtonJumpTo = New BarButtonItem
-        If BOS.CSBase.AllowOperationOrView(1, 311) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

@@ -749,7 +749,7 @@ Public Class QWOffWindow
         ' The button object always exists, even without permission, so the IsEnabled calls
         ' elsewhere never hit Nothing. It only appears in the ribbon when the operation is
         ' allowed.
-        If BOS.CSBase.AllowOperationOrView(5, 134, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.ShortLifeItemsSS, NavigationBarCommands.QWOperationsJournal, True) Then
             With BarButtonQWOperJournal
                 .Content = QuataVik.Accountant.BusinessObjects.Resources.Resources.QWOperations
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -763,7 +763,7 @@ Public Class QWOffWindow
 
         BarButtonJumpTo = New BarButtonItem
         ' Same rule as the journal button: it is always created, but shown only with permission.
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = CoreResources.JumpTo

@@ -550,7 +550,7 @@ Public Class RSWayBillWindow
     Private Sub BE_ShowPartnerMT_Click(sender As Object, e As RoutedEventArgs) Handles BE_ShowPartnerMT.Click
         Dim partnerMTDV As New Directories.PartnersMTDataView(False)
         partnerMTDV.PartnerCode = DD_Partner.Code
-        partnerMTDV.AllowOperation = Main.BOS.UserAccess(4, 344, False)
+        partnerMTDV.AllowOperation = Main.BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.PartnersMT, False)
         partnerMTDV.Show(False, False)
     End Sub
 

@@ -675,7 +675,7 @@ Public Class ReconciliationStatementWindow
         ' AfterStore can set IsEnabled even when the button is not placed on the ribbon.
         BarButtonJumpTo = New DevExpress.Xpf.Bars.BarButtonItem
 
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
 
             AddRibbonPageGroupActions()
 

@@ -348,7 +348,7 @@ Public Class SyntAccPartGroupRevaluationWindow
     ' elsewhere never meet Nothing.
     BarButtonJumpTo = New BarButtonItem()
 
-    If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+    If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
       AddRibbonPageGroupActions()
       With BarButtonJumpTo
         .Content = Core.Resources.JumpTo

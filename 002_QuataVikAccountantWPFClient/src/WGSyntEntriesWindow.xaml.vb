@@ -397,7 +397,7 @@ Public Class WG_SyntEntriesWindow
 		' handles its clicks, and a Nothing reference would fail there.
 		BarButtonJumpTo = New BarButtonItem
 		If Main.BOS.CSBase.AllowOperationOrView( _
-		  1, 311, _
+		  1, NavigationBarCommands.AllDocumentsJournal, _
 		  True) Then
 			AddRibbonPageGroupActions()
 			With BarButtonJumpTo

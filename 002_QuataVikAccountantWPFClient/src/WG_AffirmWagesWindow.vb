@@ -185,7 +185,7 @@ Public Class WG_AffirmWagesWindow
         BarButtonJumpTo = New BarButtonItem
         ' The jump button is created even without permission, because other code enables and
         ' disables it unconditionally; it is just not placed on the ribbon.
-        If BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

@@ -499,7 +499,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
         ' ConstructUI and AfterStore need them. They are added to the ribbon only when the
         ' user has the permission.
         BarButtonWgRepEntries = New BarButtonItem
-        If (Main.BOS.CSBase.AllowOperationOrView(2, 144, True)) Then
+        If (Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, True)) Then
             With BarButtonWgRepEntries
                 .Content = QuataVik.Accountant.BusinessObjects.Resources.Resources.WgRepEntries
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -513,7 +513,7 @@ Public Class WG_ConstFeeHoldWindow : Inherits PODocumentWindow(Of WG_ConstFeeHol
         End If
 
         BarButtonJumpTo = New BarButtonItem
-        If (Main.BOS.CSBase.AllowOperationOrView(1, 311, True)) Then
+        If (Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True)) Then
             AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

@@ -327,7 +327,7 @@ Public Class WG_PaymentsFromAccWindow
         ' IsEnabled on it unconditionally; only its links depend on the permission.
         ' BarButtonJumpTo follows the same rule.
         BarButtonWgRepEntries = New DevExpress.Xpf.Bars.BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(2, 144, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, True) Then
             With BarButtonWgRepEntries
                 .Content = BusinessObjects.Resources.Resources.WgRepEntries
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -342,7 +342,7 @@ Public Class WG_PaymentsFromAccWindow
 
         ' BarButtonCreateBasedOnDoc exists only with this right. Nothing outside its own handler
         ' touches it.
-        If Main.BOS.CSBase.AllowOperationOrView(1, 193, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder, True) Then
             BarButtonCreateBasedOnDoc = New BarButtonItem
             With BarButtonCreateBasedOnDoc
                 .Content = QuataVik.Core.Resources.CreateBasedOnDoc
@@ -355,7 +355,7 @@ Public Class WG_PaymentsFromAccWindow
             Ribbon.ToolbarItemLinks.Add(BarButtonCreateBasedOnDoc.CreateLink)
         End If
         BarButtonJumpTo = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonJumpTo
                 .Content = QuataVik.Core.Resources.JumpTo
                 .Glyph = Settings.GetImage("doc_JumpTo_16.png", False, "")

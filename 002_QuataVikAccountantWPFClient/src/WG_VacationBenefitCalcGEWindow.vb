@@ -266,7 +266,7 @@ Public Class WG_VacationBenefitCalcGEWindow
         ' The button is created even without permission, so ConstructUI and AfterStore can always
         ' enable or disable it.
         BarButtonWgRepEntries = New BarButtonItem()
-        If BOS.CSBase().AllowOperationOrView(2, 144, True) Then
+        If BOS.CSBase().AllowOperationOrView(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, True) Then
             With BarButtonWgRepEntries
                 .Content = BusinessObjects.Resources.Resources.WgRepEntries
                 .Glyph = Settings.GetImage("report_16.png", False, "")
@@ -279,7 +279,7 @@ Public Class WG_VacationBenefitCalcGEWindow
         End If
 
         BarButtonJumpTo = New BarButtonItem()
-        If BOS.CSBase().AllowOperationOrView(1, 311, True) Then
+        If BOS.CSBase().AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             Me.AddRibbonPageGroupActions()
             With BarButtonJumpTo
                 .Content = Core.Resources.JumpTo

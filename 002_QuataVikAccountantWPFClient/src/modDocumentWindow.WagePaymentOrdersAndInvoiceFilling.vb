@@ -395,7 +395,7 @@ Partial Module modDocumentWindow
 
         ' The first check gates opening the journal. The second, non-throwing check only decides
         ' AllowOperation.
-        If Not BOS.UserAccess(6, 309, True) Then
+        If Not BOS.UserAccess(SubSystemTypes.BankSS, NavigationBarCommands.PaymentOrdersJournal, True) Then
             Throw New ASException(Res.AccessDenied)
         End If
         ' Value throws if no payroll calculation date is set.
@@ -403,7 +403,7 @@ Partial Module modDocumentWindow
         With New PayOrdJournalDataView() With {
             .DateBegin = DateSerial(CalcDate.Year, CalcDate.Month, 1),
             .DateEnd = DateSerial(CalcDate.Year, CalcDate.Month + 1, 15),
-            .AllowOperation = BOS.UserAccess(6, 309, False)
+            .AllowOperation = BOS.UserAccess(SubSystemTypes.BankSS, NavigationBarCommands.PaymentOrdersJournal, False)
         }
             .Show(True, False)
         End With
@@ -421,8 +421,8 @@ Partial Module modDocumentWindow
     Friend Sub CreatePaymentOrdersByEmployees()
         Try
             ' Both rights are required; lacking either one throws AccessDenied.
-            If Not BOS.UserAccess(2, 317, True) OrElse
-            Not BOS.UserAccess(1, 193, False) Then
+            If Not BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGDocumentsJournal, True) OrElse
+            Not BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder, False) Then
                 Throw New ASException(Res.AccessDenied)
             End If
             Dim CalcDate As Date = BOS.Params().WgCalcDate.Value

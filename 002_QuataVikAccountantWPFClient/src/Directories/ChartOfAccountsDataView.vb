@@ -339,8 +339,8 @@ Namespace Directories
                                 ' The right checked depends on whether the account is
                                 ' partner-based. myFuncShowInitRemIn checks the same pair of
                                 ' rights, so change both together.
-                                If ((Not SynthAcc.Ident) AndAlso BOS.UserAccess(1, 115, True)) OrElse
-                                    ((SynthAcc.Ident) AndAlso BOS.UserAccess(1, 116, True)) Then
+                                If ((Not SynthAcc.Ident) AndAlso BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.SyntheticAccountsInitialRems, True)) OrElse
+                                    ((SynthAcc.Ident) AndAlso BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AnalyticsInitialRems, True)) Then
                                     .AddContextFunction("ContextFunctions", "ShowInitRemIn",
                                                     Resources.Resources.InitRemIn, New ButtonClickFunction(AddressOf myFuncShowInitRemIn), "", "", False, True)
                                 End If
@@ -636,7 +636,7 @@ Namespace Directories
                             accRow.Analytic1,
                             accRow.Analytic2,
                             accRow.Acc, 0) With {
-                                .AllowOperation = IIf(accRow.Ident, BOS.UserAccess(1, 116, False), BOS.UserAccess(1, 115, False))
+                                .AllowOperation = IIf(accRow.Ident, BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AnalyticsInitialRems, False), BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.SyntheticAccountsInitialRems, False))
                             }
                             .Show(False, True)
                         End With

@@ -354,7 +354,7 @@ Public Class EmployeeDocumentWindow
         ' Created whether or not access is granted, because other methods set IsEnabled on it
         ' unconditionally.
         BarButtonAllDocsJournal = New BarButtonItem
-        If Main.BOS.CSBase.AllowOperationOrView(1, 311, True) Then
+        If Main.BOS.CSBase.AllowOperationOrView(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
             With BarButtonAllDocsJournal
                 .Content = Core.Resources.DocumentsJournal
                 .Glyph = Settings.GetImage("journal_16.png")
@@ -382,7 +382,7 @@ Public Class EmployeeDocumentWindow
     Private Sub BarButtonAllDocsJournal_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs) Handles BarButtonAllDocsJournal.ItemClick
         Dim DV As New Reports.DocumentsJournalDataView("ALLDOCUMENT")
         With DV
-            .AllowOperation = Main.BOS.UserAccess(1, 311, False)
+            .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False)
             .EmplCode = Me.Doc.EmployeeCode
         End With
         DV.Show()

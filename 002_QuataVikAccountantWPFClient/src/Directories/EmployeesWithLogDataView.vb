@@ -319,11 +319,11 @@ Namespace Directories
                 ' Both branches add the same EmployeeOrders item. Only the access right checked
                 ' differs, depending on the HR system parameter.
                 If bWgUseHRSystem Then
-                    If Main.BOS.UserAccess(2, 433, True) Then
+                    If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_AffirmWages, True) Then
                         .AddContextFunction("ContextFunctions", "EmployeeOrders", BusinessObjects.Resources.Resources.EmplFessHolds, AddressOf myFuncEmployeeOrders, "", "", False, True)
                     End If
                 Else
-                    If Main.BOS.UserAccess(2, 220, True) Then
+                    If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_OperAffirmWages, True) Then
                         .AddContextFunction("ContextFunctions", "EmployeeOrders", BusinessObjects.Resources.Resources.EmplFessHolds, AddressOf myFuncEmployeeOrders, "", "", False, True)
                     End If
                 End If
@@ -338,7 +338,7 @@ Namespace Directories
                     End If
                 End If
 
-                If Main.BOS.UserAccess(1, 311, True) Then
+                If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then
                     .AddContextFunction("ContextFunctions", "Documents", Core.Resources.Documents, AddressOf myFuncShowEmployeeDocuments, "journal_16.png", "", False, True)
                 End If
 
@@ -351,7 +351,7 @@ Namespace Directories
             Dim focusedRow As EmployeesRow = CType(Main.CurrentViewPanel.FocusedRow(), EmployeesRow)
             If IsNothing(focusedRow) Then Return
 
-            Dim DataView As Reports.DocumentsJournalDataView = New Reports.DocumentsJournalDataView("ALLDOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False) With {.AllowOperation = Main.BOS.UserAccess(1, 311, False)}
+            Dim DataView As Reports.DocumentsJournalDataView = New Reports.DocumentsJournalDataView("ALLDOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False) With {.AllowOperation = Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False)}
             DataView.EmplCode = focusedRow.EmployeeCode
             DataView.Show(True, False)
         End Sub
@@ -409,7 +409,7 @@ Namespace Directories
 
             ' Changing the orders requires both access rights. Either one alone opens the view
             ' read-only.
-            Dim RepDataView As EmployeeOrdersDataView = New EmployeeOrdersDataView("ONEEMPLOYEE", focusedRow.EmployeeID, "", "", #1/1/2001#) With {.AllowOperation = (Main.BOS.UserAccess(2, 220, False) AndAlso Main.BOS.UserAccess(2, 169, False))}
+            Dim RepDataView As EmployeeOrdersDataView = New EmployeeOrdersDataView("ONEEMPLOYEE", focusedRow.EmployeeID, "", "", #1/1/2001#) With {.AllowOperation = (Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_OperAffirmWages, False) AndAlso Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.Employees, False))}
 
             RepDataView.Show(False, True)
         End Sub

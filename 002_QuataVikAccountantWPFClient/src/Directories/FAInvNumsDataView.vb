@@ -21,7 +21,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
 
         ' The right is read once here. AddNewEnabled and EditEnabled reuse it for the life of this
         ' view, so a later change in rights is not picked up.
-        mAllowOperationWithAdditionButtons = BOS.UserAccess(3, 178, False)
+        mAllowOperationWithAdditionButtons = BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAFixedAssets, False)
 
         With Columns
 
@@ -233,15 +233,15 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
         If CurrentViewPanel IsNot Nothing Then
             With CurrentViewPanel
                 ' Group purchase needs both right 178 and right 329.
-                If BOS.UserAccess(3, 178, False) Then
-                    If BOS.UserAccess(3, 329, True) Then
+                If BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAFixedAssets, False) Then
+                    If BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAGroupPurchase, True) Then
                         .AddContextFunction("ContextFunctions", "FAGroupPurchase", Resources.FAGroupPurchase, AddressOf myFuncFAGroupPurchase, "", "", True, True)
                     End If
                 End If
                 ' Documents and code editing act on the focused row, so they are offered only when
                 ' one exists.
                 If Not IsNothing(.FocusedRow) Then
-                    If BOS.UserAccess(3, 183, True) Then
+                    If BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FADocumentsJournal, True) Then
                         .AddContextFunction("ContextFunctions", "Documents", Core.Resources.Documents, AddressOf myFuncShowFADocuments, "journal_16.png", "", False, True)
                     End If
 
@@ -265,7 +265,7 @@ Public Class FAInvNumsDataView : Inherits DataView(Of FAInvNumsRow, BusinessObje
                 ' The journal is filtered to the focused row's InvNumCode. Whether operations are
                 ' allowed in it depends on right 183.
                 Dim reportViewer As New DocumentsJournalDataView("FADOCUMENT", "", Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
-                reportViewer.AllowOperation = BOS.UserAccess(3, 183, False)
+                reportViewer.AllowOperation = BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FADocumentsJournal, False)
                 reportViewer.InvNumCode = row.InvNumCode
                 reportViewer.Show(True, True)
             End If

@@ -24,7 +24,7 @@ Namespace Directories
             ' Read once, here. It governs only the add and edit buttons of the drop-down. The
             ' screen's own add, edit, copy, delete and export rights come from AllowOperation
             ' instead.
-            mAllowOperationWithAdditionButtons = Main.BOS.UserAccess(4, 161, False)
+            mAllowOperationWithAdditionButtons = Main.BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MaterGrps, False)
 
             DataProvider = Main.BOS.Data.GetMTGroupDataProvider(ParentAccount, mShowAsTree)
 

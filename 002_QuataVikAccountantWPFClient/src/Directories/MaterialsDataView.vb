@@ -21,7 +21,7 @@ Namespace Directories
             DataProvider = New MaterialsListDataProvider(BOS)
             ' Read once at construction. It gates both adding and editing for the life of the
             ' view.
-            mAllowOperationWithAdditionButtons = BOS.UserAccess(4, 152, False)
+            mAllowOperationWithAdditionButtons = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials, False)
             With Columns
                 ' With includeBarCodeCol the bar code comes first. The extended view then skips
                 ' its own bar code column, so it is never added twice.

@@ -28,7 +28,7 @@ Public Class MaterialsWithPricesDataView
         ' This right is read once at construction and decides whether the drop-down's add and edit
         ' buttons are enabled. Later changes to the user's rights take effect only in a new
         ' instance.
-        mAllowOperationWithAdditionButtons = BOS.UserAccess(4, 152, False)
+        mAllowOperationWithAdditionButtons = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials, False)
 
         With Columns
             .Add("MTCode", Core.Resources.Code)
@@ -340,17 +340,17 @@ Public Class MaterialsWithPricesDataView
                 End If
 
                 If Not IsNothing(.FocusedRow) Then
-                    If BOS.UserAccess(4, 304, True) Then
+                    If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTPriceList, True) Then
                         .AddContextFunction("ContextFunctions", "ShowPriceList", Core.Resources.Prices, AddressOf myFuncShowPriceList, "", "", False, True)
                     End If
 
-                    If BOS.UserAccess(4, 250, True) Then
+                    If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTComplectsParts, True) Then
                         .AddContextFunction("ContextFunctions", "ShowComplectPart", QuataVik.Accountant.BusinessObjects.Resources.Resources.MTComplectation, AddressOf myFuncShowComplectPart, "", "", False, True)
                     End If
                 End If
 
                 If Not IsNothing(.FocusedRow) OrElse .GetSelectedAny Then
-                    If BOS.UserAccess(4, 197, True) Then
+                    If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTIncome, True) Then
                         .AddContextFunction("ContextFunctions", "CreateDoc", Core.Resources.CreateDoc, AddressOf CreateNewMTIncomeDoc, "", "", False, True)
                     End If
 
@@ -359,7 +359,7 @@ Public Class MaterialsWithPricesDataView
                 If Not IsNothing(.FocusedRow) Then
                     .AddContextSeparator("ContextFunctions")
                     .AddContextFunction("ContextFunctions", "GoodsReports", Core.Resources.Reports, AddressOf myFuncGoodsReports, "report_16.png", "", True, True)
-                    If BOS.UserAccess(4, 232, True) Then
+                    If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTDocumentsJournal, True) Then
                         .AddContextFunction("ContextFunctions", "Documents", Core.Resources.Documents, AddressOf myFuncShowMaterialDocuments, "journal_16.png", "", False, True)
                     End If
 
@@ -368,7 +368,7 @@ Public Class MaterialsWithPricesDataView
                     End If
                 End If
 
-                If BOS.UserAccess(4, 344, True) Then
+                If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.PartnersMT, True) Then
                     .AddContextFunction("ContextFunctions", "ShowPartnersMT", Core.Resources.Suppliers, AddressOf myFuncShowPartnersMT, "", "", False, True)
                 End If
                 If BOS.IsAdmin Then
@@ -395,7 +395,7 @@ Public Class MaterialsWithPricesDataView
                 Dim dv As MTComplectsPartsDataView = New MTComplectsPartsDataView(row.MTId)
                 ' The child view is editable only if the user holds both its own right and the
                 ' item edit right checked in the constructor.
-                dv.AllowOperation = BOS.UserAccess(4, 250, False) AndAlso BOS.UserAccess(4, 152, False)
+                dv.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTComplectsParts, False) AndAlso BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials, False)
 
                 dv.Show(False, True)
             End If
@@ -485,7 +485,7 @@ Public Class MaterialsWithPricesDataView
             If Not row Is Nothing Then
                 Dim dv As New PartnersMTDataView(False)
                 dv.ItemCode = row.MTCode
-                dv.AllowOperation = BOS.UserAccess(4, 344, False) AndAlso BOS.UserAccess(4, 152, False)
+                dv.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.PartnersMT, False) AndAlso BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials, False)
                 dv.Show(False, True)
             End If
         End If
@@ -519,7 +519,7 @@ Public Class MaterialsWithPricesDataView
             Dim row As BusinessObjects.Directories.MaterialsRow = CType(CurrentViewPanel.FocusedRow, BusinessObjects.Directories.MaterialsRow)
             If Not row Is Nothing Then
                 Dim dv As New PriceListsDataView(False, row.MTID)
-                dv.AllowOperation = BOS.UserAccess(4, 304, False) AndAlso BOS.UserAccess(4, 152, False)
+                dv.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTPriceList, False) AndAlso BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials, False)
                 dv.Show(True, True)
             End If
         End If
@@ -593,7 +593,7 @@ Public Class MaterialsWithPricesDataView
             If Not row Is Nothing Then
                 Dim DocumentsJournal As New QuataVik.Accountant.WPFClient.Reports.DocumentsJournalDataView("MTDOCUMENT", "", Accountant.BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 
-                DocumentsJournal.AllowOperation = BOS.CSBase.AllowOperationOrView(4, 232, False)
+                DocumentsJournal.AllowOperation = BOS.CSBase.AllowOperationOrView(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTDocumentsJournal, False)
                 DocumentsJournal.MtCode = row.MTCode
 
                 DocumentsJournal.Show(True, True)

@@ -22,7 +22,7 @@ Namespace Directories
             DataProvider = New PartnersListDataProvider(BOS)
             ' Access is read once, when the view is built. AddNewEnabled and EditEnabled both
             ' return this value, so a change of rights does not reach an existing view.
-            mAllowOperationWithAdditionButtons = BOS.UserAccess(1, 151, False)
+            mAllowOperationWithAdditionButtons = BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.Partners, False)
             mShowColumnsModeType = showColumnsModeType
             With Columns
                 ' In TINCode mode the tax code is the first column. The check further down skips

@@ -29,7 +29,7 @@ Namespace Directories
             DataProvider = BOS.Data.GetPartnersItemsDataProvider()
             ' The result gates adding and editing from the drop-down only. Toolbar operations go
             ' through AllowOperation.
-            mAllowOperationWithAdditionButtons = BOS.UserAccess(4, 344)
+            mAllowOperationWithAdditionButtons = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.PartnersMT)
             AddParameter("ItemCode", BusinessObjects.Resources.Resources.MaterialValue, "")
             AddParameter("PartnerCode", QuataVik.Core.Resources.Partner, "")
 

@@ -20,7 +20,7 @@ Namespace Directories
 
             DataProvider = New ServicesListDataProvider(BOS)
             ' Read once at construction; both AddNewEnabled and EditEnabled return this value.
-            mAllowOperationWithAdditionButtons = BOS.UserAccess(1, 153, False)
+            mAllowOperationWithAdditionButtons = BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.Services, False)
             With Columns
                 .Add("ServCode", Core.Resources.Code)
                 .Add("Caption", Core.Resources.Name)

@@ -27,7 +27,7 @@ Public Class RSServiceSellerInvoicesDataView
             With Main.CurrentViewPanel
                 .AddContextFunction("ContextFunctions", "ImportInvoices", QuataVik.Core.GE.Resources.ImportInvoices, AddressOf ImportInvoices, "", "", False, True)
                 ' Offered only when a row is focused and the user passes the access check.
-                If Not IsNothing(.FocusedRow) AndAlso Main.BOS.UserAccess(1, 200, True) Then
+                If Not IsNothing(.FocusedRow) AndAlso Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.Invoice, True) Then
                     .AddContextFunction("ContextFunctions", "OpenCorrespondentDoc", QuataVik.Core.Resources.OpenCorrespondentDoc, AddressOf OpenCorrespondentDoc, "", "", False, True)
                 End If
             End With

@@ -183,14 +183,14 @@ Namespace Reports
                     AddressOf myFuncCloseAnalyticAccounts,
                     , , , True)
 
-                If dvp.GetSelectedCount() <= 1 AndAlso Main.BOS.UserAccess(1, 103, True) Then
+                If dvp.GetSelectedCount() <= 1 AndAlso Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerRevaluation, True) Then
                     dvp.AddContextFunction(
                         "ContextFunctions",
                         "CreateAnalyticRevaluation",
                         BusinessObjects.Resources.Resources.AnalyticRevaluation,
                         AddressOf myFuncCreateAnalyticRevaluation,
                         , , , True)
-                ElseIf dvp.GetSelectedCount() > 1 AndAlso Main.BOS.UserAccess(1, 307, True) Then
+                ElseIf dvp.GetSelectedCount() > 1 AndAlso Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersGroupRevaluation, True) Then
                     dvp.AddContextFunction(
                         "ContextFunctions",
                         "CreateAnalyticRevaluation",

@@ -418,7 +418,7 @@ Namespace Reports
             ' The detailed view takes the account's own dimension flags and partner 0, so all
             ' partners are listed. Editing rights come from a separate access check.
             Dim accph As New AccountsInitialRemsDataView(acc.Ident, acc.Analytic1, acc.Analytic2, acc.Acc, 0) With {
-                .AllowOperation = BOS.UserAccess(1S, 116S, False)
+                .AllowOperation = BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AnalyticsInitialRems, False)
             }
 
             accph.Show(False, True)

@@ -479,13 +479,13 @@ Namespace Reports
                     ' get the operations without a right check.
                     Select Case mFolderState
                         Case "1"
-                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 216, False)
+                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FACardsFolderPUR, False)
                         Case "2"
-                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 217, False)
+                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FACardsFolderPIO, False)
                         Case "3"
-                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 218, False)
+                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FACardsFolderTMP, False)
                         Case "4"
-                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 219, False)
+                            mAddAccess = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FACardsFolderOFF, False)
                         Case Else
                             mAddAccess = True
                     End Select
@@ -526,7 +526,7 @@ Namespace Reports
                     End If ' mAddAccess
 
                     ' Получение списка  "Все ОС" ( у лица, ответственного за ОС есть роль "Аккаунтинг ОС - Отчеты - Журналы - Журналы учета ОС - Все ОС - Работа с ОС пользователя - Просмотр объектов по документам" 
-                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 183, True) Then
+                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FADocumentsJournal, True) Then
                         .AddContextSeparator("ContextFunctions")
                         .AddContextFunction("ContextFunctions", "ShowFADocumentsJournal", Resources_Accountant.FADocumentsJournal, AddressOf myFuncShowFADocumentsJournal, "", "", False, True)
                     End If
@@ -539,7 +539,7 @@ Namespace Reports
             If CurrentViewPanel IsNot Nothing Then
                 Dim fa = DirectCast(CurrentViewPanel.FocusedRow(), FACardFoldersRow)
                 If fa IsNot Nothing Then
-                    Dim dvp As New DocumentsJournalDataView("FADOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False) With {.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, 183, False)}
+                    Dim dvp As New DocumentsJournalDataView("FADOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False) With {.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FADocumentsJournal, False)}
                     dvp.InvNumCode = fa.InvNumCode
                     dvp.Show(True, True)
                 End If ' .FocusedRow() Is Nothing

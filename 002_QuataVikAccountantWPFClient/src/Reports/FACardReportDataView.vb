@@ -68,7 +68,7 @@ Namespace Reports
             With Main.CurrentViewPanel
                 If Not IsNothing(.FocusedRow()) Then
                     If String.IsNullOrWhiteSpace(FAGroupBy) Then
-                        If Main.BOS.UserAccess(3, 183, True) Then
+                        If Main.BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FADocumentsJournal, True) Then
                             .AddContextFunction("ContextFunctions", "ShowFADocumentsJournal", Resources.Resources.FADocumentsJournal, AddressOf myFuncShowFADocumentsJournal, "", "", False, True)
                         End If
                     Else
@@ -87,7 +87,7 @@ Namespace Reports
             ' journal. The journal is filtered to the focused card's inventory number.
             Dim mDocumentsJournalDataView As New DocumentsJournalDataView("FADOCUMENT", "", CommonConst.TaxInvoiceTypes.ReturnBase, False) With
                 {
-                    .AllowOperation = Main.BOS.UserAccess(3, 183, False),
+                    .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FADocumentsJournal, False),
                     .InvNumCode = r.InvNumCode
                 }
             mDocumentsJournalDataView.Show(True, True)

@@ -255,11 +255,11 @@ Public Class FANewDepCalcDataView : Inherits DataView(Of FANewDepCalcRow, Busine
         ' Context functions are offered only in the group view, and only when a panel exists.
         If mDetails OrElse CurrentViewPanel Is Nothing Then Exit Sub
         With CurrentViewPanel
-            If BOS.UserAccess(3, 183, True) Then
+            If BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FADocumentsJournal, True) Then
                 .AddContextSeparator("ContextFunctions")
                 .AddContextFunction("ContextFunctions", "ShowDetails", BusinessObjects.Resources.Resources.FADetails, AddressOf myFuncShowFADetails)
             End If
-            If BOS.UserAccess(3, 342, True) Then
+            If BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAInitValues, True) Then
                 .AddContextFunction("ContextFunctions", "FillFAGroupsInitValues", BusinessObjects.Resources.Resources.FillFAGroupsInitValuesFromDepCalc, AddressOf myFuncFillFAGroupsInitValues)
             End If
         End With
@@ -278,7 +278,7 @@ Public Class FANewDepCalcDataView : Inherits DataView(Of FANewDepCalcRow, Busine
         Dim ed As Date = p.EndDate
         ' The detail view receives one group plus this view's current Calc and period parameters.
         Dim f As New FANewDepCalcDataView(r.FAGroup, True, Calc, StartDate, EndDate)
-        f.AllowOperation = BOS.UserAccess(3, 343, False)
+        f.AllowOperation = BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FANewDepCalcReport, False)
         f.Show(False, True)
     End Sub
 
@@ -404,7 +404,7 @@ Public Class FANewDepCalcDataView : Inherits DataView(Of FANewDepCalcRow, Busine
                 ' FAInitValuesDataView then lets the user enter the missing opening values.
                 If Me.bExistFAInitValues = False Then
                     With New FAInitValuesDataView()
-                        .AllowOperation = BOS.UserAccess(3, 342, False)
+                        .AllowOperation = BOS.UserAccess(SubSystemTypes.FixedAssetsSS, NavigationBarCommands.FAInitValues, False)
                         .Show(False, False)
                     End With
                 End If

@@ -212,10 +212,10 @@ Namespace Reports
                         If mCheckByAnalyse Then
                             ' Each entry appears only if its access check passes; the journal's
                             ' own AllowOperation is then computed separately.
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 109, True) Then .AddContextFunction("ContextFunctions", "ShowDocumentsJournal", Core.Resources.DocumentsJournal, New ButtonClickFunction(AddressOf myFuncShowDocumentsJournal))
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 232, True) Then .AddContextFunction("ContextFunctions", "ShowMTDocumentsJournal", BusinessObjects.Resources.Resources.MTDocumentsJournalShort, New ButtonClickFunction(AddressOf myFuncShowMTDocumentsJournal))
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 128, True) Then .AddContextFunction("ContextFunctions", "ShowMTOperationsJournal", BusinessObjects.Resources.Resources.MTOperationsJournal, New ButtonClickFunction(AddressOf myFuncShowMTOperationsJournal))
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311, True) Then .AddContextFunction("ContextFunctions", "SuspiciousDocumentsJournal", BusinessObjects.Resources.Resources.SuspiciousDocumentsJournal, New ButtonClickFunction(AddressOf myFuncShowSuspiciousDocumentsJournal))
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.Like4_1DocumentsJournal, True) Then .AddContextFunction("ContextFunctions", "ShowDocumentsJournal", Core.Resources.DocumentsJournal, New ButtonClickFunction(AddressOf myFuncShowDocumentsJournal))
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTDocumentsJournal, True) Then .AddContextFunction("ContextFunctions", "ShowMTDocumentsJournal", BusinessObjects.Resources.Resources.MTDocumentsJournalShort, New ButtonClickFunction(AddressOf myFuncShowMTDocumentsJournal))
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, True) Then .AddContextFunction("ContextFunctions", "ShowMTOperationsJournal", BusinessObjects.Resources.Resources.MTOperationsJournal, New ButtonClickFunction(AddressOf myFuncShowMTOperationsJournal))
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, True) Then .AddContextFunction("ContextFunctions", "SuspiciousDocumentsJournal", BusinessObjects.Resources.Resources.SuspiciousDocumentsJournal, New ButtonClickFunction(AddressOf myFuncShowSuspiciousDocumentsJournal))
                         Else
                             ' In as-of-date mode the only drill-down is to the per-date variance
                             ' of the focused account.
@@ -244,7 +244,7 @@ Namespace Reports
 			If lCurrentMTAnalyticSyntheticCheckRow IsNot Nothing Then
 				Dim lJournalDataView = New DocumentsJournalDataView("DOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 				With lJournalDataView
-					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 109, False)
+					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.Like4_1DocumentsJournal, False)
 					' The journal is limited to the single day of the focused row.
 					.DateBegin = lCurrentMTAnalyticSyntheticCheckRow.Date
 					.DateEnd = lCurrentMTAnalyticSyntheticCheckRow.Date
@@ -258,7 +258,7 @@ Namespace Reports
 			If lCurrentMTAnalyticSyntheticCheckRow IsNot Nothing Then
 				Dim lJournalDataView = New DocumentsJournalDataView("MTDOCUMENT", "", BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 				With lJournalDataView
-					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 232, False)
+					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTDocumentsJournal, False)
 					.DateBegin = lCurrentMTAnalyticSyntheticCheckRow.Date
 					.DateEnd = lCurrentMTAnalyticSyntheticCheckRow.Date
 				End With
@@ -270,7 +270,7 @@ Namespace Reports
 			If lCurrentMTAnalyticSyntheticCheckRow IsNot Nothing Then
 				Dim lDvMTOperationsJournal As New MTOperationsJournalDataView()
 				With lDvMTOperationsJournal
-					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 128, False)
+					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTOperationsJournal, False)
 					.DateBegin = lCurrentMTAnalyticSyntheticCheckRow.Date
 					.DateEnd = lCurrentMTAnalyticSyntheticCheckRow.Date
 					' Unlike the document journals, the operations journal is also filtered by the
@@ -286,7 +286,7 @@ Namespace Reports
 			If lCurrentMTAnalyticSyntheticCheckRow IsNot Nothing Then
 				Dim lJournalDataView = New DocumentsJournalDataView("ALLDOCUMENT", lCurrentMTAnalyticSyntheticCheckRow.MTAccCode, BusinessObjects.Common.CommonConst.TaxInvoiceTypes.ReturnBase, False)
 				With lJournalDataView
-					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 311, False)
+					.AllowOperation = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.AllDocumentsJournal, False)
 					.DateBegin = lCurrentMTAnalyticSyntheticCheckRow.Date
 					.DateEnd = lCurrentMTAnalyticSyntheticCheckRow.Date
 				End With

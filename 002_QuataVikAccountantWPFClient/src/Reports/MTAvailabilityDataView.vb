@@ -618,7 +618,7 @@ Namespace Reports
             If CurrentViewPanel IsNot Nothing AndAlso Not _isFromDatabasesDataView Then
                 With CurrentViewPanel
                     If Not IsNothing(.FocusedRow) Then
-                        If BOS.UserAccess(4, 129, True) Then
+                        If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, True) Then
                             .AddContextFunction("ContextFunctions", "ShowMTTAccount", BusinessObjects.Resources.Resources.MaterialTAccount, AddressOf myFuncShowMTTAccount, "", "", False, True)
                         End If
                         ' This is true when both flags are on or both are off. The both-on case
@@ -655,7 +655,7 @@ Namespace Reports
                         End If
                         tAcc.ShowVATSumma = ShowVATSumma
                         tAcc.AccountCode = av.MTAccCode
-                        tAcc.AllowOperation = BOS.UserAccess(4, 129, False)
+                        tAcc.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
                         tAcc.Show(True, True)
                     End If
                 Else
@@ -676,7 +676,7 @@ Namespace Reports
                     Next
                     Dim tAcc As New MTTAccountReportViewer(True, ShowByDifferentParties, LST)
                     tAcc.ShowVATSumma = ShowVATSumma
-                    tAcc.AllowOperation = BOS.UserAccess(4, 129, False)
+                    tAcc.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
                     tAcc.Show(True, True)
                 End If
 
@@ -832,7 +832,7 @@ Namespace Reports
                 For Each docType In docTypes
                     Select Case docType.fType
                         Case DocumentType.MTInvoiceDoc
-                            If BOS.UserAccess(4, 200, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Invoice, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -840,7 +840,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTInvoiceRetailDoc
-                            If BOS.UserAccess(4, 259, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.InvoiceRetail, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -848,7 +848,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTMoveDoc
-                            If BOS.UserAccess(4, 201, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTMove, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -856,7 +856,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTExpenseDoc
-                            If BOS.UserAccess(4, 199, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTExpense, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -864,7 +864,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTRevaluationDoc
-                            If BOS.UserAccess(4, 104, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTRevaluation, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -872,7 +872,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTVATCorrectionDoc
-                            If BOS.UserAccess(4, 427, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTVATCorrectionDoc, True) Then
                                 Dim newDocumentType As New MenuItem
                                 newDocumentType.Header = docType.fComment
                                 newDocumentType.Tag = docType.fType
@@ -909,7 +909,7 @@ Namespace Reports
                 For Each docType In docTypes
                     Select Case docType.fType
                         Case DocumentType.MTInvoiceDoc
-                            If BOS.UserAccess(4, 200, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Invoice, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -917,7 +917,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTInvoiceRetailDoc
-                            If BOS.UserAccess(4, 259, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.InvoiceRetail, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -925,7 +925,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTMoveDoc
-                            If BOS.UserAccess(4, 201, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTMove, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType
@@ -933,7 +933,7 @@ Namespace Reports
                                 cm.Items.Add(NewDocumentType)
                             End If
                         Case DocumentType.MTExpenseDoc
-                            If BOS.UserAccess(4, 199, True) Then
+                            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTExpense, True) Then
                                 Dim NewDocumentType As New MenuItem
                                 NewDocumentType.Header = docType.fComment
                                 NewDocumentType.Tag = docType.fType

@@ -17,7 +17,7 @@ Namespace Reports
 			' Curr is not passed here. It reaches the provider only through
 			' ApplyParametersToDataProvider.
 			DataProvider = Main.BOS.Data.GetMTAvailabilityListDataProvider(AsOfDate, Storage, sPriceListType)
-			mAllowOperationWithAdditionButtons = Main.BOS.UserAccess(4, 152, False) 'Allow to add/edit addition data, but not have to allow to use this report
+			mAllowOperationWithAdditionButtons = Main.BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.Materials, False) 'Allow to add/edit addition data, but not have to allow to use this report
 
 			AddParameter("AsOfDate", QuataVik.Core.Resources.DateWord, AsOfDate, "", True, Nothing)
 			AddParameter("Storage", QuataVik.Core.Resources.Storage, Storage, "", True, Nothing)

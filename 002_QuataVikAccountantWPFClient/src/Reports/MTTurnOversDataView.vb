@@ -836,7 +836,7 @@ Namespace Reports
       If Main.CurrentViewPanel IsNot Nothing AndAlso Not _isFromDatabasesDataView Then
         With Main.CurrentViewPanel
           If Not IsNothing(.FocusedRow) Then
-            If BOS.UserAccess(4, 129, True) Then
+            If BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, True) Then
               .AddContextFunction("ContextFunctions", "ShowMTTAccount", BusinessObjects.Resources.Resources.MaterialTAccount, AddressOf myFuncShowMTTAccount)
             End If
           End If
@@ -856,7 +856,7 @@ Namespace Reports
         If row IsNot Nothing Then
           Dim v = New MTTAccountReportViewer() With {.ShowFromTurns = True,
           .DateBegin = Me.DateBegin, .DateEnd = Me.DateEnd, .MaterialCode = row.MTCode, .Storage = row.Storage, .ShowVATSumma = Me.ShowVATSumma, .AccountCode = row.MTAccCode}
-          v.AllowOperation = BOS.UserAccess(4, 129, False)
+          v.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
           v.Show(True, True)
         End If
       Else
@@ -875,7 +875,7 @@ Namespace Reports
 
         Dim v = New MTTAccountReportViewer(True, Me.ShowByDifferentParties, lstSell) With {.ShowFromTurns = True,
           .DateBegin = Me.DateBegin, .DateEnd = Me.DateEnd, .ShowVATSumma = Me.ShowVATSumma}
-        v.AllowOperation = BOS.UserAccess(4, 129, False)
+        v.AllowOperation = BOS.UserAccess(SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
         v.Show(True, True)
       End If
 

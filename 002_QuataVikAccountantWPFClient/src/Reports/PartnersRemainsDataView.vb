@@ -414,7 +414,7 @@ Namespace Reports
 
                     If IsNothing(.FocusedRow) Then Exit Sub
 
-                    If Main.BOS.UserAccess(1, 117, True) Then
+                    If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, True) Then
                         .AddContextFunction("ContextFunctions", "ShowPartTAccount", Accounting.Resources.PartTAccount,
                                             AddressOf myFuncShowPartTAccount, "", "", False, True)
                     End If
@@ -427,12 +427,12 @@ Namespace Reports
                         ' balance in currency, because that balance becomes the document amount.
                         If CType(.FocusedRow, DataRow).RemCrCurr <> 0D Then
 
-                            If Main.BOS.UserAccess(1, 193, True) Then
+                            If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PaymentOrder, True) Then
                                 .AddContextFunction("ContextFunctions", "CreatePayOrder", Resources.PaymentOrder,
                                                     AddressOf myFuncCreatePaymentOrder, "", "", False, True)
                             End If
 
-                            If Main.BOS.UserAccess(1, 195, True) Then
+                            If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.CashOutputOrder, True) Then
                                 .AddContextFunction("ContextFunctions", "CreateCashOut", Resources.DocCashOutShort,
                                                     AddressOf myFuncCreateCashOut, "", "", False, True)
                             End If
@@ -441,25 +441,25 @@ Namespace Reports
 
                         ' Revaluation and closing both require right 118 in addition to their own
                         ' right.
-                        If Main.BOS.UserAccess(1, 118, False) Then
+                        If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains, False) Then
                             ' A single row and a multi-row selection are checked against different
                             ' rights and get different captions. Both run the same handler, which
                             ' splits on the selection count again.
                             If .GetSelectedCount <= 1 Then
-                                If Main.BOS.UserAccess(1, 103, True) Then
+                                If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerRevaluation, True) Then
                                     .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation",
                                                     Accounting.Resources.PartnerRevaluation,
                                                     AddressOf myFuncCreatePartnerRevaluation, "", "", False, True)
                                 End If
                             Else
-                                If Main.BOS.UserAccess(1, 307, True) Then
+                                If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersGroupRevaluation, True) Then
                                     .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation",
                                                         Accounting.Resources.PartnersGroupRevaluation,
                                                         AddressOf myFuncCreatePartnerRevaluation, "", "", False, True)
                                 End If
                             End If
 
-                            If Main.BOS.UserAccess(1, 262, True) Then
+                            If Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.ClosingOfPartners, True) Then
                                 .AddContextFunction("ContextFunctions", "ClosePartnerAccounts",
                                                 Accounting.Resources.ClosingOfPartners,
                                                 AddressOf myFuncClosePartnerAccounts, "", "", False, True)
@@ -587,7 +587,7 @@ Namespace Reports
                 ' Right 117 is read once here and only controls whether operations are allowed in
                 ' the T-account window. Access to open it was checked when the menu item was
                 ' added.
-                Dim r As Boolean = Main.BOS.UserAccess(1, 117, False)
+                Dim r As Boolean = Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, False)
                 ' With at most one selected row, the selected row is preferred over the focused
                 ' row. With several, the T-account report receives a list of account, currency and
                 ' partner ID, plus whether the currency column is visible.

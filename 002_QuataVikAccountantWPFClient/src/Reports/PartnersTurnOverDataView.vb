@@ -472,7 +472,7 @@ Public Class PartnersTurnOverDataView
         ' database to the viewer.
         If Main.CurrentViewPanel IsNot Nothing AndAlso Not _isFromDatabasesDataView Then
             With Main.CurrentViewPanel
-                If Not IsNothing(.FocusedRow) AndAlso Main.BOS.UserAccess(1, 117, True) Then
+                If Not IsNothing(.FocusedRow) AndAlso Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, True) Then
                     .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, AddressOf ShowPartTAccount, "", "", False, True)
                 End If
             End With
@@ -483,7 +483,7 @@ Public Class PartnersTurnOverDataView
 
         If Main.CurrentViewPanel IsNot Nothing Then
 
-            Dim allowOperation As Boolean = Main.BOS.UserAccess(1, 117, False)
+            Dim allowOperation As Boolean = Main.BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, False)
 
             ' With zero or one selected row, one T-account is opened for that row or for the
             ' focused row. If neither exists, nothing opens.

@@ -140,7 +140,7 @@ Public Class PriceListDataView
             ' Prices is offered only for a focused row, when operations are allowed and the user
             ' has this access right.
             If Not IsNothing(.FocusedRow()) AndAlso AllowOperation Then
-                If Main.BOS.UserAccess(2S, 464S, True) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.PriceList, True) Then
                     .AddContextFunction("ContextFunctions", "Prices", QuataVik.Core.Resources.Prices, AddressOf Prices, "", "", True, True)
                 End If
             End If

@@ -374,7 +374,7 @@ Namespace Reports
                     Select Case row.fType
                         Case DocumentType.QWMoveDoc
                             ' Each document type is offered only when the user has access to it.
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.ShortLifeItemsSS, 204, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.ShortLifeItemsSS, NavigationBarCommands.QWMove, True) Then
                                 mi = New System.Windows.Controls.MenuItem
                                 mi.Header = row.fComment
                                 mi.Tag = row.fType
@@ -382,7 +382,7 @@ Namespace Reports
                                 menu.Items.Add(mi)
                             End If
                         Case DocumentType.QWOffDoc
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.ShortLifeItemsSS, 205, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.ShortLifeItemsSS, NavigationBarCommands.QWOff, True) Then
                                 mi = New System.Windows.Controls.MenuItem
                                 mi.Header = row.fComment
                                 mi.Tag = row.fType

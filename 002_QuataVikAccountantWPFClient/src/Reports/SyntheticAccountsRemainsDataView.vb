@@ -653,49 +653,49 @@ Namespace Reports
                 ' nothing fits.
                 If .GetSelectedCount > 1 Then
 
-                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, True) Then
+                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.TAccount, True) Then
                         .AddContextFunction("ContextFunctions", "ShowTAccount", BusinessObjects.Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
                     End If
                     ' Partner rows exist only in tree mode, so the partner T-account is opened
                     ' with showAsTree True and reads the codes in swapped form.
                     If ShowAsTree Then
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
                         End If
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartnerRemains", BusinessObjects.Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                         End If
                         If AnalyticsCount <> 0 Then
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 404, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.Analytic1Remains, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", BusinessObjects.Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
                             End If
                             If AnalyticsCount = 2 Then
-                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 406, True) Then
+                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.Analytic2Remains, True) Then
                                     .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", BusinessObjects.Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
                                 End If
                             End If
                         End If
                     Else
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(False), "", "", False, True)
                         End If
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartnerRemains", BusinessObjects.Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                         End If
                     End If
                     ' Revaluation and closing are offered only when ReportCurrTypes is not "1".
                     If ReportCurrTypes <> "1" Then
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.SyntAccGroupRevaluation, True) Then
                             .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", BusinessObjects.Resources.Resources.SyntAccGroupRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
                         End If
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 261, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.CloseAccountsBalances, True) Then
                             .AddContextFunction("ContextFunctions", "CloseSyntAccounts", BusinessObjects.Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
                         End If
                         If ShowAsTree Then
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.SyntAccGroupRevaluation, True) Then
                                 .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", BusinessObjects.Resources.Resources.PartnersGroupRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 262, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.ClosingOfPartners, True) Then
                                 .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", BusinessObjects.Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
                             End If
                         End If
@@ -719,16 +719,16 @@ Namespace Reports
                     ' shorter menu further down.
                     If Not row.PartnerRow AndAlso Not row.Analytic1Row AndAlso Not row.Analytic2Row Then
 
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.TAccount, True) Then
                             .AddContextFunction("ContextFunctions", "ShowTAccount", BusinessObjects.Resources.Resources.TAccount, AddressOf ShowTAccount, "", "", False, True)
                         End If
                         If Not String.IsNullOrWhiteSpace(row.PartCode) Then
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(), "", "", False, True)
                             End If
                         End If
                         If row.Ident Then
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 118, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnersRemains, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowPartnerRemains", BusinessObjects.Resources.Resources.OLAPPartRemains, AddressOf ShowPartnerRemains, "", "", False, True)
                             End If
                         End If
@@ -736,21 +736,21 @@ Namespace Reports
                         ' account row in tree mode.
                         If (Not row.Leaf OrElse ShowAsTree) Then
                             If AnalyticsCount <> 0 Then
-                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 404, True) Then
+                                If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.Analytic1Remains, True) Then
                                     .AddContextFunction("ContextFunctions", "ShowAnalytic1Remains", BusinessObjects.Resources.Resources.Analytic1Remains, Sub() ShowAnalyticRemains(1), "", "", False, True)
                                 End If
                                 If AnalyticsCount = 2 Then
-                                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 406, True) Then
+                                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.Analytic2Remains, True) Then
                                         .AddContextFunction("ContextFunctions", "ShowAnalytic2Remains", BusinessObjects.Resources.Resources.Analytic2Remains, Sub() ShowAnalyticRemains(2), "", "", False, True)
                                     End If
                                 End If
                             End If
                         End If
-                        If ReportCurrTypes <> "1" AndAlso BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 106, False) Then
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 102, True) Then
+                        If ReportCurrTypes <> "1" AndAlso BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.SyntheticAccountsRemains, False) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.SyntAccRevaluation, True) Then
                                 .AddContextFunction("ContextFunctions", "CreateSyntAccRevaluation", BusinessObjects.Resources.Resources.AccRevaluation, AddressOf CreateSyntAccRevaluation, "", "", True, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 261, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.CloseAccountsBalances, True) Then
                                 .AddContextFunction("ContextFunctions", "CloseSyntAccounts", BusinessObjects.Resources.Resources.CloseAccountsBalances, AddressOf CloseSyntAccounts, "", "", True, True)
                             End If
 
@@ -758,29 +758,29 @@ Namespace Reports
                         ' Material reports are offered only for leaf rows whose Ident flag is
                         ' False.
                         If row.Leaf AndAlso row.Ident = False Then
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 131, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTAvailability, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowMTTAvailability", BusinessObjects.Resources.Resources.MatRepAvail, AddressOf ShowMTAvailibility, "", "", False, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 129, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, True) Then
                                 .AddContextFunction("ContextFunctions", "ShowMTTAccount", BusinessObjects.Resources.Resources.MaterialTAccount, AddressOf ShowMTTAccount, "", "", False, True)
                             End If
                         End If
                     ElseIf row.PartnerRow Then
-                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, True) Then
+                        If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, True) Then
                             .AddContextFunction("ContextFunctions", "ShowPartTAccount", BusinessObjects.Resources.Resources.PartTAccount, Sub() FuncShowPartTAccount(True), "", "", False, True)
                         End If
                         If ReportCurrTypes <> "1" Then
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 306, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.SyntAccGroupRevaluation, True) Then
                                 .AddContextFunction("ContextFunctions", "CreatePartnerRevaluation", BusinessObjects.Resources.Resources.PartnerRevaluation, AddressOf CreatePartnerRevaluation, "", "", True, True)
                             End If
-                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 262, True) Then
+                            If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.ClosingOfPartners, True) Then
                                 .AddContextFunction("ContextFunctions", "ClosePartnerAccounts", BusinessObjects.Resources.Resources.ClosingOfPartners, AddressOf ClosePartnerAccounts, "", "", False, True)
                             End If
                         End If
                     End If
                     ' The journal is offered for every single row, analytic sub-rows included. The
                     ' lambda captures the row chosen above.
-                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 108, False) Then
+                    If BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.TransactionsJournal, False) Then
                         .AddContextFunction("ContextFunctions", "ShowTransactionsJournal", BusinessObjects.Resources.Resources.TransactionsJournal, Sub() ShowTransactionsJournal(row), "", "", False, True)
                     End If
                 End If
@@ -789,7 +789,7 @@ Namespace Reports
 
         Private Sub ShowTransactionsJournal(remainRow As BusinessObjects.Reports.SyntheticAccountsRemainsDataProvider.DataRow)
             Dim _TransactionsJournalDataView As New TransactionsJournalDataView(False, False, True, True)
-            _TransactionsJournalDataView.AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, 108, False)
+            _TransactionsJournalDataView.AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.TransactionsJournal, False)
             ' For a partner row the codes are swapped back: the partner code goes into the partner
             ' filters and the account code into the account filters, on both the debit and credit
             ' sides.
@@ -819,7 +819,7 @@ Namespace Reports
             If CurrentViewPanel Is Nothing Then
                 Exit Sub
             End If
-            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 117, False)
+            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.PartnerTAccount, False)
 
             If CurrentViewPanel.GetSelectedCount <= 1 Then
 
@@ -884,7 +884,7 @@ Namespace Reports
             If CurrentViewPanel Is Nothing Then
                 Exit Sub
             End If
-            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, 105, False)
+            Dim allowOperation As Boolean = BOS.UserAccess(BusinessObjects.Common.SubSystemTypes.AccountantSS, NavigationBarCommands.TAccount, False)
 
             If CurrentViewPanel.GetSelectedCount <= 1 Then
 
@@ -1051,7 +1051,7 @@ Namespace Reports
             Dim v = New MTTAccountReportViewer()
             With v
                 .AccountCode = row.AccCode.Trim
-                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 129, False)
+                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTTAccount, False)
                 .Show(True, True)
             End With
         End Sub
@@ -1074,7 +1074,7 @@ Namespace Reports
 
             Dim v = New MTAvailabilityDataView()
             With v
-                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, 131, False)
+                .AllowOperation = BOS.CSBase.AllowOperationOrView(BusinessObjects.Common.SubSystemTypes.MaterialsSS, NavigationBarCommands.MTAvailability, False)
                 .AccountCode = row.AccCode.Trim
                 .Show(True, True)
             End With

@@ -1434,7 +1434,7 @@ Public Class TransactionsJournalDataView
             Else
                 MyDV = New InValidAccCorrsReportViewer(MyObj.InValidAccCorrsPairsList, mByPartner, mDraftEntries, DateBegin, DateEnd, ShowCurrencies, ShowPartners)
             End If
-            MyDV.AllowOperation = BOS.UserAccess(1S, 238S, False)
+            MyDV.AllowOperation = BOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.AccCorrs, False)
             MyDV.Show()
         Else
             MessageBox.Show(BusinessObjects.Resources.Resources.AccCorrsCheckSuccessful, CommonConst.ProgramName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Information)

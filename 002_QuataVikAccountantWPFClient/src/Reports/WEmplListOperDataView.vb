@@ -108,19 +108,19 @@ Namespace Reports
             If Main.CurrentViewPanel Is Nothing Then Exit Sub
             With Main.CurrentViewPanel
                 If IsNothing(.FocusedRow) Then Exit Sub
-                If Main.BOS.UserAccess(2, 169, True) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.Employees, True) Then
                     .AddContextFunction("ContextFunctions", "OpenEmployee", Core.Resources.Employees, AddressOf myFuncOpenEmployee)
                 End If
-                If Main.BOS.UserAccess(2, 140) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_CalculationSheet) Then
                     .AddContextFunction("ContextFunctions", "WgRepCalcSheet", BusinessObjects.Resources.Resources.WgRepRList, AddressOf myFuncShowCalcSheet)
                 End If
-                If Main.BOS.UserAccess(2, 144) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries) Then
                     .AddContextFunction("ContextFunctions", "WgRepWGEntries", BusinessObjects.Resources.Resources.WgRepEntries, AddressOf myFuncShowEntries)
                 End If
-                If Main.BOS.UserAccess(2, 224) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_CalcSalary) Then
                     .AddContextFunction("ContextFunctions", "WgOperCalcSalary", BusinessObjects.Resources.Resources.WgOperCalcSalary, AddressOf myFuncCalcSalary)
                 End If
-                If Main.BOS.UserAccess(2, 330) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_CalcWGTaxByPayments) Then
                     .AddContextFunction("ContextFunctions", "WgOperCalcTaxesByPayments", BusinessObjects.Resources.Resources.WgOperCalcTaxesByPayments, AddressOf myFuncCalcTaxesByPayments)
                 End If
             End With
@@ -146,7 +146,7 @@ Namespace Reports
             Dim row As WEmplListOperRow = Main.CurrentViewPanel.FocusedRow
             If IsNothing(row) Then Exit Sub
             Dim win = New Directories.EmployeeDocumentWindow With {.Doc = New BusinessObjects.Employee(Main.BOS, row.EmplID)}
-            win.Show(Not Main.BOS.UserAccess(2, 169, False))
+            win.Show(Not Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.Employees, False))
         End Sub
 
         Private Sub myFuncShowCalcSheet()
@@ -160,7 +160,7 @@ Namespace Reports
             Dim employees = SelectedEmployees()
             If employees.Count = 0 Then Exit Sub
             Dim calcDate As Date = Main.BOS.Params.WgCalcDate.Value
-            Dim entries As New WEntriesDataView(employees) With {.StartDate = calcDate, .EndDate = calcDate, .AllowOperation = Main.BOS.UserAccess(2, 144, False)}
+            Dim entries As New WEntriesDataView(employees) With {.StartDate = calcDate, .EndDate = calcDate, .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, False)}
             entries.Show(True)
         End Sub
 

@@ -247,36 +247,36 @@ Namespace Reports
             With Main.CurrentViewPanel
                 If IsNothing(.FocusedRow) Then Exit Sub
 
-                If Main.BOS.UserAccess(2, 140) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_CalculationSheet) Then
                     .AddContextFunction("ContextFunctions", "WgRepCalcSheet", BusinessObjects.Resources.Resources.WgRepRList, AddressOf myFuncShowWGEmployeesCalcSheet)
                 End If
-                If Main.BOS.UserAccess(2, 141) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_TotalReport) Then
                     .AddContextFunction("ContextFunctions", "WgRepTotalReport", BusinessObjects.Resources.Resources.WgRepItogi, AddressOf myFuncShowWGEmployeesTotalReport)
                 End If
-                If Main.BOS.UserAccess(2, 143) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGChess) Then
                     .AddContextFunction("ContextFunctions", "WgRepChess", BusinessObjects.Resources.Resources.WgRepChess, AddressOf myFuncShowWGChess)
                 End If
-                If Main.BOS.UserAccess(2, 144) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries) Then
                     .AddContextFunction("ContextFunctions", "WgRepWGEntries", BusinessObjects.Resources.Resources.WgRepEntries, AddressOf myFuncShowWGEmployeeEntries)
                 End If
 
                 ' The HR journal needs both the HR system parameter and its own access code.
-                If Main.BOS.Params.WgUseHRSystem AndAlso Main.BOS.UserAccess(2, 435) Then
+                If Main.BOS.Params.WgUseHRSystem AndAlso Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.HR_OperationsJournal) Then
                     .AddContextFunction("ContextFunctions", "WgRepHROperationJournal", BusinessObjects.Resources.Resources.HROperationsJournal, AddressOf myFuncShowHROperationJournal)
                 End If
 
-                If Main.BOS.UserAccess(2, 140) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WG_CalculationSheet) Then
                     .AddContextFunction("ContextFunctions", "SendWgRepRListByEmail", BusinessObjects.Resources.Resources.SendWgRepRListByEmail,
                                         AddressOf SendWgRepRListByEmail, "send_mail_16.png")
                 End If
                 .AddContextSeparator("ContextFunctions")
-                If Main.BOS.UserAccess(2, 273) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WgIncomeTax) Then
                     .AddContextFunction("ContextFunctions", "WGIncomeTaxReport", BusinessObjects.Resources.Resources.WgIncomeTaxReport, AddressOf myFuncShowWGIncomeTaxReport, "doc_export_excel_16.png")
                 End If
-                If Main.BOS.UserAccess(2, 274) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WgSocialTax) Then
                     .AddContextFunction("ContextFunctions", "WGSocialTaxReport", BusinessObjects.Resources.Resources.WGSocTaxReport, AddressOf myFuncShowWGSocTaxReport, "doc_export_excel_16.png")
                 End If
-                If Main.BOS.UserAccess(2, 247) Then
+                If Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.EmployeeTimeSheet) Then
                     .AddContextFunction("ContextFunctions", "EmployeeTimeSheet", BusinessObjects.Resources.Resources.ShowTemplatesCaption5, AddressOf myFuncShowEmployeeTimeSheet, "doc_export_excel_16.png")
                 End If
 
@@ -380,7 +380,7 @@ Namespace Reports
 
                 If Not IsNothing(Тек_Row) Then
                     Dim EntriesDV As New WEntriesDataView(Nothing) With {.Employee = Тек_Row.EmplTabCode, .StartDate = StartDate,
-                                                               .EndDate = StartDate, .AllowOperation = Main.BOS.UserAccess(2, 144, False)}
+                                                               .EndDate = StartDate, .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, False)}
                     EntriesDV.Show(True)
                 End If
             Else
@@ -388,7 +388,7 @@ Namespace Reports
                 For Each Тек_Row In Main.CurrentViewPanel.GetSelectedRows(Of QuataVik.Accountant.BusinessObjects.Reports.WRepEmplListRow)
                     DataList.Add(Тек_Row.EmplID)
                 Next
-                Dim EntriesDV As New WEntriesDataView(DataList) With {.StartDate = StartDate, .EndDate = StartDate, .AllowOperation = Main.BOS.UserAccess(2, 144, False)}
+                Dim EntriesDV As New WEntriesDataView(DataList) With {.StartDate = StartDate, .EndDate = StartDate, .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.WGEntries, False)}
                 EntriesDV.Show(True)
             End If
         End Sub
@@ -404,7 +404,7 @@ Namespace Reports
 
                 If Not IsNothing(Тек_Row) Then
                     Dim HROperationsJournalDataView = New HROperationsJournalDataView(Nothing) With {.Employee = Тек_Row.EmplTabCode, .DateBegin = StartDate,
-                                                               .DateEnd = StartDate, .AllowOperation = Main.BOS.UserAccess(2, 435, False)}
+                                                               .DateEnd = StartDate, .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.HR_OperationsJournal, False)}
                     HROperationsJournalDataView.Show(True)
                 End If
             Else
@@ -412,7 +412,7 @@ Namespace Reports
                 For Each Тек_Row In Main.CurrentViewPanel.GetSelectedRows(Of QuataVik.Accountant.BusinessObjects.Reports.WRepEmplListRow)
                     DataList.Add(Тек_Row.EmplID)
                 Next
-                Dim HROperationsJournalDataView = New HROperationsJournalDataView(DataList) With {.DateBegin = StartDate, .DateEnd = StartDate, .AllowOperation = Main.BOS.UserAccess(2, 435, False)}
+                Dim HROperationsJournalDataView = New HROperationsJournalDataView(DataList) With {.DateBegin = StartDate, .DateEnd = StartDate, .AllowOperation = Main.BOS.UserAccess(SubSystemTypes.SalarySS, NavigationBarCommands.HR_OperationsJournal, False)}
                 HROperationsJournalDataView.Show(True)
             End If
         End Sub
