@@ -892,7 +892,7 @@ Partial Public Class MainWindow
             Exit For
           End If
         Next
-        ShowDocument(Guid.Empty, 20, False, False, dvpId)
+        ShowDocument(Guid.Empty, DocumentType.MTInvoiceRetailDoc, False, False, dvpId)
         SyncVar = False
       End If
     Catch ex As Exception
@@ -908,7 +908,7 @@ Partial Public Class MainWindow
         BOS.CheckActiveTrans()
         If mBOS.UserAccess(SubSystemTypes.AccountantSS, NavigationBarCommands.MemorialOrder) Then
           SyncVar = True
-          ShowDocument(Guid.Empty, 1)
+          ShowDocument(Guid.Empty, DocumentType.MemOrderDoc)
           SyncVar = False
         End If
       Catch ex As Exception
