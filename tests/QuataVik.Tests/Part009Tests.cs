@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using DocumentFormat.OpenXml.Packaging;
 using QuataVik.Core;
+using QuataVik.Core.Attachments;
 using QuataVik.Core.PrintTemplatesSubstitution;
 using QuataVik.Core.Text;
 using Xunit;
@@ -234,6 +235,22 @@ namespace QuataVik.Tests
             string message;
             Assert.Null(new UpdateCheckServices().GetApplicationUpdateResponse(request, out message));
             Assert.Equal("", message);
+        }
+
+        #endregion
+
+        #region Attachments
+
+        [Fact]
+        public void ImportedAttachmentSource_WithoutBaseDirectoryStaysInTheCurrentFolder()
+        {
+            // Import reads a file attachment from Source, taken relative to the folder of the imported file.
+            var resolve = typeof(AttachmentsManager).GetMethod("ResolveSourcePath",
+                System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static);
+            string outside = Path.Combine(Path.GetTempPath(), "..", "outside.txt");
+            string cwd = Directory.GetCurrentDirectory();
+            Assert.Null(resolve.Invoke(null, new object[] { "", Path.GetFullPath(outside) }));
+            Assert.Equal(Path.Combine(cwd, "scan.pdf"), resolve.Invoke(null, new object[] { "", "scan.pdf" }));
         }
 
         #endregion

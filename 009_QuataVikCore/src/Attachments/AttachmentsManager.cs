@@ -745,7 +745,7 @@ namespace QuataVik.Core.Attachments
         private static string ResolveSourcePath(string baseDirectory, string source)
         {
             if (String.IsNullOrEmpty(baseDirectory))
-                return source;
+                baseDirectory = Directory.GetCurrentDirectory();
 
             string lBase = Path.GetFullPath(baseDirectory);
             if (!lBase.EndsWith(Path.DirectorySeparatorChar.ToString()))
