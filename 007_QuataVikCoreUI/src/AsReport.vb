@@ -132,6 +132,8 @@ Public MustInherit Class AsReport
         Dim XtraReportTemplate As XtraReportTemplate = TryCast(FilePath, XtraReportTemplate)
         If Not IsNothing(XtraReportTemplate) Then
             XtraReportTemplate.ShowPreview
+        ElseIf IsNothing(FilePath) Then
+            MessageBox.Show(My.Resources.PrintTemplateNotFound)
         Else
             System.Diagnostics.Process.Start(FilePath.ToString)
         End If
@@ -141,9 +143,11 @@ Public MustInherit Class AsReport
         Dim FilePath = CreatePreview(RowInfo)
         Dim XtraReportTemplate As XtraReportTemplate = TryCast(FilePath, XtraReportTemplate)
         If Not IsNothing(XtraReportTemplate) Then
-            ' Only a report template is exported. Any other result is opened through the shell,
-            ' just as in Preview.
+            ' Only a report template is exported. Any other result but Nothing is opened through
+            ' the shell, just as in Preview.
             DocumentPrint(XtraReportTemplate, PrintMode.ExportToExcel, 0, "", True, "")
+        ElseIf IsNothing(FilePath) Then
+            MessageBox.Show(My.Resources.PrintTemplateNotFound)
         Else
             System.Diagnostics.Process.Start(FilePath.ToString)
         End If
@@ -154,6 +158,8 @@ Public MustInherit Class AsReport
         Dim XtraReportTemplate As XtraReportTemplate = TryCast(FilePath, XtraReportTemplate)
         If Not IsNothing(XtraReportTemplate) Then
             DocumentPrint(XtraReportTemplate, PrintMode.ExportToWord, 0, "", True, "")
+        ElseIf IsNothing(FilePath) Then
+            MessageBox.Show(My.Resources.PrintTemplateNotFound)
         Else
             System.Diagnostics.Process.Start(FilePath.ToString)
         End If
