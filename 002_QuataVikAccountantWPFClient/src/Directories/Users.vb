@@ -310,7 +310,7 @@ Namespace Directories
                     End If
                 Else
                     .Value("Login") = True
-                    .Value("Admin") = True
+                    .Value("Admin") = False
                 End If
 
                 If mode = DialogWindowMode.NewMode Then
