@@ -376,6 +376,21 @@ Public Class WFeesHoldsDataView
             End With
         End If
 
+        ' The pension flags exist only for the pension codes. EditStandardValidation reads them
+        ' under the same code tests, so the checks must stay in step.
+        If row.Code.Inlist("941", "942", "943", "945") Then
+            With dialog.AddBooleanControl("EmployerPension", Accountant.BusinessObjects.Resources.Resources.EmployerPension, False)
+                .IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                .IsChecked = row.EmployerPension
+            End With
+            If row.Code = "941" OrElse row.Code = "945" Then
+                With dialog.AddBooleanControl("MandatoryPension", Accountant.BusinessObjects.Resources.Resources.MandatoryPension, False)
+                    .IsReadOnly = (mode = DialogWindowMode.ViewMode)
+                    .IsChecked = row.MandatoryPension
+                End With
+            End If
+        End If
+
         ' Codes 990, 991, 942 and 943 get no account control. EditStandardValidation skips AccCode
         ' for the same four codes and keeps the stored account instead.
         If row.Code <> "990" AndAlso row.Code <> "991" AndAlso row.Code <> "942" AndAlso row.Code <> "943" Then
