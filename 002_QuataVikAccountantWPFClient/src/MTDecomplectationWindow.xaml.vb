@@ -649,19 +649,18 @@ Public Class MTDecomplectationWindow
                                 .RowID = maxRowId
                             End With
 
-                            ' SummaPart is taken here from the quantity before it is divided by
-                            ' ComplectQTY below, so its order against that division decides the
-                            ' stored sum. Example: QTY 2, kit quantity 3 gives 6; SummPart 1.5
-                            ' gives SummaPart 9; ComplectQTY 2 then leaves Quantity 3 while
-                            ' SummaPart stays 9.
-                            MTDecomplectationSpecificationRowRow.SummaPart =
-                                                RoundAs(MTComplectsPartsRowRow.SummPart * MTDecomplectationSpecificationRowRow.Quantity, 4)
                             ' A zero ComplectQTY leaves the quantity undivided.
                             If MTComplectsPartsRowRow.ComplectQTY <> 0 Then
                                 MTDecomplectationSpecificationRowRow.Quantity =
                                     RoundAs(MTDecomplectationSpecificationRowRow.Quantity / MTComplectsPartsRowRow.ComplectQTY,
                                             4)
                             End If
+                            ' SummaPart is taken from the quantity after it is divided by
+                            ' ComplectQTY above, so it is the price times the final quantity.
+                            ' Example: QTY 2, kit quantity 3 gives 6; ComplectQTY 2 leaves
+                            ' Quantity 3; SummPart 1.5 then gives SummaPart 4.5.
+                            MTDecomplectationSpecificationRowRow.SummaPart =
+                                                RoundAs(MTComplectsPartsRowRow.SummPart * MTDecomplectationSpecificationRowRow.Quantity, 4)
                             MTComplectPartsList.Add(MTDecomplectationSpecificationRowRow)
                             maxRowId += 1
                         End If
