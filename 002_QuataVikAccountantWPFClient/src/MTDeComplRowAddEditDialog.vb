@@ -319,7 +319,6 @@ Public Class MTDeComplRowAddEditDialog
             ' Only Copy mode creates a row, so every other mode needs a source row.
             If Mode = DialogWindowMode.NewMode Then
                 sRow = New MTDecomplectationSpecificationRow(doc)
-                mMTDecomplectationList.Add(sRow)
             Else
                 sRow = mSourceRow
             End If
@@ -346,7 +345,9 @@ Public Class MTDeComplRowAddEditDialog
                     ' reuse this one. AddedRows tells the caller how many rows were appended.
                     mMaxRowID += 1
                     AddedRows += 1
-                    ' The new row was appended above, so its index is the last one.
+                    ' The new row is appended only once its fields are filled, so a failed
+                    ' save leaves no empty row, and its index is the last one.
+                    mMTDecomplectationList.Add(sRow)
                     rArgs.rowNumber = mMTDecomplectationList.Count - 1
                     mMTDecomplectationGrid.InnerAddRow(rArgs)
                 End If

@@ -229,9 +229,6 @@ Public Class MTIncomeRemRowAddEditDialog
             Dim sourceRow As MTIncomeRem.MTIncomeRemSpecificationRow
             If Mode = DialogWindowMode.NewMode Then
                 sourceRow = New MTIncomeRem.MTIncomeRemSpecificationRow(doc)
-                ' The new row is appended before its fields are filled, so it is the last item
-                ' when rowNumber is computed below.
-                mMTIncomeRemList.Add(sourceRow)
             Else
                 sourceRow = Me.sourceRow
             End If
@@ -259,6 +256,9 @@ Public Class MTIncomeRemRowAddEditDialog
                     ' RowID.
                     mMaxRowId += 1
                     AddedRows += 1
+                    ' The new row is appended only once its fields are filled, so a failed
+                    ' save leaves no empty row, and it is the last item for rowNumber.
+                    mMTIncomeRemList.Add(sourceRow)
                     args1.rowNumber = mMTIncomeRemList.Count - 1
                     mMTIncomeRemGrid.InnerAddRow(args1)
                 End If
