@@ -286,11 +286,10 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
     Private Sub IncomeRow_WindowValidation(window As DialogWindow, args As DialogWindowValidationArgs) Handles MyBase.WindowValidation
         Try
             Dim MTIncomeRow As MTIncomeSpecificationRow
-            ' In Copy mode a new row is appended to the list before it is filled. Other modes
+            ' In Copy mode a new row is appended to the list once it is filled. Other modes
             ' overwrite the source row in place.
             If Mode = DialogWindowMode.NewMode Then
                 MTIncomeRow = New MTIncomeSpecificationRow(doc)
-                Me.MTIncomeList.Add(MTIncomeRow)
             Else
                 MTIncomeRow = m_SourceRow
             End If
@@ -325,6 +324,7 @@ Public Class MTIncomeRowAddEditDialog : Inherits DialogWindow
                     MaxRowId += 1
                     AddedRows += 1
                     ' The new row is the last item in the list.
+                    Me.MTIncomeList.Add(MTIncomeRow)
                     args2.rowNumber = MTIncomeList.Count - 1
                     MTIncomeGrid.InnerAddRow(args2)
                 End If
