@@ -518,10 +518,10 @@ Inherits PODocumentWindow(Of MTStockTaking)
                                 End If
                             Next
 
-                            ' Details are reloaded only when an existing code is replaced by a
-                            ' different one. A code entered where none was before leaves the other
-                            ' columns as they are.
-                            If (e.OldValue IsNot Nothing) AndAlso (e.OldValue.ToString() <> e.Value.ToString()) Then
+                            ' Details are reloaded when a code is entered where none was before
+                            ' or an existing code is replaced by a different one. The same code
+                            ' entered again leaves the other columns as they are.
+                            If (e.OldValue Is Nothing) OrElse (e.OldValue.ToString() <> e.Value.ToString()) Then
                                 NewMaterial = New Material(Main.BOS, MTCode, False)
                                 MTStockTakingsList(I).MTID = NewMaterial.MTID
                                 ' This lookup filters by storage and material only, not by the
