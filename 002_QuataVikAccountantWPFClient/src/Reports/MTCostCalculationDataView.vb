@@ -19,8 +19,10 @@ Public Class MTCostCalculationDataView
     Private mSupplierCode As String = ""
     Private mSupplierName As String = ""
     Private mBaseDoc As MTIncomeGE = Nothing
+    Private mDialogSupported As Boolean
     Sub New(Optional ByVal BaseISN As Guid = Nothing)
         MyBase.DataProvider = Main.BOS.Data().GetMTCostCalculationDataProvider()
+        mDialogSupported = (BaseISN = Guid.Empty)
         AddParameter("BaseISN", BaseDoc, BaseISN, "", False, Nothing)
         AddParameter("DateBegin", DatePeriodBegin, UI.Settings.HostingEnvironment.DateBegin, "dd/MM/yy", True, Nothing)
         AddParameter("DateEnd", DatePeriodEnd, UI.Settings.HostingEnvironment.DateEnd, "dd/MM/yy", True, Nothing)
@@ -51,7 +53,7 @@ Public Class MTCostCalculationDataView
     Public Overrides ReadOnly Property DialogSupported As Boolean
         Get
             ' The parameter dialog is offered only when no receipt was given to the constructor.
-            Return BaseISN = Guid.Empty
+            Return mDialogSupported
         End Get
     End Property
 
