@@ -794,9 +794,10 @@ Namespace Reports
                 ' PayOrd normally, PassPay when bForPassPay is set.
                 If Not bForPassPay Then xmlMainEl = xmlDoc.CreateElement("PayOrd") Else xmlMainEl = xmlDoc.CreateElement("PassPay")
                 Dim xmlRoot AS System.Xml.XmlElement =
-                        xmlDoc.CreateElement("<gemini:BatchImport xmlns:gemini='http://www.mygemini.com/schemas/mygemini' " +
-                                             "xmlns:xsi='http://www.w3.org/2001/XMLSchema-instance' " +
-                                             "xsi:schemaLocation='http://www.mygemini.com/schemas/mygemini batch_import.xsd'>")
+                        xmlDoc.CreateElement("gemini:BatchImport", "http://www.mygemini.com/schemas/mygemini")
+                xmlRoot.SetAttribute("xmlns:xsi", "http://www.w3.org/2001/XMLSchema-instance")
+                xmlRoot.SetAttribute("schemaLocation", "http://www.w3.org/2001/XMLSchema-instance",
+                                     "http://www.mygemini.com/schemas/mygemini batch_import.xsd")
                 For Each doc AS PayOrd In PayOrders
                     If Not bForPassPay Then
                         xmlMainEl.AppendChild(SerializeOnePayOrd(doc, xmlDoc))
