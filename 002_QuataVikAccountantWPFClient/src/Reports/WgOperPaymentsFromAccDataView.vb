@@ -535,9 +535,8 @@ Namespace Reports
             result.AppendChild(ChildNode)
 
             ChildNode = xmlDoc.CreateElement("gemini:AMOUNT", xNamespace)
-            ' In national currency each employee row carries its own SummaR. In any other currency
-            ' the document's Summ is written for every row. Both are rounded to two decimals.
-            ChildNode.InnerText = If(Doc.CurrCode = Main.BOS.NCC, EmployeeRow.SummaR.RoundAs(2), Doc.Summ.RoundAs(2))
+            ' In any currency each employee row carries its own SummaR, rounded to two decimals.
+            ChildNode.InnerText = EmployeeRow.SummaR.RoundAs(2)
             result.AppendChild(ChildNode)
 
             ChildNode = xmlDoc.CreateElement("gemini:DESCR", xNamespace)
