@@ -232,12 +232,9 @@ Public Class WG_AutoFeeHoldWindow
             If .EmplList.Count > 0 Then
                 ' Выполнение условий запрета для двойного ввода по одному сотруднику
                 For Each row In .EmplList
-                    ' Only rows with a positive SummaR reach the grid. FillDocument rebuilds
-                    ' EmplList from the grid, so rows with zero or negative amounts are
-                    ' dropped when the document is saved again.
-                    If row.SummaR > 0 Then
-                        WGAutoFHList.Add(row)
-                    End If
+                    ' Every stored row reaches the grid, whatever its SummaR, because
+                    ' FillDocument rebuilds EmplList from the grid.
+                    WGAutoFHList.Add(row)
                 Next
 
                 ' The header fields are locked while rows exist, because every row amount was

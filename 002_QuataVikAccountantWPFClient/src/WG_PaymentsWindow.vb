@@ -257,14 +257,12 @@ Public Class WG_PaymentsWindow
       CB_Comment.EditValue = .Comment
 
 
-      ' Only rows with a positive paid amount reach the grid. FillDocument rebuilds EmplList
-      ' from this grid list, so rows with zero or negative SummaR are gone after the next save.
+      ' Every stored row reaches the grid, whatever its paid amount, because FillDocument
+      ' rebuilds EmplList from this grid list.
       WGPaymentsList.Clear()
       If .EmplList.Count > 0 Then
         For Each eRow As WG_ConstFeeHold.WGConstFeeHoldSpecificationRow In .EmplList
-          If eRow.SummaR > 0 Then
-            WGPaymentsList.Add(eRow)
-          End If
+          WGPaymentsList.Add(eRow)
         Next
         ' Once rows exist, the department filter and the load button are locked, so a second
         ' load cannot mix in another department's employees.
