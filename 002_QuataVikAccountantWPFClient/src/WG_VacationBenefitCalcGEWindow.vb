@@ -207,6 +207,9 @@ Public Class WG_VacationBenefitCalcGEWindow
             DC_Date.EditValue = .DocDate
 
             BE_DocNum.EditValue = .DocNum
+            ' Set before the stored rows are loaded, so the period-start handler does not
+            ' recompute them: their month names, working days and sums stay as saved.
+            DC_PeriodStart.EditValue = .PeriodStart
             DC_PeriodEnd.EditValue = .PeriodEnd
             DD_BenefitType.Code = .BenefitType
             ' The employee handler loads a default average wage. Setting the employee before the
@@ -223,10 +226,6 @@ Public Class WG_VacationBenefitCalcGEWindow
                 WGDaySummList.Add(ds)
             Next
             WGDaySummGrid.ItemsSource = WGDaySummList
-            ' Set only after the rows are loaded, so the period-start handler finds them and
-            ' recomputes month names, working days and sums from the current timesheet and average
-            ' wage. Wherever working days are nonzero, this replaces the stored sums.
-            DC_PeriodStart.EditValue = .PeriodStart
             WGDaySummGrid.Grid.RefreshData()
         End With
     End Sub
