@@ -191,9 +191,6 @@ Partial Module modDocumentWindow
                     .MaxRowId = mRowId
                     .VATType = "2"
 
-                    CalcSummAndSummVAT(mMTInvoice)
-
-
                     ' When no partner matches, BuyerCode stays unset and the VAT type stays "2".
                     ' Only a partner that is not a VAT payer switches it to "3".
                     Dim b As BusinessObjects.Partner = GetPartnerDoc(.BuyerTaxCode, .BuyerName, .ShippingAddressEnd, False, "")
@@ -201,6 +198,8 @@ Partial Module modDocumentWindow
                         .BuyerCode = b.PartCode
                         If Not b.VATPayer Then .VATType = "3"
                     End If
+
+                    CalcSummAndSummVAT(mMTInvoice)
 
                     Dim SaleDbAccount = Main.BOS.Params.SaleDbAccount
                     ' The parameter overrides the account only when it is not blank.

@@ -178,15 +178,15 @@ Partial Module modDocumentWindow
                     ' gives 3.
                     .MaxRowId = RowID
                     .VATType = "2"
-                    ' This runs before the partner lookup below, so the totals are computed
-                    ' while VATType is still "2".
-                    CalcSummAndSummVAT(myRetFromCustomer)
                     ' When no partner is found, BuyerCode stays unset and VATType stays "2".
                     Dim mPartner As Partner = GetPartnerDoc(.BuyerTaxCode, .BuyerName, .ShippingAddressEnd, False, "")
                     If Not mPartner Is Nothing Then
                         .BuyerCode = mPartner.PartCode
                         If Not mPartner.VATPayer Then .VATType = "3"
                     End If
+                    ' This runs after the partner lookup, so the totals are computed under the
+                    ' final VATType.
+                    CalcSummAndSummVAT(myRetFromCustomer)
                     ' The account parameters override the document's value only when they are
                     ' not blank.
                     Dim tmpAcc As String = Main.BOS.Params().SaleDbAccount
