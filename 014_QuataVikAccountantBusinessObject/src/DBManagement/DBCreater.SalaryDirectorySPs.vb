@@ -534,14 +534,15 @@ Namespace DBManagement
                     ' ============================================= asp_deleteEmplRowFromWGAverageList
                     DeleteSP("asp_deleteEmplRowFromWGAverageList", Nothing)
 
-                    ' There is no employee filter here. Every average list whose ISN is the fBASE
-                    ' of any WENTRIES row dated @Date is deleted, whichever employee that entry
-                    ' belongs to. The docs-list counterpart also requires a matching @EmplID.
+                    ' Deletes the average list that one of the employee's own WENTRIES rows for
+                    ' @Date points to through fBASE. Other employees' lists stay.
                     .CommandText = "CREATE PROCEDURE asp_deleteEmplRowFromWGAverageList " & _
-                      "  @Date smalldatetime  " & _
+                      "  @EmplID int " & _
+                      ", @Date smalldatetime  " & _
                       "  AS " & _
                       "    DELETE FROM WGAVERAGELIST " & _
-                      "    WHERE fISN IN (SELECT fBASE FROM WENTRIES AS E WHERE E.fDATE = @Date) "
+                      "    WHERE fISN IN (SELECT fBASE FROM WENTRIES AS E WHERE E.fEMPLID = @EmplID " & _
+                      "                                                     AND E.fDATE = @Date) "
                     .ExecuteNonQuery()
 
                     ' ============================================= asp_LoadWGAverageList
