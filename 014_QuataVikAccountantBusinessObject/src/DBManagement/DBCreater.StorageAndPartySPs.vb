@@ -179,11 +179,9 @@ Namespace DBManagement
 
 
                     Me.DeleteSP("asp_editPartyBASE", Nothing)
-                    ' Rows are matched on fMTID, not on the party key. Every PARTIES row of that
-                    ' material gets the same @PartyBase and @PartyRow, and its global party is set
-                    ' to that same pair. All the material's batches therefore collapse onto one
-                    ' key, and later calls to asp_editParty, asp_editPartyCost and
-                    ' asp_editPartyExpiredDate will touch all of them.
+                    ' Matched on the material and @PartyRow, e.g. the shared row -2 of an
+                    ' average-cost material, which gets the new @PartyBase as its own global party.
+                    ' The material's other batches stay as they are.
                     .CommandText = "CREATE PROCEDURE asp_editPartyBASE " _
                         & "  @Date smalldatetime " _
                         & ", @PartyBase uniqueIdentifier " _
@@ -200,7 +198,7 @@ Namespace DBManagement
                         & "        , fGLOBALPARTYBASE = @PartyBase, fGLOBALPARTYROW = @PartyRow " _
                         & "        , fDATE = @Date, fMTID = @MTID, fTRANS = @Trans " _
                         & "        , fPARTID = @PartID, fCOST = @Cost, fCOSTVAT = @CostVAT, fVAT = @VAT " _
-                        & "    WHERE fMTID = @MTID "
+                        & "    WHERE fMTID = @MTID And fPARTYROW = @PartyRow "
                     .ExecuteNonQuery()
 
 
