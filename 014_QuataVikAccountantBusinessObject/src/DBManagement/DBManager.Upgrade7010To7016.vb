@@ -146,7 +146,7 @@ Namespace DBManagement
                         .CommandTimeout = 3600
                         .CommandText = " ALTER TABLE " & tableName & "    ADD fDEFINCBALACC nvarchar(" & 12 & ")      , fDEFINCDEPACC nvarchar(" & 12 & ")       , fDEFINCEXPACC nvarchar(" & 12 & ")      , fDEFINCCALCLASTDATE smalldatetime       , fDEFINCISDEPRECIATE bit        , fDEFINCUSEFULLIFE smallint      , fDEFINCBALREM money       , fDEFINCDEPREM money      , fDEFINCFULLDEPREM money   "
                         .ExecuteNonQuery()
-                        .CommandText = " UPDATE " & tableName & "    SET fDEFINCBALACC = ''      , fDEFINCDEPACC = ''      , fDEFINCEXPACC = ''      , fDEFINCISDEPRECIATE = 0       , fDEFINCUSEFULLIFE = 0      , fDEFINCBALREM = 0      , fDEFINCDEPREM = 0      , fDEFINCFULLDEPREM = 0  "
+                        .CommandText = " UPDATE " & tableName & "    SET fDEFINCBALACC = ''      , fDEFINCDEPACC = ''      , fDEFINCEXPACC = ''      , fDEFINCCALCLASTDATE = fFINCALCLASTDATE      , fDEFINCISDEPRECIATE = 0       , fDEFINCUSEFULLIFE = 0      , fDEFINCBALREM = 0      , fDEFINCDEPREM = 0      , fDEFINCFULLDEPREM = 0  "
                         .ExecuteNonQuery()
                     End With
                 End Using
@@ -157,9 +157,8 @@ Namespace DBManagement
                 MakeColumnNotNull(tableName, "fDEFINCBALACC", "nvarchar(" & 12 & ")")
                 MakeColumnNotNull(tableName, "fDEFINCDEPACC", "nvarchar(" & 12 & ")")
                 MakeColumnNotNull(tableName, "fDEFINCEXPACC", "nvarchar(" & 12 & ")")
-                ' fDEFINCCALCLASTDATE gets no default in the UPDATE above, so only the rows
-                ' UpdateFARESTTable matched have a date; this NOT NULL change succeeds only if
-                ' every FAREST row was matched.
+                ' fDEFINCCALCLASTDATE starts as fFINCALCLASTDATE in the UPDATE above, so rows
+                ' UpdateFARESTTable doesn't match still have a date here.
                 MakeColumnNotNull(tableName, "fDEFINCCALCLASTDATE", "smalldatetime")
                 MakeColumnNotNull(tableName, "fDEFINCISDEPRECIATE", "bit")
                 MakeColumnNotNull(tableName, "fDEFINCUSEFULLIFE", "smallint")
@@ -191,7 +190,7 @@ Namespace DBManagement
         ''' <summary>
         ''' For each inventory number, takes the largest fOPID among its FACALCLIST rows flagged
         ''' with fDEFINCISDATACHANGED = 1 and stores that operation's fDATE. Inventory numbers with
-        ''' no flagged row are left NULL.
+        ''' no flagged row keep the date they have.
         ''' </summary>
         Private Sub UpdateFARESTTable()
             Using cmd As New SqlClient.SqlCommand
