@@ -432,13 +432,14 @@ Partial Public Class DBManager : Inherits DBManagerBase
                 .CommandText = "ALTER TABLE IBTRANSACTIONS ALTER COLUMN fCOMMENT nvarchar(" & 140 & ") NOT NULL "
                 .ExecuteNonQuery()
 
-                ' Unlike the BANKAM step, this has no existence check, so PK_MTEXPDRAFTLIST must
-                ' exist when it runs.
-                .CommandText = " DROP INDEX PK_MTEXPDRAFTLIST ON MTEXPDRAFTLIST "
+                ' Each index is dropped or built only if needed, so a rerun of this step passes.
+                .CommandText = " IF EXISTS (SELECT name FROM sysindexes WHERE name = 'PK_MTEXPDRAFTLIST') " &
+                               " DROP INDEX PK_MTEXPDRAFTLIST ON MTEXPDRAFTLIST "
                 .ExecuteNonQuery()
                 ' The replacement clustered index is not unique, so rows that repeat this key
                 ' combination are allowed.
                 .CommandText =
+                    " IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'I_MTEXPDRAFTLIST') " &
                     "CREATE CLUSTERED INDEX  I_MTEXPDRAFTLIST ON MTEXPDRAFTLIST " &
                     "(fISN, fROWID, fPARTYBASE, fPARTYROW)"
                 .ExecuteNonQuery()
