@@ -91,10 +91,6 @@ Public Class AccountInBanksDataProvider
                     String.Format(BusinessObjects.Resources.Resources.IncorrectAccInSettlAcc, SettlAccount.Trim, SyntAcc.Trim), "SyntAcc")
             End If
         End If
-        ' This runs only for a row flagged as default, and before the insert.
-        If IsDefault Then
-            UpdateDefaultAccountNotDefault(SettlAccount, Curr)
-        End If
         Using cmd As New SqlCommand
             cmd.Connection = BOS.Connection
             cmd.CommandType = CommandType.StoredProcedure
@@ -119,7 +115,10 @@ Public Class AccountInBanksDataProvider
                     key += " (" + Curr + ")"
                     Throw New ASException(String.Format(Core.Resources.RowWithCodeAlreadyExists, key, Core.Resources.SettlementAccount))
                 End If
-
+                ' This runs only for a row flagged as default, and only once the insert has passed.
+                If IsDefault Then
+                    UpdateDefaultAccountNotDefault(SettlAccount, Curr)
+                End If
             End With
         End Using
         ' This is reached only when nothing above threw, so a rejected insert leaves the TS
@@ -160,7 +159,7 @@ Public Class AccountInBanksDataProvider
                 If CInt(.Parameters("@RowCount").Value) = 0 Then
                     Throw New ASException(Core.Resources.RowChangedWhenEdited)
                 End If
-                ' Unlike Add, the default is cleared only after the update has passed both checks.
+                ' As in Add, the default is cleared only after the update has passed both checks.
                 If IsDefault Then
                     UpdateDefaultAccountNotDefault(SettlAccount, Curr)
                 End If
