@@ -102,11 +102,6 @@ Namespace Directories
         End If
       End If
 
-      ' Runs only for a desk marked default, and before the insert.
-      If isDefault Then
-        UpdateDefaultCashNotDefault(code)
-      End If
-
       Using cmd As New SqlCommand()
         cmd.Connection = BOS.Connection()
         cmd.CommandType = CommandType.StoredProcedure
@@ -141,6 +136,11 @@ Namespace Directories
         End With
       End Using
 
+      ' Runs only for a desk marked default, and after the insert.
+      If isDefault Then
+        UpdateDefaultCashNotDefault(code)
+      End If
+
       ' Bumping the cache timestamp makes ReloadRequired true for lists filled earlier.
       BOS.Cache.Cashes.UpdateTS()
     End Sub
@@ -154,10 +154,6 @@ Namespace Directories
                     ByVal nextNumOut As String, ByVal ecrCrn As String, ByVal ecrIP As String, ByVal ecrPort As String,
                     ByVal ecrPassword As String, ByVal ecrDepWithVAT As String, ByVal ecrDepWithOutVAT As String,
                     ByVal ecrPrintMode As String, ByVal ts As Byte())
-
-      If isDefault Then
-        UpdateDefaultCashNotDefault(code)
-      End If
 
       Using cmd As New SqlCommand()
         cmd.Connection = BOS.Connection()
@@ -195,6 +191,10 @@ Namespace Directories
           End Select
         End With
       End Using
+
+      If isDefault Then
+        UpdateDefaultCashNotDefault(code)
+      End If
 
       BOS.Cache.Cashes.UpdateTS()
     End Sub
@@ -265,7 +265,7 @@ Namespace Directories
     End Function
 
   ''' <summary>
-  ''' Called by Add and Edit only when the desk being saved is marked default, before its own row is
+  ''' Called by Add and Edit only when the desk being saved is marked default, after its own row is
   ''' written.
   ''' </summary>
   Private Sub UpdateDefaultCashNotDefault(ByVal code As String)
