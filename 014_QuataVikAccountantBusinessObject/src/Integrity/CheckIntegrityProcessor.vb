@@ -368,6 +368,12 @@ Namespace Integrity
           TempItem.AccCurrString = .AccCurrString
           TempItem.PartIDNotExistInPartners = .PartIDNotExistInPartners
           TempItem.PartCode = .PartCode
+          TempItem.AccAnalytic1 = .AccAnalytic1
+          TempItem.AccAnalytic2 = .AccAnalytic2
+          TempItem.Analytic1Code = .Analytic1Code
+          TempItem.Analytic2Code = .Analytic2Code
+          TempItem.Analytic1CodeNotExist = .Analytic1CodeNotExist
+          TempItem.Analytic2CodeNotExist = .Analytic2CodeNotExist
 
           CheckAccountMustBeLeafLevel(TempItem, SubSyn, QuataVik.Core.Resources.CheckEntriesIntegrity, True)
 
@@ -382,6 +388,12 @@ Namespace Integrity
           TempItem.AccCurrString = .AccCurrStringCor
           TempItem.PartIDNotExistInPartners = .PartIDCorNotExistInPartners
           TempItem.PartCode = .PartCodeCor
+          TempItem.AccAnalytic1 = .AccAnalytic1Cor
+          TempItem.AccAnalytic2 = .AccAnalytic2Cor
+          TempItem.Analytic1Code = .Analytic1CodeCor
+          TempItem.Analytic2Code = .Analytic2CodeCor
+          TempItem.Analytic1CodeNotExist = .Analytic1CodeCorNotExist
+          TempItem.Analytic2CodeNotExist = .Analytic2CodeCorNotExist
 
           ' Both sides share the de-duplication dictionaries, so an account fault is reported once
           ' whichever side it appears on.

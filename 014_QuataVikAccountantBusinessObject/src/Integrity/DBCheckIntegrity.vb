@@ -172,14 +172,16 @@ Friend Class DBCheckIntegrity
     ''' </summary>
     Public Function GetEntriesCheckIntegrityList() As List(Of ListOfEntriesIntegrity)
         Dim ordDate, ordBase, ordTrans, ordDbCr, ordAcc, ordPartID, ordCur, ordAccCor, ordPartIDCor, ordCurCor, ordLeaf, ordIdent, ordOffBalance, ordType, ordCurrencies, ordLeafCor, ordIdentCor, ordOffBalanceCor, ordTypeCor, ordCurrenciesCor, ordPartCode, ordPartCodeCor, ordDocType As Integer
+        Dim ordAnalytic1, ordAnalytic2, ordAnalytic1Cor, ordAnalytic2Cor, ordAccAnalytic1, ordAccAnalytic2, ordAccAnalytic1Cor, ordAccAnalytic2Cor, ordAnalytic1Code, ordAnalytic2Code, ordAnalytic1CodeCor, ordAnalytic2CodeCor As Integer
         Dim result As New List(Of ListOfEntriesIntegrity)
         Dim item As ListOfEntriesIntegrity
         Using cmd As New SqlCommand
             cmd.Connection = myBOS.Connection()
             cmd.CommandTimeout = 3600
             ' One row is returned per distinct entry line. It carries chart data for both
-            ' accounts, both partner codes and the type of the base document.
-            cmd.CommandText = " SELECT Distinct   E.fDATE, E.fBASE, E.fTRANS, E.fDBCR , E.fACC   , E.fPARTID   , E.fCUR , E.fACCCOR, E.fPARTIDCOR, E.fCURCOR , COADb.fLEAF AS fLEAF, COADb.fIDENT AS fIDENT , COADb.fTYPE AS fTYPE, COADb.fCURRENCIES AS fCURRENCIES , COADb.fOFFBALANCE AS fOFFBALANCE , COACr.fLEAF AS fLEAFCOR, COACr.fIDENT AS fIDENTCOR , COACr.fTYPE AS fTYPECOR, COACr.fCURRENCIES AS fCURRENCIESCOR , COACr.fOFFBALANCE AS fOFFBALANCECOR , PARTDb.fPARTCODE AS fPARTCODE , PARTCr.fPARTCODE AS fPARTCODECOR , D.fDOCTYPE  FROM ENTRIES AS E    LEFT OUTER JOIN CHARTOFACC AS COADb                 ON (E.fACC = COADb.fACC)    LEFT OUTER JOIN CHARTOFACC AS COACr                 ON (E.fACCCOR = COACr.fACC)    LEFT OUTER JOIN PARTNERS AS PARTDb                 ON (E.fPARTID = PARTDb.fPARTID)    LEFT OUTER JOIN PARTNERS AS PARTCr                 ON (E.fPARTIDCOR = PARTCr.fPARTID)    LEFT OUTER JOIN DOCUMENTS AS D                 ON (E.fBASE = D.fISN) "
+            ' accounts, both partner codes, both sides' analytics with their group codes and the
+            ' type of the base document.
+            cmd.CommandText = " SELECT Distinct   E.fDATE, E.fBASE, E.fTRANS, E.fDBCR , E.fACC   , E.fPARTID   , E.fCUR , E.fACCCOR, E.fPARTIDCOR, E.fCURCOR , E.fANALYTIC1, E.fANALYTIC2, E.fANALYTIC1COR, E.fANALYTIC2COR , COADb.fLEAF AS fLEAF, COADb.fIDENT AS fIDENT , COADb.fTYPE AS fTYPE, COADb.fCURRENCIES AS fCURRENCIES , COADb.fOFFBALANCE AS fOFFBALANCE , COADb.fANALYTIC1 AS fACCANALYTIC1, COADb.fANALYTIC2 AS fACCANALYTIC2 , COACr.fLEAF AS fLEAFCOR, COACr.fIDENT AS fIDENTCOR , COACr.fTYPE AS fTYPECOR, COACr.fCURRENCIES AS fCURRENCIESCOR , COACr.fOFFBALANCE AS fOFFBALANCECOR , COACr.fANALYTIC1 AS fACCANALYTIC1COR, COACr.fANALYTIC2 AS fACCANALYTIC2COR , PARTDb.fPARTCODE AS fPARTCODE , PARTCr.fPARTCODE AS fPARTCODECOR , AN1Db.fCODE AS fANALYTIC1CODE, AN2Db.fCODE AS fANALYTIC2CODE, AN1Cr.fCODE AS fANALYTIC1CODECOR, AN2Cr.fCODE AS fANALYTIC2CODECOR , D.fDOCTYPE  FROM ENTRIES AS E    LEFT OUTER JOIN CHARTOFACC AS COADb                 ON (E.fACC = COADb.fACC)    LEFT OUTER JOIN CHARTOFACC AS COACr                 ON (E.fACCCOR = COACr.fACC)    LEFT OUTER JOIN PARTNERS AS PARTDb                 ON (E.fPARTID = PARTDb.fPARTID)    LEFT OUTER JOIN PARTNERS AS PARTCr                 ON (E.fPARTIDCOR = PARTCr.fPARTID)    LEFT OUTER JOIN ANALYTICGROUPS1 AS AN1Db                 ON (E.fANALYTIC1 = AN1Db.fCODE)    LEFT OUTER JOIN ANALYTICGROUPS2 AS AN2Db                 ON (E.fANALYTIC2 = AN2Db.fCODE)    LEFT OUTER JOIN ANALYTICGROUPS1 AS AN1Cr                 ON (E.fANALYTIC1COR = AN1Cr.fCODE)    LEFT OUTER JOIN ANALYTICGROUPS2 AS AN2Cr                 ON (E.fANALYTIC2COR = AN2Cr.fCODE)    LEFT OUTER JOIN DOCUMENTS AS D                 ON (E.fBASE = D.fISN) "
             Using reader As SqlDataReader = cmd.ExecuteReader()
                 With reader
                     ordDate = .GetOrdinal("fDATE")
@@ -205,6 +207,18 @@ Friend Class DBCheckIntegrity
                     ordPartCode = .GetOrdinal("fPARTCODE")
                     ordPartCodeCor = .GetOrdinal("fPARTCODECOR")
                     ordDocType = .GetOrdinal("fDOCTYPE")
+                    ordAnalytic1 = .GetOrdinal("fANALYTIC1")
+                    ordAnalytic2 = .GetOrdinal("fANALYTIC2")
+                    ordAnalytic1Cor = .GetOrdinal("fANALYTIC1COR")
+                    ordAnalytic2Cor = .GetOrdinal("fANALYTIC2COR")
+                    ordAccAnalytic1 = .GetOrdinal("fACCANALYTIC1")
+                    ordAccAnalytic2 = .GetOrdinal("fACCANALYTIC2")
+                    ordAccAnalytic1Cor = .GetOrdinal("fACCANALYTIC1COR")
+                    ordAccAnalytic2Cor = .GetOrdinal("fACCANALYTIC2COR")
+                    ordAnalytic1Code = .GetOrdinal("fANALYTIC1CODE")
+                    ordAnalytic2Code = .GetOrdinal("fANALYTIC2CODE")
+                    ordAnalytic1CodeCor = .GetOrdinal("fANALYTIC1CODECOR")
+                    ordAnalytic2CodeCor = .GetOrdinal("fANALYTIC2CODECOR")
                 End With
                 While reader.Read()
                     item = New ListOfEntriesIntegrity
@@ -219,6 +233,10 @@ Friend Class DBCheckIntegrity
                         .AccCodeCor = reader.GetString(ordAccCor)
                         .PartIDCor = reader.GetInt32(ordPartIDCor)
                         .CurrCodeCor = reader.GetString(ordCurCor)
+                        .Analytic1Code = reader.GetString(ordAnalytic1)
+                        .Analytic2Code = reader.GetString(ordAnalytic2)
+                        .Analytic1CodeCor = reader.GetString(ordAnalytic1Cor)
+                        .Analytic2CodeCor = reader.GetString(ordAnalytic2Cor)
                         ' A null fTYPE is taken to mean the account has no chart row. The other
                         ' chart columns are read only when it is present.
                         If reader.IsDBNull(ordType) Then
@@ -229,6 +247,8 @@ Friend Class DBCheckIntegrity
                             .AccOffBalance = reader.GetBoolean(ordOffBalance)
                             .AccType = reader.GetString(ordType)
                             .AccCurrString = reader.GetString(ordCurrencies)
+                            .AccAnalytic1 = reader.GetBoolean(ordAccAnalytic1)
+                            .AccAnalytic2 = reader.GetBoolean(ordAccAnalytic2)
                         End If
                         If reader.IsDBNull(ordTypeCor) Then
                             .AccCodeCorNotExistInCOA = True
@@ -238,7 +258,15 @@ Friend Class DBCheckIntegrity
                             .AccOffBalanceCor = reader.GetBoolean(ordOffBalanceCor)
                             .AccTypeCor = reader.GetString(ordTypeCor)
                             .AccCurrStringCor = reader.GetString(ordCurrenciesCor)
+                            .AccAnalytic1Cor = reader.GetBoolean(ordAccAnalytic1Cor)
+                            .AccAnalytic2Cor = reader.GetBoolean(ordAccAnalytic2Cor)
                         End If
+                        ' As for the balances, only a non-blank analytic code with no matching
+                        ' group is flagged.
+                        .Analytic1CodeNotExist = Not String.IsNullOrWhiteSpace(.Analytic1Code) AndAlso reader.IsDBNull(ordAnalytic1Code)
+                        .Analytic2CodeNotExist = Not String.IsNullOrWhiteSpace(.Analytic2Code) AndAlso reader.IsDBNull(ordAnalytic2Code)
+                        .Analytic1CodeCorNotExist = Not String.IsNullOrWhiteSpace(.Analytic1CodeCor) AndAlso reader.IsDBNull(ordAnalytic1CodeCor)
+                        .Analytic2CodeCorNotExist = Not String.IsNullOrWhiteSpace(.Analytic2CodeCor) AndAlso reader.IsDBNull(ordAnalytic2CodeCor)
                         If reader.IsDBNull(ordPartCode) Then
                             .PartIDNotExistInPartners = True
                         Else
@@ -1673,9 +1701,13 @@ Friend Class DBCheckIntegrity
         Public AccCurrString As String = ""
         Public AccLeafCor As Boolean, AccIdentCor As Boolean, AccOffBalanceCor As Boolean, AccTypeCor As String = ""
         Public AccCurrStringCor As String = ""
+        Public AccAnalytic1 As Boolean, AccAnalytic2 As Boolean, AccAnalytic1Cor As Boolean, AccAnalytic2Cor As Boolean
 
         Public PartIDNotExistInPartners As Boolean = False, PartIDCorNotExistInPartners As Boolean = False
         Public PartCode As String = "", PartCodeCor As String = ""
+        Public Analytic1Code As String = "", Analytic2Code As String = "", Analytic1CodeCor As String = "", Analytic2CodeCor As String = ""
+        Public Analytic1CodeNotExist As Boolean = False, Analytic2CodeNotExist As Boolean = False
+        Public Analytic1CodeCorNotExist As Boolean = False, Analytic2CodeCorNotExist As Boolean = False
         ''' <summary>
         ''' Stays 0 when the entry's base has no document.
         ''' </summary>
