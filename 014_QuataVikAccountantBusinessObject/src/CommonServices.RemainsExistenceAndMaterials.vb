@@ -302,6 +302,8 @@ Partial Public Class CommonServices
                         .Parameters.Add("@PartID", SqlDbType.Int).Value = intPartID
 
                     End If
+                Else
+                    .CommandText &= "    GROUP BY fCUR "
                 End If
 
                 ' Added in every branch, even when the text has no WHERE. SqlClient binds
