@@ -40,10 +40,10 @@ Partial Public Class CommonServices
         Dim retStr As String = ""
         For Each item As String In columns.SplitSelected
             ' Skips the first 8 characters of each value and converts the rest to money; NULL
-            ' becomes 0 and defaultValue is not applied. The alias takes only the 15th
-            ' character of the column name, so "MAXDatePrice_t3" gives "MaxPrice_t3" and
-            ' "MAXDatePrice_t12" gives "MaxPrice_t1". Names shorter than 15 characters throw.
-            retStr = retStr & " ( CASE WHEN " & item & " IS NULL THEN 0 " & "ELSE  CONVERT (money , SUBSTRING( " & item & ", 9, LEN(" & item & ") - 8))  END " & ") AS MaxPrice_t" & item.Substring(14, 1) & " , "
+            ' becomes 0 and defaultValue is not applied. The alias takes the column name from
+            ' its 15th character on, so "MAXDatePrice_t3" gives "MaxPrice_t3" and
+            ' "MAXDatePrice_t12" gives "MaxPrice_t12". Names shorter than 14 characters throw.
+            retStr = retStr & " ( CASE WHEN " & item & " IS NULL THEN 0 " & "ELSE  CONVERT (money , SUBSTRING( " & item & ", 9, LEN(" & item & ") - 8))  END " & ") AS MaxPrice_t" & item.Substring(14) & " , "
         Next
         If Not String.IsNullOrWhiteSpace(retStr) Then retStr = retStr.Substring(0, retStr.Length - 2)
         Return retStr

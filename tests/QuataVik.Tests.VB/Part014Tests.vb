@@ -351,4 +351,13 @@ Public Class Part014Tests
         Assert.Throws(Of FormatException)(Function() GE.TBC.AccountStatement.Parse(LoadStatement(xml)))
     End Sub
 
+    ' The stock report's price columns: each MAXDatePrice_tN is read back under MaxPrice_tN, so a
+    ' type of two digits keeps both in its alias.
+    <Fact>
+    Public Sub MaxPriceColumns_TwoDigitTypeKeepsItsOwnAlias()
+        Dim sql = New BusinessObjectsServer("127.0.0.1").CS().AddingIsNullSubstringClauseToColumns("MAXDatePrice_t1, MAXDatePrice_t12")
+        Assert.Contains("AS MaxPrice_t1 ,", sql)
+        Assert.Contains("AS MaxPrice_t12 ", sql)
+    End Sub
+
 End Class
