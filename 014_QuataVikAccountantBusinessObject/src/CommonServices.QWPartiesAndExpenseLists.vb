@@ -48,10 +48,10 @@ Partial Public Class CommonServices
 				.Parameters.Add("@FADep", SqlDbType.NChar, 3).Value = FADep
 				.Parameters.Add("@EmplID", SqlDbType.Int).Value = GetEmployeeIDFromEmployeeCode(myBOS, EmplCode, Nothing)
 				.Parameters.Add("@MTID", SqlDbType.Int).Value = MTID
-				' DocDate must be supplied. Its default, Nothing, is the year 1, which
-				' SmallDateTime cannot hold, since that type only covers 1900 to 2079. Dates are
+				' An omitted DocDate, Nothing, is the year 1, which SmallDateTime cannot hold,
+				' since that type only covers 1900 to 2079, so it takes today's lots. Dates are
 				' also rounded to the minute.
-				.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = DocDate
+				.Parameters.Add("@Date", SqlDbType.SmallDateTime).Value = If(DocDate = Nothing, Today, DocDate)
 
 				Using MyReader As SqlDataReader = .ExecuteReader
 					With MyReader
