@@ -14,10 +14,10 @@ Partial Public Class FormulaEngine
 #Region "Methods: Currency"
 
     ''' <summary>
-    ''' Callers see the result as an OLE Automation Currency value. The Decimal from GetROE is
-    ''' narrowed to Double on return.
+    ''' Callers see the result as an OLE Automation Double (R8) value, the type formulas compute
+    ''' in. The Decimal from GetROE is narrowed to Double on return.
     ''' </summary>
-    Public Function ROE(sum As Decimal) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function ROE(sum As Decimal) As <MarshalAs(UnmanagedType.R8)> Double
         ' The source is always the national currency, so this converts an NCC amount into cur2.
         Dim cur1 As String = BOS.NCC
         Dim cur2 As String = BOS.NCC
