@@ -13,9 +13,9 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Optional arguments are start date, end date, debit currency code, and a fourth value passed
     ''' on as the credit-side currency code. Returns the national-currency amount, handed to COM
-    ''' callers as CURRENCY with four decimal places.
+    ''' callers as a Double (R8), the type formulas compute in.
     ''' </summary>
-    Public Function TurnDbCr(ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function TurnDbCr(ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pDBegin As Object = Nothing
         Dim pDEnd As Object = Nothing
         Dim pCurrCode As String = ""
@@ -47,7 +47,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Uses CurrCode for both the debit and the credit side and returns the currency amount.
     ''' </summary>
-    Public Function CurTurnDbCr(ByVal CurrCode As String, ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnDbCr(ByVal CurrCode As String, ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pDBegin As Object = Nothing
         Dim pDEnd As Object = Nothing
 
@@ -69,7 +69,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Like CurTurnDbCr, but the debit and credit sides can have different currency codes.
     ''' </summary>
-    Public Function CurTurnDbCrExt(ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal CurrCodeDb As String, ByVal CurrCodeCr As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnDbCrExt(ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal CurrCodeDb As String, ByVal CurrCodeCr As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pDBegin As Object = Nothing
         Dim pDEnd As Object = Nothing
 
@@ -118,7 +118,7 @@ Partial Public Class FormulaEngine
     ''' Optional arguments are account code, balance date and currency code. The group functions
     ''' take the date first instead.
     ''' </summary>
-    Public Function RemCrAn(ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemCrAn(ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pRDate As Object = Nothing
         Dim pSyntAcc As String = ""
         Dim pCurrCode As String = ""
@@ -148,7 +148,7 @@ Partial Public Class FormulaEngine
     End Function
 
     ''' <summary> Описание: Отдаёт дебет по счёту на определённый дату и с учётом данного Контрагента. Т.е. сальдо по счёту. </summary>
-    Public Function RemDbAn(ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemDbAn(ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pRDate As Object = Nothing
         Dim pSyntAcc As String = ""
         Dim pCurrCode As String = ""
@@ -176,7 +176,7 @@ Partial Public Class FormulaEngine
     End Function
 
     ''' <summary> Описание: Отдаёт кредит по счёту на определённый дату и с учётом данного Контрагента. Т.е. сальдо по счёту. </summary>
-    Public Function CurRemCrAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemCrAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pRDate As Object = Nothing
         Dim pSyntAcc As String = ""
 
@@ -194,7 +194,7 @@ Partial Public Class FormulaEngine
         Return CDbl(PartnersRemains(False, False, Partners, pDate, pSyntAcc, CurrCode))
     End Function
 
-    Public Function CurRemDbAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemDbAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pRDate As Object = Nothing
         Dim pSyntAcc As String = ""
 
@@ -213,7 +213,7 @@ Partial Public Class FormulaEngine
     End Function
 
     ''' <summary> Отдаёт кредит по счёту на определённый дату и с учётом Контрагентов по группах. </summary>
-    Public Function RemCrByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemCrByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pDate As Object = Nothing
         Dim pSynthAcc As String = ""
         Dim pCurrCode As String = ""
@@ -237,7 +237,7 @@ Partial Public Class FormulaEngine
     End Function
 
     ''' <summary> Отдаёт кредит по счёту на на начало указанного периода и с учётом Контрагентов по группах. </summary>
-    Public Function RemCrByAnGroupS(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemCrByAnGroupS(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pBeginDate As Object = Nothing
         Dim pSynthAcc As String = ""
         Dim pCurrCode As String = ""
@@ -261,7 +261,7 @@ Partial Public Class FormulaEngine
         Return CDbl(PartnersRemains(True, False, "", PBD_1, pSynthAcc, pCurrCode, PartnerGroups))
     End Function
 
-    Public Function RemDbByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemDbByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pDate As Object = Nothing
         Dim pSynthAcc As String = ""
         Dim pCurrCode As String = ""
@@ -284,7 +284,7 @@ Partial Public Class FormulaEngine
     End Function
 
     ''' <summary> Отдаёт дебет по счёту на на начало указанного периода и с учётом Контрагентов по группах. </summary>
-    Public Function RemDbByAnGroupS(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemDbByAnGroupS(ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pBeginDate As Object = Nothing
         Dim pSynthAcc As String = ""
         Dim pCurrCode As String = ""
@@ -308,7 +308,7 @@ Partial Public Class FormulaEngine
         Return CDbl(PartnersRemains(True, True, "", PBD_1, pSynthAcc, pCurrCode, PartnerGroups))
     End Function
 
-    Public Function CurRemCrByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemCrByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pDate As Object = Nothing
         Dim pSynthAcc As String = ""
 
@@ -327,7 +327,7 @@ Partial Public Class FormulaEngine
 
     End Function
 
-    Public Function CurRemDbByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemDbByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr As Object()) As <MarshalAs(UnmanagedType.R8)> Double
         Dim pDate As Object = Nothing
         Dim pSynthAcc As String = ""
 
