@@ -9,9 +9,9 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Credit balance, in currency amounts, of the listed group 2 analytic codes at a date. The sum
     ''' is kept as Decimal and converted to Double only on return. The MarshalAs attribute exposes
-    ''' the result to COM callers as Currency.
+    ''' the result to COM callers as a Double (R8).
     ''' </summary>
-    Public Function CurRemCrAn2(ByVal CurrCode As String, ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function CurRemCrAn2(ByVal CurrCode As String, ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim AnalyticGroup2Code As String = ""
         Dim LastRemDate As Object = Nothing
         Dim RemDate As Date
@@ -33,7 +33,7 @@ Partial Public Class FormulaEngine
     ''' Debit balance, in currency amounts, of the listed group 1 analytic codes at a date. The
     ''' extra values are read in the same way as in CurRemCrAn2.
     ''' </summary>
-    Public Function CurRemDbAn1(ByVal CurrCode As String, ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function CurRemDbAn1(ByVal CurrCode As String, ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim AnalyticGroup1Code As String = ""
         Dim LastRemDate As Object = Nothing
         Dim RemDate As Date
@@ -51,7 +51,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Debit balance, in currency amounts, of the listed group 2 analytic codes at a date.
     ''' </summary>
-    Public Function CurRemDbAn2(ByVal CurrCode As String, ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function CurRemDbAn2(ByVal CurrCode As String, ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim AnalyticGroup2Code As String = ""
         Dim LastRemDate As Object = Nothing
         Dim RemDate As Date
@@ -341,7 +341,7 @@ Partial Public Class FormulaEngine
     ''' 5) Անալիտիկ 1
     ''' 6) Անալիտիկ 2
     ''' </summary>
-    Public Function TurnDbAccGr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function TurnDbAccGr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim LastDate As Object = Nothing
         Dim PartCode As String = ""
@@ -374,7 +374,7 @@ Partial Public Class FormulaEngine
     ''' 5) Անալիտիկ 1
     ''' 6) Անալիտիկ 2
     ''' </summary>
-    Public Function TurnCrAccGr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function TurnCrAccGr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim LastDate As Object = Nothing
         Dim PartCode As String = ""
@@ -396,7 +396,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Վերադարձնում է ըստ նշված բաժինների և անալիտիկ խմբերի գումարը դեբետ/կրեդիտ շրջանառությունների բանաձեւի սկզբունքով։
     ''' </summary>
-    Public Function TurnDbCrAccGr(ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function TurnDbCrAccGr(ByVal SyntAccountDb As String, ByVal SyntAccountCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim LastDate As Object = Nothing
         Dim PartCode As String = ""

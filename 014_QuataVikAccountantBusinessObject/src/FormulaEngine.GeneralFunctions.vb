@@ -219,7 +219,7 @@ Partial Public Class FormulaEngine
         End If
     End Function
 
-    Public Overloads Function IIf(ByVal Condition As Boolean, ByVal ExpressionTrue As Double, ByVal ExpressionFalse As Double) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Overloads Function IIf(ByVal Condition As Boolean, ByVal ExpressionTrue As Double, ByVal ExpressionFalse As Double) As <MarshalAs(UnmanagedType.R8)> Double
         If Condition Then
             Return ExpressionTrue
         Else
@@ -249,7 +249,7 @@ Partial Public Class FormulaEngine
     ''' <param name="FormulaCodes"></param>
     ''' <param name="Arr"></param>
     ''' <returns></returns>
-    Public Function f(ByVal FormulaCodes As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function f(ByVal FormulaCodes As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         ' Arr(0) is the period start and Arr(1) the period end. Either may be missing or Nothing.
         ' CDate throws if the value cannot be read as a date.
         Dim DateBegin As Object = Nothing
@@ -327,7 +327,7 @@ Partial Public Class FormulaEngine
     End Function
 
 
-    Public Function EvalSum(ByVal FormulaTxt As String) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function EvalSum(ByVal FormulaTxt As String) As <MarshalAs(UnmanagedType.R8)> Double
         ' No wrapping here, so errors reach the caller as thrown.
         Return SC.CompileDynamic(FormulaTxt).Evaluate()
     End Function
@@ -339,7 +339,7 @@ Partial Public Class FormulaEngine
     ''' <param name="DateBeginEnd">Если включен учет периода (Date1,Date2). Дата z(DateBegin) и z(DateEnd)</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function Sum(ByVal CodsForSum As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function Sum(ByVal CodsForSum As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         ' Unlike f, the period is written straight to DateFirst and DateLast, and then every code
         ' is evaluated with that same period.
@@ -362,7 +362,7 @@ Partial Public Class FormulaEngine
         Return res
     End Function
 
-    Public Function AsRound(ByVal Number As Double, ByVal Precision As Integer) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function AsRound(ByVal Number As Double, ByVal Precision As Integer) As <MarshalAs(UnmanagedType.R8)> Double
         ' Converting to Decimal throws OverflowException for NaN, infinity or values beyond the
         ' Decimal range.
         Return New Decimal(Number).RoundAs(Precision)
@@ -621,14 +621,14 @@ Partial Public Class FormulaEngine
     ''' The key is "SUMMACUR" plus the row number, e.g. "SUMMACUR2". A missing row throws here,
     ''' while SUMROE returns 0 for the same case.
     ''' </summary>
-    Public Function SUMMA(ByVal rownum As Integer) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function SUMMA(ByVal rownum As Integer) As <MarshalAs(UnmanagedType.R8)> Double
         If DictPatternSumValues.ContainsKey(GetPrephix(PatternCalcMode.SummaCurr) & rownum) Then
             Return DictPatternSumValues(GetPrephix(PatternCalcMode.SummaCurr) & rownum)
         Else
             Throw New ASException("SUMMA(" & rownum & ") Invalid formula!")
         End If
     End Function
-    Public Function SUMMANC(ByVal rownum As Integer) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function SUMMANC(ByVal rownum As Integer) As <MarshalAs(UnmanagedType.R8)> Double
         If DictPatternSumValues.ContainsKey(GetPrephix(PatternCalcMode.SummaNCC) & rownum) Then
             Return DictPatternSumValues(GetPrephix(PatternCalcMode.SummaNCC) & rownum)
         Else
@@ -666,7 +666,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Both currencies default to the national currency from BOS.NCC().
     ''' </summary>
-    Public Function SUMROE(ByVal rownum As Integer) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function SUMROE(ByVal rownum As Integer) As <MarshalAs(UnmanagedType.R8)> Double
         Dim DBCurr As String = BOS.NCC()
         Dim CRCurr As String = BOS.NCC()
         Dim SummaCurr As Decimal = 0

@@ -153,7 +153,7 @@ Partial Public Class FormulaEngine
 
 
 #Region "Materials"
-    Public Function MTRemSum(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTRemSum(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim ToDate As Object = Nothing
         Dim SetupCode As String = ""
         Dim StSummType As SummaTypes
@@ -180,7 +180,7 @@ Partial Public Class FormulaEngine
         Return MTRemainsSumm(StSummType, LastDate, SetupCode, Materials)
     End Function
 
-    Public Function MTGroupRemSum(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupRemSum(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim ToDate As Object = Nothing
         Dim SetupCode As String = ""
         Dim StSummType As SummaTypes
@@ -268,7 +268,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Քանակ Մնացորդի դաշտ</returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Public Function MTRemCount(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTRemCount(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim ToDate As Object = Nothing
         Dim SetupCode As String = ""
 
@@ -299,7 +299,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Քանակ Մնացորդի դաշտ</returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Public Function MTGroupRemCount(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupRemCount(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim ToDate As Object = Nothing
         Dim SetupCode As String = ""
 
@@ -334,7 +334,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Քանակ * Գին մնացորդները </returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Function MTRemPriceSum(PriceType As String, Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Function MTRemPriceSum(PriceType As String, Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         ' This function has no access modifier. A class member declared that way is Public in
         ' Visual Basic, so it is exposed like the others.
         Dim ToDate As Object = Nothing
@@ -371,7 +371,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Քանակ * Գին մնացորդները </returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Function MTGroupRemPriceSum(PriceType As String, MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Function MTGroupRemPriceSum(PriceType As String, MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim ToDate As Object = Nothing
         Dim SetupCode As String = ""
 
@@ -415,7 +415,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Ըստ նշված պայմանների Ցույց տալ մուտքի գումարը նյութով</returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Public Function MTTurnInSum(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTTurnInSum(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim DocType As String = ""
@@ -471,7 +471,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Ըստ նշված պայմանների Ցույց տալ մուտքի գումարը նյութերով</returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Public Function MTGroupTurnInSum(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupTurnInSum(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim DocType As String = ""
@@ -522,7 +522,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Ըստ նշված պայմանների Ցույց տալ մուտքի տևլաշարժի տարեկան թվի Քանակի դաշտը նյութով</returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Public Function MTTurnInCount(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTTurnInCount(Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim DocType As String = ""
@@ -565,7 +565,7 @@ Partial Public Class FormulaEngine
     ''' </code></param>
     ''' <returns>Ըստ նշված պայմանների Ցույց տալ մուտքի տևլաշարժի տարեկան թվի Քանակի դաշտը նյութով</returns>
     ''' <remarks>Առանձին մնացած արժեքների համար պետք նշել Nothing</remarks>
-    Public Function MTGroupTurnInCount(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupTurnInCount(MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim DocType As String = ""

@@ -16,7 +16,7 @@ Partial Public Class FormulaEngine
 #Region "IFormulaEngine Members"
 
 
-    Public Function MTCostSaleSumByPartner(ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTCostSaleSumByPartner(ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim LastDate As Object = Nothing
         Dim Partner As String = ""
@@ -40,7 +40,7 @@ Partial Public Class FormulaEngine
         Return Convert.ToDouble(GetMTCostSaleSumByPartner(SummaType, Materials, StartDateD, LastDateD, PrGroup, "", Partner))
     End Function
 
-    Public Function MTGroupSaleSum(ByVal bGetQty As Boolean, ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupSaleSum(ByVal bGetQty As Boolean, ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim LastDate As Object = Nothing
         Dim Partner As String = ""
@@ -74,7 +74,7 @@ Partial Public Class FormulaEngine
         Return Convert.ToDouble(Sum)
     End Function
 
-    Public Function MTSaleSumByPRGroup(ByVal bGetQty As Boolean, ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTSaleSumByPRGroup(ByVal bGetQty As Boolean, ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim LastDate As Object = Nothing
         Dim Partner As String = ""
@@ -94,7 +94,7 @@ Partial Public Class FormulaEngine
         Return Convert.ToDouble(GetMTSaleSum(bGetQty, SummaType, Materials, StartDateD, LastDateD, Partner, PrGroup, ""))
     End Function
 
-    Public Function MTGroupSaleSumByPRGroup(ByVal bGetQty As Boolean, ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupSaleSumByPRGroup(ByVal bGetQty As Boolean, ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim LastDate As Object = Nothing
         Dim Partner As String = ""

@@ -26,7 +26,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Անբաժանելի ելքի գումար
     ''' </summary>
-    Public Function MTTurnOutSum(ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTTurnOutSum(ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -79,7 +79,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Անբաժանելի խմբի համախառն ելք
     ''' </summary>
-    Public Function MTGroupTurnOutSum(ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupTurnOutSum(ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -132,7 +132,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Անբաժանելի ելքի որակական
     ''' </summary>
-    Public Function MTTurnOutCount(ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTTurnOutCount(ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -168,7 +168,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Անբաժանելի խմբի համախառն ելք
     ''' </summary>
-    Public Function MTGroupTurnOutCount(ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTGroupTurnOutCount(ByVal MTGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -212,7 +212,7 @@ Partial Public Class FormulaEngine
     ''' Անբաժանելի ցանկացած փաստաթղթում տեղափոխելու տեսակի գործողությամբ ելքի գումարը
     ''' </summary>
     Public Function MTTurnOperSum(ByVal Materials As String, ByVal OpType As String,
-                        ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                        ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -249,7 +249,7 @@ Partial Public Class FormulaEngine
     '''  Անբաժանելի խմբի համախառն տեղափոխելու տեսակի գործողությամբ ելքի գումարը
     ''' </summary>
     Public Function MTGroupTurnOperSum(ByVal MTGroups As String, ByVal OpType As String,
-                                       ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                                       ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -291,7 +291,7 @@ Partial Public Class FormulaEngine
     ''' Անբաժանելի ցանկացած փաստաթղթում տեղափոխելու տեսակի գործողությամբ ելքի քանակը
     ''' </summary>
     Public Function MTTurnOperCount(ByVal Materials As String, ByVal OpType As String,
-                        ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                        ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -319,7 +319,7 @@ Partial Public Class FormulaEngine
     '''  Անբաժանելի խմբի համախառն տեղափոխելու տեսակի գործողությամբ ելքի քանակը
     ''' </summary>
     Public Function MTGroupTurnOperCount(ByVal MTGroups As String, ByVal OpType As String,
-                                       ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                                       ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -359,7 +359,7 @@ Partial Public Class FormulaEngine
     ''' <param name="StorageOut">Վերջնակետ</param>
     ''' <param name="Arr">Սկզբի ամսաթիվ, Ավարտ ամսաթվ</param>
     Public Function MTMoveSum(ByVal Materials As String, ByVal StorageIn As String, ByVal StorageOut As String,
-                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -388,7 +388,7 @@ Partial Public Class FormulaEngine
     ''' <param name="StorageOut">Վերջնակետ</param>
     ''' <param name="Arr">Սկզբի ամսաթիվ, Ավարտ ամսաթվ</param>
     Public Function MTGroupMoveSum(ByVal MTGroups As String, ByVal StorageIn As String, ByVal StorageOut As String,
-                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -419,7 +419,7 @@ Partial Public Class FormulaEngine
     ''' <param name="StorageOut">Վերջնակետ</param>
     ''' <param name="Arr">Սկզբի ամսաթիվ, Ավարտ ամսաթվ</param>
     Public Function MTMoveCount(ByVal Materials As String, ByVal StorageIn As String, ByVal StorageOut As String,
-                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -446,7 +446,7 @@ Partial Public Class FormulaEngine
     ''' <param name="StorageOut">Վերջնակետ</param>
     ''' <param name="Arr">Սկզբի ամսաթիվ, Ավարտ ամսաթվ</param>
     Public Function MTGroupMoveCount(ByVal MTGroups As String, ByVal StorageIn As String, ByVal StorageOut As String,
-                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+                              ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
 
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
@@ -477,7 +477,7 @@ Partial Public Class FormulaEngine
     ''' <param name="bGetQty">True եթե վերադարձվում է որակական արտահայտությունը հակառակ դեպքում՝ դրամային</param>
     ''' <param name="Materials">Անբաժանելի ծածկագիր</param>
     ''' <param name="Arr">Սկզբի ամսաթիվ, Ավարտ ամսաթվ, Գործող դրամանիշ, Գույք գնորդի ծածկագիր, Գումարի տեսակ</param>
-    Public Function MTSaleSum(ByVal bGetQty As Boolean, ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function MTSaleSum(ByVal bGetQty As Boolean, ByVal Materials As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SDate As Object = Nothing
         Dim LDate As Object = Nothing
         Dim Cur As String = ""

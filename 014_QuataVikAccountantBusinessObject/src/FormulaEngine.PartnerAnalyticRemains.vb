@@ -11,9 +11,9 @@ Partial Public Class FormulaEngine
     ''' arguments are, in order: Analytic2, account code, date, currency code. A Nothing entry
     ''' keeps its default, so a middle argument can be skipped. A date that CDate cannot convert
     ''' throws InvalidCastException. The Decimal result is returned as Double and marshaled to
-    ''' COM as CURRENCY.
+    ''' COM as R8.
     ''' </summary>
-    Public Function PartRemDbByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartRemDbByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim Analytic2 As String = ""
         Dim RemDate As Object = Nothing
         Dim Synt As String = ""
@@ -41,7 +41,7 @@ Partial Public Class FormulaEngine
     ''' Same as PartRemDbByAn1 with the analytic roles swapped: Analytic2 is fixed and Arr(0)
     ''' supplies Analytic1.
     ''' </summary>
-    Public Function PartRemDbByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartRemDbByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim Analytic1 As String = ""
         Dim RemDate As Object = Nothing
         Dim Synt As String = ""
@@ -67,7 +67,7 @@ Partial Public Class FormulaEngine
     ''' Credit balance in the transaction currency CurrCode. The optional arguments are
     ''' Analytic2, account code and date. There is no currency slot, since CurrCode is required.
     ''' </summary>
-    Public Function CurPartRemCrByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartRemCrByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim Analytic2 As String = ""
         Dim RemDate As Object = Nothing
         Dim Synt As String = ""
@@ -90,7 +90,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Credit balance in CurrCode with Analytic2 fixed; Arr(0) supplies Analytic1.
     ''' </summary>
-    Public Function CurPartRemCrByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartRemCrByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim Analytic1 As String = ""
         Dim RemDate As Object = Nothing
         Dim Synt As String = ""
@@ -113,7 +113,7 @@ Partial Public Class FormulaEngine
     ''' Debit balance in CurrCode with Analytic1 fixed; optional Analytic2, account code and
     ''' date.
     ''' </summary>
-    Public Function CurPartRemDbByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartRemDbByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim Analytic2 As String = ""
         Dim RemDate As Object = Nothing
         Dim Synt As String = ""
@@ -136,7 +136,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Debit balance in CurrCode with Analytic2 fixed; Arr(0) supplies Analytic1.
     ''' </summary>
-    Public Function CurPartRemDbByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartRemDbByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim Analytic1 As String = ""
         Dim RemDate As Object = Nothing
         Dim Synt As String = ""
@@ -250,7 +250,7 @@ Partial Public Class FormulaEngine
     ''' code, start date, end date and currency code. Missing dates are resolved by GetStartDate
     ''' and GetLastDate.
     ''' </summary>
-    Public Function TurnCrAn(ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function TurnCrAn(ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim Synt As String = ""
@@ -271,7 +271,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Debit turnover in national currency, with the same optional arguments as TurnCrAn.
     ''' </summary>
-    Public Function TurnDbAn(ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function TurnDbAn(ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim Synt As String = ""
@@ -293,7 +293,7 @@ Partial Public Class FormulaEngine
     ''' Credit turnover in the transaction currency CurrCode. The optional arguments are account
     ''' code, start date and end date.
     ''' </summary>
-    Public Function CurTurnCrAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnCrAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim Synt As String = ""
@@ -312,7 +312,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Debit turnover in CurrCode, with the same optional arguments as CurTurnCrAn.
     ''' </summary>
-    Public Function CurTurnDbAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnDbAn(ByVal CurrCode As String, ByVal Partners As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim Synt As String = ""
@@ -333,7 +333,7 @@ Partial Public Class FormulaEngine
     ''' optional argument order differs from CurTurnCrAn: start date, end date, then account
     ''' code. Partners is passed blank so that the group list is used.
     ''' </summary>
-    Public Function CurTurnCrByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnCrByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim Synt As String = ""
@@ -352,7 +352,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Debit counterpart of CurTurnCrByAnGroup, with the same argument order.
     ''' </summary>
-    Public Function CurTurnDbByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnDbByAnGroup(ByVal CurrCode As String, ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
         Dim Synt As String = ""

@@ -13,10 +13,9 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Credit turnover in the national currency. Optional arguments by position are account,
     ''' currency code, start date, end date and sort expression. The Decimal total is widened to
-    ''' Double and reaches COM callers as Currency, which keeps four decimal places, so 12.345678
-    ''' arrives as 12.3457.
+    ''' Double and reaches COM callers as a Double (R8).
     ''' </summary>
-    Public Function PartTurnCrByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartTurnCrByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -45,7 +44,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Same optional arguments as PartTurnCrByAn1, with the credit turnover filtered by Analytic2.
     ''' </summary>
-    Public Function PartTurnCrByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartTurnCrByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -69,7 +68,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Same optional arguments as PartTurnCrByAn1, but returns the debit turnover.
     ''' </summary>
-    Public Function PartTurnDbByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartTurnDbByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -93,7 +92,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Same optional arguments as PartTurnCrByAn1, with the debit turnover filtered by Analytic2.
     ''' </summary>
-    Public Function PartTurnDbByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartTurnDbByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -119,7 +118,7 @@ Partial Public Class FormulaEngine
     ''' are account, sort expression, start date and end date, so slot 1 differs from the
     ''' national-currency functions.
     ''' </summary>
-    Public Function CurPartTurnCrByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartTurnCrByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -141,7 +140,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Same argument layout as CurPartTurnCrByAn1, with the credit turnover filtered by Analytic2.
     ''' </summary>
-    Public Function CurPartTurnCrByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartTurnCrByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -163,7 +162,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Same argument layout as CurPartTurnCrByAn1, but returns the debit turnover.
     ''' </summary>
-    Public Function CurPartTurnDbByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartTurnDbByAn1(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -185,7 +184,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Same argument layout as CurPartTurnCrByAn1, with the debit turnover filtered by Analytic2.
     ''' </summary>
-    Public Function CurPartTurnDbByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurPartTurnDbByAn2(ByVal CurrCode As String, ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim StartDate As Object = Nothing
         Dim EndDate As Object = Nothing
@@ -301,7 +300,7 @@ Partial Public Class FormulaEngine
     ''' Credit remains at a single date, so only an end date is taken. Optional slots are account,
     ''' currency code, end date and sort expression.
     ''' </summary>
-    Public Function PartRemCrByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartRemCrByAn1(ByVal Partners As String, ByVal Analytic1 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim EndDate As Object = Nothing
         Dim CurrCode As String = ""
@@ -324,7 +323,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' Same optional arguments as PartRemCrByAn1, with the remains filtered by Analytic2.
     ''' </summary>
-    Public Function PartRemCrByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function PartRemCrByAn2(ByVal Partners As String, ByVal Analytic2 As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim SyntAccount As String = ""
         Dim EndDate As Object = Nothing
         Dim CurrCode As String = ""

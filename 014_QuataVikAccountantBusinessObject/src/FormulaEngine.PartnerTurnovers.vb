@@ -104,7 +104,7 @@ Partial Public Class FormulaEngine
     ''' CStr cannot convert throws. Only the national-currency turnover is returned, and the result
     ''' is not cached.
     ''' </summary>
-    Public Function TurnCrByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function TurnCrByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDat As Object = Nothing
         Dim EndDat As Object = Nothing
         Dim SyntAccountDb As String = ""
@@ -163,7 +163,7 @@ Partial Public Class FormulaEngine
     ''' The same argument order applies as in TurnCrByAnGroup. Passing True as the first argument to
     ''' GetTurnByPartnerGroups selects the debit side.
     ''' </summary>
-    Public Function TurnDbByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function TurnDbByAnGroup(ByVal PartnerGroups As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDat As Object = Nothing
         Dim EndDat As Object = Nothing
         Dim SyntAccountDb As String = ""
@@ -218,7 +218,7 @@ Partial Public Class FormulaEngine
     ''' The turnover between the debit and credit partners is returned in national currency (IsNCC
     ''' True). Arr is read as in TurnCrByAnGroup.
     ''' </summary>
-    Public Function TurnDbCrAn(ByVal PartnerDb As String, ByVal PartnerCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function TurnDbCrAn(ByVal PartnerDb As String, ByVal PartnerCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDat As Object = Nothing
         Dim EndDat As Object = Nothing
         Dim SyntAccountDb As String = ""
@@ -266,7 +266,7 @@ Partial Public Class FormulaEngine
     ''' The same currency code is applied to both the debit and credit sides, and Arr holds only
     ''' dates and accounts. The foreign-currency turnover is returned.
     ''' </summary>
-    Public Function CurTurnDbCrAn(ByVal CurrCode As String, ByVal PartnerDb As String, ByVal PartnerCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function CurTurnDbCrAn(ByVal CurrCode As String, ByVal PartnerDb As String, ByVal PartnerCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDat As Object = Nothing
         Dim EndDat As Object = Nothing
         Dim SyntAccountDb As String = ""
@@ -301,7 +301,7 @@ Partial Public Class FormulaEngine
     ''' <summary>
     ''' This is like CurTurnDbCrAn, except the debit and credit currencies are given separately.
     ''' </summary>
-    Public Function CurTurnDbCrAnExt(ByVal PartnerDb As String, ByVal PartnerCr As String, ByVal CurrCodeDB As String, ByVal CurrCodeCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function CurTurnDbCrAnExt(ByVal PartnerDb As String, ByVal PartnerCr As String, ByVal CurrCodeDB As String, ByVal CurrCodeCr As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim StartDat As Object = Nothing
         Dim EndDat As Object = Nothing
         Dim SyntAccountDb As String = ""
@@ -397,7 +397,7 @@ ByVal StartDate As Date, ByVal EndDate As Date, ByVal SyntAccountDb As String, B
     ''' <summary>
     ''' Unlike the turnover functions, Arr is read here as partner, date, currency.
     ''' </summary>
-    Public Function RemCrAn1(ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function RemCrAn1(ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim Dat As Object = Nothing
         Dim Partner As String = ""
         Dim CurrCode As String = ""
@@ -433,7 +433,7 @@ ByVal StartDate As Date, ByVal EndDate As Date, ByVal SyntAccountDb As String, B
     ''' <summary>
     ''' This matches RemCrAn1, but remains are read by the second analytic codes.
     ''' </summary>
-    Public Function RemCrAn2(ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function RemCrAn2(ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim Dat As Object = Nothing
         Dim Partner As String = ""
         Dim CurrCode As String = ""
@@ -466,7 +466,7 @@ ByVal StartDate As Date, ByVal EndDate As Date, ByVal SyntAccountDb As String, B
     ''' <summary>
     ''' This differs from RemCrAn1 only in the second flag, which is True.
     ''' </summary>
-    Public Function RemDbAn1(ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function RemDbAn1(ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim Dat As Object = Nothing
         Dim Partner As String = ""
         Dim CurrCode As String = ""
@@ -500,7 +500,7 @@ ByVal StartDate As Date, ByVal EndDate As Date, ByVal SyntAccountDb As String, B
     ''' <summary>
     ''' This differs from RemCrAn2 only in the second flag, which is True.
     ''' </summary>
-    Public Function RemDbAn2(ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function RemDbAn2(ByVal Analytic2s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim Dat As Object = Nothing
         Dim Partner As String = ""
         Dim CurrCode As String = ""
@@ -533,7 +533,7 @@ ByVal StartDate As Date, ByVal EndDate As Date, ByVal SyntAccountDb As String, B
     ''' <summary>
     ''' CurrCode is a required parameter here, so Arr holds only the partner and the date.
     ''' </summary>
-    Public Function CurRemCrAn1(ByVal CurrCode As String, ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Currency)> Double
+    Public Function CurRemCrAn1(ByVal CurrCode As String, ByVal Analytic1s As String, ByVal ParamArray Arr() As Object) As <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.R8)> Double
         Dim Dat As Object = Nothing
         Dim Partner As String = ""
         If Not IsNothing(Arr) Then

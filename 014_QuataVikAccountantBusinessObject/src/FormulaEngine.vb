@@ -110,10 +110,10 @@ Partial Public Class FormulaEngine
 #Region "Remains"
 
     ''' <summary>
-    ''' The Decimal sum is widened to Double for the return, then marshalled to COM as Currency,
-    ''' which keeps four decimal places.
+    ''' The Decimal sum is widened to Double for the return, then marshalled to COM as a Double
+    ''' (R8).
     ''' </summary>
-    Public Function RemCr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemCr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         Dim CurrCode As String = ""
         If IsNothing(Arr) = False Then
@@ -138,7 +138,7 @@ Partial Public Class FormulaEngine
         ' still passed down to the account list and the balance query.
         Return SyntAccountRemains(True, False, SyntAccounts, mPDate, CurrCode)
     End Function
-    Public Function RemDb(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemDb(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         Dim CurrCode As String = ""
         If IsNothing(Arr) = False Then
@@ -161,7 +161,7 @@ Partial Public Class FormulaEngine
     ''' The currency variants read RemainCurr and always take the date from GetLastDate, even when
     ''' called from a pattern.
     ''' </summary>
-    Public Function CurRemCr(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemCr(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         If IsNothing(Arr) = False AndAlso UBound(Arr) >= 0 AndAlso IsNothing(Arr(0)) = False Then
             PDate = CDate(Arr(0))
@@ -169,7 +169,7 @@ Partial Public Class FormulaEngine
         Dim mPDate As Date = GetLastDate(PDate)
         Return SyntAccountRemains(False, False, SyntAccounts, mPDate, CurrCode)
     End Function
-    Public Function CurRemDb(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemDb(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         If IsNothing(Arr) = False AndAlso UBound(Arr) >= 0 AndAlso IsNothing(Arr(0)) = False Then
             PDate = CDate(Arr(0))
@@ -177,7 +177,7 @@ Partial Public Class FormulaEngine
         Dim mPDate As Date = GetLastDate(PDate)
         Return SyntAccountRemains(False, True, SyntAccounts, mPDate, CurrCode)
     End Function
-    Public Function RemCrS(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemCrS(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         Dim CurrCode As String = ""
         If IsNothing(Arr) = False Then
@@ -193,7 +193,7 @@ Partial Public Class FormulaEngine
         ' on the start day itself are left out.
         Return SyntAccountRemains(True, False, SyntAccounts, mPDate.AddDays(-1), CurrCode)
     End Function
-    Public Function RemDbS(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function RemDbS(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         Dim CurrCode As String = ""
         If IsNothing(Arr) = False Then
@@ -207,7 +207,7 @@ Partial Public Class FormulaEngine
         Dim mPDate As Date = GetStartDate(PDate)
         Return SyntAccountRemains(True, True, SyntAccounts, mPDate.AddDays(-1), CurrCode)
     End Function
-    Public Function CurRemCrS(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemCrS(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         If IsNothing(Arr) = False AndAlso UBound(Arr) >= 0 AndAlso IsNothing(Arr(0)) = False Then
             PDate = CDate(Arr(0))
@@ -215,7 +215,7 @@ Partial Public Class FormulaEngine
         Dim mPDate As Date = GetStartDate(PDate)
         Return SyntAccountRemains(False, False, SyntAccounts, mPDate.AddDays(-1), CurrCode)
     End Function
-    Public Function CurRemDbS(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurRemDbS(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PDate As Object = Nothing
         If IsNothing(Arr) = False AndAlso UBound(Arr) >= 0 AndAlso IsNothing(Arr(0)) = False Then
             PDate = CDate(Arr(0))
@@ -321,7 +321,7 @@ Partial Public Class FormulaEngine
 #End Region
 
 #Region "TurnOvers"
-    Public Function TurnCr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function TurnCr(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PStartDate As Object = Nothing
         Dim PEndDate As Object = Nothing
 
@@ -345,7 +345,7 @@ Partial Public Class FormulaEngine
         Dim mPEndDate As Date = GetLastDate(PEndDate)
         Return SyntAccountTurnOvers(True, False, SyntAccounts, mPStartDate, mPEndDate, CurrCode)
     End Function
-    Public Function TurnDb(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function TurnDb(ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PStartDate As Object = Nothing
         Dim PEndDate As Object = Nothing
 
@@ -365,7 +365,7 @@ Partial Public Class FormulaEngine
         Dim mPEndDate As Date = GetLastDate(PEndDate)
         Return SyntAccountTurnOvers(True, True, SyntAccounts, mPStartDate, mPEndDate, CurrCode)
     End Function
-    Public Function CurTurnCr(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnCr(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PStartDate As Object = Nothing
         Dim PEndDate As Object = Nothing
         If IsNothing(Arr) = False Then
@@ -380,7 +380,7 @@ Partial Public Class FormulaEngine
         Dim mPEndDate As Date = GetLastDate(PEndDate)
         Return SyntAccountTurnOvers(IsNCC:=False, IsDebit:=False, SyntAccounts:=SyntAccounts, StartDate:=mPStartDate, EndDate:=mPEndDate, CurrCode:=CurrCode)
     End Function
-    Public Function CurTurnDb(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.Currency)> Double
+    Public Function CurTurnDb(ByVal CurrCode As String, ByVal SyntAccounts As String, ByVal ParamArray Arr() As Object) As <MarshalAs(UnmanagedType.R8)> Double
         Dim PStartDate As Object = Nothing
         Dim PEndDate As Object = Nothing
         If IsNothing(Arr) = False Then
