@@ -327,10 +327,10 @@ Partial Public Class Reconciliation
 
     ''' <summary>
     ''' The copy is built without an ISN, so it is a new unsaved document that carries over the
-    ''' header values and the line lists.
+    ''' header values and copies of the lines, each row belonging to the copy.
     ''' </summary>
     Friend Overrides Function Clone() As Document
-        Return New Reconciliation(Me.BOS) With {.DocDate = DocDate, .CurrCode = CurrCode,
+        Dim res As New Reconciliation(Me.BOS) With {.DocDate = DocDate, .CurrCode = CurrCode,
             .PartnerCode = PartnerCode,
             .PeriodStart = PeriodStart,
             .PeriodEnd = PeriodEnd,
@@ -339,9 +339,18 @@ Partial Public Class Reconciliation
             .OurStartRem = OurStartRem,
             .OurEndRem = OurEndRem,
             .OurVarianceSumm = OurVarianceSumm,
-            .OurCalcsList = OurCalcsList,
-            .PartnerCalcsList = PartnerCalcsList,
-            .ReconcilationAccountsList = ReconcilationAccountsList}
+            .PartnerCalcsList = PartnerCalcsList}
+        For Each Row In OurCalcsList
+            Dim NewRow As New ReconcilationSpecificationRow(res)
+            Row.Clone(NewRow)
+            res.OurCalcsList.Add(NewRow)
+        Next
+        For Each Row In ReconcilationAccountsList
+            Dim NewRow As New ReconcilationAccountSpecificationRow(res)
+            Row.Clone(NewRow)
+            res.ReconcilationAccountsList.Add(NewRow)
+        Next
+        Return res
     End Function
 
 

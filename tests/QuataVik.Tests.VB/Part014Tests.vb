@@ -360,4 +360,19 @@ Public Class Part014Tests
         Assert.Contains("AS MaxPrice_t12 ", sql)
     End Sub
 
+    ' A copied reconciliation holds its own lines: a row added to the copy, as its window adds
+    ' one, leaves the original alone, and the copy's rows validate as one document's list.
+    <Fact>
+    Public Sub Reconciliation_Copy_HoldsItsOwnLines()
+        Dim doc As New Reconciliation(New BusinessObjectsServer("127.0.0.1") With {.ConvertMode = True})
+        doc.OurCalcsList.Add(New Reconciliation.ReconcilationSpecificationRow(doc) With {.Type = "1", .Date = #3/5/2024#, .DBSumm = 10D})
+        Dim clone = GetType(Reconciliation).GetMethod("Clone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim copy = DirectCast(clone.Invoke(doc, Nothing), Reconciliation)
+        copy.OurCalcsList.Add(New Reconciliation.ReconcilationSpecificationRow(copy) With {.Type = "1", .Date = #3/6/2024#, .CRSumm = 5D})
+
+        Assert.Single(doc.OurCalcsList)
+        Assert.Equal(10D, copy.OurCalcsList(0).DBSumm)
+        QuataVik.Core.DocumentGridRow.ValidateList(copy.OurCalcsList)
+    End Sub
+
 End Class
