@@ -88,7 +88,8 @@ Partial Public Class DBManager
 
     ''' <summary>
     ''' Builds one MemOrder per run of adjacent salary entries (fOP 'S', fDBCR 1) that share an
-    ''' fBASE, and stores each in its own transaction. Afterwards all 'S' entries are marked 'M'.
+    ''' fBASE, and stores each in its own transaction. Afterwards the 'S' entries of each stored
+    ''' document are marked 'M'; those of a document whose Store failed stay 'S'.
     ''' TotalCount receives the number of documents built, including any whose Store later failed.
     ''' </summary>
     Friend Sub CreateMemOrdDocumentsForSalaryEntries(ByRef TotalCount As Integer)
@@ -188,7 +189,8 @@ Partial Public Class DBManager
                     .CommandText = " UPDATE ENTRIES  " & _
                                     "SET fOP = 'M' " & _
                                     If(mBOS.UpgradeMode, ", fSYSTEMGENERATE = 0 ", "") & _
-                                    " WHERE fOP = 'S' "
+                                    " WHERE fOP = 'S' " & _
+                                    "   AND fBASE IN (SELECT fISN FROM DOCUMENTS WHERE fDOCTYPE = " & CByte(DocumentType.MemOrderDoc) & ") "
                     .ExecuteNonQuery()
                     '-------------------------------------------------------------------------------------
                 End With
