@@ -162,6 +162,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
                 mBOS.CommitTrans()
             Catch ex As Exception
                 mBOS.RollBackTrans()
+                Throw
             End Try
         End Using
     End Sub
