@@ -557,6 +557,7 @@ Inherits QuataVik.Core.DBManagement.DBManagerBase
             mBOS.CommitTrans()
         Catch ex As Exception
             mBOS.RollBackTrans()
+            Throw
         End Try
 
     End Sub
