@@ -100,11 +100,11 @@ Public Class FANewDepCalcReportDataProvider
 
             strCommandText = " WITH FA AS (" & strMainSelect
 
-            ' Calc must be "1" or "2". Only then is the FA CTE emitted, and the final select joins
-            ' it.
+            ' Calc "1" takes the financial basis and any other value the tax basis, as in
+            ' ProcessDataReaderRow. Either way the FA CTE is emitted, and the final select joins it.
             If Calc = "1" Then
                 strCommandText = strCommandText & ", '1' AS Calc " & " FROM FAINVNUM " & strWhere & "), "
-            ElseIf Calc = "2" Then
+            Else
                 strCommandText = strCommandText & ", '2' AS Calc " & " FROM FAINVNUM " & strWhere & "), "
             End If
 
