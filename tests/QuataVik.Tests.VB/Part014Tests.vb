@@ -375,4 +375,27 @@ Public Class Part014Tests
         QuataVik.Core.DocumentGridRow.ValidateList(copy.OurCalcsList)
     End Sub
 
+    ' The synthetic accounts turnovers with a currency chosen and null rows hidden: a row in
+    ' another currency is left out even when it carries amounts, as it is with null rows shown.
+    <Fact>
+    Public Sub SyntheticTurnovers_ChosenCurrency_LeavesOutOtherCurrencyRows()
+        Dim dp As New Reports.SyntheticAccountsTurnoversDataProvider(New BusinessObjectsServer("127.0.0.1")) With {.CurrCode = "USD"}
+        Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim rowType = GetType(Reports.SyntheticAccountsTurnoversDataProvider).GetNestedType("AccTurnoverRow", Reflection.BindingFlags.NonPublic)
+        Dim coaRows = DirectCast(Activator.CreateInstance(GetType(List(Of )).MakeGenericType(rowType)), Collections.IList)
+        For Each curr In {"USD", ""}
+            Dim row = Activator.CreateInstance(rowType, dp.Schema)
+            rowType.GetProperty("AccCode").SetValue(row, "60")
+            rowType.GetProperty("Path").SetValue(row, "60")
+            rowType.GetProperty("CurrCode").SetValue(row, curr)
+            rowType.GetProperty("TurnOverDbNCC").SetValue(row, 100D)
+            coaRows.Add(row)
+        Next
+        GetType(Reports.SyntheticAccountsTurnoversDataProvider).GetField("COA_Rows", flags).SetValue(dp, coaRows)
+        dp.GetType().BaseType.GetMethod("SetRows", flags).Invoke(dp, {New List(Of Reports.SyntheticAccountsTurnoversDataProvider.DataRow)})
+        dp.GetType().GetMethod("AfterFillRows", flags).Invoke(dp, {Nothing})
+
+        Assert.Equal("USD", Assert.Single(dp.GetRows()).CurrCode)
+    End Sub
+
 End Class

@@ -542,9 +542,9 @@ Namespace Reports
 
                     Dim sw = COA_Rows(iAccTurn)
 
-                    ' With ShowNullRows, only the currency Skip hides a row. Without it, Skip is
-                    ' ignored and the zero test alone decides.
-                    If ShowNullRows Then
+                    ' The currency Skip always hides a row. With ShowNullRows nothing else does;
+                    ' without it, the zero test decides for the rows left.
+                    If ShowNullRows OrElse COA_Rows(iAccTurn).Skip Then
                         bSkip = COA_Rows(iAccTurn).Skip
                     Else
                         If COA_Rows(iAccTurn).StartRemNCC = 0 AndAlso COA_Rows(iAccTurn).TurnOverDbNCC = 0 AndAlso COA_Rows(iAccTurn).TurnOverCrNCC = 0 AndAlso COA_Rows(iAccTurn).StartRemCurr = 0 AndAlso _
