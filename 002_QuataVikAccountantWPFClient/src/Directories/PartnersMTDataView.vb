@@ -865,6 +865,7 @@ Namespace Directories
                 Next
                 CurrentWaybill = Nothing
             Catch ex As Exception
+                Settings.ErrorHandler(ex)
             End Try
             Return InsertCount
         End Function
