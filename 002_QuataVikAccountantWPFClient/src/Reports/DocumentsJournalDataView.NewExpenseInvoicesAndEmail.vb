@@ -318,6 +318,7 @@ Partial Public Class DocumentsJournalDataView
                         End If
                     End If
                 Catch ex As Exception
+                    Settings.ErrorHandler(ex)
                 End Try
                 index = index + 1
                 If isOSVersionWindows8OrGreater Then
@@ -507,6 +508,7 @@ Partial Public Class DocumentsJournalDataView
                         End If
                     End If
                 Catch ex As Exception
+                    Settings.ErrorHandler(ex)
                 End Try
                 index = index + 1
                 If isOSVersionWindows8OrGreater Then
