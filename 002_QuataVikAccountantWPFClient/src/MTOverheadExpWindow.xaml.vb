@@ -645,12 +645,17 @@ Public Class MTOverheadExpWindow
     ''' Spreads the overhead sum over the included rows, in national currency. Rows are weighted
     ''' by their Summa when the distribution base is "1", by Quantity when it is "2", and by
     ''' Quantity × Coeff otherwise. Example: a sum of 100 at rate 450 / base 100 becomes 450.00.
-    ''' Rows with Summa 300 and 600 then get 150.00 and 300.00. Only the "1" distribution type
-    ''' calls this; DistrType "2" keeps amounts typed by hand.
+    ''' Rows with Summa 300 and 600 then get 150.00 and 300.00. Under DistrType "2" nothing is
+    ''' spread: the amounts typed by hand are kept and only the VAT is refreshed.
     ''' </summary>
     Private Sub CE_SummValueChanged()
         ' With no rows there is nothing to spread, and the VAT is not recalculated either.
         If MTOverheadExpsList.Count = 0 Then Exit Sub
+        If DD_DistrType.Code = "2" Then
+            CalcSummVAT()
+            MTOverheadExpGrid.Grid.RefreshData()
+            Exit Sub
+        End If
         Dim Summa As Decimal = 0D
         ' If the rate fails validation, Summa stays 0 and every row's distributed amount is
         ' cleared in the loop below.
