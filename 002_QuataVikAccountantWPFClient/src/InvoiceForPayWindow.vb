@@ -1207,7 +1207,10 @@ Public Class InvoiceForPayWindow
                 ' discount is derived. Example: discount 10 and price 90 give initial price
                 ' 100. Initial price 200 and price 150 give discount 25.
                 row.Price = (CType(e.Value, Decimal))
-                If row.InitPrice = Decimal.Zero Then
+                If row.InitPrice = Decimal.Zero AndAlso row.Discount = 100 Then
+                    row.InitPrice = row.Price
+                    row.Discount = 0
+                ElseIf row.InitPrice = Decimal.Zero Then
                     row.InitPrice = ((row.Price * 100) / (100 - row.Discount)).RoundAs(4)
                 Else
                     row.Discount = ((100 * (row.InitPrice - row.Price)) / row.InitPrice).RoundAs(2)
@@ -1220,7 +1223,10 @@ Public Class InvoiceForPayWindow
                 row.Summa = CDec(e.Value)
                 If row.Quantity > Decimal.Zero Then
                     row.Price = (row.Summa / row.Quantity).RoundAs(4)
-                    If isUsingDiscount Then
+                    If isUsingDiscount AndAlso row.Discount = 100 Then
+                        row.InitPrice = row.Price
+                        row.Discount = 0
+                    ElseIf isUsingDiscount Then
                         row.InitPrice = ((row.Price * 100) / (100 - row.Discount)).RoundAs(4)
                     Else
                         row.InitPrice = row.Price

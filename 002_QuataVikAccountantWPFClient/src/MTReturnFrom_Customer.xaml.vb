@@ -259,7 +259,10 @@ Partial Public Class MTReturnFromCustomerWindow
                     .Summa = ((.Price * .Quantity).RoundAs(2))
                 ElseIf e.Column Is PriceCol Then
                     .Price = CDec(e.Value)
-                    If .InitPrice = 0 Then
+                    If .InitPrice = 0 AndAlso .Discount = 100 Then
+                        .InitPrice = .Price
+                        .Discount = 0
+                    ElseIf .InitPrice = 0 Then
                         ' With no initial price, it is rebuilt from the price and the current
                         ' discount. For example, price 85 at 15% gives 85 * 100 / 85 = 100.0000.
                         .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4)
@@ -277,7 +280,10 @@ Partial Public Class MTReturnFromCustomerWindow
                     If .Quantity > 0 Then
                         .Price = (.Summa / .Quantity).RoundAs(4)
                         If UseDiscount Then
-                            If .InitPrice = 0 Then
+                            If .InitPrice = 0 AndAlso .Discount = 100 Then
+                                .InitPrice = .Price
+                                .Discount = 0
+                            ElseIf .InitPrice = 0 Then
                                 .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4)
                             Else
                                 .Discount = ((100 * (.InitPrice - .Price) / .InitPrice).RoundAs(2))
