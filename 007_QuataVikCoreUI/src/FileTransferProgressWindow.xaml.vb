@@ -65,7 +65,8 @@ Partial Public Class FileTransferProgressWindow
     End Sub
 
     Private Sub worker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles worker.RunWorkerCompleted
-        ' Enabled however the transfer ended; nothing here checks the result.
+        ' A failed transfer shows its error; OK is enabled however the transfer ended.
+        If e.Error IsNot Nothing Then Settings.HostingEnvironment.ErrorHandler(e.Error)
         OKButton.IsEnabled = True
     End Sub
 
