@@ -28,6 +28,7 @@ Partial Public Class TreeViewPanel
     ''' </summary>
     Public ReadOnly Id As Integer
     Private Shared IdCounter As Integer = 1
+    Private Shared IsColumnChooserFocusHandlerRegistered As Boolean
 
     Public Const BestFitMaxRowCount As Integer = 50
 
@@ -66,10 +67,13 @@ Partial Public Class TreeViewPanel
         SetRibbonItemsStates()
 
         ' The class handler applies to every ListBox in the application, not only to this panel's,
-        ' and this runs once per constructed panel.
-        EventManager.RegisterClassHandler(GetType(ListBox),
-                                          ListBox.GotFocusEvent,
-                                          New RoutedEventHandler(AddressOf OnTreeColumnChooserListBoxGotFocus))
+        ' so only the first panel registers it.
+        If Not IsColumnChooserFocusHandlerRegistered Then
+            EventManager.RegisterClassHandler(GetType(ListBox),
+                                              ListBox.GotFocusEvent,
+                                              New RoutedEventHandler(AddressOf OnTreeColumnChooserListBoxGotFocus))
+            IsColumnChooserFocusHandlerRegistered = True
+        End If
 
         ' If the user's filter setting cannot be read, the panel falls back to the Excel-style
         ' filter popup instead of failing to open.
