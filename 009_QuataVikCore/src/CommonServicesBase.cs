@@ -1075,7 +1075,15 @@ namespace QuataVik.Core
                       // edited bank takes the plain name.
                       if (item.State == 8)
                           bankName = "(" + Resources.NotActive + ") " + bankName;
-                      bankProvider.Add(item.Code, bankName, placeOfOperation, item.SWIFTCode);
+                      try
+                      {
+                          bankProvider.Add(item.Code, bankName, placeOfOperation, item.SWIFTCode);
+                      }
+                      catch
+                      {
+                          BOS.RollBackTrans();
+                          throw;
+                      }
                       countAdd++;
 
                       BOS.CommitTrans();
@@ -1088,7 +1096,15 @@ namespace QuataVik.Core
                       {
                           BOS.BeginTrans();
 
-                          bankProvider.Edit(item.Code, item.Name, placeOfOperation, item.SWIFTCode, row.TS);
+                          try
+                          {
+                              bankProvider.Edit(item.Code, item.Name, placeOfOperation, item.SWIFTCode, row.TS);
+                          }
+                          catch
+                          {
+                              BOS.RollBackTrans();
+                              throw;
+                          }
                           countUpdate++;
 
                           BOS.CommitTrans();
