@@ -172,7 +172,12 @@ Partial Public Class AccountantService
             Service.BarCode = ServiceInfo.BarCode
             ' The import runs inside a transaction on the session's business object set.
             context.BOS.BeginTrans()
-            Service.Import(context.BOS, QuataVik.Core.Exchange.ImportMode.PreserveState)
+            Try
+                Service.Import(context.BOS, QuataVik.Core.Exchange.ImportMode.PreserveState)
+            Catch
+                context.BOS.RollBackTrans()
+                Throw
+            End Try
             context.BOS.CommitTrans()
             ' The counter only moves forward when the saved code equals the current
             ' NextService after trimming. That happens when the code was assigned
