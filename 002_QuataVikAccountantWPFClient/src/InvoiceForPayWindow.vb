@@ -1207,10 +1207,8 @@ Public Class InvoiceForPayWindow
                 ' discount is derived. Example: discount 10 and price 90 give initial price
                 ' 100. Initial price 200 and price 150 give discount 25.
                 row.Price = (CType(e.Value, Decimal))
-                If row.InitPrice = Decimal.Zero AndAlso row.Discount = 100 Then
-                    row.InitPrice = row.Price
-                    row.Discount = 0
-                ElseIf row.InitPrice = Decimal.Zero Then
+                If row.InitPrice = Decimal.Zero Then
+                    If row.Discount = 100 Then row.Discount = 0
                     row.InitPrice = ((row.Price * 100) / (100 - row.Discount)).RoundAs(4)
                 Else
                     row.Discount = ((100 * (row.InitPrice - row.Price)) / row.InitPrice).RoundAs(2)
@@ -1223,10 +1221,8 @@ Public Class InvoiceForPayWindow
                 row.Summa = CDec(e.Value)
                 If row.Quantity > Decimal.Zero Then
                     row.Price = (row.Summa / row.Quantity).RoundAs(4)
-                    If isUsingDiscount AndAlso row.Discount = 100 Then
-                        row.InitPrice = row.Price
-                        row.Discount = 0
-                    ElseIf isUsingDiscount Then
+                    If isUsingDiscount Then
+                        If row.Discount = 100 Then row.Discount = 0
                         row.InitPrice = ((row.Price * 100) / (100 - row.Discount)).RoundAs(4)
                     Else
                         row.InitPrice = row.Price

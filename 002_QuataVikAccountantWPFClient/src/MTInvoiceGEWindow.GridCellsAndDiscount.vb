@@ -288,13 +288,12 @@ Partial Public Class MTInvoiceGEWindow
             CurrentRow.Summa = (CurrentRow.Price * CurrentRow.Quantity).RoundAs(2)
         ElseIf e.Column Is PriceCol Then
             CurrentRow.Price = CDec(e.Value)
-            If CurrentRow.InitPrice = 0 AndAlso CurrentRow.Discount = 100 Then
-                CurrentRow.InitPrice = CurrentRow.Price
-                CurrentRow.Discount = 0
-            ElseIf CurrentRow.InitPrice = 0 Then
+            If CurrentRow.InitPrice = 0 Then
                 ' With no initial price, the initial price is rebuilt from the typed price and
                 ' the current discount. For example, a price of 90 with a discount of 10 gives
-                ' 90 * 100 / 90 = 100.0000.
+                ' 90 * 100 / 90 = 100.0000. At 100 percent the discount is reset to 0 instead,
+                ' so both prices are equal.
+                If CurrentRow.Discount = 100 Then CurrentRow.Discount = 0
                 CurrentRow.InitPrice = (CurrentRow.Price * 100 / (100 - CurrentRow.Discount)).RoundAs(4)
             Else
                 ' With an initial price present, the discount is derived from the typed price
@@ -311,10 +310,8 @@ Partial Public Class MTInvoiceGEWindow
                 ' the price stays as it was.
                 CurrentRow.Price = (CurrentRow.Summa / CurrentRow.Quantity).RoundAs(4)
                 If mUseDiscount Then
-                    If CurrentRow.InitPrice = 0 AndAlso CurrentRow.Discount = 100 Then
-                        CurrentRow.InitPrice = CurrentRow.Price
-                        CurrentRow.Discount = 0
-                    ElseIf CurrentRow.InitPrice = 0 Then
+                    If CurrentRow.InitPrice = 0 Then
+                        If CurrentRow.Discount = 100 Then CurrentRow.Discount = 0
                         CurrentRow.InitPrice = (CurrentRow.Price * 100 / (100 - CurrentRow.Discount)).RoundAs(4)
                     Else
                         CurrentRow.Discount = (100 * (CurrentRow.InitPrice - CurrentRow.Price) / CurrentRow.InitPrice).RoundAs(2)

@@ -259,12 +259,11 @@ Partial Public Class MTReturnFromCustomerWindow
                     .Summa = ((.Price * .Quantity).RoundAs(2))
                 ElseIf e.Column Is PriceCol Then
                     .Price = CDec(e.Value)
-                    If .InitPrice = 0 AndAlso .Discount = 100 Then
-                        .InitPrice = .Price
-                        .Discount = 0
-                    ElseIf .InitPrice = 0 Then
+                    If .InitPrice = 0 Then
                         ' With no initial price, it is rebuilt from the price and the current
                         ' discount. For example, price 85 at 15% gives 85 * 100 / 85 = 100.0000.
+                        ' At 100% the discount is reset to 0 instead, so both prices are equal.
+                        If .Discount = 100 Then .Discount = 0
                         .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4)
                     Else
                         ' Otherwise the discount follows from the entered price. For example,
@@ -280,10 +279,8 @@ Partial Public Class MTReturnFromCustomerWindow
                     If .Quantity > 0 Then
                         .Price = (.Summa / .Quantity).RoundAs(4)
                         If UseDiscount Then
-                            If .InitPrice = 0 AndAlso .Discount = 100 Then
-                                .InitPrice = .Price
-                                .Discount = 0
-                            ElseIf .InitPrice = 0 Then
+                            If .InitPrice = 0 Then
+                                If .Discount = 100 Then .Discount = 0
                                 .InitPrice = (.Price * 100D / (100 - .Discount)).RoundAs(4)
                             Else
                                 .Discount = ((100 * (.InitPrice - .Price) / .InitPrice).RoundAs(2))
