@@ -241,7 +241,11 @@ Partial Public Class OptionsWindow
         ' IsChecked.Value throws when the check box is in its indeterminate state, so these
         ' check boxes must hold True or False.
         If Not IsNothing(ck) Then Main.BOS.Params.SetBoolParam(ParId, ck.IsChecked.Value, -1, False) : Exit Sub
-        If Not IsNothing(popupCalc) AndAlso popupCalc.DoValidate() Then Main.BOS.Params.SetDecimalParam(ParId, popupCalc.Value, -1, False) : Exit Sub
+        ' A calculator editor whose value fails validation stores nothing.
+        If Not IsNothing(popupCalc) Then
+            If popupCalc.DoValidate() Then Main.BOS.Params.SetDecimalParam(ParId, popupCalc.Value, -1, False)
+            Exit Sub
+        End If
         ' Convert.ToInt32 rounds a decimal half to even: 2.5 gives 2 and 3.5 gives 4.
         If Not IsNothing(se) Then Main.BOS.Params.SetIntegerParam(ParId, Convert.ToInt32(se.Value), -1, False) : Exit Sub
         If Not IsNothing(edt) Then Main.BOS.Params.SetStringParam(ParId, edt.Text, -1, True) : Exit Sub
