@@ -453,7 +453,9 @@ Public Class AsTableReportTree
         Dim summTable As New XRTable
         summTable.WidthF = reportWidth
         summTable.Padding = New PaddingInfo(3, 3, 1, 1)
-        If summTable.WidthF > contentWidth AndAlso pi.FitToPage AndAlso isPreview Then
+        ' reportWidth already holds contentWidth when the columns were fitted, so the totals keep
+        ' the columns' decision.
+        If fitToPage Then
             fitToPage = True
             summTable.WidthF = contentWidth
         Else
