@@ -313,7 +313,6 @@ Public Class AsTableReportTree
         ' contentWidth.
         If reportWidth > contentWidth AndAlso pi.FitToPage AndAlso isPreview Then
             fitToPage = True
-            reportWidth = contentWidth
         Else
             fitToPage = False
         End If
@@ -354,12 +353,12 @@ Public Class AsTableReportTree
 
         rep = New XRTable
         rep.BeginInit()
-        rep.WidthF = reportWidth
+        rep.WidthF = If(fitToPage, contentWidth, reportWidth)
         rep.Rows.Add(xrRow)
         rep.EndInit()
 
         Dim recTable As New XRTable
-        recTable.WidthF = reportWidth
+        recTable.WidthF = If(fitToPage, contentWidth, reportWidth)
         recTable.BeginInit()
 
         For i As Integer = 0 To grd.VisibleRowCount - 1
@@ -453,9 +452,7 @@ Public Class AsTableReportTree
         Dim summTable As New XRTable
         summTable.WidthF = reportWidth
         summTable.Padding = New PaddingInfo(3, 3, 1, 1)
-        ' reportWidth already holds contentWidth when the columns were fitted, so the totals keep
-        ' the columns' decision.
-        If fitToPage Then
+        If summTable.WidthF > contentWidth AndAlso pi.FitToPage AndAlso isPreview Then
             fitToPage = True
             summTable.WidthF = contentWidth
         Else
